@@ -1,0 +1,12 @@
+using DralaRia.Common.Model;
+
+namespace DralaRia.Common.Model.ActionBarButtons
+{
+    /// <summary>
+    /// Message result that can also ask the client to refresh.
+    /// </summary>
+    public class ActionBarButtonResult : MessageInformation
+    {
+        public bool Refresh;
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace RnD.Common.Attributes
+{
+  [AttributeUsage(AttributeTargets.Property)]
+  public class UnilinkIgnoreMappingAttribute : Attribute
+  {
+  }
+}

@@ -1,0 +1,9 @@
+using System;
+
+
+namespace RnD.Common.Attributes
+{
+  public class UserNameAttribute : Attribute
+  {
+  }
+}

@@ -1,0 +1,25 @@
+using System.Configuration;
+using System;
+
+namespace RnD.Common.Configuration
+{
+    public class Configuration21CFR11
+    {
+        private static bool mIsEnabled;
+        private const string CFRKey = "21CFR11Enabled";
+
+        /// <summary>
+        /// The setting is read again on every call, and any value other than a case-insensitive
+        /// "true" or "false" counts as disabled.
+        /// </summary>
+        public static bool IsEnabled()
+        {
+            // TryParse writes false into the shared field whenever the key is missing or not a
+            // valid boolean, so every call reflects the current setting rather than an earlier
+            // result.
+            Boolean.TryParse(ConfigurationManager.AppSettings.Get(CFRKey), out mIsEnabled);
+
+            return mIsEnabled;
+        }
+    }
+}

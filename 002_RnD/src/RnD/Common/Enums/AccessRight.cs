@@ -1,0 +1,34 @@
+using System.ComponentModel;
+using YAXLib;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// Access rights specify what rights a particular user profile or user 
+    /// based on a user profile has for objects
+    /// </summary>
+    [YAXEnumDefaultValue(AccessRight.Undefined)]
+    public enum AccessRight
+    {
+        /// <summary>
+        /// Access Right Undefined
+        /// </summary>
+        [Description("")]
+        Undefined = 0,
+        /// <summary>
+        /// Access Right Type Read/Write
+        /// </summary>
+        [Description("W")]
+        Write = 1,
+        /// <summary>
+        /// Access Right Type Read Only
+        /// </summary>
+        [Description("R")]
+        Read = 2,
+        /// <summary>
+        /// Access Right Type No Access
+        /// </summary>
+        [Description("N")]
+        NoAccess = 3
+    }
+}

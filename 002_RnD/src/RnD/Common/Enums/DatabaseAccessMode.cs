@@ -1,0 +1,25 @@
+using System.ComponentModel;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// The database access modes available in client enquiry mode.
+    /// </summary>
+    public enum DatabaseAccessMode
+    {
+        /// <summary>
+        /// If false, then system objects are hidden and read-only. End-user objects are read-only unless modification is
+        /// explicitly switched on as required.
+        /// (System objects are considered to be those below the second level of system hierarchy,
+        /// i.e. SystemObject\User Defined\[User Defined Entity]\*)
+        /// </summary>
+        [Description("F")]
+        ConfigurationalObjectsUserAccess,
+        /// <summary>
+        /// If true then styem objects are hidden and read-only. End-user objects are read-only unless modification
+        /// is explicitly switched on as required.
+        /// </summary>
+        [Description("T")]
+        ConfigurationalObjectsFullReadAccess
+    }
+}

@@ -1,0 +1,29 @@
+using System.ComponentModel;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// Defines types of layout columns.
+    /// </summary>
+    public enum LayoutColumnId
+    {
+        /// <summary>
+        /// Descriptions are column template codes; Undefined maps to an empty code and is value
+        /// zero.
+        /// </summary>
+        [Description("")]
+        Undefined,
+        [Description("ANY_TP")]
+        AnyTp,
+        [Description("ME_TP")]
+        MeTp,
+        [Description("SP_TP")]
+        SpTp,
+        [Description("SC_TP")]
+        ScTp,
+        [Description("CELL_TP")]
+        CellTp,
+        [Description("BUTTON_TP")]
+        ButtonTp
+    }
+}

@@ -1,0 +1,81 @@
+using System;
+using System.ComponentModel;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// Defines types of layout columns.
+    /// </summary>
+    public enum LayoutColumnType
+    {
+        /// <summary>
+        /// Each description is the stored view-type code; Undefined is zero with an empty code.
+        /// </summary>
+        [Description("")]
+        Undefined,
+        [Description("STDPROP_VTP")]
+        StandardProperty,
+        [Description("STDPROP_UOM")]
+        StandardPropertyUom,
+        [Description("RQ_VTP")]
+        Request,
+        [Description("SC_VTP")]
+        Sample,
+        [Description("AU_VTP")]
+        Attribute,
+        [Description("DA_VTP")]
+        DynamicAttribute,
+        [Description("LO_VTP")]
+        Location,
+        [Description("WELL_VTP")]
+        Well,
+        [Description("CELLS_VTP")]
+        Cell,
+        [Description("IE_VTP")]
+        InfoField,
+        [Description("CALL_VTP")]
+        Call,
+        [Description("BUTTON_VTP")]
+        Button,
+        [Description("PLANT_VTP")]
+        Plant,
+        /// <summary>
+        /// The three spec-set members differ only by letter; their codes must stay distinct and in
+        /// step with the names.
+        /// </summary>
+        [Description("SPECSETA_VTP")]
+        SpecSetA,
+        [Description("SPECSETB_VTP")]
+        SpecSetB,
+        [Description("SPECSETC_VTP")]
+        SpecSetC,
+        /// <summary>
+        /// The FM codes belong to formulation columns; calculated and contributed quantities have
+        /// their own codes.
+        /// </summary>
+        [Description("FMAU_VTP")]
+        FormulationAttribute,
+        [Description("FMBOMAU_VTP")]
+        FormulationBoMAttribute,
+        [Description("FMPAR_VTP")]
+        FormulationParameterQuantity,
+        [Description("FMCON_VTP")]
+        FormulationParameterContributedQuantity,
+        [Description("FMCPA_VTP")]
+        CalculatedParameterQuantity,
+        [Description("FMCPS_VTP")]
+        CalculatedParameterValueS,
+        [Description("FMPC_VTP")]
+        FormulationPrice,
+        [Description("FMCONPC_VTP")]
+        FormulationContributedPrice,
+        [Description("MA_VTP")]
+        Material,
+        /// <summary>
+        /// Same code as LayoutAttributes.Material, so both enums resolve this code to the
+        /// material-attribute kind.
+        /// </summary>
+        [Description("MAAU_VTP")]
+        MaterialAttribute
+    }
+}

@@ -1,0 +1,23 @@
+using System.ComponentModel;
+using YAXLib;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// Boolean value that may be undefined.
+    /// </summary>
+    [YAXEnumDefaultValue(0)]
+    public enum NullableBool
+    {
+        /// <summary>
+        /// Undefined has a null description, so it has no stored code; True stores "1" and False
+        /// stores "0".
+        /// </summary>
+        [Description(null)]
+        Undefined,
+        [Description("1")]
+        True,
+        [Description("0")]
+        False
+    }
+}

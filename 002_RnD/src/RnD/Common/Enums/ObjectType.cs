@@ -1,0 +1,337 @@
+using System;
+using System.ComponentModel;
+using YAXLib;
+
+namespace RnD.Common.Enums
+{
+    using RnD.Common.Attributes;
+    using RnD.Common.Helpers;
+
+    /// <summary>
+    /// Defines the object types.
+    /// </summary>
+    [YAXEnumDefaultValue(0)]
+    public enum ObjectType
+    {
+        /// <summary>
+        /// Descriptions are the short object codes used for storage and lookup. Undefined is zero
+        /// with an empty code and is the YAXLib fallback.
+        /// </summary>
+        [Description("")]
+        Undefined,
+        [Description("au")]
+        Attribute,
+        [Description("dc")]
+        Document,
+        [Description("ic")]
+        InfoCard,
+        [Description("ii")]
+        InfoField,
+        [Description("ie")]
+        InfoFieldDefinition,
+        [Description("ip")]
+        InfoProfile,
+        [Description("lc")]
+        LifeCycle,
+        /// <summary>
+        /// Depth attributes set where a type sits in the operational or configurational hierarchy;
+        /// the first number is its level and the second tells a plain object (0) from its link
+        /// object (1).
+        /// </summary>
+        [Description("pa")]
+        [OperationalDepthLevel(3 ,0)]
+        Parameter,
+        /// <summary>
+        /// Configurational counterpart of Parameter, at level 3.
+        /// </summary>
+        [Description("pr")]
+        [ConfigurationalDepthLevel(3, 0)]
+        ParameterDefinition,
+        [Description("pg")]
+        [OperationalDepthLevel(2, 0)]
+        ParameterGroup,
+        [Description("pp")]
+        [ConfigurationalDepthLevel(2, 0)]
+        ParameterProfile,
+        /// <summary>
+        /// Report and Request are both at operational level 0.
+        /// </summary>
+        [Description("rp")]
+        [OperationalDepthLevel(0, 0)]
+        Report,
+        [Description("rq")]
+        [OperationalDepthLevel(0, 0)]
+        Request,
+        [Description("rqic")]
+        RequestInfoCard,
+        [Description("rqii")]
+        RequestInfoField,
+        /// <summary>
+        /// Top of the configurational chain: request template 0, sample type 1, parameter profile
+        /// 2, parameter definition 3, method definition 4.
+        /// </summary>
+        [Description("rt")]
+        [ConfigurationalDepthLevel(0, 0)]
+        RequestTemplate,
+        /// <summary>
+        /// Operational chain: request 0, sample 1, parameter group 2, parameter 3, method 4.
+        /// </summary>
+        [Description("sc")]
+        [OperationalDepthLevel(1, 0)]
+        Sample,
+        [Description("scic")]
+        SampleInfoCard,
+        [Description("scii")]
+        SampleInfoField,
+        [Description("st")]
+        [ConfigurationalDepthLevel(1, 0)]
+        SampleType,
+        [Description("tk")]
+        Task,
+        [Description("uc")]
+        UniqueCodeMask,
+        [Description("up")]
+        UserProfile,
+        [Description("sd")]
+        Study,
+        [Description("mt")]
+        [ConfigurationalDepthLevel(4, 0)]
+        MethodDefinition,
+        [Description("me")]
+        [OperationalDepthLevel(4, 0)]
+        Method,
+        [Description("ws")]
+        Worksheet,
+        /// <summary>
+        /// A second value of 1 marks the link between level n and n+1; for example 0,1 joins
+        /// request template to sample type.
+        /// </summary>
+        [Description("rtst")]
+        [ConfigurationalDepthLevel(0, 1)]
+        RequestTemplateSampleType,
+        [Description("stpp")]
+        [ConfigurationalDepthLevel(1, 1)]
+        SampleTypeParameterProfile,
+        [Description("pppr")]
+        [ConfigurationalDepthLevel(2, 1)]
+        ParameterProfileParameterDefinition,
+        [Description("prmt")]
+        [ConfigurationalDepthLevel(3, 1)]
+        ParameterDefinitionMethodDefinition,
+        [Description("mtcell")]
+        MethodCellDefinition,
+        [Description("mecell")]
+        MethodCell,
+        /// <summary>
+        /// Operational links follow the same rule; 0,1 joins request to sample.
+        /// </summary>
+        [Description("rqsc")]
+        [OperationalDepthLevel(0, 1)]
+        RequestSample,
+        [Description("scpp")]
+        [OperationalDepthLevel(1, 1)]
+        SampleParameterGroup,
+        [Description("scpa")]
+        [OperationalDepthLevel(2, 1)]
+        SampleParameter,
+        [Description("scme")]
+        [OperationalDepthLevel(3, 1)]
+        SampleMethod,
+        [Description("pt")]
+        Protocol,
+        [Description("cn")]
+        Condition,
+        [Description("cs")]
+        ConditionSet,
+        [Description("lo")]
+        Location,
+        [Description("ptip")]
+        ProtocolInfoProfile,
+        [Description("ptcs")]
+        ProtocolConditionSet,
+        [Description("pttp")]
+        ProtocolTimePoint,
+        [Description("ptcellip")]
+        ProtocolCellInfoProfile,
+        [Description("ptcellpp")]
+        ProtocolCellParameterProfile,
+        [Description("ptcellst")]
+        ProtocolCellSampleType,
+        [Description("sdcellsc")]
+        StudyCellSample,
+        [Description("us")]
+        User,
+        [Description("wt")]
+        WorksheetType,
+        [Description("scau")]
+        SampleAttribute,
+        [Description("rqau")]
+        RequestAttribute,
+        [Description("meau")]
+        MethodAttribute,
+        [Description("wsic")]
+        WorksheetInfoCard,
+        [Description("wsii")]
+        WorksheetInfoField,
+        [Description("wsau")]
+        WorksheetAttribute,
+        [Description("cy")]
+        ChartType,
+        [Description("ch")]
+        Chart,
+        [Description("dp")]
+        DataPoint,
+        [Description("wp")]
+        Workspace,
+        [Description("eq")]
+        Equipment,
+        [Description("eqtp")]
+        EquipmentType,
+        [Description("ly")]
+        Layout,
+        [Description("eqca")]
+        EquipmentIntervention,
+        [Description("lang")]
+        DataLanguage,
+        [Description("culture")]
+        ApplicationCulture,
+        [Description("fr")]
+        Frame,
+        [Description("sp")]
+        Specification,
+        [Description("ma")]
+        Material,
+        [Description("spii")]
+        SpecificationInfoField,
+        [Description("spic")]
+        SpecificationInfoCard,
+        /// <summary>
+        /// The code equals LayoutType.BomHeader's code, so the two enums share it.
+        /// </summary>
+        [Description("bomheader")]
+        BillOfMaterialHeader,
+        [Description("bomitem")]
+        BillOfMaterialItem,
+        [Description("en")]
+        Enquiry,
+        [Description("cp")]
+        Component,
+        [Description("spcp")]
+        SpecificationComponent,
+        [Description("fmcp")]
+        FormulationComponent,
+        [Description("fmrcp")]
+        FormulationRolledupComponent,
+        [Description("al")]
+        Allergen,
+        [Description("sy")]
+        Synonym,
+        [Description("reg")]
+        Regulation,
+        [Description("fmmat")]
+        FmMaterial,
+        [Description("is")]
+        InfoProfileWithSpecObjects,
+        [Description("enic")]
+        EnquiryInfoCard,
+        [Description("enii")]
+        EnquiryInfoField,
+        [Description("lotp")]
+        LocationType,
+        [Description("sptp")]
+        SpecificationType,
+        [Description("rtcl")]
+        RequestTemplateClass,
+        [Description("co")]
+        Contact,
+        [Description("coimg")]
+        ContactImage,
+        [Description("pc")]
+        Price,
+        [Description("cm")]
+        Competence,
+        [Description("ss")]
+        Status,
+        [Description("scht")]
+        SchedulerTemplate,
+        [Description("et")]
+        EventTemplate,
+        [Description("sch")]
+        Scheduler,
+        [Description("wf")]
+        Workflow,
+        [Description("wftp")]
+        WorkflowTemplate,
+        [Description("wsdt")]
+        WorksheetDetails,
+        [Description("wfic")]
+        WorkflowInfoCard,
+        [Description("wfii")]
+        WorkflowInfoField,
+        [Description("schev")]
+        SchedulerEvent,
+        [Description("schevic")]
+        SchedulerEventInfoCard,
+        [Description("schevii")]
+        SchedulerEventInfoField,
+        [Description("ir")]
+        InfoProfileWithSpecRequestObjects,
+        [Description("lctr")]
+        StatusTransition,
+        [Description("fmmatcpa")]
+        FormulationCalculatedParameter,
+        [Description("fmfav")]
+        FormulationFavorite,
+        [Description("fmmatpc")]
+        FormulationPrice,
+        [Description("fmmatau")]
+        FormulationAttribute,
+        [Description("fmmatpa")]
+        FormulationParameter,
+        [Description("fmlyd")]
+        FormulationLayoutDetail,
+        /// <summary>
+        /// Unlike the short codes, this description is the full member name.
+        /// </summary>
+        [Description("WorkflowInfoCardCreated")]
+        WorkflowInfoCardCreated,
+        [Description("gr")]
+        ComponentGroup,
+        [Description("fn")]
+        ComponentFunction,
+        [Description("pl")]
+        Plate,
+        [Description("plic")]
+        PlateInfoCard,
+        [Description("plii")]
+        PlateInfoField,
+        [Description("plt")]
+        PlateType,
+        [Description("plau")]
+        PlateAttribute,
+        /// <summary>
+        /// Code for the lifecycle-type object; do not confuse it with the LifeCycleType enum's
+        /// member codes.
+        /// </summary>
+        [Description("lctype")]
+        LifeCycleType,
+        /// <summary>
+        /// "plwell" is also LayoutType.PlateWell's code.
+        /// </summary>
+        [Description("plwell")]
+        PlateWell,
+        [Description("rqpl")]
+        RequestPlate,
+        [Description("wlt")]
+        WellType,
+        [Description("spau")]
+        SpecificationAttribute,
+        [Description("unit")]
+        Unit,
+        [Description("pcau")]
+        PriceAttribute,
+        [Description("dcau")]
+        DocumentAttribute
+    }
+
+}

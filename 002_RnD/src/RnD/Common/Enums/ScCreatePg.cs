@@ -1,0 +1,16 @@
+using System;
+
+namespace RnD.Common.Enums
+{
+    /// <summary>
+    /// Undefined is 0 so a default value means no rule was chosen.
+    /// </summary>
+    [Serializable]
+    public enum ScCreatePg
+    {
+        Undefined = 0,
+        OnSampleCreation = 1,
+        WhenInfoAvailable = 2,
+        ManualAssignment = 3,
+    }
+}

@@ -1,0 +1,22 @@
+using System.ComponentModel;
+using YAXLib;
+
+namespace RnD.Common.Enums
+{
+	/// <summary>
+	/// Undefined is first and so is 0. The Description codes "0", "1" and "2" do not equal the
+	/// member numbers; No is 1 but is coded "0".
+	/// </summary>
+	[YAXEnumDefaultValueAttribute(ThreeState.Undefined)]
+	public enum ThreeState
+	{
+		[Description("")]
+		Undefined,
+        [Description("0")]
+        No,
+        [Description("1")]
+        Yes,
+        [Description("2")]
+        NotSpecified
+    }
+}

@@ -1,0 +1,16 @@
+using System.ComponentModel;
+namespace RnD.Common.Enums
+{
+    public enum WellVisualizationMode
+    {
+        /// <summary>
+        /// The Descriptions are display and key text; DataEntry contains a space.
+        /// </summary>
+        [Description("ASSIGNMENT")]
+        Assignment,
+        [Description("VALIDATION")]
+        Validation,
+        [Description("DATA ENTRY")]
+        DataEntry
+    }
+}

@@ -1,0 +1,5 @@
+Partial Public Class ExtendedAPI
+	Inherits RnD.API.AdvancedAPI
+	Implements IExtendedAPI
+
+End Class

@@ -1,0 +1,112 @@
+Imports System.Data.Entity
+
+
+Imports RnD.Common.DateTimeTools
+Imports Z.EntityFramework.Extensions
+Imports RnD.Common.Language
+
+Partial Public Class RnDConnection : Inherits DbContext
+
+#Region "Properties"
+
+    ''' <summary>
+    ''' Entity Framework fills in every DbSet property that has a public setter when the context
+    ''' is constructed. These therefore stay plain auto-properties, with no initializer or
+    ''' narrower setter.
+    ''' </summary>
+    Public Property RndvEnAc() As DbSet(Of RndvEnAc)
+    Public Property RndvEnIc() As DbSet(Of RndvEnIc)
+    Public Property RndvEnIcAc() As DbSet(Of RndvEnIcAc)
+    Public Property RndvEnIcLang() As DbSet(Of RndvEnIcLang)
+    Public Property RndvEnIi() As DbSet(Of RndvEnIi)
+    Public Property RndvEnIiAc() As DbSet(Of RndvEnIiAc)
+    Public Property RndvEnIiLang() As DbSet(Of RndvEnIiLang)
+    Public Property RndvEnIiPs() As DbSet(Of RndvEnIiPs)
+    Public Property RndvEnLang() As DbSet(Of RndvEnLang)
+    Public Property RndvSpIiCompAuLang() As DbSet(Of RndvSpIiCompAuLang)
+    Public Property RndvContactAuHsDetails() As DbSet(Of RndvContactAuHsDetails)
+    Public Property RndvEn() As DbSet(Of RndvEn)
+    Public Property RndvEnHs() As DbSet(Of RndvEnHs)
+    Public Property RndvEnHsDetails() As DbSet(Of RndvEnHsDetails)
+    Public Property RndvCompAuHsDetails() As DbSet(Of RndvCompAuHsDetails)
+    Public Property RndvCompAuLang() As DbSet(Of RndvCompAuLang)
+    Public Property RndvRegHs() As DbSet(Of RndvRegHs)
+    Public Property RndvRegHsDetails() As DbSet(Of RndvRegHsDetails)
+    Public Property RndvRegLang() As DbSet(Of RndvRegLang)
+    Public Property RndvEnIcHs() As DbSet(Of RndvEnIcHs)
+    Public Property RndvEnIcHsDetails() As DbSet(Of RndvEnIcHsDetails)
+    Public Property RndvEnIiHsDetails() As DbSet(Of RndvEnIiHsDetails)
+    Public Property RndvEnAu() As DbSet(Of RndvEnAu)
+    Public Property RndvEnAuHsDetails() As DbSet(Of RndvEnAuHsDetails)
+    Public Property RndvEnAuLang() As DbSet(Of RndvEnAuLang)
+    Public Property RndvEnIcAu() As DbSet(Of RndvEnIcAu)
+    Public Property RndvEnIcAuHsDetails() As DbSet(Of RndvEnIcAuHsDetails)
+    Public Property RndvEnIcAuLang() As DbSet(Of RndvEnIcAuLang)
+    Public Property RndvEnIiPsAu() As DbSet(Of RndvEnIiPsAu)
+    Public Property RndvEnIiPsAuHsDetails() As DbSet(Of RndvEnIiPsAuHsDetails)
+    Public Property RndvEnIiPsAuLang() As DbSet(Of RndvEnIiPsAuLang)
+    Public Property RndvRtClHs() As DbSet(Of RndvRtClHs)
+    Public Property RndvRtClHsDetails() As DbSet(Of RndvRtClHsDetails)
+    Public Property RndvEnIiComp() As DbSet(Of RndvEnIiComp)
+    Public Property RndvEnIiCompAl() As DbSet(Of RndvEnIiCompAl)
+    Public Property RndvEnIiCompAu() As DbSet(Of RndvEnIiCompAu)
+    Public Property RndvEnIiCompAuHsDetails() As DbSet(Of RndvEnIiCompAuHsDetails)
+    Public Property RndvEnIiCompAuLang() As DbSet(Of RndvEnIiCompAuLang)
+    Public Property RndvEnIiCompHs() As DbSet(Of RndvEnIiCompHs)
+    Public Property RndvEnIiCompHsDetails() As DbSet(Of RndvEnIiCompHsDetails)
+    Public Property RndvEnIiCompLang() As DbSet(Of RndvEnIiCompLang)
+    Public Property RndvEnIiFormula() As DbSet(Of RndvEnIiFormula)
+    Public Property RndvLp() As DbSet(Of RndvLp)
+    Public Property RndvLpWdg() As DbSet(Of RndvLpWdg)
+    Public Property RndvWdg() As DbSet(Of RndvWdg)
+    Public Property RndvWdgTkShortcut() As DbSet(Of RndvWdgTkShortcut)
+    Public Property RndvWdgTkShortcutExpression() As DbSet(Of RndvWdgTkShortcutExpression)
+    Public Property RndvContactDc() As DbSet(Of RndvContactDc)
+    Public Property RndvMtCellSpreadSheet() As DbSet(Of RndvMtCellSpreadSheet)
+    Public Property RndvMtCellSpreadSheetCell() As DbSet(Of RndvMtCellSpreadSheetCell)
+    Public Property RndvIpIeSpreadSheet() As DbSet(Of RndvIpIeSpreadSheet)
+    Public Property RndvIpIeSpreadSheetCell() As DbSet(Of RndvIpIeSpreadSheetCell)
+    Public Property RndvScMeCellSpreadSheet() As DbSet(Of RndvScMeCellSpreadSheet)
+    Public Property RndvScMeCellSpreadSheetCell() As DbSet(Of RndvScMeCellSpreadSheetCell)
+    Public Property RndvScMeCellSpreadSheetCellOutput() As DbSet(Of RndvScMeCellSpreadSheetCellOutput)
+    Public Property RndvScIiSpreadSheet() As DbSet(Of RndvScIiSpreadSheet)
+    Public Property RndvScIiSpreadSheetCell() As DbSet(Of RndvScIiSpreadSheetCell)
+    Public Property RndvRqIiSpreadSheet() As DbSet(Of RndvRqIiSpreadSheet)
+    Public Property RndvRqIiSpreadSheetCell() As DbSet(Of RndvRqIiSpreadSheetCell)
+    Public Property RndvWsIiSpreadSheet() As DbSet(Of RndvWsIiSpreadSheet)
+    Public Property RndvWsIiSpreadSheetCell() As DbSet(Of RndvWsIiSpreadSheetCell)
+    Public Property RndvPlIiSpreadSheet() As DbSet(Of RndvPlIiSpreadSheet)
+    Public Property RndvPlIiSpreadSheetCell() As DbSet(Of RndvPlIiSpreadSheetCell)
+    Public Property RndvWfIiSpreadSheet() As DbSet(Of RndvWfIiSpreadSheet)
+    Public Property RndvWfIiSpreadSheetCell() As DbSet(Of RndvWfIiSpreadSheetCell)
+    Public Property RndvSpIiSpreadSheet() As DbSet(Of RndvSpIiSpreadSheet)
+    Public Property RndvSpIiSpreadSheetCell() As DbSet(Of RndvSpIiSpreadSheetCell)
+    Public Property RndvSpreadSheetCoCellValidation() As DbSet(Of RndvSpreadSheetCoCellValidation)
+    Public Property RndvSpreadSheetCo() As DbSet(Of RndvSpreadSheetCo)
+    Public Property RndvSpreadSheetCoName() As DbSet(Of RndvSpreadSheetCoName)
+    Public Property RndvSpreadSheetCoColumn() As DbSet(Of RndvSpreadSheetCoColumn)
+    Public Property RndvSpreadSheetCoRow() As DbSet(Of RndvSpreadSheetCoRow)
+    Public Property RndvSpreadSheetCoWs() As DbSet(Of RndvSpreadSheetCoWs)
+    Public Property RndvSpreadSheetOpCellValidation() As DbSet(Of RndvSpreadSheetOpCellValidation)
+    Public Property RndvSpreadSheetOp() As DbSet(Of RndvSpreadSheetOp)
+    Public Property RndvSpreadSheetOpName() As DbSet(Of RndvSpreadSheetOpName)
+    Public Property RndvSpreadSheetOpColumn() As DbSet(Of RndvSpreadSheetOpColumn)
+    Public Property RndvSpreadSheetOpRow() As DbSet(Of RndvSpreadSheetOpRow)
+    Public Property RndvSpreadSheetOpWs() As DbSet(Of RndvSpreadSheetOpWs)
+    Public Property RndvCm() As DbSet(Of RndvCm)
+    Public Property RndvCmHs() As DbSet(Of RndvCmHs)
+    Public Property RndvCmHsDetails() As DbSet(Of RndvCmHsDetails)
+    Public Property RndvCmLang() As DbSet(Of RndvCmLang)
+    Public Property RndvCmRt() As DbSet(Of RndvCmRt)
+    Public Property RndvCmRtHsDetails() As DbSet(Of RndvCmRtHsDetails)
+    Public Property RndvMtCm() As DbSet(Of RndvMtCm)
+    Public Property RndvUsCm() As DbSet(Of RndvUsCm)
+    Public Property RndvCmDc() As DbSet(Of RndvCmDc)
+    Public Property RndvScIiDc() As DbSet(Of RndvScIiDc)
+    Public Property RndvScMeCellDc() As DbSet(Of RndvScMeCellDc)
+    Public Property RndvPlIiDc() As DbSet(Of RndvPlIiDc)
+
+
+#End Region
+
+End Class

@@ -1,0 +1,13 @@
+''' <summary>
+''' Row returned by RndprCreateLoginUser. Every numeric error field is nullable.
+''' </summary>
+Public Class RndprCreateLoginUser_Result
+
+Public Property ErrorNumber As Nullable(Of Integer)
+Public Property ErrorSeverity As Nullable(Of Integer)
+Public Property ErrorState As Nullable(Of Integer)
+Public Property ErrorProcedure As String
+Public Property ErrorLine As Nullable(Of Integer)
+Public Property ErrorMessage As String
+
+End Class

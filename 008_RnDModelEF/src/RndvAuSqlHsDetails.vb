@@ -1,0 +1,26 @@
+Imports System.ComponentModel.DataAnnotations.Schema
+Imports RnD.Common
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+''' <summary>
+''' Holds field-level changes for RndvAuSql history. It uses the same two-part key as
+''' RndvAuHsDetails, so each version holds one row.
+''' </summary>
+Public Class RndvAuSqlHsDetails
+    Inherits BaseEntity
+    Implements IEntity, IExtendedAuditEntity
+
+    <EntityKey(1)>
+    Public Property AU() As Decimal Implements IExtendedAuditEntity.AU
+
+    <EntityKey(2)>
+    Public Property VERSION() As Decimal Implements IExtendedAuditEntity.VERSION
+    Public Property TR_SEQ() As Decimal Implements IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY]() As String Implements IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE() As String Implements IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE() As String Implements IExtendedAuditEntity.NEW_VALUE
+    Public Overrides Function ToString() As String
+        Return GetStringFunction(Me)
+    End Function
+End Class

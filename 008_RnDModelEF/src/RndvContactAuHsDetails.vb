@@ -1,0 +1,45 @@
+Imports RnD.Common
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+
+''' <summary>
+''' One changed property for a contact's AU entry.
+''' </summary>
+Public Class RndvContactAuHsDetails
+    Inherits BaseEntity
+    Implements IEntity, IExtendedAuditEntity
+
+    '----------------
+    ' Properties
+    '----------------
+    <EntityKey(1)>
+    Public Property CONTACT() As Decimal    'NUMBER(7,0)            
+    ''' <summary>
+    ''' The composite key is CONTACT, AU and AUSEQ, in that order.
+    ''' </summary>
+    <EntityKey(2)>
+    Public Property AU() As Decimal    'NUMBER(10,0)          
+    <EntityKey(3)>
+    Public Property AUSEQ() As Decimal    'NUMBER(10,0)          
+    Public Property TR_SEQ() As Decimal Implements IExtendedAuditEntity.TR_SEQ    'NUMBER(10,0)          
+    Public Property EV_SEQ() As Decimal Implements IExtendedAuditEntity.EV_SEQ    'NUMBER(10,0)          
+    ''' <summary>
+    ''' The bracketed name avoids the Visual Basic keyword. OLD_VALUE and NEW_VALUE are CLOB text.
+    ''' </summary>
+    Public Property [PROPERTY]() As [String] Implements IExtendedAuditEntity.[PROPERTY]    'VARCHAR2(30)          
+    Public Property OLD_VALUE() As [String] Implements IExtendedAuditEntity.OLD_VALUE    'CLOB                  
+    Public Property NEW_VALUE() As [String] Implements IExtendedAuditEntity.NEW_VALUE    'CLOB                  
+
+    '------------
+    ' Methods
+    '------------
+
+#Region "ToString"
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+#End Region
+
+
+End Class

@@ -1,0 +1,69 @@
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.History
+
+''' <summary>Represents a detail of a history of changes that happened on <see cref='RndEnBase'/>.</summary>
+Public Class RndvEnIcAuHsDetails
+    Inherits BaseEntity
+    Implements IEntity, IExtendedAuditEntity
+
+
+    ''' <summary>Gets or sets the ID of the entity those changes this detail holds.</summary>
+    ''' <returns></returns>
+    <Attributes.EntityKey(1)>
+    Public Property EN As Decimal
+
+    ''' <summary>Gets or sets the ID of the containing folder.</summary>
+    ''' <returns></returns>
+    Public Property IC As Decimal
+
+    ''' <summary>
+    ''' Unlike RndvEnIcHsDetails, ICNODE carries no EntityKey here, so EN is the only key part this
+    ''' class declares.
+    ''' </summary>
+    Public Property ICNODE As Decimal
+
+	''' <summary>
+	''' AU is an ordinary column and is not part of the key.
+	''' </summary>
+	Public Property AU As Decimal
+
+	''' <summary>
+	''' AUSEQ is not a key part either, so rows sharing one EN are not told apart by any key this
+	''' class declares.
+	''' </summary>
+	Public Property AUSEQ As Decimal
+
+	''' <summary>Gets or sets the ID of the log holding this detail.</summary>
+	''' <returns></returns>
+	Public Property TR_SEQ As Decimal Implements IBaseHistoryDetailEntity.TR_SEQ
+
+	''' <summary>Gets or sets the ID of the event triggered this change.</summary>
+	''' <returns></returns>
+	Public Property EV_SEQ As Decimal Implements IBaseEventScoped.EV_SEQ
+
+	''' <summary>Gets or sets the name of the changed property of the <see cref='RnD.Common.Entities.Units.IUnit'/>.</summary>
+	''' <returns></returns>
+	Public Property [PROPERTY] As String Implements IExtendedAuditEntity.PROPERTY
+
+	''' <summary>Gets or sets the value of the changed property before the change.</summary>
+	''' <returns></returns>
+	Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+
+	''' <summary>Gets or sets the value of the changed property after the change.</summary>
+	''' <returns></returns>
+	Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
+
+#Region "Overrides"
+
+	''' <summary>
+	''' Formatting is delegated to RnDConnection.GetStringFunction, which all six entities here call
+	''' the same way. Change text output there, not per class.
+	''' </summary>
+	Public Overrides Function ToString() As String
+		Return RnDConnection.GetStringFunction(Me)
+	End Function
+
+#End Region
+
+End Class

@@ -1,0 +1,46 @@
+Imports RnD.Common
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+''' <summary>
+''' Price history entry; RQ, MAT_UNIQUE_ID, PC, LO and PC_TYPE_ID, in that key order, identify it.
+''' </summary>
+Public Class RndvFmMatPriceHs
+    Inherits BaseEntity
+    Implements IEntity, IStandardAuditEntity
+
+    Public Sub New()
+    End Sub
+    <EntityKey(1)>
+    Public Property RQ As Decimal
+    <EntityKey(2)>
+    Public Property MAT_UNIQUE_ID As Decimal
+    <EntityKey(3)>
+    Public Property PC As Decimal
+    <EntityKey(4)>
+    Public Property LO As Decimal
+    <EntityKey(5)>
+    Public Property PC_TYPE_ID As Decimal
+
+    Public Property WHO As Decimal
+    Public Property WHO_DESCRIPTION As String
+    Public Property WHAT As String
+    Public Property WHAT_DESCRIPTION As String
+    ''' <summary>
+    ''' Keeps the offset the change was logged with.
+    ''' </summary>
+    Public Property LOGDATE As DateTimeOffset
+    Public Property WHY As String
+
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
+    Public Property DETAILS As String
+    ''' <summary>
+    ''' Nullable, so a row may carry no language.
+    ''' </summary>
+    Public Property LANG_ID As Decimal?
+
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+End Class

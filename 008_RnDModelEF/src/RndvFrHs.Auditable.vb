@@ -1,0 +1,16 @@
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+
+<HistoryTable(GetType(RndvFrHs))> _
+<HistoryDetails(GetType(RndvFrAuHsDetails))> _
+Partial Public Class RndvFrAuLang
+    ''' <summary>
+    ''' Private, so reachable only through IAudit; yields the RndvFrAu navigation value, possibly
+    ''' Nothing.
+    ''' </summary>
+    Private ReadOnly Property ParentEntity As IAuditable Implements IAudit.ParentEntity
+        Get
+            Return Me.RndvFrAu
+        End Get
+    End Property
+End Class

@@ -1,0 +1,42 @@
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.History
+Imports System
+Imports RnD.Model.EF.Attributes
+
+''' <summary>
+''' History header for an item: who, what, when and why of one change. Keyed by IE and then VERSION.
+''' </summary>
+Public Class RndvIeHs
+    Inherits BaseEntity
+    Implements IEntity
+    Implements IStandardAuditEntity
+
+    ''' <summary>
+    ''' EntityKey numbers give the order of the parts in the composite key: IE, then VERSION.
+    ''' </summary>
+    <EntityKey(1)>
+    Public Property IE As Decimal
+
+    <EntityKey(2)>
+    Public Property VERSION As Decimal
+
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
+    ''' <summary>
+    ''' Nullable, so a history row may carry no language.
+    ''' </summary>
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
+
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.ComponentModel.DataAnnotations.Schema
+
+Partial Public Class RndvLcFa
+
+
+End Class

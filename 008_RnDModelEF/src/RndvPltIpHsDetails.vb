@@ -1,0 +1,50 @@
+Imports System
+Imports System.ComponentModel.DataAnnotations
+Imports System.ComponentModel.DataAnnotations.Schema
+Imports System.Data.Entity.Spatial
+Imports RnD.Common
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+
+''' <summary>
+''' History detail for a plate info profile, with one changed PROPERTY per row as old and new
+''' text.
+''' </summary>
+Public Class RndvPltIpHsDetails
+    Inherits BaseEntity
+    Implements IEntity, IExtendedAuditEntity
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Four-part key in order PT, VERSION, IP, SEQ. It lacks the AU and AUSEQ parts of the
+    ''' attribute detail.
+    ''' </summary>
+    <EntityKey(1)>
+    Public Property PT As Decimal
+
+    <EntityKey(2)>
+    Public Property VERSION As Decimal
+
+    <EntityKey(3)>
+    Public Property IP As Decimal
+
+    <EntityKey(4)>
+    Public Property SEQ As Decimal
+
+    Public Property TR_SEQ As Decimal
+
+    Public Property EV_SEQ As Decimal
+
+    Public Property [PROPERTY] As String
+
+    Public Property OLD_VALUE As String
+
+    Public Property NEW_VALUE As String
+
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+End Class

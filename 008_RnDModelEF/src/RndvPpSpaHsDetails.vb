@@ -1,0 +1,69 @@
+Imports RnD.Model.EF.Attributes
+
+''' <summary>
+''' One change record for a limit set: which property changed, with its old and new values, both
+''' held as text.
+''' </summary>
+Public Class RndvPpSpaHsDetails
+    Inherits BaseEntity
+    Implements Common.IEntity
+    Implements Common.History.IExtendedAuditEntity
+
+#Region "Entity properties"
+
+    ''' <summary>
+    ''' Key positions 1 to 10 cover the whole row identity, including all five context keys.
+    ''' </summary>
+    <EntityKey(1)>
+    Public Property PP As Decimal
+
+    <EntityKey(2)>
+    Public Property VERSION As Decimal
+
+    <EntityKey(3)>
+    Public Property CONTEXT As Decimal
+
+    <EntityKey(4)>
+    Public Property CONTEXT_KEY1 As String
+
+    <EntityKey(5)>
+    Public Property CONTEXT_KEY2 As String
+
+    <EntityKey(6)>
+    Public Property CONTEXT_KEY3 As String
+
+    <EntityKey(7)>
+    Public Property CONTEXT_KEY4 As String
+
+    <EntityKey(8)>
+    Public Property CONTEXT_KEY5 As String
+
+    <EntityKey(9)>
+    Public Property PR As Decimal
+
+    <EntityKey(10)>
+    Public Property SEQ As Decimal
+
+    ''' <summary>
+    ''' TR_SEQ and EV_SEQ are not key columns.
+    ''' </summary>
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
+
+#End Region
+
+#Region "Overriden Methods"
+
+    Public Overrides Function ToString() As String
+        Return GetStringFunction(Me)
+    End Function
+#End Region
+
+End Class

@@ -1,0 +1,36 @@
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+
+Public Class RndvRegHs
+    Inherits Model.EF.BaseEntity
+    Implements IEntity
+    Implements IStandardAuditEntity
+
+    ''' <summary>
+    ''' Only REG is marked as key; TR_SEQ and EV_SEQ are plain columns here.
+    ''' </summary>
+    <EntityKey(1)> Public Property REG As Decimal
+
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
+    ''' <summary>
+    ''' DateTimeOffset keeps the offset with the logged time.
+    ''' </summary>
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
+    ''' <summary>
+    ''' Nullable, so a row may carry no language.
+    ''' </summary>
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
+
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+End Class

@@ -1,0 +1,67 @@
+Imports RnD.Common.Interfaces
+
+Partial Public Class RndvRtPpAu
+    Inherits BaseEntity
+    Implements Common.IEntity, IConfigurationalEntityWithContext
+    Public Sub New()
+    End Sub
+    ''' <summary>
+    ''' ROOT_PARENT_ID is stored in _RT. It is the first of the entity key parts.
+    ''' </summary>
+    <Model.EF.Attributes.EntityKey(1)>
+    Public Property ROOT_PARENT_ID As Decimal
+        Get
+            Return _RT
+        End Get
+        Set(value As Decimal)
+            _RT = value
+        End Set
+    End Property
+    <Model.EF.Attributes.EntityKey(2)>
+    Public Property VERSION As Decimal
+        Get
+            Return _VERSION
+        End Get
+        Set(value As Decimal)
+            _VERSION = value
+        End Set
+    End Property
+    <Model.EF.Attributes.EntityKey(3)>
+    Public Property PP As Decimal
+        Get
+            Return _PP
+        End Get
+        Set(value As Decimal)
+            _PP = value
+        End Set
+    End Property
+    Public Property PP_VERSION As Decimal
+    ''' <summary>
+    ''' The context value and its five keys are not marked as entity keys. They do not take part
+    ''' in identifying the row.
+    ''' </summary>
+    Public Property CONTEXT As Decimal Implements IConfigurationalEntityWithContext.CONTEXT
+    Public Property CONTEXT_KEY1 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY1
+    Public Property CONTEXT_KEY2 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY2
+    Public Property CONTEXT_KEY3 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY3
+    Public Property CONTEXT_KEY4 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY4
+    Public Property CONTEXT_KEY5 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY5
+
+    Public Property AU As Decimal
+    Public Property AU_VERSION As Decimal
+    Public Property AUSEQ As Decimal
+    Public Property VALUE As String
+    ''' <summary>
+    ''' The key ordinal jumps from 3 to 15. SEQ is still part of the key, ordered after
+    ''' ROOT_PARENT_ID, VERSION and PP.
+    ''' </summary>
+    <Model.EF.Attributes.EntityKey(15)>
+    Public Property SEQ As Decimal
+    <Obsolete>
+    Public Property VALUE_MAIN As String
+    Public Overridable Property RndvAu As RndvAu
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+End Class

@@ -1,0 +1,45 @@
+Imports RnD.Common
+Imports RnD.Common.History
+Imports RnD.Model.EF.Attributes
+
+''' <summary>
+''' Header row of a schedule's change history. The per-field old and new values sit in
+''' RndvSchtHsDetails under the same key.
+''' </summary>
+Public Class RndvSchtHs
+  Inherits BaseEntity
+  Implements IEntity, IStandardAuditEntity
+
+  ''' <summary>
+  ''' The key is SCHT plus VERSION. SCHT alone is also exposed as the audit ObjectId.
+  ''' </summary>
+  <EntityKey(1)>
+  Public Property SCHT As Decimal Implements IStandardAuditEntity.ObjectId ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  <EntityKey(2)>
+  Public Property VERSION As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property WHO As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  ''' <summary>
+  ''' One property backs both WhoDescription and ObjectDescription, so setting either sets both.
+  ''' Both must fit 200 characters.
+  ''' </summary>
+  Public Property WHO_DESCRIPTION As String Implements IDescriptive.WhoDescription, IStandardAuditEntity.ObjectDescription ''' <remarks><summary>Longitud máxima: 200. Mandatorio: Si</summary></remarks>
+  Public Property WHAT As String Implements IStandardAuditEntity.What ''' <remarks><summary>Longitud máxima: 50. Mandatorio: Si</summary></remarks>
+  Public Property WHAT_DESCRIPTION As String Implements IDescriptive.WhatDescription ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
+  Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LogDate ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property WHY As String Implements IStandardAuditEntity.Why ''' <remarks><summary>Longitud máxima: 60. Mandatorio: Si</summary></remarks>
+  Public Property TR_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property EV_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property DETAILS As String Implements IStandardAuditEntity.Details ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
+  ''' <summary>
+  ''' The only column here that may be Nothing.
+  ''' </summary>
+  Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LanguageId
+
+#Region "Relaciones"
+#End Region
+
+  Public Overrides Function ToString() As String
+    Return RnDConnection.GetStringFunction(Me)
+  End Function
+
+End Class

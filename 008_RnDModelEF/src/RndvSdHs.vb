@@ -1,0 +1,38 @@
+Imports RnD.Common.History
+Imports RnD.Common
+Imports RnD.Common.Enums
+
+''' <summary>
+''' An instance of an Account's subscription history catalogue
+''' </summary>
+''' <remarks></remarks>
+Public Class RndvSdHs
+    Inherits BaseEntity
+    Implements IEntity, IStandardAuditEntity
+    ''' <summary>
+    ''' Both RndvSdSc and RndvSdCsCn name this type in their HistoryTable attribute, so their
+    ''' changes land here.
+    ''' </summary>
+    <Global.RnD.Model.EF.Attributes.EntityKey(1)>
+    Public Property SD As Decimal
+    ''' <summary>
+    ''' WHO is numeric, and its readable form is held in WHO_DESCRIPTION.
+    ''' </summary>
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
+    ''' <summary>
+    ''' This may be Nothing, so a history row need not name a language.
+    ''' </summary>
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+
+End Class

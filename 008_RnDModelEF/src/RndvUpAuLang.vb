@@ -1,0 +1,79 @@
+Imports System.ComponentModel.DataAnnotations.Schema
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.History
+Imports RnD.Common.Interfaces
+Imports RnD.Model.EF.Attributes
+''' <summary>
+''' Per-language value of one RndvUpAu entry. Changes are written to RndvUpHs and RndvUpAuHsDetails.
+''' </summary>
+<HistoryTable(GetType(RndvUpHs))>
+<HistoryDetails(GetType(RndvUpAuHsDetails))>
+Public Class RndvUpAuLang
+    Inherits BaseEntity
+    Implements ILanguageEntityHasValue
+    Implements IHasAuditableEntity
+    ''' <summary>
+    ''' Alias of LANG_ID, so assigning either one changes the last key part.
+    ''' </summary>
+    Public Property LanguageId As Decimal Implements ILanguageEntityHasValue.LanguageId
+        Get
+            Return LANG_ID
+        End Get
+        Set(value As Decimal)
+            LANG_ID = value
+        End Set
+    End Property
+#Region "Parent Entity"
+    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+        Get
+            Return RndvUpAu
+        End Get
+    End Property
+#End Region
+    ''' <summary>
+    ''' Key is the parent key UP, VERSION, AU, AUSEQ, followed by LANG_ID.
+    ''' </summary>
+    <EntityKey(1)>
+    Public Property UP As Decimal
+    <EntityKey(2)>
+    Public Property VERSION As Decimal
+    <EntityKey(3)>
+    Public Property AU As Decimal
+    <EntityKey(4)>
+    Public Property AUSEQ As Decimal
+    <EntityKey(5)>
+    Public Property LANG_ID As Decimal
+    Public Property VALUE As String Implements ILanguageEntityHasValue.Value
+    Private Property mWHAT As String
+    Public Property WHAT As String
+        Get
+            Return mWHAT
+        End Get
+        Set(value As String)
+            ' Once WHAT holds What.None, later assignments are silently dropped.
+            If mWHAT <> Global.RnD.Common.Enums.What.None.GetDescription() Then
+                mWHAT = value
+            End If
+        End Set
+    End Property
+    Public Property WHAT_DESCRIPTION As String
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
+
+
+    Public Overrides Function ToString() As String
+        Return RnDConnection.GetStringFunction(Me)
+    End Function
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
+        Get
+            Return Me
+        End Get
+    End Property
+    ''' <summary>
+    ''' Column order must follow the parent key. LANG_ID is left out.
+    ''' </summary>
+    <ForeignKey("UP,VERSION,AU,AUSEQ")>
+    Public Overridable Property RndvUpAu As RndvUpAu
+End Class

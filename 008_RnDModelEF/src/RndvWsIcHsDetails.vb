@@ -1,0 +1,63 @@
+Imports RnD.Common.History
+Imports System.ComponentModel.DataAnnotations.Schema
+Imports RnD.Model.EF.Attributes
+Imports System.ComponentModel.DataAnnotations
+Imports System.Data.Entity
+Imports RnD.Common
+Imports RnD.Common.Interfaces
+Imports RnD.Common.Enums
+Imports RnD.Model.EF.Enums
+Imports System.Linq.Expressions
+Imports RnD.Common.Utils
+
+' RNDV_WS_IC_HS_DETAILS
+Public Class RndvWsIcHsDetails
+  Inherits BaseEntity
+  Implements IEntity, IExtendedAuditEntity
+
+  ''' <summary>
+  ''' Entity Framework needs a parameterless constructor to build entities from rows, so keep it
+  ''' public.
+  ''' </summary>
+  Public Sub New()
+
+  End Sub
+
+  ' Primary Key
+  <EntityKey(1)>
+  Public Property WS As Decimal
+
+
+  ' Primary Key
+  <EntityKey(2)>
+  Public Property IC As Decimal
+
+
+  ' Primary Key
+  <EntityKey(3)>
+  Public Property ICNODE As Decimal
+
+  Public Property TR_SEQ As Decimal
+
+  Public Property EV_SEQ As Decimal
+
+
+  ''' <summary>
+  ''' The brackets are needed because Property is a Visual Basic keyword.
+  ''' </summary>
+  Public Property [PROPERTY] As String
+
+  Public Property OLD_VALUE As String
+
+  Public Property NEW_VALUE As String
+
+
+  ''' <summary>
+  ''' Formatting goes through the shared RnDConnection helper, so changing it affects every
+  ''' entity.
+  ''' </summary>
+  Public Overrides Function ToString() As String
+    Return RnDConnection.GetStringFunction(Me)
+  End Function
+
+End Class

@@ -1,0 +1,90 @@
+Imports RnD.Common.History
+Imports System.ComponentModel.DataAnnotations.Schema
+Imports RnD.Model.EF.Attributes
+Imports System.ComponentModel.DataAnnotations
+Imports System.Data.Entity
+Imports RnD.Common
+Imports RnD.Common.Interfaces
+Imports RnD.Common.Enums
+Imports RnD.Model.EF.Enums
+Imports System.Linq.Expressions
+Imports RnD.Common.Utils
+
+' RNDV_WS_II_SPREAD_SHEET_CELL_HS_DETAILS
+Public Class RndvWsIiSpreadSheetCellHsDetails
+  Inherits BaseEntity
+  Implements IEntity, IExtendedAuditEntity
+
+  ''' <summary>
+  ''' This is the parameterless constructor Entity Framework uses. The key runs from WS to ID in
+  ''' EntityKey order 1 to 9, and WS_ID is a separate part from WS.
+  ''' </summary>
+  Public Sub New()
+
+
+  End Sub
+  ' Primary Key
+  <EntityKey(1)>
+  Public Property WS As Decimal
+
+
+  ' Primary Key
+  <EntityKey(2)>
+  Public Property IC As Decimal
+
+
+  ' Primary Key
+  <EntityKey(3)>
+  Public Property ICNODE As Decimal
+
+
+  ' Primary Key
+  <EntityKey(4)>
+  Public Property II As Decimal
+
+
+  ' Primary Key
+  <EntityKey(5)>
+  Public Property IINODE As Decimal
+
+
+  ' Primary Key
+  <EntityKey(6)>
+  Public Property SS_ID As Decimal
+
+
+  ' Primary Key
+  <EntityKey(7)>
+  Public Property WS_ID As Decimal
+
+
+  ' Primary Key
+  <EntityKey(8)>
+  Public Property ROW_ID As Decimal
+
+
+  ' Primary Key
+  <EntityKey(9)>
+  Public Property ID As Decimal
+
+  Public Property TR_SEQ As Decimal
+
+  Public Property EV_SEQ As Decimal
+
+  ''' <summary>
+  ''' The brackets are needed because Property is a Visual Basic keyword.
+  ''' </summary>
+  Public Property [PROPERTY] As String
+
+  ''' <summary>
+  ''' Old and new values are both kept as text, whatever type the cell holds.
+  ''' </summary>
+  Public Property OLD_VALUE As String
+
+  Public Property NEW_VALUE As String
+
+  Public Overrides Function ToString() As String
+    Return RnDConnection.GetStringFunction(Me)
+  End Function
+
+End Class

@@ -1,0 +1,40 @@
+Imports RnD.BusinessLayer.EF
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.Interfaces
+Imports RnD.Common.Utilities
+Imports RnD.EventManager.Configuration
+Imports RnD.EventManager.EventFactory
+Imports RnD.EventManager.LifecycleManagement
+Imports RnD.EventManager.Utils
+Imports RnD.Model.EF
+
+Namespace DomainModel
+    ''' <summary>
+    ''' Represents a Contact domain object in the Event Manager.
+    ''' </summary>
+    Public Class Contact
+        Inherits GenericDomainObject(Of RndvContact)
+
+#Region "Public"
+
+        ''' <inheritdoc/>
+        Public Sub New(aSession As ISession(Of RnDConnection), aContact As RndvContact)
+            MyBase.New(aSession, aContact)
+        End Sub
+        ''' <inheritdoc/>
+        Protected Overrides Sub OnStatusChanged(ByVal aSender As Object, ByVal aEventArgs As EntityStatusChangedEventArgs)
+            ' Marks the entity as promoted before the event is created; non-auditable entities
+            ' skip this.
+            SetWhatProperty(Entity, What.LifeCyclePromoted.GetDescription())
+
+            ' Each status change inserts one event into the session's event tree, tagged with the
+            ' configured event manager name.
+            Session.EventTree.Insert(Session, Create(Entity, EventType.ChartTypeLifecyclePromoted, EventManagerConfiguration.Instance.EventManagerName))
+        End Sub
+
+#End Region
+
+    End Class
+End Namespace

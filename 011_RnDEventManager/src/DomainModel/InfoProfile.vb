@@ -1,0 +1,41 @@
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.EventManager.LifecycleManagement
+Imports RnD.EventManager.Utils
+Imports RnD.EventManager.Configuration
+Imports RnD.Common.Interfaces
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.Utilities
+Imports RnD.Model.EF
+
+Namespace DomainModel
+
+
+    ''' <summary>
+    ''' Wraps an RndvIp entity so that its status changes are recorded as events.
+    ''' </summary>
+    Public Class InfoProfile
+        Inherits GenericDomainObject(Of RndvIp)
+
+#Region "Constructor"
+
+        Public Sub New(aSession As ISession(Of RnDConnection), aInfoProfile As RndvIp)
+            MyBase.New(aSession, aInfoProfile)
+        End Sub
+
+#End Region
+
+#Region "Protected methods"
+
+        Protected Overrides Sub OnStatusChanged(aSender As Object, aEventArgs As EntityStatusChangedEventArgs)
+            ' The origin is tagged first, so the entity already carries it when passed to
+            ' EventFactory.Create.
+            Utils.Utils.SetWhatProperty(Me.Entity, What.EventManager.GetDescription())
+            ' INFOPROFILE_DELETED is used for every status change; aEventArgs is not read.
+            MyBase.Session.EventTree.Insert(MyBase.Session, EventFactory.Create(Me.Entity, EventType.INFOPROFILE_DELETED, EventManagerConfiguration.Instance.EventManagerName))
+        End Sub
+
+#End Region
+
+    End Class
+End Namespace

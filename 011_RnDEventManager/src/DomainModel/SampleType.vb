@@ -1,0 +1,24 @@
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.Common.Enums
+Imports RnD.EventManager.Configuration
+Imports RnD.EventManager.Utils
+Imports RnD.Model.EF
+
+Namespace DomainModel
+    Public Class SampleType
+        Inherits GenericDomainObject(Of Model.EF.RndvSt)
+
+        Public Sub New(aSession As ISession(Of RnDConnection), aSampleType As RndvSt)
+            MyBase.New(aSession, aSampleType)
+        End Sub
+
+        ''' <summary>
+        ''' On a lifecycle status change, the entity's What is set to Lifecycle, then a
+        ''' SampleType_Created event is inserted into the session event tree.
+        ''' </summary>
+        Protected Overrides Sub OnStatusChanged(aSender As Object, aEventArgs As LifecycleManagement.EntityStatusChangedEventArgs)
+            Utils.Utils.SetWhatProperty(entity, EnumExtensions.GetDescription(What.Lifecycle))
+            Session.EventTree.Insert(Session, EventFactory.Create(entity, EventType.SampleType_Created, Configuration.EventManagerConfiguration.Instance.EventManagerName))
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,22 @@
+using RALSATO.Common.Operations;
+using RALSATO.Helpers.FARAuthorizer;
+using RnD.Model.EF;
+using System.Collections.Generic;
+using System.Web.Http;
+using RALSATO.Common.Models;
+using RnD.BusinessLayer.Interfaces.Belmebex.Model;
+using RnD.BusinessLayer.Interfaces.Factory;
+using RnD.Common.Enums;
+using GenericIntegrationLayer.Helpers;
+using Microsoft.AspNet.OData;
+using Microsoft.AspNet.OData.Routing;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// IE Configuration data: Individual Entility Drop-down List Entry entity
+    /// </summary>
+    public class RndvIeListController : EntityODataController<RndvGeneralConfigModuleOpenFARAuthorizer, RndvIeList>
+    {
+    }
+}

@@ -1,0 +1,14 @@
+using GenericIntegrationLayer.Helpers;
+using Microsoft.AspNet.OData;
+using RnD.Model.EF;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// Uses the default licence and access authorizer. Only the inherited paged Get is exposed.
+    /// </summary>
+    public class RndvLyBomHeaderDetailsController : EntityODataController<RndvLyBomHeaderDetails>
+    {
+
+    }
+}

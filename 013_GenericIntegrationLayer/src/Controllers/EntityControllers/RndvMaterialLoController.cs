@@ -1,0 +1,22 @@
+using System.Web.Http;
+using RALSATO.Common.Models;
+using RALSATO.Common.Operations;
+using RALSATO.Helpers.FARAuthorizer;
+using GenericIntegrationLayer.Helpers;
+using Microsoft.AspNet.OData;
+using Microsoft.AspNet.OData.Routing;
+using RnD.BusinessLayer.Interfaces.Factory;
+using RnD.BusinessLayer.Interfaces.Belmebex.Model;
+using RnD.Common.Enums;
+using RnD.Model.EF;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// Material legislative context records exposed through the material access rights authorizer,
+    /// the same one used for the material and material auxiliary sets.
+    /// </summary>
+    public class RndvMaterialLoController : EntityODataController<RndvMaterialOpenFARAuthorizer, RndvMaterialLo>
+    {
+    }
+}

@@ -1,0 +1,13 @@
+using GenericIntegrationLayer.Controllers.EntityControllers;
+using RALSATO.Helpers.FARAuthorizer;
+using RnD.Model.EF;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// This class represents the OData endpoint for the RndvPl.
+    /// </summary>
+    public class RndvPlController : EntityODataController<RndvPlOpenFARAuthorizer, RndvPl>
+    {
+    }
+}

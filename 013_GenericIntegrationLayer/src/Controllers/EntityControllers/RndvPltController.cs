@@ -1,0 +1,13 @@
+using GenericIntegrationLayer.Controllers.EntityControllers;
+using RALSATO.Helpers.FARAuthorizer;
+using RnD.Model.EF;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// This class represents the OData endpoint for the RndvPlt.
+    /// </summary>
+    public class RndvPltController : EntityODataController<RndvQualityConfigModuleOpenFARAuthorizer, RndvPlt>
+    {
+    }
+}

@@ -1,0 +1,16 @@
+using System.Web.Http;
+using System.Net.Http;
+using Microsoft.AspNet.OData;
+using Microsoft.AspNet.OData.Routing;
+using RnD.Model.EF;
+using GenericIntegrationLayer.Controllers;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+	/// <summary>
+	/// Controller for Table for Test Characteristic Class Name controller for OData endpoint access.
+	/// </summary>
+	public class RndvRtClController : EntityODataController<RALSATO.Helpers.FARAuthorizer.RndvQualityConfigModuleOpenFARAuthorizer, RndvRtCl>
+	{
+	}
+}

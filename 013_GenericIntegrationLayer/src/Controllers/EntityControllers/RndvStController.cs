@@ -1,0 +1,15 @@
+using Microsoft.AspNet.OData;
+using RnD.Model.EF;
+using GenericIntegrationLayer.Controllers;
+using RALSATO.Helpers.FARAuthorizer;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// Plain OData access to RndvSt, gated by the quality-config authorizer.
+    /// </summary>
+    public class RndvStController : EntityODataController<RndvQualityConfigModuleOpenFARAuthorizer, RnD.Model.EF.RndvSt>
+    {
+	}
+
+}

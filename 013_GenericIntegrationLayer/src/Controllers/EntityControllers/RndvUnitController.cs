@@ -1,0 +1,14 @@
+using Microsoft.AspNet.OData;
+using RnD.Model.EF;
+using GenericIntegrationLayer.Controllers;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// Uses the base controller overload that takes no authorizer type.
+    /// </summary>
+    public class RndvUnitController : EntityODataController<RnD.Model.EF.RndvUnit>
+    {
+	}
+
+}

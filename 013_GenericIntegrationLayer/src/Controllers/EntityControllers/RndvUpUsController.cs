@@ -1,0 +1,15 @@
+using Microsoft.AspNet.OData;
+using RnD.Model.EF;
+using GenericIntegrationLayer.Controllers;
+using RALSATO.Helpers.FARAuthorizer;
+
+namespace GenericIntegrationLayer.Controllers.EntityControllers
+{
+    /// <summary>
+    /// Plain OData access to RndvUpUs, gated by RndvUpViewFARAuthorizer.
+    /// </summary>
+    public class RndvUpUsController : EntityODataController<RndvUpViewFARAuthorizer, RnD.Model.EF.RndvUpUs>
+    {
+	}
+
+}

@@ -1,0 +1,54 @@
+using System.Linq;
+using System.Linq.Expressions;
+using RnD.BusinessLayer.Interfaces.DataObjects;
+using RnD.BusinessLayer.Interfaces.Factory;
+using RnD.BusinessLayer.Interfaces.Model;
+using RnD.Model;
+using RnD.Model.BaseTypes;
+using RnD.Customizations.Helpers;
+using RnD.Customizations.Model.Helpers;
+using RnD.Customizations.API;
+using RnD.Customizations.API.Model;
+using LorriVio.Common.Utilities;
+using LorriVio.RALSATO.Common.Operations;
+using RnD.EF.Helpers;
+
+
+namespace RALSATO.Common.Operations
+{
+    /// <summary>
+    /// Request-side info field lookups and document updates.
+    /// </summary>
+    public class RndvRqIiOperations : InfoFieldOperations
+    {
+
+        /// <summary>
+        /// Walks request, card, then field, matching each on ID and node; any missing level gives
+        /// null. The entity version is not used.
+        /// </summary>
+        public override IInfoField GetInfoField(IEventAwareObjectFactory bof, decimal entityId, decimal IC, decimal ICNODE, decimal II, decimal IINODE, decimal? entityVersion = null)
+        {
+            RndvRqOperations tst = new RndvRqOperations();
+            IRequest request = tst.GetRequest(bof, entityId);
+            var infoCard = request?.InfoCards.FirstOrDefault(x => x.ID == IC && x.NodeNumber == ICNODE);
+            return infoCard?.InfoFields.FirstOrDefault(x => x.ID == II && x.InfoFieldNodeNumber == IINODE);
+        }
+        /// <summary>
+        /// Lazy variant working on DTOs from the request info field store instead of loading the
+        /// full request.
+        /// </summary>
+        public InfoFieldFullDTO GetInfoFieldLazy(IEventAwareObjectFactory uow, decimal entityId, decimal IC, decimal ICNODE, decimal II, decimal IINODE, decimal? entityVersion = null)
+        {
+            var laziness = uow.RequestInfoField.GetLazy(entityId, IC, ICNODE, true);
+            return laziness?.FirstOrDefault(i => i.ID == II && i.InfoFieldNodeNumber == IINODE);
+        }
+
+        /// <summary>
+        /// Both DTOs go to the store, which compares old and new documents.
+        /// </summary>
+        public override void AssignDocuments(IEventAwareObjectFactory uow, InfoFieldFullDTO newInfoField, InfoFieldFullDTO oldInfoField)
+        {
+            uow.RequestInfoField.UpdateInfoFieldDocuments(newInfoField, oldInfoField);
+        }
+    }
+}

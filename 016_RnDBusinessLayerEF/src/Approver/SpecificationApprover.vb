@@ -1,0 +1,95 @@
+Imports RnD.Model
+Imports RnD.Model.EF
+Imports RnD.Model.EF.ExtensionMethods
+
+Namespace Approver
+''' <summary>
+''' Approval setup for one specification version (SP, SP_VERSION) when its status changes.
+''' </summary>
+Public Class SpecificationApprover
+    Inherits EntityApprover(Of RndvSp, RndvSpApproval)
+    Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SpecificationApprover))
+
+    Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection), aEntity As Model.EF.RndvSp)
+        MyBase.New(aSession, aEntity)
+    End Sub
+
+    Public Overrides Sub FillApprovers(aSsFrom As Decimal, aSsTo As Decimal)
+        ' get the approvers from base class
+        Dim lApprovers = GetApprovers(aSsFrom, aSsTo)
+
+        Dim lSP = mEntity.SP
+        Dim lSP_VERSION = mEntity.SP_VERSION
+
+        ' insert into R_D_VARIABLE_SP_APPROVAL
+        For Each Approver2 In lApprovers
+
+            ' Only users with ACTIVE = 1 get an approval row; unknown or inactive user IDs are
+            ' skipped without notice.
+            If Session.Context.RndvUs.FirstOrDefault(Function(x) x.US = Approver2.UserID And x.ACTIVE = 1) IsNot Nothing Then
+                ' The row is recorded against the target status aSsTo, not the source status.
+                Session.Context.RndvSpApproval.AddFast(Session.Context, New RndvSpApproval With {
+                    .SP = lSP,
+                    .SP_VERSION = lSP_VERSION,
+                    .US = Approver2.UserID,
+                    .SS = CDec(aSsTo),
+                    .MUST_APPROVE = Approver2.MustApprove})
+            End If
+        Next
+    End Sub
+
+    Protected Overrides Function HandleCustomApprovers(lUsers As List(Of IUserCustomApproval), aSsFrom As Decimal, aSsTo As Decimal) As List(Of IUserCustomApproval)
+        Dim lCustomFuntion As CustomFunctionTypes.ICustomSpecificationApprovers = CustomFunctionResolver.GetCustomFunction(Of CustomFunctionTypes.ICustomSpecificationApprovers)(mCustomFunctionIdentifier)
+
+        ' With no custom function resolved, the configured list is returned unchanged.
+        If lCustomFuntion IsNot Nothing Then
+
+            Dim lSpecification As Model.ISpecification = Session.CustomizationObjectFactory.API.Specification.GetSpecification(mEntity.SP, mEntity.SP_VERSION)
+
+            Try
+                ' Start capture custom function execution time
+                Using lMeasurement As New Utilities.CustomCodeStopwatchScope(Session, lCustomFuntion)
+                    ' lUsers is replaced only when Execute returns, so after an exception the
+                    ' incoming configured list is still used.
+                    lUsers = lCustomFuntion.Execute(lSpecification, aSsFrom, aSsTo, lUsers)
+                End Using
+            Catch ex As Exception
+                Dim lMsg = String.Format("Custom function invocation 'CustomSpecificationApprovers' of type '{0}' for Specification '{1}' with Version '{2}' from status '{3}' to '{4}' failed! Using configured list of approver users.", "ICustomSpecificationApprovers", mEntity.SP, mEntity.SP_VERSION, aSsFrom, aSsTo)
+                Log.Error(lMsg, ex)
+            End Try
+
+        End If
+
+        Return lUsers
+    End Function
+
+    Public Overrides Sub FillLastStatusChange()
+        ' If this specification version is not found, nothing is stamped; the two effective-date
+        ' methods behave the same way.
+        Dim lSpecification = Session.Context.RndvSp.FindFast(Session.Context, mEntity.SP, mEntity.SP_VERSION)
+        If lSpecification IsNot Nothing Then
+            ' The time is taken in the client time zone, not server time.
+            lSpecification.LAST_STATUS_CHANGE = TimeZone.ClientTimeZoneNow()
+        End If
+
+    End Sub
+    Public Overrides Sub FillEffectiveTill()
+
+        Dim lSpAggr = Session.Context.RndvSp.FindFast(Session.Context, mEntity.SP, mEntity.SP_VERSION)
+
+        If lSpAggr IsNot Nothing Then
+            lSpAggr.EFFECTIVE_TILL = TimeZone.ClientTimeZoneNow()
+        End If
+
+    End Sub
+    Public Overrides Sub FillEffectiveFrom()
+
+        Dim lSpAggr = Session.Context.RndvSp.FindFast(Session.Context, mEntity.SP, mEntity.SP_VERSION)
+
+        If lSpAggr IsNot Nothing Then
+            lSpAggr.EFFECTIVE_FROM = TimeZone.ClientTimeZoneNow()
+        End If
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,39 @@
+Imports PostSharp.Patterns.Model
+Imports RnD.BusinessLayer.Interfaces.Chart
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common.Attributes.Licenses
+Imports RnD.Common.Enums
+Imports RnD.Model.EF
+Imports System.Data.Entity
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.BusinessLayer.EF.AccessRight
+
+Namespace Chart
+Public Class ChartAccessRights
+    Inherits AccessRights
+    Implements IChartAccessRights
+
+    ''' <summary>
+    ''' Constructor
+    ''' </summary>
+    ''' <param name="aSession"></param>
+    Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
+        MyBase.New(aSession)
+    End Sub
+
+    ''' <summary>
+    ''' Get the headers with access rights to the chart
+    ''' </summary>
+    ''' <param name="aChartId">The unique identifier of the chart you want access rights for</param>
+    ''' <returns>List of AccessRightDTO</returns>
+    ''' <remarks>FSDP014</remarks>
+    <BooleanAccessLicense>
+    Public Function GetHeaders(ByVal aChartId As Decimal?) As List(Of AccessRightDTO)
+        ' Loads every access-right row of the chart before mapping. A chart with no rows gives an
+        ' empty list, not an error.
+        Dim lChartAccessRights = (From lAr In Session.Context.RndvChAc Where lAr.CH = aChartId Select lAr).ToList()
+        Return MapEntitites(lChartAccessRights)
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,37 @@
+Imports RnD.BusinessLayer.EF.Base
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.Common.Enums
+Imports RnD.Model.EF
+Imports System.Transactions
+Imports System.Data.Entity.Core.Objects
+Imports RnD.BusinessLayer.EF.Session
+
+Namespace Common
+    Public Class IdSequenceGenerator
+        Inherits BusinessObject
+
+        ''' <summary>
+        ''' A single output parameter is reused by every call; its value is read after the procedure
+        ''' returns.
+        ''' </summary>
+        Private ReadOnly mOp As ObjectParameter
+
+        Public Sub New(aSession As ISession(Of RnD.Model.EF.RnDConnection))
+            MyBase.New(aSession)
+            mOp = New ObjectParameter("anSeq", GetType(Decimal))
+        End Sub
+
+        Friend Function GetSequence(aSequence As String) As Decimal
+            ' The ambient transaction is suppressed and a separate context is opened, so fetching
+            ' the next value runs outside any transaction the session has open.
+            Using lScope As TransactionScope = TransactionUtils.CreateTransactionScope(TransactionScopeOption.Suppress)
+                Using lContext As New RnDConnection(Session.ConnectionName, NullableBool.True, Nothing, Nothing)
+                    lContext.RndprGetSeqNextValue(aSequence, mOp)
+                End Using
+            End Using
+            Dim lResult As Decimal = Decimal.Parse(mOp.Value.ToString)
+            Return lResult
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,74 @@
+Imports RnD.BusinessLayer.EF.Base
+Imports RnD.BusinessLayer.Interfaces.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.Exceptions
+Imports RnD.Common.Interfaces
+
+Namespace Common
+
+  ''' <content>
+  ''' Contains helper methods.
+  ''' </content>
+  Partial Public Class StatusModifier
+    Inherits BusinessObject
+    Implements IStatusModifier
+
+    ''' <summary>
+    ''' Returns only transitions whose SS_TO equals aTargetedStatus; an empty list comes back only
+    ''' when aExceptionToBeThrown is False.
+    ''' </summary>
+    Private Function GetNextTransitions(ByVal aTargetedStatus As Decimal, ByVal aEntity As IEntityWithLifecycle, Optional ByVal aOnlyManualTransitions As Boolean = False, Optional ByVal aExceptionToBeThrown As Boolean = True) As List(Of Transition)
+      Dim result As List(Of Transition)
+      ' Group Join keeps transitions with no matching access rights, giving them an empty FARs
+      ' group; rights must match on all five key columns.
+      Dim allowedTransitions = (From LcTr In Session.Context.RndvLcTr
+                                Group Join LcFa In Session.Context.RndvLcFa
+                                  On New With {Key LcTr.LC, Key LcTr.VERSION, Key LcTr.SS_FROM, Key LcTr.SS_TO, Key LcTr.TR_NO} Equals
+                                     New With {Key LcFa.LC, Key LcFa.VERSION, Key LcFa.SS_FROM, Key LcFa.SS_TO, Key LcFa.TR_NO}
+                                  Into FARs = Group)
+
+      ' Both branches build Transition the same way and differ only in the tag and filter passed.
+      If aOnlyManualTransitions Then
+        result = CType(Session, IBusinessLayerSession).Cache.GetLcTrWithFars(
+          aEntity,
+          allowedTransitions,
+          "TM",
+          AddressOf GetLcTrWithFarsManual_ConcreteWhere,
+          Function(x) New Transition() With {
+            .FunctionalAccessRights = x.FARs,
+            .RndvLcTr = x.LcTr
+          }
+        )
+      Else
+        result = CType(Session, IBusinessLayerSession).Cache.GetLcTrWithFars(
+          aEntity,
+          allowedTransitions,
+          "TA",
+          AddressOf GetLcTrWithFarsAll_ConcreteWhere,
+          Function(x) New Transition() With {
+            .FunctionalAccessRights = x.FARs,
+            .RndvLcTr = x.LcTr
+          }
+        )
+      End If
+      Dim correctTransitions As List(Of Transition)
+      ' The target-status filter runs in memory on the list from the cache.
+      correctTransitions = (From Tr In result
+                Where Tr.RndvLcTr.SS_TO = aTargetedStatus).ToList
+
+      ' With aExceptionToBeThrown True this throws; otherwise it logs.
+      If correctTransitions.Count = 0 Then
+        If aExceptionToBeThrown Then
+          Throw New BusinessException(GetTranslatedException("NoTransitionDefined"))
+        Else
+          Dim transitionFormat = "in lifecycle {0} from status {1} to status {2}"
+          Dim description = $"There are no transitions defined {String.Join(", ", correctTransitions.Select(Function(t) String.Format(transitionFormat, t.RndvLcTr.LC, t.RndvLcTr.SS_FROM, t.RndvLcTr.SS_TO)))}."
+          sLogger.Info(description)
+        End If
+      End If
+
+      Return correctTransitions
+    End Function
+
+  End Class
+End Namespace

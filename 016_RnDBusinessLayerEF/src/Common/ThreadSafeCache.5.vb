@@ -1,0 +1,141 @@
+Imports System.Collections.Concurrent
+Imports System.Linq.Expressions
+Imports RnD.Common.Interfaces
+Imports RnD.Model.EF
+
+Namespace Common
+
+    Partial Public NotInheritable Class ThreadSafeCache
+
+        Public Function GetAttributeQueryExpression(aType As String) As Func(Of RnDConnection, Decimal, IEnumerable(Of IAttributeEntity))
+            ' Filled on first use. Two threads can both find the dictionary empty; TryAdd keeps
+            ' the first entry for each name and ignores the second.
+            If mAttributeQueryCachedFuncs.Count = 0 Then
+                ' The query is deferred. It runs against the database only when the result is
+                ' enumerated, filtered by the instance id.
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) aContext.RndvRqAus.Where(Function(x) x.RQ_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) aContext.RndvRqIcAus.Where(Function(x) x.RQ_IC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) aContext.RndvWsAus.Where(Function(x) x.WS_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) aContext.RndvWsIcAus.Where(Function(x) x.WS_IC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) aContext.RndvPlAus.Where(Function(x) x.PL_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) aContext.RndvPlIcAus.Where(Function(x) x.PL_IC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScAu).Name, Function(aContext, aID) aContext.RndvScAus.Where(Function(x) x.SC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, Function(aContext, aID) aContext.RndvScPgAus.Where(Function(x) x.SCPG_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, Function(aContext, aID) aContext.RndvScPaAus.Where(Function(x) x.SCPA_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, Function(aContext, aID) aContext.RndvScMeAus.Where(Function(x) x.SCME_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, Function(aContext, aID) aContext.RndvScIcAus.Where(Function(x) x.SC_IC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWpAu).Name, Function(aContext, aID) aContext.RndvWpAus.Where(Function(x) x.WP_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPcAu).Name, Function(aContext, aID) aContext.RndvPcAus.Where(Function(x) x.PC_INSTANCE_ID = aID))
+            End If
+
+            ' aType must be the simple Type.Name of one of the types above. Any other name throws
+            ' KeyNotFoundException.
+            Return mAttributeQueryCachedFuncs(aType)
+        End Function
+
+        Public Function GetAttributeSearchExpression(aType As String) As Func(Of IEnumerable(Of IAttributeEntity), Decimal(), IAttributeEntity)
+            If mAttributeSearchCachedFuncs.Count = 0 Then
+                ' The cast succeeds only if the sequence's runtime element type is the named
+                ' record type. aID must hold two values for every type except RndvScMeAu.
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvRqAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvRqIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWsAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWsIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPlAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPlIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScPgAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScPaAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                ' This type is searched by three ids, so aID needs three entries here.
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScMeAu)).AsQueryable.FindEntity(aID(0), aID(1), aID(2)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWpAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWpAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+            End If
+
+            Return mAttributeSearchCachedFuncs(aType)
+        End Function
+
+        Private Function GetEntityKeys(Of T As IAttributeEntity)() As List(Of String)
+            Dim x = DynamicQueryHelper.GetPropertyKeys(GetType(T)).ToList
+            ' Appended last, so the version is always the final condition and takes the last id in
+            ' GetDynamicWhereExpression.
+            x.Add("AU_VERSION")
+            Return x
+        End Function
+
+        ''' <summary>
+        ''' Builds x =&gt; x.K1 = aIds(0) AndAlso x.K2 = aIds(1) ..., where K0..Kn are the type's
+        ''' key properties followed by AU_VERSION. The first key (K0) is never compared. With keys
+        ''' [A, B, C] plus AU_VERSION, the filter is B = aIds(0) AndAlso C = aIds(1) AndAlso
+        ''' AU_VERSION = aIds(2), so aIds needs at least propertyPath.Count - 1 entries.
+        ''' </summary>
+        Private Function GetDynamicWhereExpression(Of T As IAttributeEntity)(aIds As Decimal()) As Expression(Of Func(Of T, Boolean))
+            If mEntityPrimaryKeys.Count = 0 Then
+                mEntityPrimaryKeys.TryAdd(GetType(RndvRqAu).Name, GetEntityKeys(Of RndvRqAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvRqIcAu).Name, GetEntityKeys(Of RndvRqIcAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvWsAu).Name, GetEntityKeys(Of RndvWsAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvWsIcAu).Name, GetEntityKeys(Of RndvWsIcAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvPlAu).Name, GetEntityKeys(Of RndvPlAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvPlIcAu).Name, GetEntityKeys(Of RndvPlIcAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvScAu).Name, GetEntityKeys(Of RndvScAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvScPgAu).Name, GetEntityKeys(Of RndvScPgAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvScPaAu).Name, GetEntityKeys(Of RndvScPaAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvScMeAu).Name, GetEntityKeys(Of RndvScMeAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvScIcAu).Name, GetEntityKeys(Of RndvScIcAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvWpAu).Name, GetEntityKeys(Of RndvWpAu)())
+                mEntityPrimaryKeys.TryAdd(GetType(RndvPcAu).Name, GetEntityKeys(Of RndvPcAu)())
+            End If
+            Dim entityType = GetType(T)
+            Dim valueType = GetType(Decimal)
+            Dim propertyPath As List(Of String) = mEntityPrimaryKeys.Item(entityType.Name)
+            Dim parameter = Expression.Parameter(entityType, "x")
+
+            ' ElementAt(1) throws if the key list has fewer than two entries. Each compared
+            ' property must be of type Decimal, or Expression.Equal rejects the Decimal constant.
+            Dim curProperty = Expression.Property(parameter, entityType.GetProperty(propertyPath.ElementAt(1)))
+            Dim curConstant = Expression.Constant(aIds(0), valueType)
+            Dim logicalExpression = Expression.Equal(curProperty, curConstant)
+
+            For i = 2 To propertyPath.Count - 1
+                Dim anotherProperty = Expression.Property(parameter, entityType.GetProperty(propertyPath.ElementAt(i)))
+                ' Key i is paired with aIds(i - 1) because the key list starts one position ahead
+                ' of the ids.
+                curConstant = Expression.Constant(aIds(i - 1), valueType)
+                Dim anotherExpression = Expression.Equal(anotherProperty, curConstant)
+                logicalExpression = Expression.AndAlso(logicalExpression, anotherExpression)
+            Next
+
+            Return Expression.Lambda(Of Func(Of T, Boolean))(logicalExpression, New ParameterExpression() {parameter})
+        End Function
+
+        Public Sub AddAfterSaveChangesNotification(aNotification As MessageDispatcher.NotficationMessage)
+            AfterSaveChangesNotifications.Add(aNotification)
+        End Sub
+
+        Public Function AfterSaveChangesNotificationCount() As Integer
+            ' Reads the field directly so that counting never creates an empty bag.
+            If mAfterSaveChangesNotifications Is Nothing Then
+                Return 0
+            End If
+            Return AfterSaveChangesNotifications.Count
+        End Function
+
+        Public Function GetAfterSaveChangesNotifications() As IReadOnlyCollection(Of MessageDispatcher.NotficationMessage)
+            ' Returns a copy. Later additions do not appear in it, nothing is removed from the
+            ' bag, and ConcurrentBag does not keep insertion order.
+            Return AfterSaveChangesNotifications.ToList()
+        End Function
+
+        Private ReadOnly Property AfterSaveChangesNotifications() As ConcurrentBag(Of MessageDispatcher.NotficationMessage)
+            Get
+                ' The bag is created on first access.
+                If mAfterSaveChangesNotifications Is Nothing Then
+                    mAfterSaveChangesNotifications = New ConcurrentBag(Of MessageDispatcher.NotficationMessage)
+                End If
+                Return mAfterSaveChangesNotifications
+            End Get
+        End Property
+
+    End Class
+End Namespace

@@ -1,0 +1,140 @@
+Imports System.Data.Entity
+Imports RnD.BusinessLayer.EF.Base
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Layout
+Imports RnD.Common.DTO
+Imports RnD.Common.Enums
+Imports RnD.Common.Interfaces
+Imports RnD.Model.EF
+
+Namespace Layout
+    ''' <summary>
+    ''' Base for layout configurations over a source object of type T. T needs a parameterless
+    ''' constructor so the base can create the source itself.
+    ''' </summary>
+    Public MustInherit Class GenericLayoutConfiguration(Of T As {New, Common.Interfaces.BaseDTO})
+        Inherits SessionObject
+        Implements ILayoutConfiguration
+#Region "Variables"
+
+        Private _LayoutSource As T
+        Private mAttributes As Attributes
+        Private mLocations As EF.Location.LocationType
+        Private mInfoFields As EF.InfoProfile.InfoProfileInfoFields
+        Private mMethodCells As EF.MethodDefinition.MethodDefinitions
+        Private mLayoutButtonsFactory As LayoutButtonsFactory
+
+#End Region
+
+#Region "Constructor"
+
+        Public Sub New(ByVal aSession As ISession(Of RnDConnection))
+            MyBase.New(aSession)
+            ' Starts every instance with an empty T, so LayoutSource is never Nothing unless a
+            ' subclass assigns Nothing.
+            LayoutSource = New T
+        End Sub
+
+#End Region
+
+#Region "Properties"
+
+        Protected Property LayoutSource As T
+            Get
+                Return _LayoutSource
+            End Get
+            Set(value As T)
+                _LayoutSource = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' This and the other helper properties below create their helper on first access with the
+        ''' current Session. Later calls return that same instance.
+        ''' </summary>
+        Protected ReadOnly Property Attributes As Attributes
+            Get
+                ' The check-then-assign has no locking, so two threads reading at once could each
+                ' create their own Attributes.
+                If mAttributes Is Nothing Then
+                    mAttributes = New Attributes(Session)
+                End If
+                Return mAttributes
+            End Get
+        End Property
+
+        Protected ReadOnly Property Locations As EF.Location.LocationType
+            Get
+                If mLocations Is Nothing Then
+                    mLocations = New EF.Location.LocationType(Session)
+                End If
+
+                Return mLocations
+            End Get
+        End Property
+
+        Protected ReadOnly Property InfoFields As EF.InfoProfile.InfoProfileInfoFields
+            Get
+                If mInfoFields Is Nothing Then
+                    mInfoFields = New EF.InfoProfile.InfoProfileInfoFields(Session)
+                End If
+
+                Return mInfoFields
+            End Get
+        End Property
+
+
+        Protected ReadOnly Property MethodCells As EF.MethodDefinition.MethodDefinitions
+            Get
+                If mMethodCells Is Nothing Then
+                    mMethodCells = New EF.MethodDefinition.MethodDefinitions(Session)
+                End If
+
+                Return mMethodCells
+            End Get
+        End Property
+
+        Protected ReadOnly Property LayoutButtonsFactory As LayoutButtonsFactory
+            Get
+                If mLayoutButtonsFactory Is Nothing Then
+                    mLayoutButtonsFactory = New LayoutButtonsFactory(Session)
+                End If
+                Return mLayoutButtonsFactory
+            End Get
+        End Property
+
+#End Region
+
+        ''' <summary>
+        ''' Maps a cell type to the display type used to render it.
+        ''' </summary>
+        Protected Function GetDisplayType(aType As CellType) As DisplayType
+            Select Case aType
+                Case CellType.DropDown
+                    Return DisplayType.Code
+                Case CellType.Link
+                    Return DisplayType.Hyperlink
+                Case CellType.Label
+                    Return DisplayType.DateTime
+                Case CellType.RichText
+                    Return DisplayType.RichText
+                Case CellType.CheckBox
+                    Return DisplayType.CheckBox
+                Case CellType.InfoField
+                    Return DisplayType.InfoField
+                Case CellType.TextBlock
+                    Return DisplayType.Text
+                Case CellType.WebLink
+                    Return DisplayType.WebLink
+                Case CellType.Image
+                    Return DisplayType.Image
+                ' Any cell type not listed, including values added to CellType later, is shown as
+                ' plain text.
+                Case Else
+                    Return DisplayType.Text
+            End Select
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,167 @@
+Imports RnD.Common.Enums
+Imports RnD.Common.Configuration
+Imports RnD.BusinessLayer.EF.Sample
+Imports RnD.BusinessLayer.Interfaces.Layout
+Imports AutoMapper
+
+
+Namespace Layout
+
+    ''' <summary>
+    ''' Sample list layout: a fixed set of sample header columns, plus one column per active
+    ''' attribute, location type and info field. The dynamic columns are rebuilt on every call.
+    ''' </summary>
+    Public Class SampleListLayoutConfiguration
+        Inherits GenericLayoutConfiguration(Of BusinessLayer.Interfaces.Model.SampleHeaderDTO)
+        Implements BusinessLayer.Interfaces.Layout.IHasAttributesInLayout, BusinessLayer.Interfaces.Layout.IHasInfoFieldsInLayout, BusinessLayer.Interfaces.Layout.IHasButtonsInLayout, BusinessLayer.Interfaces.Layout.IHasLocationsInLayout
+        Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+            MyBase.New(aSession)
+        End Sub
+
+        Public Overrides ReadOnly Property LayoutType() As RnD.Common.Enums.LayoutType
+            Get
+                Return RnD.Common.Enums.LayoutType.Sample
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Editable() As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property HasDefaultSort() As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Public ReadOnly Property AttributeTypes() As LayoutAttributes() Implements IHasAttributesInLayout.AttributeTypes
+            Get
+                ' The bound in VB is the upper index, so this array holds one element with the
+                ' type's default value; it is not empty.
+                Return New LayoutAttributes(0) {}
+            End Get
+        End Property
+    
+        REM Attributes
+        Public Function GetAttributesMetadata() As IQueryable(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO) Implements IHasAttributesInLayout.GetAttributesMetadata
+            ' ToList materializes the headers, so the projection below runs in memory over the
+            ' list.
+            Dim activeAttrList = Attributes.GetActiveHeaders().ToList()
+            ' Every dynamic column shares ColumnId Sample, so ColumnType and ColumnTypeSelector
+            ' (the attribute ID as text) tell the columns apart.
+            Dim attributeMetadataList = activeAttrList.[Select](Function(activeAttr As BusinessLayer.Interfaces.Model.AttributeDTO) (New BusinessLayer.Interfaces.Model.PropertyMetadataDTO() With
+                    {
+                .Name = activeAttr.ShortDescription,
+                .Type = "Attribute",
+                .Mandatory = False,
+                .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                .ColumnType = LayoutColumnType.Attribute.GetDescription(),
+                .ColumnTypeSelector = activeAttr.ID.ToString()
+                })).ToList()
+        
+            ' The sequences are set on the objects held in the list built by ToList. A lazy Select
+            ' would create new DTOs on each enumeration, and the updated sequences would be lost.
+            BusinessLayer.EF.Common.SequenceCalculator.VerifyAndUpdateSequences(attributeMetadataList.AsEnumerable(), True)
+            ' Wraps the in-memory list, so no database query runs here. When there are no active
+            ' attributes, the result is empty.
+            Return attributeMetadataList.AsQueryable()
+        End Function
+
+        REM Location subheader types 
+        Public Function GetLocationsMetadata() As IQueryable(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO) Implements IHasLocationsInLayout.GetLocationsMetadata
+            ' As for attributes, the list is materialized first so the projected objects stay the
+            ' same instances.
+            Dim activeLocationList = Locations.GetActiveHeaders().ToList()
+            Dim locationsMetadataList = activeLocationList.[Select](Function(location As BusinessLayer.Interfaces.Model.LocationTypeDTO) (New BusinessLayer.Interfaces.Model.InfoFieldMetadataDTO() With
+                {
+                    .Name = location.Description,
+                    .Type = "LocationType",
+                    .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                    .ColumnType = LayoutColumnType.Location.GetDescription(),
+                    .ColumnTypeSelector = location.ID.ToString(),
+                    .Mandatory = False
+                })).ToList()
+            ' Must run before the return, for the same reason as for attributes.
+            BusinessLayer.EF.Common.SequenceCalculator.VerifyAndUpdateSequences(locationsMetadataList.AsEnumerable(), True)
+
+            Return locationsMetadataList.AsQueryable()
+        End Function
+
+        REM Info fields
+        Public Function GetInfoFieldsMetadata() As IQueryable(Of BusinessLayer.Interfaces.Model.InfoFieldMetadataDTO) Implements IHasInfoFieldsInLayout.GetInfoFieldsMetadata
+            ' Info fields are read through GetHeadersForLayout, not GetActiveHeaders as the other
+            ' two groups are.
+            Dim activeInfoFieldList = InfoFields.GetHeadersForLayout().ToList()
+            ' HasPostAction and HasValidation only record whether PostAction and ValidationCF are
+            ' present; a null value gives False.
+            Dim infoFieldsMetadataList = activeInfoFieldList.[Select](Function(infoField As BusinessLayer.Interfaces.Model.InfoFieldDTO) (New BusinessLayer.Interfaces.Model.InfoFieldMetadataDTO() With
+                    {
+                        .Name = infoField.ShortDescription,
+                        .Type = "InfoField",
+                        .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                        .ColumnType = LayoutColumnType.InfoField.GetDescription(),
+                        .ColumnTypeSelector = infoField.ID.ToString(),
+                        .Mandatory = False,
+                        .DisplayType = infoField.DisplayType,
+                        .HasPostAction = infoField.PostAction IsNot Nothing,
+                        .HasValidation = infoField.ValidationCF IsNot Nothing
+                    })).ToList()
+            ' Must run before the return, for the same reason as for attributes.
+            BusinessLayer.EF.Common.SequenceCalculator.VerifyAndUpdateSequences(infoFieldsMetadataList.AsEnumerable(), True)
+
+            Return infoFieldsMetadataList.AsQueryable()
+        End Function
+        
+        Protected Overrides ReadOnly Property PropertyMetadata As List(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO)
+            Get
+                ' Built on first read and cached in mPropertyMetadata. Later reads return the same
+                ' list object, so changes made through it persist for this instance.
+                If mPropertyMetadata Is Nothing Then
+                    mPropertyMetadata = New List(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO)
+                    With mPropertyMetadata
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        ' Dates in this fixed set are declared as LayoutColumnType.Text like every
+                        ' other fixed field, and all of them are IncludedInLayout.Yes.
+                        .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeShortDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeVersion, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM Shelf life (value and unit)
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeValue, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeUnit, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SamplingDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM created by
+                        .Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUsername, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM execution start date
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM execution end date
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM priority
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Priority, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM Label format
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LabelFormat, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM Description document
+                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocument, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM Description document version 
+                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocumentVersion, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        REM Date1/2/3/4/5
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date1, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date2, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date3, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date4, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date5, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                    End With
+                End If
+                Return mPropertyMetadata
+            End Get
+        End Property
+
+    End Class
+End Namespace

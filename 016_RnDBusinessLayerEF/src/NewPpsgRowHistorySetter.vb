@@ -1,0 +1,3 @@
+Partial Public Class NewPpsgRowHistorySetter
+    Implements IHistorySetter
+End Class

@@ -1,0 +1,37 @@
+Imports RnD.BusinessLayer.EF.Task
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common.Enums
+
+Namespace Task
+
+  ''' <summary>
+  ''' List-screen preference set for price books. It offers one saved-layout choice, limited to
+  ''' Pricebook layouts.
+  ''' </summary>
+  Public Class PricebookPreferenceConfiguration
+    Inherits TaskPreferenceConfiguration
+
+    ''' <summary>
+    ''' Both constructors only forward to the matching base overloads.
+    ''' </summary>
+    Public Sub New(aLayoutProvider As ILayoutProvider, aTaskProvider As ITaskProvider, aPreferenceProvider As IPreferenceProvider)
+      MyBase.New(aLayoutProvider, aTaskProvider, aPreferenceProvider)
+    End Sub
+
+    Public Sub New(aLayoutProvider As ILayoutProvider, aTaskProvider As ITaskProvider, aPreferenceProvider As IPreferenceProvider, aTaskPreferenceProvider As ITaskPreferenceProvider, aUserTaskPreferenceProvider As IUserTaskPreferenceProvider)
+      MyBase.New(aLayoutProvider, aTaskProvider, aPreferenceProvider, aTaskPreferenceProvider, aUserTaskPreferenceProvider)
+    End Sub
+    ''' <summary>
+    ''' The option key is the name of Preferences.pricebookLy, so renaming that member changes the
+    ''' key text.
+    ''' </summary>
+    Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
+      Return New TaskPreferenceConfigurationDTO With {
+         .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
+           GetLayoutPreferenceOption(Preferences.pricebookLy.ToString(), LayoutType.Pricebook)
+         }
+       }
+    End Function
+  End Class
+End Namespace

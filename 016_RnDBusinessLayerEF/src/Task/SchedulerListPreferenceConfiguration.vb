@@ -1,0 +1,39 @@
+Imports RnD.BusinessLayer.EF.Task
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common.Enums
+
+Namespace Task
+
+  ''' <summary>
+  ''' List-screen preference set for schedules. It offers one saved-layout choice, limited to
+  ''' SchedulerList layouts.
+  ''' </summary>
+  Public Class SchedulerListPreferenceConfiguration
+    Inherits TaskPreferenceConfiguration
+
+    ''' <summary>
+    ''' Both constructors only forward to the matching base overloads.
+    ''' </summary>
+    Public Sub New(aLayoutProvider As ILayoutProvider, aTaskProvider As ITaskProvider, aPreferenceProvider As IPreferenceProvider)
+      MyBase.New(aLayoutProvider, aTaskProvider, aPreferenceProvider)
+    End Sub
+
+    Public Sub New(aLayoutProvider As ILayoutProvider, aTaskProvider As ITaskProvider, aPreferenceProvider As IPreferenceProvider, aTaskPreferenceProvider As ITaskPreferenceProvider, aUserTaskPreferenceProvider As IUserTaskPreferenceProvider)
+      MyBase.New(aLayoutProvider, aTaskProvider, aPreferenceProvider, aTaskPreferenceProvider, aUserTaskPreferenceProvider)
+    End Sub
+
+    ''' <summary>
+    ''' The option key is the name of Preferences.schedulerLy, so renaming that member changes the
+    ''' key text.
+    ''' </summary>
+    Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
+      Return New TaskPreferenceConfigurationDTO With {
+        .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
+          GetLayoutPreferenceOption(Preferences.schedulerLy.ToString(), LayoutType.SchedulerList)
+        }
+      }
+    End Function
+
+  End Class
+End Namespace

@@ -1,0 +1,43 @@
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Model.EF
+
+Namespace Task
+
+    ''' <summary>
+    ''' Task key filter configuration for the specification list, the widest of the specification
+    ''' screens.
+    ''' </summary>
+    Public Class SpecificationListConfiguration
+        Inherits TaskKeyConfiguration
+
+        Public Sub New(aPropertyMapper As ITaskKeyPropertyDisplayValueMapper, aTranslator As ITaskKeyConfigurationTranslator, aLocalizablePropertyGetter As ILocalizablePropertyGetter)
+            MyBase.New(aPropertyMapper, aTranslator, aLocalizablePropertyGetter)
+        End Sub
+
+        ''' <summary>
+        ''' Every entry of SpecApprovalListConfiguration plus "Component Attribute" and "BomItems".
+        ''' RndvLo keeps TaskKeyEntityType.Main here, unlike RndvRqLo in the request list, which is
+        ''' typed Location.
+        ''' </summary>
+        Protected Overrides Function GetSupportedEntities() As FilterableObjectDTO()
+            Return {
+                    GetFilterable(GetType(RndvSp), "Specification", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvFr), "Frame", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvLo), "Location", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvSpContext), "SpecificationContext", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvContext), "Context", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvMaterialAu), "MaterialAttribute", TaskKeyEntityType.Attribute),
+                    GetFilterable(GetType(RndvSpAu), "Attribute", TaskKeyEntityType.Attribute),
+                    GetFilterable(GetType(RndvSpIi), "InfoField", TaskKeyEntityType.InfoField),
+                    GetFilterable(GetType(RndvSpIiComp), "Components", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvSpIiCompAu), "Component Attribute", TaskKeyEntityType.Attribute),
+                    GetFilterable(GetType(RndvSpIiPpsgRow), "Parameters", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvSpIiPpsgCell), "ParameterValues", TaskKeyEntityType.Main),
+                    GetFilterable(GetType(RndvBomImplosion), "BomItems", TaskKeyEntityType.Main)
+                }
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,31 @@
+Imports RnD.Common
+Imports System.Globalization
+Imports System.Resources
+
+Namespace Task
+
+    Public Class TaskKeyPropertyDisplayValueMapper : Implements ITaskKeyPropertyDisplayValueMapper
+
+        Dim mResource As ResourceManager
+        Dim mCultureInfo As CultureInfo
+
+        Public Sub New(ByVal aResource As ResourceManager, ByVal aCultureInfo As CultureInfo)
+            mResource = aResource
+            mCultureInfo = aCultureInfo
+        End Sub
+
+        ''' <summary>
+        ''' Uses the property name itself as the resource key, with no prefix. If the lookup throws,
+        ''' the untranslated name is returned.
+        ''' </summary>
+        Public Function Map(aPropertyName As String) As String Implements ITaskKeyPropertyDisplayValueMapper.Map
+            Try
+                Return Me.mResource.GetString(aPropertyName, Me.mCultureInfo)
+            Catch ex As Exception
+                Return aPropertyName
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

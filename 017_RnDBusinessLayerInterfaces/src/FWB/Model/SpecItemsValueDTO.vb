@@ -1,0 +1,20 @@
+Imports RnD.BusinessLayer.Interfaces.FWB.Model
+Namespace FWB.Model
+    Public Class SpecItemsValueDTO
+        Inherits Common.Interfaces.BaseDTO
+        Public Property MaterialList As List(Of SpecValues)
+        ''' <summary>
+        ''' ItemList is skipped during validation.
+        ''' </summary>
+        <Common.Attributes.IgnoreValidation>
+        Public Property ItemList As List(Of Decimal)
+    End Class
+
+    Public Class SpecValues
+        ''' <summary>
+        ''' Specification and version are nullable, so either may be absent.
+        ''' </summary>
+        Public Property Specification As Decimal?
+        Public Property SpecificationVersion As Decimal?
+    End Class
+End Namespace

@@ -1,0 +1,21 @@
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports System.Collections.Generic
+
+Namespace InfoProfile
+''' <summary>
+''' Exposes the methods related to access rights for Scheme
+''' </summary>
+Public Interface IInfoProfileAccessRights
+
+    ''' <summary>
+    ''' Gets access rights information for a specific Scheme
+    ''' </summary>
+    ''' <param name="aId">The ID of a Scheme</param>
+    ''' <param name="aVersion">The version of a Scheme</param>
+    ''' <returns>Returns a list of AccessRightDTO for a Scheme, otherwise return nothing</returns>
+    Function GetHeaders(aId As Decimal?, aVersion As Decimal?) As List(Of AccessRightDTO)
+
+
+End Interface
+
+End Namespace

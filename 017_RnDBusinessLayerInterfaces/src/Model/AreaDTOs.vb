@@ -1,0 +1,4 @@
+Imports RnD.Common.Enums
+
+Namespace Model
+End Namespace

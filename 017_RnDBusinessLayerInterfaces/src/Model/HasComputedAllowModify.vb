@@ -1,0 +1,39 @@
+Imports RnD.BusinessLayer.Interfaces.Model.Interfaces
+Imports RnD.Common.Attributes
+Imports RnD.Common.Enums
+Imports RnD.Common.Interfaces
+
+Namespace Model
+	Public Class HasComputedAllowModify
+		Inherits BaseDTO
+		Implements IHasComputedAllowModify
+
+		''' <summary>
+		''' ComputedAllowModify returns any value other than NoModify unchanged; NoModify, the
+		''' initial value, makes it compose the result instead.
+		''' </summary>
+		Private mAllowModify As AllowModify = AllowModify.NoModify
+
+		''' <summary>
+		''' Private, so it can only be reached through IHasAllowModify.
+		''' </summary>
+		<IgnoreCompare>
+		Private Property StatusAllowModify As AllowModify Implements IHasAllowModify.AllowModify
+
+		Public Overridable Property AccessRight As AccessRight Implements IHasAccessRights.AccessRight
+
+		<IgnoreCompare>
+		Public ReadOnly Property ComputedAllowModify As AllowModify Implements IHasComputedAllowModify.ComputedAllowModify
+			Get
+				Dim mComputedAllowModify As AllowModify
+				If mAllowModify = AllowModify.NoModify Then
+					mComputedAllowModify = InterfaceFunctions.ComputedAllowModify.GetComposedAllowModify(Me)
+				Else
+					mComputedAllowModify = mAllowModify
+				End If
+				Return mComputedAllowModify
+			End Get
+		End Property
+
+	End Class
+End Namespace

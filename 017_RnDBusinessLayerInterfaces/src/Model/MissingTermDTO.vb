@@ -1,0 +1,4 @@
+Namespace Model
+    
+
+End Namespace

@@ -1,0 +1,2 @@
+Namespace Model
+End Namespace

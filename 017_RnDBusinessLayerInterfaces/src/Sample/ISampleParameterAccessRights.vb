@@ -1,0 +1,14 @@
+Imports RnD.BusinessLayer.Interfaces.Model
+
+Namespace Sample
+
+  Public Interface ISampleParameterAccessRights
+
+    ''' <summary>
+    ''' A parameter is keyed by sample, group and group node, and parameter and parameter node.
+    ''' </summary>
+    Function GetHeaders(ByVal aSampleId As Decimal, ByVal aParameterGroup As Decimal, ByVal aParameterGroupNode As Decimal, ByVal aParameter As Decimal, ByVal aParameterNode As Decimal) As List(Of AccessRightDTO)
+
+  End Interface
+
+End Namespace

@@ -1,0 +1,27 @@
+Imports System.Collections.Generic
+Imports System.Linq
+Imports RnD.BusinessLayer.Interfaces.Model
+
+Namespace Scheduler
+
+    Public Interface ISchedulerEventInfoCardAccessRights
+
+        ''' <summary>
+        ''' All three keys are nullable.
+        ''' </summary>
+        Function GetHeaders(aEventId As [Decimal]?, aInfoCardId As [Decimal]?, aInfoCardNode As [Decimal]?) As IEnumerable(Of AccessRightDTO)
+
+
+    End Interface
+
+    Public Interface ISchedulerEventInfoCards
+
+        ''' <summary>
+        ''' The event id is nullable.
+        ''' </summary>
+        Function [GetAll](aEventId As [Decimal]?) As IQueryable(Of InfoCardFullDTO)
+
+    End Interface
+
+
+End Namespace

@@ -1,0 +1,106 @@
+Imports System.ComponentModel.DataAnnotations
+
+''' <summary>
+''' Object listed in a workspace. One set of properties serves IAssignableToWorkspaceDTO, IHasId and
+''' the lifecycle interface together.
+''' </summary>
+Public Class WorkspaceObjectDTO
+    Inherits Common.Interfaces.BaseDTO
+    Implements Common.Interfaces.IHasId, Common.Interfaces.IAssignableToWorkspaceDTO, Model.Interfaces.IDTOWithLifecycle
+
+
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    '    'RESLT.RSLTWSPC
+    Public Property ID As Decimal? Implements Common.Interfaces.IHasId.ID
+
+
+    '   'RESLT.RSLTNAME 
+    <MaxLength(20)>
+    Public Property ShortDescription As String
+
+    '   'RESLT.RSLTNAML
+    <MaxLength(80)>
+    Public Property Description As String
+
+    'RESLT.RSLTUMUSR
+    Public Property CreatedBy As Decimal?
+
+    Public Property EntityObjectType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.EntityObjectType
+
+    Public Property Sequence As Decimal? Implements Common.Interfaces.IAssignableToWorkspaceDTO.Sequence
+
+    ''' <summary>
+    ''' Unlike ID, UNIQUE_ID and Version are not nullable, so an unfilled object reports 0 for them.
+    ''' </summary>
+    Public Property UNIQUE_ID As Decimal Implements Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
+
+    Public Property ObjectType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
+
+    ''' <summary>
+    ''' RequestClass and StatusColor belong to no interface, so code holding the object only through
+    ''' its interfaces cannot see them.
+    ''' </summary>
+    Public Property RequestClass As String
+
+    Public Property ConfigurableType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.ConfigurableType
+
+    'from state of the lifecycle relatedd to this workspace
+    Public Property StatusDescription As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusColor As String
+
+    Public Property Active As Common.Enums.NullableBool Implements Common.Interfaces.IAssignableToWorkspaceDTO.Active
+    Public Property AllowModify As Common.Enums.AllowModify Implements Common.Interfaces.IAssignableToWorkspaceDTO.AllowModify
+
+    Public Property LifeCycle As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.Lifecycle
+
+    Public Property LifecycleVersion As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.LifecycleVersion
+
+    Public Property Status As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.Status
+
+    ''' <summary>
+    ''' Private, so IDTOWithLifecycle.StatusDescription is reached only through that interface and
+    ''' keeps its own value. Setting it does not change the public StatusDescription, nor the
+    ''' reverse.
+    ''' </summary>
+    Private Property StatusDescription1 As String Implements Model.Interfaces.IDTOWithLifecycle.StatusDescription
+
+    Public Property Version As Decimal Implements Common.Interfaces.IAssignableToWorkspaceDTO.Version
+
+    Public Overrides Function ToString() As String
+        Return String.Format(ShortDescription)
+    End Function
+
+
+    ''' <summary>
+    ''' IHasPrimaryKeys is not listed on the class, so one of the listed interfaces inherits it.
+    ''' These members satisfy it.
+    ''' </summary>
+    Public Property PrimaryKeys As List(Of Common.Model.PrimaryKey) Implements Common.Interfaces.IHasPrimaryKeys.PrimaryKeys
+
+    Public Property ContextKey1 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey1
+
+    Public Property ContextKey2 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey2
+
+    Public Property ContextKey3 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey3
+
+    Public Property ContextKey4 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey4
+
+    Public Property ContextKey5 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey5
+
+    Public Property ContextDescription As String Implements Common.Interfaces.IHasPrimaryKeys.ContextDescription
+
+    Public Property ContextKey1Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey1Description
+
+    Public Property ContextKey2Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey2Description
+
+    Public Property ContextKey3Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey3Description
+
+    Public Property ContextKey4Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey4Description
+
+    Public Property ContextKey5Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey5Description
+
+    Public Property CanBeOpened As Common.Enums.NullableBool Implements Common.Interfaces.IAssignableToWorkspaceDTO.CanBeOpened
+End Class

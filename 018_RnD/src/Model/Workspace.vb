@@ -1,0 +1,153 @@
+Imports RnD.API
+Imports RnD.API.Procedures
+Imports RnD.Common.Enums
+Imports RnD.Customizations.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common
+Imports RnD.Model.EF
+
+Imports RnD.Utilities
+Imports RnD.Common.Extensions
+
+Namespace Model
+
+
+    Public Class Workspace
+        Inherits CustomizationObject(Of WorkspaceFullDTO, EF.RndvWp)
+        Implements IWorkspace
+
+#Region "Constructor Interaction with Business Layer DTO"
+
+        Friend Sub New()
+            MyBase.New()
+        End Sub
+
+
+        Public Sub New(ByVal aWorkspaceFullDTO As WorkspaceFullDTO, ByVal aApi As IAPI)
+            MyBase.New(aWorkspaceFullDTO, aApi)
+        End Sub
+
+#End Region
+
+#Region "IWorkspace interface"
+
+        Public ReadOnly Property AllowModify As AllowModify Implements IWorkspace.AllowModify
+            Get
+                ' Reads StatusAllowModify, whereas WorksheetType reads AllowModify. DirectCast
+                ' throws InvalidCastException if the DTO is not a HasComputedAllowModify.
+                Return DirectCast(Me.InternalDTO, HasComputedAllowModify).StatusAllowModify
+            End Get
+        End Property
+
+
+        Public ReadOnly Property IsActive As NullableBool Implements IWorkspace.IsActive
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).IsActive
+            End Get
+        End Property
+
+        Public ReadOnly Property Status As Decimal? Implements IWorkspace.Status
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Status
+            End Get
+        End Property
+
+        Public ReadOnly Property ID As Decimal? Implements IWorkspace.ID
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ID
+            End Get
+        End Property
+
+        Public ReadOnly Property ShortDescription As String Implements IWorkspace.ShortDescription
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ShortDescription
+            End Get
+        End Property
+
+        Public Property Description As String Implements IWorkspace.Description
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Description
+            End Get
+            Set(value As String)
+                Dim anInternalDTO As WorkspaceHeaderDTO = DirectCast(Me.InternalDTO, WorkspaceHeaderDTO)
+                ' String.Compare treats two Nothing values as equal and Nothing as less than any
+                ' string. Assigning the same text again raises no change notification, but going
+                ' from Nothing to an empty string does.
+                If (String.Compare(value, anInternalDTO.Description) <> 0) Then
+                    anInternalDTO.Description = value
+                    NotifyPropertyChanged()
+                End If
+            End Set
+        End Property
+
+        Public ReadOnly Property CreatedBy As Decimal? Implements IWorkspace.CreatedBy
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).CreatedBy
+            End Get
+        End Property
+
+        Public ReadOnly Property CreatedByUsername As String Implements IWorkspace.CreatedByUsername
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).CreatedByUsername
+            End Get
+        End Property
+
+        Public ReadOnly Property AccessRight As AccessRight Implements IWorkspace.AccessRight
+            Get
+                Return DirectCast(Me.InternalDTO, HasComputedAllowModify).AccessRight
+            End Get
+        End Property
+
+        Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IWorkspace.Attributes
+            Get
+                ' Builds new wrappers on every read, so two reads do not return the same
+                ' collection instance.
+                Return WrapperConverter.GetAttributes(Me.InternalDTO.Attributes, Me.API, Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IHasAccessRight.AccessRights
+            Get
+                ' Access rights load lazily on first read. An empty list counts as not loaded, so
+                ' a workspace with no rights queries the business layer again on every read.
+                If InternalDTO.AccessRights Is Nothing OrElse Not InternalDTO.AccessRights.Any Then
+                    InternalDTO.AccessRights = Me.InstanceAPI.BusinessObjectFactory.WorkspaceAccessRights.GetHeaders(DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ID)
+                    ' The initial snapshot gets a deep copy of the loaded list. It starts equal to
+                    ' the live list, and later edits to the live list leave it untouched.
+                    Me.InitialInternalDTO.AccessRights = Me.GetDeepCopy(Of List(Of AccessRightDTO))(Me.InternalDTO.AccessRights)
+                End If
+                Return WrapperConverter.GetAccessRights(Me.InternalDTO.AccessRights, Me.API, Me)
+            End Get
+        End Property
+
+        Public ReadOnly Property Objects As IReadOnlyCollection(Of IWorkspaceObject) Implements IWorkspace.Objects
+            Get
+                ' Unlike Attributes and AccessRights, the object wrappers get no reference back to
+                ' this workspace.
+                Return WrapperConverter.GetWorkspaceObjects(Me.InternalDTO.Objects, Me.API)
+            End Get
+        End Property
+
+        Public ReadOnly Property LifeCycle() As Decimal? Implements IWorkspace.LifeCycle
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifeCycleID
+            End Get
+        End Property
+
+        Public ReadOnly Property LifeCycleVersion() As Decimal? Implements IWorkspace.LifeCycleVersion
+            Get
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifecycleVersion
+            End Get
+        End Property
+
+        Friend Overrides Sub CommitChanges()
+            ' Saving goes through the workspace procedures. The cast throws if
+            ' InstanceAPI.Workspace is not a WorkspaceProcedures.
+            DirectCast(Me.InstanceAPI.Workspace, WorkspaceProcedures).UpdateWorkspace(Me)
+        End Sub
+
+#End Region
+
+    End Class
+End Namespace

@@ -1,0 +1,15 @@
+Imports RnD.Common.Exceptions
+
+Namespace Exceptions
+Public Class SynchronizationException
+    Inherits BusinessException
+
+    ''' <summary>
+    ''' aMessage is a format string whose placeholders are filled from aMessageArguments by
+    ''' String.Format.
+    ''' </summary>
+    Sub New(ByVal aMessage As String, ByVal ParamArray aMessageArguments As String())
+        MyBase.New(String.Format(aMessage, aMessageArguments))
+    End Sub
+End Class
+End Namespace

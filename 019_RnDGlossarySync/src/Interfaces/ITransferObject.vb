@@ -1,0 +1,44 @@
+Imports RnD.Model.EF
+
+Namespace Interfaces
+Public Interface ITransferObject
+
+    ''' <summary>
+    ''' Checks if transfer object represents an object already in target database.
+    ''' </summary>
+    ''' <returns>true or false</returns>
+    Function CheckIfMustBeTransfered() As Boolean
+
+    ''' <summary>
+    ''' Checks transferability of object and its referenced data.
+    ''' Throws exception if object can not be transfered to target environment.
+    ''' </summary>
+    Sub CheckTransferability()
+
+    ''' <summary>
+    ''' The synonym implementation of this method does nothing.
+    ''' </summary>
+    Sub OperationalLifecycleExists()
+
+    ''' <summary>
+    ''' Transfers object data and related data
+    ''' </summary>
+    ''' <param name="aSyncExecutor">User who executed synchronization</param>
+    Sub Transfer(
+        ByVal aSyncExecutor As RndvUs,
+        ByVal aSourceDBName As String,
+        ByVal aTargetDBName As String)
+
+
+    ''' <summary>
+    ''' Marks the object that is being replaced in the target database as inactive.
+    ''' </summary>
+    Sub DeactivateOldObjectInTargetDatabase()
+
+    ''' <summary>
+    ''' Returns the transfer objects this object depends on.
+    ''' </summary>
+    Function GetReferencedData() As List(Of ITransferObject)
+
+End Interface
+End Namespace

@@ -1,0 +1,130 @@
+Imports KellermanSoftware.CompareNetObjects
+Imports PostSharp.Patterns.Diagnostics
+Imports RnD.BusinessLayer.EF.Base
+Imports RnD.BusinessLayer.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Belmebex.Specifications
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces.Session
+Imports RnD.Common.Enums
+Imports RnD.Common.Interfaces
+Imports RnD.Customizations.Interfaces
+Imports RnD.Belmebex.EF.ModelAssemblers
+Imports RnD.Model.EF
+Imports System.Data.Entity
+
+Namespace Specification
+    Partial Public Class SpecificationInfoCards
+        Inherits InfoCardBase
+        Implements ISpecificationInfoCards
+
+#Region "Methods"
+
+#Region "Protected"
+
+        Private Sub MergeComponentListInfoFieldData(aSourceSpecId As Decimal, aSourceSpecVersion As Decimal, aSourceInfoFieldEntity As SpecificationInfoItemRecord, aTargetInfoFieldEntity As SpecificationInfoItemRecord, aTargetInfoFieldDto As BusinessLayer.Interfaces.Model.InfoFieldDTO)
+            Dim componentEntities = Me.Session.Context.RndvSpIiComp.Where(Function(x) x.SP = aSourceSpecId AndAlso x.SP_VERSION = aSourceSpecVersion AndAlso x.ICNODE = aSourceInfoFieldEntity.ICNODE AndAlso x.IINODE = aSourceInfoFieldEntity.IINODE).ToList()
+
+            Dim uniqueIdOldNewPairs As New Dictionary(Of Decimal, Decimal)
+
+            ' One new id is drawn per distinct old UNIQUE_ID, so source ids 10, 10, 11 take two
+            ' sequence values.
+            Dim newUniqueIds = SequenceGenerator.GetSequenceList(Of RndvSpIiComp)(componentEntities.Select(Function(x) x.UNIQUE_ID).Distinct.ToList.Count())
+
+            ' Distinct keeps first-seen order, so the i-th distinct old id is paired with the i-th
+            ' new sequence value.
+            For i = 0 To componentEntities.Select(Function(x) x.UNIQUE_ID).Distinct.ToList.Count() - 1
+                uniqueIdOldNewPairs.Add(componentEntities.Select(Function(x) x.UNIQUE_ID).Distinct.ToList.Item(i), newUniqueIds(i))
+            Next
+
+            For Each item In componentEntities
+                Dim aComponentEntity = New RndvSpIiComp
+                ComponentAssembler.Map(item, aComponentEntity)
+
+                aComponentEntity.UNIQUE_ID = uniqueIdOldNewPairs(item.UNIQUE_ID)
+                ' Every parent id must be among the copied rows' UNIQUE_ID values, or the
+                ' dictionary lookup throws. Mapping through the same table keeps the tree shape:
+                ' if old 7 becomes 501, a child whose parent was 7 now points to 501.
+                aComponentEntity.PARENT_IDENTIFIER = If(item.PARENT_IDENTIFIER Is Nothing, CType(Nothing, Decimal?),
+                        uniqueIdOldNewPairs(item.PARENT_IDENTIFIER.Value))
+                aComponentEntity.SP = aTargetInfoFieldEntity.SP
+                aComponentEntity.SP_VERSION = aTargetInfoFieldEntity.SP_VERSION
+                aComponentEntity.IINODE = aTargetInfoFieldEntity.IINODE
+                aComponentEntity.ICNODE = aTargetInfoFieldEntity.ICNODE
+                ' CP_VERSION is set after Map and replaces the copied version, so the alternative
+                ' and author lookups below read the component's active version, not the source
+                ' one.
+                aComponentEntity.CP_VERSION = MyBase.VersionValidator.GetActiveVersion(Of RndvComp)(aComponentEntity.CP, -1D)
+                ' Rows are only staged in the context. Nothing here calls SaveChanges.
+                Session.Context.RndvSpIiComp.Add(aComponentEntity)
+
+                'handle component langs entity
+                Dim compLangEntities = Me.Session.Context.RndvSpIiCompLang.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
+                ' Language texts are found by the old UNIQUE_ID and stored under the new one.
+                If compLangEntities.Any Then
+                    Dim compLangEntitiesToMerge As List(Of RndvSpIiCompLang) = compLangEntities.Select(Function(x) New RndvSpIiCompLang() With {.COMPDSC = x.COMPDSC, .COMPDSCLONG = x.COMPDSCLONG, .RNDLANGID = x.RNDLANGID, .UNIQUE_ID = aComponentEntity.UNIQUE_ID}).ToList
+
+                    Session.Context.RndvSpIiCompLang.AddRange(compLangEntitiesToMerge)
+                End If
+
+                'handle alternative components
+                Dim aCompAlEntities = Me.Session.Context.RndvSpIiCompAl.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
+                If aCompAlEntities.Any Then
+                    Dim aCompAlEntitiesToMerge As New List(Of RndvSpIiCompAl)
+                    Dim targetCompAlEntities = Me.Session.Context.RndvCompAl.Where(Function(x) x.CP = aComponentEntity.CP AndAlso x.VERSION = aComponentEntity.CP_VERSION).ToList()
+                    aCompAlEntities.ForEach(Sub(aCompAlEntity)
+                                                Dim aNewCompAlEntity As New RndvSpIiCompAl() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID}
+                                                ' Each source alternative must exist among the
+                                                ' target version's alternatives. Otherwise
+                                                ' FirstOrDefault returns Nothing and reading its id
+                                                ' throws.
+                                                aNewCompAlEntity.SP_COMP_UNIQUE_ID = targetCompAlEntities.FirstOrDefault(Function(x) x.SP_COMP_UNIQUE_ID = aCompAlEntity.SP_COMP_UNIQUE_ID).SP_COMP_UNIQUE_ID
+                                                aNewCompAlEntity.SP_COMP_ID = aNewCompAlEntity.SP_COMP_UNIQUE_ID
+                                                aCompAlEntitiesToMerge.Add(aNewCompAlEntity)
+                                            End Sub)
+                    Session.Context.RndvSpIiCompAl.AddRange(aCompAlEntitiesToMerge)
+                End If
+
+                'handle standard/new authors
+                Dim compAuEntities = Me.Session.Context.RndvSpIiCompAu.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).OrderBy(Function(x) x.AUSEQ).ToList()
+                If compAuEntities.Any Then
+                    Dim compAuEntitiesToMerge As New List(Of RndvSpIiCompAu)
+                    Dim selected As Collections.Generic.List(Of RndvCompAu) = Me.Session.Context.RndvCompAu.Where(Function(x) x.CP = aComponentEntity.CP AndAlso x.VERSION = aComponentEntity.CP_VERSION).OrderBy(Function(x) x.AUSEQ).ToList()
+                    Dim targetAuNewSeqId = Me.GetMaxAUSEQ(aComponentEntity.UNIQUE_ID)
+                    compAuEntities.ForEach(Sub(x)
+                                               ' A source author whose CHECKSUM matches a standard
+                                               ' author is skipped, because the standard authors
+                                               ' are added below. Only unmatched authors are copied
+                                               ' as new ones.
+                                               Dim targetCompAu = selected.Where(Function(a) a.CHECKSUM = x.CHECKSUM).FirstOrDefault
+                                               If targetCompAu Is Nothing Then
+                                                   Dim aNewCompAuEntity As New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AUNEW = x.AUNEW, .LASTN = x.LASTN, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .TITLE = x.TITLE, .ROLE = x.ROLE, .MAIL = x.MAIL, .AUSEQ = targetAuNewSeqId}
+                                                   compAuEntitiesToMerge.Add(aNewCompAuEntity)
+                                                   ' New authors are numbered in a row from the
+                                                   ' starting value, so a start of 5 with two new
+                                                   ' authors gives 5 and 6.
+                                                   targetAuNewSeqId = targetAuNewSeqId + 1
+                                               End If
+                                           End Sub)
+                    ' Standard authors keep their own AUSEQ and are added only when the source
+                    ' component had authors.
+                    If selected.Any Then
+                        selected.ForEach(Sub(x) Session.Context.RndvSpIiCompAu.Add(New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .LASTN = x.LASTN, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .TITLE = x.TITLE, .ROLE = x.ROLE, .MAIL = x.MAIL, .AUSEQ = x.AUSEQ, .SP_COMP_AUTHOR_UNIQUE_ID = x.SP_COMP_AUTHOR_UNIQUE_ID}))
+                    End If
+                    MyBase.Session.Context.RndvSpIiCompAu.AddRange(compAuEntitiesToMerge)
+
+                    Dim compAuLangEntities = Me.Session.Context.RndvSpIiCompAuLang.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
+                    If compAuLangEntities.Any Then
+                        Dim compAuLangEntitiesToMerge As List(Of RndvSpIiCompAuLang) = compAuLangEntities.Select(Function(x) New RndvSpIiCompAuLang() With {.AUNEW = x.AUNEW, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .RNDLANGID = x.RNDLANGID, .TITLE = x.TITLE, .ROLE = x.ROLE, .AUSEQ = x.AUSEQ, .SP_COMP_AUTHOR_UNIQUE_ID = x.SP_COMP_AUTHOR_UNIQUE_ID}).ToList
+
+                        MyBase.Session.Context.RndvSpIiCompAuLang.AddRange(compAuLangEntitiesToMerge)
+                    End If
+                End If
+            Next
+
+        End Sub
+
+#End Region
+
+#End Region
+    End Class
+End Namespace
