@@ -6,7 +6,7 @@ using System.ComponentModel;
 using System.Reflection;
 
 
-namespace DralaRia.Common.Enums
+namespace RnD.Common.Enums
 {
     /// <summary>
     /// Each wrapper has the same name and signature as the matching System.Linq.Queryable operator.

@@ -1,7 +1,7 @@
 using System;
 using System.Runtime.Serialization;
 
-namespace DralaRia.Common.Exceptions
+namespace RnD.Common.Exceptions
 {
     [Serializable]
     public class BusinessException : Exception

@@ -1,6 +1,6 @@
-namespace DralaRia.Common.Exceptions
+namespace RnD.Common.Exceptions
 {
-    using DralaRia.Common.Enums;
+    using RnD.Common.Enums;
     using System;
 
     /// <summary>

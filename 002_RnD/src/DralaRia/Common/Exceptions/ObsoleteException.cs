@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Exceptions
+namespace RnD.Common.Exceptions
 {
     using System;
 

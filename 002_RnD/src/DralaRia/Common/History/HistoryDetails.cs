@@ -1,4 +1,4 @@
-namespace DralaRia.Common.History
+namespace RnD.Common.History
 {
     using System;
     using System.Collections.Generic;

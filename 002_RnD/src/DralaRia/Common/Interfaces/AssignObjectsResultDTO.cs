@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Interfaces
+namespace RnD.Common.Interfaces
 {
     using System.Collections.Generic;
     using System.Linq;

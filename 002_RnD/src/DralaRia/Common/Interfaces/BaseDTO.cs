@@ -1,8 +1,8 @@
-namespace DralaRia.Common.Interfaces
+namespace RnD.Common.Interfaces
 {
     using LorriVio.Logger;
-    using DralaRia.Common.ExtensionMethods;
-    using DralaRia.Common.Model;
+    using RnD.Common.ExtensionMethods;
+    using RnD.Common.Model;
     using System.Runtime.Serialization;
 
     public abstract class BaseDTO : IBaseDTO

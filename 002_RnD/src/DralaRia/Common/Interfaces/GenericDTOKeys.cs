@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Interfaces
+namespace RnD.Common.Interfaces
 {
     /// <summary>
     /// Base class for a ValueHelp Item. This could be a Translation, Material Type or what have you. This base class makes all items with the right keys

@@ -2,7 +2,7 @@ using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Reflection;
 
-namespace DralaRia.Common.MetaData
+namespace RnD.Common.MetaData
 {
     /// <summary>
     /// Process-wide reflection caches keyed by string. The inner List and Dictionary are not

@@ -1,4 +1,4 @@
-namespace DralaRia.Common.MetaData
+namespace RnD.Common.MetaData
 {
     /// <summary>
     /// Holds the information to map one property to another

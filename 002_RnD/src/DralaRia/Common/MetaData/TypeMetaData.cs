@@ -1,4 +1,4 @@
-namespace DralaRia.Common.MetaData
+namespace RnD.Common.MetaData
 {
     using System;
     using System.Collections;

@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     /// <summary>
     /// This relays information about the custom function call of calculations <see cref="CalculationAgent"/>

@@ -1,6 +1,6 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
-    using DralaRia.Common.Enums;
+    using RnD.Common.Enums;
     using System;
 
     /// <summary>

@@ -1,6 +1,6 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
-    using DralaRia.Common.Interfaces;
+    using RnD.Common.Interfaces;
 
     /// <summary>
     /// Input for formatting: a string or decimal value plus the format string to apply.

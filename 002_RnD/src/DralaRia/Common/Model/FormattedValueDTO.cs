@@ -1,6 +1,6 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
-    using DralaRia.Common.Interfaces;
+    using RnD.Common.Interfaces;
 
     /// <summary>
     /// Formatting output: the display text, the parsed and raw numbers, and a validation outcome.

@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     /// <summary>
     /// Used in IClientContextFacade to return calculation values to fwb sheet

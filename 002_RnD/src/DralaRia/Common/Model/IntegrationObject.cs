@@ -1,6 +1,6 @@
 using System;
 
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     /// <summary>
     /// Identifies an integration call by ID and caller IP; the remaining members are filled later.

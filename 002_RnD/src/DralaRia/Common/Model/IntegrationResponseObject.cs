@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     using System;
 

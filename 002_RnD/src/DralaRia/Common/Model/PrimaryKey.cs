@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     public class PrimaryKey : IPrimaryKey
     {

@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
     /// <summary>
     /// ErrorCode defaults to 0 and the node number to null.

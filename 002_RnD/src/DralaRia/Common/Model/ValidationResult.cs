@@ -1,6 +1,6 @@
-namespace DralaRia.Common.Model
+namespace RnD.Common.Model
 {
-    using DralaRia.Common.Interfaces;
+    using RnD.Common.Interfaces;
 
     /// <summary>
     /// Outcome of a custom validation. Valid and ShowNotification default to false unless set.

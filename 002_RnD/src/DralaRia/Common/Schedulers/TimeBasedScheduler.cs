@@ -1,8 +1,8 @@
 using System;
-using DralaRia.Common.Enums;
-using DralaRia.Common.Exceptions;
+using RnD.Common.Enums;
+using RnD.Common.Exceptions;
 
-namespace DralaRia.Common.Schedulers
+namespace RnD.Common.Schedulers
 {
     /// <summary>
     /// Computes due, timeout, upfront and grace dates for recurring schedules. The unit is matched

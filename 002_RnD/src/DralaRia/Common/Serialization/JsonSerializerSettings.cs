@@ -2,7 +2,7 @@ using Newtonsoft.Json;
 using Newtonsoft.Json.Converters;
 using System.Runtime.Serialization;
 
-namespace DralaRia.Common.Serialization
+namespace RnD.Common.Serialization
 {
     /// <summary>
     /// Lazily built shared Newtonsoft settings. The instances are mutable and shared, so callers

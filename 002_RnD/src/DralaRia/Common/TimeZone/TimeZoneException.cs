@@ -1,7 +1,7 @@
 using System;
-using DralaRia.Common.Exceptions;
+using RnD.Common.Exceptions;
 
-namespace DralaRia.Common.TimeZone
+namespace RnD.Common.TimeZone
 {
     /// <summary>
     /// Business exception for time zone failures. The overload taking only an inner exception

@@ -1,4 +1,4 @@
-namespace DralaRia.Common.TimeZone
+namespace RnD.Common.TimeZone
 {
     /// <summary>
     /// Time zone identifier qualified by the database it belongs to. The same Value in two

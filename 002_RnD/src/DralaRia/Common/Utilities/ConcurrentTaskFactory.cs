@@ -1,7 +1,7 @@
 using System.Configuration;
 using System.Threading.Tasks;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     /// <summary>
     /// Process-wide TaskFactory backed by LimitedConcurrencyLevelTaskScheduler.

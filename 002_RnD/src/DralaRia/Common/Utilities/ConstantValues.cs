@@ -1,4 +1,4 @@
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     public class ConstantValues
     {

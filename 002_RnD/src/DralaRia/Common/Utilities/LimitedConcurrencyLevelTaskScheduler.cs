@@ -4,7 +4,7 @@ using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     [Serializable]
     public class CustomKeyValuePair<K, V>

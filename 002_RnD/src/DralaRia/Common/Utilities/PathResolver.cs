@@ -1,6 +1,6 @@
 using System;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     public static class PathResolver
     {

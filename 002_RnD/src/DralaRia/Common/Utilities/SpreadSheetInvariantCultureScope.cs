@@ -2,7 +2,7 @@ using System;
 using System.Globalization;
 using System.Threading;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     /// <summary>
     /// Switches the current thread to the invariant culture for the lifetime of the scope and

@@ -3,7 +3,7 @@ using Telerik.Windows.Documents.Model;
 using Telerik.Windows.Documents.Spreadsheet.FormatProviders;
 using Telerik.Windows.Documents.Spreadsheet.FormatProviders.Pdf;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     /// <summary>
     /// Plain field bag of export options. Nothing in this type checks ranges or defaults the

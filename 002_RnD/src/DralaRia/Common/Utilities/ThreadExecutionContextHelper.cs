@@ -4,7 +4,7 @@ using System.Security.Principal;
 using System.Web;
 using Microsoft.Win32.SafeHandles;
 
-namespace DralaRia.Common.Utilities
+namespace RnD.Common.Utilities
 {
     public static class ThreadExecutionContextHelper {
         /// <summary>

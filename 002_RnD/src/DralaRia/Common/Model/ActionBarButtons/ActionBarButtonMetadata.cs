@@ -1,7 +1,7 @@
-using DralaRia.Common.Enums;
+using RnD.Common.Enums;
 using System.Collections.Generic;
 
-namespace DralaRia.Common.Model.ActionBarButtons
+namespace RnD.Common.Model.ActionBarButtons
 {
     public class ActionBarButtonMetadata
     {

@@ -1,6 +1,6 @@
-using DralaRia.Common.Model;
+using RnD.Common.Model;
 
-namespace DralaRia.Common.Model.ActionBarButtons
+namespace RnD.Common.Model.ActionBarButtons
 {
     /// <summary>
     /// Message result that can also ask the client to refresh.

@@ -1,6 +1,6 @@
-using DralaRia.Common.Exceptions;
+using RnD.Common.Exceptions;
 
-namespace DralaRia.Common.SubstitutionSyntax.Conversion
+namespace RnD.Common.SubstitutionSyntax.Conversion
 {
     public class Conversion : ISubstitutable
     {
