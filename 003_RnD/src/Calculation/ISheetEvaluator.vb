@@ -10,6 +10,8 @@ Namespace Calculation
     ''' <param name="aCalculatedCells">Represents the list of calculated cells that must be evaluated.</param>
     ''' <remarks></remarks>
     Sub Evaluate(ByVal aCalculatedCells As IEnumerable(Of Tuple(Of ICellBase, String)))
+    Sub AddOrSetCalculationFormula(ByVal aCell As ICellBase, ByVal aCalculationFormula As String)
+    Sub EvaluateFunctions()
 
   End Interface
 
