@@ -128,7 +128,7 @@ Public Class CellExpression
                 Case "max"
                     Dim vals As List(Of Double) = New List(Of Double)
                     Dim val As Double
-                    For Each NCalcExpression As Expression In .Parameters
+                    For Each NCalcExpression As Global.NCalc.Expression In .Parameters
                         val = Convert.ToDouble(NCalcExpression.Evaluate())
                         vals.Add(val)
                     Next
@@ -149,9 +149,9 @@ Public Class CellExpression
                     ' count it rounds away from zero, so 1.25 to 1 digit gives 1.3. With any other
                     ' argument count no result is set.
                     If .Parameters.Count = 1 Then
-                        arguments.Result = Math.Round(Double.Parse(.Parameters.Item(0).Evaluate().ToString))
+                        arguments.Result = Math.Round(Double.Parse(.Parameters(0).Evaluate().ToString))
                     ElseIf .Parameters.Count = 2 Then
-                        arguments.Result = Math.Round(Double.Parse(.Parameters.Item(0).Evaluate().ToString), Integer.Parse(.Parameters(1).Evaluate().ToString), MidpointRounding.AwayFromZero)
+                        arguments.Result = Math.Round(Double.Parse(.Parameters(0).Evaluate().ToString), Integer.Parse(.Parameters(1).Evaluate().ToString), MidpointRounding.AwayFromZero)
                     End If
 
                 Case "sum"
@@ -208,7 +208,7 @@ Public Class CellExpression
                         Else
                             ' The fallback is evaluated only when the first value is null.
                             ' Arguments after the second are ignored.
-                            arguments.Result = .Parameters.Item(1).Evaluate
+                            arguments.Result = .Parameters(1).Evaluate
                         End If
                     End If
 

@@ -107,7 +107,7 @@ Public Class SheetEvaluator
         ElseIf TypeOf aResult Is Boolean Then
             Return New BooleanValue(CBool(aResult))
         ElseIf TypeOf aResult Is Boolean? Then
-            Return New BooleanValue(aResult)
+            Return New BooleanValue(CType(aResult, Boolean?))
         ElseIf TypeOf aResult Is Decimal Then
             Return New DecimalValue(Convert.ToDecimal(aResult, CultureInfo.InvariantCulture))
         ElseIf TypeOf aResult Is Decimal? Then
@@ -153,7 +153,7 @@ Public Class SheetEvaluator
 
         Dim resultParams = New List(Of ICellCalculationArgument)
         Dim res As IValueType
-        For Each itm As Expression In args.Parameters
+        For Each itm As Global.NCalc.Expression In args.Parameters
             Dim tpa = New CellCalculationArgument
             ' Identifiers are looked up on the sheet and keep their name as ContextId. Other
             ' arguments are evaluated and have no ContextId.
