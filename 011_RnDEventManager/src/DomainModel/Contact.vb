@@ -31,7 +31,7 @@ Namespace DomainModel
 
             ' Each status change inserts one event into the session's event tree, tagged with the
             ' configured event manager name.
-            Session.EventTree.Insert(Session, Create(Entity, EventType.ChartTypeLifecyclePromoted, EventManagerConfiguration.Instance.EventManagerName))
+            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.ChartTypeLifecyclePromoted, EventManagerConfiguration.Instance.EventManagerName))
         End Sub
 
 #End Region
