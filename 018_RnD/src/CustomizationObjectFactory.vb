@@ -16,7 +16,7 @@ Friend Class CustomizationObjectFactory
     Private mAdvancedAPI As RnD.API.IAdvancedAPI
     Private mEventManagerAPI As RnD.API.IEventManagerAPI = Nothing
 
-    Friend ReadOnly Property BusinessLayerAPI As RnD.API.IBusinessLayerAPI
+    Friend ReadOnly Property BusinessLayerAPI As RnD.API.IBusinessLayerAPI Implements ICustomizationObjectFactory.BusinessLayerAPI
         Get
             If mBusinessLayerAPI Is Nothing Then mBusinessLayerAPI = New RnD.API.BusinessLayerAPI(_mBusinessObjectFactory)
             Return mBusinessLayerAPI

@@ -112,7 +112,7 @@ Namespace API
         ''' the customization session that the lazy properties have already created keep the factory
         ''' they were built with. Only objects created after this call use the new session.
         ''' </summary>
-        Public Sub SetSession(ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection)) Implements IAPI.SetSession
+        Public Sub SetSession(ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))
             _mBusinessObjectFactory = New BusinessObjectFactory(aSession)
         End Sub
 
@@ -193,7 +193,7 @@ Namespace API
         ''' <summary>
         ''' Creates a standalone variable on each call; nothing is registered on the API.
         ''' </summary>
-        Public Function GetVariable(ByVal aName As String, ByVal aValue As Object) As RnD.IVariable Implements RnD.API.IAPI.GetVariable
+        Public Function GetVariable(ByVal aName As String, ByVal aValue As Object) As RnD.IVariable
             Dim wVariable As New Calculation.Variable(aName, aValue)
             Return wVariable
         End Function
@@ -1217,14 +1217,14 @@ Namespace API
         ''' <summary>
         ''' The contact updater takes only the edited DTO, so no initial state is sent with it.
         ''' </summary>
-        Public Sub SaveContact(ByVal aContact As IContact) Implements IAPI.SaveContact
+        Public Sub SaveContact(ByVal aContact As IContact)
             Dim wContact = CType(aContact, Contact)
             Dim wDTO As ContactFullDTO = aContact.GetInternalDTO(Of ContactFullDTO)
             BusinessObjectFactory.Contact.UpdateContact(wDTO)
             wContact.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveWorksheet(ByVal aWorksheet As IWorksheet) Implements IAPI.SaveWorksheet
+        Public Sub SaveWorksheet(ByVal aWorksheet As IWorksheet)
             Dim wWorksheet = CType(aWorksheet, Worksheet)
             Dim wOldDTO As WorksheetFullDTO = aWorksheet.GetInitialInternalDTO(Of WorksheetFullDTO)()
             Dim wDTO As WorksheetFullDTO = aWorksheet.GetInternalDTO(Of WorksheetFullDTO)()
@@ -1232,7 +1232,7 @@ Namespace API
             wWorksheet.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveSampleType(ByVal aSampleType As ISampleType) Implements IAPI.SaveSampleType
+        Public Sub SaveSampleType(ByVal aSampleType As ISampleType)
             Dim wSampleType = CType(aSampleType, SampleType)
             Dim wOldDTO = aSampleType.GetInitialInternalDTO(Of SampleTypeFullDTO)()
             Dim wDTO = aSampleType.GetInternalDTO(Of SampleTypeFullDTO)()
@@ -1240,7 +1240,7 @@ Namespace API
             wSampleType.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveRequestType(ByVal aRequestType As IRequestType) Implements IAPI.SaveRequestType
+        Public Sub SaveRequestType(ByVal aRequestType As IRequestType)
             Dim wRequestType = CType(aRequestType, RequestType)
             Dim wOldDTO = aRequestType.GetInitialInternalDTO(Of RequestTemplateFullDTO)()
             Dim wDTO = aRequestType.GetInternalDTO(Of RequestTemplateFullDTO)()
@@ -1248,7 +1248,7 @@ Namespace API
             wRequestType.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveParameterGroup(ByVal aParameterGroup As IParameterGroup) Implements IAPI.SaveParameterGroup
+        Public Sub SaveParameterGroup(ByVal aParameterGroup As IParameterGroup)
             Dim wParameterGroup = CType(aParameterGroup, ParameterGroup)
             Dim wDTO As ParameterGroupFullDTO = aParameterGroup.GetInternalDTO(Of ParameterGroupFullDTO)()
             Dim wOldDTO As ParameterGroupFullDTO = aParameterGroup.GetInitialInternalDTO(Of ParameterGroupFullDTO)()
@@ -1266,7 +1266,7 @@ Namespace API
             wParameterGroup.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveParameter(ByVal aParameter As IParameter) Implements IAPI.SaveParameter
+        Public Sub SaveParameter(ByVal aParameter As IParameter)
             Dim wParameter = CType(aParameter, Parameter)
             Dim wDTO As ParameterFullDTO = aParameter.GetInternalDTO(Of ParameterFullDTO)()
             Dim wOldDTO As ParameterFullDTO = aParameter.GetInitialInternalDTO(Of ParameterFullDTO)()
@@ -1283,7 +1283,7 @@ Namespace API
             wParameter.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveMethod(ByVal aMethod As IMethod) Implements IAPI.SaveMethod
+        Public Sub SaveMethod(ByVal aMethod As IMethod)
             Dim wMethod = CType(aMethod, Method)
             Dim wDTO As MethodFullDTO = aMethod.GetInternalDTO(Of MethodFullDTO)()
             Dim wOldDTO As MethodFullDTO = aMethod.GetInitialInternalDTO(Of MethodFullDTO)()
@@ -1300,7 +1300,7 @@ Namespace API
             wMethod.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveSpecSets(ByVal aSpecSet As ISpecSet) Implements IAPI.SaveSpecSets
+        Public Sub SaveSpecSets(ByVal aSpecSet As ISpecSet)
             Dim wSpecSet = CType(aSpecSet, SpecSet)
             Dim wDTO As SpecSetDTO = wSpecSet.GetInternalDTO(Of SpecSetDTO)()
             Dim wOldDTO As SpecSetDTO = wSpecSet.GetInitialInternalDTO(Of SpecSetDTO)()
@@ -1320,7 +1320,7 @@ Namespace API
         ''' the parent's initial DTO. A parent of any other type saves nothing. DirectCast requires
         ''' the parent to be the concrete class named in each branch.
         ''' </summary>
-        Public Sub SaveInfoCard(ByVal aInfoCard As IInfoCard) Implements IAPI.SaveInfoCard
+        Public Sub SaveInfoCard(ByVal aInfoCard As IInfoCard)
             Dim wParent = aInfoCard.ParentInstance
             If TypeOf wParent Is IRequest Then
                 Dim wRequest = DirectCast(wParent, Request)
@@ -1454,7 +1454,7 @@ Namespace API
             wAttributeDefinition.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveDocument(ByVal aDocument As RnD.Model.IDocument) Implements RnD.API.IAPI.SaveDocument
+        Public Sub SaveDocument(ByVal aDocument As RnD.Model.IDocument)
             Dim wDoc = CType(aDocument, RnD.Model.Document)
             Dim wDTO As DocumentDTO = aDocument.GetInternalDTO(Of DocumentDTO)
             Dim wOldDTO As DocumentDTO = aDocument.GetInitialInternalDTO(Of DocumentDTO)
@@ -1462,7 +1462,7 @@ Namespace API
             wDoc.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveEquipment(ByVal aEquipment As RnD.Model.IEquipment) Implements RnD.API.IAPI.SaveEquipment
+        Public Sub SaveEquipment(ByVal aEquipment As RnD.Model.IEquipment)
             Dim wEq = CType(aEquipment, RnD.Model.Equipment)
             Dim wOldDTO As EquipmentFullDTO = aEquipment.GetInitialInternalDTO(Of EquipmentFullDTO)
             Dim wDTO As EquipmentFullDTO = aEquipment.GetInternalDTO(Of EquipmentFullDTO)
@@ -1470,7 +1470,7 @@ Namespace API
             wEq.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveSchedulerTemplate(ByVal aSchedulerTemplate As RnD.Model.ISchedulerTemplate) Implements RnD.API.IAPI.SaveSchedulerTemplate
+        Public Sub SaveSchedulerTemplate(ByVal aSchedulerTemplate As RnD.Model.ISchedulerTemplate)
             Dim wSchedulerTemplate = CType(aSchedulerTemplate, RnD.Model.SchedulerTemplate)
             Dim wOldDTO = aSchedulerTemplate.GetInitialInternalDTO(Of SchedulerTemplateFullDTO)
             Dim wDTO = aSchedulerTemplate.GetInternalDTO(Of SchedulerTemplateFullDTO)
@@ -1479,7 +1479,7 @@ Namespace API
 
         End Sub
 
-        Public Sub SaveFrame(ByVal aFrame As RnD.Model.IFrame) Implements RnD.API.IAPI.SaveFrame
+        Public Sub SaveFrame(ByVal aFrame As RnD.Model.IFrame)
             Dim wFrame = CType(aFrame, RnD.Model.Frame)
             Dim wOldDTO As FrameFullDTO = wFrame.GetInitialInternalDTO(Of FrameFullDTO)
             Dim wDTO As FrameFullDTO = wFrame.GetInternalDTO(Of FrameFullDTO)
@@ -1487,7 +1487,7 @@ Namespace API
             wFrame.UpdateCopy(wDTO)
         End Sub
 
-        Public Sub SaveEventTemplate(ByVal aEventTemplate As RnD.Model.IEventTemplate) Implements RnD.API.IAPI.SaveEventTemplate
+        Public Sub SaveEventTemplate(ByVal aEventTemplate As RnD.Model.IEventTemplate)
             Dim wEventTemplate = CType(aEventTemplate, RnD.Model.EventTemplate)
             Dim wOldDTO As EventTemplateFullDTO = aEventTemplate.GetInitialInternalDTO(Of EventTemplateFullDTO)
             Dim wDTO As EventTemplateFullDTO = aEventTemplate.GetInternalDTO(Of EventTemplateFullDTO)
@@ -1502,7 +1502,7 @@ Namespace API
         ''' specifications go through their access right updaters. Groups, parameters, info cards,
         ''' info fields and documents are saved as a whole.
         ''' </summary>
-        Public Sub SaveAccessRight(aAccessRight As IAccessRight) Implements IAPI.SaveAccessRight
+        Public Sub SaveAccessRight(aAccessRight As IAccessRight)
             Dim wParent = aAccessRight.ParentInstance
             If TypeOf wParent Is IRequest Then
                 ' wParent is passed without a cast. This relies on implicit narrowing under Option
@@ -1534,7 +1534,7 @@ Namespace API
         ''' worksheets, specifications and materials use their attribute updaters; the other parents
         ''' are saved as a whole.
         ''' </summary>
-        Public Sub SaveAttribute(aAttribute As IAttribute) Implements IAPI.SaveAttribute
+        Public Sub SaveAttribute(aAttribute As IAttribute)
             Dim wParent = aAttribute.ParentInstance
             If TypeOf wParent Is IRequest Then
                 SaveRequestAttributes(wParent)
@@ -1658,7 +1658,7 @@ Namespace API
             End Get
         End Property
 
-        ReadOnly Property BusinessObjectFactory As BusinessObjectFactory Implements IAPI.BusinessObjectFactory
+        ReadOnly Property BusinessObjectFactory As BusinessObjectFactory
             Get
                 Return _mBusinessObjectFactory
             End Get
@@ -2055,7 +2055,7 @@ Namespace API
 
         End Property
 
-        ReadOnly Property ComponentLabelTranslator As Procedures.IComponentLabelTranslatorProcedures Implements Common.Interfaces.IAPI.ComponentLabelTranslator
+        ReadOnly Property ComponentLabelTranslator As Procedures.IComponentLabelTranslatorProcedures Implements IAPI.ComponentLabelTranslator
             Get
                 If mComponentLabelTranslator Is Nothing Then
                     mComponentLabelTranslator = New RnD.ComponentLabelTranslatorProcedures(_mBusinessObjectFactory)
@@ -2064,7 +2064,7 @@ Namespace API
             End Get
         End Property
 
-        ReadOnly Property ComponentLabel As RnD.IComponentLabelProcedures Implements Common.Interfaces.IAPI.ComponentLabel
+        ReadOnly Property ComponentLabel As RnD.IComponentLabelProcedures Implements IAPI.ComponentLabel
             Get
                 If mComponentLabel Is Nothing Then
                     mComponentLabel = New RnD.ComponentLabelProcedures(_mBusinessObjectFactory)
@@ -2072,7 +2072,7 @@ Namespace API
                 Return mComponentLabel
             End Get
         End Property
-        ReadOnly Property GroupFormatter As RnD.IGroupFormatterProcedures Implements Common.Interfaces.IAPI.GroupFormatter
+        ReadOnly Property GroupFormatter As RnD.IGroupFormatterProcedures Implements IAPI.GroupFormatter
             Get
                 If mGroupFormatter Is Nothing Then
                     mGroupFormatter = New RnD.GroupFormatterProcedures(_mBusinessObjectFactory)

@@ -16,6 +16,7 @@ Namespace API.Procedures
 ''' </summary>
 Friend Class InfoFieldProcedures
     Inherits Procedure
+    Implements IInfoFieldProcedures
 
     Public Sub New(aBusinessFactorySession As BusinessLayer.EF.Factory.BusinessObjectFactory)
         MyBase.New(aBusinessFactorySession)
@@ -24,7 +25,7 @@ Friend Class InfoFieldProcedures
     ''' <summary>
     ''' Only the one resolved entity is passed to the status modifier, as a single-element array.
     ''' </summary>
-    Public Sub ChangeStatus(aInfoField As IInfoField, aStatusId As Decimal)
+    Public Sub ChangeStatus(aInfoField As IInfoField, aStatusId As Decimal) Implements IInfoFieldProcedures.ChangeStatus
         ' GetEntity returns Nothing when no known interface matches. If the matched entity does
         ' not implement IStatusChangingEntity, this cast throws InvalidCastException.
         Dim wInfoField = CType(GetEntity(aInfoField), IStatusChangingEntity)
@@ -35,7 +36,7 @@ Friend Class InfoFieldProcedures
     ''' Returns Nothing, not an empty list, when T is not one of the handled interfaces or no
     ''' definition row is found. Callers must check for Nothing.
     ''' </summary>
-    Public Function GetValueList(Of T As IHasInfoCards)(aInfoField As IInfoField, aInfoCard As IInfoCard) As List(Of IValueListItem)
+    Public Function GetValueList(Of T As IHasInfoCards)(aInfoField As IInfoField, aInfoCard As IInfoCard) As List(Of IValueListItem) Implements IInfoFieldProcedures.GetValueList
         Dim wInfoFieldDefinitionValuelist As New BusinessLayer.EF.InfoFieldDefinition.InfoFieldDefinitionValueList(BusinessObjectFactory.GenericFactorySession)
         ' Collects each field's InternalDTO in card order. Every field must derive from
         ' BaseCustomisationObject(Of InfoFieldFullDTO), or the cast throws.

@@ -39,7 +39,7 @@ Namespace API.Procedures
         ''' <summary>
         ''' Creates new request based on predefined template by short description
         ''' </summary>
-        Function CreateRequest(aShortDescription As String, Optional aCreationType As RqCreateSc = RqCreateSc.CR) As Model.IRequest Implements IRequestProcedures.CreateRequest
+        Function CreateRequest(aShortDescription As String, Optional aCreationType As RqCreateSc = RqCreateSc.NormalCreation) As Model.IRequest Implements IRequestProcedures.CreateRequest
             ' Only active templates count. SingleOrDefault throws if two active templates share
             ' the short description.
             Dim lRequestTemplate = BusinessObjectFactory.GenericFactorySession.Context.RndvRt.Where(Function(lRndvRt) lRndvRt.SHORT_DESC = aShortDescription AndAlso lRndvRt.ACTIVE = 1).SingleOrDefault
@@ -69,7 +69,7 @@ Namespace API.Procedures
         ''' <summary>
         ''' Creates new request based on predefined template
         ''' </summary>
-        Function CreateRequest(aRequestTemplate As Decimal?, aRequestTemplateVersion As Decimal?, Optional aCreationType As RqCreateSc = RqCreateSc.CR) As Model.IRequest Implements IRequestProcedures.CreateRequest
+        Function CreateRequest(aRequestTemplate As Decimal?, aRequestTemplateVersion As Decimal?, Optional aCreationType As RqCreateSc = RqCreateSc.NormalCreation) As Model.IRequest Implements IRequestProcedures.CreateRequest
             Dim lRequestDTO = BusinessObjectFactory.Request.CreateRequest(aRequestTemplate, aRequestTemplateVersion, aCreationType, Nothing, Nothing, Nothing, "")
             ' The new DTO is stored in the session cache under its id, which must have a value.
             BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddRequestFullDTO(lRequestDTO.ID.Value, BusinessObjectFactory, lRequestDTO)
