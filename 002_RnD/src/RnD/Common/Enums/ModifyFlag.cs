@@ -1,7 +1,6 @@
 namespace RnD.Common.Enums
 {
     using RnD.Common.Attributes;
-    using RnD.Common.Helpers;
 
     /// <summary>
     /// Defines the different types of manipulations that could be made to an object.

@@ -5,7 +5,6 @@ using YAXLib;
 namespace RnD.Common.Enums
 {
     using RnD.Common.Attributes;
-    using RnD.Common.Helpers;
 
     /// <summary>
     /// Defines the object types.
