@@ -9,6 +9,10 @@ namespace RnD.Common.Enums
     public enum ScCreatePg
     {
         Undefined = 0,
+        /// <summary>
+        /// The scripting API's default: no creation rule is forced, so the template's own rule applies.
+        /// </summary>
+        NormalCreation = Undefined,
         OnSampleCreation = 1,
         WhenInfoAvailable = 2,
         ManualAssignment = 3,

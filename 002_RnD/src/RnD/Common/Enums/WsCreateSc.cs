@@ -11,6 +11,10 @@ namespace RnD.Common.Enums
         /// </summary>
         Undefined = 0,
         /// <summary>
+        /// The scripting API's default: no creation rule is forced, so the template's own rule applies.
+        /// </summary>
+        NormalCreation = Undefined,
+        /// <summary>
         /// After Worksheet creation
         /// </summary>
         OnWorksheetCreation,
