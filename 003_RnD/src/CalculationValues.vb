@@ -1,11 +1,3 @@
-Public Enum ValueTypes
-    NumericValue
-    DecimalValue
-    StringValue
-    BooleanValue
-    Empty
-End Enum
-
 ''' <summary>
 ''' IsEmpty and IsResolved are independent flags; the interface does not tie one to the other.
 ''' </summary>

@@ -5,7 +5,7 @@ Imports LorriVio.Logger
 
 Namespace Model
 Public Class BaseCustomFunction
-    Implements IBaseCustomFunction
+    Implements IBaseCustomFunction, IBaseCustomCalculation
 
 #Region "Fields"
     Private ReadOnly mLog As ILog

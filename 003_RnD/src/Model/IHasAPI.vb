@@ -1,6 +1,7 @@
 Namespace Model
     Namespace BaseTypes
         Public Interface IHasAPI
+            Inherits ICustomizationObject
             ''' <summary>
             ''' This is read-only: implementers supply the API instance and callers cannot replace
             ''' it.

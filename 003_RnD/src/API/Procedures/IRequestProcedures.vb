@@ -29,7 +29,7 @@ Namespace API.Procedures
     ''' <param name="aCreationType">Specify if as from this level creation must be done in depth. NOTE: this is only supported for sampletypes at this moment,
     '''                             other types will be created without depth creation.</param>
     ''' <returns>The newly created request</returns>
-    Overloads Function CreateRequest(ByVal aRequestTemplate As Nullable(Of Decimal),
+    Function CreateRequest(ByVal aRequestTemplate As Nullable(Of Decimal),
                           ByVal aRequestTemplateVersion As Nullable(Of Decimal),
                           Optional aCreationType As Common.Enums.RqCreateSc = Common.Enums.RqCreateSc.NormalCreation) As IRequest
 
