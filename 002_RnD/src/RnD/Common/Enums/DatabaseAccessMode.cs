@@ -20,6 +20,12 @@ namespace RnD.Common.Enums
         /// is explicitly switched on as required.
         /// </summary>
         [Description("T")]
-        ConfigurationalObjectsFullReadAccess
+        ConfigurationalObjectsFullReadAccess,
+        /// <summary>
+        /// The modes in which the event manager (011) opens its sessions.
+        /// </summary>
+        ReadWrite,
+        Entity,
+        SaveChanges
     }
 }

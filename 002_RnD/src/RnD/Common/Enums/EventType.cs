@@ -571,5 +571,103 @@ namespace RnD.Common.Enums
         FrameStatusChanged = 237,
         [Description("CustomCalculationExecution")]
         CustomCalculationExecution = 238,
+        /// <summary>
+        /// The event types the event manager (011) raises and handles. Where its callers give no
+        /// other code, the stored code is the member's name.
+        /// </summary>
+        [Description("AssignObject")]
+        AssignObject = 239,
+        [Description("AttributeLifecyclePromoted")]
+        AttributeLifecyclePromoted = 240,
+        [Description("ChartLifecyclePromoted")]
+        ChartLifecyclePromoted = 241,
+        [Description("ChartTypeLifecyclePromoted")]
+        ChartTypeLifecyclePromoted = 242,
+        [Description("CompetenceLifecyclePromoted")]
+        CompetenceLifecyclePromoted = 243,
+        [Description("ConsolidationComplete")]
+        ConsolidationComplete = 244,
+        [Description("DOCUMENT_STATUS_CHANGED")]
+        DOCUMENT_STATUS_CHANGED = 245,
+        [Description("DeleteInfoField")]
+        DeleteInfoField = 246,
+        [Description("ENTITY_STATUS_CHANGE")]
+        ENTITY_STATUS_CHANGE = 247,
+        [Description("EQ_ASSIGNED2RESOURCE")]
+        EQ_ASSIGNED2RESOURCE = 248,
+        [Description("EVENTTEMPLATE_ASSIGNED2RESOURCE")]
+        EVENTTEMPLATE_ASSIGNED2RESOURCE = 249,
+        [Description("FRAME_DELETED")]
+        FRAME_DELETED = 250,
+        [Description("ForceRefresh")]
+        ForceRefresh = 251,
+        [Description("INFOPROFILE_DELETED")]
+        INFOPROFILE_DELETED = 252,
+        [Description("InfoFieldDefinitionInserted")]
+        InfoFieldDefinitionInserted = 253,
+        [Description("METHODDEFINITION_DELETED")]
+        METHODDEFINITION_DELETED = 254,
+        [Description("MethodDeleted")]
+        MethodDeleted = 255,
+        [Description("MethodInserted")]
+        MethodInserted = 256,
+        [Description("ObjectAttributeUpdated")]
+        ObjectAttributeUpdated = 257,
+        [Description("ObjectGroupKeyUpdated")]
+        ObjectGroupKeyUpdated = 258,
+        [Description("PARAMETERDEFINITION_DELETED")]
+        PARAMETERDEFINITION_DELETED = 259,
+        [Description("PARAMETERPROFILE_DELETED")]
+        PARAMETERPROFILE_DELETED = 260,
+        [Description("ParameterDeleted")]
+        ParameterDeleted = 261,
+        [Description("ParameterGroupDeleted")]
+        ParameterGroupDeleted = 262,
+        [Description("ParameterInserted")]
+        ParameterInserted = 263,
+        [Description("PlIcStatusChanged")]
+        PlateInfoCardStatusChanged = 264,
+        [Description("PlateType_Created")]
+        PlateType_Created = 265,
+        [Description("RequestDeleted")]
+        RequestDeleted = 266,
+        [Description("RequestTemplate_Created")]
+        RequestTemplate_Created = 267,
+        [Description("SampleDeleted")]
+        SampleDeleted = 268,
+        [Description("SampleParameterGroupInserted")]
+        SampleParameterGroupInserted = 269,
+        [Description("SampleType_Created")]
+        SampleType_Created = 270,
+        [Description("SchedulerEvent_Created")]
+        SchedulerEvent_Created = 271,
+        [Description("SchedulerTemplateActivated")]
+        SchedulerTemplateActivated = 272,
+        [Description("Scheduler_Created")]
+        Scheduler_Created = 273,
+        [Description("SignIn")]
+        SignIn = 274,
+        [Description("SignOut")]
+        SignOut = 275,
+        [Description("SpecificationActivated")]
+        SpecificationActivated = 276,
+        [Description("SpecificationInfoCardActivated")]
+        SpecificationInfoCardActivated = 277,
+        [Description("StateChanged")]
+        StateChanged = 278,
+        [Description("UserActivated")]
+        UserActivated = 279,
+        [Description("WorkflowChangeStatus")]
+        WorkflowChangeStatus = 280,
+        [Description("WorkflowInfoCardActivated")]
+        WorkflowInfoCardActivated = 281,
+        [Description("WorksheetDeleted")]
+        WorksheetDeleted = 282,
+        [Description("WsIcStatusChanged")]
+        WorksheetInfoCardStatusChanged = 283,
+        [Description("WorksheetMethodAssigned")]
+        WorksheetMethodAssigned = 284,
+        [Description("WorksheetMethodResultUpdated")]
+        WorksheetMethodResultUpdated = 285,
     }
 }

@@ -2988,6 +2988,23 @@ namespace RnD.Common.Enums {
         /// <summary>
         /// Specification description is updated for eq with non elrivel material
         /// </summary>
-        SpecificationDescriptionUpdatedNonELRIVELMaterial
+        SpecificationDescriptionUpdatedNonELRIVELMaterial,
+        /// <summary>
+        /// The codes the event manager (011) writes.
+        /// </summary>
+        Default,
+        EventManager,
+        LifeCyclePromoted,
+        Lifecycle,
+        NotSet,
+        ParameterDataChanged,
+        Plate,
+        SIGNAL_R_SIGN_IN,
+        SIGNAL_R_SIGN_OUT,
+        STATUS_CHANGED,
+        SampleChange,
+        SchedulerEvent,
+        SpecificationInfoCardDeleted,
+        WorkflowStateChanged
     }
 }
