@@ -45,7 +45,7 @@ Public Class DomainObjectFactory
         ' Select Case does not fall through: the first matching Case alone runs, and each one
         ' does a single lookup keyed by the event's ids.
         Select Case aEvent.ObjectType
-            Case ObjectType.fameobject_equipment
+            Case ObjectType.Equipment
                 ' Passes the whole id array as the key for the lookup.
                 Dim eq As RndvEq = Session.Context.RndvEq.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If eq Is Nothing Then
@@ -58,7 +58,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Equipment(Session, eq)
                 sLogger.Info("Equipment domain object successfully created.")
-            Case ObjectType.fameobject_chart
+            Case ObjectType.Chart
                 Dim ch As RndvCh = Nothing
                 ' Only this branch checks the id array and uses just its first element as the
                 ' key; any further ids are ignored. An empty array skips the lookup and leaves
@@ -71,7 +71,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Chart(Session, ch)
                 sLogger.Info("Chart domain object successfully created.")
-            Case ObjectType.fameobject_worksheet
+            Case ObjectType.Worksheet
                 Dim ws As RndvWs = Session.Context.RndvWs.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ws Is Nothing Then
                     Throw New EventManagerException("Worksheet not found.", ed)
@@ -79,7 +79,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Worksheet(Session, ws)
                 sLogger.Info("Worksheet domain object successfully created.")
-            Case ObjectType.fameobject_sampletype
+            Case ObjectType.SampleType
                 Dim st As RndvSt = Session.Context.RndvSt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If st Is Nothing Then
                     Throw New EventManagerException("SampleType not found.", ed)
@@ -87,7 +87,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SampleType(Session, st)
                 sLogger.Info("SampleType domain object successfully created.")
-            Case ObjectType.fameobject_requestTemplate
+            Case ObjectType.RequestTemplate
                 Dim rt As RndvRt = Session.Context.RndvRt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If rt Is Nothing Then
                     Throw New EventManagerException("RequestTemplate not found.", ed)
@@ -95,7 +95,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.RequestTemplate(Session, rt)
                 sLogger.Info("RequestTemplate domain object successfully created.")
-            Case ObjectType.fameobject_request
+            Case ObjectType.Request
                 Dim rq As RndvRq = Session.Context.RndvRq.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If rq Is Nothing Then
                     Throw New EventManagerException("Request not found.", ed)
@@ -103,7 +103,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Request(Session, rq)
                 sLogger.Info("Request domain object successfully created.")
-            Case ObjectType.fameobject_requestificard
+            Case ObjectType.RequestInfoCard
                 Dim ri As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ri Is Nothing Then
                     Throw New EventManagerException("Request info card not found.", ed)
@@ -111,7 +111,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.RequestInfoCard(Session, ri)
                 sLogger.Info("RequestInfoCard domain object successfully created.")
-            Case ObjectType.fameobject_requestiifield
+            Case ObjectType.RequestInfoField
                 ' Each Case is its own block scope, so reusing the name ri from the info card
                 ' branch does not clash.
                 Dim ri As RndvRqIi = Session.Context.RndvRqIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
@@ -121,7 +121,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.RequestInfoField(Session, ri)
                 sLogger.Info("RequestInfoField domain object successfully created.")
-            Case ObjectType.fameobject_sample
+            Case ObjectType.Sample
                 Dim sa As RndvSc = Session.Context.RndvSc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If sa Is Nothing Then
                     Throw New EventManagerException("Sample not found.", ed)
@@ -129,7 +129,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Sample(Session, sa)
                 sLogger.Info("Sample domain object successfully created.")
-            Case ObjectType.fameobject_sampleificard
+            Case ObjectType.SampleInfoCard
                 Dim si As RndvScIc = Session.Context.RndvScIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If si Is Nothing Then
                     Throw New EventManagerException("Sample info card not found.", ed)
@@ -137,7 +137,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SampleInfoCard(Session, si)
                 sLogger.Info("SampleInfoCard domain object successfully created.")
-            Case ObjectType.fameobject_sampleiifield
+            Case ObjectType.SampleInfoField
                 Dim si As RndvScIi = Session.Context.RndvScIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If si Is Nothing Then
                     Throw New EventManagerException("Sample info field not found.", ed)
@@ -145,7 +145,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SampleInfoField(Session, si)
                 sLogger.Info("SampleInfoField domain object successfully created.")
-            Case ObjectType.fameobject_wsificard
+            Case ObjectType.WorksheetInfoCard
                 Dim wsic As RndvWsIc = Session.Context.RndvWsIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If wsic Is Nothing Then
                     Throw New EventManagerException("Worksheet info card not found.", ed)
@@ -153,7 +153,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.WorksheetInfoCard(Session, wsic)
                 sLogger.Info("WorksheetInfoCard domain object successfully created.")
-            Case ObjectType.fameobject_wsiifield
+            Case ObjectType.WorksheetInfoField
                 Dim wsii As RndvWsIi = Session.Context.RndvWsIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If wsii Is Nothing Then
                     Throw New EventManagerException("Worksheet info field not found.", ed)
@@ -161,7 +161,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.WorksheetInfoField(Session, wsii)
                 sLogger.Info("WorksheetInfoField domain object successfully created.")
-            Case ObjectType.fameobject_plateificard
+            Case ObjectType.PlateInfoCard
                 Dim plic As RndvPlIc = Session.Context.RndvPlIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If plic Is Nothing Then
                     Throw New EventManagerException("Plate info card not found.", ed)
@@ -169,7 +169,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.PlateInfoCard(Session, plic)
                 sLogger.Info("PlateInfoCard domain object successfully created.")
-            Case ObjectType.fameobject_plateiifield
+            Case ObjectType.PlateInfoField
                 Dim plii As RndvPlIi = Session.Context.RndvPlIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If plii Is Nothing Then
                     Throw New EventManagerException("Plate info field not found.", ed)
@@ -177,7 +177,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.PlateInfoField(Session, plii)
                 sLogger.Info("PlateInfoField domain object successfully created.")
-            Case ObjectType.fameobject_parametergroup
+            Case ObjectType.ParameterGroup
                 Dim spg As RndvScPg = Session.Context.RndvScPg.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If spg Is Nothing Then
                     Throw New EventManagerException("Sample parameter group not found.", ed)
@@ -185,7 +185,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.ParameterGroup(Session, spg)
                 sLogger.Info("ParameterGroup domain object successfully created.")
-            Case ObjectType.fameobject_parameter
+            Case ObjectType.Parameter
                 Dim pa As RndvScPa = Session.Context.RndvScPa.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If pa Is Nothing Then
                     Throw New EventManagerException("Sample parameter not found.", ed)
@@ -193,7 +193,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Parameter(Session, pa)
                 sLogger.Info("Parameter domain object successfully created.")
-            Case ObjectType.fameobject_method
+            Case ObjectType.Method
                 ' The trailing underscore is needed because Me is a reserved word in Visual
                 ' Basic.
                 Dim me_ As RndvScMe = Session.Context.RndvScMe.FindFast(Session.Context, aEvent.ObjectIdsArray)
@@ -203,7 +203,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Method(Session, me_)
                 sLogger.Info("Method domain object successfully created.")
-            Case ObjectType.fameobject_document
+            Case ObjectType.Document
                 Dim doc As RndvDc = Session.Context.RndvDc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If doc Is Nothing Then
                     Throw New EventManagerException("Document not found.", ed)
@@ -211,7 +211,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Document(Session, doc)
                 sLogger.Info("Document domain object successfully created.")
-            Case ObjectType.fameobject_attribute
+            Case ObjectType.Attribute
                 Dim att As RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If att Is Nothing Then
                     Throw New EventManagerException("Attribute not found.", ed)
@@ -219,7 +219,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Attribute(Session, att)
                 sLogger.Info("Attribute  domain object successfully created.")
-            Case ObjectType.fameobject_infofielddefinition
+            Case ObjectType.InfoFieldDefinition
                 Dim ie As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ie Is Nothing Then
                     Throw New EventManagerException("InfoField definition not found.", ed)
@@ -227,7 +227,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.InfoFieldDefinition(Session, ie)
                 sLogger.Info("InfoField definition  domain object successfully created.")
-            Case ObjectType.fameobject_infoprofile
+            Case ObjectType.InfoProfile
                 Dim ip As RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ip Is Nothing Then
                     Throw New EventManagerException("InfoProfile not found.", ed)
@@ -235,7 +235,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.InfoProfile(Session, ip)
                 sLogger.Info("InfoProfile  domain object successfully created.")
-            Case ObjectType.fameobject_methoddefinition
+            Case ObjectType.MethodDefinition
                 Dim ip As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ip Is Nothing Then
                     Throw New EventManagerException("MethodDefinition not found.", ed)
@@ -243,7 +243,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.MethodDefinition(Session, ip)
                 sLogger.Info("MethodDefinition domain object successfully created.")
-            Case ObjectType.fameobject_parameterdefinition
+            Case ObjectType.ParameterDefinition
                 Dim pa As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If pa Is Nothing Then
                     Throw New EventManagerException("ParameterDefinition not found.", ed)
@@ -251,7 +251,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.ParameterDefinition(Session, pa)
                 sLogger.Info("ParameterDefinition domain object successfully created.")
-            Case ObjectType.fameobject_parameterprofile
+            Case ObjectType.ParameterProfile
                 Dim pr As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If pr Is Nothing Then
                     Throw New EventManagerException("ParameterProfile not found.", ed)
@@ -259,7 +259,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.ParameterProfile(Session, pr)
                 sLogger.Info("ParameterProfile domain object successfully created.")
-            Case ObjectType.fameobject_worksheettype
+            Case ObjectType.WorksheetType
                 Dim WrkshtType As RndvWt = Session.Context.RndvWt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If WrkshtType Is Nothing Then
                     Throw New EventManagerException("Worksheet type not found.", ed)
@@ -269,7 +269,7 @@ Public Class DomainObjectFactory
                 ' The log text names a worksheet, not a worksheet type, so these lines cannot
                 ' be told apart from worksheet lines in the log.
                 sLogger.Info("Worksheet domain object sucessfully created.")
-            Case ObjectType.fameobject_platetype
+            Case ObjectType.PlateType
                 Dim PlateType As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If PlateType Is Nothing Then
                     Throw New EventManagerException("Plate type not found.", ed)
@@ -279,7 +279,7 @@ Public Class DomainObjectFactory
                 ' The log text names a plate, not a plate type, so it matches the plate
                 ' branch's success line.
                 sLogger.Info("Plate domain object sucessfully created.")
-            Case ObjectType.fameobject_workspace
+            Case ObjectType.Workspace
                 Dim ws As RndvWp = Session.Context.RndvWp.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ws Is Nothing Then
                     Throw New EventManagerException("Workspace not found.", ed)
@@ -291,7 +291,7 @@ Public Class DomainObjectFactory
             ' This branch, like the enquiry, user, contact, chart type and scheduler event
             ' branches below, writes no success log line. Its absence from the log does not
             ' mean the object was not built.
-            Case ObjectType.fameobject_specification
+            Case ObjectType.Specification
                 Dim spec As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If spec Is Nothing Then
                     Throw New EventManagerException("Specification not found.", ed)
@@ -299,7 +299,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Specification(Session, spec)
 
-            Case ObjectType.fameobject_specificationicard
+            Case ObjectType.SpecificationInfoCard
                 Dim speci As RndvSpIc = Session.Context.RndvSpIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If speci Is Nothing Then
                     Throw New EventManagerException("Specification InfoCard not found.", ed)
@@ -307,7 +307,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SpecificationInfoCard(Session, speci)
 
-            Case ObjectType.fameobject_specificationiifield
+            Case ObjectType.SpecificationInfoField
                 Dim specii As RndvSpIi = Session.Context.RndvSpIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If specii Is Nothing Then
                     Throw New EventManagerException("Specification InfoField not found.", ed)
@@ -315,7 +315,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SpecificationInfoField(Session, specii)
 
-            Case ObjectType.fameobject_enquiry
+            Case ObjectType.Enquiry
                 Dim enq As RndvEn = Session.Context.RndvEn.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If enq Is Nothing Then
                     Throw New EventManagerException("Enquiry not found.", ed)
@@ -323,7 +323,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Enquiry(Session, enq)
 
-            Case ObjectType.fameobject_enquiryinfocard
+            Case ObjectType.EnquiryInfoCard
                 Dim enq As RndvEnIc = Session.Context.RndvEnIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If enq Is Nothing Then
                     ' This message, and the ones in the two enquiry info branches, read the
@@ -334,7 +334,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.EnquiryInfoCard(Session, enq)
 
-            Case ObjectType.fameobject_enquiryinfofield
+            Case ObjectType.EnquiryInfoField
                 Dim enq As RndvEnIi = Session.Context.RndvEnIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If enq Is Nothing Then
                     Throw New EventManagerException("Enquiry not found.", ed)
@@ -342,14 +342,14 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.EnquiryInfoField(Session, enq)
 
-            Case ObjectType.fameobject_user
+            Case ObjectType.User
                 Dim usr As RndvUs = Session.Context.RndvUs.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If usr Is Nothing Then
                     Throw New EventManagerException("User not found.", ed)
                 End If
 
                 result = New DomainModel.User(Session, usr)
-            Case ObjectType.fameobject_contact
+            Case ObjectType.Contact
                 Dim usr As RndvContact = Session.Context.RndvContact.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If usr Is Nothing Then
                     Throw New EventManagerException("Contact not found.", ed)
@@ -357,7 +357,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Contact(Session, usr)
 
-            Case ObjectType.fameobject_chartType
+            Case ObjectType.ChartType
                 Dim ct As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If ct Is Nothing Then
                     Throw New EventManagerException("Chart type not found.", ed)
@@ -365,7 +365,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.ChartType(Session, ct)
 
-            Case ObjectType.fameobject_scheduleritem
+            Case ObjectType.SchedulerEvent
                 Dim item As RndvSchEv = Session.Context.RndvSchEv.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If item Is Nothing Then
                     Throw New EventManagerException("SchedulerEvent not found.", ed)
@@ -373,7 +373,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SchedulerEvent(Session, item)
 
-            Case ObjectType.fameobject_scheduleritemInfocard
+            Case ObjectType.SchedulerEventInfoCard
                 Dim item As RndvSchEvIc = Session.Context.RndvSchEvIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If item Is Nothing Then
                     Throw New EventManagerException("SchedulerEventInfoCard not found.", ed)
@@ -381,7 +381,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SchedulerEventInfoCard(Session, item)
 
-            Case ObjectType.fameobject_scheduleritemInfofield
+            Case ObjectType.SchedulerEventInfoField
                 Dim item As RndvSchEvIi = Session.Context.RndvSchEvIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If item Is Nothing Then
                     Throw New EventManagerException("SchedulerEventInfoField not found.", ed)
@@ -389,7 +389,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SchedulerEventInfoField(Session, item)
 
-            Case ObjectType.fameobject_workflow
+            Case ObjectType.Workflow
                 Dim wf As RndvWf = Session.Context.RndvWf.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If wf Is Nothing Then
                     Throw New EventManagerException("Workflow not found.", ed)
@@ -397,7 +397,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.Workflow(Session, wf)
                 sLogger.Info("Workflow domain object successfully created.")
-            Case ObjectType.fameobject_workflowic
+            Case ObjectType.WorkflowInfoCard
                 Dim wfic As RndvWfIc = Session.Context.RndvWfIc.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If wfic Is Nothing Then
                     Throw New EventManagerException("Workflow step info card not found.", ed)
@@ -405,7 +405,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.WorkflowInfoCard(Session, wfic)
                 sLogger.Info("Workflow Step InfoCard domain object successfully created.")
-            Case ObjectType.fameobject_workflowiifield
+            Case ObjectType.WorkflowInfoField
                 Dim wfii As RndvWfIi = Session.Context.RndvWfIi.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If wfii Is Nothing Then
                     Throw New EventManagerException("Workflow info field not found.", ed)
@@ -414,7 +414,7 @@ Public Class DomainObjectFactory
                 result = New DomainModel.WorkflowInfoField(Session, wfii)
                 sLogger.Info("WorkflowInfoField domain object successfully created.")
 
-            Case ObjectType.fameobject_scheduler
+            Case ObjectType.Scheduler
                 Dim schedulerItem As RndvSch = Session.Context.RndvSch.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If schedulerItem Is Nothing Then
                     Throw New EventManagerException("Scheduler not found.", ed)
@@ -423,7 +423,7 @@ Public Class DomainObjectFactory
                 result = New DomainModel.Scheduler(Session, schedulerItem)
                 sLogger.Info("Scheduler domain object successfully created.")
 
-            Case ObjectType.fameobject_scheduler_template
+            Case ObjectType.SchedulerTemplate
                 Dim template As RndvScht = Session.Context.RndvScht.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If template Is Nothing Then
                     Throw New EventManagerException("Scheduler template not found.", ed)
@@ -431,7 +431,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.SchedulerTemplate(Session, template)
                 sLogger.Info("Scheduler template domain object successfully created.")
-            Case ObjectType.fameobject_plate
+            Case ObjectType.Plate
                 Dim pl As RndvPl = Session.Context.RndvPl.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If pl Is Nothing Then
                     Throw New EventManagerException("Plate not found.", ed)
@@ -441,7 +441,7 @@ Public Class DomainObjectFactory
                 sLogger.Info("Plate domain object successfully created.")
             ' A blank line before the null check does not change the flow; the record is still
             ' checked before the domain object is built.
-            Case ObjectType.fameobject_competence
+            Case ObjectType.Competence
                 Dim cm As RndvCm = Session.Context.RndvCm.FindFast(Session.Context, aEvent.ObjectIdsArray)
 
                 If cm Is Nothing Then
@@ -451,7 +451,7 @@ Public Class DomainObjectFactory
                 result = New DomainModel.Competence(Session, cm)
                 sLogger.Info("Competence object successfully created.")
 
-            Case ObjectType.fameobject_eventTemplate
+            Case ObjectType.EventTemplate
                 Dim eventType As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If eventType Is Nothing Then
                     Throw New EventManagerException("Event Template type not found.", ed)
@@ -459,7 +459,7 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.EventTemplate(Session, eventType)
                 sLogger.Info("Event Template domain object sucessfully created.")
-            Case ObjectType.fameobject_frame
+            Case ObjectType.Frame
                 Dim fr As RndvFr = Session.Context.RndvFr.FindFast(Session.Context, aEvent.ObjectIdsArray)
                 If fr Is Nothing Then
                     Throw New EventManagerException("Frame not found.", ed)

@@ -70,7 +70,7 @@ Namespace DomainModel
             ' The marker goes on the entity before the event is created from it, so it is already
             ' present at creation.
             Utils.Utils.SetWhatProperty(Entity, What.STATUS_CHANGED.GetDescription())
-            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.REQUEST_STATUS_CHANGED, configuration.EventManagerConfiguration.Instance.EventManagerName))
+            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.RequestStatusChanged, configuration.EventManagerConfiguration.Instance.EventManagerName))
         End Sub
 
     End Class

@@ -27,7 +27,7 @@ Namespace DomainModel
             ' Set before the event is built, so the marker is on the entity when the event is
             ' created.
             Utils.Utils.SetWhatProperty(Entity, What.STATUS_CHANGED.GetDescription())
-            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.WORKSHEETTYPE_STATUS_CHANGED, configuration.EventManagerConfiguration.Instance.EventManagerName))
+            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.WorksheetTypeStatusChanged, configuration.EventManagerConfiguration.Instance.EventManagerName))
         End Sub
 
     End Class

@@ -22,7 +22,7 @@ Namespace DomainModel
             ' The marker is set first, so the event is created from an entity that already carries
             ' it.
             Utils.Utils.SetWhatProperty(Entity, What.STATUS_CHANGED.GetDescription())
-            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.WORKSPACE_STATUS_CHANGED, configuration.EventManagerConfiguration.Instance.EventManagerName))
+            Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.WorkspaceStatusChanged, configuration.EventManagerConfiguration.Instance.EventManagerName))
         End Sub
 
     End Class

@@ -97,11 +97,11 @@ Namespace EventHandler
           lEventHandler = New FormulationBuilderAfterSaveEventHandler(Session, aEvent)
         Case EventType.CompetenceUpdated
           lEventHandler = New CompetenceUpdatedEventHandler(Session, aEvent)
-        Case EventType.ReplantTraining
+        Case EventType.ReplanTraining
           lEventHandler = New ReplantTrainingEventHandler(Session, aEvent)
         Case EventType.TrainingExpired
           lEventHandler = New TrainingExpiredEventHandler(Session, aEvent)
-        Case EventType.DeleteScheduler
+        Case EventType.DeleteSchedulerEvent
           lEventHandler = New DeleteSchedulerEventHandler(Session, aEvent)
         Case EventType.SpecificationFrameRefresh
           lEventHandler = New SpecificationFrameRefreshHandler(Session, aEvent)
