@@ -20,6 +20,7 @@ Public Class ParameterProfileSpecificationGrid
     Private Shared mParameterSpecificationsPropertyName As String = Utils.GetPropertyName(Of PPSGGridFullDTO, ICollection(Of ParameterPPSGFullDTO))(Function(x) x.SpecSet)
     Private Shared mAddedParameterSpecificationsPropertyName As String = "AddedParameterSpecifications"
     Private Shared mRemovedParameterSpecificationsPropertyName As String = "RemovedParameterSpecifications"
+    Private Shared ReadOnly mChangedCellsKey As String = NameOf(PPSGAction.ModifiedPPSGs)
 
     Private mInfoField As IInfoField
 

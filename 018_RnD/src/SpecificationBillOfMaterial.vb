@@ -30,6 +30,8 @@ Public Class SpecificationBillOfMaterial
     Private Shared ReadOnly mAddedBomItemsPropertyName As String = NameOf(BillOfMaterialFullDTO.AddedBomItems)
     Private Shared ReadOnly mRemovedBomItemsPropertyName As String = NameOf(BillOfMaterialFullDTO.RemovedBomItems)
     Private Shared ReadOnly mBomPropertyName As String = NameOf(BillOfMaterialFullDTO.BomItems)
+    Private Shared ReadOnly mChangedBomItemCellsKey As String = NameOf(BomAction.ModifiedBomItems)
+    Private Shared ReadOnly mChangedBomHeaderCellsKey As String = NameOf(BomAction.ModifiedBomHeader)
 #End Region
 
 #Region "Constructor"

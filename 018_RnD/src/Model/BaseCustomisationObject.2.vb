@@ -17,6 +17,8 @@ Namespace Model
         Implements BaseTypes.IHasAPI
         Implements IBaseCustomizationObject
 
+        Private mApi As API.IAPI
+
         Protected Sub New()
 
         End Sub
@@ -164,7 +166,7 @@ Namespace Model
 
         End Sub
 
-        Protected Shared ReadOnly Log As LorriVio.Logger.IRnDLog = LorriVio.Logger.LogManager.GetLogger(GetType(BaseCustomisationObject(Of TType)))
+        Protected Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(BaseCustomisationObject(Of TType)))
 
     End Class
 

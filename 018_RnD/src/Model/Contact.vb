@@ -35,6 +35,12 @@ Namespace Model
 
 #Region " Properties From DTO "
 
+        Private ReadOnly Property DTO As ContactFullDTO
+            Get
+                Return InternalDTO
+            End Get
+        End Property
+
 
         Public Property ID() As Decimal Implements IContact.ID
             Get

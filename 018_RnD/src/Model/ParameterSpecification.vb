@@ -9,6 +9,9 @@ Namespace Model
 
 #Region "Dependencies"
     Dim mInfoField As IInfoField 'Ref is tricky here. Do not make Weak otherwise object without refs can be collected while InstanceAPi has hard ref.
+    Private mAttributes As IReadOnlyCollection(Of IAttribute) = Nothing
+    Private Shared ReadOnly mDTOType As Type
+    Private Shared ReadOnly mEditableProperties As List(Of String)
 #End Region
 
 #Region "Constructor"

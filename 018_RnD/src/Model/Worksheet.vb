@@ -18,6 +18,9 @@ Partial Public Class Worksheet
     Inherits CustomizationObject(Of WorksheetFullDTO, RndvWs)
     Implements IWorksheet
 
+    Private mAccessRights As List(Of AccessRightDTO)
+    Private mSamples As List(Of SampleFullDTO)
+
 #Region "Constructors"
 
     Public Sub New(ByVal aWorksheetFullDTO As WorksheetFullDTO, ByVal aApi As API.IAPI)

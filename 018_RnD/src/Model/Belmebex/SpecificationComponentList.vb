@@ -23,6 +23,7 @@ Public Class SpecificationComponentList
     Implements IHasNestedObjectsWithChangeTracking
 
     Private Shared ReadOnly mComponentsPropertyName As String = Utils.GetPropertyName(Of ComponentListFullDTO, List(Of ComponentFullDTO))(Function(x) x.Components)
+    Private Shared ReadOnly mChangedCellsKey As String = NameOf(ComponentListAction.ModifiedComponents)
     Private mLayoutDetails As IReadOnlyList(Of ILayout)
     Private mComponents As List(Of ISpecificationComponent) = Nothing
     Private mInfoField As IInfoField

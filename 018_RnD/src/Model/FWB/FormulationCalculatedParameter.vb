@@ -10,6 +10,8 @@ Namespace Model.FWB
 ''' </summary>
 Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPriceDTO, RndvFmMatPrice) : Implements IFormulationPrice
 
+    Private ReadOnly _ParentInstance As IStandardCustomizationObject
+
 #Region " Constructor "
 
     Public Sub New(ByVal aParam As FormulationPriceDTO, ByVal aApi As API.IAPI)
@@ -124,6 +126,8 @@ Namespace Model.FWB
 ''' ParameterSequence fields of FormulationParameterHeaderDTO.
 ''' </summary>
 Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of FormulationCalculatedParameterDTO, RndvFmCPs) : Implements IFormulationCalculatedParameter
+
+    Private ReadOnly _ParentInstance As IStandardCustomizationObject
 
 
 #Region " Constructor "
