@@ -24,11 +24,11 @@ Friend Class GroupFormatterProcedures
 
   Private Shared Function GetComponentFunctionFormatter(functionFormat As FunctionFormatType) As GroupAndFunctionFormatter
     Select Case functionFormat
-      Case FunctionFormatType.FunctionContentEnumeratorInPharantheses
+      Case FunctionFormatType.FunctionContentEnumeratedInPharanteses
         Return New FunctionContentEnumeratorInPharanteses
-      Case FunctionFormatType.FunctionContentSimpleEnumerator
+      Case FunctionFormatType.FunctionContentSimplyEnumerated
         Return New FunctionContentSimpleEnumerator
-      Case FunctionFormatType.FunctionContentEnumeratorAfterAColon
+      Case FunctionFormatType.FunctionContentEnumeratedAfterAColon
         Return New FunctionContentEnumeratorAfterAColon
       ' Unknown formats fall back to the same parenthesised enumerator as the explicit case.
       Case Else
