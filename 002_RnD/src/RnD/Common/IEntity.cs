@@ -2,10 +2,10 @@ namespace RnD.Common
 {
     /// <summary>
     /// Base of every entity of the model. Its values are read through the more specific
-    /// interfaces (IAuditable, IHasSequence, ...); ToString gives the text shown for the entity.
+    /// interfaces (IAuditable, IHasSequence, ...); the text shown for an entity is its own
+    /// ToString override.
     /// </summary>
     public interface IEntity
     {
-        string ToString();
     }
 }

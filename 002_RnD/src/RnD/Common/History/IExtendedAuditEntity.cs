@@ -3,10 +3,8 @@ namespace RnD.Common.History
     /// <summary>
     /// One property-level change row: old and new value of a named property.
     /// </summary>
-    public interface IExtendedAuditEntity : IEntity
+    public interface IExtendedAuditEntity : IAuditEntity
     {
-        decimal TR_SEQ { get; set; }
-        decimal EV_SEQ { get; set; }
         string PROPERTY { get; set; }
         string OLD_VALUE { get; set; }
         string NEW_VALUE { get; set; }

@@ -5,7 +5,7 @@ namespace RnD.Common.History
     /// <summary>
     /// Standard audit row holding who, what, why and when; LANG_ID is optional.
     /// </summary>
-    public interface IStandardAuditEntity : IEntity
+    public interface IStandardAuditEntity : IAuditEntity
     {
         decimal WHO { get; set; }
         string WHO_DESCRIPTION { get; set; }
@@ -14,8 +14,6 @@ namespace RnD.Common.History
         decimal? LANG_ID { get; set; }
         DateTimeOffset LOGDATE { get; set; }
         string WHAT { get; set; }
-        decimal TR_SEQ { get; set; }
-        decimal EV_SEQ { get; set; }
         string DETAILS { get; set; }
     }
 }
