@@ -27,7 +27,7 @@ Public Class RndvMtCellListLang
     ''' Returns the navigation property, so it is Nothing until the parent is loaded or
     ''' attached.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
         Get
             Return Me.RndvMtCellList
         End Get
@@ -101,7 +101,7 @@ Public Class RndvMtCellListLang
     ''' The language row itself is the audited record, and ParentEntity supplies the record its
     ''' history is linked to.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -139,7 +139,7 @@ Public Class RndvAuListLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
         Get
             Return Me.RndvAuList
         End Get
@@ -181,7 +181,7 @@ Public Class RndvAuListLang
     Public Property EV_SEQ As Decimal
     Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -221,7 +221,7 @@ Public Class RndvPpLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
         Get
             Return Me.RndvPp
         End Get
@@ -281,7 +281,7 @@ Public Class RndvPpLang
     Public Property EV_SEQ As Decimal
     Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -320,7 +320,7 @@ Public Class RndvPpAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
         Get
             Return Me.RndvPpAu
         End Get
@@ -387,7 +387,7 @@ Public Class RndvPpAuLang
     Public Property EV_SEQ As Decimal
     Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -93,7 +93,7 @@ Public Class RndvWpLang
     ''' This row is itself IAuditable and carries its own history attributes, so it audits
     ''' itself rather than its parent.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity() As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -205,7 +205,7 @@ Public Class RndvWpAuLang
 
 #End Region
 
-    Public ReadOnly Property AuditableEntity() As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

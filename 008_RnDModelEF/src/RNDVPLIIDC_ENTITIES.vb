@@ -51,11 +51,11 @@ Public Class RndvPlIiHsDetails
   ''' <summary>
   ''' TR_SEQ and EV_SEQ are not key parts here.
   ''' </summary>
-  Public Property TR_SEQ() As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ() As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY]() As String Implements History.IExtendedAuditEntity.PROPERTY
-  Public Property OLD_VALUE() As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE() As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY]() As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+  Public Property OLD_VALUE() As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE() As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)
@@ -86,11 +86,11 @@ Public Class RndvPlIiSpreadSheetCellHsDetails
   <EntityKey(8)> Public Property ROW_ID() As Decimal
   <EntityKey(9)> Public Property ID() As Decimal
 
-  Public Property TR_SEQ() As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ() As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY]() As String Implements History.IExtendedAuditEntity.PROPERTY
-  Public Property OLD_VALUE() As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE() As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY]() As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+  Public Property OLD_VALUE() As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE() As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)
@@ -208,11 +208,11 @@ Public Class RndvPltAuHsDetails
   <EntityKey(3)> Public Property AU() As Decimal
   <EntityKey(4)> Public Property AUSEQ() As Decimal
 
-  Public Property TR_SEQ() As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ() As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY]() As String Implements History.IExtendedAuditEntity.PROPERTY
-  Public Property OLD_VALUE() As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE() As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ() As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY]() As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+  Public Property OLD_VALUE() As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE() As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)
@@ -226,19 +226,19 @@ Public Class RndvPltHs
 
   <EntityKey(1)> Public Property PT() As Decimal
   <EntityKey(2)> Public Property VERSION() As Decimal
-  Public Property WHO() As Decimal Implements History.IStandardAuditEntity.WHO
-  Public Property WHO_DESCRIPTION() As String Implements History.IStandardAuditEntity.WHO_DESCRIPTION
-  Public Property WHAT() As String Implements History.IStandardAuditEntity.WHAT
-  Public Property WHAT_DESCRIPTION() As String Implements History.IStandardAuditEntity.WHAT_DESCRIPTION
-  Public Property LOGDATE() As DateTimeOffset Implements History.IStandardAuditEntity.LOGDATE
-  Public Property WHY() As String Implements History.IStandardAuditEntity.WHY
-  Public Property TR_SEQ() As Decimal Implements History.IStandardAuditEntity.TR_SEQ
-  Public Property EV_SEQ() As Decimal Implements History.IStandardAuditEntity.EV_SEQ
-  Public Property DETAILS() As String Implements History.IStandardAuditEntity.DETAILS
+  Public Property WHO() As Decimal Implements Common.History.IStandardAuditEntity.WHO
+  Public Property WHO_DESCRIPTION() As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+  Public Property WHAT() As String Implements Common.History.IStandardAuditEntity.WHAT
+  Public Property WHAT_DESCRIPTION() As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+  Public Property LOGDATE() As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
+  Public Property WHY() As String Implements Common.History.IStandardAuditEntity.WHY
+  Public Property TR_SEQ() As Decimal Implements Common.History.IStandardAuditEntity.TR_SEQ
+  Public Property EV_SEQ() As Decimal Implements Common.History.IStandardAuditEntity.EV_SEQ
+  Public Property DETAILS() As String Implements Common.History.IStandardAuditEntity.DETAILS
   ''' <summary>
   ''' Nullable, so a history row may carry no language.
   ''' </summary>
-  Public Property LANG_ID() As Decimal? Implements History.IStandardAuditEntity.LANG_ID
+  Public Property LANG_ID() As Decimal? Implements Common.History.IStandardAuditEntity.LANG_ID
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)

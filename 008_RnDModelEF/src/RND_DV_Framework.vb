@@ -63,14 +63,14 @@ Public Class RndvWfTpHsDetails
     ''' The Implements clause ties each member to the interface by name, so renaming the
     ''' property keeps the mapping.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
     ''' <summary>
     ''' The brackets are needed because Property is a Visual Basic keyword.
     ''' </summary>
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -97,11 +97,11 @@ Public Class RndvWfTpIpAuHsDetails
     <EntityKey(5)>
     Public Property AUSEQ As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -155,11 +155,11 @@ Public Class RndvWfTpIpHsDetails
     <EntityKey(4)>
     Public Property SEQ As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

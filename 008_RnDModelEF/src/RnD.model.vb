@@ -13,7 +13,7 @@ Imports RnD.Model.EF.Enums
 Public Class RndvSdTp
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IAuditable
+    Implements Common.History.IAuditable
     Implements IHasAuditableEntity
 
     <EntityKey(1)>
@@ -98,7 +98,7 @@ End Class
 Public Class RndvSpAc
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IAuditable
+    Implements Common.History.IAuditable
     Implements IHasAuditableEntity
     Implements IAccessRightEntity
 
@@ -184,7 +184,7 @@ End Class
 Public Class RndvSpAuHsDetails
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IExtendedAuditEntity
+    Implements Common.History.IExtendedAuditEntity
 
     <EntityKey(1)>
     Public Property SP As Decimal
@@ -195,11 +195,11 @@ Public Class RndvSpAuHsDetails
     <EntityKey(4)>
     Public Property AUSEQ As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -213,22 +213,22 @@ End Class
 Public Class RndvSpHs
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IStandardAuditEntity
+    Implements Common.History.IStandardAuditEntity
 
     <EntityKey(1)>
     Public Property SP As Decimal
     <EntityKey(2)>
     Public Property SP_VERSION As Decimal
-    Public Property WHO As Decimal Implements History.IStandardAuditEntity.WHO
-    Public Property WHO_DESCRIPTION As String Implements History.IStandardAuditEntity.WHO_DESCRIPTION
-    Public Property WHAT As String Implements History.IStandardAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String Implements History.IStandardAuditEntity.WHAT_DESCRIPTION
-    Public Property LOGDATE As DateTimeOffset Implements History.IStandardAuditEntity.LOGDATE
-    Public Property WHY As String Implements History.IStandardAuditEntity.WHY
-    Public Property TR_SEQ As Decimal Implements History.IStandardAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IStandardAuditEntity.EV_SEQ
-    Public Property DETAILS As String Implements History.IStandardAuditEntity.DETAILS
-    Public Property LANG_ID As Decimal? Implements History.IStandardAuditEntity.LANG_ID
+    Public Property WHO As Decimal Implements Common.History.IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements Common.History.IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements Common.History.IStandardAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IStandardAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
+    Public Property LANG_ID As Decimal? Implements Common.History.IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -241,18 +241,18 @@ End Class
 Public Class RndvSpHsDetails
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IExtendedAuditEntity
+    Implements Common.History.IExtendedAuditEntity
 
     <EntityKey(1)>
     Public Property SP As Decimal
     <EntityKey(2)>
     Public Property SP_VERSION As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -18,7 +18,7 @@ Imports RnD.Model.EF.Enums
        Implements IHasLocalizableValue
        Implements IHasDescriptions
        Implements IEntityWithLifecycle
-       Implements History.IAuditable
+       Implements Common.History.IAuditable
        Implements IHasAuditableEntity
        Implements IEntityWithAttributes
        Implements IConfigurationalEntityWithVersioning
@@ -634,7 +634,7 @@ Imports RnD.Model.EF.Enums
        ''' <summary>
        ''' Audit label that the history tables read for this change.
        ''' </summary>
-       Public Property WHAT As String Implements History.IAuditable.WHAT
+       Public Property WHAT As String Implements Common.History.IAuditable.WHAT
            Get
                Return mWHAT
            End Get
@@ -649,7 +649,7 @@ Imports RnD.Model.EF.Enums
            End Set
        End Property
 
-       Public Property WHAT_DESCRIPTION As String Implements History.IAuditable.WHAT_DESCRIPTION
+       Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
        Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 
@@ -658,9 +658,9 @@ Imports RnD.Model.EF.Enums
        ''' <summary>
        ''' The constructor sets this to True, so history is recorded unless a caller turns it off.
        ''' </summary>
-       Public Property EnableHistory As Boolean Implements History.IAuditable.EnableHistory
+       Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
 
-       Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+       Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
            Get
                ' The entity is its own audit record, and WHAT and EnableHistory are read from
                ' this instance.

@@ -24,7 +24,7 @@ Public Class RndvEnIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
   Get
    Return RndvEnIcAu
   End Get
@@ -90,7 +90,7 @@ Public Class RndvEnIcAuLang
  ''' This returns itself rather than the parent, because this row carries its own WHAT, TR_SEQ and
  ''' EV_SEQ fields.
  ''' </summary>
- Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+ Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
   Get
    Return Me
   End Get

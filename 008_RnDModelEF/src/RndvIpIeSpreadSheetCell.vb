@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvIpIeSpreadSheetCell
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IAuditable
+    Implements Common.History.IAuditable
     Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow)
     Implements IHasAuditableEntity
 
@@ -81,13 +81,13 @@ Public Class RndvIpIeSpreadSheetCell
     Public Property WHAT_DESCRIPTION As String Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).TR_SEQ
     Public Property EV_SEQ As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).EV_SEQ
-    Public Property EnableHistory As Boolean Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
 
     ''' <summary>
     ''' The cell is its own audit target, so the history settings read through this property are
     ''' the cell's own EnableHistory.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -98,7 +98,7 @@ Public Class RndvIpIeSpreadSheetCell
     ''' </summary>
     Public Overridable Property RndvSpreadSheetRow As RndvSpreadSheetCoRow Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).RndvSpreadSheetRow
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class
@@ -110,7 +110,7 @@ End Class
 Public Class RndvIpIeSpreadSheetCellHsDetails
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IExtendedAuditEntity
+    Implements Common.History.IExtendedAuditEntity
 
     <EntityKey(1)> Public Property IP As Decimal
     <EntityKey(2)> Public Property VERSION As Decimal
@@ -120,13 +120,13 @@ Public Class RndvIpIeSpreadSheetCellHsDetails
     <EntityKey(5)> Public Property ROW_ID As Decimal
     <EntityKey(6)> Public Property ID As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -16,7 +16,7 @@ Public Class RndvLang
 	Public Property SHORT_DESC As String
 	Public Property [DESCRIPTION] As String
 
-	Public Overrides Function ToString() As String Implements IEntity.ToString
+	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)
 	End Function
 End Class

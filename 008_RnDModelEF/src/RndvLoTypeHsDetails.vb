@@ -12,12 +12,12 @@ Public Class RndvLoTypeHsDetails
     ''' <summary>
     ''' TR_SEQ and EV_SEQ tie this detail to its transaction and event.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
 
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)

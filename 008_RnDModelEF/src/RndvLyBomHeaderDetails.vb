@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvLyHs)), HistoryDetails(GetType(RndvLyHsDetails))>
 Public Class RndvLyBomHeaderDetails
     Inherits BaseEntity
-    Implements IHasLanguageEntity, History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements IHasLanguageEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
 
     ''' <summary>
     ''' The collection is created here so AttachLanguageEntity and LanguageView work on a new
@@ -312,9 +312,9 @@ Public Class RndvLyBomHeaderDetails
     Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ
 
-    Public Property EnableHistory() As Boolean Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' This entity serves as its own auditable entity.
             Return Me

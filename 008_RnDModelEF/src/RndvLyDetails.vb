@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvLyHs)), HistoryDetails(GetType(RndvLyHsDetails))>
 Public Class RndvLyDetails
     Inherits BaseEntity
-    Implements IHasLanguageEntity, History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements IHasLanguageEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
 
     ''' <summary>
     ''' Creating the collection here lets AttachLanguageEntity and LanguageView work before
@@ -308,9 +308,9 @@ Public Class RndvLyDetails
     Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ
 
-    Public Property EnableHistory() As Boolean Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity audits itself.
             Return Me

@@ -27,7 +27,7 @@ Public Class RndvMtHsDetails : Inherits BaseEntity : Implements IEntity
     ''' <summary>
     ''' All entities shown here hand formatting to RnDConnection.GetStringFunction.
     ''' </summary>
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -58,7 +58,7 @@ Public Class RndvMtMr : Inherits BaseEntity : Implements IEntity
         End Get
     End Property
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 #End Region

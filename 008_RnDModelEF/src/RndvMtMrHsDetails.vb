@@ -29,7 +29,7 @@ Public Class RndvMtMrHsDetails : Inherits BaseEntity : Implements IEntity
 
 #Region ".ctor"
 #End Region
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

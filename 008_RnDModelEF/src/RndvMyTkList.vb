@@ -198,7 +198,7 @@ Public Class RndvMyTkList : Inherits BaseEntity : Implements IEntity
 
 #Region "Virtual Properies and Methods redefined form virtual DTO"
     'aplicotion logic properties
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 #End Region

@@ -44,7 +44,7 @@ Public Class RndvObDcTp : Inherits BaseEntity : Implements IEntity
 #Region "Virtual Properies and Methods redefined form virtual DTO"
     'aplicotion logic properties
     Public Overridable Property RndvDcTp As RndvDcTp
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 #End Region

@@ -82,7 +82,7 @@ Public Class RndvObjects
         End Set
     End Property
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -24,7 +24,7 @@ Public Class RndvOtDetails
     <Attributes.EntityKey(8)> Public Property DISP_WIDTH As Decimal
     Public Property DISP_FORMAT As String
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 

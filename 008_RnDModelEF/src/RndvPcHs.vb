@@ -29,7 +29,7 @@ Public Class RndvPcHs
     Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LanguageId
 
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -79,7 +79,7 @@ Public Class RndvPlAc
     Public Overridable Property RndvPl As RndvPl
     Private _AR_STR As String
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -19,7 +19,7 @@ Public Class RndvPlAuHsDetails
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.Old_Value
     Public Property NEW_VALUE As String Implements IExtendedAuditEntity.New_Value
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

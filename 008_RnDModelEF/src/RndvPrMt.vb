@@ -256,7 +256,7 @@ End Class
 
 Public Class RndvPrMtHsDetails
 	Inherits BaseEntity
-	Implements IEntity, History.IExtendedAuditEntity
+	Implements IEntity, Common.History.IExtendedAuditEntity
 	<EntityKey(1)>
 	Property PR As Decimal
 	<EntityKey(2)>

@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 <RnD.Model.EF.Attributes.HistoryTable(GetType(RndvPtHs))>
 Partial Public Class RndvPtIpAu
     Inherits BaseEntity
-    Implements Common.IEntity, History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements Common.IEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
     ''' <summary>
     ''' New records start with history tracking switched on, so changes are audited unless a
     ''' caller turns EnableHistory off.

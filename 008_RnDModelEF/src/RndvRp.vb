@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvRp
     Inherits BaseEntity
     Implements IEntityWithLifecycle
-    Implements History.IAuditable, Interfaces.IHasAuditableEntity, IDeactivatableEntity, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace, Common.Interfaces.IHasDescriptions
+    Implements Common.History.IAuditable, Interfaces.IHasAuditableEntity, IDeactivatableEntity, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace, Common.Interfaces.IHasDescriptions
     ''' <summary>
     ''' History is on by default. Both collections are created empty, so the navigation
     ''' properties are never Nothing on a new instance.

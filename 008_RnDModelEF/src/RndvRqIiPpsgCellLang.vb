@@ -22,7 +22,7 @@ Public Class RndvRqIiPpsgCellLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
   Get
    Return RndvRqIiPpsgCell
   End Get
@@ -40,7 +40,7 @@ Public Class RndvRqIiPpsgCellLang
  ''' <summary>
  ''' Auditing goes to the parent cell. This row does not implement IAuditable itself.
  ''' </summary>
- Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+ Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
   Get
    Return ParentEntity
   End Get

@@ -97,7 +97,7 @@ Partial Public Class RndvRqIiSpreadSheetCell
     ''' <summary>
     ''' On by default, so every cell change is audited unless a caller turns it off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The cell audits itself. Its history goes to the types named in the HistoryTable and
     ''' HistoryDetails attributes.

@@ -73,7 +73,7 @@ Public Class RndvRtLang
 
   Public Overridable Property RndvRt As RndvRt
 
-  Public ReadOnly Property ParentEntity As History.IAuditable Implements ILanguageEntity.ParentEntity
+  Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
     Get
       Return RndvRt
     End Get

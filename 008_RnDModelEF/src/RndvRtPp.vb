@@ -16,7 +16,7 @@ Public Class RndvRtPp
     Inherits BaseEntity
 
     Implements IEntity
-    Implements History.IAuditable
+    Implements Common.History.IAuditable
     Implements Interfaces.IHasAuditableEntity
     Implements AssignmentFrequency.IHasAssignmentFrequency
     Implements Interfaces.IEntityWithAttributes
@@ -171,7 +171,7 @@ Public Class RndvRtPp
     ''' This entity is its own audit subject, so history is taken from this instance and not
     ''' from a parent.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -189,7 +189,7 @@ End Class
 Public Class RndvRtPpHsDetails
     Inherits BaseEntity
     Implements IEntity
-    Implements History.IExtendedAuditEntity
+    Implements Common.History.IExtendedAuditEntity
     <EntityKey(1)>
     Public Property RT As Decimal
 
@@ -212,17 +212,17 @@ Public Class RndvRtPpHsDetails
     <EntityKey(10)>
     Public Property SEQ As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
 
     ''' <summary>
     ''' The brackets are needed because PROPERTY is a reserved word in Visual Basic.
     ''' </summary>
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
 
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

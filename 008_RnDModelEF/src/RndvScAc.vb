@@ -81,7 +81,7 @@ Public Class RndvScAc
     Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Overrides Function toString() As String Implements IEntity.toString
+    Public Overrides Function toString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 

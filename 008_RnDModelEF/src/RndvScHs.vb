@@ -8,7 +8,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvScHs
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IStandardAuditEntity
+	Implements Common.History.IStandardAuditEntity
 
 #Region "properties"
 	''' <summary>
@@ -17,15 +17,15 @@ Public Class RndvScHs
 	<EntityKey(1)>
 	Public Property SC As Decimal
 
-	Public Property WHO As Decimal Implements History.IStandardAuditEntity.WHO
-	Public Property WHO_DESCRIPTION As String Implements History.IStandardAuditEntity.WHO_DESCRIPTION
-	Public Property WHAT As String Implements History.IStandardAuditEntity.WHAT
-	Public Property WHAT_DESCRIPTION As String Implements History.IStandardAuditEntity.WHAT_DESCRIPTION
-	Public Property LOGDATE As DateTimeOffset Implements History.IStandardAuditEntity.LOGDATE
-	Public Property WHY As String Implements History.IStandardAuditEntity.WHY
-	Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-	Public Property DETAILS As String Implements History.IStandardAuditEntity.DETAILS
+	Public Property WHO As Decimal Implements Common.History.IStandardAuditEntity.WHO
+	Public Property WHO_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+	Public Property WHAT As String Implements Common.History.IStandardAuditEntity.WHAT
+	Public Property WHAT_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+	Public Property LOGDATE As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
+	Public Property WHY As String Implements Common.History.IStandardAuditEntity.WHY
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+	Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
 
 	''' <summary>
 	''' LANG_ID belongs to no audit interface and may be null.
@@ -58,18 +58,18 @@ End Class 'RndvScHs
 Public Class RndvScHsDetails
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IExtendedAuditEntity
+	Implements Common.History.IExtendedAuditEntity
 
 
 #Region "properties"
 
 	<EntityKey(1)>
 	Public Property SC As Decimal
-	Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-	Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-	Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-	Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+	Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+	Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+	Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region 'properties
 

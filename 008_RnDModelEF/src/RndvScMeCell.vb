@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvScMeCellHsDetails))>
 Public Class RndvScMeCell
     Inherits BaseEntity
-    Implements Common.Interfaces.IEntityWithComment, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IEntityWithUnitAndFormat, Common.Interfaces.IEventRules, Common.IEntity, History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScMeCellSpreadSheet)
+    Implements Common.Interfaces.IEntityWithComment, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IEntityWithUnitAndFormat, Common.Interfaces.IEventRules, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScMeCellSpreadSheet)
 
     Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
     Private _DSP_TITLE_COMPUTED As String
@@ -419,11 +419,11 @@ Public Class RndvScMeCell
     Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
 #End Region
-    Public Property EnableHistory As Boolean Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The cell is its own auditable entity.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 ''' Audit rows for this link go to RndvScPaHs, with details in RndvScPaDcHsDetails.
 ''' </summary>
 <HistoryTable(GetType(RndvScPaHs))> <HistoryDetails(GetType(RndvScPaDcHsDetails))>
-Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity, History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithLastComment
+Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithLastComment
 
     <EntityKey(1)> Public Property SC As Decimal
     <EntityKey(2)> Public Property PG As Decimal
@@ -47,7 +47,7 @@ Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity,
     ''' True by default, so every new instance is audited unless a caller turns it off.
     ''' </summary>
     Public Property EnableHistory As Boolean = True Implements RnD.Common.Interfaces.IHasAuditableEntity.EnableHistory
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements History.IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.History.IAuditable.AuditableEntity
         Get
             ' The entity is its own audit subject.
             Return CType(Me, Common.History.IAuditable)

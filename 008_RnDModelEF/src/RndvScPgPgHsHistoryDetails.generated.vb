@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Enums
 ''' </summary>
 Public Class RndvScPaSpcHsDetails
   Inherits BaseEntity
-  Implements IEntity, History.IExtendedAuditEntity
+  Implements IEntity, Common.History.IExtendedAuditEntity
 
 
   #Region " Persisted Properties "
@@ -74,11 +74,11 @@ Public Class RndvScPaSpcHsDetails
   ''' <summary>
   ''' The audit fields are not key parts. The key is made of SC, PG, PGNODE, PA and PANODE alone.
   ''' </summary>
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 #End Region
 
 #Region " Obsolete Fields "
@@ -98,7 +98,7 @@ End Class
 
 Public Class RndvScPaSqcHsDetails
   Inherits BaseEntity
-  Implements IEntity, History.IExtendedAuditEntity
+  Implements IEntity, Common.History.IExtendedAuditEntity
 
 
   #Region " Persisted Properties "
@@ -158,11 +158,11 @@ Public Class RndvScPaSqcHsDetails
       End Set
   End Property
 
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 #End Region
 
 #Region " Obsolete Fields "
@@ -178,7 +178,7 @@ End Class
 
 Public Class RndvScPaTdHsDetails
   Inherits BaseEntity
-  Implements IEntity, History.IExtendedAuditEntity
+  Implements IEntity, Common.History.IExtendedAuditEntity
 
 
   #Region " Persisted Properties "
@@ -253,11 +253,11 @@ Public Class RndvScPaTdHsDetails
       End Set
   End Property
 
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 #End Region
 
 #Region " Obsolete Fields "
@@ -277,7 +277,7 @@ End Class
 <HistoryTable(GetType(RndvScPgHs))>
 Public Class RndvScPgAc
   Inherits BaseEntity
-  Implements IEntity, History.IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IAccessRightEntity
+  Implements IEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IAccessRightEntity
 
 
   #Region " Persisted Properties "
@@ -371,15 +371,15 @@ Public Class RndvScPgAc
   End Property
 
   Public Property WHAT_DESCRIPTION As String
-  Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+  Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
   ''' <summary>
   ''' This starts as True, so a new access-right row is audited unless the caller turns history
   ''' off before saving.
   ''' </summary>
   Private _EnableHistory As Boolean = True
-  Public Property EnableHistory As Boolean Implements History.IAuditable.EnableHistory
+  Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
       Get
           Return _EnableHistory
       End Get
@@ -392,7 +392,7 @@ Public Class RndvScPgAc
   ''' The entity is its own auditable object, so code working through IHasAuditableEntity reads
   ''' and sets TR_SEQ, EV_SEQ and EnableHistory on this same instance.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
       Get
           Return Me
       End Get
@@ -433,7 +433,7 @@ End Class
 ''' </summary>
 Public Class RndvScPgAuHsDetails
   Inherits BaseEntity
-  Implements IEntity, History.IExtendedAuditEntity
+  Implements IEntity, Common.History.IExtendedAuditEntity
 
 
   #Region " Persisted Properties "
@@ -493,11 +493,11 @@ Public Class RndvScPgAuHsDetails
       End Set
   End Property
 
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 #End Region
 
 #Region " Obsolete Fields "

@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvSchtAc
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IAuditable
+	Implements Common.History.IAuditable
 	Implements Common.Interfaces.IHasAuditableEntity
 	Implements Common.Interfaces.IAccessRightEntity
 
@@ -20,9 +20,9 @@ Public Class RndvSchtAc
 	''' SCHT and VERSION form the key and reach the history layer as SIP_SC and SIP_SC_VERSION.
 	''' </summary>
 	<EntityKey(1)>
-	Public Property SCHT As Decimal Implements History.IAuditable.SIP_SC
+	Public Property SCHT As Decimal Implements Common.History.IAuditable.SIP_SC
 	<EntityKey(2)>
-	Public Property VERSION As Decimal Implements History.IAuditable.SIP_SC_VERSION
+	Public Property VERSION As Decimal Implements Common.History.IAuditable.SIP_SC_VERSION
 	Public Property UP As Decimal
 	Public Property US As Decimal
 	Private _AR_STR As String
@@ -52,7 +52,7 @@ Public Class RndvSchtAc
 		End Set
 	End Property
 	Private Property mWHAT As String
-	Public Property WHAT As String Implements History.IAuditable.WHAT, Common.Interfaces.IAccessRightEntity.WHAT
+	Public Property WHAT As String Implements Common.History.IAuditable.WHAT, Common.Interfaces.IAccessRightEntity.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -65,18 +65,18 @@ Public Class RndvSchtAc
 			End If
 		End Set
 	End Property
-	Public Property WHAT_DESCRIPTION As String Implements History.IAuditable.WHAT_DESCRIPTION
-	Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+	Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
 	''' <summary>
 	''' History is enabled by default for every new instance.
 	''' </summary>
-	Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
+	Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 	''' <summary>
 	''' The entity serves as its own auditable entity.
 	''' </summary>
-	Public ReadOnly Property AuditableEntity As History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+	Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me
 		End Get
@@ -114,7 +114,7 @@ End Class 'RndvSchtAc
 Public Class RndvSchtAuHsDetails
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IExtendedAuditEntity
+	Implements Common.History.IExtendedAuditEntity
 
 #Region "properties"
 
@@ -126,11 +126,11 @@ Public Class RndvSchtAuHsDetails
 	Public Property AU As Decimal
 	<EntityKey(4)>
 	Public Property AUSEQ As Decimal
-	Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-	Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-	Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-	Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+	Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+	Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+	Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region 'properties
 
@@ -158,19 +158,19 @@ End Class 'RndvSchtAuHsDetails
 Public Class RndvSchtEt
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IAuditable
+	Implements Common.History.IAuditable
 	Implements Common.Interfaces.IHasAuditableEntity
 
 #Region "properties"
 
 	<EntityKey(1)>
-	Public Property SCHT As Decimal Implements History.IAuditable.SIP_SC
+	Public Property SCHT As Decimal Implements Common.History.IAuditable.SIP_SC
 	<EntityKey(2)>
-	Public Property VERSION As Decimal Implements History.IAuditable.SIP_SC_VERSION
+	Public Property VERSION As Decimal Implements Common.History.IAuditable.SIP_SC_VERSION
 	<EntityKey(3)>
 	Public Property ET As Decimal
 	Private Property mWHAT As String
-	Public Property WHAT As String Implements History.IAuditable.WHAT
+	Public Property WHAT As String Implements Common.History.IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -182,12 +182,12 @@ Public Class RndvSchtEt
 			End If
 		End Set
 	End Property
-	Public Property WHAT_DESCRIPTION As String Implements History.IAuditable.WHAT_DESCRIPTION
-	Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+	Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-	Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
-	Public ReadOnly Property AuditableEntity As History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+	Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
+	Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me
 		End Get
@@ -222,7 +222,7 @@ End Class 'RndvSchtEt
 Public Class RndvSchtEtHsDetails
 	Inherits BaseEntity
 	Implements IEntity
-	Implements History.IExtendedAuditEntity
+	Implements Common.History.IExtendedAuditEntity
 
 #Region "properties"
 
@@ -235,11 +235,11 @@ Public Class RndvSchtEtHsDetails
 	Public Property SCHT_VERSION As Decimal
 	<EntityKey(3)>
 	Public Property ET As Decimal
-	Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-	Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.[PROPERTY]
-	Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-	Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+	Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+	Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+	Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+	Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region 'properties
 

@@ -19,7 +19,7 @@ Public Class RndvSpIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
   Get
    Return RndvSpIcAu
   End Get
@@ -41,7 +41,7 @@ Public Class RndvSpIcAuLang
  ''' <summary>
  ''' Auditing is delegated to the parent attribute row.
  ''' </summary>
- Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+ Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
   Get
    Return ParentEntity
   End Get

@@ -188,7 +188,7 @@ Public Class RndvRtSt
     ''' The text form comes from the shared connection helper rather than being built from the
     ''' fields here.
     ''' </summary>
-    Public Overrides Function toString() As String Implements IEntity.toString
+    Public Overrides Function toString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -233,7 +233,7 @@ Public Class RndvRtStAuHsDetails
     Property OLD_VALUE As String Implements IAuditDetails.OLD_VALUE
     Property NEW_VALUE As String Implements IAuditDetails.NEW_VALUE
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class
@@ -261,7 +261,7 @@ Public Class RndvRtStHsDetails
     Property OLD_VALUE As String Implements IAuditDetails.OLD_VALUE
     Property NEW_VALUE As String Implements IAuditDetails.NEW_VALUE
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

@@ -8,26 +8,26 @@ Imports RnD.Model.EF.Attributes
 'RNDV_STYPE_HS
 Public Class RndvStypeHs
     Inherits BaseEntity
-    Implements IEntity, History.IStandardAuditEntity
+    Implements IEntity, Common.History.IStandardAuditEntity
 
     <EntityKey(1)> Public Property STYPE() As Decimal
-    Public Property WHO As Decimal Implements History.IAuditEntity.WHO
-    Public Property WHO_DESCRIPTION As String Implements History.IAuditEntity.WHO_DESCRIPTION
-    Public Property WHAT As String Implements History.IAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String Implements History.IAuditEntity.WHAT_DESCRIPTION
+    Public Property WHO As Decimal Implements Common.History.IAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
     ''' <summary>
     ''' DateTimeOffset keeps the offset with the time, so entries logged in different zones can
     ''' still be ordered.
     ''' </summary>
-    Public Property LOGDATE As DateTimeOffset Implements History.IAuditEntity.LOGDATE
-    Public Property WHY As String Implements History.IAuditEntity.WHY
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-    Public Property DETAILS As String Implements History.IStandardAuditEntity.DETAILS
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IAuditEntity.LOGDATE
+    Public Property WHY As String Implements Common.History.IAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
     ''' <summary>
     ''' Nullable, so an entry may carry no language.
     ''' </summary>
-    Public Property LANG_ID As Decimal? Implements History.IStandardAuditEntity.LANG_ID
+    Public Property LANG_ID As Decimal? Implements Common.History.IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)
@@ -36,21 +36,21 @@ End Class
 
 Public Class RndvStypeHsDetails
     Inherits BaseEntity
-    Implements IEntity, History.IExtendedAuditEntity
+    Implements IEntity, Common.History.IExtendedAuditEntity
 
     ''' <summary>
     ''' Only STYPE is marked as the key, so TR_SEQ, EV_SEQ and PROPERTY are not part of it.
     ''' </summary>
     <EntityKey(1)> Public Property STYPE() As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
     ''' <summary>
     ''' Brackets are needed because Property is a Visual Basic keyword.
     ''' </summary>
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)
@@ -59,19 +59,19 @@ End Class
 
 Public Class RndvSynHs
     Inherits BaseEntity
-    Implements IEntity, History.IStandardAuditEntity
+    Implements IEntity, Common.History.IStandardAuditEntity
 
     <EntityKey(1)> Public Property SY() As Decimal
-    Public Property WHO As Decimal Implements History.IAuditEntity.WHO
-    Public Property WHO_DESCRIPTION As String Implements History.IAuditEntity.WHO_DESCRIPTION
-    Public Property WHAT As String Implements History.IAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String Implements History.IAuditEntity.WHAT_DESCRIPTION
-    Public Property LOGDATE As DateTimeOffset Implements History.IAuditEntity.LOGDATE
-    Public Property WHY As String Implements History.IAuditEntity.WHY
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-    Public Property DETAILS As String Implements History.IStandardAuditEntity.DETAILS
-    Public Property LANG_ID As Decimal? Implements History.IStandardAuditEntity.LANG_ID
+    Public Property WHO As Decimal Implements Common.History.IAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IAuditEntity.LOGDATE
+    Public Property WHY As String Implements Common.History.IAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
+    Public Property LANG_ID As Decimal? Implements Common.History.IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)
@@ -80,15 +80,15 @@ End Class
 
 Public Class RndvSynHsDetails
     Inherits BaseEntity
-    Implements IEntity, History.IExtendedAuditEntity
+    Implements IEntity, Common.History.IExtendedAuditEntity
 
     <EntityKey(1)> Public Property SY() As Decimal
 
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)
@@ -116,7 +116,7 @@ End Class
 
 Public Class RndvTkDetailsHsDetails
     Inherits BaseEntity
-    Implements IEntity, History.IExtendedAuditEntity
+    Implements IEntity, Common.History.IExtendedAuditEntity
 
     <EntityKey(1)> Public Property TK() As Decimal
     <EntityKey(2)> Public Property VERSION() As Decimal
@@ -125,11 +125,11 @@ Public Class RndvTkDetailsHsDetails
     ''' </summary>
     <EntityKey(3)> Public Property SEQ() As Decimal
     <EntityKey(4)> Public Property COL_ID() As String
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
-    Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
-    Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)
@@ -144,7 +144,7 @@ End Class
 <HistoryDetails(GetType(RndvTkDetailsSqlHsDetails))>
 Public Class RndvTkDetailsSql
     Inherits BaseEntity
-    Implements IEntity, History.IAuditable, IHasAuditableEntity, IEntityWithSQLValue
+    Implements IEntity, Common.History.IAuditable, IHasAuditableEntity, IEntityWithSQLValue
 
     <EntityKey(1)> Public Property TK() As Decimal
     <EntityKey(2)> Public Property VERSION() As Decimal
@@ -168,7 +168,7 @@ Public Class RndvTkDetailsSql
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Property mWHAT As String
-    Public Property WHAT As String Implements History.IAuditEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
         Get
             Return mWHAT
         End Get
@@ -180,14 +180,14 @@ Public Class RndvTkDetailsSql
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements History.IAuditEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
     ''' <summary>
     ''' History is on by default; set this to False to leave a change out of the audit.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             ' The entity is its own auditable entity, so audit fields are read from this
             ' object.

@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Enums
 <HistoryDetails(GetType(RndvSynHsDetails))>
 Public Class RndvSyn
     Inherits BaseEntity
-    Implements IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, History.IAuditable, IHasAuditableEntity, IDeactivatableEntity, ITransferableEntityWithoutVersioning, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace
+    Implements IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, Common.History.IAuditable, IHasAuditableEntity, IDeactivatableEntity, ITransferableEntityWithoutVersioning, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace
 
     ''' <summary>
     ''' This property has two modes. With a language delegate attached, writes go through the
@@ -280,8 +280,8 @@ Public Class RndvSyn
     ''' <summary>
     ''' This starts True on every new instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements History.IAuditable.AuditableEntity
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.History.IAuditable.AuditableEntity
         Get
             Return Me
         End Get

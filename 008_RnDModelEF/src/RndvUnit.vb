@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Enums
 <HistoryDetails(GetType(RndvUnitHsDetails))>
 Public Class RndvUnit
     Inherits BaseEntity
-    Implements IHasLanguageEntity, IEntity, History.IAuditable, IHasAuditableEntity, IHasSequence
+    Implements IHasLanguageEntity, IEntity, Common.History.IAuditable, IHasAuditableEntity, IHasSequence
 
     ''' <summary>
     ''' UNIT reads from UNIT_COMPUTED when a language delegate is attached and from UNIT_MAIN
@@ -130,8 +130,8 @@ Public Class RndvUnit
     Public Property TR_SEQ As Decimal
     Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
 
-    Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements History.IAuditable.AuditableEntity
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.History.IAuditable.AuditableEntity
         Get
             Return Me
         End Get

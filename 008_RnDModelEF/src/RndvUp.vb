@@ -170,12 +170,12 @@ Public Class RndvUp
   ''' <summary>
   ''' History is recorded by default. Set this to False to skip auditing this instance.
   ''' </summary>
-  Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
+  Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
   ''' <summary>
   ''' The entity is its own audit target and does not hand auditing to another object.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get
       Return Me
     End Get

@@ -238,12 +238,12 @@ Public Class RndvUs
   ''' <summary>
   ''' History is recorded by default. Set this to False to stop auditing this instance.
   ''' </summary>
-  Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
+  Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
   ''' <summary>
   ''' The entity is its own audit target.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get
       Return Me
     End Get

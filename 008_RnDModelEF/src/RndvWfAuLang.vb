@@ -18,7 +18,7 @@ Public Class RndvWfAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
   Get
    Return RndvWfAu
   End Get
@@ -40,7 +40,7 @@ Public Class RndvWfAuLang
  ''' <summary>
  ''' Auditing is delegated to the parent attribute.
  ''' </summary>
- Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+ Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
   Get
    Return ParentEntity
   End Get

@@ -16,23 +16,23 @@ Public Class RndvWfHs
     <EntityKey(1)>
     Public Property WF As Decimal
 
-    Public Property WHO As Decimal Implements History.IStandardAuditEntity.WHO
+    Public Property WHO As Decimal Implements Common.History.IStandardAuditEntity.WHO
 
-    Public Property WHO_DESCRIPTION As String Implements History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
 
-    Public Property WHAT As String Implements History.IStandardAuditEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IStandardAuditEntity.WHAT
 
-    Public Property WHAT_DESCRIPTION As String Implements History.IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
 
-    Public Property LOGDATE As DateTimeOffset Implements History.IStandardAuditEntity.LOGDATE
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
 
-    Public Property WHY As String Implements History.IStandardAuditEntity.WHY
+    Public Property WHY As String Implements Common.History.IStandardAuditEntity.WHY
 
-    Public Property TR_SEQ As Decimal Implements History.IStandardAuditEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IStandardAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements History.IStandardAuditEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IStandardAuditEntity.EV_SEQ
 
-    Public Property DETAILS As String Implements History.IStandardAuditEntity.DETAILS
+    Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
 
     ''' <summary>
     ''' Nullable and outside the audit interface, so code that uses only IStandardAuditEntity never

@@ -22,7 +22,7 @@ Public Class RndvWfIcLang
  ''' <summary>
  ''' This returns the parent row. The class has no audit fields and no AuditableEntity of its own.
  ''' </summary>
- Public ReadOnly Property ParentEntity As History.IAuditable Implements ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvWfIc
   End Get

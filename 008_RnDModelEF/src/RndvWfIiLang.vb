@@ -19,7 +19,7 @@ Public Class RndvWfIiLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements ILanguageEntityHasValue.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntityHasValue.ParentEntity
   Get
    Return RndvWfIi
   End Get
@@ -40,7 +40,7 @@ Public Class RndvWfIiLang
  ''' <summary>
  ''' Auditing goes through the parent RndvWfIi row.
  ''' </summary>
- Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+ Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
   Get
    Return ParentEntity
   End Get

@@ -19,7 +19,7 @@ Public Class RndvWfLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As History.IAuditable Implements ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvWf
   End Get

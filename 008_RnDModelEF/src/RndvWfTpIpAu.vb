@@ -127,11 +127,11 @@ Partial Public Class RndvWfTpIpAu
 
 #Region "Audit"
 
-    Public Property AU As Decimal Implements History.IAuditable.AU
-    Public Property AU_VERSION As Decimal Implements History.IAuditable.AU_VERSION
-    Public Property AUSEQ As Decimal Implements History.IAuditable.AUSEQ
+    Public Property AU As Decimal Implements Common.History.IAuditable.AU
+    Public Property AU_VERSION As Decimal Implements Common.History.IAuditable.AU_VERSION
+    Public Property AUSEQ As Decimal Implements Common.History.IAuditable.AUSEQ
     Private Property mWHAT As String
-    Public Property WHAT As String Implements History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -143,11 +143,11 @@ Partial Public Class RndvWfTpIpAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements History.IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean
-    Public ReadOnly Property AuditableEntity As History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity acts as its own audit record.
             Return Me

@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvWsHsDetails))>
 Public Class RndvWs
         Inherits BaseEntity
-        Implements IEventRules, IUiSynchronizable, IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IHasParentLanguageEntity, IEntityWithLifecycle, History.IAuditable, IHasAuditableEntity, IEntityWithExecDates, IDeactivatableEntity, IHasSequence, IStatusChangingEntity, IAssignableToWorkspace, IEntityWithLastComment
+        Implements IEventRules, IUiSynchronizable, IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IHasParentLanguageEntity, IEntityWithLifecycle, Common.History.IAuditable, IHasAuditableEntity, IEntityWithExecDates, IDeactivatableEntity, IHasSequence, IStatusChangingEntity, IAssignableToWorkspace, IEntityWithLastComment
 
         ''' <summary>
         ''' History is on by default. Every navigation collection starts empty rather than Nothing,
@@ -537,12 +537,12 @@ Public Class RndvWs
         ''' <summary>
         ''' Shall the history table be used for this entity?
         ''' </summary>
-        Public Property EnableHistory As Boolean Implements History.IAuditable.EnableHistory
+        Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
 
         ''' <summary>
         ''' The workspace audits itself. History settings are read from this same instance.
         ''' </summary>
-        Public ReadOnly Property AuditableEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity
+        Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
             Get
                 Return Me
             End Get

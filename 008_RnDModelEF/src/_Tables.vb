@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvPpPrAuHsDetails
   Inherits BaseEntity
   Implements IEntity
-  Implements History.IExtendedAuditEntity
+  Implements Common.History.IExtendedAuditEntity
 
   <EntityKey(1)> Public Property PP As Decimal
   <EntityKey(2)> Public Property [VERSION] As Decimal
@@ -26,11 +26,11 @@ Public Class RndvPpPrAuHsDetails
   <EntityKey(11)> Public Property AU As Decimal
   <EntityKey(12)> Public Property AUSEQ As Decimal
 
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return GetStringFunction(Me)
@@ -43,7 +43,7 @@ End Class
 Public Class RndvPpPrHsDetails
   Inherits BaseEntity
   Implements IEntity
-  Implements History.IExtendedAuditEntity
+  Implements Common.History.IExtendedAuditEntity
 
   <EntityKey(1)> Public Property PP As Decimal
   <EntityKey(2)> Public Property [VERSION] As Decimal
@@ -56,11 +56,11 @@ Public Class RndvPpPrHsDetails
   <EntityKey(9)> Public Property PR As Decimal
   <EntityKey(10)> Public Property SEQ As Decimal
 
-  Public Property TR_SEQ As Decimal Implements History.IExtendedAuditEntity.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IExtendedAuditEntity.EV_SEQ
-  Public Property [PROPERTY] As String Implements History.IExtendedAuditEntity.PROPERTY
-  Public Property OLD_VALUE As String Implements History.IExtendedAuditEntity.OLD_VALUE
-  Public Property NEW_VALUE As String Implements History.IExtendedAuditEntity.NEW_VALUE
+  Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+  Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+  Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+  Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return GetStringFunction(Me)
@@ -75,7 +75,7 @@ End Class
 Public Class RndvPpSpa
   Inherits BaseEntity
   Implements IEntity
-  Implements History.IAuditable
+  Implements Common.History.IAuditable
   Implements RnD.Common.Interfaces.IHasAuditableEntity
   Implements RnD.Common.Interfaces.IConfigurationalEntityWithContext
 
@@ -123,8 +123,8 @@ Public Class RndvPpSpa
 
   Public Property WHAT_DESCRIPTION As String
 
-  Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+  Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
   ''' <summary>
   ''' History is written unless a caller sets this to False first.
   ''' </summary>
@@ -133,7 +133,7 @@ Public Class RndvPpSpa
   ''' <summary>
   ''' The record audits itself, so history is attached to this instance.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
     Get
       Return Me
     End Get

@@ -42,7 +42,7 @@ Public Class RndvScMeAuLang
 	End Property
 	Private m_RndvScMeAu As RndvScMeAu
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -57,7 +57,7 @@ Public Class RndvScMeAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScMeAu
         End Get

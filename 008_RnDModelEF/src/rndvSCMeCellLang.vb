@@ -41,7 +41,7 @@ Public Class RndvScMeCellLang
 	End Property
 	Private m_RndvScMeCell As RndvScMeCell
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -56,7 +56,7 @@ Public Class RndvScMeCellLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScMeCell
         End Get

@@ -38,7 +38,7 @@ Public Class RndvScMeCellListLang
 	End Property
 	Private m_RndvScMeCellList As RndvScMeCellList
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -59,7 +59,7 @@ Public Class RndvScMeCellListLang
     ''' <summary>
     ''' One property serves both interfaces, so auditing and language handling see the same parent.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScMeCellList
         End Get

@@ -36,7 +36,7 @@ Public Class RndvScPaAuLang
 	End Property
 	Private m_RndvScPaAu As RndvScPaAu
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -51,7 +51,7 @@ Public Class RndvScPaAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScPaAu
         End Get

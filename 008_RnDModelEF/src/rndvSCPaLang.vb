@@ -39,7 +39,7 @@ Public Class RndvScPaLang
 	End Property
 	Private m_RndvScPa As RndvScPa
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -58,7 +58,7 @@ Public Class RndvScPaLang
     ''' This returns the navigation property as it stands, so it is Nothing when the parent is not
     ''' set or loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScPa
         End Get

@@ -38,7 +38,7 @@ Public Class RndvScPgLang
 	End Property
 	Private m_RndvScPg As RndvScPg
 
-    Public Overrides Function ToString() As String Implements IEntity.ToString
+    Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
@@ -57,7 +57,7 @@ Public Class RndvScPgLang
     ''' This returns the navigation property as it stands, so it is Nothing when the parent is not
     ''' set or loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity, ILanguageEntityHasValue.ParentEntity
         Get
             Return RndvScPg
         End Get

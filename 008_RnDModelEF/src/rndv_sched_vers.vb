@@ -398,7 +398,7 @@ Partial Public Class RndvPltLang
   Inherits BaseEntity
   Implements Interfaces.ILanguageEntity
   Implements IEntity
-  Implements History.IAuditable
+  Implements Common.History.IAuditable
   Implements Interfaces.IHasAuditableEntity
 
 

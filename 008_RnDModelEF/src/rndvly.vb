@@ -28,8 +28,8 @@ Public Class RndvLyPref
 
     Public Property PREF_VALUE As String
 
-    Public Property TR_SEQ As Decimal Implements History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements History.IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Private Property mWHAT As String
 
@@ -37,7 +37,7 @@ Public Class RndvLyPref
     ''' Once WHAT holds the LayoutPrefs description, later sets are ignored. Example: set it to
     ''' that description, then to another value, and it still reads the description.
     ''' </summary>
-    Public Property WHAT As String Implements History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -48,12 +48,12 @@ Public Class RndvLyPref
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' Starts as True, so history is recorded unless a caller turns it off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The preference is its own auditable entity.
     ''' </summary>
