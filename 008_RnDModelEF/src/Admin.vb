@@ -136,14 +136,14 @@ Partial Public Class RndvWsIcAc
     <EntityKey(3)>
     Public Property ICNODE As Decimal
 
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
+    Public Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
 
     ''' <summary>
     ''' The setter is Protected, so code outside the class and its subclasses changes the right
     ''' only through AccessRight.
     ''' </summary>
-    <Obsolete> Public Property AR_STR As String Implements Interfaces.IAccessRightEntity.AR_STR
+    <Obsolete> Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -156,7 +156,7 @@ Partial Public Class RndvWsIcAc
     ''' AccessRight is the typed view of AR_STR. Both accessors work on the same stored text, so
     ''' there is no second field to keep in step.
     ''' </summary>
-    Public Property AccessRight As AccessRight Implements Interfaces.IAccessRightEntity.AccessRight
+    Public Property AccessRight As AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             ' The text is parsed again on every read, so any value placed in AR_STR must be
             ' one that ConvertAccessRight accepts.

@@ -21,14 +21,14 @@ Public Class RndvAlHs
     Public Property WHAT As String Implements IStandardAuditEntity.WHAT
     Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
     Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
-    Public Property WHY As String
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
     Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
-    Public Property DETAILS As String
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
     ''' <summary>
     ''' Nullable, so a record may have no language.
     ''' </summary>
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 #End Region
 
     Public Overrides Function ToString() As String
@@ -54,9 +54,9 @@ Public Class RndvAlHsDetails
     ''' <summary>
     ''' Brackets are needed because Property is a Visual Basic keyword.
     ''' </summary>
-    Public Property [PROPERTY] As String
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 #End Region
 
     Public Overrides Function ToString() As String

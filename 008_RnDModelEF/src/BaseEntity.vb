@@ -92,7 +92,7 @@ Public Class RndvEnLang
     ''' ParentEntity returns the navigation property as it is. It is Nothing when the parent is not
     ''' loaded and cannot be lazily loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvEn
         End Get
@@ -190,7 +190,7 @@ Public Class RndvCompLang
     ''' <summary>
     ''' ParentEntity is Nothing when RndvComp is not loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvComp
         End Get
@@ -277,7 +277,7 @@ Public Class RndvAlLang
     ''' <summary>
     ''' ParentEntity is Nothing when RndvAl is not loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvAl
         End Get
@@ -364,7 +364,7 @@ Public Class RndvRegLang
     ''' <summary>
     ''' ParentEntity is Nothing when RndvReg is not loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvReg
         End Get
@@ -451,7 +451,7 @@ Public Class RndvSynLang
     ''' <summary>
     ''' ParentEntity is Nothing when RndvSyn is not loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvSyn
         End Get

@@ -44,7 +44,7 @@ Public Class RndvBomItemAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping is cached per type name, so it is built once per type. The
             ' dictionary argument is still created on every call. It pairs the translation's
@@ -62,13 +62,13 @@ Public Class RndvBomItemAu
     ''' </summary>
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Friend Property OverridableParentView As IHasLanguageEntity
+    Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
     ''' <summary>
     ''' In translation mode (delegate set), reads return the last value set or computed, not
     ''' VALUE_MAIN, so the main-language value is never shown as the translation.
     ''' </summary>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -103,7 +103,7 @@ Public Class RndvBomItemAu
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate() As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView() As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView() As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list, so adding to it does not change the translations. Use
             ' AttachLanguageEntity instead.
@@ -122,7 +122,7 @@ Public Class RndvBomItemAu
     ''' Key order runs 1 to 8. ROOT_PARENT_ID is stored in _SP.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _SP
         End Get
@@ -152,9 +152,9 @@ Public Class RndvBomItemAu
     <EntityKey(8)>
     Public Property IINODE As Decimal
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     ''' <summary>
     ''' The setter is protected. Outside code writes through VALUE so blank values and
@@ -185,7 +185,7 @@ Public Class RndvBomItemAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -198,10 +198,10 @@ Public Class RndvBomItemAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' The entity audits itself.
@@ -255,7 +255,7 @@ Public Class RndvWfTpAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(
                 Me.GetType().Name,
@@ -270,7 +270,7 @@ Public Class RndvWfTpAu
     ''' </summary>
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -303,7 +303,7 @@ Public Class RndvWfTpAu
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate() As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView() As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView() As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a copy. Changes to it are not kept.
             Return Me.RndvWfTpAuLang.Cast(Of ILanguageEntity)().ToList()
@@ -317,7 +317,7 @@ Public Class RndvWfTpAu
     End Sub
 
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WF_TP
         End Get
@@ -329,9 +329,9 @@ Public Class RndvWfTpAu
     <EntityKey(2)>
     Public Property WF_TP_VERSION As Decimal
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     <Obsolete>
     Public Property VALUE_COMPUTED As String
@@ -357,7 +357,7 @@ Public Class RndvWfTpAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -370,10 +370,10 @@ Public Class RndvWfTpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -382,7 +382,7 @@ Public Class RndvWfTpAu
     End Property
 
     Public Overridable Property RndvWfTp As RndvWfTp
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvWfTpAuLang As ICollection(Of RndvWfTpAuLang)
 
     Public Overrides Function ToString() As String

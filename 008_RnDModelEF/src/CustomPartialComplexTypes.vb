@@ -128,23 +128,23 @@ Partial Public Class RndvSpreadSheetOp
         Me.RndvScMeCellSpreadSheet = New HashSet(Of RndvScMeCellSpreadSheet)()
     End Sub
 
-    Public Overridable Property RndvScIiSpreadSheet As ICollection(Of RndvScIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvScIiSpreadSheet
+    Public Overridable Property RndvScIiSpreadSheet As ICollection(Of RndvScIiSpreadSheet)
 
-    Public Overridable Property RndvRqIiSpreadSheet As ICollection(Of RndvRqIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvRqIiSpreadSheet
+    Public Overridable Property RndvRqIiSpreadSheet As ICollection(Of RndvRqIiSpreadSheet)
 
-    Public Overridable Property RndvWsIiSpreadSheet As ICollection(Of RndvWsIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvWsIiSpreadSheet
+    Public Overridable Property RndvWsIiSpreadSheet As ICollection(Of RndvWsIiSpreadSheet)
 
-    Public Overridable Property RndvPlIiSpreadSheet As ICollection(Of RndvPlIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvPlIiSpreadSheet
+    Public Overridable Property RndvPlIiSpreadSheet As ICollection(Of RndvPlIiSpreadSheet)
 
-    Public Overridable Property RndvSpIiSpreadSheet As ICollection(Of RndvSpIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvSpIiSpreadSheet
+    Public Overridable Property RndvSpIiSpreadSheet As ICollection(Of RndvSpIiSpreadSheet)
 
-    Public Overridable Property RndvWfIiSpreadSheet As ICollection(Of RndvWfIiSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvWfIiSpreadSheet
+    Public Overridable Property RndvWfIiSpreadSheet As ICollection(Of RndvWfIiSpreadSheet)
 
     Public Overridable Property RndvSpreadSheetWs As ICollection(Of RndvSpreadSheetOpWs) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvSpreadSheetWs
 
     Public Overridable Property RndvSpreadSheetName As ICollection(Of RndvSpreadSheetOpName) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvSpreadSheetName
 
-    Public Overridable Property RndvScMeCellSpreadSheet As ICollection(Of RndvScMeCellSpreadSheet) Implements RnD.Common.Interfaces.ISpreadSheetEntity(Of RndvSpreadSheetOpWs, RndvSpreadSheetOpName).RndvScMeCellSpreadSheet
+    Public Overridable Property RndvScMeCellSpreadSheet As ICollection(Of RndvScMeCellSpreadSheet)
 
 #End Region
 

@@ -83,11 +83,12 @@ Partial Public Class RndvUsAu
         End If
     End Sub
 
+    Public Property US As Decimal
     ''' <summary>
     ''' This is key part 1 and reads and writes the _US field directly.
     ''' </summary>
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _US
         End Get
@@ -95,14 +96,15 @@ Partial Public Class RndvUsAu
             _US = value
         End Set
     End Property
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete()>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -114,12 +116,13 @@ Partial Public Class RndvUsAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     ''' <summary>
     ''' IAttributeEntity.VALUE also maps here, so callers going through that interface read the
     ''' main-language value and never see the delegate logic in VALUE.
     ''' </summary>
     <Obsolete()>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN, IAttributeEntity.VALUE
+    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE
         Get
             Return _VALUE_MAIN
         End Get
@@ -129,7 +132,7 @@ Partial Public Class RndvUsAu
     End Property
 
     Private Property mWHAT As String
-    Property WHAT As String Implements IAttributeEntity.WHAT
+    Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -140,13 +143,13 @@ Partial Public Class RndvUsAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IAttributeEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -222,8 +225,9 @@ Partial Public Class RndvWtIpAu
         End If
     End Sub
 
+    Public Property WT As Decimal
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WT
         End Get
@@ -243,14 +247,15 @@ Partial Public Class RndvWtIpAu
     <Attributes.EntityKey(5)>
     Public Property SEQ As Decimal
 
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete()>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -261,8 +266,9 @@ Partial Public Class RndvWtIpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete()>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN, IAttributeEntity.VALUE
+    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE
         Get
             Return _VALUE_MAIN
         End Get
@@ -272,7 +278,7 @@ Partial Public Class RndvWtIpAu
     End Property
 
     Private Property mWHAT As String
-    Property WHAT As String Implements IAttributeEntity.WHAT
+    Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -282,13 +288,13 @@ Partial Public Class RndvWtIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IAttributeEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -365,11 +371,12 @@ Partial Public Class RndvContactAu
         End If
     End Sub
 
+    Public Property CONTACT As Decimal
     ''' <summary>
     ''' This is key part 1 and reads and writes the _CONTACT field directly.
     ''' </summary>
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _CONTACT
         End Get
@@ -377,14 +384,15 @@ Partial Public Class RndvContactAu
             _CONTACT = value
         End Set
     End Property
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete()>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -395,8 +403,9 @@ Partial Public Class RndvContactAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete()>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN, IAttributeEntity.VALUE
+    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE
         Get
             Return _VALUE_MAIN
         End Get
@@ -406,7 +415,7 @@ Partial Public Class RndvContactAu
     End Property
 
     Private Property mWHAT As String
-    Property WHAT As String Implements IAttributeEntity.WHAT
+    Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -416,13 +425,13 @@ Partial Public Class RndvContactAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IAttributeEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

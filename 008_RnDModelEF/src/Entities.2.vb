@@ -27,7 +27,7 @@ Public Class RndvSpIiHsDetails
     ''' through the interface alone.
     ''' </summary>
     <EntityKey(1)>
-    Public Property SP() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP
+    Public Property SP() As Decimal
         Get
             Return _SP
         End Get
@@ -38,7 +38,7 @@ Public Class RndvSpIiHsDetails
 
     Private _SP_VERSION As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP_VERSION
+    Public Property SP_VERSION() As Decimal
         Get
             Return _SP_VERSION
         End Get
@@ -49,7 +49,7 @@ Public Class RndvSpIiHsDetails
 
     Private _IC As Decimal
     <EntityKey(3)>
-    Public Property IC() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IC
+    Public Property IC() As Decimal
         Get
             Return _IC
         End Get
@@ -60,7 +60,7 @@ Public Class RndvSpIiHsDetails
 
     Private _ICNODE As Decimal
     <EntityKey(4)>
-    Public Property ICNODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.ICNODE
+    Public Property ICNODE() As Decimal
         Get
             Return _ICNODE
         End Get
@@ -71,7 +71,7 @@ Public Class RndvSpIiHsDetails
 
     Private _IINODE As Decimal
     <EntityKey(5)>
-    Public Property IINODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IINODE
+    Public Property IINODE() As Decimal
         Get
             Return _IINODE
         End Get
@@ -85,19 +85,19 @@ Public Class RndvSpIiHsDetails
     ''' the key parts. The transaction and event are recorded on the row, not used to identify
     ''' it.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     ''' <summary>
     ''' PROPERTY is a reserved word in Visual Basic, so the brackets are required for it to be
     ''' declared as a property name. Removing them stops the class from compiling.
     ''' </summary>
-    Public Property [PROPERTY] As String
+    Public Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[PROPERTY]
     ''' <summary>
     ''' OLD_VALUE and NEW_VALUE are held as String whatever the type of the changed property.
     ''' Code that reads them back has to convert the text itself.
     ''' </summary>
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region
 
@@ -128,7 +128,7 @@ Public Class RndvSpIiPpsgCellHsDetails
 
     Private _SP As Decimal
     <EntityKey(1)>
-    Public Property SP() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP
+    Public Property SP() As Decimal
         Get
             Return _SP
         End Get
@@ -139,7 +139,7 @@ Public Class RndvSpIiPpsgCellHsDetails
 
     Private _SP_VERSION As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP_VERSION
+    Public Property SP_VERSION() As Decimal
         Get
             Return _SP_VERSION
         End Get
@@ -150,7 +150,7 @@ Public Class RndvSpIiPpsgCellHsDetails
 
     Private _IC As Decimal
     <EntityKey(3)>
-    Public Property IC() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IC
+    Public Property IC() As Decimal
         Get
             Return _IC
         End Get
@@ -161,7 +161,7 @@ Public Class RndvSpIiPpsgCellHsDetails
 
     Private _ICNODE As Decimal
     <EntityKey(4)>
-    Public Property ICNODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.ICNODE
+    Public Property ICNODE() As Decimal
         Get
             Return _ICNODE
         End Get
@@ -172,7 +172,7 @@ Public Class RndvSpIiPpsgCellHsDetails
 
     Private _IINODE As Decimal
     <EntityKey(5)>
-    Public Property IINODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IINODE
+    Public Property IINODE() As Decimal
         Get
             Return _IINODE
         End Get
@@ -207,11 +207,11 @@ Public Class RndvSpIiPpsgCellHsDetails
         End Set
     End Property
 
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Property [PROPERTY] As String
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region
 
@@ -238,7 +238,7 @@ Public Class RndvSpIiPpsgRowHsDetails
 
     Private _SP As Decimal
     <EntityKey(1)>
-    Public Property SP() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP
+    Public Property SP() As Decimal
         Get
             Return _SP
         End Get
@@ -249,7 +249,7 @@ Public Class RndvSpIiPpsgRowHsDetails
 
     Private _SP_VERSION As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP_VERSION
+    Public Property SP_VERSION() As Decimal
         Get
             Return _SP_VERSION
         End Get
@@ -260,7 +260,7 @@ Public Class RndvSpIiPpsgRowHsDetails
 
     Private _IC As Decimal
     <EntityKey(3)>
-    Public Property IC() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IC
+    Public Property IC() As Decimal
         Get
             Return _IC
         End Get
@@ -271,7 +271,7 @@ Public Class RndvSpIiPpsgRowHsDetails
 
     Private _ICNODE As Decimal
     <EntityKey(4)>
-    Public Property ICNODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.ICNODE
+    Public Property ICNODE() As Decimal
         Get
             Return _ICNODE
         End Get
@@ -282,7 +282,7 @@ Public Class RndvSpIiPpsgRowHsDetails
 
     Private _IINODE As Decimal
     <EntityKey(5)>
-    Public Property IINODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IINODE
+    Public Property IINODE() As Decimal
         Get
             Return _IINODE
         End Get
@@ -305,11 +305,11 @@ Public Class RndvSpIiPpsgRowHsDetails
         End Set
     End Property
 
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Property [PROPERTY] As String
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region
 
@@ -336,7 +336,7 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
 
     Private _SP As Decimal
     <EntityKey(1)>
-    Public Property SP() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP
+    Public Property SP() As Decimal
         Get
             Return _SP
         End Get
@@ -347,7 +347,7 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
 
     Private _SP_VERSION As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.SP_VERSION
+    Public Property SP_VERSION() As Decimal
         Get
             Return _SP_VERSION
         End Get
@@ -358,7 +358,7 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
 
     Private _IC As Decimal
     <EntityKey(3)>
-    Public Property IC() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IC
+    Public Property IC() As Decimal
         Get
             Return _IC
         End Get
@@ -369,7 +369,7 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
 
     Private _ICNODE As Decimal
     <EntityKey(4)>
-    Public Property ICNODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.ICNODE
+    Public Property ICNODE() As Decimal
         Get
             Return _ICNODE
         End Get
@@ -380,7 +380,7 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
 
     Private _IINODE As Decimal
     <EntityKey(5)>
-    Public Property IINODE() As Decimal Implements RnD.Common.History.IExtendedAuditEntity.IINODE
+    Public Property IINODE() As Decimal
         Get
             Return _IINODE
         End Get
@@ -437,11 +437,11 @@ Public Class RndvSpIiSpreadSheetCellHsDetails
         End Set
     End Property
 
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Property [PROPERTY] As String
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
 #End Region
 

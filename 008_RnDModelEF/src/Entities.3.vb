@@ -25,22 +25,22 @@ Public Class RndvFrIp
     
     #Region "primary properties"
         <EntityKey(1)>
-        Public Property [FR] As Decimal Implements IEntityWithAttributes.ParentId
+        Public Property [FR] As Decimal
         Public Property [FR_VALUE] As String
         ''' <summary>
         ''' Key order numbers skip 2 and 6. FR_VALUE and IP_VERSION carry no EntityKey attribute.
         ''' </summary>
         <EntityKey(3)>
-        Public Property [VERSION] As Decimal Implements IEntityWithAttributes.VersionID
+        Public Property [VERSION] As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
         <EntityKey(4)>
         Public Property [CONTEXT] As Decimal
         <EntityKey(5)>
-        Public Property [IP] As Decimal Implements IEntityWithAttributes.ChildId
-        Public Property [IP_VERSION] As Decimal Implements IEntityWithAttributes.ChildVersionID
+        Public Property [IP] As Decimal
+        Public Property [IP_VERSION] As Decimal
         <EntityKey(7)>
-        Public Property [SEQ] As Decimal Implements IEntity.SEQ
+        Public Property [SEQ] As Decimal
         <Obsolete()>
-        Public Property [INHERIT_AU_STR] As String Implements IEntityWithAttributes.INHERIT_AU_STR
+        Public Property [INHERIT_AU_STR] As String
             Get
                 Return _INHERIT_AU_STR
             End Get
@@ -62,7 +62,7 @@ Public Class RndvFrIp
             End Set
         End Property
         <Obsolete()>
-        Public Property [IS_PROTECTED_STR] As String Implements IEntityWithAttributes.IS_PROTECTED_STR
+        Public Property [IS_PROTECTED_STR] As String
             Get
                 Return _IS_PROTECTED_STR
             End Get
@@ -75,7 +75,7 @@ Public Class RndvFrIp
         ''' Same pattern as INHERIT_AU: IS_PROTECTED_STR stores the description of the ThreeState
         ''' value.
         ''' </summary>
-        Public Property [IS_PROTECTED] As ThreeState Implements IEntityWithAttributes.IS_PROTECTED
+        Public Property [IS_PROTECTED] As ThreeState
             Get
                 Return EdmFunctions.ConvertThreeState(IS_PROTECTED_STR)
             End Get
@@ -85,7 +85,7 @@ Public Class RndvFrIp
         End Property
 
         <Obsolete()>
-        Public Property [FREQ_TP_STR] As String Implements IHasAssignmentFrequency.FREQ_TP_STR
+        Public Property [FREQ_TP_STR] As String
             Get
                 Return _FREQ_TP_STR
             End Get
@@ -117,7 +117,7 @@ Public Class RndvFrIp
     #End Region
 
     <Obsolete()>
-    Public Property [DSP_TITLE_COMPUTED] As String Implements IHasLanguageEntity.DSP_TITLE_COMPUTED
+    Public Property [DSP_TITLE_COMPUTED] As String
         Get
             Return _DSP_TITLE_COMPUTED
         End Get
@@ -127,7 +127,7 @@ Public Class RndvFrIp
     End Property
     Private _DSP_TITLE_COMPUTED As String
     <Obsolete()>
-    Public Property [DSP_TITLE_MAIN] As String Implements IHasLanguageEntity.DSP_TITLE_MAIN
+    Public Property [DSP_TITLE_MAIN] As String
         Get
             Return _DSP_TITLE_MAIN
         End Get
@@ -137,7 +137,7 @@ Public Class RndvFrIp
     End Property
     Private _DSP_TITLE_MAIN As String
     <IgnoreTrack>
-    Public Property [DSP_TITLE] As String Implements IHasLanguageEntity.DSP_TITLE
+    Public Property [DSP_TITLE] As String
         Get
             ' With a delegate attached, the title is handed to that delegate rather than stored in
             ' DSP_TITLE_MAIN, so the last value set (COMPUTED) is returned instead.
@@ -193,7 +193,7 @@ Public Class RndvFrIp
 
     ' hidden properties
     Private Property mWHAT As String
-    Public Property [WHAT] As String Implements IEntityWithAttributes.WHAT
+    Public Property [WHAT] As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -207,17 +207,17 @@ Public Class RndvFrIp
             End If
         End Set
     End Property
-    Public Property [WHAT_DESCRIPTION] As String
-    Public Property [TR_SEQ] As Decimal
+    Public Property [WHAT_DESCRIPTION] As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property [TR_SEQ] As Decimal Implements IAuditable.TR_SEQ
 
-    <EntityKey(-1)> Public Property [EV_SEQ] As Decimal Implements IEntityWithAttributes.EV_SEQ
+    <EntityKey(-1)> Public Property [EV_SEQ] As Decimal Implements IAuditable.EV_SEQ
 
     ' History data 
-    Public Property EnableHistory As Boolean = True Implements IEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     ''' <summary>
     ''' Returns this instance, so audit code receives the entity itself.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -257,19 +257,19 @@ Public Class RndvWfTpIp
     
     #Region "primary properties"
         <EntityKey(1)>
-        Public Property [WF_TP] As Decimal Implements IEntityWithAttributes.ParentId
+        Public Property [WF_TP] As Decimal
         <EntityKey(2)>
-        Public Property [VERSION] As Decimal Implements IEntityWithAttributes.VersionID
+        Public Property [VERSION] As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
         <EntityKey(3)>
-        Public Property [IP] As Decimal Implements IEntityWithAttributes.ChildId
-        Public Property [IP_VERSION] As Decimal Implements IEntityWithAttributes.ChildVersionID
+        Public Property [IP] As Decimal
+        Public Property [IP_VERSION] As Decimal
         ''' <summary>
         ''' Keys are numbered 1, 2, 3 and 5. IP_VERSION carries no EntityKey attribute.
         ''' </summary>
         <EntityKey(5)>
-        Public Property [SEQ] As Decimal Implements IEntity.SEQ
+        Public Property [SEQ] As Decimal
         <Obsolete()>
-        Public Property [INHERIT_AU_STR] As String Implements IEntityWithAttributes.INHERIT_AU_STR
+        Public Property [INHERIT_AU_STR] As String
             Get
                 Return _INHERIT_AU_STR
             End Get
@@ -287,7 +287,7 @@ Public Class RndvWfTpIp
             End Set
         End Property
         <Obsolete()>
-        Public Property [IS_PROTECTED_STR] As String Implements IEntityWithAttributes.IS_PROTECTED_STR
+        Public Property [IS_PROTECTED_STR] As String
             Get
                 Return _IS_PROTECTED_STR
             End Get
@@ -300,7 +300,7 @@ Public Class RndvWfTpIp
         ''' IS_PROTECTED_STR stores the description of the ThreeState value and is converted on
         ''' every read.
         ''' </summary>
-        Public Property [IS_PROTECTED] As ThreeState Implements IEntityWithAttributes.IS_PROTECTED
+        Public Property [IS_PROTECTED] As ThreeState
             Get
                 Return EdmFunctions.ConvertThreeState(IS_PROTECTED_STR)
             End Get
@@ -310,7 +310,7 @@ Public Class RndvWfTpIp
         End Property
 
         <Obsolete()>
-        Public Property [FREQ_TP_STR] As String Implements IHasAssignmentFrequency.FREQ_TP_STR
+        Public Property [FREQ_TP_STR] As String
             Get
                 Return _FREQ_TP_STR
             End Get
@@ -342,7 +342,7 @@ Public Class RndvWfTpIp
     #End Region
 
     <Obsolete()>
-    Public Property [DSP_TITLE_COMPUTED] As String Implements IHasLanguageEntity.DSP_TITLE_COMPUTED
+    Public Property [DSP_TITLE_COMPUTED] As String
         Get
             Return _DSP_TITLE_COMPUTED
         End Get
@@ -352,7 +352,7 @@ Public Class RndvWfTpIp
     End Property
     Private _DSP_TITLE_COMPUTED As String
     <Obsolete()>
-    Public Property [DSP_TITLE_MAIN] As String Implements IHasLanguageEntity.DSP_TITLE_MAIN
+    Public Property [DSP_TITLE_MAIN] As String
         Get
             Return _DSP_TITLE_MAIN
         End Get
@@ -362,7 +362,7 @@ Public Class RndvWfTpIp
     End Property
     Private _DSP_TITLE_MAIN As String
     <IgnoreTrack>
-    Public Property [DSP_TITLE] As String Implements IHasLanguageEntity.DSP_TITLE
+    Public Property [DSP_TITLE] As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return Me.DSP_TITLE_COMPUTED
@@ -408,7 +408,7 @@ Public Class RndvWfTpIp
 
     ' hidden properties
     Private Property mWHAT As String
-    Public Property [WHAT] As String Implements IEntityWithAttributes.WHAT
+    Public Property [WHAT] As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -421,14 +421,14 @@ Public Class RndvWfTpIp
             End If
         End Set
     End Property
-    Public Property [WHAT_DESCRIPTION] As String
-    Public Property [TR_SEQ] As Decimal
+    Public Property [WHAT_DESCRIPTION] As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property [TR_SEQ] As Decimal Implements IAuditable.TR_SEQ
 
-    <EntityKey(-1)> Public Property [EV_SEQ] As Decimal Implements IEntityWithAttributes.EV_SEQ
+    <EntityKey(-1)> Public Property [EV_SEQ] As Decimal Implements IAuditable.EV_SEQ
 
     ' History data 
-    Public Property EnableHistory As Boolean = True Implements IEntity.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IEntity.AuditableEntity
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -31,7 +31,7 @@ Public Class RndvEnIiComp
 
     ' For merging 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasLanguageEntity.SHORT_DESC
+    Public Property SHORT_DESC As String
         Get
             ' With a delegate, reads come from the computed (localized) value. Without one, they
             ' come from the main value.
@@ -61,7 +61,7 @@ Public Class RndvEnIiComp
     End Property
 
     <IgnoreTrack>
-    Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -132,7 +132,7 @@ Public Class RndvEnIiComp
     ''' be written through SHORT_DESC, which normalizes blanks and updates both fields.
     ''' </summary>
     <Obsolete>
-    Public Property SHORT_DESC_COMPUTED As String Implements IHasLanguageEntity.SHORT_DESC_COMPUTED
+    Public Property SHORT_DESC_COMPUTED As String
         Get
             Return _SHORT_DESC_COMPUTED
         End Get
@@ -142,7 +142,7 @@ Public Class RndvEnIiComp
     End Property
     Private _SHORT_DESC_MAIN As String
     <Obsolete>
-    Public Property SHORT_DESC_MAIN As String Implements IHasLanguageEntity.SHORT_DESC_MAIN
+    Public Property SHORT_DESC_MAIN As String
         Get
             Return _SHORT_DESC_MAIN
         End Get
@@ -152,7 +152,7 @@ Public Class RndvEnIiComp
     End Property
     Private _DESCRIPTION_COMPUTED As String
     <Obsolete>
-    Public Property DESCRIPTION_COMPUTED As String Implements IHasLanguageEntity.DESCRIPTION_COMPUTED
+    Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -162,7 +162,7 @@ Public Class RndvEnIiComp
     End Property
     Private _DESCRIPTION_MAIN As String
     <Obsolete>
-    Public Property DESCRIPTION_MAIN As String Implements IHasLanguageEntity.DESCRIPTION_MAIN
+    Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -202,7 +202,7 @@ Public Class RndvEnIiComp
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -220,17 +220,17 @@ Public Class RndvEnIiComp
     ''' Descriptions of specific activities
     ''' </summary>
     ''' <returns></returns>
-    Public Property WHAT_DESCRIPTION() As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
 
 
-    Public Property TR_SEQ() As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements IEntity.EV_SEQ
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Enable or Disable history triggering for this table
     ''' </summary>
     ''' <returns></returns>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own audit target, so history settings such as EnableHistory are read from
     ''' this instance.
@@ -281,7 +281,7 @@ Public Class RndvEnIiCompAu
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -324,15 +324,15 @@ Public Class RndvEnIiCompAu
 
     ' Not properly implemented
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasSortableDetailEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IHasSortableDetailEntity.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal Implements IEntityWithAttribute.AUSEQ
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IEntityWithAttribute.AUSEQ, IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Overloads Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Overloads Property VALUE_COMPUTED As String
         Get
             Return Me._VALUE_COMPUTED
         End Get
@@ -344,7 +344,7 @@ Public Class RndvEnIiCompAu
     End Property
     Private _VALUE_MAIN As String
     <Obsolete>
-    Public Overloads Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Overloads Property VALUE_MAIN As String
         Get
             Return Me._VALUE_MAIN
         End Get
@@ -354,7 +354,7 @@ Public Class RndvEnIiCompAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -371,17 +371,17 @@ Public Class RndvEnIiCompAu
     ''' Descriptions of specific activities
     ''' </summary>
     ''' <returns></returns>
-    Public Property WHAT_DESCRIPTION() As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String
 
 
-    Public Property TR_SEQ() As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements IEntity.EV_SEQ
+    Public Property TR_SEQ() As Decimal
+    Public Property EV_SEQ() As Decimal
 
     ''' <summary>
     ''' Enable or Disable history triggering for this table
     ''' </summary>
     ''' <returns></returns>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

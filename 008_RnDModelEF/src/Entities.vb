@@ -14,7 +14,7 @@ Imports RnD.Model.EF.Enums
 <HistoryKeyMapping(GetType(RndvFmMat), "UNIQUE_ID", "MAT")> _
 Public Class RndvFmPs
     Inherits BaseEntity
-    Implements Interfaces.IEventRules, IEntity, IAuditable, Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.IEventRules, IEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
     ''' <summary>
     ''' History is enabled for every new instance. Callers must clear EnableHistory explicitly
@@ -105,7 +105,7 @@ Public Class RndvFmPs
     ''' The entity is its own auditable record, so the audit fields are read from this same
     ''' instance.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -125,7 +125,7 @@ End Class
 ''' </summary>
 Public Class RndvFmRolledupComp
     Inherits BaseEntity
-    Implements Interfaces.IEventRules, IEntity
+    Implements Common.Interfaces.IEventRules, IEntity
 
     Public Sub New()
     End Sub
@@ -168,7 +168,7 @@ End Class
 <HistoryDetails(GetType(RndvPcHsDetails))> _
 Public Class RndvPc
     Inherits BaseEntity
-    Implements Interfaces.IEventRules, IEntity, IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IHasSequence, Interfaces.IEntityWithEffectiveDates
+    Implements Common.Interfaces.IEventRules, IEntity, IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSequence, Common.Interfaces.IEntityWithEffectiveDates
 
     Public Sub New()
         EnableHistory = True
@@ -186,8 +186,8 @@ Public Class RndvPc
     ''' <summary>
     ''' Either bound may be Nothing.
     ''' </summary>
-    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
-    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
+    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements Common.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
+    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements Common.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     Public Property PRICE_TYPE As Decimal
     Public Property CONTEXT As System.Nullable(Of Decimal)
@@ -234,7 +234,7 @@ Public Class RndvPc
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -33,7 +33,7 @@ Public Class RndvEnIiCompAuLang
 
 	#Region "Implementation of IHasAuditableEntity"
 
-	Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvEnIiCompAu
 		End Get
@@ -102,7 +102,7 @@ Public Class RndvEnIiCompAuLang
 	''' <summary>
 	''' Returns Me because this row has its own history table and is audited directly.
 	''' </summary>
-	Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+	Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me
 		End Get
@@ -141,7 +141,7 @@ Public Class RndvCompAuLang
 	End Property
 
 
-	Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvCompAu
 		End Get
@@ -224,7 +224,7 @@ Public Class RndvCmLang
 
 	#Region "Implementation of IHasAuditableEntity"
 
-	Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvCm
 		End Get
@@ -270,7 +270,7 @@ Public Class RndvCmLang
 	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
-	Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+	Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me
 		End Get
@@ -305,7 +305,7 @@ Public Class RndvWdgLang
 	''' Not part of IHasAuditableEntity, so auditing code that goes through that interface does
 	''' not see this parent.
 	''' </summary>
-	Public ReadOnly Property ParentEntity As IAuditable
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			' Yields Nothing when the widget is not loaded or does not implement IAuditable.
 			' Callers must handle that case.
@@ -354,7 +354,7 @@ Public Class RndvSchtLang
 
 	#Region "Implementation of IHasAuditableEntity"
 
-	Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvScht
 		End Get
@@ -402,7 +402,7 @@ Public Class RndvSchtLang
 	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
-	Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+	Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me
 		End Get
@@ -437,7 +437,7 @@ Public Class RndvEtLang
 	''' Not part of IHasAuditableEntity, so auditing code that goes through that interface does
 	''' not see this parent.
 	''' </summary>
-	Public ReadOnly Property ParentEntity As IAuditable
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvEt
 		End Get
@@ -478,7 +478,7 @@ Public Class RndvEtAuLang
 	End Property
 #End Region
 
-	Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+	Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
 		Get
 			Return RndvEtAu
 		End Get

@@ -8,7 +8,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 Imports System.Data.Entity.Spatial
 Imports System.Reflection
-<ObjectType(Enums.ObjectType.RndvEqTp, Enums.ParentObjectType.RndvVf)>
+<ObjectType(Common.Enums.ObjectType.RndvEqTp, Common.Enums.ParentObjectType.RndvVf)>
 Public Class RndvEqTp
     Inherits BaseEntity
     Implements IHasLanguageEntity, IHasDescriptions, IEntity, ITransferableEntity, IHasSequence, IAssignableToWorkspace
@@ -165,7 +165,7 @@ Public Class RndvEqTp
     End Property
 
 #Region "CUSTOM PROPERTIES"
-    Public Property UNIQUE_ID As Decimal Implements IHasSequence.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
 
 #End Region
@@ -204,7 +204,7 @@ Public Class RndvIeAu
     'its used to store the Language dependant field value here only for Lag Tracking
     Private Property VALUE_COMPUTED_TEMP() As String = VALUE_COMPUTED
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' GetOrAdd is keyed by the runtime type name, so a subclass gets its own cache
             ' entry. The first caller's dictionary wins. The dictionary argument is still
@@ -318,7 +318,7 @@ Public Class RndvIeAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -333,13 +333,13 @@ Public Class RndvIeAu
         End Set
     End Property
 
-    <IgnoreSerialization()> Public Shadows Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    <IgnoreSerialization()> Public Shadows Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    <IgnoreSerialization()> Public Shadows Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    <IgnoreSerialization()> Public Shadows Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    <IgnoreSerialization()> Public Shadows Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    <IgnoreSerialization()> Public Shadows Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless a caller sets this to False.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
@@ -457,7 +457,7 @@ Public Class RndvIeList
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -471,10 +471,10 @@ Public Class RndvIeList
         End Set
     End Property
 
-    <IgnoreSerialization()> Public Shadows Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    <IgnoreSerialization()> Public Shadows Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    <IgnoreSerialization()> Public Shadows Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Property EnableHistory As Boolean = True
+    <IgnoreSerialization()> Public Shadows Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    <IgnoreSerialization()> Public Shadows Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    <IgnoreSerialization()> Public Shadows Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

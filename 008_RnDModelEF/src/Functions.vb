@@ -27,7 +27,7 @@ Public Class RndvMtCellListLang
     ''' Returns the navigation property, so it is Nothing until the parent is loaded or
     ''' attached.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvMtCellList
         End Get
@@ -95,7 +95,7 @@ Public Class RndvMtCellListLang
     ''' Starts True on every new instance. It is exposed through IHasAuditableEntity so the flag
     ''' can be changed for each row.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
 
     ''' <summary>
     ''' The language row itself is the audited record, and ParentEntity supplies the record its
@@ -139,7 +139,7 @@ Public Class RndvAuListLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvAuList
         End Get
@@ -179,7 +179,7 @@ Public Class RndvAuListLang
     Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ As Decimal
     Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
 
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -221,7 +221,7 @@ Public Class RndvPpLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPp
         End Get
@@ -279,7 +279,7 @@ Public Class RndvPpLang
     Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ As Decimal
     Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
 
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -320,7 +320,7 @@ Public Class RndvPpAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPpAu
         End Get
@@ -385,7 +385,7 @@ Public Class RndvPpAuLang
     Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ As Decimal
     Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
 
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

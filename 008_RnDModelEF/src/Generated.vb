@@ -26,9 +26,9 @@ Public Class RndvWpAc
     Public Property WP As Decimal
 
 
-    Public Property UP As Decimal
+    Public Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
 
-    Public Property US As Decimal
+    Public Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
 
     ''' <summary>
     ''' Obsolete, with a protected setter, so outside code writes through AccessRight and the
@@ -49,7 +49,7 @@ Public Class RndvWpAc
     ''' round trip holds only while ConvertAccessRight accepts every string GetDescription
     ''' produces.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -60,7 +60,7 @@ Public Class RndvWpAc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Once mWHAT holds the redo-CRUD marker, later assignments are silently dropped,
             ' so the marker survives any code that sets WHAT afterwards. Any other value,
@@ -72,11 +72,11 @@ Public Class RndvWpAc
         End Get
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
@@ -164,7 +164,7 @@ Public Class RndvWpContent
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Same sticky rule as RndvWpAc: once the redo-CRUD marker is stored, it can't be
             ' replaced through this setter.
@@ -175,11 +175,11 @@ Public Class RndvWpContent
         End Get
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
@@ -222,9 +222,9 @@ Public Class RndvWpHs
 
     Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
 
-    Public Property DETAILS As String
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
 
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -279,9 +279,9 @@ Public Class RndvWsAc
     Public Property WS As Decimal
 
 
-    Public Property UP As Decimal
+    Public Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
 
-    Public Property US As Decimal
+    Public Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
 
     ''' <summary>
     ''' Obsolete, with a protected setter, so outside code writes through AccessRight and the
@@ -301,7 +301,7 @@ Public Class RndvWsAc
     ''' Same text-backed mapping as RndvWpAc.AccessRight. Renaming an AccessRight description
     ''' changes what is stored and what old rows parse to.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -312,7 +312,7 @@ Public Class RndvWsAc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Same sticky rule as RndvWpAc: once the redo-CRUD marker is stored, it can't be
             ' replaced through this setter.
@@ -323,11 +323,11 @@ Public Class RndvWsAc
         End Get
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

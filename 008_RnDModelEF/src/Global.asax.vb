@@ -37,7 +37,7 @@ Public Class RndvWtLang
     ''' Audit entries point at the parent worksheet type. This is Nothing until RndvWt is loaded or
     ''' assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity, Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvWt
         End Get
@@ -54,7 +54,7 @@ Public Class RndvWtLang
     Public Property DESCRIPTION As String
     Private Property mWHAT As String = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_LANG)
 
-    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String Implements Common.IEntity.WHAT
+    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -66,10 +66,10 @@ Public Class RndvWtLang
         End Set
     End Property
 
-    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String Implements Common.IEntity.WHAT_DESCRIPTION
+    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String
 
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
 
     <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
 

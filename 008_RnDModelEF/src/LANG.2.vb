@@ -34,7 +34,7 @@ Public Class RndvWpLang
     ''' Assignments are discarded. The parent always comes from the RndvWp navigation property,
     ''' so set RndvWp or the WP key to change it.
     ''' </summary>
-    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvWp
         End Get
@@ -58,7 +58,7 @@ Public Class RndvWpLang
 #Region "Context Columns"
     ' we do not need to set this column we get it from the WHAT property implemented from the IEntity interface
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -76,16 +76,16 @@ Public Class RndvWpLang
     End Property
 
     ' Here we set this column to store description of the What value set
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
     ' Here we set this column to keep Transaction sequence, the same sequence for all actions done in the same moment
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     ' Here we set this column to keep Event sequence, a new sequence for each action (except if the user change multiple tabs at the same time)
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is on by default. Set this to False before saving to skip history for this row.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
 #End Region
 
@@ -93,7 +93,7 @@ Public Class RndvWpLang
     ''' This row is itself IAuditable and carries its own history attributes, so it audits
     ''' itself rather than its parent.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -175,7 +175,7 @@ Public Class RndvWpAuLang
 #Region "Context Columns"
     ' we do not need to set this column we get it from the WHAT property implemented from the IEntity interface
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -192,20 +192,20 @@ Public Class RndvWpAuLang
     End Property
 
     ' Here we set this column to store description of the What value set
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
     ' Here we set this column to keep Transaction sequence, the same sequence for all actions done in the same moment
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     ' Here we set this column to keep Event sequence, a new sequence for each action (except if the user change multiple tabs at the same time)
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is on by default. Set this to False before saving to skip history for this row.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
 #End Region
 
-    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity() As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -252,7 +252,7 @@ Public Class RndvWsLang
     ''' <summary>
     ''' Assignments are discarded. The parent is always read from RndvWs.
     ''' </summary>
-    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvWs
         End Get
@@ -372,7 +372,7 @@ Public Class RndvWsIcLang
     ''' <summary>
     ''' Assignments are discarded. The parent is always read from RndvWsIc.
     ''' </summary>
-    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public Overridable Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvWsIc
         End Get

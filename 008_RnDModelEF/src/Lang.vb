@@ -16,8 +16,8 @@ Imports RnD.Common.Enums
 <HistoryDetails(GetType(RndvStPpAuHsDetails))>
 Public Class RndvStPpAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IEntity
     Implements IAuditable
 
@@ -31,7 +31,7 @@ Public Class RndvStPpAuLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             ' Exposes LANG_ID under the common interface name, so shared translation code can
             ' read and set the language without knowing this table's columns.
@@ -42,14 +42,14 @@ Public Class RndvStPpAuLang
         End Set
     End Property
     '----  ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             ' Nothing until the RndvStPpAu navigation property is loaded or set.
             Return Me.RndvStPpAu
         End Get
     End Property
 
-    Public Property LanguageValue() As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property LanguageValue() As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
         Get
             Return Me.VALUE
         End Get
@@ -80,10 +80,10 @@ Public Class RndvStPpAuLang
     '====  Props
     Private Property mWHAT As String
     ''' <summary>
-    ''' WHAT holds the text from GetDescription of an Enums.What value, and the comparison below
+    ''' WHAT holds the text from GetDescription of an Common.Enums.What value, and the comparison below
     ''' relies on that same form.
     ''' </summary>
-    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT
+    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -91,25 +91,25 @@ Public Class RndvStPpAuLang
             ' Once the row is marked as deleted, later assignments are ignored, so the delete
             ' mark cannot be turned back into an insert or update by code that touches the row
             ' afterwards.
-            If mWHAT = Enums.What.DELETE.GetDescription Then Exit Property
+            If mWHAT = Common.Enums.What.DELETE.GetDescription Then Exit Property
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
     ''' <summary>
     ''' TR_SEQ and EV_SEQ are read through IBaselogger when this row is written to the audit
     ''' log.
     ''' </summary>
-    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ
-    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ
+    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
 #Region "====  Ссылки"
 
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' This row is its own audit target, so its changes go to the history tables named
             ' on the class, not to those of the parent.
@@ -145,8 +145,8 @@ End Class
 <HistoryDetails(GetType(RndvStypeHsDetails))>
 Public Class RndvStypeLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IEntity
     Implements IAuditable
 
@@ -160,7 +160,7 @@ Public Class RndvStypeLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -169,7 +169,7 @@ Public Class RndvStypeLang
         End Set
     End Property
     '----  ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             ' Nothing until the RndvStype navigation property is loaded or set.
             Return Me.RndvStype
@@ -180,7 +180,7 @@ Public Class RndvStypeLang
     ''' The shared Value maps to STYPE_VALUE only; DESCRIPTION is not reached through
     ''' ILanguageEntityHasValue and must be set directly.
     ''' </summary>
-    Public Property Value() As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property Value() As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
         Get
             Return STYPE_VALUE
         End Get
@@ -195,27 +195,27 @@ Public Class RndvStypeLang
     Public Property DESCRIPTION As String
     '====  Props
     Private Property mWHAT As String
-    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT
+    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(ByVal value As String)
             ' A delete mark is final for this instance; later assignments are ignored.
-            If mWHAT = Enums.What.DELETE.GetDescription Then Exit Property
+            If mWHAT = Common.Enums.What.DELETE.GetDescription Then Exit Property
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ
-    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
 #Region "====  Ссылки"
 
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -245,7 +245,7 @@ End Class
 ''' </remarks>
 Public Class RndvSpLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntity
+    Implements Common.Interfaces.ILanguageEntity
     Implements IEntity
 
     ''' <summary>
@@ -257,7 +257,7 @@ Public Class RndvSpLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -266,7 +266,7 @@ Public Class RndvSpLang
         End Set
     End Property
     '----  ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvSp
         End Get
@@ -296,8 +296,8 @@ End Class
 ''' </remarks>
 Public Class RndvSpAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IEntity
 
     ''' <summary>
@@ -309,7 +309,7 @@ Public Class RndvSpAuLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -318,12 +318,12 @@ Public Class RndvSpAuLang
         End Set
     End Property
     '----  ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvSpAu
         End Get
     End Property
-    Public Property LanguageValue() As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property LanguageValue() As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
         Get
             Return Me.VALUE
         End Get
@@ -332,7 +332,7 @@ Public Class RndvSpAuLang
         End Set
     End Property
     '----  IHasAuditableEntity
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' Audit goes to the parent RndvSpAu, not to this row, because this class does not
             ' implement IAuditable. The result is Nothing while RndvSpAu is not loaded or set.
@@ -370,8 +370,8 @@ End Class
 ''' </remarks>
 Public Class RndvMaterialAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IEntity
 
 
@@ -384,7 +384,7 @@ Public Class RndvMaterialAuLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -393,12 +393,12 @@ Public Class RndvMaterialAuLang
         End Set
     End Property
     '----  ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvMaterialAu
         End Get
     End Property
-    Public Property LanguageValue() As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property LanguageValue() As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
         Get
             Return Me.VALUE
         End Get
@@ -407,7 +407,7 @@ Public Class RndvMaterialAuLang
         End Set
     End Property
     '----  IHasAuditableEntity
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' Audit goes to the parent RndvMaterialAu, because this class does not implement
             ' IAuditable. The result is Nothing while RndvMaterialAu is not loaded or set.
@@ -449,8 +449,8 @@ End Class
 <HistoryDetails(GetType(RndvEnAuHsDetails))>
 Public Class RndvEnAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IEntity
     Implements IAuditable
 
@@ -464,7 +464,7 @@ Public Class RndvEnAuLang
     End Sub
 
     '----  IEntity
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -473,13 +473,13 @@ Public Class RndvEnAuLang
         End Set
     End Property
     '----- ILanguageEntity
-    Public ReadOnly Property ParentEntity() As IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvEnAu
         End Get
     End Property
 
-    Public Property LanguageValue() As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property LanguageValue() As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
         Get
             Return Me.VALUE
         End Get
@@ -498,26 +498,26 @@ Public Class RndvEnAuLang
 
     '=== Props
     Private Property mWHAT As String
-    Public Property WHAT() As String Implements AuditLogger.IBaselogger.WHAT
+    Public Property WHAT() As String Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(ByVal value As String)
             ' A delete mark is final for this instance; later assignments are ignored.
-            If mWHAT = Enums.What.DELETE.GetDescription Then Exit Property
+            If mWHAT = Common.Enums.What.DELETE.GetDescription Then Exit Property
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements AuditLogger.IBaselogger.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements AuditLogger.IBaselogger.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
 #Region "====  Ссылки"
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' This row is its own audit target, so its changes go to RndvEnHs and
             ' RndvEnAuHsDetails, not to the parent's history.

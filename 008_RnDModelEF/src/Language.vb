@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvScPgAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.ILanguageEntityHasValue
     Implements Common.Interfaces.IHasAuditableEntity
 
 #Region " #7100 NutritionCategory Property Changes "
@@ -30,7 +30,7 @@ Public Class RndvScPgAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(6)> _
     Public Property LANG_ID As Decimal
-    Public Property VALUE As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property VALUE As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
 
 #End Region
 
@@ -42,7 +42,7 @@ Public Class RndvScPgAuLang
     ''' <summary>
     ''' Alias of LANG_ID for the language interfaces; both names read and write the same value.
     ''' </summary>
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -51,7 +51,7 @@ Public Class RndvScPgAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvScPgAu
         End Get
@@ -81,7 +81,7 @@ End Class
 ''' </summary>
 Public Class RndvMaterialLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntity
+    Implements Common.Interfaces.ILanguageEntity
 
 #Region " #7080 Material Property Changes "
 
@@ -95,7 +95,7 @@ Public Class RndvMaterialLang
 
     Public Overridable Property RndvMaterial As RndvMaterial
 
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -104,7 +104,7 @@ Public Class RndvMaterialLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvMaterial
         End Get
@@ -124,7 +124,7 @@ End Class
 <HistoryDetails(GetType(RndvSsHsDetails))> _
 Public Class RndvSsLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntity
+    Implements Common.Interfaces.ILanguageEntity
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
@@ -143,7 +143,7 @@ Public Class RndvSsLang
 
     Public Overridable Property RndvSs As RndvSs
 
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -152,7 +152,7 @@ Public Class RndvSsLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvSs
         End Get
@@ -198,7 +198,7 @@ End Class
 <HistoryDetails(GetType(RndvStHsDetails))> _
 Public Class RndvStLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntity
+    Implements Common.Interfaces.ILanguageEntity
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
@@ -218,7 +218,7 @@ Public Class RndvStLang
 
     Public Overridable Property RndvSt As RndvSt
 
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -227,7 +227,7 @@ Public Class RndvStLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvSt
         End Get
@@ -268,7 +268,7 @@ End Class
 <HistoryDetails(GetType(RndvStAuHsDetails))> _
 Public Class RndvStAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.ILanguageEntityHasValue
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
@@ -284,13 +284,13 @@ Public Class RndvStAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(5)> _
     Public Property LANG_ID As Decimal
-    Public Property VALUE As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property VALUE As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
 
 #End Region
 
     Public Overridable Property RndvStAu As RndvStAu
 
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -299,7 +299,7 @@ Public Class RndvStAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvStAu
         End Get
@@ -338,7 +338,7 @@ End Class
 ''' </summary>
 Public Class RndvStIpAuLang
     Inherits BaseEntity
-    Implements Interfaces.ILanguageEntityHasValue
+    Implements Common.Interfaces.ILanguageEntityHasValue
     Implements Common.Interfaces.IHasAuditableEntity
 
 #Region " #7070 Property Changes "
@@ -357,14 +357,14 @@ Public Class RndvStIpAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(7)> _
     Public Property LANG_ID As Decimal
-    Public Property VALUE As String Implements Interfaces.ILanguageEntityHasValue.Value
+    Public Property VALUE As String Implements Common.Interfaces.ILanguageEntityHasValue.Value
 
 #End Region
 
 
     Public Overridable Property RndvStIpAu As RndvStIpAu
 
-    Public Property LanguageId As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return LANG_ID
         End Get
@@ -373,7 +373,7 @@ Public Class RndvStIpAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return Me.RndvStIpAu
         End Get

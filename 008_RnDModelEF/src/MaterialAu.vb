@@ -50,7 +50,7 @@ Partial Public Class RndvMaterialAu
     End Property
 
     Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) _
-        Implements IHasLocalizableValue.LocalizablePropertyMapping
+
         Get
             ' The map is cached per runtime type name. Only the first call for a name stores
             ' its dictionary, but a new dictionary is built on every call. GetProperty gives
@@ -67,7 +67,7 @@ Partial Public Class RndvMaterialAu
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With no delegate, VALUE reads and writes VALUE_MAIN directly. With a delegate,
             ' it returns the cached computed value.
@@ -126,7 +126,7 @@ Partial Public Class RndvMaterialAu
 #Region "Keys"
 
     <EntityKey(1)>
-    Property ROOT_PARENT_ID As [Decimal]
+    Property ROOT_PARENT_ID As [Decimal] Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             ' The key reads and writes _MA directly, so both names always hold the same value.
             Return _MA
@@ -140,14 +140,14 @@ Partial Public Class RndvMaterialAu
 
 #Region "Properties"
 
-    Property AU As Decimal
-    Property AU_VERSION As [Decimal]
-    Property AUSEQ As [Decimal]
+    Property AU As Decimal Implements IAttributeEntityBase.AU
+    Property AU_VERSION As [Decimal] Implements IAttributeEntityBase.AU_VERSION
+    Property AUSEQ As [Decimal] Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_MAIN As String
 
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -159,7 +159,7 @@ Partial Public Class RndvMaterialAu
     Private _VALUE_COMPUTED As String
 
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -173,7 +173,7 @@ Partial Public Class RndvMaterialAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IAttributeEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -184,9 +184,9 @@ Partial Public Class RndvMaterialAu
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String
-    Property TR_SEQ As [Decimal]
-    Property EV_SEQ As [Decimal]
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Property TR_SEQ As [Decimal] Implements IAuditable.TR_SEQ
+    Property EV_SEQ As [Decimal] Implements IAuditable.EV_SEQ
 
     Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
@@ -253,7 +253,7 @@ Partial Public Class RndvFrAu
     End Property
 
     Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) _
-        Implements IHasLocalizableValue.LocalizablePropertyMapping
+
         Get
             Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType().Name,
                                                                               New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
@@ -337,7 +337,7 @@ Partial Public Class RndvFrAu
     Private _VALUE_COMPUTED As String
 
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -352,7 +352,7 @@ Partial Public Class RndvFrAu
     Private _VALUE_MAIN As String
 
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -363,7 +363,7 @@ Partial Public Class RndvFrAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -373,9 +373,9 @@ Partial Public Class RndvFrAu
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String
-    Property TR_SEQ As [Decimal]
-    Property EV_SEQ As [Decimal]
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Property TR_SEQ As [Decimal] Implements IAuditable.TR_SEQ
+    Property EV_SEQ As [Decimal] Implements IAuditable.EV_SEQ
 
     Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

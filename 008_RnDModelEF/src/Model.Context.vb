@@ -886,7 +886,7 @@ Partial Public Class RndvScPa
         End Set
     End Property
 
-    Public Property WHAT As String Implements Common.Interfaces.IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -898,7 +898,7 @@ Partial Public Class RndvScPa
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
         Get
             Return _WHAT_DESCRIPTION
         End Get
@@ -911,7 +911,7 @@ Partial Public Class RndvScPa
     ''' Contains the sequence in LC of the actually applied state.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityWithLifecycle.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
         Get
             Return _TR_SEQ
         End Get
@@ -923,7 +923,7 @@ Partial Public Class RndvScPa
     ''' <summary>
     ''' Non-nullable and 0 on a new instance, like TR_SEQ.
     ''' </summary>
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
         Get
             Return _EV_SEQ
         End Get

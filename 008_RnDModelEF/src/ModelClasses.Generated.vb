@@ -159,12 +159,12 @@ Public Class RndvRqIiAc
 	<EntityKey(5)> _
 	Public Property IINODE() As Decimal
 
-	Public Property UP() As Decimal
+	Public Property UP() As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
 
-	Public Property US() As Decimal
+	Public Property US() As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
 	<Obsolete()>
-	Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+	Public Property AR_STR As String
 		Protected Set(value As String)
 			_AR_STR = value
 		End Set
@@ -231,9 +231,9 @@ Public Class RndvRqIiDc
 	<EntityKey(5)> _
 	Public Property IINODE() As Decimal
 
-	Public Property DC() As Decimal
+	Public Property DC() As Decimal Implements RnD.Common.Interfaces.IDocumentEntity.DC
 
-	Public Property DC_VERSION() As Decimal
+	Public Property DC_VERSION() As Decimal Implements RnD.Common.Interfaces.IDocumentEntity.DC_VERSION
 
 
 	#Region "Virtual Properties"

@@ -22,8 +22,8 @@ Public Class RndvPlIiDc
   ''' <summary>
   ''' Together with DC_VERSION, this picks a specific version of the document.
   ''' </summary>
-  Public Property DC() As Decimal
-  Public Property DC_VERSION() As Decimal
+  Public Property DC() As Decimal Implements IDocumentEntity.DC
+  Public Property DC_VERSION() As Decimal Implements IDocumentEntity.DC_VERSION
 
   Public Overridable Property RndvDc() As RndvDc
   Public Overridable Property RndvPlIi() As RndvPlIi
@@ -116,8 +116,8 @@ Public Class RndvPltAc
 
   <EntityKey(1)> Public Property PT() As Decimal
   <EntityKey(2)> Public Property VERSION() As Decimal
-  Public Property UP() As Decimal
-  Public Property US() As Decimal
+  Public Property UP() As Decimal Implements IAccessRightEntity.UP
+  Public Property US() As Decimal Implements IAccessRightEntity.US
 
   ''' <summary>
   ''' The setter is protected; outside code changes the stored text through AccessRight.
@@ -154,7 +154,7 @@ Public Class RndvPltAc
   ''' Shadows hides the base WHAT, so code holding this object as BaseEntity reads and writes the
   ''' base member, not this guarded one.
   ''' </summary>
-  Public Shadows Property WHAT() As String
+  Public Shadows Property WHAT() As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -166,7 +166,7 @@ Public Class RndvPltAc
       End If
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION() As String
+  Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
 
   ''' <summary>
   ''' These shadow the base members, so TR_SEQ and EV_SEQ set through IAuditable are not visible

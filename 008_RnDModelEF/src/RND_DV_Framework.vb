@@ -18,23 +18,23 @@ Public Class RndvWfTpHs
     Public Property WF_TP As Decimal
     <EntityKey(2)>
     Public Property WF_TP_VERSION As Decimal
-    Public Property WHO As Decimal
-    Public Property WHO_DESCRIPTION As String
-    Public Property WHAT As String
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHO As Decimal Implements RnD.Common.History.IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
     ''' <summary>
     ''' DateTimeOffset stores the offset with the time, so entries logged in different zones
     ''' still compare by instant.
     ''' </summary>
-    Public Property LOGDATE As DateTimeOffset
-    Public Property WHY As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property DETAILS As String
+    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.History.IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements RnD.Common.History.IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements RnD.Common.History.IStandardAuditEntity.DETAILS
     ''' <summary>
     ''' LANG_ID is the only nullable column, so a record may carry no language.
     ''' </summary>
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements RnD.Common.History.IStandardAuditEntity.LANG_ID
 
     ''' <summary>
     ''' The text form comes from the shared RnDConnection.GetStringFunction, so every audit
@@ -121,16 +121,16 @@ Public Class RndvWfTpIpHs
     <EntityKey(3)>
     Public Property SEQ As Decimal
 
-    Public Property WHO As Decimal
-    Public Property WHO_DESCRIPTION As String
-    Public Property WHAT As String
-    Public Property WHAT_DESCRIPTION As String
-    Public Property LOGDATE As DateTimeOffset
-    Public Property WHY As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property DETAILS As String
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property WHO As Decimal Implements RnD.Common.History.IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.History.IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements RnD.Common.History.IStandardAuditEntity.WHY
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements RnD.Common.History.IStandardAuditEntity.DETAILS
+    Public Property LANG_ID As Nullable(Of Decimal) Implements RnD.Common.History.IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

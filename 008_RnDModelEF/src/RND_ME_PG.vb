@@ -8,21 +8,21 @@ Public Class RndvScMeCellOutput
 
     Private _SAVE_TP_STR As String
 
-    Public Property SC As Decimal
+    Public Property SC As Decimal Implements RnD.Common.Interfaces.IOutputTarget.SC
 
-    Public Property PG As Decimal
+    Public Property PG As Decimal Implements RnD.Common.Interfaces.IOutputTarget.PG
 
-    Public Property PGNODE As Decimal
+    Public Property PGNODE As Decimal Implements RnD.Common.Interfaces.IOutputTarget.PGNODE
 
-    Public Property PA As Decimal
+    Public Property PA As Decimal Implements RnD.Common.Interfaces.IOutputTarget.PA
 
-    Public Property PANODE As Decimal
+    Public Property PANODE As Decimal Implements RnD.Common.Interfaces.IOutputTarget.PANODE
 
-    Public Property [ME] As Decimal
+    Public Property [ME] As Decimal Implements RnD.Common.Interfaces.IOutputTarget.[ME]
 
-    Public Property MENODE As Decimal
+    Public Property MENODE As Decimal Implements RnD.Common.Interfaces.IOutputTarget.MENODE
 
-    Public Property REANALYSIS As Decimal
+    Public Property REANALYSIS As Decimal Implements RnD.Common.Interfaces.IOutputTarget.REANALYSIS
 
     ''' <summary>
     ''' CELL carries key position 9.
@@ -30,29 +30,29 @@ Public Class RndvScMeCellOutput
     <EntityKey(9)>
     Public Property CELL As Decimal
 
-    Public Property SAVE_PG As Nullable(Of Decimal)
+    Public Property SAVE_PG As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PG
 
-    Public Property SAVE_PGNODE As Nullable(Of Decimal)
+    Public Property SAVE_PGNODE As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PGNODE
 
-    Public Property SAVE_PP_VERSION As Nullable(Of Decimal)
+    Public Property SAVE_PP_VERSION As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PP_VERSION
 
-    Public Property SAVE_PA As Nullable(Of Decimal)
+    Public Property SAVE_PA As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PA
 
-    Public Property SAVE_PANODE As Nullable(Of Decimal)
+    Public Property SAVE_PANODE As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PANODE
 
-    Public Property SAVE_PR_VERSION As Nullable(Of Decimal)
+    Public Property SAVE_PR_VERSION As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_PR_VERSION
 
-    Public Property SAVE_ME As Nullable(Of Decimal)
+    Public Property SAVE_ME As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_ME
 
-    Public Property SAVE_MENODE As Nullable(Of Decimal)
+    Public Property SAVE_MENODE As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_MENODE
 
-    Public Property SAVE_MT_VERSION As Nullable(Of Decimal)
+    Public Property SAVE_MT_VERSION As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_MT_VERSION
 
-    Public Property SAVE_IDNODE As Nullable(Of Decimal)
+    Public Property SAVE_IDNODE As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_IDNODE
 
-    Public Property SAVE_REANALYSIS As Nullable(Of Decimal)
+    Public Property SAVE_REANALYSIS As Nullable(Of Decimal) Implements RnD.Common.Interfaces.IOutputTarget.SAVE_REANALYSIS
 
-    Public Property CREATE_NEW As String
+    Public Property CREATE_NEW As String Implements RnD.Common.Interfaces.IOutputTarget.CREATE_NEW
 
     ''' <summary>
     ''' Marked obsolete so that direct use raises a compiler warning. The setter is protected,
@@ -73,7 +73,7 @@ Public Class RndvScMeCellOutput
     ''' description text, and reading converts that text back, so the string must match a
     ''' SaveType description to round-trip.
     ''' </summary>
-    Public Property SAVE_TP() As SaveType
+    Public Property SAVE_TP() As SaveType Implements RnD.Common.Interfaces.IOutputTarget.SAVE_TP
         Get
             Return EdmFunctions.ConvertSaveType(SAVE_TP_STR)
         End Get
@@ -129,7 +129,7 @@ Public Class RndvScMeCellSpreadSheet
     ''' <summary>
     ''' ID is not part of the key, so two rows for the same cell key collide regardless of ID.
     ''' </summary>
-    Public Property ID As Decimal
+    Public Property ID As Decimal Implements RnD.Common.Interfaces.ISpreadSheetEntityLink(Of RndvSpreadSheetOp).ID
 
     Public Overridable Property RndvScMeCell As RndvScMeCell
 

@@ -213,7 +213,7 @@ Public Class RndvDcAc
         End Set
     End Property
 
-    Public Property AccessRight As Common.Enums.AccessRight
+    Public Property AccessRight As Common.Enums.AccessRight Implements RnD.Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             Return AR_STR.ConvertAccessRight
         End Get

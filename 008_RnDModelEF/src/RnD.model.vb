@@ -106,8 +106,8 @@ Public Class RndvSpAc
     Public Property SP As Decimal
     <EntityKey(2)>
     Public Property SP_VERSION As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     Private _AR_STR As String
     ''' <summary>
@@ -127,7 +127,7 @@ Public Class RndvSpAc
     ''' AccessRight has no storage of its own. Reads convert AR_STR through ConvertAccessRight
     ''' and writes store the enum's description, so both always reflect the same stored string.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get

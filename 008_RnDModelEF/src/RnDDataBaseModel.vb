@@ -68,7 +68,7 @@ Public Class RndvPrMtAu
             Me.RndvPrMtAuLang.Add(CType(aLangEntity, RndvPrMtAuLang))
         End If
     End Sub
-    Friend ReadOnly Property LocalizablePropertyNameMapping As System.Collections.Generic.Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As System.Collections.Generic.Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Keyed by the runtime type name, so each concrete type caches its own mapping.
             ' The per-value VALUE text is paired with the attribute's DEFAULT_VALUE text. A
@@ -212,7 +212,7 @@ Public Class RndvPrMtAu
 
 #Region "Localization Field Property Accessor"
 
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             ' With a language handler attached, the language-resolved value is returned.
             ' Without one, the plain main column is returned.

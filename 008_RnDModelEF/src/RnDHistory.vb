@@ -72,7 +72,7 @@ Public Class RndvEtAc : Inherits BaseEntity
             _AR_STR = value
         End Set
     End Property
-    Public Property AccessRight As Common.Enums.AccessRight
+    Public Property AccessRight As Common.Enums.AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             ' The access right is stored only as its description text in AR_STR and parsed
             ' back on each read, so the enum descriptions must stay in step with what

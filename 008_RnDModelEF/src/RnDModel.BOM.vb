@@ -35,9 +35,9 @@ Public Class RndvBomHeaderAc
     <EntityKey(7)>
     Public Property IINODE As Decimal
 
-    Public Property UP As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
 
-    Public Property US As Decimal
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
 #Region "DbProperties"
     ''' <summary>
@@ -59,7 +59,7 @@ Public Class RndvBomHeaderAc
     ''' The setter stores the enum's description text, and the getter parses AR_STR with
     ''' ConvertAccessRight. Both must agree for a value to round-trip.
     ''' </summary>
-    Public Property AccessRight As RnD.Common.Enums.AccessRight
+    Public Property AccessRight As RnD.Common.Enums.AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -115,25 +115,25 @@ Public Class RndvBomHeaderHs
     <EntityKey(7)>
     Public Property ICNODE As Decimal
 
-    Public Property WHO As Decimal
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
 
-    Public Property WHO_DESCRIPTION As String
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
 
-    Public Property LOGDATE As DateTimeOffset
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
 
-    Public Property WHY As String
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Property DETAILS As String
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
 
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -171,15 +171,15 @@ Public Class RndvBomHeaderHsDetails
     ''' <summary>
     ''' TR_SEQ and EV_SEQ are not key columns, so they do not tell rows apart.
     ''' </summary>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Property [PROPERTY] As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
 
-    Public Property OLD_VALUE As String
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -25,15 +25,15 @@ Public Class RndvBomExplosionAuHsDetails
     <EntityKey(5)>
     Public Property AUSEQ As Decimal
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Property [PROPERTY] As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
 
-    Public Property OLD_VALUE As String
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -57,25 +57,25 @@ Public Class RndvBomExplosionHs
     <EntityKey(3)>
     Public Property SEQ As Decimal
 
-    Public Property WHO As Decimal
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
 
-    Public Property WHO_DESCRIPTION As String
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
 
-    Public Property LOGDATE As DateTimeOffset
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
 
-    Public Property WHY As String
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Property DETAILS As String
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
 
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -219,7 +219,7 @@ Public Class RndvFn
 
     Public Property EFFECTIVE_FROM As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
-    Public Property LAST_MODIFIED As DateTimeOffset? Implements IAuditable.LAST_MODIFIED
+    Public Property LAST_MODIFIED As DateTimeOffset? Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _TRANSFERRED_STR As String
     <Obsolete>
@@ -241,7 +241,7 @@ Public Class RndvFn
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithoutVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private _LOG_HS_STR As String
     <Obsolete>

@@ -45,7 +45,7 @@ Public Class RndvMtAu
 #Region "Localization Support"
 
 #Region "IHasLocalizableValue"
-    Friend ReadOnly Property LocalizablePropertyNameMapping() As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping() As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by the runtime type name, which differs from RndvMtAu for an
             ' Entity Framework proxy. A proxy and a plain instance each get their own entry with
@@ -205,7 +205,7 @@ Public Class RndvMtAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -221,11 +221,11 @@ Public Class RndvMtAu
     ''' <summary>
     ''' Gets or sets the WHAT_DESCRIPTION.
     ''' </summary>
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' New instances record history unless this is switched off.
@@ -426,7 +426,7 @@ Public Class RndvMtCellList
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -441,11 +441,11 @@ Public Class RndvMtCellList
     ''' <summary>
     ''' Gets or sets the WHAT_DESCRIPTION (string). 
     ''' </summary>
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
@@ -583,7 +583,7 @@ Public Class RndvAuList
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -598,11 +598,11 @@ Public Class RndvAuList
     ''' <summary>
     ''' Gets or sets the WHAT_DESCRIPTION.
     ''' </summary>
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -60,7 +60,7 @@ Public Class RndvMtCell
     End Property
 
     <IgnoreTrack>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             Return VALUE_S_MAIN
         End Get
@@ -521,7 +521,7 @@ Public Class RndvMtCell
 
     ' ----------
 
-    Public Overridable Property SqlNavigationProperty As RndvMtCellSql
+    Public Overridable Property SqlNavigationProperty As RndvMtCellSql Implements IHasSqlEntity(Of RndvMtCellSql).SqlNavigationProperty
 
     ''' <summary>
     ''' The collection starts empty rather than Nothing, so Add works on a new entity before any

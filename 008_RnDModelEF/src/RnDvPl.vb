@@ -43,7 +43,7 @@ Partial Public Class RndvPl
   End Property
 
 
-  Friend Overrides ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+  Friend Overrides ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
       ' The cache is keyed by the runtime type name, so the first mapping stored for that name is
       ' reused on later calls. Each plate language property maps to its counterpart on the plate
@@ -64,7 +64,7 @@ Partial Public Class RndvPl
   ''' 
 
   <IgnoreTrack, Filterable>
-  Public Property PT_SHORT_DESC As String Implements IHasLanguageEntity.SHORT_DESC
+  Public Property PT_SHORT_DESC As String
     Get
       ' With a language delegate attached, reads come from the computed value. Without one, they
       ' come from the main column.
@@ -91,7 +91,7 @@ Partial Public Class RndvPl
     End Set
   End Property
 
-  Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+  Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
     Get
       ' The delegate decides which backing value is read, the same as in PT_SHORT_DESC.
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
@@ -151,7 +151,7 @@ Partial Public Class RndvPl
   ''' PL is the first key column of the entity.
   ''' </summary>
   <EntityKey(1)>
-  Public Property PL As Decimal Implements IHasDescriptions.PL
+  Public Property PL As Decimal
 
   Private _PL_VALUE As String
 
@@ -249,7 +249,7 @@ Partial Public Class RndvPl
   ''' <summary>
   ''' The creation date is the entity's definition date for the exec-dates contract.
   ''' </summary>
-  <Filterable> Public Property CREATION_DATE As DateTimeOffset? Implements IEntityWithExecDates.DEFINITION_DATE
+  <Filterable> Public Property CREATION_DATE As DateTimeOffset?
     Get
       Return _CREATION_DATE
     End Get
@@ -268,7 +268,7 @@ Partial Public Class RndvPl
   ''' <value></value>
   ''' <returns></returns>
   ''' <remarks></remarks>
-  <Filterable> Public Property CREATED_BY As Decimal? Implements IEntityWithExecDates.CREATED_BY
+  <Filterable> Public Property CREATED_BY As Decimal?
 
   ''' <summary>
   ''' Good if it's possible to groups Experiments into buckets
@@ -318,7 +318,7 @@ Partial Public Class RndvPl
       _ALLOW_MODIFY_STR = value
     End Set
   End Property
-  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithAccessRights.ALLOW_MODIFY
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       ' ALLOW_MODIFY is persisted as the enum description in ALLOW_MODIFY_STR.
       Return ConvertAllowModify(ALLOW_MODIFY_STR)
@@ -352,7 +352,7 @@ Partial Public Class RndvPl
 
   Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-  Public Property SS As Decimal?
+  Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
 
   Private _ALLOW_ANY_IP_STR As String
@@ -419,7 +419,7 @@ Partial Public Class RndvPl
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IEventRules.WHAT
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -434,9 +434,9 @@ Partial Public Class RndvPl
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
   ''' <summary>

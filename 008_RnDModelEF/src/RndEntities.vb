@@ -38,12 +38,12 @@ Public Class RndvSpIcAc
     ''' <summary>
     ''' The User ID of who created reference information.
 	''' </summary>
-    Public Property UP As Decimal
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
 
     ''' <summary>
     ''' The date that reference information was created.
 	''' </summary>
-    Public Property US As Decimal
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     ''' <summary>
     ''' The only storage for the access right; AccessRight has no field of its own.
@@ -54,7 +54,7 @@ Public Class RndvSpIcAc
     ''' The access rights string.
 	''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -137,12 +137,12 @@ Public Class RndvSpIcAuHsDetails
     ''' <summary>
     ''' The Change Transaction Sequence Number.
 	''' </summary>
-    Public Property TR_SEQ As Decimal Implements RnD.Common.History.IExtendedAuditEntity.TransactionSequence
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
     ''' <summary>
     ''' The Change Event Sequence Number.
 	''' </summary>
-    Public Property EV_SEQ As Decimal Implements RnD.Common.History.IExtendedAuditEntity.EventSequence
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
     ''' <summary>
     ''' Bracketed because Property is a Visual Basic keyword.
@@ -152,9 +152,9 @@ Public Class RndvSpIcAuHsDetails
     ''' <summary>
     ''' Old and new values are held as text whatever the type of the changed field.
     ''' </summary>
-    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OldValue
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NewValue
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -193,43 +193,43 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The User ID of who made the change.
 	''' </summary>
-    Public Property WHO As Decimal Implements RnD.Common.IAuditControl.Who
+    Public Property WHO As Decimal Implements RnD.Common.IAuditControl.Who, RnD.Common.History.IStandardAuditEntity.WHO
 
     ''' <summary>
     ''' The User Name of who made the change.
 	''' </summary>
-    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhoDescription
+    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhoDescription, RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
 
     ''' <summary>
     ''' The change event identifier.
 	''' </summary>
-    Public Property WHAT As String Implements RnD.Common.IAuditControl.What
+    Public Property WHAT As String Implements RnD.Common.IAuditControl.What, RnD.Common.History.IStandardAuditEntity.WHAT
 
     ''' <summary>
     ''' The change event. User friendly description.
 	''' </summary>
-    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhatDescription
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhatDescription, RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' The Created Date of change - (UTC Time)
     ''' </summary>
     ''' <remarks>Logged date is date/time at the server database.</remarks>
-    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.IAuditControlCreate.When
+    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.IAuditControlCreate.When, RnD.Common.History.IStandardAuditEntity.LOGDATE
 
     ''' <summary>
     ''' The root cause of the change. User Supplied.
 	''' </summary>
-    Public Property WHY As String Implements RnD.Common.IAuditControl.Why
+    Public Property WHY As String Implements RnD.Common.IAuditControl.Why, RnD.Common.History.IStandardAuditEntity.WHY
 
     ''' <summary>
     ''' The Transaction Sequence.
 	''' </summary>
-    Public Property TR_SEQ As Decimal Implements RnD.Common.History.IStandardAuditEntity.TransactionSequence
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
     ''' <summary>
     ''' The Event Log.
 	''' </summary>
-    Public Property EV_SEQ As Decimal Implements RnD.Common.History.IStandardAuditEntity.EventSequence
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
     ''' <summary>
     ''' The Audit trail detail.
@@ -239,7 +239,7 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' Nullable, unlike the other numeric columns, so a history row may carry no language.
     ''' </summary>
-    Public Property LANG_ID As Decimal? Implements RnD.Common.History.IStandardAuditEntity.Language
+    Public Property LANG_ID As Decimal? Implements RnD.Common.History.IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -276,18 +276,18 @@ Public Class RndvSpIcHsDetails
     <EntityKey(4)>
     Public Property ICNODE As Decimal
 
-    Public Property TR_SEQ As Decimal Implements RnD.Common.History.IExtendedAuditEntity.TransactionSequence
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements RnD.Common.History.IExtendedAuditEntity.EventSequence
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
     ''' <summary>
     ''' Bracketed because Property is a Visual Basic keyword.
     ''' </summary>
     Public Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[Property]
 
-    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OldValue
+    Public Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NewValue
+    Public Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -332,12 +332,12 @@ Public Class RndvSpIiAc
     ''' <summary>
     ''' The User ID of who created reference information.
 	''' </summary>
-    Public Property UP As Decimal
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
 
     ''' <summary>
     ''' The date that reference information was created.
 	''' </summary>
-    Public Property US As Decimal
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     Private _AR_STR As String
 
@@ -345,7 +345,7 @@ Public Class RndvSpIiAc
     ''' The access rights string.
 	''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

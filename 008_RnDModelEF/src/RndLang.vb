@@ -44,7 +44,7 @@ Public Class RndvLyDetailsLang
     ''' Points to the owning detail row; it is Nothing when the navigation property has not been
     ''' loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvLyDetails
         End Get
@@ -141,7 +141,7 @@ Public Class RndvLyBomHeaderDetailsLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvLyBomHeaderDetails
         End Get
@@ -226,7 +226,7 @@ Public Class RndvFmLyDetailsLang
     ''' <summary>
     ''' Returns the owning form layout row. The property is not bound to an interface here.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvFmLyDetails
         End Get
@@ -290,7 +290,7 @@ Public Class RndvMtLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvMt
         End Get
@@ -382,7 +382,7 @@ Public Class RndvMtAuLang
     End Property
 
 
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvMtAu
         End Get

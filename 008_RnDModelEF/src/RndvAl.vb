@@ -77,7 +77,7 @@ Public Class RndvAl
             _SHORT_DESC_MAIN = value
         End Set
     End Property
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The delegate decides the source. Attaching or removing it switches reads between
             ' the computed and the main value.
@@ -126,7 +126,7 @@ Public Class RndvAl
             _DESCRIPTION_MAIN = value
         End Set
     End Property
-    Public Property DESCRIPTION As String
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -152,7 +152,7 @@ Public Class RndvAl
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' ToList returns a new list, so adding to or removing from this view leaves
             ' RndvAlLang unchanged.
@@ -176,9 +176,9 @@ Public Class RndvAl
     <EntityKey(1)>
     Public Property AL As Decimal
 
-    Public Property LC As Nullable(Of Decimal)
-    Public Property LC_VERSION As Nullable(Of Decimal)
-    Public Property SS As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     Private _ACTIVE_STR As String
     ' Access only from ACTIVE property!!!
@@ -191,7 +191,7 @@ Public Class RndvAl
             _ACTIVE_STR = value
         End Set
     End Property
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             ' The flag is stored as text. The getter converts on every read, and the setter
             ' stores the enum's description, so ACTIVE_STR must only hold such descriptions.
@@ -213,7 +213,7 @@ Public Class RndvAl
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' Stored as text like the other flags. Only values produced by
             ' AllowModify.GetDescription should reach ALLOW_MODIFY_STR.
@@ -223,8 +223,8 @@ Public Class RndvAl
             ALLOW_MODIFY_STR = value.GetDescription
         End Set
     End Property
-    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset)
-    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset)
+    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
+    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     Private _LOG_HS_STR As String
     ' Access only from LOG_HS property!!!
@@ -246,7 +246,7 @@ Public Class RndvAl
         End Set
     End Property
 
-    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset)
+    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _TRANSFERRED_STR As String
     ' Access only from TRANSFERRED property!!!
@@ -259,7 +259,7 @@ Public Class RndvAl
             _TRANSFERRED_STR = value
         End Set
     End Property
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             Return EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
         End Get
@@ -271,7 +271,7 @@ Public Class RndvAl
     Public Property UNIQUE_ID As Decimal
 
     Private mLifeCycleEvaluationPath As List(Of Decimal?)
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' Created on first access, so this never returns Nothing even though the
             ' constructor clears the field.
@@ -281,7 +281,7 @@ Public Class RndvAl
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -294,10 +294,10 @@ Public Class RndvAl
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -141,7 +141,7 @@ Imports RnD.Model.EF.Enums
        ''' </summary>
        ''' <returns></returns>
        <Filterable>
-       Public Property SHORT_DESC As String Implements IHasLocalizableValue.Value
+       Public Property SHORT_DESC As String Implements IHasLocalizableValue.Value, IHasDescriptions.SHORT_DESC
            Get
                ' Two storage modes. While UpdateLanguageInstanceDelegate is set, reads come from
                ' the COMPUTED copy. Otherwise they come from the MAIN column.
@@ -159,7 +159,7 @@ Imports RnD.Model.EF.Enums
                ' "SHORT_DESC", or more than one. Renaming the property does not rename that key.
                If UpdateLanguageInstanceDelegate IsNot Nothing Then
                    'call outside action method to store value in the language instance (associated through AU)
-                   UpdateLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
+                   UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
                Else
                    Me.SHORT_DESC_MAIN = value
                End If
@@ -173,7 +173,7 @@ Imports RnD.Model.EF.Enums
        ''' </summary>
        ''' <returns></returns>    
        <Filterable>
-       Public Property DESCRIPTION As String Implements IHasDescriptions.Text
+       Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
            Get
                If UpdateLanguageInstanceDelegate IsNot Nothing Then
                    Return [DESCRIPTION_COMPUTED]
@@ -187,7 +187,7 @@ Imports RnD.Model.EF.Enums
                If String.IsNullOrWhiteSpace(value) = True Then value = Nothing
                If UpdateLanguageInstanceDelegate IsNot Nothing Then
                    'call outside action method to store value in the language instance (associated through AU)
-                   UpdateLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                   UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
                Else
                    Me.DESCRIPTION_MAIN = value
                End If
@@ -213,7 +213,7 @@ Imports RnD.Model.EF.Enums
                If String.IsNullOrWhiteSpace(value) = True Then value = Nothing
                If UpdateLanguageInstanceDelegate IsNot Nothing Then
                    'call outside action method to store value in the language instance (associated through AU)
-                   UpdateLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "DEFAULT_VALUE"), value, Me)
+                   UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvAu)).Single(Function(x) x.Name = "DEFAULT_VALUE"), value, Me)
                Else
                    Me.DEFAULT_VALUE_MAIN = value
                End If
@@ -251,6 +251,7 @@ Imports RnD.Model.EF.Enums
            End If
        End Sub
 
+       Public Property AU As Decimal
        ''' <summary>
        ''' Implements IConfEntityWithNumericId.ID
        ''' </summary>
@@ -544,7 +545,7 @@ Imports RnD.Model.EF.Enums
        ''' ALLOW_MODIFY round-trips through ConvertAllowModify and GetDescription, like the other
        ''' text-backed flags.
        ''' </summary>
-       Public Property ALLOW_MODIFY As AllowModify Implements IConfigurationalEntityWithVersioning.ALLOW_MODIFY
+       Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
            Get
                Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
            End Get
@@ -616,7 +617,7 @@ Imports RnD.Model.EF.Enums
            End Set
        End Property
 
-       Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithVersioning.UNIQUE_ID
+       Public Property UNIQUE_ID As Decimal
 
        Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
            Get

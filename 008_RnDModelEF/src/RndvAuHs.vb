@@ -12,10 +12,10 @@ Public Class RndvAuHs
     Implements IEntity, IStandardAuditEntity
 
     <EntityKey(1)>
-    Public Property AU() As Decimal Implements IStandardAuditEntity.AU
+    Public Property AU() As Decimal
 
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements IStandardAuditEntity.VERSION
+    Public Property VERSION() As Decimal
     Public Property WHO() As Decimal Implements IStandardAuditEntity.WHO
     Public Property WHO_DESCRIPTION() As String Implements IStandardAuditEntity.WHO_DESCRIPTION
     Public Property WHAT() As String Implements IStandardAuditEntity.WHAT
@@ -28,7 +28,7 @@ Public Class RndvAuHs
     ''' <summary>
     ''' Unlike the interface members, this is nullable, so a history row may carry no language.
     ''' </summary>
-    Public Property LANG_ID() As Nullable(Of Decimal)
+    Public Property LANG_ID() As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return GetStringFunction(Me)

@@ -12,10 +12,10 @@ Public Class RndvAuHsDetails
     Implements IEntity, IExtendedAuditEntity
 
     <EntityKey(1)>
-    Public Property AU() As Decimal Implements IExtendedAuditEntity.AU
+    Public Property AU() As Decimal
 
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements IExtendedAuditEntity.VERSION
+    Public Property VERSION() As Decimal
     Public Property TR_SEQ() As Decimal Implements IExtendedAuditEntity.TR_SEQ
     Public Property EV_SEQ() As Decimal Implements IExtendedAuditEntity.EV_SEQ
     Public Property [PROPERTY]() As String Implements IExtendedAuditEntity.[PROPERTY]

@@ -121,7 +121,7 @@ Public Class RndvAuLang
     ''' update cannot revive it. Because of Shadows, only callers using IEntity or this type get
     ''' the guard; a BaseEntity reference reaches the base member.
     ''' </summary>
-    Public Shadows Property WHAT() As String Implements IEntity.WHAT
+    Public Shadows Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -132,7 +132,7 @@ Public Class RndvAuLang
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAuditableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>

@@ -10,10 +10,10 @@ Public Class RndvAuListHsDetails
     Implements IEntity, IExtendedAuditEntity
 
     <EntityKey(1)>
-    Public Property AU() As Decimal Implements IExtendedAuditEntity.AU
+    Public Property AU() As Decimal
 
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements IExtendedAuditEntity.VERSION
+    Public Property VERSION() As Decimal
 
     ''' <summary>
     ''' SEQ is the third key part, so one AU and VERSION can hold several changed-property rows.

@@ -19,7 +19,7 @@ Public Class RndvAuSql
 
     <EntityKey(2)>
     Public Property VERSION() As Decimal
-    Public Property SQLTEXT() As String Implements IEntityWithSQLValue.Value
+    Public Property SQLTEXT() As String Implements IEntityWithSQLValue.SQLTEXT
 
     Private Property mWHAT As String
     <IgnoreChanges>
@@ -35,8 +35,8 @@ Public Class RndvAuSql
     End Property
 
     Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
     <NotMapped>
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     <NotMapped>

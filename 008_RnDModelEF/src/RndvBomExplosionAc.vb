@@ -17,8 +17,8 @@ Public Class RndvBomExplosionAc
     <EntityKey(3)>
     Public Property SEQ() As Decimal
 
-    Public Property UP() As Decimal
-    Public Property US() As Decimal
+    Public Property UP() As Decimal Implements IAccessRightEntity.UP
+    Public Property US() As Decimal Implements IAccessRightEntity.US
 
 
     ''' <summary>

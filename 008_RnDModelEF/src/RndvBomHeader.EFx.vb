@@ -119,7 +119,7 @@ Partial Public Class RndvBomHeader
     ''' Private backing so that every write goes through the guarded WHAT setter.
     ''' </summary>
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -130,10 +130,10 @@ Partial Public Class RndvBomHeader
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Set to True by the constructor; this turns history recording for the entity on or off.

@@ -25,7 +25,7 @@ Public Class RndvBomHeaderLang
     ''' Audit entries point at the BOM header. This is Nothing until RndvBomHeader is loaded or
     ''' assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity, Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvBomHeader
         End Get
@@ -46,7 +46,7 @@ Public Class RndvBomHeaderLang
     Public Property DESCRIPTION As String
     Private Property mWHAT As String = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_BOM_HEADER_LANG)
 
-    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String Implements Common.IEntity.WHAT
+    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -56,10 +56,10 @@ Public Class RndvBomHeaderLang
         End Set
     End Property
 
-    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String Implements Common.IEntity.WHAT_DESCRIPTION
+    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String
 
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
     <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
     ''' <summary>
     ''' The constructor is declared after the properties but still runs on every construction, so

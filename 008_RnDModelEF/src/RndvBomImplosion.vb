@@ -4,7 +4,7 @@ Imports System.Data.Entity
 
 Public Class RndvBomImplosion
     Inherits BaseEntity
-    Implements IEntity, Interfaces.IHasSequence
+    Implements IEntity, Common.Interfaces.IHasSequence
 
     ''' <summary>
     ''' Rows are keyed by IMPLOSION_ID together with SEQ. SEQ also serves IHasSequence, so one
@@ -13,7 +13,7 @@ Public Class RndvBomImplosion
     <Attributes.EntityKey(1)>
     Public Property IMPLOSION_ID As Decimal
     <Attributes.EntityKey(2)>
-    Public Property SEQ As Decimal Implements Interfaces.IHasSequence.SEQ
+    Public Property SEQ As Decimal
 
     ' Search Key (Parent)
     Public Property SP As Decimal 'Virtual

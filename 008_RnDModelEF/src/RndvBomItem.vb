@@ -118,7 +118,7 @@ Public Class RndvBomItem
     ''' <summary>
     ''' Request Parameter indicating the type of action being performed.
     ''' </summary>
-    Public Property WHAT As String Implements IAuditable.ACTION
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Once WHAT holds the EDIT_ITEM description, later assignments are ignored, so an
             ' edit action is never replaced by an action set after it.
@@ -129,13 +129,13 @@ Public Class RndvBomItem
         End Get
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAuditable.ACTION_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Indicates if a history will be recorded.  Default is True
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' The item is its own audit record, so callers asking for an IAuditable get this same

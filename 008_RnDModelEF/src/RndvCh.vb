@@ -598,7 +598,7 @@ Public Class RndvCh
     ''' normalization of OBJ_SHORT_DESC. The value is stored exactly as given.
     ''' </summary>
     <Filterable>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             Return _CH_VALUE
         End Get
@@ -813,7 +813,7 @@ Public Class RndvCh
     Private Property mWHAT As String
 
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -826,12 +826,12 @@ Public Class RndvCh
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 
-    Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Get or Set the flag that allows to do History Recording
     ''' </summary>

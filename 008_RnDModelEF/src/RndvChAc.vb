@@ -30,7 +30,7 @@ Partial Public Class RndvChAc
     ''' Converted from AR_STR on every read, nothing cached; the setter stores the enum's
     ''' description text, so changing a description changes how existing stored rows convert back.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get

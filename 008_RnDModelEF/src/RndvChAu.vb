@@ -30,7 +30,7 @@ Public Class RndvChAu
 
     Private Property VALUE_COMPUTED_TEMP() As String
 
-    Public Property VALUE() As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE() As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads come from VALUE_COMPUTED_TEMP, which
             ' this setter and the VALUE_COMPUTED setter keep current; without one, VALUE_MAIN
@@ -107,13 +107,13 @@ Public Class RndvChAu
 
 #Region "BaseEntity (TextEntity)"
     <Attributes.EntityKey(1)> _
-    Public Property ROOT_PARENT_ID() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 
 #End Region
 
 #Region "AttributeEntity"
     Public Property AU() As Decimal Implements IAttributeEntity.AU
-    Public Property AU_VERSION() As Decimal
+    Public Property AU_VERSION() As Decimal Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ() As Decimal Implements IAttributeEntity.AUSEQ
 #End Region
 
@@ -150,7 +150,7 @@ Public Class RndvChAu
 #Region "Navigation Properties"
     Public Overridable Property RndvCh() As RndvCh
 
-    Public Overridable Property RndvAu() As RndvAu Implements IAttributeEntity.AttributeType
+    Public Overridable Property RndvAu() As RndvAu
     Public Overridable Property RndvChAuLang() As ICollection(Of RndvChAuLang)
 
 #End Region

@@ -267,7 +267,7 @@ Public Class RndvChDpPa
     ''' and reading parses ACTIVE_STR back. A value survives the round trip only if
     ''' ConvertNullableBool accepts the text that GetDescription gives for it.
     ''' </summary>
-    Public Property [ACTIVE]() As Common.Enums.NullableBool
+    Public Property [ACTIVE]() As Common.Enums.NullableBool Implements Common.Interfaces.IDeactivatableEntity.ACTIVE
         Get
             ' The conversion runs on every get, so a change to ACTIVE_STR shows here at once, with
             ' no cached copy to refresh.

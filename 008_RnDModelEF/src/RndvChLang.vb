@@ -62,7 +62,7 @@ Public Class RndvChLang
     ''' Once Deleted, further assignments are ignored. Code holding a BaseEntity reference
     ''' reaches the base member instead, because of Shadows.
     ''' </summary>
-    Public Shadows Property WHAT() As String Implements IEntity.WHAT
+    Public Shadows Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -72,7 +72,7 @@ Public Class RndvChLang
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IHasAuditableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory

@@ -19,7 +19,7 @@ Public Class RndvCm
 #Region "Language Text Properties"
 
     Private _SHORT_DESC_COMPUTED As String
-    <Obsolete> Public Property SHORT_DESC_COMPUTED As String Implements IHasLanguageEntity.SHORT_DESC_COMPUTED
+    <Obsolete> Public Property SHORT_DESC_COMPUTED As String
         Get
             Return _SHORT_DESC_COMPUTED
         End Get
@@ -29,7 +29,7 @@ Public Class RndvCm
     End Property
 
     Private _SHORT_DESC_MAIN As String
-    <Obsolete> Public Property SHORT_DESC_MAIN As String Implements IHasLanguageEntity.SHORT_DESC_MAIN
+    <Obsolete> Public Property SHORT_DESC_MAIN As String
         Get
             Return _SHORT_DESC_MAIN
         End Get
@@ -38,7 +38,7 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, the computed text is returned; otherwise the
             ' main-table text is returned.
@@ -61,7 +61,7 @@ Public Class RndvCm
     End Property
 
     Private _DESCRIPTION_COMPUTED As String
-    <Obsolete> Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+    <Obsolete> Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -71,7 +71,7 @@ Public Class RndvCm
     End Property
 
     Private _DESCRIPTION_MAIN As String
-    <Obsolete> Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+    <Obsolete> Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -117,7 +117,7 @@ Public Class RndvCm
 #Region "System Properties"
 
     <Attributes.EntityKey(1)>
-    Public Property CM As Decimal Implements IEntity.ID
+    Public Property CM As Decimal
 
     Private _LOG_HS_STR As String
     <Obsolete> Public Property LOG_HS_STR As String
@@ -150,7 +150,7 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify Implements IEntity.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' Persisted as the text in ALLOW_MODIFY_STR, and converted on each read.
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
@@ -170,7 +170,7 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property ACTIVE As NullableBool Implements ISecurable.ACTIVE
+    Public Property ACTIVE As NullableBool Implements ISecurable.ACTIVE, IDeactivatableEntity.ACTIVE
         Get
             ' Persisted as the text in ACTIVE_STR. The enum value is converted to and from
             ' that text.
@@ -184,7 +184,7 @@ Public Class RndvCm
     Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
     Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
     Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
-    Public Property LAST_MODIFIED As DateTimeOffset? Implements IHasAuditableEntity.LIFECYCLE_LAST_MODIFIED
+    Public Property LAST_MODIFIED As DateTimeOffset? Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     <Obsolete> Protected Property TRANSFERRED_STR As String
     Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
@@ -198,7 +198,7 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithoutVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private Dim mLifeCycleEvaluationPath As List(Of Decimal?)
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
@@ -211,7 +211,7 @@ Public Class RndvCm
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasAuditableEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -225,15 +225,15 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAuditableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
 
     ''' <summary>
     ''' History is on by default for every new instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntityWithLifecycle.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -282,7 +282,7 @@ Public Class RndvWdg
     ''' The widget title is what this entity provides for the SHORT_DESC_COMPUTED member of
     ''' IHasLanguageEntity, and TITLE_MAIN is what it provides for SHORT_DESC_MAIN.
     ''' </summary>
-    <Obsolete> Public Property TITLE_COMPUTED As String Implements IHasLanguageEntity.SHORT_DESC_COMPUTED
+    <Obsolete> Public Property TITLE_COMPUTED As String
         Get
             Return _TITLE_COMPUTED
         End Get
@@ -292,7 +292,7 @@ Public Class RndvWdg
     End Property
 
     Private _TITLE_MAIN As String
-    <Obsolete> Public Property TITLE_MAIN As String Implements IHasLanguageEntity.SHORT_DESC_MAIN
+    <Obsolete> Public Property TITLE_MAIN As String
         Get
             Return _TITLE_MAIN
         End Get
@@ -319,7 +319,7 @@ Public Class RndvWdg
     End Property
 
     Private _DESCRIPTION_COMPUTED As String
-    <Obsolete> Public Property DESCRIPTION_COMPUTED As String Implements IHasLanguageEntity.DESCRIPTION_COMPUTED
+    <Obsolete> Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -329,7 +329,7 @@ Public Class RndvWdg
     End Property
 
     Private _DESCRIPTION_MAIN As String
-    <Obsolete> Public Property DESCRIPTION_MAIN As String Implements IHasLanguageEntity.DESCRIPTION_MAIN
+    <Obsolete> Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -339,7 +339,7 @@ Public Class RndvWdg
     End Property
 
     <Attributes.IgnoreTrack>
-    Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -380,7 +380,7 @@ Public Class RndvWdg
 #Region "System Properties"
 
     <Attributes.EntityKey(1)>
-    Public Property WDG As Decimal Implements IEntity.ID
+    Public Property WDG As Decimal
     Public Property [TYPE] As WidgetType
     Public Property CATEGORY As WidgetCategory
     Public Property ACTION As WidgetAction

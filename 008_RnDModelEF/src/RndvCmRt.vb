@@ -43,7 +43,7 @@ Public Class RndvCmRt
     ''' History is on by default. Set it to False on an instance to skip logging for that record
     ''' only.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             ' The entity serves as its own auditable source.

@@ -81,7 +81,7 @@ Partial Public Class RndvCn
 	<IgnoreSerialization>
 	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get
 			' ToList builds a new list; adding to or removing from it leaves RndvCnLang
 			' unchanged.

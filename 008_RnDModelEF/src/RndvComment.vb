@@ -50,7 +50,7 @@ Partial Public Class RndvComment
 	<IgnoreSerialization>
 	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get
 			' A new list each call; changes to it do not reach RndvCommentLang.
 			Return Me.RndvCommentLang.Cast(Of ILanguageEntity).ToList

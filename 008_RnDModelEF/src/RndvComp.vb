@@ -74,7 +74,7 @@ Public Class RndvComp
 	<IgnoreSerialization>
 	Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get
 			' ToList builds a new list, so adding to or removing from this view leaves
 			' RndvCompLang unchanged.
@@ -90,14 +90,14 @@ Public Class RndvComp
 	End Sub
 
 	<EntityKey(1)>
-	Public Property ID As Decimal Implements IHasNumericId.ID
+	Public Property ID As Decimal Implements IHasNumericId.ID, IConfEntityWithNumericId.ID
 
 	Property VERSION As Decimal Implements IConfEntityWithNumericId.VERSION
 
-	<Obsolete> Public Property SHORT_DESC_COMPUTED As String Implements IHasDescriptions.SHORT_DESC_COMPUTED
-	<Obsolete> Public Property SHORT_DESC_MAIN As String Implements IHasLanguageEntity.SHORT_DESC_MAIN
-	<Obsolete> Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
-	<Obsolete> Public Property DESCRIPTION_MAIN As String Implements IHasLanguageEntity.DESCRIPTION_MAIN
+	<Obsolete> Public Property SHORT_DESC_COMPUTED As String
+	<Obsolete> Public Property SHORT_DESC_MAIN As String
+	<Obsolete> Public Property DESCRIPTION_COMPUTED As String
+	<Obsolete> Public Property DESCRIPTION_MAIN As String
 
 	'*** System attributes
 	Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
@@ -105,7 +105,7 @@ Public Class RndvComp
 	Public Property SS As Nullable(Of Decimal) Implements IStatusChangingEntity.SS
 
 	'*** DEACTIVATING ATTRIBUTES
-	<Obsolete> Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+	<Obsolete> Public Property ACTIVE_STR As String
 	''' <summary>
 	''' The string column below is the stored form, and this typed view is left out of
 	''' serialization.
@@ -120,9 +120,9 @@ Public Class RndvComp
 		End Set
 	End Property
 
-	<Obsolete> Public Property ALLOW_MODIFY_STR As String Implements IAssignableToWorkspace.ALLOW_MODIFY_STR
+	<Obsolete> Public Property ALLOW_MODIFY_STR As String
 	<IgnoreSerialization>
-	Public Property ALLOW_MODIFY As AllowModify Implements IAssignableToWorkspace.ALLOW_MODIFY
+	Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
 		Get
 			Return ConvertAllowModify(ALLOW_MODIFY_STR)
 		End Get
@@ -133,15 +133,15 @@ Public Class RndvComp
 
 	Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
 	Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
-	Public Property SOURCE_CP As Nullable(Of Decimal) Implements ITransferableEntityWithVersioning.SOURCE_CP
-	Public Property SOURCE_VERSION As Nullable(Of Decimal) Implements ITransferableEntityWithVersioning.SOURCE_VERSION
-	Public Property REC_CP As Nullable(Of Decimal) Implements ITransferableEntityWithVersioning.REC_CP
-	Public Property REC_VERSION As Nullable(Of Decimal) Implements ITransferableEntityWithVersioning.REC_VERSION
-	Public Property DECLARED As Boolean Implements ITransferableEntityWithVersioning.DECLARED
-	Public Property REC_FACTOR As Nullable(Of Decimal) Implements ITransferableEntityWithVersioning.REC_FACTOR
+	Public Property SOURCE_CP As Nullable(Of Decimal)
+	Public Property SOURCE_VERSION As Nullable(Of Decimal)
+	Public Property REC_CP As Nullable(Of Decimal)
+	Public Property REC_VERSION As Nullable(Of Decimal)
+	Public Property DECLARED As Boolean
+	Public Property REC_FACTOR As Nullable(Of Decimal)
 
 	'***** TRANSFERRED Object
-	<Obsolete> Public Property TRANSFERRED_STR As String Implements ITransferableEntityWithVersioning.TRANSFERRED_STR
+	<Obsolete> Public Property TRANSFERRED_STR As String
 	<IgnoreSerialization>
 	Public Property TRANSFERRED As NullableBool Implements ITransferableEntityWithVersioning.TRANSFERRED
 		Get
@@ -151,10 +151,10 @@ Public Class RndvComp
 			TRANSFERRED_STR = value.GetDescription
 		End Set
 	End Property
-	Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithVersioning.UNIQUE_ID
+	Public Property UNIQUE_ID As Decimal
 
-	<Obsolete> Public Property LOG_HS_STR As String Implements ITransferableEntityWithVersioning.LOG_HS_STR
-	Public Property LOG_HS As NullableBool Implements ITransferableEntityWithVersioning.LOG_HS
+	<Obsolete> Public Property LOG_HS_STR As String
+	Public Property LOG_HS As NullableBool
 		Get
 			Return ConvertNullableBool(LOG_HS_STR)
 		End Get
@@ -176,7 +176,7 @@ Public Class RndvComp
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements IConfigurationalEntityWithSequence.WHAT
+	Public Property WHAT As String Implements IConfigurationalEntityWithSequence.WHAT, IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -189,9 +189,9 @@ Public Class RndvComp
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IConfigurationalEntityWithSequence.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IConfigurationalEntityWithSequence.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements IConfigurationalEntityWithSequence.EV_SEQ
+	Public Property EV_SEQ As Decimal Implements IConfigurationalEntityWithSequence.EV_SEQ, IAuditable.EV_SEQ
 	''' <summary>
 	''' History is enabled by default for every new instance.
 	''' </summary>

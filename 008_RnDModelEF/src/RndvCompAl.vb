@@ -41,7 +41,7 @@ Public Class RndvCompAl
     ''' <summary>
     ''' Defaults to True. Clearing it turns off history logging for this record only.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -6,7 +6,7 @@ Imports RnD.Common.History
 <Model.EF.Attributes.HistoryTable(GetType(RndvCompHs)), Model.EF.Attributes.HistoryDetails(GetType(RndvCompAuHsDetails))>
 Partial Public Class RndvCompAu
     Inherits BaseEntity
-    Implements Interfaces.IFilterableEntity, Interfaces.IHasLocalizableValue, Interfaces.IAttributeEntity, IAuditable, Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
     Sub New()
         ' Copies whatever VALUE_COMPUTED holds at construction; later assignments go through its
@@ -16,7 +16,7 @@ Partial Public Class RndvCompAu
         RndvCompAuLang = New HashSet(Of RndvCompAuLang)
     End Sub
   
-    Private ReadOnly Property ConfigurationalEntity As Interfaces.IParentOfFilterableEntity Implements Interfaces.IFilterableEntity.ConfigurationalEntity
+    Private ReadOnly Property ConfigurationalEntity As Common.Interfaces.IParentOfFilterableEntity Implements Common.Interfaces.IFilterableEntity.ConfigurationalEntity
         Get
             Return RndvAu
         End Get
@@ -28,7 +28,7 @@ Partial Public Class RndvCompAu
     ''' <summary>
     ''' Reads and writes only VALUE_MAIN; unlike RndvIpAu, no language delegate is consulted here.
     ''' </summary>
-    Public Property VALUE As String Implements Interfaces.IAttributeEntity.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IAttributeEntity.VALUE, Common.Interfaces.IHasLocalizableValue.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -39,35 +39,36 @@ Partial Public Class RndvCompAu
         End Set
     End Property
 
-    Private ReadOnly Property Format As String Implements Interfaces.IEntityWithFormat.Format
+    Private ReadOnly Property Format As String Implements Common.Interfaces.IEntityWithFormat.Format
         Get
             ' Empty string, not Nothing, when the parent attribute is not loaded.
             Return If(RndvAu IsNot Nothing, RndvAu.FORMAT, String.Empty)
         End Get
     End Property
 
-    <Model.EF.Attributes.IgnoreSerialization> Private Property AddLanguageInstanceDelegate As Interfaces.AddLanguageInstance Implements Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
+    <Model.EF.Attributes.IgnoreSerialization> Private Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' ToList returns a new list, so adding to it does not change RndvCompAuLang; use
             ' AttachLanguageEntity instead.
-            Return RndvCompAuLang.Cast(Of Interfaces.ILanguageEntity)().ToList()
+            Return RndvCompAuLang.Cast(Of Common.Interfaces.ILanguageEntity)().ToList()
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(aLangEntity As Interfaces.ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         ' Nothing is ignored; any type other than RndvCompAuLang fails the DirectCast with
         ' InvalidCastException.
         If aLangEntity IsNot Nothing Then RndvCompAuLang.Add(DirectCast(aLangEntity, RndvCompAuLang))
     End Sub
 
+    Public Property CP As Decimal
     ''' <summary>
     ''' Key order is ROOT_PARENT_ID, VERSION, AUSEQ, AU_VERSION, AU, which differs from declaration
     ''' order.
     ''' </summary>
     <Model.EF.Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
 		Get
 			Return _CP
 		End Get
@@ -76,8 +77,9 @@ Partial Public Class RndvCompAu
 		End Set
 	End Property
 
+    Private _VERSION As Decimal
     <Model.EF.Attributes.EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntity.VERSION
+    Public Property VERSION As Decimal
 		Get
 			Return _VERSION
 		End Get
@@ -87,20 +89,21 @@ Partial Public Class RndvCompAu
 	End Property
 
     <Model.EF.Attributes.EntityKey(5)>
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
 
     <Model.EF.Attributes.EntityKey(4)>
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
     <Model.EF.Attributes.EntityKey(3)>
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     ''' <summary>
     ''' Use VALUE property instead!
     ''' </summary>
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements Interfaces.IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
 		Get
 			Return _VALUE_COMPUTED
 		End Get
@@ -109,11 +112,12 @@ Partial Public Class RndvCompAu
             VALUE_COMPUTED_TEMP = value
         End Set
     End Property
+    Private _VALUE_MAIN As String
     ''' <summary>
     ''' Use VALUE property instead!
     ''' </summary>
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements Interfaces.IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
 		Get
 			Return _VALUE_MAIN
 		End Get
@@ -123,7 +127,7 @@ Partial Public Class RndvCompAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -136,14 +140,14 @@ Partial Public Class RndvCompAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     <Ignore(GetType(Add))>
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -101,7 +101,7 @@ Partial Public Class RndvContact
     ''' Uses the same text mapping as the flags above, but through the AllowModify enum rather than
     ''' NullableBool.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -150,7 +150,7 @@ Partial Public Class RndvContact
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasWhat.WHAT
+    Public Property WHAT As String Implements IHasWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -162,9 +162,9 @@ Partial Public Class RndvContact
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>

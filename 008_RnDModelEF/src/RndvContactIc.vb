@@ -71,7 +71,7 @@ Public Class RndvContactIc
         End Set
     End Property
 
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements RnD.Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             ' ToList builds a new list on every call, so adding to or removing from the result
             ' never changes RndvContactIcLang.
@@ -221,7 +221,7 @@ Public Class RndvContactIc
     ''' ALLOW_MODIFY is kept as its description string in ALLOW_MODIFY_STR and parsed back on each
     ''' read.
     ''' </summary>
-    Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Common.Interfaces.IEntityWithLastComment.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements RnD.Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get

@@ -38,7 +38,7 @@ Partial Public Class RndvContactIi
   Private Property IIVALUE_COMPUTED_TEMP As String
 
   <Attributes.IgnoreTrack>
-  Public Property VALUE As String Implements IEntityWithValue(Of String).Value
+  Public Property VALUE As String Implements IEntityWithValue(Of String).Value, IHasLocalizableValue.VALUE
     Get
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
         Return IIVALUE_COMPUTED_TEMP
@@ -93,7 +93,7 @@ Partial Public Class RndvContactIi
   Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
   ' Liste für die Language-Entities vom Typ ILanguageEntity
-  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
     Get
       ' Returns a new list on each call; adding to it does not change RndvContactIiLang.
       Return RndvContactIiLang.Cast(Of ILanguageEntity).ToList

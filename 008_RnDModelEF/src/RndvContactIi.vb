@@ -116,7 +116,7 @@ Partial Public Class RndvContactIi
   End Property
   <Obsolete>
   Public Property ALLOW_MODIFY_STR As String
-  Public Property ALLOW_MODIFY As AllowModify
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       Return EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
     End Get
@@ -126,7 +126,7 @@ Partial Public Class RndvContactIi
   End Property
   <Obsolete>
   Public Property ACTIVE_STR As String
-  Public Property ACTIVE As NullableBool
+  Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
     Get
       Return EF.Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)
     End Get
@@ -134,11 +134,11 @@ Partial Public Class RndvContactIi
       ACTIVE_STR = value.GetDescription
     End Set
   End Property
-  Public Property LC As Nullable(Of Decimal) Implements ILifecycleEntity.LC
+  Public Property LC As Nullable(Of Decimal) Implements ILifecycleEntity.LC, IEntityWithLifecycle.LC
 
-  Public Property LC_VERSION As Nullable(Of Decimal) Implements ILifecycleEntity.LC_VERSION
+  Public Property LC_VERSION As Nullable(Of Decimal) Implements ILifecycleEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
 
-  Public Property SS As Nullable(Of Decimal)
+  Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
   <Obsolete>
   Public Property COMMENT_REQUIRED_STR As String
   Public Property COMMENT_REQUIRED As NullableBool
@@ -172,7 +172,7 @@ Partial Public Class RndvContactIi
   ''' </summary>
   Dim mLifeCycleEvaluationPath As List(Of Decimal?)
 
-  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
     Get
       If mLifeCycleEvaluationPath Is Nothing Then
         mLifeCycleEvaluationPath = New List(Of Decimal?)

@@ -40,7 +40,7 @@ Public Class RndvContextAc
 	End Property
 
 
-	Public Property AccessRight As AccessRight
+	Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
 		Get
 			Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
 		End Get

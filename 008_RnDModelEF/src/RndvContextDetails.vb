@@ -49,7 +49,7 @@ Partial Public Class RndvContextDetails
 	<IgnoreSerialization>
 	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get
 			' Returns a copy; editing it leaves RndvContextDetailsLang unchanged.
 			Return Me.RndvContextDetailsLang.Cast(Of ILanguageEntity).ToList
@@ -94,11 +94,11 @@ Partial Public Class RndvContextDetails
 	''' description there, so both sides must stay in step.
 	''' </summary>
 	<IgnoreSerialization>
-	Public Property IS_MANDATORY As Enums.NullableBool
+	Public Property IS_MANDATORY As Common.Enums.NullableBool
 		Get
 			Return Enums.EdmFunctions.ConvertNullableBool(Me.IS_MANDATORY_STR)
 		End Get
-		Set(Value As Enums.NullableBool)
+		Set(Value As Common.Enums.NullableBool)
 			Me.IS_MANDATORY_STR = Value.GetDescription
 		End Set
 	End Property

@@ -36,7 +36,7 @@ Public Class RndvRtClLang : Inherits BaseEntity : Implements ILanguageEntity, IE
     ''' This is the loaded parent navigation. It is Nothing when the parent has not been loaded
     ''' or attached.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvRtCl
         End Get
@@ -45,7 +45,7 @@ Public Class RndvRtClLang : Inherits BaseEntity : Implements ILanguageEntity, IE
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IHistory.WHAT
+    Public Property WHAT As String Implements IHistory.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -58,9 +58,9 @@ Public Class RndvRtClLang : Inherits BaseEntity : Implements ILanguageEntity, IE
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHistory.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 
@@ -122,7 +122,7 @@ Public Class RndvScLang : Inherits BaseEntity : Implements ILanguageEntity, IEnt
     ''' This does not implement any interface member. It only exposes the RndvSc navigation,
     ''' which is Nothing until loaded.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvSc
         End Get
@@ -159,7 +159,7 @@ Public Class RndvScAuLang : Inherits BaseEntity : Implements ILanguageEntityHasV
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvScAu
         End Get
@@ -225,7 +225,7 @@ Public Class RndvScIcLang : Inherits BaseEntity : Implements ILanguageEntity, IE
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvScIc
         End Get
@@ -266,7 +266,7 @@ Public Class RndvScIcAuLang : Inherits BaseEntity : Implements ILanguageEntityHa
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvScIcAu
         End Get
@@ -324,7 +324,7 @@ Public Class RndvScIiLang : Inherits BaseEntity : Implements ILanguageEntityHasV
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvScIi
         End Get
@@ -384,7 +384,7 @@ Public Class RndvScMeLang : Inherits BaseEntity : Implements ILanguageEntityHasV
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvScMe
         End Get

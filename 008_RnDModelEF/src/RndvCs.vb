@@ -85,7 +85,7 @@ Partial Public Class RndvCs
 	<IgnoreSerialization>
 	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get
 			' ToList returns a snapshot; changes to it do not reach RndvCsLang.
 			Return Me.RndvCsLang.Cast(Of ILanguageEntity).ToList

@@ -21,7 +21,7 @@ Partial Public Class RndvCsAu
   ''' <summary>
   ''' field for localizable values in case when config is not defined
   ''' </summary>
-  Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       ' Always returns VALUE_MAIN, whether or not a language delegate is set.
       Return VALUE_MAIN
@@ -48,6 +48,7 @@ Partial Public Class RndvCsAu
     End Get
   End Property
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   ''' <summary>
   ''' Add Language instance to list
   ''' </summary>
@@ -85,11 +86,12 @@ Partial Public Class RndvCsAu
     End If
   End Sub
 
+  Public Property CS As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'CS'
   ''' </summary>
   <EntityKey(1)>
-  Public Property ROOT_PARENT_ID As Decimal
+  Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     Get
       ' Key part 1, stored in the _CS field.
       Return _CS
@@ -99,14 +101,15 @@ Partial Public Class RndvCsAu
     End Set
   End Property
 
-  Public Property AU As Decimal
+  Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-  Public Property AU_VERSION As Decimal
+  Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-  Public Property AUSEQ As Decimal
+  Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 #End Region
 
+  Private _VALUE_COMPUTED As String
   ''' <summary>
   ''' before inserting the AU value must be looked up as language depending and need to be validated. If invalid for language it will be replaced with a default value.
   ''' This value can be: <br />
@@ -128,6 +131,7 @@ Partial Public Class RndvCsAu
     End Set
   End Property
 
+  Private _VALUE_MAIN As String
   ''' <summary>
   ''' Stores the raw processed value of the value of VALUE_COMPUTED into the default Base language, not the real Main Language.
   ''' </summary>

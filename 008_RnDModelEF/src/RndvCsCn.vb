@@ -74,6 +74,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   ''' <summary>
   ''' Add Language instance to list
   ''' </summary>
@@ -110,6 +111,7 @@ Partial Public Class RndvCsCn
     End If
   End Sub
 
+  Private _CS As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'CS'
   ''' </summary>
@@ -123,6 +125,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Private _CN As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'CN'
   ''' </summary>
@@ -138,6 +141,7 @@ Partial Public Class RndvCsCn
 
 #Region "Localization"
 
+  Private _CN_SHORT_DESC_COMPUTED As String
   ''' <summary>
   ''' before inserting the CN_SHORT_DESC value must be looked up as language depending and need to be validated. If invalid for language it will be replaced with a default value.
   ''' This value can be: <br />
@@ -156,6 +160,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Private _CN_SHORT_DESC_MAIN As String
   ''' <summary>
   ''' Stores the raw processed value of the value of CN_SHORT_DESC_COMPUTED into the default Base language, not the real Main Language.
   ''' </summary>
@@ -169,6 +174,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Private _CNSEQ As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'CNSEQ'
   ''' </summary>
@@ -182,6 +188,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Private _VALUE_COMPUTED As String
   ''' <summary>
   ''' before inserting the VALUE value must be looked up as language depending and need to be validated. If invalid for language it will be replaced with a default value.
   ''' This value can be: <br />
@@ -203,6 +210,7 @@ Partial Public Class RndvCsCn
     End Set
   End Property
 
+  Private _VALUE_MAIN As String
   ''' <summary>
   ''' Stores the raw processed value of the value of VALUE_COMPUTED into the default Base language, not the real Main Language.
   ''' </summary>

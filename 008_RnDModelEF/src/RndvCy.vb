@@ -62,7 +62,7 @@ Partial Public Class RndvCy
   ''' Short description text.
   ''' </summary>
   <Obsolete("Use the SHORT_DESC_COMPUTED or the SHORT_DESC_MAIN instead. This property remains only for backward compatibility.")>
-  Public Property SHORT_DESC As String
+  Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
     Get
       ' With a language delegate attached the getter returns the computed text; without one it
       ' returns the main text. The value read back therefore depends on whether a delegate is
@@ -279,6 +279,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   ''' <summary>
   ''' While this is Nothing, every localized getter reads the _MAIN value and every setter writes
   ''' _MAIN directly.
@@ -310,6 +311,7 @@ Partial Public Class RndvCy
     End If
   End Sub
 
+  Public Property CY As Decimal
   ''' <summary>
   ''' ID reads and writes _CY, so ID and _CY always hold the same key value.
   ''' </summary>
@@ -346,11 +348,11 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property VERSION As Decimal Implements RnD.Common.Interfaces.IHasVersion.VERSION
-  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_FROM
-  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_TILL
+  Public Property VERSION As Decimal Implements RnD.Common.Interfaces.IHasVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
+  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_FROM, IEntityWithEffectiveDates.EFFECTIVE_FROM
+  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_TILL, IEntityWithEffectiveDates.EFFECTIVE_TILL
   Private _DESCRIPTION_MAIN As String
-  <Obsolete()> Public Property DESCRIPTION_MAIN As String Implements RnD.Common.Interfaces.IHasDescriptions.DESCRIPTION_MAIN
+  <Obsolete()> Public Property DESCRIPTION_MAIN As String
     Get
       Return _DESCRIPTION_MAIN
     End Get
@@ -360,7 +362,7 @@ Partial Public Class RndvCy
   End Property
 
   Private _DESCRIPTION_COMPUTED As String
-  <Obsolete()> Public Property DESCRIPTION_COMPUTED As String Implements RnD.Common.Interfaces.IHasDescriptions.DESCRIPTION_COMPUTED
+  <Obsolete()> Public Property DESCRIPTION_COMPUTED As String
     Get
       Return _DESCRIPTION_COMPUTED
     End Get
@@ -587,7 +589,7 @@ Partial Public Class RndvCy
   ''' <summary>
   ''' A ThreeState kept as text in INHERIT_AU_STR and converted by EdmFunctions.ConvertThreeState.
   ''' </summary>
-  Public Property INHERIT_AU As ThreeState
+  Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
     Get
       Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
     End Get
@@ -596,7 +598,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property LAST_COMMENT As String
+  Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
   Public Property CY_CLASS As String
   Private _LOG_HS_STR As String
   <Obsolete()> Public Property LOG_HS_STR As String
@@ -634,7 +636,7 @@ Partial Public Class RndvCy
   ''' Part of IDeactivatableEntity together with ACTIVE. Both are parsed from their _STR columns
   ''' on every read.
   ''' </summary>
-  Public Property ALLOW_MODIFY As AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
     End Get
@@ -662,9 +664,9 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property LC As Nullable(Of Decimal) Implements IConfigurationalEntityWithVersioning.LC
-  Public Property LC_VERSION As Nullable(Of Decimal) Implements IConfigurationalEntityWithVersioning.LC_VERSION
-  Public Property SS As Nullable(Of Decimal) Implements IConfigurationalEntityWithVersioning.SS
+  Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+  Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+  Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
   Private _AR_STR As String
   <Obsolete()> Public Property AR_STR As String
     Get
@@ -679,7 +681,7 @@ Partial Public Class RndvCy
   ''' This is the single storage point for the access right. The private AccessRight member above
   ''' forwards here.
   ''' </summary>
-  Public Property AR As RnD.Common.Enums.AccessRight Implements IEntityWithAccessRights.AR
+  Public Property AR As RnD.Common.Enums.AccessRight
     Get
       Return EdmFunctions.ConvertAccessRight(AR_STR)
     End Get
@@ -688,7 +690,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property UNIQUE_ID As Decimal Implements ITransferableEntity.UNIQUE_ID
+  Public Property UNIQUE_ID As Decimal
   Private _TRANSFERRED_STR As String
   <Obsolete()> Public Property TRANSFERRED_STR As String
     Get
@@ -728,7 +730,7 @@ Partial Public Class RndvCy
   ''' </summary>
   Private Property mWHAT As String
 
-  Property WHAT As String Implements IEntityWithLifecycle.WHAT
+  Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -742,7 +744,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
   Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
   Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

@@ -44,7 +44,7 @@ Public Class RndvCyAc
 		End Set
 	End Property
 
-	Public Property AccessRight As AccessRight
+	Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
 		Get
 			Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
 		End Get

@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvCyAuHsDetails))>
 Partial Public Class RndvCyAu
   Inherits BaseEntity
-  Implements Interfaces.IHasLocalizableValue, Interfaces.IAttributeEntity, IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IEntityWithFormat
+  Implements Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithFormat
 
   ''' <summary>
   ''' temp value of VALUE_COMPUTED, for replacement of localized values if exist.
@@ -32,7 +32,7 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' field for localizable values in case when config is not defined
   ''' </summary>
-  Public Property VALUE As String Implements Interfaces.IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       ' Always returns VALUE_MAIN, whether or not a language delegate is set.
       Return VALUE_MAIN
@@ -47,7 +47,7 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' Returns the format of the related AU, or an empty string if there is none.
   ''' </summary>
-  Private ReadOnly Property IEntityWithFormat_Format As String Implements Interfaces.IEntityWithFormat.Format
+  Private ReadOnly Property IEntityWithFormat_Format As String Implements Common.Interfaces.IEntityWithFormat.Format
     Get
       If RndvAu IsNot Nothing Then
         Return RndvAu.FORMAT
@@ -58,15 +58,16 @@ Partial Public Class RndvCyAu
     End Get
   End Property
 
+  Public Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
   ''' <summary>
   ''' Add Language instance to list
   ''' </summary>
   <IgnoreSerialization>
-  Private Property UpdateLanguageInstanceDelegate As Interfaces.AddLanguageInstance Implements Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
+  Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
     Get
       Return _AddLanguageInstanceDelegate
     End Get
-    Set(value As Interfaces.AddLanguageInstance)
+    Set(value As Common.Interfaces.AddLanguageInstance)
       _AddLanguageInstanceDelegate = value
     End Set
   End Property
@@ -74,10 +75,10 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' Returns language instances
   ''' </summary>
-  Friend ReadOnly Property LanguageView As ICollection(Of Interfaces.ILanguageEntity) Implements Interfaces.IHasLanguageEntity.LanguageView
+  Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
     Get
       ' A new list is built per call, so adding to it leaves RndvCyAuLang unchanged.
-      Return Me.RndvCyAuLang.Cast(Of Interfaces.ILanguageEntity).ToList
+      Return Me.RndvCyAuLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList
     End Get
   End Property
 
@@ -85,7 +86,7 @@ Partial Public Class RndvCyAu
   ''' attaching the language instance
   ''' </summary>
   ''' <param name="aLangEntity"></param>
-  Friend Sub AttachLanguageEntity(aLangEntity As Interfaces.ILanguageEntity) Implements Interfaces.IHasLanguageEntity.AttachLanguageEntity
+  Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.AttachLanguageEntity
     If aLangEntity IsNot Nothing Then
       ' Nothing is ignored. The argument is narrowed to RndvCyAuLang on add, so any other
       ' ILanguageEntity fails at run time.
@@ -93,11 +94,12 @@ Partial Public Class RndvCyAu
     End If
   End Sub
 
+  Public Property CY As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'CY'
   ''' </summary>
   <EntityKey(1)>
-  Public Property ROOT_PARENT_ID As Decimal
+  Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
     Get
       ' Key part 1, stored in the _CY field. VERSION is key part 2.
       Return _CY
@@ -107,6 +109,7 @@ Partial Public Class RndvCyAu
     End Set
   End Property
 
+  Private _VERSION As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'VERSION'
   ''' </summary>
@@ -120,12 +123,13 @@ Partial Public Class RndvCyAu
     End Set
   End Property
 
-  Public Property AU As Decimal
+  Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-  Public Property AU_VERSION As Decimal
+  Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-  Public Property AUSEQ As Decimal
+  Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+  Private _VALUE_COMPUTED As String
   ''' <summary>
   ''' before inserting the AU value must be looked up as language depending and need to be validated. If invalid for language it will be replaced with a default value.
   ''' This value can be: <br />
@@ -146,6 +150,7 @@ Partial Public Class RndvCyAu
     End Set
   End Property
 
+  Private _VALUE_MAIN As String
   ''' <summary>
   ''' Stores the raw processed value of the value of VALUE_COMPUTED into the default Base language, not the real Main Language.
   ''' </summary>
@@ -168,7 +173,7 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' Stands for the writable WHAT column for auditing control.
   ''' </summary>
-  Public Property WHAT As String
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -185,26 +190,26 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' Stands for WHAT description column for auditing control
   ''' </summary>
-  Public Property WHAT_DESCRIPTION As String
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
   ''' <summary>
   ''' Track sequence for Audit trail
   ''' </summary>
-  Public Property TR_SEQ As Decimal
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
 #End Region
 
   ''' <summary>
   ''' Event sequence for Audit trail
   ''' </summary>
-  Public Property EV_SEQ As Decimal
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
   ''' <summary>
   ''' If history is enabled, it updates the history table.
   ''' </summary>
-  Public Property EnableHistory As Boolean
+  Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
-  Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
     Get
       ' Returns the entity itself, so audit handling reached through IHasAuditableEntity acts on
       ' this object directly.

@@ -71,7 +71,7 @@ Imports RnD.Common.Enums
             End Get
         End Property
 
-        Public Overrides Property DESCRIPTION As String
+        Public Overrides Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
             Get
                 ' When a language delegate is attached, reads come from the computed value and
                 ' never from DESCRIPTION_MAIN, even if DESCRIPTION_MAIN was changed directly.
@@ -146,7 +146,7 @@ Imports RnD.Common.Enums
 
         Private _DESCRIPTION_MAIN As String
         <Obsolete()>
-        Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+        Public Property DESCRIPTION_MAIN As String
             Get
                 Return _DESCRIPTION_MAIN
             End Get
@@ -162,7 +162,7 @@ Imports RnD.Common.Enums
         <Attributes.Filterable()>
         Public Property CREATED_BY As Nullable(Of Decimal)
 
-        Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements IAuditable.LAST_MODIFIED
+        Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
         Public Property TOOLTIP As String
 
@@ -185,10 +185,10 @@ Imports RnD.Common.Enums
 
         Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
-        Public Property SS As Nullable(Of Decimal) Implements IEntityWithStatus.SS
+        Public Property SS As Nullable(Of Decimal) Implements IEntityWithStatus.SS, IEntityWithLifecycle.SS
 
         <Attributes.Filterable()>
-        Public Property SHORT_DESC As String
+        Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
 
         Private _LOG_HS_STR As String
         <Obsolete()>
@@ -200,7 +200,7 @@ Imports RnD.Common.Enums
                 _LOG_HS_STR = value
             End Set
         End Property
-        Property LOG_HS As NullableBool Implements IHasAuditableEntity.LOG_HS
+        Property LOG_HS As NullableBool
             Get
                 ' The enum is held only as its description text in LOG_HS_STR and is converted
                 ' back on every read. Setting either property changes the other.
@@ -224,7 +224,7 @@ Imports RnD.Common.Enums
         ''' The value is stored as description text in ALLOW_MODIFY_STR and converted back to the
         ''' enum on each read.
         ''' </summary>
-        Property ALLOW_MODIFY As AllowModify
+        Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
             Get
                 Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
             End Get
@@ -285,7 +285,7 @@ Imports RnD.Common.Enums
 
         Property DATA_HASH As String
 
-        Property UNIQUE_ID As Decimal Implements IHasSequence.UNIQUE_ID
+        Property UNIQUE_ID As Decimal
 
         <Obsolete()>
         Protected Property TRANSFERRED_STR As String
@@ -318,7 +318,7 @@ Imports RnD.Common.Enums
         End Property
 
         Dim mWHAT As String
-        Property WHAT As String Implements IEntityWithLifecycle.WHAT
+        Property WHAT As String Implements IAuditable.WHAT
             Get
                 Return mWHAT
             End Get
@@ -329,18 +329,18 @@ Imports RnD.Common.Enums
             End Set
         End Property
 
-        Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+        Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-        Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
+        Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-        Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+        Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 #Region "NAVIGATION PROPERTIES"
         Public Overridable Property RndvSs As RndvSs
 
         <Attributes.AccessRightObject()>
-        Public Overridable Property RndvDcAc As ICollection(Of RndvDcAc) Implements IEntityWithAccessRights.Rights
+        Public Overridable Property RndvDcAc As ICollection(Of RndvDcAc)
 
         Public Overridable Property RndvDcTp As RndvDcTp
 
@@ -390,7 +390,7 @@ Imports RnD.Common.Enums
         ''' History logging is on by default for every new instance and must be turned off
         ''' explicitly.
         ''' </summary>
-        Property EnableHistory As Boolean = True Implements ILoggable.EnableHistory
+        Property EnableHistory As Boolean = True Implements ILoggable.EnableHistory, IAuditable.EnableHistory
 
         ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
             Get

@@ -51,6 +51,7 @@ Partial Public Class RndvDcTp
     End Set
   End Property
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   ''' <summary>
   ''' Add Language instance to list
   ''' </summary>
@@ -86,6 +87,7 @@ Partial Public Class RndvDcTp
     End If
   End Sub
 
+  Private _DC_TP As Decimal
   ''' <summary>
   ''' Version independent code for Audit trails and history table. It stands for 'DC_TP'
   ''' </summary>
@@ -101,6 +103,7 @@ Partial Public Class RndvDcTp
 
 #Region "Localization"
 
+  Private _DESCRIPTION_COMPUTED As String
   ''' <summary>
   ''' before inserting the DESCRIPTION value must be looked up as language depending and need to be validated. If invalid for language it will be replaced with a default value.
   ''' This value can be: <br />
@@ -119,6 +122,7 @@ Partial Public Class RndvDcTp
     End Set
   End Property
 
+  Private _DESCRIPTION_MAIN As String
   ''' <summary>
   ''' Stores the raw processed value of the value of DESCRIPTION_COMPUTED into the default Base language, not the real Main Language.
   ''' </summary>

@@ -131,8 +131,8 @@ Public Class RndvEn
     Public Property FR_VERSION() As Decimal Implements IHasFrom.FR_VERSION
     Public Property CREATED_BY() As System.Nullable(Of Decimal) Implements IHasCreateWithEntities.CREATED_BY
     Public Property CREATED_ON() As System.Nullable(Of DateTimeOffset) Implements IHasCreateWithEntities.CREATED_ON
-    Public Property SP() As Decimal Implements IStatusChangingEntity.SP
-    Public Property SP_VERSION() As Decimal Implements IStatusChangingEntity.SP_VERSION
+    Public Property SP() As Decimal
+    Public Property SP_VERSION() As Decimal
 
     ''' <summary>
     ''' Nullable, so an entity can exist without any lifecycle assigned.
@@ -160,10 +160,10 @@ Public Class RndvEn
         End Set
     End Property
 
-    Public Property SS() As System.Nullable(Of Decimal) Implements IDeactivatableEntity.SS
+    Public Property SS() As System.Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     <Obsolete> _
-    Public Property ALLOW_MODIFY_STR() As String Implements IDeactivatableEntity.ALLOW_MODIFY_STR
+    Public Property ALLOW_MODIFY_STR() As String
         Get
             Return _ALLOW_MODIFY_STR
         End Get
@@ -176,7 +176,7 @@ Public Class RndvEn
     ''' the enum value's description, so changing a description changes the text written to the
     ''' column.
     ''' </summary>
-    Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -186,7 +186,7 @@ Public Class RndvEn
     End Property
 
     <Obsolete> _
-    Public Property ACTIVE_STR() As String Implements IDeactivatableEntity.ACTIVE_STR
+    Public Property ACTIVE_STR() As String
         Get
             Return _ACTIVE_STR
         End Get
@@ -207,7 +207,7 @@ Public Class RndvEn
     End Property
 
     <Obsolete> _
-    Public Property LOG_HS_STR() As String Implements IHasAuditableEntity.LOG_HS_STR
+    Public Property LOG_HS_STR() As String
         Get
             Return _LOG_HS_STR
         End Get
@@ -218,7 +218,7 @@ Public Class RndvEn
     ''' <summary>
     ''' Same mapping as ALLOW_MODIFY, over the LOG_HS_STR column.
     ''' </summary>
-    Public Property LOG_HS() As RnD.Common.Enums.NullableBool Implements IHasAuditableEntity.LOG_HS
+    Public Property LOG_HS() As RnD.Common.Enums.NullableBool
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(LOG_HS_STR)
         End Get
@@ -232,7 +232,7 @@ Public Class RndvEn
     Public Property LAST_COMMENT() As String Implements IEntityWithLastComment.LAST_COMMENT
 
     <Obsolete> _
-    Public Property AR_STR() As String Implements IEntityWithAccessRights.AR_STR
+    Public Property AR_STR() As String
         Get
             Return _AR_STR
         End Get
@@ -243,7 +243,7 @@ Public Class RndvEn
     ''' <summary>
     ''' Same mapping as ALLOW_MODIFY, over the AR_STR column.
     ''' </summary>
-    Public Property AR() As AccessRight Implements IEntityWithAccessRights.AR
+    Public Property AR() As AccessRight
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -253,7 +253,7 @@ Public Class RndvEn
     End Property
 
     <Obsolete> _
-    Public Property ALLOW_ANY_IP_STR() As String Implements IEntityWithAccessRights.ALLOW_ANY_IP_STR
+    Public Property ALLOW_ANY_IP_STR() As String
         Get
             Return _ALLOW_ANY_IP_STR
         End Get
@@ -264,7 +264,7 @@ Public Class RndvEn
     ''' <summary>
     ''' Same mapping as ALLOW_MODIFY, over the ALLOW_ANY_IP_STR column.
     ''' </summary>
-    Public Property ALLOW_ANY_IP() As RnD.Common.Enums.NullableBool Implements IEntityWithAccessRights.ALLOW_ANY_IP
+    Public Property ALLOW_ANY_IP() As RnD.Common.Enums.NullableBool
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(ALLOW_ANY_IP_STR)
         End Get
@@ -294,7 +294,7 @@ Public Class RndvEn
 #Region "IWhatEntity Implementation"
     Private Property mWHAT As String
 
-    Public Property WHAT() As String Implements IWhatEntity.WHAT
+    Public Property WHAT() As String Implements IWhatEntity.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -307,12 +307,12 @@ Public Class RndvEn
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String Implements IWhatEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements IWhatEntity.TR_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IWhatEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IWhatEntity.TR_SEQ, IAuditable.TR_SEQ
 #End Region
 
 #Region "IEntityWithLifecycle Implementation"
-    Public Property EV_SEQ() As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
 #Region "IAuditable Implementation"

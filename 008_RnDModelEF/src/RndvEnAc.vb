@@ -17,11 +17,11 @@ Public Class RndvEnAc
 
     <Attributes.EntityKey(1)>
     Public Property EN As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     <Obsolete()>
-    Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

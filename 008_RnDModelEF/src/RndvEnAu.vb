@@ -37,7 +37,7 @@ Partial Public Class RndvEnAu
             End Get
         End Property
 
-        Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+        Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
             Get
                 ' GetOrAdd is keyed by type name, so the first mapping cached for this type is
                 ' kept. The language VALUE maps to the definition language's DEFAULT_VALUE.
@@ -45,7 +45,7 @@ Partial Public Class RndvEnAu
             End Get
         End Property
 
-        Public Property VALUE As String
+        Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
             Get
                 If UpdateLanguageInstanceDelegate IsNot Nothing Then
                     ' While a language delegate is set, the setter does not write VALUE_MAIN, so
@@ -81,6 +81,7 @@ Partial Public Class RndvEnAu
             End Get
         End Property
 
+        Public Property AddLanguageInstanceDelegate As AddLanguageInstance
         <IgnoreSerialization>
         Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
             Get
@@ -91,7 +92,7 @@ Partial Public Class RndvEnAu
             End Set
         End Property
 
-        Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+        Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
             Get
                 ' This returns a new list, so adding to it does not change RndvEnAuLang. Use
                 ' AttachLanguageEntity to add.
@@ -108,6 +109,7 @@ Partial Public Class RndvEnAu
 
         End Sub
 
+        Public Property EN As Decimal
         ''' <summary>
         ''' ROOT_PARENT_ID reads and writes the _EN field.
         ''' </summary>
@@ -121,14 +123,15 @@ Partial Public Class RndvEnAu
             End Set
         End Property
 
-        Public Property AU As Decimal
+        Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-        Public Property [AU_VERSION] As Decimal
+        Public Property [AU_VERSION] As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-        Public Property [AUSEQ] As Decimal Implements Interfaces.IAttributeEntity.AUSEQ
+        Public Property [AUSEQ] As Decimal Implements Common.Interfaces.IAttributeEntity.AUSEQ
 
+        Private _VALUE_COMPUTED As String
         <Obsolete>
-        Public Property VALUE_COMPUTED As String Implements Interfaces.IHasLocalizableValue.VALUE_COMPUTED
+        Public Property VALUE_COMPUTED As String
             Get
                 Return _VALUE_COMPUTED
             End Get
@@ -139,8 +142,9 @@ Partial Public Class RndvEnAu
         End Set
     End Property
 
+        Private _VALUE_MAIN As String
         <Obsolete>
-        Public Property VALUE_MAIN As String Implements Interfaces.IHasLocalizableValue.VALUE_MAIN
+        Public Property VALUE_MAIN As String
             Get
                 Return _VALUE_MAIN
             End Get
@@ -150,7 +154,7 @@ Partial Public Class RndvEnAu
     End Property
 
         Private Property mWHAT As String
-        Public Property WHAT As String Implements IAttributeEntity.WHAT
+        Public Property WHAT As String Implements IAuditable.WHAT
             Get
                 Return mWHAT
             End Get
@@ -163,11 +167,11 @@ Partial Public Class RndvEnAu
             End Set
         End Property
 
-        Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
+        Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-        Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
+        Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-        Public Property EV_SEQ As Decimal
+        Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
         Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

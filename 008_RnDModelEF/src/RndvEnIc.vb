@@ -231,7 +231,7 @@ Public Class RndvEnIc
   ''' <summary>
   '''  Only used by other modules than Model
   ''' </summary>
-  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
     Get
       ' This is a copy. Changes must go through AttachLanguageEntity to reach RndvEnIcLang.
       Return RndvEnIcLang.Cast(Of ILanguageEntity)().ToList()
@@ -380,7 +380,7 @@ Public Class RndvEnIc
       _ALLOW_MODIFY_STR = value
     End Set
   End Property
-  Public Property ALLOW_MODIFY As AllowModify
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
     End Get
@@ -390,7 +390,7 @@ Public Class RndvEnIc
   End Property
   Private _ACTIVE_STR As String
   <Obsolete()>
-  Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+  Public Property ACTIVE_STR As String
     Get
       Return _ACTIVE_STR
     End Get
@@ -414,11 +414,11 @@ Public Class RndvEnIc
   Public Property LC As Decimal? Implements IStatusChangingEntity.LC
   Public Property LC_VERSION As Decimal? Implements IStatusChangingEntity.LC_VERSION
   Public Property SS As Decimal? Implements IStatusChangingEntity.SS
-  Public Property UNIQUE_ID As Decimal Implements IInfoCardEntity.UNIQUE_ID
-  Public Property IMG_LINK As String Implements IInfoCardEntity.IMG_LINK
+  Public Property UNIQUE_ID As Decimal
+  Public Property IMG_LINK As String
   Private _AR_STR As String
   <Obsolete()>
-  Public Property AR_STR As String Implements IEntityWithAccessRights.AR_STR
+  Public Property AR_STR As String
     Get
       Return _AR_STR
     End Get
@@ -430,7 +430,7 @@ Public Class RndvEnIc
   ''' AR is string-backed as well. The interface's AccessRight member is an alias for this same
   ''' property.
   ''' </summary>
-  Public Property AR As AccessRight Implements Common.Interfaces.IEntityWithAccessRights.AR
+  Public Property AR As AccessRight
     Get
       Return EdmFunctions.ConvertAccessRight(AR_STR)
     End Get
@@ -453,7 +453,7 @@ Public Class RndvEnIc
   ''' The setter is not a plain assignment. Reading WHAT back after setting it can return the
   ''' earlier value.
   ''' </summary>
-  Public Property WHAT As String Implements IEventRules.WHAT
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -467,9 +467,9 @@ Public Class RndvEnIc
 
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
   Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get

@@ -25,14 +25,14 @@ Public Class RndvEnIcAc
     Public Property IC As Decimal
     <Attributes.EntityKey(3)>
     Public Property ICNODE As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     ''' <summary>
     ''' The setter is protected, so outside code can change this text only through AccessRight.
     ''' </summary>
     <Obsolete()>
-    Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

@@ -43,7 +43,7 @@ Public Class RndvEnIcAu : Inherits BaseEntity
   Private Property VALUE_COMPUTED_TEMP As String
 
   <NotMapped>
-  Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       Return VALUE_MAIN
     End Get
@@ -67,7 +67,7 @@ Public Class RndvEnIcAu : Inherits BaseEntity
   ''' Key order is ROOT_PARENT_ID, IC, ICNODE.
   ''' </summary>
   <EntityKey(1)>
-  Public Property ROOT_PARENT_ID As Decimal
+  Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
     Get
       Return _EN
     End Get

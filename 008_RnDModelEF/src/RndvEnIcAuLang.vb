@@ -24,7 +24,7 @@ Public Class RndvEnIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
   Get
    Return RndvEnIcAu
   End Get

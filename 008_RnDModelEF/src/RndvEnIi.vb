@@ -81,7 +81,7 @@ Public Class RndvEnIi
     Private Property IIVALUE_COMPUTED_TEMP() As String = IIVALUE_COMPUTED
 
     <IgnoreTrack>
-    Public Property VALUE() As String Implements IInfoFieldEntity.IIVALUE
+    Public Property VALUE() As String Implements IInfoFieldEntity.IIVALUE, IHasLocalizableValue.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return IIVALUE_COMPUTED_TEMP
@@ -369,7 +369,7 @@ Public Class RndvEnIi
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -388,7 +388,7 @@ Public Class RndvEnIi
         End Set
     End Property
 
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -397,9 +397,9 @@ Public Class RndvEnIi
         End Set
     End Property
 
-    Public Property LC As Decimal?
-    Public Property LC_VERSION As Decimal?
-    Public Property SS As Decimal?
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _COMMENT_REQUIRED_STR As String
     <Obsolete> Public Property COMMENT_REQUIRED_STR As String
@@ -420,9 +420,9 @@ Public Class RndvEnIi
         End Set
     End Property
 
-    Public Property CALC_FORMULA As String Implements IInfoFieldEntity.CALC_FORMULA
+    Public Property CALC_FORMULA As String
     Public Property IIVALUEF As Double? Implements IInfoFieldEntity.IIVALUEF
-    Public Property IDENTIFIER As String Implements IInfoFieldEntity.IDENTIFIER
+    Public Property IDENTIFIER As String
 
     Private _AR_STR As String
     <Obsolete> Public Property AR_STR As String
@@ -466,7 +466,7 @@ Public Class RndvEnIi
     Protected mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -480,9 +480,9 @@ Public Class RndvEnIi
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default until a caller turns it off.
     ''' </summary>

@@ -42,7 +42,7 @@ Public Class RndvEnIiAc
 
     ''' <summary>Gets or sets the access right.</summary>
     ''' <returns></returns>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             ' Every read converts the stored text again, with nothing cached, so a change to
             ' AR_STR shows on the next read.

@@ -55,7 +55,7 @@ Partial Public Class RndvEnIiPsAu
     'Localization of Language Entity On Parent Entity
 #Disable Warning BC42030
     <LocalizablePropertyMapping("VALUE")>
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by the runtime type name, and the first dictionary stored for
             ' that name is kept. A new dictionary is still built on every call. It maps the
@@ -74,7 +74,7 @@ Partial Public Class RndvEnIiPsAu
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
     <LocalizablePropertyMapping("VALUE")>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, reads return the cached value (the last
             ' value set, or VALUE_COMPUTED), never VALUE_MAIN.
@@ -136,12 +136,13 @@ Partial Public Class RndvEnIiPsAu
         End If
     End Sub
 #Disable Warning BC42030
+    Public Property EN As Decimal
     ''' <summary>
     ''' The key order is EN, IC, ICNODE, IINODE, PR_SEQ. ROOT_PARENT_ID reads and writes the EN
     ''' field.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal Implements IEventRules.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _EN
         End Get
@@ -150,6 +151,7 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _IC As Decimal
     <EntityKey(2)>
     Public Property IC() As Decimal
         Get
@@ -160,6 +162,7 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _ICNODE As Decimal
     <EntityKey(3)>
     Public Property ICNODE() As Decimal
         Get
@@ -170,8 +173,9 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _IINODE As Decimal
     <EntityKey(4)>
-    Public Property IINODE() As Decimal Implements IEventRules.IINODE
+    Public Property IINODE() As Decimal
         Get
             Return _IINODE
         End Get
@@ -180,6 +184,7 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _PR_SEQ As Decimal
     <EntityKey(5)>
     Public Property PR_SEQ() As Decimal
         Get
@@ -190,10 +195,11 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _AU As Decimal
     ''' <summary>
     ''' AU, AU_VERSION and AUSEQ are not part of the entity key.
     ''' </summary>
-    Public Property AU() As Decimal
+    Public Property AU() As Decimal Implements IAttributeEntityBase.AU
         Get
             Return _AU
         End Get
@@ -203,7 +209,8 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
 
-    Public Property AU_VERSION() As Decimal
+    Private _AU_VERSION As Decimal
+    Public Property AU_VERSION() As Decimal Implements IAttributeEntityBase.AU_VERSION
         Get
             Return _AU_VERSION
         End Get
@@ -213,7 +220,8 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
 
-    Public Property AUSEQ() As Decimal
+    Private _AUSEQ As Decimal
+    Public Property AUSEQ() As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
         Get
             Return _AUSEQ
         End Get
@@ -222,8 +230,9 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED() As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED() As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -234,8 +243,9 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN() As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN() As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -262,7 +272,8 @@ Partial Public Class RndvEnIiPsAu
 
     Public Property WHAT_DESCRIPTION As String
 
-    Public Property TR_SEQ() As Decimal Implements IEventRules.TR_SEQ
+    Private _TR_SEQ As Decimal
+    Public Property TR_SEQ() As Decimal
         Get
             Return _TR_SEQ
         End Get
@@ -272,7 +283,8 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
 
-    Public Property EV_SEQ() As Decimal Implements IEventRules.EV_SEQ
+    Private _EV_SEQ As Decimal
+    Public Property EV_SEQ() As Decimal
         Get
             Return _EV_SEQ
         End Get
@@ -282,7 +294,7 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
 
-    Public Property EnableHistory As Boolean Implements IAttributeEntity.EnableHistory
+    Public Property EnableHistory As Boolean
 #Enable Warning BC42030
 
 
@@ -293,7 +305,7 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
     Public Overridable Property RndvEnIiPs As RndvEnIiPs
-    Public Overridable Property RndvAu As RndvAu Implements IHasParentLanguageEntity.ParentEntity
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overridable Property RndvEnIiPsAuLang As ICollection(Of RndvEnIiPsAuLang)
 

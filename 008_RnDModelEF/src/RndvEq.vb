@@ -396,7 +396,7 @@ Public Class RndvEq
     ''' Gets or sets the AllowModify attribute 
     ''' </summary>
     ''' <remarks>AllowModify is calculated and denormalized in the application.</remarks>
-    Public Overloads Property ALLOW_MODIFY As AllowModify Implements IEntityWithAccessRights.ALLOW_MODIFY
+    Public Overloads Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get
@@ -438,19 +438,19 @@ Public Class RndvEq
     ''' <summary>
     ''' Gets or sets the status of current revision of this entity. 
     ''' </summary>
-    Public Property SS As Decimal? Implements ICrEntity.SS
+    Public Property SS As Decimal? Implements ICrEntity.SS, IEntityWithLifecycle.SS
 
     ''' <summary>
     ''' Gets or sets the change level of current revision of this entity. 
     ''' </summary>
-    Public Property LC As Decimal? Implements ICrEntity.LC
+    Public Property LC As Decimal? Implements ICrEntity.LC, IEntityWithLifecycle.LC
 
     ''' <summary>
     ''' Gets or sets the version of change level of current revision of this entity. 
     ''' </summary>
-    Public Property LC_VERSION As Decimal? Implements ICrEntity.LC_VERSION
+    Public Property LC_VERSION As Decimal? Implements ICrEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
 
-    Public Property LAST_MODIFIED As DateTimeOffset? Implements ICrEntity.LAST_MODIFIED
+    Public Property LAST_MODIFIED As DateTimeOffset? Implements ICrEntity.LAST_MODIFIED, ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _AR_STR As String
 
@@ -477,7 +477,7 @@ Public Class RndvEq
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithoutVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private _TRANSFERRED_STR As String
 
@@ -523,7 +523,7 @@ Public Class RndvEq
     End Property
 
     <Obsolete()>
-    Public Overloads Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -539,7 +539,7 @@ Public Class RndvEq
     End Property
 
     <Obsolete()>
-    Public Overloads Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Overloads Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' Gets or Sets the Transfer Sequence
@@ -547,7 +547,7 @@ Public Class RndvEq
     ''' <remarks>Complies with IHasSequence</remarks>
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IEntityWithEffectiveDates.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History logging is on by default for every new instance and has to be switched off

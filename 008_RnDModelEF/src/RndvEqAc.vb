@@ -57,7 +57,7 @@ Public Class RndvEqAc
     ''' <summary>
     ''' Access right of this entity.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             ' Always read from AR_STR, so the enum reflects the mapped text column; unknown or
             ' empty text is handled by ConvertAccessRight.
@@ -92,7 +92,7 @@ Public Class RndvEqAc
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' Returns this same instance, so the audit fields live on the entity itself.

@@ -27,10 +27,10 @@ Partial Public Class RndvEqAu
         End Get
     End Property
 
-    Private Property VALUE_COMPUTED_TEMP As String Implements IHasLocalizableValue.VALUE_COMPUTED_TEMP
+    Private Property VALUE_COMPUTED_TEMP As String
 
     <IgnoreTrack>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate set, the value comes from the copy last loaded or assigned,
             ' not from VALUE_MAIN.
@@ -88,8 +88,9 @@ Partial Public Class RndvEqAu
 
 #Region "IEntity"
 
+    Public Property EQ As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _EQ
         End Get
@@ -99,7 +100,7 @@ Partial Public Class RndvEqAu
     End Property
 
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntity.VERSION
+    Public Property VERSION As Decimal
 
 #End Region
 
@@ -109,6 +110,7 @@ Partial Public Class RndvEqAu
 
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete("Should not be used. The property is used for db access only")>
     <IgnoreTrack>
     Public Property VALUE_COMPUTED As String
@@ -123,6 +125,7 @@ Partial Public Class RndvEqAu
         End Get
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete("Should not be used. The property is used for db access only")>
     <IgnoreTrack>
     Public Property VALUE_MAIN As String
@@ -137,7 +140,7 @@ Partial Public Class RndvEqAu
     Private Property mWHAT As String
 
     <IgnoreSerialization>
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get

@@ -78,10 +78,10 @@ Partial Public Class RndvEqCt
     ''' EQ serves as the root parent ID and the first key part.
     ''' </summary>
     <EntityKey(1)>
-    Public Property EQ As Decimal Implements IEntity.ROOT_PARENT_ID
+    Public Property EQ As Decimal
 
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntity.VERSION
+    Public Property VERSION As Decimal
 
 #End Region
 
@@ -92,6 +92,7 @@ Partial Public Class RndvEqCt
     Public Property CT As String
 
 #Region "MANUALLY_ENTERED"
+    Private _MANUALLY_ENTERED_STR As String
     <Obsolete("Should not be used. The property is used for db access only")>
     Public Property MANUALLY_ENTERED_STR As String
         Protected Set(ByVal value As String)
@@ -116,6 +117,7 @@ Partial Public Class RndvEqCt
 #End Region
 
 #Region "VALUE_S"
+    Private _VALUE_S_COMPUTED As String
     <Obsolete("Should not be used. The property is used for db access only")>
     Public Property VALUE_S_COMPUTED As String
         Protected Set(ByVal value As String)
@@ -129,6 +131,7 @@ Partial Public Class RndvEqCt
         End Get
     End Property
 
+    Private _VALUE_S_MAIN As String
     <Obsolete("Should not be used. The property is used for db access only")>
     Public Property VALUE_S_MAIN As String
         Protected Set(ByVal value As String)
@@ -158,7 +161,7 @@ Partial Public Class RndvEqCt
     Private Property mWHAT As String
 
     <IgnoreSerialization>
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get

@@ -97,7 +97,7 @@ Public Class RndvEqInt
     <EntityKey(3)>
     Public Property INTERVENTION As String
 
-    Public Property SEQ As Decimal? Implements IHasSequence.SEQ
+    Public Property SEQ As Decimal?
 
     Private _DESCRIPTION_COMPUTED As String
 
@@ -189,9 +189,9 @@ Public Class RndvEqInt
         End Set
     End Property
 
-    Public Property LAST_SCHED As DateTimeOffset?
-    Public Property LAST_VAL As String
-    Public Property LAST_CNT As Decimal
+    Public Property LAST_SCHED As DateTimeOffset? Implements IHasAssignmentFrequency.LAST_SCHED
+    Public Property LAST_VAL As String Implements IHasAssignmentFrequency.LAST_VAL
+    Public Property LAST_CNT As Decimal Implements IHasAssignmentFrequency.LAST_CNT
     Public Property SUSPEND As String
     Public Property GRACE_VAL As Decimal?
     Public Property GRACE_UNIT As String
@@ -264,7 +264,7 @@ Public Class RndvEqInt
     Public Property CUSTOM_FUNCTION_NAME As String
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -278,9 +278,9 @@ Public Class RndvEqInt
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

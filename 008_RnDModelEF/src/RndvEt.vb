@@ -146,7 +146,7 @@ Public Class RndvEt
     ''' Gets the language entities child collection.
     ''' </summary>
     ''' <remarks>Used to set the language instances that are not loaded from the database.</remarks>
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' ToList returns a new list. Adding to or removing from the result does not change
             ' RndvEtLang, so use AttachLanguageEntity to add instances.
@@ -180,12 +180,12 @@ Public Class RndvEt
     ''' Gets or sets the Entity TYPE ID
     ''' </summary>
     <EntityKey(1)>
-    Public Property ID As Decimal
+    Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
 
     ''' <summary>
     ''' Gets or sets the Version Number
     ''' </summary>
-    Public Property VERSION As Decimal Implements IHasLifeCycle.VERSION, IEntityWithVersioning.VERSION
+    Public Property VERSION As Decimal Implements IHasLifeCycle.VERSION, IEntityWithVersioning.VERSION, IConfigurationalEntityWithVersioning.VERSION
 
     ''' <summary>
     ''' This is the backing value returned by SHORT_DESC while a language delegate is attached.
@@ -278,17 +278,17 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Numeric ID
     ''' </summary>
-    Public Property LC As Decimal? Implements IHasLifeCycle.LC, IHasSchedulingEvents.LC
+    Public Property LC As Decimal? Implements IHasLifeCycle.LC, IHasSchedulingEvents.LC, IEntityWithLifecycle.LC
 
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Version
     ''' </summary>
-    Public Property LC_VERSION As Decimal? Implements IHasLifeCycle.LC_VERSION, IHasSchedulingEvents.LC_VERSION
+    Public Property LC_VERSION As Decimal? Implements IHasLifeCycle.LC_VERSION, IHasSchedulingEvents.LC_VERSION, IEntityWithLifecycle.LC_VERSION
 
     ''' <summary>
     ''' Gets or sets the Status Set Numeric ID
     ''' </summary>
-    Public Property SS As Decimal? Implements IHasLifeCycle.SS, IHasSchedulingEvents.SS
+    Public Property SS As Decimal? Implements IHasLifeCycle.SS, IHasSchedulingEvents.SS, IEntityWithLifecycle.SS
 
     ''' <summary>
     ''' This string is the stored form of ACTIVE. The protected setter leaves writes to this class
@@ -350,7 +350,7 @@ Public Class RndvEt
     ''' R -> Only relations
     ''' DR -> Data and Relations
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' This reads the stored string, which holds the description of an AllowModify value,
             ' such as D, R or DR per the summary.
@@ -413,7 +413,7 @@ Public Class RndvEt
     ''' Gets or sets the numeric key of entity, which is unique across all versions.
     ''' </summary>
     <EntityKey(2)>
-    Public Property UNIQUE_ID As Decimal Implements IConfEntityWithNumericId.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     ''' <summary>
     ''' This string is the stored form of TRANSFERRED.
@@ -466,7 +466,7 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the AR of the entity.
     ''' </summary>
-    Public Property AR As AccessRight Implements IEntityWithAccessRights.AR
+    Public Property AR As AccessRight
         Get
             ' This is converted from AR_STR on every read, and the setter stores the enum
             ' description.
@@ -486,7 +486,7 @@ Public Class RndvEt
     ''' Gets evaluation path
     ''' </summary>
     ''' <remarks>Evaluation path contains IDs of Relation that should be evaluated in order to find the path leading to reference implementation point.</remarks>
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first read and the same instance is returned afterwards.
             ' Callers therefore never get Nothing, and they all change one shared list.
@@ -502,7 +502,7 @@ Public Class RndvEt
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -517,20 +517,20 @@ Public Class RndvEt
     ''' Gets or sets value that stores the WHAT column value in relations view.
     ''' </summary>
     ''' <value>The what description.</value>
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     ''' <summary>
     ''' Gets or sets the status change sequence of transition.
     ''' </summary>
     ''' <value>The transition sequence value.</value>
     ''' <remarks>Sequence of transition event number. Lower value mean earlier transition.</remarks>
-    Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     ''' Gets or sets the status change sequence of event.
     ''' </summary>
     ''' <value>The event sequence value.</value>
     ''' <remarks>Sequence of transition event number. Lower value mean earlier event.</remarks>
-    Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
 #End Region

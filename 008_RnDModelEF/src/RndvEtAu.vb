@@ -23,7 +23,7 @@ Public Class RndvEtAu
         Me.RndvEtAuLang = New HashSet(Of RndvEtAuLang)
     End Sub
 
-    Public Property VALUE As String Implements IAttributeEntity.VALUE
+    Public Property VALUE As String Implements IAttributeEntity.VALUE, IHasLocalizableValue.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -52,7 +52,7 @@ Public Class RndvEtAu
     <IgnoreSerialization>
     Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a new list, so adding to or removing from it leaves RndvEtAuLang
             ' unchanged.
@@ -60,7 +60,7 @@ Public Class RndvEtAu
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' The argument must be an RndvEtAuLang at runtime, because the collection is typed
             ' to that class. A Nothing argument is ignored.
@@ -80,7 +80,7 @@ Public Class RndvEtAu
         End Set
     End Property
 
-    <EntityKey(2)> Public Property VERSION As Decimal Implements IAttributeEntity.VERSION
+    <EntityKey(2)> Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -95,7 +95,7 @@ Public Class RndvEtAu
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IAttributeEntity.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -107,7 +107,7 @@ Public Class RndvEtAu
     End Property
 
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -116,7 +116,7 @@ Public Class RndvEtAu
         End Set
     End Property
 
-    Public Property WHAT As String Implements IAttributeEntity.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -132,15 +132,15 @@ Public Class RndvEtAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IAttributeEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
     ''' <summary>
     ''' History is recorded by default, and each instance can switch it off.
     ''' </summary>
     Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -174,7 +174,7 @@ Public Class RndvSchtAu
         Me.RndvSchtAuLang = New HashSet(Of RndvSchtAuLang)
     End Sub
 
-    Public Property VALUE As String Implements IAttributeEntity.VALUE
+    Public Property VALUE As String Implements IAttributeEntity.VALUE, IHasLocalizableValue.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -199,14 +199,14 @@ Public Class RndvSchtAu
     <IgnoreSerialization>
     Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a copy, so changes to it do not reach RndvSchtAuLang.
             Return Me.RndvSchtAuLang.Cast(Of ILanguageEntity).ToList
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' The argument must be an RndvSchtAuLang at runtime. A Nothing argument is
             ' ignored.
@@ -223,7 +223,7 @@ Public Class RndvSchtAu
         End Set
     End Property
 
-    <EntityKey(2)> Public Property VERSION As Decimal Implements IAttributeEntity.VERSION
+    <EntityKey(2)> Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -238,7 +238,7 @@ Public Class RndvSchtAu
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IAttributeEntity.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -250,7 +250,7 @@ Public Class RndvSchtAu
     End Property
 
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -259,7 +259,7 @@ Public Class RndvSchtAu
         End Set
     End Property
 
-    Public Property WHAT As String Implements IAttributeEntity.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -272,12 +272,12 @@ Public Class RndvSchtAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String Implements IAttributeEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IAttributeEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IAttributeEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
     Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

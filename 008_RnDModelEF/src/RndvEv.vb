@@ -17,9 +17,9 @@ Public Class RndvEv
     ''' EV_SEQ's number.
     ''' </summary>
     <EntityKey(1)>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     <EntityKey(2)>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property CREATED_ON As DateTimeOffset?
     Public Property CLIENT_ID As String
     Public Property APPLIC As String

@@ -11,7 +11,7 @@ Public Class RndvEvTimed
     Implements IEntity, IHasSequence
 
     <EntityKey(1)>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Not nullable here, unlike in the other event classes. An unset value stays at the
     ''' DateTimeOffset default instead of Nothing.

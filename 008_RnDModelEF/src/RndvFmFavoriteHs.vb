@@ -29,7 +29,7 @@ Public Class RndvFmFavoriteHs
 	''' This is not part of IStandardAuditEntity, so code that handles entries through that
 	''' interface never reads it. Nothing is allowed.
 	''' </summary>
-	Public Property LANG_ID As System.Nullable(Of Decimal)
+	Public Property LANG_ID As System.Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)

@@ -30,7 +30,7 @@ Partial Public Class RndvFmLyDetails
     ''' The delegate decides which backing value a caller sees.
     ''' </summary>
     <IgnoreTrack()>
-    Public Property DISP_TITLE() As String Implements IHasLanguageEntity.DISP_TITLE
+    Public Property DISP_TITLE() As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DISP_TITLE_COMPUTED
@@ -57,6 +57,7 @@ Partial Public Class RndvFmLyDetails
             DISP_TITLE_COMPUTED = value
         End Set
     End Property
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     ''' <summary>
     ''' The delegate is not serialized, so a deserialized instance reads DISP_TITLE_MAIN until a
     ''' delegate is assigned again.
@@ -91,6 +92,7 @@ Partial Public Class RndvFmLyDetails
     End Sub
 
 
+    Private _RQ As Decimal
     ''' <summary>
     ''' Key parts in order: RQ, LY, LY_VERSION, SEQ. All four together identify one column of a
     ''' layout version.
@@ -105,6 +107,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _LY As Decimal
     <EntityKey(2)>
     Property LY As Decimal
         Get
@@ -115,6 +118,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _LY_VERSION As Decimal
     <EntityKey(3)>
     Property LY_VERSION As Decimal
         Get
@@ -125,6 +129,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _SEQ As Decimal
     <EntityKey(4)>
     Property SEQ As Decimal
         Get
@@ -135,6 +140,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_ID As String
     <IgnoreTrack()>
     Property COL_ID As String
         Get
@@ -145,6 +151,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_TP As String
     <IgnoreTrack()>
     Property COL_TP As String
         Get
@@ -155,6 +162,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_LEN As Decimal
     <IgnoreTrack()>
     Property COL_LEN As Decimal
         Get
@@ -165,11 +173,12 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DISP_TITLE_COMPUTED As String
     ''' <summary>
     ''' The setter is protected; outside code changes this value only through DISP_TITLE.
     ''' </summary>
     <Obsolete()>
-    Property DISP_TITLE_COMPUTED As String Implements IHasLanguageEntity.DISP_TITLE_COMPUTED
+    Property DISP_TITLE_COMPUTED As String
         Get
             Return _DISP_TITLE_COMPUTED
         End Get
@@ -178,11 +187,12 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DISP_TITLE_MAIN As String
     ''' <summary>
     ''' The setter is protected; outside code changes this value only through DISP_TITLE.
     ''' </summary>
     <Obsolete()>
-    Property DISP_TITLE_MAIN As String Implements IHasLanguageEntity.DISP_TITLE_MAIN
+    Property DISP_TITLE_MAIN As String
         Get
             Return _DISP_TITLE_MAIN
         End Get
@@ -191,6 +201,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DISP_STYLE As Nullable(Of Decimal)
     <IgnoreTrack()>
     Property DISP_STYLE As Nullable(Of Decimal)
         Get
@@ -201,6 +212,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DSP_TP_STR As String
     ''' <summary>
     ''' This holds the stored string form; callers use DSP_TP, which converts to and from it.
     ''' </summary>
@@ -228,6 +240,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DISP_WIDTH As Decimal
     <IgnoreTrack()>
     Property DISP_WIDTH As Decimal
         Get
@@ -238,6 +251,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DISP_FORMAT As String
     Property DISP_FORMAT As String
         Get
             Return _DISP_FORMAT
@@ -247,6 +261,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_ORDER As Decimal
     Property COL_ORDER As Decimal
         Get
             Return _COL_ORDER
@@ -256,6 +271,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_ASC As String
     Property COL_ASC As String
         Get
             Return _COL_ASC
@@ -265,6 +281,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_ALIGNMENT_HEADER_STR As String
     <Obsolete()>
     Property COL_ALIGNMENT_HEADER_STR As String
         Get
@@ -287,6 +304,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_ALIGNMENT_STR As String
     <Obsolete()>
     Property COL_ALIGNMENT_STR As String
         Get
@@ -306,6 +324,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_HIDDEN_STR As String
     <Obsolete()>
     Property COL_HIDDEN_STR As String
         Get
@@ -329,6 +348,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_PROTECTED_STR As String
     <Obsolete()>
     Property COL_PROTECTED_STR As String
         Get
@@ -348,6 +368,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_FROZEN_STR As String
     <Obsolete()>
     Property COL_FROZEN_STR As String
         Get
@@ -367,6 +388,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_RESIZABLE_STR As String
     <Obsolete()>
     Property COL_RESIZABLE_STR As String
         Get
@@ -386,6 +408,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_FILTER_STR As String
     <Obsolete()>
     Property COL_FILTER_STR As String
         Get
@@ -405,6 +428,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _COL_AGGREGATE As String
     Property COL_AGGREGATE As String
         Get
             Return _COL_AGGREGATE
@@ -414,6 +438,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _LOG_HS_STR As String
     <Obsolete()>
     Property LOG_HS_STR As String
         Get
@@ -433,6 +458,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _DEFAULT_FORMULA As String
     Property DEFAULT_FORMULA As String
         Get
             Return _DEFAULT_FORMULA
@@ -442,6 +468,7 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
+    Private _mWHAT As String
     Private Property mWHAT() As String
         Get
             Return _mWHAT
@@ -455,7 +482,7 @@ Partial Public Class RndvFmLyDetails
     ''' Once WHAT holds the SQL_Update description, later assignments are dropped. Setting
     ''' SQL_Update and then any other value leaves SQL_Update in place.
     ''' </summary>
-    Public Property WHAT() As String Implements IEntity.WHAT
+    Public Property WHAT() As String
         Get
             Return mWHAT
         End Get
@@ -466,11 +493,11 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String
 
-    Public Property TR_SEQ() As Decimal Implements IEntity.TR_SEQ
+    Public Property TR_SEQ() As Decimal
 
-    Public Property EV_SEQ() As Decimal Implements IEntity.EV_SEQ
+    Public Property EV_SEQ() As Decimal
 
     Public Property EnableHistory() As Boolean Implements IHasAuditableEntity.EnableHistory
     ''' <summary>

@@ -28,7 +28,7 @@ Public Class RndvFmLyDetailsHs
 	Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
 	Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
 	Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
-	Public Property LANG_ID As System.Nullable(Of Decimal)
+	Public Property LANG_ID As System.Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)

@@ -13,6 +13,7 @@ Partial Public Class RndvFmMatAu
     Implements IEventRules
 
 
+    Public Property RQ As Decimal
     ''' <summary>
     ''' First key part, kept in the _RQ field.
     ''' </summary>
@@ -26,6 +27,7 @@ Partial Public Class RndvFmMatAu
         End Set
     End Property
 
+    Private _MAT As Decimal
     ''' <summary>
     ''' Second key part. MAT is also the name given in the class's HistoryKeyMapping for
     ''' RndvFmMat.
@@ -48,6 +50,7 @@ Partial Public Class RndvFmMatAu
     Property AUSEQ As Decimal
     Property VALUE As String
 
+    Private _LOG_HS_STR As String
     <Obsolete()>
     Property LOG_HS_STR As String
         Get
@@ -73,6 +76,7 @@ Partial Public Class RndvFmMatAu
 
     Property TYPE As Decimal
 
+    Private _mWHAT As String
     Private Property mWHAT() As String
         Get
             Return _mWHAT
@@ -85,7 +89,7 @@ Partial Public Class RndvFmMatAu
     ''' <summary>
     ''' Once WHAT holds the SQL_Update description, later assignments are ignored.
     ''' </summary>
-    Public Property WHAT() As String Implements IEntity.WHAT
+    Public Property WHAT() As String
         Get
             Return mWHAT
         End Get
@@ -96,11 +100,11 @@ Partial Public Class RndvFmMatAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String
 
-    Public Property TR_SEQ() As Decimal Implements IEntity.TR_SEQ
+    Public Property TR_SEQ() As Decimal
 
-    Public Property EV_SEQ() As Decimal Implements IEntity.EV_SEQ
+    Public Property EV_SEQ() As Decimal
 
     Public Property EnableHistory() As Boolean Implements IHasAuditableEntity.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

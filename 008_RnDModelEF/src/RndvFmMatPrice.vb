@@ -91,13 +91,13 @@ Public Class RndvFmMatPrice
 #Region "Virtual attributes"
 	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 	''' <summary>
 	''' History is on by default for each instance.
 	''' </summary>
-	Public Property EnableHistory As Boolean = True
+	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
 	Public Shadows ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -21,23 +21,23 @@ Public Class RndvFmMatPriceHs
     <EntityKey(5)>
     Public Property PC_TYPE_ID As Decimal
 
-    Public Property WHO As Decimal
-    Public Property WHO_DESCRIPTION As String
-    Public Property WHAT As String
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHO As Decimal Implements IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
     ''' <summary>
     ''' Keeps the offset the change was logged with.
     ''' </summary>
-    Public Property LOGDATE As DateTimeOffset
-    Public Property WHY As String
+    Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements IStandardAuditEntity.WHY
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property DETAILS As String
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
     ''' <summary>
     ''' Nullable, so a row may carry no language.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -23,14 +23,14 @@ Public Class RndvFmMatPriceHsDetails
     <EntityKey(5)>
     Public Property PC_TYPE_ID As Decimal
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     ''' <summary>
     ''' Brackets escape the VB keyword Property; old and new values are stored as text.
     ''' </summary>
-    Public Property [PROPERTY] As String
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
 
     Public Overrides Function ToString() As String

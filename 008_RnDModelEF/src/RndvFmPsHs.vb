@@ -37,8 +37,8 @@ Public Property WHY As String Implements IStandardAuditEntity.WHY
 ''' <summary>
 ''' TR_SEQ and EV_SEQ implement no interface member here, unlike in RndvFmPsHsDetails.
 ''' </summary>
-Public Property TR_SEQ As Decimal
-Public Property EV_SEQ As Decimal
+Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
 ''' <summary>
 ''' Nullable, so a row may carry no language.

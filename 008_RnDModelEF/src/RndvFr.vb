@@ -45,7 +45,7 @@ Public Class RndvFr
     End Sub
 
     <Filterable>
-    Public Property SHORT_DESC() As String Implements ISHORT_DESC.SHORT_DESC
+    Public Property SHORT_DESC() As String Implements ISHORT_DESC.SHORT_DESC, IHasDescriptions.SHORT_DESC
         Get
             Return FR_VALUE
         End Get
@@ -75,7 +75,7 @@ Public Class RndvFr
 
 #Region "language"
 #Region "language helper properties"
-    Public Property DESCRIPTION() As String Implements IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION() As String Implements IHasDescriptions.DESCRIPTION
         Get
             ' The getter chooses its source the same way the setter chooses where to write, so
             ' switching the delegate on or off changes which stored value is visible.
@@ -141,7 +141,7 @@ Public Class RndvFr
     ''' ID is backed by _FR. Together with VERSION (key order 3), it forms the entity key.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ID As Decimal
+    Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
         Get
             Return _FR
         End Get
@@ -154,7 +154,7 @@ Public Class RndvFr
     Public Property FR_VALUE As String
 
     <EntityKey(3), Filterable>
-    Public Property VERSION As Decimal
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
         Get
             Return _FR_VERSION
         End Get
@@ -211,7 +211,7 @@ Public Class RndvFr
     ''' INHERIT_AU, AR, LOG_HS, ALLOW_ANY_IP, TRANSFERRED) follow the same pattern, and their _STR
     ''' setters are protected so outside code goes through the typed property.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IConfigurationalEntityWithVersioning.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -258,7 +258,7 @@ Public Class RndvFr
         End Set
     End Property
 
-    Public Property INHERIT_AU As ThreeState Implements IEntityWithAccessRights.INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -330,7 +330,7 @@ Public Class RndvFr
 
     Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Public Property IMG_LINK As String
 

@@ -21,8 +21,8 @@ Public Property CONTEXT As Decimal
 ''' <summary>
 ''' UP serves as the audit WHO for this entity.
 ''' </summary>
-Public Property UP As Decimal Implements IStandardAuditEntity.WHO
-Public Property US As Decimal
+Public Property UP As Decimal Implements IStandardAuditEntity.WHO, IAccessRightEntity.UP
+Public Property US As Decimal Implements IAccessRightEntity.US
 
 Private _AR_STR As String
 
@@ -53,7 +53,7 @@ End Set
 End Property
 
 Private Property mWHAT As String
-Public Property WHAT As String Implements IStandardAuditEntity.WHAT
+Public Property WHAT As String Implements IStandardAuditEntity.WHAT, IAuditable.WHAT
 Get
 Return Me.mWHAT
 End Get
@@ -66,11 +66,11 @@ End If
 End Set
 End Property
 
-Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
-Public Property TR_SEQ As Decimal
-Public Property EV_SEQ As Decimal
+Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-Public Property EnableHistory As Boolean = True
+Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
 Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 Get

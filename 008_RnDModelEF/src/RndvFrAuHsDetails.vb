@@ -14,9 +14,9 @@ Public Class RndvFrAuHsDetails
     <EntityKeyAttribute(1)>
     Public Property FR() As Decimal Implements Common.IKeyEntity.FR
     <EntityKeyAttribute(2)>
-    Public Property FR_VERSION() As Decimal Implements Common.History.IAuditEntity.FR_VERSION
+    Public Property FR_VERSION() As Decimal
     <EntityKeyAttribute(3)>
-    Public Property CONTEXT() As Decimal Implements Common.History.IAuditEntity.CONTEXT
+    Public Property CONTEXT() As Decimal
 
     ''' <summary>
     ''' AU and AUSEQ are key parts that no audit interface exposes, so only this class can reach

@@ -14,27 +14,27 @@ Public Class RndvFrHs
     <EntityKeyAttribute(1)>
     Public Property FR() As Decimal Implements Common.IKeyEntity.FR
     <EntityKeyAttribute(2)>
-    Public Property FR_VERSION() As Decimal Implements Common.History.IAuditEntity.FR_VERSION
+    Public Property FR_VERSION() As Decimal
     <EntityKeyAttribute(3)>
-    Public Property CONTEXT() As Decimal Implements Common.History.IAuditEntity.CONTEXT
+    Public Property CONTEXT() As Decimal
 
-    Public Property WHO() As Decimal Implements Common.History.IAuditEntity.Who
-    Public Property WHO_DESCRIPTION() As String Implements Common.History.IAuditEntity.Who_Description
+    Public Property WHO() As Decimal Implements RnD.Common.History.IStandardAuditEntity.Who
+    Public Property WHO_DESCRIPTION() As String Implements RnD.Common.History.IStandardAuditEntity.Who_Description
     ''' <summary>
     ''' Interface callers see this value as METHOD, so a rename on either side must keep the
     ''' Implements clause matched.
     ''' </summary>
-    Public Property WHAT() As String Implements Common.History.IStandardAuditEntity.METHOD
+    Public Property WHAT() As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
     Public Property WHAT_DESCRIPTION() As String Implements Common.History.IStandardAuditEntity.What_Description
     ''' <summary>
     ''' DateTimeOffset keeps the offset with the timestamp.
     ''' </summary>
-    Public Property LOGDATE() As DateTimeOffset Implements Common.History.IAuditEntity.Logdate
+    Public Property LOGDATE() As DateTimeOffset Implements RnD.Common.History.IStandardAuditEntity.Logdate
     ''' <summary>
     ''' WHY implements no interface member, so code holding only IStandardAuditEntity cannot
     ''' read it.
     ''' </summary>
-    Public Property WHY() As String
+    Public Property WHY() As String Implements RnD.Common.History.IStandardAuditEntity.WHY
     Public Property TR_SEQ() As Decimal Implements Common.History.IAuditEntity.TR_SEQ
     Public Property EV_SEQ() As Decimal Implements Common.History.IAuditEntity.EV_SEQ
     Public Property DETAILS() As String Implements Common.History.IStandardAuditEntity.DETAILS

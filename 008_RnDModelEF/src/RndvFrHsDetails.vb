@@ -14,9 +14,9 @@ Public Class RndvFrHsDetails
     <EntityKeyAttribute(1)>
     Public Property FR() As Decimal Implements Common.IKeyEntity.FR
     <EntityKeyAttribute(2)>
-    Public Property FR_VERSION() As Decimal Implements Common.History.IAuditEntity.FR_VERSION
+    Public Property FR_VERSION() As Decimal
     <EntityKeyAttribute(3)>
-    Public Property CONTEXT() As Decimal Implements Common.History.IAuditEntity.CONTEXT
+    Public Property CONTEXT() As Decimal
 
     ''' <summary>
     ''' TR_SEQ and EV_SEQ are not key parts here, though they are shared through IAuditEntity.

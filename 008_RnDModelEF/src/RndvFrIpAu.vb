@@ -25,7 +25,7 @@ Partial Public Class RndvFrIpAu
 
 #Region "Value Computed"
 
-    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -52,14 +52,14 @@ Partial Public Class RndvFrIpAu
     <Attributes.IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance _
         Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' A new list is built on each call, so adding to it does not change
             ' RndvFrIpAuLang. Use AttachLanguageEntity instead.
             Return RndvFrIpAuLang.Cast(Of Common.Interfaces.ILanguageEntity)().ToList()
         End Get
     End Property
-    Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         ' Nothing is ignored. Any type other than RndvFrIpAuLang throws InvalidCastException
         ' at the DirectCast.
         If aLangEntity IsNot Nothing Then
@@ -71,8 +71,9 @@ Partial Public Class RndvFrIpAu
 #Region "Primary Key"
 
     'Special case where not all parents found in the hierarchy are IDENTITY_INSERT - have to use key from CONTEXT
+    Public Property FR As Decimal
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             ' The first key part lives in _FR, and ROOT_PARENT_ID reads and writes that field.
             Return _FR
@@ -102,6 +103,7 @@ Partial Public Class RndvFrIpAu
 
 #End Region
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String
         Get
@@ -114,6 +116,7 @@ Partial Public Class RndvFrIpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String
         Get
@@ -129,9 +132,9 @@ Partial Public Class RndvFrIpAu
 
 #Region "Audit"
 
-    Public Property AU As Decimal Implements Common.History.IAuditable.AU
-    Public Property AU_VERSION As Decimal Implements Common.History.IAuditable.AU_VERSION
-    Public Property AUSEQ As Decimal Implements Common.History.IAuditable.AUSEQ
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private Property mWHAT As String
     Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
@@ -148,7 +151,7 @@ Partial Public Class RndvFrIpAu
     Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity acts as its own audit record.

@@ -13,7 +13,7 @@ Public Class RndvFrIpAuHsDetails
     <EntityKeyAttribute(1)>
     Public Property FR() As Decimal Implements Common.IKeyEntity.FR
     <EntityKeyAttribute(2)>
-    Public Property FR_VERSION() As Decimal Implements Common.History.IAuditEntity.FR_VERSION
+    Public Property FR_VERSION() As Decimal
     ''' <summary>
     ''' IP takes key position 3, ahead of CONTEXT, so CONTEXT's position differs from the other
     ''' history classes.
@@ -21,7 +21,7 @@ Public Class RndvFrIpAuHsDetails
     <EntityKeyAttribute(3)>
     Public Property IP() As Decimal
     <EntityKeyAttribute(4)>
-    Public Property CONTEXT() As Decimal Implements Common.History.IAuditEntity.CONTEXT
+    Public Property CONTEXT() As Decimal
     <EntityKeyAttribute(5)>
     Public Property SEQ() As Decimal
     ''' <summary>

@@ -39,7 +39,7 @@ Public Class RndvFrIpLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' Typed as IAuditable. This is Nothing while the RndvFrIp relation is not set or not
             ' loaded.

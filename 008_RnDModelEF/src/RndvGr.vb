@@ -51,7 +51,7 @@ Public Class RndvGr : Inherits BaseEntity
         End Set
     End Property
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a new list on each call. Adding to or removing from it does not
             ' change RndvGrLang.
@@ -159,13 +159,13 @@ Public Class RndvGr : Inherits BaseEntity
     Public Property GR As Decimal
 
     <IgnoreSerialization>
-    Public Property LC As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
     <IgnoreSerialization>
-    Public Property LC_VERSION As Nullable(Of Decimal)
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
     <IgnoreSerialization>
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     Private _ACTIVE_STR As String
 
@@ -180,7 +180,7 @@ Public Class RndvGr : Inherits BaseEntity
     End Property
 
     <IgnoreSerialization>
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             ' The flag is persisted only as text in ACTIVE_STR. The getter converts the stored
             ' string and the setter writes the enum description, so both properties always
@@ -205,7 +205,7 @@ Public Class RndvGr : Inherits BaseEntity
     End Property
 
     <IgnoreSerialization>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' Stored as text in ALLOW_MODIFY_STR and converted on every read, so only values
             ' produced by GetDescription round-trip reliably.
@@ -217,13 +217,13 @@ Public Class RndvGr : Inherits BaseEntity
     End Property
 
     <IgnoreSerialization>
-    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset)
+    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
 
     <IgnoreSerialization>
-    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset)
+    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     <IgnoreSerialization>
-    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset)
+    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _TRANSFERRED_STR As String
 
@@ -238,7 +238,7 @@ Public Class RndvGr : Inherits BaseEntity
     End Property
 
     <IgnoreSerialization>
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             ' Backed by TRANSFERRED_STR in the same way as ACTIVE.
             Return ConvertNullableBool(TRANSFERRED_STR)
@@ -276,7 +276,7 @@ Public Class RndvGr : Inherits BaseEntity
 
     Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
 
-    Friend ReadOnly Property LifeCycleEvaluationPath() As List(Of Nullable(Of Decimal))
+    Friend ReadOnly Property LifeCycleEvaluationPath() As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first access, so callers never receive Nothing. Entries
             ' added to it stay on this instance for later reads.
@@ -290,7 +290,7 @@ Public Class RndvGr : Inherits BaseEntity
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -304,20 +304,20 @@ Public Class RndvGr : Inherits BaseEntity
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' In case the entity is about to be updated and the lifecycle is used, value of the TR_SEQ column of the entity in the database at the moment of updating.
     ''' When the lifecycle is not used, then it is set to the current value of the CHG_SEQ collumn.
     ''' </summary>
     <IgnoreSerialization>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     ''' <summary>
     ''' In case the entity is about to be updated and the lifecycle is used, value of the EV_SEQ column of the entity in the database at the moment of updating.
     ''' When the lifecycle is not used, then it is set to the current value of the MOD_SEQ collumn.
     ''' </summary>
     <IgnoreSerialization>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is recorded by default. It must be set to False explicitly to suppress it for an
@@ -358,7 +358,7 @@ Public Class RndvGr : Inherits BaseEntity
 #Region "Custom Properties"
 
     ' begin same as in RndvGrLang
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The delegate decides which backing value is current. When it is set, the
             ' computed copy holds the text in the current language; otherwise the
@@ -390,7 +390,7 @@ Public Class RndvGr : Inherits BaseEntity
         End Set
     End Property
 
-    Public Property DESCRIPTION As String
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             ' Same rule as SHORT_DESC: the delegate decides whether the current-language copy
             ' or the main-language column is returned.

@@ -101,13 +101,13 @@ Public Class RndvIe
     <EntityKey(1)>
     Private Property IE As Decimal Implements IConfEntityWithNumericId.ID
 
-    Public Property VERSION As Decimal
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
 
-    Public Property EFFECTIVE_FROM As DateTimeOffset?
+    Public Property EFFECTIVE_FROM As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
 
 
-    Public Property EFFECTIVE_TILL As DateTimeOffset?
+    Public Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
 
     Public Property FORMAT As String
@@ -146,7 +146,7 @@ Public Class RndvIe
     End Property
 
     <IgnoreTrack>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             ' With a language delegate attached, the read comes from the COMPUTED copy, which the
             ' setter always refreshes. Without one, it comes from the MAIN column. Both branches
@@ -280,7 +280,7 @@ Public Class RndvIe
     ''' A three-state wrapper over INHERIT_AU_STR. Assigning it replaces the stored string with the
     ''' value's description.
     ''' </summary>
-    Public Property INHERIT_AU As ThreeState
+    Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -290,16 +290,16 @@ Public Class RndvIe
     End Property
 
 
-    Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LastComment
+    Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
 
     Public Property IE_CLASS As String
 
-    Public Property LC As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Nullable(Of Decimal)
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
 
     Public Property POSTACTION_CF As String
@@ -336,7 +336,7 @@ Public Class RndvIe
     End Property
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             If Me.AddLanguageInstanceDelegate IsNot Nothing Then
                 Return Me.SHORT_DESC_COMPUTED
@@ -548,7 +548,7 @@ Public Class RndvIe
     End Property
 
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -570,7 +570,7 @@ Public Class RndvIe
     End Property
 
 
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -617,7 +617,7 @@ Public Class RndvIe
     End Property
 
 
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             Return EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
         End Get
@@ -654,7 +654,7 @@ Public Class RndvIe
 #Region "Lifecycle"
 
     Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal))
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first access, so callers never see Nothing and can append
             ' directly.
@@ -666,7 +666,7 @@ Public Class RndvIe
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -680,10 +680,10 @@ Public Class RndvIe
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 
-    Public Property TR_SEQ As Decimal Implements ITransferableEntityWithVersioning.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
 
     Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
@@ -692,7 +692,7 @@ Public Class RndvIe
     ''' <summary>
     ''' History is on by default for every new instance. Set this to False before saving to skip it.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntityWithLifecycle.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' The entity acts as its own auditable entity.
@@ -755,7 +755,7 @@ Public Class RndvIe
     <IgnoreSerialization>
     Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' The result is a copied list. Use AttachLanguageEntity to add rows, not this view.
             Return Me.RndvIeLang.Cast(Of ILanguageEntity).ToList

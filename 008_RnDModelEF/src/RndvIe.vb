@@ -43,7 +43,7 @@ Public Class RndvIeSpin
    Public Property HIGH_VAL As String
 
    Private Property mWHAT As String
-   Public Overloads Property WHAT As String Implements IEntity.WHAT
+   Public Overloads Property WHAT As String Implements IAuditable.WHAT
       Get
          Return mWHAT
       End Get
@@ -55,9 +55,9 @@ Public Class RndvIeSpin
          End If
       End Set
    End Property
-   Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-   Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-   Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+   Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
    ''' <summary>
    ''' History recording is on for every new instance unless this is cleared.
@@ -117,7 +117,7 @@ Public Class RndvIeSql
    Public Property SQLTEXT As String Implements IEntityWithSQLValue.SQLTEXT
 
    Private Property mWHAT As String
-   Public Overloads Property WHAT As String Implements IEntity.WHAT
+   Public Overloads Property WHAT As String Implements IAuditable.WHAT
       Get
          Return mWHAT
       End Get
@@ -129,9 +129,9 @@ Public Class RndvIeSql
          End If
       End Set
    End Property
-   Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-   Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-   Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+   Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

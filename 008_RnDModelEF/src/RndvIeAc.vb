@@ -51,7 +51,7 @@ Public Class RndvIeAc
     ''' Stores the enum's description text and converts it back on read, so AccessRight and
     ''' AR_STR always share one stored value.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Set(value As AccessRight)
             AR_STR = value.GetDescription
         End Set

@@ -21,7 +21,7 @@ Public Class RndvIeLang
     End Sub
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")> _
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             ' LanguageId and LANG_ID share one stored value, and LANG_ID is part of the entity
             ' key. Setting either one changes which row this instance stands for.
@@ -33,7 +33,7 @@ Public Class RndvIeLang
     End Property
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This returns the navigation property, so it is Nothing until the parent record is
             ' loaded or assigned. Audit code that climbs to the parent must allow for that.
@@ -85,7 +85,7 @@ Public Class RndvIeLang
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT
+    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -103,13 +103,13 @@ Public Class RndvIeLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 
@@ -123,7 +123,7 @@ Public Class RndvIeLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             ' The translation row is audited as itself, while ParentEntity links it to the record
             ' it belongs to.
@@ -163,7 +163,7 @@ Public Class RndvIeAuLang
     End Sub
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")> _
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return Me.LANG_ID
         End Get
@@ -173,7 +173,7 @@ Public Class RndvIeAuLang
     End Property
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
           System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This is the parent for audit purposes. It is Nothing while RndvIeAu is not set.
             Return Me.RndvIeAu
@@ -225,7 +225,7 @@ Public Class RndvIeAuLang
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT
+    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -242,13 +242,13 @@ Public Class RndvIeAuLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 
@@ -258,7 +258,7 @@ Public Class RndvIeAuLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -292,7 +292,7 @@ Public Class RndvIeListLang
     End Sub
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")> _
-    Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+    Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
         Get
             Return Me.LANG_ID
         End Get
@@ -302,7 +302,7 @@ Public Class RndvIeListLang
     End Property
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvIeList
         End Get
@@ -348,7 +348,7 @@ Public Class RndvIeListLang
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT
+    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -363,13 +363,13 @@ Public Class RndvIeListLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 
@@ -378,7 +378,7 @@ Public Class RndvIeListLang
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
@@ -417,7 +417,7 @@ Public Sub New()
 End Sub
 <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")> _
-Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
         Return Me.LANG_ID
     End Get
@@ -427,7 +427,7 @@ Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.La
 End Property
 <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
     Get
         ' This is Nothing while RndvIp is not loaded or assigned.
         Return Me.RndvIp
@@ -467,7 +467,7 @@ EntityKey(3)>
 System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
     Public Property DSP_TITLE As String
     Private Property mWHAT As String
-    Public Property WHAT As String Implements ICommon.WHAT
+    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -481,13 +481,13 @@ System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1
     End Property
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
 
 
     ''' <summary>
@@ -496,7 +496,7 @@ System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1
     ''' </summary>
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -129,7 +129,7 @@ Partial Public Class RndvIp
   End Property
 
   <RnD.Model.EF.Attributes.IgnoreTrack()>
-  Property [DSP_TITLE]() As String Implements RnD.Common.Interfaces.IHasDescriptions.DSP_TITLE
+  Property [DSP_TITLE]() As String
       Get
           ' With a delegate attached, the computed copy is returned and not the main column.
           If UpdateLanguageInstanceDelegate IsNot Nothing Then
@@ -153,6 +153,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Public Property AddLanguageInstanceDelegate As RnD.Common.Interfaces.AddLanguageInstance
   <RnD.Model.EF.Attributes.IgnoreSerialization()>
   Private Property UpdateLanguageInstanceDelegate() As RnD.Common.Interfaces.AddLanguageInstance Implements RnD.Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
       Get
@@ -180,6 +181,7 @@ Partial Public Class RndvIp
       End If
   End Sub
 
+  Public Property IP As Decimal
   <RnD.Model.EF.Attributes.EntityKey(1)>
   Property [ID]() As Decimal Implements RnD.Common.Interfaces.IConfEntityWithNumericId.ID
       Get
@@ -198,6 +200,7 @@ Partial Public Class RndvIp
 
   Public Property EFFECTIVE_TILL As DateTimeOffset? Implements RnD.Common.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
 
+  Private _DESCRIPTION_COMPUTED As String
   <Obsolete()>
   Public Property DESCRIPTION_COMPUTED() As String
       Get
@@ -208,6 +211,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _DESCRIPTION_MAIN As String
   <Obsolete()>
   Public Property DESCRIPTION_MAIN() As String
       Get
@@ -222,6 +226,7 @@ Partial Public Class RndvIp
 
   Public Property WINSIZE_Y As Decimal
 
+  Private _IS_TEMPLATE_STR As String
   <Obsolete()>
   Public Property IS_TEMPLATE_STR() As String
       Get
@@ -248,6 +253,7 @@ Partial Public Class RndvIp
 
   Public Property SC_LC_VERSION As Decimal?
 
+  Private _INHERIT_AU_STR As String
   <Obsolete()>
   Public Property INHERIT_AU_STR() As String
       Get
@@ -281,6 +287,7 @@ Partial Public Class RndvIp
 
   Public Property IMG_LINK As String
 
+  Private _SHORT_DESC_COMPUTED As String
   <Obsolete()>
   Public Property SHORT_DESC_COMPUTED() As String
       Get
@@ -291,6 +298,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _SHORT_DESC_MAIN As String
   <Obsolete()>
   Public Property SHORT_DESC_MAIN() As String
       Get
@@ -301,6 +309,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _IS_PROTECTED_STR As String
   <Obsolete()>
   Public Property IS_PROTECTED_STR() As String
       Get
@@ -322,6 +331,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _HIDDEN_STR As String
   <Obsolete()>
   Public Property HIDDEN_STR() As String
       Get
@@ -342,6 +352,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _LOG_HS_STR As String
   <Obsolete()>
   Public Property LOG_HS_STR() As String
       Get
@@ -363,6 +374,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _ALLOW_MODIFY_STR As String
   <Obsolete()>
   Public Property ALLOW_MODIFY_STR() As String
       Get
@@ -373,7 +385,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
-  Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify Implements RnD.Common.Interfaces.IConfigurationalEntityWithVersioning.ALLOW_MODIFY
+  Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify Implements RnD.Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
       Get
           ' Same text-backed pattern. ALLOW_MODIFY_STR holds the description of the AllowModify
           ' value.
@@ -384,6 +396,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _ACTIVE_STR As String
   <Obsolete()>
   Public Property ACTIVE_STR() As String
       Get
@@ -405,6 +418,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _AR_STR As String
   <Obsolete()>
   Public Property AR_STR() As String
       Get
@@ -425,6 +439,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _TRANSFERRED_STR As String
   <Obsolete()>
   Public Property TRANSFERRED_STR() As String
       Get
@@ -446,8 +461,9 @@ Partial Public Class RndvIp
       End Set
   End Property
 
-  Public Property UNIQUE_ID As Decimal Implements RnD.Common.Interfaces.ITransferableEntityWithVersioning.UNIQUE_ID
+  Public Property UNIQUE_ID As Decimal
 
+  Private _DSP_TITLE_COMPUTED As String
   <Obsolete()>
   Public Property DSP_TITLE_COMPUTED() As String
       Get
@@ -458,6 +474,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
+  Private _DSP_TITLE_MAIN As String
   <Obsolete()>
   Public Property DSP_TITLE_MAIN() As String
       Get
@@ -481,7 +498,7 @@ Partial Public Class RndvIp
 
   Private Property mWHAT As String
 
-  Public Property WHAT() As String Implements RnD.Common.Interfaces.IStatusChangingEntity.WHAT
+  Public Property WHAT() As String Implements RnD.Common.History.IAuditable.WHAT
       Get
           Return mWHAT
       End Get
@@ -495,7 +512,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements RnD.Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
   Public Property TR_SEQ As Decimal Implements RnD.Common.Interfaces.IHasSequence.TR_SEQ
 

@@ -49,7 +49,7 @@ Public Class RndvIpAc
    ''' and writes store the enum's description, so the column holds descriptions rather than
    ''' numbers.
    ''' </summary>
-   Public Property AccessRight As Common.Enums.AccessRight
+   Public Property AccessRight As Common.Enums.AccessRight Implements IAccessRightEntity.AccessRight
       Get
          Return EdmFunctions.ConvertAccessRight(Me.AR_STR)
       End Get
@@ -59,7 +59,7 @@ Public Class RndvIpAc
    End Property
 
    Private Property mWHAT As String
-   Public Overloads Property WHAT As String Implements IEntity.WHAT
+   Public Overloads Property WHAT As String Implements IAuditable.WHAT
       Get
          Return mWHAT
       End Get
@@ -72,11 +72,11 @@ Public Class RndvIpAc
       End Set
    End Property
    <Common.Attributes.Ignore()> _
-   Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
+   Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
    <Common.Attributes.Ignore()> _
-   Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
+   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
    <Common.Attributes.Ignore()> _
-   Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -10,7 +10,7 @@ Imports RnD.Common.ValueComputing
 <Model.EF.Attributes.HistoryTable(GetType(RndvIpHs)), Model.EF.Attributes.HistoryDetails(GetType(RndvIpAuHsDetails))>
 Partial Public Class RndvIpAu
     Inherits BaseEntity
-    Implements IFilterableEntity, Interfaces.IHasLocalizableValue, IHasParentLanguageEntity, IAuditable, Interfaces.IHasAuditableEntity
+    Implements IFilterableEntity, Common.Interfaces.IHasLocalizableValue, IHasParentLanguageEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
     Sub New()
         VALUE_COMPUTED_TEMP = VALUE_COMPUTED
@@ -18,7 +18,7 @@ Partial Public Class RndvIpAu
         RndvIpAuLang = New HashSet(Of RndvIpAuLang)
     End Sub
 
-    Public ReadOnly Property ConfigurationalEntity As IParentOfFilterableEntity Implements Interfaces.IFilterableEntity.ConfigurationalEntity
+    Public ReadOnly Property ConfigurationalEntity As IParentOfFilterableEntity Implements Common.Interfaces.IFilterableEntity.ConfigurationalEntity
         Get
             Return RndvAu
         End Get
@@ -31,7 +31,7 @@ Partial Public Class RndvIpAu
     ''' Returns RndvAuInternal, which is set through IHasInternalAttributeEntity and is separate
     ''' from the RndvAu navigation property.
     ''' </summary>
-    Private ReadOnly Property ParentView As IHasLanguageEntity Implements Interfaces.IHasParentLanguageEntity.ParentView
+    Private ReadOnly Property ParentView As IHasLanguageEntity Implements Common.Interfaces.IHasParentLanguageEntity.ParentView
         Get
             Return RndvAuInternal
         End Get
@@ -52,7 +52,7 @@ Partial Public Class RndvIpAu
 
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property VALUE As String Implements Interfaces.IAttributeEntity.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IAttributeEntity.VALUE, Common.Interfaces.IHasLocalizableValue.VALUE
         Get
             ' While a language delegate is set, VALUE_MAIN is bypassed and the last written or
             ' computed value is returned.
@@ -81,7 +81,7 @@ Partial Public Class RndvIpAu
         End Set
     End Property
 
-    Private ReadOnly Property Format As String Implements Interfaces.IEntityWithFormat.Format
+    Private ReadOnly Property Format As String Implements Common.Interfaces.IEntityWithFormat.Format
         Get
             Return If(RndvAu IsNot Nothing, RndvAu.FORMAT, String.Empty)
         End Get
@@ -102,12 +102,13 @@ Partial Public Class RndvIpAu
         If aLangEntity IsNot Nothing Then RndvIpAuLang.Add(DirectCast(aLangEntity, RndvIpAuLang))
     End Sub
 
+    Public Property IP As Decimal
     ''' <summary>
     ''' Key order is ROOT_PARENT_ID, VERSION, AUSEQ, AU_VERSION, AU, which differs from declaration
     ''' order.
     ''' </summary>
     <Model.EF.Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _IP
         End Get
@@ -116,8 +117,9 @@ Partial Public Class RndvIpAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <Model.EF.Attributes.EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntity.VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -136,11 +138,12 @@ Partial Public Class RndvIpAu
     <Model.EF.Attributes.EntityKey(3)>
     Public Property AUSEQ As Decimal
 
+    Private _VALUE_COMPUTED As String
     ''' <summary>
     ''' Use VALUE property instead!
     ''' </summary>
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements Interfaces.IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -151,11 +154,12 @@ Partial Public Class RndvIpAu
             VALUE_COMPUTED_TEMP = value
         End Set
     End Property
+    Private _VALUE_MAIN As String
     ''' <summary>
     ''' Use VALUE property instead!
     ''' </summary>
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements Interfaces.IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -165,7 +169,7 @@ Partial Public Class RndvIpAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -179,9 +183,9 @@ Partial Public Class RndvIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     <Ignore(GetType(Add))>
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

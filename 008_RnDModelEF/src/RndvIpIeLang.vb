@@ -75,7 +75,7 @@ Public Class RndvIpIeLang
     ''' </summary>
     Public Property DSP_TITLE As String
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -83,9 +83,9 @@ Public Class RndvIpIeLang
             If mWHAT <> Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.IpAu) Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The row audits itself rather than passing auditing to its parent.

@@ -49,6 +49,7 @@ Partial Public Class RndvIpIePs
             Me.SHORT_DESC_COMPUTED = value
         End Set
     End Property
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <IgnoreSerialization()>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get

@@ -35,7 +35,7 @@ Partial Public Class RndvIpIePsAu
     ''' VALUE_COMPUTED setter keeps this copy in step whenever it is assigned.
     ''' </summary>
     Private Property VALUE_COMPUTED_TEMP As String = Me.VALUE_COMPUTED
-    Public Property VALUE As String Implements IHasLocalizableValue.Value
+    Public Property VALUE As String Implements IHasLocalizableValue.Value, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, reads come from the temp copy instead of
             ' VALUE_MAIN.
@@ -66,6 +66,7 @@ Partial Public Class RndvIpIePsAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <IgnoreSerialization()>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -88,12 +89,13 @@ Partial Public Class RndvIpIePsAu
             RndvIpIePsAuLang.Add(aLangEntity)
         End If
     End Sub
+    Public Property IP As Decimal
     ''' <summary>
     ''' Key 1 reads and writes the _IP field directly, so ROOT_PARENT_ID and _IP always hold the
     ''' same value.
     ''' </summary>
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _IP
         End Get
@@ -114,9 +116,9 @@ Partial Public Class RndvIpIePsAu
     <Attributes.EntityKey(6)>
     Public Property PR_SEQ As Decimal
     Public Property AU As Decimal Implements IAttributeEntity.AU
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     <Attributes.EntityKey(8)>
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String
@@ -157,7 +159,7 @@ Partial Public Class RndvIpIePsAu
     Public Property TR_SEQ As Decimal
     Public Property EV_SEQ As Decimal
 
-    Public Overridable Property RndvAu As RndvAu Implements IAttributeEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overridable Property RndvIpIePs As RndvIpIePs
 

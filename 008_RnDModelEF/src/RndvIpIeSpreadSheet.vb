@@ -28,7 +28,7 @@ Partial Public Class RndvIpIeSpreadSheet
     ''' Callers using ISpreadSheetEntityLink reach this property as EntityRef, under a different
     ''' name.
     ''' </summary>
-    Public Overridable Property RndvSpreadSheet As RndvSpreadSheetCo Implements ISpreadSheetEntityLink(Of RndvSpreadSheetCo).EntityRef
+    Public Overridable Property RndvSpreadSheet As RndvSpreadSheetCo Implements ISpreadSheetEntityLink(Of RndvSpreadSheetCo).RndvSpreadSheet
 
 
     Public Overrides Function ToString() As String

@@ -39,7 +39,7 @@ Public Class RndvLc
 
 
 	<IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements RndCommon.Interfaces.IHasDescriptions.SHORT_DESC
 		Get
             ' With no language delegate the value lives in NAME_MAIN; once a delegate is attached,
             ' reads come from NAME_COMPUTED instead, so the same entity can show different names
@@ -99,7 +99,7 @@ Public Class RndvLc
 	''' Returns a new list on every call, so adding to or removing from the result never changes
 	''' RndvLcLang.
 	''' </summary>
-	Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+	Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             Return RndvLcLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList
         End Get
@@ -119,9 +119,9 @@ Public Class RndvLc
 	''' Single-column key; ID is the first and only key part.
 	''' </summary>
 	<EntityKey(1)>
-    Public Property ID As Decimal
+    Public Property ID As Decimal Implements RndCommon.Interfaces.IConfEntityWithNumericId.ID
 
-    Public Property VERSION As Decimal Implements RndCommon.Interfaces.IEntityWithLifecycle.VERSION
+    Public Property VERSION As Decimal Implements RndCommon.Interfaces.IConfigurationalEntityWithVersioning.VERSION
     Public Property EFFECTIVE_FROM As DateTimeOffset? Implements RndCommon.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements RndCommon.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
 
@@ -202,7 +202,7 @@ Public Class RndvLc
     ''' <summary>
     ''' Same pattern as IS_TEMPLATE, over INHERIT_AU_STR with a three-state value.
     ''' </summary>
-    Public Property INHERIT_AU As RndCommon.Enums.ThreeState
+    Public Property INHERIT_AU As RndCommon.Enums.ThreeState Implements RndCommon.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -217,10 +217,10 @@ Public Class RndvLc
     ''' Private, so the lifecycle reference is reachable only through IEntityWithLifecycle.LC.
     ''' </summary>
     Private Property LC_LC As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.LC
-    Public Property LC_VERSION As Decimal?
+    Public Property LC_VERSION As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.LC_VERSION
     Public Property LC_DESC As String
     Public Property LC_LC_DESC As String
-    Public Property SS As Decimal?
+    Public Property SS As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.SS
 
     Private _LOG_HS_STR As String
     <Obsolete>
@@ -254,7 +254,7 @@ Public Class RndvLc
     ''' <summary>
     ''' Backed by ALLOW_MODIFY_STR; the enum value is never held in a field of its own.
     ''' </summary>
-    Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements RndCommon.Interfaces.IDeactivatableEntity.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements RndCommon.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get
@@ -285,7 +285,7 @@ Public Class RndvLc
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements RndCommon.Interfaces.ITransferableEntityWithVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
     Private _TRANSFERRED_STR As String
     <Obsolete>
     Public Property TRANSFERRED_STR As String

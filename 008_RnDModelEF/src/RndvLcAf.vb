@@ -33,7 +33,7 @@ Public Class RndvLcAf
     ''' bypassed from outside.
     ''' </summary>
     Private Property mWHAT As String
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -45,10 +45,10 @@ Public Class RndvLcAf
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IHasAuditableEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IHasAuditableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean = True Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The entity audits itself, so history is taken from this object's own fields.
     ''' </summary>

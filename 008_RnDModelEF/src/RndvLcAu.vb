@@ -27,7 +27,7 @@ Public Class RndvLcAu
         RndvLcAuLang = New HashSet(Of RndvLcAuLang)
     End Sub
     Private Property VALUE_COMPUTED_TEMP As String
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads come from the cached value, not
             ' VALUE_MAIN.
@@ -67,13 +67,13 @@ Public Class RndvLcAu
 
     <IgnoreSerialization> Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As System.Collections.Generic.ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As System.Collections.Generic.ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a new list, so adding to it leaves RndvLcAuLang unchanged.
             Return RndvLcAuLang.Cast(Of ILanguageEntity).ToList
         End Get
     End Property
-    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' The entity must be a RndvLcAuLang, since the collection holds only that type.
             RndvLcAuLang.Add(aLangEntity)
@@ -87,9 +87,9 @@ Public Class RndvLcAu
     Public Property LC As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     <Obsolete>
     Public Property VALUE_COMPUTED As String
         Protected Set(value As String)
@@ -111,7 +111,7 @@ Public Class RndvLcAu
         End Get
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -123,9 +123,9 @@ Public Class RndvLcAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -80,7 +80,7 @@ Public Class RndvLcFa
     End Property
     Public Property CF As String
     Private Property mWHAT As String
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -92,10 +92,10 @@ Public Class RndvLcFa
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IHasAuditableEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IHasAuditableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean = True Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -17,10 +17,10 @@ Public Class RndvLcFaUpHsDetails
     Public Property UP As Decimal
 
     Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.PROPERTY
-    Public Property OLD_VALUE As String
-    Public Property NEW_VALUE As String
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
 
 #Region " Methods "

@@ -27,12 +27,12 @@ Public Class RndvLcHs
     Public Property WHY As String Implements IStandardAuditEntity.WHY
 
     Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal
-    Public Property DETAILS As String
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
     ''' <summary>
     ''' Nullable, so an entry may have no language set.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
 #Region " Methods "
     Public Overrides Function ToString() As String

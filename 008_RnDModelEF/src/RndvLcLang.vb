@@ -39,7 +39,7 @@ Public Class RndvLcLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' Returns RndvLc as IAuditable. This is Nothing while that relation is not set or not
             ' loaded.

@@ -34,10 +34,10 @@ Public Class RndvLcLcType
     End Property
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAuditable.TransactionSEQ
-    Public Property EV_SEQ As Decimal Implements IAuditable.EventSEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Defaults to True, so history is kept unless it is turned off.
     ''' </summary>

@@ -45,7 +45,7 @@ Public Class RndvLcSs
 #End Region
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.What
+    Public Property WHAT As String Implements IAuditable.What
         Get
             Return Me.mWHAT
         End Get
@@ -57,10 +57,10 @@ Public Class RndvLcSs
             Me.mWHAT = value
         End Set
     End Property
-    Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Overridable Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Overridable Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -85,8 +85,8 @@ Public Class RndvLcSsHsDetails
     Public Property VERSION As Decimal
     <EntityKey(3)>
     Public Property SS As Decimal
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
     Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE

@@ -191,7 +191,7 @@ Public Class RndvLcTr
 #End Region
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.What
+    Public Property WHAT As String Implements IAuditable.What
         Get
             Return Me.mWHAT
         End Get
@@ -203,10 +203,10 @@ Public Class RndvLcTr
             Me.mWHAT = value
         End Set
     End Property
-    Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
-    Public Overridable Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Overridable Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' The transition audits itself, so history tracking treats this instance as the auditable
@@ -251,8 +251,8 @@ Public Class RndvLcTrHsDetails
     Public Property SS_TO As Decimal
     <EntityKey(5)>
     Public Property TR_NO As Decimal
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
     Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE

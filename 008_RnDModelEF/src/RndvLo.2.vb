@@ -172,11 +172,11 @@ Public Class RndvLo
     <Filterable>
     Public Property TIMEZONE() As String
 
-    Public Property LC As Decimal?
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Decimal?
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Decimal?
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Public Property EFFECTIVE_FROM As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
 
@@ -186,7 +186,7 @@ Public Class RndvLo
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
 
-    Public Property LAST_MODIFIED As DateTimeOffset? Implements IEntityWithLifecycle.LAST_MODIFIED
+    Public Property LAST_MODIFIED As DateTimeOffset? Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     ''' <remarks>Do not use - for EF use only</remarks>
     <Obsolete>
@@ -280,7 +280,7 @@ Public Class RndvLo
         End Set
     End Property
 
-    Public Property UNIQUE_ID() As Decimal Implements IHasSequence.UNIQUE_ID
+    Public Property UNIQUE_ID() As Decimal
 
     ''' <summary>
     ''' Migrated from RnD vba rndvLcLoAccess to maintain consistency.
@@ -352,7 +352,7 @@ Public Class RndvLo
     ''' <summary>
     ''' History is recorded by default. Set this to False to skip it for this instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntityWithLifecycle.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     ''' <exclude></exclude>
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
@@ -382,7 +382,7 @@ Public Class RndvLoAu
     ''' </summary>
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -440,10 +440,10 @@ Public Class RndvLoAu
     ''' ROOT_PARENT_ID is the entity key for an attribute value row.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal
-    Public Property AU() As Decimal
-    Public Property AU_VERSION() As Decimal
-    Public Property AUSEQ() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
+    Public Property AU() As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION() As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ() As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     ''' <summary>
     ''' The original property, exposed for filters and internal use.
     ''' The real property accessor implements localization logic, using this backing store
@@ -477,7 +477,7 @@ Public Class RndvLoAu
 #Region "Navigation properties"
 
     Public Overridable Property RndvLo() As RndvLo
-    Public Overridable Property RndvAu() As RndvAu Implements IHasLocalizableValue.Attribute
+    Public Overridable Property RndvAu() As RndvAu
     Public Overridable Property RndvLoAuLang() As ICollection(Of RndvLoAuLang)
 #End Region
 

@@ -262,7 +262,7 @@ Public Class RndvMtAc
     ''' The right is stored as a text code in AR_STR. The getter converts it on every read, and
     ''' the setter writes the enum's description code back.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get

@@ -19,7 +19,7 @@ Partial Public Class RndvLoAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity() As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' Nothing when RndvLoAu is not loaded or does not implement IAuditable.
             Return TryCast(RndvLoAu, IAuditable)

@@ -20,7 +20,7 @@ Partial Public Class RndvLpLang
     ''' <summary>
     ''' Not bound to any interface here. Nothing when RndvLp is not loaded or is not IAuditable.
     ''' </summary>
-    Public ReadOnly Property ParentEntity() As Common.History.IAuditable
+    Public ReadOnly Property ParentEntity() As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return TryCast(RndvLp, Common.History.IAuditable)
         End Get

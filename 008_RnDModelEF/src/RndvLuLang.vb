@@ -18,7 +18,7 @@ Partial Public Class RndvLuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity() As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity() As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return TryCast(RndvLu, IAuditable)
         End Get

@@ -48,7 +48,7 @@ Public Class RndvLy
 
 #Disable Warning BC42304
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The source depends on whether a delegate is present: the computed value while a
             ' language delegate is attached, the main field otherwise.
@@ -146,7 +146,7 @@ Public Class RndvLy
     ''' in _LY.
     ''' </summary>
     <EntityKey(3)>
-    Public Property ID As Decimal Implements IEntityWithNumericId.ID
+    Public Property ID As Decimal Implements IEntityWithNumericId.ID, IConfEntityWithNumericId.ID
         Get
             Return _LY
         End Get
@@ -197,7 +197,7 @@ Public Class RndvLy
     ''' Current element's version.
     ''' </summary>
     ''' <remarks>DB Implementation: DECIMAL(3,0) (Numeric)</remarks>
-    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION, ITransferableEntityWithVersioning.VERSION
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
     ''' <summary>
     ''' Current element's start date of validity period.
@@ -255,7 +255,7 @@ Public Class RndvLy
     ''' <summary>
     ''' Flag to determine if an entity of a workspace can be changed or not
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IAssignableToWorkspace.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' Nothing is cached, so the result always reflects the current ALLOW_MODIFY_STR,
             ' whoever assigned it.
@@ -344,7 +344,7 @@ Public Class RndvLy
     ''' Unique element identifier.
     ''' </summary>
     ''' <remarks>DB Implementation: TIMESTAMP</remarks>
-    Public Property UNIQUE_ID As Decimal Implements IDeactivatableEntity.UNIQUE_ID, ITransferableEntityWithVersioning.UNIQUE_ID, IStatusChangingConfigurationEntity.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     ''' <summary>
     ''' String storing evaluated lifecycle states path.
@@ -373,7 +373,7 @@ Public Class RndvLy
     ''' <remarks>DB Implementation: INT (Numeric)</remarks>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT, IStatusChangingEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT, IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -388,20 +388,20 @@ Public Class RndvLy
     End Property
 
     <IgnoreTrack()>
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 
     ''' <summary>
     ''' Current element's transfer sequence.
     ''' </summary>
     ''' <remarks>DB Implementation: TIMESTAMP</remarks>
-    Public Property TR_SEQ As Decimal Implements ITransferableEntityWithVersioning.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     ''' Current element's LC evaluated sequence.
     ''' </summary>
     ''' <remarks>DB Implementation: NUMERIC(17,0)</remarks>
-    Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
 #Region "History: Auditable Element"

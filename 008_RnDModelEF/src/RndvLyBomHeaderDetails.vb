@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvLyHs)), HistoryDetails(GetType(RndvLyHsDetails))>
 Public Class RndvLyBomHeaderDetails
     Inherits BaseEntity
-    Implements IHasLanguageEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements IHasLanguageEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
 
     ''' <summary>
     ''' The collection is created here so AttachLanguageEntity and LanguageView work on a new
@@ -31,7 +31,7 @@ Public Class RndvLyBomHeaderDetails
     ''' DISP_TITLE_COMPUTED. Without one, both use DISP_TITLE_MAIN.
     ''' </summary>
     <IgnoreTrack()> Public Property DISP_TITLE As String _
-                Implements IHasLanguageEntity.DISP_TITLE
+
         Get
             'If this langcache is NOTHING means we are using the default language
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
@@ -297,24 +297,24 @@ Public Class RndvLyBomHeaderDetails
     Public Property POS_Y As Decimal?
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT
+    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT, Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(ByVal value As String)
             ' Once WHAT holds the SYSTEM description, later assignments are dropped without
             ' notice, so that marker cannot be replaced through this setter.
-            If mWHAT = EnumExtensions.GetDescription(Enums.What.SYSTEM) Then Return
+            If mWHAT = EnumExtensions.GetDescription(Common.Enums.What.SYSTEM) Then Return
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ, Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ, Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' This entity serves as its own auditable entity.
             Return Me

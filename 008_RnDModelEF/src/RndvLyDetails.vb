@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvLyHs)), HistoryDetails(GetType(RndvLyHsDetails))>
 Public Class RndvLyDetails
     Inherits BaseEntity
-    Implements IHasLanguageEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements IHasLanguageEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
 
     ''' <summary>
     ''' Creating the collection here lets AttachLanguageEntity and LanguageView work before
@@ -31,7 +31,7 @@ Public Class RndvLyDetails
     ''' DISP_TITLE_COMPUTED. Otherwise DISP_TITLE_MAIN is used both ways.
     ''' </summary>
     <IgnoreTrack()> Public Property DISP_TITLE As String _
-                Implements IHasLanguageEntity.DISP_TITLE
+
         Get
             'If this langcache is NOTHING means we are using the default language
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
@@ -293,24 +293,24 @@ Public Class RndvLyDetails
     Public Property COL_AGGREGATE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT
+    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT, Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(ByVal value As String)
             ' After WHAT is set to the SYSTEM description, further assignments have no effect
             ' and the marker stays for the life of the instance.
-            If mWHAT = EnumExtensions.GetDescription(Enums.What.SYSTEM) Then Return
+            If mWHAT = EnumExtensions.GetDescription(Common.Enums.What.SYSTEM) Then Return
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ, Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ, Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity audits itself.
             Return Me

@@ -101,11 +101,12 @@ Partial Public Class RndvMaterial
 #Region "Properties"
 
 
+    Public Property MA As Decimal
     ''' <summary>
     ''' This is the key exposed as IEntity.ID, and it reads and writes _MA.
     ''' </summary>
     <EntityKey(1)>
-    Public Property UNIQUE_ID As Decimal Implements RnD.Common.IEntity.ID
+    Public Property UNIQUE_ID As Decimal
         Get
             Return _MA
         End Get
@@ -157,7 +158,7 @@ Partial Public Class RndvMaterial
 
     Private _ACTIVE_STR As String
     <Obsolete>
-    Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    Public Property ACTIVE_STR As String
         Get
             Return _ACTIVE_STR
         End Get
@@ -181,7 +182,7 @@ Partial Public Class RndvMaterial
 
     Private _LOG_HS_STR As String
     <Obsolete>
-    Public Property LOG_HS_STR As String Implements IDeactivatableEntity.LOG_HS_STR
+    Public Property LOG_HS_STR As String
         Get
             Return _LOG_HS_STR
         End Get
@@ -189,7 +190,7 @@ Partial Public Class RndvMaterial
             _LOG_HS_STR = value
         End Set
     End Property
-    Public Property LOG_HS As NullableBool Implements IDeactivatableEntity.LOG_HS
+    Public Property LOG_HS As NullableBool
         Get
             Return Enums.EdmFunctions.ConvertNullableBool(LOG_HS_STR)
         End Get
@@ -204,7 +205,7 @@ Partial Public Class RndvMaterial
     ''' through that interface reach mWHAT directly and bypass the Deleted check in the public
     ''' WHAT setter.
     ''' </summary>
-    Private Property mWHAT As String Implements IDeactivatableEntity.WHAT
+    Private Property mWHAT As String Implements IAuditable.WHAT
 
     Public Property WHAT As String
         Get
@@ -220,7 +221,7 @@ Partial Public Class RndvMaterial
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IDeactivatableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 

@@ -143,6 +143,7 @@ Partial Public Class RndvMt
             RndvMtLang.Add(aLangEntity)
         End If
     End Sub
+Public Property MT As Decimal
     <EntityKey(1)>
 Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
         Get
@@ -157,8 +158,8 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
 
     Public Property [VERSION] As Decimal Implements IConfigurationalEntityWithVersioning.Version
 
-    Public Property [EFFECTIVE_FROM] As DateTimeOffset? Implements IEntityWithEffectiveDates.EffectiveFrom
-    Public Property [EFFECTIVE_TILL] As DateTimeOffset? Implements IEntityWithEffectiveDates.EffectiveTill
+    Public Property [EFFECTIVE_FROM] As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
+    Public Property [EFFECTIVE_TILL] As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     <Obsolete>
     Property [DESCRIPTION_COMPUTED] As String
@@ -210,7 +211,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     Public Property [FORMAT] As String
     <Obsolete>
     Property [INHERIT_AU_STR] As String
-    Property [INHERIT_AU] As ThreeState
+    Property [INHERIT_AU] As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Set(value As ThreeState)
             INHERIT_AU_STR = value.GetDescription()
         End Set
@@ -222,8 +223,8 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     Public Property [MT_CLASS] As String
 
     Public Property [LC] As Nullable(Of Decimal) Implements IStatusChangingConfigurationEntity.LC
-    Public Property [LC_VERSION] As Nullable(Of Decimal)
-    Public Property [SS] As Nullable(Of Decimal) Implements IConfigurationalEntityWithVersioning.SS
+    Public Property [LC_VERSION] As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+    Public Property [SS] As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
     <Obsolete>
     Property [SHORT_DESC_COMPUTED] As String
     <Obsolete>
@@ -290,7 +291,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     End Property
     <Obsolete>
     Property [ALLOW_MODIFY_STR] As String
-    Public Property [ALLOW_MODIFY] As AllowModify Implements IConfigurationalEntity.ALLOW_MODIFY
+    Public Property [ALLOW_MODIFY] As AllowModify Implements IConfigurationalEntity.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
         Set(value As AllowModify)
             ALLOW_MODIFY_STR = value.GetDescription()
         End Set
@@ -328,10 +329,10 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
             Return EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
         End Get
     End Property
-    Public Property [UNIQUE_ID] As Decimal Implements ITransferableEntityWithVersioning.UniqueId
+    Public Property [UNIQUE_ID] As Decimal
 
     Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal))
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first access, so callers never get Nothing. The same instance
             ' is returned each time, so changes made by one caller are seen by all.
@@ -343,7 +344,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     End Property
 
     Private Property mWHAT As String
-    Public Property [WHAT] As String Implements IEntityWithLifecycle.WHAT
+    Public Property [WHAT] As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -351,10 +352,10 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
             ' Once the stored status equals the Release description, every later write is silently
             ' dropped, so a released method cannot be moved to another status through this
             ' property. Until then any value, Nothing included, is accepted.
-            If Me.mWHAT <> Enums.What.Release.GetDescription() Then Me.mWHAT = value
+            If Me.mWHAT <> Common.Enums.What.Release.GetDescription() Then Me.mWHAT = value
         End Set
     End Property
-    Public Property [WHAT_DESCRIPTION] As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property [WHAT_DESCRIPTION] As String Implements IAuditable.WHAT_DESCRIPTION
 
 
     ''' <summary>
@@ -380,7 +381,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     Public Overridable Property [RndvMtAc] As ICollection(Of RndvMtAc)
 
     Public Overridable Property [RndvSs] As RndvSs Implements IConfigurationalEntity.RndvSs
-    Public Overridable Property [RndvLc] As RndvLc Implements IStatusChangingConfigurationEntity.RndvLc
+    Public Overridable Property [RndvLc] As RndvLc
     Public Overridable Property [RndvMtAu] As ICollection(Of RndvMtAu)
 
     Public Overridable Property [RndvPrMt] As ICollection(Of RndvPrMt)

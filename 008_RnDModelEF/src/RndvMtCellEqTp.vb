@@ -45,7 +45,7 @@ Public Class RndvMtCellEqTp
   ''' <summary>
   ''' Elemento
   ''' </summary>
-  Public Property WHAT As String
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -74,7 +74,7 @@ Public Class RndvMtCellEqTp
   ''' Utilizzato per raggruppare gli eventi nella cronologia
   ''' </summary>
   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
-  Public Property EnableHistory As Boolean Implements IAuditable.EnabledHistory
+  Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
 #End Region
 

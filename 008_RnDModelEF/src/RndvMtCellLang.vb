@@ -30,7 +30,7 @@ Public Class RndvMtCellLang
             LANG_ID = value
         End Set
     End Property
-    Public ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvMtCell
         End Get
@@ -39,7 +39,7 @@ Public Class RndvMtCellLang
     ''' <summary>
     ''' Alias of VALUE_S; setting either changes the stored translation.
     ''' </summary>
-    Public Property Value As String Implements IHasValue.Value
+    Public Property Value As String Implements IHasValue.Value, ILanguageEntityHasValue.VALUE
         Get
             Return VALUE_S
         End Get
@@ -69,7 +69,7 @@ Public Class RndvMtCellLang
     Public Property VALUE_S As String
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ILanguageEntityHasValue.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -81,10 +81,10 @@ Public Class RndvMtCellLang
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements ILanguageEntityHasValue.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ILanguageEntityHasValue.TR_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements ILanguageEntityHasValue.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function

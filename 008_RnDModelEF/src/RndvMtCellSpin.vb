@@ -84,7 +84,7 @@ Public Class RndvMtCellSpin
   ''' <summary>
   ''' Elemento
   ''' </summary>
-  Public Property WHAT As String
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -112,7 +112,7 @@ Public Class RndvMtCellSpin
   ''' Utilizzato per raggruppare gli eventi nella cronologia
   ''' </summary>
   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
-  Public Property EnableHistory As Boolean Implements IAuditable.EnabledHistory
+  Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 #End Region
 
   Public Sub New()

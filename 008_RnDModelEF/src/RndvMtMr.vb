@@ -28,7 +28,7 @@ Public Class RndvMtMr : Inherits BaseEntity : Implements IEntity
     Public Property UNIT As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -40,9 +40,9 @@ Public Class RndvMtMr : Inherits BaseEntity : Implements IEntity
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal Implements IAuditable.HistoryId
-    Public Property EV_SEQ As Decimal Implements IAuditable.EventSeq
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Starts as True on every new instance.
     ''' </summary>

@@ -12,11 +12,11 @@ Public Class RndvMtMrHsDetails : Inherits BaseEntity : Implements IEntity
     Public Property MT As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.HistoryId
-    Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EventSeq
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[Property]
-    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OldValue
-    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NewValue
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
     ''' <summary>
     ''' The key number 8 matches CP's position after the seven properties above. Keep it in step if
     ''' properties are inserted before CP.

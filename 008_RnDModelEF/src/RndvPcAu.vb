@@ -47,7 +47,7 @@ Partial Public Class RndvPcAu
 
 #Region "#Localizable"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Keyed on the runtime type name. Pairs this entity's per-language VALUE with
             ' DEFAULT_VALUE on the attribute definition's language rows. The first mapping
@@ -59,7 +59,7 @@ Partial Public Class RndvPcAu
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
     <IgnoreSerialization>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' A delegate means a language context is active. The getter then returns the
             ' computed or translated value instead of the main column.
@@ -128,7 +128,7 @@ Partial Public Class RndvPcAu
     ''' Alias for PC, exposed as the first key part.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return PC
         End Get
@@ -147,8 +147,9 @@ Partial Public Class RndvPcAu
 
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IAttributeEntity.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -160,8 +161,9 @@ Partial Public Class RndvPcAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -176,7 +178,7 @@ Partial Public Class RndvPcAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntity.WHAT, IAuditable.Operation
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -190,13 +192,13 @@ Partial Public Class RndvPcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAuditable.TransactionId
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IAuditable.EventId
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The entity audits itself, so it serves as its own auditable record.
     ''' </summary>
@@ -264,7 +266,7 @@ Partial Public Class RndvDcAu
 #Region "#Localizable"
 
     <IgnoreSerialization>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -325,7 +327,7 @@ Partial Public Class RndvDcAu
     ''' Alias for DC, the first key part. VERSION below is the second.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return DC
         End Get
@@ -347,8 +349,9 @@ Partial Public Class RndvDcAu
 
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IAttributeEntity.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -359,8 +362,9 @@ Partial Public Class RndvDcAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IAttributeEntity.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -375,7 +379,7 @@ Partial Public Class RndvDcAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntity.WHAT, IAuditable.Operation
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -388,13 +392,13 @@ Partial Public Class RndvDcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IAuditable.TransactionId
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IAuditable.EventId
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

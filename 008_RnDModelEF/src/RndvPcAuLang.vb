@@ -20,7 +20,7 @@ Public Class RndvPcAuLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity, ILanguageEntity.ParentEntity
         Get
             Return RndvPcAu
         End Get

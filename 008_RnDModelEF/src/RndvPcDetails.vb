@@ -16,7 +16,7 @@ Public Class RndvPcDetails : Inherits BaseEntity : Implements IEventRules : Impl
     Public Property PRICE As Decimal?
     <EntityKey(4)> Public Property SEQ As Decimal
     Private Property mWHAT As String 'WHAT
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -28,12 +28,12 @@ Public Class RndvPcDetails : Inherits BaseEntity : Implements IEventRules : Impl
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String 'WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal 'TR_SEQ
-    Public Property EV_SEQ As Decimal 'EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION 'WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ 'TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ 'EV_SEQ
 
 
-    Public Property EnableHistory As Boolean = True 'Used to disable history when needed.
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory 'Used to disable history when needed.
     ''' <summary>
     ''' NotMapped keeps this from becoming a column. The row audits itself, so it returns Me.
     ''' </summary>

@@ -11,8 +11,8 @@ Public Class RndvPcGo : Inherits BaseEntity : Implements IEventRules : Implement
     Implements IHasSequence, IHasDescriptions
 
     <EntityKey(1)> Public Property ID As Decimal 'ID
-    Public Property SHORT_DESC As String 'SHORT_DESC
-    Public Property DESCRIPTION As String 'DESCRIPTION
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC 'SHORT_DESC
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION 'DESCRIPTION
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function

@@ -26,7 +26,7 @@ Public Class RndvPcHs
     Public Property TR_SEQ As Decimal Implements IStandardAuditEntity.Tr_Seq
     Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.Ev_Seq
     Public Property DETAILS As String Implements IStandardAuditEntity.Details
-    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LanguageId
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
 
     Public Overrides Function ToString() As String

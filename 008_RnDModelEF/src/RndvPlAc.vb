@@ -22,8 +22,8 @@ Public Class RndvPlAc
     End Sub
 
     <EntityKey(1)> Public Property PL As Decimal
-    Public Property UP As Decimal Implements IAuditable.Up
-    Public Property US As Decimal Implements IAuditable.Us
+    Public Property UP As Decimal Implements IAccessRightEntity.Up
+    Public Property US As Decimal Implements IAccessRightEntity.Us
 
     ''' <summary>
     ''' The protected setter means outside code writes the stored text only through AccessRight.
@@ -41,7 +41,7 @@ Public Class RndvPlAc
     ''' Converted from AR_STR on every read. Setting it stores the enum's description text, not its
     ''' number.
     ''' </summary>
-    Property AccessRight As Common.Enums.AccessRight
+    Property AccessRight As Common.Enums.AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get

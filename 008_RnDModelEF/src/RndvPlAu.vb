@@ -54,7 +54,7 @@ Public Class RndvPlAu
 
    Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-   Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+   Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
       Get
          If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
             ' While a language delegate is attached, reads return the last value written or
@@ -123,7 +123,7 @@ Public Class RndvPlAu
    ''' First key component, stored in _PL.
    ''' </summary>
    <EntityKey(1)>
-   Public Property ROOT_PARENT_ID As Decimal
+   Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
       Get
          Return _PL
       End Get
@@ -168,9 +168,9 @@ Public Class RndvPlAu
 
    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-   Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-   Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
    ''' <summary>
    ''' History is recorded unless it is turned off on this instance.
@@ -252,7 +252,7 @@ Public Class RndvPlIcAu
 
    Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-   Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+   Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
       Get
          If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
             ' While a delegate is attached, reads return the last written or assigned value,
@@ -308,7 +308,7 @@ Public Class RndvPlIcAu
    End Sub
 
    <EntityKey(1)>
-   Public Property ROOT_PARENT_ID As Decimal
+   Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
       Get
          Return _PL
       End Get
@@ -360,9 +360,9 @@ Public Class RndvPlIcAu
 
    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-   Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-   Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -22,7 +22,7 @@ Public Class RndvPlAuLang : Inherits BaseEntity : Implements ILanguageEntityHasV
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 
-    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPlAu
         End Get

@@ -473,7 +473,7 @@ Public Class RndvPlIc
     ''' Stored as a string code in ALLOW_MODIFY_STR, and converted through ConvertAllowModify on
     ''' each read.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -597,7 +597,7 @@ Public Class RndvPlIc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -613,16 +613,16 @@ Public Class RndvPlIc
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is on unless a caller turns it off for this instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEventRules.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -31,8 +31,8 @@ Public Class RndvPlIcAc
 #End Region ' Standard Auditing Properties
 
 #Region "Other Properties"
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
 #Region " Properties for IAccessRightEntity "
     Private _AR_STR As String
@@ -42,7 +42,7 @@ Public Class RndvPlIcAc
     ''' AccessRight as the only public way to change it.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

@@ -25,7 +25,7 @@ Public Class RndvPlIcAuLang : Inherits BaseEntity : Implements ILanguageEntityHa
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 
-    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPlIcAu
         End Get

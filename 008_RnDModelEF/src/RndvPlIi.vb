@@ -30,7 +30,7 @@ Public Class RndvPlIi
     Implements IHasSpreadSheet(Of RndvSpreadSheetOp, RndvPlIiSpreadSheet)
 
 
-    Public Property WHY As String
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
 
     Private ReadOnly Property ConfigurationalEntity As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
@@ -40,7 +40,7 @@ Public Class RndvPlIi
         End Get
     End Property
 
-    Public Property LOOK_UP_PTR_IE As LookUpPtrIE
+    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             ' The value lives on the related RndvIe, not on this row. RndvIe must be loaded, and
             ' setting this changes that RndvIe entity.
@@ -271,7 +271,7 @@ Public Class RndvPlIi
 
     <CanBeOverriden("IEVALUE")>
     <IgnoreTrack()>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' In delegate mode VALUE reads this copy, not IIVALUE_COMPUTED. A write through
@@ -596,7 +596,7 @@ Public Class RndvPlIi
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -619,7 +619,7 @@ Public Class RndvPlIi
         End Set
     End Property
 
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -627,15 +627,15 @@ Public Class RndvPlIi
             ACTIVE_STR = value.GetDescription
         End Set
     End Property
-    Public Property LC As Decimal? Implements IDeactivatableEntity.LC
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Decimal?
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
     Public Property IIVALUEF As Double?
     Public Property CALC_FORMULA As String
     Public Property IDENTIFIER As String
 
-    Public Property SS As Decimal? Implements IHasSpreadSheet(Of RndvSpreadSheetOp, RndvPlIiSpreadSheet).SS
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _AR_STR As String
     ''' <summary>
@@ -698,7 +698,7 @@ Public Class RndvPlIi
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -711,9 +711,9 @@ Public Class RndvPlIi
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String
-    Public Property TR_SEQ() As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless a caller turns it off for this instance.
     ''' </summary>

@@ -31,7 +31,7 @@ Public Class RndvPlIiLang
     ''' <summary>
     ''' Returns the navigation property, so it is Nothing unless RndvPlIi is loaded or set.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity, ILanguageEntity.ParentEntity
         Get
             Return RndvPlIi
         End Get

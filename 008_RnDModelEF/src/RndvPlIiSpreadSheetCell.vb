@@ -110,7 +110,7 @@ Public Class RndvPlIiSpreadSheetCell
 
     Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
-    Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory, IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' Returns the entity itself, so auditing reads TR_SEQ, EV_SEQ and EnableHistory from this same
     ''' object.

@@ -54,7 +54,7 @@ Public Class RndvPlSc
     Public Property WELL_TP As Decimal?
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
 
         Get
             Return mWHAT
@@ -66,11 +66,11 @@ Public Class RndvPlSc
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
-    Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory, IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity() As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

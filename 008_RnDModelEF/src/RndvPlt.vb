@@ -129,8 +129,9 @@ Partial Public Class RndvPlt
   AttachLanguageEntity(aLangEntity)
  End Sub
 
+ Public Property PT As Decimal
  <Attributes.EntityKey(1)>
- Public Overloads Property ID As Decimal
+ Public Overloads Property ID As Decimal Implements IConfEntityWithNumericId.ID
   Get
    ' ID and _PT are the same value, so writing either one changes the key.
    Return _PT
@@ -223,7 +224,7 @@ Partial Public Class RndvPlt
  ''' Each read converts the stored text through EdmFunctions, and each write stores the enum's
  ''' description text. The _STR property is only the stored form, and its setter is Protected.
  ''' </summary>
- Public Property INHERIT_AU As ThreeState
+ Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
   Get
    Return EdmFunctions.ConvertThreeState(Me.INHERIT_AU_STR)
   End Get
@@ -247,7 +248,7 @@ Partial Public Class RndvPlt
  ''' Stored as ALLOW_MODIFY_STR text; it is converted on every read and written as the enum
  ''' description.
  ''' </summary>
- Public Property ALLOW_MODIFY As AllowModify Implements IConfigurationalEntityWithVersioning.ALLOW_MODIFY
+ Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
   Get
    Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
   End Get
@@ -299,7 +300,7 @@ Partial Public Class RndvPlt
  ''' <summary>
  ''' Stored as TRANSFERRED_STR text with the same conversion rules.
  ''' </summary>
- Public Property TRANSFERRED As NullableBool
+ Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
   Get
    Return EdmFunctions.ConvertNullableBool(Me.TRANSFERRED_STR)
   End Get
@@ -308,7 +309,7 @@ Partial Public Class RndvPlt
   End Set
  End Property
 
- Public Property UNIQUE_ID As Decimal Implements RnD.Common.Interfaces.IEntityWithAttributes.UNIQUE_ID
+ Public Property UNIQUE_ID As Decimal
 
  <Obsolete()>
  Public Property ALLOW_ANY_IP_STR As String
@@ -399,7 +400,7 @@ Partial Public Class RndvPlt
  ''' Created on first read, so callers never get Nothing. The list is shared and mutable, not a
  ''' copy.
  ''' </summary>
- Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+ Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
   Get
    If mLifeCycleEvaluationPath Is Nothing Then
     mLifeCycleEvaluationPath = New List(Of Decimal?)
@@ -410,7 +411,7 @@ Partial Public Class RndvPlt
 
  Private Property mWHAT As String
 
- Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+ Public Property WHAT As String Implements IAuditable.WHAT
   Get
    Return Me.mWHAT
   End Get
@@ -423,9 +424,9 @@ Partial Public Class RndvPlt
   End Set
  End Property
 
- Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+ Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
- Public Property TR_SEQ As Decimal Implements ITransferableEntityWithVersioning.TR_SEQ
+ Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
  Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
 

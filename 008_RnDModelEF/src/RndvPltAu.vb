@@ -29,7 +29,7 @@ Public Class RndvPltAu
         End Get
     End Property
     Private Property VALUE_COMPUTED_TEMP As String
-    Public Shadows Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Shadows Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' The language delegate decides the source: with it, the cached computed value is
             ' used; without it, VALUE_MAIN.
@@ -57,13 +57,13 @@ Public Class RndvPltAu
         End Get
     End Property
     <IgnoreSerialization> Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This is a snapshot copy, so changes to the returned list do not reach RndvPltAuLang.
             Return Me.RndvPltAuLang.Cast(Of ILanguageEntity).ToList()
         End Get
     End Property
-    Friend Sub AttachLanguageEntity(ByVal aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(ByVal aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' Only a RndvPltAuLang converts here; other types throw. Nothing is silently skipped.
             Me.RndvPltAuLang.Add(aLangEntity)
@@ -74,13 +74,13 @@ Public Class RndvPltAu
     ''' Entity key order is ROOT_PARENT_ID, then VERSION.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     <EntityKey(2)>
     Public Property VERSION As Decimal
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String

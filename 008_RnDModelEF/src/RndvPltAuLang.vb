@@ -33,7 +33,7 @@ Public Class RndvPltAuLang : Inherits BaseEntity : Implements ILanguageEntityHas
 
 #Region "What Field For Checking Pupose"
     Private Property mWHAT As String
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -53,7 +53,7 @@ Public Class RndvPltAuLang : Inherits BaseEntity : Implements ILanguageEntityHas
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
-    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPltAu
         End Get

@@ -220,7 +220,7 @@ Public Class RndvPltIp
     ''' <summary>
     ''' This is stored as description text in INHERIT_AU_STR.
     ''' </summary>
-    Public Property INHERIT_AU As ThreeState
+    Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return INHERIT_AU_STR.ConvertThreeState
         End Get
@@ -231,7 +231,7 @@ Public Class RndvPltIp
     Public Property POSITION As Decimal
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasAttributeEntity.WHAT
+    Public Property WHAT As String Implements IHasAttributeEntity.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -242,10 +242,10 @@ Public Class RndvPltIp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ, IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
@@ -284,7 +284,7 @@ Public Class RndvPltIpAu
 
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property VALUE As String Implements IAttributeEntity.VALUE
+    Public Property VALUE As String Implements IAttributeEntity.VALUE, IHasLocalizableValue.VALUE
         Get
             If CType(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -348,7 +348,7 @@ Public Class RndvPltIpAu
     ''' </summary>
     Private _PT As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _PT
         End Get
@@ -394,7 +394,7 @@ Public Class RndvPltIpAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasAttributeEntity.WHAT
+    Public Property WHAT As String Implements IHasAttributeEntity.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -405,10 +405,10 @@ Public Class RndvPltIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ, IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
@@ -419,7 +419,7 @@ Public Class RndvPltIpAu
 
     Public Overridable Property RndvPltIp As RndvPltIp
     Public Overridable Property RndvPltIpAuLang As ICollection(Of RndvPltIpAuLang)
-    Public Overridable Property RndvAu As RndvAu Implements IAttributeEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -440,7 +440,7 @@ Public Class RndvBomExplosionAu
     ''' </summary>
     Private _BOM_EXP_NO As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID() As Decimal
+    Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Set(ByVal Value As Decimal)
             _BOM_EXP_NO = Value
         End Set
@@ -459,7 +459,7 @@ Public Class RndvBomExplosionAu
     Public Property VALUE() As String Implements IAttributeEntity.VALUE
 
     Public Overridable Property RndvBomExplosion As RndvBomExplosion
-    Public Overridable Property RndvAu As RndvAu Implements IAttributeEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function

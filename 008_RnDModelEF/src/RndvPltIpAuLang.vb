@@ -36,7 +36,7 @@ Public Class RndvPltIpAuLang : Inherits BaseEntity : Implements ILanguageEntityH
 
 #Region "What Field For Checking Pupose"
     Private Property mWHAT As String
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -53,7 +53,7 @@ Public Class RndvPltIpAuLang : Inherits BaseEntity : Implements ILanguageEntityH
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
-    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements IHasAuditableEntity.ParentEntity
+    Public Overloads ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvPltIpAu
         End Get

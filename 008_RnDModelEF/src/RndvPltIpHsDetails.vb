@@ -33,15 +33,15 @@ Public Class RndvPltIpHsDetails
     <EntityKey(4)>
     Public Property SEQ As Decimal
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
-    Public Property [PROPERTY] As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
 
-    Public Property OLD_VALUE As String
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
-    Public Property NEW_VALUE As String
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -43,7 +43,7 @@ Public Class RndvPltMtCells
 
     Private Property mWHAT As String
 
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -56,11 +56,11 @@ Public Class RndvPltMtCells
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

@@ -134,7 +134,7 @@ Partial Public Class RndvPp
         End Set
     End Property
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list, so adding to or removing from it leaves RndvPpLang unchanged.
             Return Me.RndvPpLang.Cast(Of ILanguageEntity).ToList
@@ -149,6 +149,7 @@ Partial Public Class RndvPp
         End If
     End Sub
 
+    Public Property PP As Decimal
     ''' <summary>
     ''' ID reads and writes _PP, so both names always hold the same value.
     ''' </summary>
@@ -395,7 +396,7 @@ Partial Public Class RndvPp
     ''' <summary>
     ''' BULK
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithAttributes.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' ALLOW_MODIFY is stored as the description text of AllowModify and converted back
             ' through ConvertAllowModify.
@@ -463,7 +464,7 @@ Partial Public Class RndvPp
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntity.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     'IEntityWithLifecycle
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
@@ -479,7 +480,7 @@ Partial Public Class RndvPp
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IStatusChangingEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -491,9 +492,9 @@ Partial Public Class RndvPp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IStatusChangingEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntityWithVersioning.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntityWithVersioning.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default; set this to False on the instance to skip it.
     ''' </summary>

@@ -29,21 +29,21 @@ Public Class RndvPpAc
     <EntityKey(2)>
     Public Property VERSION As Decimal
 
-    Public Property CONTEXT As Decimal Implements IAuditable.CONTEXT
+    Public Property CONTEXT As Decimal Implements RnD.Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT
 
-    Public Property CONTEXT_KEY1 As String Implements IAuditable.CONTEXT_KEY1
+    Public Property CONTEXT_KEY1 As String Implements IHasContextKeys.CONTEXT_KEY1
 
-    Public Property CONTEXT_KEY2 As String Implements IAuditable.CONTEXT_KEY2
+    Public Property CONTEXT_KEY2 As String Implements IHasContextKeys.CONTEXT_KEY2
 
-    Public Property CONTEXT_KEY3 As String Implements IAuditable.CONTEXT_KEY3
+    Public Property CONTEXT_KEY3 As String Implements IHasContextKeys.CONTEXT_KEY3
 
-    Public Property CONTEXT_KEY4 As String Implements IAuditable.CONTEXT_KEY4
+    Public Property CONTEXT_KEY4 As String Implements IHasContextKeys.CONTEXT_KEY4
 
-    Public Property CONTEXT_KEY5 As String Implements IAuditable.CONTEXT_KEY5
+    Public Property CONTEXT_KEY5 As String Implements IHasContextKeys.CONTEXT_KEY5
 
-    Public Property UP As Decimal Implements IConfigurationalEntityWithContext.UP
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
 
-    Public Property US As Decimal Implements IConfigurationalEntityWithContext.US
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     Private _AR_STR As String
     <Obsolete>
@@ -56,7 +56,7 @@ Public Class RndvPpAc
         End Set
     End Property
 
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements RnD.Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             ' AccessRight is derived from AR_STR on every read. The setter stores the enum
             ' description back into AR_STR, so both properties always reflect one stored value.

@@ -50,7 +50,7 @@ Public Class RndvPpAu
     End Get
   End Property
 
-  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
 
       ' Keyed by runtime type name, so only the first dictionary built is kept and later ones
@@ -188,7 +188,7 @@ Public Class RndvPpAu
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IBaseEntity.WHAT
+  Public Property WHAT As String Implements IBaseEntity.WHAT, IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -198,11 +198,11 @@ Public Class RndvPpAu
 
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ, IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ, IAuditable.EV_SEQ
 
   <IgnoreSerialization>
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
@@ -267,7 +267,7 @@ Public Class RndvPpPrAu
     End Get
   End Property
 
-  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
 
       Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType().Name, New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
@@ -407,7 +407,7 @@ Public Class RndvPpPrAu
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IBaseEntity.WHAT
+  Public Property WHAT As String Implements IBaseEntity.WHAT, IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -417,11 +417,11 @@ Public Class RndvPpPrAu
 
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ, IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ, IAuditable.EV_SEQ
 
   <IgnoreSerialization>
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

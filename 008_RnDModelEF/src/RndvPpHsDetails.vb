@@ -24,14 +24,14 @@ Public Class RndvPpHsDetails
     Public Property CONTEXT_KEY3 As String
     Public Property CONTEXT_KEY4 As String
     Public Property CONTEXT_KEY5 As String
-    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ_PROP
-    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ_PROP
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
     ''' <summary>
     ''' Brackets are needed because Property is a Visual Basic keyword.
     ''' </summary>
-    Public Property [PROPERTY] As String Implements Common.History.IAuditEntity.PROPERTY
-    Public Property OLD_VALUE As String Implements Common.History.IAuditEntity.OLD_VALUE
-    Public Property NEW_VALUE As String Implements Common.History.IAuditEntity.NEW_VALUE
+    Public Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.PROPERTY
+    Public Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+    Public Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -20,7 +20,7 @@ Public Class RndvPpPr
     ''' </summary>
     <EntityKey(1)>
     Public Property PP As Decimal
-    Public Property VERSION As Decimal Implements Common.Interfaces.IConfigurationalEntityWithContext.VERSION
+    Public Property VERSION As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.VERSION
     ''' <summary>
     ''' CONTEXT is required here, while the history detail rows allow it to be empty.
     ''' </summary>
@@ -34,14 +34,14 @@ Public Class RndvPpPr
     Public Property PR As Decimal
     Public Property PR_VERSION As Nullable(Of Decimal)
     <EntityKey(11)>
-    Public Property SEQ As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.SEQ
-    Public Property NR_MEASUR As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.NR_MEASUR
+    Public Property SEQ As Decimal
+    Public Property NR_MEASUR As Decimal
 
 #End Region
 
     Public Property UNIT As String
     Public Property FORMAT As String
-    Public Property DELAY As Decimal Implements Common.AssignmentFrequency.IHasAssignmentFrequency.DELAY
+    Public Property DELAY As Decimal
     Public Property IS_PP As String
 
 #Region " DEPRECATED FREQUENCY IMPLEMENTATION "
@@ -54,7 +54,7 @@ Public Class RndvPpPr
 
     ''' <value>String persisted frequency type</value>
     <Obsolete>
-    Public Property FREQ_TP_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_TP_STR
+    Public Property FREQ_TP_STR As String
         Get
             Return _FREQ_TP_STR
         End Get
@@ -84,7 +84,7 @@ Public Class RndvPpPr
 
     ''' <value>String persisted invert flag</value>
     <Obsolete>
-    Public Property INVERT_FREQ_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INVERT_FREQ_STR
+    Public Property INVERT_FREQ_STR As String
         Get
             Return _INVERT_FREQ_STR
         End Get
@@ -106,7 +106,7 @@ Public Class RndvPpPr
         End Set
     End Property
 
-    Public Property ST_BASED_FREQ As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.ST_BASED_FREQ
+    Public Property ST_BASED_FREQ As String
     Public Property LAST_SCHED As Nullable(Of DateTimeOffset) Implements Common.AssignmentFrequency.IHasAssignmentFrequency.LAST_SCHED
     Public Property LAST_CNT As Decimal Implements Common.AssignmentFrequency.IHasAssignmentFrequency.LAST_CNT
     Public Property LAST_VAL As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.LAST_VAL
@@ -115,7 +115,7 @@ Public Class RndvPpPr
 
     ''' <value>String persisted three state</value>
     <Obsolete>
-    Public Property INHERIT_AU_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INHERIT_AU_STR
+    Public Property INHERIT_AU_STR As String
         Get
             Return _INHERIT_AU_STR
         End Get
@@ -125,7 +125,7 @@ Public Class RndvPpPr
     End Property
 
     <Obsolete>
-    Public Property INHERIT_AU As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements Common.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -162,7 +162,7 @@ Public Class RndvPpPr
     ''' DELAY_UNIT is not obsolete, unlike the frequency wrappers. It is the typed member the
     ''' interface uses and is backed by DELAY_UNIT_STR.
     ''' </summary>
-    Public Property DELAY_UNIT As DelayUnit Implements Common.AssignmentFrequency.IHasAssignmentFrequency.DELAY_UNIT
+    Public Property DELAY_UNIT As DelayUnit
         Get
             Return EdmFunctions.ConvertDelayUnit(DELAY_UNIT_STR)
         End Get
@@ -200,7 +200,7 @@ Public Class RndvPpPr
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements Common.Interfaces.IEntityWithAttributes.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -213,11 +213,11 @@ Public Class RndvPpPr
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityWithAttributes.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
 #Region " AUDIT "
-    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ_PROP
-    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ_PROP
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Defaults to True, so each new instance takes part in history unless it is switched off.

@@ -50,7 +50,7 @@ Public Class RndvPpPrAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(13)>
     Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
-    Public Property VALUE As String Implements IAuditableValue.Value
+    Public Property VALUE As String Implements IAuditableValue.Value, ILanguageEntityHasValue.VALUE
 
 #Region "WHAT"
     Private Property mWHAT As String
@@ -88,7 +88,7 @@ Public Class RndvPpPrAuLang
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This is Nothing until RndvPpPrAu is assigned or loaded.
             Return Me.RndvPpPrAu

@@ -164,7 +164,7 @@ Public Class RndvPrAc
   ''' AR_STR holds the enum description text. Reading converts it back through ConvertAccessRight,
   ''' so any new AccessRight value needs a description that this conversion understands.
   ''' </summary>
-  Public Property AccessRight As RnD.Common.Enums.AccessRight
+  Public Property AccessRight As RnD.Common.Enums.AccessRight Implements IAccessRightEntity.AccessRight
     Get
       Return RnD.Model.EF.Enums.EdmFunctions.ConvertAccessRight(AR_STR)
     End Get

@@ -83,7 +83,7 @@ Public Class RndvPr
 #End Region
 
 #Region "IHasLocalizableValue"
-    Property SHORT_DESC As String
+    Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, reads come from the COMPUTED copy; without
             ' one they come from the MAIN column. Both SHORT_DESC_COMPUTED and SHORT_DESC_MAIN
@@ -110,7 +110,7 @@ Public Class RndvPr
             SHORT_DESC_COMPUTED = value
         End Set
     End Property
-    Property DESCRIPTION As String
+    Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -137,7 +137,7 @@ Public Class RndvPr
     ''' text.
     ''' </summary>
     <IgnoreTrack>
-    Property VALUE As String
+    Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DEF_VAL_COMPUTED
@@ -181,7 +181,7 @@ Public Class RndvPr
             _AddLanguageInstanceDelegate = value
         End Set
     End Property
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' ToList returns a copy, so changes to the result are not saved; use
             ' AttachLanguageEntity to add a translation.
@@ -214,7 +214,7 @@ Public Class RndvPr
     ''' ID is stored in _PR and is the first key part for EntityKey.
     ''' </summary>
     <EntityKey(1)>
-    Property ID As Decimal Implements IEntityWithSimpleKey(Of Decimal).ID
+    Property ID As Decimal Implements IEntityWithSimpleKey(Of Decimal).ID, IConfEntityWithNumericId.ID
         Get
             Return _PR
         End Get
@@ -251,7 +251,7 @@ Public Class RndvPr
     ''' <remarks>Part of configuration properties
     ''' </remarks>
     <Obsolete>
-    Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+    Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -263,7 +263,7 @@ Public Class RndvPr
     Private _DESCRIPTION_MAIN As String
 
     <Obsolete>
-    Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+    Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -294,7 +294,7 @@ Public Class RndvPr
     Private _DEF_VAL_COMPUTED As String
 
     <Obsolete>
-    Public Property DEF_VAL_COMPUTED As String Implements IHasLocalizableValue.DEF_VAL_COMPUTED
+    Public Property DEF_VAL_COMPUTED As String
         Get
             Return _DEF_VAL_COMPUTED
         End Get
@@ -306,7 +306,7 @@ Public Class RndvPr
     Private _DEF_VAL_MAIN As String
 
     <Obsolete>
-    Public Property DEF_VAL_MAIN As String Implements IHasLocalizableValue.DEF_VAL_MAIN
+    Public Property DEF_VAL_MAIN As String
         Get
             Return _DEF_VAL_MAIN
         End Get
@@ -426,7 +426,7 @@ Public Class RndvPr
     ''' INHERIT_AU is three-state rather than NullableBool, converted by ConvertThreeState and
     ''' written back as its description.
     ''' </summary>
-    Property INHERIT_AU As ThreeState
+    Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -488,7 +488,7 @@ Public Class RndvPr
     ''' <remarks>Part of configuration properties
     ''' </remarks>
     <Obsolete>
-    Public Property SHORT_DESC_COMPUTED As String Implements IHasLocalizableValue.SHORT_DESC_COMPUTED
+    Public Property SHORT_DESC_COMPUTED As String
         Get
             Return _SHORT_DESC_COMPUTED
         End Get
@@ -500,7 +500,7 @@ Public Class RndvPr
     Private _SHORT_DESC_MAIN As String
 
     <Obsolete>
-    Public Property SHORT_DESC_MAIN As String Implements IHasLocalizableValue.SHORT_DESC_MAIN
+    Public Property SHORT_DESC_MAIN As String
         Get
             Return _SHORT_DESC_MAIN
         End Get
@@ -744,7 +744,7 @@ Public Class RndvPr
     ''' The stored string is the AllowModify description, which ConvertAllowModify reads back.
     ''' The doc comment above lists the expected codes.
     ''' </summary>
-    Property ALLOW_MODIFY As AllowModify
+    Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -778,7 +778,7 @@ Public Class RndvPr
     ''' The getter goes through ConvertNullableBool on ACTIVE_STR, and the setter writes the
     ''' NullableBool description.
     ''' </summary>
-    Property ACTIVE As NullableBool
+    Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -848,7 +848,7 @@ Public Class RndvPr
     ''' <remarks>Audit Parameter
     ''' </remarks>
     <IgnoreSerialization>
-    Public Property UNIQUE_ID As Decimal Implements IHasAuditableEntity.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
 #End Region
 
@@ -877,7 +877,7 @@ Public Class RndvPr
     ''' Propagated check.
     ''' </summary>
     Private Property mWHAT As String
-    Property WHAT As String Implements ITransitionCalculable.WHAT
+    Property WHAT As String Implements ITransitionCalculable.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -894,11 +894,11 @@ Public Class RndvPr
     ''' This is transient data for unit conversion together with WHAT and EV_SEQ, with no stored
     ''' column declared here.
     ''' </summary>
-    Property WHAT_DESCRIPTION As String Implements ITransitionCalculable.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements ITransitionCalculable.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 
-    Property EV_SEQ As Decimal Implements ITransitionCalculable.EV_SEQ
+    Property EV_SEQ As Decimal Implements ITransitionCalculable.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 

@@ -126,7 +126,7 @@ Public Class RndvPrAu
     ''' changes which product this row links to.
     ''' </summary>
     <EntityKey(1)>
-    Public Overloads Property ROOT_PARENT_ID As Decimal Implements RnD.Common.IEntity.ROOT_PARENT_ID
+    Public Overloads Property ROOT_PARENT_ID As Decimal
         Get
             Return Me._PR
         End Get
@@ -139,7 +139,7 @@ Public Class RndvPrAu
     ''' Key part 2 is also part of the RndvPr foreign key.
     ''' </summary>
     <EntityKey(2)>
-    Public Overloads Property VERSION As Decimal Implements RnD.Common.IEntity.VERSION
+    Public Overloads Property VERSION As Decimal
         Get
             Return Me._VERSION
         End Get
@@ -207,7 +207,7 @@ Public Class RndvPrAu
     ''' From former Logic getting the possibility to define different values if more direct links than one to a given AU exist
     ''' </summary>
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -224,13 +224,13 @@ Public Class RndvPrAu
     ''' ragypawTx periodTy period begin text
     ''' </summary>
     <NotMapped>
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     '''<summary>
     ''' ragypawTx periodTy trSeq ???
     ''' </summary>
     <NotMapped>
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     '''<summary>
     ''' contains EV object identifier if and only if the current record contains an effective value

@@ -33,7 +33,7 @@ Public Class RndvPrAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(5)>
     Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
-    Public Property VALUE As String Implements IAuditableValue.Value
+    Public Property VALUE As String Implements IAuditableValue.Value, ILanguageEntityHasValue.VALUE
 
 #Region "WHAT"
     Private Property mWHAT As String
@@ -64,7 +64,7 @@ Public Class RndvPrAuLang
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This is Nothing until RndvPrAu is assigned or loaded.
             Return Me.RndvPrAu

@@ -61,7 +61,7 @@ Public Class RndvPrLang
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This returns the navigation as-is, so it is Nothing while RndvPr is unset.
             Return Me.RndvPr

@@ -17,7 +17,7 @@ Public Class RndvPrMt
 
 	<EntityKey(1)>
 	Property PR As Decimal Implements IVersionableEntity.PR
-	Property VERSION As Decimal Implements IVersionableEntity.VERSION
+	Property VERSION As Decimal Implements IVersionableEntity.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
 	<EntityKey(3)>
 	Property MT As Decimal Implements IConfigurationalAssociationEntity.MT
 	Property MT_VERSION As Decimal? Implements IMaybeVersionedEntity.MT_VERSION
@@ -40,7 +40,7 @@ Public Class RndvPrMt
 	''' the typed IGNORE_OTHER property, so only the enum's description text is written.
 	''' </summary>
 	<Obsolete>
-	Property IGNORE_OTHER_STR As String Implements IHasAssignmentFrequency.IGNORE_OTHER_STR
+	Property IGNORE_OTHER_STR As String
 		Get
 			Return _IGNORE_OTHER_STR
 		End Get
@@ -53,7 +53,7 @@ Public Class RndvPrMt
 	''' Assigning writes Value.GetDescription() into IGNORE_OTHER_STR, and reading converts that
 	''' text back.
 	''' </summary>
-	Property IGNORE_OTHER As NullableBool Implements IHasAssignmentFrequency.IGNORE_OTHER
+	Property IGNORE_OTHER As NullableBool
 		Get
 			Return Enums.EdmFunctions.ConvertNullableBool(IGNORE_OTHER_STR)
 		End Get
@@ -72,7 +72,7 @@ Public Class RndvPrMt
 	Private _FREQ_TP_STR As String
 
 	<Obsolete>
-	Property FREQ_TP_STR As String Implements IHasAssignmentFrequency.FREQ_TP_STR
+	Property FREQ_TP_STR As String
 		Get
 			Return _FREQ_TP_STR
 		End Get
@@ -100,7 +100,7 @@ Public Class RndvPrMt
 	Private _INVERT_FREQ_STR As String
 
 	<Obsolete>
-	Property INVERT_FREQ_STR As String Implements IHasAssignmentFrequency.INVERT_FREQ_STR
+	Property INVERT_FREQ_STR As String
 		Get
 			Return _INVERT_FREQ_STR
 		End Get
@@ -133,7 +133,7 @@ Public Class RndvPrMt
 	Private _INHERIT_AU_STR As String
 
 	<Obsolete>
-	Property INHERIT_AU_STR As String Implements IHasAssignmentFrequency.INHERIT_AU_STR
+	Property INHERIT_AU_STR As String
 		Get
 			Return _INHERIT_AU_STR
 		End Get
@@ -142,7 +142,7 @@ Public Class RndvPrMt
 		End Set
 	End Property
 
-	Property INHERIT_AU As ThreeState Implements IHasAssignmentFrequency.INHERIT_AU
+	Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
 		Get
 			Return Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
 		End Get
@@ -196,9 +196,9 @@ Public Class RndvPrMt
 
 	Overridable Property RndvMt As RndvMt
 	Overridable Property RndvPr As RndvPr
-	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION
-	Property TR_SEQ As Decimal
-	Property EV_SEQ As Decimal
+	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	''' <summary>
 	''' History is on by default. Set it to False to stop audit records for this instance.
 	''' </summary>
@@ -239,14 +239,14 @@ Public Class RndvPrMtAuHsDetails
 	<EntityKey(6)>
 	Property AUSEQ As Decimal
 
-	Property TR_SEQ As Decimal
-	Property EV_SEQ As Decimal
+	Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+	Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 	''' <summary>
 	''' Name of the changed property. OLD_VALUE and NEW_VALUE carry its values as text.
 	''' </summary>
-	Property [PROPERTY] As String
-	Property OLD_VALUE As String
-	Property NEW_VALUE As String
+	Property [PROPERTY] As String Implements RnD.Common.History.IExtendedAuditEntity.[PROPERTY]
+	Property OLD_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.OLD_VALUE
+	Property NEW_VALUE As String Implements RnD.Common.History.IExtendedAuditEntity.NEW_VALUE
 
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)
@@ -266,11 +266,11 @@ Public Class RndvPrMtHsDetails
 	<EntityKey(4)>
 	Property SEQ As Decimal
 
-	Property TR_SEQ As Decimal
-	Property EV_SEQ As Decimal
-	Property [PROPERTY] As String
-	Property OLD_VALUE As String
-	Property NEW_VALUE As String
+	Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+	Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+	Property [PROPERTY] As String Implements Common.History.IExtendedAuditEntity.[PROPERTY]
+	Property OLD_VALUE As String Implements Common.History.IExtendedAuditEntity.OLD_VALUE
+	Property NEW_VALUE As String Implements Common.History.IExtendedAuditEntity.NEW_VALUE
 
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)
@@ -286,8 +286,8 @@ Public Class RndvPtAc
 	Property PT As Decimal
 	<EntityKey(2)>
 	Property VERSION As Decimal
-	Property UP As Decimal
-	Property US As Decimal
+	Property UP As Decimal Implements IAccessRightEntity.UP
+	Property US As Decimal Implements IAccessRightEntity.US
 
 	''' <summary>
 	''' Only stored form of the access right. AccessRight converts to and from this text.
@@ -295,7 +295,7 @@ Public Class RndvPtAc
 	Private _AR_STR As String
 
 	<Obsolete>
-	Property AR_STR As String Implements IAccessRightEntity.AR_STR
+	Property AR_STR As String
 		Get
 			Return _AR_STR
 		End Get
@@ -332,9 +332,9 @@ Public Class RndvPtAc
 		End Set
 	End Property
 
-	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION
-	Property TR_SEQ As Decimal
-	Property EV_SEQ As Decimal
+	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
 	ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

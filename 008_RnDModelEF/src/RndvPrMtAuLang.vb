@@ -38,7 +38,7 @@ Public Class RndvPrMtAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(7)>
     Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
-    Public Property VALUE As String Implements IAuditableValue.Value
+    Public Property VALUE As String Implements IAuditableValue.Value, ILanguageEntityHasValue.VALUE
 
 #Region "WHAT"
     Private Property mWHAT As String
@@ -69,7 +69,7 @@ Public Class RndvPrMtAuLang
         Return RnDConnection.GetStringFunction(Me)
     End Function
 
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' This is Nothing until RndvPrMtAu is assigned or loaded.
             Return Me.RndvPrMtAu

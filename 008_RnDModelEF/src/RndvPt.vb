@@ -71,9 +71,9 @@ Partial Public Class RndvPt
     ''' <summary>
     ''' Both effective dates are nullable, so either end of the range can be left open.
     ''' </summary>
-    Public Property EFFECTIVE_FROM As DateTimeOffset? Implements Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
+    Public Property EFFECTIVE_FROM As DateTimeOffset? Implements Common.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
 
-    Public Property EFFECTIVE_TILL As DateTimeOffset? Implements Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
+    Public Property EFFECTIVE_TILL As DateTimeOffset? Implements Common.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     Public Property DESCRIPTION() As String
 
@@ -198,7 +198,7 @@ Partial Public Class RndvPt
     ''' INHERIT_AU is a three-state value rather than a nullable bool, so it converts through
     ''' ConvertThreeState and not ConvertNullableBool.
     ''' </summary>
-    Public Shadows Property INHERIT_AU As Common.Enums.ThreeState
+    Public Shadows Property INHERIT_AU As Common.Enums.ThreeState Implements Common.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EF.Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -209,15 +209,15 @@ Partial Public Class RndvPt
 
     Public Property INHERIT_GK() As String
 
-    Public Property LAST_COMMENT() As String Implements Interfaces.IEntityWithLastComment.LAST_COMMENT
+    Public Property LAST_COMMENT() As String Implements Common.Interfaces.IEntityWithLastComment.LAST_COMMENT
 
     Public Property PT_CLASS() As String
 
-    Public Property LC() As System.Nullable(Of Decimal) Implements Interfaces.IEntityWithLifecycle.LC
+    Public Property LC() As System.Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION() As Nullable(Of Decimal) Implements Interfaces.IEntityWithLifecycle.LC_VERSION
+    Public Property LC_VERSION() As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS() As Nullable(Of Decimal) Implements Interfaces.IEntityWithLifecycle.SS
+    Public Property SS() As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.SS
 
     Public Property SHORT_DESC() As String
 
@@ -256,7 +256,7 @@ Partial Public Class RndvPt
     ''' ALLOW_MODIFY converts through its own enum, so it has its own set of text codes,
     ''' separate from the other flags.
     ''' </summary>
-    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify
+    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -276,7 +276,7 @@ Partial Public Class RndvPt
         End Set
     End Property
 
-    Public Shadows Property ACTIVE As Common.Enums.NullableBool
+    Public Shadows Property ACTIVE As Common.Enums.NullableBool Implements Common.Interfaces.IDeactivatableEntity.ACTIVE
         Get
             Return EF.Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -314,7 +314,7 @@ Partial Public Class RndvPt
     ''' The list is created on first access, so this property never returns Nothing. Code inside
     ''' this assembly fills it in place.
     ''' </summary>
-    Friend ReadOnly Property LifeCycleEvaluationPath() As Generic.List(Of Nullable(Of Decimal))
+    Friend ReadOnly Property LifeCycleEvaluationPath() As Generic.List(Of Nullable(Of Decimal)) Implements Common.Interfaces.IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             If mLifeCycleEvaluationPath Is Nothing Then
                 mLifeCycleEvaluationPath = New Generic.List(Of Nullable(Of Decimal))
@@ -328,7 +328,7 @@ Partial Public Class RndvPt
     ''' <summary>
     ''' The getter returns the stored text unchanged. Only the setter has a rule.
     ''' </summary>
-    Public Overloads Property WHAT() As String Implements Interfaces.IStatusChangingEntity.WHAT
+    Public Overloads Property WHAT() As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -340,17 +340,17 @@ Partial Public Class RndvPt
         End Set
     End Property
 
-    Public Overloads Property WHAT_DESCRIPTION() As String Implements Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION
+    Public Overloads Property WHAT_DESCRIPTION() As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Overloads Property TR_SEQ() As Decimal Implements Interfaces.IStatusChangingEntity.TR_SEQ
+    Public Overloads Property TR_SEQ() As Decimal Implements Common.History.IAuditable.TR_SEQ
 
-    Public Overloads Property EV_SEQ() As Decimal Implements Interfaces.IStatusChangingEntity.EV_SEQ
+    Public Overloads Property EV_SEQ() As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is recorded by default. Set this to False to leave changes to this instance out
     ''' of the audit history.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
     ''' <summary>
     ''' The entity is its own auditable object, so history is written against this same

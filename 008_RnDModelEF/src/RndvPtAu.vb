@@ -19,6 +19,7 @@ Partial Public Class RndvPtAu
         EnableHistory = True
     End Sub
 
+    Public Property PT As Decimal
     ''' <summary>
     ''' The key is (ROOT_PARENT_ID, VERSION). ROOT_PARENT_ID has no backing field of its own: it
     ''' reads and writes _PT.
@@ -32,6 +33,7 @@ Partial Public Class RndvPtAu
             _PT = value
         End Set
     End Property
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal Implements IHasStaticVersion.VERSION
         Get
@@ -47,7 +49,7 @@ Partial Public Class RndvPtAu
     Public Property VALUE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasWhat.WHAT
+    Public Property WHAT As String Implements IHasWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -59,9 +61,9 @@ Partial Public Class RndvPtAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>

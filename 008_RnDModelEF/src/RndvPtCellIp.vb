@@ -54,7 +54,7 @@ Public Class RndvPtCellIp
     Set(value As String)
         ' Once WHAT holds the DV description it is locked, and every later assignment, including
         ' Nothing, is silently ignored. Before that, any value is accepted.
-        If mWHAT <> Enums.What.DV.GetDescription() Then
+        If mWHAT <> Common.Enums.What.DV.GetDescription() Then
             mWHAT = value
         End If
     End Set
@@ -65,7 +65,7 @@ Public Class RndvPtCellIp
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' The entity is its own audit record, so the WHAT, TR_SEQ and EV_SEQ set on it are the values

@@ -71,7 +71,7 @@ Public Class RndvPtCellPp
     Set(value As String)
         ' This is the same lock as in RndvPtCellIp. After WHAT becomes the DV description, later
         ' assignments are dropped without error, so a default entry keeps its marking.
-        If mWHAT <> Enums.What.DV.GetDescription() Then
+        If mWHAT <> Common.Enums.What.DV.GetDescription() Then
             mWHAT = value
         End If
     End Set
@@ -82,7 +82,7 @@ Public Class RndvPtCellPp
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>
     ''' Returns itself, so the audit reads WHAT, TR_SEQ and EV_SEQ directly from this row.

@@ -11,7 +11,7 @@ Imports RnD.Common.History
 <HistoryTable(GetType(RndvPtHs))>
 Public Class RndvPtCellSt
   Inherits BaseEntity
-  Implements Common.IEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IEntityWithAttributes
+  Implements Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithAttributes
   ''' <summary>
   ''' Backing fields for the stored string columns. The ThreeState properties below read and write
   ''' through them.
@@ -89,7 +89,7 @@ Public Class RndvPtCellSt
   End Property
 
   Private Property mWHAT As String
-  Public Property WHAT As String Implements IEntityWithAttributes.WHAT
+  Public Property WHAT As String Implements Common.History.IAuditable.WHAT
     Get
       Return Me.mWHAT
     End Get
@@ -99,14 +99,14 @@ Public Class RndvPtCellSt
       If Not Me.mWHAT = Common.Enums.What.ST.GetDescription Then Me.mWHAT = value
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements IEntityWithAttributes.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
   Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
   Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
   ''' <summary>
   ''' Defaults to True, so a new instance has history enabled unless it is cleared.
   ''' </summary>
   Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
-  Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
     Get
       ' The entity is its own auditable object.
       Return Me

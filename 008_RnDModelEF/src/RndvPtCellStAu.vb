@@ -18,6 +18,7 @@ Partial Public Class RndvPtCellStAu
         EnableHistory = True
     End Sub
 
+    Public Property PT As Decimal
     ''' <summary>
     ''' The seven-part key, in EntityKey order, is ROOT_PARENT_ID, VERSION, PTROW, PTCOLUMN, SEQ,
     ''' ST, ST_VERSION. ROOT_PARENT_ID is stored in _PT.
@@ -31,6 +32,7 @@ Partial Public Class RndvPtCellStAu
             _PT = value
         End Set
     End Property
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal Implements IHasStaticVersion.VERSION
         Get
@@ -60,7 +62,7 @@ Partial Public Class RndvPtCellStAu
     Public Property VALUE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasWhat.WHAT
+    Public Property WHAT As String Implements IHasWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -71,9 +73,9 @@ Partial Public Class RndvPtCellStAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

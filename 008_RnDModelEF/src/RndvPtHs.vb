@@ -44,7 +44,7 @@ Public Class RndvPtHs
     ''' <summary>
     ''' This may be Nothing, so readers must handle a missing language.
     ''' </summary>
-    Public Property LANG_ID As Nullable(Of Decimal)
+    Public Property LANG_ID As Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
 #Region "ToString Override"
 

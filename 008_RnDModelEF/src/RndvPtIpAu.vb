@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 <RnD.Model.EF.Attributes.HistoryTable(GetType(RndvPtHs))>
 Partial Public Class RndvPtIpAu
     Inherits BaseEntity
-    Implements Common.IEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity
+    Implements Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
     ''' <summary>
     ''' New records start with history tracking switched on, so changes are audited unless a
     ''' caller turns EnableHistory off.
@@ -16,6 +16,7 @@ Partial Public Class RndvPtIpAu
         EnableHistory = True
     End Sub
 
+    Public Property PT As Decimal
     ''' <summary>
     ''' Key order 1 to 5 is ROOT_PARENT_ID, VERSION, IP, IP_VERSION, SEQ. ROOT_PARENT_ID reads
     ''' and writes _PT, so both names refer to the same value.
@@ -30,6 +31,7 @@ Partial Public Class RndvPtIpAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
         Get
@@ -40,6 +42,7 @@ Partial Public Class RndvPtIpAu
         End Set
     End Property
 
+    Private _IP As Decimal
     <EntityKey(3)>
     Public Property IP As Decimal
         Get
@@ -50,6 +53,7 @@ Partial Public Class RndvPtIpAu
         End Set
     End Property
 
+    Private _IP_VERSION As Decimal
     <EntityKey(4)>
     Public Property IP_VERSION As Decimal
         Get
@@ -60,6 +64,7 @@ Partial Public Class RndvPtIpAu
         End Set
     End Property
 
+    Private _SEQ As Decimal
     <EntityKey(5)>
     Public Property SEQ As Decimal
         Get
@@ -76,7 +81,7 @@ Partial Public Class RndvPtIpAu
     <Obsolete>
     Public Property VALUE_MAIN As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -89,15 +94,15 @@ Partial Public Class RndvPtIpAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory, Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' Returns this same object, so audit handling works on this record and not on a copy.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

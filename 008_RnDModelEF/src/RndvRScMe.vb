@@ -34,12 +34,12 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
 
 #Region "IHasLanguageEntity"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by runtime type name. The dictionary argument is built on every
             ' call, but only the first one stored for a name is kept. It maps this entity's
             ' language DESCRIPTION onto the parent RndvScMeLang DESCRIPTION.
-            Return MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name, New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
+            Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name, New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
                         {
                         GetType(RndvRScMeLang).GetProperty("DESCRIPTION"),
                         GetType(RndvScMeLang).GetProperty("DESCRIPTION")
@@ -49,7 +49,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
     End Property
 
     <IgnoreTrack>
-    Public Property DESCRIPTION As String Implements IHasLanguageEntity.Description
+    Public Property DESCRIPTION As String
         Get
             ' With a language delegate attached, text goes to and from the language instance.
             ' Without one, it uses the main column.
@@ -64,7 +64,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cached localizable properties of RndvRScMe contain
                 ' exactly one entry named DESCRIPTION.
-                Me.AddLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
+                Me.AddLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If
@@ -78,7 +78,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
     Private Property VALUE_S_COMPUTED_TEMP As String
 
     <IgnoreTrack>
-	Public Property VALUE_S As String Implements IHasLanguageEntity.Value
+	Public Property VALUE_S As String
 		Get
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' This reads the TEMP copy, not VALUE_S_COMPUTED. A value set through VALUE_S is
@@ -96,7 +96,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cached localizable properties of RndvRScMe contain
                 ' exactly one entry named VALUE_S.
-                Me.AddLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(VALUE_S)), value, Me)
+                Me.AddLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(VALUE_S)), value, Me)
             Else
                 Me.VALUE_S_MAIN = value
             End If
@@ -209,8 +209,8 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
 	End Property
 	Public Property UNIT As String
 	
-	Public Property EXEC_START_DATE As Nullable(Of DateTimeOffset) Implements IEntityWithExecDates.ExecStartDate
-	Public Property EXEC_END_DATE As Nullable(Of DateTimeOffset) Implements IEntityWithExecDates.ExecEndDate
+	Public Property EXEC_START_DATE As Nullable(Of DateTimeOffset) Implements IEntityWithExecDates.EXEC_START_DATE
+	Public Property EXEC_END_DATE As Nullable(Of DateTimeOffset) Implements IEntityWithExecDates.EXEC_END_DATE
 	Public Property EXECUTOR As Nullable(Of Decimal)
 	Public Property EQ As Nullable(Of Decimal)
 	Public Property EQ_VERSION As Nullable(Of Decimal)
@@ -256,11 +256,11 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
 	Public Property WINSIZE_Y As Decimal
     <EntityKeyAttribute(39)>
     Public Property REANALYSIS As Decimal
-	Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LastComment
+	Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 	Public Property ME_CLASS As String
-	Public Property LC As Nullable(Of Decimal)
-	Public Property LC_VERSION As Nullable(Of Decimal)
-	Public Property SS As Nullable(Of Decimal)
+	Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+	Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+	Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
 	<Obsolete>
 	Public Property MANUALLY_ENTERED_STR As String
@@ -424,7 +424,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
 	''' Stored through GetDescription and read back through ConvertAllowModify. The descriptions and
 	''' the converter must stay in step.
 	''' </summary>
-	Public Property ALLOW_MODIFY As AllowModify Implements IEventRules.AllowModify
+	Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
 		Get
 			Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
 		End Get

@@ -22,12 +22,12 @@ Partial Class RndvRScMeCell
 #Region "Localizable Properties Mapping"
 
     <MetaData.LocalizableMappingsPetaPoco>
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Cached once per type name. Each entry pairs a property of RndvRScMeCellLang with the
             ' same-named property of RndvScMeCellLang. If either name is misspelled, GetProperty
             ' returns Nothing and the initializer's Add throws on a Nothing key.
-            Return MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvRScMeCell).Name,
+            Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvRScMeCell).Name,
                 New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
                     {GetType(RndvRScMeCellLang).GetProperty("DSP_TITLE"),
                      GetType(RndvScMeCellLang).GetProperty("DSP_TITLE")},
@@ -55,7 +55,7 @@ Partial Class RndvRScMeCell
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named "DSP_TITLE" is
                 ' registered.
-                UpdateLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
+                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
             Else
                 DSP_TITLE_MAIN = value
             End If
@@ -81,7 +81,7 @@ Partial Class RndvRScMeCell
                 value = Nothing
             End If
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If
@@ -94,7 +94,7 @@ Partial Class RndvRScMeCell
         Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
     <MetaData.LocalizableMappingsPetaPoco>
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list, so adding to it does not change RndvRScMeCellLang.
             Return Me.RndvRScMeCellLang.Cast(Of ILanguageEntity).ToList()

@@ -43,7 +43,7 @@ Public Class RndvRScPg
     End Property
 
     <IgnoreTrack>
-    Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 DESCRIPTION = DESCRIPTION_COMPUTED
@@ -77,7 +77,7 @@ Public Class RndvRScPg
     Private Property VALUE_S_COMPUTED_TEMP As String = VALUE_S_COMPUTED
 
     <IgnoreTrack>
-    Public Property VALUE_S As String Implements IHasLanguageEntity.VALUE_S
+    Public Property VALUE_S As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 VALUE_S = VALUE_S_COMPUTED_TEMP
@@ -213,16 +213,16 @@ Public Class RndvRScPg
     ''' <summary>
     ''' Exposed to IEntityWithExecDates under the name ASSIGNED_TO_EXECUTOR.
     ''' </summary>
-    Public Property EXECUTOR As Decimal? Implements IEntityWithExecDates.ASSIGNED_TO_EXECUTOR
+    Public Property EXECUTOR As Decimal?
 
     Public Property PLANNED_EXECUTOR As Decimal?
 
-    Public Property ASSIGN_DATE As DateTimeOffset? Implements IEntityWithExecDates.ASSIGN_DATE
+    Public Property ASSIGN_DATE As DateTimeOffset?
 
     ''' <summary>
     ''' Exposed to IEntityWithExecDates under the name ASSIGNED_BY_OWNER.
     ''' </summary>
-    Public Property ASSIGNED_BY As Decimal? Implements IEntityWithExecDates.ASSIGNED_BY_OWNER
+    Public Property ASSIGNED_BY As Decimal?
 
     Public Property FORMAT As String
 
@@ -232,7 +232,7 @@ Public Class RndvRScPg
     ''' REANALYSIS is part of the key, so rows that differ only in REANALYSIS are distinct entities.
     ''' </summary>
     <EntityKey(25)>
-    Public Property REANALYSIS As Decimal Implements IEntityWithExecDates.REANALYSIS
+    Public Property REANALYSIS As Decimal
 
     Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
@@ -244,7 +244,7 @@ Public Class RndvRScPg
 
     Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Decimal?
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _MANUALLY_ENTERED_STR As String
 
@@ -421,7 +421,7 @@ Public Class RndvRScPg
     ''' The typed value is parsed from ALLOW_MODIFY_STR by ConvertAllowModify on every read.
     ''' Assigning it stores the AllowModify description text.
     ''' </summary>
-    Property ALLOW_MODIFY As AllowModify Implements IEntityWithLockInfo.ALLOW_MODIFY
+    Property ALLOW_MODIFY As AllowModify Implements IEntityWithLockInfo.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -433,7 +433,7 @@ Public Class RndvRScPg
     Private _ACTIVE_STR As String
 
     <Obsolete>
-    Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    Public Property ACTIVE_STR As String
         Get
             Return _ACTIVE_STR
         End Get

@@ -32,7 +32,7 @@ Public Class RndvReg
 
 #Region "Texts"
 
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The getter reads the computed text only while a delegate is attached; otherwise it
             ' reads the main column.
@@ -65,7 +65,7 @@ Public Class RndvReg
             SHORT_DESC_COMPUTED = value
         End Set
     End Property
-    Public Property DESCRIPTION As String
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -165,10 +165,10 @@ Public Class RndvReg
         End Set
     End Property
 
-    Public Property LC As Nullable(Of Decimal)
-    Public Property LC_VERSION As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
 #Region "Generated Enums"
     Private _ACTIVE_STR As String
@@ -181,7 +181,7 @@ Public Class RndvReg
             _ACTIVE_STR = value
         End Set
     End Property
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             ' ACTIVE is not stored itself; it is read from and written to ACTIVE_STR as text.
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
@@ -200,7 +200,7 @@ Public Class RndvReg
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' ALLOW_MODIFY is not stored itself; it is read from and written to ALLOW_MODIFY_STR
             ' as text.
@@ -212,9 +212,9 @@ Public Class RndvReg
     End Property
 #End Region
 
-    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset)
-    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset)
-    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset)
+    Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
+    Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
+    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _LOG_HS_STR As String
     <Obsolete>
@@ -246,7 +246,7 @@ Public Class RndvReg
             _TRANSFERRED_STR = value
         End Set
     End Property
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             ' TRANSFERRED is not stored itself; it is read from and written to TRANSFERRED_STR as
             ' text.
@@ -259,7 +259,7 @@ Public Class RndvReg
 
     Public Property UNIQUE_ID As Decimal
 
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal))
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first read, so callers never get Nothing and all share one
             ' list per entity.
@@ -271,7 +271,7 @@ Public Class RndvReg
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -283,12 +283,12 @@ Public Class RndvReg
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Attributes
 Public Class RndvRp
     Inherits BaseEntity
     Implements IEntityWithLifecycle
-    Implements Common.History.IAuditable, Interfaces.IHasAuditableEntity, IDeactivatableEntity, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace, Common.Interfaces.IHasDescriptions
+    Implements Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, IDeactivatableEntity, IHasSequence, IEntityWithEffectiveDates, IStatusChangingEntity, IAssignableToWorkspace, Common.Interfaces.IHasDescriptions
     ''' <summary>
     ''' History is on by default. Both collections are created empty, so the navigation
     ''' properties are never Nothing on a new instance.
@@ -28,7 +28,7 @@ Public Class RndvRp
     <EntityKey(2)>
     Public Property VERSION As Decimal
     Public Property SHORT_DESC As String Implements Common.Interfaces.IHasDescriptions.SHORT_DESC
-    Public Property DESCRIPTION As String Implements Common.Interfaces.IEntityWithDescription.DESCRIPTION
+    Public Property DESCRIPTION As String Implements Common.Interfaces.IEntityWithDescription.DESCRIPTION, Common.Interfaces.IHasDescriptions.DESCRIPTION
     Public Overridable Property RndvRpDef As ICollection(Of RndvRpDef)
     Public Overridable Property RndvRpAc As ICollection(Of RndvRpAc)
     Public Property RP_CMD As String
@@ -77,7 +77,7 @@ Public Class RndvRp
     ''' Like LOG_HS, this is backed by ALLOW_MODIFY_STR. Setting it writes the enum description
     ''' into that column.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithAllowModify.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithAllowModify.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -106,9 +106,9 @@ Public Class RndvRp
             ACTIVE_STR = EnumExtensions.GetDescription(value)
         End Set
     End Property
-    Public Property LC As Nullable(Of Decimal)
-    Public Property LC_VERSION As Nullable(Of Decimal)
-    Public Property SS As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
     Private _AR_STR As String
     <Obsolete>
     Public Property AR_STR As String
@@ -130,7 +130,7 @@ Public Class RndvRp
             AR_STR = EnumExtensions.GetDescription(value)
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspace.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
     ''' <summary>
     ''' Created on first read, so callers always get a list and never Nothing. The list is kept
     ''' only in memory and is visible only within the assembly.
@@ -145,7 +145,7 @@ Public Class RndvRp
     End Property
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -157,12 +157,12 @@ Public Class RndvRp
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory, Common.History.IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -11,6 +11,7 @@ Partial Public Class RndvRpAu
     Public Sub New()
 
     End Sub
+    Public Property RP As Decimal
     ''' <summary>
     ''' The key is ROOT_PARENT_ID then VERSION. ROOT_PARENT_ID is stored in _RP.
     ''' </summary>
@@ -23,6 +24,7 @@ Partial Public Class RndvRpAu
             _RP = value
         End Set
     End Property
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
         Get

@@ -51,7 +51,7 @@ Public Class RndvRpHs
     ''' LANG_ID is not part of the audit interface and may be empty, so a row can carry no
     ''' language.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
 #End Region
 

@@ -91,7 +91,7 @@ Public Class RndvRq
 	''' <summary>
 	''' Definition of language properties, which cannot be used as filter keys.
 	''' </summary>
-	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLanguageEntity.LocalizablePropertyNameMapping
+	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
 		Get
 			' The cache is keyed by the runtime type name, not by a fixed string. The
 			' dictionary argument is built on every call, even when the key already exists and
@@ -367,7 +367,7 @@ Public Class RndvRq
 	Private _RQ_VALUE As String
 
 	<Filterable>
-	Public Property SHORT_DESC As String
+	Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
 		Get
 			Return _RQ_VALUE
 		End Get
@@ -508,7 +508,7 @@ Public Class RndvRq
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements IEventRules.WHAT
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -522,7 +522,7 @@ Public Class RndvRq
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 

@@ -38,7 +38,7 @@ Public Class RndvRqAc
     ''' Raw stored text of the right. The setter is protected and the member is marked obsolete,
     ''' so outside code reads and writes through AccessRight.
     ''' </summary>
-    <Obsolete> Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    <Obsolete> Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -62,7 +62,7 @@ Public Class RndvRqAc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IAccessRightEntity.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -76,16 +76,16 @@ Public Class RndvRqAc
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAccessRightEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
 
-    Public Property TR_SEQ As Decimal Implements IAccessRightEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal
 
-    Public Property EV_SEQ As Decimal Implements IAccessRightEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal
 
     ''' <summary>
     ''' History is recorded by default unless a caller turns it off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IAccessRightEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

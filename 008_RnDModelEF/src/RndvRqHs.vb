@@ -46,7 +46,7 @@ Public Class RndvRqHs
     ''' <summary>
     ''' LANG_ID is outside IStandardAuditEntity and may be empty.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
 #End Region
 

@@ -203,7 +203,7 @@ Public Class RndvRqIc
     ''' Gets the value of computed fallback language if the translation is not present in the database for the current language. If thats false, it gets the language representation located in the Entity itself.
     ''' </summary>
     <Attributes.IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, reads come from the computed copy, which holds
             ' the translation or fallback. Without one, they come from the main copy stored on the
@@ -405,10 +405,10 @@ Public Class RndvRqIc
 
     Public Property IC_CLASS As String
 
-    Public Property LC As Decimal? Implements IEventRules.LC
-    Public Property LC_VERSION As Decimal? Implements IEventRules.LC_VERSION
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Decimal? Implements IEventRules.SS
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
 
     
@@ -548,7 +548,7 @@ Public Class RndvRqIc
     ''' Stored as text in ALLOW_MODIFY_STR. Writing any value replaces the text with that value's
     ''' description.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -673,7 +673,7 @@ Public Class RndvRqIc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
 
@@ -689,9 +689,9 @@ Public Class RndvRqIc
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As decimal Implements IStatusChangingEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
 #Region "CAUTION: is SWAPPED PART in generated File"

@@ -38,7 +38,7 @@ Public Class RndvRqIcAc
     ''' <summary>
     ''' The setter is protected and the member is marked obsolete; callers use AccessRight.
     ''' </summary>
-    <Obsolete> Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    <Obsolete> Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

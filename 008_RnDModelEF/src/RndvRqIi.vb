@@ -52,7 +52,7 @@ Public Class RndvRqIi
     End Sub
 
     <IgnoreMap(), IgnoreUpdate(1603)>
-    Public Property WHY As String Implements IComment.WHY
+    Public Property WHY As String Implements IComment.WHY, IEntityWithComment.WHY
 
     Private ReadOnly Property Config As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
         Get
@@ -134,7 +134,7 @@ Public Class RndvRqIi
     ''' LocalizablePropertyNameMapping.
     ''' </summary>
     <CanBeOverriden("IEVALUE"), IgnoreTrack()>
-    Public Property VALUE As String Implements IInfoFieldEntity.IIVALUE
+    Public Property VALUE As String Implements IInfoFieldEntity.IIVALUE, IHasLocalizableValue.VALUE
         Get
             ' Without a language delegate the main column is read; with one the working copy
             ' is read, which holds whatever VALUE was last set to or loaded.
@@ -502,7 +502,7 @@ Public Class RndvRqIi
     Private Property mWHAT As String
 
     <IgnoreMap(), IgnoreUpdate(1659)>
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -516,13 +516,13 @@ Public Class RndvRqIi
     End Property
 
     <IgnoreMap(), IgnoreUpdate(1587)>
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     <IgnoreMap(), IgnoreUpdate(1622)>
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     <IgnoreMap(), IgnoreUpdate(1548)>
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

@@ -30,7 +30,7 @@ Public Class RndvRqIiPpsgCell
     ''' Interface entry point that forwards to VALUE_S, so interface callers get the same
     ''' delegate-aware get and set.
     ''' </summary>
-    Public Property VALUE__S As String Implements IHasLocalizableValue.VALUE_S
+    Public Property VALUE__S As String Implements RnD.Common.Interfaces.IPPSGCellEntityWithAttributes.VALUE_S
         Get
             Return VALUE_S
         End Get
@@ -56,9 +56,9 @@ Public Class RndvRqIiPpsgCell
         End Set
     End Property
 #Region "IHasPpsgInfoFieldParent"
-    Public Property InternalFormat As String Implements IHasPpsgInfoFieldParent.InternalFormat
+    Public Property InternalFormat As String Implements IHasPpsgInfoFieldParent.InternalFormat, RnD.Common.Interfaces.IPPSGCellEntityWithAttributes.InternalFormat
 
-    Public ReadOnly Property Format As String Implements IHasPpsgInfoFieldParent.Format
+    Public ReadOnly Property Format As String Implements IHasPpsgInfoFieldParent.Format, IEntityWithFormat.FORMAT
         Get
             ' Read-only view of InternalFormat, the value the interface exposes as Format.
             Return InternalFormat
@@ -178,8 +178,8 @@ Public Class RndvRqIiPpsgCell
             VALUE_S_COMPUTED_TEMP = value
         End Set
     End Property
-    Public Property VALUE As Double? Implements IHasLocalizableValue.VALUE
-    Public Property COL_TP As String Implements IHasLocalizableValue.COL_TP
+    Public Property VALUE As Double? Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property COL_TP As String
     Private Property mWHAT As String
     Public Property WHAT As String Implements ICanBeWhat.WHAT
         Get

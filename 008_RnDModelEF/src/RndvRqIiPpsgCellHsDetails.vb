@@ -17,7 +17,7 @@ Public Class RndvRqIiPpsgCellHsDetails
     <EntityKey(4)> Public Property IINODE As Decimal
     <EntityKey(5)> Public Property PR_SEQ As Decimal
     <EntityKey(6)> Public Property LY_SEQ As Decimal
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TRANS_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EV_SEQ
     ''' <summary>
     ''' Brackets are required because Property is a Visual Basic keyword.

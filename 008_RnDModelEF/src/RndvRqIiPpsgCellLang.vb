@@ -22,7 +22,7 @@ Public Class RndvRqIiPpsgCellLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
   Get
    Return RndvRqIiPpsgCell
   End Get

@@ -20,7 +20,7 @@ Public Class RndvRqIiPpsgRowHsDetails
     ''' Mapped to the interface member TRANS_SEQ; renaming this property leaves the interface
     ''' name unchanged.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TRANS_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE

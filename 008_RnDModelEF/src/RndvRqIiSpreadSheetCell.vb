@@ -73,7 +73,7 @@ Partial Public Class RndvRqIiSpreadSheetCell
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -89,9 +89,9 @@ Partial Public Class RndvRqIiSpreadSheetCell
             End If
         End Set
     End Property
-   Public Property WHAT_DESCRIPTION() As String Implements IEventRules.WHAT_DESCRIPTION
-   Public Property TR_SEQ() As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements IEventRules.EV_SEQ
+   Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+   Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
 
     ''' <summary>

@@ -23,7 +23,7 @@ Public Class RndvRqIiSpreadSheetCellHsDetails
     ''' Callers through IExtendedAuditEntity read this as TRANS_SEQ; the names differ but the
     ''' value is the same.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TRANS_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE

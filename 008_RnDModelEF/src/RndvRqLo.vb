@@ -48,7 +48,7 @@ Attributes.HistoryDetails(GetType(RndvRqLoHsDetails))> _
 
     Private Property mWHAT() As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -62,9 +62,9 @@ Attributes.HistoryDetails(GetType(RndvRqLoHsDetails))> _
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -14,7 +14,7 @@ Public Class RndvRqLoHsDetails
     <EntityKey(1)> Public Property RQ As Decimal
     <EntityKey(2)> Public Property LO_TYPE As Decimal
     <EntityKey(3)> Public Property SEQUENCE As Decimal
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TRANS_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EV_SEQ
     ''' <summary>
     ''' Bracketed because Property is a Visual Basic keyword.

@@ -51,7 +51,7 @@ Public Partial Class RndvRqPp : Inherits BaseEntity : Implements IHasLanguageEnt
     <IgnoreSerialization> _
     Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a new list, so adding to or removing from it leaves RndvRqPpLang
             ' unchanged.

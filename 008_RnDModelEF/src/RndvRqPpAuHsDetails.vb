@@ -25,7 +25,7 @@ Public Class RndvRqPpAuHsDetails
     <EntityKey(8)> Public Property CONTEXT_KEY5 As String
     <EntityKey(9)> Public Property AU As Decimal
     <EntityKey(10)> Public Property AUSEQ As Decimal
-    Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TRANS_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IExtendedAuditEntity.EV_SEQ
     Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE

@@ -12,8 +12,8 @@ Partial Public Class RndvRt
     Implements Common.Interfaces.IEntityWithAccessRights, Common.Interfaces.IHasLanguageEntity,
     Common.Interfaces.IHasDescriptions, Common.Interfaces.IEntityWithLifecycle, RnD.Common.History.IAuditable,
     Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithAttributes,
-    IConfigurationalEntityWithVersioning, Interfaces.IDeactivatableEntity, Interfaces.ITransferableEntityWithVersioning,
-    Interfaces.IHasSequence, Common.Interfaces.IPlannableEntity, Common.Interfaces.IEntityWithEffectiveDates,
+    IConfigurationalEntityWithVersioning, Common.Interfaces.IDeactivatableEntity, Common.Interfaces.ITransferableEntityWithVersioning,
+    Common.Interfaces.IHasSequence, Common.Interfaces.IPlannableEntity, Common.Interfaces.IEntityWithEffectiveDates,
     Common.Interfaces.IConfEntityWithNumericId, Common.Interfaces.IPriceable, Common.Interfaces.IStatusChangingEntity,
     Common.Interfaces.IStatusChangingConfigurationEntity, Common.Interfaces.IAssignableToWorkspace, Common.Interfaces.IEntityWithLastComment
 
@@ -29,7 +29,7 @@ Partial Public Class RndvRt
             AR = value
         End Set
     End Property
-    Private ReadOnly Property AccessRights() As IEnumerable(Of IAccessRightEntity) Implements Interfaces.IEntityWithAccessRights.AccessRights
+    Private ReadOnly Property AccessRights() As IEnumerable(Of IAccessRightEntity) Implements Common.Interfaces.IEntityWithAccessRights.AccessRights
         Get
             ' ToList builds a new list, so adding to or removing from the result leaves
             ' RndvRtAc unchanged.
@@ -37,7 +37,7 @@ Partial Public Class RndvRt
         End Get
     End Property
 
-    Public Property SHORT_DESC As String Implements Common.Interfaces.IHasLanguageEntity.SHORT_DESC
+    Public Property SHORT_DESC As String Implements Common.Interfaces.IHasDescriptions.SHORT_DESC
         Get
             ' Reads mirror the setter's routing: with a delegate, the last computed value is
             ' returned; otherwise the main column is returned.
@@ -66,7 +66,7 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property DESCRIPTION As String Implements Common.Interfaces.IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String Implements Common.Interfaces.IHasDescriptions.DESCRIPTION
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -89,6 +89,7 @@ Partial Public Class RndvRt
         End Set
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <Attributes.IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -99,7 +100,7 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             ' This is a copy as well. Rows added to it are not tracked, so attach language
             ' rows through AttachLanguageEntity instead.
@@ -115,6 +116,7 @@ Partial Public Class RndvRt
     End Sub
 
 #Region "class properties section"
+    Public Property RT As Decimal
     ''' <summary>
     ''' The value lives in the _RT field of this partial class. EntityKey(1) marks it as the
     ''' first key part.
@@ -158,8 +160,8 @@ Partial Public Class RndvRt
             _DESCRIPTION_MAIN = value
         End Set
     End Property
-    Public Property DESCR_DOC() As String Implements IHasDescriptions.DESCR_DOC
-    Public Property DESCR_DOC_VERSION() As Decimal? Implements IHasDescriptions.DESCR_DOC_VERSION
+    Public Property DESCR_DOC() As String
+    Public Property DESCR_DOC_VERSION() As Decimal?
     Private _IS_TEMPLATE_STR As String
     ''' <summary>
     ''' This is the raw column text. Because the setter is Protected, code outside the class
@@ -177,7 +179,7 @@ Partial Public Class RndvRt
     ''' The interface exposes this as TEMPLATE, so both names read and write the same
     ''' IS_TEMPLATE_STR column.
     ''' </summary>
-    Public Property IS_TEMPLATE() As NullableBool Implements Interfaces.IStatusChangingConfigurationEntity.TEMPLATE
+    Public Property IS_TEMPLATE() As NullableBool
         Get
             ' Each typed flag stores its value as text through GetDescription and reads it
             ' back through an EdmFunctions converter. A round trip only works if the converter
@@ -193,7 +195,7 @@ Partial Public Class RndvRt
     ''' <summary>
     ''' Planning code sees this value under the interface name NR_PLANNED_MONITOR.
     ''' </summary>
-    Public Property NR_PLANNED_RQ() As Decimal? Implements Common.Interfaces.IPlannableEntity.NR_PLANNED_MONITOR
+    Public Property NR_PLANNED_RQ() As Decimal?
     ''' <summary>
     ''' This follows the same text-column and typed-wrapper pattern as IS_TEMPLATE_STR. The same
     ''' applies to the other *_STR properties below.
@@ -207,7 +209,7 @@ Partial Public Class RndvRt
             _FREQ_TP_STR = value
         End Set
     End Property
-    Public Property FREQ_TP() As FrequencyType Implements Interfaces.IPlannableEntity.FREQ_TP
+    Public Property FREQ_TP() As FrequencyType Implements Common.Interfaces.IPlannableEntity.FREQ_TP
         Get
             Return EdmFunctions.ConvertFrequencyType(Me.FREQ_TP_STR)
         End Get
@@ -216,8 +218,8 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property FREQ_VAL() As Decimal Implements Interfaces.IPlannableEntity.FREQ_VAL
-    Public Property FREQ_UNIT() As String Implements Interfaces.IHasScheduleInfo.FREQ_UNIT
+    Public Property FREQ_VAL() As Decimal
+    Public Property FREQ_UNIT() As String Implements Interfaces.IHasScheduleInfo.FREQ_UNIT, Common.Interfaces.IPlannableEntity.FREQ_UNIT
     Private _INVERT_FREQ_STR As String
     <Obsolete> Public Property INVERT_FREQ_STR() As String
         Get
@@ -236,9 +238,9 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property LAST_SCHED() As DateTimeOffset? Implements Interfaces.IHasScheduleInfo.LAST_SCHED
+    Public Property LAST_SCHED() As DateTimeOffset? Implements Interfaces.IHasScheduleInfo.LAST_SCHED, Common.Interfaces.IPlannableEntity.LAST_SCHED
     Public Property LAST_CNT() As Decimal Implements Interfaces.IHasScheduleInfo.LAST_CNT
-    Public Property LAST_VAL() As String Implements Interfaces.IPlannableEntity.LAST_VAL
+    Public Property LAST_VAL() As String
     <Attributes.Filterable> Public Property PRIORITY() As Decimal?
     <Attributes.Filterable> Public Property LABEL_FORMAT() As String
     Public Property ALLOW_ANY_ST() As String
@@ -269,7 +271,7 @@ Partial Public Class RndvRt
             _HAS_FORMULAWORKBENCH_STR = value
         End Set
     End Property
-    Public Property HAS_FORMULAWORKBENCH() As NullableBool Implements IStatusChangingEntity.HAS_FORMULAWORKBENCH
+    Public Property HAS_FORMULAWORKBENCH() As NullableBool
         Get
             Return EdmFunctions.ConvertNullableBool(Me.HAS_FORMULAWORKBENCH_STR)
         End Get
@@ -278,7 +280,7 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property ALLOW_NEW_SC() As String Implements IStatusChangingConfigurationEntity.ALLOW_NEW_SC
+    Public Property ALLOW_NEW_SC() As String
     Private _ADD_STPP_STR As String
     <Obsolete> Public Property ADD_STPP_STR() As String
         Get
@@ -306,7 +308,7 @@ Partial Public Class RndvRt
     ''' <summary>
     ''' Planning code sees this value under the interface name PLANNED_RESPONSIBLE_USRID.
     ''' </summary>
-    <Attributes.Filterable> Public Property PLANNED_RESPONSIBLE As Decimal? Implements IPlannableEntity.PLANNED_RESPONSIBLE_USRID
+    <Attributes.Filterable> Public Property PLANNED_RESPONSIBLE As Decimal?
     Public Property SC_UC() As String
     Public Property RQ_UC() As String Implements Common.Interfaces.IHasScheduleInfo.RQ_UC
     Public Property RQ_LC() As Decimal?
@@ -320,7 +322,7 @@ Partial Public Class RndvRt
             _INHERIT_AU_STR = value
         End Set
     End Property
-    Public Property INHERIT_AU() As ThreeState
+    Public Property INHERIT_AU() As ThreeState Implements Common.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(Me.INHERIT_AU_STR)
         End Get
@@ -330,12 +332,12 @@ Partial Public Class RndvRt
     End Property
 
     Public Property INHERIT_GK() As String
-    Public Property LAST_COMMENT() As String
+    Public Property LAST_COMMENT() As String Implements Common.Interfaces.IEntityWithLastComment.LAST_COMMENT
     <Attributes.Filterable> Public Property RT_CLASS() As String
-    Public Property LC() As Decimal?
-    Public Property LC_VERSION() As Decimal?
+    Public Property LC() As Decimal? Implements Common.Interfaces.IEntityWithLifecycle.LC
+    Public Property LC_VERSION() As Decimal? Implements Common.Interfaces.IEntityWithLifecycle.LC_VERSION
     <Attributes.Filterable> Public Property CONTEXT() As Decimal?
-    Public Property SS As Decimal?
+    Public Property SS As Decimal? Implements Common.Interfaces.IEntityWithLifecycle.SS
 
     Private _SHORT_DESC_COMPUTED As String
     <Obsolete> Public Property SHORT_DESC_COMPUTED() As String
@@ -382,7 +384,7 @@ Partial Public Class RndvRt
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY() As AllowModify Implements IHasScheduleInfo.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY() As AllowModify Implements IHasScheduleInfo.ALLOW_MODIFY, Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get
@@ -400,7 +402,7 @@ Partial Public Class RndvRt
             _ACTIVE_STR = value
         End Set
     End Property
-    Public Property ACTIVE() As NullableBool Implements Interfaces.IDeactivatableEntity.ACTIVE
+    Public Property ACTIVE() As NullableBool Implements Common.Interfaces.IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(Me.ACTIVE_STR)
         End Get
@@ -440,7 +442,7 @@ Partial Public Class RndvRt
             _TRANSFERRED_STR = value
         End Set
     End Property
-    Public Property TRANSFERRED() As NullableBool Implements Interfaces.ITransferableEntityWithVersioning.TRANSFERRED
+    Public Property TRANSFERRED() As NullableBool Implements Common.Interfaces.ITransferableEntityWithVersioning.TRANSFERRED
         Get
             Return EdmFunctions.ConvertNullableBool(Me.TRANSFERRED_STR)
         End Get
@@ -463,7 +465,7 @@ Partial Public Class RndvRt
 
     Private Property mWHAT As String 'this property is readonly for clients such as windows or web
 
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -476,16 +478,16 @@ Partial Public Class RndvRt
             End If
         End Set
     End Property
-    <Obsolete> Public Property WHAT_DESCRIPTION() As String
-    Public Property TR_SEQ() As Decimal Implements Interfaces.ITransferableEntityWithVersioning.TR_SEQ
-    Public Property EV_SEQ() As Decimal
+    <Obsolete> Public Property WHAT_DESCRIPTION() As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 #End Region
 
     ''' <summary>
     ''' LogicalType: Toggle property. When Hs will be enabled before update within Rnd services.<seealso cref="Common.History.IAuditable"/>
     ''' </summary>
     ''' <remarks>When EnableHistory true audit trail will be made. </remarks>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements RnD.Common.History.IAuditable.EnableHistory
 
     ''' <summary>
     ''' The entity audits itself: IHasAuditableEntity consumers receive this same instance, and

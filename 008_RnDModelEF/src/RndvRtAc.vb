@@ -17,8 +17,8 @@ Public Class RndvRtAc
     Public Property RT As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
-    Public Property UP As Decimal Implements IAuditable.UP
-    Public Property US As Decimal Implements IAuditable.US
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     Private _AR_STR As String
     <Obsolete()>
@@ -30,7 +30,7 @@ Public Class RndvRtAc
             _AR_STR = value
         End Set
     End Property
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             ' Worked out from AR_STR on every read, so AR_STR is the only stored form of the
             ' access right.

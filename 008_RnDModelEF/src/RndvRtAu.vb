@@ -33,6 +33,7 @@ Partial Public Class RndvRtAu
     End Property
 
 
+	Public Property RndvAuInternal As RndvAu
 	''' <summary>
 	''' This can differ from the RndvAu navigation, so ParentView and ConfigurationalEntity may
 	''' point at different instances.
@@ -52,7 +53,7 @@ Partial Public Class RndvRtAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by runtime type name, so the first mapping stored for a name is
             ' reused on later calls.
@@ -111,6 +112,7 @@ Partial Public Class RndvRtAu
 		End Get
 	End Property
 
+	Public Property AddLanguageInstanceDelegate As AddLanguageInstance
 	<IgnoreSerialization>
 	Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 		Get
@@ -147,8 +149,9 @@ Public Property [VERSION] As Decimal
 
 
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -158,8 +161,9 @@ Public Property [VERSION] As Decimal
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -169,7 +173,7 @@ Public Property [VERSION] As Decimal
 	End Property
 
 
-	Private Property mWHAT As String Implements IHasLocalizableValue.WHAT
+	Private Property mWHAT As String Implements IAuditable.WHAT
 	Public Property WHAT As String
 		Get
 			Return mWHAT
@@ -182,9 +186,9 @@ Public Property [VERSION] As Decimal
 			End If
 		End Set
 	End Property
-	Public Property WHAT_DESCRIPTION As String
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
 	Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

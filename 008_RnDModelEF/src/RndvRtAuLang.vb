@@ -40,7 +40,7 @@ Public Class RndvRtAuLang
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements RnD.Common.Interfaces.IHasAuditableEntity.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -54,9 +54,9 @@ Public Class RndvRtAuLang
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.Interfaces.IHasAuditableEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements RnD.Common.Interfaces.IHasAuditableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements RnD.Common.Interfaces.IHasAuditableEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean = True Implements RnD.Common.History.IAuditable.EnableHistory
 

@@ -90,6 +90,7 @@ Partial Public Class RndvRtCl
 #Region "Properties"
     <EntityKey(1)> _
     Public Property RT_CL As String
+    Private _DESCRIPTION_COMPUTED As String
     <Obsolete>
     Public Property DESCRIPTION_COMPUTED As String
         Protected Set(value As String)
@@ -99,6 +100,7 @@ Partial Public Class RndvRtCl
             Return _DESCRIPTION_COMPUTED
         End Get
     End Property
+    Private _DESCRIPTION_MAIN As String
     <Obsolete>
     Public Property DESCRIPTION_MAIN As String
         Protected Set(value As String)
@@ -124,7 +126,7 @@ Partial Public Class RndvRtCl
     ''' Persisted as the enum description string in TRANSFERRED_STR. Reading converts that string
     ''' back, so both directions must use the same text.
     ''' </summary>
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             Return Enums.EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
 

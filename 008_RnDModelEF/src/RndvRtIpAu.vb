@@ -36,7 +36,7 @@ Partial Public Class RndvRtIpAu
 	End Property
 
 	<IgnoreSerialization>
-	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements ILanguageEntity.LocalizablePropertyNameMapping
+	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
 		Get
 			' The mapping is cached once per type name, but the dictionary argument is still built
 			' on every call. The translation's VALUE is paired with the attribute's DEFAULT_VALUE.
@@ -51,7 +51,7 @@ Partial Public Class RndvRtIpAu
 
 	<NotMapped>
 	<Language(True)>
-	Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+	Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
 		Get
 			' Once a language delegate is set, reads return the last value set or loaded, not
 			' VALUE_MAIN.
@@ -105,8 +105,9 @@ Partial Public Class RndvRtIpAu
 
 #End Region
 
+	Public Property RT As Decimal
 	<EntityKey(1)>
-	Public Property ROOT_PARENT_ID As Decimal Implements IEntity.Id
+	Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 		Get
 			' The entity Id and the first key part share _RT.
 			Return _RT
@@ -127,14 +128,14 @@ Partial Public Class RndvRtIpAu
 	<EntityKey(5)>
 	Public Property SEQ As Decimal
 
-	Public Property AU As Decimal Implements ISortable.AU
-	Public Property AU_VERSION As Decimal Implements ISortable.AU_VERSION
-	Public Property AUSEQ As Decimal
+	Public Property AU As Decimal Implements ISortable.AU, IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements ISortable.AU_VERSION, IAttributeEntityBase.AU_VERSION
+	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 	Private _VALUE_COMPUTED As String
 
 	<Obsolete>
-	Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+	Public Property VALUE_COMPUTED As String
 		Get
 			Return _VALUE_COMPUTED
 		End Get
@@ -159,7 +160,7 @@ Partial Public Class RndvRtIpAu
 		End Set
 	End Property
 
-	Public Property WHAT As String
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -170,13 +171,13 @@ Partial Public Class RndvRtIpAu
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IHasWhatDescription.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IHasWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
 #Region "History Handling"
 
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
-	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableAuditChangeTracking
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 	<IgnoreSerialization>
 	Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 		Get
@@ -187,11 +188,11 @@ Partial Public Class RndvRtIpAu
 
 #End Region
 
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
 	Public Overridable Property RndvIp As RndvIp
 
-	Public Overridable Property RndvRtIpAuLang As ICollection(Of RndvRtIpAuLang) Implements IHasLanguageEntity.LanguageEntity
+	Public Overridable Property RndvRtIpAuLang As ICollection(Of RndvRtIpAuLang)
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)
 	End Function

@@ -38,7 +38,7 @@ Public Class RndvRtIpLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' Returns the RndvRtIp relation as IAuditable. This is Nothing when that relation is
             ' not set or not loaded.

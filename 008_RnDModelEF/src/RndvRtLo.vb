@@ -46,18 +46,18 @@ Public Class RndvRtLo
 
 #Region "EF Audit Properties"
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' The What.Unknown description is sticky: once stored, WHAT keeps it.
-            If mWHAT <> CType(Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT
         End Get
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 

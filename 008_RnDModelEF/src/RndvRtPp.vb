@@ -17,10 +17,10 @@ Public Class RndvRtPp
 
     Implements IEntity
     Implements Common.History.IAuditable
-    Implements Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements AssignmentFrequency.IHasAssignmentFrequency
-    Implements Interfaces.IEntityWithAttributes
-    Implements Interfaces.IConfigurationalEntityWithContext
+    Implements Common.Interfaces.IEntityWithAttributes
+    Implements Common.Interfaces.IConfigurationalEntityWithContext
 
     Public Sub New()
         ' Every new instance starts with history enabled; callers must set EnableHistory to
@@ -38,12 +38,12 @@ Public Class RndvRtPp
     Public Property PP As Decimal
 
     Public Property PP_VERSION As Decimal?
-    Public Property CONTEXT As Decimal Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT
-    Public Property CONTEXT_KEY1 As String Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY1
-    Public Property CONTEXT_KEY2 As String Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY2
-    Public Property CONTEXT_KEY3 As String Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY3
-    Public Property CONTEXT_KEY4 As String Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY4
-    Public Property CONTEXT_KEY5 As String Implements Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY5
+    Public Property CONTEXT As Decimal Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT
+    Public Property CONTEXT_KEY1 As String Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY1
+    Public Property CONTEXT_KEY2 As String Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY2
+    Public Property CONTEXT_KEY3 As String Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY3
+    Public Property CONTEXT_KEY4 As String Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY4
+    Public Property CONTEXT_KEY5 As String Implements Common.Interfaces.IConfigurationalEntityWithContext.CONTEXT_KEY5
 
     ''' <summary>
     ''' RT, VERSION, PP and SEQ make up the key. The CONTEXT fields are not key parts here, but
@@ -124,7 +124,7 @@ Public Class RndvRtPp
         End Set
     End Property
 
-    Public Property INHERIT_AU As Common.Enums.ThreeState Implements Interfaces.IConfigurationalEntityWithContext.INHERIT_AU
+    Public Property INHERIT_AU As Common.Enums.ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EF.Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -153,7 +153,7 @@ Public Class RndvRtPp
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IWhat.WHAT
+    Public Property WHAT As String Implements Interfaces.IWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -163,15 +163,15 @@ Public Class RndvRtPp
             If mWHAT <> Common.Enums.What.Version.GetDescription Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements History.Interfaces.IWithWhatDescription.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.EV_SEQ
-    Property EnableHistory As Boolean Implements IEntity.EnableHistory
+    Public Property WHAT_DESCRIPTION As String Implements History.Interfaces.IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.EV_SEQ, IAuditable.EV_SEQ
+    Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' This entity is its own audit subject, so history is taken from this instance and not
     ''' from a parent.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -5,6 +5,7 @@ Partial Public Class RndvRtPpAu
     Implements Common.IEntity, IConfigurationalEntityWithContext
     Public Sub New()
     End Sub
+    Public Property RT As Decimal
     ''' <summary>
     ''' ROOT_PARENT_ID is stored in _RT. It is the first of the entity key parts.
     ''' </summary>
@@ -17,6 +18,7 @@ Partial Public Class RndvRtPpAu
             _RT = value
         End Set
     End Property
+    Private _VERSION As Decimal
     <Model.EF.Attributes.EntityKey(2)>
     Public Property VERSION As Decimal
         Get
@@ -26,6 +28,7 @@ Partial Public Class RndvRtPpAu
             _VERSION = value
         End Set
     End Property
+    Private _PP As Decimal
     <Model.EF.Attributes.EntityKey(3)>
     Public Property PP As Decimal
         Get

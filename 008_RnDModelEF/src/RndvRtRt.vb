@@ -140,7 +140,7 @@ Public Class RndvRtRt
     Public Property POSITION As Decimal
 
     Private Property mWHAT() As String
-    Public Property WHAT As String Implements IEntityWithAttributes.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -154,7 +154,7 @@ Public Class RndvRtRt
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithAttributes.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ' History
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ

@@ -37,7 +37,7 @@ Partial Public Class RndvRtRtAu
 	End Property
 
 	<IgnoreSerialization>
-	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements ILanguageEntity.LocalizablePropertyNameMapping
+	Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
 		Get
 			' The mapping is cached once per type name, but the dictionary argument is still built
 			' on every call. The translation's VALUE is paired with the attribute's DEFAULT_VALUE.
@@ -52,7 +52,7 @@ Partial Public Class RndvRtRtAu
 
 	<NotMapped>
 	<Language(True)>
-	Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+	Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
 		Get
 			' Once a language delegate is set, reads return the last value set or loaded, not
 			' VALUE_MAIN.
@@ -106,8 +106,9 @@ Partial Public Class RndvRtRtAu
 
 #End Region
 
+	Public Property RT As Decimal
 	<EntityKey(1)>
-	Public Property ROOT_PARENT_ID As Decimal Implements IEntity.Id
+	Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 		Get
 			' The entity Id and the first key part share _RT.
 			Return _RT
@@ -126,14 +127,14 @@ Partial Public Class RndvRtRtAu
 	<EntityKey(4)>
 	Public Property SEQ As Decimal
 
-	Public Property AU As Decimal Implements ISortable.AU
-	Public Property AU_VERSION As Decimal Implements ISortable.AU_VERSION
-	Public Property AUSEQ As Decimal
+	Public Property AU As Decimal Implements ISortable.AU, IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements ISortable.AU_VERSION, IAttributeEntityBase.AU_VERSION
+	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 	Private _VALUE_COMPUTED As String
 
 	<Obsolete>
-	Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+	Public Property VALUE_COMPUTED As String
 		Get
 			Return _VALUE_COMPUTED
 		End Get
@@ -160,7 +161,7 @@ Partial Public Class RndvRtRtAu
 
 	Private mWHAT As String
 
-	Public Property WHAT As String
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -171,13 +172,13 @@ Partial Public Class RndvRtRtAu
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IHasWhatDescription.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IHasWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
 #Region "History Handling"
 
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
-	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableAuditChangeTracking
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 	<IgnoreSerialization>
 	Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
 		Get
@@ -188,9 +189,9 @@ Partial Public Class RndvRtRtAu
 
 #End Region
 
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
-	Public Overridable Property RndvRtRtAuLang As ICollection(Of RndvRtRtAuLang) Implements IHasLanguageEntity.LanguageEntity
+	Public Overridable Property RndvRtRtAuLang As ICollection(Of RndvRtRtAuLang)
 	Public Overrides Function ToString() As String
 		Return RnDConnection.GetStringFunction(Me)
 	End Function

@@ -34,7 +34,7 @@ Partial Public Class RndvRtStAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Keyed by type name, so every instance shares one mapping: this entity's language
             ' VALUE pairs with the attribute language DEFAULT_VALUE.

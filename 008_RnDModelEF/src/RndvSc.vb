@@ -79,7 +79,7 @@ Partial Public Class RndvSc
       End Get
    End Property
 
-   Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+   Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
       Get
          ' This pairs each sample language property with the matching template language property.
          ' The cache key is the runtime type name, so the first dictionary stored for that name is
@@ -92,7 +92,7 @@ Partial Public Class RndvSc
 
    <Filterable>
    <IgnoreTrack>
-   Public Property ST_SHORT_DESC As String Implements IHasDescriptions.ST_SHORT_DESC
+   Public Property ST_SHORT_DESC As String
       Get
          ' With no delegate the getter reads the stored main column; with one it reads the
          ' computed value. This is the value the setter last wrote, or the value held by the
@@ -166,6 +166,7 @@ Partial Public Class RndvSc
       End If
    End Sub
 
+   Public Property SC As Decimal
    ''' <summary>
    ''' The key is kept in the _SC field even though the property is named UNIQUE_ID.
    ''' </summary>
@@ -178,6 +179,7 @@ Partial Public Class RndvSc
          _SC = value
       End Set
    End Property
+   Private _ST As Decimal?
    Public Property ST() As Decimal?
       Get
          Return _ST
@@ -186,6 +188,7 @@ Partial Public Class RndvSc
          _ST = value
       End Set
    End Property
+   Private _ST_VERSION As Decimal?
    Public Property ST_VERSION() As Decimal?
       Get
          Return _ST_VERSION
@@ -194,6 +197,7 @@ Partial Public Class RndvSc
          _ST_VERSION = value
       End Set
    End Property
+   Private _DESCRIPTION_COMPUTED As String
    <Obsolete> Public Property DESCRIPTION_COMPUTED() As String
       Get
          Return _DESCRIPTION_COMPUTED
@@ -202,6 +206,7 @@ Partial Public Class RndvSc
          _DESCRIPTION_COMPUTED = value
       End Set
    End Property
+   Private _DESCRIPTION_MAIN As String
    <Obsolete> Public Property DESCRIPTION_MAIN() As String
       Get
          Return _DESCRIPTION_MAIN
@@ -210,6 +215,7 @@ Partial Public Class RndvSc
          _DESCRIPTION_MAIN = value
       End Set
    End Property
+   Private _SHELF_LIFE_VAL As Decimal
    Public Property SHELF_LIFE_VAL() As Decimal
       Get
          Return _SHELF_LIFE_VAL
@@ -218,6 +224,7 @@ Partial Public Class RndvSc
          _SHELF_LIFE_VAL = value
       End Set
    End Property
+   Private _SHELF_LIFE_UNIT As String
    Public Property SHELF_LIFE_UNIT() As String
       Get
          Return _SHELF_LIFE_UNIT
@@ -226,6 +233,7 @@ Partial Public Class RndvSc
          _SHELF_LIFE_UNIT = value
       End Set
    End Property
+   Private _SAMPLING_DATE As DateTimeOffset?
    <Filterable> Public Property SAMPLING_DATE() As DateTimeOffset?
       Get
          Return _SAMPLING_DATE
@@ -234,6 +242,7 @@ Partial Public Class RndvSc
          _SAMPLING_DATE = value
       End Set
    End Property
+   Private _CREATION_DATE As DateTimeOffset?
    <Filterable> Public Property CREATION_DATE() As DateTimeOffset?
       Get
          Return _CREATION_DATE
@@ -242,6 +251,7 @@ Partial Public Class RndvSc
          _CREATION_DATE = value
       End Set
    End Property
+   Private _CREATED_BY As Decimal?
    <Filterable> Public Property CREATED_BY() As Decimal?
       Get
          Return _CREATED_BY
@@ -250,6 +260,7 @@ Partial Public Class RndvSc
          _CREATED_BY = value
       End Set
    End Property
+   Private _IS_INTERVENTION_STR As String
    <Obsolete> Public Property IS_INTERVENTION_STR() As String
       Get
          Return _IS_INTERVENTION_STR
@@ -270,6 +281,7 @@ Partial Public Class RndvSc
    End Property
    Public Property EXEC_START_DATE As DateTimeOffset? Implements IEntityWithExecDates.EXEC_START_DATE
    Public Property EXEC_END_DATE As DateTimeOffset? Implements IEntityWithExecDates.EXEC_END_DATE
+   Private _PRIORITY As Decimal?
    <Filterable> Public Property PRIORITY() As Decimal?
       Get
          Return _PRIORITY
@@ -278,6 +290,7 @@ Partial Public Class RndvSc
          _PRIORITY = value
       End Set
    End Property
+   Private _LABEL_FORMAT As String
    <Filterable> Public Property LABEL_FORMAT() As String
       Get
          Return _LABEL_FORMAT
@@ -286,6 +299,7 @@ Partial Public Class RndvSc
          _LABEL_FORMAT = value
       End Set
    End Property
+   Private _DESCR_DOC As String
    Public Property DESCR_DOC() As String
       Get
          Return _DESCR_DOC
@@ -294,6 +308,7 @@ Partial Public Class RndvSc
          _DESCR_DOC = value
       End Set
    End Property
+   Private _DESCR_DOC_VERSION As Decimal?
    Public Property DESCR_DOC_VERSION() As Decimal?
       Get
          Return _DESCR_DOC_VERSION
@@ -302,6 +317,7 @@ Partial Public Class RndvSc
          _DESCR_DOC_VERSION = value
       End Set
    End Property
+   Private _SD As Decimal?
    Public Property SD() As Decimal?
       Get
          Return _SD
@@ -310,6 +326,7 @@ Partial Public Class RndvSc
          _SD = value
       End Set
    End Property
+   Private _DATE1 As DateTimeOffset?
    <Filterable> Public Property DATE1() As DateTimeOffset?
       Get
          Return _DATE1
@@ -318,6 +335,7 @@ Partial Public Class RndvSc
          _DATE1 = value
       End Set
    End Property
+   Private _DATE2 As DateTimeOffset?
    <Filterable> Public Property DATE2() As DateTimeOffset?
       Get
          Return _DATE2
@@ -326,6 +344,7 @@ Partial Public Class RndvSc
          _DATE2 = value
       End Set
    End Property
+   Private _DATE3 As DateTimeOffset?
    <Filterable> Public Property DATE3() As DateTimeOffset?
       Get
          Return _DATE3
@@ -334,6 +353,7 @@ Partial Public Class RndvSc
          _DATE3 = value
       End Set
    End Property
+   Private _DATE4 As DateTimeOffset?
    <Filterable> Public Property DATE4() As DateTimeOffset?
       Get
          Return _DATE4
@@ -342,6 +362,7 @@ Partial Public Class RndvSc
          _DATE4 = value
       End Set
    End Property
+   Private _DATE5 As DateTimeOffset?
    <Filterable> Public Property DATE5() As DateTimeOffset?
       Get
          Return _DATE5
@@ -351,6 +372,7 @@ Partial Public Class RndvSc
       End Set
    End Property
    Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
+   Private _SC_CLASS As String
    Public Property SC_CLASS() As String
       Get
          Return _SC_CLASS
@@ -362,6 +384,7 @@ Partial Public Class RndvSc
    Public Property LC() As Decimal? Implements IEntityWithLifecycle.LC
    Public Property LC_VERSION() As Decimal? Implements IEntityWithLifecycle.LC_VERSION
    Public Property SS() As Decimal? Implements IStatusChangingEntity.SS
+   Private _CONTEXT As Decimal?
    <Filterable> Public Property CONTEXT() As Decimal?
       Get
          Return _CONTEXT
@@ -370,6 +393,7 @@ Partial Public Class RndvSc
          _CONTEXT = value
       End Set
    End Property
+   Private _HASH_PG As String
    <IgnoreTrack> Public Property HASH_PG() As String
       Get
          Return _HASH_PG
@@ -378,11 +402,12 @@ Partial Public Class RndvSc
          _HASH_PG = value
       End Set
    End Property
+   Public Property SC_VALUE As String
    ''' <summary>
    ''' SHORT_DESC is kept in _SC_VALUE. It is the sample's own short text, separate from the
    ''' translated ST_SHORT_DESC.
    ''' </summary>
-   <Filterable> Public Property SHORT_DESC() As String
+   <Filterable> Public Property SHORT_DESC() As String Implements IHasDescriptions.SHORT_DESC
       Get
          Return _SC_VALUE
       End Get
@@ -390,6 +415,7 @@ Partial Public Class RndvSc
          _SC_VALUE = value
       End Set
    End Property
+   Private _ST_SHORT_DESC_COMPUTED As String
    <Obsolete> Public Property ST_SHORT_DESC_COMPUTED() As String
       Get
          Return _ST_SHORT_DESC_COMPUTED
@@ -398,6 +424,7 @@ Partial Public Class RndvSc
          _ST_SHORT_DESC_COMPUTED = value
       End Set
    End Property
+   Private _ST_SHORT_DESC_MAIN As String
    <Obsolete> Public Property ST_SHORT_DESC_MAIN() As String
       Get
          Return _ST_SHORT_DESC_MAIN
@@ -406,6 +433,7 @@ Partial Public Class RndvSc
          _ST_SHORT_DESC_MAIN = value
       End Set
    End Property
+   Private _ALLOW_ANY_PP_STR As String
    <Obsolete> Public Property ALLOW_ANY_PP_STR() As String
       Get
          Return _ALLOW_ANY_PP_STR
@@ -422,6 +450,7 @@ Partial Public Class RndvSc
          ALLOW_ANY_PP_STR = value.GetDescription()
       End Set
    End Property
+   Private _ALLOW_ANY_IP_STR As String
    <Obsolete> Public Property ALLOW_ANY_IP_STR() As String
       Get
          Return _ALLOW_ANY_IP_STR
@@ -438,6 +467,7 @@ Partial Public Class RndvSc
          ALLOW_ANY_IP_STR = value.GetDescription()
       End Set
    End Property
+   Private _LOG_HS_STR As String
    <Obsolete> Public Property LOG_HS_STR() As String
       Get
          Return _LOG_HS_STR
@@ -454,6 +484,7 @@ Partial Public Class RndvSc
          LOG_HS_STR = value.GetDescription()
       End Set
    End Property
+   Private _ALLOW_MODIFY_STR As String
    <Obsolete> Public Property ALLOW_MODIFY_STR() As String
       Get
          Return _ALLOW_MODIFY_STR
@@ -462,7 +493,7 @@ Partial Public Class RndvSc
          _ALLOW_MODIFY_STR = value
       End Set
    End Property
-   Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify
+   Public Property ALLOW_MODIFY() As RnD.Common.Enums.AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
       Get
          Return RnD.Model.EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
       End Get
@@ -470,6 +501,7 @@ Partial Public Class RndvSc
          ALLOW_MODIFY_STR = value.GetDescription()
       End Set
    End Property
+   Private _ACTIVE_STR As String
    <Obsolete> Public Property ACTIVE_STR() As String
       Get
          Return _ACTIVE_STR
@@ -478,7 +510,7 @@ Partial Public Class RndvSc
          _ACTIVE_STR = value
       End Set
    End Property
-   Public Property ACTIVE As RnD.Common.Enums.NullableBool
+   Public Property ACTIVE As RnD.Common.Enums.NullableBool Implements IDeactivatableEntity.ACTIVE
       Get
          Return RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)
       End Get
@@ -487,6 +519,7 @@ Partial Public Class RndvSc
       End Set
    End Property
 
+   Private _AR_STR As String
    <Obsolete>
    Public Property AR_STR() As String
       Get
@@ -499,7 +532,7 @@ Partial Public Class RndvSc
    ''' <summary>
    ''' The enum is stored through AR_STR as its description text and converted back on every read.
    ''' </summary>
-   Public Property AR() As RnD.Common.Enums.AccessRight Implements IEntityWithLifecycle.AR
+   Public Property AR() As RnD.Common.Enums.AccessRight
       Get
          Return EdmFunctions.ConvertAccessRight(AR_STR)
       End Get

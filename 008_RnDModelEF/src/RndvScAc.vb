@@ -33,8 +33,8 @@ Public Class RndvScAc
     End Property
 
     <EntityKey(1)> Public Property SC As Decimal
-    <EntityKey(1)> Public Property UP As Decimal Implements IAccessPoint.UP
-    <EntityKey(1)> Public Property US As Decimal Implements IAccessPoint.US
+    <EntityKey(1)> Public Property UP As Decimal Implements IAccessPoint.UP, IAccessRightEntity.UP
+    <EntityKey(1)> Public Property US As Decimal Implements IAccessPoint.US, IAccessRightEntity.US
 
     Private _AR_STR As String
 
@@ -52,7 +52,7 @@ Public Class RndvScAc
     ''' This is a typed view over AR_STR. The setter stores the enum description and the getter
     ''' converts it back on each read, so descriptions and stored values must stay matched.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -63,7 +63,7 @@ Public Class RndvScAc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithAttributes.WHAT
+    Public Property WHAT As String Implements IEntityWithAttributes.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -76,10 +76,10 @@ Public Class RndvScAc
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String Implements IEntityWithAttributes.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements IEntityWithAttributes.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
-    Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ, IAuditable.TR_SEQ
+    Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ, IAuditable.EV_SEQ
 
     Public Overrides Function toString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -25,7 +25,7 @@ Partial Public Class RndvScAu
             Return Me.RndvAu
         End Get
     End Property
-    Friend ReadOnly Property LocalizablePropertyNameMapping() As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements Common.Interfaces.IHasLanguageEntity.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping() As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping is cached per type name, so the first one built for this type is reused.
             ' It pairs each language row's VALUE with the parent attribute's DEFAULT_VALUE for the
@@ -42,7 +42,7 @@ Partial Public Class RndvScAu
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
     Friend Property OverridableParentView As Common.Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasOverridableLanguageEntity.OverridableParentView
-    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, reads return the last value written in
             ' memory, not VALUE_MAIN.
@@ -118,7 +118,7 @@ Partial Public Class RndvScAu
     Public Property AU As Decimal Implements Common.Interfaces.IAttributeEntity.AU
     Public Property AU_VERSION As Decimal Implements Common.Interfaces.IAttributeEntity.AU_VERSION
     Public Property AUSEQ As Decimal Implements Common.Interfaces.IAttributeEntity.AUSEQ
-    <Obsolete()> Public Property VALUE_COMPUTED As String Implements Common.Interfaces.IHasLocalizableValue.VALUE_COMPUTED
+    <Obsolete()> Public Property VALUE_COMPUTED As String
         Get
             Return Me._VALUE_COMPUTED
         End Get
@@ -128,7 +128,7 @@ Partial Public Class RndvScAu
         End Set
     End Property
 
-    <Obsolete()> Public Property VALUE_MAIN As String Implements Common.Interfaces.IHasLocalizableValue.VALUE_MAIN
+    <Obsolete()> Public Property VALUE_MAIN As String
         Get
             Return Me._VALUE_MAIN
         End Get
@@ -139,7 +139,7 @@ Partial Public Class RndvScAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements Common.Interfaces.IEventRules.WHAT
+    Public Property WHAT As String
         Get
             Return Me.mWHAT
         End Get
@@ -152,9 +152,9 @@ Partial Public Class RndvScAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
     ''' <summary>
     ''' History is recorded unless this is switched off.
     ''' </summary>
@@ -166,7 +166,7 @@ Partial Public Class RndvScAu
     End Property
 
     Public Overridable Property RndvSc As RndvSc
-    Public Overridable Property RndvAu As RndvAu Implements Common.Interfaces.IAttributeEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overridable Property RndvScAuLang As ICollection(Of RndvScAuLang) = New HashSet(Of RndvScAuLang)
     Public Overrides Function ToString() As String

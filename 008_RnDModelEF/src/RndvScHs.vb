@@ -30,7 +30,7 @@ Public Class RndvScHs
 	''' <summary>
 	''' LANG_ID belongs to no audit interface and may be null.
 	''' </summary>
-	Public Property LANG_ID As Nullable(Of Decimal)
+	Public Property LANG_ID As Nullable(Of Decimal) Implements Common.History.IStandardAuditEntity.LANG_ID
 
 #End Region 'properties
 

@@ -169,7 +169,7 @@ Public Class RndvScIc
 
 #Region "Localization"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Pairs each localizable property of RndvScIcLang with the matching property of
             ' RndvIpLang, and caches the pairs under this type's name. The dictionary argument
@@ -191,7 +191,7 @@ Public Class RndvScIc
 #Region "IC Short desc"
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasOverridableLanguageEntity.SHORT_DESC
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The three localizable texts share one pattern. While a language delegate is
             ' attached, reads return the COMPUTED copy. Otherwise they return the MAIN column
@@ -227,7 +227,7 @@ Public Class RndvScIc
     ''' <summary>
     ''' DESCRIPTION
     ''' </summary>      
-    Public Property DESCRIPTION As String Implements IHasOverridableLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return Me.DESCRIPTION_COMPUTED
@@ -253,11 +253,11 @@ Public Class RndvScIc
 
 #Region "Localisable entity title"
 
-    Friend Property OverridableParentView As IHasLanguageEntity Implements IHasParentLanguageEntity.OverridableParentView
+    Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
     <CanBeOverriden(NameOf(IHasLanguageEntity.DSP_TITLE))>
     <IgnoreTrack>
-    Public Property DSP_TITLE As String Implements IHasOverridableLanguageEntity.DSP_TITLE
+    Public Property DSP_TITLE As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return Me.DSP_TITLE_COMPUTED
@@ -378,9 +378,9 @@ Public Class RndvScIc
     Public Property NEXT_II As Nullable(Of Decimal)
     Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
     Public Property IC_CLASS As String
-    Public Property LC As Nullable(Of Decimal)
-    Public Property LC_VERSION As Nullable(Of Decimal)
-    Public Property SS As Nullable(Of Decimal)
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
     ''' <summary>
     ''' IC_SHORT_DESC
     ''' </summary>
@@ -508,7 +508,7 @@ Public Class RndvScIc
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -523,7 +523,7 @@ Public Class RndvScIc
     ''' <summary>
     ''' This is the raw stored text behind ACTIVE. IDeactivatableEntity reads it directly.
     ''' </summary>
-    <Obsolete> Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    <Obsolete> Public Property ACTIVE_STR As String
         Get
             Return _ACTIVE_STR
         End Get
@@ -546,7 +546,7 @@ Public Class RndvScIc
     ''' <summary>
     ''' This is the raw stored text behind AR. IEntityWithAccessRights reads it directly.
     ''' </summary>
-    <Obsolete> Public Property AR_STR As String Implements IEntityWithAccessRights.AR_STR
+    <Obsolete> Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -562,7 +562,7 @@ Public Class RndvScIc
             AR_STR = value.GetDescription
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal Implements IUiSynchronizable.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
     Public Property IMG_LINK As String
     Private _DSP_TITLE_COMPUTED As String
     ''' <summary>
@@ -612,7 +612,7 @@ Public Class RndvScIc
 
 #Region "Lifecycle"
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first access, so callers never get Nothing.
             If mLifeCycleEvaluationPath Is Nothing Then mLifeCycleEvaluationPath = New List(Of Decimal?)
@@ -623,7 +623,7 @@ Public Class RndvScIc
 #End Region
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -636,9 +636,9 @@ Public Class RndvScIc
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -648,7 +648,7 @@ Public Class RndvScIc
     ''' <summary>
     ''' History is recorded by default. Set this to False to skip tracking for this instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEventRules.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             ' The card is audited as itself and has no separate auditable owner.

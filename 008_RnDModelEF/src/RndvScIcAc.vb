@@ -19,8 +19,8 @@ Public Class RndvScIcAc
   Public Property IC As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   <EntityKey(3)>
   Public Property ICNODE As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property UP As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property US As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property UP As Decimal Implements IAccessRightEntity.UP ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property US As Decimal Implements IAccessRightEntity.US ''' <remarks><summary>Mandatorio: Si</summary></remarks>
 
   '''<remarks>
   '''<summary>Deprecated. Use AccessRight instead.</summary>
@@ -28,7 +28,7 @@ Public Class RndvScIcAc
   '''</remarks>
   <Obsolete>
   Public Property AR_STR As String _
-    Implements IAccessRightEntity.AR_STR ''' <remarks><summary>Longitud máxima: 50. Mandatorio: Si</summary></remarks>
+ ''' <remarks><summary>Longitud máxima: 50. Mandatorio: Si</summary></remarks>
     Get
       Return _AR_STR
     End Get

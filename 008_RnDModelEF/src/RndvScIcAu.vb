@@ -21,7 +21,7 @@ Public Class RndvScIcAu
         ' Created here so AttachLanguageEntity can add without a null check.
         RndvScIcAuLang = New HashSet(Of RndvScIcAuLang)
     End Sub
-    Public Property WHY As String Implements Common.Interfaces.IEntityWithComment.WHY, Common.Interfaces.IEventRules.WHY
+    Public Property WHY As String Implements Common.Interfaces.IEntityWithComment.WHY
 
 
     Private ReadOnly Property ParentView As Common.Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasParentLanguageEntity.ParentView
@@ -29,7 +29,7 @@ Public Class RndvScIcAu
             Return RndvAu
         End Get
     End Property
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements Common.Interfaces.IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping is cached under the runtime type name, so the first dictionary stored
             ' for a name is the one every later call gets.
@@ -40,7 +40,7 @@ Public Class RndvScIcAu
     End Property
     Private Property VALUE_COMPUTED_TEMP As String
     Friend Property OverridableParentView As Common.Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasOverridableLanguageEntity.OverridableParentView
-    Public Property VALUE As String Implements Common.IEntityWithValue.VALUE
+    Public Property VALUE As String Implements Common.IEntityWithValue.VALUE, Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, writes go to a language instance and never
             ' reach VALUE_MAIN, so the getter returns the cached value of the last write.
@@ -72,7 +72,7 @@ Public Class RndvScIcAu
     End Property
     <Attributes.IgnoreSerialization>
     Private Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list, so adding to it does not change the underlying collection.
             Return RndvScIcAuLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList
@@ -85,11 +85,12 @@ Public Class RndvScIcAu
         RndvScIcAuLang.Add(aLangEntity)
 
     End Sub
+    Public Property SC As Decimal
     ''' <summary>
     ''' Together with IC and ICNODE this forms the composite key, in that order.
     ''' </summary>
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntityWithParent.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntityWithParent.ROOT_PARENT_ID, Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _SC
         End Get
@@ -97,8 +98,9 @@ Public Class RndvScIcAu
             _SC = value
         End Set
     End Property
+    Private _IC As Decimal
     <Attributes.EntityKey(2)>
-    Public Property IC As Decimal Implements Common.IEntity.IC
+    Public Property IC As Decimal
         Get
             Return _IC
         End Get
@@ -106,8 +108,9 @@ Public Class RndvScIcAu
             _IC = value
         End Set
     End Property
+    Private _ICNODE As Decimal
     <Attributes.EntityKey(3)>
-    Public Property ICNODE As Decimal Implements Common.IEntity.ICNODE
+    Public Property ICNODE As Decimal
         Get
             Return _ICNODE
         End Get
@@ -117,9 +120,10 @@ Public Class RndvScIcAu
     End Property
 
 
-    Public Property AU As Decimal Implements Common.IEntity.AU
-    Public Property AU_VERSION As Decimal Implements Common.IEntity.AU_VERSION
-    Public Property AUSEQ As Decimal Implements Common.IEntity.AUSEQ
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String Implements Common.IEntityWithValue.VALUE_COMPUTED
         Get
@@ -130,6 +134,7 @@ Public Class RndvScIcAu
             VALUE_COMPUTED_TEMP = value
         End Set
     End Property
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String Implements Common.IEntityWithValue.VALUE_MAIN
         Get
@@ -142,7 +147,7 @@ Public Class RndvScIcAu
 
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.IEntityWithValue.WHAT
+    Public Property WHAT As String Implements Common.IEntityWithValue.WHAT, Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -157,11 +162,11 @@ Public Class RndvScIcAu
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.IEntityWithValue.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.IEntityWithValue.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements Common.IEntityWithValue.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.IEntityWithValue.TR_SEQ, Common.History.IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements Common.IEntityWithValue.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.IEntityWithValue.EV_SEQ, Common.History.IAuditable.EV_SEQ
 
 
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory

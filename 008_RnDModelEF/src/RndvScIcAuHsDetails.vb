@@ -20,15 +20,15 @@ Public Class RndvScIcAuHsDetails
   Public Property AU As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   <EntityKey(5)>
   Public Property AUSEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property TR_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property EV_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   ''' <summary>
   ''' Brackets are needed because Property is a Visual Basic keyword. PROPERTY, OLD_VALUE and
   ''' NEW_VALUE are optional, up to 500 characters each.
   ''' </summary>
-  Public Property [PROPERTY] As String Implements IExtendedAuditEntity.PropertyName ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
-  Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OldValue ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
-  Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NewValue ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
+  Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY] ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
+  Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
+  Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE ''' <remarks><summary>Longitud máxima: 500. Mandatorio: No</summary></remarks>
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)

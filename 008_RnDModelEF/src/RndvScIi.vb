@@ -46,7 +46,7 @@ Public Class RndvScIi
 
 #Region "Legacy DB mapping"
 
-    Public Property WHY As String Implements IAuditable.WHY
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
 #End Region
 
@@ -65,7 +65,7 @@ Public Class RndvScIi
     ''' <summary>
     ''' Get / Set Look-up pointer
     ''' </summary>
-    Public Property LOOK_UP_PTR_IE As LookUpPtrIE
+    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             ' The look-up pointer belongs to the parent RndvIe, not to this row. Reading or
             ' writing it throws when RndvIe is not loaded. A write changes the parent object,
@@ -254,7 +254,7 @@ Public Class RndvScIi
 
 #Region "Localization"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Entries are cached per runtime type name, so a derived type gets its own entry.
             ' The dictionary argument is built on every call, but only the first one stored
@@ -311,7 +311,7 @@ Public Class RndvScIi
 
     <CanBeOverriden("IEVALUE")>
     <IgnoreTrack>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             ' With a language delegate attached, reads come from the computed copy. Without
             ' one, reads come from IIVALUE_MAIN, so the same instance can return different
@@ -797,7 +797,7 @@ Public Class RndvScIi
 #End Region
 
     Private _RndvScIiSpreadSheet As ICollection(Of RndvScIiSpreadSheet)
-    Public Overridable Property SpreadSheet As ICollection(Of RndvScIiSpreadSheet)
+    Public Overridable Property SpreadSheet As ICollection(Of RndvScIiSpreadSheet) Implements IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScIiSpreadSheet).SpreadSheet
         Get
             Return _RndvScIiSpreadSheet
         End Get

@@ -23,11 +23,11 @@ Public Class RndvScIiAc
    Public Property II As Decimal
    <EntityKey(5)>
    Public Property IINODE As Decimal
-   Public Property UP As Decimal
-   Public Property US As Decimal
+   Public Property UP As Decimal Implements IAccessRightEntity.UP
+   Public Property US As Decimal Implements IAccessRightEntity.US
    <Obsolete>
    Public Property AR_STR As String _
-             Implements IAccessRightEntity.AR_STR
+
       Get
          Return _AR_STR
       End Get

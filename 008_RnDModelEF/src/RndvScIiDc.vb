@@ -18,7 +18,7 @@ Public Class RndvScIiDc
    ''' <summary>
    ''' DC and DC_VERSION carry no EntityKey mark, so the five item parts alone identify a row.
    ''' </summary>
-   Public Property DC As Decimal
+   Public Property DC As Decimal Implements IDocumentEntity.DC
    Public Property DC_VERSION As Decimal Implements IDocumentEntity.DC_VERSION
 
    Public Overridable Property RndvDc As RndvDc

@@ -58,7 +58,7 @@ Public Class RndvScMe
 #Region "SHORT_DESC"
 
     '------------------------------------ SHORT_DESC data ----------------------------------
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Cached per runtime type name, so the first mapping stored for a name is the one
             ' every later call returns. Each language field maps to the matching field of the
@@ -71,7 +71,7 @@ Public Class RndvScMe
     ''' </summary>
     ''' <value>Short description in the set language</value>
     <Filterable, IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasLocalizableValue.SHORT_DESC
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, reads come from the computed column for the set
             ' language. Without one, they come from the main-language column.
@@ -141,7 +141,7 @@ Public Class RndvScMe
     Private Property VALUE_S_COMPUTED_TEMP As String = VALUE_S_COMPUTED
 
     <Filterable, IgnoreTrack>
-    Public Property VALUE As String Implements IEntityWithFormat.Value
+    Public Property VALUE As String Implements IHasLocalizableValue.Value
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Reads the temp copy rather than VALUE_S_COMPUTED, because the setter below
@@ -364,7 +364,7 @@ Public Class RndvScMe
     Public Property ME_CLASS As String
     Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
     Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
     <Filterable>
     Public Property SC_VALUE As String
 
@@ -578,7 +578,7 @@ Public Class RndvScMe
     ''' <summary>
     ''' Stored as a description string in ALLOW_MODIFY_STR and converted on every read.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -645,7 +645,7 @@ Public Class RndvScMe
         End Get
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IStatusChangingEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -657,9 +657,9 @@ Public Class RndvScMe
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IStatusChangingEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default. Setting this False turns it off for this instance.
     ''' </summary>

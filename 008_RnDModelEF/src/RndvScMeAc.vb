@@ -32,11 +32,11 @@ Public Class RndvScMeAc
    <EntityKey(6)> Public Property [ME] As Decimal
    <EntityKey(7)> Public Property MENODE As Decimal
 
-   Public Property UP As Decimal
-   Public Property US As Decimal
+   Public Property UP As Decimal Implements IAccessRightEntity.UP
+   Public Property US As Decimal Implements IAccessRightEntity.US
    <Obsolete>
    Public Property AR_STR As String _
-             Implements IAccessRightEntity.AR_STR
+
       Get
          Return _AR_STR
       End Get
@@ -57,7 +57,7 @@ Public Class RndvScMeAc
 
    Private Property mWHAT As String
 
-   Public Property WHAT As String
+   Public Property WHAT As String Implements IAuditable.WHAT
       Get
          Return mWHAT
       End Get
@@ -70,7 +70,7 @@ Public Class RndvScMeAc
       End Set
    End Property
 
-   Public Property WHAT_DESCRIPTION As String
+   Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

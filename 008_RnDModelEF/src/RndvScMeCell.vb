@@ -39,9 +39,9 @@ Public Class RndvScMeCell
         Me.SpreadSheet = New HashSet(Of RndvScMeCellSpreadSheet)
         Me.RndvScMeCellDc = New HashSet(Of RndvScMeCellDc)
     End Sub
-    Public Property WHY As String Implements Common.IEntity.WHY
+    Public Property WHY As String Implements Common.Interfaces.IEntityWithComment.WHY
     <Attributes.IgnoreTrack>
-    Public Property DSP_TITLE As String Implements Interfaces.IHasLocalizableValue.DSP_TITLE
+    Public Property DSP_TITLE As String
         Get
             ' The delegate decides the source: the computed title when one is attached, the main
             ' title otherwise.
@@ -69,7 +69,7 @@ Public Class RndvScMeCell
     End Property
     Private Property VALUE_S_COMPUTED_TEMP As String
     <Attributes.IgnoreTrack>
-    Public Property VALUE As String Implements Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
         Get
             ' With a delegate attached, VALUE reads VALUE_S_COMPUTED_TEMP. The setter below
             ' updates only that copy, never _VALUE_S_COMPUTED.
@@ -114,14 +114,14 @@ Public Class RndvScMeCell
             _AddLanguageInstanceDelegate = value
         End Set
     End Property
-    Friend ReadOnly Property LanguageView As ICollection(Of Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasParentLanguageEntity.LanguageView
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasParentLanguageEntity.LanguageView
         Get
             ' Returns a new list on each call, so adding to it does not change RndvScMeCellLang.
-            Return RndvScMeCellLang.Cast(Of Interfaces.ILanguageEntity).ToList()
+            Return RndvScMeCellLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList()
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(ByVal aLangEntity As Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.AttachLanguageEntity
+    Friend Sub AttachLanguageEntity(ByVal aLangEntity As Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.AttachLanguageEntity
         ' Nothing is ignored. Any other type than RndvScMeCellLang fails the CType cast.
         If aLangEntity IsNot Nothing Then
             Me.RndvScMeCellLang.Add(CType(aLangEntity, RndvScMeCellLang))
@@ -139,7 +139,7 @@ Public Class RndvScMeCell
              })
         End Get
     End Property
-    Public ReadOnly Property ParentView As Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasParentLanguageEntity.ParentView
+    Public ReadOnly Property ParentView As Common.Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasParentLanguageEntity.ParentView
         Get
             ' Finds the template cell with the same CELL number in the method's RndvMt. Returns
             ' Nothing when any link is missing. SingleOrDefault throws if two template cells share
@@ -404,7 +404,7 @@ Public Class RndvScMeCell
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.IEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -415,9 +415,9 @@ Public Class RndvScMeCell
             If Me.mWHAT <> Common.Enums.What.D.GetDescription Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 #End Region
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     ''' <summary>

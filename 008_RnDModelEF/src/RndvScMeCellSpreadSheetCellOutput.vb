@@ -12,35 +12,35 @@ Public Class RndvScMeCellSpreadSheetCellOutput : Inherits BaseEntity
 
     Private _SAVE_TP_STR As String
 
-    Property SC As Decimal
-    Property PG As Decimal
-    Property PGNODE As Decimal
-    Property PA As Decimal
-    Property PANODE As Decimal
-    Property [ME] As Decimal
-    Property MENODE As Decimal
+    Property SC As Decimal Implements Common.Interfaces.IOutputTarget.SC
+    Property PG As Decimal Implements Common.Interfaces.IOutputTarget.PG
+    Property PGNODE As Decimal Implements Common.Interfaces.IOutputTarget.PGNODE
+    Property PA As Decimal Implements Common.Interfaces.IOutputTarget.PA
+    Property PANODE As Decimal Implements Common.Interfaces.IOutputTarget.PANODE
+    Property [ME] As Decimal Implements Common.Interfaces.IOutputTarget.[ME]
+    Property MENODE As Decimal Implements Common.Interfaces.IOutputTarget.MENODE
 
     <EntityKey(8)> Public Property SS_ID As Decimal
     <EntityKey(9)> Public Property WS_ID As Decimal
     <EntityKey(10)> Public Property ROW_ID As Decimal
     <EntityKey(11)> Public Property ID As Decimal
 
-    Property SAVE_PG As Decimal?
-    Property SAVE_PGNODE As Decimal?
-    Property SAVE_PP_VERSION As Decimal?
+    Property SAVE_PG As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PG
+    Property SAVE_PGNODE As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PGNODE
+    Property SAVE_PP_VERSION As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PP_VERSION
 
-    Property SAVE_PA As Decimal?
-    Property SAVE_PANODE As Decimal?
-    Property SAVE_PR_VERSION As Decimal?
+    Property SAVE_PA As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PA
+    Property SAVE_PANODE As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PANODE
+    Property SAVE_PR_VERSION As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_PR_VERSION
 
-    Property SAVE_ME As Decimal?
-    Property SAVE_MENODE As Decimal?
-    Property SAVE_MT_VERSION As Decimal?
+    Property SAVE_ME As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_ME
+    Property SAVE_MENODE As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_MENODE
+    Property SAVE_MT_VERSION As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_MT_VERSION
 
-    Property SAVE_IDNODE As Decimal?
-    Property SAVE_REANALYSIS As Decimal?
+    Property SAVE_IDNODE As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_IDNODE
+    Property SAVE_REANALYSIS As Decimal? Implements Common.Interfaces.IOutputTarget.SAVE_REANALYSIS
 
-    Public Property CREATE_NEW As String
+    Public Property CREATE_NEW As String Implements Common.Interfaces.IOutputTarget.CREATE_NEW
     Public Property UNIT As String
     ''' <summary>
     ''' Raw stored text. Only this class and subclasses can set it, so outside callers write through
@@ -56,7 +56,7 @@ Public Class RndvScMeCellSpreadSheetCellOutput : Inherits BaseEntity
         End Set
     End Property
 
-    Public Property SAVE_TP As SaveType
+    Public Property SAVE_TP As SaveType Implements Common.Interfaces.IOutputTarget.SAVE_TP
         Get
             ' Read back by converting the stored description, so it must stay a text that
             ' ConvertSaveType accepts.
@@ -69,7 +69,7 @@ Public Class RndvScMeCellSpreadSheetCellOutput : Inherits BaseEntity
     End Property
 
     Public Property SAVE_ID As String
-    Public Property REANALYSIS As Decimal
+    Public Property REANALYSIS As Decimal Implements Common.Interfaces.IOutputTarget.REANALYSIS
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

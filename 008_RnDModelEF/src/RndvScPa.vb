@@ -73,7 +73,7 @@ Partial Public Class RndvScPa
     ''' but only the first one stored for a name is ever returned. It pairs each localizable
     ''' column of RndvScPaLang with the matching column of RndvPrLang.
     ''' </summary>
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements Common.Interfaces.IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements Common.Interfaces.IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' -XML-MERGE-MARKER-MAPPING-START
             Return Global.RnD.Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType().Name,
@@ -184,7 +184,7 @@ Partial Public Class RndvScPa
 
     Private Property VALUE_S_COMPUTED_TEMP As String = VALUE_S_COMPUTED
     <Attributes.IgnoreTrack>
-    Public Property VALUE As String Implements Common.Interfaces.IHasLanguageEntity.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
         Get
             '-> For VALUEs
             If CType(Me, Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then

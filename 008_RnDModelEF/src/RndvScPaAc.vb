@@ -28,13 +28,13 @@ Public Class RndvScPaAc
     ''' <summary>
     ''' UP and US carry no EntityKey attribute, so they are not part of the declared key order.
     ''' </summary>
-    Public Overloads Property UP As Decimal
-    Public Overloads Property US As Decimal
+    Public Overloads Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
+    Public Overloads Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
     ''' <summary>
     ''' The setter is protected, so outside code changes the stored string only through AccessRight.
     ''' </summary>
     <Obsolete>
-    Public Overloads Property AR_STR As String Implements Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Overloads Property AR_STR As String
         Protected Set(ByVal value As String)
             _AR_STR = value
         End Set
@@ -75,7 +75,7 @@ Public Class RndvScPaAc
     ''' <summary>
     ''' History is on by default. Set it to False to opt this instance out.
     ''' </summary>
-    Public Overloads Property EnableHistory As Boolean = True Implements Common.History.IHasHistory.EnableHistory
+    Public Overloads Property EnableHistory As Boolean = True Implements Common.History.IHasHistory.EnableHistory, Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own audit record, so its WHAT, TR_SEQ and EV_SEQ are the audited values.
     ''' </summary>

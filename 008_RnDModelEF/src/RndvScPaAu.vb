@@ -43,7 +43,7 @@ Partial Public Class RndvScPaAu
 #End Region
 
 #Region "Custom Properties"
-Property WHY As String
+Property WHY As String Implements IEntityWithComment.WHY
 #End Region
 #Region "Custom Properties"
 #Region "Implements IHasParentLanguageEntity"
@@ -54,7 +54,7 @@ Property WHY As String
   End Property
 #End Region
 #Region "Implements IHasLocalizableValue"
-  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
       ' The mapping is cached per runtime type name and pairs the language row's VALUE with
       ' DEFAULT_VALUE of the parent attribute's language row. The first dictionary stored under
@@ -73,7 +73,7 @@ Property WHY As String
   Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 #End Region
 
-  Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       ' While a language delegate is attached, reads come from the cached copy and not from
       ' VALUE_MAIN, so a read returns what the last write sent to the language instance.
@@ -115,6 +115,7 @@ Property WHY As String
 #End Region
 #Region "Implements IHasOverridableLanguageEntity"
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   ''' <summary>
   ''' Keeps the delegate out of serialized output.
   ''' </summary>
@@ -153,11 +154,12 @@ Property WHY As String
 
 #End Region
 #Region "Custom Properties"
+Public Property SC As Decimal
 ''' <summary>
 ''' The composite key is ordered 1 to 5. ROOT_PARENT_ID is stored in _SC.
 ''' </summary>
 <EntityKey(1)>
-Public Property ROOT_PARENT_ID As Decimal  Implements IEntity.ROOT_PARENT_ID
+Public Property ROOT_PARENT_ID As Decimal  Implements IAttributeEntity.ROOT_PARENT_ID
   Get
     Return _SC
   End Get
@@ -167,6 +169,7 @@ Public Property ROOT_PARENT_ID As Decimal  Implements IEntity.ROOT_PARENT_ID
 End Property
 #End Region
 #Region "Custom Properties"
+Private _PG As Decimal
 <EntityKey(2)>
 Public Property PG As Decimal
   Get
@@ -178,6 +181,7 @@ Public Property PG As Decimal
 End Property
 #End Region
 #Region "Custom Properties"
+Private _PGNODE As Decimal
 <EntityKey(3)>
 Public Property PGNODE As Decimal
   Get
@@ -189,6 +193,7 @@ Public Property PGNODE As Decimal
 End Property
 #End Region
 #Region "Custom Properties"
+Private _PA As Decimal
 <EntityKey(4)>
 Public Property PA As Decimal
   Get
@@ -200,6 +205,7 @@ Public Property PA As Decimal
 End Property
 #End Region
 #Region "Custom Properties"
+Private _PANODE As Decimal
 <EntityKey(5)>
 Public Property PANODE As Decimal
   Get
@@ -211,15 +217,16 @@ Public Property PANODE As Decimal
 End Property
 #End Region
 #Region "Custom Properties"
-Property AU As Decimal
+Property AU As Decimal Implements IAttributeEntityBase.AU
 #End Region
 #Region "Custom Properties"
-Property AU_VERSION As Decimal
+Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 #End Region
 #Region "Custom Properties"
-Property AUSEQ As Decimal
+Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 #End Region
 #Region "Custom Properties"
+Private _VALUE_COMPUTED As String
 <Obsolete>
 Public Property VALUE_COMPUTED As String
   Get
@@ -233,6 +240,7 @@ Public Property VALUE_COMPUTED As String
 End Property
 #End Region
 #Region "Custom Properties"
+Private _VALUE_MAIN As String
 <Obsolete>
 Public Property VALUE_MAIN As String
   Get
@@ -247,7 +255,7 @@ End Property
 Private Property mWHAT As String
 #End Region
 #Region "Custom Properties"
-Public Property WHAT As String
+Public Property WHAT As String Implements IAuditable.WHAT
   Get
     Return mWHAT
   End Get
@@ -263,13 +271,13 @@ Public Property WHAT As String
 End Property
 #End Region
 #Region "Custom Properties"
-Public Property WHAT_DESCRIPTION As String
+Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 #End Region
 #Region "Custom Properties"
-Property TR_SEQ As Decimal
+Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 #End Region
 #Region "Custom Properties"
-Property EV_SEQ As Decimal
+Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 #Region "Custom Properties"
 Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

@@ -22,12 +22,12 @@ Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity,
     <EntityKey(7)> Public Property VERSION As Decimal
 
     Public Property LAST_COMMENT As String Implements Common.Interfaces.IEntityWithLastComment.LAST_COMMENT
-    Public Property ASSIGN_DATE As DateTimeOffset? Implements Common.Interfaces.IEntityWithLastComment.ASSIGN_DATE
-    Public Property ASSIGNED_BY As Decimal? Implements RnD.Common.Interfaces.IEntityWithLastComment.ASSIGNED_BY
+    Public Property ASSIGN_DATE As DateTimeOffset?
+    Public Property ASSIGNED_BY As Decimal?
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements Common.Interfaces.IEntityWithLastComment.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -40,14 +40,14 @@ Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity,
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityWithLastComment.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IHasAuditableEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IHasAuditableEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' True by default, so every new instance is audited unless a caller turns it off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements RnD.Common.Interfaces.IHasAuditableEntity.EnableHistory
-    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.History.IAuditable.AuditableEntity
+    Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
+    Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity is its own audit subject.
             Return CType(Me, Common.History.IAuditable)

@@ -30,27 +30,27 @@ Public Class RndvScPaHs
     ''' IStandardAuditEntity brings in both; removing either from it breaks these Implements
     ''' clauses.
     ''' </summary>
-    Public Property WHO As Decimal Implements Common.History.IAuditEntity.WHO
+    Public Property WHO As Decimal Implements RnD.Common.History.IStandardAuditEntity.WHO
 
-    Public Property WHO_DESCRIPTION As String Implements Common.History.IAuditEntity.WHO_DESCRIPTION
+    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
 
-    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
 
-    Public Property LOGDATE As DateTimeOffset Implements Common.History.IAuditEntity.LOGDATE
+    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.History.IStandardAuditEntity.LOGDATE
 
-    Public Property WHY As String Implements Common.History.IAuditEntity.WHY
+    Public Property WHY As String Implements RnD.Common.History.IStandardAuditEntity.WHY
 
     Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
 
     Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
 
-    Public Property DETAILS As String Implements Common.History.IAuditEntity.DETAILS
+    Public Property DETAILS As String Implements RnD.Common.History.IStandardAuditEntity.DETAILS
 
     ''' <summary>
     ''' Nullable, so a record may have no language.
     ''' </summary>
-    Public Property LANG_ID As Nullable(Of Decimal) Implements Common.History.IAuditEntity.LANG_ID
+    Public Property LANG_ID As Nullable(Of Decimal) Implements RnD.Common.History.IStandardAuditEntity.LANG_ID
 
 End Class

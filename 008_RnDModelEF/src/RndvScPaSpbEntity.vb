@@ -46,7 +46,7 @@ Partial Public class RndvScPaSpb
     Public Property HIGH_DEV As System.Nullable(Of Double)
     Public Property REL_HIGH_DEV As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -58,14 +58,14 @@ Partial Public class RndvScPaSpb
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' Kept out of history, so switching history on or off is not itself recorded as a change.
     ''' </summary>
     <History.IgnorePropertyAttribute()> _
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

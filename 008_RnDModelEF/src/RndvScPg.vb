@@ -86,7 +86,7 @@ Partial Public Class RndvScPg
     End Property
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' Two storage modes. With a delegate set, reads come from the COMPUTED copy and
             ' writes go to the language entity. Without one, reads and writes use the MAIN
@@ -151,7 +151,7 @@ Partial Public Class RndvScPg
     '''     Language dependent, editable from the view model
     ''' </summary>
     <IgnoreTrack>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             ' Language-mode reads use VALUE_S_COMPUTED_TEMP, not VALUE_S_COMPUTED. Writes
             ' through VALUE update the temp copy and leave VALUE_S_COMPUTED unchanged.
@@ -785,7 +785,7 @@ Partial Public Class RndvScPg
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -797,17 +797,17 @@ Partial Public Class RndvScPg
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     '''     Defines the processing sequence for Protocols
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     '''     Defines the processing sequence for Events
     ''' </summary>
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     '''     Tells infrastructure whether changes to this instance are tracked

@@ -49,7 +49,7 @@ Partial Public Class RndvScPgAu
 
 	Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 	
-	Public Property [VALUE] As String Implements IHasLocalizableValue.VALUE
+	Public Property [VALUE] As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, reads come from the cached value, not
             ' VALUE_MAIN.
@@ -88,6 +88,7 @@ Partial Public Class RndvScPgAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <RnD.Model.EF.Attributes.IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -113,7 +114,8 @@ Partial Public Class RndvScPgAu
         End If
     End Sub
 #End Region
-	<RnD.Model.EF.Attributes.EntityKey(1)>  Property [ROOT_PARENT_ID] As Decimal Implements RnD.Common.IEntity.ROOT_PARENT_ID
+	Public Property SC As Decimal
+	<RnD.Model.EF.Attributes.EntityKey(1)>  Property [ROOT_PARENT_ID] As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     	Get
     		' The first key part is stored in _SC and exposed as ROOT_PARENT_ID.
     		Return _SC
@@ -122,6 +124,7 @@ Partial Public Class RndvScPgAu
     		_SC = Value
     	End Set
     End Property
+	Private _PG As Decimal
 	<RnD.Model.EF.Attributes.EntityKey(2)>  Property [PG] As Decimal
     	Get
     		Return _PG
@@ -130,6 +133,7 @@ Partial Public Class RndvScPgAu
     		_PG = Value
     	End Set
     End Property
+	Private _PGNODE As Decimal
 	<RnD.Model.EF.Attributes.EntityKey(3)>  Property [PGNODE] As Decimal
     	Get
     		Return _PGNODE
@@ -138,10 +142,11 @@ Partial Public Class RndvScPgAu
     		_PGNODE = Value
     	End Set
     End Property
-	Public Property [AU] As Decimal
-	Public Property [AU_VERSION] As Decimal
+	Public Property [AU] As Decimal Implements IAttributeEntityBase.AU
+	Public Property [AU_VERSION] As Decimal Implements IAttributeEntityBase.AU_VERSION
 	Public Property [AUSEQ] As Decimal Implements RnD.Common.Interfaces.IAttributeEntity.AUSEQ
-	<Obsolete>  Property [VALUE_COMPUTED] As String Implements RnD.Common.Interfaces.IAttributeEntity.VALUE_COMPUTED
+	Private _VALUE_COMPUTED As String
+	<Obsolete>  Property [VALUE_COMPUTED] As String
     	Get
     		Return _VALUE_COMPUTED
     	End Get
@@ -151,7 +156,8 @@ Partial Public Class RndvScPgAu
     		VALUE_COMPUTED_TEMP = Value
     	End Set
     End Property
-	<Obsolete>  Property [VALUE_MAIN] As String Implements RnD.Common.Interfaces.IAttributeEntity.VALUE_MAIN
+	Private _VALUE_MAIN As String
+	<Obsolete>  Property [VALUE_MAIN] As String
     	Get
     		Return _VALUE_MAIN
     	End Get
@@ -162,21 +168,21 @@ Partial Public Class RndvScPgAu
 
     Private Property [mWHAT] As String
 
-    Property [WHAT] As String Implements RnD.Common.IEntity.WHAT
+    Property [WHAT] As String
         Get
             Return Me.[mWHAT]
         End Get
         Set(value As String)
             ' Once WHAT holds the TRANSLATE description, later assignments are ignored, including
             ' attempts to clear it.
-            If Not Me.[mWHAT] = Enums.What.TRANSLATE.GetDescription() Then
+            If Not Me.[mWHAT] = Common.Enums.What.TRANSLATE.GetDescription() Then
                 Me.[mWHAT] = value
             End If
         End Set
     End Property
-	Public Property [WHAT_DESCRIPTION] As String Implements RnD.Common.Interfaces.IAttributeEntity.WHAT_DESCRIPTION
-	Public Property [TR_SEQ] As Decimal Implements RnD.Common.Interfaces.IAttributeEntity.TR_SEQ
-	Public Property [EV_SEQ] As Decimal Implements RnD.Common.Interfaces.IAttributeEntity.EV_SEQ
+	Public Property [WHAT_DESCRIPTION] As String
+	Public Property [TR_SEQ] As Decimal
+	Public Property [EV_SEQ] As Decimal
 
     Public Property EnableHistory As Boolean Implements RnD.Common.Interfaces.IHasAuditableEntity.EnableHistory
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity
@@ -186,7 +192,7 @@ Partial Public Class RndvScPgAu
     End Property
 
 	Public Overridable Property [RndvAu] As RndvAu Implements IHasPropertyValueEntity.RndvAu
-	Public Overridable Property [RndvScPgAuLang] As ICollection(Of RndvScPgAuLang) Implements IHasLanguageEntity.LanguageEntity
+	Public Overridable Property [RndvScPgAuLang] As ICollection(Of RndvScPgAuLang)
 
     Public Overrides Function toString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -277,7 +277,7 @@ End Class
 <HistoryTable(GetType(RndvScPgHs))>
 Public Class RndvScPgAc
   Inherits BaseEntity
-  Implements IEntity, Common.History.IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IAccessRightEntity
+  Implements IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IAccessRightEntity
 
 
   #Region " Persisted Properties "
@@ -315,8 +315,8 @@ Public Class RndvScPgAc
       End Set
   End Property
 
-  Public Property UP As Decimal
-  Public Property US As Decimal
+  Public Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
+  Public Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
   Private _AR_STR As String
   ''' <summary>
   ''' This is marked obsolete and can only be set from this class or a subclass, so outside code
@@ -337,7 +337,7 @@ Public Class RndvScPgAc
   ''' EdmFunctions.ConvertAccessRight. A round trip only holds while GetDescription and that
   ''' conversion agree on the text of each enum value.
   ''' </summary>
-  Public Property AccessRight As Common.Enums.AccessRight Implements Interfaces.IAccessRightEntity.AccessRight
+  Public Property AccessRight As Common.Enums.AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
       Get
           Return EdmFunctions.ConvertAccessRight(AR_STR)
       End Get
@@ -357,7 +357,7 @@ Public Class RndvScPgAc
   End Property
 
 
-  Public Property WHAT As String
+  Public Property WHAT As String Implements Common.History.IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -370,7 +370,7 @@ Public Class RndvScPgAc
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String
+  Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
   Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
   Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
@@ -392,7 +392,7 @@ Public Class RndvScPgAc
   ''' The entity is its own auditable object, so code working through IHasAuditableEntity reads
   ''' and sets TR_SEQ, EV_SEQ and EnableHistory on this same instance.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
       Get
           Return Me
       End Get

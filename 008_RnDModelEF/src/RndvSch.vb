@@ -33,7 +33,7 @@ Public Class RndvSch
 		RndvSchAu = New HashSet(Of RndvSchAu)
 	End Sub
 
-	#Region "Interfaces.IEntityWithAccessRights Implementation"
+	#Region "Common.Interfaces.IEntityWithAccessRights Implementation"
 	Private Property AccessRight As Common.Enums.AccessRight Implements Common.Interfaces.IEntityWithAccessRights.AccessRight
 		Get
 			Return AR
@@ -53,11 +53,11 @@ Public Class RndvSch
 	#End Region
 
 
-	#Region "Interfaces.IHasLanguageEntity Implementation"
+	#Region "Common.Interfaces.IHasLanguageEntity Implementation"
 
 	<RnD.Model.EF.Attributes.Filterable>
 	<RnD.Model.EF.Attributes.IgnoreTrack>
-	Public Property SHORT_DESC As String Implements Common.Interfaces.IHasLanguageEntity.ShortDescription 'MAIN VALUE
+	Public Property SHORT_DESC As String 'MAIN VALUE
 		Get
 			' While a language delegate is attached, reads return the value for the current
 			' language rather than the stored main text.
@@ -86,7 +86,7 @@ Public Class RndvSch
 
 	<RnD.Model.EF.Attributes.Filterable>
 	<RnD.Model.EF.Attributes.IgnoreTrack>
-	Public Property DESCRIPTION As String Implements Common.Interfaces.IHasLanguageEntity.Description 'MAIN VALUE
+	Public Property DESCRIPTION As String 'MAIN VALUE
 		Get
 			If DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
 				Return DESCRIPTION_COMPUTED
@@ -197,9 +197,9 @@ Public Class RndvSch
 	Public Property SCHT_VERSION As Decimal
 	Public Property SCH_GROUP As Decimal? 'FK von RndvSchGroupLink, da MappingFehler beim Runtergensen von Datenmodell mit System.Nullable statt simplen ?, müssen FK-s mit Nullable gecastet werden
 
-	Public Property LC As Nullable(Of Decimal)
-	Public Property LC_VERSION As Nullable(Of Decimal)
-	Public Property SS As Nullable(Of Decimal)
+	Public Property LC As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC
+	Public Property LC_VERSION As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC_VERSION
+	Public Property SS As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.SS
 
 	<Obsolete>
 	Private _ACTIVE_STR As String
@@ -235,7 +235,7 @@ Public Class RndvSch
 		End Set
 	End Property
 
-	Public Property ALLOW_MODIFY As Common.Enums.AllowModify
+	Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
 		Get
 			Return RnD.Model.EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
 		End Get
@@ -298,7 +298,7 @@ Public Class RndvSch
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements Common.Interfaces.IStatusChangingEntity.WHAT
+	Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -312,12 +312,12 @@ Public Class RndvSch
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ
+	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
 
-	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory
+	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
 	''' <summary>
 	''' The entity audits itself, so history handling receives this same instance.
 	''' </summary>

@@ -14,8 +14,8 @@ Partial Public Class RndvSchAc
 
     <Model.EF.Attributes.EntityKey(1)>
     Public Property SCH As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     Private _AR_STR As String
     ''' <summary>
@@ -23,7 +23,7 @@ Partial Public Class RndvSchAc
     ''' stores the enum's description text here.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -63,7 +63,7 @@ Partial Public Class RndvSchAc
     ''' <summary>
     ''' Defaults to True, so new instances take part in history unless this is switched off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements Common.History.IHistoryEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements Common.History.IHistoryEntity.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' Returns itself, so the audit fields live on this row.

@@ -26,7 +26,7 @@ Public Class RndvSchAu
 		End Get
 	End Property
 
-	#Region "Interfaces.IHasParentLanguageEntity Implementation"
+	#Region "Common.Interfaces.IHasParentLanguageEntity Implementation"
 	Private ReadOnly Property ParentView As RnD.Common.Interfaces.IHasLanguageEntity Implements RnD.Common.Interfaces.IHasParentLanguageEntity.ParentView
 		Get
 			Return RndvAu
@@ -34,7 +34,7 @@ Public Class RndvSchAu
 	End Property
 	#End Region
 
-	#Region "Interfaces.IHasOverridableLanguageEntity Implementation"
+	#Region "Common.Interfaces.IHasOverridableLanguageEntity Implementation"
 	Friend ReadOnly Property LocalizablePropertyNameMapping As System.Collections.Generic.Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements Common.Interfaces.IHasOverridableLanguageEntity.LocalizablePropertyNameMapping
 		Get
 			' The cache is keyed by type name, so the first mapping stored for "RndvSchAu" is
@@ -52,7 +52,7 @@ Public Class RndvSchAu
 
 	#End Region
 
-	Property VALUE As String Implements Common.Interfaces.IFilterableEntity.VALUE  'MAIN VALUE
+	Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE  'MAIN VALUE
 		Get
 			If DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
 				' This reads the temporary field, not VALUE_COMPUTED, so that values assigned in
@@ -88,7 +88,7 @@ Public Class RndvSchAu
 
 	#End Region
 
-	#Region "Interfaces.IHasLanguageEntity Implementation"
+	#Region "Common.Interfaces.IHasLanguageEntity Implementation"
 	<RnD.Model.EF.Attributes.IgnoreSerialization()>
 	Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
 		Get
@@ -117,7 +117,7 @@ Public Class RndvSchAu
 	''' </summary>
 	Private _SCH As Decimal
 	<RnD.Model.EF.Attributes.EntityKey(1)>
-	Public Property ROOT_PARENT_ID As Decimal
+	Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
 		Get
 			Return _SCH
 		End Get
@@ -126,9 +126,9 @@ Public Class RndvSchAu
 		End Set
 	End Property
 
-	Public Property AU As Decimal
-	Public Property AU_VERSION As Decimal
-	Public Property AUSEQ As Decimal
+	Public Property AU As Decimal Implements IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 	Private _VALUE_COMPUTED As String
 	<Obsolete>
@@ -161,7 +161,7 @@ Public Class RndvSchAu
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements Common.Interfaces.IStatusChangingEntity.WHAT
+	Public Property WHAT As String Implements Common.Interfaces.IStatusChangingEntity.WHAT, RnD.Common.History.IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -173,14 +173,14 @@ Public Class RndvSchAu
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION, RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ
+	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
 	#End Region
 
 
-	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory
+	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
 	Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me

@@ -70,9 +70,9 @@ Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implemen
     Public Property [RECURRENCE_ID] As Nullable(Of Decimal)
     Public Property [RECURRENCE_RULE] As String
     Public Property [RECURRENCE_EXCEPTION] As String
-    Public Property [LC] As Nullable(Of Decimal)
-    Public Property [LC_VERSION] As Nullable(Of Decimal)
-    Public Property [SS] As Nullable(Of Decimal)
+    Public Property [LC] As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
+    Public Property [LC_VERSION] As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
+    Public Property [SS] As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
     Private _ACTIVE_STR As String
     <Obsolete> Public Property [ACTIVE_STR] As String
         Get
@@ -86,7 +86,7 @@ Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implemen
     ''' Reads and writes go through ACTIVE_STR. The enum is stored as its description text, and
     ''' unrecognised text is left to ConvertNullableBool.
     ''' </summary>
-    <NotMapped()> Property [ACTIVE] As NullableBool
+    <NotMapped()> Property [ACTIVE] As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return ACTIVE_STR.ConvertNullableBool()
         End Get
@@ -103,7 +103,7 @@ Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implemen
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    <NotMapped()> Property [ALLOW_MODIFY] As AllowModify
+    <NotMapped()> Property [ALLOW_MODIFY] As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return ALLOW_MODIFY_STR.ConvertAllowModify()
         End Get
@@ -162,7 +162,7 @@ Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implemen
 
 
     Private Property mWHAT As String
-    Public Property [WHAT] As String Implements IEventRules.WHAT
+    Public Property [WHAT] As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -174,13 +174,13 @@ Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implemen
             End If
         End Set
     End Property
-    Public Property [WHAT_DESCRIPTION] As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property [TR_SEQ] As Decimal Implements IEventRules.TR_SEQ
-    Public Property [EV_SEQ] As Decimal Implements IEventRules.SEQ
+    Public Property [WHAT_DESCRIPTION] As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property [TR_SEQ] As Decimal Implements IAuditable.TR_SEQ
+    Public Property [EV_SEQ] As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless a caller turns it off for this instance.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -14,8 +14,8 @@ Partial Public Class RndvSchEvAc
     ''' </summary>
     <Model.EF.Attributes.EntityKey(1)>
     Public Property EV As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     Private _AR_STR As String
     ''' <summary>
@@ -23,7 +23,7 @@ Partial Public Class RndvSchEvAc
     ''' writes the enum's description and reads it back with ConvertAccessRight.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

@@ -182,7 +182,7 @@ Public Class RndvSchEvIc
     End Get
   End Property
 
-  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
       ' Cached under the runtime type name. Each property of the card's language row is paired
       ' with its counterpart on the parent RndvIpLang. The short description maps to a
@@ -305,17 +305,17 @@ Public Class RndvSchEvIc
 #End Region
 
 #Region "Implementation of IEventRules"
-  Public Property SCH As Decimal Implements IEventRules.SCH
+  Public Property SCH As Decimal
   <EntityKey(2)>
-  Public Property EV As Decimal Implements IEventRules.EV
+  Public Property EV As Decimal
   <EntityKey(3)>
-  Public Property IC As Decimal Implements IEventRules.IC
+  Public Property IC As Decimal
   <EntityKey(4)>
-  Public Shadows Property ICNODE As Decimal Implements IEventRules.ICNODE
+  Public Shadows Property ICNODE As Decimal
 #End Region
 
   ''' <summary> Версия ИР </summary>
-  Public Shadows Property IP_VERSION As Decimal Implements IEventRules.IP_VERSION
+  Public Shadows Property IP_VERSION As Decimal
 
   <Obsolete>
   Public Property IC_SHORT_DESC_COMPUTED As String
@@ -439,17 +439,17 @@ Public Class RndvSchEvIc
   ''' <summary>
   ''' Жизненный цикл
   ''' </summary>
-  Public Shadows Property LC As Decimal?
+  Public Shadows Property LC As Decimal? Implements IEntityWithLifecycle.LC
 
   ''' <summary>
   ''' Версия жизненного цикла
   ''' </summary>
-  Public Shadows Property LC_VERSION As Decimal?
+  Public Shadows Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
   ''' <summary>
   ''' Статус в жизненном цикле
   ''' </summary>
-  Public Shadows Property SS As Decimal?
+  Public Shadows Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
   <Obsolete>
   Public Property ACTIVE_STR() As String
@@ -461,7 +461,7 @@ Public Class RndvSchEvIc
     End Set
   End Property
 
-  Public Shadows Property ACTIVE() As NullableBool
+  Public Shadows Property ACTIVE() As NullableBool Implements IDeactivatableEntity.ACTIVE
     Get
       ' Stored as the description string in ACTIVE_STR and converted back on read.
       Return Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)
@@ -481,7 +481,7 @@ Public Class RndvSchEvIc
     End Set
   End Property
 
-  Public Shadows Property ALLOW_MODIFY() As AllowModify
+  Public Shadows Property ALLOW_MODIFY() As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       ' Stored as the description string in ALLOW_MODIFY_STR and converted back on read.
       Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
@@ -515,7 +515,7 @@ Public Class RndvSchEvIc
 
 #Region "Implementation of IEntityWithAccessRights"
   <Obsolete>
-  Public Property AR_STR As String Implements IEntityWithAccessRights.AR_STR
+  Public Property AR_STR As String
     Get
       Return _AR_STR
     End Get
@@ -524,7 +524,7 @@ Public Class RndvSchEvIc
     End Set
   End Property
 
-  Public Property AR As AccessRight Implements IEntityWithAccessRights.AR
+  Public Property AR As AccessRight
     Get
       ' Stored as the description string in AR_STR and converted back on read.
       Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
@@ -536,7 +536,7 @@ Public Class RndvSchEvIc
 #End Region
 
 #Region "Реализация интерфейса IEntityWithLifecycle"
-  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
     Get
       ' Created on first read, so callers never get Nothing and always share the same list.
       If mLifeCycleEvaluationPath Is Nothing Then
@@ -550,7 +550,7 @@ Public Class RndvSchEvIc
   '''<summary> Акроним дерева-объекта (стандартного свойства) </summary>
   Private Property mWHAT As String
 
-  Public Overloads Property WHAT As String Implements IEntityWithLifecycle.WHAT
+  Public Overloads Property WHAT As String Implements IAuditable.WHAT
     Get
       Return Me.mWHAT
     End Get
@@ -565,14 +565,14 @@ Public Class RndvSchEvIc
   End Property
 
   ''' <summary> Признак наличия свойства </summary>
-  Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
   ''' <summary> На один больше чем последний SEQ в LC_T для WHAT=IC </summary>
-  Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 #End Region
 
 #Region "Реализация интерфейса IEventRules"
   ''' <summary> На один больше чем последний SEQ в IC </summary>
-  Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
 #Region "Implementation of IAuditable"

@@ -18,8 +18,8 @@ Partial Public Class RndvSchEvIcAc
     Public Property IC As Decimal
     <Model.EF.Attributes.EntityKey(3)>
     Public Property ICNODE As Decimal
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.UP
+    Public Property US As Decimal Implements RnD.Common.Interfaces.IAccessRightEntity.US
 
     Private _AR_STR As String
     ''' <summary>
@@ -27,7 +27,7 @@ Partial Public Class RndvSchEvIcAc
     ''' description text and reads it back with ConvertAccessRight.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements RnD.Common.Interfaces.IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

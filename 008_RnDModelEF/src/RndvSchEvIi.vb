@@ -28,16 +28,16 @@ Public Class RndvSchEvIi
         RndvSchEvIiDc = New HashSet(Of RndvSchEvIiDc)()
     End Sub
 
-    Public Property WHY As String Implements IEventRules.WHY
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
 #Region "IInfoFieldEntity"
-    Public Property LOOK_UP_PTR_IE As Enums.LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
+    Public Property LOOK_UP_PTR_IE As Common.Enums.LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             ' Reads through the RndvIe navigation and writes into that entity too. It throws
             ' NullReferenceException when RndvIe is not loaded.
             Return Me.RndvIe.LOOK_UP_PTR_IE
         End Get
-        Set(value As Enums.LookUpPtrIE)
+        Set(value As Common.Enums.LookUpPtrIE)
             Me.RndvIe.LOOK_UP_PTR_IE = value
         End Set
     End Property
@@ -72,29 +72,29 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Private Property IInfoFieldEntity_LOG_HS As Enums.NullableBool Implements IInfoFieldEntity.LOG_HS
+    Private Property IInfoFieldEntity_LOG_HS As Common.Enums.NullableBool
         Get
             Return Me.LOG_HS
         End Get
-        Set(value As Enums.NullableBool)
+        Set(value As Common.Enums.NullableBool)
             Me.LOG_HS = value
         End Set
     End Property
 
-    Private Property IInfoFieldEntity_IS_PROTECTED As Enums.ThreeState Implements IInfoFieldEntity.IS_PROTECTED
+    Private Property IInfoFieldEntity_IS_PROTECTED As Common.Enums.ThreeState
         Get
             Return Me.IS_PROTECTED
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             Me.IS_PROTECTED = value
         End Set
     End Property
 
-    Private Property IInfoFieldEntity_HIDDEN As Enums.ThreeState Implements IInfoFieldEntity.HIDDEN
+    Private Property IInfoFieldEntity_HIDDEN As Common.Enums.ThreeState
         Get
             Return Me.HIDDEN
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             Me.HIDDEN = value
         End Set
     End Property
@@ -150,20 +150,20 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Private Property IInfoFieldEntity_DSP_TP As Enums.DisplayType Implements IInfoFieldEntity.DSP_TP
+    Private Property IInfoFieldEntity_DSP_TP As Common.Enums.DisplayType
         Get
             Return Me.DSP_TP
         End Get
-        Set(value As Enums.DisplayType)
+        Set(value As Common.Enums.DisplayType)
             Me.DSP_TP = value
         End Set
     End Property
 
-    Private Property IInfoFieldEntity_MANDATORY As Enums.ThreeState Implements IInfoFieldEntity.MANDATORY
+    Private Property IInfoFieldEntity_MANDATORY As Common.Enums.ThreeState
         Get
             Return Me.MANDATORY
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             Me.MANDATORY = value
         End Set
     End Property
@@ -203,11 +203,11 @@ Public Class RndvSchEvIi
             Me.IC = value
         End Set
     End Property
-    Private Property AccessRight As Enums.AccessRight Implements IEntityWithAccessRights.AccessRight
+    Private Property AccessRight As Common.Enums.AccessRight Implements IEntityWithAccessRights.AccessRight
         Get
             Return Me.AR
         End Get
-        Set(value As Enums.AccessRight)
+        Set(value As Common.Enums.AccessRight)
             Me.AR = value
         End Set
     End Property
@@ -225,7 +225,7 @@ Public Class RndvSchEvIi
             Return Me.RndvIe
         End Get
     End Property
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Cached per runtime type name, and only the first dictionary stored for a name is
             ' kept. The From initializer still builds a new dictionary on every call. Keys are
@@ -279,7 +279,7 @@ Public Class RndvSchEvIi
 	''' </summary>
 	<CanBeOverriden("IEVALUE")> 
 	<IgnoreTrack()>
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             If AddLanguageInstanceDelegate Is Nothing Then
                 Return IIVALUE_MAIN
@@ -448,13 +448,13 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property IS_PROTECTED As Enums.ThreeState
+    Public Property IS_PROTECTED As Common.Enums.ThreeState Implements IInfoFieldEntity.IS_PROTECTED
         Get
             ' The enum is converted from the stored string on every read. It round-trips only
             ' while the enum's Description matches what ConvertThreeState accepts.
             Return Model.EF.Enums.EdmFunctions.ConvertThreeState(Me.IS_PROTECTED_STR)
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             ' Writes the enum's Description text. Changing an enum Description changes what is
             ' persisted.
             Me.IS_PROTECTED_STR = value.GetDescription()
@@ -472,11 +472,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property MANDATORY As Enums.ThreeState
+    Public Property MANDATORY As Common.Enums.ThreeState Implements IInfoFieldEntity.MANDATORY
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertThreeState(Me.MANDATORY_STR)
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             Me.MANDATORY_STR = value.GetDescription()
         End Set
     End Property
@@ -492,11 +492,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property HIDDEN As Enums.ThreeState
+    Public Property HIDDEN As Common.Enums.ThreeState Implements IInfoFieldEntity.HIDDEN
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertThreeState(Me.HIDDEN_STR)
         End Get
-        Set(value As Enums.ThreeState)
+        Set(value As Common.Enums.ThreeState)
             Me.HIDDEN_STR = value.GetDescription()
         End Set
     End Property
@@ -536,11 +536,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property DSP_TP As Enums.DisplayType
+    Public Property DSP_TP As Common.Enums.DisplayType Implements IInfoFieldEntity.DSP_TP
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertDisplayType(Me.DSP_TP_STR)
         End Get
-        Set(value As Enums.DisplayType)
+        Set(value As Common.Enums.DisplayType)
             Me.DSP_TP_STR = value.GetDescription()
         End Set
     End Property
@@ -560,11 +560,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property LOG_HS As Enums.NullableBool
+    Public Property LOG_HS As Common.Enums.NullableBool Implements IInfoFieldEntity.LOG_HS
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertNullableBool(Me.LOG_HS_STR)
         End Get
-        Set(value As Enums.NullableBool)
+        Set(value As Common.Enums.NullableBool)
             Me.LOG_HS_STR = value.GetDescription()
         End Set
     End Property
@@ -579,11 +579,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As Enums.AllowModify
+    Public Property ALLOW_MODIFY As Common.Enums.AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get
-        Set(value As Enums.AllowModify)
+        Set(value As Common.Enums.AllowModify)
             Me.ALLOW_MODIFY_STR = value.GetDescription()
         End Set
     End Property
@@ -597,11 +597,11 @@ Public Class RndvSchEvIi
             _ACTIVE_STR = value
         End Set
     End Property
-    Public Property ACTIVE As Enums.NullableBool Implements IDeactivatableEntity.ACTIVE
+    Public Property ACTIVE As Common.Enums.NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertNullableBool(Me.ACTIVE_STR)
         End Get
-        Set(value As Enums.NullableBool)
+        Set(value As Common.Enums.NullableBool)
             Me.ACTIVE_STR = value.GetDescription()
         End Set
     End Property
@@ -620,11 +620,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property COMMENT_REQUIRED As Enums.NullableBool
+    Public Property COMMENT_REQUIRED As Common.Enums.NullableBool
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertNullableBool(Me.COMMENT_REQUIRED_STR)
         End Get
-        Set(value As Enums.NullableBool)
+        Set(value As Common.Enums.NullableBool)
             Me.COMMENT_REQUIRED_STR = value.GetDescription()
         End Set
     End Property
@@ -646,11 +646,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
 
-    Public Property AR As Enums.AccessRight
+    Public Property AR As Common.Enums.AccessRight
         Get
             Return Model.EF.Enums.EdmFunctions.ConvertAccessRight(Me.AR_STR)
         End Get
-        Set(value As Enums.AccessRight)
+        Set(value As Common.Enums.AccessRight)
             Me.AR_STR = value.GetDescription()
         End Set
     End Property
@@ -668,7 +668,7 @@ Public Class RndvSchEvIi
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -679,11 +679,11 @@ Public Class RndvSchEvIi
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String _
-        Implements IEntityWithComment.WHAT_DESCRIPTION
+        Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IEntityWithComment.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IEntityWithComment.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is recorded by default. Set False to suppress it for this instance.

@@ -44,7 +44,7 @@ Public Class RndvSchEvIiAc
     ''' This is the way to read and write the right. The stored text is the enum's description,
     ''' so renaming a description in AccessRight changes what gets saved and read back.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
         Get
             Return EdmFunctions.ConvertAccessRight(AR_STR)
         End Get

@@ -81,7 +81,7 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Key alias for SCHT. Reading or writing ID reads or writes SCHT.
     ''' </summary>
-    <EntityKey(1)> Public Property ID As Decimal Implements IEntityWithKey.ID
+    <EntityKey(1)> Public Property ID As Decimal Implements IEntityWithKey.ID, IConfEntityWithNumericId.ID
         Get
             Return SCHT
         End Get
@@ -90,11 +90,11 @@ Partial Public Class RndvScht
         End Set
     End Property
 
-    Public Property VERSION As Decimal Implements IEntityWithVersion.VERSION
+    Public Property VERSION As Decimal Implements IEntityWithVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
 
     Private _SHORT_DESC_COMPUTED As String
     <Obsolete>
-    Public Property SHORT_DESC_COMPUTED As String Implements IHasDescriptions.SHORT_DESC_COMPUTED
+    Public Property SHORT_DESC_COMPUTED As String
         Get
             Return _SHORT_DESC_COMPUTED
         End Get
@@ -105,7 +105,7 @@ Partial Public Class RndvScht
 
     Private _SHORT_DESC_MAIN As String
     <Obsolete>
-    Public Property SHORT_DESC_MAIN As String Implements IHasDescriptions.SHORT_DESC_MAIN
+    Public Property SHORT_DESC_MAIN As String
         Get
             Return _SHORT_DESC_MAIN
         End Get
@@ -116,7 +116,7 @@ Partial Public Class RndvScht
 
     Private _DESCRIPTION_COMPUTED As String
     <Obsolete>
-    Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+    Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -127,7 +127,7 @@ Partial Public Class RndvScht
 
     Private _DESCRIPTION_MAIN As String
     <Obsolete>
-    Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+    Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -198,13 +198,13 @@ Partial Public Class RndvScht
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     Public Property SCH_TK As Decimal
-    Public Property LC As Decimal? Implements IConfigurationalEntity.LC
-    Public Property LC_VERSION As Decimal? Implements IConfigurationalEntity.LC_VERSION
-    Public Property SS As Decimal?
+    Public Property LC As Decimal? Implements IConfigurationalEntity.LC, IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Decimal? Implements IConfigurationalEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _ACTIVE_STR As String
     <Obsolete>
-    Public Overloads Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    Public Overloads Property ACTIVE_STR As String
         Get
             Return _ACTIVE_STR
         End Get
@@ -227,7 +227,7 @@ Partial Public Class RndvScht
 
     Private _ALLOW_MODIFY_STR As String
     <Obsolete>
-    Public Overloads Property ALLOW_MODIFY_STR As String Implements IDeactivatableEntity.ALLOW_MODIFY_STR
+    Public Overloads Property ALLOW_MODIFY_STR As String
         Get
             Return _ALLOW_MODIFY_STR
         End Get
@@ -238,7 +238,7 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Backed by ALLOW_MODIFY_STR, which holds the enum's description text.
     ''' </summary>
-    Public Overloads Property ALLOW_MODIFY As AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+    Public Overloads Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -271,7 +271,7 @@ Partial Public Class RndvScht
 
     Private _INHERIT_AU_STR As String
     <Obsolete>
-    Public Overloads Property INHERIT_AU_STR As String Implements IEntityWithAccessRights.INHERIT_AU_STR
+    Public Overloads Property INHERIT_AU_STR As String
         Get
             Return _INHERIT_AU_STR
         End Get
@@ -282,7 +282,7 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Backed by INHERIT_AU_STR, which holds the enum's description text.
     ''' </summary>
-    Public Overloads Property INHERIT_AU As ThreeState Implements IEntityWithAccessRights.INHERIT_AU
+    Public Overloads Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -293,7 +293,7 @@ Partial Public Class RndvScht
 
     Private _AR_STR As String
     <Obsolete>
-    Public Overloads Property AR_STR As String Implements IEntityWithAccessRights.AR_STR
+    Public Overloads Property AR_STR As String
         Get
             Return _AR_STR
         End Get
@@ -305,7 +305,7 @@ Partial Public Class RndvScht
     ''' Backed by AR_STR. The explicit AccessRight implementation above reads and writes through
     ''' this property, so both stay in step.
     ''' </summary>
-    Public Overloads Property AR As AccessRight Implements IEntityWithAccessRights.AR
+    Public Overloads Property AR As AccessRight
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -317,11 +317,11 @@ Partial Public Class RndvScht
     Public Overloads Property SCH_LC As Decimal?
     Public Overloads Property SCH_LC_VERSION As Decimal?
 
-    Public Property UNIQUE_ID As Decimal Implements IConfEntityWithNumericId.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private _TRANSFERRED_STR As String
     <Obsolete>
-    Public Overloads Property TRANSFERRED_STR As String Implements ITransferableEntity.TRANSFERRED_STR
+    Public Overloads Property TRANSFERRED_STR As String
         Get
             Return _TRANSFERRED_STR
         End Get
@@ -357,7 +357,7 @@ Partial Public Class RndvScht
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT() As String Implements IStatusChangingEntity.WHAT
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -368,9 +368,9 @@ Partial Public Class RndvScht
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IHasSM.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IStatusChangingConfigurationEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IHasSM.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own auditable target.
@@ -383,10 +383,10 @@ Partial Public Class RndvScht
 
     <AccessRightObject>
     <ConfigurationalAccessRightObject>
-    Public Overridable Property RndvSchtAc As ICollection(Of RndvSchtAc) Implements IEntityWithAccessRights.AccessRightCollection
-    Public Overridable Property RndvSchtLang As ICollection(Of RndvSchtLang) Implements IHasLanguageEntity.LanguageCollection
-    Public Overridable Property RndvSchtEt As ICollection(Of RndvSchtEt) Implements IEntityWithAttributes.ETCollection
-    Public Overridable Property RndvSchtAu As ICollection(Of RndvSchtAu) Implements IEntityWithAttributes.AUCollection
+    Public Overridable Property RndvSchtAc As ICollection(Of RndvSchtAc)
+    Public Overridable Property RndvSchtLang As ICollection(Of RndvSchtLang)
+    Public Overridable Property RndvSchtEt As ICollection(Of RndvSchtEt)
+    Public Overridable Property RndvSchtAu As ICollection(Of RndvSchtAu)
     ''' <summary>
     ''' Children of the weak parent RndvSs are the RndvSch entries.
     ''' </summary>

@@ -20,11 +20,11 @@ Public Class RndvSchtAc
 	''' SCHT and VERSION form the key and reach the history layer as SIP_SC and SIP_SC_VERSION.
 	''' </summary>
 	<EntityKey(1)>
-	Public Property SCHT As Decimal Implements Common.History.IAuditable.SIP_SC
+	Public Property SCHT As Decimal
 	<EntityKey(2)>
-	Public Property VERSION As Decimal Implements Common.History.IAuditable.SIP_SC_VERSION
-	Public Property UP As Decimal
-	Public Property US As Decimal
+	Public Property VERSION As Decimal
+	Public Property UP As Decimal Implements Common.Interfaces.IAccessRightEntity.UP
+	Public Property US As Decimal Implements Common.Interfaces.IAccessRightEntity.US
 	Private _AR_STR As String
 	''' <summary>
 	''' Outside code can read AR_STR but only derived types can set it; the AccessRight setter
@@ -52,7 +52,7 @@ Public Class RndvSchtAc
 		End Set
 	End Property
 	Private Property mWHAT As String
-	Public Property WHAT As String Implements Common.History.IAuditable.WHAT, Common.Interfaces.IAccessRightEntity.WHAT
+	Public Property WHAT As String Implements Common.History.IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -164,9 +164,9 @@ Public Class RndvSchtEt
 #Region "properties"
 
 	<EntityKey(1)>
-	Public Property SCHT As Decimal Implements Common.History.IAuditable.SIP_SC
+	Public Property SCHT As Decimal
 	<EntityKey(2)>
-	Public Property VERSION As Decimal Implements Common.History.IAuditable.SIP_SC_VERSION
+	Public Property VERSION As Decimal
 	<EntityKey(3)>
 	Public Property ET As Decimal
 	Private Property mWHAT As String

@@ -14,26 +14,26 @@ Public Class RndvSchtHs
   ''' The key is SCHT plus VERSION. SCHT alone is also exposed as the audit ObjectId.
   ''' </summary>
   <EntityKey(1)>
-  Public Property SCHT As Decimal Implements IStandardAuditEntity.ObjectId ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property SCHT As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   <EntityKey(2)>
   Public Property VERSION As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property WHO As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property WHO As Decimal Implements IStandardAuditEntity.WHO ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   ''' <summary>
   ''' One property backs both WhoDescription and ObjectDescription, so setting either sets both.
   ''' Both must fit 200 characters.
   ''' </summary>
-  Public Property WHO_DESCRIPTION As String Implements IDescriptive.WhoDescription, IStandardAuditEntity.ObjectDescription ''' <remarks><summary>Longitud máxima: 200. Mandatorio: Si</summary></remarks>
+  Public Property WHO_DESCRIPTION As String Implements IDescriptive.WhoDescription, IStandardAuditEntity.WHO_DESCRIPTION ''' <remarks><summary>Longitud máxima: 200. Mandatorio: Si</summary></remarks>
   Public Property WHAT As String Implements IStandardAuditEntity.What ''' <remarks><summary>Longitud máxima: 50. Mandatorio: Si</summary></remarks>
-  Public Property WHAT_DESCRIPTION As String Implements IDescriptive.WhatDescription ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
+  Public Property WHAT_DESCRIPTION As String Implements IDescriptive.WhatDescription, IStandardAuditEntity.WHAT_DESCRIPTION ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
   Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LogDate ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   Public Property WHY As String Implements IStandardAuditEntity.Why ''' <remarks><summary>Longitud máxima: 60. Mandatorio: Si</summary></remarks>
-  Public Property TR_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
-  Public Property EV_SEQ As Decimal ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ ''' <remarks><summary>Mandatorio: Si</summary></remarks>
+  Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   Public Property DETAILS As String Implements IStandardAuditEntity.Details ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
   ''' <summary>
   ''' The only column here that may be Nothing.
   ''' </summary>
-  Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LanguageId
+  Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
 #Region "Relaciones"
 #End Region

@@ -80,17 +80,17 @@ Public Class RndvSd
 
     Public Property T0_DATE As Nullable(Of DateTimeOffset)
 
-    Public Property NR_SC_CURRENT As Nullable(Of Decimal) Implements IStatusChangingEntity.CurrentEntRecNum
+    Public Property NR_SC_CURRENT As Nullable(Of Decimal)
 
     Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
     Public Property SD_CLASS As String
 
-    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLC.LC
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLC.LC, IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLC.LC_VERSION
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLC.LC_VERSION, IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     ''' <summary>
     ''' Name der Stammdaten
@@ -143,7 +143,7 @@ Public Class RndvSd
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return ALLOW_MODIFY_STR.ConvertAllowModify
         End Get
@@ -235,7 +235,7 @@ Public Class RndvSd
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ

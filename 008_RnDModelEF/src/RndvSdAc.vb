@@ -43,7 +43,7 @@ Public Class RndvSdAc
 	''' EdmFunctions.ConvertAccessRight, so this property and AR_STR always hold the same value.
 	''' </summary>
 	<EntityKey(5)>
-	Public Property AccessRight As AccessRight
+	Public Property AccessRight As AccessRight Implements IAccessRightEntity.AccessRight
 		Get
 			Return EdmFunctions.ConvertAccessRight(AR_STR)
 		End Get

@@ -42,9 +42,9 @@ Partial Public Class RndvSdAu
     ''' <summary>
     ''' AU and AU_VERSION supply the generic key and version through IEntity.
     ''' </summary>
-    Public Property AU() As Decimal Implements IEntity.Key0
+    Public Property AU() As Decimal
 
-    Public Property AU_VERSION() As Decimal Implements IEntity.Version
+    Public Property AU_VERSION() As Decimal
 
     ''' <summary>
     ''' Quick-target by this property. Has no meaning. Just an AU.

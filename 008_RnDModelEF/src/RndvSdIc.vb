@@ -168,7 +168,7 @@ Public Class RndvSdIc
     ''' The stored string holds the AllowModify description, and reading maps it back with
     ''' ConvertAllowModify.
     ''' </summary>
-    Public Property ALLOW_MODIFY() As AllowModify
+    Public Property ALLOW_MODIFY() As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -187,7 +187,7 @@ Public Class RndvSdIc
         End Set
     End Property
     Private _ACTIVE_STR As String
-    Public Property ACTIVE() As NullableBool
+    Public Property ACTIVE() As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -200,11 +200,11 @@ Public Class RndvSdIc
     ''' LC, LC_VERSION and SS each serve both lifecycle interfaces, so both interfaces always see
     ''' the same values.
     ''' </summary>
-    Public Property LC() As Decimal? Implements IEntityWithLifecycle.LC, IDeactivatableEntity.LC
+    Public Property LC() As Decimal? Implements IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION() As Decimal? Implements IEntityWithLifecycle.LC_VERSION, IDeactivatableEntity.LC_VERSION
+    Public Property LC_VERSION() As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS() As Decimal? Implements IEntityWithLifecycle.SS, IDeactivatableEntity.SS
+    Public Property SS() As Decimal? Implements IEntityWithLifecycle.SS
 
     <Obsolete()>
     Public Property AR_STR As String
@@ -239,7 +239,7 @@ Public Class RndvSdIc
 
     Private Property mWHAT As String
 
-    Public Property WHAT() As String Implements IAuditable.WHAT, IStatusChangingEntity.WHAT
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -257,12 +257,12 @@ Public Class RndvSdIc
     ''' <summary>
     ''' The Transaction ID of the transaction this Audit-log was written within.
     ''' </summary>
-    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ, IStatusChangingEntity.TR_SEQ
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     ''' The EvolutionCounter associated with this Transaction and this AuditLog.
     ''' </summary>
-    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ, IStatusChangingEntity.EV_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory
 
@@ -316,9 +316,9 @@ Partial Public Class RndvSdIcAu
 
 #Region "Properties"
 
-    Public Property AU() As Decimal Implements IEntity.Key0
+    Public Property AU() As Decimal
 
-    Public Property AU_VERSION() As Decimal Implements IEntity.Version
+    Public Property AU_VERSION() As Decimal
 
     ''' <summary>
     ''' Quick-target by this property. Has no meaning. Just an AU.

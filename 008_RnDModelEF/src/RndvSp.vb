@@ -4,7 +4,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.Specification, Enums.ObjectDefinitions.SPECIFICATION)>
+<ObjectType(ObjectType.Specification, Common.Enums.ObjectDefinitions.SPECIFICATION)>
 <HistoryTable(GetType(RndvSpHs))>
 <HistoryDetails(GetType(RndvSpHsDetails))>
 Public Class RndvSp
@@ -80,7 +80,7 @@ Public Class RndvSp
     ''' </summary>
     ''' <returns>A string representing the computed desicription</returns>
     ''' <remarks>Works in conjunction with <see cref="IHasLanguageEntity.UpdateLanguageInstanceDelegate"/> delegate. <see cref="EdmEntity.AddLanguageInstance"/></remarks>
-    Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             ' With a language delegate attached, the getter reads the computed value for the
             ' current language. Without one, it reads the main column directly.
@@ -148,7 +148,7 @@ Public Class RndvSp
     <EntityKey(1)>
     Public Property SP As Decimal
     <Filterable>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
 
 
     <EntityKey(3)>
@@ -161,7 +161,7 @@ Public Class RndvSp
     ''' changes only through DESCRIPTION.
     ''' </summary>
     <Obsolete>
-    Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+    Public Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -176,7 +176,7 @@ Public Class RndvSp
     ''' no language delegate is attached.
     ''' </summary>
     <Obsolete>
-    Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+    Public Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -189,18 +189,18 @@ Public Class RndvSp
     Public Property LAST_STATUS_CHANGE As DateTimeOffset? Implements IHasLastStatusChange.LAST_STATUS_CHANGE
 
     <Filterable>
-    Public Property CREATED_BY As Decimal? Implements IHasAuditableEntity.CREATED_BY
+    Public Property CREATED_BY As Decimal?
     <Filterable>
-    Public Property CREATED_ON As DateTimeOffset? Implements IHasAuditableEntity.CREATED_ON
+    Public Property CREATED_ON As DateTimeOffset?
 
-    Public Property FR As Decimal Implements IEntityWithLifecycle.FR
-    Public Property FR_VERSION As Decimal Implements IEntityWithLifecycle.FR_VERSION
+    Public Property FR As Decimal
+    Public Property FR_VERSION As Decimal
     Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
     Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
     Public Property SS As Decimal? Implements IStatusChangingEntity.SS
 
     <Filterable>
-    Public Property STYPE As Decimal Implements IEntityWithLifecycle.STYPE
+    Public Property STYPE As Decimal
 
     Private _ALLOW_MODIFY_STR As String
     <Obsolete>
@@ -218,7 +218,7 @@ Public Class RndvSp
     ''' read converts it back. Changing an enum description changes what is stored, and stored
     ''' text that no longer matches it may no longer convert.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IHasSystemAttributes.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IHasSystemAttributes.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
 #Enable Warning IDE1006 ' Naming Styles
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
@@ -278,7 +278,7 @@ Public Class RndvSp
         End Set
     End Property
     <Filterable>
-    Public Property CONTEXT As Decimal? Implements IEntityWithLifecycle.CONTEXT
+    Public Property CONTEXT As Decimal?
 
     Private _LOG_HS_STR As String
     <Obsolete>
@@ -360,7 +360,7 @@ Public Class RndvSp
     End Property
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -368,23 +368,23 @@ Public Class RndvSp
             ' Once WHAT holds the ObjectCreated description, later assignments are ignored.
             ' The creation event therefore survives any other event set afterwards on the same
             ' instance. Any other value can still be overwritten.
-            If mWHAT <> Enums.What.ObjectCreated.GetDescription Then
+            If mWHAT <> Common.Enums.What.ObjectCreated.GetDescription Then
                 mWHAT = value
             End If
         End Set
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntityWithStatusChangeRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IEntityWithStatusChangeRules.EV_SEQ, IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Property containing the EnableHistory flag to this specific _specification
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks>When EnableHistory flag is set to true automatically history is created after saveChanges method. <see cref="EdmEntity.OnSavingChanges"/></remarks>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -32,7 +32,7 @@ Partial Public Class RndvSpApproval
     ''' PASSED is a typed view over the stored PASSED_STR text. Reads convert that text, and writes
     ''' store the enum's description, so setting either property changes the other.
     ''' </summary>
-    Public Property PASSED As NullableBool
+    Public Property PASSED As NullableBool Implements IApprovalEntity.PASSED
 
         Get
             Return EdmFunctions.ConvertNullableBool(PASSED_STR)

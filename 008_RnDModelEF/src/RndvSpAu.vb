@@ -37,6 +37,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
 #Region "IHasLocalizableValue"
     Private Property VALUE_COMPUTED_TEMP As String
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -72,7 +73,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
         RndvSpAuLang.Add(aLangEntity)
     End Sub
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Keyed on the runtime type name, so a subclass gets its own entry. The dictionary
             ' is built on every call but added only once. It maps the language VALUE onto the
@@ -83,7 +84,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
         End Get
     End Property
 
-    Public Property VALUE As String
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads come from the cached value rather than
             ' VALUE_MAIN, so they reflect the language-aware value set or loaded last.
@@ -122,7 +123,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
 #Region "Base Entity Properties"
 
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             ' Alias for SP, forming the key with SP_VERSION.
             Return SP
@@ -135,12 +136,13 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
     <EntityKey(2)>
     Public Property SP_VERSION As Decimal
 
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String
         Get
@@ -151,6 +153,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
         End Set
     End Property
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String
         Get
@@ -170,7 +173,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
     ''' Once WHAT holds the UMA_V_PARENT_ATTRIBUTE description, every later assignment is
     ''' ignored, so that marking sticks.
     ''' </summary>
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -182,11 +185,11 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

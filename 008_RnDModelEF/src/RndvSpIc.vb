@@ -201,7 +201,7 @@ Public Class RndvSpIc
 
     End Property
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
 
             ' The getter follows the same switch as the setter: the computed copy while a delegate
@@ -590,7 +590,7 @@ Public Class RndvSpIc
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements IUiSynchronizable.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     <Obsolete>
     Public Property LAST_COMMENT_MAIN As String
@@ -670,9 +670,9 @@ Public Class RndvSpIc
 
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

@@ -28,7 +28,7 @@ Partial Public Class RndvSpIcAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping is cached per type name. VALUE on the language row falls back to
             ' DEFAULT_VALUE on the definition's language row. The dictionary argument is built on
@@ -53,7 +53,7 @@ Partial Public Class RndvSpIcAu
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads come from the cached value, not VALUE_MAIN,
             ' so both branches of the setter must refresh VALUE_COMPUTED_TEMP.
@@ -88,7 +88,7 @@ Partial Public Class RndvSpIcAu
     ''' <summary>
     ''' Local language collection view
     ''' </summary>    
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 
         Get
             ' Returns a new list, so adding to it does not change RndvSpIcAuLang.
@@ -106,7 +106,8 @@ Partial Public Class RndvSpIcAu
 
 #End Region
 #Region " EntityKey "
-    <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IEntityPK.ROOT_PARENT_ID
+    Public Property SP As Decimal
+    <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IEntityPK.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _SP
         End Get
@@ -115,6 +116,7 @@ Partial Public Class RndvSpIcAu
         End Set
     End Property
 
+    Private _SP_VERSION As Decimal
     <EntityKey(2)> Public Property SP_VERSION As Decimal
         Get
             Return _SP_VERSION
@@ -131,9 +133,9 @@ Partial Public Class RndvSpIcAu
     ''' <summary>
     ''' AU implements IEntityPK.ID but carries no EntityKey attribute.
     ''' </summary>
-    Public Property AU As Decimal Implements IEntityPK.ID
-    Public Property AU_VERSION As Decimal Implements IEntityWithVersion.VERSION
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IEntityPK.ID, IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IEntityWithVersion.VERSION, IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
     Private _VALUE_MAIN As String
@@ -166,7 +168,7 @@ Partial Public Class RndvSpIcAu
 
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntityWithWhatIs.WHAT
+    Public Property WHAT As String Implements IEntityWithWhatIs.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -179,10 +181,10 @@ Partial Public Class RndvSpIcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatIs.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntityWithWhatIs.TR_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatIs.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IEntityWithWhatIs.TR_SEQ, IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #Region " History "
 

@@ -19,7 +19,7 @@ Public Class RndvSpIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
   Get
    Return RndvSpIcAu
   End Get

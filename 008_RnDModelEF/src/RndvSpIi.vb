@@ -30,7 +30,7 @@ Public Class RndvSpIi
         Me.RndvSpIiDc = New HashSet(Of RndvSpIiDc)()
     End Sub
 
-    Public Property WHY As String Implements IEntityWithComment.Comment
+    Public Property WHY As String Implements IEntityWithComment.WHY
     Private ReadOnly Property ConfigurationalEntity As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
         Get
             ' Filtering configuration comes from the linked RndvIe, which is Nothing until
@@ -38,7 +38,7 @@ Public Class RndvSpIi
             Return Me.RndvIe
         End Get
     End Property
-    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IFilterableEntity.LOOK_UP_PTR_IE
+    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             ' This reads through RndvIe and throws NullReferenceException when the navigation
             ' is not loaded or is Nothing.
@@ -63,7 +63,7 @@ Public Class RndvSpIi
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' This maps each translated column of RndvSpIiLang to the RndvIeLang column used
             ' as fallback, for example IIVALUE to IEVALUE. The names are strings: if one is
@@ -144,7 +144,7 @@ Public Class RndvSpIi
     ''' <value>Explanatory string value.</value>
     ''' <remarks>IIVALUE_COMPUTED_TEMP is temporary variable holding general information field value.</remarks>
     <CanBeOverriden(NameOf(RndvIeLang.IEVALUE)), IgnoreTrack>
-    Public Property VALUE As String Implements IInfoFieldEntity.IIVALUE
+    Public Property VALUE As String Implements IInfoFieldEntity.IIVALUE, IHasLocalizableValue.VALUE
         Get
             ' This follows the same rule as II_SHORT_DESC. With a delegate, the translated
             ' holder is returned. Without one, the primary-language column IIVALUE_MAIN is
@@ -262,13 +262,13 @@ Public Class RndvSpIi
     ''' with EntityKey(7), is also part of it, while II carries no EntityKey.
     ''' </summary>
     <EntityKey(1)>
-    Public Property SP As Decimal Implements IInfoFieldEntity.SP
+    Public Property SP As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION As Decimal Implements IInfoFieldEntity.SP_VERSION
+    Public Property SP_VERSION As Decimal
     <EntityKey(3)>
     Public Property IC As Decimal Implements IInfoFieldEntity.IC
     <EntityKey(4)>
-    Public Property ICNODE As Decimal Implements IInfoFieldEntity.ICNODE
+    Public Property ICNODE As Decimal
     Public Property II As Decimal Implements IInfoFieldEntity.II
     ''' <summary>
     ''' The backing field for II_SHORT_DESC_COMPUTED. In language mode, II_SHORT_DESC reads and
@@ -328,7 +328,7 @@ Public Class RndvSpIi
     ''' <value>String value [Y=yes | N=no].</value>
     ''' <remarks>Obsolete. Use IS_PROTECTED instead.</remarks>
     <Obsolete>
-    Public Property IS_PROTECTED_STR As String Implements IUiSynchronizable.IS_PROTECTED_STR
+    Public Property IS_PROTECTED_STR As String
         Get
             Return Me._IS_PROTECTED_STR
         End Get
@@ -340,7 +340,7 @@ Public Class RndvSpIi
     ''' Switch whether field can be edited or not
     ''' </summary>
     ''' <value>ThreeState enum value.</value>
-    Public Property IS_PROTECTED As ThreeState Implements IInfoFieldEntity.IS_PROTECTED, IUiSynchronizable.IS_PROTECTED
+    Public Property IS_PROTECTED As ThreeState Implements IInfoFieldEntity.IS_PROTECTED
         Get
             ' The stored code is parsed by EdmFunctions. The setter writes the enum's
             ' description, so a round trip only holds while that description is a code
@@ -359,7 +359,7 @@ Public Class RndvSpIi
     ''' <value>String value: [Y=yes | N=no].</value>
     ''' <remarks>Obsolete. Use MANDATORY instead.</remarks>
     <Obsolete>
-    Public Property MANDATORY_STR As String Implements IUiSynchronizable.MANDATORY_STR
+    Public Property MANDATORY_STR As String
         Get
             Return Me._MANDATORY_STR
         End Get
@@ -371,7 +371,7 @@ Public Class RndvSpIi
     ''' Switch whether to show field, or not
     ''' </summary>
     ''' <value>ThreeState enum value.</value>
-    Public Property MANDATORY As ThreeState Implements IInfoFieldEntity.MANDATORY, IUiSynchronizable.MANDATORY
+    Public Property MANDATORY As ThreeState Implements IInfoFieldEntity.MANDATORY
         Get
             ' The same code round trip applies: description out, ConvertThreeState back in.
             Return EdmFunctions.ConvertThreeState(Me.MANDATORY_STR)
@@ -387,7 +387,7 @@ Public Class RndvSpIi
     ''' <value>String value [Y=yes (hidden) | N=no (shown)].</value>
     ''' <remarks>Obsolete. Use HIDDEN instead.</remarks>
     <Obsolete>
-    Public Property HIDDEN_STR As String Implements IUiSynchronizable.HIDDEN_STR
+    Public Property HIDDEN_STR As String
         Get
             Return Me._HIDDEN_STR
         End Get
@@ -399,7 +399,7 @@ Public Class RndvSpIi
     ''' Specifies that field should be visible or hidden
     ''' </summary>
     ''' <value>ThreeState enum value.</value>
-    Public Property HIDDEN As ThreeState Implements IInfoFieldEntity.HIDDEN, IUiSynchronizable.HIDDEN
+    Public Property HIDDEN As ThreeState Implements IInfoFieldEntity.HIDDEN
         Get
             ' The same code round trip applies for HIDDEN_STR.
             Return EdmFunctions.ConvertThreeState(Me.HIDDEN_STR)
@@ -430,7 +430,7 @@ Public Class RndvSpIi
     Public Property DSP_LEN As Decimal Implements IInfoFieldEntity.DSP_LEN
     Private _DSP_TP_STR As String
     <Obsolete>
-    Public Property DSP_TP_STR As String Implements IUiSynchronizable.DSP_TP_STR
+    Public Property DSP_TP_STR As String
         Get
             Return Me._DSP_TP_STR
         End Get
@@ -438,7 +438,7 @@ Public Class RndvSpIi
             Me._DSP_TP_STR = value
         End Set
     End Property
-    Public Property DSP_TP As DisplayType Implements IInfoFieldEntity.DSP_TP, IUiSynchronizable.DSP_TP
+    Public Property DSP_TP As DisplayType Implements IInfoFieldEntity.DSP_TP
         Get
             ' DSP_TP_STR is parsed by ConvertDisplayType. The setter stores the DisplayType
             ' description, which must be a code that function accepts.
@@ -457,7 +457,7 @@ Public Class RndvSpIi
     ''' <value>String value [Y=yes | N=no].</value>
     ''' <remarks>Obsolete. Use LOG_HS instead.</remarks>
     <Obsolete>
-    Public Property LOG_HS_STR As String Implements IUiSynchronizable.LOG_HS_STR
+    Public Property LOG_HS_STR As String
         Get
             Return Me._LOG_HS_STR
         End Get
@@ -469,7 +469,7 @@ Public Class RndvSpIi
     ''' Switch whether information collected should be logged to metric system
     ''' </summary>
     ''' <value>String value [Y=yes | N=no].</value>
-    Public Property LOG_HS As NullableBool Implements IInfoFieldEntity.LOG_HS, IUiSynchronizable.LOG_HS
+    Public Property LOG_HS As NullableBool Implements IInfoFieldEntity.LOG_HS
         Get
             ' This is a NullableBool, not a plain Boolean, so a stored code that is neither
             ' yes nor no can still be represented.
@@ -486,7 +486,7 @@ Public Class RndvSpIi
     ''' <value>String value [Y=yes | N=no].</value>
     ''' <remarks>Obsolete. Use ALLOW_MODIFY instead.</remarks>
     <Obsolete>
-    Public Property ALLOW_MODIFY_STR As String Implements IUiSynchronizable.ALLOW_MODIFY_STR
+    Public Property ALLOW_MODIFY_STR As String
         Get
             Return Me._ALLOW_MODIFY_STR
         End Get
@@ -499,7 +499,7 @@ Public Class RndvSpIi
     ''' It can not be null, so there is no property nullable.
     ''' </summary>
     ''' <value>String value [Y=yes | N=no].</value>
-    Public Property ALLOW_MODIFY As AllowModify Implements IUiSynchronizable.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' The AllowModify description must be a code that ConvertAllowModify maps back to
             ' the same member, or the value changes on reload.
@@ -517,7 +517,7 @@ Public Class RndvSpIi
     ''' <value>String value [Y=active entity | N=inactive entity].</value>
     ''' <remarks>Obsolete. Use ACTIVE instead.</remarks>
     <Obsolete>
-    Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    Public Property ACTIVE_STR As String
         Get
             Return Me._ACTIVE_STR
         End Get
@@ -561,12 +561,12 @@ Public Class RndvSpIi
     ''' Used for PIDM term
     ''' </summary>
     ''' <value>String value.</value>
-    Public Property CALC_FORMULA As String Implements IInfoFieldEntity.CALC_FORMULA
+    Public Property CALC_FORMULA As String
     ''' <summary>
     ''' Type of lookup
     ''' </summary>
     ''' <value>Explanatory string value.</value>
-    Public Property IDENTIFIER As String Implements IInfoFieldEntity.IDENTIFIER
+    Public Property IDENTIFIER As String
     Public Property IIVALUEF As System.Nullable(Of Double) Implements IInfoFieldEntity.IIVALUEF
     ''' <summary>
     ''' It represents classification type for single or multi response forms.
@@ -574,7 +574,7 @@ Public Class RndvSpIi
     '''   multi, values are 1, 2, etc...
     ''' </summary>
     ''' <value>String value.</value>
-    Public Property RADIO_BUTTON_GROUP As String Implements IInfoFieldEntity.RADIO_BUTTON_GROUP
+    Public Property RADIO_BUTTON_GROUP As String
     Private _COMMENT_REQUIRED_STR As String
     ''' <summary>
     ''' Obsolete. Use COMMENT_REQUIRED instead.
@@ -583,7 +583,7 @@ Public Class RndvSpIi
     ''' </summary>
     ''' <value>String value [Y=comment required | N=comment not required].</value>
     <Obsolete>
-    Public Property COMMENT_REQUIRED_STR As String Implements IUiSynchronizable.COMMENT_REQUIRED_STR
+    Public Property COMMENT_REQUIRED_STR As String
         Get
             Return Me._COMMENT_REQUIRED_STR
         End Get
@@ -596,7 +596,7 @@ Public Class RndvSpIi
     ''' Possible values: Y=yes, N=no.
     ''' </summary>
     ''' <value>String value [Y=comment required | N=comment not required].</value>
-    Public Property COMMENT_REQUIRED As NullableBool Implements IInfoFieldEntity.COMMENT_REQUIRED, IUiSynchronizable.COMMENT_REQUIRED
+    Public Property COMMENT_REQUIRED As NullableBool
         Get
             ' COMMENT_REQUIRED is derived from COMMENT_REQUIRED_STR the same way on every
             ' read.
@@ -670,7 +670,7 @@ Public Class RndvSpIi
     ''' <value>String value.</value>
     ''' <remarks>Obsolete. Use AR instead.</remarks>
     <Obsolete>
-    Public Property AR_STR As String Implements IUiSynchronizable.AR_STR
+    Public Property AR_STR As String
         Get
             Return Me._AR_STR
         End Get
@@ -682,7 +682,7 @@ Public Class RndvSpIi
     ''' Access right string value
     ''' </summary>
     ''' <value>AccessRight enum value.</value>
-    Public Property AR As AccessRight Implements IEntityWithAccessRights.AccessRight, IUiSynchronizable.AR
+    Public Property AR As AccessRight Implements IEntityWithAccessRights.AccessRight
         Get
             ' AR_STR holds the stored access right code. The setter writes the AccessRight
             ' description, which must convert back through ConvertAccessRight.
@@ -725,7 +725,7 @@ Public Class RndvSpIi
     ''' <summary>
     ''' LC management variable - to hold target state (e.g. 'GO') of completeness action.
     ''' </summary>
-    Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -744,17 +744,17 @@ Public Class RndvSpIi
     ''' <value>Target state transition description.</value>
     ''' <remarks>Obsolete. Why? Does not exists in database.</remarks>
     <Obsolete>
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
     ''' <summary>
     ''' Main transition table's sequence identifier
     ''' </summary>
     ''' <value>Decimal value.</value>
-    Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
     ''' <summary>
     ''' Main event's sequence identifier
     ''' </summary>
     ''' <value>Decimal value.</value>
-    Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History recording is on for every new instance unless it is switched off before saving.
     ''' </summary>

@@ -27,7 +27,7 @@ Partial Public Class RndvSpIiComp
         RndvSpIiCompAu = New HashSet(Of RndvSpIiCompAu)()
     End Sub
 
-    Public Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public Property ParentEntity As IAuditable Implements IComplexAuditableEntity.ParentEntity
         Get
             ' Until a parent is assigned explicitly, the RndvSpIi navigation property serves
             ' as the audit parent. Assigning Nothing restores this fallback.
@@ -63,7 +63,7 @@ Partial Public Class RndvSpIiComp
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws if the localizable metadata for RndvSpIiComp has no SHORT_DESC
                 ' entry, or has more than one.
-                AddLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties("RndvSpIiComp").Single(Function(x As Reflection.PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSpIiComp").Single(Function(x As Reflection.PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If
@@ -86,7 +86,7 @@ Partial Public Class RndvSpIiComp
             ' Same routing as SHORT_DESC. DESCRIPTION_MAIN changes only when no delegate is
             ' attached.
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties("RndvSpIiComp").Single(Function(x As Reflection.PropertyInfo) x.Name = "DESCRIPTION"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSpIiComp").Single(Function(x As Reflection.PropertyInfo) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If
@@ -347,7 +347,7 @@ Partial Public Class RndvSpIiComp
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ISymbolEntity.WHAT
+    Public Property WHAT As String Implements ISymbolEntity.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -360,7 +360,7 @@ Partial Public Class RndvSpIiComp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements ISymbolEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ISymbolEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 

@@ -28,7 +28,7 @@ Public Class [RndvSpIiPpsgRow]
     End Sub
 
 #Region "Old things from description"
-    Public Property SHORT_DESC As String Implements Interfaces.IHasDescriptions.SHORT_DESC
+    Public Property SHORT_DESC As String Implements Common.Interfaces.IHasDescriptions.SHORT_DESC
         Get
             Dim ret As String
             ' Reads return the computed text whenever a language delegate is attached, but the
@@ -50,7 +50,7 @@ Public Class [RndvSpIiPpsgRow]
     End Property
 
 
-    Public Property DESCRIPTION As String Implements Interfaces.IHasDescriptions.DESCRIPTION
+    Public Property DESCRIPTION As String Implements Common.Interfaces.IHasDescriptions.DESCRIPTION
         Get
             Dim ret As String
             ' Reads return the computed text whenever a language delegate is attached, but the
@@ -83,14 +83,14 @@ Public Class [RndvSpIiPpsgRow]
     ''' </summary>
     ''' <param name="aLangEntity"></param>
     ''' <remarks></remarks>
-    Friend Sub AttachLanguageEntity(ByVal aLangEntity As Interfaces.ILanguageEntity) Implements [Interfaces].IHasLanguageEntity.AttachLanguageEntity
+    Friend Sub AttachLanguageEntity(ByVal aLangEntity As Common.Interfaces.ILanguageEntity) Implements [Interfaces].IHasLanguageEntity.AttachLanguageEntity
     End Sub
 
     ''' <summary>
     ''' A new empty list is built on every call, so items added to the returned collection are not
     ''' kept.
     ''' </summary>
-    Friend ReadOnly Property LanguageView() As System.Collections.Generic.ICollection(Of Interfaces.ILanguageEntity) Implements [Interfaces].IHasLanguageEntity.LanguageView
+    Friend ReadOnly Property LanguageView() As System.Collections.Generic.ICollection(Of Common.Interfaces.ILanguageEntity) Implements [Interfaces].IHasLanguageEntity.LanguageView
         Get
             Return New System.Collections.Generic.List(Of Common.Interfaces.ILanguageEntity)()
         End Get

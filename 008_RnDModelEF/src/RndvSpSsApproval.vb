@@ -81,7 +81,7 @@ Public Class RndvSpSsApproval : Inherits BaseEntity
             ' Once WOVU is stored, every later assignment, Nothing included, is silently ignored.
             ' The first value written is kept only if it is WOVU; any other value can still be
             ' overwritten.
-            If Not mWHAT = Enums.What.WOVU.GetDescription Then mWHAT = Value
+            If Not mWHAT = Common.Enums.What.WOVU.GetDescription Then mWHAT = Value
         End Set
     End Property
     ''' <summary>

@@ -12,12 +12,12 @@ Public Class RndvSpreadSheetOpName : Inherits BaseEntity : Implements IEntity, I
     Public Overloads Property SS_ID As [Decimal] Implements ISpreadSheetCommonEntity.SS_ID, ISpreadSheetName.Ss_Id
 
     <EntityKey(2)>
-    Public Property Name As String
+    Public Property Name As String Implements ISpreadSheetName.Name
 
     ''' <summary>
     ''' Stored as text, whatever kind of value it holds.
     ''' </summary>
-    Public Property Value As String
+    Public Property Value As String Implements ISpreadSheetName.VALUE
     Public Overridable Property RndvSpreadSheet As RndvSpreadSheetOp
 
     Public Overrides Function ToString() As String

@@ -82,7 +82,7 @@ Public Class RndvSs
     ''' actual values, carry no IgnoreTrack.
     ''' </summary>
     <IgnoreTrack()>
-    Public Overloads Property NAME As String Implements IHasLanguageEntity.NAME
+    Public Overloads Property NAME As String
         Get
             ' Which backing value a read returns depends only on whether a language delegate is
             ' attached: NAME_COMPUTED if it is, NAME_MAIN if not.
@@ -226,7 +226,7 @@ Public Class RndvSs
     ''' SHORT_DESC reads and writes this field. There is no separate SS_DESC property.
     ''' </summary>
     Private _SS_DESC As String
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             Return _SS_DESC
         End Get
@@ -263,7 +263,7 @@ Public Class RndvSs
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithoutLifeCycle.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private _LOG_HS_STR As String
     <Obsolete>

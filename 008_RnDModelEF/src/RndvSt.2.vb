@@ -63,7 +63,7 @@ Partial Public Class RndvSt
     End Property
 
     ''' <summary> Returns appropriate descritption according to the language of the object. </summary>
-    Property SHORT_DESC As String
+    Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' Inside a VB Get, assigning to the property name sets the return value and does
             ' not call the setter. With a language delegate attached, the text from
@@ -92,7 +92,7 @@ Partial Public Class RndvSt
     End Property
 
     ''' <summary> Returns appropriate descritption according to the language of the object. </summary>
-    Property DESCRIPTION As String
+    Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             ' Follows the same rules as SHORT_DESC: whitespace input becomes Nothing, the
             ' delegate decides the store, and DESCRIPTION_COMPUTED always mirrors the last
@@ -116,6 +116,7 @@ Partial Public Class RndvSt
         End Set
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     ''' <summary>
     ''' The delegate is excluded from serialization, so a deserialized instance has none and
     ''' reads and writes the main description columns until one is attached again.
@@ -145,6 +146,7 @@ Partial Public Class RndvSt
         If aLangEntity IsNot Nothing Then RndvStLang.Add(aLangEntity)
     End Sub
 
+    Public Property ST As Decimal
     ''' <summary>
     ''' The numeric key is kept in the _ST field.
     ''' </summary>
@@ -156,11 +158,12 @@ Partial Public Class RndvSt
             _ST = value
         End Set
     End Property
-    Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION, ITransferableEntityWithVersioning.VERSION
+    Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
     Property EFFECTIVE_FROM As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
     Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
+    Private _DESCRIPTION_COMPUTED As String
     <Obsolete>
-    Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+    Property DESCRIPTION_COMPUTED As String
         Get
             Return _DESCRIPTION_COMPUTED
         End Get
@@ -168,8 +171,9 @@ Partial Public Class RndvSt
             _DESCRIPTION_COMPUTED = value
         End Set
     End Property
+    Private _DESCRIPTION_MAIN As String
     <Obsolete>
-    Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+    Property DESCRIPTION_MAIN As String
         Get
             Return _DESCRIPTION_MAIN
         End Get
@@ -177,6 +181,7 @@ Partial Public Class RndvSt
             _DESCRIPTION_MAIN = value
         End Set
     End Property
+    Private _IS_TEMPLATE_STR As String
     <Obsolete>
     Property IS_TEMPLATE_STR As String
         Get
@@ -204,6 +209,7 @@ Partial Public Class RndvSt
     Property SHELF_LIFE_VAL As Decimal
     Property SHELF_LIFE_UNIT As String
     Property NR_PLANNED_SC As Decimal?
+    Private _FREQ_TP_STR As String
     <Obsolete>
     Property FREQ_TP_STR As String
         Get
@@ -221,8 +227,9 @@ Partial Public Class RndvSt
             FREQ_TP_STR = value.GetDescription
         End Set
     End Property
-    Property FREQ_VAL As Decimal Implements IPlannableEntity.FREQ_VAL
+    Property FREQ_VAL As Decimal
     Property FREQ_UNIT As String Implements IPlannableEntity.FREQ_UNIT
+    Private _INVERT_FREQ_STR As String
     <Obsolete>
     Property INVERT_FREQ_STR As String
         Get
@@ -232,7 +239,7 @@ Partial Public Class RndvSt
             _INVERT_FREQ_STR = value
         End Set
     End Property
-    Property INVERT_FREQ As NullableBool Implements IPlannableEntity.INVERT_FREQ
+    Property INVERT_FREQ As NullableBool
         Get
             Return EdmFunctions.ConvertNullableBool(INVERT_FREQ_STR)
         End Get
@@ -241,8 +248,8 @@ Partial Public Class RndvSt
         End Set
     End Property
     Property LAST_SCHED As DateTimeOffset? Implements IPlannableEntity.LAST_SCHED
-    Property LAST_CNT As Decimal Implements IPlannableEntity.LAST_CNT
-    Property LAST_VAL As String Implements IPlannableEntity.LAST_VAL
+    Property LAST_CNT As Decimal
+    Property LAST_VAL As String
     <Filterable> Property PRIORITY As Decimal?
     <Filterable> Property LABEL_FORMAT As String
     Property DESCR_DOC As String
@@ -251,6 +258,7 @@ Partial Public Class RndvSt
     Property SC_SC_UC As String
     Property SC_LC As Decimal?
     Property SC_LC_VERSION As Decimal?
+    Private _INHERIT_AU_STR As String
     <Obsolete>
     Property INHERIT_AU_STR As String
         Get
@@ -260,7 +268,7 @@ Partial Public Class RndvSt
             _INHERIT_AU_STR = value
         End Set
     End Property
-    Property INHERIT_AU As ThreeState
+    Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -274,10 +282,11 @@ Partial Public Class RndvSt
     <Filterable> Property ST_CLASS As String
     Property LC As Decimal? Implements IStatusChangingEntity.LC
     Property LC_VERSION As Decimal? Implements IStatusChangingEntity.LC_VERSION
-    <Filterable> Property CONTEXT As Decimal? Implements IStatusChangingEntity.CONTEXT
-    Property SS As Decimal? Implements IAssignableToWorkspace.SS
+    <Filterable> Property CONTEXT As Decimal?
+    Property SS As Decimal? Implements IEntityWithLifecycle.SS
+    Private _SHORT_DESC_COMPUTED As String
     <Obsolete>
-    Property SHORT_DESC_COMPUTED As String Implements IHasDescriptions.SHORT_DESC_COMPUTED
+    Property SHORT_DESC_COMPUTED As String
         Get
             Return _SHORT_DESC_COMPUTED
         End Get
@@ -285,8 +294,9 @@ Partial Public Class RndvSt
             _SHORT_DESC_COMPUTED = value
         End Set
     End Property
+    Private _SHORT_DESC_MAIN As String
     <Obsolete>
-    Property SHORT_DESC_MAIN As String Implements IHasDescriptions.SHORT_DESC_MAIN
+    Property SHORT_DESC_MAIN As String
         Get
             Return _SHORT_DESC_MAIN
         End Get
@@ -294,6 +304,7 @@ Partial Public Class RndvSt
             _SHORT_DESC_MAIN = value
         End Set
     End Property
+    Private _ALLOW_ANY_PP_STR As String
     <Obsolete>
     Property ALLOW_ANY_PP_STR As String
         Get
@@ -311,6 +322,7 @@ Partial Public Class RndvSt
             ALLOW_ANY_PP_STR = value.GetDescription
         End Set
     End Property
+    Private _ALLOW_ANY_IP_STR As String
     <Obsolete>
     Property ALLOW_ANY_IP_STR As String
         Get
@@ -328,6 +340,7 @@ Partial Public Class RndvSt
             ALLOW_ANY_IP_STR = value.GetDescription
         End Set
     End Property
+    Private _LOG_HS_STR As String
     <Obsolete>
     Property LOG_HS_STR As String
         Get
@@ -345,6 +358,7 @@ Partial Public Class RndvSt
             LOG_HS_STR = value.GetDescription
         End Set
     End Property
+    Private _ALLOW_MODIFY_STR As String
     <Obsolete>
     Property ALLOW_MODIFY_STR As String
         Get
@@ -362,6 +376,7 @@ Partial Public Class RndvSt
             ALLOW_MODIFY_STR = value.GetDescription
         End Set
     End Property
+    Private _ACTIVE_STR As String
     <Obsolete>
     Property ACTIVE_STR As String
         Get
@@ -379,6 +394,7 @@ Partial Public Class RndvSt
             ACTIVE_STR = value.GetDescription
         End Set
     End Property
+    Private _AR_STR As String
     <Obsolete>
     Property AR_STR As String
         Get
@@ -396,6 +412,7 @@ Partial Public Class RndvSt
             AR_STR = value.GetDescription
         End Set
     End Property
+    Private _TRANSFERRED_STR As String
     <Obsolete>
     Property TRANSFERRED_STR As String
         Get
@@ -413,7 +430,7 @@ Partial Public Class RndvSt
             TRANSFERRED_STR = value.GetDescription
         End Set
     End Property
-    Property UNIQUE_ID As Decimal Implements ITransferableEntityWithVersioning.UNIQUE_ID
+    Property UNIQUE_ID As Decimal
     <IgnoreSerialization>
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifecycleEvaluationPath
         Get
@@ -428,7 +445,7 @@ Partial Public Class RndvSt
     ''' Shadows hides the base WHAT rather than overriding it; code that reaches this entity
     ''' through a BaseEntity reference uses the base member and bypasses the delete guard.
     ''' </summary>
-    Shadows Property WHAT As String
+    Shadows Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -440,7 +457,7 @@ Partial Public Class RndvSt
         End Set
     End Property
     Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-    Property TR_SEQ As Decimal Implements ITransferableEntityWithVersioning.TR_SEQ
+    Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>

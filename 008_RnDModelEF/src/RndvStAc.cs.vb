@@ -24,8 +24,8 @@ Public Class RndvStAc
 
 	<EntityKeyAttribute(2)>
 	Public Property VERSION() As Decimal
-	Public Overloads Property UP() As Decimal Implements IAuditable.UP
-	Public Overloads Property US() As Decimal Implements IAuditable.US
+	Public Overloads Property UP() As Decimal Implements IAccessRightEntity.UP
+	Public Overloads Property US() As Decimal Implements IAccessRightEntity.US
 
 	Private _AR_STR As String
 	''' <summary>
@@ -42,7 +42,7 @@ Public Class RndvStAc
 		End Set
 	End Property
 
-	Public Overloads Property AccessRight() As AccessRight
+	Public Overloads Property AccessRight() As AccessRight Implements IAccessRightEntity.AccessRight
 		Get
 			' Parsed from the stored text on every read; nothing is cached.
 			Return AR_STR.ConvertAccessRight()

@@ -35,6 +35,7 @@ Partial Public Class RndvStAu
     End Property
 
 
+	Public Property RndvAuInternal As RndvAu
 	''' <summary>
 	''' This is kept separately from the RndvAu navigation, so ParentView and ConfigurationalEntity
 	''' may differ.
@@ -54,7 +55,7 @@ Partial Public Class RndvStAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping is cached under the runtime type name, and the first one stored for that
             ' name wins.
@@ -115,6 +116,7 @@ Partial Public Class RndvStAu
 		End Get
 	End Property
 
+	Public Property AddLanguageInstanceDelegate As AddLanguageInstance
 	<IgnoreSerialization>
 	Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 		Get
@@ -150,8 +152,9 @@ Public Property [VERSION] As Decimal
 
 
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -161,8 +164,9 @@ Public Property [VERSION] As Decimal
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -172,7 +176,7 @@ Public Property [VERSION] As Decimal
 	End Property
 
 
-	Private Property mWHAT As String Implements IHasLocalizableValue.WHAT
+	Private Property mWHAT As String Implements IAuditable.WHAT
 	Public Property WHAT As String
 		Get
 			Return mWHAT
@@ -185,9 +189,9 @@ Public Property [VERSION] As Decimal
 			End If
 		End Set
 	End Property
-	Public Property WHAT_DESCRIPTION As String
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
 	Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

@@ -70,7 +70,7 @@ Public Class RndvStIp
   <EF.Attributes.EntityKey(1)>
   Public Property ST() As Decimal
 
-  Property VERSION As Decimal Implements IHasAttributes.VERSION
+  Property VERSION As Decimal Implements IHasAttributes.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
   Public Property IP_VERSION() As [Decimal]?
@@ -172,7 +172,7 @@ Public Class RndvStIp
     End Set
   End Property
 
-  Public Property IS_PROTECTED As ThreeState Implements IEntityWithAttributes.IS_PROTECTED
+  Public Property IS_PROTECTED As ThreeState
     Get
       Return Enums.EdmFunctions.ConvertThreeState(IS_PROTECTED_STR)
     End Get
@@ -193,7 +193,7 @@ Public Class RndvStIp
     End Set
   End Property
 
-  Public Property HIDDEN As ThreeState Implements IEntityWithAttributes.HIDDEN
+  Public Property HIDDEN As ThreeState
     Get
       Return Enums.EdmFunctions.ConvertThreeState(HIDDEN_STR)
     End Get
@@ -201,7 +201,7 @@ Public Class RndvStIp
       HIDDEN_STR = value.GetDescription()
     End Set
   End Property
-  Public Property IMG_LINK() As String Implements IEntityWithAttributes.IMG_LINK
+  Public Property IMG_LINK() As String
 
   Private _DSP_TITLE_COMPUTED As String
 
@@ -232,7 +232,7 @@ Public Class RndvStIp
   Private Property mWHAT As String
 
   <[ReadOnly](True)>
-  Property WHAT As String Implements IConfigurationalAssociationEntityWithVersioning.WHAT
+  Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -245,14 +245,14 @@ Public Class RndvStIp
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IConfigurationalAssociationEntityWithVersioning.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal Implements IConfigurationalAssociationEntityWithVersioning.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IConfigurationalAssociationEntityWithVersioning.EV_SEQ
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
   ''' <summary>
   ''' History is on for every new instance unless a caller turns it off.
   ''' </summary>
-  Public Property EnableHistory() As Boolean = True Implements IConfigurationalAssociationEntityWithVersioning.EnableHistory
+  Public Property EnableHistory() As Boolean = True Implements IAuditable.EnableHistory
 
   Public ReadOnly Property AuditableEntity() As IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get
@@ -321,7 +321,7 @@ Public Class RndvRtIp
   <EF.Attributes.EntityKey(1)>
   Public Property RT() As Decimal
 
-  Property VERSION As Decimal Implements IHasAttributes.VERSION
+  Property VERSION As Decimal Implements IHasAttributes.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
   Public Property IP_VERSION() As [Decimal]?
@@ -413,7 +413,7 @@ Public Class RndvRtIp
     End Set
   End Property
 
-  Public Property IS_PROTECTED As ThreeState Implements IEntityWithAttributes.IS_PROTECTED
+  Public Property IS_PROTECTED As ThreeState
     Get
       Return Enums.EdmFunctions.ConvertThreeState(IS_PROTECTED_STR)
     End Get
@@ -434,7 +434,7 @@ Public Class RndvRtIp
     End Set
   End Property
 
-  Public Property HIDDEN As ThreeState Implements IEntityWithAttributes.HIDDEN
+  Public Property HIDDEN As ThreeState
     Get
       Return Enums.EdmFunctions.ConvertThreeState(HIDDEN_STR)
     End Get
@@ -442,7 +442,7 @@ Public Class RndvRtIp
       HIDDEN_STR = value.GetDescription()
     End Set
   End Property
-  Public Property IMG_LINK() As String Implements IEntityWithAttributes.IMG_LINK
+  Public Property IMG_LINK() As String
 
   Private _DSP_TITLE_COMPUTED As String
 
@@ -473,7 +473,7 @@ Public Class RndvRtIp
   Private Property mWHAT As String
 
   <[ReadOnly](True)>
-  Property WHAT As String Implements IConfigurationalAssociationEntityWithVersioning.WHAT
+  Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -485,11 +485,11 @@ Public Class RndvRtIp
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IConfigurationalAssociationEntityWithVersioning.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal Implements IConfigurationalAssociationEntityWithVersioning.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IConfigurationalAssociationEntityWithVersioning.EV_SEQ
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-  Public Property EnableHistory() As Boolean = True Implements IConfigurationalAssociationEntityWithVersioning.EnableHistory
+  Public Property EnableHistory() As Boolean = True Implements IAuditable.EnableHistory
 
   Public ReadOnly Property AuditableEntity() As IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get

@@ -22,6 +22,7 @@ Partial Public Class RndvStIpAu
         Me.RndvStIpAuLang = New HashSet(Of RndvStIpAuLang)
     End Sub
 
+    Public Property RndvAuInternal As RndvAu
     Private Property InternalRndvAu As RndvAu Implements IHasInternalAttributeEntity(Of RndvAu).InternalRndvAu
         Get
             Return _RndvAuInternal
@@ -38,13 +39,13 @@ Partial Public Class RndvStIpAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
 
             ' The mapping is cached under the simple type name, so the first dictionary stored for
             ' this name is the one reused. The language VALUE falls back to
             ' RndvAuLang.DEFAULT_VALUE. The dictionary argument is still built on every read.
-            Return MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvStIpAu).Name,
+            Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvStIpAu).Name,
                                                                                       New Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)() From
             {
                 {
@@ -75,7 +76,7 @@ Partial Public Class RndvStIpAu
             If (UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless the cache lists exactly one localizable property named
                 ' VALUE for this type.
-                UpdateLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStIpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
+                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStIpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -96,6 +97,7 @@ Partial Public Class RndvStIpAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     ''' <summary>
     ''' used by WCF service to notify any changes back to entity
     ''' </summary>
@@ -125,6 +127,7 @@ Partial Public Class RndvStIpAu
         End If
     End Sub
 
+    Public Property ST As Decimal
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IEntityWithParentEntity(Of RndvStHs).ROOT_PARENT_ID
         Get
@@ -135,6 +138,7 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).VERSION
         Get
@@ -145,6 +149,7 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
+    Private _IP As Decimal
     <EntityKey(3)>
     Public Property IP As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_ID
         Get
@@ -155,6 +160,7 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
+    Private _IP_VERSION As Decimal
     ''' <summary>
     ''' IP_VERSION carries no EntityKey, so it is not part of the composite key.
     ''' </summary>
@@ -167,6 +173,7 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
+    Private _SEQ As Decimal
     ''' <summary>
     ''' Key order jumps from 3 to 5. The key is ROOT_PARENT_ID, VERSION, IP and SEQ.
     ''' </summary>
@@ -185,6 +192,7 @@ Partial Public Class RndvStIpAu
     Public Property AUSEQ As Decimal
 
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String Implements IHasComputedLocalizableValue.VALUE_COMPUTED
         Get
@@ -198,6 +206,7 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String Implements IHasMainLocalizableValue.VALUE_MAIN
         Get
@@ -210,7 +219,7 @@ Partial Public Class RndvStIpAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT
+    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -224,10 +233,10 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ, IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

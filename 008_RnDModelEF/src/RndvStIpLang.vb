@@ -58,7 +58,7 @@ Public Class RndvStIpLang
     Public Property LANG_ID As Decimal
     Public Property DSP_TITLE As String
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -66,9 +66,9 @@ Public Class RndvStIpLang
             If mWHAT <> Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.IpAu) Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The row audits itself rather than passing auditing to its parent.

@@ -22,6 +22,7 @@ Partial Public Class RndvStPpAu
         Me.RndvStPpAuLang = New HashSet(Of RndvStPpAuLang)
     End Sub
 
+    Public Property RndvAuInternal As RndvAu
     Private Property InternalRndvAu As RndvAu Implements IHasInternalAttributeEntity(Of RndvAu).InternalRndvAu
         Get
             Return _RndvAuInternal
@@ -38,13 +39,13 @@ Partial Public Class RndvStPpAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
 
             ' The mapping is cached under the simple type name, so the first dictionary stored for
             ' this name is reused. The language VALUE falls back to RndvAuLang.DEFAULT_VALUE. The
             ' dictionary argument is still built on every read.
-            Return MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvStPpAu).Name,
+            Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(GetType(RndvStPpAu).Name,
                                                                                       New Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)() From
             {
                 {
@@ -75,7 +76,7 @@ Partial Public Class RndvStPpAu
             If (UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless the cache lists exactly one localizable property named
                 ' VALUE for this type.
-                UpdateLanguageInstanceDelegate(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStPpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
+                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStPpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -96,6 +97,7 @@ Partial Public Class RndvStPpAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     ''' <summary>
     ''' used by WCF service to notify any changes back to entity
     ''' </summary>
@@ -125,6 +127,7 @@ Partial Public Class RndvStPpAu
         End If
     End Sub
 
+    Public Property ST As Decimal
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IEntityWithParentEntity(Of RndvStHs).ROOT_PARENT_ID
         Get
@@ -135,6 +138,7 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).VERSION
         Get
@@ -145,6 +149,7 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
+    Private _PP As Decimal
     <EntityKey(3)>
     Public Property PP As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_ID
         Get
@@ -155,6 +160,7 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
+    Private _PP_VERSION As Decimal
     ''' <summary>
     ''' PP_VERSION carries no EntityKey, so it is not part of the composite key.
     ''' </summary>
@@ -179,6 +185,7 @@ Partial Public Class RndvStPpAu
     Public Property CONTEXT_KEY5 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY5
 
     'given the table does not have a primary key need to add that
+    Private _SEQ As Decimal
     <EntityKey(11)>
     Public Property SEQ As Decimal Implements ITotallyOrdered.SEQ
         Get
@@ -194,6 +201,7 @@ Partial Public Class RndvStPpAu
     Public Property AUSEQ As Decimal
 
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String Implements IHasComputedLocalizableValue.VALUE_COMPUTED
         Get
@@ -207,6 +215,7 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String Implements IHasMainLocalizableValue.VALUE_MAIN
         Get
@@ -220,7 +229,7 @@ Partial Public Class RndvStPpAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT
+    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -234,10 +243,10 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ, IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

@@ -30,15 +30,15 @@ Public Class RndvStPrFreq
     <EntityKey(4)> Public Property PP_VERSION As Decimal Implements IEntityWithContext.PP_VERSION
 #End Region
 #Region "Контекст"
-    Public Property [CONTEXT] As Decimal Implements IEntityWithContext.CONTEXT
+    Public Property [CONTEXT] As Decimal Implements IEntityWithContext.CONTEXT, IConfigurationalEntityWithContext.CONTEXT
     ''' <summary>
     ''' Only CONTEXT_KEY1 is bound to a change-notification interface. Keys 2–5 are not.
     ''' </summary>
-    Public Property [CONTEXT_KEY1] As String Implements INotifyContextKey1Changed.CONTEXT_KEY1
-    Public Property [CONTEXT_KEY2] As String
-    Public Property [CONTEXT_KEY3] As String
-    Public Property [CONTEXT_KEY4] As String
-    Public Property [CONTEXT_KEY5] As String
+    Public Property [CONTEXT_KEY1] As String Implements INotifyContextKey1Changed.CONTEXT_KEY1, IHasContextKeys.CONTEXT_KEY1
+    Public Property [CONTEXT_KEY2] As String Implements IHasContextKeys.CONTEXT_KEY2
+    Public Property [CONTEXT_KEY3] As String Implements IHasContextKeys.CONTEXT_KEY3
+    Public Property [CONTEXT_KEY4] As String Implements IHasContextKeys.CONTEXT_KEY4
+    Public Property [CONTEXT_KEY5] As String Implements IHasContextKeys.CONTEXT_KEY5
 #End Region
 
 #Region "Свойства периодичности"
@@ -115,7 +115,7 @@ Public Class RndvStPrFreq
 #Region "Событие"
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithWhatAction.WHAT
+    Public Property WHAT As String Implements IEntityWithWhatAction.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -128,9 +128,9 @@ Public Class RndvStPrFreq
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatAction.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntityWithWhatAction.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntityWithWhatAction.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatAction.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IEntityWithWhatAction.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IEntityWithWhatAction.EV_SEQ, IAuditable.EV_SEQ
 #End Region
 
 #End Region
@@ -182,23 +182,23 @@ Public Class RndvStPrFreqHsDetails
     Public Property PR_VERSION As Nullable(Of Decimal)
 
     ''' <summary>Неизменяемая часть ключа</summary>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
     ''' <summary>Неизменяемая часть ключа</summary>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 #End Region
     ''' <summary>
     ''' Измененное поле
     ''' </summary>
-    Public Property [PROPERTY] As String
+    Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
     ''' <summary>
     ''' Старое значение
     ''' </summary>
-    Public Property OLD_VALUE As String
+    Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
     ''' <summary>
     ''' Новое значение
     ''' </summary>
-    Public Property NEW_VALUE As String
+    Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

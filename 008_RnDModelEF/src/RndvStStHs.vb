@@ -24,7 +24,7 @@ Public Class RndvStSt
     ''' Defaults to True, so every new instance is history-tracked unless a caller switches it
     ''' off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntityWithAttributes.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
 #Region " Property: ST "
@@ -171,7 +171,7 @@ Public Class RndvStSt
     ''' Stores the ThreeState as its description text in INHERIT_AU_STR and converts it back on
     ''' read.
     ''' </summary>
-    Public Property INHERIT_AU As ThreeState Implements IHasAssignmentFrequency.INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -224,7 +224,7 @@ Public Class RndvStSt
     ''' Once WHAT holds the HistoryRemoval description, later assignments are ignored without
     ''' error. A removal marker therefore survives any further change on the same instance.
     ''' </summary>
-    Public Overloads Property WHAT As String Implements RnD.Common.IHistoryName.WHAT
+    Public Overloads Property WHAT As String Implements RnD.Common.IHistoryName.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -237,15 +237,15 @@ Public Class RndvStSt
 #End Region
 
 #Region " Property: WHAT_DESCRIPTION "
-    Public Property WHAT_DESCRIPTION As String Implements IHistoryName.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IHistoryName.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 #End Region
 
 #Region " Property: TR_SEQ "
-    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ, IAuditable.TR_SEQ
 #End Region
 
 #Region " Property: EV_SEQ "
-    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ, IAuditable.EV_SEQ
 #End Region
 
 #Region " Navigation Properties "

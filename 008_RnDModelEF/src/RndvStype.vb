@@ -35,7 +35,7 @@ Partial Public Class RndvStype
     End Sub
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             Dim lValue As String
             ' With a language delegate attached, reads come from the computed column; without one,
@@ -94,7 +94,7 @@ Partial Public Class RndvStype
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' ToList builds a new list on every call, so adding to it does not attach anything;
             ' use AttachLanguageEntity instead.
@@ -119,7 +119,7 @@ Public Property STYPE As Decimal
       ''' setters store the enum's description.
       ''' </summary>
       <Obsolete()> Public Property ALLOW_MODIFY_STR As String
-Public Property ALLOW_MODIFY As AllowModify
+Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get
@@ -128,7 +128,7 @@ Public Property ALLOW_MODIFY As AllowModify
         End Set
     End Property
       <Obsolete()> Public Property ACTIVE_STR As String
-Public Property ACTIVE As NullableBool 
+Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE 
         Get
             Return EdmFunctions.ConvertNullableBool(Me.ACTIVE_STR)
         End Get
@@ -136,9 +136,9 @@ Public Property ACTIVE As NullableBool
             Me.ACTIVE_STR = value.GetDescription
         End Set
     End Property
-Public Property LC As Nullable(Of Decimal) 
-Public Property LC_VERSION As Nullable(Of Decimal) 
-Public Property SS As Nullable(Of Decimal) 
+Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC 
+Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION 
+Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS 
       <Obsolete()> Public Property RELEVANT_TO_REG_ROLLUP_STR As String
  Public Property RELEVANT_TO_REG_ROLLUP As NullableBool 
         Get
@@ -148,11 +148,11 @@ Public Property SS As Nullable(Of Decimal)
             Me.RELEVANT_TO_REG_ROLLUP_STR = value.GetDescription
         End Set
     End Property
-Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) 
-Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) 
-Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) 
+Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM 
+Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL 
+Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED 
       <Obsolete()> Public Property TRANSFERRED_STR As String
-Public Property TRANSFERRED As NullableBool 
+Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED 
         Get
             Return EdmFunctions.ConvertNullableBool(Me.TRANSFERRED_STR)
         End Get
@@ -194,7 +194,7 @@ Public Property WHAT As String Implements IAuditable.WHAT
             mWHAT = arg
         End Set
     End Property
-Public Property WHAT_DESCRIPTION As String 
+Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION 
 Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
     <IgnoreSerialization>

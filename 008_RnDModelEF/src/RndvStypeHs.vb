@@ -11,16 +11,16 @@ Public Class RndvStypeHs
     Implements IEntity, Common.History.IStandardAuditEntity
 
     <EntityKey(1)> Public Property STYPE() As Decimal
-    Public Property WHO As Decimal Implements Common.History.IAuditEntity.WHO
-    Public Property WHO_DESCRIPTION As String Implements Common.History.IAuditEntity.WHO_DESCRIPTION
-    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
+    Public Property WHO As Decimal Implements Common.History.IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
     ''' <summary>
     ''' DateTimeOffset keeps the offset with the time, so entries logged in different zones can
     ''' still be ordered.
     ''' </summary>
-    Public Property LOGDATE As DateTimeOffset Implements Common.History.IAuditEntity.LOGDATE
-    Public Property WHY As String Implements Common.History.IAuditEntity.WHY
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements Common.History.IStandardAuditEntity.WHY
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
     Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
@@ -62,12 +62,12 @@ Public Class RndvSynHs
     Implements IEntity, Common.History.IStandardAuditEntity
 
     <EntityKey(1)> Public Property SY() As Decimal
-    Public Property WHO As Decimal Implements Common.History.IAuditEntity.WHO
-    Public Property WHO_DESCRIPTION As String Implements Common.History.IAuditEntity.WHO_DESCRIPTION
-    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
-    Public Property LOGDATE As DateTimeOffset Implements Common.History.IAuditEntity.LOGDATE
-    Public Property WHY As String Implements Common.History.IAuditEntity.WHY
+    Public Property WHO As Decimal Implements Common.History.IStandardAuditEntity.WHO
+    Public Property WHO_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHAT As String Implements Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property LOGDATE As DateTimeOffset Implements Common.History.IStandardAuditEntity.LOGDATE
+    Public Property WHY As String Implements Common.History.IStandardAuditEntity.WHY
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
     Public Property DETAILS As String Implements Common.History.IStandardAuditEntity.DETAILS
@@ -158,7 +158,7 @@ Public Class RndvTkDetailsSql
     ''' Code working through IEntityWithSQLValue sees this text as SQLVALUE, while code that
     ''' maps by name sees SQLTEXT.
     ''' </summary>
-    Public Property SQLTEXT As String Implements IEntityWithSQLValue.SQLVALUE
+    Public Property SQLTEXT As String Implements IEntityWithSQLValue.SQLTEXT
     Public Property LY As Decimal?
     Public Property LY_VERSION As Decimal?
     ''' <summary>
@@ -168,21 +168,21 @@ Public Class RndvTkDetailsSql
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT, Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(value As String)
             ' Once WHAT holds the ENTITY_DETAILS_NEW description, later assignments are
             ' ignored, so a mapper copying WHAT onto this entity cannot replace that value.
-            If mWHAT <> Enums.What.ENTITY_DETAILS_NEW.GetDescription Then
+            If mWHAT <> Common.Enums.What.ENTITY_DETAILS_NEW.GetDescription Then
                 mWHAT = value
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ, Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ, Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History is on by default; set this to False to leave a change out of the audit.
     ''' </summary>

@@ -18,7 +18,7 @@ Public Class RndvSyn
     ''' delegate and reads come from the COMPUTED copy. Without one, MAIN holds the text
     ''' directly.
     ''' </summary>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return SHORT_DESC_COMPUTED
@@ -45,7 +45,7 @@ Public Class RndvSyn
         End Set
     End Property
 
-    Public Property DESCRIPTION As String
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -146,7 +146,7 @@ Public Class RndvSyn
     End Property
     Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
     Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
-    Public Property SS As Nullable(Of Decimal)
+    Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     Private _ACTIVE_STR As String
     <Obsolete>
@@ -186,7 +186,7 @@ Public Class RndvSyn
     ''' description.
     ''' </summary>
     <IgnoreSerialization>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -196,7 +196,7 @@ Public Class RndvSyn
     End Property
     Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
-    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset)
+    Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset) Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _TRANSFERRED_STR As String
     <Obsolete>
@@ -209,7 +209,7 @@ Public Class RndvSyn
         End Set
     End Property
     <IgnoreSerialization>
-    Public Property TRANSFERRED As NullableBool
+    Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
         Get
             Return EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
         End Get
@@ -245,7 +245,7 @@ Public Class RndvSyn
     Public Overridable Property RndvLc As RndvLc
 
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             ' The list is created on first access, so callers always receive a list, never
             ' Nothing, and all callers share the same instance.
@@ -257,7 +257,7 @@ Public Class RndvSyn
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -270,9 +270,9 @@ Public Class RndvSyn
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Overridable Property RndvRegSyn As ICollection(Of RndvRegSyn)
     Public Overridable Property RndvCompSyn As ICollection(Of RndvCompSyn)
@@ -281,7 +281,7 @@ Public Class RndvSyn
     ''' This starts True on every new instance.
     ''' </summary>
     Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.History.IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -97,8 +97,9 @@ Public Partial Class RndvTk
 
     Public Property TK_TP As String
 
+    Public Property TK As Decimal
     <EntityKey(2)>
-    Public Property ID As Decimal Implements IEKNumId.ID
+    Public Property ID As Decimal Implements IEKNumId.ID, IConfEntityWithNumericId.ID
         Get
             ' ID has no storage of its own; it reads and writes _TK.
             Return _TK
@@ -108,7 +109,7 @@ Public Partial Class RndvTk
         End Set
     End Property
 
-    Public Property VERSION As Decimal Implements IHasConfigurableVersion.VERSION
+    Public Property VERSION As Decimal Implements IHasConfigurableVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
 
     Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
@@ -140,7 +141,7 @@ Public Partial Class RndvTk
     Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
     Private _LOG_HS_STR As String
-    <Obsolete> Public Property LOG_HS_STR As String Implements IAuditable.LOG_HS_STR
+    <Obsolete> Public Property LOG_HS_STR As String
         Get
             Return _LOG_HS_STR
         End Get
@@ -148,7 +149,7 @@ Public Partial Class RndvTk
             _LOG_HS_STR = value
         End Set
     End Property
-    Public Property LOG_HS As NullableBool Implements IAuditable.LOG_HS
+    Public Property LOG_HS As NullableBool
         Get
             ' The flag is kept as text in LOG_HS_STR. The getter converts that text and the setter
             ' stores the enum's description, so both go through the same column.
@@ -160,7 +161,7 @@ Public Partial Class RndvTk
     End Property
 
     Private _ALLOW_MODIFY_STR As String
-    <Obsolete> Public Property ALLOW_MODIFY_STR As String Implements IAuditable.ALLOW_MODIFY_STR
+    <Obsolete> Public Property ALLOW_MODIFY_STR As String
         Get
             Return _ALLOW_MODIFY_STR
         End Get
@@ -168,7 +169,7 @@ Public Partial Class RndvTk
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY As AllowModify Implements IAuditable.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -178,7 +179,7 @@ Public Partial Class RndvTk
     End Property
 
     Private _ACTIVE_STR As String
-    <Obsolete> Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+    <Obsolete> Public Property ACTIVE_STR As String
         Get
             Return _ACTIVE_STR
         End Get
@@ -214,7 +215,7 @@ Public Partial Class RndvTk
         End Set
     End Property
     Private _TRANSFERRED_STR As String
-    <Obsolete> Public Property TRANSFERRED_STR As String Implements ITransferableEntityWithVersioning.TRANSFERRED_STR
+    <Obsolete> Public Property TRANSFERRED_STR As String
         Get
             Return _TRANSFERRED_STR
         End Get
@@ -230,9 +231,9 @@ Public Partial Class RndvTk
             TRANSFERRED_STR = EnumExtensions.GetDescription(value)
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal Implements ITransferableEntityWithVersioning.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
     Public Property SQLTEXT As String
-    Public Property US As Nullable(Of Decimal) Implements IAssignableToWorkspace.US
+    Public Property US As Nullable(Of Decimal)
 
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
@@ -244,7 +245,7 @@ Public Partial Class RndvTk
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasConfHistory.WHAT
+    Public Property WHAT As String Implements IHasConfHistory.WHAT, IAuditable.WHAT
         Set
             ' Once WHAT holds the description of What.Unchanged, every later assignment is
             ' ignored, so that marker cannot be overwritten on this instance.
@@ -255,11 +256,11 @@ Public Partial Class RndvTk
             Return mWHAT
         End Get
     End Property
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             ' The entity serves as its own audit source.

@@ -77,6 +77,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Public Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
     ''' <summary>
     ''' Whether this delegate is set decides, per instance, if localizable properties use the
     ''' language rows or the main columns.
@@ -95,7 +96,7 @@ Partial Public Class RndvTkDetails
     ''' Returns a new list, so adding to it does not change RndvTkDetailsLang; use
     ''' AttachLanguageEntity for that.
     ''' </summary>
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             Return Me.RndvTkDetailsLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList()
         End Get
@@ -112,6 +113,7 @@ Partial Public Class RndvTkDetails
         End If
     End Sub
 
+    Private _TK As Decimal
     ''' <summary>
     ''' The key is made of TK, VERSION, COL_ID and SEQ, ordered by their EntityKey numbers.
     ''' </summary>
@@ -125,6 +127,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal
         Get
@@ -135,6 +138,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _COL_ID As String
     <EntityKey(3)>
     Public Property COL_ID As String
         Get
@@ -145,6 +149,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _COL_TP As String
     Public Property COL_TP As String
         Get
             Return _COL_TP
@@ -154,6 +159,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DSP_TITLE_COMPUTED As String
     ''' <summary>
     ''' Using this raw column gives a compiler warning; DSP_TITLE chooses between it and
     ''' DSP_TITLE_MAIN.
@@ -168,6 +174,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DSP_TITLE_MAIN As String
     <Obsolete()>
     Public Property DSP_TITLE_MAIN As String
         Get
@@ -178,6 +185,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _SEQ As Decimal
     <EntityKey(7)>
     Public Property SEQ As Decimal
         Get
@@ -188,6 +196,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _ORDER_NR As Decimal
     Public Property ORDER_NR As Decimal
         Get
             Return _ORDER_NR
@@ -197,6 +206,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _OPERAT As String
     Public Property OPERAT As String
         Get
             Return _OPERAT
@@ -206,6 +216,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DEF_VAL_COMPUTED As String
     <Obsolete()>
     Public Property DEF_VAL_COMPUTED As String
         Get
@@ -216,6 +227,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DEF_VAL_MAIN As String
     <Obsolete()>
     Public Property DEF_VAL_MAIN As String
         Get
@@ -226,6 +238,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _HIDDEN_STR As String
     ''' <summary>
     ''' Stored text form of HIDDEN; the other _STR columns below follow the same pattern with
     ''' their typed wrappers.
@@ -253,6 +266,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _IS_PROTECTED_STR As String
     <Obsolete()>
     Public Property IS_PROTECTED_STR As String
         Get
@@ -272,6 +286,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _MANDATORY_STR As String
     <Obsolete()>
     Public Property MANDATORY_STR As String
         Get
@@ -291,6 +306,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _COL_ASC As String
     Public Property COL_ASC As String
         Get
             Return _COL_ASC
@@ -300,6 +316,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DSP_LEN As Nullable(Of Decimal)
     Public Property DSP_LEN As Nullable(Of Decimal)
         Get
             Return _DSP_LEN
@@ -309,6 +326,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _VALUE_LIST_TP_STR As String
     <Obsolete()>
     Public Property VALUE_LIST_TP_STR As String
         Get
@@ -331,6 +349,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _OPERAT_PROTECT As String
     Public Property OPERAT_PROTECT As String
         Get
             Return _OPERAT_PROTECT
@@ -340,6 +359,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _DSP_TP_STR As String
     <Obsolete()>
     Public Property DSP_TP_STR As String
         Get
@@ -359,6 +379,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _MIN_NR_CHAR As Decimal
     Public Property MIN_NR_CHAR As Decimal
         Get
             Return _MIN_NR_CHAR
@@ -368,6 +389,7 @@ Partial Public Class RndvTkDetails
         End Set
     End Property
 
+    Private _USE_MULTI_LANG_STR As String
     <Obsolete()>
     Public Property USE_MULTI_LANG_STR As String
         Get
@@ -389,6 +411,7 @@ Partial Public Class RndvTkDetails
             USE_MULTI_LANG_STR = value.GetDescription()
         End Set
     End Property
+    Private _mWHAT As String
     Private Property mWHAT As String
         Get
             Return _mWHAT
@@ -427,6 +450,7 @@ Partial Public Class RndvTkDetails
         End Get
     End Property
 
+    Public Property RndvTkDetailsSql As RndvTkDetailsSql
     Public Overridable Property SqlNavigationProperty As RndvTkDetailsSql Implements Common.Interfaces.IHasSqlEntity(Of RndvTkDetailsSql).SqlNavigationProperty
         Get
             Return _RndvTkDetailsSql
@@ -435,6 +459,7 @@ Partial Public Class RndvTkDetails
             _RndvTkDetailsSql = value
         End Set
     End Property
+    Private _RndvTkDetailsLang As ICollection(Of RndvTkDetailsLang)
     Public Overridable Property RndvTkDetailsLang As ICollection(Of RndvTkDetailsLang)
         Get
             Return _RndvTkDetailsLang

@@ -27,7 +27,7 @@ Public Class RndvTkLang
         End Set
     End Property
 #Region "Parent Entity"
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvTk
         End Get
@@ -48,7 +48,7 @@ Public Class RndvTkLang
     Public Property SHORT_DESC As String
     Public Property DESCRIPTION As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -60,9 +60,9 @@ Public Class RndvTkLang
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
     Public Overrides Function ToString() As String
@@ -102,7 +102,7 @@ Public Class RndvTkDetailsLang
         End Set
     End Property
 #Region "Parent Entity"
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvTkDetails
         End Get
@@ -122,7 +122,7 @@ Public Class RndvTkDetailsLang
     Public Property DSP_TITLE As String
     Public Property DEF_VAL As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -133,9 +133,9 @@ Public Class RndvTkDetailsLang
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 

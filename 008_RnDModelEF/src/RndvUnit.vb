@@ -114,7 +114,7 @@ Public Class RndvUnit
 
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -126,12 +126,12 @@ Public Class RndvUnit
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.History.IAuditable.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

@@ -19,6 +19,7 @@ Partial Public Class RndvUpAu
         Me.RndvUpAuLang = New HashSet(Of RndvUpAuLang)()
     End Sub
 
+    Private _VALUE_COMPUTED_TEMP As String
     ''' <summary>
     ''' Returned by VALUE while a language delegate is set; VALUE writes it directly without
     ''' touching VALUE_COMPUTED.
@@ -32,7 +33,7 @@ Partial Public Class RndvUpAu
         End Set
     End Property
     <IgnoreTrack()>
-    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -67,6 +68,7 @@ Partial Public Class RndvUpAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
     <IgnoreSerialization()>
     Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -80,7 +82,7 @@ Partial Public Class RndvUpAu
     ''' <summary>
     ''' Returns a copy; changes to it do not reach RndvUpAuLang.
     ''' </summary>
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             Return Me.RndvUpAuLang.Cast(Of Common.Interfaces.ILanguageEntity).ToList()
         End Get
@@ -96,11 +98,12 @@ Partial Public Class RndvUpAu
     End Sub
 
 
+    Public Property UP As Decimal
     ''' <summary>
     ''' Key together with VERSION and AUSEQ; stored in _UP.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IGetRootIdentity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.IGetRootIdentity.ROOT_PARENT_ID, Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _UP
         End Get
@@ -109,6 +112,7 @@ Partial Public Class RndvUpAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     <EntityKey(2)>
     Public Property VERSION As Decimal Implements Common.Interfaces.IHasVersion.VERSION
         Get
@@ -120,9 +124,10 @@ Partial Public Class RndvUpAu
     End Property
 
     Public Property AU As Decimal Implements Common.Interfaces.IAttributeEntity.AU
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     <EntityKey(8)>
-    Public Property AUSEQ As Decimal Implements Common.Interfaces.IHasAttributeKey.AUSEQ
+    Public Property AUSEQ As Decimal Implements Common.Interfaces.IHasAttributeKey.AUSEQ, IAttributeEntityWithoutRootId.AUSEQ
+    Private _VALUE_COMPUTED As String
     <Obsolete()>
     Public Property VALUE_COMPUTED As String Implements Common.Interfaces.IHasLocalizableEntity.VALUE_COMPUTED
         Get
@@ -135,6 +140,7 @@ Partial Public Class RndvUpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete()>
     Public Property VALUE_MAIN As String Implements Common.Interfaces.IHasLocalizableEntity.VALUE_MAIN
         Get
@@ -145,6 +151,7 @@ Partial Public Class RndvUpAu
         End Set
     End Property
 
+    Private _mWHAT As String
     Private Property mWHAT As String
         Get
             Return _mWHAT
@@ -177,6 +184,7 @@ Partial Public Class RndvUpAu
         End Get
     End Property
 
+    Private _RndvUp As RndvUp
     Public Overridable Property RndvUp As RndvUp
         Get
             Return _RndvUp
@@ -186,6 +194,7 @@ Partial Public Class RndvUpAu
         End Set
     End Property
     Public Overridable Property RndvAu As RndvAu
+    Private _RndvUpAuLang As ICollection(Of RndvUpAuLang)
     Public Overridable Property RndvUpAuLang As ICollection(Of RndvUpAuLang)
         Get
             Return _RndvUpAuLang

@@ -25,7 +25,7 @@ Public Class RndvUpAuLang
         End Set
     End Property
 #Region "Parent Entity"
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity, ILanguageEntity.ParentEntity
         Get
             Return RndvUpAu
         End Get

@@ -217,7 +217,7 @@ Public Class RndvUs
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+  Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -230,10 +230,10 @@ Public Class RndvUs
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements IEntityWithLifecycle.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IEntityWithLifecycle.EV_SEQ
+  Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
   ''' <summary>
   ''' History is recorded by default. Set this to False to stop auditing this instance.

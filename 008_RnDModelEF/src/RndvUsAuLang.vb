@@ -25,7 +25,7 @@ Public Class RndvUsAuLang
         End Set
     End Property
 #Region "Parent Entity"
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity, ILanguageEntity.ParentEntity
         Get
             Return RndvUsAu
         End Get

@@ -63,7 +63,7 @@ Public Class RndvWf
 
 #Region "IHasLanguageEntity"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The mapping pairs each language property of this entity with the matching
             ' property on the type's language entity. The dictionary argument is built on
@@ -73,7 +73,7 @@ Public Class RndvWf
     End Property
 
     <IgnoreTrack>
-    Public Property WF_TP_SHORT_DESC As String Implements IHasDescriptions.WF_TP_SHORT_DESC
+    Public Property WF_TP_SHORT_DESC As String
         Get
             ' While a language delegate is attached, reads return the computed value rather
             ' than the main column, so the caller sees the text for the active language.
@@ -234,7 +234,7 @@ Public Class RndvWf
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' The value is stored as the enum's description string. Assigning ALLOW_MODIFY_STR
             ' directly must use the same form to read back correctly.
@@ -349,13 +349,13 @@ Public Class RndvWf
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Used in audit to identify if to enable trace and audit of the entity <br/>
     ''' True if history is enabled for the entity, False otherwise
     ''' </summary>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
     <IgnoreSerialization>
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -37,7 +37,7 @@ Public Class RndvWfAc
         End Set
     End Property
 
-    Public Property AccessRight As Common.Enums.AccessRight
+    Public Property AccessRight As Common.Enums.AccessRight Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             ' Parsed from the stored string on every read.
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)

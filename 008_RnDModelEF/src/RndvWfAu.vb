@@ -36,7 +36,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
 
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property [VALUE] As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property [VALUE] As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads come from the cached value rather than
             ' VALUE_MAIN, so they return whatever was last assigned or loaded.
@@ -98,6 +98,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
 
 #Region "Custom Properties"
 
+    Public Property WF As Decimal
     ''' <summary>
     ''' Alias for _WF, and acts as the first entity key component.
     ''' </summary>
@@ -113,8 +114,9 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
 
     Public Property AU As Decimal Implements Common.Interfaces.IAttributeEntity.AU
     Public Property AU_VERSION As Decimal Implements Common.Interfaces.IAttributeEntity.AU_VERSION
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String
         Get
@@ -125,6 +127,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
         End Set
     End Property
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String
         Get
@@ -139,7 +142,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements Common.Interfaces.IAttributeEntity.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -152,9 +155,9 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IAttributeEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IAttributeEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 #End Region
 
 #Region "History"

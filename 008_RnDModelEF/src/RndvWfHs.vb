@@ -38,7 +38,7 @@ Public Class RndvWfHs
     ''' Nullable and outside the audit interface, so code that uses only IStandardAuditEntity never
     ''' sees it.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -191,7 +191,7 @@ Public Class RndvWfIc
     End Property
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, the value comes from the COMPUTED field, which
             ' holds the last assigned value. Without one, it comes from the MAIN column.
@@ -425,7 +425,7 @@ Public Class RndvWfIc
         End Set
     End Property
 
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             ' Stored as the AllowModify description string and converted back on each read.
             Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
@@ -558,7 +558,7 @@ Public Class RndvWfIc
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ILifecycleTabAbleEntity.WHAT
+    Public Property WHAT As String Implements ILifecycleTabAbleEntity.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -571,11 +571,11 @@ Public Class RndvWfIc
         'NOTE: Should not be updated!
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements ILifecycleTabAbleEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements ILifecycleTabAbleEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' True for every new instance unless a caller turns it off.

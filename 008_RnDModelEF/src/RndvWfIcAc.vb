@@ -22,8 +22,8 @@ Public Class RndvWfIcAc
     <EntityKey(3)>
     Public Property ICNODE As Decimal
 
-    Public Property UP As Decimal Implements IAccess.UP
-    Public Property US As Decimal Implements IAccess.US
+    Public Property UP As Decimal Implements IAccess.UP, IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccess.US, IAccessRightEntity.US
 
     Private _AR_STR As String
 

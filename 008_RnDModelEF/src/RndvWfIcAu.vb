@@ -37,7 +37,7 @@ Partial Public Class RndvWfIcAu
 #End Region
 
 #Region "IHasLocalizableValue"
-  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
       ' Cached per type name, mapping a translation's VALUE to the parent attribute's
       ' DEFAULT_VALUE for fallback.
@@ -54,7 +54,7 @@ Partial Public Class RndvWfIcAu
   Private Property VALUE_COMPUTED_TEMP As String
 
   Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
-  Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       Dim result As String
       ' While a language delegate is attached, the value last set or loaded is returned, not
@@ -94,6 +94,7 @@ Partial Public Class RndvWfIcAu
     End Get
   End Property
 
+  Public Property AddLanguageInstanceDelegate As AddLanguageInstance
   <IgnoreSerialization>
   Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
     Get
@@ -117,10 +118,11 @@ Partial Public Class RndvWfIcAu
 #End Region
 
 #Region "IAttributeEntity"
+  Public Property WF As Decimal
   ''' <summary>
   ''' Alias for the backing field _WF; first part of the key.
   ''' </summary>
-  <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal
+  <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     Get
       Return _WF
     End Get
@@ -132,10 +134,11 @@ Partial Public Class RndvWfIcAu
   <EntityKey(3)> Public Property ICNODE As Decimal
 #End Region
 
-  Public Property AU As Decimal
-  Public Property AU_VERSION As Decimal
-  Public Property AUSEQ As Decimal
+  Public Property AU As Decimal Implements IAttributeEntityBase.AU
+  Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+  Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
+  Private _VALUE_COMPUTED As String
   <Obsolete>
   Public Property VALUE_COMPUTED As String
     Protected Set(value As String)
@@ -147,6 +150,7 @@ Partial Public Class RndvWfIcAu
       Return _VALUE_COMPUTED
     End Get
   End Property
+  Private _VALUE_MAIN As String
   <Obsolete>
   Public Property VALUE_MAIN As String
     Protected Set(value As String)
@@ -158,7 +162,7 @@ Partial Public Class RndvWfIcAu
   End Property
 
   Private Property mWHAT As String
-  Public Property WHAT As String Implements IEntity.WHAT
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -169,9 +173,9 @@ Partial Public Class RndvWfIcAu
       End If
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal
-  Public Property EV_SEQ As Decimal
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
   Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get
@@ -179,9 +183,9 @@ Partial Public Class RndvWfIcAu
     End Get
   End Property
 
-  Public Overridable Property RndvAu As RndvAu Implements IAttributeEntity.RndvAu
+  Public Overridable Property RndvAu As RndvAu
   Public Overridable Property RndvWfIcAuLang As ICollection(Of RndvWfIcAuLang)
-  Public Overridable Property RndvWfIc As RndvWfIc Implements IAttributeEntity.RndvWfIc
+  Public Overridable Property RndvWfIc As RndvWfIc
 
 #Region "Custom attributes"
 #End Region

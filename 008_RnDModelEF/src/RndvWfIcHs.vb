@@ -41,7 +41,7 @@ Public Class RndvWfIcHs
     ''' <summary>
     ''' Nullable and outside the audit interface.
     ''' </summary>
-    Public Property LANG_ID As Decimal?
+    Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

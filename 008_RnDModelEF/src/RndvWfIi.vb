@@ -36,7 +36,7 @@ Public Class RndvWfIi
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IErrorRules.WHAT
+    Public Property WHAT As String Implements IErrorRules.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -46,10 +46,10 @@ Public Class RndvWfIi
             If mWHAT <> Global.RnD.Common.Enums.What.IS_NOT_AVL_OR_DELETED.GetDescription Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IErrorRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IErrorRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IErrorRules.EV_SEQ
-    Public Property WHY As String Implements IErrorRules.WHY
+    Public Property WHAT_DESCRIPTION As String Implements IErrorRules.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IErrorRules.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IErrorRules.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHY As String Implements IErrorRules.WHY, IEntityWithComment.WHY
 
 #End Region
 
@@ -82,7 +82,7 @@ Public Class RndvWfIi
 
 #Region "IHasFilterEntity"
 
-    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IFilterableEntity.LOOK_UP_PTR_IE
+    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             ' Reads and writes go straight to RndvIe. RndvIe must be loaded, or a
             ' NullReferenceException is thrown.
@@ -300,7 +300,7 @@ Public Class RndvWfIi
     ''' Without a language delegate, the value comes from the MAIN column. With one, it comes from
     ''' the COMPUTED column.
     ''' </summary>
-    <IgnoreTrack> Public Property II_SHORT_DESC As String Implements IHasLocalizableValue.II_SHORT_DESC_LOCALIZED
+    <IgnoreTrack> Public Property II_SHORT_DESC As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return Me.II_SHORT_DESC_COMPUTED
@@ -335,7 +335,7 @@ Public Class RndvWfIi
 
     <CanBeOverridenAttribute("IEVALUE")>
     <IgnoreTrack>
-    Public Property VALUE As String Implements IHasOverridableLanguageEntity.VALUE, IHasLocalizableValue.VALUE_LOCALIZED
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get
             ' Returns the temp copy, not IIVALUE_COMPUTED, while a language delegate is set.
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
@@ -360,7 +360,7 @@ Public Class RndvWfIi
 
     <CanBeOverriden("DSP_TITLE")>
     <IgnoreTrack>
-    Public Property DSP_TITLE As String Implements IHasOverridableLanguageEntity.DSP_TITLE_LOCALIZED
+    Public Property DSP_TITLE As String
         Get
             ' Without a language delegate, the value comes from DSP_TITLE_MAIN. With one, it comes
             ' from DSP_TITLE_COMPUTED.
@@ -586,7 +586,7 @@ Public Class RndvWfIi
     ''' <summary>
     ''' Stored as ALLOW_MODIFY_STR text, holding the AllowModify description.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -608,7 +608,7 @@ Public Class RndvWfIi
     ''' <summary>
     ''' Stored as ACTIVE_STR text, holding the NullableBool description.
     ''' </summary>
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -619,7 +619,7 @@ Public Class RndvWfIi
 
     Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
     Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
-    Public Property SS As Decimal?
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Public Property CALC_FORMULA As String
     Public Property IDENTIFIER As String

@@ -23,8 +23,8 @@ Public Class RndvWfIiAc
     <EntityKey(5)>
     Public Property IINODE As Decimal
 
-    Public Property UP As Decimal Implements IAccess.UP
-    Public Property US As Decimal Implements IAccess.US
+    Public Property UP As Decimal Implements IAccess.UP, IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccess.US, IAccessRightEntity.US
 
     Private _AR_STR As String
 

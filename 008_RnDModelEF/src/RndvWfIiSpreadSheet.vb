@@ -56,7 +56,7 @@ Partial Public Class RndvWfIiSpreadSheet
     ''' </summary>
     Public Property ID As Decimal Implements ISpreadSheetEntityLink(Of RndvSpreadSheetOp).ID
     Public Overridable Property RndvWfIi As RndvWfIi
-    Public Overridable Property RndvSpreadSheet As RndvSpreadSheetOp Implements ISpreadSheetEntityLink(Of RndvSpreadSheetOp).Sheet
+    Public Overridable Property RndvSpreadSheet As RndvSpreadSheetOp Implements ISpreadSheetEntityLink(Of RndvSpreadSheetOp).RndvSpreadSheet
 #End Region
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -74,44 +74,44 @@ Partial Public Class RndvWfIiSpreadSheetCell
     ''' WF through IINODE fill PRIMARY_KEY_1 to PRIMARY_KEY_5 in this order, so reordering them
     ''' changes which key slot each column fills.
     ''' </summary>
-    Public Property WF As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).PRIMARY_KEY_1
-    Public Property IC As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).PRIMARY_KEY_2
-    Public Property ICNODE As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).PRIMARY_KEY_3
-    Public Property II As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).PRIMARY_KEY_4
-    Public Property IINODE As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).PRIMARY_KEY_5
-    Public Property SS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).SPREADSHEET_ID
-    Public Property WS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).WORKSHEET_ID
+    Public Property WF As Decimal
+    Public Property IC As Decimal
+    Public Property ICNODE As Decimal
+    Public Property II As Decimal
+    Public Property IINODE As Decimal
+    Public Property SS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).SS_ID
+    Public Property WS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).WS_ID
     Public Property ROW_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).ROW_ID
     Public Property ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).ID
-    Public Property BACKGROUND As String
-    Public Property BOLD As String
-    Public Property BORDER_BOTTOM_SIZE As Decimal?
-    Public Property BORDER_BOTTOM_COLOR As String
-    Public Property BORDER_LEFT_SIZE As Decimal?
-    Public Property BORDER_LEFT_COLOR As String
-    Public Property BORDER_TOP_SIZE As Decimal?
-    Public Property BORDER_TOP_COLOR As String
-    Public Property BORDER_RIGHT_SIZE As Decimal?
-    Public Property BORDER_RIGHT_COLOR As String
-    Public Property COLOR As String
-    Public Property EDITOR As String
-    Public Property ENABLE As String
-    Public Property FONT As String
-    Public Property FONT_SIZE As Decimal?
-    Public Property FORMAT As String
-    Public Property FORMULA As String
-    Public Property ITALIC As String
-    Public Property LINK As String
-    Public Property TEXT_ALIGN As String
-    Public Property UNDERLINE As String
-    Public Property VALUE As String
-    Public Property VERTICAL_ALIGN As String
-    Public Property WRAP As String
+    Public Property BACKGROUND As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BACKGROUND
+    Public Property BOLD As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BOLD
+    Public Property BORDER_BOTTOM_SIZE As Decimal? Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_BOTTOM_SIZE
+    Public Property BORDER_BOTTOM_COLOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_BOTTOM_COLOR
+    Public Property BORDER_LEFT_SIZE As Decimal? Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_LEFT_SIZE
+    Public Property BORDER_LEFT_COLOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_LEFT_COLOR
+    Public Property BORDER_TOP_SIZE As Decimal? Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_TOP_SIZE
+    Public Property BORDER_TOP_COLOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_TOP_COLOR
+    Public Property BORDER_RIGHT_SIZE As Decimal? Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_RIGHT_SIZE
+    Public Property BORDER_RIGHT_COLOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).BORDER_RIGHT_COLOR
+    Public Property COLOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).COLOR
+    Public Property EDITOR As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).EDITOR
+    Public Property ENABLE As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).ENABLE
+    Public Property FONT As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).FONT
+    Public Property FONT_SIZE As Decimal? Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).FONT_SIZE
+    Public Property FORMAT As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).FORMAT
+    Public Property FORMULA As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).FORMULA
+    Public Property ITALIC As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).ITALIC
+    Public Property LINK As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).LINK
+    Public Property TEXT_ALIGN As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).TEXT_ALIGN
+    Public Property UNDERLINE As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).UNDERLINE
+    Public Property VALUE As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).VALUE
+    Public Property VERTICAL_ALIGN As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).VERTICAL_ALIGN
+    Public Property WRAP As String Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).WRAP
     ''' <summary>
     ''' Backing field for WHAT, so the setter can check the current value before replacing it.
     ''' </summary>
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -123,7 +123,7 @@ Partial Public Class RndvWfIiSpreadSheetCell
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
 #End Region
@@ -140,7 +140,7 @@ Partial Public Class RndvWfIiSpreadSheetCell
         End Get
     End Property
 #End Region
-    Public Overridable Property RndvSpreadSheetRow As RndvSpreadSheetOpRow Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).Row
+    Public Overridable Property RndvSpreadSheetRow As RndvSpreadSheetOpRow Implements ISpreadSheetCell(Of RndvSpreadSheetOpRow).RndvSpreadSheetRow
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function

@@ -30,7 +30,7 @@ Public Class RndvWfSc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -43,9 +43,9 @@ Public Class RndvWfSc
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>

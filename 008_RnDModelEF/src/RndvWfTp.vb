@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(RnD.Common.Enums.ObjectType.WfTp, Enums.ObjectType.WfTp)>
+<ObjectType(RnD.Common.Enums.ObjectType.WfTp, Common.Enums.ObjectType.WfTp)>
 <HistoryTable(GetType(RndvWfTpHs))>
 <HistoryDetails(GetType(RndvWfTpHsDetails))>
 Partial Public Class RndvWfTp
@@ -36,7 +36,7 @@ Partial Public Class RndvWfTp
   ''' The list is created on first read, so callers never see Nothing. It is kept per instance and
   ''' is not reset by this class.
   ''' </summary>
-  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
     Get
       If mLifeCycleEvaluationPath Is Nothing Then
         mLifeCycleEvaluationPath = New List(Of Decimal?)
@@ -51,7 +51,7 @@ Partial Public Class RndvWfTp
   ''' <summary>
   ''' History recording is on by default for new instances.
   ''' </summary>
-  Public Property EnableHistory As Boolean = True
+  Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
   Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
     Get
       ' The entity acts as its own auditable entity.
@@ -66,7 +66,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use SHORT_DESC instead.)
   ''' </summary>
   <Obsolete>
-  Public Property SHORT_DESC_COMPUTED As String Implements IHasDescriptions.SHORT_DESC_COMPUTED
+  Public Property SHORT_DESC_COMPUTED As String
     Get
       Return _SHORT_DESC_COMPUTED
     End Get
@@ -80,7 +80,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use SHORT_DESC instead.)
   ''' </summary>
   <Obsolete>
-  Public Property SHORT_DESC_MAIN As String Implements IHasDescriptions.SHORT_DESC_MAIN
+  Public Property SHORT_DESC_MAIN As String
     Get
       Return _SHORT_DESC_MAIN
     End Get
@@ -94,7 +94,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use DESCRIPTION instead.)
   ''' </summary>
   <Obsolete>
-  Public Property DESCRIPTION_COMPUTED As String Implements IHasDescriptions.DESCRIPTION_COMPUTED
+  Public Property DESCRIPTION_COMPUTED As String
     Get
       Return _DESCRIPTION_COMPUTED
     End Get
@@ -108,7 +108,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use DESCRIPTION instead.)
   ''' </summary>
   <Obsolete>
-  Public Property DESCRIPTION_MAIN As String Implements IHasDescriptions.DESCRIPTION_MAIN
+  Public Property DESCRIPTION_MAIN As String
     Get
       Return _DESCRIPTION_MAIN
     End Get
@@ -119,18 +119,18 @@ Partial Public Class RndvWfTp
 
   ''' <summary>   System(DB) &gt; EffectiveUserID(impersonated) &gt; SessionUserID	</summary>
   <Filterable>
-  Public Property CREATED_BY As Decimal? Implements IHasAuditableEntity.CREATED_BY
+  Public Property CREATED_BY As Decimal?
 
   ''' <summary> System(DB) </summary>
   <Filterable>
-  Public Property CREATION_DATE As DateTimeOffset? Implements IHasAuditableEntity.CREATION_DATE
+  Public Property CREATION_DATE As DateTimeOffset?
 
   Private _ALLOW_MODIFY_STR As String
   ''' <summary>
   ''' DO NOT USE it directly. (Use ALLOW_MODIFY instead.)
   ''' </summary>
   <Obsolete>
-  Public Property ALLOW_MODIFY_STR As String Implements IDeactivatableEntity.ALLOW_MODIFY_STR
+  Public Property ALLOW_MODIFY_STR As String
     Get
       Return _ALLOW_MODIFY_STR
     End Get
@@ -138,7 +138,7 @@ Partial Public Class RndvWfTp
       _ALLOW_MODIFY_STR = value
     End Set
   End Property
-  Public Property ALLOW_MODIFY As AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       ' The typed value is derived from ALLOW_MODIFY_STR on each read. Setting it stores the
       ' enum's description string in the string column.
@@ -154,7 +154,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use ACTIVE instead.)
   ''' </summary>
   <Obsolete>
-  Public Property ACTIVE_STR As String Implements IDeactivatableEntity.ACTIVE_STR
+  Public Property ACTIVE_STR As String
     Get
       Return _ACTIVE_STR
     End Get
@@ -173,16 +173,16 @@ Partial Public Class RndvWfTp
     End Set
   End Property
 
-  Public Property LC As Decimal? Implements IHasAuditableEntity.LC
-  Public Property LC_VERSION As Decimal? Implements IHasAuditableEntity.LC_VERSION
-  Public Property SS As Decimal? Implements IHasAuditableEntity.SS
+  Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
+  Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
+  Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
   Private _INHERIT_AU_STR As String
   ''' <summary>
   ''' DO NOT USE it directly. (Use INHERIT_AU instead.)
   ''' </summary>
   <Obsolete>
-  Public Property INHERIT_AU_STR As String Implements IEntityWithAttributes.INHERIT_AU_STR
+  Public Property INHERIT_AU_STR As String
     Get
       Return _INHERIT_AU_STR
     End Get
@@ -205,7 +205,7 @@ Partial Public Class RndvWfTp
   ''' DO NOT USE it directly. (Use AR instead.)
   ''' </summary>
   <Obsolete>
-  Public Property AR_STR As String Implements IEntityWithAccessRights.AR_STR
+  Public Property AR_STR As String
     Get
       Return _AR_STR
     End Get
@@ -259,7 +259,7 @@ Partial Public Class RndvWfTp
 
   Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
-  Public Property UNIQUE_ID As Decimal Implements IConfEntityWithNumericId.UNIQUE_ID
+  Public Property UNIQUE_ID As Decimal
 
 #End Region
 
@@ -294,7 +294,7 @@ Partial Public Class RndvWfTp
 
 #Region "What"
 
-  Public Property WHAT As String
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -309,16 +309,16 @@ Partial Public Class RndvWfTp
       Me.mWHAT = value
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 #End Region
 
 #Region "Transaction log and event log"
   '  Transaction/Event log
 
-  Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements IStatusChangingConfigurationEntity.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 

@@ -47,14 +47,14 @@ Public Class RndvWfTpAc
     Private _WF_TP_VERSION As Decimal
 
 
-    Public Property UP As Decimal
-    Public Property US As Decimal
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
     ''' <summary>
     ''' The setter is Protected, so outside code assigns access through AccessRight, which writes
     ''' this string.
     ''' </summary>
     <Obsolete()>
-    Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

@@ -26,7 +26,7 @@ Partial Public Class RndvWfTpIpAu
 
 #Region "Value Computed"
 
-    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             Return VALUE_MAIN
         End Get
@@ -53,14 +53,14 @@ Partial Public Class RndvWfTpIpAu
     <Attributes.IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance _
         Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
-    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' A new list is built on each call, so adding to it does not change
             ' RndvWfTpIpAuLang. Use AttachLanguageEntity instead.
             Return RndvWfTpIpAuLang.Cast(Of Common.Interfaces.ILanguageEntity)().ToList()
         End Get
     End Property
-    Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         ' Nothing is ignored. Any type other than RndvWfTpIpAuLang throws InvalidCastException
         ' at the DirectCast.
         If aLangEntity IsNot Nothing Then
@@ -71,8 +71,9 @@ Partial Public Class RndvWfTpIpAu
 
 #Region "Primary Key"
 
+    Public Property WF_TP As Decimal
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             ' The first key part lives in _WF_TP, and ROOT_PARENT_ID reads and writes that
             ' field.
@@ -100,6 +101,7 @@ Partial Public Class RndvWfTpIpAu
 
 #End Region
 
+    Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String
         Get
@@ -112,6 +114,7 @@ Partial Public Class RndvWfTpIpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete>
     Public Property VALUE_MAIN As String
         Get
@@ -127,9 +130,9 @@ Partial Public Class RndvWfTpIpAu
 
 #Region "Audit"
 
-    Public Property AU As Decimal Implements Common.History.IAuditable.AU
-    Public Property AU_VERSION As Decimal Implements Common.History.IAuditable.AU_VERSION
-    Public Property AUSEQ As Decimal Implements Common.History.IAuditable.AUSEQ
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private Property mWHAT As String
     Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
@@ -146,7 +149,7 @@ Partial Public Class RndvWfTpIpAu
     Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity acts as its own audit record.

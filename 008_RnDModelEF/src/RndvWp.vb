@@ -307,9 +307,9 @@ Public Class RndvWp
 
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' True on every new instance unless a caller sets it otherwise.

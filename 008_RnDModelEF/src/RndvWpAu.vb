@@ -41,7 +41,7 @@ Partial Public Class RndvWpAu
     ''' Work package attribute value
     ''' </summary>
     <KeepOriginalDataAfterEdit>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -93,7 +93,7 @@ Partial Public Class RndvWpAu
     ''' <summary>
     ''' Collection of RndvWpAuLang defined for given work package attribute value (used only for multilingual WPs)
     ''' </summary>
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list, so adding to it does not change RndvWpAuLang. Use
             ' AttachLanguageEntity instead.
@@ -101,7 +101,7 @@ Partial Public Class RndvWpAu
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' Nothing is skipped. Any entity that is not a RndvWpAuLang throws
             ' InvalidCastException.
@@ -122,12 +122,13 @@ Partial Public Class RndvWpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IAttributeEntity.AUD
-    Public Property AU_VERSION As Decimal Implements IAttributeEntity.VERSION
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 #End Region
 
 #Region "Old Properties"
+    Private _VALUE_COMPUTED As String
     ''' <summary>
     ''' Work package attribute value as string
     ''' </summary>
@@ -143,6 +144,7 @@ Partial Public Class RndvWpAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     ''' <summary>
     ''' Work package attribute value in proper (native) data format
     ''' </summary>
@@ -162,7 +164,7 @@ Partial Public Class RndvWpAu
     ''' </summary>
     ''' <returns></returns>
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -175,11 +177,11 @@ Partial Public Class RndvWpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

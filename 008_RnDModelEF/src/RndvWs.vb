@@ -74,7 +74,7 @@ Public Class RndvWs
                 ' under a name is kept, and later calls get that one back. The mapping ties the
                 ' workspace language columns to the matching columns of the workspace type's
                 ' language entity: WT_SHORT_DESC to SHORT_DESC, and DESCRIPTION to DESCRIPTION.
-                Return MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name,
+                Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name,
                                                      New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
                        {GetType(RndvWsLang).GetProperty(NameOf(RndvWsLang.WT_SHORT_DESC)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.SHORT_DESC))},
                        {GetType(RndvWsLang).GetProperty(NameOf(RndvWsLang.DESCRIPTION)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.DESCRIPTION))}
@@ -108,7 +108,7 @@ Public Class RndvWs
                     ' In language mode the write goes through the delegate to the language rows
                     ' instead of the main column. Single throws unless the cached localizable
                     ' properties for RndvWs contain exactly one entry named WT_SHORT_DESC.
-                    UpdateLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvWs)).Single(Function(x) x.Name = NameOf(WT_SHORT_DESC)), value, Me)
+                    UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvWs)).Single(Function(x) x.Name = NameOf(WT_SHORT_DESC)), value, Me)
                 End If
                 ' This runs in both modes, after the store. In language mode the getter returns
                 ' this computed value, so a read right after a write returns the written value
@@ -118,7 +118,7 @@ Public Class RndvWs
         End Property
 
         <IgnoreTrack>
-        Public Property DESCRIPTION As String Implements IHasLanguageEntity.DESCRIPTION
+        Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
             Get
                 If UpdateLanguageInstanceDelegate Is Nothing Then
                     Return DESCRIPTION_MAIN
@@ -137,7 +137,7 @@ Public Class RndvWs
                 Else
                     ' Same routing as WT_SHORT_DESC. Single throws unless exactly one localizable
                     ' property named DESCRIPTION is registered for RndvWs.
-                    UpdateLanguageInstanceDelegate.Invoke(MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvWs)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
+                    UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvWs)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
                 End If
                 ' This runs in both modes, so a read in language mode returns the value just
                 ' written.
@@ -319,11 +319,11 @@ Public Class RndvWs
 
         Public Property WS_CLASS As String
 
-        Public Property LC As Nullable(Of Decimal) Implements IHasLifeCycle.LC
+        Public Property LC As Nullable(Of Decimal) Implements IHasLifeCycle.LC, IEntityWithLifecycle.LC
 
-        Public Property LC_VERSION As Nullable(Of Decimal) Implements IHasLifeCycle.LC_VERSION
+        Public Property LC_VERSION As Nullable(Of Decimal) Implements IHasLifeCycle.LC_VERSION, IEntityWithLifecycle.LC_VERSION
 
-        Public Property SS As Nullable(Of Decimal) Implements IHasStatus.SS
+        Public Property SS As Nullable(Of Decimal) Implements IHasStatus.SS, IEntityWithLifecycle.SS
 
         Private _WS_VALUE As String
 
@@ -331,7 +331,7 @@ Public Class RndvWs
         ''' SHORT_DESC is backed by _WS_VALUE. It is not localized, unlike WT_SHORT_DESC.
         ''' </summary>
         <Filterable>
-        Public Property SHORT_DESC As String
+        Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
             Get
                 Return _WS_VALUE
             End Get
@@ -421,7 +421,7 @@ Public Class RndvWs
             End Set
         End Property
 
-        Public Property ALLOW_MODIFY As AllowModify Implements IDeactivatableEntity.ALLOW_MODIFY
+        Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
             Get
                 Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
             End Get
@@ -513,7 +513,7 @@ Public Class RndvWs
         Private Property mWHAT As String
 
         <NotMapped>
-        Public Property WHAT As String Implements IEntityWithLifecycle.WHAT
+        Public Property WHAT As String Implements Common.History.IAuditable.WHAT
             Get
                 Return mWHAT
             End Get
@@ -521,13 +521,13 @@ Public Class RndvWs
                 ' Once WHAT holds the ApprovalObject description, every later assignment is
                 ' ignored. Callers cannot overwrite or clear that marker through this setter.
                 ' Before that, any value, including Nothing, is accepted.
-                If mWHAT <> Enums.What.ApprovalObject.GetDescription Then
+                If mWHAT <> Common.Enums.What.ApprovalObject.GetDescription Then
                     mWHAT = value
                 End If
             End Set
         End Property
 
-        Public Property WHAT_DESCRIPTION As String Implements IEntityWithLifecycle.WHAT_DESCRIPTION
+        Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
         Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
         Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ

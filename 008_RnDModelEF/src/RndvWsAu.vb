@@ -66,7 +66,7 @@ Partial Public Class RndvWsAu
     ''' <summary>
     ''' Gets the attribute language map for localization.
     ''' </summary>
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Keyed by the runtime type name. The dictionary argument is built on every call, but
             ' only the first one stored under that name is kept. It maps this entity's VALUE to
@@ -86,7 +86,7 @@ Partial Public Class RndvWsAu
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-    Public Property VALUE As String Implements IHasOverridableLanguageEntity.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a delegate the write goes elsewhere, so the read must come from the cached copy
             ' and not from VALUE_MAIN.
@@ -121,6 +121,7 @@ Partial Public Class RndvWsAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -158,11 +159,12 @@ Partial Public Class RndvWsAu
 
 #Region "Composite PK"
 
+    Public Property WS As Decimal
     ''' <summary>
     ''' The only key part here; it reads and writes the _WS backing field.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WS
         End Get
@@ -180,8 +182,9 @@ Partial Public Class RndvWsAu
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
 #Region "Summary"
+    Private _VALUE_COMPUTED As String
     ''' <summary>è un campo calcolato che contiene il valore dell'awu di primo livello</summary>
-    <Obsolete> Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    <Obsolete> Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -191,8 +194,9 @@ Partial Public Class RndvWsAu
             VALUE_COMPUTED_TEMP = value
         End Set
     End Property
+    Private _VALUE_MAIN As String
     ''' <summary> è un campo calcolato che contiene il valore originale dell'awu di primo livello</summary>
-    <Obsolete> Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    <Obsolete> Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -214,7 +218,7 @@ Partial Public Class RndvWsAu
     ''' <returns>
     ''' Se non è impostato torna il descrittivo del Cosa.
     ''' </returns>
-    Public Property WHAT As String Implements IHasLocalizableValue.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -225,17 +229,17 @@ Partial Public Class RndvWsAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasLocalizableValue.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
 
     ''' <summary>
     ''' Contatore che identifica RENDEVOUZ.TR
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal
 
     ''' <summary>
     ''' il numero progressivo di evento di quel modello di tabella 
     ''' </summary>
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal
 
     ''' <summary>
     ''' Specifies if history should be active; default set to TRUE
@@ -255,7 +259,7 @@ Partial Public Class RndvWsAu
 #Region "Navigation Proprerty"
     Public Overridable Property RndvWs As RndvWs
 
-    Public Overridable Property RndvAu As RndvAu Implements IHasParentLanguageEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overridable Property RndvWsAuLang As Generic.ICollection(Of RndvWsAuLang)
 

@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryDetails(GetType(RndvWsIcHsDetails))>
 Public Class RndvWsIc
     Inherits BaseEntity
-    Implements Interfaces.IEventRules, Interfaces.IInfoCardEntity, Interfaces.IUiSynchronizable, Interfaces.IEntityWithAccessRights, Interfaces.IHasLanguageEntity, Interfaces.IHasOverridableLanguageEntity, Interfaces.IHasParentLanguageEntity, Interfaces.IHasNodeNumber, Interfaces.IEntityWithLifecycle, Common.History.IAuditable, Interfaces.IHasAuditableEntity, Interfaces.IDeactivatableEntity, Interfaces.IStatusChangingEntity, Interfaces.IEntityWithLastComment
+    Implements Common.Interfaces.IEventRules, Common.Interfaces.IInfoCardEntity, Common.Interfaces.IUiSynchronizable, Common.Interfaces.IEntityWithAccessRights, Common.Interfaces.IHasLanguageEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IHasNodeNumber, Common.Interfaces.IEntityWithLifecycle, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IDeactivatableEntity, Common.Interfaces.IStatusChangingEntity, Common.Interfaces.IEntityWithLastComment
 
     Private mLifeCycleEvaluationPath As List(Of Decimal?)
 
@@ -34,7 +34,7 @@ Public Class RndvWsIc
     ''' The explicit interface members forward to the public properties, so interface writes get the
     ''' same whitespace handling and language routing.
     ''' </summary>
-    Private Property IInfoCardEntity_DESCRIPTION As String Implements Interfaces.IInfoCardEntity.DESCRIPTION
+    Private Property IInfoCardEntity_DESCRIPTION As String Implements Common.Interfaces.IInfoCardEntity.DESCRIPTION
         Get
             Return DESCRIPTION
         End Get
@@ -43,7 +43,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_DSP_TITLE As String Implements Interfaces.IInfoCardEntity.DSP_TITLE
+    Private Property IInfoCardEntity_DSP_TITLE As String Implements Common.Interfaces.IInfoCardEntity.DSP_TITLE
         Get
             Return DSP_TITLE
         End Get
@@ -52,7 +52,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_IC_SHORT_DESC As String Implements Interfaces.IInfoCardEntity.IC_SHORT_DESC
+    Private Property IInfoCardEntity_IC_SHORT_DESC As String Implements Common.Interfaces.IInfoCardEntity.IC_SHORT_DESC
         Get
             Return IC_SHORT_DESC
         End Get
@@ -61,7 +61,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_LOG_HS As NullableBool Implements Interfaces.IInfoCardEntity.LOG_HS
+    Private Property IInfoCardEntity_LOG_HS As NullableBool Implements Common.Interfaces.IInfoCardEntity.LOG_HS
         Get
             Return LOG_HS
         End Get
@@ -70,7 +70,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_MANUALLY_ADDED As NullableBool Implements Interfaces.IInfoCardEntity.MANUALLY_ADDED
+    Private Property IInfoCardEntity_MANUALLY_ADDED As NullableBool Implements Common.Interfaces.IInfoCardEntity.MANUALLY_ADDED
         Get
             Return MANUALLY_ADDED
         End Get
@@ -79,7 +79,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_HIDDEN As ThreeState Implements Interfaces.IInfoCardEntity.HIDDEN
+    Private Property IInfoCardEntity_HIDDEN As ThreeState Implements Common.Interfaces.IInfoCardEntity.HIDDEN
         Get
             Return HIDDEN
         End Get
@@ -88,7 +88,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_IS_PROTECTED As ThreeState Implements Interfaces.IInfoCardEntity.IS_PROTECTED
+    Private Property IInfoCardEntity_IS_PROTECTED As ThreeState Implements Common.Interfaces.IInfoCardEntity.IS_PROTECTED
         Get
             Return IS_PROTECTED
         End Get
@@ -97,7 +97,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_WINSIZE_Y As Decimal Implements Interfaces.IInfoCardEntity.WINSIZE_Y
+    Private Property IInfoCardEntity_WINSIZE_Y As Decimal Implements Common.Interfaces.IInfoCardEntity.WINSIZE_Y
         Get
             Return WINSIZE_Y
         End Get
@@ -106,7 +106,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_WINSIZE_X As Decimal Implements Interfaces.IInfoCardEntity.WINSIZE_X
+    Private Property IInfoCardEntity_WINSIZE_X As Decimal Implements Common.Interfaces.IInfoCardEntity.WINSIZE_X
         Get
             Return WINSIZE_X
         End Get
@@ -115,7 +115,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_IC_CLASS As String Implements Interfaces.IInfoCardEntity.IC_CLASS
+    Private Property IInfoCardEntity_IC_CLASS As String Implements Common.Interfaces.IInfoCardEntity.IC_CLASS
         Get
             Return IC_CLASS
         End Get
@@ -124,7 +124,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_EXEC_START_DATE As Nullable(Of DateTimeOffset) Implements Interfaces.IInfoCardEntity.EXEC_START_DATE
+    Private Property IInfoCardEntity_EXEC_START_DATE As Nullable(Of DateTimeOffset) Implements Common.Interfaces.IInfoCardEntity.EXEC_START_DATE
         Get
             ' Always Nothing, and the setter discards its value, so execution dates cannot be
             ' stored through IInfoCardEntity.
@@ -134,7 +134,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Private Property IInfoCardEntity_EXEC_END_DATE As Nullable(Of DateTimeOffset) Implements Interfaces.IInfoCardEntity.EXEC_END_DATE
+    Private Property IInfoCardEntity_EXEC_END_DATE As Nullable(Of DateTimeOffset) Implements Common.Interfaces.IInfoCardEntity.EXEC_END_DATE
         Get
             Return Nothing
 
@@ -173,7 +173,7 @@ Public Class RndvWsIc
 
 #Region "ILanguageEntity"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements Interfaces.IHasLanguageEntity.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements Common.Interfaces.IHasLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache key is the runtime type name, so a derived type gets its own entry. The
             ' dictionary argument is built on every call, even when the key is already cached.
@@ -246,7 +246,7 @@ Public Class RndvWsIc
     End Property
 
 
-    Friend Property OverridableParentView As IHasLanguageEntity Implements Interfaces.IHasOverridableLanguageEntity.OverridableParentView
+    Friend Property OverridableParentView As IHasLanguageEntity Implements Common.Interfaces.IHasOverridableLanguageEntity.OverridableParentView
 
     ''' <summary>
     ''' DSP_TITLE is the only localizable property here that is marked as overridable.
@@ -278,16 +278,16 @@ Public Class RndvWsIc
     End Property
 
     <IgnoreSerialization>
-    Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
+    Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements Interfaces.IHasLanguageEntity.LanguageView
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             ' Returns a snapshot list; use AttachLanguageEntity to add to RndvWsIcLang.
             Return Me.RndvWsIcLang.Cast(Of ILanguageEntity).ToList
         End Get
     End Property
 
-    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements Interfaces.IHasLanguageEntity.AttachLanguageEntity
+    Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.AttachLanguageEntity
         ' A Nothing entity is ignored rather than added.
         If aLangEntity Is Nothing Then
             Return
@@ -300,7 +300,7 @@ Public Class RndvWsIc
     ''' <summary>
     ''' ICNODE is part of the entity key, so setting NodeNumber changes the record's identity.
     ''' </summary>
-    Public Property NodeNumber As Decimal Implements Interfaces.IHasNodeNumber.NodeNumber
+    Public Property NodeNumber As Decimal Implements Common.Interfaces.IHasNodeNumber.NodeNumber
         Get
             Return ICNODE
         End Get
@@ -460,7 +460,7 @@ Public Class RndvWsIc
 
     Public Property NEXT_II As Nullable(Of Decimal)
 
-    Public Property LAST_COMMENT As String Implements Interfaces.IEntityWithLastComment.LAST_COMMENT
+    Public Property LAST_COMMENT As String Implements Common.Interfaces.IEntityWithLastComment.LAST_COMMENT
 
     Public Property IC_CLASS As String
 
@@ -501,7 +501,7 @@ Public Class RndvWsIc
     ''' The string column is the stored state; each read converts it again through
     ''' ConvertAllowModify.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements Interfaces.IUiSynchronizable.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements Common.Interfaces.IUiSynchronizable.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -522,7 +522,7 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Public Property ACTIVE As NullableBool Implements Interfaces.IDeactivatableEntity.ACTIVE
+    Public Property ACTIVE As NullableBool Implements Common.Interfaces.IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -531,11 +531,11 @@ Public Class RndvWsIc
         End Set
     End Property
 
-    Public Property LC As Nullable(Of Decimal) Implements Interfaces.IEntityWithLifecycle.LC
+    Public Property LC As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Nullable(Of Decimal) Implements Interfaces.IEntityWithLifecycle.LC_VERSION
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements Common.Interfaces.IEntityWithLifecycle.LC_VERSION
 
-    Public Property SS As Nullable(Of Decimal) Implements Interfaces.IStatusChangingEntity.SS
+    Public Property SS As Nullable(Of Decimal) Implements Common.Interfaces.IStatusChangingEntity.SS
 
     Private _AR_STR As String
 
@@ -630,7 +630,7 @@ Public Class RndvWsIc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IStatusChangingEntity.WHAT
+    Public Property WHAT As String Implements IStatusChangingEntity.WHAT, Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -644,11 +644,11 @@ Public Class RndvWsIc
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements IStatusChangingEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IStatusChangingEntity.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ, Common.History.IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ, Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
 

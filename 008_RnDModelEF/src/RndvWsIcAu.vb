@@ -53,7 +53,7 @@ Partial Public Class RndvWsIcAu
     ''' <summary>
     ''' Gets the attribute language map for localization.
     ''' </summary>
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Stored per runtime type name. The dictionary is rebuilt on each call but discarded
             ' once an entry exists. Each language VALUE falls back to the parent's DEFAULT_VALUE.
@@ -72,7 +72,7 @@ Partial Public Class RndvWsIcAu
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-    Public Property VALUE As String Implements IHasOverridableLanguageEntity.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' When the delegate handles writes, VALUE_MAIN is not updated, so the cached copy is
             ' the current value.
@@ -106,6 +106,7 @@ Partial Public Class RndvWsIcAu
         End Get
     End Property
 
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
         Get
@@ -140,11 +141,12 @@ Partial Public Class RndvWsIcAu
 
 #Region "Composite PK"
 
+    Public Property WS As Decimal
     ''' <summary>
     ''' Key part 1 of 3, backed by _WS; with IC and ICNODE it identifies one item node's attribute.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WS
         End Get
@@ -168,8 +170,9 @@ Partial Public Class RndvWsIcAu
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
 #Region "Summary"
+    Private _VALUE_COMPUTED As String
     ''' <summary>è un campo calcolato che contiene il valore dell'awu di primo livello</summary>
-    <Obsolete> Public Property VALUE_COMPUTED As String Implements IHasLocalizableValue.VALUE_COMPUTED
+    <Obsolete> Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -180,8 +183,9 @@ Partial Public Class RndvWsIcAu
             VALUE_COMPUTED_TEMP = value
         End Set
     End Property
+    Private _VALUE_MAIN As String
     ''' <summary> è un campo calcolato che contiene il valore originale dell'awu di primo livello</summary>
-    <Obsolete> Public Property VALUE_MAIN As String Implements IHasLocalizableValue.VALUE_MAIN
+    <Obsolete> Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -205,7 +209,7 @@ Partial Public Class RndvWsIcAu
     ''' <returns>
     ''' Se non è impostato torna il descrittivo del Cosa.
     ''' </returns>
-    Public Property WHAT As String Implements IHasLocalizableValue.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -216,17 +220,17 @@ Partial Public Class RndvWsIcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasLocalizableValue.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
 
     ''' <summary>
     ''' Contatore che identifica RENDEVOUZ.TR
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
+    Public Property TR_SEQ As Decimal
 
     ''' <summary>
     ''' il numero progressivo di evento di quel modello di tabella 
     ''' </summary>
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property EV_SEQ As Decimal
 
     ''' <summary>
     ''' Specifies if history should be active; default set to TRUE
@@ -247,7 +251,7 @@ Partial Public Class RndvWsIcAu
 
     Public Overridable Property RndvWsIc As RndvWsIc
 
-    Public Overridable Property RndvAu As RndvAu Implements IHasParentLanguageEntity.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overridable Property RndvWsIcAuLang As Generic.ICollection(Of RndvWsIcAuLang)
 

@@ -6,7 +6,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvWsIcPk
     Inherits BaseEntity
-    Implements Interfaces.IEventRules
+    Implements Common.Interfaces.IEventRules
     Implements IEntity
 
     <EntityKey(1)>

@@ -41,7 +41,7 @@ Public Class RndvWsIi
         Me.RndvWsIiDc = New HashSet(Of RndvWsIiDc)()
     End Sub
 
-    Public Property WHY As String Implements IWhyComment.WHY
+    Public Property WHY As String Implements IWhyComment.WHY, IEntityWithComment.WHY
 
 #Region "implements IFilterableEntity"
     Private ReadOnly Property ICfilterableEntity As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
@@ -54,7 +54,7 @@ Public Class RndvWsIi
     ''' Reads and writes go straight to RndvIe with no null check. RndvIe must be loaded, or a
     ''' NullReferenceException is thrown.
     ''' </summary>
-    Public Property LOOK_UP_PTR_IE As LookUpPtrIE
+    Public Property LOOK_UP_PTR_IE As LookUpPtrIE Implements IInfoFieldEntity.LOOK_UP_PTR_IE
         Get
             Return RndvIe.LOOK_UP_PTR_IE
         End Get
@@ -253,7 +253,7 @@ Public Class RndvWsIi
 #End Region
 
 #Region "implements IHasLocalizableValue"
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache key is the runtime type name. The dictionary argument is built on every
             ' call, but only the first one stored for a name is kept. Each entry maps a property
@@ -418,11 +418,11 @@ Public Class RndvWsIi
     <EntityKey(3)>
     Public Property ICNODE As Decimal
     <EntityKey(4)>
-    Public Property II As Decimal Implements IEntityWithLifecycle.II
+    Public Property II As Decimal
 
     Private _II_SHORT_DESC_COMPUTED As String
     <Obsolete()>
-    Public Property II_SHORT_DESC_COMPUTED As String Implements IHasOverridableLanguageEntity.VistaValue
+    Public Property II_SHORT_DESC_COMPUTED As String
         Get
             Return _II_SHORT_DESC_COMPUTED
         End Get
@@ -433,7 +433,7 @@ Public Class RndvWsIi
 
     Private _II_SHORT_DESC_MAIN As String
     <Obsolete()>
-    Public Property II_SHORT_DESC_MAIN As String Implements IHasOverridableLanguageEntity.MainValue
+    Public Property II_SHORT_DESC_MAIN As String
         Get
             Return _II_SHORT_DESC_MAIN
         End Get
@@ -448,7 +448,7 @@ Public Class RndvWsIi
 
     Private _IIVALUE_COMPUTED As String
     <Obsolete()>
-    Public Property IIVALUE_COMPUTED As String Implements IUiSynchronizable.Value, IInfoFieldEntity.ConstantValue, IEntityWithLifecycle.ConstantValue
+    Public Property IIVALUE_COMPUTED As String Implements IHasLocalizableValue.Value
         Get
             Return _IIVALUE_COMPUTED
         End Get
@@ -463,7 +463,7 @@ Public Class RndvWsIi
 
     Private _IIVALUE_MAIN As String
     <Obsolete()>
-    Public Property IIVALUE_MAIN As String Implements IUiSynchronizable.BaseValue
+    Public Property IIVALUE_MAIN As String
         Get
             Return _IIVALUE_MAIN
         End Get
@@ -542,7 +542,7 @@ Public Class RndvWsIi
 
     Private _DSP_TITLE_COMPUTED As String
     <Obsolete()>
-    Public Property DSP_TITLE_COMPUTED As String Implements IUiSynchronizable.ShortDesc
+    Public Property DSP_TITLE_COMPUTED As String
         Get
             Return _DSP_TITLE_COMPUTED
         End Get
@@ -553,7 +553,7 @@ Public Class RndvWsIi
 
     Private _DSP_TITLE_MAIN As String
     <Obsolete()>
-    Public Property DSP_TITLE_MAIN As String Implements IUiSynchronizable.BaseShortDesc
+    Public Property DSP_TITLE_MAIN As String
         Get
             Return _DSP_TITLE_MAIN
         End Get
@@ -616,7 +616,7 @@ Public Class RndvWsIi
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY As AllowModify
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -635,7 +635,7 @@ Public Class RndvWsIi
             _ACTIVE_STR = value
         End Set
     End Property
-    Public Property ACTIVE As NullableBool
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             Return EdmFunctions.ConvertNullableBool(ACTIVE_STR)
         End Get
@@ -644,12 +644,12 @@ Public Class RndvWsIi
         End Set
     End Property
 
-    Public Property LC As Decimal?
-    Public Property LC_VERSION As Decimal?
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
     Public Property IIVALUEF As Double?
     Public Property CALC_FORMULA As String
-    Public Property IDENTIFIER As String Implements IEntityWithLifecycle.ITEM_CODE
-    Public Property SS As Decimal?
+    Public Property IDENTIFIER As String
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _AR_STR As String
     <Obsolete()> Public Property AR_STR As String
@@ -698,7 +698,7 @@ Public Class RndvWsIi
     ''' Created on first access, so callers never receive Nothing. The constructor clears the field,
     ''' and the list is then built lazily.
     ''' </summary>
-    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?)
+    Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get
             If mLifeCycleEvaluationPath Is Nothing Then
                 mLifeCycleEvaluationPath = New List(Of Decimal?)
@@ -709,7 +709,7 @@ Public Class RndvWsIi
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IHasWHAT.WHAT
+    Public Property WHAT As String Implements IHasWHAT.WHAT, IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -723,11 +723,11 @@ Public Class RndvWsIi
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String Implements IHasWHAT.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements IHasWHAT.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Property TR_SEQ As Decimal Implements IHasWHAT.TR_SEQ
+    Property TR_SEQ As Decimal Implements IHasWHAT.TR_SEQ, IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IHasWHAT.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IHasWHAT.EV_SEQ, IAuditable.EV_SEQ
 
 #End Region
 

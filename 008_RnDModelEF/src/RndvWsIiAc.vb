@@ -45,14 +45,14 @@ Public Class RndvWsIiAc
   <EntityKey(5)>
   Public Property IINODE As Decimal
 
-  Public Property UP As Decimal
+  Public Property UP As Decimal Implements IAccessRightEntity.UP
 
-  Public Property US As Decimal
+  Public Property US As Decimal Implements IAccessRightEntity.US
 
 
   ' DataBase Fields
   <Obsolete()>
-  Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+  Public Property AR_STR As String
     Get
       Return _AR_STR
     End Get

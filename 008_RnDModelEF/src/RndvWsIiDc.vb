@@ -49,9 +49,9 @@ Public Class RndvWsIiDc
   ''' <summary>
   ''' The document reference sits outside the key, which ends at IINODE.
   ''' </summary>
-  Public Property DC As Decimal
+  Public Property DC As Decimal Implements IDocumentEntity.DC
 
-  Public Property DC_VERSION As Decimal
+  Public Property DC_VERSION As Decimal Implements IDocumentEntity.DC_VERSION
 
   ''' <summary>
   ''' Both navigations are Overridable so that Entity Framework proxies can lazy-load them.

@@ -46,22 +46,22 @@ Public Class RndvWsIiHsDetails
   <EntityKey(5)>
   Public Property IINODE As Decimal
 
-  Public Property TR_SEQ As Decimal
+  Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-  Public Property EV_SEQ As Decimal
+  Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
 
   ''' <summary>
   ''' The brackets are needed because Property is a Visual Basic keyword.
   ''' </summary>
-  Public Property [PROPERTY] As String
+  Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
 
   ''' <summary>
   ''' Old and new values are both kept as text, whatever type the changed field has.
   ''' </summary>
-  Public Property OLD_VALUE As String
+  Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
-  Public Property NEW_VALUE As String
+  Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
 
   Public Overrides Function ToString() As String

@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvWsIiPk
     Inherits BaseEntity
-    Implements Interfaces.IEventRules
+    Implements Common.Interfaces.IEventRules
     Implements IEntity
     <EntityKey(1)>
     Public Property WS As Decimal

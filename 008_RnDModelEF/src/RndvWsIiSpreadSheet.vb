@@ -24,7 +24,7 @@ Public Class RndvWsIiSpreadSheet
     ''' <summary>
     ''' ID is not marked as a key, so only the five numbered fields identify the record.
     ''' </summary>
-    Public Property ID As Decimal
+    Public Property ID As Decimal Implements ISpreadSheetEntityLink(Of RndvSpreadSheetOp).ID
 
     Public Overridable Property RndvWsIi As RndvWsIi
     ''' <summary>

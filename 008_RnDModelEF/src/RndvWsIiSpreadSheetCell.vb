@@ -70,7 +70,7 @@ Public Class RndvWsIiSpreadSheetCell
 
     Private Property mWHAT As String
 
-    Public Shadows Property WHAT() As String Implements IEventRules.WHAT
+    Public Shadows Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -85,9 +85,9 @@ Public Class RndvWsIiSpreadSheetCell
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As System.String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As System.Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ() As System.Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As System.String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As System.Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As System.Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -152,7 +152,7 @@ Public Class RndvWsSc
 
     Private Property mWHAT As String
 
-    Public Shadows Property WHAT() As String Implements IEventRules.WHAT
+    Public Shadows Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -168,9 +168,9 @@ Public Class RndvWsSc
 
 #End Region
 
-    Public Property WHAT_DESCRIPTION() As System.String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As System.Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ() As System.Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As System.String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As System.Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As System.Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -271,10 +271,10 @@ Public Class RndvWsScIi
     ''' This is a plain property without the WS_VALIDATION_RESULT guard, so any assignment
     ''' overwrites it.
     ''' </summary>
-    Public Property WHAT() As String Implements IEventRules.WHAT
-    Public Property WHAT_DESCRIPTION() As System.String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As System.Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ() As System.Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT() As String
+    Public Property WHAT_DESCRIPTION() As System.String
+    Public Property TR_SEQ() As System.Decimal
+    Public Property EV_SEQ() As System.Decimal
 
 #End Region
 

@@ -67,21 +67,21 @@ Public Class RndvWsIiSpreadSheetCellHsDetails
   <EntityKey(9)>
   Public Property ID As Decimal
 
-  Public Property TR_SEQ As Decimal
+  Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-  Public Property EV_SEQ As Decimal
+  Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
   ''' <summary>
   ''' The brackets are needed because Property is a Visual Basic keyword.
   ''' </summary>
-  Public Property [PROPERTY] As String
+  Public Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
 
   ''' <summary>
   ''' Old and new values are both kept as text, whatever type the cell holds.
   ''' </summary>
-  Public Property OLD_VALUE As String
+  Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
 
-  Public Property NEW_VALUE As String
+  Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
   Public Overrides Function ToString() As String
     Return RnDConnection.GetStringFunction(Me)

@@ -43,7 +43,7 @@ Public Class RndvWsScMe
     ''' through the typed property.
     ''' </summary>
     <Obsolete>
-    Public Property FIXED_POSITION_STR As String Implements Interfaces.IEventRules.FIXED_POSITION_STR
+    Public Property FIXED_POSITION_STR As String
         Get
             Return _FIXED_POSITION_STR
         End Get
@@ -51,7 +51,7 @@ Public Class RndvWsScMe
             _FIXED_POSITION_STR = value
         End Set
     End Property
-    Public Property FIXED_POSITION As RnD.Common.Enums.NullableBool Implements Interfaces.IEventRules.FIXED_POSITION
+    Public Property FIXED_POSITION As RnD.Common.Enums.NullableBool
         Get
             ' The text is converted to a NullableBool on every read, and no enum value is cached.
             ' Setting the property stores the enum's description.
@@ -65,19 +65,19 @@ Public Class RndvWsScMe
 
 #Region "EF Audit Properties"
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntity.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Once WHAT holds the description of What.Unknown, every later assignment is silently
             ' ignored.
-            If mWHAT <> CType(Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT
         End Get
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntity.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntity.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntity.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 #Region "BOH - EF Navigation Properties"

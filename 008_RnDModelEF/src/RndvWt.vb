@@ -107,7 +107,7 @@ Partial Public Class RndvWt
 
 
   ' A shortcut to underlying language table 
-  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+  Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
     Get
       ' This is a copy of RndvWtLang, so adding to it attaches nothing. Use AttachLanguageEntity
       ' instead.
@@ -130,7 +130,7 @@ Partial Public Class RndvWt
 
 
   <EntityKey(1)>
-  Public Property ID As [Decimal] Implements IEntity.ID
+  Public Property ID As [Decimal] Implements IConfEntityWithNumericId.ID
     Get
       ' The entity key ID is the WT value under another name. Setting either changes both.
       Return WT
@@ -141,16 +141,16 @@ Partial Public Class RndvWt
   End Property
 
   <Obsolete>
-  Public Property SHORT_DESC_COMPUTED As [String] Implements IHasDescriptions.SHORT_DESC_COMPUTED
+  Public Property SHORT_DESC_COMPUTED As [String]
   <Obsolete>
-  Public Property SHORT_DESC_MAIN As [String] Implements IHasDescriptions.SHORT_DESC_MAIN
-  Public Property VERSION As [Decimal] Implements IEntityWithVersions.VERSION
-  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_FROM
-  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_TILL
+  Public Property SHORT_DESC_MAIN As [String]
+  Public Property VERSION As [Decimal] Implements IEntityWithVersions.VERSION, IConfigurationalEntityWithVersioning.VERSION
+  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_FROM, IEntityWithEffectiveDates.EFFECTIVE_FROM
+  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_TILL, IEntityWithEffectiveDates.EFFECTIVE_TILL
   <Obsolete>
-  Public Property DESCRIPTION_COMPUTED As [String] Implements IHasDescriptions.DESCRIPTION_COMPUTED
+  Public Property DESCRIPTION_COMPUTED As [String]
   <Obsolete>
-  Public Property DESCRIPTION_MAIN As [String] Implements IHasDescriptions.DESCRIPTION_MAIN
+  Public Property DESCRIPTION_MAIN As [String]
   Public Property MIN_ROWS As [Decimal]
   Public Property MAX_ROWS As [Decimal]
   Public Property VALID_CF As [String]
@@ -168,7 +168,7 @@ Partial Public Class RndvWt
   ''' serialized.
   ''' </summary>
   <IgnoreSerialization()>
-  Public Property INHERIT_AU As ThreeState
+  Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
     Get
       Return Enums.EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
     End Get
@@ -194,7 +194,7 @@ Partial Public Class RndvWt
   <Obsolete>
   Public Property ALLOW_MODIFY_STR As [String]
   <IgnoreSerialization()>
-  Public Property ALLOW_MODIFY As AllowModify
+  Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
     Get
       Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
     End Get
@@ -206,7 +206,7 @@ Partial Public Class RndvWt
   <Obsolete>
   Public Property ACTIVE_STR As [String]
   <IgnoreSerialization()>
-  Public Property ACTIVE As NullableBool
+  Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
     Get
       Return Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)
     End Get
@@ -215,9 +215,9 @@ Partial Public Class RndvWt
     End Set
   End Property
 
-  Public Property LC As Nullable(Of [Decimal])
-  Public Property LC_VERSION As Nullable(Of [Decimal])
-  Public Property SS As Nullable(Of [Decimal])
+  Public Property LC As Nullable(Of [Decimal]) Implements IEntityWithLifecycle.LC
+  Public Property LC_VERSION As Nullable(Of [Decimal]) Implements IEntityWithLifecycle.LC_VERSION
+  Public Property SS As Nullable(Of [Decimal]) Implements IEntityWithLifecycle.SS
   <Obsolete>
   Public Property ALLOW_ANY_IP_STR As [String]
   Public Property ALLOW_ANY_IP As NullableBool
@@ -260,7 +260,7 @@ Partial Public Class RndvWt
   <Obsolete>
   Public Property TRANSFERRED_STR As [String]
   <IgnoreSerialization()>
-  Public Property TRANSFERRED As NullableBool Implements IConfigurationEntityWithTransfer.TRANSFERRED
+  Public Property TRANSFERRED As NullableBool Implements IConfigurationEntityWithTransfer.TRANSFERRED, ITransferableEntity.TRANSFERRED
     Get
       Return Enums.EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
     End Get
@@ -273,7 +273,7 @@ Partial Public Class RndvWt
   Private mLifeCycleEvaluationPath As List(Of [Nullable](Of [Decimal])) = Nothing
 
   <IgnoreSerialization()>
-  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of [Nullable](Of [Decimal]))
+  Friend ReadOnly Property LifeCycleEvaluationPath As List(Of [Nullable](Of [Decimal])) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
     Get
       ' Created on first access, so callers never see Nothing and can append to the list directly.
       If mLifeCycleEvaluationPath Is Nothing Then
@@ -290,7 +290,7 @@ Partial Public Class RndvWt
 
   Private Property mWHAT As [String] ' Interface property is implemented explicitly
 
-  Public Property WHAT() As [String] Implements IEntityWithWhat.WHAT
+  Public Property WHAT() As [String] Implements IEntityWithWhat.WHAT, IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -304,7 +304,7 @@ Partial Public Class RndvWt
   End Property
 
   <IgnoreSerialization()>
-  Public Property WHAT_DESCRIPTION As [String] Implements IEntityWithWhat.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As [String] Implements IEntityWithWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
   <IgnoreSerialization()>
   Public Property TR_SEQ As [Decimal] Implements IHasSequence.TR_SEQ

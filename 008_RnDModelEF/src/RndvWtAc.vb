@@ -25,12 +25,12 @@ Public Class RndvWtAc
 	<EntityKey(2)>
 	Public Property VERSION As Decimal
 
-	Public Property UP As Decimal
-	Public Property US As Decimal
+	Public Property UP As Decimal Implements IAccessRightEntity.UP
+	Public Property US As Decimal Implements IAccessRightEntity.US
 
 	Private _AR_STR As String
 	<Obsolete>
-	Public Property AR_STR As String Implements IAccessRightEntity.AR_STR
+	Public Property AR_STR As String
 		Get
 			Return _AR_STR
 		End Get
@@ -53,7 +53,7 @@ Public Class RndvWtAc
 	End Property
 
 	Private Property mWHAT As String
-	Public Property WHAT As String
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -65,9 +65,9 @@ Public Class RndvWtAc
 			End If
 		End Set
 	End Property
-	Public Property WHAT_DESCRIPTION As String
-	Public Property TR_SEQ As Decimal
-	Public Property EV_SEQ As Decimal
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 #End Region
 #Region " Tables Properties "

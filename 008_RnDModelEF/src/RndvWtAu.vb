@@ -30,7 +30,7 @@ Public Class RndvWtAu
         End Get
     End Property
     Private Property VALUE_COMPUTED_TEMP As String
-    Public Shadows Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Shadows Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate set, VALUE returns the last computed value that was written
             ' or loaded. Otherwise it returns VALUE_MAIN.
@@ -58,13 +58,13 @@ Public Class RndvWtAu
         End Get
     End Property
     <IgnoreSerialization> Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
-    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' This returns a new list, so adding to it does not change RndvWtAuLang.
             Return Me.RndvWtAuLang.Cast(Of ILanguageEntity).ToList()
         End Get
     End Property
-    Friend Sub AttachLanguageEntity(ByVal aLangEntity As ILanguageEntity)
+    Friend Sub AttachLanguageEntity(ByVal aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         If aLangEntity IsNot Nothing Then
             ' The argument must be a RndvWtAuLang, or the implicit conversion fails. Nothing is
             ' skipped.
@@ -76,13 +76,13 @@ Public Class RndvWtAu
     ''' The composite key is ROOT_PARENT_ID first and VERSION second.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     <EntityKey(2)>
     Public Property VERSION As Decimal
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private _VALUE_COMPUTED As String
     <Obsolete>
     Public Property VALUE_COMPUTED As String

@@ -31,7 +31,7 @@ Public Class RndvWtAuLang
     ''' Audit entries point at the owning attribute row. This is Nothing until RndvWtAu is loaded or
     ''' assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvWtAu
         End Get
@@ -63,7 +63,7 @@ Public Class RndvWtAuLang
     Public Property VALUE As String
     Private Property mWHAT As String = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_AU_LANG)
 
-    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String Implements Common.IEntity.WHAT
+    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -73,11 +73,11 @@ Public Class RndvWtAuLang
         End Set
     End Property
 
-    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String Implements Common.IEntity.WHAT_DESCRIPTION
+    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String
 
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
-    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me

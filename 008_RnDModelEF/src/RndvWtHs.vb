@@ -27,9 +27,9 @@ Public Class RndvWtHs
     ''' WHO_DESCRIPTION and WHAT_DESCRIPTION are not part of IStandardAuditEntity, so code working
     ''' only through the interface never fills them.
     ''' </summary>
-    Public Property WHO_DESCRIPTION As String
+    Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION
     Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION
     ''' <summary>
     ''' DateTimeOffset keeps the writer's UTC offset alongside the time.
     ''' </summary>

@@ -32,7 +32,7 @@ Public Class RndvWtIpAuLang
     ''' Audit entries point at the attribute-within-info-profile row. This is Nothing until
     ''' RndvWtIpAu is loaded or assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvWtIpAu
         End Get
@@ -67,7 +67,7 @@ Public Class RndvWtIpAuLang
     Public Property VALUE As String
     Private Property mWHAT As String = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_IP_AU_LANG)
 
-    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String Implements Common.IEntity.WHAT
+    <System.Xml.Serialization.XmlIgnore()> Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -77,11 +77,11 @@ Public Class RndvWtIpAuLang
         End Set
     End Property
 
-    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String Implements Common.IEntity.WHAT_DESCRIPTION
+    <System.Xml.Serialization.XmlIgnore()> <DependentVariable("What")> Public Property WHAT_DESCRIPTION As String
 
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal Implements Common.IEntity.TR_SEQ
-    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal Implements Common.IEntity.EV_SEQ
-    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
+    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -32,7 +32,7 @@ Public Class RndvWtIpLang
         End Set
     End Property
 
-    Public ReadOnly Property ParentEntity As IAuditable
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             ' Returns RndvWtIp as IAuditable. This is Nothing while that relation is not set or
             ' not loaded.

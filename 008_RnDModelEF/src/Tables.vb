@@ -243,7 +243,7 @@ Public Class RndvFmComp
     End Property
 
 
-    Public Property WHAT() As String
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -251,7 +251,7 @@ Public Class RndvFmComp
             ' Once WHAT holds the RNDV_FM_COMP description, later assignments are ignored, so
             ' that value sticks for the life of the instance. Any other value can still be
             ' overwritten.
-            If mWHAT <> Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
+            If mWHAT <> Common.Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
         End Set
     End Property
 
@@ -261,11 +261,11 @@ Public Class RndvFmComp
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own audit target. Code that reaches it through IHasAuditableEntity
     ''' gets this same instance.
@@ -520,22 +520,22 @@ Public Class RndvFmCPs
         End Set
     End Property
 
-    Public Property WHAT() As String
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set
-            If mWHAT <> Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
+            If mWHAT <> Common.Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
         End Set
     End Property
 
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' Returns this same instance as the audit target.
     ''' </summary>
@@ -764,22 +764,22 @@ Public Class RndvFmFavorite
         End Set
     End Property
 
-    Public Property WHAT() As String
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set
-            If mWHAT <> Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
+            If mWHAT <> Common.Enums.What.RNDV_FM_COMP.GetDescription() Then mWHAT = Value
         End Set
     End Property
 
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' Returns this same instance as the audit target.
     ''' </summary>

@@ -108,20 +108,20 @@ Public Class RndvPpSpa
   Public Property REL_HIGH_DEV As String
 
   Private Property mWHAT As String
-  Public Property WHAT As String
+  Public Property WHAT As String Implements Common.History.IAuditable.WHAT
     Get
       Return mWHAT
     End Get
     Set(value As String)
       ' Once WHAT holds the GRP description it is frozen: later assignments are silently
       ' ignored, so assigning GRP before another value keeps GRP.
-      If Not mWHAT = Enums.GetDescription(Enums.What.GRP) Then
+      If Not mWHAT = Enums.GetDescription(Common.Enums.What.GRP) Then
         mWHAT = value
       End If
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String
+  Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
   Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
   Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
@@ -133,7 +133,7 @@ Public Class RndvPpSpa
   ''' <summary>
   ''' The record audits itself, so history is attached to this instance.
   ''' </summary>
-  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+  Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
     Get
       Return Me
     End Get

@@ -44,7 +44,7 @@ Partial Public Class RndvSpIiCompAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasLocalizableValue.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' Cached by runtime type name, so the factory runs only when no entry exists for that
             ' name. It maps the language row's VALUE to RndvAuLang.DEFAULT_VALUE.
@@ -57,7 +57,7 @@ Partial Public Class RndvSpIiCompAu
     Private Property VALUE_COMPUTED_TEMP As String
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' Without a language delegate, the main column is read directly.
             If UpdateLanguageInstanceDelegate Is Nothing Then Return VALUE_MAIN
@@ -102,7 +102,7 @@ Partial Public Class RndvSpIiCompAu
     End Sub
 
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IParentOfFilterableEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IParentOfFilterableEntity.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
         Get
             ' Alias of UNIQUE_ID; setting either one changes both.
             Return UNIQUE_ID
@@ -122,7 +122,7 @@ Partial Public Class RndvSpIiCompAu
     Protected Overridable Property VALUE_MAIN As String
     Public Property SP As Decimal Implements IHasComplexAttributeEntity.SP
     Public Property SP_VERSION As Decimal Implements IHasComplexAttributeEntity.SP_VERSION
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -136,9 +136,9 @@ Partial Public Class RndvSpIiCompAu
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -61,7 +61,7 @@ Partial Public Class RndvSpIiPpsgCell
 
     Private Property VALUE_S_COMPUTED_TEMP As String
     <IgnoreTrack>
-    Public Property VALUE_S As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE_S As String Implements IHasLocalizableValue.VALUE, IPPSGCellEntityWithAttributes.VALUE_S
         Get
             ' With a delegate set, this returns the value last set through VALUE_S, or the
             ' VALUE_S_COMPUTED copy taken at construction, rather than VALUE_S_MAIN.
@@ -128,7 +128,7 @@ Partial Public Class RndvSpIiPpsgCell
     Public Property VALUE As Double? Implements IPPSGCellEntityWithCOLTP.VALUE
     Public Property COL_TP As String Implements IPPSGCellEntityWithCOLTP.COL_TP
 
-    Public Property WHAT As String Implements IEventRules.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -142,9 +142,9 @@ Partial Public Class RndvSpIiPpsgCell
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String Implements IEventRules.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEventRules.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEventRules.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String
+    Public Property TR_SEQ As Decimal
+    Public Property EV_SEQ As Decimal
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

@@ -49,8 +49,8 @@ Public Class RndvWtIp
     End Sub
 #Region " IConfigurationalAssociationEntityWithVersioning "
     <Attributes.EntityKey(1)>
-    Public Property WT As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.WT
-    Public Property VERSION As Decimal
+    Public Property WT As Decimal
+    Public Property VERSION As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.VERSION
     <Attributes.EntityKey(3)>
     Public Property IP As Decimal
     Public Property IP_VERSION As Decimal
@@ -66,7 +66,7 @@ Public Class RndvWtIp
     ''' IS_PROTECTED property.
     ''' </summary>
     <Obsolete>
-    Public Property IS_PROTECTED_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.IS_PROTECTED_STR
+    Public Property IS_PROTECTED_STR As String
         Get
             Return _IS_PROTECTED_STR
         End Get
@@ -88,7 +88,7 @@ Public Class RndvWtIp
 
     ''' <remarks>TRI-STATE: set in next program to inherit state</remarks>
     <Obsolete>
-    Public Property HIDDEN_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.HIDDEN_STR
+    Public Property HIDDEN_STR As String
         Get
             Return _HIDDEN_STR
         End Get
@@ -107,7 +107,7 @@ Public Class RndvWtIp
     End Property
 
     <Obsolete>
-    Public Property FREQ_TP_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_TP_STR
+    Public Property FREQ_TP_STR As String
         Get
             Return _FREQ_TP_STR
         End Get
@@ -116,7 +116,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _FREQ_TP_STR As String
-    Public Property FREQ_TP As Common.Enums.FrequencyType Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).FREQ_TP
+    Public Property FREQ_TP As Common.Enums.FrequencyType Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).FREQ_TP, Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_TP
         Get
             ' Stored as the description text in FREQ_TP_STR. ConvertFrequencyType must accept
             ' every text GetDescription produces.
@@ -131,7 +131,7 @@ Public Class RndvWtIp
     Property FREQ_UNIT As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_UNIT
 
     <Obsolete>
-    Public Property INVERT_FREQ_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INVERT_FREQ_STR
+    Public Property INVERT_FREQ_STR As String
         Get
             Return _INVERT_FREQ_STR
         End Get
@@ -140,7 +140,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _INVERT_FREQ_STR As String
-    Public Property INVERT_FREQ As Common.Enums.NullableBool Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INVERT_FREQ
+    Public Property INVERT_FREQ As Common.Enums.NullableBool Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INVERT_FREQ, Common.AssignmentFrequency.IHasAssignmentFrequency.INVERT_FREQ
         Get
             ' Stored as the description text in INVERT_FREQ_STR, read back through
             ' ConvertNullableBool.
@@ -188,7 +188,7 @@ Public Class RndvWtIp
 
 
     <Obsolete>
-    Public Property INHERIT_AU_STR As String Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INHERIT_AU_STR
+    Public Property INHERIT_AU_STR As String
         Get
             Return _INHERIT_AU_STR
         End Get
@@ -197,7 +197,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _INHERIT_AU_STR As String
-    Public Property INHERIT_AU As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INHERIT_AU, Common.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(Me.INHERIT_AU_STR)
         End Get
@@ -209,7 +209,7 @@ Public Class RndvWtIp
     Public Property POSITION As Decimal
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT
+    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT, IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -222,10 +222,10 @@ Public Class RndvWtIp
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ, IAuditable.EV_SEQ
     ''' <summary>
     ''' History is on unless turned off per instance.
     ''' </summary>
@@ -277,7 +277,7 @@ Public Class RndvIpIeAu
         End Get
     End Property
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements Common.Interfaces.IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The key is the runtime type name, so a derived or proxy type gets its own entry.
             ' The dictionary argument is built on every call, but GetOrAdd keeps only the
@@ -387,7 +387,7 @@ Public Class RndvIpIeAu
     Private _VALUE_MAIN As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT
+    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT, IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -399,9 +399,9 @@ Public Class RndvIpIeAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ, IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get

@@ -3,8 +3,8 @@ Imports RnD.Common.Enums
 
 Partial Public Class RndvSchtAuLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntityHasValue
-  Implements Interfaces.IHasAuditableEntity
+  Implements Common.Interfaces.ILanguageEntityHasValue
+  Implements Common.Interfaces.IHasAuditableEntity
   Implements IEntity
 
 
@@ -18,7 +18,7 @@ Partial Public Class RndvSchtAuLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       ' LanguageId is LANG_ID under the interface name, so setting it changes part of the row's
       ' key.
@@ -95,7 +95,7 @@ End Class
 
 Partial Public Class RndvSchLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntity
+  Implements Common.Interfaces.ILanguageEntity
   Implements IEntity
 
   ''' <summary>
@@ -110,7 +110,7 @@ Partial Public Class RndvSchLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get
@@ -152,7 +152,7 @@ End Class
 
 Partial Public Class RndvSchEvIcLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntity
+  Implements Common.Interfaces.ILanguageEntity
   Implements IEntity
 
   ''' <summary>
@@ -166,7 +166,7 @@ Partial Public Class RndvSchEvIcLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get
@@ -216,8 +216,8 @@ End Class
 
 Partial Public Class RndvSchEvIiLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntityHasValue
-  Implements Interfaces.IHasAuditableEntity
+  Implements Common.Interfaces.ILanguageEntityHasValue
+  Implements Common.Interfaces.IHasAuditableEntity
   Implements IEntity
 
 
@@ -232,7 +232,7 @@ Partial Public Class RndvSchEvIiLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get
@@ -308,8 +308,8 @@ End Class
 
 Partial Public Class RndvSchAuLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntityHasValue
-  Implements Interfaces.IHasAuditableEntity
+  Implements Common.Interfaces.ILanguageEntityHasValue
+  Implements Common.Interfaces.IHasAuditableEntity
   Implements IEntity
 
   ''' <summary>
@@ -323,7 +323,7 @@ Partial Public Class RndvSchAuLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get
@@ -396,10 +396,10 @@ End Class
 <Attributes.HistoryDetails(GetType(RndvPltHsDetails))>
 Partial Public Class RndvPltLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntity
+  Implements Common.Interfaces.ILanguageEntity
   Implements IEntity
   Implements Common.History.IAuditable
-  Implements Interfaces.IHasAuditableEntity
+  Implements Common.Interfaces.IHasAuditableEntity
 
 
   ''' <summary>
@@ -415,7 +415,7 @@ Partial Public Class RndvPltLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get
@@ -455,7 +455,7 @@ Partial Public Class RndvPltLang
   ''' Holds the value behind WHAT; writing here skips the POINT guard in the setter below.
   ''' </summary>
   Private Property mWHAT As String
-  Public Property WHAT As String
+  Public Property WHAT As String Implements Common.History.IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -469,11 +469,11 @@ Partial Public Class RndvPltLang
     End Set
   End Property
 
-  Public Property WHAT_DESCRIPTION As String
+  Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal
+  Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal
+  Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
 #End Region
 
@@ -512,7 +512,7 @@ End Class
 
 Partial Public Class RndvPltIpLang
   Inherits BaseEntity
-  Implements Interfaces.ILanguageEntity
+  Implements Common.Interfaces.ILanguageEntity
   Implements IEntity
 
   ''' <summary>
@@ -526,7 +526,7 @@ Partial Public Class RndvPltIpLang
   ''' Language property
   ''' </summary>
   ''' <remarks>Implements <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public Property LanguageId() As Decimal Implements Interfaces.ILanguageEntity.LanguageId
+  Public Property LanguageId() As Decimal Implements Common.Interfaces.ILanguageEntity.LanguageId
     Get
       Return LANG_ID
     End Get

@@ -7,7 +7,7 @@ Imports RnD.Common.Enums
 <Attributes.HistoryTable(GetType(RndvLyHs))>
 Public Class RndvLyPref
     Inherits BaseEntity
-    Implements IEntity, IAuditable, Interfaces.IHasAuditableEntity
+    Implements IEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
 #Region "Properties"
     <Attributes.EntityKey(1)>
@@ -57,7 +57,7 @@ Public Class RndvLyPref
     ''' <summary>
     ''' The preference is its own auditable entity.
     ''' </summary>
-    Public ReadOnly Property AuditableEntity As IAuditable Implements Interfaces.IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
