@@ -1,7 +1,7 @@
 // Stand-in for the product's licence server, which is not part of this code: a WCF service over
 // basicHttpBinding implementing the business layer's IServerLicenseManager contract. It grants
 // nothing: every server licence flag is off, every user licence is refused, and it knows no
-// databases. Start: LicenseServer.exe [base address], default http://localhost:8733/LicenseServer.
+// databases. Start: LicenseServer.exe [base address], default: the Address of its App.config (127.0.0.1).
 using System;
 using System.ServiceModel;
 using System.Threading;
@@ -55,7 +55,7 @@ namespace LicenseServerStandIn
     {
         public static void Main(string[] args)
         {
-            var lAddress = new Uri(args.Length > 0 ? args[0] : "http://localhost:8733/LicenseServer");
+            var lAddress = new Uri(args.Length > 0 ? args[0] : System.Configuration.ConfigurationManager.AppSettings["Address"]);
             using (var lHost = new ServiceHost(typeof(RefusingLicenseServer), lAddress))
             {
                 lHost.AddServiceEndpoint(typeof(IServerLicenseManager), new BasicHttpBinding(), string.Empty);
