@@ -15,7 +15,7 @@ Public Class Expression
 
     Protected mNCalcExpression As Global.NCalc.Expression
     Protected mNCalcLogicalExpression As Global.NCalc.Domain.LogicalExpression
-    Public Property ValueSetHandler As IValueSetHandler 
+    Public Property ValueSetHandler As IValueSetHandler Implements IExpression.ValueSetHandler
     Private Property FakeValueSetHandler As ValueSetHandler 
 
     Private Const OuterMostFunctionMarker As String = "_MainFunction"
@@ -60,7 +60,7 @@ Public Class Expression
     ''' <summary>
     ''' NCalc evaluates the tree again on every call.
     ''' </summary>
-    Public Function Evaluate() As Object
+    Public Function Evaluate() As Object Implements IExpression.Evaluate
         Return mNCalcExpression.Evaluate
     End Function
 
