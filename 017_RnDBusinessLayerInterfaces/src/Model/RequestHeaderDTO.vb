@@ -53,6 +53,7 @@ Namespace Model
         <IgnoreCompareAttribute()>
         <MaxLength(20)>
         Public Property CodeMask As String Implements ISupportsCodeMask.CodeMask
+        Public Property ShortDescription As String
         ''' <summary>
         ''' Request context
         ''' </summary>

@@ -31,5 +31,7 @@ Namespace SubstitutionSyntax
 
         Property ContextProviderFactory As ContextProvider.ISubstitutionContextFactory
 
+        Property DatabaseContext As RnD.Model.EF.RnDConnection
+
     End Interface
 End Namespace

@@ -17,5 +17,6 @@ Namespace SubstitutionSyntax
         ReadOnly Property ParentObject() As Common.SubstitutionSyntax.ISubstitutable
         ReadOnly Property Method() As System.Reflection.MethodInfo
         ReadOnly Property Parameters() As List(Of System.Reflection.ParameterInfo)
+        Function Execute(ByVal aParameters As IEnumerable(Of Object)) As Object
     End Interface
 End Namespace
