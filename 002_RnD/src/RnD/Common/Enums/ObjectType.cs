@@ -330,7 +330,9 @@ namespace RnD.Common.Enums
         [Description("pcau")]
         PriceAttribute,
         [Description("dcau")]
-        DocumentAttribute
+        DocumentAttribute,
+        [Description("re")]
+        Requirements
     }
 
 }
