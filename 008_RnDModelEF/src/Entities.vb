@@ -163,7 +163,7 @@ End Class
 ''' Price condition with effective dates, up to five context keys and a discount. History is
 ''' enabled from construction.
 ''' </summary>
-<ObjectType(Common.Enums.ObjectType.PriceCondition, 30)>
+<ObjectType(Common.Enums.ObjectType.Price, 30)>
 <HistoryTable(GetType(RndvPcHs))> _
 <HistoryDetails(GetType(RndvPcHsDetails))> _
 Public Class RndvPc

@@ -8,7 +8,7 @@ Imports System.ComponentModel
 Imports System.ComponentModel.DataAnnotations
 Imports System.Data.Entity.Spatial
 Imports System.Reflection
-<ObjectType(Common.Enums.ObjectType.RndvEqTp, Common.Enums.ParentObjectType.RndvVf)>
+<ObjectType(Common.Enums.ObjectType.EquipmentType, 17)>
 Public Class RndvEqTp
     Inherits BaseEntity
     Implements IHasLanguageEntity, IHasDescriptions, IEntity, ITransferableEntity, IHasSequence, IAssignableToWorkspace

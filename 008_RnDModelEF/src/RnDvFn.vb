@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Interfaces
 Imports LorriVio.Logger
 
-<Global.RnD.Model.EF.Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.RndvFn, 19)>
+<Global.RnD.Model.EF.Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.ComponentFunction, 19)>
 <HistoryTable(GetType(RndvFnHs))>
 <HistoryDetails(GetType(RndvFnHsDetails))>
 Public Class RndvFn

@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Model.EF.Language
 Imports RnD.Common.MetaData
 
-<ObjectType(ObjectType.obtp_rndv_pl, 32), HistoryTable(GetType(RndvPlHs)), HistoryDetails(GetType(RndvPlHsDetails))>
+<ObjectType(ObjectType.Plate, 32), HistoryTable(GetType(RndvPlHs)), HistoryDetails(GetType(RndvPlHsDetails))>
 Partial Public Class RndvPl
   Inherits BaseEntity
   Implements IEventRules, IUiSynchronizable, IEntityWithAccessRights,

@@ -12,7 +12,7 @@ Imports System.Linq
 Imports LorriVio.Logger
 
 
-<ObjectType(ObjectType.Area, 1)>
+<ObjectType(ObjectType.Allergen, 1)>
 <HistoryTable(GetType(Global.RnD.Model.EF.RndvAlHs))>
 <HistoryDetails(GetType(Global.RnD.Model.EF.RndvAlHsDetails))>
 Public Class RndvAl

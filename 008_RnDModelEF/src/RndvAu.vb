@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Enums
    ''' <summary>
 ''' -- UDM Attributes (Stores attribute configurational values) --
 ''' </summary>
-<ObjectType(ObjectType.ATTR, 2)>
+<ObjectType(ObjectType.Attribute, 2)>
    <HistoryTable(GetType(RndvAuHs))> <HistoryDetails(GetType(RndvAuHsDetails))>
    Partial Public Class RndvAu
        Inherits BaseEntity

@@ -5,7 +5,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Common
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.RndvBomHeader, ObjectLevel.TransactionalLevel)> _
+<ObjectType(ObjectType.BillOfMaterialHeader, 3)> _
 <HistoryTable(GetType(RndvBomHeaderHs))> _
 <HistoryDetails(GetType(RndvBomHeaderHsDetails))> _
 Partial Public Class RndvBomHeader

@@ -7,7 +7,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(ObjectType.RndvCh, 4)>
+<ObjectType(ObjectType.Chart, 4)>
 <HistoryTable(GetType(RndvChHs))>
 <HistoryDetails(GetType(RndvChHsDetails))>
 Public Class RndvCh

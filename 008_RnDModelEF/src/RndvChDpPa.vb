@@ -10,7 +10,7 @@ Imports RnD.Model.EF.Enums
 ''' in the order set by their EntityKey attributes. As an IDeactivatableEntity it has an active
 ''' state, stored in ACTIVE_STR and exposed through ACTIVE.
 ''' </summary>
-<Attributes.ObjectType(Common.Enums.ObjectType.ChDpPa, 5)>
+<Attributes.ObjectType(Common.Enums.ObjectType.DataPoint, 5)>
 Public Class RndvChDpPa
     Inherits BaseEntity
     Implements IEventRules, Common.IEntity, Common.Interfaces.IDeactivatableEntity

@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Enums
 ''' Catalogue record with localizable short text and description, lifecycle state, audit data,
 ''' and active, modify and transfer flags stored as text.
 ''' </summary>
-<Attributes.ObjectType(ObjectType.RndvCm, 6)>
+<Attributes.ObjectType(ObjectType.Competence, 6)>
 <Attributes.HistoryTable(GetType(RndvCmHs))>
 <Attributes.HistoryDetails(GetType(RndvCmHsDetails))>
 Public Class RndvCm

@@ -8,7 +8,7 @@ Imports RnD.Common.Enums
 Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 
-<ObjectTypeAttribute(ObjectType.CompetencyDictionaryadv, 7)>
+<ObjectTypeAttribute(ObjectType.Component, 7)>
 <HistoryTable(GetType(RndvCompHs))>
 <HistoryDetails(GetType(RndvCompHsDetails))>
 Public Class RndvComp

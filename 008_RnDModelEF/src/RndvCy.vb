@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 
 <HistoryTable(GetType(RndvCyHs))> _
 <HistoryDetails(GetType(RndvCyHsDetails))> _
-<ObjectType(RnD.Common.Enums.ObjectType.CHART_TEMPLATE, 9)> _
+<ObjectType(RnD.Common.Enums.ObjectType.ChartType, 9)> _
 Partial Public Class RndvCy
   Inherits BaseEntity
   Implements IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, IAuditable,

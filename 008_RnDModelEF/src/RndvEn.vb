@@ -13,7 +13,7 @@ Imports RnD.Common.Extensions
 ''' The history attributes name the types that receive this entity's audit rows and their
 ''' details.
 ''' </summary>
-<Attributes.ObjectType(ObjectType.Entity, RnD.Common.Enums.Table.RDEN)> _
+<Attributes.ObjectType(ObjectType.Enquiry, 12)> _
 <Attributes.HistoryTable(GetType(RndvEnHs))> _
 <Attributes.HistoryDetails(GetType(RndvEnHsDetails))> _
 Public Class RndvEn

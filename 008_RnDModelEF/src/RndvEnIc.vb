@@ -7,7 +7,7 @@ Imports RnD.Common.Extensions
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(ObjectType.Template, 13)>
+<ObjectType(ObjectType.EnquiryInfoCard, 13)>
 <HistoryTable(GetType(RndvEnIcHs))>
 <HistoryDetails(GetType(RndvEnIcHsDetails))>
 Public Class RndvEnIc

@@ -6,7 +6,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(ObjectType.IE, 14)>
+<ObjectType(ObjectType.EnquiryInfoField, 14)>
 <HistoryTable(GetType(RndvEnIcHs))>
 <HistoryDetails(GetType(RndvEnIiHsDetails))>
 Public Class RndvEnIi

@@ -8,7 +8,7 @@ Imports RnD.Model.EF.Enums
 ''' <summary>
 ''' The history table and history detail types named here are RndvEqHs and RndvEqHsDetails.
 ''' </summary>
-<ObjectType(ObjectType.EQ, 15)>
+<ObjectType(ObjectType.Equipment, 15)>
 <HistoryTable(GetType(RndvEqHs))>
 <HistoryDetails(GetType(RndvEqHsDetails))>
 Public Class RndvEq

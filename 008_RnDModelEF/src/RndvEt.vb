@@ -8,7 +8,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 Imports RnDLogger
 
-<ObjectType(Global.RnD.Common.Enums.ObjectType.vEntityTypes, 18)>
+<ObjectType(Global.RnD.Common.Enums.ObjectType.EventTemplate, 18)>
 <HistoryTable(GetType(RndvEtHs))>
 <HistoryDetails(GetType(RndvEtHsDetails))>
 Public Class RndvEt

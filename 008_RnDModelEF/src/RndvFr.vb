@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Common.MetaData
 Imports RnD.Common
 
-<Attributes.ObjectType(RnD.Common.Enums.ObjectType.RndvFr, 20), HistoryTable(GetType(RndvFrHs)), HistoryDetails(GetType(RndvFrHsDetails))>
+<Attributes.ObjectType(RnD.Common.Enums.ObjectType.Frame, 20), HistoryTable(GetType(RndvFrHs)), HistoryDetails(GetType(RndvFrHsDetails))>
 Public Class RndvFr
     Inherits BaseEntity
     Implements IHasDescriptions, IEntityWithAccessRights, IHasLanguageEntity, IEntityWithLifecycle, _

@@ -9,7 +9,7 @@ Imports RnD.Common.MetaData
 ''' Registers the entity as reference data with its history table and history details types. The
 ''' number is part of the object type registration.
 ''' </summary>
-<ObjectType(ObjectType.ReferenceData, 21)>
+<ObjectType(ObjectType.ComponentGroup, 21)>
 <HistoryTable(GetType(RndvGrHs))>
 <HistoryDetails(GetType(RndvGrHsDetails))>
 Public Class RndvGr : Inherits BaseEntity

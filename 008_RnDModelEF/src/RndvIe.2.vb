@@ -12,7 +12,7 @@ Imports RnD.Common.History
 ''' AddLanguageInstanceDelegate, and flag or enum columns are stored as strings behind typed wrapper
 ''' properties.
 ''' </summary>
-<ObjectType(RnD.Common.Enums.ObjectType.InformationElement, 22)>
+<ObjectType(RnD.Common.Enums.ObjectType.InfoFieldDefinition, 22)>
 <HistoryTable(GetType(RndvIeHs))>
 <HistoryDetails(GetType(RndvIeHsDetails))>
 Public Class RndvIe

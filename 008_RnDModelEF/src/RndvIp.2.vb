@@ -1,6 +1,6 @@
 Imports RnD.Common.MetaData
 
-<RnD.Model.EF.Attributes.ObjectType(RnD.Common.Enums.ObjectType.Configuration, 23), RnD.Model.EF.Attributes.HistoryTable(GetType(RndvIpHs)), RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvIpHsDetails))>
+<RnD.Model.EF.Attributes.ObjectType(RnD.Common.Enums.ObjectType.InfoProfile, 23), RnD.Model.EF.Attributes.HistoryTable(GetType(RndvIpHs)), RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvIpHsDetails))>
 Partial Public Class RndvIp
   Inherits BaseEntity
   Implements RnD.Common.Interfaces.IEntityWithAccessRights,

@@ -15,7 +15,7 @@ Imports RnD.Model.EF.Enums
 ''' Lifecycle definition whose name and description can be localized. Boolean-like settings are kept
 ''' as strings with typed enum wrappers over them, and every change is audited into RndvLcHs.
 ''' </summary>
-<ObjectTypeAttribute(RnD.Common.Enums.ObjectType.Lc, RnD.Common.Enums.ObjectCode.Lifecycle)>
+<ObjectTypeAttribute(RnD.Common.Enums.ObjectType.LifeCycle, 24)>
 <HistoryTableAttribute(GetType(RndvLcHs))>
 <HistoryDetailsAttribute(GetType(RndvLcHsDetails))>
 Public Class RndvLc

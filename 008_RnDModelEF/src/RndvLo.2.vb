@@ -5,7 +5,7 @@ Imports RnD.Common.History
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Common.Enums
-<ObjectType(ObjectType.LO, 26)>
+<ObjectType(ObjectType.Location, 26)>
 <HistoryTable(GetType(RndvLoHs))>
 <HistoryDetails(GetType(RndvLoHsDetails))>
 Public Class RndvLo

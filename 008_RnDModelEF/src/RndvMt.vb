@@ -6,7 +6,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Common.History
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.RndvMt, 29)>
+<ObjectType(ObjectType.MethodDefinition, 29)>
 <HistoryTable(GetType(RndvMtHs))>
 <HistoryDetails(GetType(RndvMtHsDetails))>
 Partial Public Class RndvMt

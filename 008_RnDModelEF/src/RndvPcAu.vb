@@ -6,7 +6,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.RndvPcAu, 31)>
+<ObjectType(ObjectType.PriceAttribute, 31)>
 <HistoryTable(GetType(RndvPcHs))>
 <ParentEntityType(GetType(RndvPc))>
 <HistoryDetails(GetType(RndvPcAuHsDetails))>
@@ -230,7 +230,7 @@ Partial Public Class RndvPcAu
 
 End Class
 
-<ObjectType(ObjectType.RndvDcAu, 11)>
+<ObjectType(ObjectType.DocumentAttribute, 11)>
 <HistoryTable(GetType(RndvDcHs))>
 <HistoryDetails(GetType(RndvDcAuHsDetails))>
 Partial Public Class RndvDcAu

@@ -9,7 +9,7 @@ Imports System.Collections.Generic
 Imports System.Reflection
 
 #Region "Entity Classes"
-<ObjectType(ObjectType.RndvPlAu, 33), HistoryTable(GetType(RndvPlHs)), HistoryDetails(GetType(RndvPlAuHsDetails))>
+<ObjectType(ObjectType.PlateAttribute, 33), HistoryTable(GetType(RndvPlHs)), HistoryDetails(GetType(RndvPlAuHsDetails))>
 Public Class RndvPlAu
    Inherits BaseEntity
 

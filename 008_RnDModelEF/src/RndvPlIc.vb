@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(ObjectType.cRNDV_PL_IC, 34)>
+<ObjectType(ObjectType.PlateInfoCard, 34)>
 <HistoryTable(GetType(RndvPlIcHs))>
 <HistoryDetails(GetType(RndvPlIcHsDetails))>
 Public Class RndvPlIc

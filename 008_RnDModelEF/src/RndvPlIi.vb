@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Enums
 ''' <summary>
 ''' This class represents the data model class for Action Object Instance
 ''' </summary>
-<ObjectType(ObjectType.ActionObjectInstance, 35)>
+<ObjectType(ObjectType.PlateInfoField, 35)>
 <HistoryTable(GetType(RndvPlIcHs))>
 <HistoryDetails(GetType(RndvPlIiHsDetails))>
 Public Class RndvPlIi

@@ -7,7 +7,7 @@ Imports RnD.Common.History
 Imports RnD.Model.EF.Enums
 
 
-<Attributes.ObjectType(ObjectType.DataVerificationPlate, 36)>
+<Attributes.ObjectType(ObjectType.PlateType, 36)>
 <Attributes.HistoryTable(GetType(RndvPltHs))>
 <Attributes.HistoryDetails(GetType(RndvPltHsDetails))>
 Partial Public Class RndvPlt

@@ -3,7 +3,7 @@ Imports RnD.Common.Enums
 Imports RnD.Model.EF.Attributes
 Imports RnD.Common.History
 
-<ObjectType(Common.Enums.ObjectType.Pp, Common.Enums.SystemObjectType.PulsePlan)>
+<ObjectType(Common.Enums.ObjectType.ParameterProfile, 37)>
 <HistoryTable(GetType(RndvPpHs))>
 <HistoryDetails(GetType(RndvPpHsDetails))>
 Partial Public Class RndvPp

@@ -4,7 +4,7 @@ Imports System.Runtime.CompilerServices
 Imports RnD.Common
 Imports RnD.Common.Enums
 
-<Attributes.ObjectType(ObjectType.RndvPt, ObjectType.RndvPtObj)>
+<Attributes.ObjectType(ObjectType.Protocol, 39)>
 <Attributes.HistoryTable(GetType(RndvPtHs))>
 Partial Public Class RndvPt
     Inherits BaseEntity

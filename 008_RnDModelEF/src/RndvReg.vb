@@ -8,7 +8,7 @@ Imports System.ComponentModel.DataAnnotations.Schema
 Imports System.ComponentModel.DataAnnotations
 Imports RnD.Common.MetaData.LanguageMetadataCache
 
-<ObjectType(RnD.Common.Enums.ObjectType.Reg, 40)>
+<ObjectType(RnD.Common.Enums.ObjectType.Regulation, 40)>
 <HistoryTable(GetType(RndvRegHs))>
 <HistoryDetails(GetType(RndvRegHsDetails))>
 Public Class RndvReg

@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 Imports Z.EntityFramework.Extensions
 
-<ObjectType(RnD.Common.Enums.ObjectType.rq_id, 41)>
+<ObjectType(RnD.Common.Enums.ObjectType.Request, 41)>
 <HistoryTable(GetType(RndvRqHs))>
 <HistoryDetails(GetType(RndvRqHsDetails))>
 Public Class RndvRq

@@ -1,7 +1,7 @@
 Imports RnD.Common.Enums
 Imports RnD.Model.EF.Attributes
 
-<Attributes.ObjectType(Common.Enums.ObjectType.RndvRqAu, TargetType.RndvRq)>
+<Attributes.ObjectType(Common.Enums.ObjectType.RequestAttribute, 42)>
 <HistoryTable(GetType(RndvRqHs))>
 <HistoryDetails(GetType(RndvRqAuHsDetails))>
 Partial Public Class RndvRqAu

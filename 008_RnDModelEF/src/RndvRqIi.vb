@@ -11,7 +11,7 @@ Imports RnD.Common
 ''' AddLanguageInstanceDelegate when it is set and through the _MAIN columns otherwise.
 ''' Flag-like settings are stored as strings behind typed properties.
 ''' </summary>
-<Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.AUXILIARY, 44), HistoryTable(GetType(RndvRqIcHs)), HistoryDetails(GetType(RndvRqIiHsDetails))>
+<Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.RequestInfoField, 44), HistoryTable(GetType(RndvRqIcHs)), HistoryDetails(GetType(RndvRqIiHsDetails))>
 Public Class RndvRqIi
     Inherits BaseEntity
     Implements IEntityWithComment, IEventRules, IFilterableEntity, IInfoFieldEntity, IUiSynchronizable, IEntityWithAccessRights, IHasLocalizableValue, IHasOverridableLanguageEntity, IHasParentLanguageEntity, IEntityWithLifecycle, IAuditable, IHasAuditableEntity, IDeactivatableEntity, IStatusChangingEntity, IHasSpreadSheet(Of RndvSpreadSheetOp, RndvRqIiSpreadSheet)

@@ -23,7 +23,7 @@ Imports RnD.Model.EF.Attributes
 ''' This entity supports the audit history tracking system through the 
 ''' HistoryTable and HistoryDetails attributes and implements the IAuditable interface.
 ''' </remarks>
-<Attributes.ObjectType(RnD.Common.Enums.ObjectType.Request, RnD.Common.Enums.ObjectType.Sample)>
+<Attributes.ObjectType(RnD.Common.Enums.ObjectType.Request, 45)>
 <HistoryTable(GetType(RndvRqHs))>
 <HistoryDetails(GetType(RndvRqScHsDetails))>
 Public Class RndvRqSc

@@ -6,7 +6,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Common
 Imports RnD.Common.MetaData
 
-<Attributes.ObjectType(ObjectType.RT, 46), HistoryTable(GetType(RndvRtHs)), HistoryDetails(GetType(RndvRtHsDetails))>
+<Attributes.ObjectType(ObjectType.RequestTemplate, 46), HistoryTable(GetType(RndvRtHs)), HistoryDetails(GetType(RndvRtHsDetails))>
 Partial Public Class RndvRt
     Inherits BaseEntity
     Implements Common.Interfaces.IEntityWithAccessRights, Common.Interfaces.IHasLanguageEntity,

@@ -5,7 +5,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.RT, ObjectType.CL)>
+<ObjectType(ObjectType.RequestTemplateClass, 47)>
 <HistoryTable(GetType(RndvRtClHs))>
 <HistoryDetails(GetType(RndvRtClHsDetails))>
 Partial Public Class RndvRtCl

@@ -8,7 +8,7 @@ Imports RnD.Common
 
 <HistoryTable(GetType(RndvScHs))>
 <HistoryDetails(GetType(RndvScHsDetails))> _
-<ObjectType(Global.RnD.Common.Enums.ObjectType.Sample, Global.RnD.Common.Enums.ModuleType.Common)> _
+<ObjectType(Global.RnD.Common.Enums.ObjectType.Sample, 48)> _
 Partial Public Class RndvSc
    Inherits BaseEntity
    Implements IEventRules

@@ -1,7 +1,7 @@
 Imports RnD.Common.Enums
 Imports RnD.Model.EF.Attributes
 
-<Attributes.ObjectType(Common.Enums.ObjectType.RndvScAu, TargetType.RndvSc)>
+<Attributes.ObjectType(Common.Enums.ObjectType.SampleAttribute, 49)>
 <HistoryTable(GetType(RndvScHs))>
 <HistoryDetails(GetType(RndvScAuHsDetails))>
 Partial Public Class RndvScAu

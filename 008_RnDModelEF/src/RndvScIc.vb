@@ -14,7 +14,7 @@ Imports CommonEnums = RnD.Common.Enums
 ''' Entity for one specification's info card. Its key is the SC, IC, ICNODE triple, and its
 ''' history rows go to the types named in the two attributes below.
 ''' </summary>
-<Global.RnD.Model.EF.Attributes.ObjectType(CommonEnums.ObjectType.ConceptInfoCard, 55)>
+<Global.RnD.Model.EF.Attributes.ObjectType(CommonEnums.ObjectType.SampleInfoCard, 55)>
     <Global.RnD.Model.EF.Attributes.HistoryTable(GetType(Global.RnD.Model.EF.RndvScIcHs))>
     <Global.RnD.Model.EF.Attributes.HistoryDetails(GetType(Global.RnD.Model.EF.RndvScIcHsDetails))>
 Public Class RndvScIc

@@ -11,7 +11,7 @@ Imports RnD.Common.Enums
 Imports RnD.Common.Extensions
 Imports RnD.Common.History
 
-<ObjectType(RnD.Common.Enums.ObjectType.Table, 56)>
+<ObjectType(RnD.Common.Enums.ObjectType.SampleInfoField, 56)>
 <HistoryTable(GetType(RndvScIcHs))>
 <HistoryDetails(GetType(RndvScIiHsDetails))>
 Public Class RndvScIi

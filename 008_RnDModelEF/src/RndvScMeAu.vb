@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Attributes
 ''' <remarks>
 ''' Instances of this class define metadata and are used to construct the DbSets defined in the DataModelContext
 ''' </remarks>
-<ObjectType(ObjectType.RndvScMeAu, 58)>
+<ObjectType(ObjectType.MethodAttribute, 58)>
 <HistoryTable(GetType(RndvScMeHs))>
 <HistoryDetails(GetType(RndvScMeAuHsDetails))>
 Partial Public Class RndvScMeAu

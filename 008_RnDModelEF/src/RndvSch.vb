@@ -4,7 +4,7 @@ Imports RnD.Common
 ''' Schedule entity. Its history rows go to RndvSchHs, and field-level details go to
 ''' RndvSchHsDetails.
 ''' </summary>
-<RnD.Model.EF.Attributes.ObjectType(Common.Enums.ObjectType.RNDVSCH, Common.Enums.AccState.READ)>
+<RnD.Model.EF.Attributes.ObjectType(Common.Enums.ObjectType.Scheduler, 50)>
 <RnD.Model.EF.Attributes.HistoryTable(GetType(RndvSchHs))>
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvSchHsDetails))>
 Public Class RndvSch

@@ -8,7 +8,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Common.Interfaces
 
 <HistoryTable(GetType(RndvSchEvHs)), HistoryDetails(GetType(RndvSchEvHsDetails))>
-<ObjectType(ObjectType.RndvSchEv, 51)>
+<ObjectType(ObjectType.SchedulerEvent, 51)>
 Public Class RndvSchEv : Inherits BaseEntity : Implements IEventRules : Implements IEntityWithAccessRights
     Implements IEntityWithLifecycle : Implements IAuditable : Implements IHasAuditableEntity : Implements IDeactivatableEntity
     Implements IHasSequence : Implements IStatusChangingEntity

@@ -13,7 +13,7 @@ Imports RnD.Model.EF.Enums
 ''' Event rule attached to an info card. Its localized texts live in RndvSchEvIcLang rows, and its
 ''' enum-valued fields are stored as description strings.
 ''' </summary>
-<ObjectType(Global.RnD.Common.Enums.ObjectType.IC_EVENT, 52)>
+<ObjectType(Global.RnD.Common.Enums.ObjectType.SchedulerEventInfoCard, 52)>
 <HistoryTable(GetType(RndvSchEvHs))>
 <HistoryDetails(GetType(RndvSchEvIcHsDetails))>
 Public Class RndvSchEvIc

@@ -7,7 +7,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.Schedule, 54)>
+<ObjectType(ObjectType.SchedulerTemplate, 54)>
 <HistoryTable(GetType(RndvSchtHs))>
 <HistoryDetails(GetType(RndvSchtHsDetails))>
 Partial Public Class RndvScht

@@ -6,7 +6,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 Imports RnD.Common.Interfaces
 
-<ObjectType(Common.Enums.ObjectType.SelvidorSd, 61)>
+<ObjectType(Common.Enums.ObjectType.Study, 61)>
 <HistoryTable(GetType(RndvSdHs))>
 Public Class RndvSd
     Inherits BaseEntity

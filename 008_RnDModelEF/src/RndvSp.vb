@@ -4,7 +4,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.Specification, Common.Enums.ObjectDefinitions.SPECIFICATION)>
+<ObjectType(ObjectType.Specification, 62)>
 <HistoryTable(GetType(RndvSpHs))>
 <HistoryDetails(GetType(RndvSpHsDetails))>
 Public Class RndvSp

@@ -9,7 +9,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports EntityKey = RnD.Model.EF.Attributes.EntityKey
 
-<Attributes.ObjectType(ObjectType.B__ATTRIBUTE_UM_B, 63)>
+<Attributes.ObjectType(ObjectType.SpecificationAttribute, 63)>
 <HistoryDetails(GetType(RndvSpAuHsDetails))>
 <HistoryTable(GetType(RndvSpHs))>
 Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IFilterableEntity, IUiSynchronizable, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity, IAuditable, IHasAuditableEntity

@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 Imports RnD.Common.History
 
-<ObjectType(ObjectType.SPIC,64)>
+<ObjectType(ObjectType.SpecificationInfoCard,64)>
 <HistoryTable(GetType(RndvSpIcHs))>
 <HistoryDetails(GetType(RndvSpIcHsDetails))>
 Public Class RndvSpIc

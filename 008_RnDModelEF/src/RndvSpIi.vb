@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Localization
 Imports System.Reflection
 Imports RnD.Common.MetaData
 
-<ObjectType(ObjectType.RNDV_SP_II, 65)>
+<ObjectType(ObjectType.SpecificationInfoField, 65)>
 <HistoryTable(GetType(RndvSpIcHs))>
 <HistoryDetails(GetType(RndvSpIiHsDetails))>
 Public Class RndvSpIi

@@ -5,7 +5,7 @@ Imports RnD.Common.Interfaces
 Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(RnD.Common.Enums.ObjectType.rndvSs, 66)>
+<ObjectType(RnD.Common.Enums.ObjectType.Status, 66)>
 <HistoryTable(GetType(RndvSsHs))>
 <HistoryDetails(GetType(RndvSsHsDetails))>
 Public Class RndvSs

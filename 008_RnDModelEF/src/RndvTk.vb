@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 '''** Toolkit
 '''اطلاعات و نسخه های تولیدی جعبه ابزار
 '''</summary>
-<ObjectType(ObjectType.RndvTk, 70)>
+<ObjectType(ObjectType.Task, 70)>
 <HistoryTable(GetType(RndvTkHs))>
 <HistoryDetails(GetType(RndvTkHsDetails))>
 Public Partial Class RndvTk

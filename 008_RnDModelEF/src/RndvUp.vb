@@ -9,7 +9,7 @@ Imports RnD.Common.Helpers
 ''' A profile is identified by UP together with VERSION. Changes to it are recorded in the
 ''' RndvUpHs and RndvUpHsDetails types.
 ''' </summary>
-<Attributes.ObjectType(RnD.Common.Enums.ObjectType.UP, 72)>
+<Attributes.ObjectType(RnD.Common.Enums.ObjectType.UserProfile, 72)>
 <HistoryTable(GetType(RndvUpHs))>
 <HistoryDetails(GetType(RndvUpHsDetails))>
 Public Class RndvUp

@@ -10,7 +10,7 @@ Imports RnD.Common.History
 ''' A user is keyed by US alone. Changes to it are recorded in the RndvUsHs and RndvUsHsDetails
 ''' types.
 ''' </summary>
-<Attributes.ObjectType(RnD.Common.Enums.ObjectType.US, 73)>
+<Attributes.ObjectType(RnD.Common.Enums.ObjectType.User, 73)>
 <HistoryTable(GetType(RndvUsHs))>
 <HistoryDetails(GetType(RndvUsHsDetails))>
 Public Class RndvUs

@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 ''' One workflow instance. Enum-like settings are persisted as description strings in the *_STR
 ''' properties, and the typed properties convert on every read and write.
 ''' </summary>
-<ObjectType(Global.RnD.Common.Enums.ObjectType.KvTab, 74)>
+<ObjectType(Global.RnD.Common.Enums.ObjectType.Workflow, 74)>
 <HistoryTable(GetType(RndvWfHs))>
 <HistoryDetails(GetType(RndvWfHsDetails))>
 Public Class RndvWf

@@ -16,7 +16,7 @@ Imports RnD.Common.History
 ''' RndvWfIiHsDetails. Localizable text has a MAIN column, a COMPUTED column and a public wrapper
 ''' that chooses between them.
 ''' </summary>
-<ObjectType(ObjectType.EventImpl, 76)>
+<ObjectType(ObjectType.WorkflowInfoField, 76)>
 <HistoryTable(GetType(RndvWfIcHs))>
 <HistoryDetails(GetType(RndvWfIiHsDetails))>
 Public Class RndvWfIi

@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
-<ObjectType(RnD.Common.Enums.ObjectType.WfTp, Common.Enums.ObjectType.WfTp)>
+<ObjectType(RnD.Common.Enums.ObjectType.WorkflowTemplate, 77)>
 <HistoryTable(GetType(RndvWfTpHs))>
 <HistoryDetails(GetType(RndvWfTpHsDetails))>
 Partial Public Class RndvWfTp

@@ -12,7 +12,7 @@ Imports RnD.Model.EF.Enums
 ''' Work package entity with change history kept in RndvWpHs and RndvWpHsDetails. It carries
 ''' lifecycle (LC, LC_VERSION), status (SS), modify permission and access rights.
 ''' </summary>
-<ObjectType(ObjectType.WorkPackage, 78)>
+<ObjectType(ObjectType.Workspace, 78)>
 <HistoryTable(GetType(RndvWpHs))>
 <HistoryDetails(GetType(RndvWpHsDetails))>
 Public Class RndvWp

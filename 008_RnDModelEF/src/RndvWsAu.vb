@@ -4,7 +4,7 @@ Imports RnD.Common.History
 Imports RnD.Common.Interfaces
 Imports RnD.Model.EF.Attributes
 Imports RnD.Common.MetaData
-<ObjectType(ObjectType.RndvWsAuLng, 80)>
+<ObjectType(ObjectType.WorksheetAttribute, 80)>
 <HistoryTable(GetType(RndvWsHs))>
 <HistoryDetails(GetType(RndvWsAuHsDetails))>
 Partial Public Class RndvWsAu

@@ -11,7 +11,7 @@ Imports RnD.Model.EF.Enums
 ''' localized and overridden from the configuration object RndvIe. Enum-valued flags are stored as
 ''' strings.
 ''' </summary>
-<ObjectType(ObjectType.WsInstance, 82)>
+<ObjectType(ObjectType.WorksheetInfoField, 82)>
 <HistoryTable(GetType(RndvWsIcHs))>
 <HistoryDetails(GetType(RndvWsIiHsDetails))>
 Public Class RndvWsIi

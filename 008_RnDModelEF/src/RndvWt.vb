@@ -10,7 +10,7 @@ Imports RnD.Common.MetaData
 Imports RnD.Common.Enums
 
 
-<Attributes.ObjectType(ObjectType.Web, 83)>
+<Attributes.ObjectType(ObjectType.WorksheetType, 83)>
 <Attributes.HistoryTable(GetType(RnD.Model.EF.RndvWtHs))> 
 <Attributes.HistoryDetails(GetType(RnD.Model.EF.RndvWtHsDetails))> 
 Partial Public Class RndvWt 

@@ -1,5 +1,6 @@
 Imports System.Data.Entity
 Imports RnD.Common.Enums
+Imports System.Runtime.CompilerServices
 
 Namespace Enums
 ''' <summary>
@@ -9,7 +10,7 @@ Namespace Enums
 ''' ProfileProfile for object types. No function throws on an unknown code; each one returns a
 ''' fallback member instead, usually Undefined or Null.
 ''' </summary>
-Public Class EdmFunctions
+Public Module EdmFunctions
 
 #Region "Conversions"
 
@@ -20,23 +21,24 @@ Public Class EdmFunctions
     ''' here without changing it there makes query results and in-memory results disagree.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertInputType")>
-    Public Shared Function ConvertInputType(ByVal aValue As String) As InputType
+    <Extension>
+    Public Function ConvertInputType(ByVal aValue As String) As InputType
         ' Select Case takes the first matching Case, so every code in a table has to be unique, or
         ' the later branch can never be reached. Nothing and the empty string match no code here
         ' and give Undefined.
         Select Case aValue
             Case "kb"
-                Return InputType.Knowbase
+                Return InputType.Keyboard
             Case "dr"
-                Return InputType.DesignRule
+                Return InputType.Driver
             Case "mt"
-                Return InputType.MultiTable
+                Return InputType.InputMethodResult
             Case "pr"
-                Return InputType.PricingEngine
+                Return InputType.InputParameterResult
             Case "eq"
-                Return InputType.EquationEngine
+                Return InputType.Equipment
             Case "me"
-                Return InputType.MacroEngine
+                Return InputType.InputMethodProperty
             Case Else
                 Return InputType.Undefined
         End Select
@@ -47,24 +49,25 @@ Public Class EdmFunctions
     ''' match is on the whole string, so "pr" and "prau" never collide.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertSaveType")>
-    Public Shared Function ConvertSaveType(ByVal aValue As String) As SaveType
+    <Extension>
+    Public Function ConvertSaveType(ByVal aValue As String) As SaveType
         Select Case aValue
             Case "ppau"
-                Return SaveType.ParameterAuditTrail
+                Return SaveType.ParameterProfileAttribute
             Case "prau"
-                Return SaveType.ProjectAuditTrail
+                Return SaveType.ParameterDefinitionAttribute
             Case "mtau"
-                Return SaveType.MultiTableAuditTrail
+                Return SaveType.MethodDefinitionAttribute
             Case "pr"
-                Return SaveType.ProjectRevision
+                Return SaveType.SaveParameterResult
             Case "eq"
-                Return SaveType.Equation
+                Return SaveType.Equipment
             Case "me"
-                Return SaveType.MacroEngine
+                Return SaveType.SaveMethodProperty
             Case "mt"
-                Return SaveType.MultiTable
+                Return SaveType.SaveMethodResult
             Case "rd"
-                Return SaveType.RunData
+                Return SaveType.RawData
 
             Case Else
                 Return SaveType.Undefined
@@ -76,20 +79,21 @@ Public Class EdmFunctions
     ''' ConvertDisplayType trims its input.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertCalculationMethod")>
-    Public Shared Function ConvertCalculationMethod(ByVal aValue As String) As CalculationMethod
+    <Extension>
+    Public Function ConvertCalculationMethod(ByVal aValue As String) As CalculationMethod
         Select Case aValue
             Case "F"
-                Return CalculationMethod.Fomular
+                Return CalculationMethod.F
             Case "L"
-                Return CalculationMethod.Lookup
+                Return CalculationMethod.L
             Case "H"
-                Return CalculationMethod.Hybrid
+                Return CalculationMethod.H
             Case "A"
-                Return CalculationMethod.Algorithm
+                Return CalculationMethod.A
             Case "C"
-                Return CalculationMethod.Copy
+                Return CalculationMethod.C
             Case "N"
-                Return CalculationMethod.Manual
+                Return CalculationMethod.N
             Case Else
                 Return CalculationMethod.Undefined
         End Select
@@ -100,30 +104,31 @@ Public Class EdmFunctions
     ''' the method leaves translated queries unaffected; renaming the attribute does not.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertDataTp")>
-    Public Shared Function ConvertDataType(ByVal aValue As String) As DataType
+    <Extension>
+    Public Function ConvertDataType(ByVal aValue As String) As DataType
         Select Case aValue
             Case "A"
-                Return DataType.Alphanumeric
+                Return DataType.AnyCharacter
             Case "D"
-                Return DataType.DateTime
+                Return DataType.DateType
             Case "M"
-                Return DataType.MetricDecimal
+                Return DataType.TimeType
             Case "I"
-                Return DataType.MetricInteger
+                Return DataType.IntegerType
             Case "F"
-                Return DataType.FloatingPoint
+                Return DataType.FloatType
             Case "P"
-                Return DataType.Picklist
+                Return DataType.PasswordType
             Case "T"
-                Return DataType.Text
+                Return DataType.TemplateType
             Case "B"
-                Return DataType.BinaryLargeOBject
+                Return DataType.DocumentBlobType
             Case "W"
-                Return DataType.Whole
+                Return DataType.FormulaWorkbenchType
             Case "R"
-                Return DataType.References
+                Return DataType.R
             Case "U"
-                Return DataType.Automatically
+                Return DataType.U
             Case Else
                 Return DataType.Undefined
         End Select
@@ -134,12 +139,13 @@ Public Class EdmFunctions
     ''' other tables that use the same letters.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertDefaultValueType")>
-    Public Shared Function ConvertDefaultValueType(ByVal aValue As String) As DefaultValueType
+    <Extension>
+    Public Function ConvertDefaultValueType(ByVal aValue As String) As DefaultValueType
         Select Case aValue
             Case "A"
-                Return DefaultValueType.Active
+                Return DefaultValueType.Attribute
             Case "F"
-                Return DefaultValueType.Follow
+                Return DefaultValueType.Fixed
             Case "S"
                 Return DefaultValueType.Standard
             Case Else
@@ -153,74 +159,75 @@ Public Class EdmFunctions
     ''' _ are all codes, so a new code must not reuse any of them.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertDisplayType")>
-    Public Shared Function ConvertDisplayType(ByVal aValue As String) As DisplayType
+    <Extension>
+    Public Function ConvertDisplayType(ByVal aValue As String) As DisplayType
         Select Case Trim(aValue)
             Case "@"
-                Return DisplayType.NoDisplay
+                Return DisplayType.ParameterProfileGrid
             Case "A"
-                Return DisplayType.Alphanumeric
+                Return DisplayType.LinkedDocument
             Case "B"
-                Return DisplayType.AlphaBlank
+                Return DisplayType.CheckBox
             Case "C"
-                Return DisplayType.AlphaCurrency
+                Return DisplayType.ComboBox
             Case "D"
-                Return DisplayType.AlphaDate
+                Return DisplayType.DropDownListBox
             Case "E"
-                Return DisplayType.AlphaTime
+                Return DisplayType.EmbeddedObject
             Case "F"
-                Return DisplayType.Float
+                Return DisplayType.FixedText
             Case "G"
-                Return DisplayType.PositiveFloat
+                Return DisplayType.DateControl
             Case "H"
-                Return DisplayType.PositiveNumber
+                Return DisplayType.HyperLink
             Case "I"
-                Return DisplayType.Int
+                Return DisplayType.EditField
             Case "J"
-                Return DisplayType.PositiveInt
+                Return DisplayType.MultiComboBox
             Case "K"
-                Return DisplayType.Number
+                Return DisplayType.CalculatedField
             Case "L"
-                Return DisplayType.List
+                Return DisplayType.ListBox
             Case "M"
-                Return DisplayType.Memo
+                Return DisplayType.EditMask0Parameter
             Case "N"
-                Return DisplayType.Popup
+                Return DisplayType.DocumentIcon
             Case "O"
-                Return DisplayType.ProgramSDF
+                Return DisplayType.OnDemand
             Case "P"
-                Return DisplayType.MType2
+                Return DisplayType.PreLoaded
             Case "Q"
-                Return DisplayType.MType3
+                Return DisplayType.Table
             Case "R"
-                Return DisplayType.AlphaLikeNumeric
+                Return DisplayType.RadioButton
             Case "S"
-                Return DisplayType.SDF
+                Return DisplayType.SpinBox
             Case "T"
-                Return DisplayType.TypeIn
+                Return DisplayType.TableInputCell0ResultControl
             Case "U"
-                Return DisplayType.Combo
+                Return DisplayType.MultiLineEditField
             Case "V"
-                Return DisplayType.MType1
+                Return DisplayType.DocumentListView
             Case "W"
-                Return DisplayType.LimitedChoice
+                Return DisplayType.DocumentDetailedView
             Case "X"
-                Return DisplayType.AlphanumericChoice
+                Return DisplayType.FWBMatrixView
             Case "Y"
-                Return DisplayType.NumericChoice
+                Return DisplayType.DateTimeControl
             Case "Z"
-                Return DisplayType.CheckboxMemo
+                Return DisplayType.RichTextBox
             Case "%"
-                Return DisplayType.AlphaPercentage
+                Return DisplayType.BillOfMaterial
             Case "#"
-                Return DisplayType.NumericForAlpha
+                Return DisplayType.Image
             Case "*"
-                Return DisplayType.AlphaForNumeric
+                Return DisplayType.ComponentList
             Case "+"
-                Return DisplayType.Positive
+                Return DisplayType.LookUpValues
             Case "-"
-                Return DisplayType.Negative
+                Return DisplayType.Button
             Case "_"
-                Return DisplayType.AlphaNumericLikeCurrency
+                Return DisplayType.SpreadSheet
             Case Else
                 Return DisplayType.Undefined
         End Select
@@ -232,7 +239,8 @@ Public Class EdmFunctions
     ''' added to one is not recognised by the other.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertFrequencyUnit")>
-    Public Shared Function ConvertFrequencyUnit(ByVal aValue As String) As FrequencyUnit
+    <Extension>
+    Public Function ConvertFrequencyUnit(ByVal aValue As String) As FrequencyUnit
         Select Case aValue
             Case "MI"
                 Return FrequencyUnit.Minutes
@@ -245,55 +253,57 @@ Public Class EdmFunctions
             Case "MM"
                 Return FrequencyUnit.Months
             Case "MF"
-                Return FrequencyUnit.MonthsFromToday
+                Return FrequencyUnit.FixedMonths
             Case "YY"
                 Return FrequencyUnit.Years
             Case "YF"
-                Return FrequencyUnit.YearsFromToday
+                Return FrequencyUnit.FixedYears
             Case Else
                 Return FrequencyUnit.Undefined
         End Select
     End Function
 
     <DbFunction("RnD.Model", "ConvertFrequencyType")>
-    Public Shared Function ConvertFrequencyType(ByVal aValue As String) As FrequencyType
+    <Extension>
+    Public Function ConvertFrequencyType(ByVal aValue As String) As FrequencyType
         Select Case aValue
             Case "A"
-                Return FrequencyType.Actual
+                Return FrequencyType.Always
             Case "O"
-                Return FrequencyType.Odometer
+                Return FrequencyType.Once
             Case "N"
-                Return FrequencyType.Number
+                Return FrequencyType.Manual
             Case "T"
-                Return FrequencyType.Time
+                Return FrequencyType.TimeBased
             Case "S"
-                Return FrequencyType.Sync
+                Return FrequencyType.CountBased
             Case "C"
-                Return FrequencyType.Copy
+                Return FrequencyType.Custom
             Case Else
                 Return FrequencyType.Undefined
         End Select
     End Function
 
     <DbFunction("RnD.Model", "ConvertDelayUnit")>
-    Public Shared Function ConvertDelayUnit(ByVal aValue As String) As DelayUnit
+    <Extension>
+    Public Function ConvertDelayUnit(ByVal aValue As String) As DelayUnit
         Select Case aValue
             Case "MI"
-                Return DelayUnit.Minutes
+                Return DelayUnit.Minute
             Case "HH"
-                Return DelayUnit.Hours
+                Return DelayUnit.Hour
             Case "DD"
-                Return DelayUnit.Days
+                Return DelayUnit.Day
             Case "MM"
-                Return DelayUnit.Months
+                Return DelayUnit.Month
             Case "MF"
-                Return DelayUnit.MonthsFromToday
+                Return DelayUnit.MonthFixed
             Case "YY"
-                Return DelayUnit.Years
+                Return DelayUnit.Year
             Case "YF"
-                Return DelayUnit.YearsFromToday
+                Return DelayUnit.YearFixed
             Case "WW"
-                Return DelayUnit.Weeks
+                Return DelayUnit.Week
             Case Else
                 Return DelayUnit.Undefined
         End Select
@@ -305,7 +315,8 @@ Public Class EdmFunctions
     ''' means it held no recognised code.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertThreeState")>
-    Public Shared Function ConvertThreeState(ByVal aValue As String) As ThreeState
+    <Extension>
+    Public Function ConvertThreeState(ByVal aValue As String) As ThreeState
         Select Case aValue
             Case "0"
                 Return ThreeState.No
@@ -314,7 +325,7 @@ Public Class EdmFunctions
             Case "2"
                 Return ThreeState.Undefined
             Case Else
-                Return ThreeState.Null
+                Return ThreeState.Undefined
         End Select
     End Function
 
@@ -323,7 +334,8 @@ Public Class EdmFunctions
     ''' Null for anything unrecognised.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertAllowModify")>
-    Public Shared Function ConvertAllowModify(ByVal aValue As String) As AllowModify
+    <Extension>
+    Public Function ConvertAllowModify(ByVal aValue As String) As AllowModify
         Select Case aValue
             Case "1"
                 Return AllowModify.Yes
@@ -332,7 +344,7 @@ Public Class EdmFunctions
             Case "#"
                 Return AllowModify.Undefined
             Case Else
-                Return AllowModify.Null
+                Return AllowModify.Undefined
         End Select
     End Function
 
@@ -340,16 +352,17 @@ Public Class EdmFunctions
     ''' Unrecognised, empty or Nothing input gives Null; this table has no Undefined result.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertAccessRight")>
-    Public Shared Function ConvertAccessRight(ByVal aValue As String) As AccessRight
+    <Extension>
+    Public Function ConvertAccessRight(ByVal aValue As String) As AccessRight
         Select Case aValue
             Case "W"
                 Return AccessRight.Write
             Case "R"
                 Return AccessRight.Read
             Case "N"
-                Return AccessRight.No
+                Return AccessRight.NoAccess
             Case Else
-                Return AccessRight.Null
+                Return AccessRight.Undefined
         End Select
     End Function
     ''' <summary>
@@ -357,7 +370,7 @@ Public Class EdmFunctions
     ''' ConvertAccessRight turns back into Null, so a round trip keeps all four values.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertAccessRight")>
-    Public Shared Function ConvertAccessRightToString(ByVal aValue As AccessRight) As String
+    Public Function ConvertAccessRightToString(ByVal aValue As AccessRight) As String
         Select Case aValue
             Case AccessRight.Write
                 Return "W"
@@ -374,18 +387,20 @@ Public Class EdmFunctions
     ''' Null.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertNullableBool")>
-    Public Shared Function ConvertNullableBool(ByVal aValue As String) As NullableBool
+    <Extension>
+    Public Function ConvertNullableBool(ByVal aValue As String) As NullableBool
         Select Case aValue
             Case "1"
-                Return NullableBool.Yes
+                Return NullableBool.True
             Case "0"
-                Return NullableBool.No
+                Return NullableBool.False
             Case Else
-                Return NullableBool.Null
+                Return NullableBool.Undefined
         End Select
     End Function
     <DbFunction("RnD.Model", "ConvertAlignment")>
-    Public Shared Function ConvertAlignment(ByVal aValue As String) As Alignment
+    <Extension>
+    Public Function ConvertAlignment(ByVal aValue As String) As Alignment
         Select Case aValue
             Case "L"
                 Return Alignment.Left
@@ -394,7 +409,7 @@ Public Class EdmFunctions
             Case "C"
                 Return Alignment.Center
             Case Else
-                Return Alignment.Null
+                Return Alignment.Undefined
         End Select
     End Function
 
@@ -403,46 +418,47 @@ Public Class EdmFunctions
     ''' is List. A code therefore cannot be inferred from the member name.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertCellType")>
-    Public Shared Function ConvertCellType(ByVal aValue As String) As CellType
+    <Extension>
+    Public Function ConvertCellType(ByVal aValue As String) As CellType
         Select Case aValue
             Case "F"
-                Return CellType.Field
+                Return CellType.FixedTextBox
             Case "S"
-                Return CellType.Singleton
+                Return CellType.SpinBox
             Case "I"
-                Return CellType.Row
+                Return CellType.SingleLineEditBox
             Case "L"
-                Return CellType.Column
+                Return CellType.ListBox
             Case "D"
-                Return CellType.Table
+                Return CellType.DropDownList
             Case "C"
-                Return CellType.Constant
+                Return CellType.ComboBox
             Case "T"
-                Return CellType.List
+                Return CellType.TableInput
             Case "B"
-                Return CellType.Block
+                Return CellType.CheckBox
             Case "A"
-                Return CellType.MultiSelect
+                Return CellType.LinkedDoc
             Case "K"
-                Return CellType.Picklist
+                Return CellType.CalculatedField
             Case "P"
-                Return CellType.Popup
+                Return CellType.Button
             Case "R"
-                Return CellType.SinglePage
+                Return CellType.RadioButton
             Case "M"
-                Return CellType.Memo
+                Return CellType.EditMask
             Case "G"
-                Return CellType.MultiPage
+                Return CellType.DateControl
             Case "Y"
-                Return CellType.Rename
+                Return CellType.DateTimeControl
             Case "Z"
-                Return CellType.Variable
+                Return CellType.RichTextBox
             Case "U"
-                Return CellType.Unit
+                Return CellType.MultiLineEditBox
             Case "E"
-                Return CellType.Sdf
+                Return CellType.SpreadSheet
             Case "V"
-                Return CellType.CheckboxMemo
+                Return CellType.DocumentListView
             Case Else
                 Return CellType.Undefined
         End Select
@@ -454,76 +470,77 @@ Public Class EdmFunctions
     ''' the shorter one.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertObjectType")>
-    Public Shared Function ConvertObjectType(ByVal aValue As String) As ObjectType
+    <Extension>
+    Public Function ConvertObjectType(ByVal aValue As String) As ObjectType
         ' The fallback Undefined also covers codes written with surrounding spaces, since this
         ' table does not trim.
         Select Case aValue
             Case "au"
-                Return ObjectType.AuditTrail
+                Return ObjectType.Attribute
             Case "dc"
-                Return ObjectType.DynamicChoice
+                Return ObjectType.Document
             Case "ic"
-                Return ObjectType.InputCommon
+                Return ObjectType.InfoCard
             Case "ii"
-                Return ObjectType.InputIndividual
+                Return ObjectType.InfoField
             Case "ie"
-                Return ObjectType.InputEquation
+                Return ObjectType.InfoFieldDefinition
             Case "ip"
-                Return ObjectType.InputPricing
+                Return ObjectType.InfoProfile
             Case "lc"
-                Return ObjectType.LanguageConstant
+                Return ObjectType.LifeCycle
             Case "lctype"
-                Return ObjectType.LanguageConstantType
+                Return ObjectType.LifeCycleType
             Case "me"
-                Return ObjectType.Macro
+                Return ObjectType.Method
             Case "pa"
                 Return ObjectType.Parameter
             Case "pr"
-                Return ObjectType.ProfileProfile
+                Return ObjectType.ParameterDefinition
             Case "pg"
-                Return ObjectType.ProfileGroup
+                Return ObjectType.ParameterGroup
             Case "pp"
-                Return ObjectType.ProfileParameter
+                Return ObjectType.ParameterProfile
             Case "rq"
                 Return ObjectType.Request
             Case "rqic"
-                Return ObjectType.RequestInputCommon
+                Return ObjectType.RequestInfoCard
             Case "rqii"
-                Return ObjectType.RequestInputIndividual
+                Return ObjectType.RequestInfoField
             Case "rt"
-                Return ObjectType.RndTable
+                Return ObjectType.RequestTemplate
             Case "rtcl"
-                Return ObjectType.RndTableCell
+                Return ObjectType.RequestTemplateClass
             Case "sc"
-                Return ObjectType.Spec
+                Return ObjectType.Sample
             Case "st"
-                Return ObjectType.Structure
+                Return ObjectType.SampleType
             Case "tk"
                 Return ObjectType.Task
             Case "uc"
-                Return ObjectType.UserClasses
+                Return ObjectType.UniqueCodeMask
             Case "up"
                 Return ObjectType.UserProfile
             Case "sd"
-                Return ObjectType.SpecDetail
+                Return ObjectType.Study
             Case "pppr"
-                Return ObjectType.PerformedParametersProject
+                Return ObjectType.ParameterProfileParameterDefinition
             Case "prmt"
-                Return ObjectType.ProjectMultiTableUsage
+                Return ObjectType.ParameterDefinitionMethodDefinition
             Case "mt"
-                Return ObjectType.MultiTable
+                Return ObjectType.MethodDefinition
             Case "ws"
                 Return ObjectType.Worksheet
             Case "wt"
-                Return ObjectType.WorksheetTemplate
+                Return ObjectType.WorksheetType
             Case "wp"
-                Return ObjectType.WorksheetProjectTemplate
+                Return ObjectType.Workspace
             Case "pt"
-                Return ObjectType.FieldDefinition
+                Return ObjectType.Protocol
             Case "cn"
-                Return ObjectType.Country
+                Return ObjectType.Condition
             Case "cs"
-                Return ObjectType.ChainSpecification
+                Return ObjectType.ConditionSet
             Case "lo"
                 Return ObjectType.Location
             Case "lotp"
@@ -531,115 +548,115 @@ Public Class EdmFunctions
             Case "sptp"
                 Return ObjectType.SpecificationType
             Case "ptip"
-                Return ObjectType.MetaTableInputParameter
+                Return ObjectType.ProtocolInfoProfile
             Case "ptcs"
-                Return ObjectType.MetaTableCellSpec
+                Return ObjectType.ProtocolConditionSet
             Case "pttp"
-                Return ObjectType.MetaTableType
+                Return ObjectType.ProtocolTimePoint
             Case "ptcellip"
-                Return ObjectType.MetaTableCellInputParameter
+                Return ObjectType.ProtocolCellInfoProfile
             Case "ptcellpp"
-                Return ObjectType.MetaTableCellProcessingParameter
+                Return ObjectType.ProtocolCellParameterProfile
             Case "ptcellst"
-                Return ObjectType.MetaTableCellStructure
+                Return ObjectType.ProtocolCellSampleType
             Case "sdcellsc"
-                Return ObjectType.SpecDetailCellScale
+                Return ObjectType.StudyCellSample
             Case "us"
                 Return ObjectType.Unit
             Case "wsic"
-                Return ObjectType.WorksheetInputCommon
+                Return ObjectType.WorksheetInfoCard
             Case "wsii"
-                Return ObjectType.WorksheetInputIndividual
+                Return ObjectType.WorksheetInfoField
             Case "cy"
-                Return ObjectType.Currency
+                Return ObjectType.ChartType
             Case "ch"
-                Return ObjectType.SpecificationCharacteristic
+                Return ObjectType.Chart
             Case "rqau"
-                Return ObjectType.RequestAuditTrail
+                Return ObjectType.RequestAttribute
             Case "eq"
-                Return ObjectType.EquationEngine
+                Return ObjectType.Equipment
             Case "eqtp"
-                Return ObjectType.EquationEngineType
+                Return ObjectType.EquipmentType
             Case "sp"
-                Return ObjectType.SplitProject
+                Return ObjectType.Specification
             Case "fr"
-                Return ObjectType.Formulation
+                Return ObjectType.Frame
             Case "spii"
-                Return ObjectType.SplitProjectInputIndividual
+                Return ObjectType.SpecificationInfoField
             Case "en"
-                Return ObjectType.Engine
+                Return ObjectType.Enquiry
             Case "ly"
                 Return ObjectType.Layout
             Case "cp"
-                Return ObjectType.ComputationProfile
+                Return ObjectType.Component
             Case "spcp"
-                Return ObjectType.SplitProjectCP
+                Return ObjectType.SpecificationComponent
             Case "fmcp"
-                Return ObjectType.FormulationCP
+                Return ObjectType.FormulationComponent
             Case "fmrcp"
-                Return ObjectType.FormulationRunCP
+                Return ObjectType.FormulationRolledupComponent
             Case "fmmatau"
-                Return ObjectType.MaterialAuditTraiul
+                Return ObjectType.FormulationAttribute
             Case "fmmatpa"
-                Return ObjectType.MaterialPreperationAction
+                Return ObjectType.FormulationParameter
             Case "fmmatpc"
-                Return ObjectType.MaterialPriceContract
+                Return ObjectType.FormulationPrice
             Case "fmmatcpa"
-                Return ObjectType.MaterialConsolidatedPreperationAction
+                Return ObjectType.FormulationCalculatedParameter
             Case "fmfav"
                 Return ObjectType.FormulationFavorite
             Case "fmlyd"
-                Return ObjectType.FormulationLoadYieldData
+                Return ObjectType.FormulationLayoutDetail
             Case "al"
-                Return ObjectType.Models
+                Return ObjectType.Allergen
             Case "sy"
-                Return ObjectType.Recipes
+                Return ObjectType.Synonym
             Case "is"
-                Return ObjectType.LayoutIngredientSelection
+                Return ObjectType.InfoProfileWithSpecObjects
             Case "re"
                 Return ObjectType.Requirements
             Case "fmmat"
-                Return ObjectType.FormulationMaterial
+                Return ObjectType.FmMaterial
             Case "enic"
-                Return ObjectType.EngineInputCommon
+                Return ObjectType.EnquiryInfoCard
             Case "enii"
-                Return ObjectType.EngineInputIndividual
+                Return ObjectType.EnquiryInfoField
             Case "co"
-                Return ObjectType.CostuctureMaterial
+                Return ObjectType.Contact
             Case "wf"
                 Return ObjectType.WorkFlow
             Case "wfic"
-                Return ObjectType.WorkFlowInputCommon
+                Return ObjectType.WorkflowInfoCard
             Case "wfii"
-                Return ObjectType.WorkFlowInputIndividual
+                Return ObjectType.WorkflowInfoField
             Case "wftp"
                 Return ObjectType.WorkFlowTemplate
             Case "wsdt"
-                Return ObjectType.WorksheetDetail
+                Return ObjectType.WorksheetDetails
             Case "coimg"
-                Return ObjectType.CostuctureMaterialImage
+                Return ObjectType.ContactImage
             Case "ss"
-                Return ObjectType.SustainabilityScore
+                Return ObjectType.Status
             Case "lctr"
-                Return ObjectType.Lctr
+                Return ObjectType.StatusTransition
             Case "gr"
-                Return ObjectType.Gr
+                Return ObjectType.ComponentGroup
             Case "fn"
-                Return ObjectType.Finance
+                Return ObjectType.ComponentFunction
             Case "pl"
-                Return ObjectType.Plant
+                Return ObjectType.Plate
             Case "plic"
-                Return ObjectType.PlantInputCommon
+                Return ObjectType.PlateInfoCard
             Case "plii"
-                Return ObjectType.PlantInputIndividual
+                Return ObjectType.PlateInfoField
             Case "plt"
-                Return ObjectType.PlantType
+                Return ObjectType.PlateType
             Case "plau"
-                Return ObjectType.PlantAuditTrail
+                Return ObjectType.PlateAttribute
             Case "unit"
-                Return ObjectType.UnitProfileGroup
+                Return ObjectType.Unit
             Case "pcau"
-                Return ObjectType.ProfileChangeAuditTrail
+                Return ObjectType.PriceAttribute
             Case Else
                 Return ObjectType.Undefined
         End Select
@@ -651,142 +668,146 @@ Public Class EdmFunctions
     ''' trimming. A stored value must match one of these strings exactly, or it gives Undefined.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertLayoutType")>
-    Public Shared Function ConvertLayoutType(ByVal aValue As String) As LayoutType
+    <Extension>
+    Public Function ConvertLayoutType(ByVal aValue As String) As LayoutType
         Select Case aValue
             Case "bomitemlist"
                 Return LayoutType.BomitemList
             Case "bomheader"
                 Return LayoutType.BomHeader
             Case "chlist"
-                Return LayoutType.Chlist
+                Return LayoutType.ChartList
             Case "dclist"
-                Return LayoutType.Dclist
+                Return LayoutType.DocumentList
             Case "dclistview"
-                Return LayoutType.DcListView
+                Return LayoutType.DocumentListView
             Case "eqlist"
-                Return LayoutType.Eqlist
+                Return LayoutType.EquipmentList
             Case "eqintlist"
-                Return LayoutType.EqIntList
+                Return LayoutType.EquipmentInterventionList
             Case "framelist"
                 Return LayoutType.Framelist
             Case "melist"
-                Return LayoutType.Melist
+                Return LayoutType.MethodList
             Case "materiallist"
                 Return LayoutType.MaterialList
             Case "palist"
-                Return LayoutType.Palist
+                Return LayoutType.ParameterList
             Case "pglist"
-                Return LayoutType.PgList
+                Return LayoutType.ParameterGroupList
             Case "rnd_rq_header"
-                Return LayoutType.RndRqHeader
+                Return LayoutType.PivotTableRQHeader
             Case "rnd_sc_header"
-                Return LayoutType.RndScHeader
+                Return LayoutType.PivotTableSCHeader
             Case "rqcreate"
-                Return LayoutType.RqCreate
+                Return LayoutType.RequestCreation
             Case "rqlist"
-                Return LayoutType.RqList
+                Return LayoutType.RequestList
             Case "sccreate"
-                Return LayoutType.ScCreate
+                Return LayoutType.SampleCreation
             Case "sclist"
-                Return LayoutType.ScList
+                Return LayoutType.SampleList
             Case "scpaspec"
-                Return LayoutType.ScPaSpec
+                Return LayoutType.SampleParameterSpecifications
             Case "sdcreate"
-                Return LayoutType.SdCreate
+                Return LayoutType.StudyCreation
             Case "speclist"
-                Return LayoutType.SpecList
+                Return LayoutType.SpecificationList
             Case "specpplist"
-                Return LayoutType.SpecPpList
+                Return LayoutType.SpecificationParameterList
             Case "wscreate"
-                Return LayoutType.WsCreate
+                Return LayoutType.WorkSheetCreation
             Case "wsdetails"
-                Return LayoutType.WsDetails
+                Return LayoutType.WorkSheetDetails
             Case "wslist"
-                Return LayoutType.WsList
+                Return LayoutType.WorkSheetList
             Case "iplist"
-                Return LayoutType.Iplist
+                Return LayoutType.InfoProfileList
             Case "pareanalysis"
-                Return LayoutType.ParaEAnalysis
+                Return LayoutType.ParameterReanalysis
             Case "mereanalysis"
-                Return LayoutType.MereAnalysis
+                Return LayoutType.MethodReanalysis
             Case "rqlistpaau"
-                Return LayoutType.RqListPaAu
+                Return LayoutType.PivotTableParameterAttributes
             Case "Enquirylist"
                 Return LayoutType.EnquiryList
             Case "complist"
-                Return LayoutType.CompList
+                Return LayoutType.SpecificationComponentList
             Case "fmcreate"
-                Return LayoutType.FMCreate
+                Return LayoutType.FormulationCreation
             Case "fmlist"
-                Return LayoutType.FMList
+                Return LayoutType.FormulationList
             Case "fmnode"
-                Return LayoutType.FmNode
+                Return LayoutType.FormulationNode
             Case "component"
-                Return LayoutType.Component
+                Return LayoutType.ComponentListComponents
             Case "chStatisticsHeader"
-                Return LayoutType.ChStatisticsHeader
+                Return LayoutType.ChartStatistics
             Case "aulist"
-                Return LayoutType.AuList
+                Return LayoutType.AttributeList
             Case "schlist"
-                Return LayoutType.schList
+                Return LayoutType.SchedulerList
             Case "schtlist"
-                Return LayoutType.Schtlist
+                Return LayoutType.SchedulerTemplateList
             Case "pclist"
-                Return LayoutType.PcList
+                Return LayoutType.Pricebook
             Case "atplist"
-                Return LayoutType.AtpList
+                Return LayoutType.AssignTestPlan
             Case "wflist"
-                Return LayoutType.WFList
+                Return LayoutType.WorkflowList
             Case "plwell"
-                Return LayoutType.PlWell
+                Return LayoutType.PlateWell
             Case "pllist"
-                Return LayoutType.PlList
+                Return LayoutType.PlateList
             Case "plcreate"
-                Return LayoutType.PlCreate
+                Return LayoutType.PlateCreation
             Case "pamelist"
-                Return LayoutType.PameList
+                Return LayoutType.ParameterMethodList
             Case Else
                 Return LayoutType.Undefined
         End Select
     End Function
 
     <DbFunction("RnD.Model", "ConvertLookUpPtrIE")>
-    Public Shared Function ConvertLookUpPtrIE(ByVal aValue As String) As LookUpPtrIE
+    <Extension>
+    Public Function ConvertLookUpPtrIE(ByVal aValue As String) As LookUpPtrIE
         Select Case aValue
             Case "RndtIeList"
-                Return LookUpPtrIE.RndtIeList
+                Return LookUpPtrIE.List
             Case "RndtIeSql"
-                Return LookUpPtrIE.RndtIeSql
+                Return LookUpPtrIE.Sql
             Case "RndtIeSpin"
-                Return LookUpPtrIE.RndtIeSpin
+                Return LookUpPtrIE.Spin
             Case Else
                 Return LookUpPtrIE.Undefined
         End Select
     End Function
 
     <DbFunction("RnD.Model", "ConvertLookUpPtrMTCell")>
-    Public Shared Function ConvertLookUpPtrMTCELL(ByVal aValue As String) As LookUpPtrMTCELL
+    <Extension>
+    Public Function ConvertLookUpPtrMTCELL(ByVal aValue As String) As LookUpPtrMTCELL
         Select Case aValue
             Case "RndvMtcelllist"
-                Return LookUpPtrMTCELL.RndvMtcellList
+                Return LookUpPtrMTCELL.List
             Case "RndvMtcellsql"
-                Return LookUpPtrMTCELL.RndvMtcellSql
+                Return LookUpPtrMTCELL.Sql
             Case "RndvMtcellspin"
-                Return LookUpPtrMTCELL.RndvMtcellspin
+                Return LookUpPtrMTCELL.Spin
             Case Else
                 Return LookUpPtrMTCELL.Undefined
         End Select
     End Function
 
     <DbFunction("RnD.Model", "ConvertArgumentValueType")>
-    Public Shared Function ConvertArgumentValueType(ByVal aValue As String) As ArgumentValueType
+    <Extension>
+    Public Function ConvertArgumentValueType(ByVal aValue As String) As ArgumentValueType
         Select Case aValue
             Case "F"
-                Return ArgumentValueType.Fixed
+                Return ArgumentValueType.FunctionBased
             Case "D"
                 Return ArgumentValueType.Dynamic
             Case "S"
-                Return ArgumentValueType.Static
+                Return ArgumentValueType.StaticType
             Case Else
                 Return ArgumentValueType.Undefined
         End Select
@@ -798,7 +819,7 @@ Public Class EdmFunctions
     ''' an empty string.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertToString")>
-    Public Shared Function ConvertToString(aValue As Decimal?) As String
+    Public Function ConvertToString(aValue As Decimal?) As String
         ' No format provider is passed, so the current culture applies, and the decimal keeps its
         ' scale. For example, 1.50D gives "1.50", or "1,50" under a culture that uses a decimal
         ' comma.
@@ -806,14 +827,15 @@ Public Class EdmFunctions
     End Function
 
     <DbFunction("RnD.Model", "ConvertValueListType")>
-    Public Shared Function ConvertValueListType(ByVal aValue As String) As ValueListType
+    <Extension>
+    Public Function ConvertValueListType(ByVal aValue As String) As ValueListType
         Select Case aValue
             Case "F"
-                Return ValueListType.Fixed
+                Return ValueListType.List
             Case "Q"
-                Return ValueListType.Equation
+                Return ValueListType.Sql
             Case "E"
-                Return ValueListType.Macro
+                Return ValueListType.ExistingValues
             Case Else
                 Return ValueListType.Undefined
         End Select
@@ -824,17 +846,18 @@ Public Class EdmFunctions
     ''' empty and unknown codes, gives Equal, so a missing code reads as an equality check.
     ''' </summary>
     <DbFunction("RnD.Model", "ConvertValidationType")>
-    Public Shared Function ConvertValidationType(ByVal aValue As String) As ValidationType
+    <Extension>
+    Public Function ConvertValidationType(ByVal aValue As String) As ValidationType
         Select Case aValue
             Case "<"
                 Return ValidationType.Less
             Case ">"
                 Return ValidationType.Greater
             Case Else
-                Return ValidationType.Equal
+                Return ValidationType.Undefined
         End Select
     End Function
 #End Region
 
-End Class
+End Module
 End Namespace
