@@ -18,7 +18,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">SampleTypeParameterProfileHeaderDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New SampleTypeParameterProfileHeaderDTO</returns>
-    Public Overloads Shared Function Copy(source As SampleTypeParameterProfileHeaderDTO,
+    Public Shared Function Copy(source As SampleTypeParameterProfileHeaderDTO,
                                           target As SampleTypeParameterProfileHeaderDTO,
                                           ParamArray counter() As Integer) As SampleTypeParameterProfileHeaderDTO
 
@@ -91,7 +91,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">SampleTypeParameterProfileFullDTO</param>
     ''' <returns>New SampleTypeParameterProfileFullDTO</returns>
-    Public Overloads Shared Function Copy(source As SampleTypeParameterProfileFullDTO) As SampleTypeParameterProfileFullDTO
+    Public Shared Function Copy(source As SampleTypeParameterProfileFullDTO) As SampleTypeParameterProfileFullDTO
         ' The single-argument overloads take no counter and have no recursion guard. A null
         ' source is their only early exit.
         If source Is Nothing Then
@@ -148,7 +148,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">SampleTypeParameterProfileFullDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New SampleTypeParameterProfileFullDTO</returns>
-    Public Overloads Shared Function Copy(source As SampleTypeParameterProfileFullDTO,
+    Public Shared Function Copy(source As SampleTypeParameterProfileFullDTO,
                                           target As SampleTypeParameterProfileFullDTO,
                                           ParamArray counter() As Integer) As SampleTypeParameterProfileFullDTO
 
@@ -224,7 +224,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">LaunchpadDTO</param>
     ''' <returns>New LaunchpadDTO</returns>
-    Public Overloads Shared Function Copy(source As LaunchpadDTO) As LaunchpadDTO
+    Public Shared Function Copy(source As LaunchpadDTO) As LaunchpadDTO
         ' A null source gives Nothing. No recursion counter is involved in this overload.
         If source Is Nothing Then
             Return Nothing
@@ -249,7 +249,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">LaunchpadDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New LaunchpadDTO</returns>
-    Public Overloads Shared Function Copy(source As LaunchpadDTO,
+    Public Shared Function Copy(source As LaunchpadDTO,
                                           target As LaunchpadDTO,
                                           ParamArray counter() As Integer) As LaunchpadDTO
 
@@ -290,7 +290,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">WidgetDTO</param>
     ''' <returns>New WidgetDTO</returns>
-    Public Overloads Shared Function Copy(source As WidgetDTO) As WidgetDTO
+    Public Shared Function Copy(source As WidgetDTO) As WidgetDTO
         ' A null source gives Nothing. Otherwise 23 members are assigned, from ID through
         ' PositionY.
         If source Is Nothing Then
@@ -333,7 +333,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">WidgetDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New WidgetDTO</returns>
-    Public Overloads Shared Function Copy(source As WidgetDTO,
+    Public Shared Function Copy(source As WidgetDTO,
                                           target As WidgetDTO,
                                           ParamArray counter() As Integer) As WidgetDTO
 
@@ -391,7 +391,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">TaskShortcutWidgetDTO</param>
     ''' <returns>New TaskShortcutWidgetDTO</returns>
-    Public Overloads Shared Function Copy(source As TaskShortcutWidgetDTO) As TaskShortcutWidgetDTO
+    Public Shared Function Copy(source As TaskShortcutWidgetDTO) As TaskShortcutWidgetDTO
         ' Visual Basic picks this overload at compile time from the argument's declared type.
         ' An argument declared as WidgetDTO binds to the WidgetDTO overload, which does not
         ' copy Task, Version, FilterList or FilterExpression.
@@ -440,7 +440,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">TaskShortcutWidgetDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New TaskShortcutWidgetDTO</returns>
-    Public Overloads Shared Function Copy(source As TaskShortcutWidgetDTO,
+    Public Shared Function Copy(source As TaskShortcutWidgetDTO,
                                           target As TaskShortcutWidgetDTO,
                                           ParamArray counter() As Integer) As TaskShortcutWidgetDTO
 
@@ -504,7 +504,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">WorksheetTypeHeaderDTO</param>
     ''' <returns>New WorksheetTypeHeaderDTO</returns>
-    Public Overloads Shared Function Copy(source As WorksheetTypeHeaderDTO) As WorksheetTypeHeaderDTO
+    Public Shared Function Copy(source As WorksheetTypeHeaderDTO) As WorksheetTypeHeaderDTO
         ' A null source gives Nothing. Otherwise 32 assignments run, from AllowModify through
         ' UNIQUE_ID.
         If source Is Nothing Then
@@ -557,7 +557,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">WorksheetTypeHeaderDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New WorksheetTypeHeaderDTO</returns>
-    Public Overloads Shared Function Copy(source As WorksheetTypeHeaderDTO,
+    Public Shared Function Copy(source As WorksheetTypeHeaderDTO,
                                           target As WorksheetTypeHeaderDTO,
                                           ParamArray counter() As Integer) As WorksheetTypeHeaderDTO
 
@@ -624,7 +624,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">WorksheetTypeFullDTO</param>
     ''' <returns>New WorksheetTypeFullDTO</returns>
-    Public Overloads Shared Function Copy(source As WorksheetTypeFullDTO) As WorksheetTypeFullDTO
+    Public Shared Function Copy(source As WorksheetTypeFullDTO) As WorksheetTypeFullDTO
         If source Is Nothing Then
             Return Nothing
         End If
@@ -682,7 +682,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">WorksheetTypeFullDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New WorksheetTypeFullDTO</returns>
-    Public Overloads Shared Function Copy(source As WorksheetTypeFullDTO,
+    Public Shared Function Copy(source As WorksheetTypeFullDTO,
                                           target As WorksheetTypeFullDTO,
                                           ParamArray counter() As Integer) As WorksheetTypeFullDTO
 
@@ -760,7 +760,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">ProtocolTimePointDTO</param>
     ''' <returns>New ProtocolTimePointDTO</returns>
-    Public Overloads Shared Function Copy(source As ProtocolTimePointDTO) As ProtocolTimePointDTO
+    Public Shared Function Copy(source As ProtocolTimePointDTO) As ProtocolTimePointDTO
         ' A null source gives Nothing. Otherwise nine members are assigned, from Protocol
         ' through AllowOverdueUnit.
         If source Is Nothing Then
@@ -789,7 +789,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">ProtocolTimePointDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New ProtocolTimePointDTO</returns>
-    Public Overloads Shared Function Copy(source As ProtocolTimePointDTO,
+    Public Shared Function Copy(source As ProtocolTimePointDTO,
                                           target As ProtocolTimePointDTO,
                                           ParamArray counter() As Integer) As ProtocolTimePointDTO
 
@@ -835,7 +835,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">ProtocolInfoProfileDTO</param>
     ''' <returns>New ProtocolInfoProfileDTO</returns>
-    Public Overloads Shared Function Copy(source As ProtocolInfoProfileDTO) As ProtocolInfoProfileDTO
+    Public Shared Function Copy(source As ProtocolInfoProfileDTO) As ProtocolInfoProfileDTO
         ' A null source gives Nothing. Otherwise 18 members are assigned, ending with
         ' Attributes.
         If source Is Nothing Then
@@ -872,7 +872,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">ProtocolInfoProfileDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New ProtocolInfoProfileDTO</returns>
-    Public Overloads Shared Function Copy(source As ProtocolInfoProfileDTO,
+    Public Shared Function Copy(source As ProtocolInfoProfileDTO,
                                           target As ProtocolInfoProfileDTO,
                                           ParamArray counter() As Integer) As ProtocolInfoProfileDTO
 
@@ -930,7 +930,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">ConditionDTO</param>
     ''' <returns>New ConditionDTO</returns>
-    Public Overloads Shared Function Copy(source As ConditionDTO) As ConditionDTO
+    Public Shared Function Copy(source As ConditionDTO) As ConditionDTO
         ' A null source gives Nothing. Otherwise only ID, ShortDescription and Description are
         ' copied.
         If source Is Nothing Then
@@ -951,7 +951,7 @@ Partial Public Class DeepCopy
     ''' <param name="target">ConditionDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
     ''' <returns>New ConditionDTO</returns>
-    Public Overloads Shared Function Copy(source As ConditionDTO,
+    Public Shared Function Copy(source As ConditionDTO,
                                           target As ConditionDTO,
                                           ParamArray counter() As Integer) As ConditionDTO
 
@@ -991,7 +991,7 @@ Partial Public Class DeepCopy
     ''' </summary>
     ''' <param name="source">CategoryDTO</param>
     ''' <returns>New CategoryDTO</returns>
-    Public Overloads Shared Function Copy(source As CategoryDTO) As CategoryDTO
+    Public Shared Function Copy(source As CategoryDTO) As CategoryDTO
         ' A null source gives Nothing. Otherwise a new CategoryDTO receives Category and
         ' Description.
         If source Is Nothing Then

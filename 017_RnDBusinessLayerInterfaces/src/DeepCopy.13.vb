@@ -19,7 +19,7 @@ Partial Public Class DeepCopy
     ''' Writes every field of source onto the existing target in place. The counter is a
     ''' ParamArray, so outside callers can leave it out and nested calls pass it along.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As TransitionAuthorizationDTO, ByVal target As TransitionAuthorizationDTO, ParamArray counter() As Integer) As TransitionAuthorizationDTO
+    Shared Function Copy(ByVal [source] As TransitionAuthorizationDTO, ByVal target As TransitionAuthorizationDTO, ParamArray counter() As Integer) As TransitionAuthorizationDTO
 
         ' The recursion guard runs before the null check. A call cut off by ShouldBreak
         ' therefore returns Nothing even when both arguments are set, and target is left
@@ -53,7 +53,7 @@ Partial Public Class DeepCopy
     ''' Builds a new StyleDto from source. Nothing in gives Nothing out. This overload takes no
     ''' counter and makes no nested Copy call.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StyleDto) As StyleDto
+    Shared Function Copy(ByVal [source] As StyleDto) As StyleDto
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New StyleDto()
@@ -71,7 +71,7 @@ Partial Public Class DeepCopy
     ''' Overwrites the fields of an existing target. The guard and null checks come first, so a
     ''' stopped or null call leaves target untouched.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StyleDto, ByVal target As StyleDto, ParamArray counter() As Integer) As StyleDto
+    Shared Function Copy(ByVal [source] As StyleDto, ByVal target As StyleDto, ParamArray counter() As Integer) As StyleDto
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -98,7 +98,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Builds a new ObjectDocumentTypeDTO. Nothing in gives Nothing out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ObjectDocumentTypeDTO) As ObjectDocumentTypeDTO
+    Shared Function Copy(ByVal [source] As ObjectDocumentTypeDTO) As ObjectDocumentTypeDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New ObjectDocumentTypeDTO()
@@ -117,7 +117,7 @@ Partial Public Class DeepCopy
     ''' Overwrites an existing target. The counter is checked before the arguments, so a call
     ''' stopped by ShouldBreak returns Nothing and changes nothing.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ObjectDocumentTypeDTO, ByVal target As ObjectDocumentTypeDTO, ParamArray counter() As Integer) As ObjectDocumentTypeDTO
+    Shared Function Copy(ByVal [source] As ObjectDocumentTypeDTO, ByVal target As ObjectDocumentTypeDTO, ParamArray counter() As Integer) As ObjectDocumentTypeDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -142,7 +142,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Builds a new ContextDTO from the six fields of source. Nothing in gives Nothing out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ContextDTO) As ContextDTO
+    Shared Function Copy(ByVal [source] As ContextDTO) As ContextDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New ContextDTO()
@@ -161,7 +161,7 @@ Partial Public Class DeepCopy
     ''' Overwrites the same six fields on target. The guard and null checks come first and leave
     ''' target unchanged when either one returns.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ContextDTO, ByVal target As ContextDTO, ParamArray counter() As Integer) As ContextDTO
+    Shared Function Copy(ByVal [source] As ContextDTO, ByVal target As ContextDTO, ParamArray counter() As Integer) As ContextDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -188,7 +188,7 @@ Partial Public Class DeepCopy
     ''' Builds a new ConditionSetHeaderDTO. ID is copied too, so the result carries the same
     ''' identity as source.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ConditionSetHeaderDTO) As ConditionSetHeaderDTO
+    Shared Function Copy(ByVal [source] As ConditionSetHeaderDTO) As ConditionSetHeaderDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New ConditionSetHeaderDTO()
@@ -204,7 +204,7 @@ Partial Public Class DeepCopy
     ''' Overwrites ID and both descriptions on target. The recursion guard runs before the null
     ''' check.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ConditionSetHeaderDTO, ByVal target As ConditionSetHeaderDTO, ParamArray counter() As Integer) As ConditionSetHeaderDTO
+    Shared Function Copy(ByVal [source] As ConditionSetHeaderDTO, ByVal target As ConditionSetHeaderDTO, ParamArray counter() As Integer) As ConditionSetHeaderDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -228,7 +228,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Builds a new ConditionSetFullDTO. Nothing in gives Nothing out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ConditionSetFullDTO) As ConditionSetFullDTO
+    Shared Function Copy(ByVal [source] As ConditionSetFullDTO) As ConditionSetFullDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New ConditionSetFullDTO()
@@ -248,7 +248,7 @@ Partial Public Class DeepCopy
     ''' Overwrites an existing target. A call stopped by ShouldBreak, or one with a Nothing
     ''' argument, returns Nothing with target unchanged.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As ConditionSetFullDTO, ByVal target As ConditionSetFullDTO, ParamArray counter() As Integer) As ConditionSetFullDTO
+    Shared Function Copy(ByVal [source] As ConditionSetFullDTO, ByVal target As ConditionSetFullDTO, ParamArray counter() As Integer) As ConditionSetFullDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -276,7 +276,7 @@ Partial Public Class DeepCopy
     ''' Builds a new TrainingTemplateDetailsDTO from its four fields. Nothing in gives Nothing
     ''' out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As TrainingTemplateDetailsDTO) As TrainingTemplateDetailsDTO
+    Shared Function Copy(ByVal [source] As TrainingTemplateDetailsDTO) As TrainingTemplateDetailsDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New TrainingTemplateDetailsDTO()
@@ -292,7 +292,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Overwrites the four fields on target. The guard and null checks come first.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As TrainingTemplateDetailsDTO, ByVal target As TrainingTemplateDetailsDTO, ParamArray counter() As Integer) As TrainingTemplateDetailsDTO
+    Shared Function Copy(ByVal [source] As TrainingTemplateDetailsDTO, ByVal target As TrainingTemplateDetailsDTO, ParamArray counter() As Integer) As TrainingTemplateDetailsDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -317,7 +317,7 @@ Partial Public Class DeepCopy
     ''' Builds a new UserFullDTO. Base-type members are set as well as the ones declared for the
     ''' full user.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserFullDTO) As UserFullDTO
+    Shared Function Copy(ByVal [source] As UserFullDTO) As UserFullDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New UserFullDTO()
@@ -364,7 +364,7 @@ Partial Public Class DeepCopy
     ''' Overwrites an existing UserFullDTO. The counter is checked before the arguments, so a
     ''' call stopped by ShouldBreak returns Nothing and changes nothing.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserFullDTO, ByVal target As UserFullDTO, ParamArray counter() As Integer) As UserFullDTO
+    Shared Function Copy(ByVal [source] As UserFullDTO, ByVal target As UserFullDTO, ParamArray counter() As Integer) As UserFullDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -418,7 +418,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Builds a new UserHeaderDTO. Nothing in gives Nothing out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserHeaderDTO) As UserHeaderDTO
+    Shared Function Copy(ByVal [source] As UserHeaderDTO) As UserHeaderDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New UserHeaderDTO()
@@ -455,7 +455,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Overwrites the header fields on target. The guard and null checks come first.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserHeaderDTO, ByVal target As UserHeaderDTO, ParamArray counter() As Integer) As UserHeaderDTO
+    Shared Function Copy(ByVal [source] As UserHeaderDTO, ByVal target As UserHeaderDTO, ParamArray counter() As Integer) As UserHeaderDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -500,7 +500,7 @@ Partial Public Class DeepCopy
     ''' Builds a new UserIdentificationDTO from ID and the name parts. Nothing in gives Nothing
     ''' out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserIdentificationDTO) As UserIdentificationDTO
+    Shared Function Copy(ByVal [source] As UserIdentificationDTO) As UserIdentificationDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New UserIdentificationDTO()
@@ -518,7 +518,7 @@ Partial Public Class DeepCopy
     ''' Overwrites ID and the name parts on target. The recursion guard runs before the null
     ''' check.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As UserIdentificationDTO, ByVal target As UserIdentificationDTO, ParamArray counter() As Integer) As UserIdentificationDTO
+    Shared Function Copy(ByVal [source] As UserIdentificationDTO, ByVal target As UserIdentificationDTO, ParamArray counter() As Integer) As UserIdentificationDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -545,7 +545,7 @@ Partial Public Class DeepCopy
     ''' including the scheduling state LastScheduled, LastCount and LastValue, so the result
     ''' starts from the same schedule position as source.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeHeaderDTO) As RequestTemplateSampleTypeHeaderDTO
+    Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeHeaderDTO) As RequestTemplateSampleTypeHeaderDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New RequestTemplateSampleTypeHeaderDTO()
@@ -579,7 +579,7 @@ Partial Public Class DeepCopy
     ''' Overwrites every header field on target, including the last-scheduled state. The guard
     ''' and null checks come first and leave target unchanged when either one returns.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeHeaderDTO, ByVal target As RequestTemplateSampleTypeHeaderDTO, ParamArray counter() As Integer) As RequestTemplateSampleTypeHeaderDTO
+    Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeHeaderDTO, ByVal target As RequestTemplateSampleTypeHeaderDTO, ParamArray counter() As Integer) As RequestTemplateSampleTypeHeaderDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -620,7 +620,7 @@ Partial Public Class DeepCopy
     ''' Builds a new RequestTemplateSampleTypeFullDTO with the same fields as the header
     ''' overload, plus Attributes.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeFullDTO) As RequestTemplateSampleTypeFullDTO
+    Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeFullDTO) As RequestTemplateSampleTypeFullDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New RequestTemplateSampleTypeFullDTO()
@@ -657,7 +657,7 @@ Partial Public Class DeepCopy
     ''' Overwrites every field on target, including Attributes. A call stopped by ShouldBreak,
     ''' or one with a Nothing argument, returns Nothing with target unchanged.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeFullDTO, ByVal target As RequestTemplateSampleTypeFullDTO, ParamArray counter() As Integer) As RequestTemplateSampleTypeFullDTO
+    Shared Function Copy(ByVal [source] As RequestTemplateSampleTypeFullDTO, ByVal target As RequestTemplateSampleTypeFullDTO, ParamArray counter() As Integer) As RequestTemplateSampleTypeFullDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -699,7 +699,7 @@ Partial Public Class DeepCopy
     ''' Builds a new StudyInfoFieldDTO. Values, layout and lifecycle fields are all assigned
     ''' directly.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StudyInfoFieldDTO) As StudyInfoFieldDTO
+    Shared Function Copy(ByVal [source] As StudyInfoFieldDTO) As StudyInfoFieldDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New StudyInfoFieldDTO()
@@ -739,7 +739,7 @@ Partial Public Class DeepCopy
     ''' Overwrites every field on target, including Study and the info card and field keys, so
     ''' target takes on the identity of source.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StudyInfoFieldDTO, ByVal target As StudyInfoFieldDTO, ParamArray counter() As Integer) As StudyInfoFieldDTO
+    Shared Function Copy(ByVal [source] As StudyInfoFieldDTO, ByVal target As StudyInfoFieldDTO, ParamArray counter() As Integer) As StudyInfoFieldDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
@@ -786,7 +786,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Builds a new StudyConditionSetDTO from its six fields. Nothing in gives Nothing out.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StudyConditionSetDTO) As StudyConditionSetDTO
+    Shared Function Copy(ByVal [source] As StudyConditionSetDTO) As StudyConditionSetDTO
 
         If source Is Nothing Then Return Nothing
         Dim [result] As New StudyConditionSetDTO()
@@ -805,7 +805,7 @@ Partial Public Class DeepCopy
     ''' Overwrites the six fields on target, Study and ConditionSet included. The guard and null
     ''' checks come first.
     ''' </summary>
-    Overloads Shared Function Copy(ByVal [source] As StudyConditionSetDTO, ByVal target As StudyConditionSetDTO, ParamArray counter() As Integer) As StudyConditionSetDTO
+    Shared Function Copy(ByVal [source] As StudyConditionSetDTO, ByVal target As StudyConditionSetDTO, ParamArray counter() As Integer) As StudyConditionSetDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing

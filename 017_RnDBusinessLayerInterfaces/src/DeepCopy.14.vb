@@ -8,7 +8,7 @@ Partial Public Class DeepCopy
     ''' using it. Each value is assigned as it is, so any reference-typed member ends up shared
     ''' between source and copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As LocationHeaderDTO) As LocationHeaderDTO
+    Public Shared Function Copy(source As LocationHeaderDTO) As LocationHeaderDTO
         ' A Nothing source stops here, before any property is read, so no NullReferenceException
         ' can come from the initializer below.
         If source Is Nothing Then Return Nothing
@@ -39,7 +39,7 @@ Partial Public Class DeepCopy
     ''' properties outside this list are touched, so anything else already on target stays as it
     ''' was.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As LocationHeaderDTO, target As LocationHeaderDTO, ParamArray counter As Integer()) As LocationHeaderDTO
+    Public Shared Function Copy(source As LocationHeaderDTO, target As LocationHeaderDTO, ParamArray counter As Integer()) As LocationHeaderDTO
         ' When the caller leaves out counter, Visual Basic passes an empty array rather than
         ' Nothing. HandleCounter gets that array, and whatever it returns replaces the local
         ' counter for the rest of the method.
@@ -81,7 +81,7 @@ Partial Public Class DeepCopy
     ''' are assigned by reference, not rebuilt, so if they are collections, adding to one afterwards
     ''' shows up in the other.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As LocationFullDTO) As LocationFullDTO
+    Public Shared Function Copy(source As LocationFullDTO) As LocationFullDTO
         If source Is Nothing Then Return Nothing
         Return New LocationFullDTO() With {
             .ID = source.ID,
@@ -113,7 +113,7 @@ Partial Public Class DeepCopy
     ''' LocationHeaderDTO overload, then the three extra members. A guard or depth stop leaves
     ''' target untouched.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As LocationFullDTO, target As LocationFullDTO, ParamArray counter As Integer()) As LocationFullDTO
+    Public Shared Function Copy(source As LocationFullDTO, target As LocationFullDTO, ParamArray counter As Integer()) As LocationFullDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -148,7 +148,7 @@ Partial Public Class DeepCopy
     ''' Copies a chart-type assignment: the CONTEXT value, five context keys with their descriptions
     ''' and types, and the parameter-definition and chart-type identifiers.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterDefinitionChartTypeDTO) As ParameterDefinitionChartTypeDTO
+    Public Shared Function Copy(source As ParameterDefinitionChartTypeDTO) As ParameterDefinitionChartTypeDTO
         If source Is Nothing Then Return Nothing
         Return New ParameterDefinitionChartTypeDTO() With {
             .CONTEXT = source.CONTEXT,
@@ -180,7 +180,7 @@ Partial Public Class DeepCopy
     ''' In-place form for ParameterDefinitionChartTypeDTO. A depth stop or a missing argument
     ''' returns Nothing before target is written.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterDefinitionChartTypeDTO, target As ParameterDefinitionChartTypeDTO, ParamArray counter As Integer()) As ParameterDefinitionChartTypeDTO
+    Public Shared Function Copy(source As ParameterDefinitionChartTypeDTO, target As ParameterDefinitionChartTypeDTO, ParamArray counter As Integer()) As ParameterDefinitionChartTypeDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -216,7 +216,7 @@ Partial Public Class DeepCopy
     ''' Builds the copy one property per statement instead of through an object initializer. A
     ''' Nothing source returns Nothing.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As SchedulerEventHeaderDTO) As SchedulerEventHeaderDTO
+    Public Shared Function Copy(source As SchedulerEventHeaderDTO) As SchedulerEventHeaderDTO
         If source Is Nothing Then Return Nothing
         ' Each property of this new object is set from source below, and the object is returned
         ' after the last assignment.
@@ -252,7 +252,7 @@ Partial Public Class DeepCopy
     ''' In-place form for SchedulerEventHeaderDTO. It writes the same twenty assignments as the
     ''' new-object overload, onto target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As SchedulerEventHeaderDTO, target As SchedulerEventHeaderDTO, ParamArray counter As Integer()) As SchedulerEventHeaderDTO
+    Public Shared Function Copy(source As SchedulerEventHeaderDTO, target As SchedulerEventHeaderDTO, ParamArray counter As Integer()) As SchedulerEventHeaderDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -284,7 +284,7 @@ Partial Public Class DeepCopy
     ''' Same properties as the scheduler header copy, plus InfoCards, TestPlan and Attributes, all
     ''' assigned by reference.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As SchedulerEventFullDTO) As SchedulerEventFullDTO
+    Public Shared Function Copy(source As SchedulerEventFullDTO) As SchedulerEventFullDTO
         If source Is Nothing Then Return Nothing
         Dim result As New SchedulerEventFullDTO()
         result.AllowModify = source.AllowModify
@@ -319,7 +319,7 @@ Partial Public Class DeepCopy
     ''' In-place form for SchedulerEventFullDTO. A depth stop or a missing argument returns Nothing
     ''' with target unchanged.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As SchedulerEventFullDTO, target As SchedulerEventFullDTO, ParamArray counter As Integer()) As SchedulerEventFullDTO
+    Public Shared Function Copy(source As SchedulerEventFullDTO, target As SchedulerEventFullDTO, ParamArray counter As Integer()) As SchedulerEventFullDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -354,7 +354,7 @@ Partial Public Class DeepCopy
     ''' Copies a parameter specification row: its identifiers and position, descriptions, unit and
     ''' format, and the numeric and string limit, spec, deviation, warning and target values.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterSpecSetDTO) As ParameterSpecSetDTO
+    Public Shared Function Copy(source As ParameterSpecSetDTO) As ParameterSpecSetDTO
         If source Is Nothing Then Return Nothing
         ' The low and high limits, specs and deviations are copied as they stand. No check is made
         ' here that a low value lies below its high value, and no value is derived from another.
@@ -400,7 +400,7 @@ Partial Public Class DeepCopy
     ''' In-place form for ParameterSpecSetDTO. It writes all thirty-four properties onto target once
     ''' the depth and argument checks pass.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterSpecSetDTO, target As ParameterSpecSetDTO, ParamArray counter As Integer()) As ParameterSpecSetDTO
+    Public Shared Function Copy(source As ParameterSpecSetDTO, target As ParameterSpecSetDTO, ParamArray counter As Integer()) As ParameterSpecSetDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -448,7 +448,7 @@ Partial Public Class DeepCopy
     ''' Same thirty-four properties as ParameterSpecSetDTO, plus Attributes, DynamicAttributes, SP
     ''' and SP_VERSION.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterPPSGSpecificationDTO) As ParameterPPSGSpecificationDTO
+    Public Shared Function Copy(source As ParameterPPSGSpecificationDTO) As ParameterPPSGSpecificationDTO
         If source Is Nothing Then Return Nothing
         Return New ParameterPPSGSpecificationDTO() With {
             .ID = source.ID,
@@ -496,7 +496,7 @@ Partial Public Class DeepCopy
     ''' In-place form for ParameterPPSGSpecificationDTO. Attributes and DynamicAttributes end up as
     ''' the same references source holds.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterPPSGSpecificationDTO, target As ParameterPPSGSpecificationDTO, ParamArray counter As Integer()) As ParameterPPSGSpecificationDTO
+    Public Shared Function Copy(source As ParameterPPSGSpecificationDTO, target As ParameterPPSGSpecificationDTO, ParamArray counter As Integer()) As ParameterPPSGSpecificationDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -546,7 +546,7 @@ Partial Public Class DeepCopy
     ''' Same thirty-six properties as ParameterPPSGSpecificationDTO minus SP and SP_VERSION, plus
     ''' RQ.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterPPSGRequestDTO) As ParameterPPSGRequestDTO
+    Public Shared Function Copy(source As ParameterPPSGRequestDTO) As ParameterPPSGRequestDTO
         If source Is Nothing Then Return Nothing
         Return New ParameterPPSGRequestDTO() With {
             .ID = source.ID,
@@ -593,7 +593,7 @@ Partial Public Class DeepCopy
     ''' In-place form for ParameterPPSGRequestDTO. A depth stop or a missing argument returns
     ''' Nothing before target is written.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterPPSGRequestDTO, target As ParameterPPSGRequestDTO, ParamArray counter As Integer()) As ParameterPPSGRequestDTO
+    Public Shared Function Copy(source As ParameterPPSGRequestDTO, target As ParameterPPSGRequestDTO, ParamArray counter As Integer()) As ParameterPPSGRequestDTO
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -642,7 +642,7 @@ Partial Public Class DeepCopy
     ''' Copies the thirty-six properties shared by the PPSG specification and request records. It
     ''' carries neither SP, SP_VERSION nor RQ. A Nothing source returns Nothing.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterPPSGFullDTO) As ParameterPPSGFullDTO
+    Public Shared Function Copy(source As ParameterPPSGFullDTO) As ParameterPPSGFullDTO
         If source Is Nothing Then Return Nothing
         Return New ParameterPPSGFullDTO() With {
             .ID = source.ID,

@@ -11,7 +11,7 @@ Partial Public Class DeepCopy
     ''' Builds a new InfoProfileFullDTO from source's fields. A Nothing source gives Nothing, so
     ''' callers can pass an optional member straight through without checking it first.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO) As Common.Model.InfoProfileFullDTO
+    Public Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO) As Common.Model.InfoProfileFullDTO
         If source Is Nothing Then Return Nothing
         Dim target As New Common.Model.InfoProfileFullDTO()
 
@@ -63,7 +63,7 @@ Partial Public Class DeepCopy
     ''' Writes source's fields onto the caller's target in place. The counter arguments bound how
     ''' deep nested copies may go.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO,
+    Public Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO,
                                      target As Common.Model.InfoProfileFullDTO, ParamArray counter() As Integer) As Common.Model.InfoProfileFullDTO
 
         ' ShouldBreak reads the array that HandleCounter returns, so these two lines cannot swap.
@@ -124,7 +124,7 @@ Partial Public Class DeepCopy
     ''' Every member, including Translations and LocalizableProperties, is assigned in the
     ''' initializer as it stands. None goes through Copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As Common.Model.InterventionDTO) As Common.Model.InterventionDTO
+    Public Shared Function Copy(ByVal source As Common.Model.InterventionDTO) As Common.Model.InterventionDTO
         If source Is Nothing Then Return Nothing
         Dim target As New Common.Model.InterventionDTO With {
         .EquipmentId = source.EquipmentId,
@@ -176,7 +176,7 @@ Partial Public Class DeepCopy
     ''' Same order as the InfoProfileFullDTO overload: update the counter, check depth, then check
     ''' for Nothing, all before target is touched.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As Common.Model.InterventionDTO,
+    Public Shared Function Copy(ByVal source As Common.Model.InterventionDTO,
                                      target As Common.Model.InterventionDTO, ParamArray counter() As Integer) As Common.Model.InterventionDTO
 
         counter = HandleCounter(counter)
@@ -233,7 +233,7 @@ Partial Public Class DeepCopy
     ''' The scalar fields match the EnquiryHeaderDTO overload. This one also carries Attributes,
     ''' InfoCards, InfoFields and AccessRights, assigned directly.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SCC.Model.EnquiryFullDTO) As SCC.Model.EnquiryFullDTO
+    Public Shared Function Copy(ByVal source As SCC.Model.EnquiryFullDTO) As SCC.Model.EnquiryFullDTO
         If source Is Nothing Then Return Nothing
         Dim target As New SCC.Model.EnquiryFullDTO()
 
@@ -270,7 +270,7 @@ Partial Public Class DeepCopy
     ''' Same counter handling and early exits as the other in-place overloads. Target is written
     ''' only after all three checks pass.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SCC.Model.EnquiryFullDTO,
+    Public Shared Function Copy(ByVal source As SCC.Model.EnquiryFullDTO,
                                      target As SCC.Model.EnquiryFullDTO, ParamArray counter() As Integer) As SCC.Model.EnquiryFullDTO
 
         counter = HandleCounter(counter)
@@ -312,7 +312,7 @@ Partial Public Class DeepCopy
     ''' Copies the same scalar fields as the EnquiryFullDTO overload. It does not set Attributes,
     ''' InfoCards, InfoFields or AccessRights.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SCC.Model.EnquiryHeaderDTO) As SCC.Model.EnquiryHeaderDTO
+    Public Shared Function Copy(ByVal source As SCC.Model.EnquiryHeaderDTO) As SCC.Model.EnquiryHeaderDTO
         If source Is Nothing Then Return Nothing
         Dim target As New SCC.Model.EnquiryHeaderDTO()
 
@@ -344,7 +344,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Same counter handling and early exits as the other in-place overloads.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SCC.Model.EnquiryHeaderDTO,
+    Public Shared Function Copy(ByVal source As SCC.Model.EnquiryHeaderDTO,
                                      target As SCC.Model.EnquiryHeaderDTO, ParamArray counter() As Integer) As SCC.Model.EnquiryHeaderDTO
 
         counter = HandleCounter(counter)
@@ -382,7 +382,7 @@ Partial Public Class DeepCopy
     ''' Builds a new header with twenty fields, from ST through UseCurrentVersion. Any other member
     ''' keeps its constructor default.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SampleTypeSampleTypeHeaderDTO) As SampleTypeSampleTypeHeaderDTO
+    Public Shared Function Copy(ByVal source As SampleTypeSampleTypeHeaderDTO) As SampleTypeSampleTypeHeaderDTO
         If source Is Nothing Then Return Nothing
         Dim target As New SampleTypeSampleTypeHeaderDTO With {
         .ST = source.ST,
@@ -414,7 +414,7 @@ Partial Public Class DeepCopy
     ''' Same counter handling and early exits as the other in-place overloads. The field list
     ''' matches the one-argument overload above.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SampleTypeSampleTypeHeaderDTO,
+    Public Shared Function Copy(ByVal source As SampleTypeSampleTypeHeaderDTO,
                                      target As SampleTypeSampleTypeHeaderDTO, ParamArray counter() As Integer) As SampleTypeSampleTypeHeaderDTO
 
         counter = HandleCounter(counter)
@@ -451,7 +451,7 @@ Partial Public Class DeepCopy
     ''' Copies exactly the same twenty fields as the SampleTypeSampleTypeHeaderDTO overload. Nothing
     ''' beyond that list is set on the new object.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SampleTypeSampleTypeFullDTO) As SampleTypeSampleTypeFullDTO
+    Public Shared Function Copy(ByVal source As SampleTypeSampleTypeFullDTO) As SampleTypeSampleTypeFullDTO
         If source Is Nothing Then Return Nothing
         Dim target As New SampleTypeSampleTypeFullDTO With {
         .ST = source.ST,
@@ -483,7 +483,7 @@ Partial Public Class DeepCopy
     ''' Same counter handling and early exits as the other in-place overloads. The field list is the
     ''' same twenty fields as the header version.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As SampleTypeSampleTypeFullDTO,
+    Public Shared Function Copy(ByVal source As SampleTypeSampleTypeFullDTO,
                                      target As SampleTypeSampleTypeFullDTO, ParamArray counter() As Integer) As SampleTypeSampleTypeFullDTO
 
         counter = HandleCounter(counter)
@@ -520,7 +520,7 @@ Partial Public Class DeepCopy
     ''' MaterialObject is the only member passed through a one-argument Copy. All other members are
     ''' assigned as they stand. That inner Copy call carries no depth counter.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationPriceDTO) As FormulationPriceDTO
+    Public Shared Function Copy(ByVal source As FormulationPriceDTO) As FormulationPriceDTO
         If source Is Nothing Then Return Nothing
         Dim target As New FormulationPriceDTO With {
         .ID = source.ID,
@@ -549,7 +549,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Same counter handling and early exits as the other in-place overloads.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationPriceDTO,
+    Public Shared Function Copy(ByVal source As FormulationPriceDTO,
                                      target As FormulationPriceDTO, ParamArray counter() As Integer) As FormulationPriceDTO
 
         counter = HandleCounter(counter)
@@ -586,7 +586,7 @@ Partial Public Class DeepCopy
     ''' Sets the same first twelve members as the FormulationPriceDTO overload. PlantContext,
     ''' PriceTypeDescription, MaterialUniqueID, IsDynamic, DynamicPlant and LogHistory are not set.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationPriceValuesDTO) As FormulationPriceValuesDTO
+    Public Shared Function Copy(ByVal source As FormulationPriceValuesDTO) As FormulationPriceValuesDTO
         If source Is Nothing Then Return Nothing
         Dim target As New FormulationPriceValuesDTO With {
         .ID = source.ID,
@@ -610,7 +610,7 @@ Partial Public Class DeepCopy
     ''' Same counter handling and early exits as the other in-place overloads. It covers the same
     ''' twelve members as the one-argument overload above.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationPriceValuesDTO,
+    Public Shared Function Copy(ByVal source As FormulationPriceValuesDTO,
                                      target As FormulationPriceValuesDTO, ParamArray counter() As Integer) As FormulationPriceValuesDTO
 
         counter = HandleCounter(counter)
@@ -641,7 +641,7 @@ Partial Public Class DeepCopy
     ''' Builds a new FormulationMaterialDTO. Parent is the only member passed through Copy. Every
     ''' other member, collections included, is assigned as it stands.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationMaterialDTO) As FormulationMaterialDTO
+    Public Shared Function Copy(ByVal source As FormulationMaterialDTO) As FormulationMaterialDTO
         If source Is Nothing Then Return Nothing
         Dim target As New FormulationMaterialDTO
 
@@ -692,7 +692,7 @@ Partial Public Class DeepCopy
     ''' Same counter handling and early exits as the other in-place overloads. Target is written
     ''' only after the depth and Nothing checks pass.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationMaterialDTO,
+    Public Shared Function Copy(ByVal source As FormulationMaterialDTO,
                                      target As FormulationMaterialDTO, ParamArray counter() As Integer) As FormulationMaterialDTO
 
         counter = HandleCounter(counter)

@@ -6,7 +6,7 @@ Partial Public Class DeepCopy
     ''' Copies the rolled-up component's values onto an existing target. Nothing is returned when
     ''' the counter check stops the call or when source or target is Nothing.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationRolledupComponentDTO, ByVal target As FormulationRolledupComponentDTO, ParamArray counter As Integer()) As FormulationRolledupComponentDTO
+    Public Shared Function Copy(ByVal source As FormulationRolledupComponentDTO, ByVal target As FormulationRolledupComponentDTO, ParamArray counter As Integer()) As FormulationRolledupComponentDTO
 
         ' ParamArray lets callers leave the counter out. The array is then empty rather than
         ' Nothing, and HandleCounter receives it before any other step.
@@ -56,7 +56,7 @@ Partial Public Class DeepCopy
     ''' Builds a new builder record from source, and Nothing in gives Nothing out. Formulations and
     ''' Materials are assigned as they stand rather than passed through Copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderDTO) As FormulationBuilderDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderDTO) As FormulationBuilderDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -77,7 +77,7 @@ Partial Public Class DeepCopy
     ''' Writes the same six values as the single-argument builder copy onto target. Both lists must
     ''' change together when the record gains a property.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderDTO, ByVal target As FormulationBuilderDTO, ParamArray counter As Integer()) As FormulationBuilderDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderDTO, ByVal target As FormulationBuilderDTO, ParamArray counter As Integer()) As FormulationBuilderDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -105,7 +105,7 @@ Partial Public Class DeepCopy
     ''' Builds a new record of one material's identifiers, quantities and prices, and Nothing in
     ''' gives Nothing out.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderQuantitiesAndIdentifiers) As FormulationBuilderQuantitiesAndIdentifiers
+    Public Shared Function Copy(ByVal source As FormulationBuilderQuantitiesAndIdentifiers) As FormulationBuilderQuantitiesAndIdentifiers
 
         If (source Is Nothing) Then
             Return Nothing
@@ -135,7 +135,7 @@ Partial Public Class DeepCopy
     ''' In-place form of the quantities copy. It writes the same eleven values as the initializer
     ''' above, in the same order.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderQuantitiesAndIdentifiers, ByVal target As FormulationBuilderQuantitiesAndIdentifiers, ParamArray counter As Integer()) As FormulationBuilderQuantitiesAndIdentifiers
+    Public Shared Function Copy(ByVal source As FormulationBuilderQuantitiesAndIdentifiers, ByVal target As FormulationBuilderQuantitiesAndIdentifiers, ParamArray counter As Integer()) As FormulationBuilderQuantitiesAndIdentifiers
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -169,7 +169,7 @@ Partial Public Class DeepCopy
     ''' FormulationBuilderQuantitiesAndIdentifiers. It then adds SheetId, Id, Order,
     ''' ShortDescription and RQ.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderColumnDTO) As FormulationBuilderColumnDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderColumnDTO) As FormulationBuilderColumnDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -200,7 +200,7 @@ Partial Public Class DeepCopy
     ''' Must list the same sixteen values as the single-argument column copy. A value left out here
     ''' keeps its old content on target.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderColumnDTO, ByVal target As FormulationBuilderColumnDTO, ParamArray counter As Integer()) As FormulationBuilderColumnDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderColumnDTO, ByVal target As FormulationBuilderColumnDTO, ParamArray counter As Integer()) As FormulationBuilderColumnDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -238,7 +238,7 @@ Partial Public Class DeepCopy
     ''' The row cell copy takes the eleven shared quantity and price values, plus FormulationId and
     ''' Comment.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderRowCellDTO) As FormulationBuilderRowCellDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderRowCellDTO) As FormulationBuilderRowCellDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -265,7 +265,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Writes the same thirteen values as the single-argument cell copy onto target.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderRowCellDTO, ByVal target As FormulationBuilderRowCellDTO, ParamArray counter As Integer()) As FormulationBuilderRowCellDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderRowCellDTO, ByVal target As FormulationBuilderRowCellDTO, ParamArray counter As Integer()) As FormulationBuilderRowCellDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -300,7 +300,7 @@ Partial Public Class DeepCopy
     ''' Cells, Prices and Attributes are assigned as they stand, not passed through Copy. The new
     ''' row holds whatever those properties hold in source.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderRowDTO) As FormulationBuilderRowDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderRowDTO) As FormulationBuilderRowDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -326,7 +326,7 @@ Partial Public Class DeepCopy
     ''' Writes the same twelve values as the single-argument row copy. parentId, id, hasChildren and
     ''' Level are written together, so target takes all of them from source.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationBuilderRowDTO, ByVal target As FormulationBuilderRowDTO, ParamArray counter As Integer()) As FormulationBuilderRowDTO
+    Public Shared Function Copy(ByVal source As FormulationBuilderRowDTO, ByVal target As FormulationBuilderRowDTO, ParamArray counter As Integer()) As FormulationBuilderRowDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -361,7 +361,7 @@ Partial Public Class DeepCopy
     ''' FormulationGridLayoutDetails and DefaultCalculationFormulas are assigned as they stand, not
     ''' passed through Copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutDTO) As FormulationLayoutDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutDTO) As FormulationLayoutDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -380,7 +380,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Writes the same six layout values as the single-argument copy onto target.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutDTO, ByVal target As FormulationLayoutDTO, ParamArray counter As Integer()) As FormulationLayoutDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutDTO, ByVal target As FormulationLayoutDTO, ParamArray counter As Integer()) As FormulationLayoutDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -408,7 +408,7 @@ Partial Public Class DeepCopy
     ''' The header copy covers only Request, Layout, LayoutVersion and LayoutType, the four values
     ''' it shares with FormulationLayoutDTO.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutHeaderDTO) As FormulationLayoutHeaderDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutHeaderDTO) As FormulationLayoutHeaderDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -422,7 +422,7 @@ Partial Public Class DeepCopy
         End If
     End Function
 
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutHeaderDTO, ByVal target As FormulationLayoutHeaderDTO, ParamArray counter As Integer()) As FormulationLayoutHeaderDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutHeaderDTO, ByVal target As FormulationLayoutHeaderDTO, ParamArray counter As Integer()) As FormulationLayoutHeaderDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -448,7 +448,7 @@ Partial Public Class DeepCopy
     ''' Copies the twenty-eight settings of one layout column. These are its keys, column flags,
     ''' display settings, LogHistory and DefaultFormula.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutDetailDTO) As FormulationLayoutDetailDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutDetailDTO) As FormulationLayoutDetailDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -490,7 +490,7 @@ Partial Public Class DeepCopy
     ''' Must list the same twenty-eight values as the single-argument detail copy, or target keeps
     ''' stale settings for the ones left out.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationLayoutDetailDTO, ByVal target As FormulationLayoutDetailDTO, ParamArray counter As Integer()) As FormulationLayoutDetailDTO
+    Public Shared Function Copy(ByVal source As FormulationLayoutDetailDTO, ByVal target As FormulationLayoutDetailDTO, ParamArray counter As Integer()) As FormulationLayoutDetailDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -541,7 +541,7 @@ Partial Public Class DeepCopy
     ''' Value and OriginalValue are both copied as stored. A comparison of the two gives the same
     ''' result on the copy as on source.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationAttributeDTO) As FormulationAttributeDTO
+    Public Shared Function Copy(ByVal source As FormulationAttributeDTO) As FormulationAttributeDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -567,7 +567,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Writes the same thirteen attribute values as the single-argument copy onto target.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationAttributeDTO, ByVal target As FormulationAttributeDTO, ParamArray counter As Integer()) As FormulationAttributeDTO
+    Public Shared Function Copy(ByVal source As FormulationAttributeDTO, ByVal target As FormulationAttributeDTO, ParamArray counter As Integer()) As FormulationAttributeDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -602,7 +602,7 @@ Partial Public Class DeepCopy
     ''' The header attribute copy lists the same thirteen values as FormulationAttributeDTO, in the
     ''' same order.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationAttributeHeaderDTO) As FormulationAttributeHeaderDTO
+    Public Shared Function Copy(ByVal source As FormulationAttributeHeaderDTO) As FormulationAttributeHeaderDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -628,7 +628,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Writes the same thirteen values as the single-argument header attribute copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulationAttributeHeaderDTO, ByVal target As FormulationAttributeHeaderDTO, ParamArray counter As Integer()) As FormulationAttributeHeaderDTO
+    Public Shared Function Copy(ByVal source As FormulationAttributeHeaderDTO, ByVal target As FormulationAttributeHeaderDTO, ParamArray counter As Integer()) As FormulationAttributeHeaderDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -669,7 +669,7 @@ Partial Public Class DeepCopy
     ''' FormulationGridLayouts, FormulationFavorites and FormulationComponentDetails are assigned as
     ''' they stand.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulaWorkbenchDTO) As FormulaWorkbenchDTO
+    Public Shared Function Copy(ByVal source As FormulaWorkbenchDTO) As FormulaWorkbenchDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -689,7 +689,7 @@ Partial Public Class DeepCopy
     ''' This overload assigns all six members as they stand, including FormulationMaterial and
     ''' FormulationBomHeader. The single-argument overload passes those two through Copy instead.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As FormulaWorkbenchDTO, ByVal target As FormulaWorkbenchDTO, ParamArray counter As Integer()) As FormulaWorkbenchDTO
+    Public Shared Function Copy(ByVal source As FormulaWorkbenchDTO, ByVal target As FormulaWorkbenchDTO, ParamArray counter As Integer()) As FormulaWorkbenchDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -720,7 +720,7 @@ Partial Public Class DeepCopy
     ''' LastCount and LastValue are copied as a set, so the copy reflects the same last run as
     ''' source.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As RequestTemplateInfoProfileHeaderDTO) As RequestTemplateInfoProfileHeaderDTO
+    Public Shared Function Copy(ByVal source As RequestTemplateInfoProfileHeaderDTO) As RequestTemplateInfoProfileHeaderDTO
 
         If (source Is Nothing) Then
             Return Nothing
@@ -754,7 +754,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' Must list the same twenty-one values as the single-argument header copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As RequestTemplateInfoProfileHeaderDTO, ByVal target As RequestTemplateInfoProfileHeaderDTO, ParamArray counter As Integer()) As RequestTemplateInfoProfileHeaderDTO
+    Public Shared Function Copy(ByVal source As RequestTemplateInfoProfileHeaderDTO, ByVal target As RequestTemplateInfoProfileHeaderDTO, ParamArray counter As Integer()) As RequestTemplateInfoProfileHeaderDTO
 
         counter = HandleCounter(counter)
         If (ShouldBreak(counter)) Then
@@ -799,7 +799,7 @@ Partial Public Class DeepCopy
     ''' The full profile copy takes the twenty-one header values and adds Attributes, Translations
     ''' and LocalizableProperties. Those three are assigned as they stand, not passed through Copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(ByVal source As RequestTemplateInfoProfileFullDTO) As RequestTemplateInfoProfileFullDTO
+    Public Shared Function Copy(ByVal source As RequestTemplateInfoProfileFullDTO) As RequestTemplateInfoProfileFullDTO
 
         If (source Is Nothing) Then
             Return Nothing

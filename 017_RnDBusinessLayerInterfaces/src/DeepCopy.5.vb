@@ -2,7 +2,7 @@ Imports RnD.BusinessLayer.Interfaces.Model
 
 Partial Public Class DeepCopy
 
-    Public Overloads Shared Function Copy(source As RequestClassHierarchyDTO, target As RequestClassHierarchyDTO, ParamArray counter() As Integer) As RequestClassHierarchyDTO
+    Public Shared Function Copy(source As RequestClassHierarchyDTO, target As RequestClassHierarchyDTO, ParamArray counter() As Integer) As RequestClassHierarchyDTO
         ' When the caller omits the counter, VB passes an empty array, not Nothing. The value
         ' HandleCounter returns replaces the array, and ShouldBreak then reads it.
         counter = HandleCounter(counter)
@@ -28,7 +28,7 @@ Partial Public Class DeepCopy
     ''' The single-argument overloads build a new object from source and take no counter, so
     ''' ShouldBreak never applies to them. A null source gives Nothing.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As EventTemplateFullDTO) As EventTemplateFullDTO
+    Public Shared Function Copy(source As EventTemplateFullDTO) As EventTemplateFullDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New EventTemplateFullDTO
@@ -72,7 +72,7 @@ Partial Public Class DeepCopy
     ''' The two-argument overloads write source values into the existing target. The depth and null
     ''' rules are the same as for the request class hierarchy copy above.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As EventTemplateFullDTO, target As EventTemplateFullDTO, ParamArray counter() As Integer) As EventTemplateFullDTO
+    Public Shared Function Copy(source As EventTemplateFullDTO, target As EventTemplateFullDTO, ParamArray counter() As Integer) As EventTemplateFullDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -119,7 +119,7 @@ Partial Public Class DeepCopy
     ''' This copies the scalar event template fields without AccessRights, Styles, Attributes,
     ''' Translations or LocalizableProperties.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As EventTemplateHeaderDTO) As EventTemplateHeaderDTO
+    Public Shared Function Copy(source As EventTemplateHeaderDTO) As EventTemplateHeaderDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New EventTemplateHeaderDTO
@@ -156,7 +156,7 @@ Partial Public Class DeepCopy
     ''' The field list matches the single-argument header copy. Keep both lists in step when the
     ''' header type changes.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As EventTemplateHeaderDTO, target As EventTemplateHeaderDTO, ParamArray counter() As Integer) As EventTemplateHeaderDTO
+    Public Shared Function Copy(source As EventTemplateHeaderDTO, target As EventTemplateHeaderDTO, ParamArray counter() As Integer) As EventTemplateHeaderDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -196,7 +196,7 @@ Partial Public Class DeepCopy
     ''' Only these four properties are copied. The result takes no ID from source, unlike the file
     ''' type copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As CustomFunctionDTO) As CustomFunctionDTO
+    Public Shared Function Copy(source As CustomFunctionDTO) As CustomFunctionDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New CustomFunctionDTO() With {.ShortDescription = source.ShortDescription, .CustomFunctionType = source.CustomFunctionType, .CustomFunctionArguments = source.CustomFunctionArguments, .ImplementedInterfaces = source.ImplementedInterfaces}
@@ -208,7 +208,7 @@ Partial Public Class DeepCopy
     ''' The same four properties as the single-argument custom function copy are written into
     ''' target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As CustomFunctionDTO, target As CustomFunctionDTO, ParamArray counter() As Integer) As CustomFunctionDTO
+    Public Shared Function Copy(source As CustomFunctionDTO, target As CustomFunctionDTO, ParamArray counter() As Integer) As CustomFunctionDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -228,7 +228,7 @@ Partial Public Class DeepCopy
     ''' The result keeps the source's ID, protocol reference and creation fields. It reports the
     ''' source's creator and creation date, not the caller's.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As StudyHeaderDTO) As StudyHeaderDTO
+    Public Shared Function Copy(source As StudyHeaderDTO) As StudyHeaderDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New StudyHeaderDTO
@@ -271,7 +271,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The field list matches the single-argument study header copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As StudyHeaderDTO, target As StudyHeaderDTO, ParamArray counter() As Integer) As StudyHeaderDTO
+    Public Shared Function Copy(source As StudyHeaderDTO, target As StudyHeaderDTO, ParamArray counter() As Integer) As StudyHeaderDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -316,7 +316,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' This holds the study header fields plus the attached collections and TransactionId.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As StudyFullDTO) As StudyFullDTO
+    Public Shared Function Copy(source As StudyFullDTO) As StudyFullDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New StudyFullDTO
@@ -371,7 +371,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The field list matches the single-argument full study copy, including TransactionId.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As StudyFullDTO, target As StudyFullDTO, ParamArray counter() As Integer) As StudyFullDTO
+    Public Shared Function Copy(source As StudyFullDTO, target As StudyFullDTO, ParamArray counter() As Integer) As StudyFullDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -425,7 +425,7 @@ Partial Public Class DeepCopy
         Return result
     End Function
 
-    Public Overloads Shared Function Copy(source As ProtocolCellInfoProfileDTO) As ProtocolCellInfoProfileDTO
+    Public Shared Function Copy(source As ProtocolCellInfoProfileDTO) As ProtocolCellInfoProfileDTO
         If source Is Nothing Then Return Nothing
 
         ' Protocol, Version, ProtocolRow, ProtocolColumn and Sequence are copied together, so the
@@ -438,7 +438,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The seven properties are the same as in the single-argument protocol cell copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ProtocolCellInfoProfileDTO, target As ProtocolCellInfoProfileDTO, ParamArray counter() As Integer) As ProtocolCellInfoProfileDTO
+    Public Shared Function Copy(source As ProtocolCellInfoProfileDTO, target As ProtocolCellInfoProfileDTO, ParamArray counter() As Integer) As ProtocolCellInfoProfileDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -457,7 +457,7 @@ Partial Public Class DeepCopy
         Return result
     End Function
 
-    Public Overloads Shared Function Copy(source As FileTypeDTO) As FileTypeDTO
+    Public Shared Function Copy(source As FileTypeDTO) As FileTypeDTO
         If source Is Nothing Then Return Nothing
 
         ' MaximumFileSize is copied unchanged. No range check is made here.
@@ -469,7 +469,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The five properties are the same as in the single-argument file type copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As FileTypeDTO, target As FileTypeDTO, ParamArray counter() As Integer) As FileTypeDTO
+    Public Shared Function Copy(source As FileTypeDTO, target As FileTypeDTO, ParamArray counter() As Integer) As FileTypeDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -490,7 +490,7 @@ Partial Public Class DeepCopy
     ''' WorkflowLifeCycle and WorkflowLifeCycleVersion are copied apart from LifeCycle and
     ''' LifecycleVersion, and all four come from source.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As WorkflowTemplateHeaderDTO) As WorkflowTemplateHeaderDTO
+    Public Shared Function Copy(source As WorkflowTemplateHeaderDTO) As WorkflowTemplateHeaderDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New WorkflowTemplateHeaderDTO
@@ -527,7 +527,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The field list matches the single-argument workflow template header copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As WorkflowTemplateHeaderDTO, target As WorkflowTemplateHeaderDTO, ParamArray counter() As Integer) As WorkflowTemplateHeaderDTO
+    Public Shared Function Copy(source As WorkflowTemplateHeaderDTO, target As WorkflowTemplateHeaderDTO, ParamArray counter() As Integer) As WorkflowTemplateHeaderDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing
@@ -566,7 +566,7 @@ Partial Public Class DeepCopy
     ''' This holds the workflow header fields plus Attributes, InfoProfiles, Statuses,
     ''' StatusTransitions, AccessRights, Translations and LocalizableProperties.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As WorkflowTemplateFullDTO) As WorkflowTemplateFullDTO
+    Public Shared Function Copy(source As WorkflowTemplateFullDTO) As WorkflowTemplateFullDTO
         If source Is Nothing Then Return Nothing
 
         Dim result = New WorkflowTemplateFullDTO
@@ -609,7 +609,7 @@ Partial Public Class DeepCopy
     ''' <summary>
     ''' The field list matches the single-argument full workflow template copy.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As WorkflowTemplateFullDTO, target As WorkflowTemplateFullDTO, ParamArray counter() As Integer) As WorkflowTemplateFullDTO
+    Public Shared Function Copy(source As WorkflowTemplateFullDTO, target As WorkflowTemplateFullDTO, ParamArray counter() As Integer) As WorkflowTemplateFullDTO
         counter = HandleCounter(counter)
 
         If ShouldBreak(counter) Then Return Nothing

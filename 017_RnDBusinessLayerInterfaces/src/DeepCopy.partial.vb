@@ -5,7 +5,7 @@ Partial Public Class DeepCopy
 #Region "Model"
     ' Deep copy of ParameterHeaderDTO
 
-    Public Overloads Shared Function Copy(source As ParameterHeaderDTO) As ParameterHeaderDTO
+    Public Shared Function Copy(source As ParameterHeaderDTO) As ParameterHeaderDTO
 
         ' A Nothing source gives back Nothing, not an empty ParameterHeaderDTO, so callers
         ' must test the result before using it.
@@ -125,7 +125,7 @@ Partial Public Class DeepCopy
     ''' as the overload above. The returned object is not target, so the copied values must be
     ''' read from target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterHeaderDTO, target As ParameterHeaderDTO, ParamArray counter() As Integer) As ParameterHeaderDTO
+    Public Shared Function Copy(source As ParameterHeaderDTO, target As ParameterHeaderDTO, ParamArray counter() As Integer) As ParameterHeaderDTO
 
         ' counter is a ParamArray, so callers may leave it out. It goes through HandleCounter
         ' before ShouldBreak reads it.
@@ -245,7 +245,7 @@ Partial Public Class DeepCopy
 
     ' Deep copy of ParameterFullDTO
 
-    Public Overloads Shared Function Copy(source As ParameterFullDTO) As ParameterFullDTO
+    Public Shared Function Copy(source As ParameterFullDTO) As ParameterFullDTO
 
         ' A Nothing source gives back Nothing, the same as for ParameterHeaderDTO.
         If source Is Nothing Then Return Nothing
@@ -375,7 +375,7 @@ Partial Public Class DeepCopy
     ''' Writes the ParameterFullDTO values onto an existing target in place. The returned object
     ''' is not target, so the copied values must be read from target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As ParameterFullDTO, target As ParameterFullDTO, ParamArray counter() As Integer) As ParameterFullDTO
+    Public Shared Function Copy(source As ParameterFullDTO, target As ParameterFullDTO, ParamArray counter() As Integer) As ParameterFullDTO
 
         ' counter may be left out by callers. It goes through HandleCounter before ShouldBreak
         ' reads it.
@@ -502,7 +502,7 @@ Partial Public Class DeepCopy
     End Function
     ' Deep copy of DocumentHeaderDTO
 
-    Public Overloads Shared Function Copy(source As DocumentHeaderDTO) As DocumentHeaderDTO
+    Public Shared Function Copy(source As DocumentHeaderDTO) As DocumentHeaderDTO
 
         ' A Nothing source gives back Nothing rather than an empty DocumentHeaderDTO.
         If source Is Nothing Then Return Nothing
@@ -558,7 +558,7 @@ Partial Public Class DeepCopy
     ''' Writes the DocumentHeaderDTO values onto an existing target in place. The returned
     ''' object is not target, so the copied values must be read from target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As DocumentHeaderDTO, target As DocumentHeaderDTO, ParamArray counter() As Integer) As DocumentHeaderDTO
+    Public Shared Function Copy(source As DocumentHeaderDTO, target As DocumentHeaderDTO, ParamArray counter() As Integer) As DocumentHeaderDTO
 
         ' counter may be left out by callers. It goes through HandleCounter before ShouldBreak
         ' reads it.
@@ -614,7 +614,7 @@ Partial Public Class DeepCopy
     End Function
     ' Deep copy of DocumentDTO
 
-    Public Overloads Shared Function Copy(source As DocumentDTO) As DocumentDTO
+    Public Shared Function Copy(source As DocumentDTO) As DocumentDTO
 
         ' A Nothing source gives back Nothing rather than an empty DocumentDTO.
         If source Is Nothing Then Return Nothing
@@ -670,7 +670,7 @@ Partial Public Class DeepCopy
     ''' Writes the DocumentDTO values onto an existing target in place. The returned object is
     ''' not target, so the copied values must be read from target.
     ''' </summary>
-    Public Overloads Shared Function Copy(source As DocumentDTO, target As DocumentDTO, ParamArray counter() As Integer) As DocumentDTO
+    Public Shared Function Copy(source As DocumentDTO, target As DocumentDTO, ParamArray counter() As Integer) As DocumentDTO
 
         ' counter may be left out by callers. It goes through HandleCounter before ShouldBreak
         ' reads it.

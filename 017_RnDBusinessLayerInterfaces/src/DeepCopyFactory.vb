@@ -8,7 +8,7 @@ Partial Public Class DeepCopy
   ''' Fills an existing target member by member from source. No member of target is read first, so
   ''' values it held before survive only in members this list leaves out.
   ''' </summary>
-  Public Overloads Shared Function Copy(source As PlateTypeHeaderDTO, target As PlateTypeHeaderDTO, ParamArray counter as Integer()) As PlateTypeHeaderDTO
+  Public Shared Function Copy(source As PlateTypeHeaderDTO, target As PlateTypeHeaderDTO, ParamArray counter as Integer()) As PlateTypeHeaderDTO
   ' ParamArray lets callers leave the counter out, and Visual Basic then passes an empty array.
   ' The array HandleCounter returns replaces it before ShouldBreak reads it, so a caller copying
   ' nested members passes its own counter along for the check to see the nesting.
@@ -72,7 +72,7 @@ End Function
 ''' counter, so depth never cuts it short. Each member is listed by hand in every overload for the
 ''' type, so a member added to the type needs a line in each of them.
 ''' </summary>
-Public Overloads Shared Function Copy(source As PlateTypeFullDTO) As PlateTypeFullDTO 
+Public Shared Function Copy(source As PlateTypeFullDTO) As PlateTypeFullDTO 
       If source Is Nothing Then Return Nothing
     ' Members from AllowModify through UNIQUE_ID match the header copy. The six members after them
     ' exist only in the full type.
@@ -134,7 +134,7 @@ End Function
 ''' Fills an existing PlateTypeFullDTO. It uses the same member list as the one-argument full copy,
 ''' with the counter and null rules of the header form.
 ''' </summary>
-Public Overloads Shared Function Copy(source As PlateTypeFullDTO, target As PlateTypeFullDTO, ParamArray counter as Integer()) As PlateTypeFullDTO
+Public Shared Function Copy(source As PlateTypeFullDTO, target As PlateTypeFullDTO, ParamArray counter as Integer()) As PlateTypeFullDTO
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -194,7 +194,7 @@ End Function
 ''' Builds a new RequestTemplateFullDTO from source, or returns Nothing for a Nothing source. It
 ''' takes no counter, so depth never cuts it short.
 ''' </summary>
-Public Overloads Shared Function Copy(source As RequestTemplateFullDTO) As RequestTemplateFullDTO 
+Public Shared Function Copy(source As RequestTemplateFullDTO) As RequestTemplateFullDTO 
       If source Is Nothing Then Return Nothing
     Dim target As New RequestTemplateFullDTO()
     target.AllowModify = source.AllowModify
@@ -266,7 +266,7 @@ End Function
 ''' Fills an existing RequestTemplateFullDTO. Its member list matches the one-argument full copy, so
 ''' a change to one list belongs in the other.
 ''' </summary>
-Public Overloads Shared Function Copy(source As RequestTemplateFullDTO, target As RequestTemplateFullDTO, ParamArray counter as Integer()) As RequestTemplateFullDTO
+Public Shared Function Copy(source As RequestTemplateFullDTO, target As RequestTemplateFullDTO, ParamArray counter as Integer()) As RequestTemplateFullDTO
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   ' A Nothing source or target returns Nothing with target unchanged, as in the plate-type forms.
@@ -340,7 +340,7 @@ End Function
 ''' Builds a new RequestTemplateHeaderDTO. The list stops at UNIQUE_ID, so none of the nine trailing
 ''' members of the full type are set here.
 ''' </summary>
-Public Overloads Shared Function Copy(source As RequestTemplateHeaderDTO) As RequestTemplateHeaderDTO 
+Public Shared Function Copy(source As RequestTemplateHeaderDTO) As RequestTemplateHeaderDTO 
       If source Is Nothing Then Return Nothing
     Dim target As New RequestTemplateHeaderDTO()
     target.AllowModify = source.AllowModify
@@ -401,7 +401,7 @@ End Function
 ''' Fills an existing RequestTemplateHeaderDTO. Its member list matches the one-argument header
 ''' copy.
 ''' </summary>
-Public Overloads Shared Function Copy(source As RequestTemplateHeaderDTO, target As RequestTemplateHeaderDTO, ParamArray counter as Integer()) As RequestTemplateHeaderDTO
+Public Shared Function Copy(source As RequestTemplateHeaderDTO, target As RequestTemplateHeaderDTO, ParamArray counter as Integer()) As RequestTemplateHeaderDTO
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   ' The depth check comes first, so a Nothing argument still passes through HandleCounter before
@@ -466,7 +466,7 @@ End Function
 ''' Builds a new AssignableRequestTemplateDTO from its five members, or returns Nothing for a
 ''' Nothing source.
 ''' </summary>
-Public Overloads Shared Function Copy(source As AssignableRequestTemplateDTO) As AssignableRequestTemplateDTO 
+Public Shared Function Copy(source As AssignableRequestTemplateDTO) As AssignableRequestTemplateDTO 
       If source Is Nothing Then Return Nothing
     Dim target As New AssignableRequestTemplateDTO()
     target.ID = source.ID
@@ -481,7 +481,7 @@ End Function
 ''' Fills an existing AssignableRequestTemplateDTO with the same five members. The depth check and
 ''' the null check both run before any of them is assigned.
 ''' </summary>
-Public Overloads Shared Function Copy(source As AssignableRequestTemplateDTO, target As AssignableRequestTemplateDTO, ParamArray counter as Integer()) As AssignableRequestTemplateDTO
+Public Shared Function Copy(source As AssignableRequestTemplateDTO, target As AssignableRequestTemplateDTO, ParamArray counter as Integer()) As AssignableRequestTemplateDTO
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -498,7 +498,7 @@ End Function
 ''' Builds a new AssignedRequestTemplateDTO from ID, Version and Count, or returns Nothing for a
 ''' Nothing source.
 ''' </summary>
-Public Overloads Shared Function Copy(source As AssignedRequestTemplateDTO) As AssignedRequestTemplateDTO 
+Public Shared Function Copy(source As AssignedRequestTemplateDTO) As AssignedRequestTemplateDTO 
       If source Is Nothing Then Return Nothing
     Dim target As New AssignedRequestTemplateDTO()
     target.ID = source.ID
@@ -511,7 +511,7 @@ End Function
 ''' Fills an existing AssignedRequestTemplateDTO with ID, Version and Count, after the depth and
 ''' null checks.
 ''' </summary>
-Public Overloads Shared Function Copy(source As AssignedRequestTemplateDTO, target As AssignedRequestTemplateDTO, ParamArray counter as Integer()) As AssignedRequestTemplateDTO
+Public Shared Function Copy(source As AssignedRequestTemplateDTO, target As AssignedRequestTemplateDTO, ParamArray counter as Integer()) As AssignedRequestTemplateDTO
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
@@ -526,7 +526,7 @@ End Function
 ''' Builds a new MethodCellHeaderDTO from source, or returns Nothing for a Nothing source. It takes
 ''' no counter, so nothing here limits how deep the nested copies below go.
 ''' </summary>
-Public Overloads Shared Function Copy(source As MethodCellHeaderDTO) As MethodCellHeaderDTO 
+Public Shared Function Copy(source As MethodCellHeaderDTO) As MethodCellHeaderDTO 
       If source Is Nothing Then Return Nothing
     Dim target As New MethodCellHeaderDTO()
     target.SampleId = source.SampleId
