@@ -3,7 +3,7 @@ Imports RnD.Common
 Imports RnD.BusinessLayer.Interfaces.Validation.Attributes
 
 Public Class ParameterDefinitionMethodDefinitionHeaderDTO
-    Inherits Common.Interfaces.BaseDTO
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
     Implements BusinessLayer.Interfaces.Model.Interfaces.IDTOWithPositionAndSequence
 
     ''' <summary>
@@ -81,14 +81,14 @@ Public Class ParameterDefinitionMethodDefinitionHeaderDTO
 End Class
 Public Class ParameterDefinitionMethodDefinitionFullDTO
     Inherits ParameterDefinitionMethodDefinitionHeaderDTO
-    Implements Common.Interfaces.IEnumeratorEvaluator
+    Implements Global.RnD.Common.Interfaces.IEnumeratorEvaluator
 
 
-    <Common.Attributes.ChildObject>
+    <Global.RnD.Common.Attributes.ChildObject>
     Public Property Attributes As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
 
 
-    Public Sub EvaluateNestedTypes() Implements Common.Interfaces.IEnumeratorEvaluator.EvaluateNestedTypes
+    Public Sub EvaluateNestedTypes() Implements Global.RnD.Common.Interfaces.IEnumeratorEvaluator.EvaluateNestedTypes
         ' ToList evaluates a lazy Attributes sequence once, so later reads see a fixed snapshot
         ' and never re-run the query. Nothing stays Nothing.
         If Attributes IsNot Nothing Then Attributes = Attributes.ToList
@@ -96,9 +96,9 @@ Public Class ParameterDefinitionMethodDefinitionFullDTO
 
 End Class
 
-<Common.Attributes.HasUpshotModel("Validation.InfoProfile")>
+<Global.RnD.Common.Attributes.HasUpshotModel("Validation.InfoProfile")>
 Public Class RequestTemplateInfoProfileHeaderDTO
-    Inherits Common.Interfaces.BaseDTO
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
     Implements BusinessLayer.Interfaces.Model.Interfaces.IDTOWithPositionAndSequence
     <Required>
     <MaxRangeDecimal(12)>
@@ -153,9 +153,9 @@ Public Class RequestTemplateInfoProfileFullDTO
     ''' Unlike the parameter full DTO, this class does not implement IEnumeratorEvaluator, so
     ''' Attributes is kept as whatever sequence was assigned.
     ''' </summary>
-    <Common.Attributes.ChildObject>
+    <Global.RnD.Common.Attributes.ChildObject>
     Public Property Attributes As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
 
     Property Translations As List(Of Model.TranslationDTO) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.Translations
-    Public Property LocalizableProperties As List(Of Common.Utilities.CustomKeyValuePair(Of String, String)) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.LocalizableProperties
+    Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.LocalizableProperties
 End Class

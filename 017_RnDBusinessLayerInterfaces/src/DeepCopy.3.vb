@@ -16,7 +16,7 @@ Partial Public Class DeepCopy
 	''' <param name="source">The source.</param>
 	''' <param name="target">The target.</param>
 	''' <returns>IBaseDTO.</returns>
-	Public Shared Function Copy(ByVal source As Common.Interfaces.IBaseDTO, ByVal target As Common.Interfaces.IBaseDTO) As Common.Interfaces.IBaseDTO
+	Public Shared Function Copy(ByVal source As Global.RnD.Common.Interfaces.IBaseDTO, ByVal target As Global.RnD.Common.Interfaces.IBaseDTO) As Global.RnD.Common.Interfaces.IBaseDTO
 		' Sends source to the Copy overload for its runtime type. Each branch casts to a
 		' concrete type, and that static type picks the overload at compile time. The
 		' overload's result is returned as IBaseDTO. A null source and a source of a type not

@@ -11,9 +11,9 @@ Partial Public Class DeepCopy
     ''' Builds a new InfoProfileFullDTO from source's fields. A Nothing source gives Nothing, so
     ''' callers can pass an optional member straight through without checking it first.
     ''' </summary>
-    Public Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO) As Common.Model.InfoProfileFullDTO
+    Public Shared Function Copy(ByVal source As InfoProfileFullDTO) As InfoProfileFullDTO
         If source Is Nothing Then Return Nothing
-        Dim target As New Common.Model.InfoProfileFullDTO()
+        Dim target As New InfoProfileFullDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -63,8 +63,8 @@ Partial Public Class DeepCopy
     ''' Writes source's fields onto the caller's target in place. The counter arguments bound how
     ''' deep nested copies may go.
     ''' </summary>
-    Public Shared Function Copy(ByVal source As Common.Model.InfoProfileFullDTO,
-                                     target As Common.Model.InfoProfileFullDTO, ParamArray counter() As Integer) As Common.Model.InfoProfileFullDTO
+    Public Shared Function Copy(ByVal source As InfoProfileFullDTO,
+                                     target As InfoProfileFullDTO, ParamArray counter() As Integer) As InfoProfileFullDTO
 
         ' ShouldBreak reads the array that HandleCounter returns, so these two lines cannot swap.
         ' Called with no counter arguments, counter arrives as an empty array, not Nothing.
@@ -75,7 +75,7 @@ Partial Public Class DeepCopy
         ' A Nothing source or target also returns Nothing before any field of target is written,
         ' so target is never partly updated by this path.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Common.Model.InfoProfileFullDTO()
+        Dim result As New InfoProfileFullDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -124,9 +124,9 @@ Partial Public Class DeepCopy
     ''' Every member, including Translations and LocalizableProperties, is assigned in the
     ''' initializer as it stands. None goes through Copy.
     ''' </summary>
-    Public Shared Function Copy(ByVal source As Common.Model.InterventionDTO) As Common.Model.InterventionDTO
+    Public Shared Function Copy(ByVal source As InterventionDTO) As InterventionDTO
         If source Is Nothing Then Return Nothing
-        Dim target As New Common.Model.InterventionDTO With {
+        Dim target As New InterventionDTO With {
         .EquipmentId = source.EquipmentId,
         .Version = source.Version,
         .InterventionId = source.InterventionId,
@@ -176,13 +176,13 @@ Partial Public Class DeepCopy
     ''' Same order as the InfoProfileFullDTO overload: update the counter, check depth, then check
     ''' for Nothing, all before target is touched.
     ''' </summary>
-    Public Shared Function Copy(ByVal source As Common.Model.InterventionDTO,
-                                     target As Common.Model.InterventionDTO, ParamArray counter() As Integer) As Common.Model.InterventionDTO
+    Public Shared Function Copy(ByVal source As InterventionDTO,
+                                     target As InterventionDTO, ParamArray counter() As Integer) As InterventionDTO
 
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Common.Model.InterventionDTO()
+        Dim result As New InterventionDTO()
 
         target.EquipmentId = source.EquipmentId
         target.Version = source.Version

@@ -6,7 +6,7 @@ Imports RnD.BusinessLayer.Interfaces.Validation.Attributes
 ''' FunctionalAccess alone has no Required attribute, so validation accepts it unset.
 ''' </summary>
 Public Class UserProfileFunctionalAccessRightDTO
-    Inherits Common.Interfaces.BaseDTO
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
 
 
     'RESLT.RSLTUSP
@@ -35,7 +35,7 @@ Public Class UserProfileFunctionalAccessRightDTO
     Public Property Topic As String
 
     'RESLT.RSLTCFUA 
-    Public Property FunctionalAccess As Common.Enums.NullableBool
+    Public Property FunctionalAccess As Global.RnD.Common.Enums.NullableBool
 
 
 End Class

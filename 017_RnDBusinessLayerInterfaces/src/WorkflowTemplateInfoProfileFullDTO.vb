@@ -21,6 +21,6 @@ Public Class WorkflowTemplateInfoProfileFullDTO
     ''' </summary>
     Public Property Translations As List(Of Model.TranslationDTO) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.Translations
 
-    Public Property LocalizableProperties As List(Of Utilities.CustomKeyValuePair(Of String, String)) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.LocalizableProperties
+    Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements Model.Interfaces.IConfigurationalDTOWithTranslations.LocalizableProperties
 
 End Class

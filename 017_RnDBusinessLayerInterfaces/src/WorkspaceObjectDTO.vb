@@ -5,8 +5,8 @@ Imports System.ComponentModel.DataAnnotations
 ''' the lifecycle interface together.
 ''' </summary>
 Public Class WorkspaceObjectDTO
-    Inherits Common.Interfaces.BaseDTO
-    Implements Common.Interfaces.IHasId, Common.Interfaces.IAssignableToWorkspaceDTO, Model.Interfaces.IDTOWithLifecycle
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
+    Implements Global.RnD.Common.Interfaces.IHasId, Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO, Model.Interfaces.IDTOWithLifecycle
 
 
     Public Sub New()
@@ -14,7 +14,7 @@ Public Class WorkspaceObjectDTO
     End Sub
 
     '    'RESLT.RSLTWSPC
-    Public Property ID As Decimal? Implements Common.Interfaces.IHasId.ID
+    Public Property ID As Decimal? Implements Global.RnD.Common.Interfaces.IHasId.ID
 
 
     '   'RESLT.RSLTNAME 
@@ -28,16 +28,16 @@ Public Class WorkspaceObjectDTO
     'RESLT.RSLTUMUSR
     Public Property CreatedBy As Decimal?
 
-    Public Property EntityObjectType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.EntityObjectType
+    Public Property EntityObjectType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.EntityObjectType
 
-    Public Property Sequence As Decimal? Implements Common.Interfaces.IAssignableToWorkspaceDTO.Sequence
+    Public Property Sequence As Decimal? Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Sequence
 
     ''' <summary>
     ''' Unlike ID, UNIQUE_ID and Version are not nullable, so an unfilled object reports 0 for them.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal Implements Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
 
-    Public Property ObjectType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
+    Public Property ObjectType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
 
     ''' <summary>
     ''' RequestClass and StatusColor belong to no interface, so code holding the object only through
@@ -45,14 +45,14 @@ Public Class WorkspaceObjectDTO
     ''' </summary>
     Public Property RequestClass As String
 
-    Public Property ConfigurableType As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.ConfigurableType
+    Public Property ConfigurableType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ConfigurableType
 
     'from state of the lifecycle relatedd to this workspace
-    Public Property StatusDescription As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusDescription As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.StatusDescription
     Public Property StatusColor As String
 
-    Public Property Active As Common.Enums.NullableBool Implements Common.Interfaces.IAssignableToWorkspaceDTO.Active
-    Public Property AllowModify As Common.Enums.AllowModify Implements Common.Interfaces.IAssignableToWorkspaceDTO.AllowModify
+    Public Property Active As Global.RnD.Common.Enums.NullableBool Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Active
+    Public Property AllowModify As Global.RnD.Common.Enums.AllowModify Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.AllowModify
 
     Public Property LifeCycle As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.Lifecycle
 
@@ -67,7 +67,7 @@ Public Class WorkspaceObjectDTO
     ''' </summary>
     Private Property StatusDescription1 As String Implements Model.Interfaces.IDTOWithLifecycle.StatusDescription
 
-    Public Property Version As Decimal Implements Common.Interfaces.IAssignableToWorkspaceDTO.Version
+    Public Property Version As Decimal Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Version
 
     Public Overrides Function ToString() As String
         Return String.Format(ShortDescription)
@@ -78,7 +78,7 @@ Public Class WorkspaceObjectDTO
     ''' IHasPrimaryKeys is not listed on the class, so one of the listed interfaces inherits it.
     ''' These members satisfy it.
     ''' </summary>
-    Public Property PrimaryKeys As List(Of Common.Model.PrimaryKey) Implements Common.Interfaces.IHasPrimaryKeys.PrimaryKeys
+    Public Property PrimaryKeys As List(Of Global.RnD.Common.Model.PrimaryKey) Implements Common.Interfaces.IHasPrimaryKeys.PrimaryKeys
 
     Public Property ContextKey1 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey1
 
@@ -102,5 +102,5 @@ Public Class WorkspaceObjectDTO
 
     Public Property ContextKey5Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey5Description
 
-    Public Property CanBeOpened As Common.Enums.NullableBool Implements Common.Interfaces.IAssignableToWorkspaceDTO.CanBeOpened
+    Public Property CanBeOpened As Global.RnD.Common.Enums.NullableBool Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.CanBeOpened
 End Class

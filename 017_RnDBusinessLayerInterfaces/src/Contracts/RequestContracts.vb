@@ -254,13 +254,13 @@ Namespace Contracts
         ''' two operations apart.
         ''' </summary>
         <OperationContract()>
-        Public Function AssignPhantomObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO Implements Request.IRequest.AssignPhantomObjectToRequest
+        Public Function AssignPhantomObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Global.RnD.Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO Implements Request.IRequest.AssignPhantomObjectToRequest
             Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
 
         End Function
 
         <OperationContract()>
-        Public Function AssignObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO Implements Request.IRequest.AssignObjectToRequest
+        Public Function AssignObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Global.RnD.Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO Implements Request.IRequest.AssignObjectToRequest
             Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
         End Function
 

@@ -46,7 +46,7 @@ Namespace Contracts
 
         End Sub
 
-        Public Function Validate(aMethodCellId As Decimal?, aTargetCf As String, aMethodFullDTO As Model.MethodFullDTO) As Common.Model.IValidationResultDTO(Of Model.MethodFullDTO) Implements Sample.ISampleMethodCells.Validate
+        Public Function Validate(aMethodCellId As Decimal?, aTargetCf As String, aMethodFullDTO As Model.MethodFullDTO) As Global.RnD.Common.Model.IValidationResultDTO(Of Model.MethodFullDTO) Implements Sample.ISampleMethodCells.Validate
             Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
         End Function
 

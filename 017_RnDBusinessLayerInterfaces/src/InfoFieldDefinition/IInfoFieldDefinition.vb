@@ -22,7 +22,7 @@ Namespace InfoFieldDefinition
         ''' <summary>
         ''' With no argument, the new field gets DisplayType.String_T.
         ''' </summary>
-        Function CreateInfoField(Optional aType As DisplayType = Common.Enums.DisplayType.String_T) As InfoFieldFullDTO
+        Function CreateInfoField(Optional aType As DisplayType = Global.RnD.Common.Enums.DisplayType.String_T) As InfoFieldFullDTO
 
         ''' <summary>
         ''' Id and version are nullable here, unlike the getters above, which take a plain Decimal.

@@ -35,7 +35,7 @@ Namespace Layout
         ''' <param name="aLayoutType"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Function GetHeaderLayout(ByVal aLayoutType As Common.Enums.LayoutType, aLayout As Decimal) As List(Of String)
+        Function GetHeaderLayout(ByVal aLayoutType As Global.RnD.Common.Enums.LayoutType, aLayout As Decimal) As List(Of String)
 
         ''' <summary>
         ''' Gets the short description of the layout data fields that are shown in the header
@@ -44,7 +44,7 @@ Namespace Layout
         ''' <param name="aLayoutPreference">Task entity type(usually requestentity)</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Function GetHeaderLayout(aTask As ITaskDetails, aLayoutPreference As Common.Enums.Preferences) As List(Of Tuple(Of String, String, String))
+        Function GetHeaderLayout(aTask As ITaskDetails, aLayoutPreference As Global.RnD.Common.Enums.Preferences) As List(Of Tuple(Of String, String, String))
 
         ''' <summary>
         ''' Returns the active layout for the given id

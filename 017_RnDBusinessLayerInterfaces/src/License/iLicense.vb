@@ -16,7 +16,7 @@ Namespace License
         ''' <summary>
         ''' Returns the owner as a string key paired with a Boolean value.
         ''' </summary>
-        Function GetOwner() As Utilities.CustomKeyValuePair(Of String, Boolean)
+        Function GetOwner() As Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, Boolean)
 
 #End Region
 

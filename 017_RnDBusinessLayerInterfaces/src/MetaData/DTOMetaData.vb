@@ -7,7 +7,7 @@ Namespace MetaData
     ''' built on first read.
     ''' </summary>
     Public Class DTOMetaData
-        Inherits Common.MetaData.TypeMetaData
+        Inherits Global.RnD.Common.MetaData.TypeMetaData
 
 
         Private Shared Property mSyncLock1 As New Object()
@@ -38,7 +38,7 @@ Namespace MetaData
         Public Shared Function LoadAll(ParamArray Types As System.Type()) As List(Of TypeMetaData)
             LoadAll = New List(Of TypeMetaData)
             For Each assembliesType In Types
-                Dim dtoTypes = System.Reflection.Assembly.GetAssembly(assembliesType).GetTypes().Where(Function(q) q.IsSubclassOf(GetType(Common.Interfaces.BaseDTO))).ToList()
+                Dim dtoTypes = System.Reflection.Assembly.GetAssembly(assembliesType).GetTypes().Where(Function(q) q.IsSubclassOf(GetType(Global.RnD.Common.Interfaces.BaseDTO))).ToList()
                 For Each t In dtoTypes
                     If Not t.IsInterface AndAlso Not t.IsGenericType Then
                         LoadAll.Add(New TypeMetaData(t))

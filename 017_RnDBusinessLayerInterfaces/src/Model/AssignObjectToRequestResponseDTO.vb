@@ -5,7 +5,7 @@ Namespace Model
     ''' of assigned items.
     ''' </summary>
     Public Class AssignObjectToRequestResponseDTO
-        Inherits Common.Interfaces.AssignObjectsResultDTO
+        Inherits Global.RnD.Common.Interfaces.AssignObjectsResultDTO
 
         ''' <summary>
         ''' A public field, not a property, that starts as an empty list. It is Nothing only if a

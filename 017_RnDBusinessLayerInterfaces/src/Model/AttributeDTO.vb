@@ -19,15 +19,15 @@ Namespace Model
         ''' The parent links and Sequence carry IgnoreCompare, while SecondaryParentVersion, ID and
         ''' ObjectVersion do not.
         ''' </summary>
-        <Common.Attributes.IgnoreCompareAttribute>
+        <Global.RnD.Common.Attributes.IgnoreCompareAttribute>
         <MaxRangeDecimal(12, 4)>
         Property ParentId As Nullable(Of Decimal) Implements IHasSample.SampleId, IHasRequest.RequestId
 
-        <Common.Attributes.IgnoreCompareAttribute>
+        <Global.RnD.Common.Attributes.IgnoreCompareAttribute>
         <MaxRangeDecimal(12, 4)>
         Property ParentVersion As Nullable(Of Decimal)
 
-        <Common.Attributes.IgnoreCompareAttribute>
+        <Global.RnD.Common.Attributes.IgnoreCompareAttribute>
         <MaxRangeDecimal(12, 4)>
         Property SecondaryParentId As Nullable(Of Decimal)
 
@@ -46,7 +46,7 @@ Namespace Model
         <MaxLength(2000)>
         Property OriginalValue As String
 
-        <Common.Attributes.IgnoreCompareAttribute>
+        <Global.RnD.Common.Attributes.IgnoreCompareAttribute>
         <MaxRangeDecimal(5)>
         Property Sequence As Nullable(Of Decimal)
 
@@ -91,20 +91,20 @@ Namespace Model
         ''' <summary>
         ''' LogHistory is the only property here that carries PreventCustomExport.
         ''' </summary>
-        <Common.Attributes.PreventCustomExportAttribute>
+        <Global.RnD.Common.Attributes.PreventCustomExportAttribute>
         Property LogHistory As NullableBool
 
-        Property Unit As String Implements Common.Interfaces.IHasUnitAndFormat.Unit
-        Property Format As String Implements Common.Interfaces.IHasUnitAndFormat.Format
+        Property Unit As String Implements Global.RnD.Common.Interfaces.IHasUnitAndFormat.Unit
+        Property Format As String Implements Global.RnD.Common.Interfaces.IHasUnitAndFormat.Format
         Property LookUpPtr As String
         Property ValueList As ValueList(Of ValueListBaseDTO)
         Property ValueListType As ValueListType
         Property SqlValue As String
 #Region "IHasComment"
-        Property Comment As String Implements Common.Interfaces.IHasComment.Comment
-        Property CommentRequired As NullableBool Implements Common.Interfaces.IHasComment.CommentRequired
-        Property LastComment As String Implements Common.Interfaces.IHasComment.LastComment
-        ReadOnly Property HasComments As Boolean Implements Common.Interfaces.IHasComment.HasComments
+        Property Comment As String Implements Global.RnD.Common.Interfaces.IHasComment.Comment
+        Property CommentRequired As NullableBool Implements Global.RnD.Common.Interfaces.IHasComment.CommentRequired
+        Property LastComment As String Implements Global.RnD.Common.Interfaces.IHasComment.LastComment
+        ReadOnly Property HasComments As Boolean Implements Global.RnD.Common.Interfaces.IHasComment.HasComments
             Get
                 ' Only LastComment decides this: a pending Comment with an empty LastComment still
                 ' reports no comments.
@@ -116,9 +116,9 @@ Namespace Model
         ''' Fixed to Attribute for both workspace assignment and versioning; it has no setter and is
         ''' never read from input.
         ''' </summary>
-        ReadOnly Property ObjectType As ObjectType Implements Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType, ISupportsVersioning.ObjectType
+        ReadOnly Property ObjectType As ObjectType Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType, ISupportsVersioning.ObjectType
             Get
-                Return Common.Enums.ObjectType.Attribute
+                Return Global.RnD.Common.Enums.ObjectType.Attribute
             End Get
         End Property
 

@@ -30,7 +30,7 @@ Namespace Model
         ''' </summary>
         Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
             Get
-                Return Common.Enums.ObjectType.Status
+                Return Global.RnD.Common.Enums.ObjectType.Status
             End Get
             Set(value As ObjectType)
             End Set

@@ -130,7 +130,7 @@ Namespace Model
         Public Property InitialPlant As Decimal
         Public Property GridHeight As Decimal
 
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 
         <DataAnnotations.MaxLength(40)>
         <IgnoreCompare>

@@ -3,12 +3,12 @@ Imports RnD.Common.Interfaces
 Imports RnD.BusinessLayer.Interfaces.Model.Interfaces
 
 Namespace Model
-    <Attributes.HasUpshotModel("Validation.Chart")>
+    <Global.RnD.Common.Attributes.HasUpshotModel("Validation.Chart")>
     Public Class ChartFullDTO
         Inherits ChartHeaderDTO
         Implements IHasAttributes, IEnumeratorEvaluator
         Public Property Attributes As IEnumerable(Of AttributeDTO) Implements IHasAttributes.Attributes
-        <Attributes.PreventCustomExport>
+        <Global.RnD.Common.Attributes.PreventCustomExport>
         Public Property AccessRights As List(Of AccessRightDTO)
 
         ''' <summary>

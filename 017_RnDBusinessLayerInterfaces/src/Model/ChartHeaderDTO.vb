@@ -86,7 +86,7 @@ Namespace Model
         Public Property LastComment As String
         <MaxLength(2)>
         Public Property ChartClass As String
-        <Attributes.PreventCustomExport>
+        <Global.RnD.Common.Attributes.PreventCustomExport>
         Public Property LogHistory As NullableBool
         Public Property Comment As String
         <MaxRangeDecimal(12, 4)>

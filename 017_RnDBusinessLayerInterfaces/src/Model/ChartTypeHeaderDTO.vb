@@ -26,7 +26,7 @@ Namespace Model
         <ComponentModel.DataAnnotations.MaxLength(80)>
         Public Property Description As String
 
-        Public Property IsTemplate As Common.Enums.NullableBool
+        Public Property IsTemplate As Global.RnD.Common.Enums.NullableBool
 
         <ComponentModel.DataAnnotations.MaxLength(255)>
         Public Property ChartTitle As String
@@ -41,7 +41,7 @@ Namespace Model
         <ComponentModel.DataAnnotations.MaxLength(60)>
         Public Property XLabel As String
 
-        Public Property SortByX As Common.Enums.NullableBool
+        Public Property SortByX As Global.RnD.Common.Enums.NullableBool
 
         <Validation.Attributes.MaxRangeDecimal(4, 0)> Public Property DatapointCount As Decimal?
         <ComponentModel.DataAnnotations.MaxLength(20)> Public Property DatapointUnit As String
@@ -73,7 +73,7 @@ Namespace Model
         <Validation.Attributes.MaxRangeDecimal(12, 0)> Public Property ChartLifeCycleID As Decimal?
         <Validation.Attributes.MaxRangeDecimal(12, 4)> Public Property ChartLifeCycleVersion As Decimal?
         Public Property ChartCodeMask As String
-        Public Property InheritAttribute As Common.Enums.ThreeState
+        Public Property InheritAttribute As Global.RnD.Common.Enums.ThreeState
 
         <ComponentModel.DataAnnotations.MaxLength(255)>
         Public Property LastComment As String
@@ -90,7 +90,7 @@ Namespace Model
         <ComponentModel.DataAnnotations.MaxLength(2)>
         Public Property ChartTypeClass As String
 
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 
         <Validation.Attributes.MaxRangeDecimal(12, 4)> Public Property LifecycleVersion As Decimal? Implements Interfaces.IDTOWithLifecycle.LifecycleVersion
 
@@ -117,9 +117,9 @@ Namespace Model
         ''' <summary>
         ''' Always CHARTTYPE, whatever the record holds; there is no setter to change it.
         ''' </summary>
-        Public ReadOnly Property ObjectType As Common.Enums.ObjectType Implements Interfaces.ISupportsVersioning.ObjectType
+        Public ReadOnly Property ObjectType As Global.RnD.Common.Enums.ObjectType Implements Interfaces.ISupportsVersioning.ObjectType
             Get
-                Return Common.Enums.ObjectType.CHARTTYPE
+                Return Global.RnD.Common.Enums.ObjectType.CHARTTYPE
             End Get
         End Property
 
@@ -150,8 +150,8 @@ Namespace Model
         <Validation.Attributes.MaxRangeDecimal(12, 0)> Public Overloads Property LifeCycle As Decimal?
         Public Property StatusDescription As String
         Public Property Status As Decimal? Implements Interfaces.IDTOWithLifecycle.Status
-        Public Overloads Property Active As Common.Enums.NullableBool
-        Public Overloads Property AllowModify As Common.Enums.AllowModify
+        Public Overloads Property Active As Global.RnD.Common.Enums.NullableBool
+        Public Overloads Property AllowModify As Global.RnD.Common.Enums.AllowModify
     End Class
 
 End Namespace

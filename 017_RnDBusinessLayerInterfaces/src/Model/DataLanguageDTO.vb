@@ -21,11 +21,11 @@ Namespace Model
 		''' <summary>
 		''' Always returns DataLanguage, and the setter discards any assigned value.
 		''' </summary>
-		Property ObjectType As Common.Enums.ObjectType
+		Property ObjectType As Global.RnD.Common.Enums.ObjectType
 			Get
-				Return Common.Enums.ObjectType.DataLanguage
+				Return Global.RnD.Common.Enums.ObjectType.DataLanguage
 			End Get
-			Set(ByVal value As Common.Enums.ObjectType)
+			Set(ByVal value As Global.RnD.Common.Enums.ObjectType)
 			End Set
 		End Property
 	End Class

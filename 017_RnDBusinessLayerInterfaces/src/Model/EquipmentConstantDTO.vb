@@ -10,7 +10,7 @@ Namespace Model
 	''' </summary>
 	Public Class EquipmentConstantDTO
 		Inherits BaseDTO
-		Implements Interfaces.IDTOWithSequence, Common.Interfaces.IHasValues, Common.Interfaces.IEntityWithChartAssignment
+		Implements Interfaces.IDTOWithSequence, Global.RnD.Common.Interfaces.IHasValues, Common.Interfaces.IEntityWithChartAssignment
 		<Required()>
 		<Validation.Attributes.MaxRangeDecimal(12)>
 		Public Property EquipmentId() As System.Nullable(Of Decimal)

@@ -48,7 +48,7 @@ Public Class EventTemplateHeaderDTO
     ''' </summary>
     Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
         Get
-            Return Common.Enums.ObjectType.EventTemplate
+            Return Global.RnD.Common.Enums.ObjectType.EventTemplate
         End Get
     End Property
 

@@ -54,12 +54,12 @@ Public Class InfoFieldLayoutDTO
     ''' <summary>
     ''' An enum, so when not set it holds the member with value 0.
     ''' </summary>
-    Private _LayoutType As Common.Enums.LayoutType
-    Public Property LayoutType As Common.Enums.LayoutType
+    Private _LayoutType As Global.RnD.Common.Enums.LayoutType
+    Public Property LayoutType As Global.RnD.Common.Enums.LayoutType
         Get
             Return _LayoutType
         End Get
-        Set(value As Common.Enums.LayoutType)
+        Set(value As Global.RnD.Common.Enums.LayoutType)
             _LayoutType = value
         End Set
     End Property

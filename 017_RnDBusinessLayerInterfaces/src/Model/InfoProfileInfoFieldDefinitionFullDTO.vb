@@ -34,7 +34,7 @@ Namespace Model
 		''' <returns></returns>
 		Public Property Translations As List(Of TranslationDTO) Implements IConfigurationalDTOWithTranslations.Translations
 
-		Public Property LocalizableProperties As List(Of Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
+		Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
 		''' <summary>
 		''' Replaces lazy Attributes and LayoutDetails sequences with lists, so any deferred query

@@ -159,7 +159,7 @@ Namespace Model
         ''' <summary>
         ''' Gets or sets the list of localizable propeties Key Value Pair (Key : Property Key , Value : Localized Property)
         ''' </summary>
-        Public Property LocalizableProperties As List(Of Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
+        Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 #Region "Exportable Computed Properties"
 
         ''' <summary>
@@ -230,7 +230,7 @@ Namespace Model
                 ' plain title fails with a business message rather than a parse error.
                 If TitleShouldUseConvention Then
                     If Not ComputedTitleUsesConvention Then
-                        Throw New Common.Exceptions.BusinessException("Layout title does not use a convention.")
+                        Throw New Global.RnD.Common.Exceptions.BusinessException("Layout title does not use a convention.")
                     End If
                     ' "~me@Name~" gives "~me" from the split and "me" after trimming. The object
                     ' type is compared without regard to case, and "me" is the only accepted
@@ -240,7 +240,7 @@ Namespace Model
                         Case "me"
                             oResult = ObjectType.Self
                         Case Else
-                            Throw New Common.Exceptions.BusinessException($"Unsupported object type: {oObjectType} in Display Title expression.")
+                            Throw New Global.RnD.Common.Exceptions.BusinessException($"Unsupported object type: {oObjectType} in Display Title expression.")
                     End Select
                 Else
                     ' When no convention applies, callers get 0 rather than an exception. They
@@ -258,7 +258,7 @@ Namespace Model
             Get
                 If TitleShouldUseConvention Then
                     If Not ComputedTitleUsesConvention Then
-                        Throw New Common.Exceptions.BusinessException("Layout title does not use a convention.")
+                        Throw New Global.RnD.Common.Exceptions.BusinessException("Layout title does not use a convention.")
                     End If
                     ' "~me@Name~" gives "Name". Only the second "@" segment is used, with trailing
                     ' "~" removed.

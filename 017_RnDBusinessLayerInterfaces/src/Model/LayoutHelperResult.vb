@@ -36,11 +36,11 @@ Namespace Model
 	End Class
 
 	Public Class BarcodeScanInDetailsTabResponseDTO
-		Inherits Common.Interfaces.BaseDTO
+		Inherits Global.RnD.Common.Interfaces.BaseDTO
 
 		Public Property TransactionId As Long
 		Public Property Message As String
-		Public Property MessageType As Common.Enums.MessageType
+		Public Property MessageType As Global.RnD.Common.Enums.MessageType
 		Public Property Refresh As Boolean
 
 	End Class

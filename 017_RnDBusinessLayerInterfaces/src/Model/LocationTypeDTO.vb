@@ -41,7 +41,7 @@ Public Class LocationTypeDTO
     ''' </summary>
     Public Property [ObjectType] As ObjectType Implements IDTOWithLifecycle.ObjectType
         Get
-            Return Common.Enums.ObjectType.LocationType
+            Return Global.RnD.Common.Enums.ObjectType.LocationType
         End Get
         Set(value As ObjectType)
         End Set

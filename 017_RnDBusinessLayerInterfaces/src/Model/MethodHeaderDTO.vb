@@ -4,7 +4,7 @@ Imports RnD.Common.Attributes
 
 Namespace Model
 <HasUpshotModel("Validation.Method")>
-Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Interfaces.IDTOWithLifecycle, Interfaces.IHasSample, Common.Interfaces.IHasValues, Common.Interfaces.IHasId, Interfaces.IDTOWithExecDates, Common.Interfaces.IHasComment, Common.Interfaces.IHasKeyOrder, Interfaces.IHasParent
+Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Interfaces.IDTOWithLifecycle, Interfaces.IHasSample, Global.RnD.Common.Interfaces.IHasValues, Global.RnD.Common.Interfaces.IHasId, Interfaces.IDTOWithExecDates, Global.RnD.Common.Interfaces.IHasComment, Common.Interfaces.IHasKeyOrder, Interfaces.IHasParent
 
 	Public Property SampleId As Decimal? Implements Interfaces.IHasSample.SampleId
 	Public Property Sample As SampleHeaderDTO
@@ -36,7 +36,7 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
 	<Required>
 	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(9)> Public Property MethodNode As Decimal? Implements Common.Interfaces.IHasKeyOrder.Node
 
-	Public Property ID As Decimal? Implements Common.Interfaces.IHasId.Id
+	Public Property ID As Decimal? Implements Global.RnD.Common.Interfaces.IHasId.Id
 	<MaxLength(20)> Public Property ShortDescription As String
 	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(3)> Public Property Reanalysis As Decimal?
 	''' <summary>
@@ -48,10 +48,10 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
 	Public Property ExecutionStartDate As DateTimeOffset? Implements Interfaces.IDTOWithExecDates.ExecutionStartDate
 	Public Property ExecutionEndDate As DateTimeOffset? Implements Interfaces.IDTOWithExecDates.ExecutionEndDate
 	<MaxLength(255)> Public Property StatusStyle1 As String
-    Public Property Unit As String Implements Common.Interfaces.IHasValues.Unit
-	Public Property Format As String Implements Common.Interfaces.IHasValues.Format
-	Public Property ValueF As Double? Implements Common.Interfaces.IHasValues.ValueF
-	Public Property ValueS As String Implements Common.Interfaces.IHasValues.ValueS
+    Public Property Unit As String Implements Global.RnD.Common.Interfaces.IHasValues.Unit
+	Public Property Format As String Implements Global.RnD.Common.Interfaces.IHasValues.Format
+	Public Property ValueF As Double? Implements Global.RnD.Common.Interfaces.IHasValues.ValueF
+	Public Property ValueS As String Implements Global.RnD.Common.Interfaces.IHasValues.ValueS
 	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(12, 4)> Public Property Version As Decimal?
 	Public Property IsResultEditable As Enums.NullableBool
     Public Property Equipment As Decimal?
@@ -74,7 +74,7 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
     <MaxLength(20)>
     <IgnoreCompare>
     Public Property SampleShortDescription As String
-	Public Property Comment As String Implements Common.Interfaces.IHasComment.Comment
+	Public Property Comment As String Implements Global.RnD.Common.Interfaces.IHasComment.Comment
 	Public Property ManuallyAdded As Enums.NullableBool
     Public Property AllowAdd As Enums.NullableBool
     Public Property Calibration As Enums.NullableBool
@@ -129,7 +129,7 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
 	''' </summary>
 	Public Property ObjectType As Enums.ObjectType
 		Get
-            Return Common.Enums.ObjectType.Method
+            Return Global.RnD.Common.Enums.ObjectType.Method
 		End Get
 		Set(value As Enums.ObjectType)
 		End Set

@@ -22,7 +22,7 @@ Namespace Model
         Public Property ParameterDefinitionSequence As Decimal?
         Public Property StatusStyle1 As String
         Public Property Position As Integer
-        Public Property ConfirmAssign As Common.Enums.NullableBool
+        Public Property ConfirmAssign As Global.RnD.Common.Enums.NullableBool
 
         Public Property Methods As List(Of MixedMethodDTO)
         Public ReadOnly Property IsDefinition As Boolean

@@ -23,7 +23,7 @@ Namespace Model
         ''' </summary>
         ReadOnly Property LayoutType As LayoutType
             Get
-                Return Common.Enums.LayoutType.Specification
+                Return Global.RnD.Common.Enums.LayoutType.Specification
             End Get
         End Property
         Public Property Layout As Decimal

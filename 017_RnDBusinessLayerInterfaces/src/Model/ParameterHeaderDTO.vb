@@ -84,7 +84,7 @@ Namespace Model
         ''' <summary>
         ''' Comment
         ''' </summary>
-        Public Property Comment As String Implements Common.Interfaces.IHasComment.Comment
+        Public Property Comment As String Implements Global.RnD.Common.Interfaces.IHasComment.Comment
         ''' <summary>
         ''' Employee AD-User 
         ''' </summary>
@@ -292,7 +292,7 @@ Namespace Model
         ''' </summary>
         Public Property LastComment As String
 
-        Public ReadOnly Property HasComments As Boolean Implements Common.Interfaces.IHasComment.HasComments
+        Public ReadOnly Property HasComments As Boolean Implements Global.RnD.Common.Interfaces.IHasComment.HasComments
             Get
                 ' Null and empty both count as no comments, so a LastComment of "" reports False.
                 Return Not String.IsNullOrEmpty(LastComment)
@@ -302,11 +302,11 @@ Namespace Model
         ''' <summary>
         ''' This record always reports itself as a Parameter to comment handling.
         ''' </summary>
-        Public Property ObjectType As ObjectType Implements Common.Interfaces.IHasComment.ObjectType
+        Public Property ObjectType As ObjectType Implements Global.RnD.Common.Interfaces.IHasComment.ObjectType
             Get
                 ' Values passed to the setter are discarded, so this getter's result never
                 ' changes.
-                Return Common.Enums.ObjectType.Parameter
+                Return Global.RnD.Common.Enums.ObjectType.Parameter
             End Get
             Set(value As ObjectType)
 
@@ -327,7 +327,7 @@ Namespace Model
         ''' Position. Applies only to ListDTO
         ''' </summary>
         <YaxDontSerialize>
-        Public Property Position As Integer Implements Common.Interfaces.IHasPosition.Position
+        Public Property Position As Integer Implements Global.RnD.Common.Interfaces.IHasPosition.Position
 
         ''' <summary>
         ''' Readable key for messages and logs. It shows the parameter by ShortDescription, not by

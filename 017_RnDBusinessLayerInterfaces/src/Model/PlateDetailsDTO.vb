@@ -145,9 +145,9 @@ Namespace Model
         ''' Read-only with no setter, so every WellTypeDTO always reports ObjectType.WellType,
         ''' whatever its other values are.
         ''' </summary>
-        Public Overloads ReadOnly Property ObjectType As Common.Enums.ObjectType
+        Public Overloads ReadOnly Property ObjectType As Global.RnD.Common.Enums.ObjectType
             Get
-                Return Common.Enums.ObjectType.WellType
+                Return Global.RnD.Common.Enums.ObjectType.WellType
             End Get
         End Property
     End Class

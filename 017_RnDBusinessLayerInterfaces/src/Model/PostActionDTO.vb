@@ -127,7 +127,7 @@ Namespace Model
         ''' Created together with the instance, so Results is never Nothing on a new object.
         ''' Dictionary.Add throws on an existing key; the indexer overwrites instead.
         ''' </summary>
-        Public Results As New Dictionary(Of Integer, Common.Model.PostActionResult)
+        Public Results As New Dictionary(Of Integer, Global.RnD.Common.Model.PostActionResult)
     End Class
 
     ''' <summary>

@@ -141,8 +141,8 @@ Namespace Model
         ''' </summary>
         Public Shadows ReadOnly Property AllowModify As AllowModify
             Get
-                If Not EffectiveFrom.HasValue OrElse EffectiveFrom > DateTimeOffset.Now Then Return Common.Enums.AllowModify.ModifyAllowed
-                Return Common.Enums.AllowModify.ModifyNotAllowed
+                If Not EffectiveFrom.HasValue OrElse EffectiveFrom > DateTimeOffset.Now Then Return Global.RnD.Common.Enums.AllowModify.ModifyAllowed
+                Return Global.RnD.Common.Enums.AllowModify.ModifyNotAllowed
             End Get
         End Property
 
@@ -178,7 +178,7 @@ Namespace Model
         ''' </summary>
         Public Overloads Property ObjectType As ObjectType
             Get
-                Return Common.Enums.ObjectType.Price
+                Return Global.RnD.Common.Enums.ObjectType.Price
             End Get
             Set(value As ObjectType)
 

@@ -146,8 +146,8 @@ Namespace Model
         ''' <summary>
         ''' Can inherit samples w/o restriction
         ''' </summary>
-        Public Property AllowAnyInfoProfile As Common.Enums.NullableBool
-        Public Property HasFormulaWorkbench As Common.Enums.NullableBool
+        Public Property AllowAnyInfoProfile As Global.RnD.Common.Enums.NullableBool
+        Public Property HasFormulaWorkbench As Global.RnD.Common.Enums.NullableBool
         ''' <summary>
         ''' Lifecycle node
         ''' </summary>
@@ -182,7 +182,7 @@ Namespace Model
         ''' LogHistory
         ''' </summary>
         <PreventCustomExportAttribute()>
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         <MaxRangeDecimal(3)>
         Public Property Priority As Decimal?
         <MaxLength(20)>
@@ -243,9 +243,9 @@ Namespace Model
         ''' </summary>
         Public Property ObjectType As RnD.Common.Enums.ObjectType Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
             Get
-                Return Common.Enums.ObjectType.Request
+                Return Global.RnD.Common.Enums.ObjectType.Request
             End Get
-            Set(value As Common.Enums.ObjectType)
+            Set(value As Global.RnD.Common.Enums.ObjectType)
             End Set
         End Property
 
@@ -273,7 +273,7 @@ Namespace Model
         ''' <summary>
         ''' Active flag: X=active, false = inactive
         ''' </summary>
-        Public Property Active As Common.Enums.NullableBool
+        Public Property Active As Global.RnD.Common.Enums.NullableBool
         ''' <summary>
         ''' One value serves both IDTOWithStatus.Status and IDTOWithLifecycle.Status. Status updates
         ''' made through either interface are seen by both.

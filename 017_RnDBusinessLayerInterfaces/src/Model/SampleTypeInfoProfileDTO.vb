@@ -102,7 +102,7 @@ Public Class SampleTypeInfoProfileFullDTO
 
 	Public Property Translations As List(Of TranslationDTO) Implements IConfigurationalDTOWithTranslations.Translations
 
-	Public Property LocalizableProperties As List(Of Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
+	Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
 End Class
 End Namespace

@@ -72,7 +72,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
             Get
-                Return Common.Enums.ObjectType.SchedulerTemplateHeader
+                Return Global.RnD.Common.Enums.ObjectType.SchedulerTemplateHeader
             End Get
         End Property
 #End Region

@@ -22,7 +22,7 @@ Public Class TaskDefinitionFullDTO
     ''' <summary>
     ''' Localizable properties - keys = property name, value is label to be localized
     ''' </summary>
-    Public Property LocalizableProperties As List(Of Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
+    Public Property LocalizableProperties As List(Of Global.RnD.Common.Utilities.CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
     ''' <summary>
     ''' Lists/List of values specified for specific task preference keys

@@ -82,12 +82,12 @@ Public Class TaskDefinitionHeaderDTO
     Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
     'Nullable field to override default value that comes from definition task
-    Public Property LogHistory As Common.Enums.NullableBool
+    Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 
     Public Property UserId As Nullable(Of Decimal)
     ''' <summary>
     ''' Starts as NotSet, so an unassigned value can be told apart from an explicit choice.
     ''' </summary>
-    Public Property IsPersonalTask As Common.Enums.ThreeState = Common.Enums.ThreeState.NotSet
+    Public Property IsPersonalTask As Global.RnD.Common.Enums.ThreeState = Global.RnD.Common.Enums.ThreeState.NotSet
 End Class
 End Namespace

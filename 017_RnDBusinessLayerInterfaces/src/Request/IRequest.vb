@@ -254,7 +254,7 @@ Namespace Request
         ''' <param name="aObjects">List of ids and versions of actual phantom objects.</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Function AssignPhantomObjectToRequest(ByVal aId As Decimal, ByVal aObjectType As Common.Enums.ObjectType, ByVal aObjects As List(Of Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO
+        Function AssignPhantomObjectToRequest(ByVal aId As Decimal, ByVal aObjectType As Global.RnD.Common.Enums.ObjectType, ByVal aObjects As List(Of Global.RnD.Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO
 
         ''' <summary>
         ''' Assigns object to request.
@@ -264,7 +264,7 @@ Namespace Request
         ''' <param name="aObjects">List of pairs with ID and version of actual objects.</param>
         ''' <returns>Standard response - missing roles per assigned object and valid type and dirrection.</returns>
         ''' <remarks></remarks>
-        Function AssignObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO
+        Function AssignObjectToRequest(aId As Decimal, aObjectType As ObjectType, aObjects As List(Of Global.RnD.Common.Interfaces.GenericDTOKeys)) As AssignObjectToRequestResponseDTO
 
         ''' <summary>
         ''' The object is removed by type and id, without a version. RemoveAssignedSpecification is

@@ -44,9 +44,9 @@ Namespace Sample
     ''' There are three Create overloads: by creation preference with optional context filters, by
     ''' task filters with an optional request and context, and by preference with descriptions.
     ''' </summary>
-    Function Create(ByVal aSampleTypeId As Decimal?, ByVal aSampleTypeVersion As Decimal?, ByVal aSampleCreationUserPreference As Common.Enums.ScCreatePg, Optional ByVal aContextFilters As Dictionary(Of String, String) = Nothing) As SampleFullDTO
+    Function Create(ByVal aSampleTypeId As Decimal?, ByVal aSampleTypeVersion As Decimal?, ByVal aSampleCreationUserPreference As Global.RnD.Common.Enums.ScCreatePg, Optional ByVal aContextFilters As Dictionary(Of String, String) = Nothing) As SampleFullDTO
 
-    Function CreateInterventionSample(ByVal aIntervention As InterventionDTO, ByVal aSampleCreationUserPreference As Common.Enums.ScCreatePg, ByVal aEquipmentContext As EquipmentFullDTO, Optional ByVal aContextFilters As Dictionary(Of String, String) = Nothing) As SampleFullDTO
+    Function CreateInterventionSample(ByVal aIntervention As InterventionDTO, ByVal aSampleCreationUserPreference As Global.RnD.Common.Enums.ScCreatePg, ByVal aEquipmentContext As EquipmentFullDTO, Optional ByVal aContextFilters As Dictionary(Of String, String) = Nothing) As SampleFullDTO
 
     ''' <summary>
     ''' aReferenceDate is a DateTimeOffset, so it carries its UTC offset. aNumberOfSamples is a
@@ -56,7 +56,7 @@ Namespace Sample
 
     Function Create(ByVal aSampleTypeId As Decimal?, ByVal aSampleTypeVersion As Decimal?, ByVal aTaskFilterDtos As List(Of TaskFilterDTO), Optional ByVal aRequestId As Decimal? = Nothing, Optional aContext As List(Of ContextKeyDTO) = Nothing) As SampleFullDTO
 
-    Function Create(ByVal aSampleTypeId As Decimal?, ByVal aSampleTypeVersion As Decimal?, ByVal aPreference As Common.Enums.ScCreatePg, ByVal aSampleDescription As String, ByVal aSampleShortDescription As String) As SampleFullDTO
+    Function Create(ByVal aSampleTypeId As Decimal?, ByVal aSampleTypeVersion As Decimal?, ByVal aPreference As Global.RnD.Common.Enums.ScCreatePg, ByVal aSampleDescription As String, ByVal aSampleShortDescription As String) As SampleFullDTO
 
     Sub UpdateSample(ByVal aNewSample As SampleFullDTO, ByVal aOldSample As SampleFullDTO)
 

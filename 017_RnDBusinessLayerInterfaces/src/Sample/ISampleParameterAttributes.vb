@@ -11,7 +11,7 @@ Namespace Sample
     ''' <summary>
     ''' aPreference defaults to Preferences.All.
     ''' </summary>
-    Function HasLayoutBasedAttributes(ByVal aDto As ParameterFullDTO, Optional ByVal aPreference As Common.Enums.Preferences = Common.Enums.Preferences.All) As Boolean
+    Function HasLayoutBasedAttributes(ByVal aDto As ParameterFullDTO, Optional ByVal aPreference As Global.RnD.Common.Enums.Preferences = Global.RnD.Common.Enums.Preferences.All) As Boolean
 
     ''' <summary>
     ''' SC, PG, PGNODE, PA and PANODE are the same five keys GetAll takes, in the same order.

@@ -9,6 +9,6 @@ Namespace TimeZone
 
         Function ConvertToWindowsTimeZone(ByVal aIanaId As String) As TimeZoneInfo
 
-        Function IsTimeZoneIdValid(ByVal aTimeZoneId As Common.TimeZone.TimeZoneId) As Boolean
+        Function IsTimeZoneIdValid(ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId) As Boolean
     End Interface
 End Namespace

@@ -121,7 +121,7 @@ Namespace Workspace
         ''' element type comes from Common.Model, not from the imported
         ''' RnD.BusinessLayer.Interfaces.Model, which is why it is fully qualified.
         ''' </summary>
-        Function GetAvailableWorkspaceDropdownElements() As List(Of Common.Model.WorkspaceDropdownObjectDTO)
+        Function GetAvailableWorkspaceDropdownElements() As List(Of Global.RnD.Common.Model.WorkspaceDropdownObjectDTO)
 
     End Interface
 

@@ -11,7 +11,7 @@ Namespace Belmebex.Model
     ''' A component list together with the component currently selected in it.
     ''' </summary>
     Public Class ComponentListDataContextDTO
-        Inherits Common.Interfaces.BaseDTO
+        Inherits Global.RnD.Common.Interfaces.BaseDTO
         Property ComponentList As List(Of ComponentFullDTO)
         Property SelectedComponent As ComponentFullDTO
     End Class

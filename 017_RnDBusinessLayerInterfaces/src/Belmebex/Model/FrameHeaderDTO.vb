@@ -14,13 +14,13 @@ Namespace Belmebex.Model
   ''' </summary>
   Public Class FrameHeaderDTO
     Inherits HasComputedAllowModify
-    Implements IDTOWithLifecycle, Common.Interfaces.IHasId, Common.Interfaces.IAssignableToWorkspaceDTO
+    Implements IDTOWithLifecycle, Global.RnD.Common.Interfaces.IHasId, Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO
 
     'Key
 #Region "Key fields"
 #Region "ID"
 
-    Public Property ID As Decimal? Implements Common.Interfaces.IHasId.ID
+    Public Property ID As Decimal? Implements Global.RnD.Common.Interfaces.IHasId.ID
 
 #End Region
 
@@ -43,7 +43,7 @@ Namespace Belmebex.Model
     ''' The workspace short description is the frame value, not Description, and it is Nothing when
     ''' FrameValue is. With no setter, Json.NET writes it but ignores it when deserializing.
     ''' </summary>
-    Public ReadOnly Property ShortDescription As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.ShortDescription
+    Public ReadOnly Property ShortDescription As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ShortDescription
       Get
         Return FrameValue
       End Get
@@ -128,7 +128,7 @@ Namespace Belmebex.Model
 
 #End Region
 
-    Public Property StatusStyle1 As String Implements Common.Interfaces.IAssignableToWorkspaceDTO.StatusStyle1
+    Public Property StatusStyle1 As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.StatusStyle1
 
 #Region "LifeCycleDescription"
 

@@ -11,7 +11,7 @@ Namespace Belmebex.Model
   ''' nullable so that Required can reject a missing value; a zero still passes Required.
   ''' </summary>
   Public Class FrameInfoProfileHeaderDTO
-    Inherits Common.Interfaces.BaseDTO
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
     Implements IDTOWithPositionAndSequence
 
     'Key

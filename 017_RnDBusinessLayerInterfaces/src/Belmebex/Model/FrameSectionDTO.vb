@@ -10,12 +10,12 @@ Namespace Belmebex.Model
   ''' IP_Version.
   ''' </summary>
   Public Class FrameSectionDTO
-    Inherits Common.Interfaces.BaseDTO
-    Implements Common.Interfaces.IHasId
+    Inherits Global.RnD.Common.Interfaces.BaseDTO
+    Implements Global.RnD.Common.Interfaces.IHasId
 
 #Region "ID"
 
-    Public Property ID As Decimal? Implements Common.Interfaces.IHasId.ID
+    Public Property ID As Decimal? Implements Global.RnD.Common.Interfaces.IHasId.ID
 
 #End Region
 

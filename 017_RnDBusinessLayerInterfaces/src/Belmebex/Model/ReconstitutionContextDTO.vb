@@ -7,7 +7,7 @@ Namespace Belmebex.Model
         ''' <summary>
         ''' Bracketed because Option is a Visual Basic keyword.
         ''' </summary>
-        Property [Option] As Common.Enums.ReconstitutionOption
+        Property [Option] As Global.RnD.Common.Enums.ReconstitutionOption
     End Class
 
     Public Class ReconstitutionValidationResultDTO
@@ -20,7 +20,7 @@ Namespace Belmebex.Model
             SourceComponent = New SourceComponentDTO()
             ReconstitutionComponent = New ReconstitutionComponentDTO()
         End Sub
-        Public Property Type As Common.Enums.ReconstitutionType
+        Public Property Type As Global.RnD.Common.Enums.ReconstitutionType
         Public Property SourceComponent As SourceComponentDTO
         Public Property ReconstitutionComponent As ReconstitutionComponentDTO
     End Class

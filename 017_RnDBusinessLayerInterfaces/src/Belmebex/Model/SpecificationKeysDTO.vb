@@ -53,7 +53,7 @@ Namespace Belmebex.Model
 		Public Property CONTEXT_KEY3() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY3
 		Public Property CONTEXT_KEY4() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY4
 		Public Property CONTEXT_KEY5() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY5
-		Public Property ContextKeys() As List(Of RnD.BusinessLayer.Interfaces.Model.ContextKeyDTO) Implements Common.Interfaces.IHasContextKeys.ContextKeys
+		Public Property ContextKeys() As List(Of RnD.BusinessLayer.Interfaces.Model.ContextKeyDTO) Implements Global.RnD.Common.Interfaces.IHasContextKeys.ContextKeys
 		Public Property IsCopyOrNewVersion() As Boolean
 		Public Property Translations() As List(Of RnD.BusinessLayer.Interfaces.Model.TranslationDTO) Implements RnD.Common.Interfaces.IHasContextKeys.Translations
 	End Class
@@ -91,7 +91,7 @@ Namespace Belmebex.Model
 		Public Property Status As Decimal?
 		Public Property StatusDescription As String
 		<RnD.Common.Attributes.PreventCustomExport>
-		Public Property AccessRight As Common.Enums.AccessRight
+		Public Property AccessRight As Global.RnD.Common.Enums.AccessRight
 		''' <summary>
 		''' TypeName always reports "SpecificationFullDTO", even on derived types. The setter drops
 		''' whatever is assigned, so setting or deserializing it changes nothing.
@@ -135,7 +135,7 @@ Namespace Belmebex.Model
 		''' Information type <string>. The max lenh of this information is 50.
 		''' </summary>
 		Public Property LifeCycleDescription As String
-		Public Property AllowModify As Common.Enums.AllowModify
+		Public Property AllowModify As Global.RnD.Common.Enums.AllowModify
 
 	End Class
 
@@ -143,14 +143,14 @@ Namespace Belmebex.Model
 		Inherits AssignedSpecificationDTO
 
 		Public Property IsPhantom As Boolean
-		Public Property Active As Common.Enums.NullableBool
-		Public Property Historic As Common.Enums.NullableBool
-		Public Property Approved As Common.Enums.NullableBool
+		Public Property Active As Global.RnD.Common.Enums.NullableBool
+		Public Property Historic As Global.RnD.Common.Enums.NullableBool
+		Public Property Approved As Global.RnD.Common.Enums.NullableBool
 
 	End Class
 
 	Public Class AssignObjectToSpecificationResponseDTO
-		Inherits Common.Interfaces.AssignObjectsResultDTO
+		Inherits Global.RnD.Common.Interfaces.AssignObjectsResultDTO
 
 		''' <summary>
 		''' This is a public field, not a property. Each instance creates it as an empty list, so it

@@ -4,7 +4,7 @@ Namespace FWB.Model
     ''' </summary>
     <YAXLib.YAXSerializeAs("FormulaWorkbench")>
     Public Class FormulaWorkbenchDTO
-        Inherits Common.Interfaces.BaseDTO
+        Inherits Global.RnD.Common.Interfaces.BaseDTO
         Public Property RequestId As Decimal
         Public Property FormulationMaterial As FormulationMaterialDTO
 

@@ -29,7 +29,7 @@ Namespace FWB.Model
     End Class
     Public Class FormulationAttributeHeaderDTO
         Inherits BaseDTO
-        <Attributes.IgnoreCompare()>
+        <Global.RnD.Common.Attributes.IgnoreCompare()>
         <MaxRangeDecimal(12)>
         Public Property Request As Decimal
         <MaxRangeDecimal(38)>

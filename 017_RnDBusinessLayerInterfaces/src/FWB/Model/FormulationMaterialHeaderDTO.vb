@@ -16,11 +16,11 @@ Namespace FWB.Model
         Private mRescaledQuantity As Double
         Private mRelativeQuantity As Double
 
-        <Common.Attributes.IgnoreCompare>
+        <Global.RnD.Common.Attributes.IgnoreCompare>
         <Validation.Attributes.MaxRangeDecimal(12)>
         Public Property Request As Decimal
         Public Property MaterialUniqueID As Decimal Implements IHasQuantitiesIdentifiers.MaterialUniqueID
-        <Common.Attributes.IgnoreCompare>
+        <Global.RnD.Common.Attributes.IgnoreCompare>
         <Validation.Attributes.MaxRangeDecimal(4)>
         Public Property [Order] As Decimal
         <Validation.Attributes.MaxRangeDecimal(38)>
@@ -124,16 +124,16 @@ Namespace FWB.Model
         Public Property RolledupQuantity As Double Implements IHasCalculatedQuantities.RolledupQuantity
         <System.ComponentModel.DataAnnotations.MaxLength(80)>
         Public Property Unit As String
-        Public Property IsMakeUp As Common.Enums.NullableBool
-        Public Property IsPinned As Common.Enums.NullableBool
-        Public Property ItemChanged As Common.Enums.NullableBool
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property IsMakeUp As Global.RnD.Common.Enums.NullableBool
+        Public Property IsPinned As Global.RnD.Common.Enums.NullableBool
+        Public Property ItemChanged As Global.RnD.Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 
         ''' <summary>
         ''' AddedByUser is left out of custom export and comparisons.
         ''' </summary>
-        <Common.Attributes.PreventCustomExport>
-        <Common.Attributes.IgnoreCompare>
+        <Global.RnD.Common.Attributes.PreventCustomExport>
+        <Global.RnD.Common.Attributes.IgnoreCompare>
         Public Property AddedByUser As Boolean
         Public Property RefreshedByUser As Boolean
     End Class

@@ -11,7 +11,7 @@ Namespace FWB.Model
 Public Class FormulationParameterHeaderDTO
     Inherits FWBQuantityCalculatorHandlerWithBase
     Implements IHasSpecialCopy
-    <Common.Attributes.IgnoreCompareAttribute>
+    <Global.RnD.Common.Attributes.IgnoreCompareAttribute>
     <MaxRangeDecimal(12)>
     Public Property Request As Decimal
     <MaxRangeDecimal(12)>

@@ -18,7 +18,7 @@ Namespace FWB.Model
         Public Property MaterialValue As String
         Public Property Level As Decimal
         Public Property Formulation As Decimal
-        Public Property AsGauger As Common.Enums.NullableBool
+        Public Property AsGauger As Global.RnD.Common.Enums.NullableBool
         Public Property GaugerType As String
 
         Public Class MaterialFavoriteGridCellBaseDTO : Inherits RnDSuiteGridDataCellBaseDTO

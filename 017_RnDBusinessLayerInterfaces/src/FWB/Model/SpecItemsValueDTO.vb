@@ -1,12 +1,12 @@
 Imports RnD.BusinessLayer.Interfaces.FWB.Model
 Namespace FWB.Model
     Public Class SpecItemsValueDTO
-        Inherits Common.Interfaces.BaseDTO
+        Inherits Global.RnD.Common.Interfaces.BaseDTO
         Public Property MaterialList As List(Of SpecValues)
         ''' <summary>
         ''' ItemList is skipped during validation.
         ''' </summary>
-        <Common.Attributes.IgnoreValidation>
+        <Global.RnD.Common.Attributes.IgnoreValidation>
         Public Property ItemList As List(Of Decimal)
     End Class
 
