@@ -101,15 +101,15 @@ Partial Public Class ExtendedAPI
 
 #Region "Save RqInfo field (RqIi)"
 
-    Public Sub SaveInfoField(aRequest As IRequest, aIeShortDesc As String, aValue As String, Optional aProtect As ThreeState = ThreeState.NotUsed, Optional aHide As ThreeState = ThreeState.NotUsed) Implements IExtendedAPI.SaveInfoField
+    Public Sub SaveInfoField(aRequest As IRequest, aIeShortDesc As String, aValue As String, Optional aProtect As ThreeState = ThreeState.NotSet, Optional aHide As ThreeState = ThreeState.NotSet) Implements IExtendedAPI.SaveInfoField
         ' The business object is updated first. The data layer is used only when no such info
         ' field object exists.
         Dim lInfoField As IInfoField = GetFirstInfoField(aRequest, aIeShortDesc)
         If lInfoField IsNot Nothing Then
             lInfoField.InfoFieldValue = aValue
-            ' NotUsed leaves the current flag as it is. Any other value overwrites it.
-            If aProtect <> ThreeState.NotUsed Then lInfoField.IsProtected = aProtect
-            If aHide <> ThreeState.NotUsed Then lInfoField.IsHidden = aHide
+            ' NotSet leaves the current flag as it is. Any other value overwrites it.
+            If aProtect <> ThreeState.NotSet Then lInfoField.IsProtected = aProtect
+            If aHide <> ThreeState.NotSet Then lInfoField.IsHidden = aHide
         Else
             ' Fallback searches only loaded rows and updates the one with the lowest IINODE.
             ' No row is ever created, so an info field missing from both the business objects
@@ -120,8 +120,8 @@ Partial Public Class ExtendedAPI
             If lDbRqIi IsNot Nothing Then
                 Log.InfoFormat("updating ii {0} of rq {1} via data layer", aIeShortDesc, aRequest.ShortDescription)
                 lDbRqIi.IIVALUE = aValue
-                If aProtect <> ThreeState.NotUsed Then lDbRqIi.IS_PROTECTED = aProtect
-                If aHide <> ThreeState.NotUsed Then lDbRqIi.HIDDEN = aHide
+                If aProtect <> ThreeState.NotSet Then lDbRqIi.IS_PROTECTED = aProtect
+                If aHide <> ThreeState.NotSet Then lDbRqIi.HIDDEN = aHide
             End If
         End If
     End Sub
@@ -130,14 +130,14 @@ Partial Public Class ExtendedAPI
 
 #Region "Save ScInfo field (ScIi)"
 
-    Public Sub SaveInfoField(aSample As ISample, aIeShortDesc As String, aValue As String, Optional aProtect As ThreeState = ThreeState.NotUsed, Optional aHide As ThreeState = ThreeState.NotUsed) Implements IExtendedAPI.SaveInfoField
+    Public Sub SaveInfoField(aSample As ISample, aIeShortDesc As String, aValue As String, Optional aProtect As ThreeState = ThreeState.NotSet, Optional aHide As ThreeState = ThreeState.NotSet) Implements IExtendedAPI.SaveInfoField
         ' Same rules as the request overload: business object first, then the loaded row with
         ' the lowest IINODE, never a new row.
         Dim lInfoField As IInfoField = GetFirstInfoField(aSample, aIeShortDesc)
         If lInfoField IsNot Nothing Then
             lInfoField.InfoFieldValue = aValue
-            If aProtect <> ThreeState.NotUsed Then lInfoField.IsProtected = aProtect
-            If aHide <> ThreeState.NotUsed Then lInfoField.IsHidden = aHide
+            If aProtect <> ThreeState.NotSet Then lInfoField.IsProtected = aProtect
+            If aHide <> ThreeState.NotSet Then lInfoField.IsHidden = aHide
         Else
             Dim lDbScIi = (From lDbScIi1 In DatabaseContext.RndvScIi.Local
                            Where lDbScIi1.SC = aSample.ID.Value AndAlso
@@ -145,8 +145,8 @@ Partial Public Class ExtendedAPI
             If lDbScIi IsNot Nothing Then
                 Log.InfoFormat("updating ii {0} of sc {1} via data layer", aIeShortDesc, aSample.ShortDescription)
                 lDbScIi.IIVALUE = aValue
-                If aProtect <> ThreeState.NotUsed Then lDbScIi.IS_PROTECTED = aProtect
-                If aHide <> ThreeState.NotUsed Then lDbScIi.HIDDEN = aHide
+                If aProtect <> ThreeState.NotSet Then lDbScIi.IS_PROTECTED = aProtect
+                If aHide <> ThreeState.NotSet Then lDbScIi.HIDDEN = aHide
             End If
         End If
     End Sub

@@ -234,4 +234,202 @@ Public Sub SaveSampleAttribute(aSampleId As Decimal, aAuShortDesc As String, aVa
 End Sub
 #End Region
 
+#Region "Info field definitions"
+
+' The post action custom function of the info field's definition, in the version the field uses.
+' Tracked rows are searched first, then the database; Nothing when no definition matches.
+Public Function GetInfoFieldPostAction(aInfoField As IInfoField) As String Implements IExtendedAPI.GetInfoFieldPostAction
+  Dim lRndvIe As RndvIe = DatabaseContext.RndvIe.Local.Where(Function(qry) qry.IE = aInfoField.ID.Value AndAlso qry.VERSION = aInfoField.InfoFieldVersion.Value).FirstOrDefault()
+  If lRndvIe Is Nothing Then
+    lRndvIe = DatabaseContext.RndvIe.Where(Function(lIe) lIe.IE = aInfoField.ID.Value AndAlso lIe.VERSION = aInfoField.InfoFieldVersion.Value).FirstOrDefault()
+  End If
+  If lRndvIe Is Nothing Then
+    Return Nothing
+  End If
+  Return lRndvIe.POSTACTION_CF
+End Function
+
+' The active info field definition with this short description, tracked rows first. A missing
+' definition is a BusinessException, as for GetAttribute.
+Private Function GetIE(aIeShortDesc As String) As RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO
+  Dim lRndvIe As RndvIe = DatabaseContext.RndvIe.Local.Where(Function(qry) qry.SHORT_DESC = aIeShortDesc AndAlso qry.ACTIVE = NullableBool.True).FirstOrDefault()
+  If lRndvIe Is Nothing Then
+    lRndvIe = DatabaseContext.RndvIe.Where(Function(lIe) lIe.SHORT_DESC = aIeShortDesc AndAlso lIe.ACTIVE = NullableBool.True).FirstOrDefault()
+  End If
+  If lRndvIe Is Nothing Then
+    Throw New Exceptions.BusinessException(String.Format("No active info field with short description '{0}' found in database!", aIeShortDesc))
+  End If
+  Return lBusinessObjectFactory.InfoFieldDefinition.GetFull(lRndvIe.IE, lRndvIe.VERSION)
+End Function
+
+#End Region
+
+#Region "Attributes"
+
+' Each getter returns the value of the attribute with this short description, the one with the
+' lowest AUSEQ when there are several, or Nothing when the object has none. The list getters
+' return every value in AUSEQ order. Tracked rows are searched first, then the database.
+Public Function GetRequestAttribute(aRequestId As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetRequestAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvRqAu.Local.Where(Function(qry) qry.RQ = aRequestId AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvRqAu.Where(Function(lRqAu) lRqAu.RQ = aRequestId AndAlso lRqAu.AU = lAttribute.ID.Value).OrderBy(Function(lRqAu) lRqAu.AUSEQ).Select(Function(lRqAu) lRqAu.VALUE).ToList()
+  End If
+  Return lValues.FirstOrDefault()
+End Function
+
+Public Function GetSampleAttribute(aSampleId As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetSampleAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvScAu.Local.Where(Function(qry) qry.SC = aSampleId AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvScAu.Where(Function(lScAu) lScAu.SC = aSampleId AndAlso lScAu.AU = lAttribute.ID.Value).OrderBy(Function(lScAu) lScAu.AUSEQ).Select(Function(lScAu) lScAu.VALUE).ToList()
+  End If
+  Return lValues.FirstOrDefault()
+End Function
+
+Public Function GetMtAttribute(aMethod As Decimal, aMethodTypeVersion As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetMtAttribute
+  Return GetMtAttributes(aMethod, aMethodTypeVersion, aAuShortDesc).FirstOrDefault()
+End Function
+
+Public Function GetMtAttributes(aMethod As Decimal, aMethodTypeVersion As Decimal, aAuShortDesc As String) As List(Of String) Implements IExtendedAPI.GetMtAttributes
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvMtAu.Local.Where(Function(qry) qry.MT = aMethod AndAlso qry.VERSION = aMethodTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvMtAu.Where(Function(lMtAu) lMtAu.MT = aMethod AndAlso lMtAu.VERSION = aMethodTypeVersion AndAlso lMtAu.AU = lAttribute.ID.Value).OrderBy(Function(lMtAu) lMtAu.AUSEQ).Select(Function(lMtAu) lMtAu.VALUE).ToList()
+  End If
+  Return lValues
+End Function
+
+Public Function GetSampleTypeAttribute(aSampleType As Decimal, aSampleTypeVersion As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetSampleTypeAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvStAu.Local.Where(Function(qry) qry.ST = aSampleType AndAlso qry.VERSION = aSampleTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvStAu.Where(Function(lStAu) lStAu.ST = aSampleType AndAlso lStAu.VERSION = aSampleTypeVersion AndAlso lStAu.AU = lAttribute.ID.Value).OrderBy(Function(lStAu) lStAu.AUSEQ).Select(Function(lStAu) lStAu.VALUE).ToList()
+  End If
+  Return lValues.FirstOrDefault()
+End Function
+
+Public Function GetParameterProfileAttribute(aPp As Decimal, aVersion As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetParameterProfileAttribute
+  Return GetParameterProfileAttributes(aPp, aVersion, aAuShortDesc).FirstOrDefault()
+End Function
+
+Public Function GetParameterProfileAttributes(aPp As Decimal, aVersion As Decimal, aAuShortDesc As String) As List(Of String) Implements IExtendedAPI.GetParameterProfileAttributes
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvPpAu.Local.Where(Function(qry) qry.PP = aPp AndAlso qry.VERSION = aVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvPpAu.Where(Function(lPpAu) lPpAu.PP = aPp AndAlso lPpAu.VERSION = aVersion AndAlso lPpAu.AU = lAttribute.ID.Value).OrderBy(Function(lPpAu) lPpAu.AUSEQ).Select(Function(lPpAu) lPpAu.VALUE).ToList()
+  End If
+  Return lValues
+End Function
+
+Public Function GetParameterGroupAttribute(aSample As Decimal, aPg As Decimal, aPgNode As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetParameterGroupAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvScPgAu.Local.Where(Function(qry) qry.SC = aSample AndAlso qry.PG = aPg AndAlso qry.PGNODE = aPgNode AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvScPgAu.Where(Function(lPgAu) lPgAu.SC = aSample AndAlso lPgAu.PG = aPg AndAlso lPgAu.PGNODE = aPgNode AndAlso lPgAu.AU = lAttribute.ID.Value).OrderBy(Function(lPgAu) lPgAu.AUSEQ).Select(Function(lPgAu) lPgAu.VALUE).ToList()
+  End If
+  Return lValues.FirstOrDefault()
+End Function
+
+Public Function GetParameterAttribute(aSample As Decimal, aPg As Decimal, aPgNode As Decimal, aPa As Decimal, aPaNode As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetParameterAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvScPaAu.Local.Where(Function(qry) qry.SC = aSample AndAlso qry.PG = aPg AndAlso qry.PGNODE = aPgNode AndAlso qry.PA = aPa AndAlso qry.PANODE = aPaNode AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvScPaAu.Where(Function(lPaAu) lPaAu.SC = aSample AndAlso lPaAu.PG = aPg AndAlso lPaAu.PGNODE = aPgNode AndAlso lPaAu.PA = aPa AndAlso lPaAu.PANODE = aPaNode AndAlso lPaAu.AU = lAttribute.ID.Value).OrderBy(Function(lPaAu) lPaAu.AUSEQ).Select(Function(lPaAu) lPaAu.VALUE).ToList()
+  End If
+  Return lValues.FirstOrDefault()
+End Function
+
+Public Function GetParameterAttribute(aPa As IParameter, aAuShortDesc As String) As String Implements IExtendedAPI.GetParameterAttribute
+  Return GetParameterAttribute(aPa.Sample.Value, aPa.ParameterGroup.Value, aPa.ParameterGroupNode.Value, aPa.Parameter.Value, aPa.ParameterNode.Value, aAuShortDesc)
+End Function
+
+Public Function GetParameterDefAttribute(aPr As Decimal, aVersion As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetParameterDefAttribute
+  Return GetParameterDefAttributes(aPr, aVersion, aAuShortDesc).FirstOrDefault()
+End Function
+
+Public Function GetParameterDefAttributes(aPr As Decimal, aVersion As Decimal, aAuShortDesc As String) As List(Of String) Implements IExtendedAPI.GetParameterDefAttributes
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lValues = DatabaseContext.RndvPrAu.Local.Where(Function(qry) qry.PR = aPr AndAlso qry.VERSION = aVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  If Not lValues.Any Then
+    lValues = DatabaseContext.RndvPrAu.Where(Function(lPrAu) lPrAu.PR = aPr AndAlso lPrAu.VERSION = aVersion AndAlso lPrAu.AU = lAttribute.ID.Value).OrderBy(Function(lPrAu) lPrAu.AUSEQ).Select(Function(lPrAu) lPrAu.VALUE).ToList()
+  End If
+  Return lValues
+End Function
+
+' Same rules as SaveRequestAttribute: an existing row gets its VALUE replaced, else a row is
+' staged with the attribute's current version and the next AUSEQ of the parameter group.
+Public Sub SaveParameterGroupAttribute(aPg As IParameterGroup, aAuShortDesc As String, aValue As String) Implements IExtendedAPI.SaveParameterGroupAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lPgAuEntry As RndvScPgAu = DatabaseContext.RndvScPgAu.Local.Where(Function(qry) qry.SC = aPg.Sample.Value AndAlso qry.PG = aPg.ParameterGroup.Value AndAlso qry.PGNODE = aPg.ParameterGroupNode.Value AndAlso qry.AU = lAttribute.ID.Value).FirstOrDefault
+  If lPgAuEntry Is Nothing Then
+    lPgAuEntry = DatabaseContext.RndvScPgAu.Where(Function(lPgAu) lPgAu.SC = aPg.Sample.Value AndAlso lPgAu.PG = aPg.ParameterGroup.Value AndAlso lPgAu.PGNODE = aPg.ParameterGroupNode.Value AndAlso lPgAu.AU = lAttribute.ID.Value).FirstOrDefault
+  End If
+  If lPgAuEntry IsNot Nothing Then
+    lPgAuEntry.VALUE = aValue
+  Else
+    Me.Log.InfoFormat("Creating new atribute for pg {0}", aPg.ShortDescription)
+    Dim lNewPgAu As New RndvScPgAu()
+    lNewPgAu.SC = aPg.Sample.Value
+    lNewPgAu.PG = aPg.ParameterGroup.Value
+    lNewPgAu.PGNODE = aPg.ParameterGroupNode.Value
+    lNewPgAu.AU = lAttribute.ID.Value
+    lNewPgAu.AU_VERSION = CType(lAttribute.AttributeVersion, Decimal)
+    lNewPgAu.AUSEQ = GetNextScPgAuSequence(aPg)
+    lNewPgAu.VALUE = aValue
+    lNewPgAu.WHAT = What.ParameterGroupAttributeAdded.GetDescription
+    DatabaseContext.RndvScPgAu.Add(lNewPgAu)
+  End If
+End Sub
+
+Public Sub SaveParameterAttribute(aPa As IParameter, aAuShortDesc As String, aValue As String) Implements IExtendedAPI.SaveParameterAttribute
+  Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
+  Dim lPaAuEntry As RndvScPaAu = DatabaseContext.RndvScPaAu.Local.Where(Function(qry) qry.SC = aPa.Sample.Value AndAlso qry.PG = aPa.ParameterGroup.Value AndAlso qry.PGNODE = aPa.ParameterGroupNode.Value AndAlso qry.PA = aPa.Parameter.Value AndAlso qry.PANODE = aPa.ParameterNode.Value AndAlso qry.AU = lAttribute.ID.Value).FirstOrDefault
+  If lPaAuEntry Is Nothing Then
+    lPaAuEntry = DatabaseContext.RndvScPaAu.Where(Function(lPaAu) lPaAu.SC = aPa.Sample.Value AndAlso lPaAu.PG = aPa.ParameterGroup.Value AndAlso lPaAu.PGNODE = aPa.ParameterGroupNode.Value AndAlso lPaAu.PA = aPa.Parameter.Value AndAlso lPaAu.PANODE = aPa.ParameterNode.Value AndAlso lPaAu.AU = lAttribute.ID.Value).FirstOrDefault
+  End If
+  If lPaAuEntry IsNot Nothing Then
+    lPaAuEntry.VALUE = aValue
+  Else
+    Me.Log.InfoFormat("Creating new atribute for pa {0}", aPa.ShortDescription)
+    Dim lNewPaAu As New RndvScPaAu()
+    lNewPaAu.SC = aPa.Sample.Value
+    lNewPaAu.PG = aPa.ParameterGroup.Value
+    lNewPaAu.PGNODE = aPa.ParameterGroupNode.Value
+    lNewPaAu.PA = aPa.Parameter.Value
+    lNewPaAu.PANODE = aPa.ParameterNode.Value
+    lNewPaAu.AU = lAttribute.ID.Value
+    lNewPaAu.AU_VERSION = CType(lAttribute.AttributeVersion, Decimal)
+    lNewPaAu.AUSEQ = GetNextScPaAuSequence(aPa)
+    lNewPaAu.VALUE = aValue
+    lNewPaAu.WHAT = What.ParameterAttributeAdded.GetDescription
+    DatabaseContext.RndvScPaAu.Add(lNewPaAu)
+  End If
+End Sub
+
+' Next AUSEQ of an object's attributes, as for samples and requests: the highest tracked or
+' stored value plus one, 1 when there is none.
+Private Function GetNextScPgAuSequence(aPg As IParameterGroup) As Decimal
+  Dim lPgAu As List(Of RndvScPgAu) = (From aPgAu In DatabaseContext.RndvScPgAu.Local Where aPgAu.SC = aPg.Sample.Value AndAlso aPgAu.PG = aPg.ParameterGroup.Value AndAlso aPgAu.PGNODE = aPg.ParameterGroupNode.Value).ToList()
+  lPgAu.AddRange(DatabaseContext.RndvScPgAu.Where(Function(aPgAu) aPgAu.SC = aPg.Sample.Value AndAlso aPgAu.PG = aPg.ParameterGroup.Value AndAlso aPgAu.PGNODE = aPg.ParameterGroupNode.Value).ToList())
+  If lPgAu.Count = 0 Then Return 1
+  Return lPgAu.Max(Function(aX) aX.AUSEQ) + 1
+End Function
+
+Private Function GetNextScPaAuSequence(aPa As IParameter) As Decimal
+  Dim lPaAu As List(Of RndvScPaAu) = (From aPaAu In DatabaseContext.RndvScPaAu.Local Where aPaAu.SC = aPa.Sample.Value AndAlso aPaAu.PG = aPa.ParameterGroup.Value AndAlso aPaAu.PGNODE = aPa.ParameterGroupNode.Value AndAlso aPaAu.PA = aPa.Parameter.Value AndAlso aPaAu.PANODE = aPa.ParameterNode.Value).ToList()
+  lPaAu.AddRange(DatabaseContext.RndvScPaAu.Where(Function(aPaAu) aPaAu.SC = aPa.Sample.Value AndAlso aPaAu.PG = aPa.ParameterGroup.Value AndAlso aPaAu.PGNODE = aPa.ParameterGroupNode.Value AndAlso aPaAu.PA = aPa.Parameter.Value AndAlso aPaAu.PANODE = aPa.ParameterNode.Value).ToList())
+  If lPaAu.Count = 0 Then Return 1
+  Return lPaAu.Max(Function(aX) aX.AUSEQ) + 1
+End Function
+
+Private Function GetNextScMeAuSequence(aMe As IMethod) As Decimal
+  Dim lMeAu As List(Of RndvScMeAu) = (From aMeAu In DatabaseContext.RndvScMeAu.Local Where aMeAu.SC = aMe.Sample.Value AndAlso aMeAu.PG = aMe.ParameterGroup.Value AndAlso aMeAu.PGNODE = aMe.ParameterGroupNode.Value AndAlso aMeAu.PA = aMe.Parameter.Value AndAlso aMeAu.PANODE = aMe.ParameterNode.Value AndAlso aMeAu.ME = aMe.Method.Value AndAlso aMeAu.MENODE = aMe.MethodNode.Value).ToList()
+  lMeAu.AddRange(DatabaseContext.RndvScMeAu.Where(Function(aMeAu) aMeAu.SC = aMe.Sample.Value AndAlso aMeAu.PG = aMe.ParameterGroup.Value AndAlso aMeAu.PGNODE = aMe.ParameterGroupNode.Value AndAlso aMeAu.PA = aMe.Parameter.Value AndAlso aMeAu.PANODE = aMe.ParameterNode.Value AndAlso aMeAu.ME = aMe.Method.Value AndAlso aMeAu.MENODE = aMe.MethodNode.Value).ToList())
+  If lMeAu.Count = 0 Then Return 1
+  Return lMeAu.Max(Function(aX) aX.AUSEQ) + 1
+End Function
+
+#End Region
+
 End Class
