@@ -324,11 +324,11 @@ Public Class RndvEnIiCompAu
 
     ' Not properly implemented
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasSortableDetailEntity.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 
     Public Property AU As Decimal Implements IAttributeEntityBase.AU
     Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
-    Public Property AUSEQ As Decimal Implements IEntityWithAttribute.AUSEQ, IAttributeEntityWithoutRootId.AUSEQ
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
     <Obsolete>

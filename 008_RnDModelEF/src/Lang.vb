@@ -83,7 +83,7 @@ Public Class RndvStPpAuLang
     ''' WHAT holds the text from GetDescription of an Common.Enums.What value, and the comparison below
     ''' relies on that same form.
     ''' </summary>
-    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
+    Public Property WHAT() As String  Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -95,13 +95,13 @@ Public Class RndvStPpAuLang
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
     ''' <summary>
     ''' TR_SEQ and EV_SEQ are read through IBaselogger when this row is written to the audit
     ''' log.
     ''' </summary>
-    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ() As Decimal  Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal  Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>
@@ -195,7 +195,7 @@ Public Class RndvStypeLang
     Public Property DESCRIPTION As String
     '====  Props
     Private Property mWHAT As String
-    Public Property WHAT() As String  Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
+    Public Property WHAT() As String  Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -205,9 +205,9 @@ Public Class RndvStypeLang
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal  Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ() As Decimal  Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal  Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal  Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>
@@ -498,7 +498,7 @@ Public Class RndvEnAuLang
 
     '=== Props
     Private Property mWHAT As String
-    Public Property WHAT() As String Implements AuditLogger.IBaselogger.WHAT, IAuditable.WHAT
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -508,9 +508,9 @@ Public Class RndvEnAuLang
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements AuditLogger.IBaselogger.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements AuditLogger.IBaselogger.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements AuditLogger.IBaselogger.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default for every new instance.
     ''' </summary>

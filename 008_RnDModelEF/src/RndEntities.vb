@@ -193,7 +193,7 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The User ID of who made the change.
 	''' </summary>
-    Public Property WHO As Decimal Implements RnD.Common.IAuditControl.Who, RnD.Common.History.IStandardAuditEntity.WHO
+    Public Property WHO As Decimal Implements RnD.Common.History.IStandardAuditEntity.WHO
 
     ''' <summary>
     ''' The User Name of who made the change.
@@ -203,7 +203,7 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The change event identifier.
 	''' </summary>
-    Public Property WHAT As String Implements RnD.Common.IAuditControl.What, RnD.Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
 
     ''' <summary>
     ''' The change event. User friendly description.
@@ -214,12 +214,12 @@ Public Class RndvSpIcHs
     ''' The Created Date of change - (UTC Time)
     ''' </summary>
     ''' <remarks>Logged date is date/time at the server database.</remarks>
-    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.IAuditControlCreate.When, RnD.Common.History.IStandardAuditEntity.LOGDATE
+    Public Property LOGDATE As DateTimeOffset Implements RnD.Common.History.IStandardAuditEntity.LOGDATE
 
     ''' <summary>
     ''' The root cause of the change. User Supplied.
 	''' </summary>
-    Public Property WHY As String Implements RnD.Common.IAuditControl.Why, RnD.Common.History.IStandardAuditEntity.WHY
+    Public Property WHY As String Implements RnD.Common.History.IStandardAuditEntity.WHY
 
     ''' <summary>
     ''' The Transaction Sequence.

@@ -170,7 +170,7 @@ Public Class RndvCm
         End Set
     End Property
 
-    Public Property ACTIVE As NullableBool Implements ISecurable.ACTIVE, IDeactivatableEntity.ACTIVE
+    Public Property ACTIVE As NullableBool Implements IDeactivatableEntity.ACTIVE
         Get
             ' Persisted as the text in ACTIVE_STR. The enum value is converted to and from
             ' that text.

@@ -90,7 +90,7 @@ Public Class RndvComp
 	End Sub
 
 	<EntityKey(1)>
-	Public Property ID As Decimal Implements IHasNumericId.ID, IConfEntityWithNumericId.ID
+	Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
 
 	Property VERSION As Decimal Implements IConfEntityWithNumericId.VERSION
 
@@ -176,7 +176,7 @@ Public Class RndvComp
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements IConfigurationalEntityWithSequence.WHAT, IAuditable.WHAT
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -189,9 +189,9 @@ Public Class RndvComp
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IConfigurationalEntityWithSequence.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements IConfigurationalEntityWithSequence.EV_SEQ, IAuditable.EV_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	''' <summary>
 	''' History is enabled by default for every new instance.
 	''' </summary>

@@ -38,7 +38,7 @@ Partial Public Class RndvContactIi
   Private Property IIVALUE_COMPUTED_TEMP As String
 
   <Attributes.IgnoreTrack>
-  Public Property VALUE As String Implements IEntityWithValue(Of String).Value, IHasLocalizableValue.VALUE
+  Public Property VALUE As String Implements IHasLocalizableValue.VALUE
     Get
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
         Return IIVALUE_COMPUTED_TEMP

@@ -134,9 +134,9 @@ Partial Public Class RndvContactIi
       ACTIVE_STR = value.GetDescription
     End Set
   End Property
-  Public Property LC As Nullable(Of Decimal) Implements ILifecycleEntity.LC, IEntityWithLifecycle.LC
+  Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
-  Public Property LC_VERSION As Nullable(Of Decimal) Implements ILifecycleEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+  Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
   Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
   <Obsolete>

@@ -45,7 +45,7 @@ Public Class RndvRtClLang : Inherits BaseEntity : Implements ILanguageEntity, IE
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IHistory.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -58,9 +58,9 @@ Public Class RndvRtClLang : Inherits BaseEntity : Implements ILanguageEntity, IE
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 

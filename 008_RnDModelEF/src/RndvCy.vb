@@ -348,9 +348,9 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property VERSION As Decimal Implements RnD.Common.Interfaces.IHasVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
-  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_FROM, IEntityWithEffectiveDates.EFFECTIVE_FROM
-  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements RnD.Common.Interfaces.IHasEffectiveDate.EFFECTIVE_TILL, IEntityWithEffectiveDates.EFFECTIVE_TILL
+  Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
+  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
+  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
   Private _DESCRIPTION_MAIN As String
   <Obsolete()> Public Property DESCRIPTION_MAIN As String
     Get
@@ -371,7 +371,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property CONTEXT As Decimal Implements RnD.Common.Interfaces.IEntityWithHeaderEntity.CONTEXT
+  Public Property CONTEXT As Decimal
   Private _IS_TEMPLATE_STR As String
   ''' <summary>
   ''' The _STR property holds the stored text. IS_TEMPLATE below converts it to and from

@@ -185,7 +185,7 @@ Imports RnD.Common.Enums
 
         Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
-        Public Property SS As Nullable(Of Decimal) Implements IEntityWithStatus.SS, IEntityWithLifecycle.SS
+        Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
         <Attributes.Filterable()>
         Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
@@ -390,7 +390,7 @@ Imports RnD.Common.Enums
         ''' History logging is on by default for every new instance and must be turned off
         ''' explicitly.
         ''' </summary>
-        Property EnableHistory As Boolean = True Implements ILoggable.EnableHistory, IAuditable.EnableHistory
+        Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
         ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
             Get

@@ -54,7 +54,7 @@ Public Class RndvEn
 
 #Region "Public Properties"
     <Attributes.IgnoreTrack> _
-    Public Property DESCRIPTION() As String Implements IEntityWithDescription.DESCRIPTION
+    Public Property DESCRIPTION() As String
         Get
 
             ' With a language delegate attached, reads come from DESCRIPTION_COMPUTED, which
@@ -126,11 +126,11 @@ Public Class RndvEn
     Private _AR_STR As String
     Private _ALLOW_ANY_IP_STR As String
 
-    Public Property SUPPLIER_ID() As String Implements IHasSuppier.SUPPLIER_ID
-    Public Property FR() As Decimal Implements IHasFrom.FR
-    Public Property FR_VERSION() As Decimal Implements IHasFrom.FR_VERSION
-    Public Property CREATED_BY() As System.Nullable(Of Decimal) Implements IHasCreateWithEntities.CREATED_BY
-    Public Property CREATED_ON() As System.Nullable(Of DateTimeOffset) Implements IHasCreateWithEntities.CREATED_ON
+    Public Property SUPPLIER_ID() As String
+    Public Property FR() As Decimal
+    Public Property FR_VERSION() As Decimal
+    Public Property CREATED_BY() As System.Nullable(Of Decimal)
+    Public Property CREATED_ON() As System.Nullable(Of DateTimeOffset)
     Public Property SP() As Decimal
     Public Property SP_VERSION() As Decimal
 
@@ -294,7 +294,7 @@ Public Class RndvEn
 #Region "IWhatEntity Implementation"
     Private Property mWHAT As String
 
-    Public Property WHAT() As String Implements IWhatEntity.WHAT, IAuditable.WHAT
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -307,8 +307,8 @@ Public Class RndvEn
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String Implements IWhatEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements IWhatEntity.TR_SEQ, IAuditable.TR_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
 #End Region
 
 #Region "IEntityWithLifecycle Implementation"

@@ -43,9 +43,9 @@ Public Class RndvEnIcHs
 	''' TR_SEQ and EV_SEQ come through IBaseHistoryEntity here, while the detail classes take them
 	''' from IBaseHistoryDetailEntity and IBaseEventScoped.
 	''' </summary>
-	Public Property TR_SEQ As Decimal Implements IBaseHistoryEntity.TR_SEQ
+	Public Property TR_SEQ As Decimal
 
-	Public Property EV_SEQ As Decimal Implements IBaseHistoryEntity.EV_SEQ
+	Public Property EV_SEQ As Decimal
 
 	''' <summary>Gets or sets the details of the change.</summary>
 	''' <returns></returns>

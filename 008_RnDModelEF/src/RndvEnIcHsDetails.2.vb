@@ -28,11 +28,11 @@ Public Class RndvEnIcHsDetails
 
     ''' <summary>Gets or sets the ID of the log holding this detail.</summary>
     ''' <returns></returns>
-    Public Property TR_SEQ As Decimal Implements IBaseHistoryDetailEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal
 
 	''' <summary>Gets or sets the ID of the event triggered this change.</summary>
 	''' <returns></returns>
-	Public Property EV_SEQ As Decimal Implements IBaseEventScoped.EV_SEQ
+	Public Property EV_SEQ As Decimal
 
 	''' <summary>Gets or sets the name of the changed property of the <see cref='RnD.Common.Entities.Units.IUnit'/>.</summary>
 	''' <returns></returns>

@@ -26,11 +26,11 @@ Public Class RndvEnIiCompAuHsDetails
 
 	''' <summary>Gets or sets the ID of the log holding this detail.</summary>
 	''' <returns></returns>
-	Public Property TR_SEQ As Decimal Implements IBaseHistoryDetailEntity.TR_SEQ, IAuditEntity.TR_SEQ
+	Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
 	''' <summary>Gets or sets the ID of the event triggered this change.</summary>
 	''' <returns></returns>
-	Public Property EV_SEQ As Decimal Implements IBaseEventScoped.EV_SEQ, IAuditEntity.EV_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
 	''' <summary>Gets or sets the name of the changed property of the <see cref='RnD.Common.Entities.Units.IUnit'/>.</summary>
 	''' <returns></returns>

@@ -37,9 +37,9 @@ Public Class RndvEnIiCompHs
     ''' TR_SEQ and EV_SEQ implement IBaseHistoryEntity, like in RndvEnIcHs, rather than the detail
     ''' interfaces.
     ''' </summary>
-    Public Property TR_SEQ As Decimal Implements IBaseHistoryEntity.TR_SEQ, IAuditEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-	Public Property EV_SEQ As Decimal Implements IBaseHistoryEntity.EV_SEQ, IAuditEntity.EV_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
 	''' <summary>Gets or sets the details of the change.</summary>
 	''' <returns></returns>

@@ -438,19 +438,19 @@ Public Class RndvEq
     ''' <summary>
     ''' Gets or sets the status of current revision of this entity. 
     ''' </summary>
-    Public Property SS As Decimal? Implements ICrEntity.SS, IEntityWithLifecycle.SS
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     ''' <summary>
     ''' Gets or sets the change level of current revision of this entity. 
     ''' </summary>
-    Public Property LC As Decimal? Implements ICrEntity.LC, IEntityWithLifecycle.LC
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
 
     ''' <summary>
     ''' Gets or sets the version of change level of current revision of this entity. 
     ''' </summary>
-    Public Property LC_VERSION As Decimal? Implements ICrEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
-    Public Property LAST_MODIFIED As DateTimeOffset? Implements ICrEntity.LAST_MODIFIED, ITransferableEntityWithoutVersioning.LAST_MODIFIED
+    Public Property LAST_MODIFIED As DateTimeOffset? Implements ITransferableEntityWithoutVersioning.LAST_MODIFIED
 
     Private _AR_STR As String
 

@@ -32,7 +32,7 @@ Public Class RndvEqInt
 
     <IgnoreTrack()>
     <Column("DESCRIPTION")>
-    Public Property DESCRIPTION As String Implements IEntityLookupName.NAME
+    Public Property DESCRIPTION As String
         Get
             ' The delegate decides the source: with one, the localized value in
             ' DESCRIPTION_COMPUTED is read; without one, the main-table value is read.
@@ -89,10 +89,10 @@ Public Class RndvEqInt
     ''' through IEntityKey2.
     ''' </summary>
     <EntityKey(1)>
-    Public Property EQ As Decimal Implements IEntityKey2.KeyPart1
+    Public Property EQ As Decimal
 
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntityKey2.KeyPart2
+    Public Property VERSION As Decimal
 
     <EntityKey(3)>
     Public Property INTERVENTION As String

@@ -74,7 +74,7 @@ Public Class RndvEt
     ''' Gets or sets short description.
     ''' </summary>
     ''' <remarks>The localized string is automatically loaded based on the current UI language.</remarks>
-    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC, IHasLifeCycle.SHORT_DESC, IHasSchedulingEvents.SHORT_DESC
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The source of the value depends on whether a language delegate is attached. With a
             ' delegate the localized COMPUTED value is returned. Without one the MAIN value is
@@ -110,7 +110,7 @@ Public Class RndvEt
     ''' </summary>
     ''' <remarks>The description is automatically loaded if it is localizable, 
     ''' depending on the current UI language.</remarks>
-    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION, IHasLifeCycle.DESCRIPTION, IHasSchedulingEvents.DESCRIPTION
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
         Get
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 Return DESCRIPTION_COMPUTED
@@ -185,7 +185,7 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the Version Number
     ''' </summary>
-    Public Property VERSION As Decimal Implements IHasLifeCycle.VERSION, IEntityWithVersioning.VERSION, IConfigurationalEntityWithVersioning.VERSION
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
     ''' <summary>
     ''' This is the backing value returned by SHORT_DESC while a language delegate is attached.
@@ -268,27 +268,27 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the Effective IP Entity
     ''' </summary>
-    Public Property EV_IP As Decimal Implements IHasLifeCycle.EV_IP
+    Public Property EV_IP As Decimal
 
     ''' <summary>
     ''' Gets or sets the Effective IP Entity Version
     ''' </summary>
-    Public Property EV_IP_VERSION As Decimal Implements IHasLifeCycle.EV_IP_VERSION
+    Public Property EV_IP_VERSION As Decimal
 
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Numeric ID
     ''' </summary>
-    Public Property LC As Decimal? Implements IHasLifeCycle.LC, IHasSchedulingEvents.LC, IEntityWithLifecycle.LC
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
 
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Version
     ''' </summary>
-    Public Property LC_VERSION As Decimal? Implements IHasLifeCycle.LC_VERSION, IHasSchedulingEvents.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
 
     ''' <summary>
     ''' Gets or sets the Status Set Numeric ID
     ''' </summary>
-    Public Property SS As Decimal? Implements IHasLifeCycle.SS, IHasSchedulingEvents.SS, IEntityWithLifecycle.SS
+    Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     ''' <summary>
     ''' This string is the stored form of ACTIVE. The protected setter leaves writes to this class
@@ -397,17 +397,17 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Numeric ID
     ''' </summary>
-    Public Property SCHEV_LC As Decimal? Implements IHasSchedulingEvents.SCHEV_LC
+    Public Property SCHEV_LC As Decimal?
 
     ''' <summary>
     ''' Gets or sets the Lifecycle Entity Version
     ''' </summary>
-    Public Property SCHEV_LC_VERSION As Decimal? Implements IHasSchedulingEvents.SCHEV_LC_VERSION
+    Public Property SCHEV_LC_VERSION As Decimal?
 
     ''' <summary>
     ''' Gets or sets the object color.
     ''' </summary>
-    Public Property COLOR As String Implements IHasLifeCycle.COLOR
+    Public Property COLOR As String
 
     ''' <summary>
     ''' Gets or sets the numeric key of entity, which is unique across all versions.

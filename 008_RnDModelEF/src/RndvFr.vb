@@ -45,7 +45,7 @@ Public Class RndvFr
     End Sub
 
     <Filterable>
-    Public Property SHORT_DESC() As String Implements ISHORT_DESC.SHORT_DESC, IHasDescriptions.SHORT_DESC
+    Public Property SHORT_DESC() As String Implements IHasDescriptions.SHORT_DESC
         Get
             Return FR_VALUE
         End Get

@@ -62,17 +62,17 @@ Partial Public Class RndvFrAuLang
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IAudit.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IAudit.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IAudit.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Shadows hides the base member, so code holding a BaseEntity reference sees the base property
     ''' instead. History is on by default.
     ''' </summary>
-    Public Shadows Property EnableHistory As Boolean = True Implements IAudit.EnableHistory, IAuditable.EnableHistory
+    Public Shadows Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 
-    Public ReadOnly Shadows Property AuditableEntity As Common.History.IAuditable Implements IAudit.AuditableEntity, IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Shadows Property AuditableEntity As Common.History.IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get

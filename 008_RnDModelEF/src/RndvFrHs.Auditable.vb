@@ -8,7 +8,7 @@ Partial Public Class RndvFrAuLang
     ''' Private, so reachable only through IAudit; yields the RndvFrAu navigation value, possibly
     ''' Nothing.
     ''' </summary>
-    Private ReadOnly Property ParentEntity As IAuditable Implements IAudit.ParentEntity, ILanguageEntity.ParentEntity
+    Private ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvFrAu
         End Get

@@ -12,7 +12,7 @@ Public Class RndvFrHs
 #Region "Entity properties"
 
     <EntityKeyAttribute(1)>
-    Public Property FR() As Decimal Implements Common.IKeyEntity.FR
+    Public Property FR() As Decimal
     <EntityKeyAttribute(2)>
     Public Property FR_VERSION() As Decimal
     <EntityKeyAttribute(3)>

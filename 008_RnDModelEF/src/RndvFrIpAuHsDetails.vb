@@ -11,7 +11,7 @@ Public Class RndvFrIpAuHsDetails
 #Region "Entity properties"
 
     <EntityKeyAttribute(1)>
-    Public Property FR() As Decimal Implements Common.IKeyEntity.FR
+    Public Property FR() As Decimal
     <EntityKeyAttribute(2)>
     Public Property FR_VERSION() As Decimal
     ''' <summary>

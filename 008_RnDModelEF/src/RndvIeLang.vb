@@ -85,7 +85,7 @@ Public Class RndvIeLang
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -103,13 +103,13 @@ Public Class RndvIeLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -225,7 +225,7 @@ Public Class RndvIeAuLang
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -242,13 +242,13 @@ Public Class RndvIeAuLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
        System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -348,7 +348,7 @@ Public Class RndvIeListLang
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -363,13 +363,13 @@ Public Class RndvIeListLang
 
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
            System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 
@@ -467,7 +467,7 @@ EntityKey(3)>
 System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
     Public Property DSP_TITLE As String
     Private Property mWHAT As String
-    Public Property WHAT As String Implements ICommon.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -481,13 +481,13 @@ System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1
     End Property
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property WHAT_DESCRIPTION As String Implements ICommon.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property TR_SEQ As Decimal Implements ICommon.TR_SEQ, IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),
  System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Entity.Design", "6.1.0.0")>
-    Public Property EV_SEQ As Decimal Implements ICommon.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
     ''' <summary>

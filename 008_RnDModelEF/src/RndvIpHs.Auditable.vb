@@ -9,7 +9,7 @@ Partial Public Class RndvIpIePsLang
     ''' Private, so reachable only through IAudit; yields the RndvIpIePs navigation value, possibly
     ''' Nothing.
     ''' </summary>
-    Private ReadOnly Property ParentEntity As IAuditable Implements IAudit.ParentEntity, ILanguageEntity.ParentEntity
+    Private ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return Me.RndvIpIePs
         End Get

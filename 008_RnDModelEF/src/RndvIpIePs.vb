@@ -25,7 +25,7 @@ Partial Public Class RndvIpIePs
     End Sub
 
     <IgnoreTrack()>
-    Public Property SHORT_DESC As String Implements ILocalizableEntity.SHORT_DESC
+    Public Property SHORT_DESC As String
         Get
             ' While a language delegate is attached, reads come from the computed copy instead of
             ' the main column.

@@ -59,7 +59,7 @@ Partial Public Class RndvLcAuLang
     Public Property VALUE() As String
 
     Private Property mWHAT() As String
-    Public Property WHAT() As String Implements IStamp.WHAT, IAuditable.WHAT
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -69,9 +69,9 @@ Partial Public Class RndvLcAuLang
             If mWHAT <> EnumExtensions.GetDescription(RnD.Common.Enums.What._Do) Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION() As String Implements IStamp.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ() As Decimal Implements IStamp.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ() As Decimal Implements IStamp.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity() As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -146,7 +146,7 @@ Public Class RndvLy
     ''' in _LY.
     ''' </summary>
     <EntityKey(3)>
-    Public Property ID As Decimal Implements IEntityWithNumericId.ID, IConfEntityWithNumericId.ID
+    Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
         Get
             Return _LY
         End Get

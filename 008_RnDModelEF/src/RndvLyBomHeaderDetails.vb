@@ -297,7 +297,7 @@ Public Class RndvLyBomHeaderDetails
     Public Property POS_Y As Decimal?
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -308,9 +308,9 @@ Public Class RndvLyBomHeaderDetails
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ, Common.History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 

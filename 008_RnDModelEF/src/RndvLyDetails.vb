@@ -293,7 +293,7 @@ Public Class RndvLyDetails
     Public Property COL_AGGREGATE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IHistoryLog.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -304,9 +304,9 @@ Public Class RndvLyDetails
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Interfaces.IHistoryLog.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IHistoryLog.TR_SEQ, Common.History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IHistoryLog.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory() As Boolean Implements Common.History.IAuditable.EnableHistory
 

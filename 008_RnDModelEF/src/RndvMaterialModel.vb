@@ -11,7 +11,7 @@ Imports System.Data.Entity.Core.Metadata.Edm
 <HistoryDetails(GetType(RndvMaterialHsDetails))>
 Partial Public Class RndvMaterial
     Inherits BaseEntity
-    Implements IHasLanguageEntity, IHasDescriptions, RnD.Common.IEntity, IAuditable, IHasAuditableEntity, IDeactivatableEntity, IHasSequence, RnD.Common.Interfaces.IPriceable
+    Implements IHasLanguageEntity, IHasDescriptions, RnD.Common.IEntity, IAuditable, IHasAuditableEntity, IDeactivatableEntity, IHasSequence
 
 #Region "Constructors"
 

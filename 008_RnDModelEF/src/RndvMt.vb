@@ -24,7 +24,7 @@ Partial Public Class RndvMt
     Implements IHasSequence
     Implements IEntityWithEffectiveDates
     Implements IConfEntityWithNumericId
-    Implements IPriceable
+    
     Implements IStatusChangingEntity
     Implements IStatusChangingConfigurationEntity
     Implements IAssignableToWorkspace
@@ -291,7 +291,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     End Property
     <Obsolete>
     Property [ALLOW_MODIFY_STR] As String
-    Public Property [ALLOW_MODIFY] As AllowModify Implements IConfigurationalEntity.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
+    Public Property [ALLOW_MODIFY] As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Set(value As AllowModify)
             ALLOW_MODIFY_STR = value.GetDescription()
         End Set
@@ -380,7 +380,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     <AccessRightObject>
     Public Overridable Property [RndvMtAc] As ICollection(Of RndvMtAc)
 
-    Public Overridable Property [RndvSs] As RndvSs Implements IConfigurationalEntity.RndvSs
+    Public Overridable Property [RndvSs] As RndvSs
     Public Overridable Property [RndvLc] As RndvLc
     Public Overridable Property [RndvMtAu] As ICollection(Of RndvMtAu)
 

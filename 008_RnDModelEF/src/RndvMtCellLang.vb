@@ -39,7 +39,7 @@ Public Class RndvMtCellLang
     ''' <summary>
     ''' Alias of VALUE_S; setting either changes the stored translation.
     ''' </summary>
-    Public Property Value As String Implements IHasValue.Value, ILanguageEntityHasValue.VALUE
+    Public Property Value As String Implements ILanguageEntityHasValue.VALUE
         Get
             Return VALUE_S
         End Get

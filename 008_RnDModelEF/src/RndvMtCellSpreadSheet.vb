@@ -11,9 +11,9 @@ Public Class RndvMtCellSpreadSheet
     Inherits BaseEntity
     Implements RnD.Common.IEntity, ISpreadSheetEntityLink(Of RndvSpreadSheetCo)
     <EntityKey(1)>
-    Public Property MT() As Decimal Implements ALExtensions.IKEY1.KEY1
+    Public Property MT() As Decimal
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements ALExtensions.IKEY2.KEY2
+    Public Property VERSION() As Decimal
     <EntityKey(3)>
     Public Property CELL As Decimal
 

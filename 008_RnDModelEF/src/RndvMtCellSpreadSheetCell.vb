@@ -15,9 +15,9 @@ Public Class RndvMtCellSpreadSheetCell
     Implements RnD.Common.IEntity, IAuditable, IHasAuditableEntity, ISpreadSheetCell(Of RndvSpreadSheetCoRow)
 
     <EntityKey(1)>
-    Public Property MT() As Decimal Implements ALExtensions.IKEY1.KEY1
+    Public Property MT() As Decimal
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements ALExtensions.IKEY2.KEY2
+    Public Property VERSION() As Decimal
     ''' <summary>
     ''' Only MT and VERSION are marked as keys; SS_ID, WS_ID, ROW_ID and ID carry no EntityKey here.
     ''' </summary>

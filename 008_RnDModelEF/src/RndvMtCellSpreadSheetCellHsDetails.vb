@@ -12,9 +12,9 @@ Public Class RndvMtCellSpreadSheetCellHsDetails
     Implements RnD.Common.IEntity, IExtendedAuditEntity
 
     <EntityKey(1)>
-    Public Property MT() As Decimal Implements ALExtensions.IKEY1.KEY1
+    Public Property MT() As Decimal
     <EntityKey(2)>
-    Public Property VERSION() As Decimal Implements ALExtensions.IKEY2.KEY2
+    Public Property VERSION() As Decimal
     <EntityKey(3)>
     Public Property SS_ID() As Decimal
     <EntityKey(4)>

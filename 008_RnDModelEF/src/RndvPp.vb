@@ -22,7 +22,7 @@ Partial Public Class RndvPp
     Implements IHasSequence
     Implements IEntityWithEffectiveDates
     Implements IConfEntityWithNumericId
-    Implements IPriceable
+    
     Implements IStatusChangingEntity
     Implements IStatusChangingConfigurationEntity
     Implements IAssignableToWorkspace

@@ -158,9 +158,9 @@ Public Class RndvPpAu
   Public Property CONTEXT_KEY4 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY4
   Public Property CONTEXT_KEY5 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY5
 
-  Public Property AU As Decimal Implements IKeyEntity.ID
-  Public Property AU_VERSION As Decimal Implements IEntityWithVersion.FOREIGN_VERSION
-  Public Property AUSEQ As Decimal Implements IKeyEntity.SEQ
+  Public Property AU As Decimal
+  Public Property AU_VERSION As Decimal
+  Public Property AUSEQ As Decimal
 
   <Obsolete>
   Public Property VALUE_COMPUTED As String
@@ -188,7 +188,7 @@ Public Class RndvPpAu
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IBaseEntity.WHAT, IAuditable.WHAT
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -198,11 +198,11 @@ Public Class RndvPpAu
 
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ, IAuditable.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ, IAuditable.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
   <IgnoreSerialization>
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
@@ -218,7 +218,7 @@ Public Class RndvPpAu
 
   Public Overridable Property RndvPp As RndvPp
 
-  Public Overridable Property RndvAu As RndvAu Implements IKeyEntity.InternalEntity
+  Public Overridable Property RndvAu As RndvAu
 
   Public Overridable Property RndvPpAuLang As ICollection(Of RndvPpAuLang)
 
@@ -378,9 +378,9 @@ Public Class RndvPpPrAu
   <EntityKey(11)>
   Public Property SEQ As Decimal
 
-  Public Property AU As Decimal Implements IKeyEntity.ID
-  Public Property AU_VERSION As Decimal Implements IEntityWithVersion.FOREIGN_VERSION
-  Public Property AUSEQ As Decimal Implements IKeyEntity.SEQ
+  Public Property AU As Decimal
+  Public Property AU_VERSION As Decimal
+  Public Property AUSEQ As Decimal
 
   <Obsolete>
   Public Property VALUE_COMPUTED As String
@@ -407,7 +407,7 @@ Public Class RndvPpPrAu
 
   Private Property mWHAT As String
 
-  Public Property WHAT As String Implements IBaseEntity.WHAT, IAuditable.WHAT
+  Public Property WHAT As String Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -417,11 +417,11 @@ Public Class RndvPpPrAu
 
     End Set
   End Property
-  Public Property WHAT_DESCRIPTION As String Implements ITrackingHistory.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements IEntityWithSequence.TR_SEQ, IAuditable.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements IEntityWithEvSequence.EV_SEQ, IAuditable.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
   <IgnoreSerialization>
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
@@ -434,7 +434,7 @@ Public Class RndvPpPrAu
 
   Public Overridable Property RndvPr As RndvPr
 
-  Public Overridable Property RndvAu As RndvAu Implements IKeyEntity.InternalEntity
+  Public Overridable Property RndvAu As RndvAu
 
   Public Overridable Property RndvPpPrAuLang As ICollection(Of RndvPpPrAuLang)
 

@@ -50,7 +50,7 @@ Public Class RndvPpPrAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(13)>
     Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
-    Public Property VALUE As String Implements IAuditableValue.Value, ILanguageEntityHasValue.VALUE
+    Public Property VALUE As String Implements ILanguageEntityHasValue.VALUE
 
 #Region "WHAT"
     Private Property mWHAT As String

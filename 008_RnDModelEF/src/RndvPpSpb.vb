@@ -77,7 +77,7 @@ Public Class RndvPpSpb
     Public Property REL_HIGH_DEV As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IConfigurationalEntity.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -91,7 +91,7 @@ Public Class RndvPpSpb
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IConfigurationalEntity.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
 

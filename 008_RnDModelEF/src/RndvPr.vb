@@ -214,7 +214,7 @@ Public Class RndvPr
     ''' ID is stored in _PR and is the first key part for EntityKey.
     ''' </summary>
     <EntityKey(1)>
-    Property ID As Decimal Implements IEntityWithSimpleKey(Of Decimal).ID, IConfEntityWithNumericId.ID
+    Property ID As Decimal Implements IConfEntityWithNumericId.ID
         Get
             Return _PR
         End Get
@@ -877,7 +877,7 @@ Public Class RndvPr
     ''' Propagated check.
     ''' </summary>
     Private Property mWHAT As String
-    Property WHAT As String Implements ITransitionCalculable.WHAT, IAuditable.WHAT
+    Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -894,11 +894,11 @@ Public Class RndvPr
     ''' This is transient data for unit conversion together with WHAT and EV_SEQ, with no stored
     ''' column declared here.
     ''' </summary>
-    Property WHAT_DESCRIPTION As String Implements ITransitionCalculable.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 
-    Property EV_SEQ As Decimal Implements ITransitionCalculable.EV_SEQ, IAuditable.EV_SEQ
+    Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 

@@ -66,7 +66,7 @@ Public Class RndvPrAu
     ''' value written or computed.
     ''' </summary>
     <NotMapped()>
-    Public Overloads Property VALUE As String Implements IEntityWithValue(Of RndvPrAuLang, String).VALUE
+    Public Overloads Property VALUE As String
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP

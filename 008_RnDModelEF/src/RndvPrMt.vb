@@ -16,11 +16,11 @@ Public Class RndvPrMt
 	Implements IEntity, IAuditable, IHasAuditableEntity, IHasAssignmentFrequency, IEntityWithAttributes, IConfigurationalAssociationEntityWithVersioning
 
 	<EntityKey(1)>
-	Property PR As Decimal Implements IVersionableEntity.PR
-	Property VERSION As Decimal Implements IVersionableEntity.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
+	Property PR As Decimal
+	Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
 	<EntityKey(3)>
-	Property MT As Decimal Implements IConfigurationalAssociationEntity.MT
-	Property MT_VERSION As Decimal? Implements IMaybeVersionedEntity.MT_VERSION
+	Property MT As Decimal
+	Property MT_VERSION As Decimal?
 	<EntityKey(5)>
 	Property SEQ As Decimal
 	Property NR_MEASUR As Decimal
@@ -158,7 +158,7 @@ Public Class RndvPrMt
 	Private _ALLOW_ADD_STR As String
 
 	<Obsolete>
-	Property ALLOW_ADD_STR As String Implements IConfigurationalAssociationEntity.ALLOW_ADD_STR
+	Property ALLOW_ADD_STR As String
 		Get
 			Return _ALLOW_ADD_STR
 		End Get
@@ -167,7 +167,7 @@ Public Class RndvPrMt
 		End Set
 	End Property
 
-	Property ALLOW_ADD As NullableBool Implements IConfigurationalAssociationEntity.ALLOW_ADD
+	Property ALLOW_ADD As NullableBool
 		Get
 			Return Enums.EdmFunctions.ConvertNullableBool(ALLOW_ADD_STR)
 		End Get
@@ -196,7 +196,7 @@ Public Class RndvPrMt
 
 	Overridable Property RndvMt As RndvMt
 	Overridable Property RndvPr As RndvPr
-	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 	Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 	Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	''' <summary>
@@ -332,7 +332,7 @@ Public Class RndvPtAc
 		End Set
 	End Property
 
-	Property WHAT_DESCRIPTION As String Implements IEntityWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 	Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 	Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory

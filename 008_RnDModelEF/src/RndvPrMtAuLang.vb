@@ -38,7 +38,7 @@ Public Class RndvPrMtAuLang
     Public Property AUSEQ As Decimal
     <EntityKey(7)>
     Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
-    Public Property VALUE As String Implements IAuditableValue.Value, ILanguageEntityHasValue.VALUE
+    Public Property VALUE As String Implements ILanguageEntityHasValue.VALUE
 
 #Region "WHAT"
     Private Property mWHAT As String

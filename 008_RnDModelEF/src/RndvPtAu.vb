@@ -25,7 +25,7 @@ Partial Public Class RndvPtAu
     ''' reads and writes _PT.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasArtifacts.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _PT
         End Get
@@ -35,7 +35,7 @@ Partial Public Class RndvPtAu
     End Property
     Private _VERSION As Decimal
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IHasStaticVersion.VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -43,13 +43,13 @@ Partial Public Class RndvPtAu
             _VERSION = value
         End Set
     End Property
-    Public Property AU As Decimal Implements IHasArtifacts.AU
-    Public Property AU_VERSION As Decimal Implements IHasArtifactVersions.AU_VERSION
+    Public Property AU As Decimal
+    Public Property AU_VERSION As Decimal
     Public Property AUSEQ As Decimal
     Public Property VALUE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -61,7 +61,7 @@ Partial Public Class RndvPtAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory

@@ -24,7 +24,7 @@ Partial Public Class RndvPtCellStAu
     ''' ST, ST_VERSION. ROOT_PARENT_ID is stored in _PT.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasArtifacts.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _PT
         End Get
@@ -34,7 +34,7 @@ Partial Public Class RndvPtCellStAu
     End Property
     Private _VERSION As Decimal
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IHasStaticVersion.VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -49,20 +49,20 @@ Partial Public Class RndvPtCellStAu
     <EntityKey(5)>
     Public Property SEQ As Decimal
     <EntityKey(6)>
-    Public Property ST As Decimal Implements IHasStatic.ST
+    Public Property ST As Decimal
     <EntityKey(7)>
-    Public Property ST_VERSION As Decimal Implements IHasStaticVersion.ST_VERSION
+    Public Property ST_VERSION As Decimal
     ''' <summary>
     ''' AU, AU_VERSION and AUSEQ are outside the key. Changing them alters the row's values, not
     ''' which row it is.
     ''' </summary>
-    Public Property AU As Decimal Implements IHasArtifacts.AU
-    Public Property AU_VERSION As Decimal Implements IHasArtifactVersions.AU_VERSION
+    Public Property AU As Decimal
+    Public Property AU_VERSION As Decimal
     Public Property AUSEQ As Decimal
     Public Property VALUE As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -73,7 +73,7 @@ Partial Public Class RndvPtCellStAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
@@ -91,7 +91,7 @@ Partial Public Class RndvPtCellStAu
     ''' Only this navigation is exposed through IHasArtifacts. RndvStAu and RndvPtCellSt are
     ''' reachable only on this class.
     ''' </summary>
-    Public Overridable Property RndvAu As RndvAu Implements IHasArtifacts.RndvAu
+    Public Overridable Property RndvAu As RndvAu
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

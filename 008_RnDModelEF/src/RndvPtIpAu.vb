@@ -98,7 +98,7 @@ Partial Public Class RndvPtIpAu
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory, Common.History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' Returns this same object, so audit handling works on this record and not on a copy.
     ''' </summary>

@@ -421,7 +421,7 @@ Public Class RndvRScPg
     ''' The typed value is parsed from ALLOW_MODIFY_STR by ConvertAllowModify on every read.
     ''' Assigning it stores the AllowModify description text.
     ''' </summary>
-    Property ALLOW_MODIFY As AllowModify Implements IEntityWithLockInfo.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
+    Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get

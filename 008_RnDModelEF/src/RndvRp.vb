@@ -28,7 +28,7 @@ Public Class RndvRp
     <EntityKey(2)>
     Public Property VERSION As Decimal
     Public Property SHORT_DESC As String Implements Common.Interfaces.IHasDescriptions.SHORT_DESC
-    Public Property DESCRIPTION As String Implements Common.Interfaces.IEntityWithDescription.DESCRIPTION, Common.Interfaces.IHasDescriptions.DESCRIPTION
+    Public Property DESCRIPTION As String Implements Common.Interfaces.IHasDescriptions.DESCRIPTION
     Public Overridable Property RndvRpDef As ICollection(Of RndvRpDef)
     Public Overridable Property RndvRpAc As ICollection(Of RndvRpAc)
     Public Property RP_CMD As String
@@ -51,7 +51,7 @@ Public Class RndvRp
             _LOG_HS_STR = value
         End Set
     End Property
-    Public Property LOG_HS As NullableBool Implements Common.Interfaces.IEntityWithLogHs.LOG_HS
+    Public Property LOG_HS As NullableBool
         Get
             ' Reads the stored text back through the EDM conversion, so the value comes from
             ' LOG_HS_STR every time.
@@ -77,7 +77,7 @@ Public Class RndvRp
     ''' Like LOG_HS, this is backed by ALLOW_MODIFY_STR. Setting it writes the enum description
     ''' into that column.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithAllowModify.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -122,7 +122,7 @@ Public Class RndvRp
     ''' <summary>
     ''' Backed by AR_STR. The access right round-trips through its description text.
     ''' </summary>
-    Public Property AR As AccessRight Implements IEntityWithAccessRight.AR
+    Public Property AR As AccessRight
         Get
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -161,7 +161,7 @@ Public Class RndvRp
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean Implements Common.Interfaces.IAuditableEntity.EnableHistory, Common.History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -192,7 +192,7 @@ Partial Public Class RndvRqIcAu
     End Property
 
     Public Overridable Property [RndvRqIc] As RndvRqIc
-	Public Overridable Property [RndvAu] As RndvAu Implements IHasPropertyValueEntity.RndvAu
+	Public Overridable Property [RndvAu] As RndvAu
 	Public Overridable Property [RndvRqIcAuLang] As ICollection(Of RndvRqIcAuLang)
 
     Public Overrides Function toString() As String

@@ -52,7 +52,7 @@ Public Class RndvRqIi
     End Sub
 
     <IgnoreMap(), IgnoreUpdate(1603)>
-    Public Property WHY As String Implements IComment.WHY, IEntityWithComment.WHY
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
     Private ReadOnly Property Config As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
         Get

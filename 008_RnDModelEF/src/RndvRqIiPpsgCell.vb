@@ -56,9 +56,9 @@ Public Class RndvRqIiPpsgCell
         End Set
     End Property
 #Region "IHasPpsgInfoFieldParent"
-    Public Property InternalFormat As String Implements IHasPpsgInfoFieldParent.InternalFormat, RnD.Common.Interfaces.IPPSGCellEntityWithAttributes.InternalFormat
+    Public Property InternalFormat As String Implements RnD.Common.Interfaces.IPPSGCellEntityWithAttributes.InternalFormat
 
-    Public ReadOnly Property Format As String Implements IHasPpsgInfoFieldParent.Format, IEntityWithFormat.FORMAT
+    Public ReadOnly Property Format As String Implements IEntityWithFormat.FORMAT
         Get
             ' Read-only view of InternalFormat, the value the interface exposes as Format.
             Return InternalFormat
@@ -128,7 +128,7 @@ Public Class RndvRqIiPpsgCell
     Public Property IINODE As Decimal
     <EntityKey(5)> _
     Public Property PR_SEQ As Decimal
-    Public Property LY_SEQ As Decimal Implements IHasPpsgInfoFieldParent.LY_SEQ
+    Public Property LY_SEQ As Decimal
     Public Property LY As Decimal
     Public Property LY_VERSION As Decimal
 
@@ -181,7 +181,7 @@ Public Class RndvRqIiPpsgCell
     Public Property VALUE As Double? Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
     Public Property COL_TP As String
     Private Property mWHAT As String
-    Public Property WHAT As String Implements ICanBeWhat.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -193,7 +193,7 @@ Public Class RndvRqIiPpsgCell
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements ICanBeWhat.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ() As Decimal
     Public Property EV_SEQ() As Decimal
 #Region "IAuditable implementation"
@@ -378,7 +378,7 @@ Public Class RndvRqIiPpsgRow
 #End Region
     Public Property ORDER_NUMBER As Decimal?
     Private Property mWHAT As String
-    Public Property WHAT As String Implements ICanBeWhat.WHAT
+    Public Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -390,7 +390,7 @@ Public Class RndvRqIiPpsgRow
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements ICanBeWhat.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ() As Decimal
     Public Property EV_SEQ() As Decimal
 #Region "IAuditable implementation"

@@ -219,7 +219,7 @@ Partial Public Class RndvRt
     End Property
 
     Public Property FREQ_VAL() As Decimal
-    Public Property FREQ_UNIT() As String Implements Interfaces.IHasScheduleInfo.FREQ_UNIT, Common.Interfaces.IPlannableEntity.FREQ_UNIT
+    Public Property FREQ_UNIT() As String Implements Common.Interfaces.IPlannableEntity.FREQ_UNIT
     Private _INVERT_FREQ_STR As String
     <Obsolete> Public Property INVERT_FREQ_STR() As String
         Get
@@ -229,7 +229,7 @@ Partial Public Class RndvRt
             _INVERT_FREQ_STR = value
         End Set
     End Property
-    Public Property INVERT_FREQ() As NullableBool Implements Interfaces.IHasScheduleInfo.INVERT_FREQ
+    Public Property INVERT_FREQ() As NullableBool
         Get
             Return EdmFunctions.ConvertNullableBool(Me.INVERT_FREQ_STR)
         End Get
@@ -238,8 +238,8 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property LAST_SCHED() As DateTimeOffset? Implements Interfaces.IHasScheduleInfo.LAST_SCHED, Common.Interfaces.IPlannableEntity.LAST_SCHED
-    Public Property LAST_CNT() As Decimal Implements Interfaces.IHasScheduleInfo.LAST_CNT
+    Public Property LAST_SCHED() As DateTimeOffset? Implements Common.Interfaces.IPlannableEntity.LAST_SCHED
+    Public Property LAST_CNT() As Decimal
     Public Property LAST_VAL() As String
     <Attributes.Filterable> Public Property PRIORITY() As Decimal?
     <Attributes.Filterable> Public Property LABEL_FORMAT() As String
@@ -310,7 +310,7 @@ Partial Public Class RndvRt
     ''' </summary>
     <Attributes.Filterable> Public Property PLANNED_RESPONSIBLE As Decimal?
     Public Property SC_UC() As String
-    Public Property RQ_UC() As String Implements Common.Interfaces.IHasScheduleInfo.RQ_UC
+    Public Property RQ_UC() As String
     Public Property RQ_LC() As Decimal?
     Public Property RQ_LC_VERSION() As Decimal?
     Private _INHERIT_AU_STR As String
@@ -366,7 +366,7 @@ Partial Public Class RndvRt
             _LOG_HS_STR = value
         End Set
     End Property
-    Public Property LOG_HS() As NullableBool Implements Interfaces.IHasLogChanges.LOG_HS
+    Public Property LOG_HS() As NullableBool
         Get
             Return EdmFunctions.ConvertNullableBool(LOG_HS_STR)
         End Get
@@ -384,7 +384,7 @@ Partial Public Class RndvRt
             _ALLOW_MODIFY_STR = value
         End Set
     End Property
-    Public Property ALLOW_MODIFY() As AllowModify Implements IHasScheduleInfo.ALLOW_MODIFY, Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY() As AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(Me.ALLOW_MODIFY_STR)
         End Get

@@ -153,7 +153,7 @@ Public Class RndvRtPp
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Interfaces.IWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -163,9 +163,9 @@ Public Class RndvRtPp
             If mWHAT <> Common.Enums.What.Version.GetDescription Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements History.Interfaces.IWithWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Interfaces.IConfigurationalEntityWithSeque.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' This entity is its own audit subject, so history is taken from this instance and not

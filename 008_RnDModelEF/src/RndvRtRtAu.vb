@@ -127,8 +127,8 @@ Partial Public Class RndvRtRtAu
 	<EntityKey(4)>
 	Public Property SEQ As Decimal
 
-	Public Property AU As Decimal Implements ISortable.AU, IAttributeEntityBase.AU
-	Public Property AU_VERSION As Decimal Implements ISortable.AU_VERSION, IAttributeEntityBase.AU_VERSION
+	Public Property AU As Decimal Implements IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 	Private _VALUE_COMPUTED As String
@@ -172,7 +172,7 @@ Partial Public Class RndvRtRtAu
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements IHasWhatDescription.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
 #Region "History Handling"
 

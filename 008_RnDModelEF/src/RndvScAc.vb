@@ -33,8 +33,8 @@ Public Class RndvScAc
     End Property
 
     <EntityKey(1)> Public Property SC As Decimal
-    <EntityKey(1)> Public Property UP As Decimal Implements IAccessPoint.UP, IAccessRightEntity.UP
-    <EntityKey(1)> Public Property US As Decimal Implements IAccessPoint.US, IAccessRightEntity.US
+    <EntityKey(1)> Public Property UP As Decimal Implements IAccessRightEntity.UP
+    <EntityKey(1)> Public Property US As Decimal Implements IAccessRightEntity.US
 
     Private _AR_STR As String
 

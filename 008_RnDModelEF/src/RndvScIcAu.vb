@@ -40,7 +40,7 @@ Public Class RndvScIcAu
     End Property
     Private Property VALUE_COMPUTED_TEMP As String
     Friend Property OverridableParentView As Common.Interfaces.IHasLanguageEntity Implements Common.Interfaces.IHasOverridableLanguageEntity.OverridableParentView
-    Public Property VALUE As String Implements Common.IEntityWithValue.VALUE, Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, writes go to a language instance and never
             ' reach VALUE_MAIN, so the getter returns the cached value of the last write.
@@ -90,7 +90,7 @@ Public Class RndvScIcAu
     ''' Together with IC and ICNODE this forms the composite key, in that order.
     ''' </summary>
     <Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IEntityWithParent.ROOT_PARENT_ID, Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _SC
         End Get
@@ -125,7 +125,7 @@ Public Class RndvScIcAu
     Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements Common.IEntityWithValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -136,7 +136,7 @@ Public Class RndvScIcAu
     End Property
     Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements Common.IEntityWithValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -147,7 +147,7 @@ Public Class RndvScIcAu
 
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.IEntityWithValue.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -162,11 +162,11 @@ Public Class RndvScIcAu
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.IEntityWithValue.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements Common.IEntityWithValue.TR_SEQ, Common.History.IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements Common.IEntityWithValue.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
 
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory

@@ -20,7 +20,7 @@ Public Class RndvScMe
     Implements IHasDescriptions
     Implements IHasParentLanguageEntity
     Implements IHasNodeNumber
-    Implements IEntityWithUnitAndFormat
+    
     Implements IEntityWithLifecycle
     Implements IAuditable
     Implements IHasAuditableEntity

@@ -8,7 +8,7 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvScMeCellHsDetails))>
 Public Class RndvScMeCell
     Inherits BaseEntity
-    Implements Common.Interfaces.IEntityWithComment, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IEntityWithUnitAndFormat, Common.Interfaces.IEventRules, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScMeCellSpreadSheet)
+    Implements Common.Interfaces.IEntityWithComment, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IEventRules, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScMeCellSpreadSheet)
 
     Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
     Private _DSP_TITLE_COMPUTED As String

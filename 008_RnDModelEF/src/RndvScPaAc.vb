@@ -75,7 +75,7 @@ Public Class RndvScPaAc
     ''' <summary>
     ''' History is on by default. Set it to False to opt this instance out.
     ''' </summary>
-    Public Overloads Property EnableHistory As Boolean = True Implements Common.History.IHasHistory.EnableHistory, Common.History.IAuditable.EnableHistory
+    Public Overloads Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own audit record, so its WHAT, TR_SEQ and EV_SEQ are the audited values.
     ''' </summary>

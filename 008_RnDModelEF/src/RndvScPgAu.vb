@@ -191,7 +191,7 @@ Partial Public Class RndvScPgAu
         End Get
     End Property
 
-	Public Overridable Property [RndvAu] As RndvAu Implements IHasPropertyValueEntity.RndvAu
+	Public Overridable Property [RndvAu] As RndvAu
 	Public Overridable Property [RndvScPgAuLang] As ICollection(Of RndvScPgAuLang)
 
     Public Overrides Function toString() As String

@@ -314,10 +314,10 @@ Public Class RndvSch
 
 	Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
+	Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
-	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
+	Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
 	''' <summary>
 	''' The entity audits itself, so history handling receives this same instance.
 	''' </summary>

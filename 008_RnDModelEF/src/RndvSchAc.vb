@@ -63,7 +63,7 @@ Partial Public Class RndvSchAc
     ''' <summary>
     ''' Defaults to True, so new instances take part in history unless this is switched off.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements Common.History.IHistoryEntity.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' Returns itself, so the audit fields live on this row.

@@ -175,12 +175,12 @@ Public Class RndvSchAu
 
 	Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION, RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements Common.Interfaces.IChangeSequenceEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
+	Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 	#End Region
 
 
-	Public Property EnableHistory As Boolean Implements Common.History.IHistorizable.EnableHistory, RnD.Common.History.IAuditable.EnableHistory
+	Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
 	Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
 		Get
 			Return Me

@@ -81,7 +81,7 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Key alias for SCHT. Reading or writing ID reads or writes SCHT.
     ''' </summary>
-    <EntityKey(1)> Public Property ID As Decimal Implements IEntityWithKey.ID, IConfEntityWithNumericId.ID
+    <EntityKey(1)> Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
         Get
             Return SCHT
         End Get
@@ -90,7 +90,7 @@ Partial Public Class RndvScht
         End Set
     End Property
 
-    Public Property VERSION As Decimal Implements IEntityWithVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
     Private _SHORT_DESC_COMPUTED As String
     <Obsolete>
@@ -198,8 +198,8 @@ Partial Public Class RndvScht
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
 
     Public Property SCH_TK As Decimal
-    Public Property LC As Decimal? Implements IConfigurationalEntity.LC, IEntityWithLifecycle.LC
-    Public Property LC_VERSION As Decimal? Implements IConfigurationalEntity.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+    Public Property LC As Decimal? Implements IEntityWithLifecycle.LC
+    Public Property LC_VERSION As Decimal? Implements IEntityWithLifecycle.LC_VERSION
     Public Property SS As Decimal? Implements IEntityWithLifecycle.SS
 
     Private _ACTIVE_STR As String
@@ -249,7 +249,7 @@ Partial Public Class RndvScht
 
     Private _LOG_HS_STR As String
     <Obsolete>
-    Public Overloads Property LOG_HS_STR As String Implements IConfigurationalEntity.LOG_HS_STR
+    Public Overloads Property LOG_HS_STR As String
         Get
             Return _LOG_HS_STR
         End Get
@@ -260,7 +260,7 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Backed by LOG_HS_STR, which holds the enum's description text.
     ''' </summary>
-    Public Overloads Property LOG_HS As NullableBool Implements IConfigurationalEntity.LOG_HS
+    Public Overloads Property LOG_HS As NullableBool
         Get
             Return RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(LOG_HS_STR)
         End Get
@@ -368,7 +368,7 @@ Partial Public Class RndvScht
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IHasSM.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
@@ -390,10 +390,10 @@ Partial Public Class RndvScht
     ''' <summary>
     ''' Children of the weak parent RndvSs are the RndvSch entries.
     ''' </summary>
-    Public Overridable Property RndvSch As ICollection(Of RndvSch) Implements IHasWeakParent(Of RndvSs).WeakChildrenCollection
+    Public Overridable Property RndvSch As ICollection(Of RndvSch)
 
-    Public Overridable Property RndvSs As RndvSs Implements IHasWeakParent(Of RndvSs).WeakParent
-    Public Overridable Property RndvLc As RndvLc Implements IConfigurationalEntity.LifeCycle
+    Public Overridable Property RndvSs As RndvSs
+    Public Overridable Property RndvLc As RndvLc
 
     Public Overrides Function ToString() As String
         ' Formatting is left to RnDConnection.GetStringFunction.

@@ -22,9 +22,9 @@ Public Class RndvSchtHs
   ''' One property backs both WhoDescription and ObjectDescription, so setting either sets both.
   ''' Both must fit 200 characters.
   ''' </summary>
-  Public Property WHO_DESCRIPTION As String Implements IDescriptive.WhoDescription, IStandardAuditEntity.WHO_DESCRIPTION ''' <remarks><summary>Longitud máxima: 200. Mandatorio: Si</summary></remarks>
+  Public Property WHO_DESCRIPTION As String Implements IStandardAuditEntity.WHO_DESCRIPTION ''' <remarks><summary>Longitud máxima: 200. Mandatorio: Si</summary></remarks>
   Public Property WHAT As String Implements IStandardAuditEntity.What ''' <remarks><summary>Longitud máxima: 50. Mandatorio: Si</summary></remarks>
-  Public Property WHAT_DESCRIPTION As String Implements IDescriptive.WhatDescription, IStandardAuditEntity.WHAT_DESCRIPTION ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
+  Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION ''' <remarks><summary>Longitud máxima: 1000. Mandatorio: No</summary></remarks>
   Public Property LOGDATE As DateTimeOffset Implements IStandardAuditEntity.LogDate ''' <remarks><summary>Mandatorio: Si</summary></remarks>
   Public Property WHY As String Implements IStandardAuditEntity.Why ''' <remarks><summary>Longitud máxima: 60. Mandatorio: Si</summary></remarks>
   Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ ''' <remarks><summary>Mandatorio: Si</summary></remarks>

@@ -86,9 +86,9 @@ Public Class RndvSd
 
     Public Property SD_CLASS As String
 
-    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLC.LC, IEntityWithLifecycle.LC
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
-    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLC.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
     Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 

@@ -244,7 +244,7 @@ Public Class RndvSdIi
 
     Private _ALLOW_MODIFY_STR As String
     <Obsolete>
-    Public Property ALLOW_MODIFY_STR As String Implements Interfaces.IEntityWithAllowModify.ALLOW_MODIFY_STR
+    Public Property ALLOW_MODIFY_STR As String
         Get
             Return _ALLOW_MODIFY_STR
         End Get
@@ -256,7 +256,7 @@ Public Class RndvSdIi
     ''' Shadows hides the base member with this name. Code holding a BaseEntity reference reaches
     ''' the base member, while the interface mapping and RndvSdIi references reach this one.
     ''' </summary>
-    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Interfaces.IEntityWithAllowModify.ALLOW_MODIFY, Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
+    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -357,7 +357,7 @@ Public Class RndvSdIi
 #End Region
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityWithLogAction.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -370,9 +370,9 @@ Public Class RndvSdIi
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityWithLogAction.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityWithLogAction.TR_SEQ, Common.History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityWithLogAction.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own auditable object, so history settings such as EnableHistory are read

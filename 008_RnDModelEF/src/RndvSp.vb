@@ -218,7 +218,7 @@ Public Class RndvSp
     ''' read converts it back. Changing an enum description changes what is stored, and stored
     ''' text that no longer matches it may no longer convert.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements IHasSystemAttributes.ALLOW_MODIFY, IEntityWithLifecycle.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements IEntityWithLifecycle.ALLOW_MODIFY
 #Enable Warning IDE1006 ' Naming Styles
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
@@ -253,7 +253,7 @@ Public Class RndvSp
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal Implements IHasSystemAttributes.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal
 
     Private _AR_STR As String
     <Obsolete>
@@ -269,7 +269,7 @@ Public Class RndvSp
     ''' The setter and getter round-trip through AR_STR, like ALLOW_MODIFY.
     ''' IEntityWithAccessRights.AccessRight reads and writes this same value.
     ''' </summary>
-    Public Property AR As AccessRight Implements IHasSystemAttributes.AR
+    Public Property AR As AccessRight
         Get
             Return Enums.EdmFunctions.ConvertAccessRight(AR_STR)
         End Get
@@ -377,7 +377,7 @@ Public Class RndvSp
     Private Property mWHAT As String
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntityWithStatusChangeRules.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Property containing the EnableHistory flag to this specific _specification

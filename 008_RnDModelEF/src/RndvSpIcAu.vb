@@ -107,7 +107,7 @@ Partial Public Class RndvSpIcAu
 #End Region
 #Region " EntityKey "
     Public Property SP As Decimal
-    <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IEntityPK.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
+    <EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _SP
         End Get
@@ -133,8 +133,8 @@ Partial Public Class RndvSpIcAu
     ''' <summary>
     ''' AU implements IEntityPK.ID but carries no EntityKey attribute.
     ''' </summary>
-    Public Property AU As Decimal Implements IEntityPK.ID, IAttributeEntityBase.AU
-    Public Property AU_VERSION As Decimal Implements IEntityWithVersion.VERSION, IAttributeEntityBase.AU_VERSION
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
@@ -168,7 +168,7 @@ Partial Public Class RndvSpIcAu
 
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IEntityWithWhatIs.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -181,8 +181,8 @@ Partial Public Class RndvSpIcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatIs.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntityWithWhatIs.TR_SEQ, IAuditable.TR_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 

@@ -347,7 +347,7 @@ Partial Public Class RndvSpIiComp
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ISymbolEntity.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -360,7 +360,7 @@ Partial Public Class RndvSpIiComp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements ISymbolEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
 

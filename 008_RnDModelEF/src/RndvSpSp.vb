@@ -28,7 +28,7 @@ Public Class RndvSpSp
     ''' Same lock as on the spreadsheet cell: once "not entered" is stored, later sets are
     ''' silently ignored.
     ''' </summary>
-    Public Property WHAT As String Implements IWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -39,7 +39,7 @@ Public Class RndvSpSp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 

@@ -9,7 +9,7 @@ Public Class RndvSpreadSheetOpName : Inherits BaseEntity : Implements IEntity, I
     ''' Overloads hides the SS_ID inherited from BaseEntity, and this one property serves both
     ''' interfaces.
     ''' </summary>
-    Public Overloads Property SS_ID As [Decimal] Implements ISpreadSheetCommonEntity.SS_ID, ISpreadSheetName.Ss_Id
+    Public Overloads Property SS_ID As [Decimal] Implements ISpreadSheetName.Ss_Id
 
     <EntityKey(2)>
     Public Property Name As String Implements ISpreadSheetName.Name

@@ -20,16 +20,16 @@ Public Class RndvSpreadSheetOpRow
         Me.RndvScMeCellSpreadSheetCell = New HashSet(Of RndvScMeCellSpreadSheetCell)
     End Sub
 
-    Public Property SS_ID As Decimal Implements ISpreadSheetCommonEntity.SS_ID, ISpreadSheetRow(Of RndvSpreadSheetOpWs).SS_ID
+    Public Property SS_ID As Decimal Implements ISpreadSheetRow(Of RndvSpreadSheetOpWs).SS_ID
     ''' <summary>
     ''' One WS_ID serves both interfaces and hides the base member, so the two can never hold
     ''' different worksheet ids.
     ''' </summary>
-    Public Overloads Property WS_ID As Decimal Implements ISpreadSheetWorksheetCommonEntity.WS_ID, ISpreadSheetRow(of RndvSpreadSheetOpWs).WS_ID
-    Public Property ID As Decimal Implements ISpreadSheetWorksheetItemCommonEntity.ID, ISpreadSheetRow(Of RndvSpreadSheetOpWs).ID
+    Public Overloads Property WS_ID As Decimal Implements ISpreadSheetRow(of RndvSpreadSheetOpWs).WS_ID
+    Public Property ID As Decimal Implements ISpreadSheetRow(Of RndvSpreadSheetOpWs).ID
     Public Property HEIGHT As Nullable(Of Decimal) Implements ISpreadSheetRow(Of RndvSpreadSheetOpWs).HEIGHT
 
-    Public overridable Property RndvSpreadSheetWs As RndvSpreadSheetOpWs Implements ISpreadSheetWorksheetItem(Of RndvSpreadSheetOpWs).RndvSpreadSheetWs, ISpreadSheetRow(Of RndvSpreadSheetOpWs).RndvSpreadSheetWs
+    Public overridable Property RndvSpreadSheetWs As RndvSpreadSheetOpWs Implements ISpreadSheetRow(Of RndvSpreadSheetOpWs).RndvSpreadSheetWs
 
     ''' <summary>
     ''' Overridable lets Entity Framework replace each navigation property with a lazily loaded

@@ -21,8 +21,8 @@ Public Class RndvSpreadSheetOpWs : Inherits BaseEntity
     Public Property ACTIVE_CELL As String Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp,
                                                     RndvSpreadSheetOpColumn,
                                                     RndvSpreadSheetOpRow).ACTIVE_CELL
-    Public Overloads Property SS_ID As Decimal Implements ISpreadSheetCommonEntity.SS_ID, ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).SS_ID
-    Public Overloads Property ID As Decimal Implements ISpreadSheetCommonEntity.ID, ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).ID
+    Public Overloads Property SS_ID As Decimal Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).SS_ID
+    Public Overloads Property ID As Decimal Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).ID
     Public Property NAME As String Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).NAME
     Public Property SELECTION As String Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).SELECTION
     Public Property MERGED_CELLS As String Implements ISpreadSheetWorkSheetEntity(Of RndvSpreadSheetOp, RndvSpreadSheetOpColumn, RndvSpreadSheetOpRow).MERGED_CELLS

@@ -14,7 +14,7 @@ Imports RnD.Common.Interfaces
 <HistoryDetails(GetType(RndvStHsDetails))>
 Partial Public Class RndvSt
     Inherits BaseEntity
-    Implements IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, IAuditable, IHasAuditableEntity, IEntityWithAttributes, IConfigurationalEntityWithVersioning, IDeactivatableEntity, ITransferableEntityWithVersioning, IHasSequence, IPlannableEntity, IEntityWithEffectiveDates, IConfEntityWithNumericId, IPriceable, IStatusChangingEntity, IStatusChangingConfigurationEntity, IAssignableToWorkspace, IEntityWithLastComment
+    Implements IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, IAuditable, IHasAuditableEntity, IEntityWithAttributes, IConfigurationalEntityWithVersioning, IDeactivatableEntity, ITransferableEntityWithVersioning, IHasSequence, IPlannableEntity, IEntityWithEffectiveDates, IConfEntityWithNumericId, IStatusChangingEntity, IStatusChangingConfigurationEntity, IAssignableToWorkspace, IEntityWithLastComment
 
     ''' <summary>
     ''' Every navigation collection starts as an empty HashSet, so a new template can be filled

@@ -54,7 +54,7 @@ Public Class RndvRtSt
     ''' by ST_VERSION alone.
     ''' </summary>
     <EntityKey(1)> Property RT As Decimal
-    <EntityKey(2)> Property VERSION As Decimal Implements IVersioning.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
+    <EntityKey(2)> Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
     <EntityKey(3)> Property ST As Decimal
     Property ST_VERSION As Decimal?
     <EntityKey(5)> Property SEQ As Decimal
@@ -77,7 +77,7 @@ Public Class RndvRtSt
         End Set
     End Property
 
-    Public Property FREQ_TP As FrequencyType Implements IAssignmentFrequency.FrequencyType, IHasAssignmentFrequency.FREQ_TP
+    Public Property FREQ_TP As FrequencyType Implements IHasAssignmentFrequency.FREQ_TP
         Get
             ' The stored text is converted on every read. The setter writes the enum's
             ' description, so renaming a description changes what gets saved.
@@ -88,8 +88,8 @@ Public Class RndvRtSt
         End Set
     End Property
 
-    Property FREQ_VAL As Decimal Implements IAssignmentFrequency.FrequencyValue, IHasAssignmentFrequency.FREQ_VAL
-    Property FREQ_UNIT As String Implements IAssignmentFrequency.FrequencyUnit, IHasAssignmentFrequency.FREQ_UNIT
+    Property FREQ_VAL As Decimal Implements IHasAssignmentFrequency.FREQ_VAL
+    Property FREQ_UNIT As String Implements IHasAssignmentFrequency.FREQ_UNIT
 
     Private _INVERT_FREQ_STR As String
 
@@ -116,9 +116,9 @@ Public Class RndvRtSt
         End Set
     End Property
 
-    Property LAST_SCHED As Nullable(Of DateTimeOffset) Implements IAssignmentFrequency.LastSchedule, IHasAssignmentFrequency.LAST_SCHED
-    Property LAST_CNT As Decimal Implements IAssignmentFrequency.LastCount, IHasAssignmentFrequency.LAST_CNT
-    Property LAST_VAL As String Implements IAssignmentFrequency.LastValue, IHasAssignmentFrequency.LAST_VAL
+    Property LAST_SCHED As Nullable(Of DateTimeOffset) Implements IHasAssignmentFrequency.LAST_SCHED
+    Property LAST_CNT As Decimal Implements IHasAssignmentFrequency.LAST_CNT
+    Property LAST_VAL As String Implements IHasAssignmentFrequency.LAST_VAL
 
     Private _INHERIT_AU_STR As String
 
@@ -132,7 +132,7 @@ Public Class RndvRtSt
         End Set
     End Property
 
-    Public Property INHERIT_AU As ThreeState Implements IAssignmentFrequency.InheritAssignmentUser, IEntityWithAttributes.INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(INHERIT_AU_STR)
         End Get
@@ -227,11 +227,11 @@ Public Class RndvRtStAuHsDetails
     Public Property AU As Decimal
     <EntityKey(6)>
     Public Property AUSEQ As Decimal
-    Property TR_SEQ As Decimal Implements IAuditDetails.TR_SEQ, IAuditEntity.TR_SEQ
-    Property EV_SEQ As Decimal Implements IAuditDetails.EV_SEQ, IAuditEntity.EV_SEQ
-    Property [PROPERTY] As String Implements IAuditDetails.[PROPERTY], IExtendedAuditEntity.[PROPERTY]
-    Property OLD_VALUE As String Implements IAuditDetails.OLD_VALUE, IExtendedAuditEntity.OLD_VALUE
-    Property NEW_VALUE As String Implements IAuditDetails.NEW_VALUE, IExtendedAuditEntity.NEW_VALUE
+    Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
+    Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -255,11 +255,11 @@ Public Class RndvRtStHsDetails
     Public Property ST As Decimal
     <EntityKey(4)>
     Public Property SEQ As Decimal
-    Property TR_SEQ As Decimal Implements IAuditDetails.TR_SEQ, IAuditEntity.TR_SEQ
-    Property EV_SEQ As Decimal Implements IAuditDetails.EV_SEQ, IAuditEntity.EV_SEQ
-    Property [PROPERTY] As String Implements IAuditDetails.[PROPERTY], IExtendedAuditEntity.[PROPERTY]
-    Property OLD_VALUE As String Implements IAuditDetails.OLD_VALUE, IExtendedAuditEntity.OLD_VALUE
-    Property NEW_VALUE As String Implements IAuditDetails.NEW_VALUE, IExtendedAuditEntity.NEW_VALUE
+    Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Property [PROPERTY] As String Implements IExtendedAuditEntity.[PROPERTY]
+    Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
+    Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

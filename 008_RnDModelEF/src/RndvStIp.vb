@@ -70,7 +70,7 @@ Public Class RndvStIp
   <EF.Attributes.EntityKey(1)>
   Public Property ST() As Decimal
 
-  Property VERSION As Decimal Implements IHasAttributes.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
+  Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
   Public Property IP_VERSION() As [Decimal]?
@@ -227,7 +227,7 @@ Public Class RndvStIp
     End Set
   End Property
 
-  Public Property POSITION As Decimal Implements IConfigurationalAssociationEntity.POSITION
+  Public Property POSITION As Decimal
 
   Private Property mWHAT As String
 
@@ -321,7 +321,7 @@ Public Class RndvRtIp
   <EF.Attributes.EntityKey(1)>
   Public Property RT() As Decimal
 
-  Property VERSION As Decimal Implements IHasAttributes.VERSION, IConfigurationalAssociationEntityWithVersioning.VERSION
+  Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
   Public Property IP_VERSION() As [Decimal]?
@@ -468,7 +468,7 @@ Public Class RndvRtIp
     End Set
   End Property
 
-  Public Property POSITION As Decimal Implements IConfigurationalAssociationEntity.POSITION
+  Public Property POSITION As Decimal
 
   Private Property mWHAT As String
 

@@ -129,7 +129,7 @@ Partial Public Class RndvStIpAu
 
     Public Property ST As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IEntityWithParentEntity(Of RndvStHs).ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _ST
         End Get
@@ -140,7 +140,7 @@ Partial Public Class RndvStIpAu
 
     Private _VERSION As Decimal
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -151,7 +151,7 @@ Partial Public Class RndvStIpAu
 
     Private _IP As Decimal
     <EntityKey(3)>
-    Public Property IP As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_ID
+    Public Property IP As Decimal
         Get
             Return _IP
         End Get
@@ -164,7 +164,7 @@ Partial Public Class RndvStIpAu
     ''' <summary>
     ''' IP_VERSION carries no EntityKey, so it is not part of the composite key.
     ''' </summary>
-    Public Property IP_VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_VERSION
+    Public Property IP_VERSION As Decimal
         Get
             Return _IP_VERSION
         End Get
@@ -178,7 +178,7 @@ Partial Public Class RndvStIpAu
     ''' Key order jumps from 3 to 5. The key is ROOT_PARENT_ID, VERSION, IP and SEQ.
     ''' </summary>
     <EntityKey(5)>
-    Public Property SEQ As Decimal Implements ITotallyOrdered.SEQ
+    Public Property SEQ As Decimal
         Get
             Return _SEQ
         End Get
@@ -187,14 +187,14 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IHasInternalAttributeId(Of RndvAu).INTERNAL_ID, IHasId(Of RndvAu).ID
-    Public Property AU_VERSION As Decimal Implements IHasInternalAttributeId(Of RndvAu).INTERNAL_VERSION, IHasVersion(Of RndvAu).VERSION
+    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID
+    Public Property AU_VERSION As Decimal
     Public Property AUSEQ As Decimal
 
 
     Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasComputedLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -208,7 +208,7 @@ Partial Public Class RndvStIpAu
 
     Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasMainLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -219,7 +219,7 @@ Partial Public Class RndvStIpAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -233,10 +233,10 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
@@ -246,11 +246,11 @@ Partial Public Class RndvStIpAu
         End Get
     End Property
 
-    Public Overridable Property RndvIp As RndvIp Implements IEntityWithTopLevelParent(Of RndvStHs).TopLevelParent, IEntityWithParentEntity(Of RndvStHs).ParentEntity, IEntityWithNote.ParentEntity
+    Public Overridable Property RndvIp As RndvIp
 
-    Public Overridable Property RndvAu As RndvAu Implements IEntityWithInternalNeighborEntity(Of RndvAu).InternalNeighborEntity, IEntityWithNumericId(Of RndvAu).NumericIdEntity
+    Public Overridable Property RndvAu As RndvAu
 
-    Public Overridable Property RndvStIpAuLang As ICollection(Of RndvStIpAuLang) Implements ILanguageCollectionEntity(Of RndvStIpAuLang).LanguageEntitiesView
+    Public Overridable Property RndvStIpAuLang As ICollection(Of RndvStIpAuLang)
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

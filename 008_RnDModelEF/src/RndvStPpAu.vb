@@ -129,7 +129,7 @@ Partial Public Class RndvStPpAu
 
     Public Property ST As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IEntityWithParentEntity(Of RndvStHs).ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _ST
         End Get
@@ -140,7 +140,7 @@ Partial Public Class RndvStPpAu
 
     Private _VERSION As Decimal
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -151,7 +151,7 @@ Partial Public Class RndvStPpAu
 
     Private _PP As Decimal
     <EntityKey(3)>
-    Public Property PP As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_ID
+    Public Property PP As Decimal
         Get
             Return _PP
         End Get
@@ -164,7 +164,7 @@ Partial Public Class RndvStPpAu
     ''' <summary>
     ''' PP_VERSION carries no EntityKey, so it is not part of the composite key.
     ''' </summary>
-    Public Property PP_VERSION As Decimal Implements IEntityWithParentEntity(Of RndvStHs).PARENT_VERSION
+    Public Property PP_VERSION As Decimal
         Get
             Return _PP_VERSION
         End Get
@@ -187,7 +187,7 @@ Partial Public Class RndvStPpAu
     'given the table does not have a primary key need to add that
     Private _SEQ As Decimal
     <EntityKey(11)>
-    Public Property SEQ As Decimal Implements ITotallyOrdered.SEQ
+    Public Property SEQ As Decimal
         Get
             Return _SEQ
         End Get
@@ -196,14 +196,14 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IHasInternalAttributeId(Of RndvAu).INTERNAL_ID, IHasId(Of RndvAu).ID
-    Public Property AU_VERSION As Decimal Implements IHasInternalAttributeId(Of RndvAu).INTERNAL_VERSION, IHasVersion(Of RndvAu).VERSION
+    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID
+    Public Property AU_VERSION As Decimal
     Public Property AUSEQ As Decimal
 
 
     Private _VALUE_COMPUTED As String
     <Obsolete>
-    Public Property VALUE_COMPUTED As String Implements IHasComputedLocalizableValue.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -217,7 +217,7 @@ Partial Public Class RndvStPpAu
 
     Private _VALUE_MAIN As String
     <Obsolete>
-    Public Property VALUE_MAIN As String Implements IHasMainLocalizableValue.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get
@@ -229,7 +229,7 @@ Partial Public Class RndvStPpAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithNumericWhat.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -243,10 +243,10 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithDescriptiveWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements ISchemaTransactional.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ISchemaTransactional.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
@@ -261,9 +261,9 @@ Partial Public Class RndvStPpAu
     ''' This is the only navigation declared on this entity. No parent or top-level parent
     ''' navigation is implemented here.
     ''' </summary>
-    Public Overridable Property RndvAu As RndvAu Implements IEntityWithInternalNeighborEntity(Of RndvAu).InternalNeighborEntity, IEntityWithNumericId(Of RndvAu).NumericIdEntity
+    Public Overridable Property RndvAu As RndvAu
 
-    Public Overridable Property RndvStPpAuLang As ICollection(Of RndvStPpAuLang) Implements ILanguageCollectionEntity(Of RndvStPpAuLang).LanguageEntitiesView
+    Public Overridable Property RndvStPpAuLang As ICollection(Of RndvStPpAuLang)
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -34,7 +34,7 @@ Public Class RndvStPrFreq
     ''' <summary>
     ''' Only CONTEXT_KEY1 is bound to a change-notification interface. Keys 2–5 are not.
     ''' </summary>
-    Public Property [CONTEXT_KEY1] As String Implements INotifyContextKey1Changed.CONTEXT_KEY1, IHasContextKeys.CONTEXT_KEY1
+    Public Property [CONTEXT_KEY1] As String Implements IHasContextKeys.CONTEXT_KEY1
     Public Property [CONTEXT_KEY2] As String Implements IHasContextKeys.CONTEXT_KEY2
     Public Property [CONTEXT_KEY3] As String Implements IHasContextKeys.CONTEXT_KEY3
     Public Property [CONTEXT_KEY4] As String Implements IHasContextKeys.CONTEXT_KEY4
@@ -81,7 +81,7 @@ Public Class RndvStPrFreq
     Private _INVERT_FREQ_STR As String
 
     <Obsolete>
-    Public Property INVERT_FREQ_STR As String Implements IInvertableEntity.INVERT_FREQ_STR
+    Public Property INVERT_FREQ_STR As String
         Get
             Return _INVERT_FREQ_STR
         End Get
@@ -90,7 +90,7 @@ Public Class RndvStPrFreq
         End Set
     End Property
 
-    Public Property INVERT_FREQ As NullableBool Implements IInvertableEntity.INVERT_FREQ
+    Public Property INVERT_FREQ As NullableBool
         Get
             ' Inversion is three-valued (NullableBool) and is held only as its description in
             ' INVERT_FREQ_STR.
@@ -115,7 +115,7 @@ Public Class RndvStPrFreq
 #Region "Событие"
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithWhatAction.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -128,9 +128,9 @@ Public Class RndvStPrFreq
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IEntityWithWhatAction.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IEntityWithWhatAction.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IEntityWithWhatAction.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
 #End Region
@@ -171,7 +171,7 @@ Public Class RndvStPrFreqHsDetails
 
     Public Property [CONTEXT] As Nullable(Of Decimal)
 
-    Public Property [CONTEXT_KEY1] As String Implements INotifyContextKey1HistoryChanged.CONTEXT_KEY1
+    Public Property [CONTEXT_KEY1] As String
 
     Public Property [CONTEXT_KEY2] As String
     Public Property [CONTEXT_KEY3] As String

@@ -58,7 +58,7 @@ Public Class RndvStypeApproval
     ''' <summary>
     ''' A HistoryRemoval marker in WHAT sticks, and any later assignment is ignored.
     ''' </summary>
-    Public Overloads Property WHAT As String Implements RnD.Common.IHistoryName.WHAT, IAuditable.WHAT
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -71,15 +71,15 @@ Public Class RndvStypeApproval
 #End Region
 
 #Region " Property: WHAT_DESCRIPTION "
-    Public Property WHAT_DESCRIPTION As String Implements IHistoryName.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 #End Region
 
 #Region " Property: TR_SEQ "
-    Public Property TR_SEQ As Decimal Implements IHistory.TR_SEQ, IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 #End Region
 
 #Region " Property: EV_SEQ "
-    Public Property EV_SEQ As Decimal Implements IHistory.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 
     Public Overrides Function ToString() As String

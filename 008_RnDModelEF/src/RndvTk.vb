@@ -99,7 +99,7 @@ Public Partial Class RndvTk
 
     Public Property TK As Decimal
     <EntityKey(2)>
-    Public Property ID As Decimal Implements IEKNumId.ID, IConfEntityWithNumericId.ID
+    Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
         Get
             ' ID has no storage of its own; it reads and writes _TK.
             Return _TK
@@ -109,7 +109,7 @@ Public Partial Class RndvTk
         End Set
     End Property
 
-    Public Property VERSION As Decimal Implements IHasConfigurableVersion.VERSION, IConfigurationalEntityWithVersioning.VERSION
+    Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
     Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
@@ -245,7 +245,7 @@ Public Partial Class RndvTk
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasConfHistory.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Set
             ' Once WHAT holds the description of What.Unchanged, every later assignment is
             ' ignored, so that marker cannot be overwritten on this instance.

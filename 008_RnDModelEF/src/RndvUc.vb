@@ -165,7 +165,7 @@ Public Class RndvUc
 
     Private _ALLOW_MODIFY_STR As String
     <Obsolete>
-    Public Property ALLOW_MODIFY_STR As String Implements Interfaces.IEntityWithAllowModify.ALLOW_MODIFY_STR
+    Public Property ALLOW_MODIFY_STR As String
         Get
             Return _ALLOW_MODIFY_STR
         End Get
@@ -177,7 +177,7 @@ Public Class RndvUc
     ''' Shadows hides the base member, so calls through a BaseEntity reference bypass this
     ''' conversion.
     ''' </summary>
-    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Interfaces.IEntityWithAllowModify.ALLOW_MODIFY, Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
+    Public Shadows Property ALLOW_MODIFY As Common.Enums.AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return Enums.EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -227,7 +227,7 @@ Public Class RndvUc
 #End Region
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityWithLogAction.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -240,9 +240,9 @@ Public Class RndvUc
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityWithLogAction.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityWithLogAction.TR_SEQ, Common.History.IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityWithLogAction.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get

@@ -103,7 +103,7 @@ Partial Public Class RndvUpAu
     ''' Key together with VERSION and AUSEQ; stored in _UP.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements Common.IGetRootIdentity.ROOT_PARENT_ID, Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _UP
         End Get
@@ -114,7 +114,7 @@ Partial Public Class RndvUpAu
 
     Private _VERSION As Decimal
     <EntityKey(2)>
-    Public Property VERSION As Decimal Implements Common.Interfaces.IHasVersion.VERSION
+    Public Property VERSION As Decimal
         Get
             Return _VERSION
         End Get
@@ -126,10 +126,10 @@ Partial Public Class RndvUpAu
     Public Property AU As Decimal Implements Common.Interfaces.IAttributeEntity.AU
     Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     <EntityKey(8)>
-    Public Property AUSEQ As Decimal Implements Common.Interfaces.IHasAttributeKey.AUSEQ, IAttributeEntityWithoutRootId.AUSEQ
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
     Private _VALUE_COMPUTED As String
     <Obsolete()>
-    Public Property VALUE_COMPUTED As String Implements Common.Interfaces.IHasLocalizableEntity.VALUE_COMPUTED
+    Public Property VALUE_COMPUTED As String
         Get
             Return _VALUE_COMPUTED
         End Get
@@ -142,7 +142,7 @@ Partial Public Class RndvUpAu
 
     Private _VALUE_MAIN As String
     <Obsolete()>
-    Public Property VALUE_MAIN As String Implements Common.Interfaces.IHasLocalizableEntity.VALUE_MAIN
+    Public Property VALUE_MAIN As String
         Get
             Return _VALUE_MAIN
         End Get

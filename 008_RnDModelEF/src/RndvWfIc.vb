@@ -558,7 +558,7 @@ Public Class RndvWfIc
     ''' </summary>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements ILifecycleTabAbleEntity.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -571,7 +571,7 @@ Public Class RndvWfIc
         'NOTE: Should not be updated!
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements ILifecycleTabAbleEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 

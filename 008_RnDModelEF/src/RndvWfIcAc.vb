@@ -22,8 +22,8 @@ Public Class RndvWfIcAc
     <EntityKey(3)>
     Public Property ICNODE As Decimal
 
-    Public Property UP As Decimal Implements IAccess.UP, IAccessRightEntity.UP
-    Public Property US As Decimal Implements IAccess.US, IAccessRightEntity.US
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     Private _AR_STR As String
 
@@ -31,7 +31,7 @@ Public Class RndvWfIcAc
     ''' Obsolete and protected to set, so other code should go through AccessRight.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements IAccess.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

@@ -36,7 +36,7 @@ Public Class RndvWfIi
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IErrorRules.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -46,10 +46,10 @@ Public Class RndvWfIi
             If mWHAT <> Global.RnD.Common.Enums.What.IS_NOT_AVL_OR_DELETED.GetDescription Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IErrorRules.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IErrorRules.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IErrorRules.EV_SEQ, IAuditable.EV_SEQ
-    Public Property WHY As String Implements IErrorRules.WHY, IEntityWithComment.WHY
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
 #End Region
 

@@ -23,8 +23,8 @@ Public Class RndvWfIiAc
     <EntityKey(5)>
     Public Property IINODE As Decimal
 
-    Public Property UP As Decimal Implements IAccess.UP, IAccessRightEntity.UP
-    Public Property US As Decimal Implements IAccess.US, IAccessRightEntity.US
+    Public Property UP As Decimal Implements IAccessRightEntity.UP
+    Public Property US As Decimal Implements IAccessRightEntity.US
 
     Private _AR_STR As String
 
@@ -33,7 +33,7 @@ Public Class RndvWfIiAc
     ''' the description text.
     ''' </summary>
     <Obsolete>
-    Public Property AR_STR As String Implements IAccess.AR_STR
+    Public Property AR_STR As String
         Get
             Return _AR_STR
         End Get

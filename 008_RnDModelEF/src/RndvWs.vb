@@ -319,11 +319,11 @@ Public Class RndvWs
 
         Public Property WS_CLASS As String
 
-        Public Property LC As Nullable(Of Decimal) Implements IHasLifeCycle.LC, IEntityWithLifecycle.LC
+        Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
-        Public Property LC_VERSION As Nullable(Of Decimal) Implements IHasLifeCycle.LC_VERSION, IEntityWithLifecycle.LC_VERSION
+        Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
-        Public Property SS As Nullable(Of Decimal) Implements IHasStatus.SS, IEntityWithLifecycle.SS
+        Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
         Private _WS_VALUE As String
 

@@ -164,7 +164,7 @@ Partial Public Class RndvWsAu
     ''' The only key part here; it reads and writes the _WS backing field.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WS
         End Get

@@ -173,7 +173,7 @@ Public Class RndvWsIc
 
 #Region "ILanguageEntity"
 
-    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements Common.Interfaces.IHasLanguageEntity.LocalizablePropertyNameMapping
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements Common.Interfaces.IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache key is the runtime type name, so a derived type gets its own entry. The
             ' dictionary argument is built on every call, even when the key is already cached.
@@ -501,7 +501,7 @@ Public Class RndvWsIc
     ''' The string column is the stored state; each read converts it again through
     ''' ConvertAllowModify.
     ''' </summary>
-    Public Property ALLOW_MODIFY As AllowModify Implements Common.Interfaces.IUiSynchronizable.ALLOW_MODIFY
+    Public Property ALLOW_MODIFY As AllowModify Implements Common.Interfaces.IEntityWithLifecycle.ALLOW_MODIFY
         Get
             Return EdmFunctions.ConvertAllowModify(ALLOW_MODIFY_STR)
         End Get
@@ -630,7 +630,7 @@ Public Class RndvWsIc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IStatusChangingEntity.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -644,11 +644,11 @@ Public Class RndvWsIc
     End Property
 
 
-    Public Property WHAT_DESCRIPTION As String Implements IStatusChangingEntity.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IStatusChangingEntity.TR_SEQ, Common.History.IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IStatusChangingEntity.EV_SEQ, Common.History.IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements Common.History.IAuditable.EnableHistory
 

@@ -146,7 +146,7 @@ Partial Public Class RndvWsIcAu
     ''' Key part 1 of 3, backed by _WS; with IC and ICNODE it identifies one item node's attribute.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IHasUniqueID.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _WS
         End Get

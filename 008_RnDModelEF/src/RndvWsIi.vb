@@ -41,7 +41,7 @@ Public Class RndvWsIi
         Me.RndvWsIiDc = New HashSet(Of RndvWsIiDc)()
     End Sub
 
-    Public Property WHY As String Implements IWhyComment.WHY, IEntityWithComment.WHY
+    Public Property WHY As String Implements IEntityWithComment.WHY
 
 #Region "implements IFilterableEntity"
     Private ReadOnly Property ICfilterableEntity As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
@@ -709,7 +709,7 @@ Public Class RndvWsIi
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IHasWHAT.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -723,11 +723,11 @@ Public Class RndvWsIi
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String Implements IHasWHAT.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Property TR_SEQ As Decimal Implements IHasWHAT.TR_SEQ, IAuditable.TR_SEQ
+    Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements IHasWHAT.EV_SEQ, IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #End Region
 

@@ -144,9 +144,9 @@ Partial Public Class RndvWt
   Public Property SHORT_DESC_COMPUTED As [String]
   <Obsolete>
   Public Property SHORT_DESC_MAIN As [String]
-  Public Property VERSION As [Decimal] Implements IEntityWithVersions.VERSION, IConfigurationalEntityWithVersioning.VERSION
-  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_FROM, IEntityWithEffectiveDates.EFFECTIVE_FROM
-  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IConfigurationalEntity.EFFECTIVE_TILL, IEntityWithEffectiveDates.EFFECTIVE_TILL
+  Public Property VERSION As [Decimal] Implements IConfigurationalEntityWithVersioning.VERSION
+  Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
+  Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL
   <Obsolete>
   Public Property DESCRIPTION_COMPUTED As [String]
   <Obsolete>
@@ -260,7 +260,7 @@ Partial Public Class RndvWt
   <Obsolete>
   Public Property TRANSFERRED_STR As [String]
   <IgnoreSerialization()>
-  Public Property TRANSFERRED As NullableBool Implements IConfigurationEntityWithTransfer.TRANSFERRED, ITransferableEntity.TRANSFERRED
+  Public Property TRANSFERRED As NullableBool Implements ITransferableEntity.TRANSFERRED
     Get
       Return Enums.EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
     End Get
@@ -290,7 +290,7 @@ Partial Public Class RndvWt
 
   Private Property mWHAT As [String] ' Interface property is implemented explicitly
 
-  Public Property WHAT() As [String] Implements IEntityWithWhat.WHAT, IAuditable.WHAT
+  Public Property WHAT() As [String] Implements IAuditable.WHAT
     Get
       Return mWHAT
     End Get
@@ -304,7 +304,7 @@ Partial Public Class RndvWt
   End Property
 
   <IgnoreSerialization()>
-  Public Property WHAT_DESCRIPTION As [String] Implements IEntityWithWhat.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+  Public Property WHAT_DESCRIPTION As [String] Implements IAuditable.WHAT_DESCRIPTION
 
   <IgnoreSerialization()>
   Public Property TR_SEQ As [Decimal] Implements IHasSequence.TR_SEQ

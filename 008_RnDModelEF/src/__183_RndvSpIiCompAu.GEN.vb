@@ -120,8 +120,8 @@ Partial Public Class RndvSpIiCompAu
     Protected Overridable Property VALUE_COMPUTED As String
     <Obsolete>
     Protected Overridable Property VALUE_MAIN As String
-    Public Property SP As Decimal Implements IHasComplexAttributeEntity.SP
-    Public Property SP_VERSION As Decimal Implements IHasComplexAttributeEntity.SP_VERSION
+    Public Property SP As Decimal
+    Public Property SP_VERSION As Decimal
     Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT

@@ -97,15 +97,15 @@ Partial Public Class RndvSpIiPpsgCell
     End Sub
 
     <EntityKey(1)>
-    Public Property SP As Decimal Implements IHasComplexAttributeEntity.SP
+    Public Property SP As Decimal
     <EntityKey(2)>
-    Public Property SP_VERSION As Decimal Implements IHasComplexAttributeEntity.SP_VERSION
+    Public Property SP_VERSION As Decimal
     ' Unique ID: the complete property list needed in order to identifiy a row
 
-    <EntityKey(3)> Public Property IC As Decimal Implements IRowEntity.IC
-    <EntityKey(4)> Public Property ICNODE As Decimal Implements IRowEntity.ICNODE
-    <EntityKey(5)> Public Property IINODE As Decimal Implements IRowEntity.IINODE
-    <EntityKey(6)> Public Property PR_SEQ As Decimal Implements IRowEntity.PR_SEQ
+    <EntityKey(3)> Public Property IC As Decimal
+    <EntityKey(4)> Public Property ICNODE As Decimal
+    <EntityKey(5)> Public Property IINODE As Decimal
+    <EntityKey(6)> Public Property PR_SEQ As Decimal
 
     ''' <summary>
     ''' The layout fields LY, LY_VERSION and LY_SEQ are not part of the key.
@@ -125,8 +125,8 @@ Partial Public Class RndvSpIiPpsgCell
     ''' Numeric cell value. The localizable text is VALUE_S, which is what implements
     ''' IHasLocalizableValue.VALUE.
     ''' </summary>
-    Public Property VALUE As Double? Implements IPPSGCellEntityWithCOLTP.VALUE
-    Public Property COL_TP As String Implements IPPSGCellEntityWithCOLTP.COL_TP
+    Public Property VALUE As Double?
+    Public Property COL_TP As String
 
     Public Property WHAT As String
         Get

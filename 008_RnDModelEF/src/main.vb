@@ -75,7 +75,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _IS_PROTECTED_STR As String
-    Public Property IS_PROTECTED As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).IS_PROTECTED
+    Public Property IS_PROTECTED As ThreeState
         Get
             ' The enum lives only as its description text in IS_PROTECTED_STR. A round trip
             ' needs GetDescription and ConvertThreeState to agree on every member.
@@ -97,7 +97,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _HIDDEN_STR As String
-    Public Property HIDDEN As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).HIDDEN
+    Public Property HIDDEN As ThreeState
         Get
             Return EdmFunctions.ConvertThreeState(Me.HIDDEN_STR)
         End Get
@@ -116,7 +116,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _FREQ_TP_STR As String
-    Public Property FREQ_TP As Common.Enums.FrequencyType Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).FREQ_TP, Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_TP
+    Public Property FREQ_TP As Common.Enums.FrequencyType Implements Common.AssignmentFrequency.IHasAssignmentFrequency.FREQ_TP
         Get
             ' Stored as the description text in FREQ_TP_STR. ConvertFrequencyType must accept
             ' every text GetDescription produces.
@@ -140,7 +140,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _INVERT_FREQ_STR As String
-    Public Property INVERT_FREQ As Common.Enums.NullableBool Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INVERT_FREQ, Common.AssignmentFrequency.IHasAssignmentFrequency.INVERT_FREQ
+    Public Property INVERT_FREQ As Common.Enums.NullableBool Implements Common.AssignmentFrequency.IHasAssignmentFrequency.INVERT_FREQ
         Get
             ' Stored as the description text in INVERT_FREQ_STR, read back through
             ' ConvertNullableBool.
@@ -197,7 +197,7 @@ Public Class RndvWtIp
         End Set
     End Property
     Private _INHERIT_AU_STR As String
-    Public Property INHERIT_AU As ThreeState Implements Common.AssignmentFrequency.IHasAssignmentFrequencyT(Of ThreeState, NullableBool).INHERIT_AU, Common.Interfaces.IEntityWithAttributes.INHERIT_AU
+    Public Property INHERIT_AU As ThreeState Implements Common.Interfaces.IEntityWithAttributes.INHERIT_AU
         Get
             Return EdmFunctions.ConvertThreeState(Me.INHERIT_AU_STR)
         End Get
@@ -209,7 +209,7 @@ Public Class RndvWtIp
     Public Property POSITION As Decimal
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -222,10 +222,10 @@ Public Class RndvWtIp
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     ''' <summary>
     ''' History is on unless turned off per instance.
     ''' </summary>
@@ -338,7 +338,7 @@ Public Class RndvIpIeAu
     ''' Key part 1 is stored in _IP, so ROOT_PARENT_ID and that field always hold the same
     ''' value.
     ''' </summary>
-    <Attributes.EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IEntityMultipleRoots.ROOT_PARENT_ID
+    <Attributes.EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal
         Get
             Return _IP
         End Get
@@ -348,14 +348,14 @@ Public Class RndvIpIeAu
     End Property
 
     <Attributes.EntityKey(2)>
-    Public Property VERSION As Decimal Implements Common.Interfaces.IEntityMultipleRoots.VERSION
+    Public Property VERSION As Decimal
 
     <Attributes.EntityKey(3)>
     Public Property IE As Decimal
     Public Property IE_VERSION As Decimal
 
     <Attributes.EntityKey(5)>
-    Public Property SEQ As Decimal Implements Common.Interfaces.IEnherited.SEQ
+    Public Property SEQ As Decimal
 
     Public Property AU As Decimal
     Public Property AU_VERSION As Decimal
@@ -387,7 +387,7 @@ Public Class RndvIpIeAu
     Private _VALUE_MAIN As String
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -399,9 +399,9 @@ Public Class RndvIpIeAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IEntityRDochtMessage.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements Common.Interfaces.IEntityRDochtMessage.EV_SEQ, IAuditable.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
