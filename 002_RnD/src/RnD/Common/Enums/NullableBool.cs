@@ -15,6 +15,13 @@ namespace RnD.Common.Enums
         /// </summary>
         [Description(null)]
         Undefined,
+        /// <summary>
+        /// Names of Undefined that callers use as a default ("no value"); same null description.
+        /// </summary>
+        [Description(null)]
+        Nothing = Undefined,
+        [Description(null)]
+        NULL = Undefined,
         [Description("1")]
         True,
         [Description("0")]
