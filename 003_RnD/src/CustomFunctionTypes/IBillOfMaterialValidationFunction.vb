@@ -10,7 +10,7 @@ Namespace CustomFunctionTypes
     Function ValidateNumericCell(aNewValue As Decimal?, aOldValue As Decimal?, aPropertyName As String, sBomItem As Model.Belmebex.ISpecificationBomItem, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
 
     Function ValidateStringCell(aNewValue As String, aOldValue As String, aPropertyName As String, sBomItem As Model.Belmebex.ISpecificationBomItem, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
-    Function ValidateBooleanCell(aNewValue As Common.NullableBool, aOldValue As Common.NullableBool, aPropertyName As String, sBomItem As Model.Belmebex.ISpecificationBomItem, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
+    Function ValidateBooleanCell(aNewValue As Common.Enums.NullableBool, aOldValue As Common.Enums.NullableBool, aPropertyName As String, sBomItem As Model.Belmebex.ISpecificationBomItem, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
 
     ''' <summary>
     ''' Validates an attribute

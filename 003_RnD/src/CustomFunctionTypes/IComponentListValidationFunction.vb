@@ -13,7 +13,7 @@ Namespace CustomFunctionTypes
     ''' Boolean cells use NullableBool rather than Boolean. The string and attribute validators take
     ''' plain strings.
     ''' </summary>
-    Function ValidateBooleanCell(aNewValue As Common.NullableBool, aOldValue As Common.NullableBool, aPropertyName As String, aSpecificationComponent As Model.ISpecificationComponent, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
+    Function ValidateBooleanCell(aNewValue As Common.Enums.NullableBool, aOldValue As Common.Enums.NullableBool, aPropertyName As String, aSpecificationComponent As Model.ISpecificationComponent, aInfoField As Model.IInfoField, aInfoCard As Model.IInfoCard) As Common.Model.ValidationResult
 
     ''' <summary>
     ''' Validates an attribute

@@ -113,7 +113,7 @@ Namespace API.Procedures
     ''' <param name="aMethod">The method to assign</param>
     ''' <param name="aFixedPosition">The position of the method represented by a nullable boolean value. The default value of this parameter is set to True</param>
     Sub AssignMethod(ByVal aWorksheetId As Decimal, ByVal aRowNr As Decimal, ByVal aMethod As IMethod,
-                     Optional aFixedPosition As Common.NullableBool = Common.NullableBool.True)
+                     Optional aFixedPosition As Common.Enums.NullableBool = Common.Enums.NullableBool.True)
 
     ''' <summary>
     ''' Filters and Gets the rows by the passed fixed position value. In case the passed fixed position value is true, the method will get the rows which their fixed position values are true. In case the passed fixed position value is not true, the method will get the rows which their fixed position do not equal to true
@@ -121,7 +121,7 @@ Namespace API.Procedures
     ''' <param name="aWorksheetId">The id of the parent worksheet object in which the methods are assigned</param>
     ''' <param name="aMethod">The method object which is assigned to the parent worksheet</param>
     ''' <param name="aFixedPosition">The position of the method represented by a nullable boolean value. </param>
-    Sub SetFixedPosition(ByVal aWorksheetId As Decimal, ByVal aFixedPosition As Common.NullableBool, Optional aMethod As IMethod = Nothing)
+    Sub SetFixedPosition(ByVal aWorksheetId As Decimal, ByVal aFixedPosition As Common.Enums.NullableBool, Optional aMethod As IMethod = Nothing)
 
 
     ''' <summary>
