@@ -398,6 +398,12 @@ namespace RnD.Common.Enums
         /// Gets or sets the type of the custom function that generates the component label
         /// </summary>
         [Description("CustomComponentLabelGenerator")]
-        CustomComponentLabelGenerator = 60
+        CustomComponentLabelGenerator = 60,
+
+        /// <summary>
+        /// A custom action that handles the event of any object type
+        /// </summary>
+        [Description("UniversalCustomAction")]
+        UniversalCustomAction = 61
     }
 }
