@@ -84,7 +84,7 @@ Public Class RndvBomItemAu
                 ' In translation mode the value goes to the language instance, and VALUE_MAIN
                 ' stays unchanged. Single throws unless exactly one localizable property named
                 ' VALUE is registered for this type.
-                Me.UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvBomItemAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvBomItemAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -284,7 +284,7 @@ Public Class RndvWfTpAu
             If Me.UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Translation mode sends the value to the language instance, and Single
                 ' requires exactly one VALUE entry for RndvWfTpAu.
-                Me.UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvWfTpAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvWfTpAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If

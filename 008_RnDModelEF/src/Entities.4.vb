@@ -15,6 +15,7 @@ Imports RnD.Model.EF.Extensions
 <HistoryDetails(GetType(RndvEnIiCompHsDetails))>
 Public Class RndvEnIiComp
     Inherits BaseEntity
+    Implements IAuditable
     Implements IEventRules
     Implements IHasLanguageEntity
     Implements IHasAuditableEntity

@@ -195,6 +195,7 @@ End Class
 <HistoryDetails(GetType(RndvIeAuHsDetails))>
 Public Class RndvIeAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
 
     Public Sub New()
@@ -215,7 +216,7 @@ Public Class RndvIeAu
     End Property
 
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' In language mode this reads the TEMP copy, not VALUE_COMPUTED. Both the
@@ -276,7 +277,7 @@ Public Class RndvIeAu
     ''' The composite key is ROOT_PARENT_ID then VERSION, in that order.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _IE
         End Get
@@ -286,9 +287,9 @@ Public Class RndvIeAu
     End Property
     <EntityKey(2)>
     Public Property VERSION As Decimal
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 #Region "LanguageEntity"
     Private _VALUE_COMPUTED As String
@@ -362,7 +363,7 @@ Public Class RndvIeAu
 
     Public Overridable Property RndvIe As RndvIe
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvIeAuLang As ICollection(Of RndvIeAuLang)
 

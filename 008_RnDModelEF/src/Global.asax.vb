@@ -8,6 +8,7 @@ Imports Common = RnD.Common
 <Attributes.HistoryDetails(GetType(RndvWtHsDetails))>
 Public Class RndvWtLang
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements Common.Interfaces.ILanguageEntity
 
     ''' <summary>
@@ -37,7 +38,7 @@ Public Class RndvWtLang
     ''' Audit entries point at the parent worksheet type. This is Nothing until RndvWt is loaded or
     ''' assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity, Common.Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvWt
         End Get
@@ -71,7 +72,7 @@ Public Class RndvWtLang
     <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
     <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
 
-    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean
 
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get

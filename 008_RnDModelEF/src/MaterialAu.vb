@@ -220,6 +220,7 @@ End Class
 <HistoryDetails(GetType(RndvFrAuHsDetails))>
 Partial Public Class RndvFrAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IFilterableEntity,
                IHasLocalizableValue,
                IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
@@ -264,7 +265,7 @@ Partial Public Class RndvFrAu
 
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             Return If(AddLanguageInstanceDelegate Is Nothing, VALUE_MAIN, VALUE_COMPUTED_TEMP)
         End Get
@@ -309,7 +310,7 @@ Partial Public Class RndvFrAu
 #Region "Keys"
 
     <EntityKey(1)>
-    Property ROOT_PARENT_ID As [Decimal]
+    Property ROOT_PARENT_ID As [Decimal] Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             ' Key part 1 of the composite key ROOT_PARENT_ID, FR_VERSION, CONTEXT. It reads
             ' and writes _FR directly.
@@ -330,9 +331,9 @@ Partial Public Class RndvFrAu
 
 #Region "Properties"
 
-    Property AU As Decimal
-    Property AU_VERSION As [Decimal]
-    Property AUSEQ As [Decimal]
+    Property AU As Decimal Implements IAttributeEntityBase.AU
+    Property AU_VERSION As [Decimal] Implements IAttributeEntityBase.AU_VERSION
+    Property AUSEQ As [Decimal] Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
 
@@ -389,7 +390,7 @@ Partial Public Class RndvFrAu
 #Region "Relations"
 
     Public Overridable Property RndvFr As RndvFr
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvFrAuLang As ICollection(Of RndvFrAuLang)
 
 #End Region

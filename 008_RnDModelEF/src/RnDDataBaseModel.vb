@@ -24,6 +24,7 @@ Imports System.Data.Entity
 <HistoryDetails(GetType(RndvPrMtAuHsDetails))>
 Public Class RndvPrMtAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IEntity
     Implements IHasLocalizableValue
     Implements IAuditable
@@ -105,7 +106,7 @@ Public Class RndvPrMtAu
 #Region "---------- Columns ----------"
 
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _PR
         End Get
@@ -125,11 +126,11 @@ Public Class RndvPrMtAu
     <EntityKey(5)>
     Public Property SEQ As Decimal
 
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     ''' <summary>
     ''' Protected setter: callers write through VALUE, which also keeps VALUE_COMPUTED_TEMP in
@@ -193,7 +194,7 @@ Public Class RndvPrMtAu
 
 #Region "---------- Navigation ----------"
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvPrMtAuLang As ICollection(Of RndvPrMtAuLang)
 
@@ -212,7 +213,7 @@ Public Class RndvPrMtAu
 
 #Region "Localization Field Property Accessor"
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language handler attached, the language-resolved value is returned.
             ' Without one, the plain main column is returned.
@@ -230,7 +231,7 @@ Public Class RndvPrMtAu
                 ' Single throws if the cache holds no "VALUE" entry for "RndvPrMtAu", or holds
                 ' more than one. Both names are plain strings, so renaming the class or the
                 ' property breaks this at run time.
-                Me.AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvPrMtAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+                Me.AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvPrMtAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 Me.VALUE_MAIN = value
             End If
@@ -337,7 +338,7 @@ Public Class RndvRpLabel
             If Me.AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cache holds exactly one "TEXT" entry for
                 ' "RndvRpLabel".
-                Me.AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvRpLabel").Single(Function(x) x.Name = "TEXT"), value, Me)
+                Me.AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvRpLabel").Single(Function(x) x.Name = "TEXT"), value, Me)
             Else
                 Me.TEXT_MAIN = value
             End If
@@ -442,7 +443,7 @@ Public Class RndvRpTp
             If Me.AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cache holds exactly one "DESCRIPTION" entry for
                 ' "RndvRpTp".
-                Me.AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvRpTp").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                Me.AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvRpTp").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If

@@ -13,6 +13,11 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvMtHs)),
  HistoryDetails(GetType(RndvMtAuHsDetails))>
 Public Class RndvMtAu
+    Implements IHasAuditableEntity
+    Implements IAuditable
+    Implements IHasLocalizableValue
+    Implements IHasParentLanguageEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
 #Enable Warning IDE1006 ' Naming Styles
     Inherits BaseEntity
     Implements IHasAuditableEntity,
@@ -63,7 +68,7 @@ Public Class RndvMtAu
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
     <IgnoreTrack>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With no language delegate, VALUE reads the main column. Once a delegate is set, it
             ' reads the last computed or assigned value instead, so a value set through the
@@ -148,7 +153,7 @@ Public Class RndvMtAu
     ''' Gets or sets the RndvMtAu ROOT_PARENT_ID (PK).
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _MT
         End Get
@@ -166,17 +171,17 @@ Public Class RndvMtAu
     ''' <summary>
     ''' Gets or sets the AU.
     ''' </summary>
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
     ''' <summary>
     ''' Gets or sets the AU_VERSION.
     ''' </summary>
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
     ''' <summary>
     ''' Gets or sets the AUSEQ.
     ''' </summary>
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
 
@@ -243,7 +248,7 @@ Public Class RndvMtAu
     ''' <summary>
     ''' Gets or sets the corresponding RndvAu entity for this RndvMtAu.
     ''' </summary>
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     ''' <summary>
     ''' Gets or sets the corresponding RndvMt entity for this RndvMtAu.

@@ -166,6 +166,7 @@ End Class
 ''' </summary>
 Public Class RndvSpIcHs
     Inherits BaseEntity
+    Implements RnD.Common.History.IAuditable
     Implements RnD.Common.IEntity
     Implements RnD.Common.History.IStandardAuditEntity
 
@@ -198,17 +199,17 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The User Name of who made the change.
 	''' </summary>
-    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhoDescription, RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
+    Public Property WHO_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHO_DESCRIPTION
 
     ''' <summary>
     ''' The change event identifier.
 	''' </summary>
-    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT, RnD.Common.History.IAuditable.WHAT
 
     ''' <summary>
     ''' The change event. User friendly description.
 	''' </summary>
-    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WhatDescription, RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION, RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' The Created Date of change - (UTC Time)
@@ -224,12 +225,12 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The Transaction Sequence.
 	''' </summary>
-    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
 
     ''' <summary>
     ''' The Event Log.
 	''' </summary>
-    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' The Audit trail detail.

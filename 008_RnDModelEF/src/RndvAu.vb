@@ -652,9 +652,9 @@ Imports RnD.Model.EF.Enums
 
        Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-       Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+       Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
 
-       Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+       Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
        ''' <summary>
        ''' The constructor sets this to True, so history is recorded unless a caller turns it off.

@@ -59,7 +59,7 @@ Partial Public Class RndvBomHeader
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata for RndvBomHeader holds exactly one
                 ' DESCRIPTION entry.
-                Me.UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvBomHeader").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvBomHeader").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If

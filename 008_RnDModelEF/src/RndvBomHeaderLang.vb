@@ -8,6 +8,7 @@ Imports Common = RnD.Common
 <Attributes.HistoryDetails(GetType(RndvBomHeaderHsDetails))>
 Public Class RndvBomHeaderLang
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements Common.Interfaces.ILanguageEntity
 
     <System.Xml.Serialization.XmlIgnore()>
@@ -25,7 +26,7 @@ Public Class RndvBomHeaderLang
     ''' Audit entries point at the BOM header. This is Nothing until RndvBomHeader is loaded or
     ''' assigned.
     ''' </summary>
-    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.ParentEntity, Common.Interfaces.ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements Common.Interfaces.ILanguageEntity.ParentEntity
         Get
             Return RndvBomHeader
         End Get
@@ -60,7 +61,7 @@ Public Class RndvBomHeaderLang
 
     <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property TR_SEQ As Decimal
     <System.Xml.Serialization.XmlIgnore()> <Attributes.AggregateAttribute> Public Property EV_SEQ As Decimal
-    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean Implements Common.Interfaces.IHasAuditableEntity.EnableHistory
+    <System.Xml.Serialization.XmlIgnore()> Public Property EnableHistory() As Boolean
     ''' <summary>
     ''' The constructor is declared after the properties but still runs on every construction, so
     ''' history tracking is on by default.

@@ -53,7 +53,7 @@ Public Class RndvCm
             ' attached, the value goes to the language instance for the "SHORT_DESC" metadata
             ' entry; without one, it goes to SHORT_DESC_MAIN. Single throws unless "RndvCm"
             ' has exactly one localizable property named "SHORT_DESC".
-            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCm").Single(Function(x) x.Name = "SHORT_DESC"), value, Me) Else SHORT_DESC_MAIN = value
+            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCm").Single(Function(x) x.Name = "SHORT_DESC"), value, Me) Else SHORT_DESC_MAIN = value
             ' SHORT_DESC_COMPUTED is updated on both paths, so the getter returns the new
             ' value at once when a delegate is attached.
             SHORT_DESC_COMPUTED = value
@@ -91,7 +91,7 @@ Public Class RndvCm
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' Works like SHORT_DESC: whitespace becomes Nothing, and Single needs exactly one
             ' "DESCRIPTION" entry for "RndvCm".
-            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCm").Single(Function(x) x.Name = "DESCRIPTION"), value, Me) Else DESCRIPTION_MAIN = value
+            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCm").Single(Function(x) x.Name = "DESCRIPTION"), value, Me) Else DESCRIPTION_MAIN = value
             DESCRIPTION_COMPUTED = value
         End Set
     End Property
@@ -228,7 +228,7 @@ Public Class RndvCm
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is on by default for every new instance.
@@ -313,7 +313,7 @@ Public Class RndvWdg
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' The metadata lookup uses the name "TITLE" under "RndvWdg". Renaming the property
             ' without changing the metadata makes Single throw.
-            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvWdg").Single(Function(x) x.Name = "TITLE"), value, Me) Else TITLE_MAIN = value
+            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvWdg").Single(Function(x) x.Name = "TITLE"), value, Me) Else TITLE_MAIN = value
             TITLE_COMPUTED = value
         End Set
     End Property
@@ -350,7 +350,7 @@ Public Class RndvWdg
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' Works like TITLE: whitespace becomes Nothing, and Single needs exactly one
             ' "DESCRIPTION" entry for "RndvWdg".
-            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvWdg").Single(Function(x) x.Name = "DESCRIPTION"), value, Me) Else DESCRIPTION_MAIN = value
+            If UpdateLanguageInstanceDelegate Is Nothing = False Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvWdg").Single(Function(x) x.Name = "DESCRIPTION"), value, Me) Else DESCRIPTION_MAIN = value
             DESCRIPTION_COMPUTED = value
         End Set
     End Property

@@ -190,7 +190,7 @@ Public Class RndvComp
 	End Property
 
 	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 	''' <summary>
 	''' History is enabled by default for every new instance.

@@ -10,6 +10,7 @@ Imports RnD.Common.History
 <HistoryDetails(GetType(RndvContactHsDetails))>
 Partial Public Class RndvContact
     Inherits BaseEntity
+    Implements ITransferableEntity
     Implements IEntityWithLifecycle
     Implements IAuditable
     Implements IHasAuditableEntity
@@ -163,8 +164,8 @@ Partial Public Class RndvContact
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>

@@ -25,7 +25,7 @@ Public Class RndvContactIc
                 ' Single throws unless the language metadata cache holds exactly one localizable
                 ' property with this name for "RndvContactIc", so renaming the property means
                 ' renaming its cache entry too.
-                UpdateLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvContactIc").Single(Function(x) x.Name = NameOf(IC_SHORT_DESC)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvContactIc").Single(Function(x) x.Name = NameOf(IC_SHORT_DESC)), value, Me)
             Else
                 IC_SHORT_DESC_MAIN = value
             End If
@@ -50,7 +50,7 @@ Public Class RndvContactIc
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named DESCRIPTION is
                 ' cached for "RndvContactIc".
-                UpdateLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvContactIc").Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvContactIc").Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If

@@ -83,7 +83,7 @@ Partial Public Class RndvCy
         ' Single throws unless the metadata cache lists exactly one localizable property named
         ' "SHORT_DESC" for "RndvCy". Renaming this property or the class without updating those
         ' names breaks the setter at runtime.
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "SHORT_DESC"), Value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "SHORT_DESC"), Value, Me)
       Else
         SHORT_DESC_MAIN = Value
       End If
@@ -112,7 +112,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
       Else
         DESCRIPTION_MAIN = value
       End If
@@ -139,7 +139,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE1"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE1"), value, Me)
       Else
         VALID_SQC_RULE1_MAIN = value
       End If
@@ -161,7 +161,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE2"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE2"), value, Me)
       Else
         VALID_SQC_RULE2_MAIN = value
       End If
@@ -183,7 +183,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE3"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE3"), value, Me)
       Else
         VALID_SQC_RULE3_MAIN = value
       End If
@@ -205,7 +205,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE4"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE4"), value, Me)
       Else
         VALID_SQC_RULE4_MAIN = value
       End If
@@ -227,7 +227,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE5"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE5"), value, Me)
       Else
         VALID_SQC_RULE5_MAIN = value
       End If
@@ -249,7 +249,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE6"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE6"), value, Me)
       Else
         VALID_SQC_RULE6_MAIN = value
       End If
@@ -271,7 +271,7 @@ Partial Public Class RndvCy
         value = Nothing
       End If
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE7"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCy").Single(Function(x) x.Name = "VALID_SQC_RULE7"), value, Me)
       Else
         VALID_SQC_RULE7_MAIN = value
       End If
@@ -745,8 +745,8 @@ Partial Public Class RndvCy
   End Property
 
   Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-  Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-  Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+  Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
   Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
   ''' <summary>
   ''' The entity audits itself; no separate auditable object is involved.

@@ -62,7 +62,7 @@ Partial Public Class RndvEnAu
                 If UpdateLanguageInstanceDelegate IsNot Nothing Then
                     ' Single throws unless the cached localizable properties for RndvEnAu hold
                     ' exactly one property named VALUE.
-                    UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvEnAu)).Single(Function(x) x.Name = "VALUE"), value, Me)
+                    UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvEnAu)).Single(Function(x) x.Name = "VALUE"), value, Me)
                 Else
                     VALUE_MAIN = value
                 End If

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvEnIcAuHsDetails))>
 Public Class RndvEnIcAuLang
  Inherits BaseEntity
+ Implements IHasAuditableEntity
  Implements ILanguageEntityHasValue
  Implements IAuditable
 
@@ -24,7 +25,7 @@ Public Class RndvEnIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvEnIcAu
   End Get

@@ -13,6 +13,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvEnIiPsAuHsDetails))>
 Partial Public Class RndvEnIiPsAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements IEventRules, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
 

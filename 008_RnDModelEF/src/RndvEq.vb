@@ -545,7 +545,7 @@ Public Class RndvEq
     ''' Gets or Sets the Transfer Sequence
     ''' </summary>
     ''' <remarks>Complies with IHasSequence</remarks>
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 

@@ -47,7 +47,7 @@ Partial Public Class RndvEqAu
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named VALUE is registered
                 ' for this entity.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEqAu)).Single(Function(x) x.Name = NameOf(RndvEqAu.VALUE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEqAu)).Single(Function(x) x.Name = NameOf(RndvEqAu.VALUE)), value, Me)
             Else
                 VALUE_MAIN = value
             End If

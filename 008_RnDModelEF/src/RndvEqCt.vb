@@ -42,7 +42,7 @@ Partial Public Class RndvEqCt
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named VALUE_S is
                 ' registered for this entity.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEqCt)).Single(Function(x) x.Name = NameOf(RndvEqCt.VALUE_S)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEqCt)).Single(Function(x) x.Name = NameOf(RndvEqCt.VALUE_S)), value, Me)
             Else
 
                 VALUE_S_MAIN = value

@@ -93,7 +93,7 @@ Public Class RndvEt
                 ' Single throws if the language metadata for this entity has no entry, or more
                 ' than one entry, named SHORT_DESC. The value goes to the language instance only,
                 ' and MAIN is left unchanged.
-                AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEt)).Single(Function(x) x.Name = NameOf(SHORT_DESC)),
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEt)).Single(Function(x) x.Name = NameOf(SHORT_DESC)),
                                                value,
                                                Me)
             Else
@@ -124,7 +124,7 @@ Public Class RndvEt
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property is named DESCRIPTION. MAIN
                 ' is not touched when the delegate handles the value.
-                AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEt)).Single(Function(x) x.Name = NameOf(DESCRIPTION)),
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvEt)).Single(Function(x) x.Name = NameOf(DESCRIPTION)),
                                                value,
                                                Me)
             Else

@@ -11,6 +11,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvEtAuHsDetails))>
 Public Class RndvEtAu
     Inherits BaseEntity
+    Implements Common.History.IAuditable
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
     Private _ET As Decimal
@@ -116,7 +117,7 @@ Public Class RndvEtAu
         End Set
     End Property
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -132,9 +133,9 @@ Public Class RndvEtAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded by default, and each instance can switch it off.
     ''' </summary>
@@ -163,6 +164,7 @@ End Class
 <HistoryDetails(GetType(RndvSchtAuHsDetails))>
 Public Class RndvSchtAu
     Inherits BaseEntity
+    Implements Common.History.IAuditable
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
     Private _SCHT As Decimal
@@ -259,7 +261,7 @@ Public Class RndvSchtAu
         End Set
     End Property
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -272,9 +274,9 @@ Public Class RndvSchtAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements Common.History.IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity

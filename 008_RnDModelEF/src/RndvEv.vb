@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvEv
     Inherits BaseEntity
+    Implements IAuditable
     Implements IEntity, IHasSequence
 
     ''' <summary>

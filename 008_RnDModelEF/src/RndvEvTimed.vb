@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvEvTimed
     Inherits BaseEntity
+    Implements IAuditable
     Implements IEntity, IHasSequence
 
     <EntityKey(1)>

@@ -11,6 +11,7 @@ Imports RnD.Common.MetaData
 <HistoryTable(GetType(RndvFmLyDetailsHs)), HistoryDetails(GetType(RndvFmLyDetailsHsDetails))>
 Partial Public Class RndvFmLyDetails
     Inherits BaseEntity
+    Implements IHasAuditableEntity
 
 
     Implements IEventRules
@@ -48,7 +49,7 @@ Partial Public Class RndvFmLyDetails
                 ' Single throws unless the cache holds exactly one "DISP_TITLE" entry for
                 ' "RndvFmLyDetails". Renaming the class or the property breaks this lookup at
                 ' run time.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvFmLyDetails").Single(Function(x) x.Name = "DISP_TITLE"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvFmLyDetails").Single(Function(x) x.Name = "DISP_TITLE"), value, Me)
             Else
                 DISP_TITLE_MAIN = value
             End If
@@ -499,7 +500,7 @@ Partial Public Class RndvFmLyDetails
 
     Public Property EV_SEQ() As Decimal
 
-    Public Property EnableHistory() As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory() As Boolean
     ''' <summary>
     ''' The entity is its own auditable object; no separate wrapper is created.
     ''' </summary>

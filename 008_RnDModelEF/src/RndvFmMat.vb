@@ -161,13 +161,13 @@ Public Class RndvFmMat
 #Region "Virtual attributes"
 	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-	Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 	''' <summary>
 	''' History is on by default for each instance and stays on unless a caller sets this to False.
 	''' </summary>
-	Public Property EnableHistory As Boolean = True Implements IHasSequence.EnableHistory
+	Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
 	''' <summary>

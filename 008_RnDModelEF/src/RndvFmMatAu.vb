@@ -9,6 +9,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvFmMatAuHs)), HistoryDetails(GetType(RndvFmMatAuHsDetails)), HistoryKeyMapping(GetType(RndvFmMat), "UNIQUE_ID", "MAT")>
 Partial Public Class RndvFmMatAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
 
     Implements IEventRules
 
@@ -106,7 +107,7 @@ Partial Public Class RndvFmMatAu
 
     Public Property EV_SEQ() As Decimal
 
-    Public Property EnableHistory() As Boolean Implements IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory() As Boolean
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

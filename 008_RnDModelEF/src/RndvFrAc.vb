@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvFrHs))>
 Public Class RndvFrAc
 Inherits BaseEntity
+    Implements IStandardAuditEntity
 Implements IEntity, IAuditable, IHasAuditableEntity, IAccessRightEntity
 
 #Region " Properties "
@@ -67,8 +68,8 @@ End Set
 End Property
 
 Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
-Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ, IAuditEntity.TR_SEQ
+Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ, IAuditEntity.EV_SEQ
 
 Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -13,6 +13,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvFrHsDetails))>
 Public Class RndvFrLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntity, IAuditable
 
     Public Sub New()

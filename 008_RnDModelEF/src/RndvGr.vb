@@ -378,7 +378,7 @@ Public Class RndvGr : Inherits BaseEntity
                 ' Single throws if the localizable metadata for RndvGr has no entry named
                 ' SHORT_DESC or more than one, so the name here must match the metadata
                 ' exactly.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvGr)).Single(
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvGr)).Single(
                     Function(x) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
@@ -407,7 +407,7 @@ Public Class RndvGr : Inherits BaseEntity
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata has exactly one localizable property named
                 ' DESCRIPTION.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvGr)).Single(
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvGr)).Single(
                     Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value

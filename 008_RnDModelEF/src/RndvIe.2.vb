@@ -686,7 +686,7 @@ Public Class RndvIe
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
 
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
     ''' <summary>

@@ -514,9 +514,9 @@ Partial Public Class RndvIp
 
   Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-  Public Property TR_SEQ As Decimal Implements RnD.Common.Interfaces.IHasSequence.TR_SEQ
+  Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
 
-  Public Property EV_SEQ As Decimal Implements RnD.Common.Interfaces.IHasSequence.EV_SEQ
+  Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
   Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
 

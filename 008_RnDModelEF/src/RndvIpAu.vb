@@ -10,6 +10,7 @@ Imports RnD.Common.ValueComputing
 <Model.EF.Attributes.HistoryTable(GetType(RndvIpHs)), Model.EF.Attributes.HistoryDetails(GetType(RndvIpAuHsDetails))>
 Partial Public Class RndvIpAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IFilterableEntity, Common.Interfaces.IHasLocalizableValue, IHasParentLanguageEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
     Sub New()
@@ -70,7 +71,7 @@ Partial Public Class RndvIpAu
             ' With a delegate, the write is routed to the language instance for the VALUE
             ' property; Single throws if that name is not registered exactly once.
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate(
+                AddLanguageInstanceDelegate.Invoke(
                     LanguageMetadataCache.LocalizableProperties("RndvIpAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
@@ -108,7 +109,7 @@ Partial Public Class RndvIpAu
     ''' order.
     ''' </summary>
     <Model.EF.Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _IP
         End Get
@@ -129,14 +130,14 @@ Partial Public Class RndvIpAu
     End Property
 
     <Model.EF.Attributes.EntityKey(5)>
-    Public Property AU As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
 
 
     <Model.EF.Attributes.EntityKey(4)>
-    Public Property AU_VERSION As Decimal
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
     <Model.EF.Attributes.EntityKey(3)>
-    Public Property AUSEQ As Decimal
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
     ''' <summary>
@@ -198,7 +199,7 @@ Partial Public Class RndvIpAu
 
 
 	Public Overridable Property RndvIp As RndvIp
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property RndvIpAuLang As ICollection(Of RndvIpAuLang)
  
     Public Overrides Function ToString() As String

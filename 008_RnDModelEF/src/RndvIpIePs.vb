@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <Attributes.HistoryDetails(GetType(RndvIpIePsHsDetails))>
 Partial Public Class RndvIpIePs
     Inherits BaseEntity
+    Implements Common.History.IAuditable
     Implements IHasLanguageEntity
     Implements IHasAuditableEntity
     ''' <summary>
@@ -149,7 +150,7 @@ Partial Public Class RndvIpIePs
     Public Property ORDER_NUMBER As Nullable(Of Decimal)
     Public Property VALUE_S As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Set(value As String)
             ' Once WHAT holds the REMOVED description, later sets are ignored, so a removed row
             ' cannot be given another state through this property.
@@ -161,9 +162,9 @@ Partial Public Class RndvIpIePs
             Return Me.mWHAT
         End Get
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     ''' <summary>
     ''' History is on by default for every new instance.

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <Attributes.HistoryDetails(GetType(RndvIpIePsAuHsDetails))>
 Partial Public Class RndvIpIePsAu
     Inherits BaseEntity
+    Implements Common.History.IAuditable
     Implements IHasLanguageEntity
     Implements IHasLocalizableValue
     Implements IAttributeEntity
@@ -143,7 +144,7 @@ Partial Public Class RndvIpIePsAu
     End Property
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Set(value As String)
             ' Once WHAT holds the REMOVED description, later sets are ignored, so a removed row
             ' cannot be given another state through this property.
@@ -155,9 +156,9 @@ Partial Public Class RndvIpIePsAu
             Return Me.mWHAT
         End Get
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
     Public Overridable Property RndvAu As RndvAu
 

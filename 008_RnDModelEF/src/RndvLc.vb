@@ -58,7 +58,7 @@ Public Class RndvLc
                 ' Single throws unless exactly one localizable property of RndvLc is named "NAME",
                 ' so renaming or duplicating that property breaks every localized set.
                 Dim langCollection As List(Of System.Reflection.PropertyInfo) = Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvLc")
-                UpdateLanguageInstanceDelegate(langCollection.Single(Function(x) x.Name = "NAME"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(langCollection.Single(Function(x) x.Name = "NAME"), value, Me)
             End If
             ' Always written, in both modes, so a read right after a set returns the new value
             ' even while a delegate is attached.
@@ -81,7 +81,7 @@ Public Class RndvLc
             Else
                 Dim langCollection As List(Of System.Reflection.PropertyInfo) = Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvLc")
                 ' Single throws unless exactly one localizable property is named "DESCRIPTION".
-                UpdateLanguageInstanceDelegate(langCollection.Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(langCollection.Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             End If
             DESCRIPTION_COMPUTED = value
         End Set
@@ -320,7 +320,7 @@ Public Class RndvLc
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements RndCommon.Interfaces.IHasSequence.WHAT
+    Public Property WHAT As String Implements RndCommon.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -333,9 +333,9 @@ Public Class RndvLc
             mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements RndCommon.Interfaces.IHasSequence.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements RndCommon.Interfaces.IHasSequence.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements RndCommon.Interfaces.IHasSequence.EV_SEQ
+    Public Property WHAT_DESCRIPTION As String Implements RndCommon.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements RndCommon.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements RndCommon.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless a caller turns this off for this instance.
     ''' </summary>

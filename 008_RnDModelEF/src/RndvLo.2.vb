@@ -10,6 +10,7 @@ Imports RnD.Common.Enums
 <HistoryDetails(GetType(RndvLoHsDetails))>
 Public Class RndvLo
     Inherits BaseEntity
+    Implements IAuditable
     Implements IHasLanguageEntity, IEntityWithLifecycle, IStatusChangingEntity, ITransferableEntityWithoutVersioning, IHasDescriptions, IHasSequence, IHasAuditableEntity, IDeactivatableEntity, IEntityWithEffectiveDates, IAssignableToWorkspace
 
     ''' <summary>
@@ -304,7 +305,7 @@ Public Class RndvLo
     ''' <exclude></exclude>
     Private Property mWHAT As String
     ''' <exclude></exclude>
-    Public Property WHAT As String Implements IHasSequence.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -319,11 +320,11 @@ Public Class RndvLo
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasSequence.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     ''' <remarks>Defined as NUMBER (14) in RnD</remarks>
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     ''' <remarks>Defined as NUMBER (14) in RnD</remarks>
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 #Region "Navigation properties"
 

@@ -44,7 +44,7 @@ Public Class RndvLp
             ' SHORT_DESC_MAIN stays as it was. Single throws unless the metadata cache holds
             ' exactly one SHORT_DESC entry for RndvLp.
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvLp").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvLp").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If

@@ -34,7 +34,7 @@ Public Class RndvLu
                 value = Nothing
             End If
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvLu").Single(Function(x As PropertyInfo) x.Name = "STRING_VAL"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvLu").Single(Function(x As PropertyInfo) x.Name = "STRING_VAL"), value, Me)
             Else
                 STRING_VAL_MAIN = value
             End If

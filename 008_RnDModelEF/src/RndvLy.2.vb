@@ -67,7 +67,7 @@ Public Class RndvLy
             ' unchanged. Single throws unless the metadata cache has exactly one SHORT_DESC
             ' entry for RndvLy.
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvLy").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvLy").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If

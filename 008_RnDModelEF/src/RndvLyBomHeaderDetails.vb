@@ -52,7 +52,7 @@ Public Class RndvLyBomHeaderDetails
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cache holds exactly one DISP_TITLE entry under this
                 ' class name. The value passed may be Nothing after the blank check above.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvLyBomHeaderDetails)).Single(Function(x) x.Name = NameOf(DISP_TITLE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvLyBomHeaderDetails)).Single(Function(x) x.Name = NameOf(DISP_TITLE)), value, Me)
             Else
                 DISP_TITLE_MAIN = value
             End If

@@ -51,7 +51,7 @@ Public Class RndvLyDetails
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws if the cache has no DISP_TITLE entry, or more than one, under
                 ' this class name. The value may be Nothing after the blank check.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties(NameOf(RndvLyDetails)).Single(Function(x) x.Name = NameOf(DISP_TITLE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvLyDetails)).Single(Function(x) x.Name = NameOf(DISP_TITLE)), value, Me)
             Else
                 DISP_TITLE_MAIN = value
             End If

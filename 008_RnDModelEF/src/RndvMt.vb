@@ -91,7 +91,7 @@ Partial Public Class RndvMt
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the localization metadata for RndvMt has exactly one entry
                 ' named SHORT_DESC.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvMt").
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvMt").
                     Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
@@ -115,7 +115,7 @@ Partial Public Class RndvMt
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata has exactly one DESCRIPTION entry. Otherwise
                 ' this follows the same routing as SHORT_DESC.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvMt").
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvMt").
                     Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
@@ -362,10 +362,10 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     ''' The sequence counters are marked non-trackable in metadata.
     ''' </summary>
     <MetaData(bTrackable:=False)>
-    Public Property [TR_SEQ] As Decimal Implements IHasSequence.TR_SEQ
+    Public Property [TR_SEQ] As Decimal Implements IAuditable.TR_SEQ
 
     <MetaData(bTrackable:=False)>
-    Public Property [EV_SEQ] As Decimal Implements IHasSequence.EV_SEQ
+    Public Property [EV_SEQ] As Decimal Implements IAuditable.EV_SEQ
     Public Property [EnableHistory] As Boolean Implements IAuditable.EnableHistory
     ReadOnly Property [AuditableEntity] As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

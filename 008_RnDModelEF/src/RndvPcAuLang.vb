@@ -3,6 +3,7 @@ Imports RnD.Common.History
 
 Public Class RndvPcAuLang
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements ILanguageEntityHasValue
 
     Public Sub New()

@@ -7,6 +7,7 @@ Imports RnD.Common.History
 ''' </summary>
 Public Class RndvPlIiLang
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements ILanguageEntityHasValue
 
     Public Sub New()

@@ -79,7 +79,7 @@ Partial Public Class RndvPlt
    If UpdateLanguageInstanceDelegate IsNot Nothing Then
     ' Single throws if the localizable metadata for "RndvPlt" has no SHORT_DESC entry, or more
     ' than one.
-    UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvPlt").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
+    UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvPlt").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
    Else
     Me.SHORT_DESC_MAIN = value
    End If
@@ -100,7 +100,7 @@ Partial Public Class RndvPlt
    ' "DESCRIPTION" metadata entry, and COMPUTED always mirrors the last write.
    If String.IsNullOrWhiteSpace(value) Then value = Nothing
    If UpdateLanguageInstanceDelegate IsNot Nothing Then
-    UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvPlt").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+    UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvPlt").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
    Else
     Me.DESCRIPTION_MAIN = value
    End If
@@ -428,7 +428,7 @@ Partial Public Class RndvPlt
 
  Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
- Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+ Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
  Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 

@@ -12,6 +12,7 @@ Imports RnD.Common.AssignmentFrequency
 <HistoryDetails(GetType(RndvPltIpHsDetails))>
 Public Class RndvPltIp
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements IHasLanguageEntity, IConfigurationalAssociationEntityWithVersioning, IEntityWithAttributes, IAuditable, IHasAssignmentFrequency
 
     ''' <summary>
@@ -272,6 +273,7 @@ End Class
 <HistoryDetails(GetType(RndvPltIpAuHsDetails))>
 Public Class RndvPltIpAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements IAttributeEntity, IHasLocalizableValue, IAuditable
 
     Public Sub New()

@@ -14,6 +14,7 @@ Imports RnD.Common.History
 <HistoryTable(GetType(RndvPpHs)), HistoryDetails(GetType(RndvPpAuHsDetails))>
 Public Class RndvPpAu
   Inherits BaseEntity
+  Implements IHasInternalAttributeEntity(Of RndvAu)
   Implements IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IConfigurationalEntityWithContext
 
   Public Sub New()
@@ -66,7 +67,7 @@ Public Class RndvPpAu
   ''' </summary>
   Private Property VALUE_COMPUTED_TEMP As String
 
-  Public Overloads Property VALUE As String Implements IHasLocalizableValue.VALUE
+  Public Overloads Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       ' With a language delegate attached, reads return the language-specific value instead of
       ' VALUE_MAIN.
@@ -139,7 +140,7 @@ Public Class RndvPpAu
   ''' Key order 1 then 2 (ROOT_PARENT_ID, VERSION). The value is stored in _PP.
   ''' </summary>
   <EntityKey(1)>
-  Public Property ROOT_PARENT_ID As Decimal
+  Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     Get
       Return _PP
     End Get
@@ -158,9 +159,9 @@ Public Class RndvPpAu
   Public Property CONTEXT_KEY4 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY4
   Public Property CONTEXT_KEY5 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY5
 
-  Public Property AU As Decimal
-  Public Property AU_VERSION As Decimal
-  Public Property AUSEQ As Decimal
+  Public Property AU As Decimal Implements IAttributeEntityBase.AU
+  Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+  Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
   <Obsolete>
   Public Property VALUE_COMPUTED As String
@@ -218,7 +219,7 @@ Public Class RndvPpAu
 
   Public Overridable Property RndvPp As RndvPp
 
-  Public Overridable Property RndvAu As RndvAu
+  Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
   Public Overridable Property RndvPpAuLang As ICollection(Of RndvPpAuLang)
 
@@ -235,6 +236,7 @@ End Class
 <HistoryTable(GetType(RndvPpHs)), HistoryDetails(GetType(RndvPpPrAuHsDetails))>
 Public Class RndvPpPrAu
   Inherits BaseEntity
+  Implements IHasInternalAttributeEntity(Of RndvAu)
   Implements IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IConfigurationalEntityWithContext
 
   Public Sub New()
@@ -280,7 +282,7 @@ Public Class RndvPpPrAu
   ''' </summary>
   Private Property VALUE_COMPUTED_TEMP As String
 
-  Public Overloads Property VALUE As String Implements IHasLocalizableValue.VALUE
+  Public Overloads Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
     Get
       If (UpdateLanguageInstanceDelegate IsNot Nothing) Then
         Return VALUE_COMPUTED_TEMP
@@ -345,7 +347,7 @@ Public Class RndvPpPrAu
 
   End Sub
   <EntityKey(1)>
-  Public Property ROOT_PARENT_ID As Decimal
+  Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     Get
       Return _PP
     End Get
@@ -378,9 +380,9 @@ Public Class RndvPpPrAu
   <EntityKey(11)>
   Public Property SEQ As Decimal
 
-  Public Property AU As Decimal
-  Public Property AU_VERSION As Decimal
-  Public Property AUSEQ As Decimal
+  Public Property AU As Decimal Implements IAttributeEntityBase.AU
+  Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+  Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
   <Obsolete>
   Public Property VALUE_COMPUTED As String
@@ -434,7 +436,7 @@ Public Class RndvPpPrAu
 
   Public Overridable Property RndvPr As RndvPr
 
-  Public Overridable Property RndvAu As RndvAu
+  Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
   Public Overridable Property RndvPpPrAuLang As ICollection(Of RndvPpPrAuLang)
 

@@ -896,7 +896,7 @@ Public Class RndvPr
     ''' </summary>
     Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 

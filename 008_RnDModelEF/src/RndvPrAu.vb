@@ -16,6 +16,9 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RnD.Model.EF.RndvPrAuHsDetails))>
 Public Class RndvPrAu
     Inherits BaseEntity
+    Implements IHasLanguageEntity
+    Implements IEntityWithFormat
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IFilterableEntity
     Implements IHasLocalizableValue(Of RndvPrAuLang, String)
     Implements IHasParentLanguageEntity(Of RndvPrAuLang, RndvAuLang)
@@ -66,7 +69,7 @@ Public Class RndvPrAu
     ''' value written or computed.
     ''' </summary>
     <NotMapped()>
-    Public Overloads Property VALUE As String
+    Public Overloads Property VALUE As String Implements IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -105,7 +108,7 @@ Public Class RndvPrAu
     <IgnoreSerialization()>
     Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend Overrides ReadOnly Property LanguageView As ICollection(Of ILanguageEntity)
+    Friend Overrides ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list; adding to it does not change RndvPrAuLang.
             Return Me.RndvPrAuLang.Cast(Of ILanguageEntity)().ToList()
@@ -126,7 +129,7 @@ Public Class RndvPrAu
     ''' changes which product this row links to.
     ''' </summary>
     <EntityKey(1)>
-    Public Overloads Property ROOT_PARENT_ID As Decimal
+    Public Overloads Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return Me._PR
         End Get
@@ -158,17 +161,17 @@ Public Class RndvPrAu
     '''<summary>
     ''' AU -> foreignly aus Basisklasse
     ''' </summary>
-    Public Overloads Property AU As Decimal
+    Public Overloads Property AU As Decimal Implements IAttributeEntityBase.AU
 
     '''<summary>
     ''' AU_VERSION -> foreignly aus Basisklasse
     ''' </summary>
-    Public Overloads Property AU_VERSION As Decimal
+    Public Overloads Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
 
     '''<summary>
     ''' also foreignly aus Basisklasse
     ''' </summary>
-    Public Overloads Property AUSEQ As Decimal
+    Public Overloads Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     Private _VALUE_COMPUTED As String
 
@@ -258,7 +261,7 @@ Public Class RndvPrAu
     ''' Parent Child Navigation Property: PARENTS
     ''' </summary>
     <ForeignKey("_AU, AU_VERSION")>
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     '''<summary>
     ''' State-View Self Collection (per Entity-Type; can not be separated via Languages); 

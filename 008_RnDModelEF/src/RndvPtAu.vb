@@ -7,6 +7,7 @@ Imports RnD.Common.History
 <HistoryTable(GetType(RndvPtHs))>
 Partial Public Class RndvPtAu
     Inherits BaseEntity
+    Implements ITransferableEntity
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity
@@ -62,8 +63,8 @@ Partial Public Class RndvPtAu
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements ITransferableEntity.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements ITransferableEntity.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ''' <summary>

@@ -64,7 +64,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cached localizable properties of RndvRScMe contain
                 ' exactly one entry named DESCRIPTION.
-                Me.AddLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
+                Me.AddLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If
@@ -96,7 +96,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cached localizable properties of RndvRScMe contain
                 ' exactly one entry named VALUE_S.
-                Me.AddLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(VALUE_S)), value, Me)
+                Me.AddLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvRScMe)).Single(Function(x) x.Name = NameOf(VALUE_S)), value, Me)
             Else
                 Me.VALUE_S_MAIN = value
             End If

@@ -55,7 +55,7 @@ Partial Class RndvRScMeCell
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named "DSP_TITLE" is
                 ' registered.
-                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
             Else
                 DSP_TITLE_MAIN = value
             End If
@@ -81,7 +81,7 @@ Partial Class RndvRScMeCell
                 value = Nothing
             End If
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvRScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If

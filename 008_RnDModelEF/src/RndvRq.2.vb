@@ -524,9 +524,9 @@ Public Class RndvRq
 
 	Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-	Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+	Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
-	Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+	Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 	''' <summary>
 	''' History is recorded by default. Set this to False to suppress it for this instance.

@@ -6,6 +6,8 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRqAuHsDetails))>
 Partial Public Class RndvRqAu
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
+    Implements Common.History.IAuditable
     Implements Common.Interfaces.IEntityWithComment
     Implements Common.Interfaces.IEventRules
     Implements Common.Interfaces.IFilterableEntity
@@ -141,7 +143,7 @@ Partial Public Class RndvRqAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -154,9 +156,9 @@ Partial Public Class RndvRqAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless this is switched off.
     ''' </summary>

@@ -10,6 +10,8 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvRqIcHs)), HistoryDetails(GetType(RndvRqIiPpsgCellHsDetails))> _
 Public Class RndvRqIiPpsgCell
     Inherits BaseEntity
+    Implements RnD.Common.Interfaces.IHasAuditableEntity
+    Implements RnD.Common.History.IAuditable
     Implements RnD.Common.Interfaces.IEventRules, RnD.Common.Interfaces.IHasLocalizableValue
     Implements RnD.Common.Interfaces.IPPSGCellEntityWithAttributes, RnD.Common.Interfaces.IHasPpsgInfoFieldParent
 
@@ -88,7 +90,7 @@ Public Class RndvRqIiPpsgCell
             ' VALUE_S_MAIN is left unchanged. Single throws unless the metadata holds exactly
             ' one localizable property named VALUE_S for this entity.
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties.Item("RndvRqIiPpsgCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties.Item("RndvRqIiPpsgCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If
@@ -181,7 +183,7 @@ Public Class RndvRqIiPpsgCell
     Public Property VALUE As Double? Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
     Public Property COL_TP As String
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -193,9 +195,9 @@ Public Class RndvRqIiPpsgCell
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ() As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 #Region "IAuditable implementation"
     Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity
@@ -222,6 +224,8 @@ End Class
 <HistoryTable(GetType(RndvRqIcHs)), HistoryDetails(GetType(RndvRqIiPpsgRowHsDetails))> _
 Public Class RndvRqIiPpsgRow
     Inherits BaseEntity
+    Implements RnD.Common.Interfaces.IHasAuditableEntity
+    Implements RnD.Common.History.IAuditable
     Implements RnD.Common.Interfaces.IEventRules
     Implements RnD.Common.Interfaces.IHasLanguageEntity, RnD.Common.Interfaces.IHasDescriptions
     Implements RnD.Common.Interfaces.IHasPpsgInfoFieldParent
@@ -378,7 +382,7 @@ Public Class RndvRqIiPpsgRow
 #End Region
     Public Property ORDER_NUMBER As Decimal?
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -390,9 +394,9 @@ Public Class RndvRqIiPpsgRow
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ() As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ() As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 #Region "IAuditable implementation"
     Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity

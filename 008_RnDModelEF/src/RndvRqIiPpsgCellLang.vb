@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvRqIiPpsgCellLang
  Inherits BaseEntity
+ Implements IHasAuditableEntity
  Implements ILanguageEntityHasValue
 
  ''' <summary>
@@ -22,7 +23,7 @@ Public Class RndvRqIiPpsgCellLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvRqIiPpsgCell
   End Get

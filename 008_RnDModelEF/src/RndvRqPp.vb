@@ -39,7 +39,7 @@ Public Partial Class RndvRqPp : Inherits BaseEntity : Implements IHasLanguageEnt
                 ' Single throws unless the metadata cache lists exactly one PP_SHORT_DESC
                 ' entry for RndvRqPp.
                 Dim lProp = LanguageMetadataCache.LocalizableProperties("RndvRqPp").Single(Function(x) x.Name = "PP_SHORT_DESC")
-                CType(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate(lProp, value, Me)
+                CType(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(lProp, value, Me)
             Else
                 Me.PP_SHORT_DESC_MAIN = value
             End If

@@ -55,7 +55,7 @@ Partial Public Class RndvRt
             ' main column. Single throws unless the metadata for "RndvRt" lists exactly one
             ' property named SHORT_DESC.
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvRt").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvRt").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If
@@ -79,7 +79,7 @@ Partial Public Class RndvRt
             ' metadata must contain exactly one entry named DESCRIPTION, or Single throws.
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvRt").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvRt").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If

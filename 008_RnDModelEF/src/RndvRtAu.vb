@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRtAuHsDetails))>
 Partial Public Class RndvRtAu
     Inherits BaseEntity
+	Implements IHasInternalAttributeEntity(Of RndvAu)
 	Implements IFilterableEntity, IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
 
 	''' <summary>
@@ -69,7 +70,7 @@ Partial Public Class RndvRtAu
     ''' Name of Friendly Unique Value
     ''' </summary>
     '''<remarks>Mapped with AU.LV.VALUE</remarks>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads return the last value set or loaded, not
             ' VALUE_MAIN.
@@ -140,12 +141,12 @@ Partial Public Class RndvRtAu
 	''' The composite key is ordered ROOT_PARENT_ID first, then VERSION.
 	''' </summary>
 	<EntityKey(1)>
-Public Property ROOT_PARENT_ID As Decimal
+Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 	<EntityKey(2)>
 Public Property [VERSION] As Decimal
-	Public Property AU As Decimal
-	Public Property AU_VERSION As Decimal
-	Public Property AUSEQ As Decimal
+	Public Property AU As Decimal Implements IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 
 
@@ -199,7 +200,7 @@ Public Property [VERSION] As Decimal
 		End Get
 	End Property
 
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property RndvRt As RndvRt
 	Public Overridable Property RndvRtAuLang As ICollection(Of RndvRtAuLang)
 

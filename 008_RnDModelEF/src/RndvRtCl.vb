@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRtClHsDetails))>
 Partial Public Class RndvRtCl
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ITransferableEntity
     Implements IAssignableToWorkspace
     Implements IHasLanguageEntity
@@ -161,7 +162,7 @@ Partial Public Class RndvRtCl
 
     Private Property mWHAT As String
 
-    Public Overloads Property WHAT As String Implements IHasAuditableEntity.WHAT
+    Public Overloads Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -174,14 +175,14 @@ Partial Public Class RndvRtCl
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IHasAuditableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ As [Decimal]
 
     Public Overloads Property EV_SEQ As [Decimal]
     ''' <summary>
     ''' History logging is on unless a caller turns it off.
     ''' </summary>
-    Public Overloads Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Overloads Property EnableHistory As Boolean = True
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -10,6 +10,8 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRtStAuHsDetails))>
 Partial Public Class RndvRtStAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasLocalizableValue
     Implements IHasParentLanguageEntity
 
@@ -49,7 +51,7 @@ Partial Public Class RndvRtStAu
     ''' </summary>
     Private Property VALUE_COMPUTED_TEMP As String = VALUE_COMPUTED
 
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a language delegate attached, reads and writes go through the computed value.
             ' Otherwise they use VALUE_MAIN directly.
@@ -122,7 +124,7 @@ Partial Public Class RndvRtStAu
     ''' Composite key order: ROOT_PARENT_ID, VERSION, ST, SEQ. ST_VERSION is not part of it.
     ''' </summary>
     <EntityKey(1)> _
-    Public Property ROOT_PARENT_ID As [Decimal]
+    Public Property ROOT_PARENT_ID As [Decimal] Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _RT
         End Get
@@ -159,9 +161,9 @@ Partial Public Class RndvRtStAu
             _SEQ = value
         End Set
     End Property
-    Public Property AU As [Decimal]
-    Public Property AU_VERSION As [Decimal]
-    Public Property AUSEQ As [Decimal]
+    Public Property AU As [Decimal] Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As [Decimal] Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As [Decimal] Implements IAttributeEntityWithoutRootId.AUSEQ
     <Obsolete>
     Public Property VALUE_COMPUTED As [String]
         Protected Set(value As [String])
@@ -186,7 +188,7 @@ Partial Public Class RndvRtStAu
 
     Private Property mWHAT As String
 
-    Public Overloads Property WHAT As String Implements IHasAuditableEntity.WHAT
+    Public Overloads Property WHAT As String
         Get
             Return mWHAT
         End Get
@@ -199,11 +201,11 @@ Partial Public Class RndvRtStAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements IHasAuditableEntity.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String
     Public Property TR_SEQ As [Decimal]
 
     Public Overloads Property EV_SEQ As [Decimal]
-    Public Overloads Property EnableHistory As Boolean = True Implements IHasAuditableEntity.EnableHistory
+    Public Overloads Property EnableHistory As Boolean = True
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
@@ -214,7 +216,7 @@ Partial Public Class RndvRtStAu
 #End Region
 
 #Region "Navigation Properties"
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvSt As RndvSt
     Public Overridable Property RndvRt As RndvRt
 

@@ -9,6 +9,11 @@ Imports RnD.Model.EF.Enums
 ''' </summary>
 <HistoryTable(GetType(RndvScHs))>
 Public Class RndvScAc
+    Implements IHasAuditableEntity
+    Implements IAccessRightEntity
+    Implements IAuditable
+    Implements IAuditEntity
+    Implements IEntityWithAttributes
 
     Inherits BaseEntity
     Implements IEntity
@@ -63,7 +68,7 @@ Public Class RndvScAc
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IEntityWithAttributes.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -76,7 +81,7 @@ Public Class RndvScAc
         End Set
     End Property
 
-    Property WHAT_DESCRIPTION As String Implements IEntityWithAttributes.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ, IAuditable.TR_SEQ
     Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ, IAuditable.EV_SEQ

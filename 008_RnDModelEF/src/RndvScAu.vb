@@ -6,6 +6,8 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvScAuHsDetails))>
 Partial Public Class RndvScAu
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
+    Implements Common.History.IAuditable
     Implements Common.Interfaces.IEntityWithComment
     Implements Common.Interfaces.IEventRules
     Implements Common.Interfaces.IFilterableEntity
@@ -139,7 +141,7 @@ Partial Public Class RndvScAu
 
     Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get
@@ -152,9 +154,9 @@ Partial Public Class RndvScAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
     ''' <summary>
     ''' History is recorded unless this is switched off.
     ''' </summary>

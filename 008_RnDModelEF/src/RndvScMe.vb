@@ -13,6 +13,8 @@ Imports RnD.Common.MetaData
 <ObjectType(ObjectType.SampleMethod, 57), HistoryTable(GetType(RndvScMeHs)), HistoryDetails(GetType(RndvScMeHsDetails))>
 Public Class RndvScMe
     Inherits BaseEntity
+    Implements IHasValueF
+    Implements IEntityWithUnit
     Implements IEventRules
     Implements IUiSynchronizable
     Implements IEntityWithAccessRights
@@ -91,7 +93,7 @@ Public Class RndvScMe
                 ' Single throws unless exactly one localizable property of RndvScMe is named
                 ' ME_SHORT_DESC. The value goes to the language instance, not to
                 ' ME_SHORT_DESC_MAIN.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "ME_SHORT_DESC"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "ME_SHORT_DESC"), value, Me)
             Else
                 ME_SHORT_DESC_MAIN = value
             End If
@@ -125,7 +127,7 @@ Public Class RndvScMe
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property of RndvScMe is named
                 ' DESCRIPTION.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If
@@ -157,7 +159,7 @@ Public Class RndvScMe
             End If
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Routed through the language instance under the name VALUE_S, not VALUE.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMe").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If

@@ -8,6 +8,8 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvScMeCellHsDetails))>
 Public Class RndvScMeCell
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasValueF
+    Implements Common.Interfaces.IEntityWithUnit
     Implements Common.Interfaces.IEntityWithComment, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IEventRules, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasSpreadSheet(Of RndvSpreadSheetOp, RndvScMeCellSpreadSheet)
 
     Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
@@ -60,7 +62,7 @@ Public Class RndvScMeCell
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cache lists exactly one localizable property named
                 ' DSP_TITLE for "RndvScMeCell".
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvScMeCell").Single(Function(x) x.Name = NameOf(DSP_TITLE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMeCell").Single(Function(x) x.Name = NameOf(DSP_TITLE)), value, Me)
             Else
                 DSP_TITLE_MAIN = value
             End If
@@ -85,7 +87,7 @@ Public Class RndvScMeCell
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' The lookup uses the stored name "VALUE_S", not the name VALUE. Single throws
                 ' unless exactly one entry matches.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMeCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If

@@ -10,6 +10,7 @@ Imports RnD.Common.Enums
 <HistoryTable(GetType(RndvScMeHs))>
 <HistoryDetails(GetType(RndvScMeCellSpreadSheetCellHsDetails))>
 Public Class RndvScMeCellSpreadSheetCell : Inherits BaseEntity: Implements IAuditable, ISpreadSheetCell(Of RndvSpreadSheetOpRow)
+    Implements IHasAuditableEntity
 
 ''' <summary>
 ''' The seven EntityKey parts (SC through MENODE) form the composite key in the numbered order,

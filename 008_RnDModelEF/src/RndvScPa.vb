@@ -9,6 +9,8 @@ Imports RnD.Common
 <Attributes.HistoryDetails(GetType(RndvScPaHsDetails))>
 Partial Public Class RndvScPa
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasValueF
+    Implements Common.Interfaces.IEntityWithUnit
     Implements Common.Interfaces.IUiSynchronizable, Common.Interfaces.IEntityWithAccessRights, Common.Interfaces.IHasLocalizableValue,
         Common.Interfaces.IHasDescriptions, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IHasNodeNumber, Common.Interfaces.IEntityWithUnitAndFormat,
         Common.Interfaces.IEntityWithLifecycle, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity,

@@ -5,6 +5,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvScPaHs
     Inherits BaseEntity
+    Implements Common.History.IExtendedAuditEntity
     Implements RnD.Common.IEntity, RnD.Common.History.IStandardAuditEntity
     <EntityKey(1)>
     Public Property SC() As Decimal

@@ -8,6 +8,9 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvScPgAuHsDetails))>
 Partial Public Class RndvScPgAu
     Inherits BaseEntity
+	Implements IHasLocalizableValue
+	Implements RnD.Common.Interfaces.IHasAuditableEntity
+	Implements IEntityWithComment
 	Implements IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
 
@@ -20,7 +23,7 @@ Partial Public Class RndvScPgAu
 	End Sub
 #Region "Localization Properties"
     Public Property [WHY] As String _
-        Implements IEntityWithComment.Comment
+
 
 	Private ReadOnly Property ParentView As IHasLanguageEntity Implements IHasParentLanguageEntity.ParentView
 		Get
@@ -184,7 +187,7 @@ Partial Public Class RndvScPgAu
 	Public Property [TR_SEQ] As Decimal
 	Public Property [EV_SEQ] As Decimal
 
-    Public Property EnableHistory As Boolean Implements RnD.Common.Interfaces.IHasAuditableEntity.EnableHistory
+    Public Property EnableHistory As Boolean
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -9,6 +9,7 @@ Imports RnD.Common.Enums
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvSchAuHsDetails))>
 Public Class RndvSchAu
 	Inherits BaseEntity : Implements Common.Interfaces.IEventRules, Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, RnD.Common.IEntity, RnD.Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
+    Implements Common.Interfaces.IStatusChangingEntity
 
 	Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
 
@@ -161,7 +162,7 @@ Public Class RndvSchAu
 
 	Private Property mWHAT As String
 
-	Public Property WHAT As String Implements Common.Interfaces.IStatusChangingEntity.WHAT, RnD.Common.History.IAuditable.WHAT
+	Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get
@@ -173,7 +174,7 @@ Public Class RndvSchAu
 		End Set
 	End Property
 
-	Public Property WHAT_DESCRIPTION As String Implements Common.Interfaces.IStatusChangingEntity.WHAT_DESCRIPTION, RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+	Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
 	Public Property TR_SEQ As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
 	Public Property EV_SEQ As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ

@@ -259,7 +259,7 @@ Public Class RndvSchEvIi
             If Not (AddLanguageInstanceDelegate Is Nothing) Then
                 ' Single throws unless exactly one localizable property of "RndvSchEvIi" is named
                 ' "II_SHORT_DESC".
-                AddLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "II_SHORT_DESC"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "II_SHORT_DESC"), value, Me)
             Else
                 II_SHORT_DESC_MAIN = value
             End If
@@ -296,7 +296,7 @@ Public Class RndvSchEvIi
             If Not (AddLanguageInstanceDelegate Is Nothing) Then
                 ' The lookup uses the language-row name "IIVALUE", not this property's name.
                 ' Single throws unless exactly one match exists.
-                AddLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "IIVALUE"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "IIVALUE"), value, Me)
             Else
                 IIVALUE_MAIN = value
             End If
@@ -321,7 +321,7 @@ Public Class RndvSchEvIi
 
             If Not (AddLanguageInstanceDelegate Is Nothing) Then
                 ' Single throws unless exactly one localizable property named "DSP_TITLE" exists.
-                AddLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchEvIi").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
             Else
                 DSP_TITLE_MAIN = value
             End If

@@ -222,7 +222,7 @@ Public Class RndvSd
     'Store WHAT's as Description
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IHasSequence.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -237,8 +237,8 @@ Public Class RndvSd
 
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
 #End Region

@@ -65,7 +65,7 @@ Partial Public Class RndvSpIcAu
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named VALUE is registered
                 ' for RndvSpIcAu.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvSpIcAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSpIcAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If

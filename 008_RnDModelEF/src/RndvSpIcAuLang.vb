@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvSpIcAuLang
  Inherits BaseEntity
+ Implements IHasAuditableEntity
  Implements ILanguageEntityHasValue
 
  Public Property LanguageId As Decimal Implements ILanguageEntity.LanguageId
@@ -19,7 +20,7 @@ Public Class RndvSpIcAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvSpIcAu
   End Get

@@ -5,6 +5,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvSpIcHs))> <HistoryDetails(GetType(RndvSpIiHsDetails))>
 Partial Public Class RndvSpIiCompAl
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasAuditableEntity
     Implements IComplexAuditableEntity
 
 

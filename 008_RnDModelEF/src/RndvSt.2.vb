@@ -458,7 +458,7 @@ Partial Public Class RndvSt
     End Property
     Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
     Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
-    Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
     ''' The entity acts as its own auditable object; NotMapped keeps this self-reference out of

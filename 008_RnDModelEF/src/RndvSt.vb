@@ -22,6 +22,12 @@ Imports System.ComponentModel
 <HistoryTable(GetType(RndvRtHs)),
 HistoryDetails(GetType(RndvRtStHsDetails))>
 Public Class RndvRtSt
+    Implements IEntityWithAttributes
+    Implements IConfigurationalAssociationEntityWithVersioning
+    Implements IHasAuditableEntity
+    Implements IHasAssignmentFrequency
+    Implements IAuditable
+    Implements IAuditEntity
 
     Inherits BaseEntity
     Implements IEntity

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvStAuHsDetails))>
 Partial Public Class RndvStAu
     Inherits BaseEntity
+	Implements IHasInternalAttributeEntity(Of RndvAu)
 	Implements IFilterableEntity, IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
 
 	''' <summary>
@@ -71,7 +72,7 @@ Partial Public Class RndvStAu
     ''' Name of Friendly Unique Value
     ''' </summary>
     '''<remarks>Mapped with AU.LV.VALUE</remarks>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' While a language delegate is attached, reads come from the temporary copy rather
             ' than VALUE_MAIN.
@@ -143,12 +144,12 @@ Partial Public Class RndvStAu
 	''' The key order is ROOT_PARENT_ID, then VERSION.
 	''' </summary>
 	<EntityKey(1)>
-Public Property ROOT_PARENT_ID As Decimal
+Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 	<EntityKey(2)>
 Public Property [VERSION] As Decimal
-	Public Property AU As Decimal
-	Public Property AU_VERSION As Decimal
-	Public Property AUSEQ As Decimal
+	Public Property AU As Decimal Implements IAttributeEntityBase.AU
+	Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+	Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 
 
@@ -204,7 +205,7 @@ Public Property [VERSION] As Decimal
 
 	Public Overridable Property RndvPtCellStAu As ICollection(Of RndvPtCellStAu)
 	Public Overridable Property RndvSt As RndvSt
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property RndvStAuLang As ICollection(Of RndvStAuLang)
 
 

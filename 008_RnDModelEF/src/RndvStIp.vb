@@ -14,10 +14,11 @@ Imports RnD.Common.MetaData
 <EF.Attributes.HistoryDetails(GetType(RndvStIpHsDetails))>
 Public Class RndvStIp
   Inherits BaseEntity
+  Implements ILanguageEntity
   Implements IHasLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IHasAssignmentFrequency, IEntityWithAttributes, IConfigurationalAssociationEntityWithVersioning
 
   <EF.Attributes.IgnoreTrack>
-  Public Property DSP_TITLE As String Implements ILanguageEntity.DSP_TITLE
+  Public Property DSP_TITLE As String
     Get
       ' With a delegate attached, the getter returns DSP_TITLE_COMPUTED, which is the last value
       ' set through this property, not DSP_TITLE_MAIN. Without a delegate it returns
@@ -32,7 +33,7 @@ Public Class RndvStIp
         ' The value goes to the language delegate instead of DSP_TITLE_MAIN. Single throws
         ' unless the metadata for "RndvStIp" holds exactly one property named "DSP_TITLE", so
         ' both strings must match the names used here.
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvStIp").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvStIp").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
       Else
         DSP_TITLE_MAIN = value
       End If
@@ -279,10 +280,11 @@ End Class
 <EF.Attributes.HistoryDetails(GetType(RndvRtIpHsDetails))>
 Public Class RndvRtIp
   Inherits BaseEntity
+  Implements ILanguageEntity
   Implements IHasLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IHasAssignmentFrequency, IEntityWithAttributes, IConfigurationalAssociationEntityWithVersioning
 
   <EF.Attributes.IgnoreTrack>
-  Public Property DSP_TITLE As String Implements ILanguageEntity.DSP_TITLE
+  Public Property DSP_TITLE As String
     Get
       Return If(UpdateLanguageInstanceDelegate Is Nothing, DSP_TITLE_MAIN, DSP_TITLE_COMPUTED)
     End Get
@@ -292,7 +294,7 @@ Public Class RndvRtIp
       If Not UpdateLanguageInstanceDelegate Is Nothing Then
         ' Metadata is looked up under "RndvRtIp", and Single throws unless exactly one
         ' "DSP_TITLE" entry exists there.
-        UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvRtIp").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvRtIp").Single(Function(x) x.Name = "DSP_TITLE"), value, Me)
       Else
         DSP_TITLE_MAIN = value
       End If

@@ -9,6 +9,7 @@ Imports RnD.Common.Enums
 <HistoryDetails(GetType(RndvStIpAuHsDetails))>
 Partial Public Class RndvStIpAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
 
     ''' <summary>
@@ -61,7 +62,7 @@ Partial Public Class RndvStIpAu
     ''' With a language delegate attached, reads return the last value written or loaded into
     ''' VALUE_COMPUTED. Without one, they return the stored main value.
     ''' </summary>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -76,7 +77,7 @@ Partial Public Class RndvStIpAu
             If (UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless the cache lists exactly one localizable property named
                 ' VALUE for this type.
-                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStIpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStIpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -129,7 +130,7 @@ Partial Public Class RndvStIpAu
 
     Public Property ST As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _ST
         End Get
@@ -187,9 +188,9 @@ Partial Public Class RndvStIpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID, IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 
     Private _VALUE_COMPUTED As String
@@ -248,7 +249,7 @@ Partial Public Class RndvStIpAu
 
     Public Overridable Property RndvIp As RndvIp
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvStIpAuLang As ICollection(Of RndvStIpAuLang)
 

@@ -9,6 +9,7 @@ Imports RnD.Common.Enums
 <HistoryDetails(GetType(RndvStPpAuHsDetails))>
 Partial Public Class RndvStPpAu
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasLocalizableValue, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IConfigurationalEntityWithContext
 
     ''' <summary>
@@ -61,7 +62,7 @@ Partial Public Class RndvStPpAu
     ''' With a language delegate attached, reads return the last value written or loaded into
     ''' VALUE_COMPUTED. Without one, they return the stored main value.
     ''' </summary>
-    Public Property VALUE As String Implements IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -76,7 +77,7 @@ Partial Public Class RndvStPpAu
             If (UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless the cache lists exactly one localizable property named
                 ' VALUE for this type.
-                UpdateLanguageInstanceDelegate(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStPpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties(NameOf(RndvStPpAu)).Single(Function(x) x.Name = NameOf(VALUE)), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -129,7 +130,7 @@ Partial Public Class RndvStPpAu
 
     Public Property ST As Decimal
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _ST
         End Get
@@ -196,9 +197,9 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID, IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
 
     Private _VALUE_COMPUTED As String
@@ -261,7 +262,7 @@ Partial Public Class RndvStPpAu
     ''' This is the only navigation declared on this entity. No parent or top-level parent
     ''' navigation is implemented here.
     ''' </summary>
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvStPpAuLang As ICollection(Of RndvStPpAuLang)
 

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvStHs)), HistoryDetails(GetType(RndvStPrFreqHsDetails))>
 Public Class RndvStPrFreq
     Inherits BaseEntity
+    Implements IEntityWithContext
     Implements IEntity, IAuditable, IHasAuditableEntity, IConfigurationalEntityWithContext
     Public Sub New()
         ' Every new instance starts with history on. Changes are recorded in RndvStHs, with
@@ -24,10 +25,10 @@ Public Class RndvStPrFreq
     ''' <summary>
     ''' EntityKey parts 1–4 here, together with 11–12 (PR, PR_VERSION), identify the record.
     ''' </summary>
-    <EntityKey(1)> Public Property ST As Decimal Implements IEntityWithContext.ST
-    <EntityKey(2)> Public Property VERSION As Decimal Implements IEntityWithContext.VERSION
-    <EntityKey(3)> Public Property PP As Decimal Implements IEntityWithContext.PP
-    <EntityKey(4)> Public Property PP_VERSION As Decimal Implements IEntityWithContext.PP_VERSION
+    <EntityKey(1)> Public Property ST As Decimal
+    <EntityKey(2)> Public Property VERSION As Decimal
+    <EntityKey(3)> Public Property PP As Decimal
+    <EntityKey(4)> Public Property PP_VERSION As Decimal
 #End Region
 #Region "Контекст"
     Public Property [CONTEXT] As Decimal Implements IEntityWithContext.CONTEXT, IConfigurationalEntityWithContext.CONTEXT

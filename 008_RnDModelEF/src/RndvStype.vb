@@ -57,7 +57,7 @@ Partial Public Class RndvStype
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named STYPE_VALUE is
                 ' registered for RndvStype, so renaming that metadata entry breaks this setter.
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvStype").Single(Function(x) x.Name = "STYPE_VALUE"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvStype").Single(Function(x) x.Name = "STYPE_VALUE"), value, Me)
             Else
                 Me.STYPE_VALUE_MAIN = value
             End If
@@ -84,7 +84,7 @@ Partial Public Class RndvStype
                 value = Nothing
             End If
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvStype").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvStype").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If
@@ -195,8 +195,8 @@ Public Property WHAT As String Implements IAuditable.WHAT
         End Set
     End Property
 Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION 
-Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     <IgnoreSerialization>
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -11,6 +11,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvStypeHs))>
 Public Class RndvStypeApproval
     Inherits BaseEntity
+    Implements IEntityWithAttributes
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity
@@ -19,7 +20,7 @@ Public Class RndvStypeApproval
     ''' <summary>
     ''' Defaults to True, so approval steps are history-tracked unless disabled.
     ''' </summary>
-    Public Property EnableHistory As Boolean = True Implements IEntityWithAttributes.EnableHistory, IAuditable.EnableHistory
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 #End Region
 
 #Region " Property: STYPE "

@@ -144,6 +144,7 @@ End Class
 <HistoryDetails(GetType(RndvTkDetailsSqlHsDetails))>
 Public Class RndvTkDetailsSql
     Inherits BaseEntity
+    Implements Common.History.IAuditEntity
     Implements IEntity, Common.History.IAuditable, IHasAuditableEntity, IEntityWithSQLValue
 
     <EntityKey(1)> Public Property TK() As Decimal
@@ -168,7 +169,7 @@ Public Class RndvTkDetailsSql
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Property mWHAT As String
-    Public Property WHAT As String Implements Common.History.IAuditEntity.WHAT, Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -180,7 +181,7 @@ Public Class RndvTkDetailsSql
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditEntity.WHAT_DESCRIPTION, Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditEntity.TR_SEQ, Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditEntity.EV_SEQ, Common.History.IAuditable.EV_SEQ
     ''' <summary>

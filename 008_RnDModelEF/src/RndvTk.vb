@@ -50,7 +50,7 @@ Public Partial Class RndvTk
                 ' With a language delegate attached, the write goes through the delegate with the
                 ' SHORT_DESC PropertyInfo, and SHORT_DESC_MAIN is left untouched. Single throws
                 ' unless the cache lists exactly one SHORT_DESC property for "RndvTk".
-                AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvTk").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvTk").Single(Function(x As PropertyInfo) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If
@@ -73,7 +73,7 @@ Public Partial Class RndvTk
             If AddLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the cache lists exactly one DESCRIPTION property for
                 ' "RndvTk".
-                AddLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvTk").Single(Function(x As PropertyInfo) x.Name = "DESCRIPTION"), value, Me)
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvTk").Single(Function(x As PropertyInfo) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If
@@ -257,8 +257,8 @@ Public Partial Class RndvTk
         End Get
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

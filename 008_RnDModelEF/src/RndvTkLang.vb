@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvTkHsDetails))>
 Public Class RndvTkLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntity
     Implements IAuditable
 
@@ -90,6 +91,7 @@ End Class
 <HistoryDetails(GetType(RndvTkDetailsHsDetails))>
 Public Class RndvTkDetailsLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntity
     Implements IAuditable
 

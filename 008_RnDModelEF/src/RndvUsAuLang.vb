@@ -11,6 +11,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvUsAuHsDetails))>
 Public Class RndvUsAuLang
     Inherits BaseEntity
+    Implements IAuditable
     Implements ILanguageEntityHasValue
     Implements IHasAuditableEntity
     ''' <summary>
@@ -25,7 +26,7 @@ Public Class RndvUsAuLang
         End Set
     End Property
 #Region "Parent Entity"
-    Public ReadOnly Property ParentEntity As IAuditable Implements IAuditable.ParentEntity, ILanguageEntity.ParentEntity
+    Public ReadOnly Property ParentEntity As IAuditable Implements ILanguageEntity.ParentEntity
         Get
             Return RndvUsAu
         End Get
@@ -44,7 +45,7 @@ Public Class RndvUsAuLang
     Public Property LANG_ID As Decimal
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -55,9 +56,9 @@ Public Class RndvUsAuLang
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 
     Public Overrides Function ToString() As String

@@ -347,7 +347,7 @@ Public Class RndvWf
 
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 

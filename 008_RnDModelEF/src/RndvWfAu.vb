@@ -54,7 +54,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
                 ' The write is routed to the language instance instead of VALUE_MAIN. Single
                 ' throws unless exactly one cached localizable property named VALUE exists for
                 ' RndvWfAu.
-                UpdateLanguageInstanceDelegate(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties.Item("RndvWfAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties.Item("RndvWfAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If

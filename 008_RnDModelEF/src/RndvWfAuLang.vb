@@ -7,6 +7,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvWfAuLang
  Inherits BaseEntity
+ Implements IHasAuditableEntity
  Implements ILanguageEntityHasValue
 
  Public Property LanguageId As Decimal Implements ILanguageEntity.LanguageId
@@ -18,7 +19,7 @@ Public Class RndvWfAuLang
   End Set
  End Property
 
- Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements IHasAuditableEntity.ParentEntity, ILanguageEntity.ParentEntity
+ Public ReadOnly Property ParentEntity As Common.History.IAuditable Implements ILanguageEntity.ParentEntity
   Get
    Return RndvWfAu
   End Get

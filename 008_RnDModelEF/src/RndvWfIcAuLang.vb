@@ -9,6 +9,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvWfIcAuLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntityHasValue
 
     Public Sub New()

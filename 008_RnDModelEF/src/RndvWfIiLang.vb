@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvWfIiLang
  Inherits BaseEntity
+ Implements IHasAuditableEntity
  Implements ILanguageEntityHasValue
 
  Public Property LanguageId As Decimal Implements ILanguageEntity.LanguageId

@@ -68,6 +68,7 @@ End Class
 <HistoryDetails(GetType(RndvWfIiSpreadSheetCellHsDetails))>
 Partial Public Class RndvWfIiSpreadSheetCell
     Inherits BaseEntity
+    Implements IHasSequence
     Implements IEventRules, IEntity, IAuditable, IHasAuditableEntity, ISpreadSheetCell(Of RndvSpreadSheetOpRow)
 #Region "Proprieties"
     ''' <summary>
@@ -124,8 +125,8 @@ Partial Public Class RndvWfIiSpreadSheetCell
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
-    Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 #End Region
 #Region "IAuditable implementation"
     ''' <summary>

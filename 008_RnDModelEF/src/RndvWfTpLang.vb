@@ -13,6 +13,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvWfTpHsDetails))>
 Public Class RndvWfTpLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntity, IAuditable
 
     Public Sub New()
@@ -114,6 +115,7 @@ End Class
 <HistoryDetails(GetType(RndvWfTpAuHsDetails))>
 Public Class RndvWfTpAuLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntityHasValue, IAuditable
 
     Public Sub New()
@@ -224,6 +226,7 @@ End Class
 <HistoryDetails(GetType(RndvWfTpIpAuHsDetails))>
 Public Class RndvWfTpIpAuLang
     Inherits BaseEntity
+    Implements IHasAuditableEntity
     Implements ILanguageEntityHasValue, IAuditable
     Public Sub New()
         ' Every new instance is audited unless a caller sets EnableHistory back to False.

@@ -529,8 +529,8 @@ Public Class RndvWs
 
         Public Property WHAT_DESCRIPTION As String Implements Common.History.IAuditable.WHAT_DESCRIPTION
 
-        Public Property TR_SEQ As Decimal Implements IHasSequence.TR_SEQ
-        Public Property EV_SEQ As Decimal Implements IHasSequence.EV_SEQ
+        Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
+        Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
 #Region "History"
 

@@ -9,6 +9,8 @@ Imports RnD.Common.MetaData
 <HistoryDetails(GetType(RndvWsAuHsDetails))>
 Partial Public Class RndvWsAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
+    Implements IAuditable
     Implements IEntityWithComment, IEventRules, IFilterableEntity, IUiSynchronizable, IHasLocalizableValue, IAttributeEntity
 
     Implements IHasOverridableLanguageEntity,
@@ -218,7 +220,7 @@ Partial Public Class RndvWsAu
     ''' <returns>
     ''' Se non è impostato torna il descrittivo del Cosa.
     ''' </returns>
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -229,17 +231,17 @@ Partial Public Class RndvWsAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' Contatore che identifica RENDEVOUZ.TR
     ''' </summary>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     ''' il numero progressivo di evento di quel modello di tabella 
     ''' </summary>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Specifies if history should be active; default set to TRUE

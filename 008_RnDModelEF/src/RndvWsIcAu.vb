@@ -8,6 +8,8 @@ Imports RnD.Common.MetaData
 <HistoryDetails(GetType(RndvWsIcAuHsDetails))>
 Partial Public Class RndvWsIcAu
     Inherits BaseEntity
+    Implements IHasAuditableEntity
+    Implements IAuditable
     Implements IEntityWithComment, IEventRules, IHasLocalizableValue, IAttributeEntity,
                IHasOverridableLanguageEntity,
                IHasParentLanguageEntity
@@ -209,7 +211,7 @@ Partial Public Class RndvWsIcAu
     ''' <returns>
     ''' Se non è impostato torna il descrittivo del Cosa.
     ''' </returns>
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -220,17 +222,17 @@ Partial Public Class RndvWsIcAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' Contatore che identifica RENDEVOUZ.TR
     ''' </summary>
-    Public Property TR_SEQ As Decimal
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
 
     ''' <summary>
     ''' il numero progressivo di evento di quel modello di tabella 
     ''' </summary>
-    Public Property EV_SEQ As Decimal
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Specifies if history should be active; default set to TRUE

@@ -15,6 +15,7 @@ Imports RnD.Common.Enums
 <Attributes.HistoryDetails(GetType(RnD.Model.EF.RndvWtHsDetails))> 
 Partial Public Class RndvWt 
   Inherits BaseEntity
+  Implements IEntityWithUniqueId
   Implements IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IEntityWithLifecycle, IAuditable, IHasAuditableEntity,
     IEntityWithAttributes, IConfigurationalEntityWithVersioning, IDeactivatableEntity, ITransferableEntityWithVersioning, IHasSequence,
     IEntityWithEffectiveDates, IConfEntityWithNumericId, IStatusChangingEntity, IStatusChangingConfigurationEntity, IAssignableToWorkspace,
@@ -307,10 +308,10 @@ Partial Public Class RndvWt
   Public Property WHAT_DESCRIPTION As [String] Implements IAuditable.WHAT_DESCRIPTION
 
   <IgnoreSerialization()>
-  Public Property TR_SEQ As [Decimal] Implements IHasSequence.TR_SEQ
+  Public Property TR_SEQ As [Decimal] Implements IAuditable.TR_SEQ
 
   <IgnoreSerialization()>
-  Public Property EV_SEQ As [Decimal] Implements IHasSequence.EV_SEQ
+  Public Property EV_SEQ As [Decimal] Implements IAuditable.EV_SEQ
 
   ' ======================================================================================
   ' End of interface properties block

@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvSpIiHsDetails))>
 Partial Public Class RndvSpIiCompAu
     Inherits BaseEntity
+    Implements IParentOfFilterableEntity
     Implements IEventRules, IFilterableEntity, IComplexAuditableEntity, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
     Implements IHasAuditableEntity
@@ -68,7 +69,7 @@ Partial Public Class RndvSpIiCompAu
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' The delegate receives the normalized value before the fields change. Single throws
             ' unless exactly one VALUE entry is registered for RndvSpIiCompAu.
-            If UpdateLanguageInstanceDelegate IsNot Nothing Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvSpIiCompAu").Single(Function(x) x.Name = "VALUE"), value, Me)
+            If UpdateLanguageInstanceDelegate IsNot Nothing Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSpIiCompAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             VALUE_MAIN = value
             ' Both stores get the same value, so the getter returns it whether or not a delegate
             ' is set.
@@ -102,7 +103,7 @@ Partial Public Class RndvSpIiCompAu
     End Sub
 
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal Implements IParentOfFilterableEntity.ROOT_PARENT_ID, IAttributeEntity.ROOT_PARENT_ID
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             ' Alias of UNIQUE_ID; setting either one changes both.
             Return UNIQUE_ID

@@ -8,6 +8,8 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvSpIiPpsgCellHsDetails))>
 Partial Public Class RndvSpIiPpsgCell
     Inherits BaseEntity
+    Implements IPPSGCellEntity
+    Implements IPPSGEntity
     Implements IEventRules, IHasLocalizableValue, IPPSGCellEntityWithAttributes,
                IHasLanguageEntity
     Implements IHasAuditableEntity
@@ -23,7 +25,7 @@ Partial Public Class RndvSpIiPpsgCell
     ''' Alias of VALUE_S, so writes here get the same blank-to-Nothing rule and delegate call.
     ''' </summary>
     <IgnoreTrack>
-    Public Property VALUE__S As String Implements IPPSGEntity.VALUE__S
+    Public Property VALUE__S As String
         Get
             Return VALUE_S
         End Get
@@ -34,7 +36,7 @@ Partial Public Class RndvSpIiPpsgCell
 
 
     <Filterable, IgnoreTrack>
-    Public Property LY_DSP_TITLE As String Implements IPPSGCellEntity.LY_DSP_TITLE
+    Public Property LY_DSP_TITLE As String
         Get
             ' Unlike VALUE_S, the setter neither calls the delegate nor updates
             ' LY_DSP_TITLE_COMPUTED. While a delegate is set, a newly written title is not read
@@ -61,7 +63,7 @@ Partial Public Class RndvSpIiPpsgCell
 
     Private Property VALUE_S_COMPUTED_TEMP As String
     <IgnoreTrack>
-    Public Property VALUE_S As String Implements IHasLocalizableValue.VALUE, IPPSGCellEntityWithAttributes.VALUE_S
+    Public Property VALUE_S As String Implements IHasLocalizableValue.VALUE, IPPSGCellEntityWithAttributes.VALUE_S, IPPSGCellEntity.VALUE_S
         Get
             ' With a delegate set, this returns the value last set through VALUE_S, or the
             ' VALUE_S_COMPUTED copy taken at construction, rather than VALUE_S_MAIN.
@@ -74,7 +76,7 @@ Partial Public Class RndvSpIiPpsgCell
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' Called before the fields change. Single throws unless exactly one VALUE_S entry is
             ' registered for RndvSpIiPpsgCell.
-            If UpdateLanguageInstanceDelegate IsNot Nothing Then UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvSpIiPpsgCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
+            If UpdateLanguageInstanceDelegate IsNot Nothing Then UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSpIiPpsgCell").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             VALUE_S_MAIN = value
 
             VALUE_S_COMPUTED_TEMP = value
@@ -111,8 +113,8 @@ Partial Public Class RndvSpIiPpsgCell
     ''' The layout fields LY, LY_VERSION and LY_SEQ are not part of the key.
     ''' </summary>
     Public Property LY_SEQ As Decimal Implements IPPSGCellEntity.LY_SEQ
-    Public Property LY As Decimal Implements IPPSGCellEntity.LY
-    Public Property LY_VERSION As Decimal Implements IPPSGCellEntity.LY_VERSION
+    Public Property LY As Decimal
+    Public Property LY_VERSION As Decimal
     <Obsolete>
     Protected Overridable Property LY_DSP_TITLE_COMPUTED As String
     <Obsolete>
@@ -125,10 +127,10 @@ Partial Public Class RndvSpIiPpsgCell
     ''' Numeric cell value. The localizable text is VALUE_S, which is what implements
     ''' IHasLocalizableValue.VALUE.
     ''' </summary>
-    Public Property VALUE As Double?
-    Public Property COL_TP As String
+    Public Property VALUE As Double? Implements IPPSGCellEntity.VALUE
+    Public Property COL_TP As String Implements IPPSGCellEntity.COL_TP
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -142,9 +144,9 @@ Partial Public Class RndvSpIiPpsgCell
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

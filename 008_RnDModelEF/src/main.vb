@@ -252,6 +252,7 @@ End Class
 <Attributes.HistoryTable(GetType(RndvIpHs)), Attributes.HistoryDetails(GetType(RndvIpIeAuHsDetails))>
 Public Class RndvIpIeAu
     Inherits BaseEntity
+    Implements Common.Interfaces.IHasInternalAttributeEntity(Of model.EF.RndvAu)
     Implements Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IHasParentLanguageEntity, IEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
 
     Public Sub New()
@@ -289,7 +290,7 @@ Public Class RndvIpIeAu
 
     Private Property VALUE_COMPUTED_TEMP As String
 
-    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' With a delegate, this reads the cached copy, not VALUE_COMPUTED. The cache holds
             ' the last value set here or the last loaded value, whichever came later.
@@ -338,7 +339,7 @@ Public Class RndvIpIeAu
     ''' Key part 1 is stored in _IP, so ROOT_PARENT_ID and that field always hold the same
     ''' value.
     ''' </summary>
-    <Attributes.EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal
+    <Attributes.EntityKey(1)> Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _IP
         End Get
@@ -357,9 +358,9 @@ Public Class RndvIpIeAu
     <Attributes.EntityKey(5)>
     Public Property SEQ As Decimal
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 
     <Obsolete>
     Public Property VALUE_COMPUTED As String
@@ -411,7 +412,7 @@ Public Class RndvIpIeAu
 
 
     Public Overridable Property RndvIpIe As model.EF.RndvIpIe
-    Public Overridable Property RndvAu As model.EF.RndvAu
+    Public Overridable Property RndvAu As model.EF.RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvIpIeAuLang As ICollection(Of model.EF.RndvIpIeAuLang)
 
     Public Overrides Function ToString() As String
