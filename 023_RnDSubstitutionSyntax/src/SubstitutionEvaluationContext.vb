@@ -41,7 +41,7 @@ Public Class SubstitutionEvaluationContext
 
   Public Property User As UserFullDTO Implements ISubstitutionEvaluationContext.User
 
-  Public Property TaskDefinition As TaskDefinitionFullDTO Implements ISubstitutionEvaluationContext.Task
+  Public Property TaskDefinition As TaskDefinitionFullDTO Implements ISubstitutionEvaluationContext.TaskDefinition
 
   Public Property BomItem As BillOfMaterialItemFullSubstitutionDTO Implements ISubstitutionEvaluationContext.BomItem
 

@@ -71,7 +71,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 {NameOf(MethodHeaderDTO.ExecutionStartDate), Function(x, t, p) DirectCast(x, MethodHeaderDTO).ExecutionStartDate},
                 {NameOf(MethodHeaderDTO.ExecutionEndDate), Function(x, t, p) DirectCast(x, MethodHeaderDTO).ExecutionEndDate},
                 {"Method", Function(x, t, p) DirectCast(x, MethodHeaderDTO).ID},
-                {NameOf(MethodDTO.MethodNode), Function(x, t, p) DirectCast(x, MethodHeaderDTO).MethodNode},
+                {NameOf(MethodHeaderDTO.MethodNode), Function(x, t, p) DirectCast(x, MethodHeaderDTO).MethodNode},
                 {"MethodDefinitionVersion", Function(x, t, p) DirectCast(x, MethodHeaderDTO).Version},
                 {NameOf(MethodHeaderDTO.SampleShortDescription), Function(x, t, p) DirectCast(x, MethodHeaderDTO).SampleShortDescription},
                 {NameOf(MethodHeaderDTO.Completed), Function(x, t, p) DirectCast(x, MethodHeaderDTO).Completed},

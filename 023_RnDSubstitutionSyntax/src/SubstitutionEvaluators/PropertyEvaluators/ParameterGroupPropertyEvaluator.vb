@@ -145,19 +145,19 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                                     ' ContextKey1 to ContextKey5 are exposed as separate keys. A
                                     ' template names the exact key it needs, and there is no
                                     ' indexed form.
-                                    Return x.ContextKey1
+                                    Return x.CONTEXT_KEY1
                                 End Function},
                 {"ContextKey2", Function(x As ParameterGroupFullDTO, t As String, p As ISubstitutionContextFactory)
-                                    Return x.ContextKey2
+                                    Return x.CONTEXT_KEY2
                                 End Function},
                 {"ContextKey3", Function(x As ParameterGroupFullDTO, t As String, p As ISubstitutionContextFactory)
-                                    Return x.ContextKey3
+                                    Return x.CONTEXT_KEY3
                                 End Function},
                 {"ContextKey4", Function(x As ParameterGroupFullDTO, t As String, p As ISubstitutionContextFactory)
-                                    Return x.ContextKey4
+                                    Return x.CONTEXT_KEY4
                                 End Function},
                 {"ContextKey5", Function(x As ParameterGroupFullDTO, t As String, p As ISubstitutionContextFactory)
-                                    Return x.ContextKey5
+                                    Return x.CONTEXT_KEY5
                                 End Function},
                 {"ExecutorUserName", Function(x As ParameterGroupFullDTO, t As String, p As ISubstitutionContextFactory)
                                          ' ExecutorUserName and Executor are separate keys

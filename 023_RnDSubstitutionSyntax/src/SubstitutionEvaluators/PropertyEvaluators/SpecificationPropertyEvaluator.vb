@@ -42,7 +42,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 {"StatusDescription", Function(x, t, p) x.StatusDescription},
                 {"LifeCycleDescription", Function(x, t, p) x.LifeCycleDescription},
                 {"Description", Function(x, t, p) x.Description},
-                {"LifeCycle", Function(x, t, p) x.LifeCycleID},
+                {"LifeCycle", Function(x, t, p) x.LifeCycle},
                 {"LifeCycleVersion", Function(x, t, p) x.LifeCycleVersion},
                 {"ModifyReason", Function(x, t, p) x.ModifyReason},
                 {"CreatedOn", Function(x, t, p) x.CreatedOn},

@@ -40,7 +40,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                     {"UserProfiles", Function(x, t, p) EvaluateCollectionIndex(Of UserProfileHeaderDTO)(t, x.UserProfiles)},
                     {"ID", Function(x, t, p) CType(x, UserHeaderDTO).ID},
                     {"LogHistory", Function(x, t, p) CType(x, UserHeaderDTO).LogHistory},
-                    {"IsActive", Function(x, t, p) CType(x, UserHeaderDTO).IsActive},
+                    {"IsActive", Function(x, t, p) CType(x, UserHeaderDTO).Active},
                     {"StatusDescription", Function(x, t, p) CType(x, UserHeaderDTO).StatusDescription},
                     {"EffectiveTill", Function(x, t, p) CType(x, UserHeaderDTO).EffectiveTill},
                     {"EffectiveFrom", Function(x, t, p) CType(x, UserHeaderDTO).EffectiveFrom},
