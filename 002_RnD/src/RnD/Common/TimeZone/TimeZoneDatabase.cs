@@ -14,6 +14,11 @@ namespace RnD.Common.TimeZone
         [Description("Iana")]
         Iana,
         [Description("Microsoft")]
-        Microsoft
+        Microsoft,
+        /// <summary>
+        /// The database the timed event manager (011) names for the time zone of a timed event.
+        /// </summary>
+        [Description("Oracle")]
+        Oracle
     }
 }
