@@ -41,7 +41,7 @@ Partial Public Class RndvCn
 			If Not UpdateLanguageInstanceDelegate Is Nothing Then   'this Is NOT being loaded...
 
 				'store in the EntityLanguage Instance
-				UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCn").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
+				UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCn").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
 			Else
 				'store it in the Table
 				SHORT_DESC_MAIN = value
@@ -69,7 +69,7 @@ Partial Public Class RndvCn
 			If Not UpdateLanguageInstanceDelegate Is Nothing Then   'this Is NOT being loaded...
 
 				'store in the EntityLanguage Instance
-				UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvCn").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+				UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvCn").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
 			Else
 				'store it in the Table
 				DESCRIPTION_MAIN = value
@@ -79,7 +79,7 @@ Partial Public Class RndvCn
 		End Set
 	End Property
 	<IgnoreSerialization>
-	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+	Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
 	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get

@@ -36,7 +36,7 @@ Partial Public Class RndvComment
 			If Not UpdateLanguageInstanceDelegate Is Nothing Then   'this Is NOT being loaded...
 
 				'store in the EntityLanguage Instance
-				UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvComment").Single(Function(x) x.Name = "STD_COMMENT"), value, Me)
+				UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvComment").Single(Function(x) x.Name = "STD_COMMENT"), value, Me)
 			Else
 				'store it in the Table
 				STD_COMMENT_MAIN = value
@@ -48,7 +48,7 @@ Partial Public Class RndvComment
 		End Set
 	End Property
 	<IgnoreSerialization>
-	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+	Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
 	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get

@@ -36,7 +36,7 @@ Partial Public Class RndvContextDetails
 			If Not UpdateLanguageInstanceDelegate Is Nothing Then   'this Is NOT being loaded...
 
 				'store in the EntityLanguage Instance
-				UpdateLanguageInstanceDelegate(LanguageMetadataCache.LocalizableProperties("RndvContextDetails").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
+				UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvContextDetails").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
 			Else
 				'store it in the Table
 				DESCRIPTION_MAIN = value
@@ -47,7 +47,7 @@ Partial Public Class RndvContextDetails
 		End Set
 	End Property
 	<IgnoreSerialization>
-	Private Property _AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+	Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
 	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
 		Get

@@ -61,7 +61,7 @@ Partial Public Class RndvScht
     End Property
 
     <IgnoreSerialization>
-    Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+    Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
     Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' A fresh copy on each call. Use AttachLanguageEntity to add a language row to
