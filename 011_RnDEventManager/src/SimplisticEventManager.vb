@@ -63,7 +63,7 @@ Public Class SimplisticEventManager
 
         ' RequiresNew gives this work its own transaction, apart from any ambient one the caller
         ' holds. The inner sessions join it as child sessions.
-        Using lEventsSession As ISession(Of RnDConnection) = SessionFactoryLocator.Factory.Create(aConnectionName,Common.Enums.DatabaseAccessMode.Entity,aTimezoneId,TransactionScopeOption.RequiresNew,isGsmSession:=aIsGsmSession)
+        Using lEventsSession As ISession(Of RnDConnection) = SessionFactoryLocator.Factory.Create(aConnectionName,Common.Enums.DatabaseAccessMode.Entity,aTimezoneId,TransactionScopeOption.RequiresNew,aIsGsmSession:=aIsGsmSession)
             ' This check counts equipment and other events together. With none, the user gets no
             ' start notification and no integration responses are sent.
             If GetEventsInTransaction(lEventsSession, aTransactionId).Any Then
@@ -133,9 +133,9 @@ Public Class SimplisticEventManager
                                                                                           DatabaseAccessMode.Entity,
                                                                                           aTimeZoneId,
                                                                                           TransactionScopeOption.Required,
-                                                                                          browserGuid:=aBrowserGuid,
-                                                                                          aParentSession:=aSession,
-                                                                                          isGsmSession:=aIsGsmSession)
+                                                                                          aBrowserGuid:=aBrowserGuid,
+                                                                                          aExistingSession:=aSession,
+                                                                                          aIsGsmSession:=aIsGsmSession)
         Dim lLevel As Integer
         Dim lSavedTree As BusinessLayer.EF.EventManager.EventTree
         Try
@@ -200,8 +200,8 @@ Public Class SimplisticEventManager
                                                         TransactionScopeOption.Required,
                                                         lCache,
                                                         lTransactionId,
-                                                        aParentSession:=aSession,
-                                                        isGsmSession:=aIsGsmSession)
+                                                        aExistingSession:=aSession,
+                                                        aIsGsmSession:=aIsGsmSession)
         Try
             CType(lSession, BusinessLayer.Interfaces.ISession).Configuration.IsAllowModifyCheckDisabled = True
             lSession.Context.IsHistoryEnabled = Configuration.EventManagerConfiguration.Instance.IsHistoryEnabled

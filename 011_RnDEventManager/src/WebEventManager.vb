@@ -112,7 +112,7 @@ Public Class WebEventManager
     Return Nothing
   End Function
 
-  Public Sub ProcessUnprocessedTimedEvents(aConnectionName$)
+  Public Sub ProcessUnprocessedTimedEvents(aConnectionName$) Implements IWebEventManager.ProcessUnprocessedTimedEvents
     Dim lTransactionId As Long = 0
     Dim lCache As ThreadSafeCache
 
