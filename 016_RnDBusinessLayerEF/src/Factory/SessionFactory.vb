@@ -30,6 +30,17 @@ Public Class SessionFactory
         Return New Session(aSession.ConnectionName, Nothing,)
     End Function
 
+    Public Function Create(aConnectionName As String) As ISession(Of RnDConnection) Implements ISessionFactory.Create
+        Return New Session(aConnectionName)
+    End Function
+
+    ''' <summary>
+    ''' The session's time zone is left unset, so it falls back to the system's default time zone.
+    ''' </summary>
+    Public Function Create(aConnectionName As String, aDataBaseAccessMode As DatabaseAccessMode) As ISession(Of RnDConnection) Implements ISessionFactory.Create
+        Return New Session(aConnectionName, aDataBaseAccessMode, CType(Nothing, TimeZoneId))
+    End Function
+
     Public Function Create(aConnectionString As String, aDataBaseAccessMode As DatabaseAccessMode, aTimeZoneId As TimeZoneId, Optional aTransactionId As Long? = Nothing, Optional aTask As TaskDetails = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aUseDataLanguagePref As NullableBool = NullableBool.Null, Optional aDataLanguage As String = Nothing, Optional aUserAppLanguagePref As String = Nothing, Optional aSourceConnectionString As String = Nothing, Optional aIsGsmSession As Boolean = False) As ISession(Of RnDConnection) Implements ISessionFactory.Create
         Return New Session(aConnectionString, aDataBaseAccessMode, aTimeZoneId, aTransactionId, aTask, aBrowserGuid, aUseDataLanguagePref, aDataLanguage, aUserAppLanguagePref, aSourceConnectionString, aIsGsmSession)
     End Function

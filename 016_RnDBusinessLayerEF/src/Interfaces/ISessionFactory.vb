@@ -37,6 +37,11 @@ Public Interface ISessionFactory
     ' used for webapi
     Function Create(ByVal aSession As ISession(Of Model.EF.RnDConnection)) As ISession(Of Model.EF.RnDConnection)
 
+    ' Used by the event manager: a backend session in the default access mode, or in the given one
+    Function Create(ByVal aConnectionName As String) As ISession(Of Model.EF.RnDConnection)
+
+    Function Create(ByVal aConnectionName As String, ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode) As ISession(Of Model.EF.RnDConnection)
+
     ''' <summary>
     ''' Creates a specific RnDConnection session according to requirements provided within the received arguments.   
     ''' </summary>
