@@ -129,4 +129,26 @@ Namespace Licensing
         End Function
 
     End Class
+
+    Friend Module CommunicationObjectExtensions
+
+        ''' <summary>
+        ''' Closes the client; one that is faulted or cannot close cleanly is aborted instead.
+        ''' </summary>
+        <Extension()>
+        Friend Sub TryClose(ByVal aClient As ServiceModel.ICommunicationObject)
+            If aClient.State = ServiceModel.CommunicationState.Faulted Then
+                aClient.Abort()
+                Return
+            End If
+            Try
+                aClient.Close()
+            Catch ex As ServiceModel.CommunicationException
+                aClient.Abort()
+            Catch ex As TimeoutException
+                aClient.Abort()
+            End Try
+        End Sub
+
+    End Module
 End Namespace
