@@ -113,7 +113,7 @@ Namespace DomainModel
 
       ' The card is deleted only when the parent's ALLOW_MODIFY is Modified. Otherwise nothing is
       ' deleted or saved, and the client gets an error plus a refresh.
-      If lRndvSp.ALLOW_MODIFY = AllowModify.Modified Then
+      If lRndvSp.ALLOW_MODIFY = AllowModify.Yes Then
         DeleteSpecUtils.DeleteInfoCard(lSpecificationInfoCard)
 
         ' The history entry is recorded on the parent specification and names the card's short

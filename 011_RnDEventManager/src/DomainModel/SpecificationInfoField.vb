@@ -68,7 +68,7 @@ Namespace DomainModel
                                Where x.SP = lSpecificationInfoField.SP AndAlso
                                x.SP_VERSION = lSpecificationInfoField.SP_VERSION).FirstOrDefault()
 
-      If lRndvSp.ALLOW_MODIFY <> AllowModify.Modified Then
+      If lRndvSp.ALLOW_MODIFY <> AllowModify.Yes Then
         sLogger.Info("Deleting SpecificationInfofield skipped: the specification cannot be modified.")
         Return
       End If
