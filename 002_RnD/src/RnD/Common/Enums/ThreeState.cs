@@ -17,6 +17,11 @@ namespace RnD.Common.Enums
         [Description("1")]
         Yes,
         [Description("2")]
-        NotSpecified
+        NotSpecified,
+        /// <summary>
+        /// The assignment state of a test plan item that the event manager (011) restores from its
+        /// project rather than from the user's selection.
+        /// </summary>
+        FromProject
     }
 }

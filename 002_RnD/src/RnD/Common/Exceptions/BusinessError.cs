@@ -372,5 +372,9 @@ namespace RnD.Common.Exceptions
         InvalidTpNode = 1007,
         NewTpNodeNotZero = 1008,
         NewCsNodeNotZero = 1009,
+        /// <summary>
+        /// The database lacks a row the event manager (011) needs, such as a lifecycle status.
+        /// </summary>
+        DatabaseError = 1010,
     }
 }
