@@ -125,6 +125,7 @@ Partial Public Class RndvMaterialAu
 
 #Region "Keys"
 
+    Public Property MA As [Decimal]
     <EntityKey(1)>
     Property ROOT_PARENT_ID As [Decimal] Implements IAttributeEntity.ROOT_PARENT_ID
         Get
@@ -309,6 +310,7 @@ Partial Public Class RndvFrAu
 
 #Region "Keys"
 
+    Public Property FR As [Decimal]
     <EntityKey(1)>
     Property ROOT_PARENT_ID As [Decimal] Implements IAttributeEntity.ROOT_PARENT_ID
         Get

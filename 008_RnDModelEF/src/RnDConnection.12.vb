@@ -288,7 +288,7 @@ Partial Public Class RnDConnection
       ' The count covers only entries in the Added, Deleted or Modified state, after the pre-save
       ' operations have run. Exactly 2000 changes still go through BatchSaveChanges, and 2001
       ' switch to BulkSaveChanges.
-      If Me.GetObjectContext().ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Deleted Or EntityState.Modified).Count() > 2000 Then
+      If Me.ObjectContext.ObjectStateManager.GetObjectStateEntries(EntityState.Added Or EntityState.Deleted Or EntityState.Modified).Count() > 2000 Then
         ' This is a shared library setting. It is set only on the bulk path and is not reset here,
         ' so it stays set for later saves in the process.
         EntityFrameworkManager.ForceSelectOutput = True

@@ -13,13 +13,9 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvMtHs)),
  HistoryDetails(GetType(RndvMtAuHsDetails))>
 Public Class RndvMtAu
-    Implements IHasAuditableEntity
-    Implements IAuditable
-    Implements IHasLocalizableValue
-    Implements IHasParentLanguageEntity
-    Implements IHasInternalAttributeEntity(Of RndvAu)
 #Enable Warning IDE1006 ' Naming Styles
     Inherits BaseEntity
+    Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasAuditableEntity,
                IEntity,
                IAuditable,

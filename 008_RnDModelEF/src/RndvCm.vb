@@ -262,7 +262,7 @@ Public Class RndvCm
 #End Region
 
     Public Overrides Function ToString() As String
-        Return Database.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
 
 End Class
@@ -435,7 +435,7 @@ Public Class RndvWdg
 #End Region
 
     Public Overrides Function ToString() As String
-        Return Database.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
 
 End Class

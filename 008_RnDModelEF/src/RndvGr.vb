@@ -155,7 +155,7 @@ Public Class RndvGr : Inherits BaseEntity
     ''' GR is the first part of the natural key. Changing it gives the record a different
     ''' identity.
     ''' </summary>
-    <EntityKey(NaturalKeyPart:=1)>
+    <EntityKey(1)>
     Public Property GR As Decimal
 
     <IgnoreSerialization>

@@ -44,7 +44,7 @@ Public Class RndvIe
     ''' The numeric key IE is exposed only through interface members. Callers of the class itself
     ''' cannot read IE directly.
     ''' </summary>
-    Private ReadOnly Property ID As Decimal Implements IParentOfFilterableEntity.ID
+    Friend ReadOnly Property ID As Decimal Implements IParentOfFilterableEntity.ID
         Get
             Return Me.IE
         End Get

@@ -15,10 +15,10 @@ Public Class RndvIeLy
     ''' <summary>
     ''' Four-part composite key; the iEntityKey numbers fix the key column order.
     ''' </summary>
-    <EntityKey(iEntityKey:=1)> Public Property IE As Decimal
-    <EntityKey(iEntityKey:=2)> Public Property VERSION As Decimal
-    <EntityKey(iEntityKey:=3)> Public Property LY As Decimal
-    <EntityKey(iEntityKey:=4)> Public Property LY_VERSION As Decimal
+    <EntityKey(1)> Public Property IE As Decimal
+    <EntityKey(2)> Public Property VERSION As Decimal
+    <EntityKey(3)> Public Property LY As Decimal
+    <EntityKey(4)> Public Property LY_VERSION As Decimal
     Public Property IS_DEFAULT As String
 
 #Region " WHAT - Should Not manually use this property "

@@ -124,6 +124,7 @@ Partial Public Class RndvPcAu
 
 #Region "#EntityKey"
 
+    Public Property PC As Decimal
     ''' <summary>
     ''' Alias for PC, exposed as the first key part.
     ''' </summary>
@@ -323,6 +324,7 @@ Partial Public Class RndvDcAu
 
 #Region "#EntityKey"
 
+    Public Property DC As Decimal
     ''' <summary>
     ''' Alias for DC, the first key part. VERSION below is the second.
     ''' </summary>

@@ -66,7 +66,7 @@ Public Class RndvPrCy
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Overrides Function ToString() As String
-        Return RnD.Common.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
     ''' <summary>
     ''' History is on by default. Set False to leave this entity out.

@@ -34,6 +34,6 @@ Public Class RndvPrHs
     Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
-        Return RnD.Common.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
 End Class

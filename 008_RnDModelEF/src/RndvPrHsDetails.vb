@@ -25,7 +25,7 @@ Public Class RndvPrHsDetails
     Public Property OLD_VALUE As String Implements IExtendedAuditEntity.OLD_VALUE
     Public Property NEW_VALUE As String Implements IExtendedAuditEntity.NEW_VALUE
     Public Overrides Function ToString() As String
-        Return RnD.Common.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
 
 End Class

@@ -29,7 +29,7 @@ Public Class RndvPref
     Public Property CATEGORY As String
     Public Property DESCRIPTION As String
     Public Overrides Function ToString() As String
-        Return RnD.Common.RnDConnection.GetStringFunction(Me)
+        Return RnDConnection.GetStringFunction(Me)
     End Function
 
 End Class

@@ -14,16 +14,16 @@ Partial Public Class RndvRScMeCell
 
     Public Sub New()
         Me.VALUE_S_COMPUTED_TEMP = Me.VALUE_S_COMPUTED
-        Me.CELL_TP_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.CellType.Data)
+        Me.CELL_TP_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.CellType.Undefined)
         ' With a delegate attached, DSP_TITLE reads this marker until a title is assigned.
         Me.DSP_TITLE_COMPUTED = "TO_BE_COMPUTED"
         ' A new entity reads "" through DSP_TITLE without a delegate. Assigning a blank title
         ' through the setter stores Nothing instead.
         Me.DSP_TITLE_MAIN = ""
         ' Flags start as the NotSet description text, not as Nothing.
-        Me.IS_PROTECTED_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSet)
-        Me.MANDATORY_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSet)
-        Me.HIDDEN_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSet)
+        Me.IS_PROTECTED_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSpecified)
+        Me.MANDATORY_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSpecified)
+        Me.HIDDEN_STR = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.ThreeState.NotSpecified)
         Me.VALUE_S_COMPUTED = "TO_BE_COMPUTED"
         Me.VALUE_S_MAIN = ""
         Me.POS_X = 0D

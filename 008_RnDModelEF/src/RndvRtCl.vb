@@ -113,6 +113,7 @@ Partial Public Class RndvRtCl
     End Property
     Public Property LAST_MODIFIED As Nullable(Of DateTimeOffset)
 
+    Private _TRANSFERRED_STR As [String]
     <Obsolete>
     Public Property TRANSFERRED_STR As [String]
         Protected Set(value As [String])
@@ -136,6 +137,7 @@ Partial Public Class RndvRtCl
             TRANSFERRED_STR = value.GetDescription
         End Set
     End Property
+    Private _LOG_HS_STR As [String]
     <Obsolete>
     Public Property LOG_HS_STR As [String]
         Protected Set(value As [String])

@@ -120,6 +120,7 @@ Partial Public Class RndvRtStAu
 #End Region
 
 #Region "Properties"
+    Public Property RT As [Decimal]
     ''' <summary>
     ''' Composite key order: ROOT_PARENT_ID, VERSION, ST, SEQ. ST_VERSION is not part of it.
     ''' </summary>
@@ -133,6 +134,7 @@ Partial Public Class RndvRtStAu
         End Set
     End Property
 
+    Private _VERSION As [Decimal]
     <EntityKey(2)> _
     Public Property VERSION As [Decimal]
         Get
@@ -142,6 +144,7 @@ Partial Public Class RndvRtStAu
             _VERSION = value
         End Set
     End Property
+    Private _ST As [Decimal]
     <EntityKey(3)> _
     Public Property ST As [Decimal]
         Get
@@ -152,6 +155,7 @@ Partial Public Class RndvRtStAu
         End Set
     End Property
     Public Property ST_VERSION As [Decimal]
+    Private _SEQ As [Decimal]
     <EntityKey(5)> _
     Public Property SEQ As [Decimal]
         Get
@@ -164,6 +168,7 @@ Partial Public Class RndvRtStAu
     Public Property AU As [Decimal] Implements IAttributeEntityBase.AU
     Public Property AU_VERSION As [Decimal] Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ As [Decimal] Implements IAttributeEntityWithoutRootId.AUSEQ
+    Private _VALUE_COMPUTED As [String]
     <Obsolete>
     Public Property VALUE_COMPUTED As [String]
         Protected Set(value As [String])
@@ -175,6 +180,7 @@ Partial Public Class RndvRtStAu
             Return _VALUE_COMPUTED
         End Get
     End Property
+    Private _VALUE_MAIN As [String]
     <Obsolete>
     Public Property VALUE_MAIN As [String]
         Protected Set(value As [String])

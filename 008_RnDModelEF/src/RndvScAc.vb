@@ -9,13 +9,10 @@ Imports RnD.Model.EF.Enums
 ''' </summary>
 <HistoryTable(GetType(RndvScHs))>
 Public Class RndvScAc
-    Implements IHasAuditableEntity
-    Implements IAccessRightEntity
-    Implements IAuditable
-    Implements IAuditEntity
-    Implements IEntityWithAttributes
 
     Inherits BaseEntity
+    Implements IAuditEntity
+    Implements IEntityWithAttributes
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity

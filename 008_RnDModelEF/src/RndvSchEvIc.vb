@@ -93,7 +93,7 @@ Public Class RndvSchEvIc
   Private Property HIDDEN1 As ThreeState Implements IInfoCardEntity.HIDDEN
     Get
       ' Always reports not hidden. Values written through the interface are discarded.
-      Return ThreeState.False
+      Return ThreeState.No
     End Get
     Set(value As ThreeState)
 

@@ -78,6 +78,7 @@ Partial Public Class RndvScht
         End If
     End Sub
 
+    Public Property SCHT As Decimal
     ''' <summary>
     ''' Key alias for SCHT. Reading or writing ID reads or writes SCHT.
     ''' </summary>

@@ -22,6 +22,7 @@ Partial Public Class RndvSdAu
 
 #Region "Indexers"
 
+    Public Property SD As Decimal
     ''' <summary>
     ''' Key 1 reads and writes SD directly, so this key and SD can never hold different values.
     ''' </summary>

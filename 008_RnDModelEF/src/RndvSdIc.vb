@@ -292,6 +292,7 @@ Partial Public Class RndvSdIcAu
 
 #Region "Indexers"
 
+    Public Property SD As Decimal
     ''' <summary>
     ''' Key 1 passes straight through to SD, so both names always hold the same value.
     ''' </summary>

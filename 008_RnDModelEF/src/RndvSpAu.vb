@@ -122,6 +122,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
 
 #Region "Base Entity Properties"
 
+    Public Property SP As Decimal
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get

@@ -27,6 +27,7 @@ Partial Public Class RndvSpIiComp
         RndvSpIiCompAu = New HashSet(Of RndvSpIiCompAu)()
     End Sub
 
+    Private aParent As IAuditable
     Public Property ParentEntity As IAuditable Implements IComplexAuditableEntity.ParentEntity
         Get
             ' Until a parent is assigned explicitly, the RndvSpIi navigation property serves

@@ -22,14 +22,9 @@ Imports System.ComponentModel
 <HistoryTable(GetType(RndvRtHs)),
 HistoryDetails(GetType(RndvRtStHsDetails))>
 Public Class RndvRtSt
-    Implements IEntityWithAttributes
-    Implements IConfigurationalAssociationEntityWithVersioning
-    Implements IHasAuditableEntity
-    Implements IHasAssignmentFrequency
-    Implements IAuditable
-    Implements IAuditEntity
 
     Inherits BaseEntity
+    Implements IAuditEntity
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity

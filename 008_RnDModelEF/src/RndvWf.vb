@@ -93,7 +93,7 @@ Public Class RndvWf
             If (Me.UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless exactly one localizable property with this name is
                 ' registered under the key "RndvWf".
-                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties()("RndvWf").Single(Function(x) x.Name = NameOf(WF_TP_SHORT_DESC)), value, Me)
+                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvWf").Single(Function(x) x.Name = NameOf(WF_TP_SHORT_DESC)), value, Me)
             Else
                 Me.WF_TP_SHORT_DESC_MAIN = value
             End If
@@ -122,7 +122,7 @@ Public Class RndvWf
             If (Me.UpdateLanguageInstanceDelegate IsNot Nothing) Then
                 ' Single throws unless exactly one localizable property with this name is
                 ' registered under the key "RndvWf".
-                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties()("RndvWf").Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
+                Me.UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvWf").Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If

@@ -265,6 +265,7 @@ Partial Public Class RndvWfTp
 
 #Region "Entity Keys"
 
+  Public Property WF_TP As Decimal
   <EntityKey(1)>
   Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
     Get
@@ -276,6 +277,7 @@ Partial Public Class RndvWfTp
     End Set
   End Property
 
+  Public Property WF_TP_VERSION As Decimal
   <EntityKey(2)>
   Public Property VERSION As Decimal Implements IConfEntityWithNumericId.VERSION
     Get

@@ -111,6 +111,7 @@ Partial Public Class RndvWpAu
 #End Region
 
 #Region "Normal Properties"
+    Public Property WP As Decimal
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get

@@ -130,6 +130,7 @@ Partial Public Class RndvWt
   End Sub
 
 
+  Public Property WT As [Decimal]
   <EntityKey(1)>
   Public Property ID As [Decimal] Implements IConfEntityWithNumericId.ID
     Get

@@ -21,7 +21,7 @@ Public Class SessionHelper
   Private mSetConnectionCommand As DbCommand = Nothing
   Private mEndConnectionCommand As DbCommand = Nothing
 
-  Public Sub New(ByVal aConnection As EntityConnection, ByVal databaseAccessMode As DatabaseAccessMode, Optional ByVal aApplicationUserName As String = Nothing, Optional ByVal aUseDataLanguagePref As NullableBool = NullableBool.NotSet, Optional ByVal aDataLanguage As String = Nothing)
+  Public Sub New(ByVal aConnection As EntityConnection, ByVal databaseAccessMode As DatabaseAccessMode, Optional ByVal aApplicationUserName As String = Nothing, Optional ByVal aUseDataLanguagePref As NullableBool = NullableBool.Undefined, Optional ByVal aDataLanguage As String = Nothing)
     mDatabaseAccessMode = databaseAccessMode
     mUseDataLanguagePref = aUseDataLanguagePref
     mDataLanguage = aDataLanguage

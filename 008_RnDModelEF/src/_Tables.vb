@@ -115,7 +115,7 @@ Public Class RndvPpSpa
     Set(value As String)
       ' Once WHAT holds the GRP description it is frozen: later assignments are silently
       ' ignored, so assigning GRP before another value keeps GRP.
-      If Not mWHAT = Enums.GetDescription(Common.Enums.What.GRP) Then
+      If Not mWHAT = GetDescription(Common.Enums.What.GRP) Then
         mWHAT = value
       End If
     End Set

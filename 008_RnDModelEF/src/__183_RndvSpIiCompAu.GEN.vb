@@ -27,6 +27,7 @@ Partial Public Class RndvSpIiCompAu
         End Get
     End Property
 
+    Private aParent As IAuditable
     Public Property ParentEntity As IAuditable Implements IComplexAuditableEntity.ParentEntity
         Get
             ' With no explicit parent, this falls back to the owning component's RndvSpIi. It
@@ -102,6 +103,7 @@ Partial Public Class RndvSpIiCompAu
         Me.RndvSpIiCompAuLang.Add(aLangEntity)
     End Sub
 
+    Public Property UNIQUE_ID As Decimal
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get

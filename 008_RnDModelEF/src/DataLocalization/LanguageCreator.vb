@@ -426,7 +426,7 @@ Namespace DataLocalization
             If TypeOf lOverridingInstance Is RndvIpIe Then
                 Dim lOvordingField As RndvIpIe = CType(lOverridingInstance, RndvIpIe)
 
-                If lOvordingField.DSP_TP = DisplayType.LINK OrElse lOvordingField.DSP_TP = DisplayType.Component_Link Then
+                If lOvordingField.DSP_TP = DisplayType.HyperLink OrElse lOvordingField.DSP_TP = DisplayType.ComponentList Then
 
                     If lProperty.Value.Name = "IEVALUE" Then
                         ' Link fields first try the IEVALUE-specific override. When that returns

@@ -59,7 +59,7 @@ Namespace DataLocalization
 
             ' Only the IE lookup kind yields a value; any other kind returns False.
             Select Case lRndvIe.LOOK_UP_PTR_IE
-                Case LookUpPtrIE.IE
+                Case LookUpPtrIE.List
                     Dim lRndvIeList As RndvIeList
                     lRndvIeList = Me.RnDConnection.RndvIeList.Local.FirstOrDefault(Function(x) x.IE = lRndvIe.ID AndAlso x.VERSION = lRndvIe.VERSION AndAlso CStr(lRndvIeListValueMainProp.GetValue(x)) = aRndvIpIe.IEVALUE)
                     If lRndvIeList Is Nothing Then

@@ -376,7 +376,7 @@ Public Module EdmFunctions
                 Return "W"
             Case AccessRight.Read
                 Return "R"
-            Case AccessRight.No
+            Case AccessRight.NoAccess
                 Return "N"
             Case Else
                 Return ""
