@@ -25,6 +25,9 @@ namespace RnD.Common.Enums
         [Description("1")]
         True,
         [Description("0")]
-        False
+        False,
+        /// <summary>The name the model and the integration layer use for Undefined (same stored code).</summary>
+        [Description(null)]
+        Null = Undefined
     }
 }
