@@ -1,5 +1,4 @@
 using RALSATO.Common.Attributes;
-using RALSATO.Common.Interfaces;
 using System;
 
 namespace RALSATO.Models
