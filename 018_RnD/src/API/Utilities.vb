@@ -159,15 +159,15 @@ Public Class Utilities
   ''' Named locks live on the factory session. By default a repeat call from the same session is
   ''' allowed.
   ''' </summary>
-  Public Sub AcquireNamedLock(aLockName As String, Optional aAllowCallsFromSameSession As Boolean = True) Implements IAcquireNamedLock.AcquireNamedLock
+  Public Sub AcquireNamedLock(aLockName As String, Optional aAllowCallsFromSameSession As Boolean = True) Implements IUtilities.AcquireNamedLock
     mBusinessObjectFactory.GenericFactorySession.AcquireNamedLock(aLockName, aAllowCallsFromSameSession)
   End Sub
 
-  Public Sub ReleaseAllNamedLocks() Implements IAcquireNamedLock.ReleaseAllNamedLocks
+  Public Sub ReleaseAllNamedLocks() Implements IUtilities.ReleaseAllNamedLocks
     mBusinessObjectFactory.GenericFactorySession.ReleaseAllNamedLocks()
   End Sub
 
-  Public Sub ReleaseNamedLock(aLockName As String) Implements IAcquireNamedLock.ReleaseNamedLock
+  Public Sub ReleaseNamedLock(aLockName As String) Implements IUtilities.ReleaseNamedLock
     mBusinessObjectFactory.GenericFactorySession.ReleaseNamedLock(aLockName)
   End Sub
 

@@ -29,7 +29,7 @@ Public Class Chart
 
     End Sub
 
-    Public ReadOnly Property ID As Decimal? Implements IBaseHeaderDTO.ID
+    Public ReadOnly Property ID As Decimal? Implements IChart.ID
         Get
             Return InternalDTO.ID
         End Get
@@ -51,7 +51,7 @@ Public Class Chart
     ''' Also satisfies IBaseHeaderDTO, so callers holding only the base header interface get the
     ''' same value.
     ''' </summary>
-    Public ReadOnly Property ShortDescription As String Implements IChart.ShortDescription, IBaseHeaderDTO.ShortDescription
+    Public ReadOnly Property ShortDescription As String Implements IChart.ShortDescription
         Get
             Return InternalDTO.ShortDescription
         End Get

@@ -22,7 +22,7 @@ Namespace Model
         ''' IsSelected is the only writable property.
         ''' </summary>
         Public Property IsSelected() As Boolean Implements IDataLanguage.IsSelected
-        Public ReadOnly Property ObjectType As ObjectType Implements IDataTreeItem.ObjectType
+        Public ReadOnly Property ObjectType As ObjectType Implements IDataLanguage.ObjectType
             Get
                 Return ObjectType.DataLanguage
             End Get

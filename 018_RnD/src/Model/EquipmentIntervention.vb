@@ -225,13 +225,13 @@ Public Class EquipmentIntervention : Inherits CustomizationObject(Of Interventio
         End Get
     End Property
 
-    Public ReadOnly Property UpfrontEventId As Decimal? Implements IBaseIntervention.UpfrontEventId
+    Public ReadOnly Property UpfrontEventId As Decimal? Implements IEquipmentIntervention.UpfrontEventId
         Get
             Return InternalDTO.UpfrontEventId
         End Get
     End Property
 
-    Public ReadOnly Property GraceEventId As Decimal? Implements IBaseIntervention.GraceEventId
+    Public ReadOnly Property GraceEventId As Decimal? Implements IEquipmentIntervention.GraceEventId
         Get
             Return InternalDTO.GraceEventId
         End Get

@@ -351,7 +351,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
       End If
     End Set
   End Property
-  Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IHasAccessRights.AccessRights
+  Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IInfoCard.AccessRights
     Get
       If Me.mAccessRights Is Nothing Then
         ' Built once from the DTO and then cached. Later changes to the DTO's list are not
@@ -363,7 +363,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
     End Get
   End Property
 
-  Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IAttributeHolder.Attributes
+  Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IInfoCard.Attributes
     Get
       If Me.mAttributes Is Nothing Then
         Me.mAttributes = Utilities.WrapperConverter.GetAttributes(Of TInfoCardAttributeType)(Me.InternalDTO.Attributes, Me.API, Me)

@@ -11,7 +11,7 @@ Namespace Model
         ''' <summary>
         ''' Defaults to True. It is overwritten only when the constructor receives a parent.
         ''' </summary>
-        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements IHasSynchronizationSwitch.DataLayerSyncronizationEnabled
+        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements IHasNestedObjectsWithChangeTracking.DataLayerSyncronizationEnabled
     End Class
 
 End Namespace

@@ -365,7 +365,7 @@ Friend Class InfoFieldDefinition
     End Property
 
 
-    Public ReadOnly Property Documents As IReadOnlyCollection(Of IDocument) Implements IWithDocuments.Documents
+    Public ReadOnly Property Documents As IReadOnlyCollection(Of IDocument) Implements IInfoFieldDefinition.Documents
         Get
             ' Rebuilt through the converter on every read, with this wrapper passed along. Read it
             ' once into a local when iterating.
@@ -373,7 +373,7 @@ Friend Class InfoFieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IWithAttributes.Attributes
+    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IInfoFieldDefinition.Attributes
         Get
             ' The type argument is RndvIeAu here. InfoProfile passes RndvIpAu to the same
             ' converter.
@@ -381,7 +381,7 @@ Friend Class InfoFieldDefinition
         End Get
     End Property
 
-    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IWithAccessRights.AccessRights
+    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IInfoFieldDefinition.AccessRights
         Get
             Return WrapperConverter.GetAccessRights(InternalDTO.AccessRights, API, Me)
         End Get

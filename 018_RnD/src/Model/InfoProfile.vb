@@ -190,7 +190,7 @@ Friend Class InfoProfile
         End Get
     End Property
 
-    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IWithAttributes.Attributes
+    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IInfoProfile.Attributes
         Get
             ' Same converter as for info fields, with RndvIpAu as the attribute entity type. The
             ' collection is rebuilt on each read.
@@ -198,7 +198,7 @@ Friend Class InfoProfile
         End Get
     End Property
 
-    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IWithAccessRights.AccessRights
+    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IInfoProfile.AccessRights
         Get
             Return WrapperConverter.GetAccessRights(InternalDTO.AccessRights, API, Me)
         End Get

@@ -118,7 +118,7 @@ Public Class Material
     ''' <summary>
     ''' Clearing both makes the next read of Attributes fetch the headers again.
     ''' </summary>
-    Public Sub ResetAttributeCache() Implements IAttributeContainer.ResetAttributeCache
+    Public Sub ResetAttributeCache()
         mAttributes = Nothing
         InternalDTO.Attributes = Nothing
     End Sub

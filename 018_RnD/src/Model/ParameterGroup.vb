@@ -454,7 +454,7 @@ Namespace Model
     ''' StatusAllowModify.
     ''' </summary>
     <Index(41, NameOf(Model.ParameterGroup.AllowModify), shortDescription:="Allow_Modify_Short_Desc")>
-    Public ReadOnly Property AllowModify As Enums.AllowModify Implements ICustomizationObjectFull.AllowModify
+    Public ReadOnly Property AllowModify As Enums.AllowModify Implements IParameterGroup.AllowModify
       Get
         Return InternalDTO.StatusAllowModify
       End Get

@@ -336,7 +336,7 @@ Public Class Request
   End Property
 
   <CustomizationProperty()>
-  Public Property DueDate() As DateTimeOffset? Implements IWithDueDate.DueDate
+  Public Property DueDate() As DateTimeOffset? Implements IRequest.DueDate
     Get
       Return InternalDTO.DueDate
     End Get
@@ -351,7 +351,7 @@ Public Class Request
   End Property
 
   <CustomizationProperty()>
-  Public Property ExecutionStartDate() As DateTimeOffset? Implements IWithExecutionEndDate.ExecutionStartDate
+  Public Property ExecutionStartDate() As DateTimeOffset? Implements IRequest.ExecutionStartDate
     Get
       Return InternalDTO.ExecutionStartDate
     End Get
@@ -364,7 +364,7 @@ Public Class Request
   End Property
 
   <CustomizationProperty()>
-  Public Property ExecutionEndDate() As DateTimeOffset? Implements IWithExecutionEndDate.ExecutionEndDate
+  Public Property ExecutionEndDate() As DateTimeOffset? Implements IRequest.ExecutionEndDate
     Get
       Return InternalDTO.ExecutionEndDate
     End Get

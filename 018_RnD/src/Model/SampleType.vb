@@ -25,19 +25,19 @@ Namespace Model
         ''' Every property below reads from InternalDTO on each call, so it reflects changes made to
         ''' the DTO since the wrapper was created.
         ''' </summary>
-        Public ReadOnly Property AllowModify As AllowModify Implements IHaveComputedAllowModify.AllowModify
+        Public ReadOnly Property AllowModify As AllowModify Implements ISampleType.AllowModify
             Get
                 Return InternalDTO.AllowModify
             End Get
         End Property
 
-        Public ReadOnly Property IsActive As NullableBool Implements ICodeActiveObject.IsActive
+        Public ReadOnly Property IsActive As NullableBool Implements ISampleType.IsActive
             Get
                 Return InternalDTO.IsActive
             End Get
         End Property
 
-        Public ReadOnly Property Status As Decimal? Implements IStatusObject.Status
+        Public ReadOnly Property Status As Decimal? Implements ISampleType.Status
             Get
                 Return InternalDTO.Status
             End Get
@@ -58,13 +58,13 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property ID As Decimal? Implements ICodeVersionObject.Id
+        Public ReadOnly Property ID As Decimal? Implements ISampleType.Id
             Get
                 Return InternalDTO.Id
             End Get
         End Property
 
-        Public ReadOnly Property Version As Decimal? Implements ICodeVersionObject.Version
+        Public ReadOnly Property Version As Decimal? Implements ISampleType.Version
             Get
                 Return InternalDTO.Version
             End Get
@@ -76,7 +76,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property StatusDescription As String Implements IStatusObject.StatusDescription
+        Public ReadOnly Property StatusDescription As String Implements ISampleType.StatusDescription
             Get
                 Return InternalDTO.StatusDescription
             End Get
@@ -88,7 +88,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property AccessRight As AccessRight Implements IHaveComputedAllowModify.AccessRight
+        Public ReadOnly Property AccessRight As AccessRight Implements ISampleType.AccessRight
             Get
                 Return InternalDTO.AccessRight
             End Get

@@ -46,7 +46,7 @@ Namespace Model
 
         ''part of IExportableTitle
         ''Translates to Spec
-        Public Function GetExportTitle() As String Implements IExportableTitle.GetExportTitle
+        Public Function GetExportTitle() As String Implements ISpecification.GetExportTitle
             ' The export title is the specification value.
             Return SpecificationValue
         End Function
@@ -65,7 +65,7 @@ Namespace Model
         ''' Defaults to True, so a new instance takes part in data layer synchronization until this
         ''' is switched off.
         ''' </summary>
-        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements ICanSyncDataLayer.DataLayerSyncronizationEnabled, ISpecification.DataLayerSyncronizationEnabled
+        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements ISpecification.DataLayerSyncronizationEnabled
 
 #Region "Attributes"
 
@@ -142,7 +142,7 @@ Namespace Model
         ''' <summary>
         '''     Access Right
         ''' </summary>
-        Public ReadOnly Property AccessRight As AccessRight Implements IHasComputedAccessRight.AccessRight
+        Public ReadOnly Property AccessRight As AccessRight Implements ISpecification.AccessRight
             Get
                 Return InternalDTO.AccessRight
             End Get
@@ -151,7 +151,7 @@ Namespace Model
         ''' <summary>
         '''     Access Rights
         ''' </summary>
-        Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IHasAccessRights.AccessRights
+        Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements ISpecification.AccessRights
             Get
                 If mAccessRights Is Nothing Then
                     ' Same lazy load as attributes: an empty or missing list is fetched by ID and
@@ -187,7 +187,7 @@ Namespace Model
         ''' <summary>
         '''     Created By User ID
         ''' </summary>
-        Public ReadOnly Property CreatedBy As Decimal Implements ISpecification.CreatedBy, IHasAccessLogs.CreatedBy
+        Public ReadOnly Property CreatedBy As Decimal Implements ISpecification.CreatedBy
             Get
                 Return InternalDTO.CreatedBy
             End Get
@@ -196,7 +196,7 @@ Namespace Model
         ''' <summary>
         '''     Created By UserName
         ''' </summary>
-        Public ReadOnly Property CreatedByUsername As String Implements ISpecification.CreatedByUsername, IHasAccessLogs.CreatedByUsername
+        Public ReadOnly Property CreatedByUsername As String Implements ISpecification.CreatedByUsername
             Get
                 Return InternalDTO.CreatedByUserName
             End Get
@@ -205,7 +205,7 @@ Namespace Model
         ''' <summary>
         '''     Created On Date
         ''' </summary>
-        Public ReadOnly Property CreatedOn As DateTimeOffset? Implements ISpecification.CreatedOn, IHasAccessLogs.CreatedOn
+        Public ReadOnly Property CreatedOn As DateTimeOffset? Implements ISpecification.CreatedOn
             Get
                 Return InternalDTO.CreatedOn
             End Get
@@ -234,7 +234,7 @@ Namespace Model
         '''     Effective from date
         ''' </summary>
         Public ReadOnly Property EffectiveFrom As DateTimeOffset? Implements _
-            ISpecification.EffectiveFrom, IHasEffectivity.EffectiveFrom
+            ISpecification.EffectiveFrom
             Get
                 Return InternalDTO.EffectiveFrom
             End Get
@@ -244,7 +244,7 @@ Namespace Model
         '''     Effective till date
         ''' </summary>
         Public Property EffectiveTill As DateTimeOffset? Implements _
-            ISpecification.EffectiveTill, IHasEffectivity.EffectiveTill
+            ISpecification.EffectiveTill
             Get
                 Return InternalDTO.EffectiveTill
             End Get
@@ -289,7 +289,7 @@ Namespace Model
         ''' <summary>
         '''     Specification ID
         ''' </summary>
-        Public ReadOnly Property ID As Decimal? Implements ISpecification.ID, INamedCustomizationObject.ID, IHasUniqueID.ID
+        Public ReadOnly Property ID As Decimal? Implements ISpecification.ID, IHasUniqueID.ID
             Get
                 Return InternalDTO.ID
             End Get
@@ -298,7 +298,7 @@ Namespace Model
         ''' <summary>
         '''     Is active
         ''' </summary>
-        Public ReadOnly Property IsActive As NullableBool Implements IHasComputedLookupClasses.IsActive
+        Public ReadOnly Property IsActive As NullableBool Implements ISpecification.IsActive
             Get
                 Return InternalDTO.IsActive
             End Get
@@ -384,7 +384,7 @@ Namespace Model
         ''' <summary>
         ''' Context
         ''' </summary>
-        Public ReadOnly Property Context As Decimal Implements ISpecification.Context, IHasAccessLogs.Context, IHasComputedLookupClasses.Context, IHasFinancialPeriod.Context
+        Public ReadOnly Property Context As Decimal Implements ISpecification.Context
             Get
                 Return InternalDTO.Context
             End Get

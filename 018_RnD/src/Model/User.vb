@@ -40,25 +40,25 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property IsActive As NullableBool Implements ICodeActiveObject.IsActive
+        Public ReadOnly Property IsActive As NullableBool Implements IUser.IsActive
             Get
                 Return InternalDTO.IsActive
             End Get
         End Property
 
-        Public ReadOnly Property StatusDescription As String Implements IStatusObject.StatusDescription
+        Public ReadOnly Property StatusDescription As String Implements IUser.StatusDescription
             Get
                 Return InternalDTO.StatusDescription
             End Get
         End Property
 
-        Public ReadOnly Property EffectiveTill As DateTimeOffset? Implements IEffectiveObject.EffectiveTill
+        Public ReadOnly Property EffectiveTill As DateTimeOffset? Implements IUser.EffectiveTill
             Get
                 Return InternalDTO.EffectiveTill
             End Get
         End Property
 
-        Public ReadOnly Property EffectiveFrom As DateTimeOffset? Implements IEffectiveObject.EffectiveFrom
+        Public ReadOnly Property EffectiveFrom As DateTimeOffset? Implements IUser.EffectiveFrom
             Get
                 Return InternalDTO.EffectiveFrom
             End Get
@@ -76,13 +76,13 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property AllowModify As AllowModify Implements IHaveComputedAllowModify.AllowModify
+        Public ReadOnly Property AllowModify As AllowModify Implements IUser.AllowModify
             Get
                 Return InternalDTO.AllowModify
             End Get
         End Property
 
-        Public ReadOnly Property Status As Decimal? Implements IStatusObject.Status
+        Public ReadOnly Property Status As Decimal? Implements IUser.Status
             Get
                 Return InternalDTO.Status
             End Get
@@ -100,7 +100,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IAttributeObject.Attributes
+        Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IUser.Attributes
             Get
                 ' An empty list is treated the same as Nothing. A user with no attributes
                 ' therefore triggers a fresh fetch on every read of this property.

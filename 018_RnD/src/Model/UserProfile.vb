@@ -21,10 +21,10 @@ Namespace Model
         End Sub
 
         ''' <summary>
-        ''' Scripts reach this property as IUserProfile.ID and the next one as
-        ''' ICodeActiveObject.IsActive. The class member names differ from those.
+        ''' Scripts reach this property as IUserProfile.UserProfileId and the next one as
+        ''' IUserProfile.Active.
         ''' </summary>
-        Public ReadOnly Property UserProfileId As Decimal Implements IUserProfile.ID
+        Public ReadOnly Property UserProfileId As Decimal Implements IUserProfile.UserProfileId
             Get
                 Return InternalDTO.Id
             End Get
@@ -42,19 +42,19 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property EffectiveFrom As DateTimeOffset? Implements IEffectiveObject.EffectiveFrom
+        Public ReadOnly Property EffectiveFrom As DateTimeOffset? Implements IUserProfile.EffectiveFrom
             Get
                 Return InternalDTO.EffectiveFrom
             End Get
         End Property
 
-        Public ReadOnly Property EffectiveTill As DateTimeOffset? Implements IEffectiveObject.EffectiveTill
+        Public ReadOnly Property EffectiveTill As DateTimeOffset? Implements IUserProfile.EffectiveTill
             Get
                 Return InternalDTO.EffectiveTill
             End Get
         End Property
 
-        Public ReadOnly Property Active As NullableBool Implements ICodeActiveObject.IsActive
+        Public ReadOnly Property Active As NullableBool Implements IUserProfile.Active
             Get
                 Return InternalDTO.IsActive
             End Get

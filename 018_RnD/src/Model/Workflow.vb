@@ -355,7 +355,7 @@ Public Class Workflow
     ''' The export title is the short description, so it is Nothing when the short description is
     ''' Nothing.
     ''' </summary>
-    Public Function GetExportTitle() As String Implements IExportable.GetExportTitle
+    Public Function GetExportTitle() As String Implements IWorkflow.GetExportTitle
         Return ShortDescription
     End Function
 

@@ -107,7 +107,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IHasAccessRight.AccessRights
+        Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IWorkspace.AccessRights
             Get
                 ' Access rights load lazily on first read. An empty list counts as not loaded, so
                 ' a workspace with no rights queries the business layer again on every read.
