@@ -253,7 +253,7 @@ Public Class OrderedSession
     ''' Unlike Dispose, this does not dispose the wrapped session. It hands the connection choice to
     ''' the wrapped session's CleanUp and marks only this wrapper as disposed.
     ''' </summary>
-    Friend Sub CleanUp(aCloseConnection As Boolean) Implements ISession(Of RnDConnection).CleanUp
+    Friend Sub CleanUp(Optional aCloseConnection As Boolean = True) Implements ISession(Of RnDConnection).CleanUp
         mSession.CleanUp(aCloseConnection)
 
         Dispose(True)

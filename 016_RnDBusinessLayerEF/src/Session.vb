@@ -1380,7 +1380,7 @@ Partial Public Class Session
     ''' integration responses are sent, then everything is disposed. The backend licence is
     ''' released last, keyed by the cached ConnectionIdentifier.
     ''' </summary>
-    Private Sub CleanUp(aCloseConnection As Boolean) Implements ISession(Of RnDConnection).CleanUp
+    Private Sub CleanUp(Optional aCloseConnection As Boolean = True) Implements ISession(Of RnDConnection).CleanUp
         If Not mIsDisposed Then
             mStopwatchInstances.SessionTime.Stop()
             Log.InfoFormat("Session stopwatch stopped! Time spent: {0}", mStopwatchInstances.SessionTime.Elapsed)

@@ -29,7 +29,7 @@ Public Interface ISession(Of TContext As System.Data.Entity.DbContext)
     Sub ReleaseNamedLock(ByVal aLockName As String)
 
     'closes the connection to the RnDFramework
-    Sub CleanUp(aCloseConnection As Boolean)
+    Sub CleanUp(Optional aCloseConnection As Boolean = True)
 
 End Interface
 End Namespace
