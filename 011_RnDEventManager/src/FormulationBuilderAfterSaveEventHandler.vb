@@ -35,7 +35,7 @@ Public Class FormulationBuilderAfterSaveEventHandler : Inherits BusinessLayer.EF
     Next
 
     Dim lTaskFactoryParallel As New TaskFactory()
-    Dim lTasks(lKeyValues.Count - 1) As Task
+    Dim lTasks(lKeyValues.Count - 1) As System.Threading.Tasks.Task
 
     lCount = 0
     For Each lKeyValue In lKeyValues
@@ -52,7 +52,7 @@ Public Class FormulationBuilderAfterSaveEventHandler : Inherits BusinessLayer.EF
       lCount += 1
     Next
 
-    Task.WaitAll(lTasks)
+    System.Threading.Tasks.Task.WaitAll(lTasks)
     If lTasks.Any(Function(x) x.IsFaulted) Then
       Throw New EventManagerException("Couldn't do the after save operations from Formulation Builder.")
     End If
