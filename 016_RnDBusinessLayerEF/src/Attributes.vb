@@ -11,7 +11,7 @@ Imports RnD.BusinessLayer.Interfaces.Model
 
 Partial Public Class Attributes : Inherits SessionObject : Implements IAttributes
 
-    Friend Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 
@@ -30,7 +30,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
         Return If(aOqo Is Nothing, lAttributes, aOqo.ApplyTo(lAttributes).AsNoTracking.AsQueryable)
     End Function
 
-    Public Function GetHeaders(ByVal aTaskFilters As System.Collections.Generic.List(Of Model.TaskFilterDTO), ByVal aOrderBy As String, ByVal aSkip As Integer, ByVal aTake As Integer, Optional ByVal aIncludeCount As Boolean = False) As ODataWrapper(Of Model.AttributeDTO) Implements IAttributes.GetHeaders
+    Public Function GetHeaders(ByVal aTaskFilters As System.Collections.Generic.List(Of Global.RnD.BusinessLayer.Interfaces.Model.TaskFilterDTO), ByVal aOrderBy As String, ByVal aSkip As Integer, ByVal aTake As Integer, Optional ByVal aIncludeCount As Boolean = False) As ODataWrapper(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttributes.GetHeaders
         Dim lMapper = CustomMapper.RndvAu_Dto
         Return DynamicQueryHelper.GetHeaders(Of Model.EF.RndvAu, AttributeDTO)(aTaskFilters, lMapper, aOrderBy, aSkip, aTake, Nothing, aIncludeCount)
     End Function
@@ -40,7 +40,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
       Return lAttributes.Where(Function(x) x.IsActive = NullableBool.True).OrderBy(Function(x) x.ShortDescription)
    End Function
 
-   Public Function GetFilteredHeaders(ByVal aFilter As String, ByVal aSkip As Integer, ByVal aTake As Integer) As IQueryable(Of Model.AttributeDTO) Implements IAttributes.GetFilteredHeaders
+   Public Function GetFilteredHeaders(ByVal aFilter As String, ByVal aSkip As Integer, ByVal aTake As Integer) As IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttributes.GetFilteredHeaders
       ' A null or empty filter becomes "", and Contains("") matches every row, so all active items
       ' are paged.
       Dim lSearchValue = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower
@@ -54,7 +54,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
               Where i.ShortDescription.ToLower.Contains(lSearchValue) OrElse
                  i.Description.ToLower.Contains(lSearchValue)).Skip(aSkip).Take(aTake)
    End Function
-   Friend Function GetHeadersForTaskKeys() As IQueryable(Of Model.AttributeForTaskKeysDTO) Implements IAttributes.GetHeadersForTaskKeys
+   Friend Function GetHeadersForTaskKeys() As IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeForTaskKeysDTO) Implements IAttributes.GetHeadersForTaskKeys
       ' Every version is listed, inactive ones included, so an ID can appear more than once.
       Return (From au In Session.Context.RndvAu
               Order By au.SHORT_DESC

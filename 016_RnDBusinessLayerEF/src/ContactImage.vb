@@ -45,7 +45,7 @@ Public Class ContactImage : Inherits Base.BusinessObject : Implements IContactIm
     End Function
 
 
-    Friend Function GetImageFull(aContactId As Decimal) As ContactImageDTO Implements UserManagement.IContactImage.GetImageFull
+    Friend Function GetImageFull(aContactId As Decimal) As ContactImageDTO Implements Global.RnD.BusinessLayer.Interfaces.UserManagement.IContactImage.GetImageFull
 
         ' Returns Nothing when no row matches, and throws if more than one row matches. A
         ' missing creator becomes 0.

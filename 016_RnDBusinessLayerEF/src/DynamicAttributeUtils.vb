@@ -71,7 +71,7 @@ Public Class DynamicAttributeUtils
         Session As ISession(Of RnD.Model.EF.RnDConnection),
         aInfoProfileId As Decimal,
         aInfoProfielVersion As Decimal,
-        aInfoFieldId As Decimal) As Model.EF.RndvIpIe
+        aInfoFieldId As Decimal) As Global.RnD.Model.EF.RndvIpIe
 
         ' Filters by profile and version, sorts by SEQ, then narrows to the field, so the
         ' lowest-SEQ row for this field wins when a profile version lists the field more than
@@ -98,13 +98,13 @@ Public Class DynamicAttributeUtils
         aInfoProfileVersion As Decimal,
         aInfoFieldId As Decimal,
         aParamId As Decimal,
-        aParamSeq As Decimal) As List(Of Model.EF.RndvIpIePsDa)
+        aParamSeq As Decimal) As List(Of Global.RnD.Model.EF.RndvIpIePsDa)
 
         Dim infoFieldSpecSet = GetInfoFieldSpecSetConfiguration(Session, aInfoProfileId, aInfoProfileVersion, aInfoFieldId, aParamId, aParamSeq)
 
         ' A missing field configuration or spec set yields an empty list rather than Nothing.
         If infoFieldSpecSet Is Nothing Then
-            Return New List(Of Model.EF.RndvIpIePsDa)
+            Return New List(Of Global.RnD.Model.EF.RndvIpIePsDa)
         Else
             Return infoFieldSpecSet.RndvIpIePsDa.ToList
         End If
@@ -125,7 +125,7 @@ Public Class DynamicAttributeUtils
        aInfoProfileVersion As Decimal,
        aInfoFieldId As Decimal,
        aParamId As Decimal,
-       aParamSeq As Decimal) As Model.EF.RndvIpIePs
+       aParamSeq As Decimal) As Global.RnD.Model.EF.RndvIpIePs
 
         Dim configuration = GetIpIeConfiguration(Session, aInfoProfileId, aInfoProfileVersion, aInfoFieldId)
         ' Without a field configuration there are no spec sets to search, so Nothing is passed on
@@ -150,9 +150,9 @@ Public Class DynamicAttributeUtils
     ''' <param name="aParamId">The parameter identifier.</param>
     ''' <param name="aParamSeq">The parameter sequence.</param>
     Private Shared Function GetIpIePsOrGetManualAsDefault(
-        aSpecSets As List(Of Model.EF.RndvIpIePs),
+        aSpecSets As List(Of Global.RnD.Model.EF.RndvIpIePs),
     aParamId As Decimal,
-        aParamSeq As Decimal) As Model.EF.RndvIpIePs
+        aParamSeq As Decimal) As Global.RnD.Model.EF.RndvIpIePs
 
         ' An exact match on parameter and parameter sequence takes priority. Only when none exists
         ' does it fall back to the parameter's single-frequency set, whatever its sequence. Among
@@ -170,7 +170,7 @@ Public Class DynamicAttributeUtils
     ''' </summary>
     ''' <param name="aSpecSets">The collection.</param>
     Public Shared Function GetManualIpIePsList(
-         aSpecSets As List(Of Model.EF.RndvIpIePs)) As List(Of Model.EF.RndvIpIePs)
+         aSpecSets As List(Of Global.RnD.Model.EF.RndvIpIePs)) As List(Of Global.RnD.Model.EF.RndvIpIePs)
 
         ' Returns every single-frequency set, not just the first. The fallback in
         ' GetIpIePsOrGetManualAsDefault uses the same frequency test.
@@ -188,13 +188,13 @@ Public Class DynamicAttributeUtils
         Session As ISession(Of RnD.Model.EF.RnDConnection),
      aInfoProfileId As Decimal,
       aInfoProfileVersion As Decimal,
-      aInfoFieldId As Decimal) As List(Of Model.EF.RndvIpIePs)
+      aInfoFieldId As Decimal) As List(Of Global.RnD.Model.EF.RndvIpIePs)
 
         Dim configuration = GetIpIeConfiguration(Session, aInfoProfileId, aInfoProfileVersion, aInfoFieldId)
         ' Both a missing field configuration and an unloaded spec-set collection collapse to an
         ' empty list.
         If (configuration Is Nothing OrElse configuration.RndvIpIePs Is Nothing) Then
-            Return New List(Of Model.EF.RndvIpIePs)
+            Return New List(Of Global.RnD.Model.EF.RndvIpIePs)
         End If
         Return configuration.RndvIpIePs.ToList()
     End Function
@@ -208,7 +208,7 @@ Public Class DynamicAttributeUtils
     ''' <param name="aLayoutId">The layout identifier.</param>
     ''' <param name="aDaOrderNumber">The dynamic attribute order number.</param>
     Public Shared Function GetDynamicAttributeIdsForParameter(
-        aConfigSpecSets As List(Of Model.EF.RndvIpIePs),
+        aConfigSpecSets As List(Of Global.RnD.Model.EF.RndvIpIePs),
       aParamId As Decimal,
     aParamSeq As Decimal,
     aLayoutId As Decimal,
@@ -229,10 +229,10 @@ Public Class DynamicAttributeUtils
     ''' <param name="aParamSeq">The parameter sequence.</param>
     ''' <param name="aLayoutId">The layout identifier.</param>
     Private Shared Function GetDynamicAttributesForParameter(
-        aConfigSpecSets As List(Of Model.EF.RndvIpIePs),
+        aConfigSpecSets As List(Of Global.RnD.Model.EF.RndvIpIePs),
         aParamId As Decimal,
         aParamSeq As Decimal,
-        aLayoutId As Decimal) As List(Of Model.EF.RndvIpIePsDa)
+        aLayoutId As Decimal) As List(Of Global.RnD.Model.EF.RndvIpIePsDa)
 
         Dim infoFieldSpecSet = GetIpIePsOrGetManualAsDefault(aConfigSpecSets, aParamId, aParamSeq)
         If Not infoFieldSpecSet Is Nothing Then
@@ -241,7 +241,7 @@ Public Class DynamicAttributeUtils
         Else
             ' No spec set was found, even through the single-frequency fallback. An empty list is
             ' returned so callers can enumerate without a null check.
-            Return New List(Of Model.EF.RndvIpIePsDa)
+            Return New List(Of Global.RnD.Model.EF.RndvIpIePsDa)
         End If
     End Function
 

@@ -13,7 +13,7 @@ Public MustInherit Class EntityApprover(Of TEntity As IEntity, TAEntity As IAppr
     ''' </summary>
     Protected mEntity As TEntity
 
-    Public Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection), aEntity As TEntity)
+    Public Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), aEntity As TEntity)
 
         MyBase.New(aSession)
         mEntity = aEntity

@@ -52,7 +52,7 @@ Public Class FormulationPriceEvaluator
         End If
     End Function
 
-    Public Overloads Function GetCellDTO() As Common.Interfaces.BaseDTO Implements Calculation.IVariableCell.GetCellDTO
+    Public Overloads Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO Implements Calculation.IVariableCell.GetCellDTO
         Return Me.mMaterialDTO
     End Function
 

@@ -45,7 +45,7 @@ Public Class FormulationPricePlantEvaluator
     ''' Returns the material, not a price, so callers get the same DTO at every step of the
     ''' chain.
     ''' </summary>
-    Public Overloads Function GetCellDTO() As Common.Interfaces.BaseDTO Implements Calculation.IVariableCell.GetCellDTO
+    Public Overloads Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO Implements Calculation.IVariableCell.GetCellDTO
         Return Me.mMaterialDTO
     End Function
 

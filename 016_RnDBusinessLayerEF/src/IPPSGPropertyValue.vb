@@ -10,7 +10,7 @@ End Class
 ''' Candidate value for a pivot cell: text goes in ValueS and a number in ValueF. Either one, or
 ''' both, may be set.
 ''' </summary>
-Public Class Values(Of TPpsgIiCell As Common.Interfaces.IPPSGCellEntity)
+Public Class Values(Of TPpsgIiCell As Global.RnD.Common.Interfaces.IPPSGCellEntity)
     Public Property ValueS As String = Nothing
     Public Property ValueF As Double? = Nothing
     Public Sub New()

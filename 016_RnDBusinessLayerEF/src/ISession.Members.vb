@@ -337,7 +337,7 @@ Public Class OrderedSession
     ''' <summary>
     ''' Not part of ISession, and kept only by this wrapper. The wrapped session is never given it.
     ''' </summary>
-    Public ReadOnly Property CustomizationObjectFactory As ICustomizationObjectFactory
+    Public ReadOnly Property CustomizationObjectFactory As ICustomizationObjectFactory Implements ISession(Of RnDConnection).CustomizationObjectFactory
 
         Get
             Return mCustomizationObjectObjectFactory

@@ -16,7 +16,7 @@ Public Class InfoCardFactory
     ''' builder reads ParentID, ID and InfoCardNodeNumber through .Value, so these must be set
     ''' before calling.
     ''' </summary>
-    Public Function CreateInfoCardEntity(ByVal aInfoCardDTO As Interfaces.Model.InfoCardFullDTO) As IEntity Implements IInfoCardFactory.CreateInfoCardEntity
+    Public Function CreateInfoCardEntity(ByVal aInfoCardDTO As Global.RnD.BusinessLayer.Interfaces.Model.InfoCardFullDTO) As IEntity Implements IInfoCardFactory.CreateInfoCardEntity
         Dim TmpInfoCardEntity As IEntity = Nothing
         Select Case aInfoCardDTO.InfoCardClass
             Case "SC" : TmpInfoCardEntity = CreateSampleInfoCard(aInfoCardDTO)

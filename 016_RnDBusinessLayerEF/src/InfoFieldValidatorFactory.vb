@@ -8,13 +8,13 @@ Public Class InfoFieldValidatorFactory
         ' Only DisplayType decides. Any display type not listed here, including newly added
         ' enum members, gets SimpleInfoFieldValidator.
         Select Case aInfoField.DisplayType
-            Case Common.Enums.DisplayType.BillOfMaterial
+            Case Global.RnD.Common.Enums.DisplayType.BillOfMaterial
                 ' Every validator takes the same three arguments, so a new case only needs its
                 ' own class.
                 Return New InfoFieldValidator.BomInfoFieldValidator(aInfoField, aParentEntity, aInfoFieldBusinessObject)
-            Case Common.Enums.DisplayType.PivotParameterGroup
+            Case Global.RnD.Common.Enums.DisplayType.PivotParameterGroup
                 Return New InfoFieldValidator.PPSGInfoFieldValidator(aInfoField, aParentEntity, aInfoFieldBusinessObject)
-            Case Common.Enums.DisplayType.ComponentList
+            Case Global.RnD.Common.Enums.DisplayType.ComponentList
                 Return New RnD.BusinessLayer.EF.InfoFieldValidator.ComponentListInfoFieldValidator(aInfoField, aParentEntity, aInfoFieldBusinessObject)
             Case Else
                 Return New InfoFieldValidator.SimpleInfoFieldValidator(aInfoField, aParentEntity, aInfoFieldBusinessObject)

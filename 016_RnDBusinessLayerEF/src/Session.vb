@@ -538,7 +538,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets the list of User Profiles the logged in user is assigned to
     ''' </summary>
-    Public ReadOnly Property UserProfiles As List(Of Decimal)
+    Public ReadOnly Property UserProfiles As List(Of Decimal) Implements ISession(Of RnD.Model.EF.RnDConnection).UserProfiles
         Get
             ' The result is cached only when it is non-empty. A user with no profiles is
             ' queried again on every read. Only profile ids greater than zero are kept.
@@ -552,7 +552,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets the current task being executed
     ''' </summary>
-    Public ReadOnly Property Task As ITaskDetails
+    Public ReadOnly Property Task As ITaskDetails Implements ISession(Of RnD.Model.EF.RnDConnection).Task
         Get
             Return mTask
         End Get
@@ -561,7 +561,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets the contact data of the logged in user
     ''' </summary>
-    Public ReadOnly Property UserContact As ContactHeaderDTO
+    Public ReadOnly Property UserContact As ContactHeaderDTO Implements ISession(Of RnD.Model.EF.RnDConnection).UserContact
         Get
             Return mUserContact
         End Get
@@ -571,7 +571,7 @@ Partial Public Class Session
     ''' ThreadSafe cache reference
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property Cache As ThreadSafeCache
+    Public ReadOnly Property Cache As ThreadSafeCache Implements ISession(Of RnD.Model.EF.RnDConnection).Cache
         Get
             Return mCache
         End Get
@@ -581,7 +581,7 @@ Partial Public Class Session
     ''' Get nested session flag
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property IsNestedSession As Boolean
+    Public ReadOnly Property IsNestedSession As Boolean Implements ISession(Of RnD.Model.EF.RnDConnection).IsNestedSession
         Get
             Return mIsNested
         End Get
@@ -591,18 +591,20 @@ Partial Public Class Session
     ''' Get EventManager Activity session flag
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property IsEventManagerSession As Boolean
+    Public ReadOnly Property IsEventManagerSession As Boolean Implements ISession(Of RnD.Model.EF.RnDConnection).IsEventManagerSession
         Get
             Return Not mIsBackendSession
         End Get
     End Property
+
+    Private mAuthorizer As Authorizer
 
     ''' <summary>
     ''' The authorizer for the connection
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Protected ReadOnly Property Authorizer As Authorizer
+    Protected ReadOnly Property Authorizer As Authorizer Implements ISession(Of RnD.Model.EF.RnDConnection).Authorizer
         Get
             If mAuthorizer Is Nothing Then
                 mAuthorizer = New Authorizer(Me)
@@ -625,7 +627,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets an object containing StopWatch.
     ''' </summary>
-    Public ReadOnly Property StopwatchInstances As StopwatchInstances
+    Public ReadOnly Property StopwatchInstances As StopwatchInstances Implements ISession(Of RnD.Model.EF.RnDConnection).StopwatchInstances
         Get
             Return mStopwatchInstances
         End Get
@@ -657,7 +659,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets if Licensing is enabled.
     ''' </summary>
-    Public ReadOnly Property IsLicenseManagementEnabled As Boolean
+    Public ReadOnly Property IsLicenseManagementEnabled As Boolean Implements ISession(Of RnD.Model.EF.RnDConnection).IsLicenseManagementEnabled
         Get
             Return mIsLicenseManagementEnabled
         End Get
@@ -745,7 +747,7 @@ Partial Public Class Session
     ''' <remarks>
     ''' Integration events that cause exceptions are logged here
     ''' </remarks>
-    Public ReadOnly Property IntegrationResponses As List(Of IntegrationResponseObject)
+    Public ReadOnly Property IntegrationResponses As List(Of IntegrationResponseObject) Implements ISession(Of RnD.Model.EF.RnDConnection).IntegrationResponses
         Get
             If mIntegrationResponses Is Nothing Then
                 mIntegrationResponses = New List(Of IntegrationResponseObject)
@@ -818,7 +820,7 @@ Partial Public Class Session
     ''' <summary>
     ''' Gets the application language id
     ''' </summary>
-    Public ReadOnly Property LanguageId As Decimal
+    Public ReadOnly Property LanguageId As Decimal Implements ISession(Of RnD.Model.EF.RnDConnection).LanguageId
         Get
             If mLanguageId Is Nothing Then
                 Dim lLanguageCreator As LanguageCreator = New LanguageCreator(Me.Context)
@@ -904,7 +906,7 @@ Partial Public Class Session
     ''' </summary>
     ''' <value></value>
     ''' <remarks>The connection is the lowest level object in the object chain</remarks>
-    Friend ReadOnly Property EntityConnection As EntityConnection
+    Friend ReadOnly Property EntityConnection As EntityConnection Implements ISession(Of RnD.Model.EF.RnDConnection).EntityConnection
         Get
             'Only one Entity Connection per Session instance.
             Return mConnection
@@ -916,7 +918,7 @@ Partial Public Class Session
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Friend ReadOnly Property SessionIdentifier As SessionIdentifier
+    Friend ReadOnly Property SessionIdentifier As SessionIdentifier Implements ISession(Of RnD.Model.EF.RnDConnection).SessionIdentifier
         Get
             Return mSessionIdentifier
         End Get
@@ -944,7 +946,7 @@ Partial Public Class Session
         mTimedEventSchedules.Clear()
     End Sub
     Private mAlignLabelToLeftInstallDateForMeAndIp As DateTimeOffset?
-    Public ReadOnly Property AlignLabelToLeftInstallDateForMeAndIp As DateTimeOffset
+    Public ReadOnly Property AlignLabelToLeftInstallDateForMeAndIp As DateTimeOffset Implements ISession(Of RnD.Model.EF.RnDConnection).AlignLabelToLeftInstallDateForMeAndIp
         Get
             ' Read once and cached. A missing VersionInfo row, or any other failure of the
             ' query, surfaces as the same BusinessException.
@@ -1045,7 +1047,7 @@ Partial Public Class Session
     ''' Returns the newly generated underlying transaction id.
     ''' Underlying transaction id is different than the connection transaction id
     ''' </returns>
-    Public Function GetNewUnderlyingTransactionId() As Long
+    Public Function GetNewUnderlyingTransactionId() As Long Implements ISession(Of RnD.Model.EF.RnDConnection).GetNewUnderlyingTransactionId
         ' Every call uses up a sequence value and records it. The ids are therefore unique and
         ' increasing but not necessarily contiguous.
         Dim underlyingTransactionId As Long = TransacationSequenceHelper.GetNextValue(GetType(RnD.Model.EF.RndvEv).Name)
@@ -1088,6 +1090,25 @@ Partial Public Class Session
 
     Private mUserAppLanguagePref As String = Nothing
     Private mUserApplicationCulturePref As String = Nothing
+
+    ''' <summary>
+    ''' The application language the caller passed in, Nothing when none was given.
+    ''' </summary>
+    Public ReadOnly Property UserAppLanguagePref As String Implements ISession(Of RnD.Model.EF.RnDConnection).UserAppLanguagePref
+        Get
+            Return mUserAppLanguagePref
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The user's ApplicationCulture preference, read once per session.
+    ''' </summary>
+    Public ReadOnly Property UserApplicationCulture As String Implements ISession(Of RnD.Model.EF.RnDConnection).UserApplicationCulture
+        Get
+            If mUserApplicationCulturePref Is Nothing Then mUserApplicationCulturePref = User.Preferences.GetValue("ApplicationCulture")
+            Return mUserApplicationCulturePref
+        End Get
+    End Property
 
     ''' <summary>
     ''' Default constructor for EM generated connections. The user will be impersonated and the default database access mode (read write) 
@@ -1343,7 +1364,7 @@ Partial Public Class Session
     ''' tree merges business-object changes into the context next, and only then does the
     ''' context save, followed by scope completion and local commit.
     ''' </summary>
-    Public Overridable Sub SaveChanges(aReason As String, Optional aSkipMultiLanguage As Boolean = False, Optional aSkipAccessRights As Boolean = False)
+    Public Overridable Sub SaveChanges(aReason As String, Optional aSkipMultiLanguage As Boolean = False, Optional aSkipAccessRights As Boolean = False) Implements ISession(Of RnD.Model.EF.RnDConnection).SaveChanges
         'Firing all timed events ready for scheduling.
         ProcessTimedEventSchedulings()
 

@@ -1,5 +1,5 @@
 Public Class SessionConfiguration
-	Implements Interfaces.ISessionConfiguration
+	Implements Global.RnD.BusinessLayer.Interfaces.ISessionConfiguration
 
 	''' <summary>
 	''' Both checks start enabled; setting a flag to True turns that check off for this session
@@ -9,7 +9,7 @@ Public Class SessionConfiguration
 
 	Private mIsAccessRightCheckDisabled As Boolean = False
 
-	Public Property IsAllowModifyCheckDisabled As Boolean Implements Interfaces.ISessionConfiguration.IsAllowModifyCheckDisabled
+	Public Property IsAllowModifyCheckDisabled As Boolean Implements Global.RnD.BusinessLayer.Interfaces.ISessionConfiguration.IsAllowModifyCheckDisabled
 		Get
 			Return mIsAllowModifyCheckDisabled
 		End Get
@@ -18,7 +18,7 @@ Public Class SessionConfiguration
 		End Set
 	End Property
 
-	Public Property IsAccessRightCheckDisabled As Boolean Implements Interfaces.ISessionConfiguration.IsAccessRightCheckDisabled
+	Public Property IsAccessRightCheckDisabled As Boolean Implements Global.RnD.BusinessLayer.Interfaces.ISessionConfiguration.IsAccessRightCheckDisabled
 		Get
 			Return mIsAccessRightCheckDisabled
 		End Get
@@ -31,7 +31,7 @@ Public Class SessionConfiguration
 	''' The retry count is held as a Decimal; it defaults to 5 retries, and
 	''' IntervalWhenInTransition defaults to 1000.
 	''' </summary>
-	Public Property RetriesWhenInTransition As Decimal = 5 Implements Interfaces.ISessionConfiguration.RetriesWhenInTransition
+	Public Property RetriesWhenInTransition As Decimal = 5 Implements Global.RnD.BusinessLayer.Interfaces.ISessionConfiguration.RetriesWhenInTransition
 
-	Public Property IntervalWhenInTransition As Integer = 1000 Implements Interfaces.ISessionConfiguration.IntervalWhenInTransition
+	Public Property IntervalWhenInTransition As Integer = 1000 Implements Global.RnD.BusinessLayer.Interfaces.ISessionConfiguration.IntervalWhenInTransition
 End Class

@@ -151,7 +151,7 @@ Public Class TaskDefinitionDetails : Inherits Base.BusinessObject
                                            .TK = lTaskDetail.TK, .VERSION = lTaskDetail.VERSION}
     End Function
 
-    Private Sub SetWhatDescription(ByVal aDbItem As Model.EF.RndvTkDetails)
+    Private Sub SetWhatDescription(ByVal aDbItem As Global.RnD.Model.EF.RndvTkDetails)
         Dim lColTypeDescription As String
         ' Checks run in order, and a non-numeric COL_ID skips these lookups and falls through
         ' to the resource lookup. If no matching row is found, the description stays Nothing.

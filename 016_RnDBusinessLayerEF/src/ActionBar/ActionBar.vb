@@ -42,7 +42,7 @@ Namespace ActionBar
         ''' </summary>
         Private RequestTypeClassTasks As List(Of String) = Nothing
 
-        Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
 
             MyBase.New(aSession)
 
@@ -99,13 +99,13 @@ Namespace ActionBar
                 Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionNotFound"), aCustomFunctionShortDescription))
             End If
 
-            Dim lObjects As List(Of Model.ICustomizationObject) = New List(Of Model.ICustomizationObject)
+            Dim lObjects As List(Of Global.RnD.Model.ICustomizationObject) = New List(Of Global.RnD.Model.ICustomizationObject)
 
             For Each lDTO As IBaseDTO In aDTOs
                 If lDTO Is Nothing Then
                     Log.Warn($"There was one null DTO in the received entities while invoking '{aCustomFunctionShortDescription}' custom actionbar button!")
                 Else
-                    Dim lObject As Model.ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lDTO)
+                    Dim lObject As Global.RnD.Model.ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lDTO)
                     If lObject IsNot Nothing Then
                         Dim lIHasInfoCards = TryCast(lObject, IHasInfoCards)
                         ' Tracking is switched on before Execute so that edits made by the custom
@@ -139,7 +139,7 @@ Namespace ActionBar
         Private Sub EnableChangeTrackingForInfoCards(lIHasInfoCards As IHasInfoCards)
             If lIHasInfoCards IsNot Nothing Then
                 For Each lInfoCard In lIHasInfoCards.InfoCards
-                    Dim ltracked = TryCast(lInfoCard, Model.BaseTypes.IHasChangeTracking)
+                    Dim ltracked = TryCast(lInfoCard, Global.RnD.Model.BaseTypes.IHasChangeTracking)
                     If ltracked IsNot Nothing Then
                         EnableChangeTracking(ltracked)
                         EnableChangeTrackingForInfoFields(lInfoCard.InfoFields)
@@ -155,7 +155,7 @@ Namespace ActionBar
 
         End Sub
 
-        Private Sub EnableChangeTrackingForInfoFields(lInfoFields As IReadOnlyCollection(Of Model.IInfoField))
+        Private Sub EnableChangeTrackingForInfoFields(lInfoFields As IReadOnlyCollection(Of Global.RnD.Model.IInfoField))
 
             ' Cast throws InvalidCastException if a field does not implement IHasChangeTracking.
             For Each lInfoField As IHasChangeTracking In lInfoFields.Cast(Of IHasChangeTracking)()

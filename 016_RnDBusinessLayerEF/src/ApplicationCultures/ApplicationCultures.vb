@@ -13,7 +13,7 @@ Namespace ApplicationCultures
 
 #Region " Constructor "
 
-        Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
 
             MyBase.New(aSession)
 
@@ -38,7 +38,7 @@ Namespace ApplicationCultures
         ''' </summary>
         Friend Sub AddOrUpdateUserPreferences(aUserPreferencesObject As String) Implements BusinessLayer.Interfaces.ApplicationCultures.IApplicationCultures.AddOrUpdateUserPreferences
 
-            Dim lUser As Model.EF.RndvUs
+            Dim lUser As Global.RnD.Model.EF.RndvUs
             ' GetUser returns Nothing when no row matches the session user, and lUser.US then
             ' throws.
             lUser = GetUser()
@@ -56,8 +56,8 @@ Namespace ApplicationCultures
 
         Private Sub InsertUserPreference(aUserPreferencesObject As String)
 
-            Dim lUser As Model.EF.RndvUs = GetUser()
-            Dim lPrefs As New Model.EF.RndvUsPref
+            Dim lUser As Global.RnD.Model.EF.RndvUs = GetUser()
+            Dim lPrefs As New Global.RnD.Model.EF.RndvUsPref
 
             lPrefs.US = lUser.US
             lPrefs.PREF_NAME = PreferenceName
@@ -70,14 +70,14 @@ Namespace ApplicationCultures
 
         Private Sub UpdateUserPreference(aUserPreferencesObject As String)
 
-            Dim lUser As Model.EF.RndvUs
+            Dim lUser As Global.RnD.Model.EF.RndvUs
             lUser = GetUser()
             ' The row is looked up again. The caller has already checked that it exists.
             Session.Context.RndvUsPref.FindFast(Session.Context, lUser.US, PreferenceName, 1).PREF_VALUE = aUserPreferencesObject
         End Sub
 
-        Private Function GetUser() As Model.EF.RndvUs
-            Dim lUser As Model.EF.RndvUs = (From lUs As Model.EF.RndvUs In Session.Context.RndvUs
+        Private Function GetUser() As Global.RnD.Model.EF.RndvUs
+            Dim lUser As Global.RnD.Model.EF.RndvUs = (From lUs As Global.RnD.Model.EF.RndvUs In Session.Context.RndvUs
                                             Where lUs.US = Session.User.UserId
                                             Select lUs).FirstOrDefault
 

@@ -10,7 +10,7 @@ Public Class SpecificationApprover
     Inherits EntityApprover(Of RndvSp, RndvSpApproval)
     Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SpecificationApprover))
 
-    Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection), aEntity As Model.EF.RndvSp)
+    Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), aEntity As Global.RnD.Model.EF.RndvSp)
         MyBase.New(aSession, aEntity)
     End Sub
 
@@ -44,7 +44,7 @@ Public Class SpecificationApprover
         ' With no custom function resolved, the configured list is returned unchanged.
         If lCustomFuntion IsNot Nothing Then
 
-            Dim lSpecification As Model.ISpecification = Session.CustomizationObjectFactory.API.Specification.GetSpecification(mEntity.SP, mEntity.SP_VERSION)
+            Dim lSpecification As Global.RnD.Model.ISpecification = Session.CustomizationObjectFactory.API.Specification.GetSpecification(mEntity.SP, mEntity.SP_VERSION)
 
             Try
                 ' Start capture custom function execution time

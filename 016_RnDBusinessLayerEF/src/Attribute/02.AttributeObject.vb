@@ -9,7 +9,7 @@ Namespace Attribute
     Inherits Base.BusinessObject
     Implements RnD.BusinessLayer.Interfaces.IAttribute
 
-    Public Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Public Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)
     End Sub
 
@@ -17,9 +17,9 @@ Namespace Attribute
     ''' Builds an unsaved DTO with defaults from the object definition whose OBJECT is 1. Each
     ''' lookup below must find a row, because its result is used without a check.
     ''' </summary>
-    Friend Function CreateNewAttribute() As Model.AttributeDTO Implements IAttribute.CreateNewAttribute
-      Dim lAttributeDto = New Model.AttributeDTO
-      Dim lAttributeEf = New Model.EF.RndvAu
+    Friend Function CreateNewAttribute() As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IAttribute.CreateNewAttribute
+      Dim lAttributeDto = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
+      Dim lAttributeEf = New Global.RnD.Model.EF.RndvAu
       Dim lObject = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = 1).Select(Function(lDef) lDef).FirstOrDefault
       ' The transition leaving status 1000002 in the default lifecycle supplies the starting
       ' status.
@@ -28,7 +28,7 @@ Namespace Attribute
       ' Only the active lifecycle row is used; its VERSION becomes LC_VERSION.
       Dim lLc = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = lObject.DEF_LC And lLifeCycle.ACTIVE = 1).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
 
-      lAttributeEf.AU = SequenceGenerator.GetSequence(Of Model.EF.RndvAu)()
+      lAttributeEf.AU = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvAu)()
       lAttributeEf.ACTIVE = lStatus.ACTIVE
       lAttributeEf.ALLOW_MODIFY = lStatus.ALLOW_MODIFY
       lAttributeEf.LC = lObject.DEF_LC
@@ -36,14 +36,14 @@ Namespace Attribute
       lAttributeEf.LOG_HS = lObject.LOG_HS
       lAttributeEf.SS = lTr.SS_TO
       lAttributeEf.VERSION = 1
-      lAttributeEf.INHERIT_AU = Common.Enums.ThreeState.No
+      lAttributeEf.INHERIT_AU = Global.RnD.Common.Enums.ThreeState.No
       lAttributeEf.FORMAT = "C20"
 
       CustomMapper.Map(lAttributeEf, lAttributeDto)
 
       lAttributeDto.LifeCycleDescription = lLc.NAME
       lAttributeDto.LookUpPtr = "Sql"
-      lAttributeDto.ValueList = New Model.ValueList(Of Model.ValueListBaseDTO)()
+      lAttributeDto.ValueList = New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()
 
       Return lAttributeDto
     End Function
@@ -52,13 +52,13 @@ Namespace Attribute
     ''' Copies an existing version, including value list and fixed-value translations, into the next
     ''' version number. Effective dates are cleared so the copy starts without a validity window.
     ''' </summary>
-    Friend Function CreateNewVersion(aId As Decimal?, aVersion As Decimal?) As Model.AttributeDTO Implements IAttribute.CreateNewVersion
+    Friend Function CreateNewVersion(aId As Decimal?, aVersion As Decimal?) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IAttribute.CreateNewVersion
       Dim lAttribute = GetFull(aId, aVersion, True, True, True)
       lAttribute.EffectiveFrom = Nothing
       lAttribute.EffectiveTill = Nothing
 
       Dim lOldVersion = lAttribute.Version
-      lAttribute.Version = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvAu)(aId)
+      lAttribute.Version = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvAu)(aId)
 
       ' A version number below 2 is rejected.
       If lAttribute.Version < 2 Then
@@ -72,7 +72,7 @@ Namespace Attribute
       ' The row just added is read back so the copied value list attaches to the new version. The
       ' old list is passed empty, so all entries are compared against nothing.
       Dim lLob = Session.Context.RndvAu.FindFast(Session.Context, lAttribute.ID, lAttribute.Version)
-      AttributeValueList.Update(If(lAttribute.ValueList IsNot Nothing, lAttribute.ValueList, New Model.ValueList(Of Model.ValueListBaseDTO)()), New Model.ValueList(Of Model.ValueListBaseDTO)(), lAttribute.SqlValue, lLob, lAttribute.ValueListType, False)
+      AttributeValueList.Update(If(lAttribute.ValueList IsNot Nothing, lAttribute.ValueList, New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()), New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)(), lAttribute.SqlValue, lLob, lAttribute.ValueListType, False)
 
       ' Translations are copied only when the new version is more than one above the source.
       ' Copying version 3 while version 5 exists gives version 6, a gap of 3, so they are copied.
@@ -87,14 +87,14 @@ Namespace Attribute
     ''' SingleOrDefault throws if more than one version matches, so at most one version per
     ''' attribute may have both ALLOW_MODIFY and ACTIVE equal to 2. Returns Nothing when none does.
     ''' </summary>
-    Friend Function GetEditableVersion(aId As Decimal?) As Model.AttributeDTO Implements IAttribute.GetEditableVersion
+    Friend Function GetEditableVersion(aId As Decimal?) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IAttribute.GetEditableVersion
       Dim lAttributeEf = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = aId.Value AndAlso
                                                                          x.ALLOW_MODIFY = 2 AndAlso
                                                                          x.ACTIVE = 2)
 
       If lAttributeEf Is Nothing Then Return Nothing
 
-      Dim lAttributeDto = New Model.AttributeDTO
+      Dim lAttributeDto = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
       CustomMapper.Map(lAttributeEf, lAttributeDto)
 
       Return lAttributeDto
@@ -104,16 +104,16 @@ Namespace Attribute
     ''' Ids without a row whose ACTIVE is 1 are left out, so the result can be shorter than the
     ''' input. An empty input gives an empty list.
     ''' </summary>
-    Friend Function GetAttributeList(aId As List(Of Decimal)) As List(Of Model.AttributeDTO) Implements IAttribute.GetList
+    Friend Function GetAttributeList(aId As List(Of Decimal)) As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttribute.GetList
       Return Session.Context.RndvAu.Where(Function(x) aId.Contains(x.AU) AndAlso
                                                       x.ACTIVE = 1).
                                      Select(CustomMapper.RndvAu_Dto).ToList
     End Function
 
-    Friend Function GetFull(aAttributeId As Decimal, aAttributeVersion As Decimal, Optional aFillSqlValueList As Boolean = True, Optional aFillFixedValueListTranslations As Boolean = False, Optional aFillValueList As Boolean = True) As Model.AttributeDTO Implements IAttribute.GetFull
+    Friend Function GetFull(aAttributeId As Decimal, aAttributeVersion As Decimal, Optional aFillSqlValueList As Boolean = True, Optional aFillFixedValueListTranslations As Boolean = False, Optional aFillValueList As Boolean = True) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IAttribute.GetFull
       ' A version of -1 means the currently active version.
       If aAttributeVersion = -1 Then
-        aAttributeVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvAu)(aAttributeId, -1)
+        aAttributeVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvAu)(aAttributeId, -1)
       End If
 
       ' The requested version must exist, because lAttributeEf is used below without a check.
@@ -121,13 +121,13 @@ Namespace Attribute
       Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aAttributeId, aAttributeVersion)
       ' Table-type lists are loaded even when aFillSqlValueList is False. aFillValueList False
       ' always yields an empty list.
-      If (aFillSqlValueList OrElse lAttributeDto.ValueListType = Common.Enums.ValueListType.Table) AndAlso aFillValueList Then
+      If (aFillSqlValueList OrElse lAttributeDto.ValueListType = Global.RnD.Common.Enums.ValueListType.Table) AndAlso aFillValueList Then
         lAttributeDto.ValueList = AttributeValueList.FillValueList(lAttributeEf, lAttributeDto.ValueListType, Nothing, lAttributeEf.FORMAT, aFillFixedValueListTranslations, False)
       Else
-        lAttributeDto.ValueList = New Model.ValueList(Of Model.ValueListBaseDTO)()
+        lAttributeDto.ValueList = New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()
       End If
 
-      lAttributeDto.SqlValue = If(lAttributeDto.ValueListType = Common.Enums.ValueListType.Sql, AttributeValueList.GetSqlStatement(lAttributeEf), Nothing)
+      lAttributeDto.SqlValue = If(lAttributeDto.ValueListType = Global.RnD.Common.Enums.ValueListType.Sql, AttributeValueList.GetSqlStatement(lAttributeEf), Nothing)
 
       lAttributeDto.Translations = MultiLanguage.GetTranslations(lAttributeDto)
       lAttributeDto.LocalizableProperties = MultiLanguage.GetProperties(lAttributeDto)
@@ -139,10 +139,10 @@ Namespace Attribute
     ''' Returns Nothing when the version does not exist. Value and OriginalValue both start from
     ''' DEFAULT_VALUE. Status and lifecycle texts are Nothing when the related row is missing.
     ''' </summary>
-    Private Function GetHeader(aAttributeId As Decimal, aAttributeVersion As Decimal) As Model.AttributeDTO
+    Private Function GetHeader(aAttributeId As Decimal, aAttributeVersion As Decimal) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
       Return Session.Context.RndvAu.Where(Function(lUvau) lUvau.AU = aAttributeId AndAlso
                                                           lUvau.VERSION = aAttributeVersion).
-                                    Select(Function(lUvau) New Model.AttributeDTO With
+                                    Select(Function(lUvau) New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO With
                                                          {.IsActive = lUvau.ACTIVE,
                                                           .AllowModify = lUvau.ALLOW_MODIFY,
                                                           .AllowsNewValues = lUvau.NEW_VAL_ALLOWED,
@@ -176,26 +176,26 @@ Namespace Attribute
                                     FirstOrDefault
     End Function
 
-    Function GetActiveHeader(aShortDesc As String) As Model.AttributeDTO
+    Function GetActiveHeader(aShortDesc As String) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
       ' FirstOrDefault yields 0 when nothing matches, so this relies on 0 never being a stored AU.
       Dim lAU = Session.Context.RndvAu.Where(Function(x) x.SHORT_DESC.Equals(aShortDesc)).Select(Function(x) x.AU).FirstOrDefault
-      If lAU = 0 Then Throw New Common.Exceptions.BusinessException(GetTranslatedException("AttributeNotFound"))
+      If lAU = 0 Then Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("AttributeNotFound"))
 
-      Dim lVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvAu)(lAU, -1)
+      Dim lVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvAu)(lAU, -1)
 
       Return GetHeader(lAU, lVersion)
     End Function
 
-    Friend Sub UpdateAttribute(aNewAttribute As Model.AttributeDTO, aOldAttribute As Model.AttributeDTO) Implements IAttribute.UpdateAttribute
+    Friend Sub UpdateAttribute(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttribute.UpdateAttribute
       Dim lValueListEx As Boolean
-      Dim lComparer = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(Model.AttributeDTO))
+      Dim lComparer = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO))
       Dim lIsNewItem = False
 
       ' Version 1 with ID 0 marks an unsaved attribute, which gets its ID here. The new ID differs
       ' from the old one, so the comparison below always finds differences and the record is
       ' written.
       If aNewAttribute.Version.Value = 1 AndAlso aNewAttribute.ID.Value = 0 Then
-        aNewAttribute.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvAu)
+        aNewAttribute.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvAu)
         lIsNewItem = True
       End If
 
@@ -214,7 +214,7 @@ Namespace Attribute
           If aNewAttribute.ValueList IsNot Nothing AndAlso aOldAttribute.ValueList IsNot Nothing Then lValueListEx = lComparer.Compare(aNewAttribute.ValueList.Values, aOldAttribute.ValueList.Values).Differences.Any
 
           If Not lTranslationsExist AndAlso Not lValueListEx Then
-            Throw New Common.Exceptions.BusinessException(GetTranslatedException("ReadOnlyItem"))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("ReadOnlyItem"))
           End If
 
           If lTranslationsExist Then MultiLanguage.UpdateTranslations(aNewAttribute)
@@ -249,13 +249,13 @@ Namespace Attribute
     ''' Attribute Yes always inherits. Attribute No inherits only when the entity flag is Yes. Any
     ''' other attribute flag returns False.
     ''' </summary>
-    Friend Function InheritAttributeDefinedOnEntityLevel(aEntityFlag As Common.Enums.ThreeState, lAttributeFlag As Common.Enums.ThreeState) As Boolean
+    Friend Function InheritAttributeDefinedOnEntityLevel(aEntityFlag As Global.RnD.Common.Enums.ThreeState, lAttributeFlag As Global.RnD.Common.Enums.ThreeState) As Boolean
       Select Case lAttributeFlag
-        Case Common.Enums.ThreeState.No
-          If aEntityFlag = Common.Enums.ThreeState.Yes Then
+        Case Global.RnD.Common.Enums.ThreeState.No
+          If aEntityFlag = Global.RnD.Common.Enums.ThreeState.Yes Then
             Return True
           End If
-        Case Common.Enums.ThreeState.Yes
+        Case Global.RnD.Common.Enums.ThreeState.Yes
           Return True
       End Select
 
@@ -267,22 +267,22 @@ Namespace Attribute
     ''' gives True, and Inherited defers to the entity flag. Other attribute or link values return
     ''' False.
     ''' </summary>
-    Friend Function InheritAttributeDefinedOnLinkLevel(aEntityFlag As Common.Enums.ThreeState, lAttributeFlag As Common.Enums.ThreeState, aLinkFlag As Common.Enums.ThreeState) As Boolean
+    Friend Function InheritAttributeDefinedOnLinkLevel(aEntityFlag As Global.RnD.Common.Enums.ThreeState, lAttributeFlag As Global.RnD.Common.Enums.ThreeState, aLinkFlag As Global.RnD.Common.Enums.ThreeState) As Boolean
       Select Case lAttributeFlag
-        Case Common.Enums.ThreeState.No
+        Case Global.RnD.Common.Enums.ThreeState.No
           Select Case aLinkFlag
-            Case Common.Enums.ThreeState.No
+            Case Global.RnD.Common.Enums.ThreeState.No
               Return False
-            Case Common.Enums.ThreeState.Yes
+            Case Global.RnD.Common.Enums.ThreeState.Yes
               Return True
-            Case Common.Enums.ThreeState.Inherited
-              If aEntityFlag = Common.Enums.ThreeState.Yes Then
+            Case Global.RnD.Common.Enums.ThreeState.Inherited
+              If aEntityFlag = Global.RnD.Common.Enums.ThreeState.Yes Then
                 Return True
               Else
                 Return False
               End If
           End Select
-        Case Common.Enums.ThreeState.Yes
+        Case Global.RnD.Common.Enums.ThreeState.Yes
           Return True
       End Select
 
@@ -293,17 +293,17 @@ Namespace Attribute
     ''' The list is filled with the stored list type, but SqlValue uses the type already set on
     ''' aAttribute.
     ''' </summary>
-    Friend Sub FillValueList(ByRef aAttribute As Model.AttributeDTO)
-      Dim lRndvVl As Model.EF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttribute.ID, AttributeValueList.GetCorrectVersion(Of Model.EF.RndvAu)(aAttribute.ID, aAttribute.Version))
+    Friend Sub FillValueList(ByRef aAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
+      Dim lRndvVl As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttribute.ID, AttributeValueList.GetCorrectVersion(Of Global.RnD.Model.EF.RndvAu)(aAttribute.ID, aAttribute.Version))
 
-      Dim lAttribute = New Model.AttributeDTO
+      Dim lAttribute = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
       CustomMapper.Map(lRndvVl, lAttribute)
       aAttribute.ValueList = AttributeValueList.FillValueList(lRndvVl, lAttribute.ValueListType, Nothing, lRndvVl.FORMAT, False, False)
-      aAttribute.SqlValue = If(aAttribute.ValueListType = Common.Enums.ValueListType.Sql, AttributeValueList.GetSqlStatement(lRndvVl), Nothing)
+      aAttribute.SqlValue = If(aAttribute.ValueListType = Global.RnD.Common.Enums.ValueListType.Sql, AttributeValueList.GetSqlStatement(lRndvVl), Nothing)
     End Sub
 
-    Friend Function GetValueListForAttribute(aId As Decimal, aVersion As Decimal) As Model.ValueList(Of Model.ValueListBaseDTO) Implements IAttribute.GetValueListForAttribute
-      Dim lAttribute = New Model.AttributeDTO With {.ID = aId,
+    Friend Function GetValueListForAttribute(aId As Decimal, aVersion As Decimal) As Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO) Implements IAttribute.GetValueListForAttribute
+      Dim lAttribute = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO With {.ID = aId,
                                                     .Version = aVersion
                                                    }
 
@@ -317,7 +317,7 @@ Namespace Attribute
     ''' attribute, so WHAT becomes CREATEITEM. A different ID records CREATENEWVERSION with an audit
     ''' against the old attribute.
     ''' </summary>
-    Private Sub UpdateAttributeRecord(aNewAttribute As Model.AttributeDTO, aComparisonResult As KellermanSoftware.CompareNetObjects.ComparisonResult, aOldAttribute As Model.AttributeDTO)
+    Private Sub UpdateAttributeRecord(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, aComparisonResult As KellermanSoftware.CompareNetObjects.ComparisonResult, aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
       Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.Version)
 
       If lAttributeEf Is Nothing Then
@@ -328,7 +328,7 @@ Namespace Attribute
           InsertAttribute(aNewAttribute, Nothing, aOldAttribute)
         End If
       Else
-        Dim lAttributeDto = New Model.AttributeDTO
+        Dim lAttributeDto = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
         CustomMapper.Map(lAttributeEf, lAttributeDto)
         ' Only the compared differences are applied over the stored values, so properties the
         ' comparison did not report keep their database values.
@@ -337,22 +337,22 @@ Namespace Attribute
 
         ' LC_VERSION is reset to the active lifecycle version on every update, even when the
         ' lifecycle itself did not change.
-        Dim lLcVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lAttributeDto.LifeCycleID, -1)
+        Dim lLcVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeDto.LifeCycleID, -1)
         lAttributeEf.LC_VERSION = lLcVersion
 
         ' Flag values other than Yes or No are normalised here and override what the difference
         ' mapping wrote.
-        lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Common.Enums.ThreeState.No)
+        lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Global.RnD.Common.Enums.ThreeState.No)
 
         ' On update an unknown single-valued flag becomes Nothing, whereas InsertAttribute
         ' defaults it to Yes.
-        lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Nothing)
+        lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Nothing)
 
-        lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Common.Enums.NullableBool.Yes)
+        lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.Yes)
 
-        lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Common.Enums.ThreeState.No)
+        lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Global.RnD.Common.Enums.ThreeState.No)
 
-        lAttributeEf.WHAT = Common.Enums.What.UPDATEITEM.ToString
+        lAttributeEf.WHAT = Global.RnD.Common.Enums.What.UPDATEITEM.ToString
         ' An empty format keeps the stored format.
         If Not String.IsNullOrEmpty(lAttributeDto.Format) Then
           lAttributeEf.FORMAT = lAttributeDto.Format
@@ -366,8 +366,8 @@ Namespace Attribute
     ''' Every inserted row gets status 1000003 and that status's ACTIVE and ALLOW_MODIFY flags,
     ''' whatever the DTO holds. Single throws unless exactly one such status row exists.
     ''' </summary>
-    Private Sub InsertAttribute(aNewAttribute As Model.AttributeDTO, Optional aBaseEntityVersion As Decimal? = Nothing, Optional aOldAttribute As Model.AttributeDTO = Nothing)
-      Dim lAttributeEf = New Model.EF.RndvAu
+    Private Sub InsertAttribute(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, Optional aBaseEntityVersion As Decimal? = Nothing, Optional aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO = Nothing)
+      Dim lAttributeEf = New Global.RnD.Model.EF.RndvAu
       CustomMapper.Map(aNewAttribute, lAttributeEf)
 
       Dim lStatus = Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003).Select(Function(lSs) lSs).Single
@@ -375,32 +375,32 @@ Namespace Attribute
       lAttributeEf.ACTIVE = lStatus.ACTIVE
       lAttributeEf.SS = 1000003
 
-      Dim lLifeCyleVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lAttributeEf.LC, -1)
+      Dim lLifeCyleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeEf.LC, -1)
       lAttributeEf.LC_VERSION = lLifeCyleVersion
 
-      lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Common.Enums.ThreeState.No)
+      lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Global.RnD.Common.Enums.ThreeState.No)
 
-      lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Common.Enums.NullableBool.Yes)
+      lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Global.RnD.Common.Enums.NullableBool.Yes)
 
-      lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Common.Enums.NullableBool.Yes)
+      lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.Yes)
 
-      lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Common.Enums.ThreeState.No)
+      lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Global.RnD.Common.Enums.ThreeState.No)
 
       ' A base version is passed only by CreateNewVersion. It adds the source version number to
       ' the audit description, and the WHAT branch below then sets WHAT itself.
       If aBaseEntityVersion.HasValue Then
         Dim lAdditionalProps = New Dictionary(Of String, Object)
-        lAdditionalProps.Add(Common.Enums.WhatDescriptionProperties.ObjectVersion.GetDescription(), aBaseEntityVersion)
-        lAttributeEf.SetAuditWhatDescription(Common.Enums.What.CREATENEWATTRIBUTEVERSION.GetDescription(), Session, Nothing, lAdditionalProps)
+        lAdditionalProps.Add(Global.RnD.Common.Enums.WhatDescriptionProperties.ObjectVersion.GetDescription(), aBaseEntityVersion)
+        lAttributeEf.SetAuditWhatDescription(Global.RnD.Common.Enums.What.CREATENEWATTRIBUTEVERSION.GetDescription(), Session, Nothing, lAdditionalProps)
       End If
 
       If aOldAttribute Is Nothing Then
-        lAttributeEf.WHAT = Common.Enums.What.CREATEITEM.ToString
+        lAttributeEf.WHAT = Global.RnD.Common.Enums.What.CREATEITEM.ToString
       Else
-        Dim lOldAttribute = New Model.EF.RndvAu
+        Dim lOldAttribute = New Global.RnD.Model.EF.RndvAu
         CustomMapper.Map(aOldAttribute, lOldAttribute)
 
-        lAttributeEf.WHAT = Common.Enums.What.CREATENEWVERSION.ToString
+        lAttributeEf.WHAT = Global.RnD.Common.Enums.What.CREATENEWVERSION.ToString
         lAttributeEf.SetAuditWhatDescription(lAttributeEf.WHAT, Session, lOldAttribute, Nothing)
       End If
 
@@ -408,7 +408,7 @@ Namespace Attribute
       ' versions of the same AU may share one. The check runs before AddFast, so a clash adds
       ' nothing to the context.
       If Session.Context.RndvAu.Where(Function(lAu) lAu.SHORT_DESC.ToLower = lAttributeEf.SHORT_DESC.ToLower AndAlso lAu.AU <> lAttributeEf.AU).Select(Function(lAu) lAu).Any Then
-        Throw New Common.Exceptions.BusinessException(GetTranslatedException("SameObjectShortDesc"))
+        Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("SameObjectShortDesc"))
       End If
 
       If Not String.IsNullOrEmpty(aNewAttribute.Format) Then
@@ -418,7 +418,7 @@ Namespace Attribute
       Session.Context.RndvAu.AddFast(Session.Context, lAttributeEf)
     End Sub
 
-    Private Sub UpdateValueListEntries(aNewAttribute As Model.AttributeDTO, aOldAttribute As Model.AttributeDTO)
+    Private Sub UpdateValueListEntries(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
       Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.Version)
 
       Dim lNumberIsformatted = Not String.IsNullOrWhiteSpace(aNewAttribute.Format) AndAlso aNewAttribute.Format.StartsWith(Utilities.Format.NonLocalizableFixedLengthText.GetDescription)
@@ -429,7 +429,7 @@ Namespace Attribute
 
       ' Missing lists are replaced by empty ones. The old list is used only when the ID is
       ' unchanged, so for a different ID all entries are compared against nothing.
-      AttributeValueList.Update(If(aNewAttribute.ValueList IsNot Nothing, aNewAttribute.ValueList, New Model.ValueList(Of Model.ValueListBaseDTO)()), If(aOldAttribute.ValueList IsNot Nothing AndAlso aNewAttribute.ID = aOldAttribute.ID, aOldAttribute.ValueList, New Model.ValueList(Of Model.ValueListBaseDTO)()), aNewAttribute.SqlValue, lAttributeEf, aNewAttribute.ValueListType, lChangeFormatOnNumber)
+      AttributeValueList.Update(If(aNewAttribute.ValueList IsNot Nothing, aNewAttribute.ValueList, New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()), If(aOldAttribute.ValueList IsNot Nothing AndAlso aNewAttribute.ID = aOldAttribute.ID, aOldAttribute.ValueList, New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()), aNewAttribute.SqlValue, lAttributeEf, aNewAttribute.ValueListType, lChangeFormatOnNumber)
     End Sub
 
     ''' <summary>
@@ -440,7 +440,7 @@ Namespace Attribute
       Dim lTranslations = Session.Context.RndvAuLang.Where(Function(x) x.AU = aParentID.Value AndAlso
                                                                        x.VERSION = aParentVersion.Value)
       For Each lTr In lTranslations
-        Dim lNewTrans = New Model.EF.RndvAuLang With {.AU = lTr.AU,
+        Dim lNewTrans = New Global.RnD.Model.EF.RndvAuLang With {.AU = lTr.AU,
                                                    .VERSION = aCurrentVersion.Value,
                                                    .LANG_ID = lTr.LANG_ID,
                                                    .SHORT_DESC = lTr.SHORT_DESC,

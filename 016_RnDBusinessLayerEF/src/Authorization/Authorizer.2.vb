@@ -82,7 +82,7 @@ Namespace Authorization
                         ' by the access-right switch.
                         Select Case lSch.AR
 
-                            Case AccessRight.Write
+                            Case Global.RnD.Common.Enums.AccessRight.Write
 
                                 Select Case lSch.ALLOW_MODIFY
                                     Case AllowModify.Allowed
@@ -103,7 +103,7 @@ Namespace Authorization
                                         Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTSP.ALLOW_MODIFY column of the '{0}' scheduler has an illegal value: '{1}'", lSch.SHORT_DESC, lSch.ALLOW_MODIFY.ToString()))
                                 End Select
 
-                            Case AccessRight.ReadOnly
+                            Case Global.RnD.Common.Enums.AccessRight.ReadOnly
 
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
                                     lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
@@ -112,7 +112,7 @@ Namespace Authorization
                                     lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' scheduler is read-only.", lSch.SHORT_DESC)
                                 End If
 
-                            Case AccessRight.No
+                            Case Global.RnD.Common.Enums.AccessRight.No
 
                                 If Session.Configuration.IsAccessRightCheckDisabled Then
                                     lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
@@ -198,7 +198,7 @@ Namespace Authorization
                 ' The allow-modify switch only affects Write records that are not modifiable.
                 Select Case lIp.AR
 
-                    Case AccessRight.Write
+                    Case Global.RnD.Common.Enums.AccessRight.Write
 
                         Select Case lIp.ALLOW_MODIFY
                             Case AllowModify.Allowed
@@ -216,7 +216,7 @@ Namespace Authorization
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTIP.ALLOW_MODIFY column of the '{0}' InfoProfile has an illegal value: '{1}'", aUvip.ShortDescription, aUvip.AllowModify.ToString()))
                         End Select
 
-                    Case AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
@@ -225,7 +225,7 @@ Namespace Authorization
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' InfoProfile is read-only.", aUvip.ShortDescription)
                         End If
 
-                    Case AccessRight.No
+                    Case Global.RnD.Common.Enums.AccessRight.No
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
@@ -289,7 +289,7 @@ Namespace Authorization
 
                 Select Case lMt.AR
 
-                    Case AccessRight.Write
+                    Case Global.RnD.Common.Enums.AccessRight.Write
 
                         Select Case lMt.ALLOW_MODIFY
                             Case AllowModify.Allowed
@@ -308,7 +308,7 @@ Namespace Authorization
                         End Select
 
                     ' As for info profiles, the access-right switch lifts a ReadOnly right.
-                    Case AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
@@ -317,7 +317,7 @@ Namespace Authorization
                             lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' MethodDefinition is read-only.", aUvmt.ShortDescription)
                         End If
 
-                    Case AccessRight.No
+                    Case Global.RnD.Common.Enums.AccessRight.No
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized

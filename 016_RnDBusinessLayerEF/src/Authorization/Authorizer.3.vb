@@ -39,7 +39,7 @@ Namespace Authorization
             End If
 
             Select Case lUvpr.AR
-                Case AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.AllowModify
                     Select Case lUvpr.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
@@ -61,7 +61,7 @@ Namespace Authorization
                             ' the copy below, the DTO's status fields are left unchanged.
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPR.ALLOW_MODIFY column of the '{0}' ParameterDefinition has an illegal value: '{1}'", aUvpr.ID, aUvpr.AllowModify.ToString))
                     End Select
-                Case AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                     ' With the access-right check disabled, ReadOnly and Blocked both become
                     ' AllowModifiable. The Case Else branch below ignores this setting.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -70,7 +70,7 @@ Namespace Authorization
                         lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterDefinition is read-only.", aUvpr.ShortDescription)
                     End If
-                Case AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.Blocked
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
                     Else
@@ -127,7 +127,7 @@ Namespace Authorization
             End If
 
             Select Case lUvpp.AR
-                Case AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.AllowModify
                     Select Case lUvpp.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
@@ -145,7 +145,7 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPP.ALLOW_MODIFY column of the '{0}' ParameterProfile has an illegal value: '{1}'", aUvpp.ShortDescription, aUvpp.AllowModify.ToString))
                     End Select
-                Case AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                     ' Disabling the access-right check lifts both ReadOnly and Blocked, but not
                     ' the Case Else branch.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -154,7 +154,7 @@ Namespace Authorization
                         lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterProfile is read-only.", aUvpp.ShortDescription)
                     End If
-                Case AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.Blocked
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
                     Else
@@ -210,7 +210,7 @@ Namespace Authorization
             End If
 
             Select Case lUvst.AR
-                Case AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.AllowModify
                     Select Case lUvst.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
@@ -227,7 +227,7 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTST.ALLOW_MODIFY column of the '{0}' SampleType has an illegal value: '{1}'", aUvst.ShortDescription, aUvst.AllowModify.ToString))
                     End Select
-                Case AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                     ' With the access-right check disabled, ReadOnly and Blocked both become
                     ' AllowModifiable.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -236,7 +236,7 @@ Namespace Authorization
                         lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' SampleType is read-only.", aUvst.ShortDescription)
                     End If
-                Case AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.Blocked
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
                     Else
@@ -294,7 +294,7 @@ Namespace Authorization
             End If
 
             Select Case lUvrt.AR
-                Case AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.AllowModify
                     Select Case lUvrt.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
@@ -312,7 +312,7 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTRT.ALLOW_MODIFY column of the '{0}' RequestTemplate has an illegal value: '{1}'", aUvrt.SHORT_DESC, aUvrt.ALLOW_MODIFY.ToString))
                     End Select
-                Case AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                     ' With the access-right check disabled, both ReadOnly and Blocked become
                     ' AllowModifiable.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -321,7 +321,7 @@ Namespace Authorization
                         lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' RequestTemplate is read-only.", aUvrt.SHORT_DESC)
                     End If
-                Case AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.Blocked
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
                     Else

@@ -44,7 +44,7 @@ Namespace Authorization
             ' IsAccessRightCheckDisabled bypasses only ReadOnly and NoAccess. Neither switch
             ' affects the not-assigned branch.
             Select Case lUvdc.AR
-                Case AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
                     Select Case lUvdc.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
@@ -63,14 +63,14 @@ Namespace Authorization
                             ' very strange
                             Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTDC.ALLOW_MODIFY column of the '{0}' document has an illegal value: '{1}'", aUvdc.DC_VALUE, aUvdc.ALLOW_MODIFY.ToString))
                     End Select
-                Case AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                     Else
                         lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' document is read-only.", lUvdc.DC_VALUE)
                     End If
-                Case AccessRight.NoAccess
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                     Else
@@ -126,7 +126,7 @@ Namespace Authorization
                 mEquipmentAllowModify = lEquipment.ALLOW_MODIFY
 
                 Select Case lEquipment.AR
-                    Case AccessRight.ReadWrite
+                    Case Global.RnD.Common.Enums.AccessRight.ReadWrite
                         Select Case lEquipment.ALLOW_MODIFY
                             Case AllowModify.Yes
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
@@ -143,14 +143,14 @@ Namespace Authorization
                                 ' very strange
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndtEq.ALLOW_MODIFY column of the '{0}' equipment has an illegal value: '{1}'", lEquipment.SHORT_DESC, lEquipment.ALLOW_MODIFY.ToString))
                         End Select
-                    Case AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                         Else
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' equipment is read-only.", lEquipment.SHORT_DESC)
                         End If
-                    Case AccessRight.NoAccess
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                         Else
@@ -220,7 +220,7 @@ Namespace Authorization
                 mSampleAllowModify = lSample.ALLOW_MODIFY
 
                 Select Case lSample.AR
-                    Case AccessRight.ReadWrite
+                    Case Global.RnD.Common.Enums.AccessRight.ReadWrite
                         Select Case lSample.ALLOW_MODIFY
                             Case AllowModify.Yes
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
@@ -237,14 +237,14 @@ Namespace Authorization
                                 ' very strange
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndtSc.ALLOW_MODIFY column of the '{0}' sample has an illegal value: '{1}'", lSample.SC_VALUE, lSample.ALLOW_MODIFY.ToString))
                         End Select
-                    Case AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                         Else
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' sample is read-only.", lSample.SC_VALUE)
                         End If
-                    Case AccessRight.NoAccess
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
                         Else

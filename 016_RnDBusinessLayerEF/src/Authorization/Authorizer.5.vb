@@ -58,7 +58,7 @@ Namespace Authorization
                 mSpecificationAllowModify = lSpec.ALLOW_MODIFY
                 lAR = lSpec.AR
                 Select Case lAR
-                    Case AccessRight.WriteAccess
+                    Case Global.RnD.Common.Enums.AccessRight.WriteAccess
                         Select Case lSpec.ALLOW_MODIFY
                             Case AllowModify.Modifiable
                                 lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
@@ -80,7 +80,7 @@ Namespace Authorization
                                 ' unchanged.
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTSP.ALLOW_MODIFY column of the '{0}' specification has an illegal value: '{1}'", lSpec.SP_VALUE, lSpec.ALLOW_MODIFY.ToString()))
                         End Select
-                    Case AccessRight.ReadAccess
+                    Case Global.RnD.Common.Enums.AccessRight.ReadAccess
                         ' Read-only access is refused for modification unless the access-right
                         ' check is switched off.
                         If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -89,7 +89,7 @@ Namespace Authorization
                             lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' specification is read-only.", lSpec.SP_VALUE)
                         End If
-                    Case AccessRight.NoAccess
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
                         Else
@@ -175,7 +175,7 @@ Namespace Authorization
                 mWorkflowAllowModify = lWf.ALLOW_MODIFY
                 lAR = lWf.AR
                 Select Case lAR
-                    Case AccessRight.WriteAccess
+                    Case Global.RnD.Common.Enums.AccessRight.WriteAccess
                         Select Case lWf.ALLOW_MODIFY
                             Case AllowModify.Modifiable
                                 lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
@@ -191,14 +191,14 @@ Namespace Authorization
                             Case Else
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTWF.ALLOW_MODIFY column of the '{0}' workflow has an illegal value: '{1}'", lWf.WF_VALUE, lWf.ALLOW_MODIFY.ToString()))
                         End Select
-                    Case AccessRight.ReadAccess
+                    Case Global.RnD.Common.Enums.AccessRight.ReadAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
                         Else
                             lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' workflow is read-only.", lWf.WF_VALUE)
                         End If
-                    Case AccessRight.NoAccess
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
                         Else
@@ -278,7 +278,7 @@ Namespace Authorization
             mRequestAllowModify = lTsop.ALLOW_MODIFY
             Dim lAR As AccessRight = lTsop.AR
             Select Case lAR
-                Case AccessRight.WriteAccess
+                Case Global.RnD.Common.Enums.AccessRight.WriteAccess
                     Select Case lTsop.ALLOW_MODIFY
                         Case AllowModify.Modifiable
                             lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
@@ -296,14 +296,14 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndvRq.ALLOW_MODIFY column of the '{0}' request has an illegal value: '{1}'", lTsop.RQ_VALUE, lTsop.ALLOW_MODIFY.ToString()))
                     End Select
-                Case AccessRight.ReadAccess
+                Case Global.RnD.Common.Enums.AccessRight.ReadAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
                     Else
                         lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
                         lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' request is read-only.", lTsop.RQ_VALUE)
                     End If
-                Case AccessRight.NoAccess
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
                     Else

@@ -196,7 +196,7 @@ Namespace Authorization
                 Return mSampleInfoCardAuthorizationCache.Item(aInfoCard)
             Else
                 If lInfoCard IsNot Nothing Then
-                    If lInfoCard.AR = AccessRight.Write Then
+                    If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
                         Select Case lInfoCard.ALLOW_MODIFY
                             Case AllowModify.Yes
                                 Dim lParentAuthorization = GetSampleAuthorization(lParentSample, False)
@@ -240,14 +240,14 @@ Namespace Authorization
                             Case Else
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTRQIC.ALLOW_MODIFY column of the '{0}' info card has an illegal value: '{1}'", lInfoCard.IC_SHORT_DESC, lInfoCard.ALLOW_MODIFY.ToString()))
                         End Select
-                    ElseIf lInfoCard.AR = AccessRight.Read Then
+                    ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read Then
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessReadOnlyError
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' infocard is read-only.", lInfoCard.IC_SHORT_DESC)
                         End If
-                    ElseIf lInfoCard.AR = AccessRight.Forbidden Then
+                    ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Forbidden Then
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else

@@ -56,7 +56,7 @@ Partial Public Class Authorizer
             Return mSpecificationInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card depends on its parent. The card's own Modify right
                         ' is not enough here, and the specification's authorization decides. A
@@ -121,7 +121,7 @@ Partial Public Class Authorizer
                                           lDBInfoCard.IC_SHORT_DESC,
                                           lDBInfoCard.ALLOW_MODIFY.ToString()))
                     End Select
-                ElseIf (lDBInfoCard.AR = AccessRight.Read) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read) Then
                     ' IsAccessRightCheckDisabled turns both the Read and the No access rights into
                     ' Authorized, without looking at ALLOW_MODIFY or the parent.
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
@@ -134,7 +134,7 @@ Partial Public Class Authorizer
                                           lDBInfoCard.IC_SHORT_DESC)
                     End If
 
-                ElseIf (lDBInfoCard.AR = AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
                         result.AuthorizationResult = AuthorizationResult.Authorized
                     Else
@@ -252,7 +252,7 @@ Partial Public Class Authorizer
             Return mSchedulerEventInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card consults the event, and an event refused only by UDF
                         ' still allows the card.
@@ -305,7 +305,7 @@ Partial Public Class Authorizer
                                           lDBInfoCard.IC_SHORT_DESC,
                                           lDBInfoCard.ALLOW_MODIFY.ToString()))
                     End Select
-                ElseIf (lDBInfoCard.AR = AccessRight.Read) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
                         result.AuthorizationResult = AuthorizationResult.Authorized
                     Else
@@ -315,7 +315,7 @@ Partial Public Class Authorizer
                                                   "The '{0}' infocard is read-only.",
                                                   lDBInfoCard.IC_SHORT_DESC)
                     End If
-                ElseIf (lDBInfoCard.AR = AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
                         result.AuthorizationResult = AuthorizationResult.Authorized
                     Else
@@ -423,7 +423,7 @@ Partial Public Class Authorizer
             Return mWorkflowInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card consults the workflow, and a workflow refused only
                         ' by UDF still allows the card.
@@ -475,7 +475,7 @@ Partial Public Class Authorizer
                                           lDBInfoCard.IC_SHORT_DESC,
                                           lDBInfoCard.ALLOW_MODIFY.ToString()))
                     End Select
-                ElseIf (lDBInfoCard.AR = AccessRight.Read) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
                         result.AuthorizationResult = AuthorizationResult.Authorized
                     Else
@@ -487,7 +487,7 @@ Partial Public Class Authorizer
 
                     End If
 
-                ElseIf (lDBInfoCard.AR = AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
                         result.AuthorizationResult = AuthorizationResult.Authorized
                     Else

@@ -56,7 +56,7 @@ Namespace Authorization
           Return mRequestInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
-        If lInfoCard.AR = AccessRight.ReadWrite Then
+        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadWrite Then
           ' This branch runs only when the user has read-write access. The card's modify setting
           ' then decides, and any value outside the three handled cases throws instead of
           ' defaulting.
@@ -112,7 +112,7 @@ Namespace Authorization
                               "The UTRQIC.ALLOW_MODIFY column of the '{0}' info card has an illegal value: '{1}'",
                               lInfoCard.IC_SHORT_DESC, lInfoCard.ALLOW_MODIFY.ToString))
           End Select
-        ElseIf lInfoCard.AR = AccessRight.ReadOnly Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadOnly Then
           ' A read-only card gives ReadOnly, not Unauthorized, so callers can tell it apart from a
           ' refusal.
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
@@ -123,7 +123,7 @@ Namespace Authorization
               String.Format(CustomConstants.Culture,
                             "The '{0}' info card is read-only.", lInfoCard.IC_SHORT_DESC)
           End If
-        ElseIf lInfoCard.AR = AccessRight.None Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.None Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
           Else
@@ -228,7 +228,7 @@ Namespace Authorization
           Return mWorksheetInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
-        If lInfoCard.AR = AccessRight.ReadWrite Then
+        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadWrite Then
           ' Any value outside the three handled cases throws, naming the UTWSIC column.
           Select Case lInfoCard.ALLOW_MODIFY
             Case AllowModify.ModifySpecificPhases
@@ -278,7 +278,7 @@ Namespace Authorization
                               "The UTWSIC.ALLOW_MODIFY column of the '{0}' info card has an illegal value: '{1}'",
                               lInfoCard.IC_SHORT_DESC, lInfoCard.ALLOW_MODIFY.ToString))
           End Select
-        ElseIf lInfoCard.AR = AccessRight.ReadOnly Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadOnly Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
           Else
@@ -287,7 +287,7 @@ Namespace Authorization
               String.Format(CustomConstants.Culture,
                             "The '{0}' info card is read-only.", lInfoCard.IC_SHORT_DESC)
           End If
-        ElseIf lInfoCard.AR = AccessRight.None Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.None Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
           Else

@@ -86,7 +86,7 @@ Namespace Authorization
 
             ' The access right is decided first. ALLOW_MODIFY only matters for ReadWrite.
             Select Case lUvie.AR
-                Case AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
                     Select Case lUvie.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
@@ -114,7 +114,7 @@ Namespace Authorization
                                 aUvie.ShortDescription,
                                 aUvie.AllowModify.ToString))
                     End Select
-                Case AccessRight.Read
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
                     Else
@@ -124,7 +124,7 @@ Namespace Authorization
                             "The '{0}' InfoField is read-only.",
                             aUvie.ShortDescription)
                     End If
-                Case AccessRight.Hidden
+                Case Global.RnD.Common.Enums.AccessRight.Hidden
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
                     Else
@@ -199,7 +199,7 @@ Namespace Authorization
             mPlateAllowModify = lPlate.ALLOW_MODIFY
 
             Select Case lPlate.AR
-                Case AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
                     Select Case lPlate.ALLOW_MODIFY
                         Case AllowModify.Yes
                             lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
@@ -223,7 +223,7 @@ Namespace Authorization
                                 lPlate.PL_VALUE,
                                 lPlate.ALLOW_MODIFY.ToString))
                     End Select
-                Case AccessRight.Read
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
                     Else
@@ -233,7 +233,7 @@ Namespace Authorization
                         "The '{0}' Plate is read-only.",
                         lPlate.PL_VALUE)
                     End If
-                Case AccessRight.Hidden
+                Case Global.RnD.Common.Enums.AccessRight.Hidden
                     If Session.Configuration.IsAccessRightCheckDisabled Then
                         lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
                     Else

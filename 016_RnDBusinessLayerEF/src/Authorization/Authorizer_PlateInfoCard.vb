@@ -33,7 +33,7 @@ Partial Public Class Authorizer
         If lPlateInfoCard IsNot Nothing AndAlso mPlateInfoCardAuthorizationCache.ContainsKey(lPlateInfoCard) Then
             Return mPlateInfoCardAuthorizationCache(lPlateInfoCard)
         ElseIf lPlateInfoCard IsNot Nothing Then
-            If lPlateInfoCard.AR = AccessRight.FULL Then
+            If lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.FULL Then
                 Select Case lPlateInfoCard.ALLOW_MODIFY
                     Case AllowModify.INHERITED
                         ' The info card follows its plate. A plate that is IN_TRANSITION still
@@ -82,7 +82,7 @@ Partial Public Class Authorizer
                                                                            lPlateInfoCard.IC_SHORT_DESC, lPlateInfoCard.ALLOW_MODIFY.ToString))
                 End Select
 
-            ElseIf lPlateInfoCard.AR = AccessRight.READONLY Then
+            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.READONLY Then
                 ' READONLY and NOACCESS are both authorized when the access right check is
                 ' disabled.
                 If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -91,7 +91,7 @@ Partial Public Class Authorizer
                     lResult.AuthorizationResult = AuthorizationResult.READ_ONLY
                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' info card is read-only.", lPlateInfoCard.IC_SHORT_DESC)
                 End If
-            ElseIf lPlateInfoCard.AR = AccessRight.NOACCESS Then
+            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NOACCESS Then
                 If Session.Configuration.IsAccessRightCheckDisabled Then
                     lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
                 Else

@@ -85,7 +85,7 @@ Namespace BarcodeScanner
             If lCustomFunction Is Nothing Then
                 Throw New BusinessException(GetTranslatedException("NoBarcodeScannerFunction"))
             End If
-            Dim lCustomizationObject As Model.ICustomizationObject = Nothing
+            Dim lCustomizationObject As Global.RnD.Model.ICustomizationObject = Nothing
             ' Every row and cell is visited, and each Sample, Method or MethodCell cell replaces
             ' the previous object, so the last matching cell in iteration order is the one passed
             ' on. Cells of other types leave it unchanged. With no selected cell, Nothing reaches

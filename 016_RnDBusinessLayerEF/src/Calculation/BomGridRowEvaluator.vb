@@ -6,9 +6,9 @@ Namespace Calculation
     Public Class BomGridRowEvaluator
         Implements IVariableEvaluator, IBomColumnValidator, IBomGridRowEvaluator
 
-        Private BomItem As Interfaces.Model.BillOfMaterialItemFullDTO
+        Private BomItem As Global.RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO
         Private RowIndex As Integer
-        Private mAttributeMap As Dictionary(Of String, Interfaces.Model.AttributeDTO)
+        Private mAttributeMap As Dictionary(Of String, Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
         ''' <summary>
         ''' Caches evaluators by property name. Calculated cells are stored here too, so they
         ''' replace the plain evaluator for their column.
@@ -16,14 +16,14 @@ Namespace Calculation
         Private mPropertyEvaluators As New Dictionary(Of String, IVariableEvaluator)
         Private mCellValueTypeGetter As ICellValueTypeGetter
         Private mBomCellVariableExpander As BomCellVariableExpander
-        Private ReadOnly Property AttributeMap As Dictionary(Of String, Interfaces.Model.AttributeDTO)
+        Private ReadOnly Property AttributeMap As Dictionary(Of String, Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
             Get
                 ' Built on first use from the current attributes. Attributes added to BomItem
                 ' after that are not seen. When two attributes share a ShortDescription, the first
                 ' one wins.
                 If mAttributeMap Is Nothing Then
-                    mAttributeMap = New Dictionary(Of String, Interfaces.Model.AttributeDTO)()
-                    For Each Attribute As Interfaces.Model.AttributeDTO In BomItem.Attributes
+                    mAttributeMap = New Dictionary(Of String, Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)()
+                    For Each Attribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO In BomItem.Attributes
                         If Not mAttributeMap.ContainsKey(Attribute.ShortDescription) Then
                             mAttributeMap.Add(Attribute.ShortDescription, Attribute)
                         End If
@@ -33,7 +33,7 @@ Namespace Calculation
             End Get
         End Property
 
-        Public Sub New(aBomItem As Interfaces.Model.BillOfMaterialItemFullDTO, aRowIndex As Integer,
+        Public Sub New(aBomItem As Global.RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO, aRowIndex As Integer,
                        aCellValueTypeGetter As ICellValueTypeGetter)
             BomItem = aBomItem
             RowIndex = aRowIndex
@@ -197,7 +197,7 @@ Namespace Calculation
         '*****************************************************************************************************************
         Friend Function AddCalculatedProperty(column As String, cellId As String, calculationFormula As String,
                                               aBomIfId As String,
-                                              aInfoField As Interfaces.Model.InfoFieldFullDTO) As CalculatedBomGridCell
+                                              aInfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO) As CalculatedBomGridCell
             ' Only one evaluator per column is allowed. A column already read through GetProperty
             ' is also cached, so calculated cells must be added before any read of that column.
             If Not mPropertyEvaluators.ContainsKey(column) Then

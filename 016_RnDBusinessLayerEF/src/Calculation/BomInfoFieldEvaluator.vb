@@ -21,8 +21,8 @@ Public Class BomInfoFieldEvaluator
     Private Shared bomColumnPropVisitor As New GetBomColumnPropVisitor
     Private Shared mColumnFormulaIdentifierVisitor As New ColumnFormulaIdentifierVisitor
     Private Shared mGetIndexVisitor As New GetIndexVisitor
-    Private InfoField As Interfaces.Model.InfoFieldFullDTO
-    Private BillOfMaterial As Interfaces.Model.BillOfMaterialFullDTO
+    Private InfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO
+    Private BillOfMaterial As Global.RnD.BusinessLayer.Interfaces.Model.BillOfMaterialFullDTO
     Private mVariableParser As New VariableParser()
     Private mBomItemCount As Integer?
 
@@ -83,7 +83,7 @@ Public Class BomInfoFieldEvaluator
         End Function
     End Class
 
-    Sub New(aInfoField As Interfaces.Model.InfoFieldFullDTO, aCellValueTypeGetter As ICellValueTypeGetter)
+    Sub New(aInfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO, aCellValueTypeGetter As ICellValueTypeGetter)
         Me.InfoField = aInfoField
         ' Must be assigned before BomItemCount is read below. The count is cached on first read,
         ' so reading it earlier would fix it at zero.
@@ -231,7 +231,7 @@ Public Class BomInfoFieldEvaluator
     ''' Takes the row index from the identifier itself. Syntax and duplicate errors are logged and
     ''' give Nothing. InvalidCellIdentifierException is not caught and reaches the caller.
     ''' </summary>
-    Friend Function GetCalculatedCell(calculationFormulaDTO As Interfaces.Model.CalculationFormulaDTO) As ICalculatedCell
+    Friend Function GetCalculatedCell(calculationFormulaDTO As Global.RnD.BusinessLayer.Interfaces.Model.CalculationFormulaDTO) As ICalculatedCell
         Try
             Dim vVariableParseTree = mVariableParser.GetVariableParseTree(calculationFormulaDTO.Identifier)
             Dim vColumnIdentifier = mColumnFormulaIdentifierVisitor.Visit(vVariableParseTree)
@@ -290,7 +290,7 @@ Public Class BomInfoFieldEvaluator
         Throw New NoTerminalValueException
     End Function
 
-    Function GetCellDTO() As Common.Interfaces.BaseDTO
+    Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO
         Return InfoField
     End Function
 End Class

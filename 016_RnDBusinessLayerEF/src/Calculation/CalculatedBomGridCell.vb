@@ -9,10 +9,10 @@ Namespace Calculation
 Public Class CalculatedBomGridCell
     Implements ICalculatedCell, IVariableEvaluator
 
-    Dim PropertyName As String, BomItem As Interfaces.Model.BillOfMaterialItemFullDTO, BomRowEvaluator As IBomGridRowEvaluator, PropertyEvaluator As IVariableEvaluator
-    Dim mInfoFieldDto As Interfaces.Model.InfoFieldFullDTO
+    Dim PropertyName As String, BomItem As Global.RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO, BomRowEvaluator As IBomGridRowEvaluator, PropertyEvaluator As IVariableEvaluator
+    Dim mInfoFieldDto As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO
 
-    Sub New(aPropertyName As String, aIdentifier As String, aFormula As String, aBomItem As Interfaces.Model.BillOfMaterialItemFullDTO, aBomRowEvaluator As IBomGridRowEvaluator, aPropertyEvaluator As IVariableEvaluator, aInfoField As Interfaces.Model.InfoFieldFullDTO)
+    Sub New(aPropertyName As String, aIdentifier As String, aFormula As String, aBomItem As Global.RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO, aBomRowEvaluator As IBomGridRowEvaluator, aPropertyEvaluator As IVariableEvaluator, aInfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldFullDTO)
         Me.Formula = aFormula
         Me.Id = aIdentifier
         PropertyName = aPropertyName
@@ -120,7 +120,7 @@ Public Class CalculatedBomGridCell
         Return Nothing
     End Function
 
-    Function GetCellDTO() As Common.Interfaces.BaseDTO Implements ICalculatedCell.GetCellDTO
+    Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO Implements ICalculatedCell.GetCellDTO
         Return mInfoFieldDto
     End Function
 

@@ -14,9 +14,9 @@ Namespace Calculation
 
         Private ReadOnly mMaterialDTO As FormulationMaterialDTO
         Private ReadOnly mAttributeDTO As FormulationAttributeDTO
-        Private ReadOnly mAttributeType As Common.Enums.FormulationAttributeType
+        Private ReadOnly mAttributeType As Global.RnD.Common.Enums.FormulationAttributeType
 
-        Public Sub New(aMaterial As FormulationMaterialDTO, aAttribute As FormulationAttributeDTO, aAttributeType As Common.Enums.FormulationAttributeType)
+        Public Sub New(aMaterial As FormulationMaterialDTO, aAttribute As FormulationAttributeDTO, aAttributeType As Global.RnD.Common.Enums.FormulationAttributeType)
             mMaterialDTO = aMaterial
             mAttributeDTO = aAttribute
             mAttributeType = aAttributeType

@@ -9,12 +9,12 @@ Namespace Calculation
     Public Class FormulationMaterialEvaluator
         Implements IVariableCell
 
-        Private ReadOnly mMaterialDTO As Interfaces.FWB.Model.FormulationMaterialDTO
+        Private ReadOnly mMaterialDTO As Global.RnD.BusinessLayer.Interfaces.FWB.Model.FormulationMaterialDTO
         Private mCalculatedParameterEvaluators As List(Of FormulationCalculatedParameterEvaluator)
-        Private ReadOnly mFormulationBomHeader As Interfaces.FWB.Model.FormulationBomHeaderDTO
+        Private ReadOnly mFormulationBomHeader As Global.RnD.BusinessLayer.Interfaces.FWB.Model.FormulationBomHeaderDTO
 
-        Public Sub New(ByVal aMaterial As Interfaces.FWB.Model.FormulationMaterialDTO,
-                       ByVal aFormulationBomHeader As Interfaces.FWB.Model.FormulationBomHeaderDTO,
+        Public Sub New(ByVal aMaterial As Global.RnD.BusinessLayer.Interfaces.FWB.Model.FormulationMaterialDTO,
+                       ByVal aFormulationBomHeader As Global.RnD.BusinessLayer.Interfaces.FWB.Model.FormulationBomHeaderDTO,
                        ByVal aAllCalcParamEvaluators As Dictionary(Of Decimal, Dictionary(Of Decimal, FormulationCalculatedParameterEvaluator))
                        )
             mMaterialDTO = aMaterial

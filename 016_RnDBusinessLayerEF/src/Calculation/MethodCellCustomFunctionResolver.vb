@@ -100,7 +100,7 @@ Namespace Calculation
 
         Friend Sub New(
             aMethodDTO As MethodFullDTO,
-            aSession As ISession(Of Model.EF.RnDConnection))
+            aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
 
             Me.mMethodDTO = aMethodDTO

@@ -43,7 +43,7 @@ Namespace Calculation
                 End If
             Else
                 ' here we should check if it is not a defined name in the Spreadsheet
-                Dim lDtoName As Interfaces.Model.SpreadSheet.SpreadsheetNameDTO = GetSpreadSheetNameOrDefault(aProperty)
+                Dim lDtoName As Global.RnD.BusinessLayer.Interfaces.Model.SpreadSheet.SpreadsheetNameDTO = GetSpreadSheetNameOrDefault(aProperty)
                 ' No matching defined name is reported the same way as an unknown property.
                 If lDtoName Is Nothing Then
                     Throw New NoSpecificPropertyException(aProperty)

@@ -20,7 +20,7 @@ Partial Public Class SpreadsheetCellGetter
     ''' <summary>
     ''' Always yields Nothing; this evaluator only supplies a spreadsheet.
     ''' </summary>
-    Public Overrides Function GetCellDTO() As Common.Interfaces.BaseDTO
+    Public Overrides Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO
         Return Nothing
     End Function
 

@@ -8,7 +8,7 @@ Namespace ChartType
 
 #Region " Constructors "
 
-    Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)
     End Sub
 
@@ -38,7 +38,7 @@ Namespace ChartType
     Friend Function GetHeadersAttributes() As IQueryable(Of ChartTypeFullDTO) Implements IChartTypes.GetHeadersAttributes
       ' ToList loads chart types with their attributes in one query, so the links below are set on
       ' tracked objects in memory.
-      Dim lReturn = Session.Context.RndvCy.Include($"{Global.RnD.Common.Utils.GetPropertyName(Of Model.EF.RndvCy, ICollection(Of Model.EF.RndvCyAu))(Function(x) x.RndvCyAu)}").Select(Function(lUvcy) lUvcy).ToList()
+      Dim lReturn = Session.Context.RndvCy.Include($"{Global.RnD.Common.Utils.GetPropertyName(Of Global.RnD.Model.EF.RndvCy, ICollection(Of Global.RnD.Model.EF.RndvCyAu))(Function(x) x.RndvCyAu)}").Select(Function(lUvcy) lUvcy).ToList()
       For Each lUcy In lReturn
         For Each lUcyAu In lUcy.RndvCyAu
           If lUcyAu.AU_VERSION = -1 Then

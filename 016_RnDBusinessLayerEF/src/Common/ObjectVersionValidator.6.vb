@@ -25,21 +25,21 @@ Namespace Common
 #Region " Nested Version Validator Classes "
 
         Partial Private Class RndvFrVersionValidator
-            Inherits VersionValidatorBase(Of Model.EF.RndvFr)
+            Inherits VersionValidatorBase(Of Global.RnD.Model.EF.RndvFr)
 
             ''' <summary>
             ''' Returned as an expression tree rather than a compiled delegate so Entity Framework
             ''' can translate the comparison into SQL instead of filtering rows in memory.
             ''' </summary>
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Model.EF.RndvFr, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvFr, Boolean))
                 Return Function(x) x.FR = aId
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Model.EF.RndvFr, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Global.RnD.Model.EF.RndvFr, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Model.EF.RndvFr, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Global.RnD.Model.EF.RndvFr, Boolean))
                 Throw New NotImplementedException()
             End Function
         End Class
@@ -48,9 +48,9 @@ Namespace Common
         ''' Layouts are the only type here that report string-based identifiers as supported.
         ''' </summary>
         Private Class RndvLyVersionValidator
-            Inherits VersionValidatorBase(Of Model.EF.RndvLy)
+            Inherits VersionValidatorBase(Of Global.RnD.Model.EF.RndvLy)
 
-            Public Sub New(aMSession As ISession(Of Model.EF.RnDConnection))
+            Public Sub New(aMSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
                 MyBase.New(aMSession)
             End Sub
 
@@ -75,11 +75,11 @@ Namespace Common
                 End Get
             End Property
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Model.EF.RndvLy, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Global.RnD.Model.EF.RndvLy, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Model.EF.RndvLy, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvLy, Boolean))
                 ' Matches on the LY column. The same expression-tree form applies to the FR, CP
                 ' and TK filters.
                 Return Function(x) x.LY = aId
@@ -90,11 +90,11 @@ Namespace Common
             ''' translates the query, not when this method returns, so Nothing surfaces as an error
             ''' at query time.
             ''' </summary>
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Model.EF.RndvLy, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Global.RnD.Model.EF.RndvLy, Boolean))
                 Return Function(x) x.LY = aId.Value
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Model.EF.RndvLy, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvLy, Boolean))
                 Throw New NotImplementedException()
             End Function
         End Class
@@ -104,9 +104,9 @@ Namespace Common
         ''' unsupported.
         ''' </summary>
         Private Class RndvCompVersionValidator
-            Inherits VersionValidatorBase(Of Model.EF.RndvComp)
+            Inherits VersionValidatorBase(Of Global.RnD.Model.EF.RndvComp)
 
-            Public Sub New(aMSession As ISession(Of Model.EF.RnDConnection))
+            Public Sub New(aMSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
                 MyBase.New(aMSession)
             End Sub
 
@@ -128,19 +128,19 @@ Namespace Common
                 End Get
             End Property
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Model.EF.RndvComp, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Global.RnD.Model.EF.RndvComp, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Model.EF.RndvComp, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvComp, Boolean))
                 Return Function(x) x.CP = aId
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Model.EF.RndvComp, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Global.RnD.Model.EF.RndvComp, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Model.EF.RndvComp, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvComp, Boolean))
                 Throw New NotImplementedException()
             End Function
         End Class
@@ -150,9 +150,9 @@ Namespace Common
         ''' declared in a different order.
         ''' </summary>
         Private Class RndvTkVersionValidator
-            Inherits VersionValidatorBase(Of Model.EF.RndvTk)
+            Inherits VersionValidatorBase(Of Global.RnD.Model.EF.RndvTk)
 
-            Public Sub New(aMSession As ISession(Of Model.EF.RnDConnection))
+            Public Sub New(aMSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
                 MyBase.New(aMSession)
             End Sub
 
@@ -174,19 +174,19 @@ Namespace Common
                 End Get
             End Property
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Model.EF.RndvTk, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Nullable(Of Decimal)) As Expression(Of Func(Of Global.RnD.Model.EF.RndvTk, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Model.EF.RndvTk, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvTk, Boolean))
                 Return Function(x) x.TK = aId
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Model.EF.RndvTk, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of Global.RnD.Model.EF.RndvTk, Boolean))
                 Throw New NotImplementedException()
             End Function
 
-            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Model.EF.RndvTk, Boolean))
+            Protected Overrides Function GenerateIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String) As Expression(Of Func(Of Global.RnD.Model.EF.RndvTk, Boolean))
                 Throw New NotImplementedException()
             End Function
         End Class

@@ -341,7 +341,7 @@ Namespace Common
                 ' Only exported types assignable to IEntity are scanned. A type without exactly
                 ' one ObjectTypeAttribute is skipped.
                 For Each lItem In Assembly.GetAssembly(GetType(RnDConnection)).ExportedTypes.Where(Function(x) lType.IsAssignableFrom(x))
-                    Dim lAttributes = Attribute.GetCustomAttributes(lItem, lBaseAttributeType, False)
+                    Dim lAttributes = Global.System.Attribute.GetCustomAttributes(lItem, lBaseAttributeType, False)
                     Dim lCnt = lAttributes.Count
                     If lCnt.Equals(1) Then
                         Dim lAttribute As Global.RnD.Model.EF.Attributes.ObjectTypeAttribute = CType(lAttributes(0), Global.RnD.Model.EF.Attributes.ObjectTypeAttribute)

@@ -36,7 +36,7 @@ Partial Public Class StatusModifier
 
     Private Shared ReadOnly sLogger As ILogger = LogManager.GetLogger(GetType(StatusModifier))
 
-    Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+    Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 

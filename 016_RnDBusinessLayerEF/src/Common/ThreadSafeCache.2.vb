@@ -266,7 +266,7 @@ Partial Public NotInheritable Class ThreadSafeCache
         Return rndvObject
     End Function
 
-    Public Function GetOrAddInfoField(aInfoFieldDto As Interfaces.Model.InfoFieldDTO, aContext As RnDConnection) As RndvIe
+    Public Function GetOrAddInfoField(aInfoFieldDto As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldDTO, aContext As RnDConnection) As RndvIe
         Dim lookup As New InfoFieldLookup()
         lookup.InfoField = aInfoFieldDto
         lookup.Connection = aContext
@@ -345,7 +345,7 @@ Partial Public NotInheritable Class ThreadSafeCache
         Return attributes
     End Function
 
-    Public Function GetOrAddEquipmentFullDTO(aEquipmentId As Decimal, aEquipmentVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As Interfaces.Model.EquipmentFullDTO
+    Public Function GetOrAddEquipmentFullDTO(aEquipmentId As Decimal, aEquipmentVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As Global.RnD.BusinessLayer.Interfaces.Model.EquipmentFullDTO
         Dim lookup As New EquipmentFullDtoLookupContext()
         lookup.EquipmentId = aEquipmentId
         lookup.EquipmentVersion = aEquipmentVersion
@@ -392,7 +392,7 @@ Partial Public NotInheritable Class ThreadSafeCache
     ''' The key is the sample id alone. When the id is already cached, aSample and
     ''' aBusinessObjectFactory are ignored and the stored DTO is returned.
     ''' </summary>
-    Public Function GetOrAddSampleFullDTO(aSampleId As Decimal, aBusinessObjectFactory As BusinessObjectFactory, Optional aSample As Interfaces.Model.SampleFullDTO = Nothing) As Interfaces.Model.SampleFullDTO
+    Public Function GetOrAddSampleFullDTO(aSampleId As Decimal, aBusinessObjectFactory As BusinessObjectFactory, Optional aSample As Global.RnD.BusinessLayer.Interfaces.Model.SampleFullDTO = Nothing) As Global.RnD.BusinessLayer.Interfaces.Model.SampleFullDTO
         Dim lookup As New SampleFullDtoLookupContext()
         lookup._sampleId = aSampleId
         lookup._factory = aBusinessObjectFactory

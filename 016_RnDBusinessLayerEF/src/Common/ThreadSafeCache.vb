@@ -58,8 +58,8 @@ Namespace Common
         ''' <summary>
         ''' These also use default equality, without ConfigurationalObjectIdentifierComparer.
         ''' </summary>
-        Private ReadOnly mWorksheetTypeDTOCache As New ConcurrentDictionary(Of ConfigurationalObjectIdentifier, Interfaces.Model.WorksheetTypeHeaderDTO)
-        Private ReadOnly mPlateTypeDTOCache As New ConcurrentDictionary(Of ConfigurationalObjectIdentifier, Interfaces.Model.PlateTypeHeaderDTO)
+        Private ReadOnly mWorksheetTypeDTOCache As New ConcurrentDictionary(Of ConfigurationalObjectIdentifier, Global.RnD.BusinessLayer.Interfaces.Model.WorksheetTypeHeaderDTO)
+        Private ReadOnly mPlateTypeDTOCache As New ConcurrentDictionary(Of ConfigurationalObjectIdentifier, Global.RnD.BusinessLayer.Interfaces.Model.PlateTypeHeaderDTO)
         Private ReadOnly mParameterProfileParameterDefinitionAttributesCache As New ConcurrentDictionary(Of ParameterStub, List(Of ParameterProfileParameterDefinitionAttributeStub))
         Private ReadOnly mLimitOverlayCache As New ConcurrentDictionary(Of String, List(Of RnD.Model.EF.RndvLyDetails))
         ''' <summary>

@@ -56,10 +56,10 @@ Namespace Condition
         End Function
 
         Friend Function InsertCondition(aCsCn As ConditionSetConditionDTO) As Decimal
-            Dim lRnDvCn As Model.EF.RndvCn
+            Dim lRnDvCn As Global.RnD.Model.EF.RndvCn
             ' DESCRIPTION and SHORT_DESC both take the condition's short description, and the CN
             ' is taken from the sequence before the row is added.
-            lRnDvCn = New Model.EF.RndvCn() With {.CN = SequenceGenerator.GetSequence(Of Model.EF.RndvCn), .DESCRIPTION = aCsCn.ConditionShortDescription, .SHORT_DESC = aCsCn.ConditionShortDescription}
+            lRnDvCn = New Global.RnD.Model.EF.RndvCn() With {.CN = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvCn), .DESCRIPTION = aCsCn.ConditionShortDescription, .SHORT_DESC = aCsCn.ConditionShortDescription}
 
             Session.Context.RndvCn.AddFast(Session.Context, lRnDvCn)
 

@@ -36,13 +36,13 @@ Namespace ConditionSet
             End Get
         End Property
 
-        Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
         Public Function Create() As ConditionSetFullDTO Implements IConditionSet.Create
             ' Only reserves a new ID from the sequence. No row exists until Update inserts it.
-            Return New ConditionSetFullDTO() With {.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvCs)}
+            Return New ConditionSetFullDTO() With {.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvCs)}
         End Function
 
         Public Function GetHeaders() As IQueryable(Of ConditionSetHeaderDTO) Implements IConditionSet.GetHeaders
@@ -52,7 +52,7 @@ Namespace ConditionSet
         End Function
 
         Public Function GetEmpty() As ConditionSetFullDTO Implements IConditionSet.GetEmpty
-            Return New ConditionSetFullDTO() With {.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvCs)}
+            Return New ConditionSetFullDTO() With {.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvCs)}
         End Function
 
         Public Function GetFull(aID As Decimal) As ConditionSetFullDTO Implements IConditionSet.GetFull
@@ -107,13 +107,13 @@ Namespace ConditionSet
 
                 CustomMapper.Map(lConditionSetDto, lRecord)
 
-                Session.Context.Entry(Of Model.EF.RndvCs)(lRecord).CurrentValues.SetValues(lRecord)
+                Session.Context.Entry(Of Global.RnD.Model.EF.RndvCs)(lRecord).CurrentValues.SetValues(lRecord)
 
             End If
         End Sub
 
         Private Sub InsertConditionSet(aConditionSetDto As ConditionSetFullDTO)
-            Dim NewRecord = New Model.EF.RndvCs()
+            Dim NewRecord = New Global.RnD.Model.EF.RndvCs()
             CustomMapper.Map(aConditionSetDto, NewRecord)
 
             'Walidacja SHORT_DESC

@@ -21,7 +21,7 @@ Friend Class ConditionSetCondition
         End Get
     End Property
 
-    Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 
@@ -72,7 +72,7 @@ Friend Class ConditionSetCondition
         Next
     End Sub
 
-    Private Sub AddOrUpdate(aNewCsCn As ConditionSetConditionDTO, aOldCsCn As ConditionSetConditionDTO, aItemFromDb As Model.EF.RndvCsCn)
+    Private Sub AddOrUpdate(aNewCsCn As ConditionSetConditionDTO, aOldCsCn As ConditionSetConditionDTO, aItemFromDb As Global.RnD.Model.EF.RndvCsCn)
         If aItemFromDb Is Nothing Then
             AddConditionSetCondition(aNewCsCn)
         Else
@@ -81,7 +81,7 @@ Friend Class ConditionSetCondition
     End Sub
 
     Private Sub AddConditionSetCondition(aNewCsCn As ConditionSetConditionDTO)
-        Dim lItemToAdd = New Model.EF.RndvCsCn With {
+        Dim lItemToAdd = New Global.RnD.Model.EF.RndvCsCn With {
             .CN = aNewCsCn.Condition,
             .CS = aNewCsCn.ConditionSet,
             .CN_SHORT_DESC = aNewCsCn.ConditionShortDescription,
@@ -91,7 +91,7 @@ Friend Class ConditionSetCondition
         Session.Context.RndvCsCn.AddFast(Session.Context, lItemToAdd)
     End Sub
 
-    Private Sub UpdateConditionSetCondition(aNewCsCn As ConditionSetConditionDTO, aOldCsCn As ConditionSetConditionDTO, aItemFromDb As Model.EF.RndvCsCn)
+    Private Sub UpdateConditionSetCondition(aNewCsCn As ConditionSetConditionDTO, aOldCsCn As ConditionSetConditionDTO, aItemFromDb As Global.RnD.Model.EF.RndvCsCn)
         Dim lObjectsComparer = Utilities.CompareObjectsUtils.GetObjectComparer()
         Dim lOldObject = New ConditionSetConditionDTO
         If aOldCsCn IsNot Nothing Then

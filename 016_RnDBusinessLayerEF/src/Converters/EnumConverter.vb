@@ -11,7 +11,7 @@ Namespace Converters
 
 		Public Sub New()
 			mConverterRepository = New Dictionary(Of String, System.Reflection.MethodInfo)()
-			mConvertContainerType = GetType(Model.EF.Enums.EdmFunctions)
+			mConvertContainerType = GetType(Global.RnD.Model.EF.Enums.EdmFunctions)
 		End Sub
 
         ''' <summary>

@@ -19,9 +19,9 @@ Namespace CustomFunctions
 
         Private Shared sLogger As ILogger = LogManager.GetLogger(GetType(CustomFunctionResolver))
 
-        Private mSession As ISession(Of Model.EF.RnDConnection)
+        Private mSession As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
-        Friend Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             mSession = aSession
         End Sub
 
@@ -115,12 +115,12 @@ Namespace CustomFunctions
         End Function
 
         Private Function GetCustomFunctionInstance(Of TFunctionType)(ByVal lSearchedType As Type) As TFunctionType
-            If GetType(Model.AdvancedCustomFunction).IsAssignableFrom(lSearchedType) Then
+            If GetType(Global.RnD.Model.AdvancedCustomFunction).IsAssignableFrom(lSearchedType) Then
                 ' Advanced is tested before Basic, so a type that matches both is built with the
                 ' AdvancedAPI. The type must have a public constructor taking that API object, or
                 ' Activator throws MissingMethodException.
                 Return CType(Activator.CreateInstance(lSearchedType, mSession.CustomizationObjectFactory.AdvancedAPI), TFunctionType)
-            ElseIf GetType(Model.BasicCustomFunction).IsAssignableFrom(lSearchedType) Then
+            ElseIf GetType(Global.RnD.Model.BasicCustomFunction).IsAssignableFrom(lSearchedType) Then
                 Return CType(Activator.CreateInstance(lSearchedType, mSession.CustomizationObjectFactory.API), TFunctionType)
             Else
                 ' Types deriving from neither base class need a public parameterless constructor.

@@ -15,17 +15,17 @@ Public Class DocumentAccessRights
         MyBase.New(aSession)
     End Sub
 
-    Public Function GetHeaders(aDocumentId As Decimal, aDocumentVersion As Decimal) As List(Of Model.AccessRightDTO) Implements IDocumentAccessRights.GetHeaders
+    Public Function GetHeaders(aDocumentId As Decimal, aDocumentVersion As Decimal) As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AccessRightDTO) Implements IDocumentAccessRights.GetHeaders
 
         ' Only rows for this exact document version with UP above -1 are returned.
         Dim lAccessRightList = (From lAr In Session.Context.RndvDcAc Where lAr.DC = aDocumentId AndAlso lAr.VERSION = aDocumentVersion AndAlso lAr.UP > -1 Select lAr).ToList()
 
-        Dim lDtoRoots As List(Of Model.AccessRightDTO) = MapEntitites(lAccessRightList)
+        Dim lDtoRoots As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AccessRightDTO) = MapEntitites(lAccessRightList)
 
         Return lDtoRoots
     End Function
 
-    Public Sub Update(aNewAccessRightDtos As List(Of Model.AccessRightDTO), aOldAccessRightDtos As List(Of Model.AccessRightDTO), aDocumentId As Decimal, aDocumentVersion As Decimal) Implements IDocumentAccessRights.Update
+    Public Sub Update(aNewAccessRightDtos As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AccessRightDTO), aOldAccessRightDtos As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AccessRightDTO), aDocumentId As Decimal, aDocumentVersion As Decimal) Implements IDocumentAccessRights.Update
         ' The document version must exist before any access rights are touched.
         Dim lDocument As RndvDc = Session.Context.RndvDc.FindFast(Session.Context, aDocumentId, aDocumentVersion)
 

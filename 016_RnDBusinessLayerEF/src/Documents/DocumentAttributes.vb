@@ -14,8 +14,8 @@ Public Class DocumentAttributes
         MyBase.New(aSession)
     End Sub
 
-    Friend Function GetHeaders(aDocumentId As Decimal, aDocumentVersion As Decimal) As IQueryable(Of Model.AttributeDTO) Implements IDocumentAttributes.GetHeaders
-        Dim lAttributeHeaders As New List(Of Model.AttributeDTO)
+    Friend Function GetHeaders(aDocumentId As Decimal, aDocumentVersion As Decimal) As IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IDocumentAttributes.GetHeaders
+        Dim lAttributeHeaders As New List(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
 
         Dim lAuDc = From lAu In Session.Context.RndvDcAu
                      Where lAu.DC = aDocumentId AndAlso lAu.VERSION = aDocumentVersion
@@ -27,7 +27,7 @@ Public Class DocumentAttributes
             ' Rows without a linked RndvAu are left out of the result.
             If lAu.RndvAu Is Nothing Then Continue For
 
-            Dim lAttributeDtoHeader As Model.AttributeDTO = CustomMapper.RndvDcAu_DtoCompiled(lAu)
+            Dim lAttributeDtoHeader As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO = CustomMapper.RndvDcAu_DtoCompiled(lAu)
             ' Without the GMP licence, CommentRequired is always reported as NotUsed, whatever is
             ' stored.
             lAttributeDtoHeader.CommentRequired = If(
@@ -39,7 +39,7 @@ Public Class DocumentAttributes
             lAttributeDtoHeader = FormatAttributeValueIfPossible(lAttributeDtoHeader)
             ' Each header starts with an empty value list; FillValueList then fills all headers in
             ' one pass.
-            lAttributeDtoHeader.ValueList = New Model.ValueList(Of Model.ValueListBaseDTO)
+            lAttributeDtoHeader.ValueList = New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)
 
             lAttributeHeaders.Add(lAttributeDtoHeader)
         Next
@@ -51,7 +51,7 @@ Public Class DocumentAttributes
         Return lAttributeHeaders.AsQueryable
     End Function
 
-    Friend Function AssignAttribute(aAttributeDTO As Model.AttributeDTO) As Model.AttributeDTO Implements IDocumentAttributes.AssignAttribute
+    Friend Function AssignAttribute(aAttributeDTO As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IDocumentAttributes.AssignAttribute
         Dim lParentDocument As RndvDc = Session.Context.RndvDc.FindFast(Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ParentVersion)
         If lParentDocument Is Nothing Then
             Throw New BusinessException(GetTranslatedException("DocumentNotFound"))
@@ -60,7 +60,7 @@ Public Class DocumentAttributes
         Return aAttributeDTO
     End Function
 
-    Friend Sub UpdateAttribute(aAttributeDTO As Model.AttributeDTO) Implements IDocumentAttributes.UpdateAttribute
+    Friend Sub UpdateAttribute(aAttributeDTO As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IDocumentAttributes.UpdateAttribute
         ' The row is found by document id, version, attribute id and sequence.
         Dim lUpdateEntity As RndvDcAu = Session.Context.RndvDcAu.FindFast(Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ParentVersion, aAttributeDTO.ID, aAttributeDTO.Sequence)
 
@@ -72,7 +72,7 @@ Public Class DocumentAttributes
         lUpdateEntity.VALUE = aAttributeDTO.Value
     End Sub
 
-    Friend Sub DeleteAttribute(aAttributeDTO As Model.AttributeDTO) Implements IDocumentAttributes.DeleteAttribute
+    Friend Sub DeleteAttribute(aAttributeDTO As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IDocumentAttributes.DeleteAttribute
         ' The parent version is checked first, so a missing document throws DocumentNotFound
         ' rather than failing inside RemoveAttribute.
         Dim lParentDocument As RndvDc = Session.Context.RndvDc.FindFast(Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ParentVersion)

@@ -8,7 +8,7 @@ Public Class EventDataMessage
 
     Public Property ConnectionName As String
 
-    Public Property TimeZoneId As Common.TimeZone.TimeZoneId
+    Public Property TimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId
 
     Public Property UserName As String
 

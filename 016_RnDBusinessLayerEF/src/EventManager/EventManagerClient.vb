@@ -38,7 +38,7 @@ Public Class AsyncEventManagerClient
     ''' Any exception from the channel call triggers the fallback. An exception from the queue send
     ''' is not caught here and reaches the caller.
     ''' </summary>
-    Public Sub ProcessEvents(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aIsGsmSession As Boolean = False) Implements Global.RnD.BusinessLayer.Interfaces.IAsyncEventManager.ProcessEvents
+    Public Sub ProcessEvents(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aIsGsmSession As Boolean = False) Implements Global.RnD.BusinessLayer.Interfaces.IAsyncEventManager.ProcessEvents
         Try
             Channel.ProcessEvents(aTransactionId, aConnectionName, aTimeZoneId, aUserName, aBrowserGuid, aIsGsmSession)
         Catch ex As Exception
@@ -51,7 +51,7 @@ Public Class AsyncEventManagerClient
     ''' <summary>
     ''' Each message is sent as its own single-message transaction.
     ''' </summary>
-    Private Sub SendMessageOverHttp(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing)
+    Private Sub SendMessageOverHttp(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing)
         Dim lMessage As New Message(New EventDataMessage With {.TransactionId = aTransactionId, .ConnectionName = aConnectionName, .TimeZoneId = aTimeZoneId, .UserName = aUserName, .BrowserGuid = aBrowserGuid})
         HttpMessageQueue.Send(lMessage, MessageQueueTransactionType.Single)
     End Sub
@@ -103,7 +103,7 @@ Public Class EventManagerClient
         MyBase.New(aBinding, aRemoteAddress)
     End Sub
 
-    Public Sub ProcessEvents(aTransactionId As Decimal, aConnectionName As String, aTimezoneId As Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aIsGsmSession As Boolean = False) Implements Global.RnD.BusinessLayer.Interfaces.IEventManager.ProcessEvents
+    Public Sub ProcessEvents(aTransactionId As Decimal, aConnectionName As String, aTimezoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aIsGsmSession As Boolean = False) Implements Global.RnD.BusinessLayer.Interfaces.IEventManager.ProcessEvents
         Channel.ProcessEvents(aTransactionId, aConnectionName, aTimezoneId, aUserName, aBrowserGuid, aIsGsmSession)
     End Sub
 End Class

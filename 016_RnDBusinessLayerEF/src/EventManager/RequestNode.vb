@@ -34,7 +34,7 @@ Namespace EventManager
 
 #Region " Overrides "
 
-		Protected Overrides Function TryAddChild(ByVal aInsertValue As DomainObjectNode, aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection)) As Boolean
+		Protected Overrides Function TryAddChild(ByVal aInsertValue As DomainObjectNode, aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)) As Boolean
 
 			' The sample ids load once, on the first insert attempt, and are never reloaded, so
 			' links made after that are not seen.
@@ -55,7 +55,7 @@ Namespace EventManager
 
 		End Function
 
-		Private Function TryAddSample(ByVal aInsertValue As DomainObjectNode, aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection)) As Boolean
+		Private Function TryAddSample(ByVal aInsertValue As DomainObjectNode, aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)) As Boolean
 			' A sample without an ObjectId is accepted on ContainsPrimaryKeys alone, with no check
 			' against mScIds.
 			If (aInsertValue.ObjectId Is Nothing AndAlso ContainsPrimaryKeys(aInsertValue)) OrElse _

@@ -9,17 +9,17 @@ Namespace EventManager
         ReadOnly mEventManagerClient As EventManagerClient
         ReadOnly mAsyncEventManagerClient As AsyncEventManagerClient
 
-        Public Sub New(ByVal aEventManagerType As Common.Enums.EventManagerType)
+        Public Sub New(ByVal aEventManagerType As Global.RnD.Common.Enums.EventManagerType)
             Select Case aEventManagerType
-                Case Common.Enums.EventManagerType.Async
+                Case Global.RnD.Common.Enums.EventManagerType.Async
                     mAsyncEventManagerClient = New AsyncEventManagerClient()
-                Case Common.Enums.EventManagerType.Sync
+                Case Global.RnD.Common.Enums.EventManagerType.Sync
                     mEventManagerClient = New EventManagerClient()
             End Select
         End Sub
 
         <Profiling>
-        Public Sub ProcessEvents(ByVal aTransactionId As Decimal, ByVal aConnectionName As String, ByVal aTimeZoneId As Common.TimeZone.TimeZoneId, Optional ByVal aUserName As String = Nothing, Optional ByVal aBrowserGuid As Guid = Nothing, Optional ByVal aIsGsmSession As Boolean = False)
+        Public Sub ProcessEvents(ByVal aTransactionId As Decimal, ByVal aConnectionName As String, ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional ByVal aUserName As String = Nothing, Optional ByVal aBrowserGuid As Guid = Nothing, Optional ByVal aIsGsmSession As Boolean = False)
             If mEventManagerClient IsNot Nothing Then
                 ' The sync client always receives False for the GSM flag. Only the async client
                 ' gets aIsGsmSession.

@@ -27,7 +27,7 @@ Namespace EventTemplate
         ''' takes ISession implementation instance
         ''' </summary>
         <IntentionallyExposedAttribute>
-        Friend Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

@@ -22,7 +22,7 @@ Namespace EventTemplate
         ''' Constructor
         ''' </summary>
         <IntentionallyExposedAttribute>
-        Friend Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

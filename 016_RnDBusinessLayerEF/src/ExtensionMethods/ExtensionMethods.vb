@@ -519,7 +519,7 @@ Public Module ExtensionMethods
         Dim lEntityType As Type = aEntity.GetType()
         Dim lAttrib As ObjectTypeAttribute =
                 DirectCast(
-                    Attribute.GetCustomAttributes(lEntityType, GetType(ObjectTypeAttribute), True).FirstOrDefault(),
+                    Global.System.Attribute.GetCustomAttributes(lEntityType, GetType(ObjectTypeAttribute), True).FirstOrDefault(),
                     ObjectTypeAttribute)
         If lAttrib Is Nothing Then
             Throw New ArgumentException(String.Format("Object of type '{0}' has no ObjectType value specified!",

@@ -17,7 +17,7 @@ Namespace Factory
     ''' </summary>
     Public Class BusinessObjectFactory
         Inherits ObjectFactory
-        Implements Interfaces.Factory.IBusinessObjectFactory
+        Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory
 
         ''' <summary>
         ''' This logger is Shared, so every factory instance writes through the same one.
@@ -30,29 +30,29 @@ Namespace Factory
         ''' This is ReadOnly and set only by the constructors. Every object this factory hands out
         ''' receives this same session, and SaveChanges and Dispose both act on it.
         ''' </summary>
-        Protected Friend ReadOnly mFactorySession As Interfaces.ISession(Of Model.EF.RnDConnection) = Nothing
+        Protected Friend ReadOnly mFactorySession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection) = Nothing
         ''' <summary>
         ''' The fields from here down stay Nothing until their property is first read. After that
         ''' they hold one instance for the life of the factory.
         ''' </summary>
-        Private mWelltype As Interfaces.PlateType.IWellType
-        Private mWelltypes As Interfaces.PlateType.IWellTypes
-        Private mPlateTypes As Interfaces.PlateType.IPlateTypes
-        Private mPlateType As Interfaces.PlateType.IPlateType
-        Private mPlateTypeAttributes As Interfaces.IPlateTypeAttributes
-        Private mPlateTypeInfoProfileAttributes As Interfaces.IPlateTypeInfoProfileAttributes
-        Private mPlateTypeAccessRights As Interfaces.IPlateTypeAccessRights
-        Private mWorksheetType As Interfaces.WorksheetType.IWorksheetType
-        Private mWorksheetTypeAttributes As Interfaces.IWorksheetTypeAttributes
-        Private mWorksheetTypeInfoProfileAttributes As Interfaces.IWorksheetTypeInfoProfileAttributes
-        Private mWorksheetTypeAccessRights As Interfaces.IWorksheetTypeAccessRights
-        Private mWorksheetTypes As Interfaces.WorksheetType.IWorksheetTypes
-        Private mWorkflowTemplate As Interfaces.WorkflowTemplate.IWorkflowTemplate
-        Private mWorkflowTemplateAttributes As Interfaces.IWorkflowTemplateAttributes
-        Private mWorkflowTemplateInfoProfileAttributes As Interfaces.IWorkflowTemplateInfoProfileAttributes
-        Private mWorkflowTemplateAccessRights As Interfaces.IWorkflowTemplateAccessRights
-        Private mWorkflowTemplates As Interfaces.WorkflowTemplate.IWorkflowTemplates
-        Private mTimedEvent As Interfaces.TimedEvents.ITimedEvent = Nothing
+        Private mWelltype As Global.RnD.BusinessLayer.Interfaces.PlateType.IWellType
+        Private mWelltypes As Global.RnD.BusinessLayer.Interfaces.PlateType.IWellTypes
+        Private mPlateTypes As Global.RnD.BusinessLayer.Interfaces.PlateType.IPlateTypes
+        Private mPlateType As Global.RnD.BusinessLayer.Interfaces.PlateType.IPlateType
+        Private mPlateTypeAttributes As Global.RnD.BusinessLayer.Interfaces.IPlateTypeAttributes
+        Private mPlateTypeInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IPlateTypeInfoProfileAttributes
+        Private mPlateTypeAccessRights As Global.RnD.BusinessLayer.Interfaces.IPlateTypeAccessRights
+        Private mWorksheetType As Global.RnD.BusinessLayer.Interfaces.WorksheetType.IWorksheetType
+        Private mWorksheetTypeAttributes As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeAttributes
+        Private mWorksheetTypeInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeInfoProfileAttributes
+        Private mWorksheetTypeAccessRights As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeAccessRights
+        Private mWorksheetTypes As Global.RnD.BusinessLayer.Interfaces.WorksheetType.IWorksheetTypes
+        Private mWorkflowTemplate As Global.RnD.BusinessLayer.Interfaces.WorkflowTemplate.IWorkflowTemplate
+        Private mWorkflowTemplateAttributes As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateAttributes
+        Private mWorkflowTemplateInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateInfoProfileAttributes
+        Private mWorkflowTemplateAccessRights As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateAccessRights
+        Private mWorkflowTemplates As Global.RnD.BusinessLayer.Interfaces.WorkflowTemplate.IWorkflowTemplates
+        Private mTimedEvent As Global.RnD.BusinessLayer.Interfaces.TimedEvents.ITimedEvent = Nothing
 
 #End Region
 
@@ -108,7 +108,7 @@ Namespace Factory
         ''' factory still disposes it, so a session shared with other owners ends when this factory
         ''' is disposed.
         ''' </summary>
-        Public Sub New(aConnection As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Public Sub New(aConnection As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             Me.mFactorySession = aConnection
         End Sub
 
@@ -120,19 +120,19 @@ Namespace Factory
         ''' <summary>
         ''' This exposes the same session as the generic field, typed as the non-generic interface.
         ''' </summary>
-        Public ReadOnly Property FactorySession As Interfaces.ISession Implements Interfaces.Factory.IBusinessObjectFactory.FactorySession
+        Public ReadOnly Property FactorySession As Interfaces.ISession Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.FactorySession
             Get
                 Return mFactorySession
             End Get
         End Property
 
-        Public ReadOnly Property GenericFactorySession As Interfaces.ISession(Of Model.EF.RnDConnection)
+        Public ReadOnly Property GenericFactorySession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)
             Get
-                Return CType(mFactorySession, Interfaces.ISession(Of Model.EF.RnDConnection))
+                Return CType(mFactorySession, Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             End Get
         End Property
 
-        Public ReadOnly Property GetCustomizationObjectFactory As Object Implements Interfaces.Factory.IBusinessObjectFactory.GetCustomizationObjectFactory
+        Public ReadOnly Property GetCustomizationObjectFactory As Object Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.GetCustomizationObjectFactory
             Get
                 ' This is typed as Object, so callers must cast the result to the type they
                 ' expect.
@@ -140,14 +140,14 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property UserPreferences() As Interfaces.UserManagement.IUserPreferences _
-            Implements Interfaces.Factory.IBusinessObjectFactory.UserPreferences
+        Public ReadOnly Property UserPreferences() As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUserPreferences _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UserPreferences
             Get
                 Return mFactorySession.User.Preferences
             End Get
         End Property
 
-        Public ReadOnly Property User As Interfaces.UserManagement.IUser Implements Interfaces.Factory.IBusinessObjectFactory.User
+        Public ReadOnly Property User As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUser Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.User
             Get
                 Return CType(mFactorySession, Interfaces.ISession).User
             End Get
@@ -160,7 +160,7 @@ Namespace Factory
         ''' succeeds or fails.
         ''' </summary>
         <Log>
-        Public Overridable Sub SaveChanges(Optional ByVal aReason As String = Nothing, Optional ByVal aProcessEvents As Boolean = True) Implements Interfaces.Factory.IBusinessObjectFactory.SaveChanges
+        Public Overridable Sub SaveChanges(Optional ByVal aReason As String = Nothing, Optional ByVal aProcessEvents As Boolean = True) Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SaveChanges
             ' Both Catch branches set this flag so the Finally block can tell a failed save from a
             ' successful one without catching anything itself.
             Dim _exception As Boolean = False
@@ -231,7 +231,7 @@ Namespace Factory
 #Region "Properties"
 
 
-        Public ReadOnly Property MultiLanguage() As Interfaces.MultiLanguage.IMultiLanguage Implements Interfaces.Factory.IBusinessObjectFactory.MultiLanguage
+        Public ReadOnly Property MultiLanguage() As Global.RnD.BusinessLayer.Interfaces.MultiLanguage.IMultiLanguage Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MultiLanguage
             Get
                 ' Like most getters in this region, this returns a new object on every read. Two
                 ' reads give two separate instances, so state set on one is not visible through
@@ -241,892 +241,892 @@ Namespace Factory
         End Property
 
 
-        Public ReadOnly Property Document As Interfaces.Documents.IDocument Implements Interfaces.Factory.IBusinessObjectFactory.Document
+        Public ReadOnly Property Document As Global.RnD.BusinessLayer.Interfaces.Documents.IDocument Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Document
             Get
                 Return New Documents.Document(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property DocumentAttributes() As Interfaces.Documents.IDocumentAttributes _
-            Implements Interfaces.Factory.IBusinessObjectFactory.DocumentAttributes
+        Public ReadOnly Property DocumentAttributes() As Global.RnD.BusinessLayer.Interfaces.Documents.IDocumentAttributes _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.DocumentAttributes
             Get
                 Return New Documents.DocumentAttributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property DocumentAccessRights As Interfaces.Documents.IDocumentAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.DocumentAccessRights
+        Public ReadOnly Property DocumentAccessRights As Global.RnD.BusinessLayer.Interfaces.Documents.IDocumentAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.DocumentAccessRights
             Get
                 Return New Documents.DocumentAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SequenceGenerator As Interfaces.Common.ISequenceGenerator Implements Interfaces.Factory.IBusinessObjectFactory.SequenceGenerator
+        Public ReadOnly Property SequenceGenerator As Global.RnD.BusinessLayer.Interfaces.Common.ISequenceGenerator Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SequenceGenerator
             Get
                 Return New IdSequenceGenerator(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property BarcodeScanner As Interfaces.BarcodeScanner.IBarcodeScanner Implements Interfaces.Factory.IBusinessObjectFactory.BarcodeScanner
+        Public ReadOnly Property BarcodeScanner As Global.RnD.BusinessLayer.Interfaces.BarcodeScanner.IBarcodeScanner Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.BarcodeScanner
             Get
                 Return New BarcodeScanner.BarcodeScanner(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Utilities() As Interfaces.Utilities.IUtilities Implements Interfaces.Factory.IBusinessObjectFactory.Utilities
+        Public ReadOnly Property Utilities() As Global.RnD.BusinessLayer.Interfaces.Utilities.IUtilities Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Utilities
             Get
                 Return New Utilities.Utilities(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property CustomFunctionResolver As Interfaces.CustomFunctions.ICustomFunctionResolver Implements Interfaces.Factory.IBusinessObjectFactory.CustomFunctionResolver
+        Public ReadOnly Property CustomFunctionResolver As Global.RnD.BusinessLayer.Interfaces.CustomFunctions.ICustomFunctionResolver Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.CustomFunctionResolver
             Get
                 Return New CustomFunctions.CustomFunctionResolver(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EsqlQueryProvider As Interfaces.Common.IDbQueryProvider Implements Interfaces.Factory.IBusinessObjectFactory.EsqlQueryProvider
+        Public ReadOnly Property EsqlQueryProvider As Global.RnD.BusinessLayer.Interfaces.Common.IDbQueryProvider Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EsqlQueryProvider
             Get
                 Return New EsqlProvider(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property SqlQueryProvider As Interfaces.Common.IDbQueryProvider Implements Interfaces.Factory.IBusinessObjectFactory.SqlQueryProvider
+        Public ReadOnly Property SqlQueryProvider As Global.RnD.BusinessLayer.Interfaces.Common.IDbQueryProvider Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SqlQueryProvider
             Get
                 Return New SqlProvider(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property History As Interfaces.History.IHistory Implements Interfaces.Factory.IBusinessObjectFactory.History
+        Public ReadOnly Property History As Global.RnD.BusinessLayer.Interfaces.History.IHistory Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.History
             Get
                 Return New History.History(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property VersionHelper As Interfaces.Versioning.IVersionHelper Implements Interfaces.Factory.IBusinessObjectFactory.VersionHelper
+        Public ReadOnly Property VersionHelper As Global.RnD.BusinessLayer.Interfaces.Versioning.IVersionHelper Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.VersionHelper
             Get
                 Return New Versioning.VersionHelper(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property InfoFieldDefinition As Interfaces.InfoFieldDefinition.IInfoFieldDefinition Implements Interfaces.Factory.IBusinessObjectFactory.InfoFieldDefinition
+        Public ReadOnly Property InfoFieldDefinition As Global.RnD.BusinessLayer.Interfaces.InfoFieldDefinition.IInfoFieldDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoFieldDefinition
             Get
                 Return New InfoFieldDefinition.InfoFieldDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property InfoFields As Interfaces.IInfoProfileInfoFields Implements Interfaces.Factory.IBusinessObjectFactory.InfoFields
+        Public ReadOnly Property InfoFields As Global.RnD.BusinessLayer.Interfaces.IInfoProfileInfoFields Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoFields
             Get
                 Return New InfoProfile.InfoProfileInfoFields(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property InfoProfile As Interfaces.IInfoProfile Implements Interfaces.Factory.IBusinessObjectFactory.InfoProfile
+        Public ReadOnly Property InfoProfile As Global.RnD.BusinessLayer.Interfaces.IInfoProfile Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoProfile
             Get
                 Return New InfoProfile.InfoProfile(mFactorySession)
             End Get
         End Property
 
         Public ReadOnly Property InfoProfileInfoFieldAttributes() _
-            As Interfaces.IInfoProfileInfoFieldAttributes Implements Interfaces.Factory.IBusinessObjectFactory.InfoProfileInfoFieldAttributes
+            As Global.RnD.BusinessLayer.Interfaces.IInfoProfileInfoFieldAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoProfileInfoFieldAttributes
             Get
                 Return New InfoProfile.InfoProfileInfoFieldAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property MethodDefinitions As Interfaces.IMethodDefinitions Implements Interfaces.Factory.IBusinessObjectFactory.MethodDefinitions
+        Public ReadOnly Property MethodDefinitions As Global.RnD.BusinessLayer.Interfaces.IMethodDefinitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MethodDefinitions
             Get
                 Return New MethodDefinition.MethodDefinitions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property CustomFunction As Interfaces.CustomFunctions.ICustomFunction Implements Interfaces.Factory.IBusinessObjectFactory.CustomFunction
+        Public ReadOnly Property CustomFunction As Global.RnD.BusinessLayer.Interfaces.CustomFunctions.ICustomFunction Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.CustomFunction
             Get
                 Return New CustomFunctions.CustomFunction(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property MethodCell As Interfaces.IMethodCell Implements Interfaces.Factory.IBusinessObjectFactory.MethodCell
+        Public ReadOnly Property MethodCell As Global.RnD.BusinessLayer.Interfaces.IMethodCell Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MethodCell
             Get
                 Return New MethodDefinition.MethodCell(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property MultiColumn As Interfaces.MultiColumn.IMultiColumnValueList Implements Interfaces.Factory.IBusinessObjectFactory.MultiColumn
+        Public ReadOnly Property MultiColumn As Global.RnD.BusinessLayer.Interfaces.MultiColumn.IMultiColumnValueList Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MultiColumn
             Get
                 Return New MultiColumn.MultiColumnValueList(mFactorySession)
 
             End Get
         End Property
 
-        Public ReadOnly Property StatusModifier As Interfaces.Common.IStatusModifier Implements Interfaces.Factory.IBusinessObjectFactory.StatusModifier
+        Public ReadOnly Property StatusModifier As Global.RnD.BusinessLayer.Interfaces.Common.IStatusModifier Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.StatusModifier
             Get
                 Return New StatusModifier(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SqlQueryMethods As Interfaces.QueryObject.ISqlQueryMethods Implements Interfaces.Factory.IBusinessObjectFactory.SqlQueryMethods
+        Public ReadOnly Property SqlQueryMethods As Global.RnD.BusinessLayer.Interfaces.QueryObject.ISqlQueryMethods Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SqlQueryMethods
             Get
                 Return New QueryObject.SqlQueryMethods(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterDefinition As Interfaces.IParameterDefinition Implements Interfaces.Factory.IBusinessObjectFactory.ParameterDefinition
+        Public ReadOnly Property ParameterDefinition As Global.RnD.BusinessLayer.Interfaces.IParameterDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterDefinition
             Get
                 Return New ParameterDefinition.ParameterDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfile As Interfaces.Parameter.IParameterProfile Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfile
+        Public ReadOnly Property ParameterProfile As Global.RnD.BusinessLayer.Interfaces.Parameter.IParameterProfile Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfile
             Get
                 Return New ParameterProfile.ParameterProfile(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfileAttributes As Interfaces.IParameterProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfileAttributes
+        Public ReadOnly Property ParameterProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IParameterProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfileAttributes
             Get
                 Return New ParameterProfile.ParameterProfileAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfileParameterDefinitionAttributes As Interfaces.IParameterProfileParameterDefinitionAttributes Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinitionAttributes
+        Public ReadOnly Property ParameterProfileParameterDefinitionAttributes As Global.RnD.BusinessLayer.Interfaces.IParameterProfileParameterDefinitionAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinitionAttributes
             Get
                 Return New ParameterProfile.ParameterProfileParameterDefinitionAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeAttributes As Interfaces.ISampleTypeAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeAttributes
+        Public ReadOnly Property SampleTypeAttributes As Global.RnD.BusinessLayer.Interfaces.ISampleTypeAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeAttributes
             Get
                 Return New SampleType.SampleTypeAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeParameterProfileAttributes As Interfaces.ISampleTypeParameterProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfileAttributes
+        Public ReadOnly Property SampleTypeParameterProfileAttributes As Global.RnD.BusinessLayer.Interfaces.ISampleTypeParameterProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfileAttributes
             Get
                 Return New SampleType.SampleTypeParameterProfileAttributes(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SampleTypeInfoProfileAttributes As Interfaces.ISampleTypeInfoProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeInfoProfileAttributes
+        Public ReadOnly Property SampleTypeInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.ISampleTypeInfoProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeInfoProfileAttributes
             Get
                 Return New SampleType.SampleTypeInfoProfileAttributes(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SampleTypeAccessRights As Interfaces.ISampleTypeAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeAccessRights
+        Public ReadOnly Property SampleTypeAccessRights As Global.RnD.BusinessLayer.Interfaces.ISampleTypeAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeAccessRights
             Get
                 Return New SampleType.SampleTypeAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerTemplateAccessRights As Interfaces.ISchedulerTemplateAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateAccessRights
+        Public ReadOnly Property SchedulerTemplateAccessRights As Global.RnD.BusinessLayer.Interfaces.ISchedulerTemplateAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateAccessRights
             Get
                 Return New SchedulerTemplate.SchedulerTemplateAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerTemplateEventTemplates As Interfaces.ISchedulerTemplateEventTemplate Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateEventTemplates
+        Public ReadOnly Property SchedulerTemplateEventTemplates As Global.RnD.BusinessLayer.Interfaces.ISchedulerTemplateEventTemplate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateEventTemplates
             Get
                 Return New SchedulerTemplate.SchedulerTemplateEventTemplates(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SchedulerTemplateAttributes As Interfaces.ISchedulerTemplateAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateAttributes
+        Public ReadOnly Property SchedulerTemplateAttributes As Global.RnD.BusinessLayer.Interfaces.ISchedulerTemplateAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplateAttributes
             Get
                 Return New SchedulerTemplate.SchedulerTemplateAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfileAccessRights As Interfaces.Parameter.IParameterProfileAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfileAccessRights
+        Public ReadOnly Property ParameterProfileAccessRights As Global.RnD.BusinessLayer.Interfaces.Parameter.IParameterProfileAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfileAccessRights
             Get
                 Return New ParameterProfile.ParameterProfileAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Context As Interfaces.Context.IContext Implements Interfaces.Factory.IBusinessObjectFactory.Context
+        Public ReadOnly Property Context As Global.RnD.BusinessLayer.Interfaces.Context.IContext Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Context
             Get
                 Return New Context.Context(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfiles As Interfaces.Parameter.IParameterProfiles Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfiles
+        Public ReadOnly Property ParameterProfiles As Global.RnD.BusinessLayer.Interfaces.Parameter.IParameterProfiles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfiles
             Get
                 Return New ParameterProfile.ParameterProfiles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterProfileParameterDefinition As Interfaces.IParameterProfileParameterDefinition Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinition
+        Public ReadOnly Property ParameterProfileParameterDefinition As Global.RnD.BusinessLayer.Interfaces.IParameterProfileParameterDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinition
             Get
                 Return New ParameterProfile.ParameterProfileParameterDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ParameterDefinitions As Interfaces.IParameterDefinitions Implements Interfaces.Factory.IBusinessObjectFactory.ParameterDefinitions
+        Public ReadOnly Property ParameterDefinitions As Global.RnD.BusinessLayer.Interfaces.IParameterDefinitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterDefinitions
             Get
                 Return New ParameterDefinition.ParameterDefinitions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ActionBar As Interfaces.ActionBar.IActionBar Implements Interfaces.Factory.IBusinessObjectFactory.ActionBar
+        Public ReadOnly Property ActionBar As Global.RnD.BusinessLayer.Interfaces.ActionBar.IActionBar Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ActionBar
             Get
                 Return New ActionBar.ActionBar(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EmailSender As Interfaces.SendEmail.IEmailSender Implements Interfaces.Factory.IBusinessObjectFactory.EmailSender
+        Public ReadOnly Property EmailSender As Global.RnD.BusinessLayer.Interfaces.SendEmail.IEmailSender Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EmailSender
             Get
                 Return New SendEmail.EmailSender(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskDefinition As Interfaces.TaskDefinition.ITaskDefinition Implements Interfaces.Factory.IBusinessObjectFactory.TaskDefinition
+        Public ReadOnly Property TaskDefinition As Global.RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskDefinition
             Get
                 Return New Task.TaskDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskDefinitions As Interfaces.TaskDefinition.ITaskDefinitions Implements Interfaces.Factory.IBusinessObjectFactory.TaskDefinitions
+        Public ReadOnly Property TaskDefinitions As Global.RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskDefinitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskDefinitions
             Get
                 Return New Task.TaskDefinitions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskKey As Interfaces.TaskDefinition.ITaskKey Implements Interfaces.Factory.IBusinessObjectFactory.TaskKey
+        Public ReadOnly Property TaskKey As Global.RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskKey Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskKey
             Get
                 Return New Task.TaskKey(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskKeys As Interfaces.TaskDefinition.ITaskKeys Implements Interfaces.Factory.IBusinessObjectFactory.TaskKeys
+        Public ReadOnly Property TaskKeys As Global.RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskKeys Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskKeys
             Get
                 Return New Task.TaskKeys(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskTypes As Interfaces.TaskDefinition.ITaskTypes Implements Interfaces.Factory.IBusinessObjectFactory.TaskTypes
+        Public ReadOnly Property TaskTypes As Global.RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskTypes
             Get
                 Return New Task.TaskTypes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TaskSelectDialog As Interfaces.Task.ITaskSelectDialog Implements Interfaces.Factory.IBusinessObjectFactory.TaskSelectDialog
+        Public ReadOnly Property TaskSelectDialog As Global.RnD.BusinessLayer.Interfaces.Task.ITaskSelectDialog Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TaskSelectDialog
             Get
                 Return New Task.TaskSelectDialog(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property Status As Interfaces.LifeCycle.IStatus Implements Interfaces.Factory.IBusinessObjectFactory.Status
+        Public ReadOnly Property Status As Global.RnD.BusinessLayer.Interfaces.LifeCycle.IStatus Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Status
             Get
                 Return New LifeCycle.Status(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property StatusTransitions As Interfaces.LifeCycle.IStatusTransitions Implements Interfaces.Factory.IBusinessObjectFactory.StatusTransitions
+        Public ReadOnly Property StatusTransitions As Global.RnD.BusinessLayer.Interfaces.LifeCycle.IStatusTransitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.StatusTransitions
             Get
                 Return New LifeCycle.StatusTransitions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property StatusTransition As Interfaces.LifeCycle.IStatusTransition Implements Interfaces.Factory.IBusinessObjectFactory.StatusTransition
+        Public ReadOnly Property StatusTransition As Global.RnD.BusinessLayer.Interfaces.LifeCycle.IStatusTransition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.StatusTransition
             Get
                 Return New LifeCycle.StatusTransition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycle As Interfaces.LifeCycle.ILifeCycle Implements Interfaces.Factory.IBusinessObjectFactory.LifeCycle
+        Public ReadOnly Property LifeCycle As Global.RnD.BusinessLayer.Interfaces.LifeCycle.ILifeCycle Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.LifeCycle
             Get
                 Return New LifeCycle.LifeCycle(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycles As Interfaces.LifeCycle.ILifeCycles Implements Interfaces.Factory.IBusinessObjectFactory.LifeCycles
+        Public ReadOnly Property LifeCycles As Global.RnD.BusinessLayer.Interfaces.LifeCycle.ILifeCycles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.LifeCycles
             Get
                 Return New LifeCycle.LifeCycles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property MethodDefinition As Interfaces.IMethodDefinition Implements Interfaces.Factory.IBusinessObjectFactory.MethodDefinition
+        Public ReadOnly Property MethodDefinition As Global.RnD.BusinessLayer.Interfaces.IMethodDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MethodDefinition
             Get
                 Return New MethodDefinition.MethodDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Statuses As Interfaces.LifeCycle.IStatuses Implements Interfaces.Factory.IBusinessObjectFactory.Statuses
+        Public ReadOnly Property Statuses As Global.RnD.BusinessLayer.Interfaces.LifeCycle.IStatuses Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Statuses
             Get
                 Return New LifeCycle.Statuses(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Request As Interfaces.Request.IRequest Implements Interfaces.Factory.IBusinessObjectFactory.Request
+        Public ReadOnly Property Request As Global.RnD.BusinessLayer.Interfaces.Request.IRequest Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Request
             Get
                 Return New Request.Request(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestAccessRights As Interfaces.Request.IRequestAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.RequestAccessRights
+        Public ReadOnly Property RequestAccessRights As Global.RnD.BusinessLayer.Interfaces.Request.IRequestAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestAccessRights
             Get
                 Return New Request.RequestAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestAttributes As Interfaces.Request.IRequestAttributes Implements Interfaces.Factory.IBusinessObjectFactory.RequestAttributes
+        Public ReadOnly Property RequestAttributes As Global.RnD.BusinessLayer.Interfaces.Request.IRequestAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestAttributes
             Get
                 Return New Request.RequestAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetAttributes As Interfaces.Worksheet.IWorksheetAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetAttributes
+        Public ReadOnly Property WorksheetAttributes As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetAttributes
             Get
                 Return New Worksheet.WorksheetAttributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property WorksheetInfoFields As Interfaces.Worksheet.IWorksheetInfoField Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoFields
+        Public ReadOnly Property WorksheetInfoFields As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoFields
             Get
                 Return New Worksheet.WorksheetInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetSpreadSheetInfoField As Interfaces.Worksheet.IWorksheetSpreadSheetInfoField Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetSpreadSheetInfoField
+        Public ReadOnly Property WorksheetSpreadSheetInfoField As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetSpreadSheetInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetSpreadSheetInfoField
             Get
                 Return New Worksheet.WorksheetSpreadSheetInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Workflow As Interfaces.Workflow.IWorkflow Implements Interfaces.Factory.IBusinessObjectFactory.Workflow
+        Public ReadOnly Property Workflow As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflow Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Workflow
             Get
                 Return New Workflow.Workflow(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowInfoCards As Interfaces.Workflow.IWorkflowInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoCards
+        Public ReadOnly Property WorkflowInfoCards As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoCards
             Get
                 Return New Workflow.WorkflowInfoCard(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowAccessRights As Interfaces.Workflow.IWorkflowAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowAccessRights
+        Public ReadOnly Property WorkflowAccessRights As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowAccessRights
             Get
                 Return New Workflow.WorkflowAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowInfoCardAccessRights As Interfaces.Workflow.IWorkflowInfoCardAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoCardAccessRights
+        Public ReadOnly Property WorkflowInfoCardAccessRights As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowInfoCardAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoCardAccessRights
             Get
                 Return New Workflow.WorkflowInfoCardAccessRights(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property WorkflowInfoField As Interfaces.Workflow.IWorkflowInfoField Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoField
+        Public ReadOnly Property WorkflowInfoField As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowInfoField
             Get
                 Return New Workflow.WorkflowInfoField(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property WorkflowAttributes As Interfaces.Workflow.IWorkflowAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowAttributes
+        Public ReadOnly Property WorkflowAttributes As Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowAttributes
             Get
                 Return New Workflow.WorkflowAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestInfoCardAccessRights As Interfaces.Request.IRequestInfoCardAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.RequestInfoCardAccessRights
+        Public ReadOnly Property RequestInfoCardAccessRights As Global.RnD.BusinessLayer.Interfaces.Request.IRequestInfoCardAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestInfoCardAccessRights
             Get
                 Return New Request.RequestInfoCardAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestInfoCards As Interfaces.Request.IRequestInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.RequestInfoCards
+        Public ReadOnly Property RequestInfoCards As Global.RnD.BusinessLayer.Interfaces.Request.IRequestInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestInfoCards
             Get
                 Return New Request.RequestInfoCards(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestInfoField As Interfaces.Request.IRequestInfoField Implements Interfaces.Factory.IBusinessObjectFactory.RequestInfoField
+        Public ReadOnly Property RequestInfoField As Global.RnD.BusinessLayer.Interfaces.Request.IRequestInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestInfoField
             Get
                 Return New Request.RequestInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestSpreadSheetInfoField As Interfaces.Request.IRequestSpreadSheetInfoField Implements Interfaces.Factory.IBusinessObjectFactory.RequestSpreadSheetInfoField
+        Public ReadOnly Property RequestSpreadSheetInfoField As Global.RnD.BusinessLayer.Interfaces.Request.IRequestSpreadSheetInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestSpreadSheetInfoField
             Get
                 Return New Request.RequestSpreadSheetInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestParameterProfiles As Interfaces.Request.IRequestParameterProfiles Implements Interfaces.Factory.IBusinessObjectFactory.RequestParameterProfiles
+        Public ReadOnly Property RequestParameterProfiles As Global.RnD.BusinessLayer.Interfaces.Request.IRequestParameterProfiles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestParameterProfiles
 
             Get
                 Return New Request.RequestParameterProfiles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Requests As Interfaces.Request.IRequests Implements Interfaces.Factory.IBusinessObjectFactory.Requests
+        Public ReadOnly Property Requests As Global.RnD.BusinessLayer.Interfaces.Request.IRequests Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Requests
             Get
                 Return New Request.Requests(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestTemplate As Interfaces.RequestTemplate.IRequestTemplate Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplate
+        Public ReadOnly Property RequestTemplate As Global.RnD.BusinessLayer.Interfaces.RequestTemplate.IRequestTemplate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplate
             Get
                 Return New RequestTemplate.RequestTemplate(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestTemplateAttributes As Interfaces.IRequestTemplateAttributes Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateAttributes
+        Public ReadOnly Property RequestTemplateAttributes As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateAttributes
             Get
                 Return New RequestTemplate.RequestTemplateAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestTemplateInfoProfileAttributes As Interfaces.IRequestTemplateInfoProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfileAttributes
+        Public ReadOnly Property RequestTemplateInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateInfoProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfileAttributes
             Get
                 Return New RequestTemplate.RequestTemplateInfoProfileAttributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property RequestTemplateAccessRights As Interfaces.IRequestTemplateAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateAccessRights
+        Public ReadOnly Property RequestTemplateAccessRights As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateAccessRights
             Get
                 Return New RequestTemplate.RequestTemplateAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestTemplates As Interfaces.RequestTemplate.IRequestTemplates Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplates
+        Public ReadOnly Property RequestTemplates As Global.RnD.BusinessLayer.Interfaces.RequestTemplate.IRequestTemplates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplates
             Get
                 Return New RequestTemplate.RequestTemplates(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerTemplate() As Interfaces.SchedulerTemplate.ISchedulerTemplate Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplate
+        Public ReadOnly Property SchedulerTemplate() As Global.RnD.BusinessLayer.Interfaces.SchedulerTemplate.ISchedulerTemplate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplate
             Get
                 Return New SchedulerTemplate.SchedulerTemplate(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerTemplates() As Interfaces.SchedulerTemplate.ISchedulerTemplates Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplates
+        Public ReadOnly Property SchedulerTemplates() As Global.RnD.BusinessLayer.Interfaces.SchedulerTemplate.ISchedulerTemplates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerTemplates
             Get
                 Return New SchedulerTemplate.SchedulerTemplates(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property RequestTemplateSampleType() As Interfaces.IRequestTemplateSampleType Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateSampleType
+        Public ReadOnly Property RequestTemplateSampleType() As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateSampleType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateSampleType
             Get
                 Return New RequestTemplate.RequestTemplateSampleType(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestTemplateSampleTypes As Interfaces.IRequestTemplateSampleTypes Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateSampleTypes
+        Public ReadOnly Property RequestTemplateSampleTypes As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateSampleTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateSampleTypes
             Get
                 Return New RequestTemplate.RequestTemplateSampleTypes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property RequestTemplateInfoProfile As Interfaces.IRequestTemplateInfoProfile Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfile
+        Public ReadOnly Property RequestTemplateInfoProfile As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateInfoProfile Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfile
             Get
                 Return New RequestTemplate.RequestTemplateInfoProfile(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property RequestTemplateInfoProfiles As Interfaces.IRequestTemplateInfoProfiles Implements Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfiles
+        Public ReadOnly Property RequestTemplateInfoProfiles As Global.RnD.BusinessLayer.Interfaces.IRequestTemplateInfoProfiles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestTemplateInfoProfiles
             Get
                 Return New RequestTemplate.RequestTemplateInfoProfiles(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property Schedulers() As Interfaces.Scheduler.ISchedulers Implements Interfaces.Factory.IBusinessObjectFactory.Schedulers
+        Public ReadOnly Property Schedulers() As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulers Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Schedulers
             Get
                 Return New Scheduler.Schedulers(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ConditionSet As Interfaces.ConditionSet.IConditionSet Implements Interfaces.Factory.IBusinessObjectFactory.ConditionSet
+        Public ReadOnly Property ConditionSet As Global.RnD.BusinessLayer.Interfaces.ConditionSet.IConditionSet Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ConditionSet
             Get
                 Return New ConditionSet.ConditionSet(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Price() As Interfaces.Pricebook.IPrice Implements Interfaces.Factory.IBusinessObjectFactory.Price
+        Public ReadOnly Property Price() As Global.RnD.BusinessLayer.Interfaces.Pricebook.IPrice Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Price
             Get
                 Return New Pricebook.Price(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property PriceAttributes() As Interfaces.Pricebook.IPriceAttributes Implements Interfaces.Factory.IBusinessObjectFactory.PriceAttributes
+        Public ReadOnly Property PriceAttributes() As Global.RnD.BusinessLayer.Interfaces.Pricebook.IPriceAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PriceAttributes
             Get
                 Return New Pricebook.PriceAttributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property Scheduler As Interfaces.Scheduler.IScheduler Implements Interfaces.Factory.IBusinessObjectFactory.Scheduler
+        Public ReadOnly Property Scheduler As Global.RnD.BusinessLayer.Interfaces.Scheduler.IScheduler Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Scheduler
             Get
                 Return New Scheduler.Scheduler(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerEvent As Interfaces.Scheduler.ISchedulerEvent Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerEvent
+        Public ReadOnly Property SchedulerEvent As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulerEvent Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerEvent
             Get
                 Return New Scheduler.SchedulerEvent(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerAccessRights As Interfaces.Scheduler.ISchedulerAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerAccessRights
+        Public ReadOnly Property SchedulerAccessRights As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulerAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerAccessRights
             Get
                 Return New Scheduler.SchedulerAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerEventInfoCard As Interfaces.Scheduler.ISchedulerEventInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerEventInfoCard
+        Public ReadOnly Property SchedulerEventInfoCard As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulerEventInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerEventInfoCard
             Get
                 Return New Scheduler.SchedulerEventInfoCards(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerEventInfoField As Interfaces.Scheduler.ISchedulerEventInfoField Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerEventInfoField
+        Public ReadOnly Property SchedulerEventInfoField As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulerEventInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerEventInfoField
             Get
                 Return New Scheduler.SchedulerEventInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SchedulerEventPlanner As Interfaces.Scheduler.ISchedulerEventAdvancedPlanner Implements Interfaces.Factory.IBusinessObjectFactory.SchedulerEventPlanner
+        Public ReadOnly Property SchedulerEventPlanner As Global.RnD.BusinessLayer.Interfaces.Scheduler.ISchedulerEventAdvancedPlanner Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SchedulerEventPlanner
             Get
                 Return New Scheduler.SchedulerEventAdvancedPlanner(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Prices() As Interfaces.Pricebook.IPrices Implements Interfaces.Factory.IBusinessObjectFactory.Prices
+        Public ReadOnly Property Prices() As Global.RnD.BusinessLayer.Interfaces.Pricebook.IPrices Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Prices
             Get
                 Return New Pricebook.Prices(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Sample() As Interfaces.Sample.ISample Implements Interfaces.Factory.IBusinessObjectFactory.Sample
+        Public ReadOnly Property Sample() As Global.RnD.BusinessLayer.Interfaces.Sample.ISample Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Sample
             Get
                 Return New Sample.Sample(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleAccessRights As Interfaces.Sample.ISampleAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleAccessRights
+        Public ReadOnly Property SampleAccessRights As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleAccessRights
             Get
                 Return New Sample.SampleAccessRights(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SampleAttributes() As Interfaces.Sample.ISampleAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleAttributes
+        Public ReadOnly Property SampleAttributes() As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleAttributes
             Get
                 Return New Sample.SampleAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleInfoCards As Interfaces.Sample.ISampleInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.SampleInfoCards
+        Public ReadOnly Property SampleInfoCards As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleInfoCards
             Get
                 Return New Sample.SampleInfoCards(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleInfoField As Interfaces.Sample.ISampleInfoField Implements Interfaces.Factory.IBusinessObjectFactory.SampleInfoField
+        Public ReadOnly Property SampleInfoField As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleInfoField
             Get
                 Return New Sample.SampleInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleSpreadSheetInfoField As Interfaces.Sample.ISampleSpreadSheetInfoField Implements Interfaces.Factory.IBusinessObjectFactory.SampleSpreadSheetInfoField
+        Public ReadOnly Property SampleSpreadSheetInfoField As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleSpreadSheetInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleSpreadSheetInfoField
             Get
                 Return New Sample.SampleSpreadSheetInfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleResultValidation As Interfaces.Sample.ISampleResultValidation Implements Interfaces.Factory.IBusinessObjectFactory.SampleResultValidation
+        Public ReadOnly Property SampleResultValidation As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleResultValidation Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleResultValidation
             Get
                 Return New Sample.SampleResultValidation(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypesInfoProfiles As Interfaces.SampleType.ISampleTypeInfoProfiles Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypesInfoProfiles
+        Public ReadOnly Property SampleTypesInfoProfiles As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeInfoProfiles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypesInfoProfiles
             Get
                 Return New SampleType.SampleTypeInfoProfiles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property InfoCards As Interfaces.InfoCard.IInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.InfoCards
+        Public ReadOnly Property InfoCards As Global.RnD.BusinessLayer.Interfaces.InfoCard.IInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoCards
             Get
                 Return New InfoCard.InfoCard(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleMethodCells As Interfaces.Sample.ISampleMethodCells Implements Interfaces.Factory.IBusinessObjectFactory.SampleMethodCells
+        Public ReadOnly Property SampleMethodCells As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleMethodCells Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleMethodCells
             Get
                 Return New Sample.SampleMethodCells(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleSpreadSheetMethodCell As Interfaces.Sample.ISampleSpreadSheetMethodCell Implements Interfaces.Factory.IBusinessObjectFactory.SampleSpreadSheetMethodCell
+        Public ReadOnly Property SampleSpreadSheetMethodCell As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleSpreadSheetMethodCell Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleSpreadSheetMethodCell
             Get
                 Return New Sample.SampleSpreadSheetMethodCell(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterGroups As Interfaces.Sample.ISampleParameterGroups Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroups
+        Public ReadOnly Property SampleParameterGroups As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterGroups Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroups
             Get
                 Return New Sample.SampleParameterGroups(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterGroupAttributes As Interfaces.Sample.ISampleParameterGroupAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroupAttributes
+        Public ReadOnly Property SampleParameterGroupAttributes As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterGroupAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroupAttributes
             Get
                 Return New Sample.SampleParameterGroupAttributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property SampleParameterGroupAccessRights As Interfaces.Sample.ISampleParameterGroupAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroupAccessRights
+        Public ReadOnly Property SampleParameterGroupAccessRights As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterGroupAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterGroupAccessRights
             Get
                 Return New Sample.SampleParameterGroupAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleInfoCardAccessRights As Interfaces.Sample.ISampleInfoCardAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleInfoCardAccessRights
+        Public ReadOnly Property SampleInfoCardAccessRights As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleInfoCardAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleInfoCardAccessRights
             Get
                 Return New Sample.SampleInfoCardAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetInfoCardAccessRights As Interfaces.Worksheet.IWorksheetInfoCardAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCardAccessRights
+        Public ReadOnly Property WorksheetInfoCardAccessRights As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetInfoCardAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCardAccessRights
             Get
                 Return New Worksheet.WorksheetInfoCardAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateInfoCardAccessRights As Interfaces.Plate.IPlateInfoCardAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.PlateInfoCardAccessRights
+        Public ReadOnly Property PlateInfoCardAccessRights As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateInfoCardAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateInfoCardAccessRights
             Get
                 Return New Plate.PlateInfoCardAccessRights(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SampleParameterMethods As Interfaces.Sample.ISampleParameterMethods Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethods
+        Public ReadOnly Property SampleParameterMethods As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterMethods Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethods
             Get
                 Return New Sample.SampleParameterMethods(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameters As Interfaces.Sample.ISampleParameters Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameters
+        Public ReadOnly Property SampleParameters As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameters Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameters
             Get
                 Return New Sample.SampleParameters(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterMethodAccessRights As Interfaces.Sample.ISampleParameterMethodAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethodAccessRights
+        Public ReadOnly Property SampleParameterMethodAccessRights As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterMethodAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethodAccessRights
             Get
                 Return New Sample.SampleParameterMethodAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParametersSpecs As Interfaces.Sample.ISampleParametersSpecs Implements Interfaces.Factory.IBusinessObjectFactory.SampleParametersSpecs
+        Public ReadOnly Property SampleParametersSpecs As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParametersSpecs Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParametersSpecs
             Get
                 Return New Sample.SampleParametersSpecs(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterAttributes As Interfaces.Sample.ISampleParameterAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterAttributes
+        Public ReadOnly Property SampleParameterAttributes As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterAttributes
             Get
                 Return New Sample.SampleParameterAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleInfoCardAttributes As Interfaces.Sample.ISampleInfoCardAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleInfoCardAttributes
+        Public ReadOnly Property SampleInfoCardAttributes As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleInfoCardAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleInfoCardAttributes
             Get
                 Return New Sample.SampleInfoCardAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestInfoCardAttributes As Interfaces.Request.IRequestInfoCardAttributes Implements Interfaces.Factory.IBusinessObjectFactory.RequestInfoCardAttributes
+        Public ReadOnly Property RequestInfoCardAttributes As Global.RnD.BusinessLayer.Interfaces.Request.IRequestInfoCardAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestInfoCardAttributes
             Get
                 Return New Request.RequestInfoCardAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetInfoCardAttributes As Interfaces.Worksheet.IWorkSheetInfoCardAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCardAttributes
+        Public ReadOnly Property WorksheetInfoCardAttributes As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorkSheetInfoCardAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCardAttributes
             Get
                 Return New Worksheet.WorksheetInfoCardAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateInfoCardAttributes As Interfaces.Plate.IPlateInfoCardAttributes Implements Interfaces.Factory.IBusinessObjectFactory.PlateInfoCardAttributes
+        Public ReadOnly Property PlateInfoCardAttributes As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateInfoCardAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateInfoCardAttributes
             Get
                 Return New Plate.PlateInfoCardAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterMethodAttributes As Interfaces.Sample.ISampleParameterMethodAttributes Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethodAttributes
+        Public ReadOnly Property SampleParameterMethodAttributes As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterMethodAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterMethodAttributes
             Get
                 Return New Sample.SampleParameterMethodAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleParameterAccessRights As Interfaces.Sample.ISampleParameterAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.SampleParameterAccessRights
+        Public ReadOnly Property SampleParameterAccessRights As Global.RnD.BusinessLayer.Interfaces.Sample.ISampleParameterAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleParameterAccessRights
             Get
                 Return New Sample.SampleParameterAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Samples As Interfaces.Sample.ISamples Implements Interfaces.Factory.IBusinessObjectFactory.Samples
+        Public ReadOnly Property Samples As Global.RnD.BusinessLayer.Interfaces.Sample.ISamples Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Samples
             Get
                 Return New Sample.Samples(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleType As Interfaces.SampleType.ISampleType Implements Interfaces.Factory.IBusinessObjectFactory.SampleType
+        Public ReadOnly Property SampleType As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleType
             Get
                 Return New SampleType.SampleType(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property InfoField As Interfaces.InfoField.IInfoField Implements Interfaces.Factory.IBusinessObjectFactory.InfoField
+        Public ReadOnly Property InfoField As Global.RnD.BusinessLayer.Interfaces.InfoField.IInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoField
             Get
                 Return New InfoField.InfoField(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Location As Interfaces.Location.ILocation Implements Interfaces.Factory.IBusinessObjectFactory.Location
+        Public ReadOnly Property Location As Global.RnD.BusinessLayer.Interfaces.Location.ILocation Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Location
             Get
                 Return New Location.Location(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property LocationType As Interfaces.Location.ILocationType Implements Interfaces.Factory.IBusinessObjectFactory.LocationType
+        Public ReadOnly Property LocationType As Global.RnD.BusinessLayer.Interfaces.Location.ILocationType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.LocationType
             Get
                 Return New Location.LocationType(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Locations As Interfaces.Location.ILocations Implements Interfaces.Factory.IBusinessObjectFactory.Locations
+        Public ReadOnly Property Locations As Global.RnD.BusinessLayer.Interfaces.Location.ILocations Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Locations
             Get
                 Return New Location.Locations(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeParameterDefinition As Interfaces.SampleType.ISampleTypeParameterDefinition Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterDefinition
+        Public ReadOnly Property SampleTypeParameterDefinition As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeParameterDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterDefinition
             Get
                 Return New SampleType.SampleTypeParameterDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeParameterDefinitions As Interfaces.SampleType.ISampleTypeParameterDefinitions Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterDefinitions
+        Public ReadOnly Property SampleTypeParameterDefinitions As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeParameterDefinitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterDefinitions
             Get
                 Return New SampleType.SampleTypeParameterDefinitions(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property ParameterProfileParameterDefinitionSpecs As Interfaces.IParameterProfileParameterDefinitionSpecs Implements Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinitionSpecs
+        Public ReadOnly Property ParameterProfileParameterDefinitionSpecs As Global.RnD.BusinessLayer.Interfaces.IParameterProfileParameterDefinitionSpecs Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ParameterProfileParameterDefinitionSpecs
 
             Get
                 Return New ParameterProfile.ParameterProfileParameterDefinitionSpecs(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeParameterProfile As Interfaces.SampleType.ISampleTypeParameterProfile Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfile
+        Public ReadOnly Property SampleTypeParameterProfile As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeParameterProfile Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfile
             Get
                 Return New SampleType.SampleTypeParameterProfile(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeParameterProfiles As Interfaces.SampleType.ISampleTypeParameterProfiles Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfiles
+        Public ReadOnly Property SampleTypeParameterProfiles As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeParameterProfiles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeParameterProfiles
             Get
                 Return New SampleType.SampleTypeParameterProfiles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeMethodDefinitions As Interfaces.SampleType.ISampleTypeMethodDefinitions Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeMethodDefinitions
+        Public ReadOnly Property SampleTypeMethodDefinitions As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeMethodDefinitions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeMethodDefinitions
             Get
                 Return New SampleType.SampleTypeMethodDefinitions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleTypeMethodDefinition As Interfaces.SampleType.ISampleTypeMethodDefinition Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypeMethodDefinition
+        Public ReadOnly Property SampleTypeMethodDefinition As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypeMethodDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypeMethodDefinition
             Get
                 Return New SampleType.SampleTypeMethodDefinition(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property SampleTypes() As Interfaces.SampleType.ISampleTypes Implements Interfaces.Factory.IBusinessObjectFactory.SampleTypes
+        Public ReadOnly Property SampleTypes() As Global.RnD.BusinessLayer.Interfaces.SampleType.ISampleTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleTypes
             Get
                 Return New SampleType.SampleTypes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Attribute As Interfaces.IAttribute Implements Interfaces.Factory.IBusinessObjectFactory.Attribute
+        Public ReadOnly Property Attribute As Global.RnD.BusinessLayer.Interfaces.IAttribute Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Attribute
             Get
                 Return New Attribute.AttributeObject(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property Attributes() As Interfaces.IAttributes Implements Interfaces.Factory.IBusinessObjectFactory.Attributes
+        Public ReadOnly Property Attributes() As Global.RnD.BusinessLayer.Interfaces.IAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Attributes
             Get
                 Return New Attributes(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property Comment() As Interfaces.Comment.IComment Implements Interfaces.Factory.IBusinessObjectFactory.Comment
+        Public ReadOnly Property Comment() As Global.RnD.BusinessLayer.Interfaces.Comment.IComment Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Comment
             Get
                 Return New Comment.Comment(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Layout() As Interfaces.Layout.ILayout Implements Interfaces.Factory.IBusinessObjectFactory.Layout
+        Public ReadOnly Property Layout() As Global.RnD.BusinessLayer.Interfaces.Layout.ILayout Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Layout
             Get
                 Return New Layout.Layout(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Layouts() As Interfaces.Layout.ILayouts Implements Interfaces.Factory.IBusinessObjectFactory.Layouts
+        Public ReadOnly Property Layouts() As Global.RnD.BusinessLayer.Interfaces.Layout.ILayouts Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Layouts
             Get
                 Return New Layout.Layouts(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PivotTable As Interfaces.PivotTable.IPivotTable Implements Interfaces.Factory.IBusinessObjectFactory.PivotTable
+        Public ReadOnly Property PivotTable As Global.RnD.BusinessLayer.Interfaces.PivotTable.IPivotTable Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PivotTable
             Get
                 Return New PivotTable.PivotTable(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Authorization() As Interfaces.Authorize.IAuthorization Implements Interfaces.Factory.IBusinessObjectFactory.Authorization
+        Public ReadOnly Property Authorization() As Global.RnD.BusinessLayer.Interfaces.Authorize.IAuthorization Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Authorization
             Get
                 Return New Authorization.Authorized(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ValueFormatter() As Interfaces.Common.IValueFormatter Implements Interfaces.Factory.IBusinessObjectFactory.ValueFormatter
+        Public ReadOnly Property ValueFormatter() As Global.RnD.BusinessLayer.Interfaces.Common.IValueFormatter Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ValueFormatter
             Get
                 Return New ValueFormatter(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Launchpad As Interfaces.Launchpad.ILaunchpad Implements Interfaces.Factory.IBusinessObjectFactory.Launchpad
+        Public ReadOnly Property Launchpad As Global.RnD.BusinessLayer.Interfaces.Launchpad.ILaunchpad Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Launchpad
             Get
                 Return New Launchpad.Launchpad(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property License As Interfaces.License.ILicense Implements Interfaces.Factory.IBusinessObjectFactory.License
+        Public ReadOnly Property License As Global.RnD.BusinessLayer.Interfaces.License.ILicense Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.License
             Get
                 Return New Licensing.License(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Report() As Interfaces.Report.IReport Implements Interfaces.Factory.IBusinessObjectFactory.Report
+        Public ReadOnly Property Report() As Global.RnD.BusinessLayer.Interfaces.Report.IReport Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Report
             Get
                 Return New Report.Report(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Reports() As Interfaces.Report.IReports Implements Interfaces.Factory.IBusinessObjectFactory.Reports
+        Public ReadOnly Property Reports() As Global.RnD.BusinessLayer.Interfaces.Report.IReports Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Reports
             Get
                 Return New Report.Reports(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EntityLoader As Interfaces.Unilink.IEntityLoader Implements Interfaces.Factory.IBusinessObjectFactory.EntityLoader
+        Public ReadOnly Property EntityLoader As Global.RnD.BusinessLayer.Interfaces.Unilink.IEntityLoader Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EntityLoader
             Get
                 Return New Unilink.EntityLoader(mFactorySession)
             End Get
@@ -1137,7 +1137,7 @@ Namespace Factory
         ''' return the same one, so any state it holds survives SaveChanges, which clears only the
         ''' specification cache.
         ''' </summary>
-        Public ReadOnly Property WellType As Interfaces.PlateType.IWellType Implements Interfaces.Factory.IBusinessObjectFactory.WellType
+        Public ReadOnly Property WellType As Global.RnD.BusinessLayer.Interfaces.PlateType.IWellType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WellType
             Get
                 If mWelltype Is Nothing Then
                     mWelltype = New PlateType.WellType(mFactorySession)
@@ -1149,7 +1149,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property WellTypes As Interfaces.PlateType.IWellTypes Implements Interfaces.Factory.IBusinessObjectFactory.WellTypes
+        Public ReadOnly Property WellTypes As Global.RnD.BusinessLayer.Interfaces.PlateType.IWellTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WellTypes
             Get
                 If mWelltypes Is Nothing Then
                     mWelltypes = New PlateType.WellTypes(mFactorySession)
@@ -1161,7 +1161,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property PlateTypes As Interfaces.PlateType.IPlateTypes Implements Interfaces.Factory.IBusinessObjectFactory.PlateTypes
+        Public ReadOnly Property PlateTypes As Global.RnD.BusinessLayer.Interfaces.PlateType.IPlateTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateTypes
             Get
                 If mPlateTypes Is Nothing Then
                     mPlateTypes = New PlateType.PlateTypes(mFactorySession)
@@ -1173,7 +1173,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property PlateType As Interfaces.PlateType.IPlateType Implements Interfaces.Factory.IBusinessObjectFactory.PlateType
+        Public ReadOnly Property PlateType As Global.RnD.BusinessLayer.Interfaces.PlateType.IPlateType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateType
             Get
                 If mPlateType Is Nothing Then
                     mPlateType = New PlateType.PlateType(mFactorySession)
@@ -1185,7 +1185,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property PlateTypeAttributes As Interfaces.IPlateTypeAttributes Implements Interfaces.Factory.IBusinessObjectFactory.PlateTypeAttributes
+        Public ReadOnly Property PlateTypeAttributes As Global.RnD.BusinessLayer.Interfaces.IPlateTypeAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateTypeAttributes
             Get
                 If mPlateTypeAttributes Is Nothing Then
                     mPlateTypeAttributes = New PlateType.PlateTypeAttributes(mFactorySession)
@@ -1197,7 +1197,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property PlateTypeInfoProfileAttributes As Interfaces.IPlateTypeInfoProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.PlateTypeInfoProfileAttributes
+        Public ReadOnly Property PlateTypeInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IPlateTypeInfoProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateTypeInfoProfileAttributes
             Get
                 If mPlateTypeInfoProfileAttributes Is Nothing Then
                     mPlateTypeInfoProfileAttributes = New PlateType.PlateTypeInfoProfileAttributes(mFactorySession)
@@ -1209,7 +1209,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, and the same instance is returned afterwards.
         ''' </summary>
-        Public ReadOnly Property PlateTypeAccessRights As Interfaces.IPlateTypeAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.PlateTypeAccessRights
+        Public ReadOnly Property PlateTypeAccessRights As Global.RnD.BusinessLayer.Interfaces.IPlateTypeAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateTypeAccessRights
             Get
                 If mPlateTypeAccessRights Is Nothing Then
                     mPlateTypeAccessRights = New PlateType.PlateTypeAccessRights(mFactorySession)
@@ -1222,7 +1222,7 @@ Namespace Factory
         ''' Cached on first read. The worksheet type getters down to WorksheetTypes all share this
         ''' pattern.
         ''' </summary>
-        Public ReadOnly Property WorksheetType As Interfaces.WorksheetType.IWorksheetType Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetType
+        Public ReadOnly Property WorksheetType As Global.RnD.BusinessLayer.Interfaces.WorksheetType.IWorksheetType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetType
             Get
                 If mWorksheetType Is Nothing Then
                     mWorksheetType = New WorksheetType.WorksheetType(mFactorySession)
@@ -1231,7 +1231,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetTypeAttributes As Interfaces.IWorksheetTypeAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeAttributes
+        Public ReadOnly Property WorksheetTypeAttributes As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeAttributes
             Get
                 If mWorksheetTypeAttributes Is Nothing Then
                     mWorksheetTypeAttributes = New WorksheetType.WorksheetTypeAttributes(mFactorySession)
@@ -1240,7 +1240,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetTypeInfoProfileAttributes As Interfaces.IWorksheetTypeInfoProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeInfoProfileAttributes
+        Public ReadOnly Property WorksheetTypeInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeInfoProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeInfoProfileAttributes
             Get
                 If mWorksheetTypeInfoProfileAttributes Is Nothing Then
                     mWorksheetTypeInfoProfileAttributes = New WorksheetType.WorksheetTypeInfoProfileAttributes(mFactorySession)
@@ -1249,7 +1249,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetTypeAccessRights As Interfaces.IWorksheetTypeAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeAccessRights
+        Public ReadOnly Property WorksheetTypeAccessRights As Global.RnD.BusinessLayer.Interfaces.IWorksheetTypeAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetTypeAccessRights
             Get
                 If mWorksheetTypeAccessRights Is Nothing Then
                     mWorksheetTypeAccessRights = New WorksheetType.WorksheetTypeAccessRights(mFactorySession)
@@ -1258,7 +1258,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetTypes As Interfaces.WorksheetType.IWorksheetTypes Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetTypes
+        Public ReadOnly Property WorksheetTypes As Global.RnD.BusinessLayer.Interfaces.WorksheetType.IWorksheetTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetTypes
             Get
                 If mWorksheetTypes Is Nothing Then
                     mWorksheetTypes = New WorksheetType.WorksheetTypes(mFactorySession)
@@ -1271,7 +1271,7 @@ Namespace Factory
         ''' Unlike the cached worksheet type getters around it, this builds a new object on every
         ''' read.
         ''' </summary>
-        Public ReadOnly Property WorksheetAccessRights As Interfaces.Worksheet.IWorksheetAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetAccessRights
+        Public ReadOnly Property WorksheetAccessRights As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetAccessRights
             Get
                 Return New Worksheet.WorksheetAccessRights(mFactorySession)
             End Get
@@ -1281,7 +1281,7 @@ Namespace Factory
         ''' Cached on first read. The workflow template getters down to WorkflowTemplates all share
         ''' this pattern.
         ''' </summary>
-        Public ReadOnly Property WorkflowTemplate As Interfaces.WorkflowTemplate.IWorkflowTemplate Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplate
+        Public ReadOnly Property WorkflowTemplate As Global.RnD.BusinessLayer.Interfaces.WorkflowTemplate.IWorkflowTemplate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplate
             Get
                 If mWorkflowTemplate Is Nothing Then
                     mWorkflowTemplate = New WorkflowTemplate.WorkflowTemplate(mFactorySession)
@@ -1290,7 +1290,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowTemplateAttributes As Interfaces.IWorkflowTemplateAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateAttributes
+        Public ReadOnly Property WorkflowTemplateAttributes As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateAttributes
             Get
                 If mWorkflowTemplateAttributes Is Nothing Then
                     mWorkflowTemplateAttributes = New WorkflowTemplate.WorkflowTemplateAttributes(mFactorySession)
@@ -1299,7 +1299,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowTemplateInfoProfileAttributes As Interfaces.IWorkflowTemplateInfoProfileAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateInfoProfileAttributes
+        Public ReadOnly Property WorkflowTemplateInfoProfileAttributes As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateInfoProfileAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateInfoProfileAttributes
             Get
                 If mWorkflowTemplateInfoProfileAttributes Is Nothing Then
                     mWorkflowTemplateInfoProfileAttributes = New WorkflowTemplate.WorkflowTemplateInfoProfileAttributes(mFactorySession)
@@ -1308,7 +1308,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowTemplateAccessRights As Interfaces.IWorkflowTemplateAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateAccessRights
+        Public ReadOnly Property WorkflowTemplateAccessRights As Global.RnD.BusinessLayer.Interfaces.IWorkflowTemplateAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplateAccessRights
             Get
                 If mWorkflowTemplateAccessRights Is Nothing Then
                     mWorkflowTemplateAccessRights = New WorkflowTemplate.WorkflowTemplateAccessRights(mFactorySession)
@@ -1317,7 +1317,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property WorkflowTemplates As Interfaces.WorkflowTemplate.IWorkflowTemplates Implements Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplates
+        Public ReadOnly Property WorkflowTemplates As Global.RnD.BusinessLayer.Interfaces.WorkflowTemplate.IWorkflowTemplates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkflowTemplates
             Get
                 If mWorkflowTemplates Is Nothing Then
                     mWorkflowTemplates = New WorkflowTemplate.WorkflowTemplates(mFactorySession)
@@ -1326,261 +1326,261 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property Protocol As Interfaces.Protocol.IProtocol Implements Interfaces.Factory.IBusinessObjectFactory.Protocol
+        Public ReadOnly Property Protocol As Global.RnD.BusinessLayer.Interfaces.Protocol.IProtocol Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Protocol
             Get
                 Return New Protocol.Protocol(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Protocols As Interfaces.Protocol.IProtocols Implements Interfaces.Factory.IBusinessObjectFactory.Protocols
+        Public ReadOnly Property Protocols As Global.RnD.BusinessLayer.Interfaces.Protocol.IProtocols Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Protocols
             Get
                 Return New Protocol.Protocols(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Condition As Interfaces.Condition.ICondition Implements Interfaces.Factory.IBusinessObjectFactory.Condition
+        Public ReadOnly Property Condition As Global.RnD.BusinessLayer.Interfaces.Condition.ICondition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Condition
             Get
                 Return New Condition.Condition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Study As Interfaces.Study.IStudy Implements Interfaces.Factory.IBusinessObjectFactory.Study
+        Public ReadOnly Property Study As Global.RnD.BusinessLayer.Interfaces.Study.IStudy Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Study
             Get
                 Return New Study.Study(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Studies As Interfaces.Study.IStudies Implements Interfaces.Factory.IBusinessObjectFactory.Studies
+        Public ReadOnly Property Studies As Global.RnD.BusinessLayer.Interfaces.Study.IStudies Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Studies
             Get
                 Return New Study.Studies(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property UserProfile As Interfaces.UserManagement.IUserProfile Implements Interfaces.Factory.IBusinessObjectFactory.UserProfile
+        Public ReadOnly Property UserProfile As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUserProfile Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UserProfile
             Get
                 Return New UserManagement.UserProfile(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property UserAttributes As Interfaces.UserManagement.IUserAttributes Implements Interfaces.Factory.IBusinessObjectFactory.UserAttributes
+        Public ReadOnly Property UserAttributes As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUserAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UserAttributes
             Get
                 Return New UserManagement.UserAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SubstitutionSyntax() As Interfaces.SubstitutionSyntax.ISubstitutionSyntax _
-            Implements Interfaces.Factory.IBusinessObjectFactory.SubstitutionSyntax
+        Public ReadOnly Property SubstitutionSyntax() As Global.RnD.BusinessLayer.Interfaces.SubstitutionSyntax.ISubstitutionSyntax _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SubstitutionSyntax
             Get
                 Return New SubstitutionSyntax.SubstitutionSyntax(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property UniqueCodeGenerator() As Interfaces.Common.IUniqueCodeGenerator Implements Interfaces.Factory.IBusinessObjectFactory.UniqueCodeGenerator
+        Public ReadOnly Property UniqueCodeGenerator() As Global.RnD.BusinessLayer.Interfaces.Common.IUniqueCodeGenerator Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UniqueCodeGenerator
             Get
                 Return New UniqueCodeGenerator(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SampleChildElementCodeGenerator() As Interfaces.Common.IUniqueCodeGenerator Implements Interfaces.Factory.IBusinessObjectFactory.SampleChildElementCodeGenerator
+        Public ReadOnly Property SampleChildElementCodeGenerator() As Global.RnD.BusinessLayer.Interfaces.Common.IUniqueCodeGenerator Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SampleChildElementCodeGenerator
             Get
                 Return New Request.SampleChildElementCodeGenerator(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property UnilabCalendar As Interfaces.Common.IUnilabCalendar Implements Interfaces.Factory.IBusinessObjectFactory.UnilabCalendar
+        Public ReadOnly Property UnilabCalendar As Global.RnD.BusinessLayer.Interfaces.Common.IUnilabCalendar Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UnilabCalendar
             Get
                 Return New Common.UnilabCalendar(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Worksheet As Interfaces.Worksheet.IWorksheet Implements Interfaces.Factory.IBusinessObjectFactory.Worksheet
+        Public ReadOnly Property Worksheet As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheet Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Worksheet
             Get
                 Return New Worksheet.Worksheet(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorksheetInfoCards As Interfaces.Worksheet.IWorksheetInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCards
+        Public ReadOnly Property WorksheetInfoCards As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheetInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorksheetInfoCards
             Get
                 Return New Worksheet.WorksheetInfoCards(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Worksheets As Interfaces.Worksheet.IWorksheets Implements Interfaces.Factory.IBusinessObjectFactory.Worksheets
+        Public ReadOnly Property Worksheets As Global.RnD.BusinessLayer.Interfaces.Worksheet.IWorksheets Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Worksheets
             Get
                 Return New Worksheet.Worksheets(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Plates As Interfaces.Plate.IPlates Implements Interfaces.Factory.IBusinessObjectFactory.Plates
+        Public ReadOnly Property Plates As Global.RnD.BusinessLayer.Interfaces.Plate.IPlates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Plates
             Get
                 Return New Plate.Plates(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Chart As Interfaces.Chart.IChart Implements Interfaces.Factory.IBusinessObjectFactory.Chart
+        Public ReadOnly Property Chart As Global.RnD.BusinessLayer.Interfaces.Chart.IChart Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Chart
             Get
                 Return New Chart.Chart(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Charts As Interfaces.Chart.ICharts Implements Interfaces.Factory.IBusinessObjectFactory.Charts
+        Public ReadOnly Property Charts As Global.RnD.BusinessLayer.Interfaces.Chart.ICharts Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Charts
             Get
                 Return New Chart.Charts(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ChartDataPoint As Interfaces.Chart.IChartDataPoint Implements Interfaces.Factory.IBusinessObjectFactory.ChartDataPoint
+        Public ReadOnly Property ChartDataPoint As Global.RnD.BusinessLayer.Interfaces.Chart.IChartDataPoint Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ChartDataPoint
             Get
                 Return New Chart.ChartDataPoint(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ChartDataPoints As Interfaces.Chart.IChartDataPoints Implements Interfaces.Factory.IBusinessObjectFactory.ChartDataPoints
+        Public ReadOnly Property ChartDataPoints As Global.RnD.BusinessLayer.Interfaces.Chart.IChartDataPoints Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ChartDataPoints
             Get
                 Return New Chart.ChartDataPoints(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property ChartType As Interfaces.ChartType.IChartType Implements Interfaces.Factory.IBusinessObjectFactory.ChartType
+        Public ReadOnly Property ChartType As Global.RnD.BusinessLayer.Interfaces.ChartType.IChartType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ChartType
             Get
                 Return New ChartType.ChartType(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ChartTypes As Interfaces.ChartType.IChartTypes Implements Interfaces.Factory.IBusinessObjectFactory.ChartTypes
+        Public ReadOnly Property ChartTypes As Global.RnD.BusinessLayer.Interfaces.ChartType.IChartTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ChartTypes
             Get
                 Return New ChartType.ChartTypes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EventTemplate As Interfaces.EventTemplate.IEventTemplate Implements Interfaces.Factory.IBusinessObjectFactory.EventTemplate
+        Public ReadOnly Property EventTemplate As Global.RnD.BusinessLayer.Interfaces.EventTemplate.IEventTemplate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EventTemplate
             Get
                 Return New EventTemplate.EventTemplate(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EventTemplates As Interfaces.EventTemplate.IEventTemplates Implements Interfaces.Factory.IBusinessObjectFactory.EventTemplates
+        Public ReadOnly Property EventTemplates As Global.RnD.BusinessLayer.Interfaces.EventTemplate.IEventTemplates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EventTemplates
             Get
                 Return New EventTemplates(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property MeasurementRanges() As Interfaces.MeasurementRanges.IMeasurementRanges Implements Interfaces.Factory.IBusinessObjectFactory.MeasurementRanges
+        Public ReadOnly Property MeasurementRanges() As Global.RnD.BusinessLayer.Interfaces.MeasurementRanges.IMeasurementRanges Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.MeasurementRanges
             Get
                 Return New MeasurementRanges.MeasurementRanges(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property SpreadSheetMeasurementRanges() As Interfaces.MeasurementRanges.ISpreadSheetMeasurementRanges Implements Interfaces.Factory.IBusinessObjectFactory.SpreadSheetMeasurementRanges
+        Public ReadOnly Property SpreadSheetMeasurementRanges() As Global.RnD.BusinessLayer.Interfaces.MeasurementRanges.ISpreadSheetMeasurementRanges Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SpreadSheetMeasurementRanges
             Get
                 Return New SpreadSheet.SpreadSheetMeasurementRanges(mFactorySession)
             End Get
         End Property
 
 
-        Public ReadOnly Property EquipmentType As Interfaces.EquipmentType.IEquipmentType Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentType
+        Public ReadOnly Property EquipmentType As Global.RnD.BusinessLayer.Interfaces.EquipmentType.IEquipmentType Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentType
             Get
                 Return New EquipmentType.EquipmentType(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentTypeEquipments As Interfaces.EquipmentType.IEquipmentTypeEquipments Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentTypeEquipments
+        Public ReadOnly Property EquipmentTypeEquipments As Global.RnD.BusinessLayer.Interfaces.EquipmentType.IEquipmentTypeEquipments Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentTypeEquipments
             Get
                 Return New EquipmentType.EquipmentTypeEquipments(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentTypes As Interfaces.EquipmentType.IEquipmentTypes Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentTypes
+        Public ReadOnly Property EquipmentTypes As Global.RnD.BusinessLayer.Interfaces.EquipmentType.IEquipmentTypes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentTypes
             Get
                 Return New EquipmentType.EquipmentTypes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Equipment As Interfaces.Equipment.IEquipment Implements Interfaces.Factory.IBusinessObjectFactory.Equipment
+        Public ReadOnly Property Equipment As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipment Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Equipment
             Get
                 Return New Equipment.Equipment(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentConstants As Interfaces.Equipment.IEquipmentConstants Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentConstants
+        Public ReadOnly Property EquipmentConstants As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipmentConstants Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentConstants
             Get
                 Return New Equipment.EquipmentConstants(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentAccessRights As Interfaces.Equipment.IEquipmentAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentAccessRights
+        Public ReadOnly Property EquipmentAccessRights As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipmentAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentAccessRights
             Get
                 Return New Equipment.EquipmentAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentAttributes As Interfaces.Equipment.IEquipmentAttributes Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentAttributes
+        Public ReadOnly Property EquipmentAttributes As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipmentAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentAttributes
             Get
                 Return New Equipment.EquipmentAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property EquipmentInterventions As Interfaces.Equipment.IEquipmentInterventions Implements Interfaces.Factory.IBusinessObjectFactory.EquipmentInterventions
+        Public ReadOnly Property EquipmentInterventions As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipmentInterventions Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.EquipmentInterventions
             Get
                 Return New Equipment.EquipmentInterventions(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Equipments As Interfaces.Equipment.IEquipments Implements Interfaces.Factory.IBusinessObjectFactory.Equipments
+        Public ReadOnly Property Equipments As Global.RnD.BusinessLayer.Interfaces.Equipment.IEquipments Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Equipments
             Get
                 Return New Equipment.Equipments(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Workspaces As Interfaces.Workspace.IWorkspaces Implements Interfaces.Factory.IBusinessObjectFactory.Workspaces
+        Public ReadOnly Property Workspaces As Global.RnD.BusinessLayer.Interfaces.Workspace.IWorkspaces Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Workspaces
             Get
                 Return New Workspace.Workspaces(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorkspaceAttributes As Interfaces.Workspace.IWorkspaceAttributes Implements Interfaces.Factory.IBusinessObjectFactory.WorkspaceAttributes
+        Public ReadOnly Property WorkspaceAttributes As Global.RnD.BusinessLayer.Interfaces.Workspace.IWorkspaceAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkspaceAttributes
             Get
                 Return New Workspace.WorkspaceAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property WorkspaceAccessRights As Interfaces.IWorkspaceAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.WorkspaceAccessRights
+        Public ReadOnly Property WorkspaceAccessRights As Global.RnD.BusinessLayer.Interfaces.IWorkspaceAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.WorkspaceAccessRights
             Get
                 Return New Workspace.WorkspaceAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Style As Interfaces.Style.IStyle Implements Interfaces.Factory.IBusinessObjectFactory.Style
+        Public ReadOnly Property Style As Global.RnD.BusinessLayer.Interfaces.Style.IStyle Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Style
             Get
                 Return New Style.Style(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Styles As Interfaces.Style.IStyles Implements Interfaces.Factory.IBusinessObjectFactory.Styles
+        Public ReadOnly Property Styles As Global.RnD.BusinessLayer.Interfaces.Style.IStyles Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Styles
             Get
                 Return New Style.Styles(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property UnitConverter As Interfaces.Converters.IUnitConverter Implements Interfaces.Factory.IBusinessObjectFactory.UnitConverter
+        Public ReadOnly Property UnitConverter As Global.RnD.BusinessLayer.Interfaces.Converters.IUnitConverter Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.UnitConverter
             Get
                 Return New Common.UnitConverter(mFactorySession)
             End Get
         End Property
 
         Public ReadOnly Property GlossarySynchronizerForWorkspace() _
-            As Interfaces.GlossarySync.IGlossarySynchronizerForWorkspace _
-            Implements Interfaces.Factory.IBusinessObjectFactory.GlossarySynchronizerForWorkspace
+            As Global.RnD.BusinessLayer.Interfaces.GlossarySync.IGlossarySynchronizerForWorkspace _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.GlossarySynchronizerForWorkspace
             Get
                 Return New GlossarySync.GlossarySynchronizerForWorkspace(mFactorySession)
             End Get
         End Property
 
         Public ReadOnly Property GlossarySynchronizerSettings() _
-            As Interfaces.GlossarySync.IGlossarySynchronizerSettings _
-            Implements Interfaces.Factory.IBusinessObjectFactory.GlossarySynchronizerSettings
+            As Global.RnD.BusinessLayer.Interfaces.GlossarySync.IGlossarySynchronizerSettings _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.GlossarySynchronizerSettings
             Get
                 ' This is the only getter that does not receive the session. It returns a fresh
                 ' settings object with no link to this factory's connection.
@@ -1588,34 +1588,34 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property DataLanguages As Interfaces.DataLanguages.IDataLanguages _
-            Implements Interfaces.Factory.IBusinessObjectFactory.DataLanguages
+        Public ReadOnly Property DataLanguages As Global.RnD.BusinessLayer.Interfaces.DataLanguages.IDataLanguages _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.DataLanguages
             Get
                 Return New DataLanguages.DataLanguages(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ApplicationCultures As Interfaces.ApplicationCultures.IApplicationCultures _
-            Implements Interfaces.Factory.IBusinessObjectFactory.ApplicationCultures
+        Public ReadOnly Property ApplicationCultures As Global.RnD.BusinessLayer.Interfaces.ApplicationCultures.IApplicationCultures _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ApplicationCultures
             Get
                 Return New ApplicationCultures.ApplicationCultures(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ApplicationLanguage() As Interfaces.IApplicationLanguage _
-            Implements Interfaces.Factory.IBusinessObjectFactory.ApplicationLanguage
+        Public ReadOnly Property ApplicationLanguage() As Global.RnD.BusinessLayer.Interfaces.IApplicationLanguage _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ApplicationLanguage
             Get
                 Return New ApplicationLanguage(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property TimeZone As Interfaces.TimeZone.ITimeZone Implements Interfaces.Factory.IBusinessObjectFactory.TimeZone
+        Public ReadOnly Property TimeZone As Global.RnD.BusinessLayer.Interfaces.TimeZone.ITimeZone Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TimeZone
             Get
                 Return New Timezone.TimeZone(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Belmebex As Interfaces.Belmebex.IBelmebexBusinessObjectFactory Implements Interfaces.Factory.IBusinessObjectFactory.Belmebex
+        Public ReadOnly Property Belmebex As Global.RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Belmebex
             Get
                 ' A new container is built on every read and only its Instance is returned.
                 ' Repeated reads therefore build repeated containers.
@@ -1623,7 +1623,7 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property SCC As Interfaces.SCC.ISCCBusinessObjectFactory Implements Interfaces.Factory.IBusinessObjectFactory.SCC
+        Public ReadOnly Property SCC As Global.RnD.BusinessLayer.Interfaces.SCC.ISCCBusinessObjectFactory Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SCC
             Get
                 ' As with Belmebex, a new container is built per read and only its Instance is
                 ' kept.
@@ -1631,26 +1631,26 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property Contact As Interfaces.UserManagement.IContact Implements Interfaces.Factory.IBusinessObjectFactory.Contact
+        Public ReadOnly Property Contact As Global.RnD.BusinessLayer.Interfaces.UserManagement.IContact Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Contact
             Get
                 Return New UserManagement.Contact(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ContactImage As Interfaces.UserManagement.IContactImage Implements Interfaces.Factory.IBusinessObjectFactory.ContactImage
+        Public ReadOnly Property ContactImage As Global.RnD.BusinessLayer.Interfaces.UserManagement.IContactImage Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ContactImage
             Get
                 Return New ContactImage(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ContactAttributes As Interfaces.UserManagement.IContactAttributes Implements Interfaces.Factory.IBusinessObjectFactory.ContactAttributes
+        Public ReadOnly Property ContactAttributes As Global.RnD.BusinessLayer.Interfaces.UserManagement.IContactAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ContactAttributes
             Get
                 Return New UserManagement.ContactAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property FWB As Interfaces.FWB.Factory.IFWBBusinessObjectFactory _
-            Implements Interfaces.Factory.IBusinessObjectFactory.FWB
+        Public ReadOnly Property FWB As Global.RnD.BusinessLayer.Interfaces.FWB.Factory.IFWBBusinessObjectFactory _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.FWB
             Get
                 ' As with Belmebex, a new container is built per read and only its Instance is
                 ' kept.
@@ -1658,49 +1658,49 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property TestPlan As Interfaces.TestPlan.ITestPlan Implements Interfaces.Factory.IBusinessObjectFactory.TestPlan
+        Public ReadOnly Property TestPlan As Global.RnD.BusinessLayer.Interfaces.TestPlan.ITestPlan Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TestPlan
             Get
                 Return New TestPlan.TestPlan(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property LocationLink As Interfaces.Location.ILocationLinks Implements Interfaces.Factory.IBusinessObjectFactory.LocationLink
+        Public ReadOnly Property LocationLink As Global.RnD.BusinessLayer.Interfaces.Location.ILocationLinks Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.LocationLink
             Get
                 Return New Location.LocationLinks(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Competence As Interfaces.CompetenceManagement.ICompetence _
-            Implements Interfaces.Factory.IBusinessObjectFactory.Competence
+        Public ReadOnly Property Competence As Global.RnD.BusinessLayer.Interfaces.CompetenceManagement.ICompetence _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Competence
             Get
                 Return New CompetenceManagement.Competence(mFactorySession)
             End Get
         End Property
-        Public ReadOnly Property ContextKey As Interfaces.Context.IContextKey Implements Interfaces.Factory.IBusinessObjectFactory.ContextKey
+        Public ReadOnly Property ContextKey As Global.RnD.BusinessLayer.Interfaces.Context.IContextKey Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ContextKey
             Get
                 Return New EF.ContextKeys.ContextKey(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property Training As Interfaces.CompetenceManagement.ITraining _
-            Implements Interfaces.Factory.IBusinessObjectFactory.Training
+        Public ReadOnly Property Training As Global.RnD.BusinessLayer.Interfaces.CompetenceManagement.ITraining _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Training
             Get
                 Return New CompetenceManagement.Training(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property ObjectExporter As Interfaces.ExportObject.IObjectExporter Implements Interfaces.Factory.IBusinessObjectFactory.ObjectExporter
+        Public ReadOnly Property ObjectExporter As Global.RnD.BusinessLayer.Interfaces.ExportObject.IObjectExporter Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.ObjectExporter
             Get
                 Return New ExportObject.ObjectExporter(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property CompetenceTrainingTemplates As Interfaces.CompetenceManagement.ICompetenceTrainingTemplates Implements Interfaces.Factory.IBusinessObjectFactory.CompetenceTrainingTemplates
+        Public ReadOnly Property CompetenceTrainingTemplates As Global.RnD.BusinessLayer.Interfaces.CompetenceManagement.ICompetenceTrainingTemplates Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.CompetenceTrainingTemplates
             Get
                 Return New CompetenceManagement.CompetenceTrainingTemplates(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property RequestInfoFieldParameterSpecSet As Interfaces.IRequestInfoFieldParameterSpecSet Implements Interfaces.Factory.IBusinessObjectFactory.RequestInfoFieldParameterSpecSet
+        Public ReadOnly Property RequestInfoFieldParameterSpecSet As Global.RnD.BusinessLayer.Interfaces.IRequestInfoFieldParameterSpecSet Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.RequestInfoFieldParameterSpecSet
             Get
                 ' This and InfoFieldParameterSpecSet below both construct the same
                 ' InfoField.InfoFieldParameterSpecSet class, so one class serves both interface
@@ -1713,7 +1713,7 @@ Namespace Factory
         ''' This is Private, so it is reachable only through a reference typed as
         ''' IBusinessObjectFactory, not through this class directly.
         ''' </summary>
-        Private ReadOnly Property InfoFieldParameterSpecSet As Interfaces.IInfoFieldParameterSpecSet Implements Interfaces.Factory.IBusinessObjectFactory.InfoFieldParameterSpecSet
+        Private ReadOnly Property InfoFieldParameterSpecSet As Global.RnD.BusinessLayer.Interfaces.IInfoFieldParameterSpecSet Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.InfoFieldParameterSpecSet
             Get
                 Return New InfoField.InfoFieldParameterSpecSet(mFactorySession)
             End Get
@@ -1722,7 +1722,7 @@ Namespace Factory
         ''' <summary>
         ''' Cached on first read, like the plate and worksheet type getters.
         ''' </summary>
-        Public ReadOnly Property TimedEvent As Interfaces.TimedEvents.ITimedEvent Implements Interfaces.Factory.IBusinessObjectFactory.TimedEvent
+        Public ReadOnly Property TimedEvent As Global.RnD.BusinessLayer.Interfaces.TimedEvents.ITimedEvent Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.TimedEvent
             Get
                 If mTimedEvent Is Nothing Then
                     mTimedEvent = New TimedEvents.TimedEvent(mFactorySession)
@@ -1735,12 +1735,12 @@ Namespace Factory
         ''' This is the backing field for SystemConfiguration. It stays Nothing until the first
         ''' read.
         ''' </summary>
-        Private mSystemConfiguration As Interfaces.SystemConfiguration.ISystemConfiguration = Nothing
+        Private mSystemConfiguration As Global.RnD.BusinessLayer.Interfaces.SystemConfiguration.ISystemConfiguration = Nothing
 
         ''' <summary>
         ''' Cached on first read, and the same instance is returned for the life of the factory.
         ''' </summary>
-        Public ReadOnly Property SystemConfiguration As Interfaces.SystemConfiguration.ISystemConfiguration Implements Interfaces.Factory.IBusinessObjectFactory.SystemConfiguration
+        Public ReadOnly Property SystemConfiguration As Global.RnD.BusinessLayer.Interfaces.SystemConfiguration.ISystemConfiguration Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.SystemConfiguration
             Get
                 If mSystemConfiguration Is Nothing Then
                     mSystemConfiguration = New SystemConfiguration(mFactorySession)
@@ -1752,13 +1752,13 @@ Namespace Factory
         ''' <summary>
         ''' This is the backing field for Integration. It stays Nothing until the first read.
         ''' </summary>
-        Private mIntegration As Interfaces.Integration.IIntegration
+        Private mIntegration As Global.RnD.BusinessLayer.Interfaces.Integration.IIntegration
 
         ''' <summary>
         ''' Cached on first read. The type name is fully qualified, as it is for
         ''' AccessRightDefinition and PlateSpreadSheetInfoField.
         ''' </summary>
-        Public ReadOnly Property Integration As Interfaces.Integration.IIntegration Implements Interfaces.Factory.IBusinessObjectFactory.Integration
+        Public ReadOnly Property Integration As Global.RnD.BusinessLayer.Interfaces.Integration.IIntegration Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Integration
             Get
                 If mIntegration Is Nothing Then
                     mIntegration = New BusinessLayer.EF.Integration.Integration(mFactorySession)
@@ -1767,13 +1767,13 @@ Namespace Factory
             End Get
         End Property
 
-        Public ReadOnly Property AccessRightDefinition As Interfaces.UserManagement.IAccessRightDefinition Implements Interfaces.Factory.IBusinessObjectFactory.AccessRightDefinition
+        Public ReadOnly Property AccessRightDefinition As Global.RnD.BusinessLayer.Interfaces.UserManagement.IAccessRightDefinition Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.AccessRightDefinition
             Get
                 Return New BusinessLayer.EF.UserManagement.AccessRightDefinition(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property GenericEntityLoader As Interfaces.RALSATO.IEntityLoader Implements Interfaces.Factory.IBusinessObjectFactory.GenericEntityLoader
+        Public ReadOnly Property GenericEntityLoader As Global.RnD.BusinessLayer.Interfaces.RALSATO.IEntityLoader Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.GenericEntityLoader
             Get
                 Return New RALSATO.GenericEntityLoader(mFactorySession)
             End Get
@@ -1785,51 +1785,51 @@ Namespace Factory
         ''' This becomes True after the first Dispose call. None of the property getters in this
         ''' class check it, so they still hand out objects bound to the disposed session.
         ''' </summary>
-        Public ReadOnly Property IsDisposed As Boolean Implements Interfaces.Factory.IBusinessObjectFactory.IsDisposed
+        Public ReadOnly Property IsDisposed As Boolean Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.IsDisposed
             Get
                 Return mDisposedValue
             End Get
         End Property
 
-        Public ReadOnly Property Plate As Interfaces.Plate.IPlate Implements Interfaces.Factory.IBusinessObjectFactory.Plate
+        Public ReadOnly Property Plate As Global.RnD.BusinessLayer.Interfaces.Plate.IPlate Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.Plate
             Get
                 Return New Plate.Plate(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateAssignProcedures As Interfaces.Plate.IPlateAssignProcedure Implements Interfaces.Factory.IBusinessObjectFactory.PlateAssignProcedures
+        Public ReadOnly Property PlateAssignProcedures As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateAssignProcedure Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateAssignProcedures
             Get
                 Return New Plate.PlateAssignProcedures(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateInfoCards As Interfaces.Plate.IPlateInfoCards Implements Interfaces.Factory.IBusinessObjectFactory.PlateInfoCards
+        Public ReadOnly Property PlateInfoCards As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateInfoCards Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateInfoCards
             Get
                 Return New Plate.PlateInfoCards(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateAccessRights As Interfaces.Plate.IPlateAccessRights Implements Interfaces.Factory.IBusinessObjectFactory.PlateAccessRights
+        Public ReadOnly Property PlateAccessRights As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateAccessRights Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateAccessRights
             Get
                 Return New Plate.PlateAccessRights(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateAttributes As Interfaces.Plate.IPlateAttributes Implements Interfaces.Factory.IBusinessObjectFactory.PlateAttributes
+        Public ReadOnly Property PlateAttributes As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateAttributes Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateAttributes
             Get
                 Return New Plate.PlateAttributes(mFactorySession)
             End Get
         End Property
 
-        Public ReadOnly Property PlateInfoFields As Interfaces.Plate.IPlateInfoField Implements Interfaces.Factory.IBusinessObjectFactory.PlateInfoFields
+        Public ReadOnly Property PlateInfoFields As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateInfoField Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateInfoFields
             Get
                 Return New Plate.PlateInfoField(mFactorySession)
             End Get
         End Property
 
         Public ReadOnly Property PlateSpreadSheetInfoField() _
-            As Interfaces.Plate.IPlateSpreadSheetInfoField _
-            Implements Interfaces.Factory.IBusinessObjectFactory.PlateSpreadSheetInfoField
+            As Global.RnD.BusinessLayer.Interfaces.Plate.IPlateSpreadSheetInfoField _
+            Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.PlateSpreadSheetInfoField
             Get
                 Return New BusinessLayer.EF.Plate.PlateSpreadSheetInfoField(mFactorySession)
             End Get
@@ -1878,7 +1878,7 @@ Namespace Factory
 #Region "Properties"
 
 
-        Public ReadOnly Property IsSolverInstalled As Boolean Implements Interfaces.Factory.IBusinessObjectFactory.IsSolverInstalled
+        Public ReadOnly Property IsSolverInstalled As Boolean Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.IsSolverInstalled
             Get
                 ' Every read asks SolverResolver again, and nothing is cached. The result is True
                 ' whenever a solver is returned for this session.

@@ -36,7 +36,7 @@ Namespace GlossarySync
                     Log.WarnFormat("No target connection specified")
                     Return lTargetDatabases
                 End If
-                For Each lTargetConnection As Common.Configuration.Sections.GlossarySync.TargetConnectionElement In lTargetConnectionCollection
+                For Each lTargetConnection As Global.RnD.Common.Configuration.Sections.GlossarySync.TargetConnectionElement In lTargetConnectionCollection
                     lTargetDatabases.Add(lTargetConnection.Displayed)
                 Next
                 Log.InfoFormat(String.Format("{0} target connection strings found", lTargetConnectionCollection.Count))

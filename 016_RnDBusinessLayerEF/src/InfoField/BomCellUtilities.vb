@@ -27,7 +27,7 @@ Namespace InfoField
         Public Shared Function IsNullableBoolProperty(aPropertyName As String) As Boolean
             ' NullableBool and plain Boolean are checked by separate methods. A caller must try
             ' both to find every flag property.
-            Return mDTOType.GetProperty(aPropertyName, GetType(Common.Enums.NullableBool)) IsNot Nothing
+            Return mDTOType.GetProperty(aPropertyName, GetType(Global.RnD.Common.Enums.NullableBool)) IsNot Nothing
         End Function
         <Log>
         Public Shared Function IsBoolProperty(aPropertyName As String) As Boolean

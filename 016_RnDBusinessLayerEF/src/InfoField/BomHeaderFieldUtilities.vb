@@ -22,7 +22,7 @@ Namespace InfoField
         End Function
 
         Public Shared Function IsNullableBoolProperty(aPropertyName As String) As Boolean
-            Return mDTOType.GetProperty(aPropertyName, GetType(Common.Enums.NullableBool)) IsNot Nothing
+            Return mDTOType.GetProperty(aPropertyName, GetType(Global.RnD.Common.Enums.NullableBool)) IsNot Nothing
         End Function
 
         Public Shared Function IsValidProperty(aProperty As String) As Boolean

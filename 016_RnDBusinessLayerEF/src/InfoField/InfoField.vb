@@ -88,7 +88,7 @@ Namespace InfoField
 					' to it.
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aTargetCf, GetType(IInfoFieldValidationFunction(Of IInfoCard)).Name)
 					Log.Error(lMessage, ex)
-					Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aTargetCf, GetType(IInfoFieldValidationFunction(Of IInfoCard)).Name))
+					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aTargetCf, GetType(IInfoFieldValidationFunction(Of IInfoCard)).Name))
 				End Try
 				Session.SaveChangesDisabled = False
 
@@ -266,7 +266,7 @@ Namespace InfoField
 				Catch ex As Exception
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IParameterProfileGridValidationFunction).Name)
 					Log.Error(lMessage, ex)
-					Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IParameterProfileGridValidationFunction).Name))
+					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IParameterProfileGridValidationFunction).Name))
 				End Try
 
 				Session.SaveChangesDisabled = False
@@ -427,7 +427,7 @@ Namespace InfoField
 				Catch ex As Exception
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IComponentListValidationFunction).Name)
 					Log.Error(lMessage, ex)
-					Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IComponentListValidationFunction).Name))
+					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IComponentListValidationFunction).Name))
 				End Try
 
 				Session.SaveChangesDisabled = False
@@ -600,7 +600,7 @@ Namespace InfoField
 				Catch ex As Exception
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name)
 					Log.Error(lMessage, ex)
-					Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
+					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
 				End Try
 
 				Session.SaveChangesDisabled = False
@@ -705,7 +705,7 @@ Namespace InfoField
 				Catch ex As Exception
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name)
 					Log.Error(lMessage, ex)
-					Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
+					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
 				End Try
 
 				Session.SaveChangesDisabled = False
@@ -747,7 +747,7 @@ Namespace InfoField
 			Dim lInfoFieldDto = lInfoCardDto.InfoFields.FirstOrDefault(Function(x) x.ID.Value = aInfoFieldId.Value AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber.Value)
 
 			If lInfoFieldDto Is Nothing Then
-				Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoFieldInfoCardNotFound")))
+				Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoFieldInfoCardNotFound")))
 			End If
 			Return lInfoFieldDto
 		End Function
@@ -759,7 +759,7 @@ Namespace InfoField
 			Dim lInfoCardDTO = aParentDTO.InfoCards.FirstOrDefault(Function(x) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
 
 			If lInfoCardDTO Is Nothing Then
-				Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoCardNotFound"), aParentDTO.TypeName))
+				Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoCardNotFound"), aParentDTO.TypeName))
 			End If
 			Return lInfoCardDTO
 		End Function

@@ -20,7 +20,7 @@ Namespace InfoFieldDefinition
             MyBase.New(aSession)
         End Sub
 
-        Protected Overrides Function GetListEntity(ByVal aParentInstance As RndvIe, ByVal aValueListItem As Interfaces.Model.ValueListBaseDTO) As RndvIeList
+        Protected Overrides Function GetListEntity(ByVal aParentInstance As RndvIe, ByVal aValueListItem As Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO) As RndvIeList
             Return Session.Context.RndvIeList.FindFast(Session.Context, aParentInstance.IE, aParentInstance.VERSION, aValueListItem.Sequence)
         End Function
 

@@ -30,7 +30,7 @@ Public Class InfoFieldLayouts
     ''' layout in the new list is deleted. The caller's old list is changed in place.
     ''' </summary>
     Public Sub UpdateLayoutAssociations(aOldLayoutAssociations As List(Of InfoFieldLayoutDTO), aNewLayoutAssociations As List(Of InfoFieldLayoutDTO)) Implements IInfoFieldLayouts.UpdateLayoutAssociations
-        Dim lItem As Model.EF.RndvIeLy
+        Dim lItem As Global.RnD.Model.EF.RndvIeLy
         For Each vNewLayoutAssociation In aNewLayoutAssociations
             ' Old and new entries are matched on Layout alone, so a new layout version does not
             ' make the old entry count as removed.
@@ -41,7 +41,7 @@ Public Class InfoFieldLayouts
             End If
             lItem = Session.Context.RndvIeLy.Where(Function(x) x.IE = vNewLayoutAssociation.InfoField AndAlso x.VERSION = vNewLayoutAssociation.InfoFieldVersion AndAlso x.LY = vNewLayoutAssociation.Layout).FirstOrDefault
             If lItem Is Nothing Then
-                Session.Context.RndvIeLy.AddFast(Session.Context, New Model.EF.RndvIeLy With {.IE = vNewLayoutAssociation.InfoField, .VERSION = vNewLayoutAssociation.InfoFieldVersion, .LY = vNewLayoutAssociation.Layout, .LY_VERSION = vNewLayoutAssociation.LayoutVersion, .IS_DEFAULT = If(vNewLayoutAssociation.IsDefault, "1", "0"), .LY_SHORT_DESC = vNewLayoutAssociation.ShortDescription, .WHAT = What.Add.ToString})
+                Session.Context.RndvIeLy.AddFast(Session.Context, New Global.RnD.Model.EF.RndvIeLy With {.IE = vNewLayoutAssociation.InfoField, .VERSION = vNewLayoutAssociation.InfoFieldVersion, .LY = vNewLayoutAssociation.Layout, .LY_VERSION = vNewLayoutAssociation.LayoutVersion, .IS_DEFAULT = If(vNewLayoutAssociation.IsDefault, "1", "0"), .LY_SHORT_DESC = vNewLayoutAssociation.ShortDescription, .WHAT = What.Add.ToString})
             Else
                 ' The row is marked as an edit only when it goes from not default to default.
                 ' Clearing the default changes IS_DEFAULT without touching WHAT.
@@ -82,7 +82,7 @@ Public Class InfoFieldLayouts
                 End If
                 Session.Context.RndvIeLy.Remove(ly_ie)
             End If
-            Session.Context.RndvIeLy.AddFast(Session.Context, New Model.EF.RndvIeLy With {.IE = aNewInfoField.ID.Value, .VERSION = aNewInfoField.Version.Value, .LY = lLayout.ID.Value, .LY_VERSION = lLayout.Version.Value, .IS_DEFAULT = If(aIsDefault, "1", "0"), .LY_SHORT_DESC = lLayout.ShortDescription, .WHAT = What.Add.ToString})
+            Session.Context.RndvIeLy.AddFast(Session.Context, New Global.RnD.Model.EF.RndvIeLy With {.IE = aNewInfoField.ID.Value, .VERSION = aNewInfoField.Version.Value, .LY = lLayout.ID.Value, .LY_VERSION = lLayout.Version.Value, .IS_DEFAULT = If(aIsDefault, "1", "0"), .LY_SHORT_DESC = lLayout.ShortDescription, .WHAT = What.Add.ToString})
         End If
     End Sub
 

@@ -12,7 +12,7 @@ Namespace InfoFieldValidator
         Inherits InfoFieldValidatorBase
         Implements IInfoFieldValidator
 
-        Public Sub New(ByVal aInfoField As InfoFieldFullDTO, ByVal aParent As Interfaces.Model.Interfaces.IHasInfoCards, ByVal aInfoFieldBusinessObj As InfoField.InfoField)
+        Public Sub New(ByVal aInfoField As InfoFieldFullDTO, ByVal aParent As Global.RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, ByVal aInfoFieldBusinessObj As InfoField.InfoField)
             MyBase.New(aInfoField, aParent, aInfoFieldBusinessObj)
         End Sub
 
@@ -71,7 +71,7 @@ Namespace InfoFieldValidator
 
                 ' This is an attribute cell, so the property name is Nothing and the attribute ID
                 ' is set. Only the string value is passed, and no decimal.
-                Dim lAttributeValidation As Common.Model.InfoFieldValidationResult = mInfoFieldBusinessObject.ValidateBomCell( _
+                Dim lAttributeValidation As Global.RnD.Common.Model.InfoFieldValidationResult = mInfoFieldBusinessObject.ValidateBomCell( _
                                 mInfoFieldDTO.ID, _
                                 mInfoFieldDTO.InfoFieldNodeNumber, _
                                 mInfoFieldDTO.InfoCard, _
@@ -95,11 +95,11 @@ Namespace InfoFieldValidator
 
             For Each lProperty In aBomItemProperties
 
-                Dim lBomItemPropertyValue As Common.Model.DecimalStringValuePair = InfoFieldUtilities.GetPropertyValue(aBomItem, lProperty)
+                Dim lBomItemPropertyValue As Global.RnD.Common.Model.DecimalStringValuePair = InfoFieldUtilities.GetPropertyValue(aBomItem, lProperty)
 
                 ' This is a property cell, so the property name is set and the attribute ID is
                 ' Nothing. Both the decimal and the string form of the value are passed.
-                Dim lBomItemValidation As Common.Model.InfoFieldValidationResult = mInfoFieldBusinessObject.ValidateBomCell( _
+                Dim lBomItemValidation As Global.RnD.Common.Model.InfoFieldValidationResult = mInfoFieldBusinessObject.ValidateBomCell( _
                             mInfoFieldDTO.ID, _
                             mInfoFieldDTO.InfoFieldNodeNumber, _
                             mInfoFieldDTO.InfoCard, _
@@ -137,7 +137,7 @@ Namespace InfoFieldValidator
         ''' </summary>
         Private Function ValidateBomHeaderProperty(ByVal aProperty As Reflection.PropertyInfo, ByVal aBom As BillOfMaterialFullDTO) As ValidationResult
 
-            Dim lBomPropertyValue As Common.Model.DecimalStringValuePair = InfoFieldUtilities.GetPropertyValue(aBom, aProperty)
+            Dim lBomPropertyValue As Global.RnD.Common.Model.DecimalStringValuePair = InfoFieldUtilities.GetPropertyValue(aBom, aProperty)
 
             Return New BomHeaderValidationResult(mInfoFieldBusinessObject.ValidateBomField( _
                     mInfoFieldDTO.ID, _

@@ -19,7 +19,7 @@ Namespace InfoProfile
         Implements IInfoProfile
 
 #Region "Constructors"
-        Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 #End Region
@@ -47,7 +47,7 @@ Namespace InfoProfile
         ''' </summary>
         Friend Function GetHeaders(aInfoProfileId As Decimal, aInfoProfileVersion As Decimal) As InfoProfileHeaderDTO Implements IInfoProfile.GetHeaders
             Return Session.Context.RndvIp.Where(
-                    Function(lUvip As Model.EF.RndvIp) lUvip.IP = aInfoProfileId AndAlso lUvip.VERSION = aInfoProfileVersion).Select(CustomMapper.RndvIp_Dto).FirstOrDefault()
+                    Function(lUvip As Global.RnD.Model.EF.RndvIp) lUvip.IP = aInfoProfileId AndAlso lUvip.VERSION = aInfoProfileVersion).Select(CustomMapper.RndvIp_Dto).FirstOrDefault()
         End Function
 
         Friend Function CreateNewVersion(aInfoProfileId As Decimal?, aInfoProfileVersion As Decimal?) As InfoProfileFullDTO _
@@ -78,7 +78,7 @@ Namespace InfoProfile
             ' copied.
             InsertInfoProfile(newInfoProfile, oldIpVersion)
 
-            Dim lRndvIp As Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, newInfoProfile.ID, newInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, newInfoProfile.ID, newInfoProfile.Version)
 
             ' Empty old lists make every child of the source version be inserted again under the
             ' new version.
@@ -158,17 +158,17 @@ Namespace InfoProfile
 
             ' The query is materialised here, so anything applied to the returned queryable runs
             ' in memory, not in the database.
-            Dim rndvIps As List(Of Model.EF.RndvIp) =
+            Dim rndvIps As List(Of Global.RnD.Model.EF.RndvIp) =
                     ExcludeInfoProfilesFromQuery(
                         Session.Context.RndvIp.Include(Function(x) x.RndvIpAu), aInfoFieldType).ToList
-            For Each rndvIp As Model.EF.RndvIp In rndvIps
-                For Each lRndvIpAu As Model.EF.RndvIpAu In rndvIp.RndvIpAu
+            For Each rndvIp As Global.RnD.Model.EF.RndvIp In rndvIps
+                For Each lRndvIpAu As Global.RnD.Model.EF.RndvIpAu In rndvIp.RndvIpAu
                     ' An AU_VERSION of -1 links to whichever attribute version is active. The
                     ' context's local cache is checked first, so an attribute already loaded,
                     ' including one loaded by an earlier iteration, is not queried again. If no
                     ' active version exists, the link is set to Nothing.
                     If lRndvIpAu.AU_VERSION = -1 Then
-                        Dim lRndvAu As Model.EF.RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = 1)
+                        Dim lRndvAu As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = 1)
                         If lRndvAu Is Nothing Then
                             lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = 1)
                         End If
@@ -183,24 +183,24 @@ Namespace InfoProfile
         Friend Function CreateInfoProfile() As InfoProfileFullDTO Implements IInfoProfile.CreateInfoProfile
             Dim fld As New InfoProfileFullDTO
 
-            Dim lIp As New Model.EF.RndvIp
+            Dim lIp As New Global.RnD.Model.EF.RndvIp
             ' The new profile takes the target state of this lifecycle's transition from the given
             ' start state. Its ACTIVE and ALLOW_MODIFY flags come from that state.
-            Dim defObj As Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.IP) _
+            Dim defObj As Global.RnD.Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.IP) _
                     .Select(Function(lDef) lDef).FirstOrDefault()
 
-            Dim defaultLifeCycle As Model.EF.RndvObjects =
+            Dim defaultLifeCycle As Global.RnD.Model.EF.RndvObjects =
                     Session.Context.RndvObjects.Where(Function(lDefaultLifeCycle) lDefaultLifeCycle.OBJECT = ObjectType.MK) _
                         .FirstOrDefault()
 
-            Dim ss As Model.EF.RndvLcTr =
+            Dim ss As Global.RnD.Model.EF.RndvLcTr =
                     Session.Context.RndvLcTr.Where(
                         Function(lSs) lSs.LC = defObj.DEF_LC AndAlso lSs.SS_FROM = 1000002D) _
                         .Select(Function(lSs) lSs).FirstOrDefault()
-            Dim flags As Model.EF.RndvSs =
+            Dim flags As Global.RnD.Model.EF.RndvSs =
                 Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = ss.SS_TO) _
                     .Select(Function(lFlags) lFlags).FirstOrDefault()
-            Dim ls As Model.EF.RndvLc =
+            Dim ls As Global.RnD.Model.EF.RndvLc =
                 Session.Context.RndvLc.Where(
                     Function(lLifeCycle) lLifeCycle.LC = defObj.DEF_LC AndAlso lLifeCycle.ACTIVE = 1) _
                     .Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
@@ -298,7 +298,7 @@ Namespace InfoProfile
             End If
 
             ' The entity is looked up only after the record step, which may have just added it.
-            Dim lRndvIp As Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aNewInfoProfile.ID, aNewInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aNewInfoProfile.ID, aNewInfoProfile.Version)
 
             ' Null lists become empty lists. For a new record, the old lists are ignored, so every
             ' item in the new list is treated as added.
@@ -321,9 +321,9 @@ Namespace InfoProfile
 
 #Region "Query filters"
         Friend Shared Function ExcludeInfoProfilesFromQuery(
-            aExpression As IQueryable(Of Model.EF.RndvIp), infoFieldType As Decimal) As IQueryable(Of Model.EF.RndvIp)
+            aExpression As IQueryable(Of Global.RnD.Model.EF.RndvIp), infoFieldType As Decimal) As IQueryable(Of Global.RnD.Model.EF.RndvIp)
 
-            Dim exclusionExpression As Expression(Of Func(Of Model.EF.RndvIp, Boolean)) =
+            Dim exclusionExpression As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean)) =
                 GetExclusionExpressionForInfoProfile(infoFieldType)
 
             If exclusionExpression IsNot Nothing Then
@@ -337,7 +337,7 @@ Namespace InfoProfile
         ''' An unknown type returns Nothing, and callers then apply no exclusion at all.
         ''' </summary>
         Friend Shared Function GetExclusionExpressionForInfoProfile(ByVal aInfoFieldType As Decimal) _
-            As Expression(Of Func(Of Model.EF.RndvIp, Boolean))
+            As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean))
             Select Case aInfoFieldType
                 Case 0D 'StandardIpType
                     Return ExcludingInfoProfilesWithNonStandardInfoFieldsExpression
@@ -356,20 +356,20 @@ Namespace InfoProfile
         ''' Only Specification-class profiles are removed.
         ''' </summary>
         Friend Shared ReadOnly ExcludingInfoProfilesWithNonSpecificationInfoFieldsExpression _
-            As Expression(Of Func(Of Model.EF.RndvIp, Boolean)) = Function(x) x.IP_CLASS <> ObjectType.Specification.GetDescription()
+            As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean)) = Function(x) x.IP_CLASS <> ObjectType.Specification.GetDescription()
 
         ''' <summary>
         ''' Specification and RequestType profiles are removed.
         ''' </summary>
         Friend Shared ReadOnly ExcludingInfoProfilesWithNonRequestTypeInfoFieldsExpression _
-            As Expression(Of Func(Of Model.EF.RndvIp, Boolean)) =
+            As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean)) =
                 Function(x) x.IP_CLASS <> ObjectType.Specification.GetDescription() AndAlso x.IP_CLASS <> ObjectType.RequestType.GetDescription()
 
         ''' <summary>
         ''' Specification, RequestType and StandardInfoProfile profiles are all removed.
         ''' </summary>
         Friend Shared ReadOnly ExcludingInfoProfilesWithNonStandardInfoFieldsExpression _
-            As Expression(Of Func(Of Model.EF.RndvIp, Boolean)) =
+            As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean)) =
                 Function(x) x.IP_CLASS <> ObjectType.Specification.GetDescription() AndAlso x.IP_CLASS <> ObjectType.RequestType.GetDescription() _
                     AndAlso x.IP_CLASS <> ObjectType.StandardInfoProfile.GetDescription()
 
@@ -378,7 +378,7 @@ Namespace InfoProfile
         ''' are kept.
         ''' </summary>
         Friend Shared ReadOnly ExcludingInfoProfilesWithNonWorkflowTemplateInfoFieldsExpression _
-            As Expression(Of Func(Of Model.EF.RndvIp, Boolean)) =
+            As Expression(Of Func(Of Global.RnD.Model.EF.RndvIp, Boolean)) =
                 Function(x) x.IP_CLASS <> ObjectType.RequestType.GetDescription() AndAlso x.IP_CLASS <> ObjectType.StandardInfoProfile.GetDescription()
 #End Region
 
@@ -387,7 +387,7 @@ Namespace InfoProfile
 
         Private Sub UpdateInfoProfileRecord(aInfoProfile As InfoProfileFullDTO, aComparisonResult As CompareNetObjects.ComparisonResult,
                                             aOldInfoProfile As InfoProfileFullDTO)
-            Dim lRndvIp As Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfile.ID, aInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfile.ID, aInfoProfile.Version)
 
             ' No row exists for this ID and version, so this is an insert. Clearing the old access
             ' rights makes the later AccessRights.Update treat every incoming right as new. Old
@@ -433,13 +433,13 @@ Namespace InfoProfile
         Private Sub InsertInfoProfile(ByVal aNewInfoProfileDto As InfoProfileFullDTO,
                                       Optional ByVal aBaseEntityVersion As Decimal? = Nothing,
                                       Optional ByVal aOldInfoProfileDto As InfoProfileFullDTO = Nothing)
-            Dim an_iprecord As New Model.EF.RndvIp
-            Dim oldRecord As New Model.EF.RndvIp
+            Dim an_iprecord As New Global.RnD.Model.EF.RndvIp
+            Dim oldRecord As New Global.RnD.Model.EF.RndvIp
 
             CustomMapper.Map(aNewInfoProfileDto, an_iprecord)
 
             ' check desc exits
-            Using lSession As ISession(Of Model.EF.RnDConnection) = Factory.SessionFactoryLocator.Factory.Create(Session)
+            Using lSession As ISession(Of Global.RnD.Model.EF.RnDConnection) = Factory.SessionFactoryLocator.Factory.Create(Session)
 
                 ' The check is case-insensitive and ignores rows with the same IP. Other versions
                 ' of the same profile may therefore keep the description, while any other profile
@@ -455,7 +455,7 @@ Namespace InfoProfile
 
             ' Single throws if this status row is missing or duplicated. Status, ALLOW_MODIFY and
             ' ACTIVE always come from this row, whatever the DTO carried.
-            Dim flags As Model.EF.RndvSs =
+            Dim flags As Global.RnD.Model.EF.RndvSs =
                 Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003D) _
                     .Single()
 
@@ -510,8 +510,8 @@ Namespace InfoProfile
                          Where lIP.IP = aParentID.Value AndAlso lIP.VERSION = aParentVersion.Value
                          Select lIP)
 
-            For Each lRndvTemp As Model.EF.RndvIpLang In query
-                Dim an_iprecord As New Model.EF.RndvIpLang With {
+            For Each lRndvTemp As Global.RnD.Model.EF.RndvIpLang In query
+                Dim an_iprecord As New Global.RnD.Model.EF.RndvIpLang With {
                     .IP = lRndvTemp.IP,
                     .VERSION = aCurrentVersion.Value,
                     .LANG_ID = lRndvTemp.LANG_ID,

@@ -31,7 +31,7 @@ Namespace InfoProfile
     Implements IInfoProfileAccessRights.Update
       Dim lInfoProfile = Session.Context.RndvIp.FindFast(Session.Context, aId, aVersion)
       ' Stops before any access right is changed when no profile matches this id and version.
-      If lInfoProfile Is Nothing Then Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoProfileAccessRights")))
+      If lInfoProfile Is Nothing Then Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoProfileAccessRights")))
 
       SetAccessRights(aNewAccessRights, aOldAccessRights, lInfoProfile)
     End Sub

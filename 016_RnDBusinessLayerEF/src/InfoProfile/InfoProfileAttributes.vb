@@ -43,15 +43,15 @@ Namespace InfoProfile
     ''' The audit text depends only on the kind of change.
     ''' </summary>
     Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-      Return New AttributeAuditDetails With {.What = Common.Enums.What.InfoProfileAttributeUpdated.GetDescription()}
+      Return New AttributeAuditDetails With {.What = Global.RnD.Common.Enums.What.InfoProfileAttributeUpdated.GetDescription()}
     End Function
 
     Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-      Return New AttributeAuditDetails With {.What = Common.Enums.What.InfoProfileAttributeAdded.GetDescription()}
+      Return New AttributeAuditDetails With {.What = Global.RnD.Common.Enums.What.InfoProfileAttributeAdded.GetDescription()}
     End Function
 
     Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-      Return New AttributeAuditDetails With {.What = Common.Enums.What.InfoProfileAttributeDeleted.GetDescription()}
+      Return New AttributeAuditDetails With {.What = Global.RnD.Common.Enums.What.InfoProfileAttributeDeleted.GetDescription()}
     End Function
 
     Protected Overrides Function GetSequenceNumber(aParentInstance As RndvIp) As Decimal

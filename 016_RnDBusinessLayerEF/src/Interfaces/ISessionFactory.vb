@@ -26,21 +26,21 @@ Public Interface ISessionFactory
         Optional ByVal aDataLanguage As String = Nothing,
         Optional ByVal aUserAppLanguagePref As String = Nothing,
         Optional ByVal aSourceConnectionString As String = Nothing,
-        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Model.EF.RnDConnection)
+        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     'Used by the GSM and rserv only 
     Function Create(
         ByVal aConnectionString As String,
         ByVal aTimeZoneId As TimeZone.TimeZoneId,
-        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Model.EF.RnDConnection)
+        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ' used for webapi
-    Function Create(ByVal aSession As ISession(Of Model.EF.RnDConnection)) As ISession(Of Model.EF.RnDConnection)
+    Function Create(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection)) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ' Used by the event manager: a backend session in the default access mode, or in the given one
-    Function Create(ByVal aConnectionName As String) As ISession(Of Model.EF.RnDConnection)
+    Function Create(ByVal aConnectionName As String) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
-    Function Create(ByVal aConnectionName As String, ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode) As ISession(Of Model.EF.RnDConnection)
+    Function Create(ByVal aConnectionName As String, ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ''' <summary>
     ''' Creates a specific RnDConnection session according to requirements provided within the received arguments.   
@@ -64,8 +64,8 @@ Public Interface ISessionFactory
         ByVal threadSafeCache As ThreadSafeCache,
         Optional ByVal aTransactionId As Long? = Nothing,
         Optional ByVal aIsLicensingEnabled As Boolean = True,
-        Optional ByVal aExistingSession As ISession(Of Model.EF.RnDConnection) = Nothing,
-        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Model.EF.RnDConnection)
+        Optional ByVal aExistingSession As ISession(Of Global.RnD.Model.EF.RnDConnection) = Nothing,
+        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ''' <summary>
     ''' This is like the previous overload but has no shared cache. The optional licensing flag and
@@ -79,8 +79,8 @@ Public Interface ISessionFactory
         Optional ByVal aIsLicensingEnabled As Boolean = True,
         Optional ByVal aTransactionId As Long? = Nothing,
         Optional ByVal aBrowserGuid As Guid = Nothing,
-        Optional ByVal aExistingSession As ISession(Of Model.EF.RnDConnection) = Nothing,
-        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Model.EF.RnDConnection)
+        Optional ByVal aExistingSession As ISession(Of Global.RnD.Model.EF.RnDConnection) = Nothing,
+        Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ''' <summary>
     ''' <inheritdoc/>
@@ -100,11 +100,11 @@ Public Interface ISessionFactory
             ByVal aTimeZoneId As TimeZone.TimeZoneId,
             ByVal aThreadSafeCache As ThreadSafeCache,
             ByVal aLicenses As RnD.Common.IRnDSuiteLicenses,
-            Optional ByVal aExistingSession As ISession(Of Model.EF.RnDConnection) = Nothing,
+            Optional ByVal aExistingSession As ISession(Of Global.RnD.Model.EF.RnDConnection) = Nothing,
             Optional ByVal aTask As RnD.BusinessLayer.Interfaces.TaskDefinition.TaskDetails = Nothing,
             Optional ByVal aIsGsmSession As Boolean = False,
             Optional ByVal aIsNested As Boolean = True
-            ) As ISession(Of Model.EF.RnDConnection)
+            ) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
 End Interface
 

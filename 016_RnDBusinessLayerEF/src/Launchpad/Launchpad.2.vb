@@ -108,7 +108,7 @@ Namespace Launchpad
         Public Sub CreateGlobalLaunchpad(aLaunchpad As LaunchpadDTO)
             ' The ID is assigned before mapping so the launchpad row and its widget links share
             ' it.
-            aLaunchpad.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvLp)
+            aLaunchpad.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvLp)
             aLaunchpad.Type = LaunchpadType.Global
 
             If (aLaunchpad.Widgets.Any(Function(x) x.IsPersonal = ThreeState.NO_OPTION)) Then
@@ -116,7 +116,7 @@ Namespace Launchpad
                 aLaunchpad.Widgets = aLaunchpad.Widgets.Where(Function(x) Not x.IsPersonal = ThreeState.NO_OPTION).ToList()
             End If
 
-            Dim newLpModel = New Model.EF.RndvLp()
+            Dim newLpModel = New Global.RnD.Model.EF.RndvLp()
             LaunchpadAssembler.Map(aLaunchpad, newLpModel)
 
             Session.Context.RndvLp.AddFast(Session.Context, newLpModel)
@@ -175,12 +175,12 @@ Namespace Launchpad
                 SetLaunchpadUsPref(lLaunchpadId, currentUserId)
             Else
                 ' These values are set before mapping so the new row carries them.
-                launchpad.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvLp)
+                launchpad.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvLp)
                 launchpad.ShortDescription = "CUSTOM"
                 launchpad.Owner = currentUserId
                 launchpad.Type = LaunchpadType.Personal
 
-                Dim newLpModel = New Model.EF.RndvLp()
+                Dim newLpModel = New Global.RnD.Model.EF.RndvLp()
                 LaunchpadAssembler.Map(launchpad, newLpModel)
 
                 Session.Context.RndvLp.AddFast(Session.Context, newLpModel)
@@ -198,7 +198,7 @@ Namespace Launchpad
 
                 ' The user-launchpad record is added only when the custom launchpad is first
                 ' created.
-                Dim usRecord As New Model.EF.RndvUsLp With {.US = currentUserId, .LP = launchpad.ID, .LP_TP = 1}
+                Dim usRecord As New Global.RnD.Model.EF.RndvUsLp With {.US = currentUserId, .LP = launchpad.ID, .LP_TP = 1}
                 Session.Context.RndvUsLp.AddFast(Session.Context, usRecord)
             End If
         End Sub

@@ -28,7 +28,7 @@ Partial Public Class Launchpad
     ''' <contract>
     ''' <requires name="aSession" condition="not null"></requires>
     ''' </contract>
-    Public Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Public Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 

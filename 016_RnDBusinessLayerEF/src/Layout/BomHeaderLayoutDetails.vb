@@ -19,7 +19,7 @@ Namespace Layout
         Inherits BusinessObject
         Implements IBomHeaderLayoutDetails
 
-        Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

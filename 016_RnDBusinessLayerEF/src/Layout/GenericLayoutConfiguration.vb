@@ -13,7 +13,7 @@ Namespace Layout
     ''' Base for layout configurations over a source object of type T. T needs a parameterless
     ''' constructor so the base can create the source itself.
     ''' </summary>
-    Public MustInherit Class GenericLayoutConfiguration(Of T As {New, Common.Interfaces.BaseDTO})
+    Public MustInherit Class GenericLayoutConfiguration(Of T As {New, Global.RnD.Common.Interfaces.BaseDTO})
         Inherits SessionObject
         Implements ILayoutConfiguration
 #Region "Variables"

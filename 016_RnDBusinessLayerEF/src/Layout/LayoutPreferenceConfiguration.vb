@@ -61,37 +61,37 @@ Namespace Layout
             Return New LayoutPreferenceConfigurationDTO() With {
                 .PreferenceOptions = New List(Of LayoutPreferenceOptionDTO) From {
                     New LayoutPreferenceOptionDTO() With {
-                        .PreferenceName = CType(Common.Enums.Preferences.WellLayoutGrouping, Common.Enums.Preferences).ToString() _
+                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.WellLayoutGrouping, Global.RnD.Common.Enums.Preferences).ToString() _
                        , .Values = New List(Of PossibleLayoutPreferenceDTO) From {
                             New PossibleLayoutPreferenceDTO() _
                                     With {
-                                       .DisplayValue = CType(Common.Enums.NullableBool.True, Common.Enums.NullableBool).ToString(),
+                                       .DisplayValue = CType(Global.RnD.Common.Enums.NullableBool.True, Global.RnD.Common.Enums.NullableBool).ToString(),
                                        .PreferenceValue = "1"
                                     },
                             New PossibleLayoutPreferenceDTO() _
                                     With {
-                                       .DisplayValue = CType(Common.Enums.NullableBool.False, Common.Enums.NullableBool).ToString(),
+                                       .DisplayValue = CType(Global.RnD.Common.Enums.NullableBool.False, Global.RnD.Common.Enums.NullableBool).ToString(),
                                        .PreferenceValue = "0"
                                     }
                        }
                     },
                     New LayoutPreferenceOptionDTO() With {
-                        .PreferenceName = CType(Common.Enums.Preferences.WellVisualizationMode, Common.Enums.Preferences).ToString() _
+                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.WellVisualizationMode, Global.RnD.Common.Enums.Preferences).ToString() _
                        , .Values = New List(Of PossibleLayoutPreferenceDTO) From {
                             New PossibleLayoutPreferenceDTO() _
                                     With {
-                                       .DisplayValue = CType(Common.Enums.WellVisualizationMode.DoseConcentration, Common.Enums.WellVisualizationMode).ToString(),
-                                       .PreferenceValue = CType(Common.Enums.WellVisualizationMode.DoseConcentration, Common.Enums.WellVisualizationMode).GetDescription()
+                                       .DisplayValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.DoseConcentration, Global.RnD.Common.Enums.WellVisualizationMode).ToString(),
+                                       .PreferenceValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.DoseConcentration, Global.RnD.Common.Enums.WellVisualizationMode).GetDescription()
                                     },
                             New PossibleLayoutPreferenceDTO() _
                                     With {
-                                       .DisplayValue = CType(Common.Enums.WellVisualizationMode.Color, Common.Enums.WellVisualizationMode).ToString(),
-                                       .PreferenceValue = CType(Common.Enums.WellVisualizationMode.Color, Common.Enums.WellVisualizationMode).GetDescription()
+                                       .DisplayValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.Color, Global.RnD.Common.Enums.WellVisualizationMode).ToString(),
+                                       .PreferenceValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.Color, Global.RnD.Common.Enums.WellVisualizationMode).GetDescription()
                                     },
                             New PossibleLayoutPreferenceDTO() _
                                     With {
-                                       .DisplayValue = CType(Common.Enums.WellVisualizationMode.Color_Dose, Common.Enums.WellVisualizationMode).ToString(),
-                                       .PreferenceValue = CType(Common.Enums.WellVisualizationMode.Color_Dose, Common.Enums.WellVisualizationMode).GetDescription()
+                                       .DisplayValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.Color_Dose, Global.RnD.Common.Enums.WellVisualizationMode).ToString(),
+                                       .PreferenceValue = CType(Global.RnD.Common.Enums.WellVisualizationMode.Color_Dose, Global.RnD.Common.Enums.WellVisualizationMode).GetDescription()
                                     }
                        }
                     }

@@ -15,7 +15,7 @@ Namespace Layout
         Inherits GenericLayoutConfiguration(Of MethodHeaderDTO)
         Implements IHasAttributesInLayout, IHasMethodCellsInLayout, IHasSamplePropertiesInLayout
 
-        Public Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

@@ -14,7 +14,7 @@ Namespace Layout
     Public Class SampleListLayoutConfiguration
         Inherits GenericLayoutConfiguration(Of BusinessLayer.Interfaces.Model.SampleHeaderDTO)
         Implements BusinessLayer.Interfaces.Layout.IHasAttributesInLayout, BusinessLayer.Interfaces.Layout.IHasInfoFieldsInLayout, BusinessLayer.Interfaces.Layout.IHasButtonsInLayout, BusinessLayer.Interfaces.Layout.IHasLocationsInLayout
-        Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+        Sub New(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

@@ -17,7 +17,7 @@ Namespace Layout
     ''' Creates a new instance of the layout provider for Sample Parameters Specifications.
     ''' </summary>
     ''' <param name="aSession"></param>
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)
     End Sub
 

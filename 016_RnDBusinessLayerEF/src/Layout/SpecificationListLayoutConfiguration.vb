@@ -69,7 +69,7 @@ Public Class SpecificationListLayoutConfiguration
     ''' Only active locations whose ID equals the filtered value become plant columns. The selector
     ''' is the DESCRIPTION constant, not a location ID.
     ''' </summary>
-    Public Function GetPlantsMetadata() As IQueryable(Of Interfaces.Model.PropertyMetadataDTO) Implements IHasPlantsInLayout.GetPlantsMetadata
+    Public Function GetPlantsMetadata() As IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.PropertyMetadataDTO) Implements IHasPlantsInLayout.GetPlantsMetadata
         Dim activeLocations As List(Of LocationTypeDTO) = Locations.GetActiveHeaders().ToList()
         Dim locationsProperty As List(Of InfoFieldMetadataDTO) = (From loc In activeLocations Where loc.ID = 1000000 Select New InfoFieldMetadataDTO With
                 {

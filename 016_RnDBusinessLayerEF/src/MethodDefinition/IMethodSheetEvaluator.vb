@@ -7,13 +7,13 @@ Public Interface IMethodSheetEvaluator
     ''' Receives the computed numeric, string and raw values, and the numeric and raw values may be
     ''' Nothing. It returns the value formatted against the cell's ranges.
     ''' </summary>
-    Function EvaluateMeasurementRanges(aCalculatedMethodCell As Model.EF.RndvScMeCell, aCellType As Model.EF.RndvMtCell, aChangedMethod As Model.EF.RndvScMe,
+    Function EvaluateMeasurementRanges(aCalculatedMethodCell As Global.RnD.Model.EF.RndvScMeCell, aCellType As Global.RnD.Model.EF.RndvMtCell, aChangedMethod As Global.RnD.Model.EF.RndvScMe,
                                        ByVal aNumericValue As Decimal?, ByVal aStringValue As String, ByVal aRawValue As Decimal?) As RnD.Common.Model.FormattedValueDTO
 
     ''' <summary>
     ''' The definition is found by method id, method version and cell id.
     ''' </summary>
-    Function GetMethodCellDefintion(aMethodId As Decimal, aMethodVersion As Decimal, aCellId As Decimal) As Model.EF.RndvMtCell
+    Function GetMethodCellDefintion(aMethodId As Decimal, aMethodVersion As Decimal, aCellId As Decimal) As Global.RnD.Model.EF.RndvMtCell
 
 End Interface
 End Namespace

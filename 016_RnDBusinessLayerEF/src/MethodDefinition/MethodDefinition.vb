@@ -31,7 +31,7 @@ Namespace MethodDefinition
 #End Region
 
 #Region "Ctor"
-        Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 #End Region
@@ -103,7 +103,7 @@ Namespace MethodDefinition
             lMethodDefinition.EffectiveTill = Nothing
 
             Dim lCurrentVersion As Decimal? = lMethodDefinition.Version
-            lMethodDefinition.Version = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvMt)(aMethodDefinitionId.Value)
+            lMethodDefinition.Version = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvMt)(aMethodDefinitionId.Value)
 
             ' The next version must be at least 2. A lower result aborts before anything is
             ' written.
@@ -118,7 +118,7 @@ Namespace MethodDefinition
             AccessRights.Update(lMethodDefinition.AccessRights.ToList(), New List(Of AccessRightDTO), lMethodDefinition.ID, lMethodDefinition.Version)
 
             ' create attributes
-            Dim lMethodDefinitionVersion As Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, lMethodDefinition.ID, lMethodDefinition.Version)
+            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, lMethodDefinition.ID, lMethodDefinition.Version)
 
             ' Each child update gets an empty old list, so every loaded child is written again
             ' under the new version.
@@ -157,7 +157,7 @@ Namespace MethodDefinition
         Friend Function GetEditableVersion(aId As Decimal?) As MethodDefinitionFullDTO Implements IMethodDefinition.GetEditableVersion
             ' SingleOrDefault throws if more than one version of this MT has ALLOW_MODIFY = 2 and
             ' ACTIVE = 2.
-            Dim lEditableVersion As Model.EF.RndvMt = Session.Context.RndvMt.SingleOrDefault(Function(x) x.MT = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = 2)
+            Dim lEditableVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.SingleOrDefault(Function(x) x.MT = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = 2)
             If lEditableVersion IsNot Nothing Then
                 Dim lResult As New MethodDefinitionFullDTO
                 ' Only the header part is mapped. Child collections of the result stay unset.
@@ -216,7 +216,7 @@ Namespace MethodDefinition
             ' CreateMethodDefinition already carries one.
             If aNewMethodDefinition.Version.Value = 1 Then
                 If aNewMethodDefinition.ID.Value = 0 Then
-                    aNewMethodDefinition.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvMt)
+                    aNewMethodDefinition.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvMt)
                     lIsObjectCreatedWithThisVersion = True
                 End If
             End If
@@ -268,7 +268,7 @@ Namespace MethodDefinition
                                 aNewMethodDefinition.ID, aNewMethodDefinition.Version)
 
             ' create attributes
-            Dim lMethodDefinitionVersion As Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aNewMethodDefinition.ID, aNewMethodDefinition.Version)
+            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aNewMethodDefinition.ID, aNewMethodDefinition.Version)
 
             ' For an object created in this call, the old lists are replaced by empty ones, so
             ' every child is inserted. A missing new collection is passed as an empty list.
@@ -394,7 +394,7 @@ Namespace MethodDefinition
 
         Friend Function CreateMethodDefinition() As MethodDefinitionFullDTO Implements IMethodDefinition.CreateMethodDefinition
             Dim lInstance = New MethodDefinitionFullDTO
-            Dim lMethodDefinitionHeader = New Model.EF.RndvMt
+            Dim lMethodDefinitionHeader = New Global.RnD.Model.EF.RndvMt
 
             ' The default object row, its transition out of status 1000002, the target status
             ' flags and the active life cycle must all exist. They are dereferenced without
@@ -419,7 +419,7 @@ Namespace MethodDefinition
                               Select lLc).FirstOrDefault
 
             ' An ID is drawn from the sequence although nothing is stored yet.
-            lMethodDefinitionHeader.MT = SequenceGenerator.GetSequence(Of Model.EF.RndvMt)
+            lMethodDefinitionHeader.MT = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvMt)
             lMethodDefinitionHeader.ACTIVE = lFlags.ACTIVE
             lMethodDefinitionHeader.AR = Global.RnD.Common.Enums.AccessRight.Write
             lMethodDefinitionHeader.AUTORECALC = NullableBool.TrueValue
@@ -484,7 +484,7 @@ Namespace MethodDefinition
                 ' The sample life cycle version is re-resolved only when SampleLifyCycleId is
                 ' among the differences. Otherwise the stored version stays.
                 If aComparisonResult.Differences.Any(Function(x As Difference) x.PropertyName.Equals(LifeCycleStatePropertyName)) Then
-                    Dim lObjectVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(aMethodDefinition.SampleLifyCycleId, -1D)
+                    Dim lObjectVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aMethodDefinition.SampleLifyCycleId, -1D)
                     lEntity.SC_LC_VERSION = lObjectVersion
                 End If
 
@@ -501,9 +501,9 @@ Namespace MethodDefinition
         End Sub
 
         Private Sub InsertMethodDefinition(aNewMethodDefinitionDto As MethodDefinitionFullDTO, Optional aBaseEntityVersion As Decimal? = Nothing, Optional aOldMethodDefinitionDto As MethodDefinitionFullDTO = Nothing)
-            Dim lNewMethodDefinitionEntity = New Model.EF.RndvMt
+            Dim lNewMethodDefinitionEntity = New Global.RnD.Model.EF.RndvMt
 
-            Dim lOldMethodDefinitionEntity As New Model.EF.RndvMt
+            Dim lOldMethodDefinitionEntity As New Global.RnD.Model.EF.RndvMt
 
             CustomMapper.Map(aNewMethodDefinitionDto, lNewMethodDefinitionEntity)
 
@@ -538,8 +538,8 @@ Namespace MethodDefinition
 
             ' Both life cycle versions are resolved to their active versions at insert time, not
             ' taken from the DTO.
-            Dim lLivecyleVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lNewMethodDefinitionEntity.LC, -1D)
-            Dim lScLivecyleVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lNewMethodDefinitionEntity.SC_LC, -1D)
+            Dim lLivecyleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewMethodDefinitionEntity.LC, -1D)
+            Dim lScLivecyleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewMethodDefinitionEntity.SC_LC, -1D)
 
             lNewMethodDefinitionEntity.LC_VERSION = lLivecyleVersion
             lNewMethodDefinitionEntity.SC_LC_VERSION = lScLivecyleVersion
@@ -579,7 +579,7 @@ Namespace MethodDefinition
                                        Where x.MT = aParentID.Value AndAlso x.VERSION = aParentVersion.Value)
 
             For Each lParentTranslation In lParentTranslations
-                Dim lNewTranslation As New Model.EF.RndvMtLang With {.MT = lParentTranslation.MT,
+                Dim lNewTranslation As New Global.RnD.Model.EF.RndvMtLang With {.MT = lParentTranslation.MT,
                                                                      .VERSION = aCurrentVersion.Value,
                                                                      .LANG_ID = lParentTranslation.LANG_ID,
                                                                      .SHORT_DESC = lParentTranslation.SHORT_DESC,

@@ -19,7 +19,7 @@ Namespace MethodDefinition
         Inherits BusinessObject
         Implements IMethodDefinitionCompetences
 
-        Friend Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

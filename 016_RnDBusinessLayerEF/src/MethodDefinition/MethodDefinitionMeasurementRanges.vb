@@ -21,7 +21,7 @@ Namespace MethodDefinition
 
 #Region "Constructor"
 
-        Friend Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -41,10 +41,10 @@ Namespace MethodDefinition
             Return What.SDL_DELETED.ToString()
         End Function
 
-        Protected Overrides Sub SetWatDescription(ByVal aEntity As Common.History.IAuditable, ByVal aMeasurementRangesDTO As ComponentDTO)
+        Protected Overrides Sub SetWatDescription(ByVal aEntity As Global.RnD.Common.History.IAuditable, ByVal aMeasurementRangesDTO As ComponentDTO)
 
             ' Throws InvalidCastException if aEntity is not an RndvMtMr.
-            Dim lEntityMeas As RndvMtMr = CType(aEntity, Model.EF.RndvMtMr)
+            Dim lEntityMeas As RndvMtMr = CType(aEntity, Global.RnD.Model.EF.RndvMtMr)
             ' Attaches the component's id and name only for the audit description call, then
             ' clears it so the range entity does not keep it.
             lEntityMeas.RndvCp = New RndvCp() With {.CP = aMeasurementRangesDTO.ID.Value, .SHORT_DESC = aMeasurementRangesDTO.ComponentName}
@@ -60,7 +60,7 @@ Namespace MethodDefinition
             ' Only cells still holding a temporary (negative) component id that the context is
             ' already tracking are remapped. Every such id must be a key in aIdsMapping, or the
             ' lookup throws KeyNotFoundException.
-            For Each lCell As Model.EF.RndvMtCell In Me.Session.Context.RndvMtCell.Local.Where(Function(lCell1 As Model.EF.RndvMtCell) lCell1.CP.HasValue AndAlso lCell1.CP.Value < 0).Select(Function(lCell1 As Model.EF.RndvMtCell) lCell1)
+            For Each lCell As Global.RnD.Model.EF.RndvMtCell In Me.Session.Context.RndvMtCell.Local.Where(Function(lCell1 As Global.RnD.Model.EF.RndvMtCell) lCell1.CP.HasValue AndAlso lCell1.CP.Value < 0).Select(Function(lCell1 As Global.RnD.Model.EF.RndvMtCell) lCell1)
                 lCell.CP = aIdsMapping(lCell.CP.Value)
             Next
 

@@ -272,7 +272,7 @@ Namespace MultiColumn
                 For i As Integer = 0 To _columns - 1
                     Dim column = aDataReader.GetName(i)
                     If _result.Columns.Contains(column) Then
-                        Throw New Common.Exceptions.BusinessException("SQL statement must contain unique column names.")
+                        Throw New Global.RnD.Common.Exceptions.BusinessException("SQL statement must contain unique column names.")
                     End If
                     If column.Equals(String.Empty) Then
                         column = "DefaultColumn" + i.ToString
@@ -334,7 +334,7 @@ Namespace MultiColumn
         ''' Initializes a new instance of the MultiColumnValueList class.
         ''' </summary>
         ''' <param name="aSession">The database session.</param>
-        Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+        Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

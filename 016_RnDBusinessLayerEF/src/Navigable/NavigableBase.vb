@@ -7,7 +7,7 @@ Namespace Navigable
         Inherits Base.SessionObject
 
         Public Sub New(
-              ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection),
+              ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
               ByVal aNavigableEntity As TNavigableEntity,
               Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession)

@@ -10,7 +10,7 @@ Namespace Navigable
         Inherits NavigableBase(Of RndvCmRt)
 
         Public Sub New(
-            ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection),
+            ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
             ByVal aCmRt As RndvCmRt,
             Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession, aCmRt, aIncludeInactiveVersions)

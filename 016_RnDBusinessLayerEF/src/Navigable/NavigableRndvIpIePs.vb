@@ -34,7 +34,7 @@ Namespace Navigable
         Dim mPrVersion As Decimal? = Nothing
 
         Protected Function GetParameterVersion(ByVal aId As Decimal, ByVal aVersion As Decimal) As Decimal
-            Dim mActiveParameter = VersionValidator.TryGetActiveOrDefaultVersion(Of Model.EF.RndvPr)(aId, aVersion, False)
+            Dim mActiveParameter = VersionValidator.TryGetActiveOrDefaultVersion(Of Global.RnD.Model.EF.RndvPr)(aId, aVersion, False)
             If mActiveParameter IsNot Nothing Then
                 Return mActiveParameter.Version
             End If
@@ -43,7 +43,7 @@ Namespace Navigable
         End Function
 
         Public Sub New(
-                ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection),
+                ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
                 ByVal aIpIePs As RndvIpIePs,
                 Optional ByVal aIncludeInactiveVerions As Boolean = False)
             MyBase.New(aSession, aIpIePs, aIncludeInactiveVerions)

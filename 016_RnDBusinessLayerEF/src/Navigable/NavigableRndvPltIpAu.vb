@@ -9,7 +9,7 @@ Namespace Navigable
         Inherits NavigableToAttributeBase(Of RndvPltIpAu)
 
         Public Sub New(
-            ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection),
+            ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
             ByVal aRndvPltIpAu As RndvPltIpAu,
             Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession, aRndvPltIpAu, aIncludeInactiveVersions)

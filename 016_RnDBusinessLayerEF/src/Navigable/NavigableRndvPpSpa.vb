@@ -9,7 +9,7 @@ Namespace Navigable
         Inherits NavigableBase(Of RndvPpSpa)
 
         Public Sub New(
-              ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection),
+              ByVal aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
               ByVal aNavigableEntity As RndvPpSpa,
               Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession, aNavigableEntity, aIncludeInactiveVersions)

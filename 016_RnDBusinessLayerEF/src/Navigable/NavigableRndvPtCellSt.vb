@@ -5,7 +5,7 @@ Namespace Navigable
 Partial Friend Class NavigableRndvPtCellSt
     Inherits NavigableBase(Of RndvPtCellSt)
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aPtCellSt As RndvPtCellSt, Optional ByVal aIncludeInactiveVersions As Boolean = False)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aPtCellSt As RndvPtCellSt, Optional ByVal aIncludeInactiveVersions As Boolean = False)
         MyBase.New(aSession, aPtCellSt, aIncludeInactiveVersions)
     End Sub
 

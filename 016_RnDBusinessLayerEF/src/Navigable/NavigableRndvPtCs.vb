@@ -6,12 +6,12 @@ Namespace Navigable
 Partial Public Class NavigableRndvPtCs
     Inherits SessionObject
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aPtCs As RndvPtCs)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aPtCs As RndvPtCs)
         MyBase.New(aSession)
         mPtCs = aPtCs
     End Sub
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aPtCs As RndvPtCs, ByVal aIncludeInactiveVersions As Boolean)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aPtCs As RndvPtCs, ByVal aIncludeInactiveVersions As Boolean)
         MyBase.New(aSession)
         mPtCs = aPtCs
         mIncludeInactiveVersions = aIncludeInactiveVersions

@@ -5,7 +5,7 @@ Namespace Navigable
 Partial Friend Class NavigableRndvPtIp
     Inherits NavigableBase(Of RndvPtIp)
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aPtIp As RndvPtIp, Optional ByVal aIncludeInactiveVersions As Boolean = False)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aPtIp As RndvPtIp, Optional ByVal aIncludeInactiveVersions As Boolean = False)
         MyBase.New(aSession, aPtIp, aIncludeInactiveVersions)
     End Sub
 

@@ -5,7 +5,7 @@ Namespace Navigable
 Partial Friend Class NavigableRndvRt
     Inherits SessionObject
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aRndvRt As RequestTemplateRecord)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRndvRt As RequestTemplateRecord)
         MyBase.New(aSession)
         mRndvRt = aRndvRt
     End Sub

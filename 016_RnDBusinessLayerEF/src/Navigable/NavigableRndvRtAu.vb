@@ -8,7 +8,7 @@ Namespace Navigable
 Friend Class NavigableRndvRtAu
     Inherits NavigableToAttributeBase(Of RndvRtAu)
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aRtAu As RndvRtAu, Optional ByVal aIncludeInactiveVersions As Boolean = False)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRtAu As RndvRtAu, Optional ByVal aIncludeInactiveVersions As Boolean = False)
         MyBase.New(aSession, aRtAu, aIncludeInactiveVersions)
     End Sub
 End Class

@@ -8,7 +8,7 @@ Namespace Navigable
 Friend Class NavigableRndvRtIpAu
     Inherits NavigableToAttributeBase(Of RndvRtIpAu)
 
-    Public Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection), ByVal aRndvRtIpAu As RndvRtIpAu, Optional ByVal aIncludeInactiveVersions As Boolean = False)
+    Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRndvRtIpAu As RndvRtIpAu, Optional ByVal aIncludeInactiveVersions As Boolean = False)
         MyBase.New(aSession, aRndvRtIpAu, aIncludeInactiveVersions)
     End Sub
 

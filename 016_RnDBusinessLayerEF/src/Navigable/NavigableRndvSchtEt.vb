@@ -20,7 +20,7 @@ Namespace Navigable
         Dim mETVersion As Decimal? = Nothing
 
         Public Sub New(
-              ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection),
+              ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
               ByVal aSchtEt As RndvSchtEt,
               Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession, aSchtEt, aIncludeInactiveVersions)

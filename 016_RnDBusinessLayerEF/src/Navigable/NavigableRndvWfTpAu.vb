@@ -8,7 +8,7 @@ Namespace Navigable
         Inherits NavigableToAttributeBase(Of RndvWfTpAu)
 
         Public Sub New(
-              ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection),
+              ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection),
               ByVal aStAu As RndvWfTpAu,
               Optional ByVal aIncludeInactiveVersions As Boolean = False)
             MyBase.New(aSession, aStAu, aIncludeInactiveVersions)

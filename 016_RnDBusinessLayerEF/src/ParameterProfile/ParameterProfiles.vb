@@ -234,7 +234,7 @@ Public Class ParameterProfiles
                     ' A read-only item may still have its translations changed. In that case only
                     ' the translations are saved and every other difference is dropped by Exit
                     ' Sub. Any other change to a non-modifiable item throws.
-                    If PPQuery.AccessRight = AccessRight.ReadOnlyItem AndAlso lCompareLogic.Compare(aNewParameterProfile.Translations, aOldParameterProfile.Translations).Differences.Any() Then
+                    If PPQuery.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadOnlyItem AndAlso lCompareLogic.Compare(aNewParameterProfile.Translations, aOldParameterProfile.Translations).Differences.Any() Then
                         MultiLanguage.UpdateTranslations(aNewParameterProfile)
                         Exit Sub
                     Else

@@ -5,19 +5,19 @@ Namespace Plate
 ''' </summary>
 Public Interface IPlateCustomFunctions
 
-    Sub TryExecutePlateSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateShortDesc As String, ByVal lSampleEntitiesForCustomization As List(Of Model.ISample), ByVal lCustomFunctionName As String)
+    Sub TryExecutePlateSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateShortDesc As String, ByVal lSampleEntitiesForCustomization As List(Of Global.RnD.Model.ISample), ByVal lCustomFunctionName As String)
 
-    Function TryExecuteValidatedSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateId As Decimal, ByVal aWell As Model.IPlateTypeWell, ByVal lSampleEntitiesForCustomization As List(Of Model.ISample), ByVal lCustomFunctionName As String) As Model.ISampleToPlateValidationResult
+    Function TryExecuteValidatedSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateId As Decimal, ByVal aWell As Global.RnD.Model.IPlateTypeWell, ByVal lSampleEntitiesForCustomization As List(Of Global.RnD.Model.ISample), ByVal lCustomFunctionName As String) As Global.RnD.Model.ISampleToPlateValidationResult
 
     ''' <summary>
     ''' This overload takes one Decimal in place of the sample list and has no function name
     ''' parameter.
     ''' </summary>
-    Sub TryExecutePlateSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateId As Decimal, ByVal lWell As Model.IPlateTypeWell, ByVal lSampleEntitiesForCustomization As Decimal)
+    Sub TryExecutePlateSampleAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleAssignment, ByVal lPlateId As Decimal, ByVal lWell As Global.RnD.Model.IPlateTypeWell, ByVal lSampleEntitiesForCustomization As Decimal)
 
-    Sub TryExecutePlateRequestAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateRequestAssignment, ByVal lPlateShort As String, ByVal lRequestEntitiesForCustomization As List(Of Model.IRequest), ByVal lCustomFunctionName As String)
+    Sub TryExecutePlateRequestAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateRequestAssignment, ByVal lPlateShort As String, ByVal lRequestEntitiesForCustomization As List(Of Global.RnD.Model.IRequest), ByVal lCustomFunctionName As String)
 
-    Sub TryExecutePlatesToRequestAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlatesToRequestAssignment, ByVal lRequestId As Decimal, ByVal lPlateEntitiesForCustomization As List(Of Model.IPlate), ByVal lCustomFunctionName As String)
+    Sub TryExecutePlatesToRequestAssignmentCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlatesToRequestAssignment, ByVal lRequestId As Decimal, ByVal lPlateEntitiesForCustomization As List(Of Global.RnD.Model.IPlate), ByVal lCustomFunctionName As String)
 
     ''' <summary>
     ''' There are two lookups by object type: one gives the general custom function name and the
@@ -27,13 +27,13 @@ Public Interface IPlateCustomFunctions
 
     Function GetAssignCustomFunctionNameByObjectType(ByVal aObjectType As RnD.Common.Enums.ObjectType) As String
 
-    Function ExecuteGetPlateForMethodCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForMethods, ByVal lMethodEntitiesForCustomization As List(Of Model.IMethod)) As CustomFunctionTypes.PlatesAndPlateTypes
+    Function ExecuteGetPlateForMethodCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForMethods, ByVal lMethodEntitiesForCustomization As List(Of Global.RnD.Model.IMethod)) As CustomFunctionTypes.PlatesAndPlateTypes
 
-    Function ExecuteGetPlateCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForSamples, ByVal aCustomFunctionName As String, ByVal lSampleEntitiesForCustomization As List(Of Model.ISample)) As CustomFunctionTypes.PlatesAndPlateTypes
+    Function ExecuteGetPlateCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForSamples, ByVal aCustomFunctionName As String, ByVal lSampleEntitiesForCustomization As List(Of Global.RnD.Model.ISample)) As CustomFunctionTypes.PlatesAndPlateTypes
 
-    Function ExecuteGetPlateCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForRequests, ByVal aCustomFunctionName As String, ByVal lRequestEntitiesForCustomization As List(Of Model.IRequest)) As CustomFunctionTypes.PlatesAndPlateTypes
+    Function ExecuteGetPlateCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetPlateForRequests, ByVal aCustomFunctionName As String, ByVal lRequestEntitiesForCustomization As List(Of Global.RnD.Model.IRequest)) As CustomFunctionTypes.PlatesAndPlateTypes
 
-    Function ExecuteGetRequestCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetRequestsForPlate, ByVal aCustomFunctionName As String, ByVal lPlateEntitiesForCustomization As List(Of Model.IPlate)) As CustomFunctionTypes.RequestsAndRequestTypes
+    Function ExecuteGetRequestCustomFunction(ByVal aCustomFunction As CustomFunctionTypes.IGetRequestsForPlate, ByVal aCustomFunctionName As String, ByVal lPlateEntitiesForCustomization As List(Of Global.RnD.Model.IPlate)) As CustomFunctionTypes.RequestsAndRequestTypes
 
     ''' <summary>
     ''' The well position is passed as a Decimal row and column number, the same type as the plate
@@ -77,7 +77,7 @@ Public Interface IPlateCustomFunctions
                                                             ByVal aCustomFunctionName As String, ByVal aPlateID As Decimal, ByVal aPlateType As Decimal, ByVal aPlateTypeVersion As Decimal, ByVal aRowNr As Decimal, ByVal aColNr As Decimal, ByVal aIsManualAssign As Boolean) As Integer
     Function TryGetRemoveSampleCustomFunction(ByVal aCustomFunctionName As String) As CustomFunctionTypes.IPlateSampleRemoval
 
-    Sub TryExecutePlateSampleRemoveCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleRemoval, ByVal lPlate As Model.EF.RndvPl, ByVal lSampleId As Decimal, ByVal lCustomFunctionName As String)
+    Sub TryExecutePlateSampleRemoveCustomFunction(ByVal lCustomFunction As CustomFunctionTypes.IPlateSampleRemoval, ByVal lPlate As Global.RnD.Model.EF.RndvPl, ByVal lSampleId As Decimal, ByVal lCustomFunctionName As String)
 
 End Interface
 End Namespace

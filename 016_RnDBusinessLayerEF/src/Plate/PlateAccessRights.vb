@@ -51,7 +51,7 @@ Namespace Plate
             ' A missing plate aborts with a BusinessException before SetAccessRights runs, so
             ' rights are never applied to a plate that does not exist.
             If (plate Is Nothing) Then
-                Throw New Common.Exceptions.BusinessException(GetTranslatedException("PlateAccessRights"))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("PlateAccessRights"))
             End If
             SetAccessRights(aNewAccessRightDtos, aOldAccessRightDtos, plate)
 

@@ -347,7 +347,7 @@ Partial Public Class PlateAssignProcedures
     Private Function GetSampleEntitiesForCustomization(ByVal aSampleIdSets As System.Collections.Generic.List(Of RnD.BusinessLayer.Interfaces.Model.SampleKeys)) As List(Of RnD.Model.ISample)
         Dim lSamples As New List(Of RnD.Model.ISample)
         For Each lKeys As RnD.BusinessLayer.Interfaces.Model.SampleKeys In aSampleIdSets
-            Dim lSample As RnD.Model.EF.SampleSequenceRecord = Sample.GetSample(lKeys.SampleId.Value)
+            Dim lSample As SampleSequenceRecord = Sample.GetSample(lKeys.SampleId.Value)
             Dim lSampleHeaderDTO As New RnD.BusinessLayer.Interfaces.Model.SampleHeaderDTO
             Call RnD.BusinessLayer.EF.Common.CustomMapper.Map(lSample, lSampleHeaderDTO)
             Dim lCustomizationObject As RnD.Model.ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lSampleHeaderDTO)
@@ -376,7 +376,7 @@ Partial Public Class PlateAssignProcedures
     Private Function GetRequestEntitiesForCustomization(ByVal aRequestIdSets As System.Collections.Generic.List(Of RnD.BusinessLayer.Interfaces.Model.RequestKeys)) As List(Of RnD.Model.IRequest)
         Dim lRequests As New List(Of RnD.Model.IRequest)
         For Each lKeys As RnD.BusinessLayer.Interfaces.Model.RequestKeys In aRequestIdSets
-            Dim lRequest As RnD.Model.EF.RequestRecord = GetRequest(lKeys.RequestId.Value)
+            Dim lRequest As RequestRecord = GetRequest(lKeys.RequestId.Value)
             Dim lRequestHeaderDTO As New RnD.BusinessLayer.Interfaces.Model.RequestHeaderDTO
             Call RnD.BusinessLayer.EF.Common.CustomMapper.Map(lRequest, lRequestHeaderDTO)
             Dim lCustomizationObject As RnD.Model.ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lRequestHeaderDTO)
@@ -408,7 +408,7 @@ Partial Public Class PlateAssignProcedures
     Private Function GetRequestIds(ByVal lRequestIds As System.Collections.Generic.List(Of Decimal)) As System.Collections.Generic.List(Of RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO)
         Dim lRequests As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO)
         For Each lRequestId As Decimal In lRequestIds
-            Dim lRequest As RnD.Model.EF.RequestRecord = GetRequest(lRequestId)
+            Dim lRequest As RequestRecord = GetRequest(lRequestId)
             Dim lRequestDTO As New RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO
             RnD.BusinessLayer.EF.Common.CustomMapper.Map(lRequest, lRequestDTO)
             lRequests.Add(lRequestDTO)
@@ -443,11 +443,11 @@ Partial Public Class PlateAssignProcedures
     Private Function GetRequestTypeIds(ByVal lRequestTypes As List(Of RnD.CustomFunctionTypes.RequestsAndRequestTypes.RequestType)) As List(Of RnD.BusinessLayer.Interfaces.Model.RequestTypeForPlateDTO)
         Dim lResult As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestTypeForPlateDTO)
         For Each lRequestsAndRequestType As RnD.CustomFunctionTypes.RequestsAndRequestTypes.RequestType In lRequestTypes
-            Dim lRequestType As RnD.Model.EF.RequestTemplateRecord = GetRequestType(lRequestsAndRequestType.RequestType, lRequestsAndRequestType.RequestTypeVersion)
+            Dim lRequestType As RequestTemplateRecord = GetRequestType(lRequestsAndRequestType.RequestType, lRequestsAndRequestType.RequestTypeVersion)
             Dim lRequestIds As List(Of Decimal) = lRequestsAndRequestType.RequestIds
             Dim lRequests As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO)
             For Each lRequestId As Decimal In lRequestIds
-                Dim lRequest As RnD.Model.EF.RequestRecord = GetRequest(lRequestId)
+                Dim lRequest As RequestRecord = GetRequest(lRequestId)
                 Dim lRequestDTO As New RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO
                 RnD.BusinessLayer.EF.Common.CustomMapper.Map(lRequest, lRequestDTO)
                 lRequests.Add(lRequestDTO)
@@ -463,8 +463,8 @@ Partial Public Class PlateAssignProcedures
     ''' Raises RequestNotExists instead of returning Nothing, so callers can use the record without
     ''' a null check.
     ''' </summary>
-    Private Function GetRequest(ByVal aRequestId As Decimal) As RnD.Model.EF.RequestRecord
-        Dim lResult As RnD.Model.EF.RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
+    Private Function GetRequest(ByVal aRequestId As Decimal) As RequestRecord
+        Dim lResult As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
         If lResult Is Nothing Then
             Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("RequestNotExists"))
         End If
@@ -474,8 +474,8 @@ Partial Public Class PlateAssignProcedures
     ''' The lookup needs both the request type id and its version. Either one missing from RndvRt
     ''' raises RequestTypeNotFound.
     ''' </summary>
-    Private Function GetRequestType(ByVal aRequestTypeId As Decimal, aRequestTypeVersion As Decimal) As RnD.Model.EF.RequestTemplateRecord
-        Dim lResult As RnD.Model.EF.RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTypeId, aRequestTypeVersion)
+    Private Function GetRequestType(ByVal aRequestTypeId As Decimal, aRequestTypeVersion As Decimal) As RequestTemplateRecord
+        Dim lResult As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTypeId, aRequestTypeVersion)
         If lResult Is Nothing Then
             Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("RequestTypeNotFound"))
         End If

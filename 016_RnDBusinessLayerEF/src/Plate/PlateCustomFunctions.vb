@@ -37,7 +37,7 @@ Public Class PlateCustomFunctions
     ''' Friend limits construction to this assembly; the session is handed to the base object and
     ''' reused for every timing scope.
     ''' </summary>
-    Friend Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 
@@ -198,7 +198,7 @@ Public Class PlateCustomFunctions
         Return lList
     End Function
 
-    Public Function ExecuteGetPlateCustomFunction(aCustomFunction As IGetPlateForSamples, aCustomFunctionName As String, lSampleEntitiesForCustomization As List(Of Model.ISample)) As PlatesAndPlateTypes Implements IPlateCustomFunctions.ExecuteGetPlateCustomFunction
+    Public Function ExecuteGetPlateCustomFunction(aCustomFunction As IGetPlateForSamples, aCustomFunctionName As String, lSampleEntitiesForCustomization As List(Of Global.RnD.Model.ISample)) As PlatesAndPlateTypes Implements IPlateCustomFunctions.ExecuteGetPlateCustomFunction
         Dim lList As PlatesAndPlateTypes = New PlatesAndPlateTypes()
         Try
             Using New CustomCodeStopwatchScope(Session, aCustomFunction)
@@ -212,7 +212,7 @@ Public Class PlateCustomFunctions
         Return lList
     End Function
 
-    Public Function ExecuteGetPlateCustomFunction(aCustomFunction As IGetPlateForRequests, aCustomFunctionName As String, lSampleEntitiesForCustomization As List(Of Model.IRequest)) As PlatesAndPlateTypes Implements IPlateCustomFunctions.ExecuteGetPlateCustomFunction
+    Public Function ExecuteGetPlateCustomFunction(aCustomFunction As IGetPlateForRequests, aCustomFunctionName As String, lSampleEntitiesForCustomization As List(Of Global.RnD.Model.IRequest)) As PlatesAndPlateTypes Implements IPlateCustomFunctions.ExecuteGetPlateCustomFunction
         Dim lList As PlatesAndPlateTypes = New PlatesAndPlateTypes()
         Try
             Using New CustomCodeStopwatchScope(Session, aCustomFunction)
@@ -371,7 +371,7 @@ Public Class PlateCustomFunctions
     ''' lPlate must not be Nothing, because its PL_VALUE is read before the script runs. That read
     ''' sits inside the Try, so a missing plate is reported as a failed script invocation.
     ''' </summary>
-    Public Sub TryExecutePlateSampleRemoveCustomFunction(lCustomFunction As IPlateSampleRemoval, lPlate As Model.EF.RndvPl, lSampleId As Decimal, lCustomFunctionName As String) Implements IPlateCustomFunctions.TryExecutePlateSampleRemoveCustomFunction
+    Public Sub TryExecutePlateSampleRemoveCustomFunction(lCustomFunction As IPlateSampleRemoval, lPlate As Global.RnD.Model.EF.RndvPl, lSampleId As Decimal, lCustomFunctionName As String) Implements IPlateCustomFunctions.TryExecutePlateSampleRemoveCustomFunction
         Try
             Using New CustomCodeStopwatchScope(Session, lCustomFunction)
                 lCustomFunction.RemoveSampleFromPlate(lPlate.PL_VALUE, lSampleId)

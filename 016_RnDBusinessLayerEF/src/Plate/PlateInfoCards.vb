@@ -654,7 +654,7 @@ Namespace Plate
 
             ' The caller of a newly added card gets modify rights and the default access rights
             ' list, not rights read from storage.
-            lResultDTO.AccessRight = AccessRight.Modify
+            lResultDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
 
             lResultDTO.AccessRights = AccessRights.GetDefaultAccessRights()
             Return lResultDTO

@@ -58,21 +58,21 @@ Namespace PlateType
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
 
             Return New AttributeAuditDetails With {
-                .What = Common.Enums.What.PlateTypeAttributeValueEdited.GetDescription()}
+                .What = Global.RnD.Common.Enums.What.PlateTypeAttributeValueEdited.GetDescription()}
 
         End Function
 
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
 
             Return New AttributeAuditDetails With {
-                .What = Common.Enums.What.PlateTypeUsingAttribute.GetDescription()}
+                .What = Global.RnD.Common.Enums.What.PlateTypeUsingAttribute.GetDescription()}
 
         End Function
 
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
 
             Return New AttributeAuditDetails With {
-                .What = Common.Enums.What.PlateTypeAttDeleted.GetDescription()}
+                .What = Global.RnD.Common.Enums.What.PlateTypeAttDeleted.GetDescription()}
 
         End Function
 

@@ -12,7 +12,7 @@ Namespace PlateType
         Inherits SessionObject
         Implements IWellTypes
 
-        Public Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Public Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 

@@ -18,10 +18,10 @@ Namespace Protocol
         ''' AUSEQ.
         ''' </summary>
         Friend Function GetHeaders(ByVal aProtocolId As Decimal?, ByVal aProtocolVersion As Decimal?) As IQueryable(Of AttributeDTO) Implements IProtocolAttributes.GetHeaders
-            Dim lProtocol As Model.EF.RndvPt = Session.Context.RndvPt.FindFast(Session.Context, aProtocolId, aProtocolVersion)
+            Dim lProtocol As Global.RnD.Model.EF.RndvPt = Session.Context.RndvPt.FindFast(Session.Context, aProtocolId, aProtocolVersion)
             Dim LAttributesDTOList As New List(Of AttributeDTO)
             For Each lProtAttrib As RndvPtAu In lProtocol.RndvPtAu
-                Dim lAttrib As Model.EF.RndvAu = New NavigableRndvPtAu(Session, lProtAttrib, True).RndvAu
+                Dim lAttrib As Global.RnD.Model.EF.RndvAu = New NavigableRndvPtAu(Session, lProtAttrib, True).RndvAu
                 ' One broken link fails the whole call, so no partial list is returned.
                 If lAttrib Is Nothing Then Throw New Exceptions.InconsistencyException(String.Format(GetTranslatedException("AttributeNotFound")))
                 Dim lNewAttribute As New AttributeDTO

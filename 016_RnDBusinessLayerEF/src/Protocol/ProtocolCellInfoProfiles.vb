@@ -157,7 +157,7 @@ Namespace Protocol
         Private Function GetProtocol(ByVal aProtocolId As Decimal?, ByVal aProtocolVersion As Decimal?) As RndvPt
             Dim lEntity = Session.Context.RndvPt.FindFast(Session.Context, aProtocolId, aProtocolVersion)
             If lEntity Is Nothing Then
-                Throw New Exceptions.BusinessException(String.Format(GetTranslatedException("ProtocolNotFound")))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("ProtocolNotFound")))
             End If
             Return lEntity
         End Function

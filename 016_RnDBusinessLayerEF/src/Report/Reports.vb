@@ -9,7 +9,7 @@ Public Class Reports
     Implements Global.RnD.BusinessLayer.Interfaces.Report.IReports
 
 #Region "Constructor"
-    Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 #End Region

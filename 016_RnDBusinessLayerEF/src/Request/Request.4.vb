@@ -45,16 +45,16 @@ Partial Friend Class Request
             lMaxSeq = lRndvRqQuery.Max() + 1
         End If
 
-        Dim lRqEntity As Model.EF.RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, lRequestDTO.ID)
+        Dim lRqEntity As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, lRequestDTO.ID)
         Dim lContextKeys = ContextKeys.GetContextDetails(lRqEntity)
 
         For Each lAssignedRequestTemplateDTO As AssignedRequestTemplateDTO In aRequestTemplates
-            Dim lRTData As Model.EF.RequestTemplateRecord = GetValidatedRequestTemplate(lAssignedRequestTemplateDTO.ID, lAssignedRequestTemplateDTO.Version)
+            Dim lRTData As RequestTemplateRecord = GetValidatedRequestTemplate(lAssignedRequestTemplateDTO.ID, lAssignedRequestTemplateDTO.Version)
 
             ' A Count of zero or less creates nothing for that template.
             For lCount As Integer = 1 To lAssignedRequestTemplateDTO.Count
                 Dim lChildInitializerStub As New InitializerStub()
-                lChildInitializerStub.RequestId = SequenceGenerator.GetSequence(Of Model.EF.RequestRecord)()
+                lChildInitializerStub.RequestId = SequenceGenerator.GetSequence(Of RequestRecord)()
                 lChildInitializerStub.Template = lAssignedRequestTemplateDTO.ID
                 lChildInitializerStub.TemplateVersion = lRTData.VERSION
                 lChildInitializerStub.ShortDescription = aChildRequestShortDescription
@@ -120,14 +120,14 @@ Partial Friend Class Request
         'Reason: Ticket 17059
         'If certain samples have been removed from a request in the current context, then query of rnd_v_rq_sc will return additional sample SC
         'of those removed samples. Thus to avoid it a nested query is done
-        Dim lRqSc = (From lRndvRqSc As Model.EF.RndvRqSc In Session.Context.RndvRqSc
+        Dim lRqSc = (From lRndvRqSc As Global.RnD.Model.EF.RndvRqSc In Session.Context.RndvRqSc
                          Where lRndvRqSc.RQ = aRequestId.Value)
         Dim lSamples As List(Of Decimal) = lRqSc.Select(Function(x) x.SC).ToList()
 
 
         ' Links added in the context but not yet saved are only found through the change tracker,
         ' not through the database query.
-        Dim lRqScInContext = From lRqSc1 In Session.Context.ChangeTracker.Entries(Of Model.EF.RndvRqSc)()
+        Dim lRqScInContext = From lRqSc1 In Session.Context.ChangeTracker.Entries(Of Global.RnD.Model.EF.RndvRqSc)()
                             Where IsSameRndvRqSc(lRqSc1, aRequestId)
                              Select lRqSc1.Entity.SC
 

@@ -85,7 +85,7 @@ Namespace Request
       Dim sampleResults As New List(Of SampleFullDTO)
 
       Try
-        Task.WaitAll(aTaskList.ToArray, timeout)
+        Global.System.Threading.Tasks.Task.WaitAll(aTaskList.ToArray, timeout)
 
         ' Sessions are saved in ascending Sequence order. The results below still follow the task
         ' list order, not this order.

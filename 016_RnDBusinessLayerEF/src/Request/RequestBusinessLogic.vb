@@ -133,7 +133,7 @@ Namespace Request
             Try
                 ' WaitAll throws an AggregateException when any task fails. Results are gathered
                 ' only after every task has succeeded.
-                Task.WaitAll(lTasks.ToArray(), lResults)
+                Global.System.Threading.Tasks.Task.WaitAll(lTasks.ToArray(), lResults)
                 lResult.AddRange(lTasks.Select(Function(lTask) lTask.Result))
 
             Catch lException As Exception

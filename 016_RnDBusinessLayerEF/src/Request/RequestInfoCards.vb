@@ -204,7 +204,7 @@ Namespace Request
       Dim lInfoCard As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
       ' Protected cards reject field changes before anything is read or written.
       If lInfoCard.IS_PROTECTED = ThreeState.Custom Then
-        Throw New Exceptions.BusinessException(GetTranslatedException("InfoCardProtected"))
+        Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoCardProtected"))
       End If
 
       Dim lChanged As Boolean = False
@@ -619,7 +619,7 @@ Namespace Request
       ' Only description, title, window size, flags, class, history flag and image are updated.
       ' Keys, lifecycle and status stay as stored.
       If lRndvRqIc Is Nothing Then
-        Throw New Exceptions.BusinessException(Exceptions.BusinessError.OBJECT_NOT_FOUND)
+        Throw New Global.RnD.Common.Exceptions.BusinessException(Exceptions.BusinessError.OBJECT_NOT_FOUND)
       End If
 
       lRndvRqIc.DESCRIPTION = aStubToUpdate.Description
@@ -686,14 +686,14 @@ Namespace Request
       CustomMapper.Map(lRndvRqIc, lInfoCardDto)
       ' The returned DTO reports Modify and default access rights. They are not read back from the
       ' store.
-      lInfoCardDto.AccessRight = AccessRight.Modify
+      lInfoCardDto.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
       lInfoCardDto.AccessRights = AccessRights.GetDefaultAccessRights()
 
       Return lInfoCardDto
     End Function
 
     Protected Overrides Function GetEntity(aStubToGet As Stubs.InfoCardStub) As InfoCardFullDTO
-      Throw New Exceptions.BusinessException(GetTranslatedException("InfoCardsFailed"))
+      Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoCardsFailed"))
     End Function
 
     Protected Overrides Function GetExistingNodeNumbersFromDb(
@@ -726,7 +726,7 @@ Namespace Request
       Dim lId As Decimal = aInfoCardStub.ParentId
       Dim lRndvRqIc As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, lId, aInfoCardStub.ID, aInfoCardStub.NodeNumber)
       If lRndvRqIc Is Nothing Then
-        Throw New Exceptions.BusinessException(GetTranslatedException("NoInfoCard"))
+        Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("NoInfoCard"))
       End If
 
       ' The event records RQ, IC and ICNODE of the card. A missing card raises NoInfoCard.
@@ -776,7 +776,7 @@ Namespace Request
       ' template version. A single unconfigured profile fails the whole call with an exception,
       ' not an entry in aErrors.
       If lRequest.ALLOW_ANY_IP <> NullableBool.Yes AndAlso Not areConfigured(lRequest.RT, lRequest.RT_VERSION, aInfoProfiles) Then
-        Throw New Exceptions.BusinessException(GetTranslatedException("InfoProfileNotConfigured"))
+        Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoProfileNotConfigured"))
       End If
 
       Dim lAvailableAndConfiguredInfoProfiles As List(Of RndvIp) = GetInfoProfiles(aInfoProfiles)

@@ -23,7 +23,7 @@ Namespace Request
 
 #Region " Constructor(s) "
 
-        Friend Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection), ByVal aRequestId As Decimal, ByVal aRequestTemplate As BusinessLayer.Interfaces.IRequestTemplateInformation)
+        Friend Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRequestId As Decimal, ByVal aRequestTemplate As BusinessLayer.Interfaces.IRequestTemplateInformation)
             MyBase.New(aSession)
             ' For a Decimal, Nothing means 0, so a request id of 0 is rejected here.
             If aRequestId = Nothing Then Throw New ArgumentNullException()
@@ -48,7 +48,7 @@ Namespace Request
                                          ByVal aRequestTemplateParameterGroups As ICollection(Of ParameterGroupStub),
                                          ByVal aSequenceNumber As Decimal,
                                          ByVal aShortDescription As String,
-                                         ByVal aParentRequestTemplate As Model.EF.RequestTemplateRecord,
+                                         ByVal aParentRequestTemplate As RequestTemplateRecord,
                                          Optional ByVal aContext As List(Of ContextKeyDTO) = Nothing) As SampleFullDTO
             ' Created up front but only used when the request template has parameter groups.
             Dim lSampleParameterGroups As New Sample.SampleParameterGroups(Me.Session)
@@ -172,7 +172,7 @@ Namespace Request
         End Function
 
         Private Function InheritPpAus(ByVal aSampleCode As Decimal, ByVal aParameterGroup As ParameterGroupStub,
-                                      ByVal aParameterProfile As Model.EF.RndvPp) As IEnumerable(Of RndvScPgAu)
+                                      ByVal aParameterProfile As Global.RnD.Model.EF.RndvPp) As IEnumerable(Of RndvScPgAu)
             Dim lAttributeList As New List(Of RndvScPgAu)
             Dim lNavigableRndvPp As New NavigableRndvPp(Session, aParameterProfile, False)
             For Each lRndvPpAu In lNavigableRndvPp.RndvPpAu
@@ -207,7 +207,7 @@ Namespace Request
         End Function
 
         Private Function InheritRtPpAus(ByVal aSampleCode As Decimal, ByVal aParameterGroup As ParameterGroupStub,
-                                        ByVal aParameterProfile As Model.EF.RndvPp) As IEnumerable(Of RndvScPgAu)
+                                        ByVal aParameterProfile As Global.RnD.Model.EF.RndvPp) As IEnumerable(Of RndvScPgAu)
             Dim lAttributeList As New List(Of RndvScPgAu)
             Dim lNavigableRndvPp As New NavigableRndvPp(Session, aParameterProfile, False)
             ' Only attributes set on the request template's profile links are gathered here. The

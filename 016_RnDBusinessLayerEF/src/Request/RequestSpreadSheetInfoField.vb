@@ -16,12 +16,12 @@ Namespace Request
     ''' RQ, IC, ICNODE, II and IINODE, and each cell repeats these keys.
     ''' </summary>
     Public Class RequestSpreadSheetInfoField
-        Inherits OperationalSpreadSheetBase(Of RndvRqIi, Model.EF.RndvRqIiSpreadSheet, Model.EF.RndvRqIiSpreadSheetCell)
+        Inherits OperationalSpreadSheetBase(Of RndvRqIi, Global.RnD.Model.EF.RndvRqIiSpreadSheet, Global.RnD.Model.EF.RndvRqIiSpreadSheetCell)
         Implements IRequestSpreadSheetInfoField
 
         Private mInfoFieldSpreadSheet As InfoFieldSpreadSheet
 
-        Public Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
         Private ReadOnly Property InfoFieldSpreadSheet() As InfoFieldSpreadSheet
@@ -33,23 +33,23 @@ Namespace Request
             End Get
         End Property
 
-        Private Shared ReadOnly mSelector As Expression(Of Func(Of Model.EF.RndvSpreadSheetOpWs, IEnumerable(Of ICollection(Of Model.EF.RndvRqIiSpreadSheetCell))))
+        Private Shared ReadOnly mSelector As Expression(Of Func(Of Global.RnD.Model.EF.RndvSpreadSheetOpWs, IEnumerable(Of ICollection(Of Global.RnD.Model.EF.RndvRqIiSpreadSheetCell))))
         Shared Sub New()
 
             ' Built once in the shared constructor and shared by all instances. It yields one cell
             ' collection per row of a worksheet.
             mSelector = Function(x) x.RndvSpreadSheetRow.Select(Of ICollection(Of Model.EF.RndvRqIiSpreadSheetCell))(Function(y) y.RndvRqIiSpreadSheetCell)
         End Sub
-        Protected Overrides Function GetSelector() As Expression(Of Func(Of Model.EF.RndvSpreadSheetOpWs, IEnumerable(Of ICollection(Of Model.EF.RndvRqIiSpreadSheetCell))))
+        Protected Overrides Function GetSelector() As Expression(Of Func(Of Global.RnD.Model.EF.RndvSpreadSheetOpWs, IEnumerable(Of ICollection(Of Global.RnD.Model.EF.RndvRqIiSpreadSheetCell))))
             Return mSelector
         End Function
-        Protected Overrides Function GetCellName(ByVal aCell As Model.EF.RndvRqIiSpreadSheetCell) As String
+        Protected Overrides Function GetCellName(ByVal aCell As Global.RnD.Model.EF.RndvRqIiSpreadSheetCell) As String
             ' The database query matches on RQ, IC, II, IINODE and the cell's SS_ID. ICNODE is
             ' only used in the second lookup, for the field itself.
             Dim lSpreadSheetInfoField = Session.Context.RndvRqIiSpreadSheet.FirstOrDefault(Function(x) x.RQ = aCell.RQ AndAlso x.IC = aCell.IC AndAlso
                                                                                                 x.II = aCell.II AndAlso x.IINODE = aCell.IINODE AndAlso
                                                                                                 x.ID = aCell.SS_ID)
-            Dim lInfoField As Model.EF.RndvRqIi = Nothing
+            Dim lInfoField As Global.RnD.Model.EF.RndvRqIi = Nothing
 
             If lSpreadSheetInfoField IsNot Nothing Then
                 lInfoField = Session.Context.RndvRqIi.FirstOrDefault(Function(x) x.RQ = lSpreadSheetInfoField.RQ AndAlso
@@ -88,7 +88,7 @@ Namespace Request
                 ' The DTO is changed in place, so the caller's ID is Nothing afterwards whatever
                 ' it held before.
                 aSpreadSheet.ID = Nothing
-                Dim lSpreadSheet As New Model.EF.RndvRqIiSpreadSheet With {.RQ = aParent.RQ, .IC = aParent.IC, .ICNODE = aParent.ICNODE, .II = aParent.II, .IINODE = aParent.IINODE}
+                Dim lSpreadSheet As New Global.RnD.Model.EF.RndvRqIiSpreadSheet With {.RQ = aParent.RQ, .IC = aParent.IC, .ICNODE = aParent.ICNODE, .II = aParent.II, .IINODE = aParent.IINODE}
                 AddOrUpdateInternal(aSpreadSheet, lSpreadSheet, Nothing)
             End If
 
@@ -97,7 +97,7 @@ Namespace Request
             If aSpreadSheet IsNot Nothing Then
                 ' A missing spreadsheet ID becomes 0. Each parent key uses .Value, so a field DTO
                 ' without any of the five keys throws InvalidOperationException.
-                Dim lSpreadSheet As Model.EF.RndvRqIiSpreadSheet = New Model.EF.RndvRqIiSpreadSheet() With
+                Dim lSpreadSheet As Global.RnD.Model.EF.RndvRqIiSpreadSheet = New Global.RnD.Model.EF.RndvRqIiSpreadSheet() With
                                                        {.ID = aSpreadSheet.ID.GetValueOrDefault(),
                                                         .RQ = aParent.ParentId.Value,
                                                         .IC = aParent.InfoCard.Value,
@@ -113,7 +113,7 @@ Namespace Request
         ''' <summary>
         ''' All five key parts are copied so the cell points to the same field as its spreadsheet.
         ''' </summary>
-        Friend Overrides Sub SetParentLinkKeys(ByVal lRowCell As Model.EF.RndvRqIiSpreadSheetCell, ByVal aParentLink As RndvRqIiSpreadSheet)
+        Friend Overrides Sub SetParentLinkKeys(ByVal lRowCell As Global.RnD.Model.EF.RndvRqIiSpreadSheetCell, ByVal aParentLink As RndvRqIiSpreadSheet)
             lRowCell.RQ = aParentLink.RQ
             lRowCell.IC = aParentLink.IC
             lRowCell.ICNODE = aParentLink.ICNODE
@@ -148,7 +148,7 @@ Namespace Request
 
         End Sub
 
-        Friend Overrides Sub AddWorkSheetCell(ByVal aRowCell As Model.EF.RndvRqIiSpreadSheetCell, aWsRow As RndvSpreadSheetOpRow, Optional aLogHistory As Boolean = True)
+        Friend Overrides Sub AddWorkSheetCell(ByVal aRowCell As Global.RnD.Model.EF.RndvRqIiSpreadSheetCell, aWsRow As RndvSpreadSheetOpRow, Optional aLogHistory As Boolean = True)
             ' With history logging, the object returned by AddHistory is the one stored, not the
             ' cell passed in.
             aRowCell = If(aLogHistory, AddHistory(aRowCell), aRowCell)
@@ -161,12 +161,12 @@ Namespace Request
             End If
 
         End Sub
-        Friend Overrides Function GetSpreadSheetCells(ByVal aParent As RndvSpreadSheetOpRow) As List(Of Model.EF.RndvRqIiSpreadSheetCell)
+        Friend Overrides Function GetSpreadSheetCells(ByVal aParent As RndvSpreadSheetOpRow) As List(Of Global.RnD.Model.EF.RndvRqIiSpreadSheetCell)
 
             Return aParent.RndvRqIiSpreadSheetCell.ToList()
 
         End Function
-        Friend Overrides Sub RemoveWorkSheetRowOrCells(ByVal aWsRow As Model.EF.RndvSpreadSheetOpRow, ByVal aWsCells As List(Of SheetCellValidationPair(Of RndvRqIiSpreadSheetCell, RndvSpreadSheetOpCellValidation)), ByVal aShouldDeleteRow As Boolean)
+        Friend Overrides Sub RemoveWorkSheetRowOrCells(ByVal aWsRow As Global.RnD.Model.EF.RndvSpreadSheetOpRow, ByVal aWsCells As List(Of SheetCellValidationPair(Of RndvRqIiSpreadSheetCell, RndvSpreadSheetOpCellValidation)), ByVal aShouldDeleteRow As Boolean)
             If aShouldDeleteRow Then
                 ' The whole row is dropped only if it has no custom height and the removal would
                 ' leave no tracked cells in it. Only tracked cells are counted. For example, with

@@ -10,7 +10,7 @@ Namespace RequestTemplate
 
 #Region "Constructors"
 
-        Friend Sub New(aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -41,7 +41,7 @@ Namespace RequestTemplate
             ' thrown and no access rights are changed.
             Dim lRt = Session.Context.RndvRt.FindFast(Session.Context, aRtId, aRtVersion)
             If lRt Is Nothing Then
-                Throw New Exceptions.BusinessException(GetTranslatedException("RequestTemplateAccessRights"))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("RequestTemplateAccessRights"))
             End If
             SetAccessRights(aNewAccessRights, aOldAccessRights, lRt)
         End Sub

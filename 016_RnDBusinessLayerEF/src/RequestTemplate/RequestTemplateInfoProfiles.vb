@@ -35,7 +35,7 @@ Public Class RequestTemplateInfoProfiles
 
 #Region "Constructors"
 
-  Friend Sub New(ByVal aSession As ISession(Of Model.EF.RnDConnection))
+  Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
     MyBase.New(aSession)
   End Sub
 
@@ -49,7 +49,7 @@ Public Class RequestTemplateInfoProfiles
 
   Friend Function GetFullRelations(ByVal aRequestTemplateId As Decimal?, ByVal aRequestTemplateVersion As Decimal?) As IQueryable(Of RequestTemplateInfoProfileFullDTO) Implements IRequestTemplateInfoProfiles.GetFullRelations
 
-    Dim fRequestTemplate As RnD.Model.EF.RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
+    Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
     Dim infoProfiles As New List(Of RequestTemplateInfoProfileFullDTO)
 
     For Each context In fRequestTemplate.RndvRtIp
@@ -99,7 +99,7 @@ Public Class RequestTemplateInfoProfiles
 
   Friend Function GetHeaderRelations(ByVal aRequestTemplateId As Decimal?, ByVal aRequestTemplateVersion As Decimal?) As IQueryable(Of RequestTemplateInfoProfileHeaderDTO) Implements IRequestTemplateInfoProfiles.GetHeaderRelations
 
-    Dim fRequestTemplate As RnD.Model.EF.RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
+    Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
     Dim infoProfiles As New List(Of RequestTemplateInfoProfileHeaderDTO)
 
     For Each context In fRequestTemplate.RndvRtIp
@@ -363,7 +363,7 @@ Public Class RequestTemplateInfoProfiles
   ''' </summary>
   Private Function GetInfoProfiles(ByVal aRequestTemplateId As Decimal?, ByVal aRequesTemplatetVersion As Decimal?) As IQueryable(Of InfoProfileFullDTO)
 
-    Dim fRequestTemplate As RnD.Model.EF.RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequesTemplatetVersion)
+    Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequesTemplatetVersion)
     Dim infoProfiles As New List(Of InfoProfileFullDTO)
 
     For Each context In fRequestTemplate.RndvRtIp
@@ -385,9 +385,9 @@ Public Class RequestTemplateInfoProfiles
   ''' <summary>
   ''' Throws BusinessException when no template matches the id and version.
   ''' </summary>
-  Private Function GetRequestTemplate(ByVal aRequestTemplateId As Decimal?, ByVal aRequestTypeVersion As Decimal?) As RnD.Model.EF.RequestTemplateRecord
+  Private Function GetRequestTemplate(ByVal aRequestTemplateId As Decimal?, ByVal aRequestTypeVersion As Decimal?) As RequestTemplateRecord
 
-    Dim fRndvRt As RnD.Model.EF.RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplateId, aRequestTypeVersion)
+    Dim fRndvRt As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplateId, aRequestTypeVersion)
 
     If fRndvRt Is Nothing Then
       Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("RequestTemplateNotFound"))

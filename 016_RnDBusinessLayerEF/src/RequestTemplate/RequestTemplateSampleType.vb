@@ -12,7 +12,7 @@ Namespace RequestTemplate
 		Inherits SessionObject
 		Implements IRequestTemplateSampleType
 
-		Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+		Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
 			MyBase.New(aSession)
 		End Sub
 
@@ -47,7 +47,7 @@ Namespace RequestTemplate
 			                                                                                        lRequestTemplateSampleType.Sequence)
 
 			'get ST Description
-			Dim lActiveVersion = VersionValidator.GetActiveVersion(Of Model.EF.SampleTypeRecord)(lRequestTemplateSampleType.ST.Value, lRequestTemplateSampleType.ST_Version.Value)
+			Dim lActiveVersion = VersionValidator.GetActiveVersion(Of SampleTypeRecord)(lRequestTemplateSampleType.ST.Value, lRequestTemplateSampleType.ST_Version.Value)
 			' The description comes from the sample type's active version, which can differ from
 			' the ST_Version stored on the entry.
 			Dim lST = Session.Context.RndvSt.FindFast(Session.Context, lRequestTemplateSampleType.ST, lActiveVersion)

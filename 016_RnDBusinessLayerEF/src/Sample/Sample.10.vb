@@ -68,7 +68,7 @@ Namespace Sample
             Session.Context.RndvSc.AddFast(Session.Context, lSample)
 
             CustomMapper.Map(lSample, lResult)
-            lResult.AccessRight = AccessRight.Write
+            lResult.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
 
             'retrieving default access rights from the allowed actions at state model 
             lResult.AccessRights = AccessRights.GetDefaultAccessRights().ToList()

@@ -70,7 +70,7 @@ Namespace Sample
             ' finishes; a faulted task makes it throw an AggregateException.
             Dim lTimeSpanMinFor1ms As TimeSpan = New TimeSpan(0, 0, 0, 0, -1)
             Try
-                Task.WaitAll(lListOfTasks.ToArray(), lTimeSpanMinFor1ms)
+                Global.System.Threading.Tasks.Task.WaitAll(lListOfTasks.ToArray(), lTimeSpanMinFor1ms)
 
                 ' Results follow the order of the tasks, which is the order the sample ids came
                 ' from the query.

@@ -19,7 +19,7 @@ Namespace Sample
             ' A parent is required. Without one, a BusinessException is raised before any rights
             ' are written.
             If aParentEntity Is Nothing Then
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoCardAccessRights"), aParentEntity?.DESCRIPTION))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("InfoCardAccessRights"), aParentEntity?.DESCRIPTION))
             End If
 
             MyBase.SetAccessRights(aNewAccessRightDtos, If(aOldAccessRightDtos, New List(Of RnD.BusinessLayer.Interfaces.Model.AccessRightDTO)()), aParentEntity)

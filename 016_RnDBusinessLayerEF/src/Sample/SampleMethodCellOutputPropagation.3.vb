@@ -73,7 +73,7 @@ Partial Public Class SampleMethodCellOutputPropagation
         Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
     End Sub
 
-    Private Function GetMethodCellOutputStubs(aMethodCell As Stubs.MethodCellStub, aMethodCellDefinition As Model.EF.RndvMtCell) As Stubs.MethodCellOutputStub
+    Private Function GetMethodCellOutputStubs(aMethodCell As Stubs.MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell) As Stubs.MethodCellOutputStub
         Dim lMethodCellOutputStub As Stubs.MethodCellOutputStub
         Dim lResult As New Stubs.MethodCellOutputStub(aMethodCell)
         Dim lMethodOutputCell = Session.Context.RndvScMeCellOutput.FindFast(Session.Context, aMethodCell.SampleId, aMethodCell.ParameterGroup, aMethodCell.ParameterGroupNode, aMethodCell.Parameter, aMethodCell.ParameterNode, aMethodCell.Method, aMethodCell.MethodNode, aMethodCell.Cell)
@@ -98,7 +98,7 @@ Partial Public Class SampleMethodCellOutputPropagation
         Return lMethodCellOutputStub
     End Function
 
-    Private Function GetSpreadSheetCellOutputStubs(aMethodCell As Stubs.MethodCellStub, aMethodCellDefinition As Model.EF.RndvMtCell) As IEnumerable(Of Stubs.MethodCellOutputStub)
+    Private Function GetSpreadSheetCellOutputStubs(aMethodCell As Stubs.MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell) As IEnumerable(Of Stubs.MethodCellOutputStub)
         Dim lSpreadSheetOutputs As SpreadSheetOutputs
         ' Only Result and PA save types have spreadsheet output builders; any other type raises a
         ' BusinessException.
@@ -115,7 +115,7 @@ Partial Public Class SampleMethodCellOutputPropagation
         Return lSpreadSheetOutputs
     End Function
 
-    Private Function GetMethodCellDefinition(aMethodCell As Stubs.MethodCellStub) As Model.EF.RndvMtCell
+    Private Function GetMethodCellDefinition(aMethodCell As Stubs.MethodCellStub) As Global.RnD.Model.EF.RndvMtCell
         ' The sample method's MT_VERSION decides which version of the cell definition applies.
         Dim lMethodExecVersion = (From lMethod In Session.Context.RndvScMe
                         Where lMethod.SC = aMethodCell.SampleId AndAlso _

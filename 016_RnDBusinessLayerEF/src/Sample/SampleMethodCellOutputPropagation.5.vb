@@ -253,7 +253,7 @@ Namespace Sample
 					For Each tDelayUnit In tDelayUnits
 						' The enum's instance value field has no DescriptionAttribute, so only the
 						' static members can match. That keeps GetValue(Nothing) valid.
-						Dim tAttribute As DescriptionAttribute = TryCast(Attribute.GetCustomAttribute(tDelayUnit, GetType(DescriptionAttribute)), DescriptionAttribute)
+						Dim tAttribute As DescriptionAttribute = TryCast(Global.System.Attribute.GetCustomAttribute(tDelayUnit, GetType(DescriptionAttribute)), DescriptionAttribute)
 						If tAttribute IsNot Nothing AndAlso tAttribute.Description = aStringValue Then
 							aMethodStub.DelayUnit = DirectCast(tDelayUnit.GetValue(Nothing), DelayUnit)
 							Exit For

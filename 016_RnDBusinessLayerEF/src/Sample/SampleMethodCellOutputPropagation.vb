@@ -95,7 +95,7 @@ Namespace Sample
             End Get
         End Property
 
-        Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+        Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -104,7 +104,7 @@ Namespace Sample
         ''' cells go through UpdateSpreadSheetOutputs instead. Every key on the stub must be set,
         ''' because Nullable.Value throws on an empty one.
         ''' </summary>
-        Friend Sub InsertMethodCellOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Model.EF.RndvMtCell)
+        Friend Sub InsertMethodCellOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell)
             If Not aMethodCellDefinition.SAVE_TP = SaveType.None AndAlso
                 Not aMethodCellDefinition.CELL_TP = CellType.SpreadSheet Then
                 Dim lMethodCellStub = New MethodCellOutputStub(aMethodCellStub)
@@ -118,7 +118,7 @@ Namespace Sample
         ''' Spreadsheet cells get one output row per output cell, kept in step with the definition:
         ''' new cells are inserted, existing ones updated in place, stale ones removed.
         ''' </summary>
-        Friend Sub UpdateSpreadSheetOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Model.EF.RndvMtCell)
+        Friend Sub UpdateSpreadSheetOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell)
             If Not aMethodCellDefinition.SAVE_TP = SaveType.None And
                 aMethodCellDefinition.CELL_TP = CellType.SpreadSheet Then
                 ' This must run before the query, which reads SpreadSheet.ID and would fail on a
@@ -185,7 +185,7 @@ Namespace Sample
         ''' them read Nullable.Value, so each must be set on the stub.
         ''' </summary>
         Private Sub InsertSpreadSheetCellOutput(aCellStub As MethodCellOutputStub)
-            Dim lOutputCell = New Model.EF.RndvScMeCellSpreadSheetCellOutput
+            Dim lOutputCell = New Global.RnD.Model.EF.RndvScMeCellSpreadSheetCellOutput
             With lOutputCell
                 .SC = aCellStub.SampleId.Value
                 .PG = aCellStub.ParameterGroup.Value
@@ -208,7 +208,7 @@ Namespace Sample
         ''' Changes the given row in place and returns that same row, so inserts and updates share
         ''' one mapping of the output settings.
         ''' </summary>
-        Private Function MapSpreadsheetOutput(aCellStub As MethodCellOutputStub, aSpreadSheetOutputCell As Model.EF.RndvScMeCellSpreadSheetCellOutput) As Model.EF.RndvScMeCellSpreadSheetCellOutput
+        Private Function MapSpreadsheetOutput(aCellStub As MethodCellOutputStub, aSpreadSheetOutputCell As Global.RnD.Model.EF.RndvScMeCellSpreadSheetCellOutput) As Global.RnD.Model.EF.RndvScMeCellSpreadSheetCellOutput
             aSpreadSheetOutputCell.SAVE_TP = aCellStub.SaveType
             aSpreadSheetOutputCell.SAVE_PG = aCellStub.SaveParameterGroup
             aSpreadSheetOutputCell.SAVE_PGNODE = aCellStub.SaveParameterGroupNode
@@ -230,7 +230,7 @@ Namespace Sample
         End Function
 
         Private Sub InsertMethodCellOutput(lMethodCellStub As MethodCellOutputStub)
-            Dim lMethodCellOutput As New Model.EF.RndvScMeCellOutput
+            Dim lMethodCellOutput As New Global.RnD.Model.EF.RndvScMeCellOutput
             lMethodCellOutput.SC = lMethodCellStub.SampleId.Value
             lMethodCellOutput.PG = lMethodCellStub.ParameterGroup.Value
             lMethodCellOutput.PGNODE = lMethodCellStub.ParameterGroupNode.Value

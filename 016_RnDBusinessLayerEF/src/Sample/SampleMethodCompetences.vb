@@ -11,7 +11,7 @@ Namespace Sample
         Inherits BusinessObject
         Implements BusinessLayer.Interfaces.Sample.ISampleMethodCompetences
 
-        Friend Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
 
             MyBase.New(aSession)
 
@@ -61,7 +61,7 @@ Namespace Sample
 
                     Else
 
-                        Dim lListCompetencies As New List(Of Model.EF.RndvUsCm)
+                        Dim lListCompetencies As New List(Of Global.RnD.Model.EF.RndvUsCm)
                         For Each lCm As BusinessLayer.Interfaces.Model.CompetenceHeaderDTO In lListMethodCompetencies
 
                             ' Only the first user row per competence code is kept, so later
@@ -107,7 +107,7 @@ Namespace Sample
 
             ' Loads every training request with its sample links, then matches the sample in
             ' memory.
-            Dim lListTrainingRequests As List(Of Model.EF.RequestRecord) = (From lRq In Session.Context.RndvRq.Include("RndvRqSc") Where lRq.RT_CL = "TR").ToList
+            Dim lListTrainingRequests As List(Of RequestRecord) = (From lRq In Session.Context.RndvRq.Include("RndvRqSc") Where lRq.RT_CL = "TR").ToList
 
             If lListTrainingRequests IsNot Nothing Then
 

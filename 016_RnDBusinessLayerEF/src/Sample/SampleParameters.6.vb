@@ -145,7 +145,7 @@ Partial Public Class SampleParameters
 
         Dim sValidateParameterFnc = CustomFunctionResolver.GetCustomFunction(Of ICustomParameterValueValidation)("ValidateParameter")
 
-        Dim lParameterEntity = TryCast(Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParameterDTO), Model.IParameter)
+        Dim lParameterEntity = TryCast(Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParameterDTO), Global.RnD.Model.IParameter)
         lParameterEntity.DataLayerSyncronizationEnabled = False 'crash in validations inside custom fnc that try to make a save or update
 
         Dim lResult = New ParameterValidationResultDTO

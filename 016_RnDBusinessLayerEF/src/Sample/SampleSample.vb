@@ -5,7 +5,7 @@ Namespace Sample
     Partial Public Class SampleSample
         Inherits Sample
 
-        Friend Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection), ByRef aSampleSubSampleHandler As SampleSubSampleHandler)
+        Friend Sub New(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), ByRef aSampleSubSampleHandler As SampleSubSampleHandler)
 
             MyBase.New(aSession)
 

@@ -166,7 +166,7 @@ Namespace Sample
                 ' is saved.
                 Try
                     ' a new handle for waiting the executing tasks
-                    Task.WaitAll(lCurrentTasks, lTimeOut)
+                    Global.System.Threading.Tasks.Task.WaitAll(lCurrentTasks, lTimeOut)
                 Catch ex As AggregateException
                     ' if extra information is needed at this point it can be obtained from the exception thrown
                     For Each lExceptionItem As Exception In ex.InnerExceptions
@@ -242,7 +242,7 @@ Namespace Sample
             ' then 12 with none. The pairs must form a tree for the recursion to end.
             Dim lSubSamples As IOrderedEnumerable(Of Tuple(Of Decimal, Decimal)) = (From lItem In aListOfResults Where lItem.Item1 = aParentId Order By lItem.Item2)
             If lSubSamples.Count > 0 Then
-                Sample.AssignSampleToSample(aParentId, (From lItemToBeSaved In lSubSamples Select New Common.Interfaces.GenericDTOKeys() With {.ID = lItemToBeSaved.Item2}).ToList)
+                Sample.AssignSampleToSample(aParentId, (From lItemToBeSaved In lSubSamples Select New Global.RnD.Common.Interfaces.GenericDTOKeys() With {.ID = lItemToBeSaved.Item2}).ToList)
 
                 For Each lSubSampleItem As Tuple(Of Decimal, Decimal) In lSubSamples
                     SaveAssociation(lSubSampleItem.Item2, aListOfResults)

@@ -13,14 +13,14 @@ Partial Public Class SampleTypeInformation
     ''' <summary>
     ''' The version is validated lazily on first read of SampleTypeVersion, not here.
     ''' </summary>
-    Public Sub New(aSession As ISession(Of Model.EF.RnDConnection), aSampleType As Decimal?, aSampleTypeVersion As Decimal?, Optional aSequence As Decimal? = Nothing)
+    Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), aSampleType As Decimal?, aSampleTypeVersion As Decimal?, Optional aSequence As Decimal? = Nothing)
         MyBase.New(aSession)
         mSequence = aSequence
         mSampleType = aSampleType
         mSampleTypeVersion = aSampleTypeVersion
     End Sub
 
-    Public Sub New(aSession As ISession(Of Model.EF.RnDConnection), aOtherSampleTypeInformation As SampleTypeInformation)
+    Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), aOtherSampleTypeInformation As SampleTypeInformation)
         MyBase.New(aSession)
         mSampleType = aOtherSampleTypeInformation.mSampleType
         mSampleTypeVersion = aOtherSampleTypeInformation.mSampleTypeVersion

@@ -28,7 +28,7 @@ Namespace SampleType
 
         Friend Sub Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), ByVal aId As Decimal?, ByVal aVersion As System.Decimal?) Implements RnD.BusinessLayer.Interfaces.ISampleTypeAccessRights.Update
             ' Key values are passed in id-then-version order.
-            Dim lSampleType As RnD.Model.EF.SampleTypeRecord = Session.Context.RndvSt.FindFast(Session.Context, New Object() {aId, aVersion})
+            Dim lSampleType As SampleTypeRecord = Session.Context.RndvSt.FindFast(Session.Context, New Object() {aId, aVersion})
 
             ' Throws before any change when the sample type version does not exist, so no rights
             ' are written for a missing version.

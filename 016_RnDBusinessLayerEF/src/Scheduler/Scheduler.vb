@@ -234,7 +234,7 @@ Namespace Scheduler
             CustomMapper.Map(lExistScheduler, lNewScheduler)
             ' The creating user gets Modify on the returned DTO regardless of the default access
             ' rights listed with it.
-            lNewScheduler.AccessRight = AccessRight.Modify
+            lNewScheduler.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
             lNewScheduler.AccessRights = AccessRights.GetDefaultAccessRights().ToList()
             lNewScheduler.Attributes = Me.Attributes.AddAttributes(lExistScheduler, lSchedulerType)
             Return lNewScheduler

@@ -67,7 +67,7 @@ Namespace Scheduler
 #Region "Constructor"
 
         Public Sub New(
-            ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection)
+            ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)
         )
             MyBase.New(aSession)
         End Sub
@@ -93,9 +93,9 @@ Namespace Scheduler
             ByVal schedulerId As Decimal,
             ByVal startDate As DateTimeOffset,
             ByVal endDate As DateTimeOffset
-        ) As List(Of Model.EF.RndvSchEv)
+        ) As List(Of Global.RnD.Model.EF.RndvSchEv)
 
-            Dim lResults As New List(Of Model.EF.RndvSchEv), lStartDate As DateTimeOffset, lEndDate As DateTimeOffset
+            Dim lResults As New List(Of Global.RnD.Model.EF.RndvSchEv), lStartDate As DateTimeOffset, lEndDate As DateTimeOffset
             lStartDate = GetBeginOfTheDay(startDate)
             lEndDate = GetEndOfTheDay(endDate)
 
@@ -152,7 +152,7 @@ Namespace Scheduler
         Public Function IsInRange(
             ByVal aStartRange As DateTimeOffset,
             ByVal aEndRange As DateTimeOffset,
-            ByVal aEvent As Model.EF.RndvSchEv
+            ByVal aEvent As Global.RnD.Model.EF.RndvSchEv
         ) As Boolean _
                 Implements ISchedulerEvent.IsInRange
 
@@ -174,7 +174,7 @@ Namespace Scheduler
         End Function
 
         Public Function GetOccurences(
-            ByVal aEvent As Model.EF.RndvSchEv
+            ByVal aEvent As Global.RnD.Model.EF.RndvSchEv
         ) As System.Collections.Generic.IEnumerable(Of Date) _
                 Implements ISchedulerEvent.GetOccurences
 
@@ -239,7 +239,7 @@ Namespace Scheduler
         ) As SchedulerEventFullDTO _
             Implements ISchedulerEvent.GetEmptyEvent
 
-            Dim lTaskData As New SchedulerEventFullDTO, lEventTemplate As Model.EF.RndvEt
+            Dim lTaskData As New SchedulerEventFullDTO, lEventTemplate As Global.RnD.Model.EF.RndvEt
             Dim lSchedulerTemplate = Me.Session.Context.RndvSch.FirstOrDefault(Function(x) x.SCH = aSchedulerId)
             Dim lSchedulerTemplateType = Me.Session.Context.RndvScht.FirstOrDefault(
                                               Function(x) x.SCHT = lSchedulerTemplate.SCHT AndAlso
@@ -337,7 +337,7 @@ Namespace Scheduler
                 ' with freshly initialised ones. Their values are then copied onto the newly added
                 ' rows.
                 lTempInfoCards = aNewEvent.InfoCards
-                CreateNewEvent(aNewEvent, SequenceGenerator.GetSequence(Of Model.EF.RndvSchEv), aSkipException)
+                CreateNewEvent(aNewEvent, SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvSchEv), aSkipException)
                 MergeInfoFieldValues(aNewEvent, lTempInfoCards)
 
                 If lTempInfoCards IsNot Nothing AndAlso lTempInfoCards.Any() Then
@@ -372,7 +372,7 @@ Namespace Scheduler
         ''' D at 14:30 matches a SAMPLING_DATE of D at 00:00.
         ''' </summary>
         Private Sub UpdateRelationWithSamples(aOldEvent As SchedulerEventFullDTO, aNewEvent As SchedulerEventFullDTO)
-            Dim lRelationToSample As Model.EF.RndvSchEvSc, lNewDate As Date = New Date(aOldEvent.StartDate.Year, aOldEvent.StartDate.Month, aOldEvent.StartDate.Day)
+            Dim lRelationToSample As Global.RnD.Model.EF.RndvSchEvSc, lNewDate As Date = New Date(aOldEvent.StartDate.Year, aOldEvent.StartDate.Month, aOldEvent.StartDate.Day)
             If aNewEvent.RecurrenceId.HasValue Then
                 lRelationToSample = Me.Session.Context.RndvSchEvSc.FirstOrDefault(Function(x) x.EV = aNewEvent.RecurrenceId.Value AndAlso
                                                                                               x.SAMPLING_DATE.Value = lNewDate)
@@ -391,7 +391,7 @@ Namespace Scheduler
 #End Region
 #Region "Private Methods"
 
-        Private Function ProcessResults(aResults As List(Of Model.EF.RndvSchEv)) As List(Of SchedulerEventHeaderDTO)
+        Private Function ProcessResults(aResults As List(Of Global.RnD.Model.EF.RndvSchEv)) As List(Of SchedulerEventHeaderDTO)
             Return aResults.AsQueryable().Select(SchedulerAssembler.RndvScchEv_LightMapper).ToList()
 
         End Function
@@ -401,7 +401,7 @@ Namespace Scheduler
         ''' length, while END_DATE becomes the end of the whole series. The exception is added first
         ''' so the series end is computed from the updated exception list.
         ''' </summary>
-        Private Function UpdateEventDatesInner(aStart As DateTimeOffset, aEnd As DateTimeOffset, aEvent As Model.EF.RndvSchEv, aException As Date?) As Model.EF.RndvSchEv
+        Private Function UpdateEventDatesInner(aStart As DateTimeOffset, aEnd As DateTimeOffset, aEvent As Global.RnD.Model.EF.RndvSchEv, aException As Date?) As Global.RnD.Model.EF.RndvSchEv
             If aEvent.IS_RECURRING.GetValueOrDefault() Then
                 If aException.HasValue Then
                     aEvent.RECURRENCE_EXCEPTION = SchedulerUtils.AddToExceptionList(New DateTimeOffset(aException.Value), aEvent.START_DATE, aEvent.RECURRENCE_EXCEPTION)
@@ -422,17 +422,17 @@ Namespace Scheduler
         End Function
 
         Private Sub OverruleReadOnlyRestrictions(aResult As SchedulerEventFullDTO)
-            aResult.AccessRight = AccessRight.ReadWrite
+            aResult.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
             aResult.StatusAllowModify = AllowModify.Yes
 
             For Each lCard In aResult.InfoCards
-                lCard.AccessRight = AccessRight.ReadWrite
+                lCard.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
                 lCard.AllowModify = AllowModify.Yes
                 lCard.IsProtected = ThreeState.Off
                 lCard.IsHidden = ThreeState.Off
 
                 For Each lField In lCard.InfoFields
-                    lField.AccessRight = AccessRight.ReadWrite
+                    lField.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
                     lField.StatusAllowModify = AllowModify.Yes
                 Next
             Next
@@ -453,7 +453,7 @@ Namespace Scheduler
             For Each lCard In aInfoCards
                 EventInfoCards.EvaluateCalculations(lCard, aSchedulerEvent)
 
-                Dim lTempInfoFields As List(Of Model.EF.RndvSchEvIi) = (From lEntry In Me.Session.Context.ChangeTracker.Entries(Of Model.EF.RndvSchEvIi)
+                Dim lTempInfoFields As List(Of Global.RnD.Model.EF.RndvSchEvIi) = (From lEntry In Me.Session.Context.ChangeTracker.Entries(Of Global.RnD.Model.EF.RndvSchEvIi)
                                                                         Where lEntry.State = EntityState.Added AndAlso
                                                                               lEntry.Entity.SCH = aSchedulerEvent.ScheduleID AndAlso
                                                                               lEntry.Entity.EV = aSchedulerEvent.ID.Value AndAlso
@@ -462,7 +462,7 @@ Namespace Scheduler
                 For Each lInfoField In lCard.InfoFields
                     EventInfoCards.ValidateInfoFieldValue(lInfoField, aSchedulerEvent, False)
 
-                    Dim lDbInfoField As Model.EF.RndvSchEvIi = lTempInfoFields.
+                    Dim lDbInfoField As Global.RnD.Model.EF.RndvSchEvIi = lTempInfoFields.
                             FirstOrDefault(Function(x) x.IINODE = lInfoField.InfoFieldNodeNumber.Value)
 
                     lDbInfoField.IIVALUE = lInfoField.InfoFieldValue
@@ -550,17 +550,17 @@ Namespace Scheduler
                                         Optional aNewEventId As Decimal = 0,
                                         Optional aSkipException As Boolean = False) As SchedulerEventFullDTO
 
-            Dim lDefinition As Model.EF.RndvObjects = Me.Session.Context.RndvObjects.
+            Dim lDefinition As Global.RnD.Model.EF.RndvObjects = Me.Session.Context.RndvObjects.
                 FirstOrDefault(Function(x) x.OBJECT = CType(Objects.ScheduleEvent, Short))
 
-            Dim lEventTemplate As Model.EF.RndvEt = Me.Session.Context.RndvEt.
+            Dim lEventTemplate As Global.RnD.Model.EF.RndvEt = Me.Session.Context.RndvEt.
                 FirstOrDefault(Function(x) x.ET = aNewEvent.EventTemplate AndAlso
                                            x.ACTIVE = NullableBool.True)
 
             ' An event linked to a series becomes an exception of it. Its start date is added to
             ' the parent's exception list before the new row is created.
             If Not aSkipException AndAlso aNewEvent.RecurrenceId.HasValue AndAlso aNewEvent.RecurrenceId > 0 Then
-                Dim lOriginal As Model.EF.RndvSchEv = Me.Session.Context.RndvSchEv.FindFast(Me.Session.Context, aNewEvent.RecurrenceId)
+                Dim lOriginal As Global.RnD.Model.EF.RndvSchEv = Me.Session.Context.RndvSchEv.FindFast(Me.Session.Context, aNewEvent.RecurrenceId)
                 lOriginal.RECURRENCE_EXCEPTION = SchedulerUtils.AddToExceptionList(aNewEvent.StartDate,
                                                                                    lOriginal.START_DATE,
                                                                                    lOriginal.RECURRENCE_EXCEPTION)
@@ -576,7 +576,7 @@ Namespace Scheduler
                 lEndDate = GetLastRecurrence(aNewEvent.StartDate, lEndDate, aNewEvent.RecurrenceRule,
                                              aNewEvent.RecurrenceException)
             End If
-            Dim lEvent As New Model.EF.RndvSchEv With {
+            Dim lEvent As New Global.RnD.Model.EF.RndvSchEv With {
                         .SCH = aNewEvent.ScheduleID,
                         .EV = aNewEventId, 'NEW OBJECT KEY
                         .ET = aNewEvent.EventTemplate,
@@ -670,7 +670,7 @@ Namespace Scheduler
                 Throw New BusinessException(GetTranslatedException("EmptyDescription"))
             End If
 
-            Dim lEvent As Model.EF.RndvSchEv = Me.Session.Context.RndvSchEv.
+            Dim lEvent As Global.RnD.Model.EF.RndvSchEv = Me.Session.Context.RndvSchEv.
                                                     FindFast(Me.Session.Context, aNewEvent.ID)
 
             ' A lifecycle change resets the status and switches to the lifecycle's active version.
@@ -678,7 +678,7 @@ Namespace Scheduler
             ' new values.
             If (aOldEvent.LifeCycleID <> aNewEvent.LifeCycleID).GetValueOrDefault() Then
                 aNewEvent.Status = 1000002D
-                aNewEvent.LifeCycleVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(aNewEvent.LifeCycleID, -1D)
+                aNewEvent.LifeCycleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aNewEvent.LifeCycleID, -1D)
                 InsertEvent(lEvent, EventType.ChangeLifeCycleState)
             End If
 
@@ -715,12 +715,12 @@ Namespace Scheduler
         ''' ColumnType are ignored.
         ''' </summary>
         Private Function ApplyFilters(
-            aFilters As List(Of TaskFilterDTO), aEventList As List(Of Model.EF.RndvSchEv)
-        ) As List(Of Model.EF.RndvSchEv)
+            aFilters As List(Of TaskFilterDTO), aEventList As List(Of Global.RnD.Model.EF.RndvSchEv)
+        ) As List(Of Global.RnD.Model.EF.RndvSchEv)
 
-            Dim lTempList As New List(Of Model.EF.RndvSchEv)
+            Dim lTempList As New List(Of Global.RnD.Model.EF.RndvSchEv)
 
-            For Each lEvent As Model.EF.RndvSchEv In aEventList
+            For Each lEvent As Global.RnD.Model.EF.RndvSchEv In aEventList
                 Dim lValid As Boolean = True
 
                 For Each Filter As TaskFilterDTO In aFilters
@@ -756,7 +756,7 @@ Namespace Scheduler
         ''' unknown operator falls back to contains.
         ''' </summary>
         Private Shared Function ExecuteTitleFilter(
-            lEvent As Model.EF.RndvSchEv, taskFilter As TaskFilterDTO
+            lEvent As Global.RnD.Model.EF.RndvSchEv, taskFilter As TaskFilterDTO
         ) As Boolean
             Select Case taskFilter.Operator
                 Case "contains"
@@ -784,7 +784,7 @@ Namespace Scheduler
 
         Private Shared Function ExecuteInfoFieldFilter(
             taskFilter As TaskFilterDTO, columnId As Decimal
-        ) As Func(Of Model.EF.RndvSchEvIi, Boolean)
+        ) As Func(Of Global.RnD.Model.EF.RndvSchEvIi, Boolean)
 
             ' Date fields get parsed comparisons only for =, >= and <=. Any other operator on a
             ' date field falls through to the text comparisons below.

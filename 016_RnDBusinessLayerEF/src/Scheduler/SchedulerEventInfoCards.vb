@@ -77,7 +77,7 @@ Namespace Scheduler
         End Sub
 
         Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO)
-            If aInfoField.DisplayType = Common.Enums.DisplayType.WorkingCalender Then
+            If aInfoField.DisplayType = Global.RnD.Common.Enums.DisplayType.WorkingCalender Then
                 Session.Context.RndvSchEvIi.FindFast(Session.Context, aInfoField.ParentId.Value, aInfoField.InfoCard.Value, aInfoField.InfoCardNodeNumber.Value, aInfoField.InfoFieldNodeNumber.Value)
             End If
         End Sub
@@ -129,7 +129,7 @@ Namespace Scheduler
             lFoundEntity.LOG_HS = aStubToUpdate.LogHistory
             lFoundEntity.IMG_LINK = aStubToUpdate.ImageLink
             ' Every update resets ALLOW_MODIFY to ModifyInfoCard, whatever the stub carries.
-            lFoundEntity.ALLOW_MODIFY = Common.Enums.AllowModify.ModifyInfoCard
+            lFoundEntity.ALLOW_MODIFY = Global.RnD.Common.Enums.AllowModify.ModifyInfoCard
             lFoundEntity.WHAT = What.AdapterChanged.GetDescription
 
             Dim lResult = InfoCardAssembler.MapToFull(lFoundEntity)
@@ -175,7 +175,7 @@ Namespace Scheduler
             lInfoCard = InfoCardAssembler.MapToFull(lEntity)
             ' Unlike UpdateEntity, rights are not read from stored headers here. A new card always
             ' gets AccessRight.All and the default rights.
-            lInfoCard.AccessRight = Common.Enums.AccessRight.All
+            lInfoCard.AccessRight = Global.RnD.Common.Enums.AccessRight.All
             lInfoCard.AccessRights = AccessRights.GetDefaultAccessRights()
             Return lInfoCard
         End Function

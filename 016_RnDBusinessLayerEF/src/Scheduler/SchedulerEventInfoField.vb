@@ -21,7 +21,7 @@ Namespace Scheduler
         Implements ISchedulerEventInfoField
 
 #Region "Constructor"
-        Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+        Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 #End Region
@@ -52,10 +52,10 @@ Namespace Scheduler
             End Get
         End Property
 
-        Private ReadOnly Property AssignedDocument As Documents.AssignedDocument(Of Model.EF.RndvSchEvIiDc, Model.EF.RndvSchEvIi)
+        Private ReadOnly Property AssignedDocument As Documents.AssignedDocument(Of Global.RnD.Model.EF.RndvSchEvIiDc, Global.RnD.Model.EF.RndvSchEvIi)
             Get
                 If mAssignedDocument Is Nothing Then
-                    mAssignedDocument = New Documents.AssignedDocument(Of Model.EF.RndvSchEvIiDc, Model.EF.RndvSchEvIi)(Session)
+                    mAssignedDocument = New Documents.AssignedDocument(Of Global.RnD.Model.EF.RndvSchEvIiDc, Global.RnD.Model.EF.RndvSchEvIi)(Session)
                 End If
                 Return mAssignedDocument
             End Get
@@ -170,8 +170,8 @@ Namespace Scheduler
 #End Region
 
 #Region "Create, Update Info Field"
-        Friend Overrides Function CreateInfoField(aInfoCardStub As Stubs.InfoCardStub, aInfoFieldDefinition As Model.EF.RndvIe, aInfoProfileInfoField As Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aDefaultSettings As Model.EF.RndvObjects, aInfoFieldDefinitionVersion As Decimal) As InfoFieldFullDTO
-            Dim ldlRndvSchEvIi = New Model.EF.RndvSchEvIi()
+        Friend Overrides Function CreateInfoField(aInfoCardStub As Stubs.InfoCardStub, aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aInfoProfileInfoField As Global.RnD.Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aDefaultSettings As Global.RnD.Model.EF.RndvObjects, aInfoFieldDefinitionVersion As Decimal) As InfoFieldFullDTO
+            Dim ldlRndvSchEvIi = New Global.RnD.Model.EF.RndvSchEvIi()
             With ldlRndvSchEvIi
                 .SCH = aInfoCardStub.ParentParentId
                 .IINODE = aInfoFieldNodeNumber
@@ -298,7 +298,7 @@ Namespace Scheduler
 
 #Region "Protected Methode"
 
-        Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
+        Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
             Dim lAppliedDefaultValue As String = String.Empty
             Dim lCurrentEvent = Session.Context.RndvSchEv.FindFast(Session.Context, aParentId)
             If Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
@@ -334,13 +334,13 @@ Namespace Scheduler
 #End Region
 
         Friend Overrides Sub AttachDocuments(ByRef lInfoFieldDto As InfoFieldDTO, Optional aHeadersOnly As Boolean = False)
-            Dim lRndvSchEvIi As Model.EF.RndvSchEvIi = Session.Context.RndvSchEvIi.FindFast(Session.Context, lInfoFieldDto.ParentId, lInfoFieldDto.InfoCard, lInfoFieldDto.InfoCardNodeNumber, lInfoFieldDto.InfoFieldNodeNumber)
+            Dim lRndvSchEvIi As Global.RnD.Model.EF.RndvSchEvIi = Session.Context.RndvSchEvIi.FindFast(Session.Context, lInfoFieldDto.ParentId, lInfoFieldDto.InfoCard, lInfoFieldDto.InfoCardNodeNumber, lInfoFieldDto.InfoFieldNodeNumber)
             Dim lDocuments As List(Of DocumentDTO) = New List(Of DocumentDTO)()
             Dim lDocumentHeaders As List(Of DocumentHeaderDTO) = New List(Of DocumentHeaderDTO)()
             ' A missing row still leaves both lists empty rather than null.
             If lRndvSchEvIi IsNot Nothing Then
                 If (lRndvSchEvIi.RndvSchEvIiDc IsNot Nothing) Then
-                    For Each lRndvSchEvIiDc As Model.EF.RndvSchEvIiDc In lRndvSchEvIi.RndvSchEvIiDc
+                    For Each lRndvSchEvIiDc As Global.RnD.Model.EF.RndvSchEvIiDc In lRndvSchEvIi.RndvSchEvIiDc
                         Dim lDocument As DocumentDTO = Document.GetAssignedDocument(lRndvSchEvIiDc.DC, lRndvSchEvIiDc.DC_VERSION)
                         If lDocument IsNot Nothing Then
                             ' Only one of the two lists is filled depending on aHeadersOnly. The

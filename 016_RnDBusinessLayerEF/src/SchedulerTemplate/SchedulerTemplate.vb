@@ -25,7 +25,7 @@ Namespace SchedulerTemplate
         ''' constructor for internal creation
         ''' </summary>
         ''' <remarks></remarks>
-        Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -75,7 +75,7 @@ Namespace SchedulerTemplate
             Dim lOldVersion = lSchedulerTemplate.Version
             ' Version 1 is the first version of a template, so a derived version below 2 means no
             ' valid next version exists.
-            lSchedulerTemplate.Version = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvScht)(aId.Value)
+            lSchedulerTemplate.Version = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvScht)(aId.Value)
             If lSchedulerTemplate.Version < 2 Then
                 Throw New Exception(GetTranslatedException("GetMaxVersionSchedulerTemplate"))
             End If
@@ -130,10 +130,10 @@ Namespace SchedulerTemplate
             ' The scheduler lifecycle is the active lifecycle whose LC_DESC is "SCH".
             Dim leDefSchedulerLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC_DESC = "SCH" And CInt(lLifeCycle.ACTIVE) = 1).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
-            Dim lNewRecord As New Model.EF.RndvScht
+            Dim lNewRecord As New Global.RnD.Model.EF.RndvScht
 
             'Header properties
-            lNewRecord.SCHT = SequenceGenerator.GetSequence(Of Model.EF.RndvScht)()
+            lNewRecord.SCHT = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvScht)()
             lNewRecord.ACTIVE = lLifeCycleParameters.ACTIVE
             lNewRecord.ALLOW_MODIFY = lLifeCycleParameters.ALLOW_MODIFY
             lNewRecord.AR = RnD.Common.Enums.AccessRight.leARAll
@@ -166,7 +166,7 @@ Namespace SchedulerTemplate
             ' Version 1 with ID 0 is treated as a new template. It gets a sequence ID, and the old
             ' child lists are ignored further down so that all children are inserted.
             If (aNewSchedulerTemplate.Version.Value = 1 AndAlso aNewSchedulerTemplate.ID.Value = 0) Then
-                aNewSchedulerTemplate.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvScht)()
+                aNewSchedulerTemplate.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvScht)()
                 lInsertCalled = True
             Else
                 Dim lSchedulerTemplate = (From lScht In Session.Context.RndvScht
@@ -199,7 +199,7 @@ Namespace SchedulerTemplate
                 ' A new scheduler lifecycle ID always resets its version to the active version of
                 ' that lifecycle. The version in the DTO is not used in that case.
                 If (lComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals("SchedulerLifeCycleID"))) Then
-                    Dim lActiveVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(aNewSchedulerTemplate.SchedulerLifeCycleID, -1D)
+                    Dim lActiveVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aNewSchedulerTemplate.SchedulerLifeCycleID, -1D)
                     aNewSchedulerTemplate.SchedulerLifeCycleVersion = lActiveVersion
                 End If
                 UpdateSchedulerTemplateRecord(aNewSchedulerTemplate, lComparisonResult, aOldSchedulerTemplate)
@@ -242,9 +242,9 @@ Namespace SchedulerTemplate
         ''' old values.
         ''' </summary>
         Private Sub InsertSchedulerTemplate(aNewSchedulerTemplateDto As SchedulerTemplateFullDTO, Optional aBaseEntityVersion As Decimal? = Nothing, Optional aOldSchedulerTemplateDto As SchedulerTemplateFullDTO = Nothing)
-            Dim lNewRecord As New Model.EF.RndvScht
+            Dim lNewRecord As New Global.RnD.Model.EF.RndvScht
             CustomMapper.Map(aNewSchedulerTemplateDto, lNewRecord)
-            Using lReadContext As ISession(Of Model.EF.RnDConnection) = Factory.SessionFactoryLocator.Factory.Create(Session)
+            Using lReadContext As ISession(Of Global.RnD.Model.EF.RnDConnection) = Factory.SessionFactoryLocator.Factory.Create(Session)
                 ' Short descriptions must be unique without regard to case across other template
                 ' IDs. Other versions of the same ID may share the description.
                 If lReadContext.Context.RndvScht.Where(Function(lScht) lScht.SHORT_DESC.ToLower = lNewRecord.SHORT_DESC.ToLower AndAlso lScht.SCHT <> lNewRecord.SCHT).Select(Function(lScht) lScht).ToList().Any() Then
@@ -263,13 +263,13 @@ Namespace SchedulerTemplate
 
             ' Lifecycle versions are always re-resolved to the active version, so any versions in
             ' the DTO are ignored.
-            Dim lActiveVersionLC = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lNewRecord.LC, -1D)
+            Dim lActiveVersionLC = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewRecord.LC, -1D)
             lNewRecord.LC_VERSION = lActiveVersionLC
 
             lNewRecord.SCH_LC = aNewSchedulerTemplateDto.SchedulerLifeCycleID
             ' Unlike LC, the scheduler lifecycle can fall back to a default version when it has no
             ' active one.
-            Dim lActiveSchedulerTemplateLifeCycleVersion = VersionValidator.TryGetActiveOrDefaultVersion(Of Model.EF.RndvLc)(lNewRecord.SCH_LC.Value, -1D, True).Version
+            Dim lActiveSchedulerTemplateLifeCycleVersion = VersionValidator.TryGetActiveOrDefaultVersion(Of Global.RnD.Model.EF.RndvLc)(lNewRecord.SCH_LC.Value, -1D, True).Version
             lNewRecord.SCH_LC_VERSION = lActiveSchedulerTemplateLifeCycleVersion
 
             lNewRecord.SCH_TK = aNewSchedulerTemplateDto.SchedulerTask
@@ -284,7 +284,7 @@ Namespace SchedulerTemplate
                 lNewRecord.WHAT = What.leNew.GetDescription()
             Else
                 lNewRecord.WHAT = What.leModify.GetDescription()
-                Dim oldAccountDB As New Model.EF.RndvScht
+                Dim oldAccountDB As New Global.RnD.Model.EF.RndvScht
                 CustomMapper.Map(aOldSchedulerTemplateDto, oldAccountDB)
                 lNewRecord.SetAuditWhatDescription(lNewRecord.WHAT, Session, oldAccountDB, Nothing)
             End If
@@ -326,11 +326,11 @@ Namespace SchedulerTemplate
         ''' aCurrentVersion under the same SCHT.
         ''' </summary>
         Private Sub AddTranslationsToStandardProperties(aParentID As Decimal?, aParentVersion As Decimal?, aCurrentVersion As Decimal?)
-            Dim lSelectedSchedulerTemplates As IQueryable(Of Model.EF.RndvSchtLang) = (From x In Session.Context.RndvSchtLang
+            Dim lSelectedSchedulerTemplates As IQueryable(Of Global.RnD.Model.EF.RndvSchtLang) = (From x In Session.Context.RndvSchtLang
                                                                                        Where x.SCHT = aParentID.Value AndAlso
                                                                                              x.VERSION = aParentVersion.Value)
             For Each lRecord In lSelectedSchedulerTemplates
-                Dim lNewTranslation As Model.EF.RndvSchtLang = New Model.EF.RndvSchtLang With {
+                Dim lNewTranslation As Global.RnD.Model.EF.RndvSchtLang = New Global.RnD.Model.EF.RndvSchtLang With {
                     .SCHT = lRecord.SCHT,
                     .VERSION = aCurrentVersion.Value,
                     .LANG_ID = lRecord.LANG_ID,

@@ -59,19 +59,19 @@ Public Class ServiceLocator
     ''' <summary>
     ''' Same naming rule: implementations need a constructor parameter named aSession.
     ''' </summary>
-    Friend Function GetBelmebexFactory(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory
+    Friend Function GetBelmebexFactory(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory
 
         Return mKernel.Get(Of Global.RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory)(New ConstructorArgument("aSession", aSession))
 
     End Function
 
-    Friend Function GetSCCFactory(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.SCC.ISCCBusinessObjectFactory
+    Friend Function GetSCCFactory(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.SCC.ISCCBusinessObjectFactory
 
         Return mKernel.Get(Of Global.RnD.BusinessLayer.Interfaces.SCC.ISCCBusinessObjectFactory)(New ConstructorArgument("aSession", aSession))
 
     End Function
 
-    Friend Function GetFWBFactory(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.FWB.Factory.IFWBBusinessObjectFactory
+    Friend Function GetFWBFactory(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)) As Global.RnD.BusinessLayer.Interfaces.FWB.Factory.IFWBBusinessObjectFactory
         ' Perform call to kernel to obtain the factory
         Return mKernel.Get(Of Global.RnD.BusinessLayer.Interfaces.FWB.Factory.IFWBBusinessObjectFactory)(New ConstructorArgument("aSession", aSession))
     End Function

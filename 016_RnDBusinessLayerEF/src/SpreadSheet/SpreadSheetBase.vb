@@ -8,7 +8,7 @@ Partial Public Class SpreadSheetBase
     Inherits Base.BusinessObject
 
 #Region "Constructors"
-    Public Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+    Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 #End Region

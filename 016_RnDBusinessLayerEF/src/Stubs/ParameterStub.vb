@@ -10,7 +10,7 @@ Namespace Stubs
     ''' </summary>
     Public Class ParameterStub
         Inherits ParameterStubBase
-        Implements Common.Interfaces.IBaseStub
+        Implements Global.RnD.Common.Interfaces.IBaseStub
 
 #Region "Private Fields"
 
@@ -30,24 +30,24 @@ Namespace Stubs
         Private _ParameterNode As Decimal?
         Private _ParameterDefinition As Decimal?
         Private _ParameterDefinitionVersion As Decimal?
-        Private _ConfirmUid As Common.Enums.NullableBool
-        Private _AllowAnyMethod As Common.Enums.NullableBool
+        Private _ConfirmUid As Global.RnD.Common.Enums.NullableBool
+        Private _AllowAnyMethod As Global.RnD.Common.Enums.NullableBool
         ''' <summary>
         ''' Not nullable, so an unset value reads as 0 rather than Nothing.
         ''' </summary>
         Private _MinimumNumberOfResults As Decimal
-        Private _CalculationMethod As Common.Enums.CalculationMethod
+        Private _CalculationMethod As Global.RnD.Common.Enums.CalculationMethod
         Private _CalcCf As String
         Private _AlarmOrder As String
-        Private _ValidSpecsA As Common.Enums.ValidationType
-        Private _ValidSpecsB As Common.Enums.ValidationType
-        Private _ValidSpecsC As Common.Enums.ValidationType
-        Private _ValidLimitA As Common.Enums.ValidationType
-        Private _ValidLimitB As Common.Enums.ValidationType
-        Private _ValidLimitC As Common.Enums.ValidationType
-        Private _ValidTargetA As Common.Enums.ValidationType
-        Private _ValidTargetB As Common.Enums.ValidationType
-        Private _ValidTargetC As Common.Enums.ValidationType
+        Private _ValidSpecsA As Global.RnD.Common.Enums.ValidationType
+        Private _ValidSpecsB As Global.RnD.Common.Enums.ValidationType
+        Private _ValidSpecsC As Global.RnD.Common.Enums.ValidationType
+        Private _ValidLimitA As Global.RnD.Common.Enums.ValidationType
+        Private _ValidLimitB As Global.RnD.Common.Enums.ValidationType
+        Private _ValidLimitC As Global.RnD.Common.Enums.ValidationType
+        Private _ValidTargetA As Global.RnD.Common.Enums.ValidationType
+        Private _ValidTargetB As Global.RnD.Common.Enums.ValidationType
+        Private _ValidTargetC As Global.RnD.Common.Enums.ValidationType
         Private _SpecA As Specs
         Private _SpecB As Specs
         Private _SpecC As Specs
@@ -187,20 +187,20 @@ Namespace Stubs
             End Set
         End Property
 
-        Public Property ConfirmUid As Common.Enums.NullableBool
+        Public Property ConfirmUid As Global.RnD.Common.Enums.NullableBool
             Get
                 Return _ConfirmUid
             End Get
-            Set(value As Common.Enums.NullableBool)
+            Set(value As Global.RnD.Common.Enums.NullableBool)
                 _ConfirmUid = value
             End Set
         End Property
 
-        Public Property AllowAnyMethod As Common.Enums.NullableBool
+        Public Property AllowAnyMethod As Global.RnD.Common.Enums.NullableBool
             Get
                 Return _AllowAnyMethod
             End Get
-            Set(value As Common.Enums.NullableBool)
+            Set(value As Global.RnD.Common.Enums.NullableBool)
                 _AllowAnyMethod = value
             End Set
         End Property
@@ -214,11 +214,11 @@ Namespace Stubs
             End Set
         End Property
 
-        Public Property CalculationMethod As Common.Enums.CalculationMethod
+        Public Property CalculationMethod As Global.RnD.Common.Enums.CalculationMethod
             Get
                 Return _CalculationMethod
             End Get
-            Set(value As Common.Enums.CalculationMethod)
+            Set(value As Global.RnD.Common.Enums.CalculationMethod)
                 _CalculationMethod = value
             End Set
         End Property
@@ -241,83 +241,83 @@ Namespace Stubs
             End Set
         End Property
 
-        Public Property ValidSpecsA As Common.Enums.ValidationType
+        Public Property ValidSpecsA As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidSpecsA
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidSpecsA = value
             End Set
         End Property
 
-        Public Property ValidSpecsB As Common.Enums.ValidationType
+        Public Property ValidSpecsB As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidSpecsB
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidSpecsB = value
             End Set
         End Property
 
-        Public Property ValidSpecsC As Common.Enums.ValidationType
+        Public Property ValidSpecsC As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidSpecsC
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidSpecsC = value
             End Set
         End Property
 
-        Public Property ValidLimitA As Common.Enums.ValidationType
+        Public Property ValidLimitA As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidLimitA
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidLimitA = value
             End Set
         End Property
 
-        Public Property ValidLimitB As Common.Enums.ValidationType
+        Public Property ValidLimitB As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidLimitB
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidLimitB = value
             End Set
         End Property
 
-        Public Property ValidLimitC As Common.Enums.ValidationType
+        Public Property ValidLimitC As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidLimitC
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidLimitC = value
             End Set
         End Property
 
-        Public Property ValidTargetA As Common.Enums.ValidationType
+        Public Property ValidTargetA As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidTargetA
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidTargetA = value
             End Set
         End Property
 
-        Public Property ValidTargetB As Common.Enums.ValidationType
+        Public Property ValidTargetB As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidTargetB
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidTargetB = value
             End Set
         End Property
 
-        Public Property ValidTargetC As Common.Enums.ValidationType
+        Public Property ValidTargetC As Global.RnD.Common.Enums.ValidationType
             Get
                 Return _ValidTargetC
             End Get
-            Set(value As Common.Enums.ValidationType)
+            Set(value As Global.RnD.Common.Enums.ValidationType)
                 _ValidTargetC = value
             End Set
         End Property

@@ -10,8 +10,8 @@ Namespace Stubs
         Implements IInitializer
 
 
-        Public Property ErrorContainer As Common.Exceptions.ErrorContainer Implements Common.Interfaces.IBaseStub.ErrorContainer
-        Public Property ModifyFlag As Common.Enums.ModifyFlag Implements Common.Interfaces.IBaseStub.ModifyFlag
+        Public Property ErrorContainer As Global.RnD.Common.Exceptions.ErrorContainer Implements Global.RnD.Common.Interfaces.IBaseStub.ErrorContainer
+        Public Property ModifyFlag As Global.RnD.Common.Enums.ModifyFlag Implements Global.RnD.Common.Interfaces.IBaseStub.ModifyFlag
 
         ''' <summary>
         ''' Because the constructor is Friend, only code in this assembly can create this class or
@@ -83,8 +83,8 @@ Namespace Stubs
         Public Property ValueS As String Implements ISavableStub.ValueS
         Public Property Unit As String Implements ISavableStub.Unit
         Public Property ValueF As Double? Implements ISavableStub.ValueF
-        Public Property ManuallyEntered As Common.Enums.NullableBool Implements ISavableStub.ManuallyEntered
-        Public Property ManuallyAdded As Common.Enums.NullableBool
+        Public Property ManuallyEntered As Global.RnD.Common.Enums.NullableBool Implements ISavableStub.ManuallyEntered
+        Public Property ManuallyAdded As Global.RnD.Common.Enums.NullableBool
         Public Property ExecutionStartDate As DateTimeOffset? Implements ISavableStub.ExecutionStartDate
         Public Property ExecutionEndDate As DateTimeOffset? Implements ISavableStub.ExecutionEndDate
         Public Property Executor As Decimal? Implements ISavableStub.Executor
@@ -93,12 +93,12 @@ Namespace Stubs
         Public Property AssignedBy As Decimal?
         Public Property Format As String
         Public Property Delay As Decimal? Implements ISavableStub.Delay
-        Public Property DelayUnit As Common.Enums.DelayUnit Implements ISavableStub.DelayUnit
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property DelayUnit As Global.RnD.Common.Enums.DelayUnit Implements ISavableStub.DelayUnit
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property LifeCycle As Decimal?
         Public Property LifeCycleVersion As Decimal?
-        Public Property AllowModify As Common.Enums.AllowModify
-        Public Property Active As Common.Enums.NullableBool
+        Public Property AllowModify As Global.RnD.Common.Enums.AllowModify
+        Public Property Active As Global.RnD.Common.Enums.NullableBool
 
         Public Property Status As Decimal?
         Public Property Position As Integer Implements ISavableStub.Position

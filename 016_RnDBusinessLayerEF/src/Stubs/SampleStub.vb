@@ -22,16 +22,16 @@ Namespace Stubs
         ''' together.
         ''' </summary>
         Public Property Delay As Decimal
-        Public Property DelayUnit As Common.Enums.DelayUnit
-        Public Property InheritAttributes As Common.Enums.ThreeState
+        Public Property DelayUnit As Global.RnD.Common.Enums.DelayUnit
+        Public Property InheritAttributes As Global.RnD.Common.Enums.ThreeState
         Public Property NumberOfPlannedSamples As Decimal
-        Public Property AllowModify As Common.Enums.AllowModify
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property AllowModify As Global.RnD.Common.Enums.AllowModify
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property LifeCycle As System.Nullable(Of Decimal)
         Public Property LifeCycleVersion As System.Nullable(Of Decimal)
-        Public Property IsIntervention As Common.Enums.NullableBool
+        Public Property IsIntervention As Global.RnD.Common.Enums.NullableBool
         Public Property Status As System.Nullable(Of Decimal)
-        Public Property Active As Common.Enums.NullableBool
+        Public Property Active As Global.RnD.Common.Enums.NullableBool
         Public Property Study As System.Nullable(Of Decimal)
         Public Property Protocol As String
         Public Property ProtocolVersion As Decimal

@@ -40,7 +40,7 @@ Namespace Stubs
         Public Property CreatedByUsername As String
 
         Public Property AccessRight As Enums.AccessRight
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 #End Region
 
     End Class
@@ -107,7 +107,7 @@ Namespace Stubs
         Public Property InheritGroupKey As String
         Public Property SampleTypeClass As String
         Public Property ShortDescription As String
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
 
         Public Property IsActive As Enums.NullableBool
@@ -140,7 +140,7 @@ Namespace Stubs
 #Region "Properties"
         Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
 
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property LifeCycle As Decimal?
         Public Property LifeCycleVersion As Decimal?
         Public Property Status As Decimal?
@@ -187,7 +187,7 @@ Namespace Stubs
         Public Property InheritAttributes As Enums.ThreeState
         Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
 
-        Public Property LogHistory As Common.Enums.NullableBool
+        Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 
         Public Property LifeCycle As Decimal?
 

@@ -23,7 +23,7 @@ Namespace Task
 		''' Initializes a new instance of the <see cref="TaskReports"/> class.
 		''' </summary>
 		''' <param name="aSession">The session.</param>
-		Public Sub New(aSession As EF.Interfaces.ISession(Of Model.EF.RnDConnection))
+		Public Sub New(aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
 			MyBase.New(aSession)
 		End Sub
 
@@ -112,7 +112,7 @@ Namespace Task
 		End Sub
 
 		Private Sub AddTaskReports(aNewTaskDetail As TaskReportDTO, aParentId As Decimal?, aParentVersion As Decimal?)
-			Dim trDetail As New Model.EF.RndvTkRp
+			Dim trDetail As New Global.RnD.Model.EF.RndvTkRp
 			CustomMapper.Map(aNewTaskDetail, trDetail)
 			' The parent version replaces any task version copied by the mapper.
 			trDetail.VERSION = aParentVersion.Value

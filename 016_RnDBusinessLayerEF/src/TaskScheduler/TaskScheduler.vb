@@ -50,7 +50,7 @@ Namespace TaskScheduler
 
 #Region "Constructor"
 
-        Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
             LoadSettings()
         End Sub
@@ -77,7 +77,7 @@ Namespace TaskScheduler
                 ' counting, so a blank field also fails the four-part check.
                 Dim arr = mTaskSchedulerCredential.Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
                 If arr.Length <> 4 Then
-                    Throw New Exceptions.BusinessException(GetTranslatedException("TaskSchedulerCredential"))
+                    Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("TaskSchedulerCredential"))
                 End If
                 mTaskSchedulerServer = arr(0)
                 mTaskSchedulerDomain = arr(1)

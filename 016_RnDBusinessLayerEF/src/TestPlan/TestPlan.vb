@@ -73,7 +73,7 @@ Public Class TestPlan
 
         If cf Is Nothing Then
             'System error
-            Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
 
         Else
             'we have a custom function configured
@@ -82,9 +82,9 @@ Public Class TestPlan
                 Using New CustomCodeStopwatchScope(Session, cf)
 
                     'check if the current user has far (GUI - Dialogs - TestPlan)
-                    Dim far As Boolean = Session.User.FAR.UserHasFar(Common.Enums.FunctionalAccessRights.APPLIC.GUI,
-                                                                      Common.Enums.FunctionalAccessRights.FEATURE.Dialogs,
-                                                                      Common.Enums.FunctionalAccessRights.TOPIC.TestPlan)
+                    Dim far As Boolean = Session.User.FAR.UserHasFar(Global.RnD.Common.Enums.FunctionalAccessRights.APPLIC.GUI,
+                                                                      Global.RnD.Common.Enums.FunctionalAccessRights.FEATURE.Dialogs,
+                                                                      Global.RnD.Common.Enums.FunctionalAccessRights.TOPIC.TestPlan)
 
                     ' The functional access right of the user is passed on so the custom function
                     ' can apply it to the search results.
@@ -96,7 +96,7 @@ Public Class TestPlan
                 ' exception, because the rethrown BusinessException does not wrap it.
                 Dim msg As String = $"Custom function '{cfname}' invocation failed!"
                 Log.Error(msg, ex)
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
             End Try
         End If
     End Function
@@ -114,7 +114,7 @@ Public Class TestPlan
 
         If cf Is Nothing Then
             'System error
-            Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
 
         Else
             'we have a custom function configured
@@ -128,7 +128,7 @@ Public Class TestPlan
             Catch ex As Exception
                 Dim msg As String = $"Custom function '{cfname}' invocation failed!"
                 Log.Error(msg, ex)
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
             End Try
         End If
     End Function
@@ -147,7 +147,7 @@ Public Class TestPlan
 
         If cf Is Nothing Then
             'System error
-            Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
 
         Else
             'we have a custom function configured
@@ -162,7 +162,7 @@ Public Class TestPlan
             Catch ex As Exception
                 Dim msg As String = $"Custom function '{cfname}' invocation failed!"
                 Log.Error(msg, ex)
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
             End Try
         End If
     End Function
@@ -181,7 +181,7 @@ Public Class TestPlan
 
         If cf Is Nothing Then
             'System error
-            Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
 
         Else
             'we have a custom function configured
@@ -194,7 +194,7 @@ Public Class TestPlan
             Catch ex As Exception
                 Dim msg As String = $"Custom function '{cfname}' invocation failed!"
                 Log.Error(msg, ex)
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
             End Try
         End If
     End Function
@@ -335,7 +335,7 @@ Public Class TestPlan
 
         If cf Is Nothing Then
             'System error
-            Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), cfname))
 
         Else
 
@@ -359,7 +359,7 @@ Public Class TestPlan
                 ' BusinessException that carries only the function name.
                 Dim msg As String = $"Custom function '{cfname}' invocation failed!"
                 Log.Error(msg, ex)
-                Throw New Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocation"), cfname))
             End Try
 
             ' Entries reach mObjectsToAssign only through the Mark...ForAssignment methods.

@@ -11,7 +11,7 @@ Namespace Unit
         Dim _mainCache As New Dictionary(Of String, String)
         Dim _translationCache As New Dictionary(Of String, String)
 
-        Public Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+        Public Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
 			MyBase.New(aSession)
 		End Sub
 

@@ -300,7 +300,7 @@ Namespace UserManagement
         Public Sub InsertContact(aNewContact As ContactFullDTO) Implements IContact.InsertContact
             ' A zero ID means no sequence value was assigned, so the insert is refused.
             If aNewContact.ID = Decimal.Zero Then
-                Throw New Exceptions.BusinessException(GetTranslatedException("InvalidContactID"))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InvalidContactID"))
             End If
 
             Dim lRndvContact As New RndvContact

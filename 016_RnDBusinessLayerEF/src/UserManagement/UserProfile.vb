@@ -15,7 +15,7 @@ Namespace UserManagement
 
     Private Shared ReadOnly Log As logging.ILogger = Logging.LogManager.GetLogger(GetType(UserProfile))
 
-    Public Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+    Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)
     End Sub
 
@@ -61,7 +61,7 @@ Namespace UserManagement
       ' Without a version, exactly one active row must exist. SingleOrDefault throws if several
       ' rows for this profile are active, and no active row returns Nothing.
       If Not aVersion.HasValue Then
-        Dim lUp As Model.EF.RndvUp = (From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.ACTIVE = 1).SingleOrDefault
+        Dim lUp As Global.RnD.Model.EF.RndvUp = (From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.ACTIVE = 1).SingleOrDefault
         If lUp Is Nothing Then
           Return Nothing
         End If
@@ -76,16 +76,16 @@ Namespace UserManagement
 
     Friend Function CreateUserProfile() As BusinessLayer.Interfaces.Model.UserProfileFullDTO Implements IUserProfile.CreateUserProfile
       Dim lReturnValue As New BusinessLayer.Interfaces.Model.UserProfileFullDTO
-      Dim lNewRndvUP As New Model.EF.RndvUp
+      Dim lNewRndvUP As New Global.RnD.Model.EF.RndvUp
       ' Requires the object definition row, the status row and an active row for the default life
       ' cycle to exist. Every default below is read from them.
-      Dim lDefObject As Model.EF.RndvObjects = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = 23).FirstOrDefault
+      Dim lDefObject As Global.RnD.Model.EF.RndvObjects = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = 23).FirstOrDefault
       Dim lDefFlags = (From lFlags In Session.Context.RndvSs Where lFlags.SS = 1000006D).FirstOrDefault
-      Dim lDefLc As Model.EF.RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefObject.DEF_LC And lLifeCycle.ACTIVE = 1).FirstOrDefault
+      Dim lDefLc As Global.RnD.Model.EF.RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefObject.DEF_LC And lLifeCycle.ACTIVE = 1).FirstOrDefault
 
       ' The ID is taken from the sequence now, but no row is added to the context. The result is
       ' only a DTO to be submitted later.
-      lNewRndvUP.UP = SequenceGenerator.GetSequence(Of Model.EF.RndvUp)()
+      lNewRndvUP.UP = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvUp)()
 
       ' Merge default values stored on the table, with default values stored on this object
       lNewRndvUP.VERSION = 1
@@ -109,7 +109,7 @@ Namespace UserManagement
       ' lIsnewVersion then makes the child saves below treat every item as new.
       If aNewUserProfile.Version = 1 AndAlso aNewUserProfile.ID = 0 Then
         'Generating new ID here
-        aNewUserProfile.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvUp)
+        aNewUserProfile.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvUp)
         lIsnewVersion = True
       End If
 
@@ -117,7 +117,7 @@ Namespace UserManagement
       ' Attributes, tasks, functional access rights and users are saved on every call, whether or
       ' not the header changed.
       If CompareObjectsUtils.GetObjectComparer.Compare(aNewUserProfile, aOldUserProfile).Differences.Any Then
-        Dim lUserProfile As Model.EF.RndvUp = Session.Context.RndvUp.FindFast(Session.Context, aNewUserProfile.ID, aNewUserProfile.Version)
+        Dim lUserProfile As Global.RnD.Model.EF.RndvUp = Session.Context.RndvUp.FindFast(Session.Context, aNewUserProfile.ID, aNewUserProfile.Version)
         If lUserProfile Is Nothing Then
           ' Same ID but no stored row means a first insert, audited as Created. A different ID
           ' carries the old profile along, so the insert is audited as Changed against it.
@@ -135,7 +135,7 @@ Namespace UserManagement
 
       ' Looked up again because the instance found above is Nothing whenever the header was
       ' inserted or left unchanged.
-      Dim lRndvUpInstance As Model.EF.RndvUp = Session.Context.RndvUp.FindFast(Session.Context, aNewUserProfile.ID, aNewUserProfile.Version)
+      Dim lRndvUpInstance As Global.RnD.Model.EF.RndvUp = Session.Context.RndvUp.FindFast(Session.Context, aNewUserProfile.ID, aNewUserProfile.Version)
       ' For a brand-new profile the old attributes are passed as empty, so all current attributes
       ' are treated as additions. Tasks receive the flag instead, and users get neither.
       Attributes.Update((If(aNewUserProfile.Attributes IsNot Nothing, aNewUserProfile.Attributes.ToList, New List(Of BusinessLayer.Interfaces.Model.AttributeDTO))), If((aOldUserProfile.Attributes IsNot Nothing) AndAlso (Not lIsnewVersion), aOldUserProfile.Attributes.ToList, New List(Of BusinessLayer.Interfaces.Model.AttributeDTO)), lRndvUpInstance)
@@ -250,7 +250,7 @@ Namespace UserManagement
       ' The custom function is optional. Without it an empty list is returned.
       Dim lCustomFunction As CustomFunctionTypes.IInitialUserProfileFunction = CustomFunctionResolver.GetCustomFunction(Of CustomFunctionTypes.IInitialUserProfileFunction)(NameOf(CustomFunctionTypes.IInitialUserProfileFunction.GetInitialUserProfiles))
       If lCustomFunction IsNot Nothing Then
-        Dim lInitialUserProfiles As List(Of Model.IUserProfile) = Nothing
+        Dim lInitialUserProfiles As List(Of Global.RnD.Model.IUserProfile) = Nothing
         Try
           Using lCustomCodeStopwatchScope As New CustomCodeStopwatchScope(Session, lCustomFunction)
             lInitialUserProfiles = lCustomFunction.GetInitialUserProfiles()
@@ -275,11 +275,11 @@ Namespace UserManagement
     Private Sub InsertUserProfile(aNewUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, Optional aWhat As String = "", Optional aOldUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO = Nothing)
       ' Callers must assign an ID first. SubmitUserProfile does this for unsaved profiles.
       If aNewUserProfile.ID = 0 Then Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException(NameOf(Exceptionz.InvalidUserProfileID)))
-      Dim lPreviousVersion As New Model.EF.RndvUp
-      Dim lNewVersion As New Model.EF.RndvUp
+      Dim lPreviousVersion As New Global.RnD.Model.EF.RndvUp
+      Dim lNewVersion As New Global.RnD.Model.EF.RndvUp
       CustomMapper.Map(CType(aNewUserProfile, BusinessLayer.Interfaces.Model.UserProfileHeaderDTO), lNewVersion)
       ' LC_VERSION always takes the currently active life cycle version, whatever the DTO carried.
-      Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lNewVersion.LC)
+      Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewVersion.LC)
       lNewVersion.LC_VERSION = lActiveLcVersion
       If aOldUserProfile Is Nothing Then
         ' aWhat is only used for the audit description. WHAT itself is fixed by whether an old
@@ -297,7 +297,7 @@ Namespace UserManagement
     ''' <summary>
     ''' Only the header fields and WHAT change here. LC_VERSION is not refreshed, unlike on insert.
     ''' </summary>
-    Private Sub UpdateUserProfile(aNewUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, aOldUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, aRndvUpInstance As Model.EF.RndvUp)
+    Private Sub UpdateUserProfile(aNewUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, aOldUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, aRndvUpInstance As Global.RnD.Model.EF.RndvUp)
       CustomMapper.Map(CType(aNewUserProfile, BusinessLayer.Interfaces.Model.UserProfileHeaderDTO), aRndvUpInstance)
       aRndvUpInstance.WHAT = What.Updated.ToString
     End Sub

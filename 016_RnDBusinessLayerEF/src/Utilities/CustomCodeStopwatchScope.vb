@@ -15,7 +15,7 @@ Public Class CustomCodeStopwatchScope
     Private ReadOnly mCustomFunctionTypes As String
     Private ReadOnly mCustomFunctionName As String
 
-    Public Sub New(aSession As ISession(Of Model.EF.RnDConnection), aCustomFunction As IBaseCustomFunction)
+    Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), aCustomFunction As IBaseCustomFunction)
         Session = aSession
         mCustomFunctionName = aCustomFunction.ShortDescription
         mCustomFunctionTypes = GetCustomFunctionTypes(aCustomFunction)
@@ -23,7 +23,7 @@ Public Class CustomCodeStopwatchScope
         Session.StopwatchInstances.StartTimerForFunction(mCustomFunctionName, mCustomFunctionTypes)
     End Sub
 
-    Public Property Session As ISession(Of Model.EF.RnDConnection)
+    Public Property Session As ISession(Of Global.RnD.Model.EF.RnDConnection)
     Public Property LogMessage As String
 
 

@@ -150,19 +150,19 @@ Namespace Utilities
             ' ArgumentException.
             If aColumnType.Equals("SC", StringComparison.OrdinalIgnoreCase) Then
 
-                lPropertyType = GetPropertyType(Of RnD.Model.EF.SampleSequenceRecord)(aColumnId)
+                lPropertyType = GetPropertyType(Of SampleSequenceRecord)(aColumnId)
 
             ElseIf aColumnType.Equals("RQ", StringComparison.OrdinalIgnoreCase) Then
 
-                lPropertyType = GetPropertyType(Of RnD.Model.EF.RequestRecord)(aColumnId)
+                lPropertyType = GetPropertyType(Of RequestRecord)(aColumnId)
 
             ElseIf aColumnType.Equals("ST", StringComparison.OrdinalIgnoreCase) Then
 
-                lPropertyType = GetPropertyType(Of RnD.Model.EF.SampleTypeRecord)(aColumnId)
+                lPropertyType = GetPropertyType(Of SampleTypeRecord)(aColumnId)
 
             ElseIf aColumnType.Equals("RT", StringComparison.OrdinalIgnoreCase) Then
 
-                lPropertyType = GetPropertyType(Of RnD.Model.EF.RequestTemplateRecord)(aColumnId)
+                lPropertyType = GetPropertyType(Of RequestTemplateRecord)(aColumnId)
 
             ElseIf aColumnType.Equals("ME", StringComparison.OrdinalIgnoreCase) Then
 
@@ -194,7 +194,7 @@ Namespace Utilities
 
             ElseIf aColumnType.Equals("SHORT_DESC", StringComparison.OrdinalIgnoreCase) Then
 
-                lPropertyType = GetPropertyType(Of RnD.Model.EF.RequestTemplateRecord)(aColumnId)
+                lPropertyType = GetPropertyType(Of RequestTemplateRecord)(aColumnId)
 
             ElseIf aColumnType.Equals("RndvStAu", StringComparison.OrdinalIgnoreCase) Then
 

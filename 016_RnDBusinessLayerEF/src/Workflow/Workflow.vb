@@ -545,7 +545,7 @@ Public Partial Class Workflow
         InsertEvent(lRndvWf, EventType.Creation, New CustomKeyValuePair(Of String, Object)("WF_TP_VERSION", lRndvWf.WF_TP_VERSION))
         lRndvWf.WHAT = What.But704.GetDescription()
         Session.Context.RndvWf.AddFast(Session.Context, lRndvWf)
-        lWorkflowFull.AccessRight = AccessRight.CREATE
+        lWorkflowFull.AccessRight = Global.RnD.Common.Enums.AccessRight.CREATE
         lWorkflowFull.AccessRights = AccessRights.GetDefaultAccessRights().ToList
 
         ' Attributes and info cards are created only after the workflow row is added to the

@@ -22,13 +22,13 @@ Namespace Workflow
   ''' </summary>
   Public Class WorkflowAttributes
     Inherits AttributeInheriter(Of RndvWfAu, RndvWf, RndvWfTp, RndvWfTp)
-    Implements Interfaces.Workflow.IWorkflowAttributes
+    Implements Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes
 
     Friend Sub New(aSession As EF.Interfaces.ISession(Of RnDConnection))
       MyBase.New(aSession)
     End Sub
 
-    Public Function GetHeaders(aWorkflowId As Decimal?) As IQueryable(Of AttributeDTO) Implements Interfaces.Workflow.IWorkflowAttributes.GetHeaders
+    Public Function GetHeaders(aWorkflowId As Decimal?) As IQueryable(Of AttributeDTO) Implements Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes.GetHeaders
       Dim tempAttributes As New List(Of AttributeDTO)
       Dim workflowSpecificAttributes = Session.Context.RndvWfAu.Where(Function(spau) spau.WF = aWorkflowId).OrderBy(Function(spau) spau.AUSEQ).ToList.ToList
 
@@ -52,17 +52,17 @@ Namespace Workflow
       Return tempAttributes.AsQueryable
     End Function
 
-    Public Sub AssignAttribute(aAttributeDTO As AttributeDTO) Implements Interfaces.Workflow.IWorkflowAttributes.AssignAttribute
+    Public Sub AssignAttribute(aAttributeDTO As AttributeDTO) Implements Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes.AssignAttribute
       Dim workflow As RndvWf = Session.Context.RndvWf.FindFast(Session.Context, aAttributeDTO.ParentId)
       If workflow Is Nothing Then Throw New BusinessException(GetTranslatedException("WorkflowNotFound"))
       AddAttribute(aAttributeDTO, workflow)
     End Sub
 
-    Public Sub DeleteAttribute(aAttributeDTO As AttributeDTO) Implements Interfaces.Workflow.IWorkflowAttributes.DeleteAttribute
+    Public Sub DeleteAttribute(aAttributeDTO As AttributeDTO) Implements Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes.DeleteAttribute
       RemoveAttribute(aAttributeDTO)
     End Sub
 
-    Friend Sub UpdateAttributes(aNewWorkflow As WorkflowFullDTO, aOldWorkflow As WorkflowFullDTO) Implements Interfaces.Workflow.IWorkflowAttributes.UpdateAttributes
+    Friend Sub UpdateAttributes(aNewWorkflow As WorkflowFullDTO, aOldWorkflow As WorkflowFullDTO) Implements Global.RnD.BusinessLayer.Interfaces.Workflow.IWorkflowAttributes.UpdateAttributes
       If CheckAndSetNestedProperty(aNewWorkflow.Attributes, aOldWorkflow.Attributes) Then
         ' Stops when neither side has attributes.
         If aNewWorkflow.Attributes Is Nothing AndAlso aOldWorkflow.Attributes Is Nothing Then Exit Sub

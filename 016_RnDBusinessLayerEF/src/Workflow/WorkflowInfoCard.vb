@@ -119,7 +119,7 @@ Namespace Workflow
 			lDTO = InfoCardAssembler.MapToFull(lNewInfoCard)
 			' The new card's rights are not read back by key; the creator gets Create and the
 			' default set.
-			lDTO.AccessRight = AccessRight.Create
+			lDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Create
 			lDTO.AccessRights = AccessRights.GetDefaultAccessRights()
 			Return lDTO
 		End Function

@@ -32,7 +32,7 @@ Namespace Workflow
         Inherits InfoFieldBase
         Implements IWorkflowInfoField
 
-        Public Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -104,10 +104,10 @@ Namespace Workflow
             End Get
         End Property
 
-        Private ReadOnly Property AssignedDocument As AssignedDocument(Of Model.EF.RndvWfIiDc, Model.EF.RndvWfIi)
+        Private ReadOnly Property AssignedDocument As AssignedDocument(Of Global.RnD.Model.EF.RndvWfIiDc, Global.RnD.Model.EF.RndvWfIi)
             Get
                 If _mAssignedDocument Is Nothing Then
-                    _mAssignedDocument = New AssignedDocument(Of Model.EF.RndvWfIiDc, Model.EF.RndvWfIi)(Session)
+                    _mAssignedDocument = New AssignedDocument(Of Global.RnD.Model.EF.RndvWfIiDc, Global.RnD.Model.EF.RndvWfIi)(Session)
                 End If
 
                 Return _mAssignedDocument
@@ -314,8 +314,8 @@ Namespace Workflow
         ''' <param name="aInfoFieldDefinitionVersion">Info Field versionf dfine on the LAY Info Field</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Overrides Function CreateInfoField(aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Model.EF.RndvIe, aInfoProfileInfoField As Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aDefaultSettings As Model.EF.RndvObjects, aInfoFieldDefinitionVersion As Decimal) As InfoFieldFullDTO
-            Dim lInfoField As New Model.EF.RndvWfIi
+        Friend Overrides Function CreateInfoField(aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aInfoProfileInfoField As Global.RnD.Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aDefaultSettings As Global.RnD.Model.EF.RndvObjects, aInfoFieldDefinitionVersion As Decimal) As InfoFieldFullDTO
+            Dim lInfoField As New Global.RnD.Model.EF.RndvWfIi
             DetermineInfoFieldEntity(lInfoField, aInfoCardStub, aInfoFieldDefinition, aInfoProfileInfoField, aInfoFieldNodeNumber, aInfoFieldDefinitionVersion)
 
             lInfoField.WHAT = RnD.Common.Enums.What.INFO_FIELD_CREATED.GetDescription
@@ -357,7 +357,7 @@ Namespace Workflow
                     ' active version, so after creation it no longer names the workflow.
                     ' Decimal.Parse throws on a non-numeric reference.
                     Dim lWorkflowId As Decimal = Decimal.Parse(lInfoField.REFERENCE)
-                    Dim lWorkflowVersion As Decimal = VersionValidator.GetActiveVersion(Of Model.EF.RndvWt)(lWorkflowId, -1D)
+                    Dim lWorkflowVersion As Decimal = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvWt)(lWorkflowId, -1D)
                     lInfoField.REFERENCE = Worksheet.CreateWorksheet(lWorkflowId, lWorkflowVersion, String.Empty, String.Empty, New List(Of TaskFilterDTO)).ID.ToString()
                 End If
             End If
@@ -394,7 +394,7 @@ Namespace Workflow
         ''' <param name="aInfoFieldDefinitionVersion">Info Field version define on the LAY Info Field</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function DetermineInfoFieldEntity(aInfoField As Model.EF.RndvWfIi, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Model.EF.RndvIe, aInfoPofileInfoField As Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal) As Model.EF.RndvWfIi Implements IWorkflowInfoField.DetermineInfoFieldEntity
+        Public Function DetermineInfoFieldEntity(aInfoField As Global.RnD.Model.EF.RndvWfIi, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aInfoPofileInfoField As Global.RnD.Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal) As Global.RnD.Model.EF.RndvWfIi Implements IWorkflowInfoField.DetermineInfoFieldEntity
 
             aInfoField.IINODE = aInfoFieldNodeNumber
             aInfoField.II_SHORT_DESC = aInfoFieldDefinition.SHORT_DESC
@@ -445,11 +445,11 @@ Namespace Workflow
             Return aInfoField
         End Function
 
-        Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
+        Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
             Throw New NotImplementedException
         End Function
 
-        Protected Overloads Function GetInfoFieldDefaultValueForSpec(aInfoFieldDefinition As Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
+        Protected Overloads Function GetInfoFieldDefaultValueForSpec(aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
             Dim lSpec As Decimal = aParentId
             Dim lDefaultValue As String = String.Empty
             Dim lParentTemplate = Session.Context.RndvWf.FindFast(Session.Context, lSpec)
@@ -627,7 +627,7 @@ Namespace Workflow
             lInfoFieldDto.DocumentHeaders = lDocumentHeaders.OrderBy(Function(x) x.Description).ToList
         End Sub
 
-        Public Function GetOverruledInfoFieldDefinition(aIpIe As Model.EF.RndvIpIe, aVersion As Decimal) As Model.EF.RndvIe
+        Public Function GetOverruledInfoFieldDefinition(aIpIe As Global.RnD.Model.EF.RndvIpIe, aVersion As Decimal) As Global.RnD.Model.EF.RndvIe
             Return GetOverruledInfoField(aIpIe, aVersion)
         End Function
 
@@ -635,7 +635,7 @@ Namespace Workflow
         ''' Returns the fields of one card. Spreadsheet fields get their sheet loaded with one
         ''' lookup per field, and value lists are filled only when requested.
         ''' </summary>
-        Friend Function GetInfoFields(aSpecInfoCard As Model.EF.RndvWfIc, Optional aFetchValueList As Boolean = True) As List(Of InfoFieldFullDTO)
+        Friend Function GetInfoFields(aSpecInfoCard As Global.RnD.Model.EF.RndvWfIc, Optional aFetchValueList As Boolean = True) As List(Of InfoFieldFullDTO)
             Dim lSpecInfoFields = Session.Context.RndvWfIi.Where(Function(infoField) infoField.WF = aSpecInfoCard.WF AndAlso
                                                                                  infoField.IC = aSpecInfoCard.IC AndAlso
                                                                                  infoField.ICNODE = aSpecInfoCard.ICNODE).ToList()
@@ -668,7 +668,7 @@ Namespace Workflow
         Private _mDocument As Document = Nothing
         Private _mWorkflowInfoFieldAssambler As WorkflowInfoFieldAssembler
         Private _mReferencedItemIds As List(Of Decimal)
-        Private _mAssignedDocument As AssignedDocument(Of Model.EF.RndvWfIiDc, Model.EF.RndvWfIi)
+        Private _mAssignedDocument As AssignedDocument(Of Global.RnD.Model.EF.RndvWfIiDc, Global.RnD.Model.EF.RndvWfIi)
 #End Region
 
     End Class

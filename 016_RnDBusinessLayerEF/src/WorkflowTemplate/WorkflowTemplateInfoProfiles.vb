@@ -25,7 +25,7 @@ Namespace WorkflowTemplate
 
 #Region "Constructor"
 
-    Friend Sub New(ByVal aSession As Interfaces.ISession(Of Model.EF.RnDConnection))
+    Friend Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)
     End Sub
 
@@ -145,7 +145,7 @@ Namespace WorkflowTemplate
 
     Friend Sub InsertInfoProfiles(aInfoProfiles As List(Of WorkflowTemplateInfoProfileFullDTO), aParentVersion As Decimal?)
       For Each lProfile In aInfoProfiles
-        Dim lDbEntry = New Model.EF.RndvWfTpIp()
+        Dim lDbEntry = New Global.RnD.Model.EF.RndvWfTpIp()
         CustomMapper.Map(lProfile, lDbEntry)
         ' The parent version always overrides whatever version the mapped DTO carried.
         lDbEntry.WF_TP_VERSION = aParentVersion.Value
@@ -158,7 +158,7 @@ Namespace WorkflowTemplate
         Session.Context.RndvWfTpIp.AddFast(Session.Context, lDbEntry)
       Next
     End Sub
-    Private Function GetShortDesc(aRndvWfTpIp As Model.EF.RndvWfTpIp) As Dictionary(Of String, Object)
+    Private Function GetShortDesc(aRndvWfTpIp As Global.RnD.Model.EF.RndvWfTpIp) As Dictionary(Of String, Object)
       Dim lIpShortDesc As String
       Dim lSsShortDesc As String
       Dim lShortDescriptions = New Dictionary(Of String, Object)
@@ -225,7 +225,7 @@ Namespace WorkflowTemplate
     End Sub
     Private Sub AddOrUpdate(aNewInfoProfile As WorkflowTemplateInfoProfileFullDTO,
                             aOldInfoProfile As WorkflowTemplateInfoProfileFullDTO,
-                            aItemFromDb As Model.EF.RndvWfTpIp,
+                            aItemFromDb As Global.RnD.Model.EF.RndvWfTpIp,
                             aParentId As Decimal?,
                             aParentVersion As Decimal?)
 
@@ -241,7 +241,7 @@ Namespace WorkflowTemplate
 
     Private Sub AddInfoProfile(aNewInfoProfile As WorkflowTemplateInfoProfileFullDTO, aParentId As Decimal?, aParentVersion As Decimal?)
       Dim lRndvWfTp = Session.Context.RndvWfTp.FindFast(Session.Context, aParentId, aParentVersion)
-      Dim lNewDbEntry = New Model.EF.RndvWfTpIp() With {
+      Dim lNewDbEntry = New Global.RnD.Model.EF.RndvWfTpIp() With {
           .WF_TP = aParentId.Value,
           .WF_TP_VERSION = aParentVersion.Value,
           .IP = aNewInfoProfile.IP.Value,
@@ -287,12 +287,12 @@ Namespace WorkflowTemplate
         Next
         ' The row is found again by its key so the attributes attach to the entry just added. Each
         ' attribute gets the parent id and version first.
-        Dim lItemFromDbEntry As Model.EF.RndvWfTpIp = Session.Context.RndvWfTpIp.FindFast(Session.Context, aParentId, aParentVersion, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
+        Dim lItemFromDbEntry As Global.RnD.Model.EF.RndvWfTpIp = Session.Context.RndvWfTpIp.FindFast(Session.Context, aParentId, aParentVersion, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
         Attributes.Update(lAttributes, New List(Of AttributeDTO), lItemFromDbEntry)
       End If
     End Sub
 
-    Private Sub UpdateInfoProfile(aNewInfoProfile As WorkflowTemplateInfoProfileFullDTO, aOldInfoProfile As WorkflowTemplateInfoProfileFullDTO, aItemFromDb As Model.EF.RndvWfTpIp)
+    Private Sub UpdateInfoProfile(aNewInfoProfile As WorkflowTemplateInfoProfileFullDTO, aOldInfoProfile As WorkflowTemplateInfoProfileFullDTO, aItemFromDb As Global.RnD.Model.EF.RndvWfTpIp)
       Dim lDifference = CompareObjectsUtils.GetObjectComparer(GetType(WorkflowTemplateInfoProfileFullDTO))
       Dim lOldInfoProfileDto = New WorkflowTemplateInfoProfileFullDTO
       If Not aOldInfoProfile Is Nothing Then
@@ -316,7 +316,7 @@ Namespace WorkflowTemplate
         If Not lInfoProfileDTO.Sequence.Value = aItemFromDb.SEQ Then
           ' Every stored column is copied first, so anything the mapper leaves unset keeps its
           ' stored value on the replacement row.
-          Dim lNewDbEntry = New Model.EF.RndvWfTpIp() With {
+          Dim lNewDbEntry = New Global.RnD.Model.EF.RndvWfTpIp() With {
                 .FREQ_TP = aItemFromDb.FREQ_TP,
                 .FREQ_UNIT = aItemFromDb.FREQ_UNIT,
                 .FREQ_VAL = aItemFromDb.FREQ_VAL,
@@ -351,7 +351,7 @@ Namespace WorkflowTemplate
       End If
       ' The lookup uses the new sequence, so after a resequence the attributes go to the
       ' replacement row.
-      Dim lItemFromDbEntry As Model.EF.RndvWfTpIp = Session.Context.RndvWfTpIp.FindFast(Session.Context, aNewInfoProfile.WF_TP, aNewInfoProfile.Version, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
+      Dim lItemFromDbEntry As Global.RnD.Model.EF.RndvWfTpIp = Session.Context.RndvWfTpIp.FindFast(Session.Context, aNewInfoProfile.WF_TP, aNewInfoProfile.Version, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
       Attributes.Update(If(Not aNewInfoProfile.Attributes Is Nothing, aNewInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)), If(Not aOldInfoProfile.Attributes Is Nothing, aOldInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)), lItemFromDbEntry)
       aItemFromDb.WHAT = What.RNDVWFTPIP_UPDATED.ToString()
       lShortDescriptions.Clear()
@@ -361,7 +361,7 @@ Namespace WorkflowTemplate
     End Sub
     Private Function GetSequenceNumber(aParentId As Decimal?, aParentVersion As Decimal?) As Decimal
       Dim lMaxSeq As Decimal
-      Dim lInfoProfilesFromDB As List(Of Model.EF.RndvWfTpIp) = Session.Context.RndvWfTpIp.Local.Where(Function(aX) aX.WF_TP = aParentId.Value AndAlso
+      Dim lInfoProfilesFromDB As List(Of Global.RnD.Model.EF.RndvWfTpIp) = Session.Context.RndvWfTpIp.Local.Where(Function(aX) aX.WF_TP = aParentId.Value AndAlso
                                                                                                                     aX.WF_TP_VERSION = aParentVersion.Value).ToList()
       lInfoProfilesFromDB.AddRange(Session.Context.RndvWfTpIp.Where(
                                  Function(aX) aX.WF_TP = aParentId.Value AndAlso
@@ -391,7 +391,7 @@ Namespace WorkflowTemplate
       Next
       Return lInfoProfileList.AsQueryable()
     End Function
-    Private Function GetWorkflowTemplate(aWorkflowTemplateId As Decimal?, aVersion As Decimal?) As Model.EF.RndvWfTp
+    Private Function GetWorkflowTemplate(aWorkflowTemplateId As Decimal?, aVersion As Decimal?) As Global.RnD.Model.EF.RndvWfTp
       Dim lItemFromDb = Session.Context.RndvWfTp.FindFast(Session.Context, aWorkflowTemplateId, aVersion)
       ' An unknown template id or version raises a translated BusinessException instead of
       ' returning Nothing.

@@ -765,7 +765,7 @@ Namespace Worksheet
                 End If
 
                 If aMethodCellProperties.Items.ContainsKey(mMethodCellInputTypeProperty) Then
-                    Dim lInputType As InputType = Model.EF.Enums.EdmFunctions.ConvertInputType(aMethodCellProperties.Items(mMethodCellInputTypeProperty).ToString())
+                    Dim lInputType As InputType = Global.RnD.Model.EF.Enums.EdmFunctions.ConvertInputType(aMethodCellProperties.Items(mMethodCellInputTypeProperty).ToString())
                     aExtendedProperties.Add(MethodCellInputTypePropertyName, lInputType)
                 End If
 
@@ -1131,7 +1131,7 @@ Namespace Worksheet
             lObjectEditable = False
             ' A missing allow-modify key means not editable.
             If aProperties.ContainsKey(mStatusAllowModifyProperty) Then
-                lObjectEditable = Model.EF.Enums.EdmFunctions.ConvertAllowModify(aProperties(mStatusAllowModifyProperty).ToString()) = AllowModify.Yes
+                lObjectEditable = Global.RnD.Model.EF.Enums.EdmFunctions.ConvertAllowModify(aProperties(mStatusAllowModifyProperty).ToString()) = AllowModify.Yes
             End If
 
             If lObjectEditable AndAlso aProperties.ContainsKey(mExecutionEndDateProperty) Then
@@ -1197,7 +1197,7 @@ Namespace Worksheet
             If Not aMethodCellProperties.Items.ContainsKey(mMethodCellTypeProperty) Then
                 Throw New BusinessException(String.Format(GetTranslatedException("CellPropertyNotFound"), mMethodCellTypeProperty))
             Else
-                Return Model.EF.Enums.EdmFunctions.ConvertCellType(aMethodCellProperties.Items(mMethodCellTypeProperty).ToString())
+                Return Global.RnD.Model.EF.Enums.EdmFunctions.ConvertCellType(aMethodCellProperties.Items(mMethodCellTypeProperty).ToString())
             End If
         End Function
 
@@ -1205,7 +1205,7 @@ Namespace Worksheet
             If Not aMethodCellProperties.Items.ContainsKey(mMethodCellIsProtectedProperty) Then
                 Throw New BusinessException(String.Format(GetTranslatedException("CellPropertyNotFound"), mMethodCellIsProtectedProperty))
             Else
-                Return Model.EF.Enums.EdmFunctions.ConvertThreeState(aMethodCellProperties.Items(mMethodCellIsProtectedProperty).ToString())
+                Return Global.RnD.Model.EF.Enums.EdmFunctions.ConvertThreeState(aMethodCellProperties.Items(mMethodCellIsProtectedProperty).ToString())
             End If
         End Function
 
@@ -1213,7 +1213,7 @@ Namespace Worksheet
             If Not aMethodCellProperties.Items.ContainsKey(mMethodCellIsHiddenProperty) Then
                 Throw New BusinessException(String.Format(GetTranslatedException("CellPropertyNotFound"), mMethodCellIsHiddenProperty))
             Else
-                Return Model.EF.Enums.EdmFunctions.ConvertThreeState(aMethodCellProperties.Items(mMethodCellIsHiddenProperty).ToString())
+                Return Global.RnD.Model.EF.Enums.EdmFunctions.ConvertThreeState(aMethodCellProperties.Items(mMethodCellIsHiddenProperty).ToString())
             End If
         End Function
 
@@ -1221,7 +1221,7 @@ Namespace Worksheet
             If Not aMethodCellProperties.Items.ContainsKey(mMethodAutoRecalcProperty) Then
                 Throw New BusinessException(String.Format(GetTranslatedException("CellPropertyNotFound"), mMethodAutoRecalcProperty))
             Else
-                Return Model.EF.Enums.EdmFunctions.ConvertNullableBool(aMethodCellProperties.Items(mMethodAutoRecalcProperty).ToString())
+                Return Global.RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(aMethodCellProperties.Items(mMethodAutoRecalcProperty).ToString())
             End If
         End Function
 
@@ -1229,7 +1229,7 @@ Namespace Worksheet
             If Not aMethodCellProperties.Items.ContainsKey(mMethodCellCommentRequired) Then
                 Throw New BusinessException(String.Format(GetTranslatedException("CellPropertyNotFound"), mMethodCellCommentRequired))
             Else
-                Return Model.EF.Enums.EdmFunctions.ConvertNullableBool(aMethodCellProperties.Items(mMethodCellCommentRequired).ToString())
+                Return Global.RnD.Model.EF.Enums.EdmFunctions.ConvertNullableBool(aMethodCellProperties.Items(mMethodCellCommentRequired).ToString())
             End If
         End Function
 

@@ -12,8 +12,8 @@ Namespace Worksheet
     ''' read-only status.
     ''' </summary>
     Private Sub FillSampleMethodProperties(aWorksheetDetailsRows As List(Of WorksheetDetailsData.WorksheetDetailsRow), _
-                                           aAssignedSamples As List(Of Model.EF.RndvWsSc), _
-                                           aAssignedMethods As List(Of Model.EF.RndvWsScMe), _
+                                           aAssignedSamples As List(Of Global.RnD.Model.EF.RndvWsSc), _
+                                           aAssignedMethods As List(Of Global.RnD.Model.EF.RndvWsScMe), _
                                            aWorksheetId As Decimal, _
                                            aSkipRows As Integer, _
                                            aLastRow As Integer, _

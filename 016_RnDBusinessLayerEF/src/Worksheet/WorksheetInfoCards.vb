@@ -570,7 +570,7 @@ Namespace Worksheet
             CustomMapper.Map(lRndvWsIc, lInfoCard)
             ' The new card is returned with write access and default access rights, not rights
             ' read back from the store.
-            lInfoCard.AccessRight = AccessRight.Write
+            lInfoCard.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
             lInfoCard.AccessRights = AccessRights.GetDefaultAccessRights()
 
             Return lInfoCard

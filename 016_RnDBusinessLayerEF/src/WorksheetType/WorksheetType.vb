@@ -83,7 +83,7 @@ Namespace WorksheetType
             End Get
         End Property
 
-        Friend Sub New(aSession As ISession(Of Model.EF.RnDConnection))
+        Friend Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
@@ -100,7 +100,7 @@ Namespace WorksheetType
                 lWorksheetTypeFullDTO.Translations = MultiLanguage.GetTranslations(lWorksheetTypeFullDTO)
                 lWorksheetTypeFullDTO.LocalizableProperties = MultiLanguage.GetProperties(lWorksheetTypeFullDTO)
                 ' The code mask is normalized before it is returned.
-                lWorksheetTypeFullDTO.WorksheetCodeMask = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of Model.BaseCustomCodeMask)(lWorksheetTypeFullDTO.WorksheetCodeMask)
+                lWorksheetTypeFullDTO.WorksheetCodeMask = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of Global.RnD.Model.BaseCustomCodeMask)(lWorksheetTypeFullDTO.WorksheetCodeMask)
             End If
 
             Return lWorksheetTypeFullDTO

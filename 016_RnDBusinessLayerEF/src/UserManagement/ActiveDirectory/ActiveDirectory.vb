@@ -58,8 +58,8 @@ Namespace UserManagement.ActiveDirectory
             Return lResult.AsQueryable
         End Function
 
-        Friend Function GetAllUsersFromDomain(ByVal aDomainName As String, ByVal aFilter As String, ByVal aSkip As Integer, ByVal aTake As Integer) As System.Linq.IQueryable(Of Model.ContactFullDTO) Implements IActiveDirectory.GetAllUsersFromDomain
-            Dim lResult As New List(Of Model.ContactFullDTO)
+        Friend Function GetAllUsersFromDomain(ByVal aDomainName As String, ByVal aFilter As String, ByVal aSkip As Integer, ByVal aTake As Integer) As System.Linq.IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO) Implements IActiveDirectory.GetAllUsersFromDomain
+            Dim lResult As New List(Of Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO)
             LogUser(False)
             Using impersonatedUser = HostingEnvironment.Impersonate
                 LogUser(True)
@@ -92,7 +92,7 @@ Namespace UserManagement.ActiveDirectory
 
                             If theUsers IsNot Nothing Then
                                 For Each user As SearchResult In theUsers
-                                    Dim adUser As New Model.ContactFullDTO
+                                    Dim adUser As New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO
                                     ' Results without sAMAccountName are skipped. The other
                                     ' attributes are optional, hence the Count checks.
                                     If user.Properties.Contains("sAMAccountName") Then
@@ -135,8 +135,8 @@ Namespace UserManagement.ActiveDirectory
             Return lResult.AsQueryable
         End Function
 
-        Friend Function GetActiveDirectoryUserDetails(ByVal aDomainName As String, ByVal aAccountName As String) As Model.ContactFullDTO Implements IActiveDirectory.GetActiveDirectoryUserDetails
-            Dim lResult As New Model.ContactFullDTO
+        Friend Function GetActiveDirectoryUserDetails(ByVal aDomainName As String, ByVal aAccountName As String) As Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO Implements IActiveDirectory.GetActiveDirectoryUserDetails
+            Dim lResult As New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO
             LogUser(False)
             Using impersonatedUser = HostingEnvironment.Impersonate
                 LogUser(True)
@@ -193,7 +193,7 @@ Namespace UserManagement.ActiveDirectory
         End Function
 
         Friend Function GetAllUsersFromLocalMachine() As IQueryable(Of ContactFullDTO) Implements IActiveDirectory.GetAllUsersFromLocalMachine
-            Dim lResult As New List(Of Model.ContactFullDTO)
+            Dim lResult As New List(Of Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO)
             ' Unlike the domain methods, this runs without impersonation and without the Windows
             ' authentication check. It uses the WinNT provider on this machine.
             Using localMachine As New DirectoryEntry("WinNT://" & Environment.MachineName)
@@ -202,7 +202,7 @@ Namespace UserManagement.ActiveDirectory
                     AndAlso (CInt(child.Properties("UserFlags").Value) And CInt(Security.UserFlags.Disabled)) <> Security.UserFlags.Disabled Then
                         ' The local account name doubles as FirstName, and AccountName takes the
                         ' MACHINE\name form.
-                        lResult.Add(New Model.ContactFullDTO With {.FirstName = child.Name, .AccountName = $"{Environment.MachineName}\{child.Name}"})
+                        lResult.Add(New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO With {.FirstName = child.Name, .AccountName = $"{Environment.MachineName}\{child.Name}"})
                     End If
                 Next
             End Using

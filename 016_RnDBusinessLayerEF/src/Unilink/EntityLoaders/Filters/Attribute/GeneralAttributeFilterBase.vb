@@ -72,14 +72,14 @@ Namespace Unilink.EntityLoaders.Filters.Attribute
 	''' tied to the request by RQ.
 	''' </summary>
 	Friend Class RequestAttributeFilter
-		Inherits GeneralAttributeFilterBase(Of RnD.Model.EF.RequestRecord)
+		Inherits GeneralAttributeFilterBase(Of RequestRecord)
 
 		Private Shared sAttributeLinkEntity As String = GetType(RnD.Model.EF.RndvRqAu).Name
 		Private Shared sAttributeLinkValueColumnName As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvRqAu, String)(Function(x) x.VALUE)
 		Private Shared sAttributeLinkEntityAttributeEntityIdJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvRqAu, Decimal)(Function(x) x.AU)
 		Private Shared sAttributeLinkEntityAttributeEntityVersionJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvRqAu, Decimal)(Function(x) x.AU_VERSION)
 		Private Shared sAttributeLinkEntityMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvRqAu, Decimal)(Function(x) x.RQ)
-		Private Shared sMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RequestRecord, Decimal)(Function(x) x.RQ)
+		Private Shared sMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RequestRecord, Decimal)(Function(x) x.RQ)
 
 		Protected Overrides ReadOnly Property AttributeLinkValueColumnName As String
 			Get
@@ -124,14 +124,14 @@ Namespace Unilink.EntityLoaders.Filters.Attribute
 	''' tied to the sample by SC.
 	''' </summary>
 	Friend Class SampleAttributeFilter
-		Inherits GeneralAttributeFilterBase(Of RnD.Model.EF.SampleSequenceRecord)
+		Inherits GeneralAttributeFilterBase(Of SampleSequenceRecord)
 
 		Private Shared sAttributeLinkEntity As String = GetType(RnD.Model.EF.RndvScAu).Name
 		Private Shared sAttributeLinkValueColumnName As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvScAu, String)(Function(x) x.VALUE)
 		Private Shared sAttributeLinkEntityAttributeEntityIdJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvScAu, Decimal)(Function(x) x.AU)
 		Private Shared sAttributeLinkEntityAttributeEntityVersionJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvScAu, Decimal)(Function(x) x.AU_VERSION)
 		Private Shared sAttributeLinkEntityMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvScAu, Decimal)(Function(x) x.SC)
-		Private Shared sMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.SampleSequenceRecord, Decimal)(Function(x) x.SC)
+		Private Shared sMainEntityJoinColumn As String = RnD.Common.Utils.GetLocalizedPropertyName(Of SampleSequenceRecord, Decimal)(Function(x) x.SC)
 
 		Protected Overrides ReadOnly Property AttributeLinkValueColumnName As String
 			Get

@@ -63,26 +63,26 @@ Namespace Unilink.EntityLoaders.Filters.Navigation
 	''' joined context.
 	''' </summary>
 	Friend Class SamplePpContextNavigationalFilter
-		Inherits NavigationalFiltersBase(Of RnD.Model.EF.SampleSequenceRecord, RnD.Model.EF.RndvContext)
+		Inherits NavigationalFiltersBase(Of SampleSequenceRecord, RnD.Model.EF.RndvContext)
 
-		Private Shared sJoinConditions As List(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord).JoinCondition) = New List(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord).JoinCondition) From {
-				New EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord).JoinCondition With {
-					 .JoinColumnFromMainEntitySet = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.SampleSequenceRecord, Nullable(Of Decimal))(Function(x) x.CONTEXT),
+		Private Shared sJoinConditions As List(Of EntityLoaderBase(Of SampleSequenceRecord).JoinCondition) = New List(Of EntityLoaderBase(Of SampleSequenceRecord).JoinCondition) From {
+				New EntityLoaderBase(Of SampleSequenceRecord).JoinCondition With {
+					 .JoinColumnFromMainEntitySet = RnD.Common.Utils.GetLocalizedPropertyName(Of SampleSequenceRecord, Nullable(Of Decimal))(Function(x) x.CONTEXT),
 					 .JoinColumnFromJoinedEntitySet = RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvContext, Decimal)(Function(x) x.CONTEXT)
 				}
 		  }
 
-		Private sFilterDefinitions As Dictionary(Of String, System.Action(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord), String, String)) = New Dictionary(Of String, System.Action(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord), String, String)) From {
-			  {RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.BusinessLayer.Interfaces.Model.SampleFullDTO, String)(Function(x) x.SampleContextDescription), Sub(aEntityLoader As EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord), aEntityAlias As String, aValue As String) aEntityLoader.HandleStringParameter(aEntityAlias, RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvContext, String)(Function(x) x.DESCRIPTION), aValue)}
+		Private sFilterDefinitions As Dictionary(Of String, System.Action(Of EntityLoaderBase(Of SampleSequenceRecord), String, String)) = New Dictionary(Of String, System.Action(Of EntityLoaderBase(Of SampleSequenceRecord), String, String)) From {
+			  {RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.BusinessLayer.Interfaces.Model.SampleFullDTO, String)(Function(x) x.SampleContextDescription), Sub(aEntityLoader As EntityLoaderBase(Of SampleSequenceRecord), aEntityAlias As String, aValue As String) aEntityLoader.HandleStringParameter(aEntityAlias, RnD.Common.Utils.GetLocalizedPropertyName(Of RnD.Model.EF.RndvContext, String)(Function(x) x.DESCRIPTION), aValue)}
 	  }
 
-		Protected Overrides ReadOnly Property FilterDefinitions As Dictionary(Of String, Action(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord), String, String))
+		Protected Overrides ReadOnly Property FilterDefinitions As Dictionary(Of String, Action(Of EntityLoaderBase(Of SampleSequenceRecord), String, String))
 			Get
 				Return sFilterDefinitions
 			End Get
 		End Property
 
-		Protected Overrides ReadOnly Property JoinConditions As List(Of EntityLoaderBase(Of RnD.Model.EF.SampleSequenceRecord).JoinCondition)
+		Protected Overrides ReadOnly Property JoinConditions As List(Of EntityLoaderBase(Of SampleSequenceRecord).JoinCondition)
 			Get
 				Return sJoinConditions
 			End Get

@@ -12,13 +12,13 @@ Friend Class InfoFieldOfRequestPropertyFilter
     ''' </summary>
     Private Shared ReadOnly _sFilterExpressions As New Dictionary(Of String, Action(Of IEntityLoaderWithLoaders, String)) From {
          {
-            Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, String)(Function(aValue As InfoFieldDTO) aValue.ShortDescription),
+            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, String)(Function(aValue As InfoFieldDTO) aValue.ShortDescription),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                 aEntityLoader.HandleStringParameter(Utils.GetLocalizedPropertyName(Of RndvRqIi, String)(Function(y) y.II_SHORT_DESC), aValue)
             End Sub
          },
          {
-            Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoCardNodeNumber),
+            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoCardNodeNumber),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                 ' Decimal.Parse uses the current culture and throws on empty, Nothing or
                 ' non-numeric text, so "1,5" reads as 1.5 only where comma is the decimal

@@ -12,13 +12,13 @@ Friend Class InfoFieldOfSamplePropertyFilter
     ''' </summary>
     Private Shared ReadOnly _sFilterExpressions As New Dictionary(Of String, Action(Of IEntityLoaderWithLoaders, String)) From {
          {
-            Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, String)(Function(aValue As InfoFieldDTO) aValue.ShortDescription),
+            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, String)(Function(aValue As InfoFieldDTO) aValue.ShortDescription),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                 aEntityLoader.HandleStringParameter(Utils.GetLocalizedPropertyName(Of RndvScIi, String)(Function(y) y.II_SHORT_DESC), aValue)
             End Sub
          },
          {
-            Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoFieldNodeNumber),
+            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoFieldNodeNumber),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                 ' Decimal.Parse throws on empty, Nothing or non-numeric filter text rather than
                 ' skipping the filter. The version entry below behaves the same way.

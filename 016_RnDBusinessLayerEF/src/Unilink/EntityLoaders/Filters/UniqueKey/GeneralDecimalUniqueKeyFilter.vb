@@ -4,7 +4,7 @@ Namespace Unilink.EntityLoaders.Filters.UniqueKey
     ''' general class for filtering entites with a decimal unique key 
     ''' </summary>
     ''' <typeparam name="T">entity type</typeparam>
-    Friend MustInherit Class GeneralDecimalUniqueKeyFilter(Of T As {Class, Common.IEntity})
+    Friend MustInherit Class GeneralDecimalUniqueKeyFilter(Of T As {Class, Global.RnD.Common.IEntity})
         Inherits UniqueKeyFilterBase(Of T)
 
         ''' <summary>
@@ -36,7 +36,7 @@ Namespace Unilink.EntityLoaders.Filters.UniqueKey
                 Dim lUniqueKey = PropertyFilters(UniqueKeyPropertyName)
                 aEntityLoader.HandleStringParameter(UniqueKeyColumnName, lUniqueKey)
             Else
-                Throw New Common.Exceptions.BusinessException(String.Format("{0} unique key {1} cannot be applied because it is not specified.", ObjectName, UniqueKeyPropertyName))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format("{0} unique key {1} cannot be applied because it is not specified.", ObjectName, UniqueKeyPropertyName))
             End If
         End Sub
 

@@ -4,7 +4,7 @@ Namespace Unilink.EntityLoaders.Filters.UniqueKey
     ''' general class for filtering entites with a string unique key and decimal node
     ''' </summary>
     ''' <typeparam name="T">entity type</typeparam>
-    Friend MustInherit Class GeneralStringDecimalUniqueKeyFilterBase(Of T As {Class, Common.IEntity})
+    Friend MustInherit Class GeneralStringDecimalUniqueKeyFilterBase(Of T As {Class, Global.RnD.Common.IEntity})
         Inherits UniqueKeyFilterBase(Of T)
 
         ''' <summary>
@@ -57,7 +57,7 @@ Namespace Unilink.EntityLoaders.Filters.UniqueKey
                 ' already been handed to the loader.
                 aEntityLoader.HandleDecimalParameter(NodeColumnName, Decimal.Parse(lNode))
             Else
-                Throw New Common.Exceptions.BusinessException(String.Format("{0} unique key {1},{2} cannot be applied because it is not specified.", ObjectName, UniqueKeyPropertyName, NodePropertyName))
+                Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format("{0} unique key {1},{2} cannot be applied because it is not specified.", ObjectName, UniqueKeyPropertyName, NodePropertyName))
             End If
         End Sub
 
