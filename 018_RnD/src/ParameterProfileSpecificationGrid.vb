@@ -151,7 +151,7 @@ Public Class ParameterProfileSpecificationGrid
     Private mAddedParameterSpecifications As List(Of Decimal) = Nothing
     Private mRemovedParameterSpecifications As List(Of Decimal) = Nothing
 
-    Public Sub SyncChanges()
+    Public Sub SyncChanges() Implements IHasNestedObjectsWithChangeTracking.SyncChanges
         If HasChanges() Then
             Dim changes = New List(Of PPSGChangeDTO)
             For Each parameterSpecification In mParameterSpecifications

@@ -218,7 +218,7 @@ Public Class SpecificationBillOfMaterial
         Return False
     End Function
 
-    Public Overloads Sub SyncChanges() Implements ISpecificationBillOfMaterial.SyncChanges
+    Public Overloads Sub SyncChanges() Implements IHasNestedObjectsWithChangeTracking.SyncChanges
         If HasBomItemListChanges() Then
 
             Dim changedBomItemCellList = New List(Of BomItemChangeDTO)()

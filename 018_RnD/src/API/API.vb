@@ -628,7 +628,7 @@ Namespace API
             Worksheet.AssignMethods(aWorksheetId, aMethods)
         End Sub
 
-        Public Sub AssignMethod(aWorksheetId As Decimal, aRowNr As Decimal, aMethod As IMethod, Optional aFixedPosition As NullableBool = NullableBool.True) Implements IAPI.AssignMethod
+        Public Sub AssignMethod(aWorksheetId As Decimal, aRowNr As Decimal, aMethod As IMethod, Optional aFixedPosition As NullableBool = NullableBool.Nothing) Implements IAPI.AssignMethod
             Worksheet.AssignMethod(aWorksheetId, aRowNr, aMethod, aFixedPosition)
         End Sub
 
@@ -833,7 +833,7 @@ Namespace API
         ''' In this overload the target object travels inside the details under the key ENTITY.
         ''' Without that key the call does nothing.
         ''' </summary>
-        Sub InsertEvent(aEventType As Enums.EventType, aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertEvent
+        Sub InsertEvent(aEventType As Common.Enums.EventType, aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertEvent
 
             Dim wSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection) = _mBusinessObjectFactory.GenericFactorySession
             Dim wEventFactory = New EventFactory(wSession)
@@ -872,7 +872,7 @@ Namespace API
         ''' Here the target is passed directly, and every detail, including any ENTITY entry, is
         ''' stored as given. A Nothing object inserts nothing.
         ''' </summary>
-        Sub InsertEvent(aCustomizationObject As ICustomizationObjectWithLifeCycle, aEventType As Enums.EventType, aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertEvent
+        Sub InsertEvent(aCustomizationObject As ICustomizationObjectWithLifeCycle, aEventType As Common.Enums.EventType, aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertEvent
 
             Dim wSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection) = _mBusinessObjectFactory.GenericFactorySession
             Dim wEventFactory = New EventFactory(wSession)
@@ -897,7 +897,7 @@ Namespace API
         ''' Inserts an event that runs later rather than one placed in the event tree now. The event
         ''' row and a scheduler task are both created from the same due time.
         ''' </summary>
-        Sub InsertTimedEvent(aCustomizationObject As ICustomizationObjectWithLifeCycle, aEventType As Enums.EventType, aDateTime As Nullable(Of DateTimeOffset), aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertTimedEvent
+        Sub InsertTimedEvent(aCustomizationObject As ICustomizationObjectWithLifeCycle, aEventType As Common.Enums.EventType, aDateTime As Nullable(Of DateTimeOffset), aEventDetails As List(Of KeyValuePair(Of String, Object))) Implements IAPI.InsertTimedEvent
 
             Dim wSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection) = _mBusinessObjectFactory.GenericFactorySession
             Dim wEventFactory = New EventFactory(wSession)
@@ -1099,8 +1099,8 @@ Namespace API
         ''' Rights based on a user profile may not use AccessRight.None; passing it raises a
         ''' BusinessException. The target object becomes the parent of the new instance.
         ''' </summary>
-        Public Function GetAccesRightInstance(aUserProfileId As Decimal, aAccessType As AccessRight, aTarget As ICustomizationObject) As IAccessRight Implements IAPI.GetAccesRightInstance
-            If aAccessType = AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
+        Public Function GetAccesRightInstance(aUserProfileId As Decimal, aAccessType As Common.Enums.AccessRight, aTarget As ICustomizationObject) As IAccessRight Implements IAPI.GetAccesRightInstance
+            If aAccessType = Common.Enums.AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
 
             Dim wDto As New AccessRightDTO With {.UserProfileId = aUserProfileId,
                 .AccessType = aAccessType.GetDescription}
@@ -1110,8 +1110,8 @@ Namespace API
         ''' <summary>
         ''' The same None rule applies, and the instance is built without a parent.
         ''' </summary>
-        Public Function GetAccesRightInstance(aUserProfile As IUserProfile, aAccessType As AccessRight) As IAccessRight Implements IAPI.GetAccesRightInstance
-            If aAccessType = AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
+        Public Function GetAccesRightInstance(aUserProfile As IUserProfile, aAccessType As Common.Enums.AccessRight) As IAccessRight Implements IAPI.GetAccesRightInstance
+            If aAccessType = Common.Enums.AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
 
             Dim wDto As New AccessRightDTO With {.UserProfileId = aUserProfile.UserProfileId,
                                                 .UserProfileDescription = aUserProfile.Description,
@@ -1123,7 +1123,7 @@ Namespace API
         ''' The user overload accepts every access type, None included. Full name and e-mail stay
         ''' Nothing when the user has no contact.
         ''' </summary>
-        Public Function GetAccesRightInstance(aUser As Model.IUser, aAccessType As AccessRight) As IAccessRight Implements IAPI.GetAccesRightInstance
+        Public Function GetAccesRightInstance(aUser As Model.IUser, aAccessType As Common.Enums.AccessRight) As IAccessRight Implements IAPI.GetAccesRightInstance
             Dim wDto As New AccessRightDTO With {.UserId = aUser.ID,
                 .UserName = aUser.UserName,
                 .UserFullName = If(aUser.Contact IsNot Nothing, aUser.Contact.FullName, Nothing),

@@ -42,6 +42,12 @@ Namespace Model
             CommitChanges()
         End Sub
 
+        ''' <summary>
+        ''' Saves the wrapper's changes. This is a no-op here; wrappers that are saved override it.
+        ''' </summary>
+        Friend Overridable Sub CommitChanges()
+        End Sub
+
         Friend Property InternalDTO As TType
 
         Friend Property InitialInternalDTO As TType

@@ -8,22 +8,22 @@ Namespace Model
 ''' to the underlying session, so they return its current values rather than a snapshot.
 ''' </summary>
 Public Class CustomizationSession
-    Implements RnD.Customizations.Interfaces.ICustomizationSession
+    Implements RnD.Model.ICustomizationSession
 
 
 #Region "Declarations"
 
     Private mUserProfiles As IEnumerable(Of IUserProfile)
-    Private ReadOnly mUser As RnD.Customizations.Interfaces.IUser
-    Private ReadOnly mTaskDefinition As RnD.Customizations.Interfaces.ITaskDefinition
+    Private ReadOnly mUser As RnD.Model.IUser
+    Private ReadOnly mTaskDefinition As RnD.Model.ITaskDefinition
     Private ReadOnly mSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection)
     Private ReadOnly mObjectFactory As BusinessLayer.EF.Factory.BusinessObjectFactory
 #End Region
 
 #Region "Constructors"
 
-    Public Sub New(aUser As RnD.Customizations.Interfaces.IUser,
-                   aTaskDefinition As RnD.Customizations.Interfaces.ITaskDefinition,
+    Public Sub New(aUser As RnD.Model.IUser,
+                   aTaskDefinition As RnD.Model.ITaskDefinition,
                    aObjectFactory As RnD.BusinessLayer.EF.Factory.BusinessObjectFactory)
         mUser = aUser
         mTaskDefinition = aTaskDefinition
@@ -36,7 +36,7 @@ Public Class CustomizationSession
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property User As RnD.Customizations.Interfaces.IUser Implements RnD.Customizations.Interfaces.ICustomizationSession.User
+    Public ReadOnly Property User As RnD.Model.IUser Implements RnD.Model.ICustomizationSession.User
         Get
             Return mUser
         End Get
@@ -55,7 +55,7 @@ Public Class CustomizationSession
 
     End Property
 
-    Public ReadOnly Property Task As RnD.Customizations.Interfaces.ITaskDefinition Implements RnD.Customizations.Interfaces.ICustomizationSession.Task
+    Public ReadOnly Property Task As RnD.Model.ITaskDefinition Implements RnD.Model.ICustomizationSession.Task
         Get
             Return mTaskDefinition
         End Get
@@ -107,7 +107,7 @@ Public Class CustomizationSession
 
 #Region "Methods"
 
-    Private Function GetSessionUserProfiles() As List(Of RnD.Customizations.Interfaces.IUserProfile)
+    Private Function GetSessionUserProfiles() As List(Of RnD.Model.IUserProfile)
         Dim lUserProfiles = mObjectFactory.GenericFactorySession.UserProfiles
         Dim lResult = New List(Of IUserProfile)
         For Each lUp In lUserProfiles

@@ -3,10 +3,10 @@ Namespace Model
 ''' Both keys are nullable and unchecked, so either may be Nothing.
 ''' </summary>
 Public Class TemplateInfo
-    Implements Customizations.Interfaces.ITemplateInfo
+    Implements Model.ITemplateInfo
 
-    Public Property ID As Decimal? Implements Customizations.Interfaces.ITemplateInfo.ID
+    Public Property ID As Decimal? Implements Model.ITemplateInfo.ID
 
-    Public Property Version As Decimal? Implements Customizations.Interfaces.ITemplateInfo.Version
+    Public Property Version As Decimal? Implements Model.ITemplateInfo.Version
 End Class
 End Namespace

@@ -100,7 +100,7 @@ Namespace API.Procedures
             Return DirectCast(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddMaterialDTO(aMaterialId, BusinessObjectFactory.BelmebexBusinessObjectFactory)
         End Function
 
-        Public Sub UpdateMaterial(aMaterial As RnD.Model.IMaterial) Implements IMaterialProcedures.UpdateMaterial
+        Public Sub UpdateMaterial(aMaterial As RnD.Model.IMaterial)
             ' Only the concrete RnD.Model.Material is accepted, because its InternalDTO and
             ' InitialInternalDTO are needed. Any other IMaterial implementation throws
             ' InvalidCastException.

@@ -62,7 +62,7 @@ Namespace API.Procedures
             Return lCustomSamples
         End Function
 
-        Public Sub SaveSampleStandardProperties(aSample As Model.ISample) Implements ISampleProcedures.SaveSampleStandardProperties
+        Public Sub SaveSampleStandardProperties(aSample As Model.ISample)
             ' Requires the concrete Model.Sample wrapper; any other ISample implementation throws
             ' InvalidCastException.
             Dim lSample = DirectCast(aSample, Model.Sample)

@@ -166,7 +166,7 @@ Namespace API.Procedures
         ''' Both the edited InternalDTO and the InitialInternalDTO snapshot are handed to Update.
         ''' The CType throws InvalidCastException for other ISpecification types.
         ''' </summary>
-        Public Sub UpdateSpecification(ByVal aSpecification As Model.ISpecification) Implements ISpecificationProcedures.UpdateSpecification
+        Public Sub UpdateSpecification(ByVal aSpecification As Model.ISpecification)
             Dim lSpecification As Model.Specification = CType(aSpecification, Model.Specification)
             BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.Update(lSpecification.InternalDTO, lSpecification.InitialInternalDTO)
         End Sub

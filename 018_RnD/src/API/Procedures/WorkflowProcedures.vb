@@ -32,7 +32,7 @@ Namespace API.Procedures
         ''' The initial and the current DTO both go to the update. The wrapper's copy is then
         ''' refreshed from the current DTO.
         ''' </summary>
-        Public Sub SaveWorkflowStandardProperties(aWorkflow As IWorkflow) Implements IWorkflowProcedures.SaveWorkflowStandardProperties
+        Public Sub SaveWorkflowStandardProperties(aWorkflow As IWorkflow)
             ' CType throws InvalidCastException unless aWorkflow is a Model.Workflow.
             Dim lWorkflow = CType(aWorkflow, Model.Workflow)
             Dim lWorkflowLast = aWorkflow.GetInitialInternalDTO(Of WorkflowFullDTO)()

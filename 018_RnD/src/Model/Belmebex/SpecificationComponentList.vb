@@ -258,7 +258,7 @@ Public Class SpecificationComponentList
         Return False
     End Function
 
-    Public Sub SyncChanges() Implements ISpecificationComponentList.SyncChanges
+    Public Sub SyncChanges() Implements IHasNestedObjectsWithChangeTracking.SyncChanges
 
         If HasChanges() Then
             Dim changedCells As New List(Of ComponentChangeDTO)
@@ -303,7 +303,7 @@ Public Class SpecificationComponentList
         Next
     End Sub
 
-    Friend Overrides Sub CommitChanges() Implements IHasNestedObjectsWithChangeTracking.CommitChanges
+    Friend Overrides Sub CommitChanges()
         If Not mInfoField Is Nothing Then
             InstanceAPI.SaveInfoField(mInfoField)
         End If
