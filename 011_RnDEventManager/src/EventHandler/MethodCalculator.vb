@@ -58,19 +58,19 @@ Namespace EventHandler
             ' A CALC_METHOD value not listed here leaves the parameter untouched.
             Select Case aMethod.Parameter.Entity.CALC_METHOD
 
-                Case CalculationMethod.AVERAGE
+                Case CalculationMethod.A
                     CalculateAverage(aMethod, lParameter)
 
-                Case CalculationMethod.CUSTOM_FUNCTION
+                Case CalculationMethod.C
                     CalculateCustomFunction(aMethod, lParameter)
 
-                Case CalculationMethod.FIRST_EXECUTED
+                Case CalculationMethod.F
                     CalculateFirstExecuted(aMethod, lParameter)
 
-                Case CalculationMethod.LAST_EXECUTED
+                Case CalculationMethod.L
                     CalculateLastExecuted(aMethod, lParameter)
 
-                Case CalculationMethod.NO_CALCULATION
+                Case CalculationMethod.N
                     NoCalculation(aMethod, lParameter)
 
             End Select

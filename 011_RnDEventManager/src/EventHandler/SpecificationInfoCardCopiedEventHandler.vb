@@ -60,8 +60,8 @@ Namespace EventHandler
                 If Not currentAccessRight Is Nothing Then
                     ' An existing right is only ever raised to Owner. A different non-owner source
                     ' right leaves it unchanged, and rights the source lacks are kept.
-                    If Not currentAccessRight.AR = sourceAccessRight.AR AndAlso sourceAccessRight.AR = AccessRight.Owner Then
-                        currentAccessRight.AR = AccessRight.Owner
+                    If Not currentAccessRight.AccessRight = sourceAccessRight.AccessRight AndAlso sourceAccessRight.AccessRight = AccessRight.Owner Then
+                        currentAccessRight.AccessRight = AccessRight.Owner
                     End If
                 Else
                     ' A missing right is added with the source's AR.
@@ -72,7 +72,7 @@ Namespace EventHandler
                     .ICNODE = infoCardToCopy.ICNODE,
                     .UP = sourceAccessRight.UP,
                     .US = sourceAccessRight.US,
-                    .AR = sourceAccessRight.AR
+                    .AccessRight = sourceAccessRight.AccessRight
                 })
                 End If
             Next
