@@ -26,6 +26,10 @@ namespace RnD.Common.Enums
         /// </summary>
         ReadWrite,
         Entity,
-        SaveChanges
+        SaveChanges,
+        /// <summary>
+        /// The mode the sample initializer (012) opens its factory in.
+        /// </summary>
+        InMove
     }
 }

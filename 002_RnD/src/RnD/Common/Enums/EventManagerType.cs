@@ -12,6 +12,19 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Processing is synchronous
         /// </summary>
-        Synchronous
+        Synchronous,
+        /// <summary>
+        /// Asynchronous processing without threaded execution: the integration web service's
+        /// (013) mode when a request asks for none.
+        /// </summary>
+        AsynchronousNoThreadedExecution,
+        /// <summary>
+        /// The mode of a factory whose caller names none (013's ServiceLocator).
+        /// </summary>
+        Default,
+        /// <summary>
+        /// The mode the sample initializer (012) opens its factory in.
+        /// </summary>
+        DesignTimeDesigner
     }
 }
