@@ -27,7 +27,7 @@ namespace GenericIntegrationLayer
         {
             config.MapHttpAttributeRoutes();
             // Web API routes
-            config.MapHttpRoute(
+            config.Routes.MapHttpRoute(
                 name: "DefaultApi",
                 routeTemplate: "api/{controller}/{id}",
                 defaults: new { id = RouteParameter.Optional }

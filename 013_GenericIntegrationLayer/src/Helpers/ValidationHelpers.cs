@@ -9,7 +9,7 @@ namespace GenericIntegrationLayer.Helpers
         /// Joins error messages, then exception messages. The two groups are appended with no
         /// separator between them, so "a; b" plus "c" becomes "a; bc".
         /// </summary>
-        public static string GetValidationErrors(ModelStateDictionary modelState)
+        public static string GetValidationErrors(this ModelStateDictionary modelState)
         {
             var result = string.Join("; ", modelState.Values
                 .SelectMany(v => v.Errors)

@@ -1,5 +1,4 @@
 using RALSATO.Common.Operations;
-using RnD.AttributeMapping;
 using RnD.BusinessLayer.Interfaces.Factory;
 using System;
 using System.Collections.Generic;

@@ -7,9 +7,6 @@ using RnD.Common.Enums;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Belmebex.Model;
 using RnD.BusinessLayer.Interfaces.Model;
-using RnD.BusinessLayer.Interfaces.Belmebex.Materials;
-using RnD.OData.Model.Interfaces.Entities;
-using RALSATO.Common.Interfaces;
 using RALSATO.Common.Models;
 
 

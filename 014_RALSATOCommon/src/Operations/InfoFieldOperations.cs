@@ -1,7 +1,6 @@
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Common.Model;
-using RnD.Customizations.API.Base;
 using RnD.Model;
 
 namespace RALSATO.Common.Operations

@@ -4,7 +4,6 @@ using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Common;
 using RnD.Common.Interfaces;
 using RnD.Common.Model;
-using RnD.Customizations.API;
 using RnD.Model;
 
 namespace RALSATO.Common.Operations

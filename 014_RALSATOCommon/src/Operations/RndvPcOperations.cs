@@ -1,12 +1,8 @@
 using RALSATO.Common.Models;
-using RnD.BusinessLayer.Constants;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
-using RnD.BusinessLayer.Interfaces.Query;
 using RnD.Common;
 using RnD.Common.Enums;
-using RnD.Common.FilterHelper;
-using RnD.Common.Utils;
 using System;
 using System.Collections.Generic;
 using System.Linq;

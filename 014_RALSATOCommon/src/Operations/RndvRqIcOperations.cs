@@ -1,18 +1,11 @@
 using System;
 using System.Linq;
 using System.Linq.Expressions;
-using RnD.BusinessLayer.Interfaces.DataObjects;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Model;
 using RnD.Model.BaseTypes;
-using RnD.Customizations.Helpers;
-using RnD.Customizations.Model.Helpers;
-using RnD.Customizations.API;
-using RnD.Customizations.API.Model;
-using LorriVio.Common.Utilities;
 using LorriVio.RALSATO.Common.Operations;
-using RnD.EF.Helpers;
 using RALSATO.Common.Models;
 
 

@@ -3,10 +3,8 @@ using RnD.Model.BaseTypes;
 using RALSATO.Common.Models;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
-using RnD.BusinessLayer.Interfaces.Common.Enums;
 using RnD.Common.Enums;
 using RnD.BusinessLayer.Interfaces.Belmebex.Model;
-using System.Web.OData.Builder;
 using RnD.Common;
 using System.Linq;
 

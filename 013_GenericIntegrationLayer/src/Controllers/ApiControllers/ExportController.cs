@@ -1,5 +1,4 @@
 using RnD;
-using RnD.API.BuildingBlocks.AdvancedAPIAbstractions;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.Model;
 using RnD.Model.BaseTypes;

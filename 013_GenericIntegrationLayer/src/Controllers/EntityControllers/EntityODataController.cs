@@ -14,11 +14,9 @@ using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Common.Enums;
 using RnD.Common.LicenseServer;
-using RnD.Customizations.Interfaces;
 using RnD.Model.EF;
 using System.Linq;
 using System.Web.Http;
-using RnD.DataLoaders.Contracts;
 using Microsoft.AspNet.OData.Results;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers

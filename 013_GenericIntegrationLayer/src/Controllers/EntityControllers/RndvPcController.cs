@@ -3,7 +3,6 @@ using GenericIntegrationLayer.Helpers;
 using RALSATO.Common.Operations;
 using RALSATO.Helpers.FARAuthorizer;
 using RnD.BusinessLayer.Interfaces.Factory;
-using RnD.Common.Core.Helpers;
 using RnD.Common.Enums;
 using RnD.Model.EF;
 using RnD.Security;

@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Controllers.VersioningControllers;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel.DataAnnotations;
@@ -7,11 +6,9 @@ using System.Net.Http;
 using System.Web.Http;
 using System.Web.Http.Description;
 using RnD.Model.EF;
-using GenericIntegrationLayer.Helpers.EntityControllerHelpers;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RALSATO.Common.Operations;
 using RALSATO.Common;
-using RALSATO.Helpers.EntitySetHandler;
 using RALSATO.Helpers.Mappers;
 using RnD.Common;
 using RALSATO.Helpers.FARAuthorizer;

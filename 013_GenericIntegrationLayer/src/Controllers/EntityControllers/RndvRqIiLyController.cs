@@ -6,7 +6,6 @@ using RnD.Model.EF;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RALSATO.Common.Operations;
 using RALSATO.Common;
-using RALSATO.Helpers.EntitySetHandler;
 using RALSATO.Helpers.Mappers;
 using RnD.Common;
 using RALSATO.Helpers.FARAuthorizer;

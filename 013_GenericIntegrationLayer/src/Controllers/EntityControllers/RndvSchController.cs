@@ -3,7 +3,6 @@ using System.Net.Http;
 using Microsoft.AspNet.OData;
 using Microsoft.AspNet.OData.Routing;
 using RnD.Model;
-using RnD.DataDictionary;
 using RnD.Model.EF;
 using GenericIntegrationLayer.Controllers;
 

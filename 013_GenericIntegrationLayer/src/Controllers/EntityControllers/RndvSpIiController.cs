@@ -8,31 +8,16 @@ using Microsoft.AspNet.OData;
 using Microsoft.AspNet.OData.Routing;
 using Ninject;
 using RnD.Common.Enums;
-using RnD.Common.RnDException;
 using RnD.Model.EF;
-using RnD.Models.Enums;
 using GenericIntegrationLayer.Controllers;
 using RALSATO.Common.Models;
 using RALSATO.Common.Operations;
 using RALSATO.Helpers.FARAuthorizer;
 using Microsoft.AspNet.OData.Formatter;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.SharedProjectSpreadSheet;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.Spec.InfoFieldData;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.Update.UpdateSpecSet;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.Update.UpdateSpecSetData;
 using RnD.BusinessLayer.Interfaces.Model;
-using RnD.Common.Logging.HelperClasses;
 using RnD.Common.Utilities;
-using RnD.Models.Common;
 using Newtonsoft.Json.Linq;
-using RnD.Customizations.Interfaces.BLInterface.ICId;
-using RnD.Customizations.Interfaces.Model;
 using RALSATO.Helpers;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.InfoFieldSpreedSheetImpl;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.DocumentsImpl;
-using RnD.BusinessLayer.Interfaces.Model.TypedModelHelpers;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.Bom;
-using RnD.BusinessLayer.Interfaces.Implementation.Impl.SpSpsAuditTrail;
 
 
 

@@ -3,12 +3,9 @@ using Ninject;
 using RALSATO.Helpers;
 using RALSATO.Helpers.FARAuthorizer;
 using System.Web.Http;
-using System.Web.OData;
-using System.Web.OData.Extensions;
 using RnD.Model.EF;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.Common;
-using LorriVio.Logger.EF.AppLogger;
 using static LorriVio.Logger.EF.AppLogger.AppLoggingUtilities;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers

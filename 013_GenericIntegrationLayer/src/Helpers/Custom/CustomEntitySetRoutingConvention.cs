@@ -4,6 +4,7 @@ namespace GenericIntegrationLayer.Helpers.Custom
     using Microsoft.AspNet.OData.Routing;
     using Microsoft.AspNet.OData.Routing.Conventions;
     using Microsoft.OData.UriParser;
+    using ODataPath = Microsoft.AspNet.OData.Routing.ODataPath;
     using System.Net.Http;
     using System.Web.Http.Controllers;
 

@@ -10,7 +10,6 @@ using Microsoft.AspNet.OData.Routing;
 using Microsoft.AspNet.OData.Builder;
 using Microsoft.AspNet.OData.Extensions;
 using Microsoft.AspNet.OData;
-using RnD.Customizations.Interfaces;
 using RnD.Common.Enums;
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders

@@ -1,8 +1,6 @@
 using Microsoft.AspNet.OData.Builder;
-using RALSATO_Common.Helpers;
 using RnD.Model.EF;
 using RnD.Common.Enums;
-using RALSATO_Common.Enums;
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders
 {

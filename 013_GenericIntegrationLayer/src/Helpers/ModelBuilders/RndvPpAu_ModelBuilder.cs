@@ -6,7 +6,6 @@ using System.ComponentModel.DataAnnotations.Schema;
 using Microsoft.AspNet.OData.Builder;
 using Ninject;
 
-using GenericIntegrationLayer.Interfaces;
 
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders

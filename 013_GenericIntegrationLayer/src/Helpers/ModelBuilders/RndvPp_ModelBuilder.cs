@@ -2,7 +2,6 @@ using Microsoft.AspNet.OData.Builder;
 using RnD.Common;
 using RnD.Common.Attributes;
 using RnD.Common.Enums;
-using RnD.Customizations.Interfaces;
 using RnD.Model.EF;
 using RnD.Security;
 

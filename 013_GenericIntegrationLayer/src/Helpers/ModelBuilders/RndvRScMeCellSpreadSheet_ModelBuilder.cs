@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Models;
 using Microsoft.AspNet.OData.Builder;
 using RnD.Common.Enums;
 using RnD.Model.EF;

@@ -1,5 +1,4 @@
 using System;
-using GenericIntegrationLayer.Common;
 using Microsoft.AspNet.OData.Builder;
 using Microsoft.OData.Edm;
 using RnD.Model.EF;

@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Common;
 using Microsoft.AspNet.OData.Builder;
 using Microsoft.OData.Edm;
 using RnD.Model.EF;

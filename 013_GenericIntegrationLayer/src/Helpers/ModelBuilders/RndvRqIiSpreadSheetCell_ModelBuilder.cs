@@ -1,7 +1,5 @@
 using System.Linq.Expressions;
 using Microsoft.AspNet.OData.Builder;
-using RnD.Common.ModelBuilders;
-using RnD.Customizations.Interfaces;
 using RnD.Model.EF;
 using Model = RnD.Model;
 

@@ -1,8 +1,6 @@
 using System;
 using System.Linq.Expressions;
 using Microsoft.AspNet.OData.Builder;
-using RnD.Common.ModelBuilders;
-using RnD.Customizations.Interfaces;
 using RnD.Model.EF;
 using RALSATO.Common.Models;
 using Model = RnD.Model;

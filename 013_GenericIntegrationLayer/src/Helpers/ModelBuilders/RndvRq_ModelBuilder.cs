@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Models;
 using Microsoft.AspNet.OData.Builder;
 using LorriVio.RALSATO.Common;
 using RnD.Common.Enums;

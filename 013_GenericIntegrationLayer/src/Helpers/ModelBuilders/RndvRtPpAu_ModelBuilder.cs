@@ -1,6 +1,4 @@
 using Microsoft.AspNet.OData.Builder;
-using LorriVio.RALSATO.OdataModels;
-using RndCustomizations.RmmGeneric.Generic;
 using RnD.Model.EF;
 using System.Web;
 

@@ -1,5 +1,4 @@
 using Microsoft.AspNet.OData.Builder;
-using RndCustomizations.RmmGeneric.Generic;
 using RnD.Model.EF;
 using System.Web;
 

@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Helpers.ODataUtil;
 using RALSATO.Common.Models;
 using Microsoft.AspNet.OData.Builder;
 using RnD.Model.EF;

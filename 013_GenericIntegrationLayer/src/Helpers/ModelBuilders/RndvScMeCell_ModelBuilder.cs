@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Models;
 using Microsoft.AspNet.OData.Builder;
 using Ninject;
 using LorriVio.RALSATO.Common;

@@ -1,4 +1,3 @@
-using GenericIntegrationLayer.Helpers.ODataUtil;
 using Microsoft.AspNet.OData.Builder;
 using RnD.Model.EF;
 using RnD.Common.Enums;

@@ -3,10 +3,8 @@ using Microsoft.AspNet.OData.Builder;
 using RnD.Model.EF;
 using GenericIntegrationLayer.Controllers;
 using RnD.BusinessLayer.Interfaces;
-using RnD.Model.ViewModel;
 
 using System.Xml.Serialization;
-using RnD.Common.ViewModel;
 using RnD.Common;
 using RnD.Common.Enums;
 using RALSATO.Common.Models;

@@ -1,7 +1,6 @@
 using Microsoft.AspNet.OData.Builder;
 using RnD.Model.EF;
 using Microsoft.OData.Edm;
-using GenericIntegrationLayer.Controllers.WebAPI;
 using RALSATO.Common.Models;
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders

@@ -1,5 +1,4 @@
 using Microsoft.AspNet.OData.Builder;
-using GenericIntegrationLayer.Controllers.WebAPI;
 using RnD.Model.EF;
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders

@@ -1,5 +1,4 @@
 using Microsoft.AspNet.OData.Builder;
-using GenericIntegrationLayer.Controllers.WebAPI;
 using Microsoft.OData.Edm;
 using RnD.Model.EF;
 

@@ -1,5 +1,4 @@
 using Microsoft.AspNet.OData.Builder;
-using RDnLRND.WEBAPP.API.Customizations;
 using System.Web;
 
 namespace GenericIntegrationLayer.Helpers.ModelBuilders

@@ -2,9 +2,6 @@ using System.Data.SqlClient;
 using System.Net.Http;
 using RALSATO.Helpers.FARAuthorizer;
 using System.Web.Http;
-using System.Web.OData;
-using System.Web.OData.Extensions;
-using RnD.Model.EF.SqlUtilities;
 using RnD.Common;
 using RnD.BusinessLayer.Interfaces.Factory;
 

@@ -4,7 +4,7 @@ namespace RALSATO.Helpers
     using System.Collections.Generic;
     using System.Configuration;
     using System.Linq;
-    using RALSATO.Common.Helpers;
+    using Constants = RALSATO.Common.Helpers.Constants;
     using RnD.Security.Filters;
     using System.Web.Http.Filters;
 

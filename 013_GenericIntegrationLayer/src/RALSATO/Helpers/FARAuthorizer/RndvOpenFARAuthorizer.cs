@@ -23,4 +23,11 @@ namespace RALSATO.Helpers.FARAuthorizer
     bool IsLicenseGranted(IBusinessObjectFactory bof);
     string GetUserLicenseMessage(IBusinessObjectFactory bof);
     }   
+
+  /// <summary>
+  /// What the entity controllers ask of an authorizer: access rights and the user's licence.
+  /// </summary>
+  public interface IAuthorizer : IFarAuthorizer, ILicenseChecker
+  {
+  }
 }

@@ -2,23 +2,16 @@ using RALSATO.Common.Models;
 using RALSATO.Common.Operations;
 using RnD;
 using RnD.API;
-using RnD.AttributeMapping;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.Common;
 using RnD.Common.Enums;
-using RnD.Common.Events;
-using RnD.Common.Helpers;
 using RnD.Common.Interfaces;
-using RnD.Customizations.API;
-using RnD.TreeLevelQueryExpressions;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Model;
 using RnD.Model.EF;
-using RnD.ObjectConvertor;
-using RnD.ObjectConvertor.Helper;
 
 namespace LorriVio.RALSATO.Common.Operations
 {
