@@ -12,7 +12,7 @@ Public MustInherit Class BaseValueType
     Friend Sub New()
     End Sub
 
-    Public MustOverride ReadOnly Property ValueType As ValueTypes
+    Public MustOverride ReadOnly Property ValueType As ValueTypes Implements IValueType.ValueType
 
     ''' <summary>
     ''' The defaults are not empty and resolved. The empty and unresolved singletons override these.

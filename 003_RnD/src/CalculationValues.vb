@@ -5,4 +5,5 @@ Public Interface IValueType
     Function GetValue() As Object
     ReadOnly Property IsEmpty() As Boolean
     ReadOnly Property IsResolved() As Boolean
+    ReadOnly Property ValueType As ValueTypes
 End Interface
