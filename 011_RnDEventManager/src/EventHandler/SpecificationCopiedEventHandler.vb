@@ -20,7 +20,7 @@ Namespace EventHandler
         Private ReadOnly mEvent As EventData
         Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(EventManager.EventHandler.SpecificationCopiedEventHandler))
 
-        Public Sub New(ByVal aSession As Interfaces.ISession(Of RnDConnection), ByVal aEvent As EventData)
+        Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection), ByVal aEvent As EventData)
             MyBase.New(aSession)
             mEvent = aEvent
 

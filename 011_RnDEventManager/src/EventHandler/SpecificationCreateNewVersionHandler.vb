@@ -22,7 +22,7 @@ Namespace EventHandler
         Private mEvent As EventData
         Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(EventManager.EventHandler.SpecificationFrameRefreshHandler))
 
-        Public Sub New(ByVal aSession As Interfaces.ISession(Of RnDConnection), ByVal aEvent As EventData)
+        Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection), ByVal aEvent As EventData)
             MyBase.New(aSession)
 
             mEvent = aEvent
