@@ -30,6 +30,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The mode the sample initializer (012) opens its factory in.
         /// </summary>
-        InMove
+        InMove,
+        /// <summary>
+        /// No access mode: the session is only looked up to be disposed.
+        /// </summary>
+        None
     }
 }

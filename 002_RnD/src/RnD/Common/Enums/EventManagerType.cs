@@ -25,6 +25,12 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The mode the sample initializer (012) opens its factory in.
         /// </summary>
-        DesignTimeDesigner
+        DesignTimeDesigner,
+        /// <summary>
+        /// Events are left to the event manager of the cluster node: no client is called
+        /// </summary>
+        ClusterNode,
+        Async = Asynchronous,
+        Sync = Synchronous
     }
 }
