@@ -228,7 +228,7 @@ Partial Public Class Session
     ''' <remarks></remarks>
     Private Sub Init(ByVal aConnectionName As String,
         ByVal aDatabaseAccessMode As DatabaseAccessMode,
-        Optional ByVal aUseDataLanguagePref As NullableBool = NullableBool.None,
+        Optional ByVal aUseDataLanguagePref As NullableBool = NullableBool.Undefined,
         Optional ByVal aDataLanguage As String = Nothing,
         Optional ByVal aUserAppLanguagePref As String = Nothing,
         Optional ByVal aIsConnectionString As Boolean = False,
@@ -875,7 +875,7 @@ Partial Public Class Session
                 'Use SystemConfiguration to get default time zone. 
                 'This code is executed after the session is with user.
                 Dim lDefaultTimeZone As String = (New SystemConfiguration(Me)).DefaultTimeZone
-                mTimeZoneId = New TimeZoneId(lDefaultTimeZone, TimeZoneDatabase.Windows)
+                mTimeZoneId = New TimeZoneId(lDefaultTimeZone, TimeZoneDatabase.Microsoft)
                 Log.Warn($"Invalid Time Zone information passed. Default time zone {lDefaultTimeZone} was used")
             End If
             Return mTimeZoneId
@@ -886,17 +886,17 @@ Partial Public Class Session
                 mTimeZoneId = Value
 
             Else
-                If Value.Database <> TimeZoneDatabase.Windows Then 'For IANA time zones
+                If Value.Database <> TimeZoneDatabase.Microsoft Then 'For IANA time zones
                     ' The caller's TimeZoneId object is changed in place: "UTC" becomes
                     ' "Etc/GMT" before the IANA-to-Windows lookup.
                     If Value.Value = "UTC" Then Value.Value = "Etc/GMT"
-                    lNewTimezoneValue = MapIanaToWindowsTimeZone(Value.Value())
+                    lNewTimezoneValue = MapIanaToWindowsTimeZone(Value.Value)
                 Else 'For Windows time zones
-                    lNewTimezoneValue = Value.Value()
+                    lNewTimezoneValue = Value.Value
                 End If
                 ' The stored value is always a Windows time zone id, whatever database the
                 ' caller used. An unknown IANA id throws TimeZoneException.
-                mTimeZoneId = New TimeZoneId(lNewTimezoneValue, TimeZoneDatabase.Windows)
+                mTimeZoneId = New TimeZoneId(lNewTimezoneValue, TimeZoneDatabase.Microsoft)
             End If
         End Set
     End Property
@@ -1072,7 +1072,7 @@ Partial Public Class Session
         ' string itself.
         Dim NewSession As New Session(aTimeZoneId, aUserAppLanguagePref)
         NewSession.Init(aConnectionString, DatabaseAccessMode.ReadWrite,
-                        NullableBool.None, Nothing, Nothing, False, Nothing, False, False)
+                        NullableBool.Undefined, Nothing, Nothing, False, Nothing, False, False)
         Return NewSession
     End Function
 
@@ -1117,7 +1117,7 @@ Partial Public Class Session
     Public Sub New(ByVal aConnectionString As String, Optional ByVal aTimeZoneId As TimeZoneId = Nothing, Optional ByVal aUserAppLanguagePref As String = Nothing, Optional aIsGsmSession As Boolean = False)
         TimeZoneId = aTimeZoneId
         mUserAppLanguagePref = aUserAppLanguagePref
-        Init(aConnectionString, DatabaseAccessMode.ReadWrite, NullableBool.None, Nothing, Nothing, False, Nothing, True, aIsGsmSession)
+        Init(aConnectionString, DatabaseAccessMode.ReadWrite, NullableBool.Undefined, Nothing, Nothing, False, Nothing, True, aIsGsmSession)
     End Sub
 
     ''' <summary>
@@ -1141,7 +1141,7 @@ Partial Public Class Session
     Public Sub New(ByVal aConnectionName As String, ByVal aDataBaseAccessMode As DatabaseAccessMode,
                    ByVal aTimeZoneId As TimeZoneId, Optional ByVal aTransactionId As Long? = Nothing,
                    Optional aTask As TaskDefinition.TaskDetails = Nothing, Optional ByVal aBrowserGuid As Guid = Nothing,
-                   Optional aUseDataLanguagePref As NullableBool = NullableBool.None, Optional ByVal aDataLanguage As String = Nothing,
+                   Optional aUseDataLanguagePref As NullableBool = NullableBool.Undefined, Optional ByVal aDataLanguage As String = Nothing,
                    Optional ByVal aUserAppLanguagePref As String = Nothing, Optional ByVal aSourceConnectionName As String = Nothing,
                    Optional aIsGsmSession As Boolean = False)
         ' For a target connection of a glossary-sync source, the licence service comes from

@@ -67,7 +67,7 @@ Namespace Factory
         ''' </summary>
         Public Sub New(aConnectionName As String, aDataBaseAccessMode As Enums.DatabaseAccessMode, aTimeZoneId As RnD.Common.TimeZone.TimeZoneId, Optional aIsGsmSession As Boolean = False)
             ' Create the session.
-            mFactorySession = EF.SessionFactoryLocator.Factory.Create(aConnectionName, aDataBaseAccessMode, aTimeZoneId,,,,,,,, aIsGsmSession)
+            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionName, aDataBaseAccessMode, aTimeZoneId,,,,,,,, aIsGsmSession)
         End Sub
 
         ''' <summary>
@@ -76,7 +76,7 @@ Namespace Factory
         ''' </summary>
         Public Sub New(aConnectionString As String, Optional aIsGsmSession As Boolean = False)
             ' Create the session.
-            mFactorySession = EF.SessionFactoryLocator.Factory.Create(aConnectionString,,,,,,,,,, aIsGsmSession)
+            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionString,,,,,,,,,, aIsGsmSession)
         End Sub
 
         ''' <summary>
@@ -84,7 +84,7 @@ Namespace Factory
         ''' </summary>
         Public Sub New(aConnectionName As String, aDatabaseAccessMode As Enums.DatabaseAccessMode, aTimeZoneId As RnD.Common.TimeZone.TimeZoneId, aTask As String, aTaskType As String, Optional aIsGsmSession As Boolean = False)
             ' Create the session.
-            mFactorySession = EF.SessionFactoryLocator.Factory.Create(aConnectionName, aDatabaseAccessMode, aTimeZoneId, , New TaskDetails With {
+            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionName, aDatabaseAccessMode, aTimeZoneId, , New TaskDetails With {
                                                                .Task = aTask,
                                                                .TaskType = aTaskType
                                                                },,,,,, aIsGsmSession)
@@ -96,7 +96,7 @@ Namespace Factory
         ''' </summary>
         Public Sub New(aConnectionName As String, aDatabaseAccessMode As Enums.DatabaseAccessMode, aTimeZoneId As RnD.Common.TimeZone.TimeZoneId, aTask As String, aTaskType As String, aBrowserGuid As Guid, aUseDataLanguagePref As Enums.NullableBool, aDataLanguage As String, aUserAppLanguagePref As String, aSourceConnectionName As String, Optional aIsGsmSession As Boolean = False)
             ' Create the session.
-            mFactorySession = EF.SessionFactoryLocator.Factory.Create(aConnectionName, aDatabaseAccessMode, aTimeZoneId, , New TaskDetails With {
+            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionName, aDatabaseAccessMode, aTimeZoneId, , New TaskDetails With {
                                                                .Task = aTask,
                                                                .TaskType = aTaskType
                                                                }, aBrowserGuid, aUseDataLanguagePref,
@@ -120,7 +120,7 @@ Namespace Factory
         ''' <summary>
         ''' This exposes the same session as the generic field, typed as the non-generic interface.
         ''' </summary>
-        Public ReadOnly Property FactorySession As Interfaces.ISession Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.FactorySession
+        Public ReadOnly Property FactorySession As Global.RnD.BusinessLayer.Interfaces.ISession Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.FactorySession
             Get
                 Return mFactorySession
             End Get
@@ -149,7 +149,7 @@ Namespace Factory
 
         Public ReadOnly Property User As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUser Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.User
             Get
-                Return CType(mFactorySession, Interfaces.ISession).User
+                Return CType(mFactorySession, Global.RnD.BusinessLayer.Interfaces.ISession).User
             End Get
         End Property
 

@@ -26,7 +26,7 @@ Namespace Factory
 
 #Region " Constructors "
 
-        Public Sub New(aConnectionName As String, aDatabaseAccessMode As DatabaseAccessMode, aTimeZoneId As TimeZoneId, aEventManagerType As EventManagerType, aTask As String, aTaskType As String, Optional aBrowserGuid As Guid = Nothing, Optional aUseDataLanguagePref As NullableBool = NullableBool.FromDatabase, Optional aDataLanguage As String = Nothing, Optional aUserAppLanguagePref As String = Nothing, Optional aSourceConnectionName As String = Nothing, Optional aIsGsmSession As Boolean = False)
+        Public Sub New(aConnectionName As String, aDatabaseAccessMode As DatabaseAccessMode, aTimeZoneId As TimeZoneId, aEventManagerType As EventManagerType, aTask As String, aTaskType As String, Optional aBrowserGuid As Guid = Nothing, Optional aUseDataLanguagePref As NullableBool = NullableBool.Undefined, Optional aDataLanguage As String = Nothing, Optional aUserAppLanguagePref As String = Nothing, Optional aSourceConnectionName As String = Nothing, Optional aIsGsmSession As Boolean = False)
             MyBase.New(aConnectionName, aDatabaseAccessMode, aTimeZoneId, aTask, aTaskType, aBrowserGuid, aUseDataLanguagePref, aDataLanguage, aUserAppLanguagePref, aSourceConnectionName, aIsGsmSession)
 
             ' Constructors that take no event manager type keep the ClusterNode default.
@@ -76,7 +76,7 @@ Namespace Factory
         ''' session reinitialized in case of the session has failed.
         ''' </summary>
         <Log(AttributeExclude:=True)>
-        Public Sub SaveChangesWithoutProcessingEvents(Optional aReason As String = Nothing)
+        Public Sub SaveChangesWithoutProcessingEvents(Optional aReason As String = Nothing) Implements IEventAwareObjectFactory.SaveChangesWithoutProcessingEvents
 
             MyBase.SaveChanges(aReason)
 
@@ -86,7 +86,7 @@ Namespace Factory
         ''' Processes all events.
         ''' </summary>
         <Log(AttributeExclude:=True)>
-        Public Sub ProcessEvents() Implements IEvents.ProcessEvents
+        Public Sub ProcessEvents() Implements IEventAwareObjectFactory.ProcessEvents
 
             ' This is declared outside the Try so the Catch can abort a client that was already
             ' created.

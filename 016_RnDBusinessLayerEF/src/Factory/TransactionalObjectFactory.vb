@@ -14,7 +14,7 @@ Namespace Factory
 
 #Region " Constructor "
 
-        Public Sub New(aConnectionName As String, aDatabaseAccessMode As Global.RnD.Common.Enums.DatabaseAccessMode, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, aEventManagerType As Global.RnD.Common.Enums.EventManagerType, aTask As String, aTaskType As String, Optional aBrowserGuid As Guid = Nothing, Optional aUseDataLanguagePref As NullableBool = NullableBool.FromDatabase, Optional aDataLanguage As String = Nothing, Optional aUserAppLanguagePref As String = Nothing, Optional aSourceConnectionName As String = Nothing)
+        Public Sub New(aConnectionName As String, aDatabaseAccessMode As Global.RnD.Common.Enums.DatabaseAccessMode, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, aEventManagerType As Global.RnD.Common.Enums.EventManagerType, aTask As String, aTaskType As String, Optional aBrowserGuid As Guid = Nothing, Optional aUseDataLanguagePref As NullableBool = NullableBool.Undefined, Optional aDataLanguage As String = Nothing, Optional aUserAppLanguagePref As String = Nothing, Optional aSourceConnectionName As String = Nothing)
             MyBase.New(aConnectionName, aDatabaseAccessMode, aTimeZoneId, aEventManagerType, aTask, aTaskType, aBrowserGuid, aUseDataLanguagePref, aDataLanguage, aUserAppLanguagePref, aSourceConnectionName)
 
             ' Both flags start False, so the factory behaves like its base until a caller opts in.

@@ -18,7 +18,7 @@ Public Interface ISessionFactory
     Function Create(
         ByVal aConnectionString As String,
         ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode,
-        ByVal aTimeZoneId As TimeZone.TimeZoneId,
+        ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId,
         Optional ByVal aTransactionId As Long? = Nothing,
         Optional ByVal taskDetails As RnD.BusinessLayer.Interfaces.TaskDefinition.TaskDetails = Nothing,
         Optional ByVal aBrowserGuid As Guid = Nothing,
@@ -31,7 +31,7 @@ Public Interface ISessionFactory
     'Used by the GSM and rserv only 
     Function Create(
         ByVal aConnectionString As String,
-        ByVal aTimeZoneId As TimeZone.TimeZoneId,
+        ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId,
         Optional ByVal aIsGsmSession As Boolean = False) As ISession(Of Global.RnD.Model.EF.RnDConnection)
 
     ' used for webapi
@@ -59,7 +59,7 @@ Public Interface ISessionFactory
     Function Create(
         ByVal aConnectionString As String,
         ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode,
-        ByVal aTimeZoneId As TimeZone.TimeZoneId,
+        ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId,
         ByVal aTransactionScope As TransactionScopeOption,
         ByVal threadSafeCache As ThreadSafeCache,
         Optional ByVal aTransactionId As Long? = Nothing,
@@ -74,7 +74,7 @@ Public Interface ISessionFactory
     Function Create(
         ByVal aConnectionString As String,
         ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode,
-        ByVal aTimeZoneId As TimeZone.TimeZoneId,
+        ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId,
         ByVal aTransactionScope As TransactionScopeOption,
         Optional ByVal aIsLicensingEnabled As Boolean = True,
         Optional ByVal aTransactionId As Long? = Nothing,
@@ -97,7 +97,7 @@ Public Interface ISessionFactory
     Function Create(
             ByVal aConnectionName As String,
             ByVal aDataBaseAccessMode As Enums.DatabaseAccessMode,
-            ByVal aTimeZoneId As TimeZone.TimeZoneId,
+            ByVal aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId,
             ByVal aThreadSafeCache As ThreadSafeCache,
             ByVal aLicenses As RnD.Common.IRnDSuiteLicenses,
             Optional ByVal aExistingSession As ISession(Of Global.RnD.Model.EF.RnDConnection) = Nothing,

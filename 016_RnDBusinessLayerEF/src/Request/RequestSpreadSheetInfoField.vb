@@ -38,7 +38,7 @@ Namespace Request
 
             ' Built once in the shared constructor and shared by all instances. It yields one cell
             ' collection per row of a worksheet.
-            mSelector = Function(x) x.RndvSpreadSheetRow.Select(Of ICollection(Of Model.EF.RndvRqIiSpreadSheetCell))(Function(y) y.RndvRqIiSpreadSheetCell)
+            mSelector = Function(x) x.RndvSpreadSheetRow.Select(Of ICollection(Of Global.RnD.Model.EF.RndvRqIiSpreadSheetCell))(Function(y) y.RndvRqIiSpreadSheetCell)
         End Sub
         Protected Overrides Function GetSelector() As Expression(Of Func(Of Global.RnD.Model.EF.RndvSpreadSheetOpWs, IEnumerable(Of ICollection(Of Global.RnD.Model.EF.RndvRqIiSpreadSheetCell))))
             Return mSelector

@@ -75,7 +75,7 @@ Namespace Timezone
                     windowsTimeZoneId = MapIanaToWindowsTimeZone(aTimeZoneId.Value)
                     Exit Select
 
-                Case TimeZoneDatabase.Windows
+                Case TimeZoneDatabase.Microsoft
                     windowsTimeZoneId = aTimeZoneId.Value
                     Exit Select
 
