@@ -37,7 +37,7 @@ Class ComponentListTreeProcedures
   ''' <summary>
   ''' Returns the tree node according to a list of components
   ''' </summary>
-  Public Function FromComponentFlatList(aComponentFlatList As ISpecificationComponentList) As IComponentTreeNode
+  Public Function FromComponentFlatList(aComponentFlatList As ISpecificationComponentList) As IComponentTreeNode Implements Global.RnD.API.Procedures.IComponentListTreeProcedures.FromComponentFlatList
     ' The returned root carries no component; top-level components become its children, and a
     ' null list yields an empty root.
     Dim lResult As New ComponentTreeNode

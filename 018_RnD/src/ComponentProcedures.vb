@@ -15,7 +15,7 @@ Class ComponentProcedures
 	''' <summary>
 	''' Can return several components, one for each DTO the short description matches.
 	''' </summary>
-	Public Function GetComponent(aComponentShortDescription As String) As List(Of Belmebex.Component) Implements IComponentProcedures.GetComponent
+	Public Function GetComponent(aComponentShortDescription As String) As List(Of Model.Belmebex.Component) Implements IComponentProcedures.GetComponent
 		Dim lComponentHeaderDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetComponentFullDto(aComponentShortDescription)
 		Return ComponentMapper(lComponentHeaderDTO)
 	End Function
@@ -24,13 +24,13 @@ Class ComponentProcedures
 	''' Builds one Belmebex.Component per DTO, in input order. An empty input gives an empty
 	''' list.
 	''' </summary>
-	Public Function ComponentMapper(aListComponentFullDto As List(Of ComponentFullDTO)) As List(Of Belmebex.Component) Implements IComponentProcedures.ComponentMapper
-		Dim lComponent = New List(Of Belmebex.Component)
+	Public Function ComponentMapper(aListComponentFullDto As List(Of ComponentFullDTO)) As List(Of Model.Belmebex.Component)
+		Dim lComponent = New List(Of Model.Belmebex.Component)
 		For Each lComponentFullDto In aListComponentFullDto
 			' Attribute order is kept. Each attribute is wrapped with Nothing as its third
 			' argument.
 			Dim lAttributeList = lComponentFullDto.Attributes.Select(Function(lAttribute) New Attribute(Of EF.RndvAu)(lAttribute, API, Nothing)).Cast(Of IAttribute).ToList
-			Dim Item = New Belmebex.Component(lComponentFullDto.Identifier, lComponentFullDto.ID, lComponentFullDto.ShortDescription, lComponentFullDto.Description _
+			Dim Item = New Model.Belmebex.Component(lComponentFullDto.Identifier, lComponentFullDto.ID, lComponentFullDto.ShortDescription, lComponentFullDto.Description _
 			, lComponentFullDto.Version, lComponentFullDto.Status, lComponentFullDto.Quantity, lComponentFullDto.OrderNumber, lComponentFullDto.ParentIdentifier, lAttributeList)
 			lComponent.Add(Item)
 		Next

@@ -1100,7 +1100,7 @@ Namespace API
         ''' BusinessException. The target object becomes the parent of the new instance.
         ''' </summary>
         Public Function GetAccesRightInstance(aUserProfileId As Decimal, aAccessType As Common.Enums.AccessRight, aTarget As ICustomizationObject) As IAccessRight Implements IAPI.GetAccesRightInstance
-            If aAccessType = Common.Enums.AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
+            If aAccessType = Common.Enums.AccessRight.NoAccess Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
 
             Dim wDto As New AccessRightDTO With {.UserProfileId = aUserProfileId,
                 .AccessType = aAccessType.GetDescription}
@@ -1111,7 +1111,7 @@ Namespace API
         ''' The same None rule applies, and the instance is built without a parent.
         ''' </summary>
         Public Function GetAccesRightInstance(aUserProfile As IUserProfile, aAccessType As Common.Enums.AccessRight) As IAccessRight Implements IAPI.GetAccesRightInstance
-            If aAccessType = Common.Enums.AccessRight.None Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
+            If aAccessType = Common.Enums.AccessRight.NoAccess Then Throw New BusinessException(INVALID_UP_ACCESS_TYPE_MSG)
 
             Dim wDto As New AccessRightDTO With {.UserProfileId = aUserProfile.UserProfileId,
                                                 .UserProfileDescription = aUserProfile.Description,

@@ -44,7 +44,7 @@ Namespace Model
         ''' <summary>
         ''' Get the version of the attribute
         ''' </summary>
-        Public ReadOnly Property AttributeVersion As Decimal? Implements IAttributeDefinition.Version
+        Public ReadOnly Property AttributeVersion As Decimal? Implements IAttributeDefinition.AttributeVersion
             Get
                 Return InternalDTO.Version
             End Get

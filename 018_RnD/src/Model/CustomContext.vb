@@ -47,7 +47,7 @@ Namespace Model
         ''' <summary>
         ''' Both ends are always set together, and there is no way to clear them back to Nothing.
         ''' </summary>
-        Public Sub SetTransitionStatus(aSsFrom As Decimal, aSsTo As Decimal)
+        Public Sub SetTransitionStatus(aSsFrom As Decimal, aSsTo As Decimal) Implements Global.RnD.Model.IExtendedCustomContext.SetTransitionStatus
             mSsFrom = aSsFrom
             mSsTo = aSsTo
         End Sub

@@ -8,7 +8,7 @@ Namespace Model
         Inherits CustomizationObject(Of TType, TEntity)
         Implements IHasChangeTracking
 
-        Public Property DataLayerSyncronizationEnabled As Boolean = True
+        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements Global.RnD.Model.BaseTypes.ISynchronizable.DataLayerSyncronizationEnabled
 
         Protected Sub New()
             MyBase.New()

@@ -37,7 +37,7 @@ Namespace Model
         End Property
 
         '''<inheritdoc/>
-        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements ICustomizationObject.DataLayerSyncronizationEnabled
+        Public Property DataLayerSyncronizationEnabled As Boolean = True Implements IEnquiry.DataLayerSyncronizationEnabled
 
         ''' @copydocEx RnD.BusinessLayer.Interfaces.SCC.Model.EnquiryHeaderDTO.ID
         Public ReadOnly Property ID As Decimal? Implements IEnquiry.ID

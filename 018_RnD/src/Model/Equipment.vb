@@ -129,19 +129,19 @@ Public Class Equipment
         End Get
     End Property
 
-    Public ReadOnly Property LifeCycle As Decimal?
+    Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
         Get
             Return InternalDTO.LifeCycleID
         End Get
     End Property
 
-    Public ReadOnly Property LifeCycleVersion As Decimal?
+    Public ReadOnly Property LifeCycleVersion As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
         Get
             Return InternalDTO.LifeCycleVersion
         End Get
     End Property
 
-    Public ReadOnly Property LifeCycleDescription As String
+    Public ReadOnly Property LifeCycleDescription As String Implements Global.RnD.Model.IEquipment.LifeCycleDescription
         Get
             Return InternalDTO.LifeCycleDescription
         End Get

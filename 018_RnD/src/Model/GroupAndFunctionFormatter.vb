@@ -7,7 +7,7 @@ Namespace Model
         ''' Prepend writes before the callback and Append writes after it, so the callback must
         ''' write the contents into the same label.
         ''' </summary>
-        Public Sub FormatGroupContents(aLabel As Belmebex.IComponentLabel, callback As Action)
+        Public Sub FormatGroupContents(aLabel As Belmebex.IComponentLabel, callback As Action) Implements Global.RnD.IGroupAndFunctionFormatter.FormatGroupContents
             Prepend(aLabel)
             callback.Invoke
             Append(aLabel)

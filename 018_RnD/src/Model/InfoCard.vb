@@ -98,7 +98,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
     End If
   End Sub
 
-  Public ReadOnly Property ID As Decimal? Implements IInfoCard.ID
+  Public ReadOnly Property ID As Decimal? Implements IInfoCard.ID, Global.RnD.Model.BaseTypes.IRootId.ID
     Get
       Return MyBase.InternalDTO.ID
     End Get
@@ -159,7 +159,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
   ''' <summary>
   ''' Only a specification parent has a version. Every other parent returns 0, not Nothing.
   ''' </summary>
-  Public ReadOnly Property ParentVersion As Decimal? 
+  Public ReadOnly Property ParentVersion As Decimal?  Implements Global.RnD.Model.IInfoCard.ParentVersion
     Get
       If TypeOf Me.ParentInstance Is ISpecification Then
         Return CType(CType(Me.ParentInstance, Specification).InternalDTO, BusinessLayer.Interfaces.Belmebex.Model.SpecificationHeaderDTO).Version
@@ -169,7 +169,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
     End Get
   End Property
 
-  Public ReadOnly Property InfoProfileVersion As Decimal?
+  Public ReadOnly Property InfoProfileVersion As Decimal? Implements Global.RnD.Model.IInfoCard.InfoProfileVersion
     Get
       Return MyBase.InternalDTO.InfoProfileVersion
     End Get
@@ -179,7 +179,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
       Return MyBase.InternalDTO.Status
     End Get
   End Property
-  Public ReadOnly Property AccessRight As AccessRight Implements IInfoCard.AccessRight
+  Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IInfoCard.AccessRight
     Get
       Return MyBase.InternalDTO.AccessRight
     End Get

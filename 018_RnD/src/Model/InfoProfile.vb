@@ -55,7 +55,7 @@ Friend Class InfoProfile
         End Get
     End Property
 
-    Public ReadOnly Property AccessRight As AccessRight Implements IInfoProfile.AccessRight
+    Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IInfoProfile.AccessRight
         Get
             Return InternalDTO.AccessRight
         End Get

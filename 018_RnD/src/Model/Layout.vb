@@ -164,7 +164,7 @@ Namespace Model
         ''' Renaming the property leaves the interface mapping intact but breaks callers that use
         ''' the Layout type directly.
         ''' </summary>
-        Public ReadOnly Property DispalyWidth As Nullable(Of Decimal) Implements ILayout.Displaywidth
+        Public ReadOnly Property DispalyWidth As Nullable(Of Decimal) Implements ILayout.DispalyWidth
             Get
                 Return InternalDTO.DisplayWidth
             End Get
@@ -202,7 +202,7 @@ Namespace Model
         ''' Bound to ILayout.Computedtitleuses through the Implements clause, so the two names need
         ''' not match.
         ''' </summary>
-        Public ReadOnly Property ComputedTitleUsesConvention As Boolean Implements ILayout.Computedtitleuses
+        Public ReadOnly Property ComputedTitleUsesConvention As Boolean Implements ILayout.ComputedTitleUsesConvention
             Get
                 Return InternalDTO.ComputedTitleUsesConvention
             End Get
@@ -214,7 +214,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property ComputedTitlePropertySelector As String Implements ILayout.Computedtitleproperty
+        Public ReadOnly Property ComputedTitlePropertySelector As String Implements ILayout.ComputedTitlePropertySelector
             Get
                 Return InternalDTO.ComputedTitlePropertySelector
             End Get

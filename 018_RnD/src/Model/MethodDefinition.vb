@@ -96,7 +96,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property AccessRight As AccessRight Implements IMethodDefinition.AccessRight
+        Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IMethodDefinition.AccessRight
             Get
                 ' Uses the same cast as AllowModify, so it fails the same way for a DTO of another
                 ' type.

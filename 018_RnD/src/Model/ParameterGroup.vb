@@ -565,7 +565,7 @@ Namespace Model
       InstanceAPI.BusinessObjectFactory.MultiLanguage.UpdateTranslations(Entity, aTranslations)
     End Sub
 
-    Function GetExportTitle() As String
+    Function GetExportTitle() As String Implements Global.RnD.Model.BaseTypes.ICustomizationExportableObject.GetExportTitle
       Return Me.ShortDescription
     End Function
 
@@ -588,7 +588,7 @@ Namespace Model
     ''' <summary>
     ''' Public, unlike ResetAttributeCache, so outside code can force the parameters to reload.
     ''' </summary>
-    Public Sub ResetParametersCache()
+    Public Sub ResetParametersCache() Implements Global.RnD.Model.IParameterGroup.ResetParametersCache
       mParameters = Nothing
       InternalDTO.Parameters = Nothing
     End Sub

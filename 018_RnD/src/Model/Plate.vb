@@ -31,49 +31,49 @@ Namespace Model
     End Sub
 
 #Region "Properties Read from DTO"
-    Public ReadOnly Property AllowModify As Common.Enums.AllowModify
+    Public ReadOnly Property AllowModify As Common.Enums.AllowModify Implements IPlate.AllowModify
       Get
         Return InternalDTO.StatusAllowModify
       End Get
     End Property
 
-    Public ReadOnly Property IsActive As Common.Enums.NullableBool
+    Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IPlate.IsActive
       Get
         Return InternalDTO.IsActive
       End Get
     End Property
 
-    Public ReadOnly Property LifeCycle As Decimal?
+    Public ReadOnly Property LifeCycle As Decimal? Implements IPlate.LifeCycle
       Get
         Return InternalDTO.LifeCycleID
       End Get
     End Property
 
-    Public ReadOnly Property LifeCycleVersion As Decimal?
+    Public ReadOnly Property LifeCycleVersion As Decimal? Implements IPlate.LifeCycleVersion
       Get
         Return InternalDTO.LifeCycleVersion
       End Get
     End Property
 
-    Public ReadOnly Property Status As Decimal?
+    Public ReadOnly Property Status As Decimal? Implements IPlate.Status
       Get
         Return InternalDTO.Status
       End Get
     End Property
 
-    Public ReadOnly Property AccessRight As Common.Enums.AccessRight
+    Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IPlate.AccessRight
       Get
         Return InternalDTO.AccessRight
       End Get
     End Property
 
-    Public ReadOnly Property CreatedById As Decimal?
+    Public ReadOnly Property CreatedById As Decimal? Implements IPlate.CreatedById
       Get
         Return InternalDTO.CreatedBy
       End Get
     End Property
 
-    Public ReadOnly Property CreationDate As DateTimeOffset?
+    Public ReadOnly Property CreationDate As DateTimeOffset? Implements IPlate.CreationDate
       Get
         Return InternalDTO.CreationDate
       End Get
@@ -83,7 +83,7 @@ Namespace Model
 
 #Region "Properties Wrapper DTO"
 
-    Public Property Date1 As DateTimeOffset?
+    Public Property Date1 As DateTimeOffset? Implements IPlate.Date1
       Get
         Return InternalDTO.Date1
       End Get
@@ -98,7 +98,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Date2 As DateTimeOffset?
+    Public Property Date2 As DateTimeOffset? Implements IPlate.Date2
       Get
         Return InternalDTO.Date2
       End Get
@@ -110,7 +110,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Date3 As DateTimeOffset?
+    Public Property Date3 As DateTimeOffset? Implements IPlate.Date3
       Get
         Return InternalDTO.Date3
       End Get
@@ -122,7 +122,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Date4 As DateTimeOffset?
+    Public Property Date4 As DateTimeOffset? Implements IPlate.Date4
       Get
         Return InternalDTO.Date4
       End Get
@@ -134,7 +134,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Date5 As DateTimeOffset?
+    Public Property Date5 As DateTimeOffset? Implements IPlate.Date5
       Get
         Return InternalDTO.Date5
       End Get
@@ -146,7 +146,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property DueDate As DateTimeOffset?
+    Public Property DueDate As DateTimeOffset? Implements IPlate.DueDate
       Get
         Return InternalDTO.DueDate
       End Get
@@ -158,7 +158,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellAssignmentLayout As Decimal?
+    Public Property WellAssignmentLayout As Decimal? Implements IPlate.WellAssignmentLayout
       Get
         Return InternalDTO.WellAssignmentLayoutId
       End Get
@@ -172,7 +172,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellAssignmentLayoutVersion As Decimal?
+    Public Property WellAssignmentLayoutVersion As Decimal? Implements IPlate.WellAssignmentLayoutVersion
       Get
         Return InternalDTO.WellAssignmentLayoutVersion
       End Get
@@ -184,7 +184,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellDataEntryLayout As Decimal?
+    Public Property WellDataEntryLayout As Decimal? Implements IPlate.WellDataEntryLayout
       Get
         Return InternalDTO.WellDataEntryLayoutId
       End Get
@@ -196,7 +196,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellDataEntryLayoutVersion As Decimal?
+    Public Property WellDataEntryLayoutVersion As Decimal? Implements IPlate.WellDataEntryLayoutVersion
       Get
         Return InternalDTO.WellDataEntryLayoutVersion
       End Get
@@ -208,7 +208,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellValidationLayout As Decimal?
+    Public Property WellValidationLayout As Decimal? Implements IPlate.WellValidationLayout
       Get
         Return InternalDTO.WellValidationLayoutId
       End Get
@@ -220,7 +220,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property WellValidationLayoutVersion As Decimal?
+    Public Property WellValidationLayoutVersion As Decimal? Implements IPlate.WellValidationLayoutVersion
       Get
         Return InternalDTO.WellValidationLayoutVersion
       End Get
@@ -232,7 +232,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Responsible As Decimal?
+    Public Property Responsible As Decimal? Implements IPlate.Responsible
       Get
         Return InternalDTO.Responsible
       End Get
@@ -244,7 +244,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property Description As String
+    Public Property Description As String Implements IPlate.Description
       Get
         Return InternalDTO.Description
       End Get
@@ -258,13 +258,13 @@ Namespace Model
       End Set
     End Property
 
-    Public ReadOnly Property Complete As Common.Enums.NullableBool
+    Public ReadOnly Property Complete As Common.Enums.NullableBool Implements IPlate.Complete
       Get
         Return InternalDTO.Complete
       End Get
     End Property
 
-    Public Property ExecutionEndDate As DateTimeOffset?
+    Public Property ExecutionEndDate As DateTimeOffset? Implements IPlate.ExecutionEndDate
       Get
         Return InternalDTO.ExecutionEndDate
       End Get
@@ -276,7 +276,7 @@ Namespace Model
       End Set
     End Property
 
-    Public Property ExecutionStartDate As DateTimeOffset?
+    Public Property ExecutionStartDate As DateTimeOffset? Implements IPlate.ExecutionStartDate
       Get
         Return InternalDTO.ExecutionStartDate
       End Get
@@ -288,25 +288,25 @@ Namespace Model
       End Set
     End Property
 
-    Public ReadOnly Property ID As Decimal?
+    Public ReadOnly Property ID As Decimal? Implements IPlate.ID
       Get
         Return InternalDTO.ID
       End Get
     End Property
 
-    Public ReadOnly Property LifeCycleDescription As String
+    Public ReadOnly Property LifeCycleDescription As String Implements IPlate.LifeCycleDescription
       Get
         Return InternalDTO.LifeCycleDescription
       End Get
     End Property
 
-    Public ReadOnly Property ObjectType As Common.Enums.ObjectType
+    Public ReadOnly Property ObjectType As Common.Enums.ObjectType Implements IPlate.ObjectType
       Get
         Return InternalDTO.ObjectType
       End Get
     End Property
 
-    Public Property Priority As Decimal?
+    Public Property Priority As Decimal? Implements IPlate.Priority
       Get
         Return InternalDTO.Priority
       End Get
@@ -318,55 +318,55 @@ Namespace Model
       End Set
     End Property
 
-    Public ReadOnly Property ShortDescription As String
+    Public ReadOnly Property ShortDescription As String Implements IPlate.ShortDescription
       Get
         Return InternalDTO.ShortDescription
       End Get
     End Property
 
-    Public ReadOnly Property MaxRows As Decimal?
+    Public ReadOnly Property MaxRows As Decimal? Implements IPlate.MaxRows
       Get
         Return InternalDTO.MaxRows
       End Get
     End Property
 
-    Public ReadOnly Property MaxColumns As Decimal?
+    Public ReadOnly Property MaxColumns As Decimal? Implements IPlate.MaxColumns
       Get
         Return InternalDTO.MaxColumns
       End Get
     End Property
 
-    Public ReadOnly Property StatusDescription As String
+    Public ReadOnly Property StatusDescription As String Implements IPlate.StatusDescription
       Get
         Return InternalDTO.StatusDescription
       End Get
     End Property
 
-    Public ReadOnly Property PlateType As Decimal?
+    Public ReadOnly Property PlateType As Decimal? Implements IPlate.PlateType
       Get
         Return InternalDTO.PlateType
       End Get
     End Property
 
-    Public ReadOnly Property PlateTypeDescription As String
+    Public ReadOnly Property PlateTypeDescription As String Implements IPlate.PlateTypeDescription
       Get
         Return InternalDTO.PlateTypeShortDescription
       End Get
     End Property
 
-    Public ReadOnly Property PlateTypeVersion As Decimal?
+    Public ReadOnly Property PlateTypeVersion As Decimal? Implements IPlate.PlateTypeVersion
       Get
         Return InternalDTO.PlateTypeVersion
       End Get
     End Property
 
-    Public ReadOnly Property PlateHeaderCF As String
+    Public ReadOnly Property PlateHeaderCF As String Implements IPlate.PlateHeaderCF
       Get
         Return InternalDTO.PlateHeaderCF
       End Get
     End Property
 
-    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute)
+    Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements IPlate.Attributes
       Get
         ' An empty list is treated the same as one never loaded, so a plate with no attributes
         ' queries the factory on every access.
@@ -381,7 +381,7 @@ Namespace Model
     End Property
 
     Private mAccessRights As IReadOnlyCollection(Of IAccessRight)
-    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight)
+    Public ReadOnly Property AccessRights As IReadOnlyCollection(Of IAccessRight) Implements IPlate.AccessRights
       Get
         ' Unlike Attributes and InfoCards, the cache test is on the field rather than on list
         ' contents. An empty result is kept and is not fetched again.
@@ -394,7 +394,7 @@ Namespace Model
       End Get
     End Property
 
-    Public ReadOnly Property Samples As IReadOnlyCollection(Of ISample)
+    Public ReadOnly Property Samples As IReadOnlyCollection(Of ISample) Implements IPlate.Samples
       Get
         If mSamples Is Nothing Then
           ' Samples already present in the DTO are wrapped as they are. Only a missing or empty
@@ -437,7 +437,7 @@ Namespace Model
     ''' This returns ShortDescription unchanged, so the title is Nothing when the plate has no short
     ''' description.
     ''' </summary>
-    Public Function GetExportTitle() As String Implements ICustomizationObject.GetExportTitle
+    Public Function GetExportTitle() As String Implements IPlate.GetExportTitle
       Return ShortDescription
     End Function
 

@@ -112,7 +112,7 @@ Public Class Request
   ''' Drops only the wrapper. The loaded workbench stays in the DTO, so the next read rewraps it
   ''' without fetching.
   ''' </summary>
-  Friend Sub ResetFormulationCache() Implements IRequest.ResetFormulationCache
+  Friend Sub ResetFormulationCache()
     mFormulation = Nothing
   End Sub
 
@@ -137,12 +137,12 @@ Public Class Request
   ''' Clears the DTO list too, so the next read fetches from the factory instead of rewrapping stale
   ''' data.
   ''' </summary>
-  Private Sub ResetAttributeCache() Implements IRequest.ResetAttributeCache
+  Private Sub ResetAttributeCache()
     mAttributes = Nothing
     InternalDTO.Attributes = Nothing
   End Sub
 
-  Public Sub ResetSampleCache() Implements IRequest.ResetSampleCache
+  Public Sub ResetSampleCache()
     mSamples = Nothing
     InternalDTO.Samples = Nothing
   End Sub
@@ -168,7 +168,7 @@ Public Class Request
   ''' Overloads hides the base ID; this one reads the DTO.
   ''' </summary>
   <CustomizationProperty()>
-  Public Overloads ReadOnly Property ID() As Decimal? Implements IEntity.ID
+  Public Overloads ReadOnly Property ID() As Decimal? Implements IEntity.ID, Global.RnD.Model.BaseTypes.IRootId.ID
     Get
       Return InternalDTO.ID
     End Get
@@ -329,7 +329,7 @@ Public Class Request
   End Property
 
   <CustomizationProperty()>
-  Public ReadOnly Property AccessRight() As AccessRight Implements IRequest.AccessRight
+  Public ReadOnly Property AccessRight() As Common.Enums.AccessRight Implements IRequest.AccessRight
     Get
       Return InternalDTO.AccessRight
     End Get

@@ -522,7 +522,7 @@ Public Class Sample
 
 #End Region
 
-    Public Function GetExportTitle() As String
+    Public Function GetExportTitle() As String Implements Global.RnD.Model.BaseTypes.ICustomizationExportableObject.GetExportTitle
         ' Returns Nothing when the sample has no short description.
         Return ShortDescription
     End Function
@@ -550,7 +550,7 @@ Public Class Sample
         InternalDTO.ParameterGroups = Nothing
     End Sub
 
-    Public Sub ResetAttributeCache() Implements ISample.ResetAttributeCache
+    Public Sub ResetAttributeCache()
         ' Clearing the DTO list as well forces a fresh fetch on the next Attributes access. The
         ' baseline is replaced at that point.
         mAttributes = Nothing

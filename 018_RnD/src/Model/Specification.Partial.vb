@@ -72,7 +72,7 @@ Namespace Model
         ''' <summary>
         '''     Attributes
         ''' </summary>
-        Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute)
+        Public ReadOnly Property Attributes As IReadOnlyCollection(Of IAttribute) Implements Global.RnD.Model.ISpecification.Attributes
             Get
                 ' A nonzero count mismatch means the cached wrappers no longer match the attribute
                 ' rows the context tracks locally for this specification, so the cache is dropped
@@ -142,7 +142,7 @@ Namespace Model
         ''' <summary>
         '''     Access Right
         ''' </summary>
-        Public ReadOnly Property AccessRight As AccessRight Implements ISpecification.AccessRight
+        Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements ISpecification.AccessRight
             Get
                 Return InternalDTO.AccessRight
             End Get
@@ -178,7 +178,7 @@ Namespace Model
         ''' <summary>
         ''' Allow to modify
         ''' </summary>
-        Public ReadOnly Property AllowModify As AllowModify
+        Public ReadOnly Property AllowModify As AllowModify Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.AllowModify
             Get
                 Return InternalDTO.StatusAllowModify
             End Get
@@ -215,7 +215,7 @@ Namespace Model
         ''' <summary>
         '''     Specification Description
         ''' </summary>
-        Public Property Description As String
+        Public Property Description As String Implements Global.RnD.Model.ISpecification.Description
             Get
                 Return InternalDTO.Description
             End Get
@@ -332,7 +332,7 @@ Namespace Model
         End Property
 
 
-        Public ReadOnly Property Material As IMaterial
+        Public ReadOnly Property Material As IMaterial Implements Global.RnD.Model.ISpecification.Material
             Get
                 If mMaterial Is Nothing Then
                     ' Material is fetched by specification ID only, without the version, unlike
@@ -406,7 +406,7 @@ Namespace Model
         ''' <summary>
         ''' SP type
         ''' </summary>
-        Public ReadOnly Property SpType As Decimal
+        Public ReadOnly Property SpType As Decimal Implements Global.RnD.Model.ISpecification.SpType
             Get
                 Return InternalDTO.SP_Type
             End Get
@@ -417,7 +417,7 @@ Namespace Model
         ''' <summary>
         ''' SP type short description
         ''' </summary>
-        Public ReadOnly Property SpTypeShortDsecription As String
+        Public ReadOnly Property SpTypeShortDsecription As String Implements Global.RnD.Model.ISpecification.SpTypeShortDsecription
             Get
                 Return InternalDTO.SpTypeShortDescription
             End Get
@@ -509,7 +509,7 @@ Namespace Model
         ''' <summary>
         ''' Material ID
         ''' </summary>
-        Public ReadOnly Property MaterialId As Decimal
+        Public ReadOnly Property MaterialId As Decimal Implements Global.RnD.Model.ISpecification.MaterialId
             Get
                 Return InternalDTO.MaterialId
             End Get

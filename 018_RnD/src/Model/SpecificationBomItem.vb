@@ -38,13 +38,13 @@ Namespace Model
       End Get
     End Property
 
-    Public ReadOnly Property MinimumQuantity As Decimal? Implements ISpecificationBomItem.MinQuantity
+    Public ReadOnly Property MinimumQuantity As Decimal? Implements ISpecificationBomItem.MinimumQuantity
       Get
         Return InternalDTO.MinimumQuantity
       End Get
     End Property
 
-    Public ReadOnly Property MaximumQuantity As Decimal? Implements ISpecificationBomItem.MaxQuantity
+    Public ReadOnly Property MaximumQuantity As Decimal? Implements ISpecificationBomItem.MaximumQuantity
       Get
         Return InternalDTO.MaximumQuantity
       End Get

@@ -88,13 +88,13 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycle As Decimal? Implements ILifeCycle.LifeCycle
+        Public ReadOnly Property LifeCycle As Decimal? Implements ILifeCycle.LifeCycle, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
             Get
                 Return InternalDTO.LifeCycleId
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycleVersion As Decimal? Implements ILifeCycle.LifeCycleVersion
+        Public ReadOnly Property LifeCycleVersion As Decimal? Implements ILifeCycle.LifeCycleVersion, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
             Get
                 Return InternalDTO.LifeCycleVersion
             End Get
@@ -111,7 +111,7 @@ Namespace Model
                     UpdateCopy(InternalDTO)
                 End If
 
-                Dim lUserAttributes = GetAttributes(Of EF.RndvUsAu)(InternalDTO.Attributes, API, Me)
+                Dim lUserAttributes = WrapperConverter.GetAttributes(Of EF.RndvUsAu)(InternalDTO.Attributes, API, Me)
                 Return lUserAttributes
             End Get
         End Property
@@ -124,7 +124,7 @@ Namespace Model
                 End If
 
                 ' The profile wrappers are rebuilt from the DTO list on every call.
-                Dim lUserprofiles = GetUserProfiles(InternalDTO.UserProfiles.ToList(), API)
+                Dim lUserprofiles = WrapperConverter.GetUserProfiles(InternalDTO.UserProfiles.ToList(), API)
                 Return lUserprofiles
             End Get
         End Property

@@ -68,7 +68,7 @@ Namespace Model
                     mUsers = InstanceAPI.BusinessObjectFactory.UserProfile.GetUsers(InternalDTO.Id, InternalDTO.Version).ToList()
                 End If
                 ' The cached DTOs are kept, but the IUser wrappers are created anew on each read.
-                Return GetUsers(mUsers, API)
+                Return WrapperConverter.GetUsers(mUsers, API)
             End Get
         End Property
 

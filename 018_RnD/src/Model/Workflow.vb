@@ -181,7 +181,7 @@ Public Class Workflow
     ''' To find the Access Right value, the Workflow Type of the item is collected first and checked against the roles the user belongs to. 
     ''' For every role the user belongs to, the Access Control is checked and finally the role with the highest Right is used.
     ''' </remarks>
-    Public ReadOnly Property [AccessRight] As AccessRight Implements IWorkflow.AccessRight
+    Public ReadOnly Property [AccessRight] As Common.Enums.AccessRight Implements IWorkflow.AccessRight
         Get
             Return InternalDTO.AccessRight
         End Get
@@ -382,7 +382,7 @@ Public Class Workflow
     ''' Unlike the info card reset, this also clears the DTO list, so the next read of Attributes
     ''' reloads from the store instead of rewrapping the old data.
     ''' </summary>
-    Public Sub ResetAttributeCache() Implements IWorkflow.ResetAttributeCache
+    Public Sub ResetAttributeCache()
         mAttributes = Nothing
         InternalDTO.Attributes = Nothing
     End Sub

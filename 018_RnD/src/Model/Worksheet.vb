@@ -71,7 +71,7 @@ Partial Public Class Worksheet
     End Property
 
     ''' <summary>Property is readonly</summary>
-    Public ReadOnly Property AccessRight As AccessRight Implements IWorksheet.AccessRight
+    Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IWorksheet.AccessRight
         Get
             Return InternalDTO.AccessRight
         End Get
@@ -196,7 +196,7 @@ Partial Public Class Worksheet
     End Property
 
     ''' <summary>Property is readonly</summary>
-    Public ReadOnly Property ID As Decimal? Implements IWorksheet.ID, IWorksheet.WorksheetId
+    Public ReadOnly Property ID As Decimal? Implements IWorksheet.ID
         Get
             ' This one getter serves both IWorksheet.ID and IWorksheet.WorksheetId, so the two
             ' always return the same value.
@@ -346,7 +346,7 @@ Partial Public Class Worksheet
 
 #End Region
 
-    Public Property DataLayerSyncronizationEnabled As Boolean
+    Public Property DataLayerSyncronizationEnabled As Boolean Implements Global.RnD.Model.BaseTypes.ISynchronizable.DataLayerSyncronizationEnabled
 
 #Region "Methods"
 

@@ -93,7 +93,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property AccessRight As AccessRight Implements IWorkspace.AccessRight
+        Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IWorkspace.AccessRight
             Get
                 Return DirectCast(Me.InternalDTO, HasComputedAllowModify).AccessRight
             End Get

@@ -38,7 +38,7 @@ Namespace API.Procedures
         End Function
 
         Public Function CreateWorkSheet(aShortDescription As String,
-                                        Optional aCreationType As WsCreateSc = WsCreateSc.FULL) As IWorksheet Implements IWorksheetProcedures.CreateWorkSheet
+                                        Optional aCreationType As WsCreateSc = WsCreateSc.NormalCreation) As IWorksheet Implements IWorksheetProcedures.CreateWorkSheet
 
             ' Only active types match. SingleOrDefault throws if two active types share the short
             ' description. The version is taken from the match.
@@ -54,7 +54,7 @@ Namespace API.Procedures
         End Function
 
         Public Function CreateWorkSheet(ByVal aWorksheetTypeId As Decimal?, ByVal aWorksheetTypeVersion As Decimal?,
-                                        Optional aCreationType As WsCreateSc = WsCreateSc.FULL) As IWorksheet Implements IWorksheetProcedures.CreateWorkSheet
+                                        Optional aCreationType As WsCreateSc = WsCreateSc.NormalCreation) As IWorksheet Implements IWorksheetProcedures.CreateWorkSheet
             Dim lResult = Me.BusinessObjectFactory.Worksheet.CreateWorksheet(aWorksheetTypeId, aWorksheetTypeVersion, Nothing, Nothing, Nothing)
             ' The new DTO is put in the session cache, so a later GetWorksheet by this ID returns
             ' this instance instead of reloading it.
@@ -216,7 +216,7 @@ Namespace API.Procedures
 
         End Sub
 
-        Public Sub AssignAttribute(aWorksheet As IWorksheet, aAttribute As IAttribute) Implements IWorksheetProcedures.AssignAttribute
+        Public Sub AssignAttribute(aWorksheet As IWorksheet, aAttribute As Model.IAttribute) Implements IWorksheetProcedures.AssignAttribute
             Dim lAttr = aAttribute.GetInternalDTO(Of AttributeDTO)()
             ' This changes the caller's attribute DTO in place and binds it to the target
             ' worksheet.
@@ -225,7 +225,7 @@ Namespace API.Procedures
             Me.BusinessObjectFactory.WorksheetAttributes.AssignAttribute(lAttr)
         End Sub
 
-        Public Sub RemoveAttribute(aWorksheet As IWorksheet, aAttribute As IAttribute) Implements IWorksheetProcedures.RemoveAttribute
+        Public Sub RemoveAttribute(aWorksheet As IWorksheet, aAttribute As Model.IAttribute) Implements IWorksheetProcedures.RemoveAttribute
             Dim lAttr = aAttribute.GetInternalDTO(Of AttributeDTO)()
             lAttr.ParentId = aWorksheet.ID
             ' The sequence comes from the worksheet's last attribute. With no attributes,

@@ -5,7 +5,7 @@ Imports RnD.API
 Namespace Model.Belmebex
 
     Partial Public Class Allergen
-        Implements IAllergen, IHasInternalDTO(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO)
+        Implements IAllergen, IHasInternalDTO(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO), ICustomizationObject
 
         Public Sub New(aAllergenDTO As BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO, aApi As API.IAPI)
             ' The DTO is stored as given, and every property below only reads from it. This class
@@ -54,7 +54,7 @@ Namespace Model.Belmebex
         ''' <summary>
         ''' This replaces the API instance after construction without touching the DTO.
         ''' </summary>
-        Public Sub SetAPIInstance(aApi As Api.IAPI) Implements IHasInternalDTO(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO).SetAPIInstance
+        Public Sub SetAPIInstance(aApi As Api.IAPI) Implements ICustomizationObject.SetAPIInstance
             Me.API = aApi
         End Sub
 

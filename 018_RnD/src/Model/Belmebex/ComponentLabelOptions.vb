@@ -29,22 +29,22 @@ Namespace Model.Belmebex
         ''' <summary>
         ''' Not set by the constructor, so Languages is Nothing until assigned.
         ''' </summary>
-        Public Property Languages As List(Of String)
-        Public Property Regulation As String
-        Public Property PercentRule As [Decimal]?
-        Public Property ShowAllergens As Boolean
-        Public Property ShowSubComponents As Boolean
-        Public Property ShowGroupContents As Boolean
-        Public Property HighlightAllergens As Boolean
-        Public Property UseContainsStatement As Boolean
-        Public Property ShowPercentageBetweenBrackets As Boolean
-        Public Property UseDot As Boolean
-        Public Property NumberOfDecimalsInLabel As Double?
-        Public Property IncludeCrossContaminants As Boolean
+        Public Property Languages As List(Of String) Implements IComponentLabelOptions.Languages
+        Public Property Regulation As String Implements IComponentLabelOptions.Regulation
+        Public Property PercentRule As [Decimal]? Implements IComponentLabelOptions.PercentRule
+        Public Property ShowAllergens As Boolean Implements IComponentLabelOptions.ShowAllergens
+        Public Property ShowSubComponents As Boolean Implements IComponentLabelOptions.ShowSubComponents
+        Public Property ShowGroupContents As Boolean Implements IComponentLabelOptions.ShowGroupContents
+        Public Property HighlightAllergens As Boolean Implements IComponentLabelOptions.HighlightAllergens
+        Public Property UseContainsStatement As Boolean Implements IComponentLabelOptions.UseContainsStatement
+        Public Property ShowPercentageBetweenBrackets As Boolean Implements IComponentLabelOptions.ShowPercentageBetweenBrackets
+        Public Property UseDot As Boolean Implements IComponentLabelOptions.UseDot
+        Public Property NumberOfDecimalsInLabel As Double? Implements IComponentLabelOptions.NumberOfDecimalsInLabel
+        Public Property IncludeCrossContaminants As Boolean Implements IComponentLabelOptions.IncludeCrossContaminants
         ''' <summary>
         ''' Not set by the constructor, so it keeps the enum's default value.
         ''' </summary>
-        Public Property FunctionFormatType As FunctionFormatType
+        Public Property FunctionFormatType As FunctionFormatType Implements IComponentLabelOptions.FunctionFormatType
         Public Property Language As IDataLanguage Implements IComponentLabelOptions.Language
     End Class
 

@@ -30,7 +30,7 @@ Namespace Model.Belmebex
         ''' <summary>
         ''' A root is recognised only by its missing Data.
         ''' </summary>
-        Public ReadOnly Property IsRoot As Boolean Implements IComponentTreeNode.IsRoot
+        Public ReadOnly Property IsRoot As Boolean
             Get
                 Return Data Is Nothing
             End Get

@@ -5,7 +5,7 @@ Imports RnD.API
 Namespace Model.Belmebex
 
     Partial Public Class CrossContaminant
-        Implements ICrossContaminant, IHasInternalDTO(Of BusinessLayer.Interfaces.Model.CrossContaminantFullDTO)
+        Implements ICrossContaminant, IHasInternalDTO(Of BusinessLayer.Interfaces.Model.CrossContaminantFullDTO), ICustomizationObject
         'NOTE: The interfaces are the same for the CrossContaminant entity and the CrossContaminantCrossLink entity.  
         'In the web services these CrossContaminant entities are refered to as VCrossLink or CrossContaminantCrossLink, depending on the layer
         'In this Layer (CustomisationLayer) these have been modelled as replicas of eachother but we will refer to them as CrossContaminants only because the functionality is
@@ -61,7 +61,7 @@ Namespace Model.Belmebex
         ''' This replaces the API used by this object after construction. The DTO and its values are
         ''' left as they are.
         ''' </summary>
-        Sub SetAPIInstance(aApi As API.IAPI) Implements IHasInternalDTO(Of BusinessLayer.Interfaces.Model.CrossContaminantFullDTO).SetAPIInstance
+        Sub SetAPIInstance(aApi As API.IAPI) Implements ICustomizationObject.SetAPIInstance
             Me.API = aApi
 
         End Sub

@@ -23,7 +23,7 @@ Public Class SpecificationComponent
     ''' <summary>
     ''' The name is resolved once and used as the change key when allergens are added or removed.
     ''' </summary>
-    Private Shared ReadOnly AllergensPropertyName As String = Utils.GetPropertyName(Of ComponentFullDTO, IEnumerable(Of AllergenDTO))(Function(x) x.Allergens)
+    Friend Shared ReadOnly AllergensPropertyName As String = Utils.GetPropertyName(Of ComponentFullDTO, IEnumerable(Of AllergenDTO))(Function(x) x.Allergens)
     Private Shared ReadOnly mDTOType As Type = GetType(ComponentFullDTO)
     ''' <summary>
     ''' This is the whitelist for SetValue. Any other property name throws in SetValue, even when
@@ -452,7 +452,7 @@ Public Class SpecificationComponent
 #End Region
 
 #Region "Override for 'StringQuantity' property"
-    Public Property StringQuantity As String
+    Public Property StringQuantity As String Implements Global.RnD.Model.ISpecificationComponent.StringQuantity
         Get
             Return Me.InternalDTO.StringQuantity
         End Get
@@ -466,19 +466,19 @@ Public Class SpecificationComponent
 #End Region
 
 #Region " Additional dat for Component"
-    Public ReadOnly Property Groups As IEnumerable(Of ComponentGroupDTO)
+    Public ReadOnly Property Groups As IEnumerable(Of ComponentGroupDTO) Implements Global.RnD.Model.ISpecificationComponent.Groups
         Get
             Return Me.InternalDTO.Groups
         End Get
     End Property
 
-    Public ReadOnly Property Functions As IEnumerable(Of ComponentFunctionDTO)
+    Public ReadOnly Property Functions As IEnumerable(Of ComponentFunctionDTO) Implements Global.RnD.Model.ISpecificationComponent.Functions
         Get
             Return Me.InternalDTO.Functions
         End Get
     End Property
 
-    Public ReadOnly Property Translations As List(Of TranslationDTO)
+    Public ReadOnly Property Translations As List(Of TranslationDTO) Implements Global.RnD.Model.ISpecificationComponent.Translations
         Get
             Return Me.InternalDTO.Translations
         End Get

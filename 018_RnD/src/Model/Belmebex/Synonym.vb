@@ -6,7 +6,7 @@ Imports RnD.Utilities
 
 Namespace Model.Belmebex
 Public Class Synonym
-    Implements ISynonym
+    Implements ISynonym, ICustomizationObject
 
 
     Private InternalDTO As SynonymFullDTO
@@ -54,7 +54,7 @@ Public Class Synonym
     ''' <summary>
     ''' Replaces the API used by later Regulations reads. Values already returned keep the old one.
     ''' </summary>
-    Public Sub SetAPIInstance(aApi As IAPI) Implements ISynonym.SetAPIInstance
+    Public Sub SetAPIInstance(aApi As IAPI) Implements ICustomizationObject.SetAPIInstance
         Me.API = aApi
     End Sub
 End Class

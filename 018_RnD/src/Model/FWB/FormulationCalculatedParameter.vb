@@ -38,13 +38,13 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
         End Get
     End Property
 
-    Public ReadOnly Property PriceType As Decimal Implements IFormulationPrice.Type
+    Public ReadOnly Property PriceType As Decimal Implements IFormulationPrice.PriceType
         Get
             Return DirectCast(InternalDTO, FormulationPriceValuesDTO).PriceType
         End Get
     End Property
 
-    Public ReadOnly Property PriceTypeDescription As String Implements IFormulationPrice.TypeDescription
+    Public ReadOnly Property PriceTypeDescription As String Implements IFormulationPrice.PriceTypeDescription
         Get
             Return InternalDTO.PriceTypeDescription
         End Get

@@ -179,7 +179,7 @@ Public Class FormulationMaterial
     ''' Reference to the parent instance of <see cref="IFormulationMaterial"/>, where the current
     ''' instance is added as a child <see cref="IFormulationMaterial"/> to the parent instance of <see cref="IFormulationMaterial"/>
     ''' </summary>
-    Public Property ParentMaterial As IFormulationMaterial
+    Public Property ParentMaterial As IFormulationMaterial Implements Global.RnD.Model.FWB.IFormulationMaterial.ParentMaterial
 
     ''' <summary>
     ''' Reference Request instance.
