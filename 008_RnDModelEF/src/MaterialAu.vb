@@ -50,7 +50,7 @@ Partial Public Class RndvMaterialAu
     End Property
 
     Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) _
-
+        Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The map is cached per runtime type name. Only the first call for a name stores
             ' its dictionary, but a new dictionary is built on every call. GetProperty gives
@@ -255,7 +255,7 @@ Partial Public Class RndvFrAu
     End Property
 
     Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) _
-
+        Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType().Name,
                                                                               New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {

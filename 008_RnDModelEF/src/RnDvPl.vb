@@ -43,7 +43,7 @@ Partial Public Class RndvPl
   End Property
 
 
-  Friend Overrides ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
+  Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
     Get
       ' The cache is keyed by the runtime type name, so the first mapping stored for that name is
       ' reused on later calls. Each plate language property maps to its counterpart on the plate

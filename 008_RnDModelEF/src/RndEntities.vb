@@ -166,7 +166,6 @@ End Class
 ''' </summary>
 Public Class RndvSpIcHs
     Inherits BaseEntity
-    Implements RnD.Common.History.IAuditable
     Implements RnD.Common.IEntity
     Implements RnD.Common.History.IStandardAuditEntity
 
@@ -204,12 +203,12 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The change event identifier.
 	''' </summary>
-    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT, RnD.Common.History.IAuditable.WHAT
+    Public Property WHAT As String Implements RnD.Common.History.IStandardAuditEntity.WHAT
 
     ''' <summary>
     ''' The change event. User friendly description.
 	''' </summary>
-    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION, RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements RnD.Common.History.IStandardAuditEntity.WHAT_DESCRIPTION
 
     ''' <summary>
     ''' The Created Date of change - (UTC Time)
@@ -225,12 +224,12 @@ Public Class RndvSpIcHs
     ''' <summary>
     ''' The Transaction Sequence.
 	''' </summary>
-    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ, RnD.Common.History.IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
     ''' <summary>
     ''' The Event Log.
 	''' </summary>
-    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ, RnD.Common.History.IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
     ''' <summary>
     ''' The Audit trail detail.

@@ -144,7 +144,7 @@ Partial Public Class RndvCompAu
     Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
-    <Ignore(GetType(Add))>
+    <Common.Attributes.Ignore()>
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     Public ReadOnly Property AuditableEntity As IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity

@@ -10,7 +10,6 @@ Imports RnD.Common.History
 <HistoryDetails(GetType(RndvContactHsDetails))>
 Partial Public Class RndvContact
     Inherits BaseEntity
-    Implements ITransferableEntity
     Implements IEntityWithLifecycle
     Implements IAuditable
     Implements IHasAuditableEntity

@@ -71,7 +71,7 @@ Imports RnD.Common.Enums
             End Get
         End Property
 
-        Public Overrides Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
+        Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
             Get
                 ' When a language delegate is attached, reads come from the computed value and
                 ' never from DESCRIPTION_MAIN, even if DESCRIPTION_MAIN was changed directly.

@@ -10,7 +10,6 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvEv
     Inherits BaseEntity
-    Implements IAuditable
     Implements IEntity, IHasSequence
 
     ''' <summary>
@@ -18,9 +17,9 @@ Public Class RndvEv
     ''' EV_SEQ's number.
     ''' </summary>
     <EntityKey(1)>
-    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property TR_SEQ As Decimal
     <EntityKey(2)>
-    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal
     Public Property CREATED_ON As DateTimeOffset?
     Public Property CLIENT_ID As String
     Public Property APPLIC As String

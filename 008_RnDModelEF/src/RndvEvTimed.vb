@@ -8,11 +8,10 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvEvTimed
     Inherits BaseEntity
-    Implements IAuditable
     Implements IEntity, IHasSequence
 
     <EntityKey(1)>
-    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EV_SEQ As Decimal
     ''' <summary>
     ''' Not nullable here, unlike in the other event classes. An unset value stays at the
     ''' DateTimeOffset default instead of Nothing.

@@ -8,7 +8,6 @@ Imports RnD.Model.EF.Enums
 <HistoryTable(GetType(RndvFrHs))>
 Public Class RndvFrAc
 Inherits BaseEntity
-    Implements IStandardAuditEntity
 Implements IEntity, IAuditable, IHasAuditableEntity, IAccessRightEntity
 
 #Region " Properties "
@@ -22,7 +21,7 @@ Public Property CONTEXT As Decimal
 ''' <summary>
 ''' UP serves as the audit WHO for this entity.
 ''' </summary>
-Public Property UP As Decimal Implements IStandardAuditEntity.WHO, IAccessRightEntity.UP
+Public Property UP As Decimal Implements IAccessRightEntity.UP
 Public Property US As Decimal Implements IAccessRightEntity.US
 
 Private _AR_STR As String
@@ -54,7 +53,7 @@ End Set
 End Property
 
 Private Property mWHAT As String
-Public Property WHAT As String Implements IStandardAuditEntity.WHAT, IAuditable.WHAT
+Public Property WHAT As String Implements IAuditable.WHAT
 Get
 Return Me.mWHAT
 End Get
@@ -67,9 +66,9 @@ End If
 End Set
 End Property
 
-Public Property WHAT_DESCRIPTION As String Implements IStandardAuditEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
-Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ, IAuditEntity.TR_SEQ
-Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ, IAuditEntity.EV_SEQ
+Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
 Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
 

@@ -44,6 +44,7 @@ Public Class RndvIe
     ''' The numeric key IE is exposed only through interface members. Callers of the class itself
     ''' cannot read IE directly.
     ''' </summary>
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
     Friend ReadOnly Property ID As Decimal Implements IParentOfFilterableEntity.ID
         Get
             Return Me.IE

@@ -13,6 +13,8 @@ Public Class RndvLcType
     ''' A new type starts with an empty link collection, so links can be added before the first
     ''' save.
     ''' </summary>
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
     Public Sub New()
         Me.RndvLcLcType = New HashSet(Of RndvLcLcType)
     End Sub

@@ -32,6 +32,7 @@ Public Class RndvLoType
   ''' <summary>
   ''' Stays Nothing until the LifeCycleEvaluationPath getter first reads it.
   ''' </summary>
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
   Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
 
 #Region " CONSTRUCTORS "

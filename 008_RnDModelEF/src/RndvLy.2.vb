@@ -35,6 +35,7 @@ Public Class RndvLy
     ''' Every collection starts empty, so a new layout can take details, BOM header details,
     ''' translations and links without null checks.
     ''' </summary>
+    Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
     Public Sub New()
         Me.RndvLyDetails = New HashSet(Of RndvLyDetails)
         Me.RndvLyBomHeaderDetails = New HashSet(Of RndvLyBomHeaderDetails)
@@ -295,13 +296,13 @@ Public Class RndvLy
     ''' Current element's lifecycle state.
     ''' </summary>
     ''' <remarks>DB Implementation: INT (Numeric)</remarks>
-    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC, IStatusChangingEntity.LC
+    Public Property LC As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC
 
     ''' <summary>
     ''' Current element's lifecycle version.
     ''' </summary>
     ''' <remarks>DB Implementation: NUMERIC(3,0)</remarks>
-    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION, IStatusChangingEntity.LC_VERSION
+    Public Property LC_VERSION As Nullable(Of Decimal) Implements IEntityWithLifecycle.LC_VERSION
 
     ''' <summary>
     ''' Current element's status.
@@ -365,7 +366,7 @@ Public Class RndvLy
     ''' This field is excluded from serialization. After deserialization the path starts empty
     ''' again on first access.
     ''' </summary>
-    <NonSerialized()> Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
+    Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
 
     ''' <summary>
     ''' Current element's type (general, feature, interface, ...).
@@ -373,7 +374,7 @@ Public Class RndvLy
     ''' <remarks>DB Implementation: INT (Numeric)</remarks>
     Private Property mWHAT As String
 
-    Public Property WHAT As String Implements IAuditable.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return Me.mWHAT
         End Get

@@ -30,8 +30,7 @@ Public Class RndvLyBomHeaderDetails
     ''' With a delegate attached, writes go through the language layer and reads come from
     ''' DISP_TITLE_COMPUTED. Without one, both use DISP_TITLE_MAIN.
     ''' </summary>
-    <IgnoreTrack()> Public Property DISP_TITLE As String _
-
+    <IgnoreTrack()> Public Property DISP_TITLE As String
         Get
             'If this langcache is NOTHING means we are using the default language
             If UpdateLanguageInstanceDelegate IsNot Nothing Then

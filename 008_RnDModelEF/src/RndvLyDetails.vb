@@ -30,8 +30,7 @@ Public Class RndvLyDetails
     ''' When a delegate is set, the title is written through it and read from
     ''' DISP_TITLE_COMPUTED. Otherwise DISP_TITLE_MAIN is used both ways.
     ''' </summary>
-    <IgnoreTrack()> Public Property DISP_TITLE As String _
-
+    <IgnoreTrack()> Public Property DISP_TITLE As String
         Get
             'If this langcache is NOTHING means we are using the default language
             If UpdateLanguageInstanceDelegate IsNot Nothing Then

@@ -19,6 +19,7 @@ Partial Public Class RndvMaterial
     ''' History is enabled by default, and every navigation collection starts empty rather than
     ''' Nothing, so callers can add items to a new instance at once.
     ''' </summary>
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
     Public Sub New()
         MyBase.New()
         EnableHistory = True
@@ -232,7 +233,7 @@ Partial Public Class RndvMaterial
     ''' <summary>
     ''' The material serves as its own auditable entity.
     ''' </summary>
-    <[Optional]()> Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
+    Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
 

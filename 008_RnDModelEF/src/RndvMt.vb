@@ -361,10 +361,10 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
     ''' <summary>
     ''' The sequence counters are marked non-trackable in metadata.
     ''' </summary>
-    <MetaData(bTrackable:=False)>
+    <IgnoreTrack>
     Public Property [TR_SEQ] As Decimal Implements IAuditable.TR_SEQ
 
-    <MetaData(bTrackable:=False)>
+    <IgnoreTrack>
     Public Property [EV_SEQ] As Decimal Implements IAuditable.EV_SEQ
     Public Property [EnableHistory] As Boolean Implements IAuditable.EnableHistory
     ReadOnly Property [AuditableEntity] As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -18,7 +18,7 @@ Public Class RndvPlAuLang : Inherits BaseEntity : Implements ILanguageEntityHasV
     <EntityKey(3)>
     Public Property AUSEQ As Decimal
     <EntityKey(4)>
-    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId, ILanguageEntity.LanguageId
+    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 

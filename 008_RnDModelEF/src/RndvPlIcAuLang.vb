@@ -21,7 +21,7 @@ Public Class RndvPlIcAuLang : Inherits BaseEntity : Implements ILanguageEntityHa
     <EntityKey(5)>
     Public Property AUSEQ As Decimal
     <EntityKey(6)>
-    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId, ILanguageEntity.LanguageId
+    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 

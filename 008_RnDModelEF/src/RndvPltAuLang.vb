@@ -28,7 +28,7 @@ Public Class RndvPltAuLang : Inherits BaseEntity : Implements ILanguageEntityHas
     ''' This one property serves as LanguageId for both language interfaces.
     ''' </summary>
     <EntityKey(5)>
-    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId, ILanguageEntity.LanguageId
+    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 #Region "What Field For Checking Pupose"

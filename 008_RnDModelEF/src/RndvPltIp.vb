@@ -232,7 +232,7 @@ Public Class RndvPltIp
     Public Property POSITION As Decimal
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasAttributeEntity.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -243,10 +243,10 @@ Public Class RndvPltIp
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ''' <summary>
@@ -396,7 +396,7 @@ Public Class RndvPltIpAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String Implements IHasAttributeEntity.WHAT, IAuditable.WHAT
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -407,10 +407,10 @@ Public Class RndvPltIpAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String Implements IHasAttributeEntity.WHAT_DESCRIPTION, IAuditable.WHAT_DESCRIPTION
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal Implements IHasAttributeEntity.TR_SEQ, IAuditable.TR_SEQ
-    Public Property EV_SEQ As Decimal Implements IHasAttributeEntity.EV_SEQ, IAuditable.EV_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
 
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity

@@ -31,7 +31,7 @@ Public Class RndvPltIpAuLang : Inherits BaseEntity : Implements ILanguageEntityH
     <EntityKey(6)>
     Public Property AUSEQ As Decimal
     <EntityKey(7)>
-    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId, ILanguageEntity.LanguageId
+    Public Property LANG_ID As Decimal Implements ILanguageEntityHasValue.LanguageId
     Public Property VALUE As String Implements ILanguageEntityHasValue.Value
 
 #Region "What Field For Checking Pupose"

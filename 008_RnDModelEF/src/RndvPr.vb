@@ -35,7 +35,6 @@ Public Class RndvPr
                IHasSequence,
                IEntityWithEffectiveDates,
                IConfEntityWithNumericId,
-               IPriceable,
                IStatusChangingEntity,
                IStatusChangingConfigurationEntity,
                IAssignableToWorkspace,

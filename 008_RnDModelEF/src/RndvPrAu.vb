@@ -20,8 +20,8 @@ Public Class RndvPrAu
     Implements IEntityWithFormat
     Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IFilterableEntity
-    Implements IHasLocalizableValue(Of RndvPrAuLang, String)
-    Implements IHasParentLanguageEntity(Of RndvPrAuLang, RndvAuLang)
+    Implements IHasLocalizableValue
+    Implements IHasParentLanguageEntity
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity
@@ -29,6 +29,7 @@ Public Class RndvPrAu
     ''' <summary>
     ''' built-in filter property
     ''' </summary>
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
     <NotMapped>
     ReadOnly Property ConfigurationalEntity As IParentOfFilterableEntity Implements IFilterableEntity.ConfigurationalEntity
         Get
@@ -38,7 +39,7 @@ Public Class RndvPrAu
     End Property
     Overloads Property InternalRndvAu As RndvAu Implements IHasInternalAttributeEntity(Of RndvAu).InternalRndvAu
 
-    Public ReadOnly Property ParentView As IHasLanguageEntity Implements IHasParentLanguageEntity(Of RndvPrAuLang, RndvAuLang).ParentView
+    Public ReadOnly Property ParentView As IHasLanguageEntity Implements IHasParentLanguageEntity.ParentView
         Get
             ' Uses InternalRndvAu, which is a separate property from the RndvAu navigation
             ' property used by ConfigurationalEntity and Format.
@@ -46,7 +47,7 @@ Public Class RndvPrAu
         End Get
     End Property
 
-    Friend Overloads Overrides ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo)
+    Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by the runtime type name. The language row's VALUE maps to
             ' DEFAULT_VALUE on the attribute's language row. A new dictionary is built on
@@ -69,7 +70,7 @@ Public Class RndvPrAu
     ''' value written or computed.
     ''' </summary>
     <NotMapped()>
-    Public Overloads Property VALUE As String Implements IAttributeEntityWithoutRootId.VALUE
+    Public Overloads Property VALUE As String Implements IAttributeEntityWithoutRootId.VALUE, IHasLocalizableValue.VALUE
         Get
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 Return VALUE_COMPUTED_TEMP
@@ -108,7 +109,7 @@ Public Class RndvPrAu
     <IgnoreSerialization()>
     Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
-    Friend Overrides ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
+    Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             ' Returns a new list; adding to it does not change RndvPrAuLang.
             Return Me.RndvPrAuLang.Cast(Of ILanguageEntity)().ToList()
@@ -124,6 +125,7 @@ Public Class RndvPrAu
     End Sub
 #End Region
 
+    Public Property PR As Decimal
     ''' <summary>
     ''' Key part 1 shares the _PR backing field with the RndvPr foreign key, so setting it also
     ''' changes which product this row links to.
@@ -138,6 +140,7 @@ Public Class RndvPrAu
         End Set
     End Property
 
+    Private _VERSION As Decimal
     ''' <summary>
     ''' Key part 2 is also part of the RndvPr foreign key.
     ''' </summary>

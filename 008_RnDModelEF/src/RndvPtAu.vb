@@ -7,7 +7,6 @@ Imports RnD.Common.History
 <HistoryTable(GetType(RndvPtHs))>
 Partial Public Class RndvPtAu
     Inherits BaseEntity
-    Implements ITransferableEntity
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity

@@ -106,6 +106,7 @@ Partial Public Class RndvRqAu
             Me.RndvRqAuLang.Add(aLangEntity)
         End If
     End Sub
+    Public Property RQ As Decimal
     ''' <summary>
     ''' The key is stored in _RQ, so this property and _RQ always hold the same value.
     ''' </summary>
@@ -132,6 +133,7 @@ Partial Public Class RndvRqAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete()> Public Property VALUE_MAIN As String
         Get
             Return Me._VALUE_MAIN

@@ -182,7 +182,7 @@ Public Class RndvRqIc
     End Property
 
     Friend ReadOnly Property LocalizablePropertyNameMapping() _
-        As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo)
+        As Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
             ' The cache is keyed by runtime type name, and the first dictionary stored wins. The
             ' new dictionary is still built on every call because GetOrAdd takes it by value.
@@ -277,7 +277,7 @@ Public Class RndvRqIc
     ''' Set from outside. There is no default value here.
     ''' </summary>
     Friend Property OverridableParentView _
-        As IHasLanguageEntity Implements IHasOverridableParentLanguageEntity.OverridableParentView
+        As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
     ''' <summary>
     ''' Gets the value of computed fallback language if the translation is not present in the database for the current language. If thats false, it gets the language representation located in the Entity itself.

@@ -10,7 +10,6 @@ Partial Public Class RndvRqIcAu
     Inherits BaseEntity
 	Implements IHasLocalizableValue
 	Implements RnD.Common.Interfaces.IHasAuditableEntity
-	Implements IEntityWithComment
 	Implements IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
 
@@ -22,8 +21,7 @@ Partial Public Class RndvRqIcAu
 		Me.RndvRqIcAuLang = New HashSet(Of RndvRqIcAuLang)
 	End Sub
 #Region "Localization Properties"
-    Public Property [WHY] As String _
-
+    Public Property [WHY] As String
 
 	Private ReadOnly Property ParentView As IHasLanguageEntity Implements IHasParentLanguageEntity.ParentView
 		Get

@@ -74,7 +74,7 @@ Public Class RndvRqIiPpsgCell
 
 #End Region
     <IgnoreTrack> _
-    Public Property VALUE_S As String
+    Public Property VALUE_S As String Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
         Get
             ' While a language delegate is attached, reads come from VALUE_S_COMPUTED_TEMP,
             ' not VALUE_S_COMPUTED. That way a value assigned through this setter reads back
@@ -180,7 +180,7 @@ Public Class RndvRqIiPpsgCell
             VALUE_S_COMPUTED_TEMP = value
         End Set
     End Property
-    Public Property VALUE As Double? Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE As Double?
     Public Property COL_TP As String
     Private Property mWHAT As String
     Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT

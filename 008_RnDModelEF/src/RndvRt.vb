@@ -14,7 +14,7 @@ Partial Public Class RndvRt
     Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithAttributes,
     IConfigurationalEntityWithVersioning, Common.Interfaces.IDeactivatableEntity, Common.Interfaces.ITransferableEntityWithVersioning,
     Common.Interfaces.IHasSequence, Common.Interfaces.IPlannableEntity, Common.Interfaces.IEntityWithEffectiveDates,
-    Common.Interfaces.IConfEntityWithNumericId, Common.Interfaces.IPriceable, Common.Interfaces.IStatusChangingEntity,
+    Common.Interfaces.IConfEntityWithNumericId, Common.Interfaces.IStatusChangingEntity,
     Common.Interfaces.IStatusChangingConfigurationEntity, Common.Interfaces.IAssignableToWorkspace, Common.Interfaces.IEntityWithLastComment
 
     ''' <summary>

@@ -124,7 +124,7 @@ Partial Public Class RndvRtAu
 		End Set
 	End Property
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasParentLanguageEntity.LanguageView, IHasLanguageEntity.LanguageView
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasParentLanguageEntity.LanguageView
 		Get
 			' This is a new list on each call, so adding to it does not change RndvRtAuLang; use
 			' AttachLanguageEntity.

@@ -17,6 +17,7 @@ Partial Public Class RndvRtCl
     Implements IHasDescriptions
 
 #Region "Constructors "
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
     Public Sub New()
         MyBase.New()
         Me.RndvRt = New HashSet(Of RndvRt)

@@ -11,7 +11,6 @@ Imports RnD.Model.EF.Attributes
 Partial Public Class RndvRtIpAu
 	Inherits BaseEntity
 	Implements IHasLocalizableValue
-	Implements ILanguageEntity
 	Implements IHasParentLanguageEntity
 	Implements IEntity
 	Implements IAuditable

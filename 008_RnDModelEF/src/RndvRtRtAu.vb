@@ -12,7 +12,6 @@ Imports RnD.Model.EF.Attributes
 Partial Public Class RndvRtRtAu
 	Inherits BaseEntity
 	Implements IHasLocalizableValue
-	Implements ILanguageEntity
 	Implements IHasParentLanguageEntity
 	Implements IEntity
 	Implements IAuditable

@@ -12,7 +12,6 @@ Public Class RndvScAc
 
     Inherits BaseEntity
     Implements IAuditEntity
-    Implements IEntityWithAttributes
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity

@@ -105,6 +105,7 @@ Partial Public Class RndvScAu
         End If
     End Sub
 
+    Public Property SC As Decimal
     ''' <summary>
     ''' The key is stored in _SC, so this property and _SC always hold the same value.
     ''' </summary>
@@ -120,6 +121,7 @@ Partial Public Class RndvScAu
     Public Property AU As Decimal Implements Common.Interfaces.IAttributeEntity.AU
     Public Property AU_VERSION As Decimal Implements Common.Interfaces.IAttributeEntity.AU_VERSION
     Public Property AUSEQ As Decimal Implements Common.Interfaces.IAttributeEntity.AUSEQ
+    Private _VALUE_COMPUTED As String
     <Obsolete()> Public Property VALUE_COMPUTED As String
         Get
             Return Me._VALUE_COMPUTED
@@ -130,6 +132,7 @@ Partial Public Class RndvScAu
         End Set
     End Property
 
+    Private _VALUE_MAIN As String
     <Obsolete()> Public Property VALUE_MAIN As String
         Get
             Return Me._VALUE_MAIN

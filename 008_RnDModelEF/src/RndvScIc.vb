@@ -43,10 +43,10 @@ Public Class RndvScIc
 
     Private Property IInfoCardEntity_IC_SHORT_DESC As String Implements IInfoCardEntity.IC_SHORT_DESC
         Get
-            Return SHORT_DESC
+            Return IC_SHORT_DESC
         End Get
         Set(value As String)
-            SHORT_DESC = value
+            IC_SHORT_DESC = value
         End Set
     End Property
 
@@ -191,7 +191,7 @@ Public Class RndvScIc
 #Region "IC Short desc"
 
     <IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
+    Public Property IC_SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' The three localizable texts share one pattern. While a language delegate is
             ' attached, reads return the COMPUTED copy. Otherwise they return the MAIN column
@@ -255,7 +255,7 @@ Public Class RndvScIc
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
-    <CanBeOverriden(NameOf(IHasLanguageEntity.DSP_TITLE))>
+    <CanBeOverriden(NameOf(IInfoCardEntity.DSP_TITLE))>
     <IgnoreTrack>
     Public Property DSP_TITLE As String
         Get
@@ -271,7 +271,7 @@ Public Class RndvScIc
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless exactly one localizable property named DSP_TITLE is
                 ' registered for this type.
-                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(GetType(RndvScIc).Name).Single(Function(x) x.Name = NameOf(IHasLanguageEntity.DSP_TITLE)), value, Me)
+                UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(GetType(RndvScIc).Name).Single(Function(x) x.Name = NameOf(IInfoCardEntity.DSP_TITLE)), value, Me)
             Else
                 Me.DSP_TITLE_MAIN = value
             End If

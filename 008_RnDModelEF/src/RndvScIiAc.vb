@@ -26,8 +26,7 @@ Public Class RndvScIiAc
    Public Property UP As Decimal Implements IAccessRightEntity.UP
    Public Property US As Decimal Implements IAccessRightEntity.US
    <Obsolete>
-   Public Property AR_STR As String _
-
+   Public Property AR_STR As String
       Get
          Return _AR_STR
       End Get

@@ -12,7 +12,7 @@ Partial Public Class RndvScPa
     Implements Common.Interfaces.IHasValueF
     Implements Common.Interfaces.IEntityWithUnit
     Implements Common.Interfaces.IUiSynchronizable, Common.Interfaces.IEntityWithAccessRights, Common.Interfaces.IHasLocalizableValue,
-        Common.Interfaces.IHasDescriptions, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IHasNodeNumber, Common.Interfaces.IEntityWithUnitAndFormat,
+        Common.Interfaces.IHasDescriptions, Common.Interfaces.IHasParentLanguageEntity, Common.Interfaces.IHasNodeNumber,
         Common.Interfaces.IEntityWithLifecycle, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity,
         Common.Interfaces.IEntityWithExecDates, Common.Interfaces.IDeactivatableEntity, Common.Interfaces.IStatusChangingEntity, Common.Interfaces.IEntityWithLastComment
     Implements Common.Interfaces.IEventRules

@@ -5,7 +5,6 @@ Imports RnD.Model.EF.Attributes
 ''' </summary>
 Public Class RndvScPaHs
     Inherits BaseEntity
-    Implements Common.History.IExtendedAuditEntity
     Implements RnD.Common.IEntity, RnD.Common.History.IStandardAuditEntity
     <EntityKey(1)>
     Public Property SC() As Decimal
@@ -43,9 +42,9 @@ Public Class RndvScPaHs
 
     Public Property WHY As String Implements RnD.Common.History.IStandardAuditEntity.WHY
 
-    Public Property TR_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.TR_SEQ
+    Public Property TR_SEQ As Decimal Implements IAuditEntity.TR_SEQ
 
-    Public Property EV_SEQ As Decimal Implements Common.History.IExtendedAuditEntity.EV_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditEntity.EV_SEQ
 
     Public Property DETAILS As String Implements RnD.Common.History.IStandardAuditEntity.DETAILS
 

@@ -64,7 +64,7 @@ Partial Public class RndvScPaSpc
     ''' <summary>
     ''' Kept out of history, so switching history on or off is not itself recorded as a change.
     ''' </summary>
-    <History.IgnorePropertyAttribute()> _
+    <IgnoreTrack()> _
     Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get

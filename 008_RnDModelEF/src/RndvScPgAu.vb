@@ -10,7 +10,6 @@ Partial Public Class RndvScPgAu
     Inherits BaseEntity
 	Implements IHasLocalizableValue
 	Implements RnD.Common.Interfaces.IHasAuditableEntity
-	Implements IEntityWithComment
 	Implements IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
 
@@ -22,8 +21,7 @@ Partial Public Class RndvScPgAu
 		Me.RndvScPgAuLang = New HashSet(Of RndvScPgAuLang)
 	End Sub
 #Region "Localization Properties"
-    Public Property [WHY] As String _
-
+    Public Property [WHY] As String
 
 	Private ReadOnly Property ParentView As IHasLanguageEntity Implements IHasParentLanguageEntity.ParentView
 		Get

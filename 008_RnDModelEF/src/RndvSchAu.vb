@@ -9,7 +9,6 @@ Imports RnD.Common.Enums
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvSchAuHsDetails))>
 Public Class RndvSchAu
 	Inherits BaseEntity : Implements Common.Interfaces.IEventRules, Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, RnD.Common.IEntity, RnD.Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
-    Implements Common.Interfaces.IStatusChangingEntity
 
 	Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
 

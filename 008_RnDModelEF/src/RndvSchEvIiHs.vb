@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports RnD.Common.History
 
 Partial Public Class RndvSchEvIiHs
-    Inherits BaseQueriesHistoryEntity
+    Inherits BaseEntity
 
 
 End Class

@@ -243,7 +243,7 @@ Public Class RndvSp
     ''' One property serves both the lifecycle and the deactivation interface, so either view of
     ''' ACTIVE reads and writes the same ACTIVE_STR.
     ''' </summary>
-    Public Property ACTIVE As NullableBool Implements IEntityWithLifecycle.ACTIVE, IDeactivatableEntity.ACTIVE
+    Public Property ACTIVE As NullableBool Implements IEntityWithLifecycle.ACTIVE
 #Enable Warning IDE1006 ' Naming Styles
         Get
             Return Enums.EdmFunctions.ConvertNullableBool(ACTIVE_STR)

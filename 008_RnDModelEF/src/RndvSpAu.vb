@@ -80,7 +80,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
             ' parent's DEFAULT_VALUE.
             Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType().Name,
                                                                              New Dictionary(Of PropertyInfo, PropertyInfo) From {
-                                                                                {GetType(RndvSpAuLang).GetProperty(NameOf(RndvSpAuLang.VALUE)), GetType(RndvAuLang).GetProperty(NameOf(RndvAuLang.DEFAULT_VALUE))}})
+                                                                                {GetType(RndvSpAuLang).GetProperty(NameOf(Global.RnD.Model.EF.RndvSpAuLang.VALUE)), GetType(RndvAuLang).GetProperty(NameOf(RndvAuLang.DEFAULT_VALUE))}})
         End Get
     End Property
 

@@ -108,7 +108,7 @@ Public Class RndvRtSt
     ''' This uses the same text-backed pattern as FREQ_TP. INHERIT_AU and DELAY_UNIT follow it too.
     ''' </summary>
     Public Property INVERT_FREQ As NullableBool _
-    Implements IAssignmentFrequency.InvertFrequency
+    Implements IHasAssignmentFrequency.INVERT_FREQ
         Get
             Return EdmFunctions.ConvertNullableBool(INVERT_FREQ_STR)
         End Get

@@ -128,7 +128,7 @@ Partial Public Class RndvStAu
 		End Set
 	End Property
 
-	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasParentLanguageEntity.LanguageView, IHasLanguageEntity.LanguageView
+	Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasParentLanguageEntity.LanguageView
 		Get
 			' This returns a fresh copy each call, and changes to it never reach RndvStAuLang.
 			Return Me.RndvStAuLang.Cast(Of ILanguageEntity).ToList

@@ -14,7 +14,6 @@ Imports RnD.Common.MetaData
 <EF.Attributes.HistoryDetails(GetType(RndvStIpHsDetails))>
 Public Class RndvStIp
   Inherits BaseEntity
-  Implements ILanguageEntity
   Implements IHasLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IHasAssignmentFrequency, IEntityWithAttributes, IConfigurationalAssociationEntityWithVersioning
 
   <EF.Attributes.IgnoreTrack>
@@ -280,7 +279,6 @@ End Class
 <EF.Attributes.HistoryDetails(GetType(RndvRtIpHsDetails))>
 Public Class RndvRtIp
   Inherits BaseEntity
-  Implements ILanguageEntity
   Implements IHasLanguageEntity, IEntity, IAuditable, IHasAuditableEntity, IHasAssignmentFrequency, IEntityWithAttributes, IConfigurationalAssociationEntityWithVersioning
 
   <EF.Attributes.IgnoreTrack>

@@ -40,6 +40,7 @@ Partial Public Class RndvStPpAu
         End Get
     End Property
 
+    Public Property DEFAULT_VALUE As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)
     Friend ReadOnly Property LocalizablePropertyNameMapping As Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo) Implements IHasParentLanguageEntity.LocalizablePropertyNameMapping
         Get
 
@@ -50,7 +51,7 @@ Partial Public Class RndvStPpAu
                                                                                       New Dictionary(Of System.Reflection.PropertyInfo, System.Reflection.PropertyInfo)() From
             {
                 {
-                    GetType(RndvStPpAuLang).GetProperty(NameOf(VALUE)), GetType(RndvAuLang).GetProperty(NameOf(RndvAu.DEFAULT_VALUE))
+                    GetType(RndvStPpAuLang).GetProperty(NameOf(VALUE)), GetType(RndvAuLang).GetProperty(NameOf(Global.RnD.Model.EF.RndvAuLang.DEFAULT_VALUE))
                 }
             })
         End Get
@@ -197,7 +198,7 @@ Partial Public Class RndvStPpAu
         End Set
     End Property
 
-    Public Property AU As Decimal Implements IHasId(Of RndvAu).ID, IAttributeEntityBase.AU
+    Public Property AU As Decimal Implements IAttributeEntityBase.AU
     Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
 

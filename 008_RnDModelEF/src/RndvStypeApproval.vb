@@ -11,7 +11,6 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvStypeHs))>
 Public Class RndvStypeApproval
     Inherits BaseEntity
-    Implements IEntityWithAttributes
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity

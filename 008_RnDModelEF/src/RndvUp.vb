@@ -28,6 +28,7 @@ Public Class RndvUp
   ''' Navigation collections start empty so that related records can be added to a new profile
   ''' before it is loaded or saved.
   ''' </summary>
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
   Public Sub New()
     Me.RndvUpUss = New HashSet(Of RndvUpUs)
     Me.RndvUpAu = New HashSet(Of RndvUpAu)

@@ -27,6 +27,7 @@ Public Class RndvUs
   ''' Navigation collections start empty so that related records can be added to a new user before
   ''' it is loaded or saved.
   ''' </summary>
+    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
   Public Sub New()
 
     Me.RndvUsAu = New HashSet(Of RndvUsAu)

@@ -76,8 +76,8 @@ Public Class RndvWs
                 ' language entity: WT_SHORT_DESC to SHORT_DESC, and DESCRIPTION to DESCRIPTION.
                 Return Common.MetaData.LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name,
                                                      New Dictionary(Of Reflection.PropertyInfo, Reflection.PropertyInfo) From {
-                       {GetType(RndvWsLang).GetProperty(NameOf(RndvWsLang.WT_SHORT_DESC)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.SHORT_DESC))},
-                       {GetType(RndvWsLang).GetProperty(NameOf(RndvWsLang.DESCRIPTION)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.DESCRIPTION))}
+                       {GetType(RndvWsLang).GetProperty(NameOf(Global.RnD.Model.EF.RndvWsLang.WT_SHORT_DESC)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.SHORT_DESC))},
+                       {GetType(RndvWsLang).GetProperty(NameOf(Global.RnD.Model.EF.RndvWsLang.DESCRIPTION)), GetType(RndvWtLang).GetProperty(NameOf(RndvWtLang.DESCRIPTION))}
                        })
             End Get
         End Property

@@ -8,7 +8,6 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvSpIiHsDetails))>
 Partial Public Class RndvSpIiCompAu
     Inherits BaseEntity
-    Implements IParentOfFilterableEntity
     Implements IEventRules, IFilterableEntity, IComplexAuditableEntity, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
     Implements IHasAuditableEntity

@@ -31,7 +31,7 @@ Partial Public Class RndvSchtAuLang
 
   ''' <summary>Get <seealso cref="RnD.Common.History.IAuditable"/> parent entity.</summary>
   ''' <remarks>This property is used in combination with the interface <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity, RnD.Common.Interfaces.ILanguageEntityHasValue.ParentEntity
+  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity
     Get
       ' One property serves ParentEntity of both interfaces, so both return the same parent.
       Return Me.RndvSchtAu
@@ -243,7 +243,7 @@ Partial Public Class RndvSchEvIiLang
 
   ''' <summary>Get <seealso cref="RnD.Common.History.IAuditable"/> parent entity.</summary>
   ''' <remarks>This property is used in combination with the interface <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity, RnD.Common.Interfaces.ILanguageEntityHasValue.ParentEntity
+  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity
     Get
       Return Me.RndvSchEvIi
     End Get
@@ -334,7 +334,7 @@ Partial Public Class RndvSchAuLang
 
   ''' <summary>Get <seealso cref="RnD.Common.History.IAuditable"/> parent entity.</summary>
   ''' <remarks>This property is used in combination with the interface <seealso cref="Common.Interfaces.ILanguageEntity"/></remarks>
-  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity, RnD.Common.Interfaces.ILanguageEntityHasValue.ParentEntity
+  Public ReadOnly Property ParentEntity() As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.ILanguageEntity.ParentEntity
     Get
       Return Me.RndvSchAu
     End Get

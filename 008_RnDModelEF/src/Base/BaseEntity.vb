@@ -10,4 +10,12 @@ Public MustInherit Class BaseEntity
     ''' </summary>
     Protected mLifeCycleEvaluationPath As List(Of Decimal?)
 
+    ''' <summary>
+    ''' The text shown for an entity (RnDConnection.GetStringFunction), for the entities that ask
+    ''' for it unqualified.
+    ''' </summary>
+    Protected Shared Function GetStringFunction(aEntity As IEntity) As String
+        Return RnDConnection.GetStringFunction(aEntity)
+    End Function
+
 End Class

@@ -420,6 +420,17 @@ Namespace DataLocalization
             End If
         End Sub
 
+        ''' <summary>
+        ''' Copies into a new translation of the localizable entity the value the parent's translation
+        ''' in the same language holds for the mapped property (properties matched by name).
+        ''' </summary>
+        Private Sub SetLanguageEntityPropertyValue(aLanguageInstance As ILanguageEntity, aProperty As KeyValuePair(Of PropertyInfo, PropertyInfo), aLocalizablePropertyNameMapping As Dictionary(Of PropertyInfo, PropertyInfo), aGlossaryLanguage As ILanguageEntity, aParentEntity As IHasLanguageEntity)
+            Dim lSourceProperty As PropertyInfo = aGlossaryLanguage.GetType().GetProperty(aProperty.Value.Name)
+            Dim lTargetProperty As PropertyInfo = aLanguageInstance.GetType().GetProperty(aProperty.Key.Name)
+            If lSourceProperty Is Nothing OrElse lTargetProperty Is Nothing Then Return
+            lTargetProperty.SetValue(aLanguageInstance, lSourceProperty.GetValue(aGlossaryLanguage))
+        End Sub
+
         Private Sub OverridePropertyValueForLinkElements(ByVal lOverridingInstance As IHasLanguageEntity, ByVal lGlossaryLanguage As ILanguageEntity, ByVal lLanguageEntityInstance As ILanguageEntity, ByVal lProperty As KeyValuePair(Of PropertyInfo, PropertyInfo), ByVal lOverridingAttribute As CanBeOverridenAttribute)
             Dim lPropertyForOverriding As New KeyValuePair(Of PropertyInfo, String)(lProperty.Key, lOverridingAttribute.PropertyName)
 
