@@ -14,8 +14,7 @@ Friend Class ComponentLabelProcedures
   ''' maps to FunctionFormat. A new option on either side must be added here, or it is silently
   ''' dropped.
   ''' </summary>
-  Public Function MapWithoutLanguage(aSource As Belmebex.IComponentLabelOptions) As BusinessLayer.Interfaces.Belmebex.Model.ComponentLabelOptionsDTO _
-    Implements IComponentLabelProcedures.MapWithoutLanguage
+  Public Function MapWithoutLanguage(aSource As Belmebex.IComponentLabelOptions) As BusinessLayer.Interfaces.Belmebex.Model.ComponentLabelOptionsDTO
 
     Dim lResult As New BusinessLayer.Interfaces.Belmebex.Model.ComponentLabelOptionsDTO
 
@@ -43,7 +42,7 @@ Friend Class ComponentLabelProcedures
   ''' Builds a new LabelToken for each input, keeping Value, Style, Type and order. The result
   ''' never shares token objects with aTokens, and an empty list gives an empty list.
   ''' </summary>
-  Public Function Map(aTokens As List(Of Belmebex.ILabelToken)) As List(Of Belmebex.ILabelToken) Implements IComponentLabelProcedures.Map
+  Public Function Map(aTokens As List(Of Belmebex.ILabelToken)) As List(Of Belmebex.ILabelToken)
     If aTokens Is Nothing Then Throw New ArgumentNullException(NameOf(aTokens))
 
     Dim lResult As New List(Of Belmebex.ILabelToken)

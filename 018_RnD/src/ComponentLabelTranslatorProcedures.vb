@@ -100,11 +100,11 @@ Class ComponentLabelTranslatorProcedures
   ''' <summary>
   ''' Gathers every translation the object exposes before searching for the property.
   ''' </summary>
-  Public Function GetTranslatedProperty(aObj As ICustomizationObjectWithTranslations, aPropertyName As String, aLanguage As IDataLanguage) As String Implements IComponentLabelTranslatorProcedures.GetTranslatedProperty
+  Public Function GetTranslatedProperty(aObj As ICustomizationObjectWithTranslations, aPropertyName As String, aLanguage As IDataLanguage) As String
     Dim lTranslations = aObj.GetAllTranslations()
     Return GetTranslatedProperty(lTranslations, aPropertyName, aLanguage)
   End Function
-  Public Function GetTranslatedProperty(aSpecificationComponent As ISpecificationComponent, aPropertyName As String, aLanguage As IDataLanguage) As String Implements IComponentLabelTranslatorProcedures.GetTranslatedProperty
+  Public Function GetTranslatedProperty(aSpecificationComponent As ISpecificationComponent, aPropertyName As String, aLanguage As IDataLanguage) As String
     ' Get the translation
     Dim lTranslations = aSpecificationComponent.Translations
     Return GetTranslatedProperty(lTranslations, aPropertyName, aLanguage)
@@ -115,7 +115,7 @@ Class ComponentLabelTranslatorProcedures
   ''' never reached. A null collection gives Nothing, and a language without an ID is matched as
   ''' ID 0.
   ''' </summary>
-  Public Function GetTranslatedProperty(aTranslations As IEnumerable(Of ITranslation), aPropertyName As String, aLanguage As IDataLanguage) As String Implements IComponentLabelTranslatorProcedures.GetTranslatedProperty
+  Public Function GetTranslatedProperty(aTranslations As IEnumerable(Of ITranslation), aPropertyName As String, aLanguage As IDataLanguage) As String
     Return aTranslations?.Where(Function(tr) tr.LanguageId = aLanguage.ID.GetValueOrDefault() AndAlso tr.LocalizedProperties IsNot Nothing)?.Select(Function(tr) tr.LocalizedProperties.
                                               FirstOrDefault(Function(x) x.Key = aPropertyName))?.
                                               FirstOrDefault()?.Value

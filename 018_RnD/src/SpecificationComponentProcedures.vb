@@ -21,7 +21,7 @@ Friend Class SpecificationComponentProcedures
 		MyBase.New(aBusinessFactorySession)
 	End Sub
 
-	Public Function GetAllergen(aAllergenId As Decimal) As Belmebex.IAllergen
+	Public Function GetAllergen(aAllergenId As Decimal) As Belmebex.IAllergen Implements ISpecificationComponentProcedures.GetAllergen
 		Dim lAllergenDto As AllergenDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Allergen.GetFull(aAllergenId)
 		' Returns Nothing, not an exception, when no allergen has this ID.
 		If lAllergenDto Is Nothing Then
@@ -30,7 +30,7 @@ Friend Class SpecificationComponentProcedures
 		Return New Belmebex.Allergen(lAllergenDto, API)
 	End Function
 
-	Public Function GetAllergen(aShortDescription As String) As Belmebex.IAllergen
+	Public Function GetAllergen(aShortDescription As String) As Belmebex.IAllergen Implements ISpecificationComponentProcedures.GetAllergen
 		If aShortDescription Is Nothing Then
 			Throw New ArgumentNullException(NameOf(aShortDescription))
 		End If

@@ -461,7 +461,7 @@ Namespace Model
         ''' <summary>
         ''' Gets all Translations
         ''' </summary>
-        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
             ' Translations are read for the cached entity. If no entity matched the parent type,
             ' Entity is Nothing here.
             Dim lTranslations As List(Of BusinessLayer.Interfaces.Model.TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Entity)
@@ -480,14 +480,14 @@ Namespace Model
         ''' </summary>
         ''' <param name="aLanguageId">LanguageID of translation</param>
         ''' <returns>An instance for a Translation with the given LanguageID</returns>
-        Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation
+        Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
             Return MyBase.GetTranslationInstance(aLanguageId)
         End Function
 
         ''' <summary>
         ''' Saves the collection of translation entites
         ''' </summary>
-        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
+        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
 
             For Each lTranslation In aTranslations
                 ' This is the reverse of the mapping in GetAllTranslations. It must run before the

@@ -31,7 +31,7 @@ Namespace Model
         ''' <param name="aSkipFormatting">the value should be saved exactly as come as a parameter without formatting, used by calculation engine</param>
         Public Overridable Sub SaveValue(ByVal aFloatValue As Double?, ByVal aStringValue As String, _
                                          Optional ByVal aFormat As String = "", Optional ByVal aUnit As String = "", _
-                                         Optional ByVal aSkipFormatting As Boolean = False)
+                                         Optional ByVal aSkipFormatting As Boolean = False) Implements ISupportsValueSaving.SaveValue
             ' save only what has changed or if it was never saved before
             If Nullable.Compare(aFloatValue, InternalDTO.ValueF) <> 0 _
                 OrElse String.Compare(aStringValue, InternalDTO.ValueS) <> 0 Then

@@ -53,7 +53,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
   ''' The translations passed in are changed in place: their property names are mapped to entity
   ''' names before the update.
   ''' </summary>
-  Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
+  Friend Sub SaveTranslations(aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
 
     For Each lTranslation As ITranslation In aTranslations
       AdaptToEntityPropertyNames(lTranslation.LocalizedProperties)
@@ -435,12 +435,12 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity
 
 #Region "IHasLanguage Implementation"
 
-  Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+  Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
 
     Return MyBase.GetTranslationInstance(aLanguageId)
   End Function
 
-  Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+  Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
     ' This reverses the mapping in SaveTranslations: entity property names are turned back into
     ' customization names.
     Dim lTranslations = Me.InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Me.Entity)

@@ -634,7 +634,7 @@ Namespace Model
         ''' <summary>
         ''' Reading Entity here may first query the database for the row.
         ''' </summary>
-        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
             Dim lTranslations = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Entity)
 
             For Each lTranslation In lTranslations
@@ -646,7 +646,7 @@ Namespace Model
             Return lTranslations
         End Function
 
-        Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+        Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
             Return MyBase.GetTranslationInstance(aLanguageId)
         End Function
 
@@ -654,7 +654,7 @@ Namespace Model
         ''' SaveTranslations mutates the caller's translation objects. After the call their
         ''' LocalizedProperties carry entity property names, not customization names.
         ''' </summary>
-        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
+        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
             For Each lTranslation In aTranslations
                 ' The names must be mapped back before UpdateTranslations, because it works
                 ' against the entity.

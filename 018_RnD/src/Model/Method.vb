@@ -75,7 +75,7 @@ Public Class Method
 	''' Localized property names are converted to customization names for callers. SaveTranslations
 	''' converts them back before storing.
 	''' </summary>
-	Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+	Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
 		Dim lTranslations = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(DirectCast(Entity, IHasLanguageEntity))
 		For Each lTranslation In lTranslations
 			AdaptToCustomizationPropertyNames(lTranslation.LocalizedProperties)
@@ -83,7 +83,7 @@ Public Class Method
 		Return lTranslations
 	End Function
 
-	Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation
+	Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
 		Return MyBase.GetTranslationInstance(aLanguageId)
 	End Function
 
@@ -91,7 +91,7 @@ Public Class Method
 	''' The caller's translation objects are renamed in place, so they hold entity property names
 	''' after this call.
 	''' </summary>
-	Friend Sub SaveTranslations(ByVal aTranslations As List(Of ITranslation))
+	Friend Sub SaveTranslations(ByVal aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
 		For Each lTranslation In aTranslations
 			AdaptToEntityPropertyNames(lTranslation.LocalizedProperties)
 		Next

@@ -499,7 +499,7 @@ Public Class MethodCell
     ''' Translations are read by entity property names and renamed to customization property names
     ''' before being returned.
     ''' </summary>
-    Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+    Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
         Dim lTranslations As List(Of BusinessLayer.Interfaces.Model.TranslationDTO) =
                                 InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Entity)
 
@@ -510,7 +510,7 @@ Public Class MethodCell
         Return lTranslations
     End Function
 
-    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
         Return MyBase.GetTranslationInstance(aLanguageId)
     End Function
 
@@ -518,7 +518,7 @@ Public Class MethodCell
     ''' Renames the properties back to entity names in place, so the caller's translation objects
     ''' are changed by this call.
     ''' </summary>
-    Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
+    Friend Sub SaveTranslations(aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
         For Each lTranslation In aTranslations
             AdaptToEntityPropertyNames(lTranslation.LocalizedProperties)
         Next
@@ -540,7 +540,7 @@ Public Class MethodCell
     ''' that path the base SaveValue is never called, so aFloatValue, aStringValue, aFormat and
     ''' aUnit are ignored and all three values come from the range handling.
     ''' </summary>
-    Public Overloads Sub SaveValue(aFloatValue As Double?, aStringValue As String, aRawValue As Double?, Optional aFormat As String = "", Optional aUnit As String = "", Optional aSkipFormatting As Boolean = False)
+    Public Overloads Sub SaveValue(aFloatValue As Double?, aStringValue As String, aRawValue As Double?, Optional aFormat As String = "", Optional aUnit As String = "", Optional aSkipFormatting As Boolean = False) Implements IMethodCell.SaveValue
 
         'Test to see if we need to use measurement ranges.
         If aRawValue IsNot Nothing AndAlso InternalDTO.Component IsNot Nothing Then

@@ -184,7 +184,7 @@ Namespace Model
         ''' An <see cref="IEnumerable(Of RnD.Common.Interfaces.ITranslation)" />
         ''' containing all translations.
         ''' </returns>
-        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+        Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
             Dim lResult As List(Of TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Me.Entity)
             For Each lTranslation As TranslationDTO In lResult
                 AdaptToCustomizationPropertyNames(lTranslation.LocalizedProperties)
@@ -201,7 +201,7 @@ Namespace Model
         ''' <returns>
         ''' A translation instance with the given language ID.
         ''' </returns>
-        Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+        Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
             Return MyBase.GetTranslationInstance(aLanguageId)
         End Function
 
@@ -209,7 +209,7 @@ Namespace Model
         ''' Saves the provided translations in a single hit to the DB.
         ''' </summary>
         ''' <param name="aTranslations">The translations to save.</param>
-        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
+        Friend Sub SaveTranslations(aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
             For Each lTranslation As ITranslation In aTranslations
                 AdaptToEntityPropertyNames(lTranslation.LocalizedProperties)
             Next

@@ -538,7 +538,7 @@ Namespace Model
 #End Region
 
 #Region "[Methods]"
-    Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+    Friend Function GetAllTranslations() As IEnumerable(Of Common.Interfaces.ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
       ' Translations arrive keyed by entity property names. They are renamed to customization
       ' names before callers see them.
       Dim localizations As List(Of TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Entity)
@@ -549,7 +549,7 @@ Namespace Model
       Return localizations
     End Function
 
-    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As Common.Interfaces.ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
       Return MyBase.GetTranslationInstance(aLanguageId)
     End Function
 
@@ -558,8 +558,8 @@ Namespace Model
     ''' names before UpdateTranslations runs. The objects in aTranslations are changed in place, so
     ''' the caller's list holds entity names afterwards.
     ''' </summary>
-    Friend Sub SaveTranslations(aTranslations As List(Of ITranslation))
-      For Each translation As ITranslation In aTranslations
+    Friend Sub SaveTranslations(aTranslations As List(Of Common.Interfaces.ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
+      For Each translation As Common.Interfaces.ITranslation In aTranslations
         AdaptToEntityPropertyNames(translation.LocalizedProperties)
       Next
       InstanceAPI.BusinessObjectFactory.MultiLanguage.UpdateTranslations(Entity, aTranslations)

@@ -24,7 +24,7 @@ Namespace Model
 		''' <summary>
 		''' Starts as True. No code in this class reads it.
 		''' </summary>
-		Public Property DataLayerSyncronizationEnabled As Boolean = True Implements ICustomizationObject.DataLayerSyncronizationEnabled, Global.RnD.Model.BaseTypes.ISynchronizable.DataLayerSyncronizationEnabled
+		Public Property DataLayerSyncronizationEnabled As Boolean = True Implements Global.RnD.Model.BaseTypes.ISynchronizable.DataLayerSyncronizationEnabled
 		Public ReadOnly Property PlateTypeId As Decimal Implements IPlateTypeWell.PlateTypeId
 			Get
 				Return InternalDTO.PlateTypeId

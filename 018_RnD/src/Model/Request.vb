@@ -67,7 +67,7 @@ Public Class Request
     Return lTranslations
   End Function
 
-  Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation
+  Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
     Return MyBase.GetTranslationInstance(aLanguageId)
   End Function
 

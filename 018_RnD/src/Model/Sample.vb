@@ -496,7 +496,7 @@ Public Class Sample
     ''' The returned DTOs carry customization property names, the inverse of the mapping applied in
     ''' SaveTranslations.
     ''' </summary>
-    Friend Function GetAllTranslations() As IEnumerable(Of Common.Interfaces.ITranslation)
+    Friend Function GetAllTranslations() As IEnumerable(Of Common.Interfaces.ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
         Dim mTranslations As List(Of BusinessLayer.Interfaces.Model.TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Me.Entity)
 
         For Each mDTO In mTranslations
@@ -506,11 +506,11 @@ Public Class Sample
         Return mTranslations
     End Function
 
-    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As Common.Interfaces.ITranslation
+    Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As Common.Interfaces.ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
         Return MyBase.GetTranslationInstance(aLanguageId)
     End Function
 
-    Friend Sub SaveTranslations(aTranslations As List(Of Common.Interfaces.ITranslation))
+    Friend Sub SaveTranslations(aTranslations As List(Of Common.Interfaces.ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
         ' Property names must be mapped back to entity names before UpdateTranslations runs
         ' against Me.Entity. The mapping is applied to the items of the caller's list.
         For Each lTranslationItem In aTranslations

@@ -125,6 +125,24 @@ Namespace Model
 #Region "InfoCards"
 
         ''' <summary>
+        ''' As for samples, the info cards are loaded on first read and stay cached until
+        ''' ResetInfoCardsGroupCache.
+        ''' </summary>
+        Public ReadOnly Property InfoCards As IReadOnlyCollection(Of IInfoCard) Implements ISpecification.InfoCards
+            Get
+                If mInfoCards Is Nothing Then
+                    If InternalDTO.InfoCards Is Nothing OrElse Not InternalDTO.InfoCards.Any Then
+                        Dim lDataTransferObjects = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoCards.GetLazy(InternalDTO.ID, InternalDTO.Version).ToList()
+                        InternalDTO.InfoCards = lDataTransferObjects
+                        InitialInternalDTO.InfoCards = GetDeepCopy(lDataTransferObjects)
+                    End If
+                    mInfoCards = Utilities.WrapperConverter.GetInfoCards(Of EF.RndvSpIc, EF.RndvSpIcAu, EF.RndvSpIi)(InternalDTO.InfoCards, API, Me)
+                End If
+                Return mInfoCards
+            End Get
+        End Property
+
+        ''' <summary>
         '''     Resets the internal list of infocards. Used to force fresh retrieval of the InfoCards
         ''' </summary>
         Public Sub ResetInfoCardsGroupCache()

@@ -38,6 +38,15 @@ Namespace Model
       End Get
     End Property
 
+    ''' <summary>
+    ''' The item's number within its bill of material, as BomItemId.
+    ''' </summary>
+    Public ReadOnly Property Sequence As Decimal Implements ISpecificationBomItem.Sequence
+      Get
+        Return InternalDTO.ItemNumber
+      End Get
+    End Property
+
     Public ReadOnly Property MinimumQuantity As Decimal? Implements ISpecificationBomItem.MinimumQuantity
       Get
         Return InternalDTO.MinimumQuantity
@@ -261,7 +270,7 @@ Namespace Model
     ''' then dispatched by type. An unknown name and a read-only name therefore give different
     ''' exceptions.
     ''' </summary>
-    Public Overloads Sub SetValue(aNumericValue As Decimal?, aStringValue As String, aPropertyName As String)
+    Public Overloads Sub SetValue(aNumericValue As Decimal?, aStringValue As String, aPropertyName As String) Implements ISpecificationBomItem.SetValue
       If IsValidProperty(aPropertyName) Then
         If Not mEditableProperties.Contains(aPropertyName) Then
           Throw New Exception($"Property {aPropertyName} is not editable!")
@@ -297,7 +306,7 @@ Namespace Model
     ''' If the property is neither NullableBool nor Boolean, this does nothing: no exception, no
     ''' change record and no notification.
     ''' </summary>
-    Public Overloads Sub SetValue(aBoolValue As Boolean, aPropertyName As String)
+    Public Overloads Sub SetValue(aBoolValue As Boolean, aPropertyName As String) Implements ISpecificationBomItem.SetValue
       If IsValidProperty(aPropertyName) Then
         If Not mEditableProperties.Contains(aPropertyName) Then
           Throw New Exception($"Property {aPropertyName} is not editable!")
@@ -318,7 +327,7 @@ Namespace Model
     ''' Only NullableBool properties are written here. Any other type is skipped silently, without
     ''' raising a change notification.
     ''' </summary>
-    Public Overloads Sub SetValue(aBoolValue As Enums.NullableBool, aPropertyName As String)
+    Public Overloads Sub SetValue(aBoolValue As Enums.NullableBool, aPropertyName As String) Implements ISpecificationBomItem.SetValue
       If IsValidProperty(aPropertyName) Then
         If Not mEditableProperties.Contains(aPropertyName) Then
           Throw New Exception($"Property {aPropertyName} is not editable!")

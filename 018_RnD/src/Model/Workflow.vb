@@ -325,7 +325,7 @@ Public Class Workflow
     ''' </summary>
     Public Property DataLayerSyncronizationEnabled As Boolean = True Implements IWorkflow.DataLayerSyncronizationEnabled
 
-    Friend Function GetAllTranslations() As IEnumerable(Of ITranslation)
+    Friend Function GetAllTranslations() As IEnumerable(Of ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
         ' Property names in the returned translations are changed from entity names to
         ' customization names. SaveTranslations converts them back.
         Dim original = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Entity)
@@ -337,11 +337,11 @@ Public Class Workflow
         Return original
     End Function
 
-    Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation
+    Friend Overrides Function GetTranslationInstance(ByVal aLanguageId As Integer) As ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
         Return MyBase.GetTranslationInstance(aLanguageId)
     End Function
 
-    Friend Sub SaveTranslations(ByVal aTranslations As List(Of ITranslation))
+    Friend Sub SaveTranslations(ByVal aTranslations As List(Of ITranslation)) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.SaveTranslations
         For Each lTranslation In aTranslations
             ' The caller's translation objects are changed in place to entity property names
             ' before the update. The list is not usable with customization names afterwards.

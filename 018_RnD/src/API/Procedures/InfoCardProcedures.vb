@@ -36,7 +36,7 @@ Namespace API.Procedures
             BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, New List(Of IStatusChangingEntity) From {lEntity}, aComment)
         End Sub
 
-        Public Function GetInfoProfileInfoFieldAttributes(aInfoField As IInfoField, aInfoCard As IInfoCard) As List(Of IAttribute) Implements IInfoCardProcedures.GetInfoProfileInfoFieldAttributes
+        Public Function GetInfoProfileInfoFieldAttributes(aInfoField As IInfoField, aInfoCard As IInfoCard) As List(Of Model.IAttribute) Implements IInfoCardProcedures.GetInfoProfileInfoFieldAttributes
             ' IP, VERSION, IE and IDENTIFIER are filtered in the query. IE_VERSION is matched in
             ' memory after ToList, accepting either the exact field version or -1. No ordering is
             ' applied, so when both kinds of row exist, whichever comes first is used. Reading

@@ -17,14 +17,14 @@ Namespace API.Procedures
             MyBase.New(aBusinessFactorySession)
         End Sub
 
-        Public Function GetMaterial(ByVal aMaterialId As Decimal?) As RnD.Model.IMaterial Implements Interfaces.IMaterialProcedures.GetMaterial
+        Public Function GetMaterial(ByVal aMaterialId As Decimal?) As RnD.Model.IMaterial Implements IMaterialProcedures.GetMaterial
             ' aMaterialId must have a value; calling .Value on an empty Decimal? throws
             ' InvalidOperationException before the cache is consulted.
             Dim material As RnD.Model.Material = New RnD.Model.Material(GetMaterialInternal(aMaterialId.Value), API)
             Return material
         End Function
 
-        Public Function ImportMaterialFromERP(aMaterialShortDesc As String, aNewERPCode As String, aDescription As String, aUnit As String, aMaterialSource As String, ByVal aListOfPlants As List(Of String), ByVal aTranslations As List(Of ITranslation)) As RnD.Model.IMaterial Implements Interfaces.IMaterialProcedures.ImportMaterialFromERP
+        Public Function ImportMaterialFromERP(aMaterialShortDesc As String, aNewERPCode As String, aDescription As String, aUnit As String, aMaterialSource As String, ByVal aListOfPlants As List(Of String), ByVal aTranslations As List(Of ITranslation)) As RnD.Model.IMaterial Implements IMaterialProcedures.ImportMaterialFromERP
             Dim erpMaterial As RnD.BusinessLayer.Interfaces.Belmebex.Model.ERPMaterialDTO = New RnD.BusinessLayer.Interfaces.Belmebex.Model.ERPMaterialDTO() With {
                 .ERPMaterialValue = aNewERPCode,
                 .Description = aDescription,

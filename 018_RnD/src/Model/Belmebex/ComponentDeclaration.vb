@@ -5,8 +5,8 @@ Namespace Model.Belmebex
 Public Class ComponentDeclaration
     Implements IComponentDeclaration
 
-    Public Property ExplosionIsValid() As Boolean Implements RnD.Model.IComponentDeclaration.ExplosionIsValid
-    Public Property MergedComponents() As List(Of Component) Implements RnD.Model.IComponentDeclaration.MergedComponents
+    Public Property ExplosionIsValid() As Boolean Implements IComponentDeclaration.ExplosionIsValid
+    Public Property MergedComponents() As List(Of Component) Implements IComponentDeclaration.MergedComponents
     Public Property ComponentLevel As Common.Enums.ComponentLevel Implements IComponentDeclaration.ComponentLevel
 End Class
 End Namespace

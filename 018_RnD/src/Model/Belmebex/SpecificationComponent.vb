@@ -84,7 +84,7 @@ Public Class SpecificationComponent
     ''' <param name="aNumericValue">numeric value</param>
     ''' <param name="aStringValue">formatted string value</param>
     ''' <param name="aPropertyName">property name</param>
-    Public Sub SetValue(ByVal aNumericValue As Decimal?, ByVal aStringValue As String, ByVal aPropertyName As String)
+    Public Sub SetValue(ByVal aNumericValue As Decimal?, ByVal aStringValue As String, ByVal aPropertyName As String) Implements ISpecificationComponent.SetValue
         ' The existence check runs before the editable check. A name missing from the DTO throws
         ' "not available on cell", and an existing name outside mEditableProperties throws "not
         ' editable".
@@ -124,7 +124,7 @@ Public Class SpecificationComponent
     ''' </summary>
     ''' <param name="aBoolValue">boolean value</param>
     ''' <param name="aPropertyName">property name</param>
-    Public Sub SetValue(ByVal aBoolValue As NullableBool, ByVal aPropertyName As String)
+    Public Sub SetValue(ByVal aBoolValue As NullableBool, ByVal aPropertyName As String) Implements ISpecificationComponent.SetValue
         If IsValidProperty(aPropertyName) Then
             If Not mEditableProperties.Contains(aPropertyName) Then Throw New Exception($"Property {aPropertyName} is not editable!")
 
