@@ -205,6 +205,15 @@ Public Class RndvRq
 	''' </summary>
 	Private _RQ As Decimal
 
+	Public Property RQ As Decimal
+		Get
+			Return _RQ
+		End Get
+		Set(value As Decimal)
+			_RQ = value
+		End Set
+	End Property
+
 	<EntityKey(1)>
 	Public Property UNIQUE_ID As Decimal
 		Get
