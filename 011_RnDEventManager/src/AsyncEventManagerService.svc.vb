@@ -4,15 +4,18 @@ Imports RnD.BusinessLayer.EF.EventManager
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.Interfaces
 Imports RnD.Common.TimeZone
+Imports RnD.Messages.Interfaces
+Imports RnD.Messages.Interfaces.Data
 Imports RnD.Model.EF
 
 ''' <summary>
 ''' The asynchronous event manager. Each call puts its transaction into the transactional message
 ''' queue and then consumes the queue: every message is processed by a SimplisticEventManager,
-''' with retries, and a message that keeps failing goes to the poison subqueue.
+''' with retries, and a message that keeps failing goes to the poison subqueue. As the audit
+''' service's client (DerivedFactory registers it) it records the users' sign-ins and sign-outs.
 ''' </summary>
 Public Class AsyncEventManagerService
-    Implements IAsyncEventManager
+    Implements IAsyncEventManager, IAuditClientHost
 
     Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(AsyncEventManagerService))
 
@@ -70,6 +73,13 @@ Public Class AsyncEventManagerService
         sLogger.InfoFormat("{0} timed events rescheduled.", lEvents.Count)
         Return String.Format("{0} timed events rescheduled.", lEvents.Count)
     End Function
+
+    ''' <summary>
+    ''' The audit service's call for each sign-in or sign-out: the login history is written.
+    ''' </summary>
+    Public Sub LogAuditData(aEventData As AuditEventData) Implements IAuditClientHost.LogAuditData
+        LoginDataLogger.LogAuditData(aEventData)
+    End Sub
 
     Private Sub ProcessMessage(aData As EventDataMessage)
         Dim lManager As New SimplisticEventManager()
