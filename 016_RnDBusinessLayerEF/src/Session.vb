@@ -305,6 +305,10 @@ Partial Public Class Session
                                                                                 AddressOf New AccessRightsManager(Me).InitializeAccessRights)
         End If
 
+        ' The model computes the concurrency hashes of a save through the hasher it is handed;
+        ' RnD.Model.Concurrency's HashFactory is that hasher.
+        If RnD.Model.EF.HashManager.Hasher Is Nothing Then RnD.Model.EF.HashManager.Hasher = New RnD.Model.Concurrency.HashFactory()
+
         'Creating the context
         'Initializing Connection (UsrId, ConnectionUid)
         If aIsConnectionString = True Then
