@@ -14,6 +14,7 @@ Imports RnD.Common.Exceptions
 Imports RnD.Model.EF
 Imports RnD.Model.EF.ExtensionMethods
 
+Namespace CompetenceManagement
 Partial Public Class Competence
     Inherits BusinessLayer.EF.Base.BusinessObject
     Implements ICompetence
@@ -312,3 +313,4 @@ Partial Public Class Competence
     End Property
 
 End Class
+End Namespace

@@ -12,6 +12,7 @@ Imports RnD.BusinessLayer.EF.Navigable
 Imports RnD.Model.EF
 Imports RnD.Model.EF.ExtensionMethods
 
+Namespace CompetenceManagement
 Public Class CompetenceTrainingTemplates
     Inherits BusinessObject
     Implements ICompetenceTrainingTemplates
@@ -215,3 +216,4 @@ Public Class CompetenceTrainingTemplates
     End Function
 
 End Class
+End Namespace

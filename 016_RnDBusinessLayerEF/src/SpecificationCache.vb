@@ -1,6 +1,7 @@
 Imports System.Collections.Concurrent
 Imports RnD.BusinessLayer.Interfaces.Belmebex.Specifications
 
+Namespace Helpers
 Public Class SpecificationCache
 	Implements ISpecificationCache
 
@@ -27,3 +28,4 @@ Public Class SpecificationCache
 		_sessionCache.Clear()
 	End Sub
 End Class
+End Namespace

@@ -76,7 +76,7 @@ Namespace Factory
         ''' </summary>
         Public Sub New(aConnectionString As String, Optional aIsGsmSession As Boolean = False)
             ' Create the session.
-            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionString,,,,,,,,,, aIsGsmSession)
+            mFactorySession = SessionFactoryLocator.Factory.Create(aConnectionString, Enums.DatabaseAccessMode.ReadWrite, Nothing,,,,,,,, aIsGsmSession)
         End Sub
 
         ''' <summary>
@@ -1619,7 +1619,7 @@ Namespace Factory
             Get
                 ' A new container is built on every read and only its Instance is returned.
                 ' Repeated reads therefore build repeated containers.
-                Return New Belmebex.BelmebexIoCContainer(mFactorySession).Instance
+                Return New BelmebexIoCContainer(mFactorySession).Instance
             End Get
         End Property
 
@@ -1627,7 +1627,7 @@ Namespace Factory
             Get
                 ' As with Belmebex, a new container is built per read and only its Instance is
                 ' kept.
-                Return New SCC.SCCIoCContainer(mFactorySession).Instance
+                Return New SCCIoCContainer(mFactorySession).Instance
             End Get
         End Property
 
