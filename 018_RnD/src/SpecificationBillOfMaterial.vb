@@ -44,8 +44,8 @@ Public Class SpecificationBillOfMaterial
         mAddedBomItems = New List(Of Decimal)
         mRemovedBomItems = New List(Of Decimal)
         ' mBomItems and InternalDTO.BomItems must stay in step. Add and Remove update both.
-        mBomItems = InternalDTO.BomItems.GetBomItems(aInfoField, aAPI).ToList()
-        mLayout = InternalDTO.GridLayout.GetLayouts(aAPI).ToList()
+        mBomItems = WrapperConverter.GetBomItems(InternalDTO.BomItems, aInfoField, aAPI).ToList()
+        mLayout = WrapperConverter.GetLayouts(InternalDTO.GridLayout, aAPI).ToList()
         mInfoField = aInfoField
     End Sub
 

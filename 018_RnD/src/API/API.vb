@@ -519,7 +519,7 @@ Namespace API
         Private Function GetObjectType(aCustomizationObj As Model.Interfaces.ICustomizationObjectWithLifeCycle) As Common.Enums.ObjectType
             Dim wType As System.Type = aCustomizationObj.GetType()
             If GetType(IDocument).IsAssignableFrom(wType) Then
-                Return ObjectType.Document
+                Return Common.Enums.ObjectType.Document
             End If
 
             ' An info card with no parent, or with a parent type not listed here, falls through to
@@ -528,15 +528,15 @@ Namespace API
                 Dim wInfocard As IInfoCard = CType(aCustomizationObj, IInfoCard)
                 If (wInfocard.ParentInstance IsNot Nothing AndAlso wInfocard.ParentInstance IsNot Nothing) Then
                     If (TypeOf wInfocard.ParentInstance Is ISample) Then
-                        Return ObjectType.InfoCard_Sample
+                        Return Common.Enums.ObjectType.InfoCard_Sample
                     ElseIf TypeOf wInfocard.ParentInstance Is IRequest Then
-                        Return ObjectType.InfoCard_Request
+                        Return Common.Enums.ObjectType.InfoCard_Request
                     ElseIf TypeOf wInfocard.ParentInstance Is IWorksheet Then
-                        Return ObjectType.InfoCard_Worksheet
+                        Return Common.Enums.ObjectType.InfoCard_Worksheet
                     ElseIf TypeOf wInfocard.ParentInstance Is IPlate Then
-                        Return ObjectType.InfoCard_Plate
+                        Return Common.Enums.ObjectType.InfoCard_Plate
                     ElseIf TypeOf wInfocard.ParentInstance Is ISpecification Then
-                        Return ObjectType.InfoCard_Specification
+                        Return Common.Enums.ObjectType.InfoCard_Specification
                     End If
                 End If
 
@@ -551,15 +551,15 @@ Namespace API
                     Dim wParent As RnD.Model.ICustomizationObjectWithParent = TryCast(wInfocardData.ParentInstance, RnD.Model.ICustomizationObjectWithParent)
                     If (wParent IsNot Nothing) Then
                         If (TypeOf wParent.ParentInstance Is ISample) Then
-                            Return ObjectType.InfoField_Sample
+                            Return Common.Enums.ObjectType.InfoField_Sample
                         ElseIf TypeOf wParent.ParentInstance Is IRequest Then
-                            Return ObjectType.InfoField_Request
+                            Return Common.Enums.ObjectType.InfoField_Request
                         ElseIf TypeOf wParent.ParentInstance Is IWorksheet Then
-                            Return ObjectType.InfoField_Worksheet
+                            Return Common.Enums.ObjectType.InfoField_Worksheet
                         ElseIf TypeOf wParent.ParentInstance Is IPlate Then
-                            Return ObjectType.InfoField_Plate
+                            Return Common.Enums.ObjectType.InfoField_Plate
                         ElseIf TypeOf wParent.ParentInstance Is ISpecification Then
-                            Return ObjectType.InfoField_Specification
+                            Return Common.Enums.ObjectType.InfoField_Specification
                         End If
                     End If
 
@@ -571,53 +571,53 @@ Namespace API
             ' This is reached when the parent chain gives no specific kind, so info fields are
             ' never reported as Unknown.
             If GetType(IInfoField).IsAssignableFrom(wType) Then
-                Return ObjectType.InfoField
+                Return Common.Enums.ObjectType.InfoField
             End If
 
             If GetType(IMethod).IsAssignableFrom(wType) Then
-                Return ObjectType.Method
+                Return Common.Enums.ObjectType.Method
             End If
 
             If GetType(IParameter).IsAssignableFrom(wType) Then
-                Return ObjectType.Parameter
+                Return Common.Enums.ObjectType.Parameter
 
             End If
 
             If GetType(IParameterGroup).IsAssignableFrom(wType) Then
-                Return ObjectType.ParameterGroup
+                Return Common.Enums.ObjectType.ParameterGroup
 
             End If
 
             If GetType(IRequest).IsAssignableFrom(wType) Then
-                Return ObjectType.Request
+                Return Common.Enums.ObjectType.Request
 
             End If
 
             If GetType(ISample).IsAssignableFrom(wType) Then
-                Return ObjectType.Sample
+                Return Common.Enums.ObjectType.Sample
 
             End If
 
             If GetType(IWorksheet).IsAssignableFrom(wType) Then
-                Return ObjectType.Worksheet
+                Return Common.Enums.ObjectType.Worksheet
 
             End If
 
             If GetType(IEquipment).IsAssignableFrom(wType) Then
-                Return ObjectType.Equipment
+                Return Common.Enums.ObjectType.Equipment
 
             End If
 
             If GetType(ISpecification).IsAssignableFrom(wType) Then
-                Return ObjectType.Specification
+                Return Common.Enums.ObjectType.Specification
 
             End If
             If GetType(IPlate).IsAssignableFrom(wType) Then
-                Return ObjectType.Plate
+                Return Common.Enums.ObjectType.Plate
 
             End If
 
-            Return ObjectType.Unknown
+            Return Common.Enums.ObjectType.Unknown
         End Function
 
 #End Region

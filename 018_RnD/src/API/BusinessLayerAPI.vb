@@ -43,42 +43,42 @@ Namespace API
                     Return GetInstance(Of IRequest)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, RequestHeaderDTO)
-                    Return RnD.Model.Request.GetRequest(lDTO.ID)
+                    Return Me.Request.GetRequest(lDTO.ID)
                 End If
             ElseIf TypeOf aDTO Is SpecificationHeaderDTO Then
                 If TypeOf aDTO Is SpecificationFullDTO Then
                     Return GetInstance(Of ISpecification)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, SpecificationHeaderDTO)
-                    Return RnD.Model.Specification.GetSpecification(lDTO.ID, lDTO.Version)
+                    Return Me.Specification.GetSpecification(lDTO.ID, lDTO.Version)
                 End If
             ElseIf TypeOf aDTO Is SchedulerEventHeaderDTO Then
                 If TypeOf aDTO Is SchedulerEventFullDTO Then
                     Return GetInstance(Of ISchedulerEvent)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, SchedulerEventHeaderDTO)
-                    Return RnD.Model.SchedulerEvent.GetSchedulerEvent(lDTO.ID)
+                    Return Me.SchedulerEvent.GetSchedulerEvent(lDTO.ID)
                 End If
             ElseIf TypeOf aDTO Is SampleHeaderDTO Then
                 If TypeOf aDTO Is SampleFullDTO Then
                     Return GetInstance(Of ISample)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, SampleHeaderDTO)
-                    Return RnD.Model.Sample.GetSample(lDTO.ID)
+                    Return Me.Sample.GetSample(lDTO.ID)
                 End If
             ElseIf TypeOf aDTO Is WorksheetHeaderDTO Then
                 If TypeOf aDTO Is WorksheetFullDTO Then
                     Return GetInstance(Of IWorksheet)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, WorksheetHeaderDTO)
-                    Return RnD.Model.Worksheet.GetWorksheet(lDTO.ShortDescription)
+                    Return Me.Worksheet.GetWorksheet(lDTO.ShortDescription)
                 End If
             ElseIf TypeOf aDTO Is PlateHeaderDTO Then
                 If TypeOf aDTO Is PlateFullDTO Then
                     Return GetInstance(Of IPlate)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, PlateHeaderDTO)
-                    Return RnD.Model.Plate.GetPlate(lDTO.ShortDescription, False)
+                    Return Me.Plate.GetPlate(lDTO.ShortDescription, False)
                 End If
             ElseIf TypeOf aDTO Is PlateTypeWellDTO Then
                 Return GetInstance(Of IPlateTypeWell)(aDTO)
@@ -90,7 +90,7 @@ Namespace API
                     ' A header carries only keys, so the group is found by walking down from its
                     ' sample by group name and node. If a step returns Nothing, the next call in
                     ' the chain throws.
-                    Return RnD.Model.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode)
+                    Return Me.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode)
                 End If
             ElseIf TypeOf aDTO Is ParameterHeaderDTO Then
                 If TypeOf aDTO Is ParameterFullDTO Then
@@ -98,7 +98,7 @@ Namespace API
                 Else
                     Dim lDTO = DirectCast(aDTO, ParameterHeaderDTO)
                     ' Same walk as for a group, one level deeper, by parameter name and node.
-                    Return RnD.Model.Sample.GetSample(lDTO.Sample).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode)
+                    Return Me.Sample.GetSample(lDTO.Sample).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode)
                 End If
             ElseIf TypeOf aDTO Is MethodHeaderDTO Then
                 If TypeOf aDTO Is MethodFullDTO Then
@@ -106,7 +106,7 @@ Namespace API
                 Else
                     Dim lDTO = DirectCast(aDTO, MethodHeaderDTO)
                     ' Same walk again, down to the method by its ID and method node.
-                    Return RnD.Model.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode).GetMethod(lDTO.ID, lDTO.MethodNode)
+                    Return Me.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode).GetMethod(lDTO.ID, lDTO.MethodNode)
                 End If
             ElseIf TypeOf aDTO Is MethodCellHeaderDTO Then
                 Return GetInstance(Of IMethodCell)(aDTO)

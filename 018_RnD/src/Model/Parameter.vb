@@ -285,7 +285,7 @@ Namespace Model
             End If
             If (mSpecs IsNot Nothing) Then
                 For Each lSpec In mSpecs
-                    lSpec.SetAPIInstance(aApi)
+                    DirectCast(lSpec, ICustomizationObject).SetAPIInstance(aApi)
                 Next
             End If
         End Sub

@@ -680,7 +680,7 @@ Public Class Request
       Next
     End If
     If mFormulation IsNot Nothing Then
-      mFormulation.SetAPIInstance(aApi)
+      DirectCast(mFormulation, ICustomizationObject).SetAPIInstance(aApi)
     End If
   End Sub
 

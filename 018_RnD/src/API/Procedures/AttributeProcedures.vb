@@ -34,7 +34,7 @@ Namespace API.Procedures
         ''' matched exactly against each interface, so passing a concrete class or a derived
         ''' interface as T falls through to Case Else.
         ''' </summary>
-        Private Function IAttributeProcedures_GetValueList(Of T)(aAttribute As Model.IAttribute) As List(Of Common.Model.IValueListItem) Implements IAttributeProcedures.GetValueList
+        Private Function IAttributeProcedures_GetValueList(Of T As Model.BaseTypes.IHasAttributes)(aAttribute As Model.IAttribute) As List(Of Common.Model.IValueListItem) Implements IAttributeProcedures.GetValueList
             ' The helper is bound to the same session as the lookups below, so value lists are
             ' read in that context.
             Dim lAttributeValueList As New BusinessLayer.EF.Attribute.AttributeValueList(BusinessObjectFactory.GenericFactorySession)

@@ -63,7 +63,7 @@ Namespace API.Procedures
         ''' Gets all active requests
         ''' </summary>
         Function GetActiveRequests() As List(Of IRequest) Implements IRequestProcedures.GetActiveRequests
-            Return BusinessObjectFactory.Requests.GetActiveRequests().ToList.GetRequests(API).ToList
+            Return WrapperConverter.GetRequests(BusinessObjectFactory.Requests.GetActiveRequests().ToList, API).ToList
         End Function
 
         ''' <summary>
@@ -80,7 +80,7 @@ Namespace API.Procedures
         ''' Gets all request types
         ''' </summary>
         Function GetActiveRequestTypes() As List(Of IRequestType) Implements IRequestProcedures.GetActiveRequestTypes
-            Return BusinessObjectFactory.RequestTemplate.GetActiveRequestTypes.ToList.GetRequestTypes(API).ToList
+            Return WrapperConverter.GetRequestTypes(BusinessObjectFactory.RequestTemplate.GetActiveRequestTypes.ToList, API).ToList
         End Function
 
         ''' <summary>

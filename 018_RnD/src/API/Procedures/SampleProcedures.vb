@@ -231,7 +231,7 @@ Namespace API.Procedures
 
         Public Function GetActiveSamples() As Generic.List(Of Model.ISample) Implements ISampleProcedures.GetActiveSamples
             Dim lSamples = BusinessObjectFactory.Samples.GetActiveSamples().ToList()
-            Return Utilities.WrapperConverter.GetSamples(lSamples, API).ToList()
+            Return RnD.Utilities.WrapperConverter.GetSamples(lSamples, API).ToList()
         End Function
 
 #End Region

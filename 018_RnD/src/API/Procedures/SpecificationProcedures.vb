@@ -294,7 +294,7 @@ Namespace API.Procedures
                         ' content comes from whichever implementation the resolver returns for
                         ' that name.
                         Dim lComponentLabelFactory As ICustomComponentLabelGenerator = lCustomFunctions.GetCustomFunction(Of ICustomComponentLabelGenerator)(Common.Enums.CustomFunctionType.SpecificationComponentLabelGeneration.ToString())
-                        Dim lLabel As Model.Belmebex.IComponentLabel = lComponentLabelFactory.GenerateLabel(lSpecificationComponentList, Utilities.WrapperConverter.GetComponentLabelOptions(lOptionsForBl, API), Utilities.WrapperConverter.GetCrossContaminants(lCrossContaminants, API))
+                        Dim lLabel As Model.Belmebex.IComponentLabel = lComponentLabelFactory.GenerateLabel(lSpecificationComponentList, RnD.Utilities.WrapperConverter.GetComponentLabelOptions(lOptionsForBl, API), RnD.Utilities.WrapperConverter.GetCrossContaminants(lCrossContaminants, API))
 
                         ' Each result carries the mapped tokens, the plain text, the HTML and the
                         ' language short description.

@@ -15,7 +15,7 @@ Namespace API.Procedures
             ' ToList reads all profile headers before they are wrapped, so the wrappers are built
             ' from a completed query.
             Dim lList As List(Of UserProfileHeaderDTO) = BusinessObjectFactory.UserProfile.GetAllUserProfiles().ToList()
-            Return Utilities.WrapperConverter.GetUserProfiles(lList, API).ToList()
+            Return RnD.Utilities.WrapperConverter.GetUserProfiles(lList, API).ToList()
         End Function
     End Class
 End Namespace

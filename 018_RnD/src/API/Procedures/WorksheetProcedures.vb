@@ -128,7 +128,7 @@ Namespace API.Procedures
             ' Nothing entries are skipped. The query runs only when ToList is called below.
             Dim lMethods = From lMethod In aMethods
                            Where lMethod IsNot Nothing
-                           Select New MethodKeys With
+                           Select New BusinessLayer.Interfaces.Model.MethodKeys With
                                          {.SampleId = lMethod.Sample,
                                           .ParameterGroup = lMethod.ParameterGroup,
                                           .ParameterGroupNode = lMethod.ParameterGroupNode,
@@ -144,7 +144,7 @@ Namespace API.Procedures
         ''' Unless stated otherwise, the method is placed at a fixed position.
         ''' </summary>
         Public Sub AssignMethod(aWorksheetId As System.Decimal, aRowNr As System.Decimal, aMethod As IMethod, Optional aFixedPosition As NullableBool = NullableBool.TRUE) Implements IWorksheetProcedures.AssignMethod
-            Dim lMethod = New MethodKeys With
+            Dim lMethod = New BusinessLayer.Interfaces.Model.MethodKeys With
                                  {.SampleId = aMethod.Sample,
                                   .ParameterGroup = aMethod.ParameterGroup,
                                   .ParameterGroupNode = aMethod.ParameterGroupNode,
@@ -158,9 +158,9 @@ Namespace API.Procedures
 
         Public Sub SetFixedPosition(aWorksheetId As System.Decimal, aFixedPosition As NullableBool, Optional aMethod As IMethod = Nothing) Implements IWorksheetProcedures.SetFixedPosition
             ' When no method is given, Nothing is passed on rather than an empty key set.
-            Dim lMethod As MethodKeys = Nothing
+            Dim lMethod As BusinessLayer.Interfaces.Model.MethodKeys = Nothing
             If aMethod IsNot Nothing Then
-                lMethod = New MethodKeys With
+                lMethod = New BusinessLayer.Interfaces.Model.MethodKeys With
                      {.SampleId = aMethod.Sample,
                       .ParameterGroup = aMethod.ParameterGroup,
                       .ParameterGroupNode = aMethod.ParameterGroupNode,

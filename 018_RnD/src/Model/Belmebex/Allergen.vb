@@ -17,6 +17,7 @@ Namespace Model.Belmebex
         End Sub
 
         Dim mInternalDTO As BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO
+        Private API As Api.IAPI
         Friend ReadOnly Property InternalDTO() As BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO Implements IHasInternalDTO(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO).InternalDTO
             Get
                 Return mInternalDTO

@@ -51,6 +51,7 @@ Namespace Model.Belmebex
         End Property
 
         Dim mInternalDTO As BusinessLayer.Interfaces.Model.CrossContaminantFullDTO
+        Private API As API.IAPI
         Friend ReadOnly Property InternalDTO() As BusinessLayer.Interfaces.Model.CrossContaminantFullDTO Implements IHasInternalDTO(Of BusinessLayer.Interfaces.Model.CrossContaminantFullDTO).InternalDTO
             Get
                 Return mInternalDTO

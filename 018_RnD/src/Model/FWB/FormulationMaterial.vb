@@ -107,7 +107,7 @@ Public Class FormulationMaterial
             ' InternalDTO.Parameters afterwards do not appear here. Prices and
             ' CalculatedParameters follow the same rule.
             If mParameters Is Nothing Then
-                mParameters = WrapperConverter.GetFormulationParameters(Me.InternalDTO.Parameters, Me, Me.API)
+                mParameters = WrapperConverter.GetFormulationParameters(Me.InternalDTO.Parameters, Me, Me.API).ToList()
             End If
             Return mParameters
         End Get
@@ -124,7 +124,7 @@ Public Class FormulationMaterial
     Public ReadOnly Property Prices As IReadOnlyCollection(Of IFormulationPrice) Implements IFormulationMaterial.Prices
         Get
             If mPrices Is Nothing Then
-                mPrices = WrapperConverter.GetFormulationPrices(Me.InternalDTO.Prices, Me, Me.API)
+                mPrices = WrapperConverter.GetFormulationPrices(Me.InternalDTO.Prices, Me, Me.API).ToList()
             End If
             Return mPrices
         End Get
@@ -142,7 +142,7 @@ Public Class FormulationMaterial
     Public ReadOnly Property CalculatedParameters As IReadOnlyCollection(Of IFormulationCalculatedParameter) Implements IFormulationMaterial.CalculatedParameters
         Get
             If mCalculatedParameters Is Nothing Then
-                mCalculatedParameters = WrapperConverter.GetFormulationCalculatedParameters(Me.InternalDTO.CalculatedParameters, Me, Me.API)
+                mCalculatedParameters = WrapperConverter.GetFormulationCalculatedParameters(Me.InternalDTO.CalculatedParameters, Me, Me.API).ToList()
             End If
             Return mCalculatedParameters
         End Get
@@ -169,7 +169,7 @@ Public Class FormulationMaterial
             If mMaterials IsNot Nothing AndAlso InternalDTO.Children IsNot Nothing AndAlso
                 mMaterials.Count <> InternalDTO.Children.Count Then mMaterials = Nothing
             If mMaterials Is Nothing Then
-                mMaterials = WrapperConverter.GetFormulationMaterials(Me.InternalDTO.Children, Me, Me.API)
+                mMaterials = WrapperConverter.GetFormulationMaterials(Me.InternalDTO.Children, Me, Me.API).ToList()
             End If
             Return mMaterials
         End Get
