@@ -12,6 +12,11 @@ namespace RnD.Common.Enums
 	{
 		[Description("")]
 		Undefined,
+        /// <summary>
+        /// Not set: the same value as Undefined.
+        /// </summary>
+        [Description("")]
+        NotSet = Undefined,
         [Description("0")]
         No,
         [Description("1")]
