@@ -1,6 +1,7 @@
 Imports RnD.API.Procedures
 Imports RnD.BusinessLayer.EF.Factory
 Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces.Model.Interfaces
 Imports RnD.Common.Enums
 Imports RnD.Common.Exceptions
 Imports RnD.Common.Interfaces

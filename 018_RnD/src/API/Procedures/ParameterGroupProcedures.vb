@@ -1,4 +1,5 @@
 Imports RnD.API.Procedures
+Imports RnD.BusinessLayer.EF.ExtensionMethods
 Imports RnD.BusinessLayer.EF.Factory
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Exceptions

@@ -21,7 +21,7 @@ Namespace API.Procedures
         ''' the business layer's Create returns.
         ''' </summary>
         Public Function Create(aEntity As ICustomizationObjectWithLifeCycle, aEventType As EventType, aExecutionDate As DateTimeOffset, aEventDetails As List(Of CustomKeyValuePair(Of String, Object)), Optional aScheduleTask As Boolean = True) As Decimal Implements ITimedEventProcedures.Create
-            Dim lanDataEvent As TimedEventData = BusinessObjectFactory.TimedEvent.GenerateEventData(CustomMapper.MapDto(GetDto(aEntity)), aEventType, aExecutionDate, aEventDetails)
+            Dim lanDataEvent As BusinessLayer.Interfaces.Model.TimedEventData = BusinessObjectFactory.TimedEvent.GenerateEventData(CustomMapper.MapDto(GetDto(aEntity)), aEventType, aExecutionDate, aEventDetails)
             Return BusinessObjectFactory.TimedEvent.Create(lanDataEvent, aScheduleTask)
         End Function
 
