@@ -28,16 +28,16 @@ Public Class WorkspaceObjectDTO
     'RESLT.RSLTUMUSR
     Public Property CreatedBy As Decimal?
 
-    Public Property EntityObjectType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.EntityObjectType
+    Public Property EntityObjectType As String
 
-    Public Property Sequence As Decimal? Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Sequence
+    Public Property Sequence As Decimal?
 
     ''' <summary>
     ''' Unlike ID, UNIQUE_ID and Version are not nullable, so an unfilled object reports 0 for them.
     ''' </summary>
     Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
 
-    Public Property ObjectType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
+    Public Property ObjectType As String
 
     ''' <summary>
     ''' RequestClass and StatusColor belong to no interface, so code holding the object only through
@@ -45,16 +45,16 @@ Public Class WorkspaceObjectDTO
     ''' </summary>
     Public Property RequestClass As String
 
-    Public Property ConfigurableType As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ConfigurableType
+    Public Property ConfigurableType As String
 
     'from state of the lifecycle relatedd to this workspace
-    Public Property StatusDescription As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusDescription As String
     Public Property StatusColor As String
 
-    Public Property Active As Global.RnD.Common.Enums.NullableBool Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Active
-    Public Property AllowModify As Global.RnD.Common.Enums.AllowModify Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.AllowModify
+    Public Property Active As Global.RnD.Common.Enums.NullableBool
+    Public Property AllowModify As Global.RnD.Common.Enums.AllowModify
 
-    Public Property LifeCycle As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.Lifecycle
+    Public Property LifeCycle As Decimal?
 
     Public Property LifecycleVersion As Decimal? Implements Model.Interfaces.IDTOWithLifecycle.LifecycleVersion
 
@@ -65,9 +65,9 @@ Public Class WorkspaceObjectDTO
     ''' keeps its own value. Setting it does not change the public StatusDescription, nor the
     ''' reverse.
     ''' </summary>
-    Private Property StatusDescription1 As String Implements Model.Interfaces.IDTOWithLifecycle.StatusDescription
+    Private Property StatusDescription1 As String
 
-    Public Property Version As Decimal Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.Version
+    Public Property Version As Decimal
 
     Public Overrides Function ToString() As String
         Return String.Format(ShortDescription)
@@ -78,29 +78,29 @@ Public Class WorkspaceObjectDTO
     ''' IHasPrimaryKeys is not listed on the class, so one of the listed interfaces inherits it.
     ''' These members satisfy it.
     ''' </summary>
-    Public Property PrimaryKeys As List(Of Global.RnD.Common.Model.PrimaryKey) Implements Common.Interfaces.IHasPrimaryKeys.PrimaryKeys
+    Public Property PrimaryKeys As List(Of Global.RnD.Common.Model.PrimaryKey)
 
-    Public Property ContextKey1 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey1
+    Public Property ContextKey1 As String
 
-    Public Property ContextKey2 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey2
+    Public Property ContextKey2 As String
 
-    Public Property ContextKey3 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey3
+    Public Property ContextKey3 As String
 
-    Public Property ContextKey4 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey4
+    Public Property ContextKey4 As String
 
-    Public Property ContextKey5 As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey5
+    Public Property ContextKey5 As String
 
-    Public Property ContextDescription As String Implements Common.Interfaces.IHasPrimaryKeys.ContextDescription
+    Public Property ContextDescription As String
 
-    Public Property ContextKey1Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey1Description
+    Public Property ContextKey1Description As String
 
-    Public Property ContextKey2Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey2Description
+    Public Property ContextKey2Description As String
 
-    Public Property ContextKey3Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey3Description
+    Public Property ContextKey3Description As String
 
-    Public Property ContextKey4Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey4Description
+    Public Property ContextKey4Description As String
 
-    Public Property ContextKey5Description As String Implements Common.Interfaces.IHasPrimaryKeys.ContextKey5Description
+    Public Property ContextKey5Description As String
 
-    Public Property CanBeOpened As Global.RnD.Common.Enums.NullableBool Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.CanBeOpened
+    Public Property CanBeOpened As Global.RnD.Common.Enums.NullableBool
 End Class

@@ -57,7 +57,7 @@ Namespace Contracts
             Throw New NotImplementedException()
         End Sub
 
-        Public Sub SaveMethodCell(aMethod As Model.MethodFullDTO) Implements Sample.ISampleMethodCells.SaveMethodCell
+        Public Sub SaveMethodCell(aMethod As Model.MethodFullDTO)
             Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
         End Sub
 

@@ -102,9 +102,9 @@ Namespace Model
         Property SqlValue As String
 #Region "IHasComment"
         Property Comment As String Implements Global.RnD.Common.Interfaces.IHasComment.Comment
-        Property CommentRequired As NullableBool Implements Global.RnD.Common.Interfaces.IHasComment.CommentRequired
-        Property LastComment As String Implements Global.RnD.Common.Interfaces.IHasComment.LastComment
-        ReadOnly Property HasComments As Boolean Implements Global.RnD.Common.Interfaces.IHasComment.HasComments
+        Property CommentRequired As NullableBool
+        Property LastComment As String
+        ReadOnly Property HasComments As Boolean
             Get
                 ' Only LastComment decides this: a pending Comment with an empty LastComment still
                 ' reports no comments.
@@ -116,7 +116,7 @@ Namespace Model
         ''' Fixed to Attribute for both workspace assignment and versioning; it has no setter and is
         ''' never read from input.
         ''' </summary>
-        ReadOnly Property ObjectType As ObjectType Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType, ISupportsVersioning.ObjectType
+        ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
             Get
                 Return Global.RnD.Common.Enums.ObjectType.Attribute
             End Get
@@ -139,8 +139,8 @@ Namespace Model
         ''' ParentNode and UNIQUE_ID are not nullable, so an unset value reads as 0 rather than
         ''' Nothing.
         ''' </summary>
-        Property ParentNode As Decimal Implements Common.Interfaces.IHasAUParentNode.ParentNode
-        Property UNIQUE_ID As Decimal Implements Common.Interfaces.IHasAUUniqueId.UNIQUE_ID
+        Property ParentNode As Decimal
+        Property UNIQUE_ID As Decimal Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
 #End Region
         Public Overrides Function GetIdentifier() As String
             ' A ShortDescription of "pH" gives "AuShortDesc: pH.", with the trailing period

@@ -28,7 +28,7 @@ Namespace Model
         ''' Always reads as Status; the empty setter discards any assigned value, keeping the
         ''' interface property writable without changing it.
         ''' </summary>
-        Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+        Public Property ObjectType As ObjectType
             Get
                 Return Global.RnD.Common.Enums.ObjectType.Status
             End Get

@@ -23,7 +23,7 @@ Namespace Model
         ''' UNIQUE_ID serves as the workspace primary key, while ID is a separate nullable value for
         ''' IHasId.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.PrimaryKey
+        Public Property UNIQUE_ID As Decimal
         ''' <summary>
         ''' Read-only and fixed to Competence, so every instance reports the same object type.
         ''' </summary>
@@ -35,9 +35,9 @@ Namespace Model
         Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
         Public Property LifeCycle As Decimal?
         Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
-        Public Property Active As NullableBool Implements IAssignableToWorkspaceDTO.Active
-        Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
-        Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+        Public Property Active As NullableBool
+        Public Property AllowModify As AllowModify
+        Public Property StatusDescription As String
         <MaxLength(255)> Public Property StatusStyle1 As String
         <MaxLength(40)> Public Property LifeCycleDescription As String
         Public Property ID As Decimal? Implements IHasId.ID

@@ -86,37 +86,37 @@ Namespace Model
 		End Property
 
 		<MaxLength(80)>
-		Public Property ContextDescription As String Implements IConfigurationalEntityWithContext.ContextDescription
+		Public Property ContextDescription As String
 
 		<MaxLength(40)>
-		Public Property ContextKey1Description As String Implements IConfigurationalEntityWithContext.ContextKey1Description
+		Public Property ContextKey1Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey2Description As String Implements IConfigurationalEntityWithContext.ContextKey2Description
+		Public Property ContextKey2Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey3Description As String Implements IConfigurationalEntityWithContext.ContextKey3Description
+		Public Property ContextKey3Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey4Description As String Implements IConfigurationalEntityWithContext.ContextKey4Description
+		Public Property ContextKey4Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey5Description As String Implements IConfigurationalEntityWithContext.ContextKey5Description
+		Public Property ContextKey5Description As String
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey1Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey1Type
+		Public Property ContextKey1Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey2Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey2Type
+		Public Property ContextKey2Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey3Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey3Type
+		Public Property ContextKey3Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey4Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey4Type
+		Public Property ContextKey4Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey5Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey5Type
+		Public Property ContextKey5Type As System.Nullable(Of Decimal)
 	End Class
 
 
@@ -202,37 +202,37 @@ Namespace Model
 		End Property
 
 		<MaxLength(80)>
-		Public Property ContextDescription As String Implements IConfigurationalEntityWithContext.ContextDescription
+		Public Property ContextDescription As String
 
 		<MaxLength(40)>
-		Public Property ContextKey1Description As String Implements IConfigurationalEntityWithContext.ContextKey1Description
+		Public Property ContextKey1Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey2Description As String Implements IConfigurationalEntityWithContext.ContextKey2Description
+		Public Property ContextKey2Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey3Description As String Implements IConfigurationalEntityWithContext.ContextKey3Description
+		Public Property ContextKey3Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey4Description As String Implements IConfigurationalEntityWithContext.ContextKey4Description
+		Public Property ContextKey4Description As String
 
 		<MaxLength(40)>
-		Public Property ContextKey5Description As String Implements IConfigurationalEntityWithContext.ContextKey5Description
+		Public Property ContextKey5Description As String
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey1Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey1Type
+		Public Property ContextKey1Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey2Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey2Type
+		Public Property ContextKey2Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey3Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey3Type
+		Public Property ContextKey3Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey4Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey4Type
+		Public Property ContextKey4Type As System.Nullable(Of Decimal)
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
-		Public Property ContextKey5Type As System.Nullable(Of Decimal) Implements IConfigurationalEntityWithContext.ContextKey5Type
+		Public Property ContextKey5Type As System.Nullable(Of Decimal)
 	End Class
 
 

@@ -17,7 +17,7 @@ Namespace Model
         Inherits BaseDTO
         Implements IEnumeratorEvaluator, IHasAttributes, IHasId, IDTOWithLifecycle
 
-        Public Property ID As Nullable(Of [Decimal]) Implements IDTOWithLifecycle.ID
+        Public Property ID As Nullable(Of [Decimal]) Implements IHasId.ID
         Public Property Version As Nullable(Of [Decimal])
         Public Property EffectiveFrom As Nullable(Of DateTimeOffset)
         Public Property EffectiveTill As Nullable(Of DateTimeOffset)
@@ -38,7 +38,7 @@ Namespace Model
         ''' Always Document and cannot be set, so lifecycle handling through IDTOWithLifecycle
         ''' treats every instance as a document.
         ''' </summary>
-        Public ReadOnly Property ObjectType As ObjectType Implements IDTOWithLifecycle.ObjectType
+        Public ReadOnly Property ObjectType As ObjectType
             Get
                 Return ObjectType.Document
             End Get
@@ -62,7 +62,7 @@ Namespace Model
         ''' <summary>
         ''' Serves as IDTOWithLifecycle.LifecycleId even though the name differs.
         ''' </summary>
-        Public Property LifeCycle As Nullable(Of [Decimal]) Implements IDTOWithLifecycle.LifecycleId
+        Public Property LifeCycle As Nullable(Of [Decimal])
         <MaxRangeDecimal(12, 0)> Public Property LifecycleVersion As Nullable(Of [Decimal]) Implements IDTOWithLifecycle.LifecycleVersion
         Public Property LifeCycleDescription As String
         <PreventCustomExport> Public Property LogHistory As NullableBool
@@ -84,10 +84,10 @@ Namespace Model
             If Attributes IsNot Nothing Then Attributes = Attributes.ToList()
         End Sub
         Public Property Attributes As IEnumerable(Of AttributeDTO) Implements IHasAttributes.Attributes
-        Public Property AllowModify As AllowModify Implements IDTOWithLifecycle.AllowModify
-        Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
+        Public Property AllowModify As AllowModify
+        Public Property Active As NullableBool
         Public Property Status As Nullable(Of [Decimal]) Implements IDTOWithLifecycle.Status
-        Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+        Public Property StatusDescription As String
 
     End Class
 

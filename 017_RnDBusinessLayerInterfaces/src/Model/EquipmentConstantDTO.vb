@@ -10,7 +10,7 @@ Namespace Model
 	''' </summary>
 	Public Class EquipmentConstantDTO
 		Inherits BaseDTO
-		Implements Interfaces.IDTOWithSequence, Global.RnD.Common.Interfaces.IHasValues, Common.Interfaces.IEntityWithChartAssignment
+		Implements Interfaces.IDTOWithSequence, Global.RnD.Common.Interfaces.IHasValues, Global.RnD.Common.Interfaces.IEntityWithChartAssignment
 		<Required()>
 		<Validation.Attributes.MaxRangeDecimal(12)>
 		Public Property EquipmentId() As System.Nullable(Of Decimal)
@@ -24,7 +24,7 @@ Namespace Model
 		''' <summary>
 		''' Has no Required or range attribute, so it may be Nothing.
 		''' </summary>
-		Public Property Sequence() As System.Nullable(Of Decimal)
+		Public Property Sequence() As System.Nullable(Of Decimal) Implements Interfaces.IDTOWithSequence.Sequence
 
 		<MaxLength(20)>
 		Public Property Constant As String

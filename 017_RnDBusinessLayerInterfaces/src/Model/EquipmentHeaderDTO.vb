@@ -69,7 +69,7 @@ Public Class EquipmentHeaderDTO
     ''' <summary>
     ''' Always Equipment, for both workspace assignment and versioning.
     ''' </summary>
-    Public ReadOnly Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType, ISupportsVersioning.ObjectType
+    Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
         Get
             Return Global.RnD.Common.Enums.ObjectType.Equipment
         End Get
@@ -94,7 +94,7 @@ Public Class EquipmentHeaderDTO
     Public Property Active As NullableBool
     Public Property IsLocationActive As NullableBool
 
-    Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
+    Public Property AllowModify As AllowModify
     Public Property StatusDescription As String
     Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
 

@@ -22,7 +22,7 @@ Public Class EquipmentTypeHeaderDTO
     ''' <summary>
     ''' Always EquipmentType, so workspace assignment can tell types apart from equipment records.
     ''' </summary>
-    Public ReadOnly Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+    Public ReadOnly Property ObjectType As ObjectType
         Get
             Return Global.RnD.Common.Enums.ObjectType.EquipmentType
         End Get

@@ -60,7 +60,7 @@ Public Class EventTemplateHeaderDTO
     ''' that interface.
     ''' </summary>
     Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusDescription As String
     Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
     Public Property Active As NullableBool

@@ -183,7 +183,7 @@ Namespace Model
 
         <PreventCustomExport>
         <UnilinkIgnoreMapping>
-        Public Property AllowModify As AllowModify Implements IDTOWithLifecycle.AllowModify
+        Public Property AllowModify As AllowModify
 
         <PreventCustomExport>
         <UnilinkIgnoreMapping>
@@ -203,7 +203,7 @@ Namespace Model
         <UnilinkIgnoreMapping>
         Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
-        Public Property ObjectType As String Implements IAssignableToWorkspaceDTO.ObjectType
+        Public Property ObjectType As String
 
     End Class
 

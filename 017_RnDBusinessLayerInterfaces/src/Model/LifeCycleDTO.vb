@@ -67,7 +67,7 @@ Public Class LifeCycleDTO
     ''' The getter always returns LifeCycle and the setter discards its value, so assigned or
     ''' deserialized values have no effect.
     ''' </summary>
-    Public Shadows Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+    Public Shadows Property ObjectType As ObjectType
         Get
             Return Enums.ObjectType.LifeCycle
         End Get

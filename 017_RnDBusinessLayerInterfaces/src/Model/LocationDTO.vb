@@ -29,7 +29,7 @@ Public Class LocationHeaderDTO
     ''' The getter always returns ObjectType.Location and the setter discards its value, so
     ''' assigning any other type has no effect.
     ''' </summary>
-    Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+    Public Property ObjectType As ObjectType
         Get
             Return ObjectType.Location
         End Get
@@ -37,17 +37,17 @@ Public Class LocationHeaderDTO
         End Set
     End Property
     Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
-    Public Property LifeCycleDescription As String Implements IAssignableToWorkspaceDTO.LifeCycleDescription
-    Public Property StatusStyle1 As String Implements IAssignableToWorkspaceDTO.StatusStyle1
-    <MaxRangeDecimal(12, 0)> Public Property LifeCycle As Decimal? Implements IAssignableToWorkspaceDTO.LifeCycle
+    Public Property LifeCycleDescription As String
+    Public Property StatusStyle1 As String
+    <MaxRangeDecimal(12, 0)> Public Property LifeCycle As Decimal?
     ''' <summary>
     ''' One property backs both interface members, so a status set through either interface is seen
     ''' by the other.
     ''' </summary>
-    Public Property Status As Decimal? Implements IAssignableToWorkspaceDTO.Status, IDTOWithLifecycle.Status
-    Public Property Active As NullableBool Implements IAssignableToWorkspaceDTO.Active
-    Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+    Public Property Active As NullableBool
+    Public Property AllowModify As AllowModify
+    Public Property StatusDescription As String
 End Class
 
 Public Class LocationFullDTO

@@ -31,15 +31,15 @@ Public Class LocationTypeDTO
     Public Property EffectiveFrom As System.Nullable(Of DateTimeOffset)
     Public Property EffectiveTill As System.Nullable(Of DateTimeOffset)
     Public Property LogHistory As NullableBool
-    Public Property UNIQUE_ID As Decimal Implements IHasId.UNIQUE_ID
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
-    Public Property GUID As String Implements IAssignableToWorkspaceDTO.GUID
+    Public Property GUID As String
 
     ''' <summary>
     ''' The getter always returns LocationType and the setter ignores its value. This keeps the
     ''' object type fixed even when the interface or a deserializer assigns one.
     ''' </summary>
-    Public Property [ObjectType] As ObjectType Implements IDTOWithLifecycle.ObjectType
+    Public Property [ObjectType] As ObjectType
         Get
             Return Global.RnD.Common.Enums.ObjectType.LocationType
         End Get
@@ -81,13 +81,13 @@ Public Class LocationTypeDTO
     ''' The lifecycle ID is limited to 12 digits and 0 decimals.
     ''' </summary>
     <MaxRangeDecimal(12, 0)>
-    Public Property LifeCycle As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.LifeCycle
+    Public Property LifeCycle As System.Nullable(Of Decimal)
 
     Public Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
     ''' <summary>
     ''' NullableBool, so being active can also be left undecided.
     ''' </summary>
-    Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
+    Public Property Active As NullableBool
     Public Property AllowModify As AllowModify
     Public Property StatusDescription As String
 

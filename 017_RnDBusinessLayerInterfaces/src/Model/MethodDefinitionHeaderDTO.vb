@@ -24,7 +24,7 @@ Public Class MethodDefinitionHeaderDTO
     <IgnoreCompareAttribute>
     <Required>
     <MaxRangeDecimal(12)>
-    Public Property ObjectId As Decimal? Implements ISupportsVersioning.ObjectId, IAssignableToWorkspaceDTO.ObjectId
+    Public Property ObjectId As Decimal? Implements ISupportsVersioning.ObjectId, ISupportsVersioning.ObjectId
         Get
             Return _ID
         End Get
@@ -46,7 +46,7 @@ Public Class MethodDefinitionHeaderDTO
 
 
     <MaxLength(80)>
-    Public Property Description As String Implements IAssignableToWorkspaceDTO.Description
+    Public Property Description As String
 
     <MaxRangeDecimal(5)>
     Public Property Sequence As Decimal?
@@ -70,14 +70,14 @@ Public Class MethodDefinitionHeaderDTO
     Public Property LifeCycleDescription As String
 
     <MaxLength(255)>
-    Public Property StatusStyle1 As String Implements IAssignableToWorkspaceDTO.StatusStyle
+    Public Property StatusStyle1 As String
 
     Public Property AutoCreateCells As NullableBool
 
     Public Property ResultEditable As NullableBool
 
     <MaxRangeDecimal(12)>
-    Public Property Executor As Decimal? Implements IAssignableToWorkspaceDTO.Executor
+    Public Property Executor As Decimal?
 
     <MaxLength(40)>
     Public Property Format As String
@@ -99,7 +99,7 @@ Public Class MethodDefinitionHeaderDTO
     Public Property EffectiveTill As DateTimeOffset?
 
     <MaxLength(80)>
-    Public Property Unit As String Implements IAssignableToWorkspaceDTO.Unit
+    Public Property Unit As String
 
     Public Property IsTemplate As NullableBool
 
@@ -140,7 +140,7 @@ Public Class MethodDefinitionHeaderDTO
         Return String.Format(Me.ShortDescription)
     End Function
 
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusDescription As String
 
     ''' <summary>
     ''' Together with LifecycleVersion, this is what IDTOWithLifecycle exposes; LifeCycle and
@@ -157,7 +157,7 @@ Public Class MethodDefinitionHeaderDTO
         End Set
     End Property
 
-    Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
+    Public Property AllowModify As AllowModify
 
     Public Property UNIQUE_ID As Decimal
 End Class

@@ -4,7 +4,7 @@ Imports RnD.Common.Attributes
 
 Namespace Model
 <HasUpshotModel("Validation.Method")>
-Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Interfaces.IDTOWithLifecycle, Interfaces.IHasSample, Global.RnD.Common.Interfaces.IHasValues, Global.RnD.Common.Interfaces.IHasId, Interfaces.IDTOWithExecDates, Global.RnD.Common.Interfaces.IHasComment, Common.Interfaces.IHasKeyOrder, Interfaces.IHasParent
+Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Interfaces.IDTOWithLifecycle, Interfaces.IHasSample, Global.RnD.Common.Interfaces.IHasValues, Global.RnD.Common.Interfaces.IHasId, Interfaces.IDTOWithExecDates, Global.RnD.Common.Interfaces.IHasComment, Global.RnD.Common.Interfaces.IHasKeyOrder, Interfaces.IHasParent
 
 	Public Property SampleId As Decimal? Implements Interfaces.IHasSample.SampleId
 	Public Property Sample As SampleHeaderDTO
@@ -17,7 +17,7 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
     <IgnoreCompare>
     <Required>
     <KeyForOrder(2, True)>
-	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(12)> Public Property ParameterGroup As Decimal? Implements Common.Interfaces.IHasKeyOrder.ParentId
+	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(12)> Public Property ParameterGroup As Decimal? Implements Global.RnD.Common.Interfaces.IHasKeyOrder.ParentId
 	<Required>
 	<KeyForOrder(3, True)>
 	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(9)> Public Property ParameterGroupNode As Decimal?
@@ -29,12 +29,12 @@ Public Class MethodHeaderDTO : Inherits HasComputedAllowModify : Implements Inte
     <IgnoreCompare>
     <Required>
     <KeyForOrder(4, True)>
-	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(12)> Public Property Parameter As Decimal? Implements Interfaces.IHasParent.ParentId
+	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(12)> Public Property Parameter As Decimal?
 	<Required>
 	<KeyForOrder(5, True)>
 	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(9)> Public Property ParameterNode As Decimal?
 	<Required>
-	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(9)> Public Property MethodNode As Decimal? Implements Common.Interfaces.IHasKeyOrder.Node
+	<BusinessLayer.Interfaces.Validation.Attributes.MaxRangeDecimal(9)> Public Property MethodNode As Decimal? Implements Global.RnD.Common.Interfaces.IHasKeyOrder.Node
 
 	Public Property ID As Decimal? Implements Global.RnD.Common.Interfaces.IHasId.Id
 	<MaxLength(20)> Public Property ShortDescription As String

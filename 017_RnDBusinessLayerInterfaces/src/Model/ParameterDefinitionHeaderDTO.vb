@@ -149,11 +149,11 @@ Namespace Model
             Return String.Format(Me.ShortDescription)
         End Function
 
-        Property StatusDescription As String Implements IHasStatus.StatusDescription
+        Property StatusDescription As String
         ''' <summary>
         ''' One stored value backs the status of both the lifecycle and status interfaces.
         ''' </summary>
-        Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IHasStatus.Status
+        Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
 
         Public Property Active As NullableBool
         ''' <summary>

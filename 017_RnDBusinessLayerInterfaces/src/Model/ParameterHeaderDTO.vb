@@ -20,7 +20,7 @@ Namespace Model
         Implements RnD.Common.Interfaces.IHasValues
         Implements Interfaces.IDTOWithExecDates
         Implements RnD.Common.Interfaces.IHasComment
-        Implements Common.Interfaces.IEntityWithChartAssignment
+        Implements Global.RnD.Common.Interfaces.IEntityWithChartAssignment
         Implements Interfaces.IHasParent
 
         ''' <summary>
@@ -292,7 +292,7 @@ Namespace Model
         ''' </summary>
         Public Property LastComment As String
 
-        Public ReadOnly Property HasComments As Boolean Implements Global.RnD.Common.Interfaces.IHasComment.HasComments
+        Public ReadOnly Property HasComments As Boolean
             Get
                 ' Null and empty both count as no comments, so a LastComment of "" reports False.
                 Return Not String.IsNullOrEmpty(LastComment)
@@ -302,7 +302,7 @@ Namespace Model
         ''' <summary>
         ''' This record always reports itself as a Parameter to comment handling.
         ''' </summary>
-        Public Property ObjectType As ObjectType Implements Global.RnD.Common.Interfaces.IHasComment.ObjectType
+        Public Property ObjectType As ObjectType
             Get
                 ' Values passed to the setter are discarded, so this getter's result never
                 ' changes.
@@ -322,12 +322,12 @@ Namespace Model
 
         <YaxDontSerialize>
         <PreventCustomExport>
-        Public Property TransactionId As Long Implements Common.Interfaces.IHasTransactionId.TransactionId
+        Public Property TransactionId As Long
         ''' <summary>
         ''' Position. Applies only to ListDTO
         ''' </summary>
         <YaxDontSerialize>
-        Public Property Position As Integer Implements Global.RnD.Common.Interfaces.IHasPosition.Position
+        Public Property Position As Integer
 
         ''' <summary>
         ''' Readable key for messages and logs. It shows the parameter by ShortDescription, not by
@@ -389,7 +389,7 @@ Namespace Model
         ''' Display text for LowDeviationA. The result is empty when there is no value, whatever the
         ''' flag holds.
         ''' </summary>
-        Public ReadOnly Property LowDeviationADispValue() As String Implements RnD.Common.Interfaces.IHasValues.LowDeviationADispValue
+        Public ReadOnly Property LowDeviationADispValue() As String
             Get
                 If LowDeviationA.HasValue Then
                     ' The comparison is ordinal and case-sensitive, and only the exact text "1"
@@ -414,7 +414,7 @@ Namespace Model
         ''' <summary>
         ''' Display text for HighDeviationA, with the same rules as LowDeviationADispValue.
         ''' </summary>
-        Public ReadOnly Property HighDeviationADispValue() As String Implements RnD.Common.Interfaces.IHasValues.HighDeviationADispValue
+        Public ReadOnly Property HighDeviationADispValue() As String
             Get
                 If HighDeviationA.HasValue Then
                     ' Only the exact text "1" selects the percentage form.
@@ -446,7 +446,7 @@ Namespace Model
         ''' gives "&lt;value&gt;%" in the current culture, and otherwise the invariant-culture
         ''' number.
         ''' </summary>
-        Public ReadOnly Property LowDeviationBDispValue() As String Implements RnD.Common.Interfaces.IHasValues.LowDeviationBDispValue
+        Public ReadOnly Property LowDeviationBDispValue() As String
             Get
                 If LowDeviationB.HasValue Then
                     If RelativeLowDeviationB IsNot Nothing AndAlso RelativeLowDeviationB.Equals("1") Then
@@ -463,7 +463,7 @@ Namespace Model
         ''' <summary>
         ''' Display text for HighDeviationB, with the same rules as LowDeviationBDispValue.
         ''' </summary>
-        Public ReadOnly Property HighDeviationBDispValue() As String Implements RnD.Common.Interfaces.IHasValues.HighDeviationBDispValue
+        Public ReadOnly Property HighDeviationBDispValue() As String
             Get
                 If HighDeviationB.HasValue Then
                     If RelativeHighDeviationB IsNot Nothing AndAlso RelativeHighDeviationB.Equals("1") Then
@@ -518,7 +518,7 @@ Namespace Model
         ''' gives "&lt;value&gt;%" in the current culture, and otherwise the invariant-culture
         ''' number.
         ''' </summary>
-        Public ReadOnly Property LowDeviationCDispValue() As String Implements RnD.Common.Interfaces.IHasValues.LowDeviationCDispValue
+        Public ReadOnly Property LowDeviationCDispValue() As String
             Get
                 If LowDeviationC.HasValue Then
                     If RelativeLowDeviationC IsNot Nothing AndAlso RelativeLowDeviationC.Equals("1") Then
@@ -535,7 +535,7 @@ Namespace Model
         ''' <summary>
         ''' Display text for HighDeviationC, with the same rules as LowDeviationCDispValue.
         ''' </summary>
-        Public ReadOnly Property HighDeviationCDispValue() As String Implements RnD.Common.Interfaces.IHasValues.HighDeviationCDispValue
+        Public ReadOnly Property HighDeviationCDispValue() As String
             Get
                 If HighDeviationC.HasValue Then
                     If RelativeHighDeviationC IsNot Nothing AndAlso RelativeHighDeviationC.Equals("1") Then

@@ -64,9 +64,9 @@ Namespace Model
         <MaxLength(40)> _
         Public Property LifeCycleDescription As String
 
-        Public Property EffectiveFrom As Nullable(Of DateTimeOffset) Implements IDTOWithLifecycleStatus.EffectiveFrom
+        Public Property EffectiveFrom As Nullable(Of DateTimeOffset)
 
-        Public Property EffectiveTill As Nullable(Of DateTimeOffset) Implements IDTOWithLifecycleStatus.EffectiveTill
+        Public Property EffectiveTill As Nullable(Of DateTimeOffset)
 
         <MaxLength(40)> _
         Public Property Format As String
@@ -90,12 +90,12 @@ Namespace Model
 
         Public Property InheritAttribute As ThreeState
 
-        Public Property LastComment As String Implements ILastCommentUpdated.LastComment
+        Public Property LastComment As String
 
         ''' <summary>
         ''' Derived only from LastComment, so a null or empty comment counts as having no comments.
         ''' </summary>
-        Public ReadOnly Property HasComments As Boolean Implements ILastCommentUpdated.HasComments
+        Public ReadOnly Property HasComments As Boolean
             Get
                 Return Not String.IsNullOrEmpty(Me.LastComment)
             End Get
@@ -125,18 +125,18 @@ Namespace Model
         <MaxRangeDecimal(12, 0)> _
         Public Property LifeCycle As Nullable(Of Decimal)
 
-        Public Property StatusDescription As String Implements IDTOWithLifecycleStatus.StatusDescription
+        Public Property StatusDescription As String
 
         Public Property Status As Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
 
-        Public Property Active As NullableBool Implements IActive.Active
+        Public Property Active As NullableBool
 
-        Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
+        Public Property AllowModify As AllowModify
 
         ''' <summary>
         ''' Not nullable, so an unset id reads as 0.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal Implements IUniqueIdentified.UNIQUE_ID
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
     End Class
 
     Public Class ParameterProfileFullDTO

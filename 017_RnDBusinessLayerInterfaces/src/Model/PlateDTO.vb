@@ -147,7 +147,7 @@ Namespace Model
         ''' </summary>
         <YAXDeserializeInto(GetType(List(Of SampleFullDTO)))>
         <YAXCollection(YAXCollectionSerializationTypes.Recursive, EachElementName:="Sample")>
-        Public Property Samples As IEnumerable(Of SampleFullDTO) Implements IHasInfocardsAndAttributes.Samples
+        Public Property Samples As IEnumerable(Of SampleFullDTO)
 
         Public Property InfoCards As IEnumerable(Of InfoCardFullDTO) Implements IHasInfocardsAndAttributes.InfoCards
 

@@ -36,7 +36,7 @@ Namespace Model
         ''' This is always PlateType. It feeds both the versioning and the workspace interfaces, so
         ''' both see the same object type.
         ''' </summary>
-        Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, IAssignableToWorkspaceDTO.ObjectType
+        Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
             Get
                 Return RnD.Common.Enums.ObjectType.PlateType
             End Get
@@ -112,7 +112,7 @@ Namespace Model
         Public Overloads Property AllowModify As AllowModify
 
         Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
-        Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+        Public Property StatusDescription As String
         Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 #End Region ' Properties

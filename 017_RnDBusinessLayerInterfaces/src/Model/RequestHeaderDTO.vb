@@ -79,17 +79,17 @@ Namespace Model
         ''' Request template
         ''' </summary>
         <MaxRangeDecimal(12, 4)>
-        Public Property TemplateId As Decimal? Implements Interfaces.IHasTemplate.TemplateId
+        Public Property TemplateId As Decimal? Implements ISupportsCodeMask.TemplateId
         ''' <summary>
         ''' Request template version
         ''' </summary>
         <MaxRangeDecimal(12, 4)>
-        Public Property TemplateVersion As Decimal? Implements Interfaces.IHasTemplate.TemplateVersion
+        Public Property TemplateVersion As Decimal? Implements ISupportsCodeMask.TemplateVersion
         ''' <summary>
         ''' Request template short description
         ''' </summary>
         <MaxLength(20)>
-        Public Property TemplateShortDescription As String Implements Interfaces.IHasTemplate.TemplateShortDescription
+        Public Property TemplateShortDescription As String Implements ISupportsCodeMask.TemplateShortDescription
         ''' <summary>
         ''' Request template long description
         ''' </summary>
@@ -188,14 +188,14 @@ Namespace Model
         <MaxLength(20)>
         Public Property LabelFormat As String
         <MaxLength(255)>
-        Public Property ModifyReason As String Implements Interfaces.IHasModifyReason.ModifyReason
+        Public Property ModifyReason As String
         Public Property Comment As String
         Public Property LastComment As String
         ''' <summary>
         ''' Only ModifyReason counts here. Comment and LastComment do not affect it. A null or empty
         ''' ModifyReason gives False.
         ''' </summary>
-        Public ReadOnly Property HasComments As Boolean Implements Interfaces.IHasModifyReason.HasComments
+        Public ReadOnly Property HasComments As Boolean
             Get
                 Return Not String.IsNullOrEmpty(ModifyReason)
             End Get
@@ -241,7 +241,7 @@ Namespace Model
         ''' Always returns ObjectType.Request. The setter discards its value, so assignment or
         ''' deserialization cannot change the type.
         ''' </summary>
-        Public Property ObjectType As RnD.Common.Enums.ObjectType Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ObjectType
+        Public Property ObjectType As RnD.Common.Enums.ObjectType
             Get
                 Return Global.RnD.Common.Enums.ObjectType.Request
             End Get
@@ -278,14 +278,14 @@ Namespace Model
         ''' One value serves both IDTOWithStatus.Status and IDTOWithLifecycle.Status. Status updates
         ''' made through either interface are seen by both.
         ''' </summary>
-        Public Property Status As Decimal? Implements Interfaces.IDTOWithStatus.Status, Interfaces.IDTOWithLifecycle.Status
-        Public Property StatusDescription As String Implements Interfaces.IDTOWithStatus.StatusDescription
+        Public Property Status As Decimal? Implements Interfaces.IDTOWithLifecycle.Status, Interfaces.IDTOWithLifecycle.Status
+        Public Property StatusDescription As String
 
         ''' <summary>
         ''' Overloads exposes the base AllowModify as IDTO.AllowModify. Reads and writes go straight
         ''' to the base property, so the value is kept there.
         ''' </summary>
-        Public Overloads Property AllowModify As Enums.AllowModify Implements Interfaces.IDTO.AllowModify
+        Public Overloads Property AllowModify As Enums.AllowModify
             Get
                 Return MyBase.AllowModify
             End Get

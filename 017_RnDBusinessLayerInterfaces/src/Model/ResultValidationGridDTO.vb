@@ -36,18 +36,18 @@ Namespace Model
 
 
             Public Property SampleId As Decimal? Implements IHasSample.SampleId
-            Public Property ParameterGroup As Decimal? Implements IHasParent.ParameterGroup
-            Public Property ParameterGroupNode As Decimal? Implements IHasParent.ParameterGroupNode
-            Public Property Parameter As Decimal? Implements IHasParent.Parameter
-            Public Property Version As Decimal? Implements IHasParent.Version
-            Public Property ParameterNode As Decimal? Implements IHasParent.ParameterNode
+            Public Property ParameterGroup As Decimal?
+            Public Property ParameterGroupNode As Decimal?
+            Public Property Parameter As Decimal?
+            Public Property Version As Decimal?
+            Public Property ParameterNode As Decimal?
             Public Property Comment As String Implements IHasComment.Comment
-            Public Property LastComment As String Implements IHasComment.LastComment
+            Public Property LastComment As String
             ''' <summary>
             ''' Only LastComment decides this, so a cell with Comment set but LastComment null or
             ''' empty reports no comments.
             ''' </summary>
-            Public ReadOnly Property HasComments As Boolean Implements IHasComment.HasComments
+            Public ReadOnly Property HasComments As Boolean
                 Get
                     Return Not String.IsNullOrEmpty(LastComment)
                 End Get
@@ -56,22 +56,22 @@ Namespace Model
             ''' <summary>
             ''' Always reports Result, and the empty setter makes any assigned value have no effect.
             ''' </summary>
-            Public Property ObjectType As ObjectType Implements IEntityWithChartAssignment.ObjectType
+            Public Property ObjectType As ObjectType
                 Get
                     Return ObjectType.Result
                 End Get
                 Set
                 End Set
             End Property
-            Public Property NumericValue As Double? Implements IHasParent.NumericValue
-            Public Property Style As String Implements IHasParent.Style
+            Public Property NumericValue As Double?
+            Public Property Style As String
             ''' <summary>
             ''' Nothing here initialises the list, so callers must handle Nothing as well as an
             ''' empty list.
             ''' </summary>
-            Public Property Specs As List(Of SpecDto) Implements IHasParent.Specs
-            Public Property Unit As String Implements IHasParent.Unit
-            Public Property Format As String Implements IHasParent.Format
+            Public Property Specs As List(Of SpecDto)
+            Public Property Unit As String
+            Public Property Format As String
             Public Property HasAttributes As Boolean
             Public Property LifeCycle As Decimal?
             Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion

@@ -41,7 +41,7 @@ Namespace Model
         Public Property HasSOP As Boolean
         <YAXDontSerialize>
         <PreventCustomExport>
-        Public Property TransactionId As Long Implements IHasInfocardsAndAttributes.TransactionId
+        Public Property TransactionId As Long
 
         ''' <summary>
         ''' Replaces each lazy sequence with a materialised list, so later reads see one fixed set
@@ -110,20 +110,20 @@ Namespace Model
 
         <YAXDontSerialize>
         <IgnoreCompare>
-        Public Property HasAssignableSample As Boolean Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.HasAssignableSample
+        Public Property HasAssignableSample As Boolean
         <YAXDontSerialize>
         <IgnoreCompare>
-        Public Property HasChildSamples As Boolean Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.HasChildSamples
+        Public Property HasChildSamples As Boolean
         <MaxLength(255)>
-        Public Property StatusStyle1 As String Implements IHasStatus.StatusStyle1
+        Public Property StatusStyle1 As String
 
 
         <MaxRangeDecimal(12)>
-        Public Property TemplateId As Decimal? Implements IDTOWithTemplate.TemplateId
+        Public Property TemplateId As Decimal? Implements ISupportsCodeMask.TemplateId
         <MaxLength(20)>
-<IgnoreCompare>        Public Property TemplateShortDescription As String Implements IDTOWithTemplate.TemplateShortDescription
+<IgnoreCompare>        Public Property TemplateShortDescription As String Implements ISupportsCodeMask.TemplateShortDescription
         <MaxRangeDecimal(12, 4)>
-        Public Property TemplateVersion As Decimal? Implements IDTOWithTemplate.TemplateVersion
+        Public Property TemplateVersion As Decimal? Implements ISupportsCodeMask.TemplateVersion
 
         <MaxRangeDecimal(3)>
         Public Property ShelfLifeValue As Decimal?
@@ -164,7 +164,7 @@ Namespace Model
         ''' <summary>
         ''' Only ModifyReason counts here. Comment and LastComment do not affect this flag.
         ''' </summary>
-        Public ReadOnly Property HasComments As Boolean Implements IHasComments.HasComments
+        Public ReadOnly Property HasComments As Boolean
             Get
                 Return Not String.IsNullOrEmpty(ModifyReason)
             End Get
@@ -225,10 +225,10 @@ Namespace Model
         ''' </summary>
         Public Shadows Property AllowModify As AllowModify
 
-        Public Property StatusDescription As String Implements IHasStatus.StatusDescription
+        Public Property StatusDescription As String
         Public Property Active As NullableBool
 
-        Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IHasStatus.Status
+        Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
 
         ''' <summary>
         ''' Derived from ID only. An ID of 1234 gives 1234, and a missing ID gives 0. The setter

@@ -75,7 +75,7 @@ Namespace Model
         ''' <summary>
         ''' Object type of this object.
         ''' </summary>
-        Public Property ObjectType As ObjectType Implements IDTO.ObjectType
+        Public Property ObjectType As ObjectType
             Get
                 ' Always returns SchedulerHeader. The setter below discards whatever is assigned,
                 ' so a deserialized value can never change the type.
@@ -87,10 +87,10 @@ Namespace Model
 
 
         <MaxRangeDecimal(12, 0)>
-        Public Property LifeCycle As Decimal? Implements IDTOWithLifecycle.LifeCycle
-        Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
+        Public Property LifeCycle As Decimal?
+        Public Property Active As NullableBool
         Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
-        Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+        Public Property StatusDescription As String
 
         ''' <summary>
         ''' Both accessors forward to the base property, so access through this type or through
@@ -106,7 +106,7 @@ Namespace Model
         End Property
 
         <PreventCustomExport>
-        Public Property LogHistory As NullableBool Implements IDTOWithLifecycle.LogHistory
+        Public Property LogHistory As NullableBool
 
     End Class
 
@@ -147,16 +147,16 @@ Namespace Model
         Public Property ScheduleID As Decimal
 
         <MaxRangeDecimal(12, 0)>
-        Public Property LifeCycle As Decimal? Implements IDTOWithLifecycle.LifeCycle
+        Public Property LifeCycle As Decimal?
 
         <MaxRangeDecimal(12, 4)>
         Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
 
 
-        Public Property LogHistory As NullableBool Implements IDTOWithLifecycle.LogHistory
+        Public Property LogHistory As NullableBool
 
 
-        Public Property ObjectType As ObjectType Implements IDTO.ObjectType
+        Public Property ObjectType As ObjectType
             Get
                 ' Always returns SchedulerEventHeader. The empty setter ignores assigned values,
                 ' including during deserialization.
@@ -190,9 +190,9 @@ Namespace Model
             End Set
         End Property
 
-        Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
+        Public Property Active As NullableBool
         Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
-        Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+        Public Property StatusDescription As String
 
     End Class
 

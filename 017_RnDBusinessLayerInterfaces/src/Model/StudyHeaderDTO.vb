@@ -40,7 +40,7 @@ Namespace Model
         Public Property LifeCycleDescription As String
 
         Public Property LogHistory As NullableBool
-        Public Property Active As NullableBool Implements IHasId.Active
+        Public Property Active As NullableBool
         Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
         Public Property StatusDescription As String
 

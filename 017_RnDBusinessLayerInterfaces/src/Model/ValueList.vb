@@ -21,14 +21,14 @@ Namespace Model
 
         Public Property LocalizedValues As List(Of CustomKeyValuePair(Of Integer, String)) Implements IValueListItem.LocalizedValues
 
-        Public ReadOnly Property Length As Integer Implements IValueListItem.Length
+        Public ReadOnly Property Length As Integer
             Get
                 ' Returns 0 when LocalizedValues is Nothing instead of throwing.
                 Return If(LocalizedValues Is Nothing, 0, LocalizedValues.Count)
             End Get
         End Property
 
-        Public ReadOnly Property LongLength As Long Implements IValueListItem.LongLength
+        Public ReadOnly Property LongLength As Long
             Get
                 Return If(LocalizedValues Is Nothing, 0, LocalizedValues.LongCount)
             End Get

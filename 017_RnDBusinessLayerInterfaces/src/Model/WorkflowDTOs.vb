@@ -119,7 +119,7 @@ Namespace Model
 		''' <summary>
 		''' Always Workflow. The setter discards the value, so assigning has no effect.
 		''' </summary>
-		Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+		Public Property ObjectType As ObjectType
 			Get
 				Return ObjectType.Workflow
 			End Get
@@ -143,11 +143,11 @@ Namespace Model
 		''' reads the base member, not this one.
 		''' </summary>
 		Public Shadows Property AllowModify As AllowModify
-		Public Property StatusDescription As String Implements IWithStatus.StatusDescription
+		Public Property StatusDescription As String
 
 		Private _IsActive As NullableBool
 
-		Public Property Active As NullableBool Implements IWithActive.Active
+		Public Property Active As NullableBool
 			Get
 				Return _IsActive
 			End Get
@@ -156,7 +156,7 @@ Namespace Model
 			End Set
 		End Property
 
-		Public Property Status As Decimal? Implements IWithStatus.Status, IDTOWithLifecycle.Status
+		Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
 
 		<MaxRangeDecimal(12, 4)>
 		Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion

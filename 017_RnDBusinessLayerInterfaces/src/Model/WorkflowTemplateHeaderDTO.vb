@@ -81,7 +81,7 @@ Namespace Model
 
         Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
-        Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+        Property StatusDescription As String
 
         Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 

@@ -31,13 +31,11 @@ Namespace Model
         ''' </summary>
         <IgnoreCompare>
         <MaxLength(20)>
-        Public Property CodeMask() As String Implements ISupportsCodeMask.Code, IAssignableToWorkspaceDTO.Code
-
-        ''' <summary>
+        Public Property CodeMask() As String Implements         ''' <summary>
         ''' Also serves as IAssignableToWorkspaceDTO.Description.
         ''' </summary>
         <MaxLength(80)>
-        Public Property Description() As String Implements IAssignableToWorkspaceDTO.Description
+        Public Property Description() As String
 
         ''' <summary>
         ''' Date this worksheet was created

@@ -107,9 +107,9 @@ Public Class WorksheetTypeHeaderDTO
     ''' Shared by IDTOWithLifecycle and IAssignableToWorkspaceDTO, so the lifecycle status and the
     ''' workspace status are always the same value.
     ''' </summary>
-    Public Property Status As Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IAssignableToWorkspaceDTO.Status
+    Public Property Status As Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
 
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+    Public Property StatusDescription As String
 
     Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 

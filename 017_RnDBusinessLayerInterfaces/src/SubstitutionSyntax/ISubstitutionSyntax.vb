@@ -14,7 +14,7 @@ Namespace SubstitutionSyntax
     ''' parameters.
     ''' </summary>
     Public Interface IVbFunction
-        ReadOnly Property ParentObject() As Common.SubstitutionSyntax.ISubstitutable
+        ReadOnly Property ParentObject() As Global.RnD.Common.SubstitutionSyntax.ISubstitutable
         ReadOnly Property Method() As System.Reflection.MethodInfo
         ReadOnly Property Parameters() As List(Of System.Reflection.ParameterInfo)
         Function Execute(ByVal aParameters As IEnumerable(Of Object)) As Object

@@ -43,19 +43,19 @@ Public Class AllergenDTO
     Public Property Translations As List(Of TranslationDTO) Implements IConfigurationalDTOWithTranslations.Translations
     Public Property LocalizableProperties As List(Of CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
     <MaxRangeDecimal(12, 0)>
-    Public Property LifeCycle As Decimal? Implements IAssignableToWorkspaceDTO.LifeCycle
+    Public Property LifeCycle As Decimal?
     ''' <summary>
     ''' One property backs both IDTOWithLifecycle.Status and IAssignableToWorkspaceDTO.Status, so a
     ''' write through either interface is seen by the other.
     ''' </summary>
-    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IAssignableToWorkspaceDTO.Status
-    Public Property Active As NullableBool Implements IAssignableToWorkspaceDTO.Active
+    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+    Public Property Active As NullableBool
     Public Property AllowModify As AllowModify
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
-    Public Property StatusStyle1 As String Implements IAssignableToWorkspaceDTO.StatusStyle1
-    Public Property EffectiveFrom As DateTimeOffset? Implements IAssignableToWorkspaceDTO.EffectiveFrom
-    Public Property EffectiveTill As DateTimeOffset? Implements IAssignableToWorkspaceDTO.EffectiveTill
-    Public Property LogHistory As NullableBool Implements IAssignableToWorkspaceDTO.LogHistory
+    Public Property StatusDescription As String
+    Public Property StatusStyle1 As String
+    Public Property EffectiveFrom As DateTimeOffset?
+    Public Property EffectiveTill As DateTimeOffset?
+    Public Property LogHistory As NullableBool
 
 End Class
 End Namespace

@@ -16,8 +16,8 @@ Namespace Belmebex.Model
         Implements IHasId, IDTOWithLifecycle, IConfigurationalDTOWithTranslations, IAssignableToWorkspaceDTO
 
         Property ID As Decimal? Implements IHasId.ID
-        Property ShortDescription As String Implements IConfigurationalDTO.ShortDescription
-        Property Description As String Implements IConfigurationalDTO.Description
+        Property ShortDescription As String
+        Property Description As String
         Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
         ''' <summary>
         ''' Not part of any implemented interface, so code working only through the interfaces never
@@ -27,8 +27,8 @@ Namespace Belmebex.Model
         ''' <summary>
         ''' Defaults to 0 until a value is assigned.
         ''' </summary>
-        Property UNIQUE_ID As Decimal = 0 Implements IConfigurationalDTO.UNIQUE_ID
-        Property ObjectType As ObjectType Implements IConfigurationalDTO.ObjectType
+        Property UNIQUE_ID As Decimal = 0 Implements IAssignableToWorkspaceDTO.UNIQUE_ID
+        Property ObjectType As ObjectType
             Get
                 ' The type is fixed for this class. The setter discards whatever is assigned, so
                 ' serialization round trips or interface callers can never change it.
@@ -43,20 +43,20 @@ Namespace Belmebex.Model
         Property LocalizableProperties As List(Of CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
         <Validation.Attributes.MaxRangeDecimal(12, 0)>
-        Property LifeCycle As Decimal? Implements IDTOWithLifecycles.LifeCycle
+        Property LifeCycle As Decimal?
         ''' <summary>
         ''' One backing value serves both the IDTOWithLifecycle and IDTOWithLifecycles views of
         ''' Status, so setting either changes both.
         ''' </summary>
-        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycles.Status
-        Property Active As NullableBool Implements IDTOWithLifecycles.Active
+        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Property Active As NullableBool
 
-        Property AllowModify As AllowModify Implements IDTOWithLifecycles.AllowModify
-        Property StatusDescription As String Implements IDTOWithLifecycles.StatusDescription
-        Property StatusStyle1 As String Implements IDTOWithLifecycles.StatusStyle1
-        Property EffectiveFrom As DateTimeOffset? Implements IDTOWithLifecycles.EffectiveFrom
-        Property EffectiveTill As DateTimeOffset? Implements IDTOWithLifecycles.EffectiveTill
-        Property LogHistory As NullableBool Implements IConfigurationalDTO.LogHistory
+        Property AllowModify As AllowModify
+        Property StatusDescription As String
+        Property StatusStyle1 As String
+        Property EffectiveFrom As DateTimeOffset?
+        Property EffectiveTill As DateTimeOffset?
+        Property LogHistory As NullableBool
 
     End Class
 End Namespace

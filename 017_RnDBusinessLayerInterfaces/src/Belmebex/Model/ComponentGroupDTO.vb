@@ -14,15 +14,15 @@ Namespace Belmebex.Model
         Inherits BaseDTO
         Implements IHasId, IDTOWithLifecycle, IConfigurationalDTOWithTranslations, IAssignableToWorkspaceDTO
         Property ID As Decimal? Implements IHasId.ID
-        Property ShortDescription As String Implements IConfigurationalDTO.ShortDescription
-        Property Description As String Implements IConfigurationalDTO.Description
+        Property ShortDescription As String
+        Property Description As String
         Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
         Property LifeCycleDescription As String
         ''' <summary>
         ''' Defaults to 0 until a value is assigned.
         ''' </summary>
-        Property UNIQUE_ID As Decimal = 0 Implements IConfigurationalDTO.UNIQUE_ID
-        Property ObjectType As ObjectType Implements IConfigurationalDTO.ObjectType
+        Property UNIQUE_ID As Decimal = 0 Implements IAssignableToWorkspaceDTO.UNIQUE_ID
+        Property ObjectType As ObjectType
             Get
                 ' The type is fixed for this class. Values assigned through the setter are
                 ' ignored.
@@ -37,19 +37,19 @@ Namespace Belmebex.Model
         Property LocalizableProperties As List(Of CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
         <Validation.Attributes.MaxRangeDecimal(12, 0)>
-        Property LifeCycle As Decimal? Implements IDTOWithLifecycles.LifeCycle
+        Property LifeCycle As Decimal?
         ''' <summary>
         ''' Shared by the IDTOWithLifecycle and IDTOWithLifecycles Status members, so both always
         ''' report the same value.
         ''' </summary>
-        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycles.Status
-        Property Active As NullableBool Implements IDTOWithLifecycles.Active
+        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Property Active As NullableBool
 
-        Property AllowModify As AllowModify Implements IDTOWithLifecycles.AllowModify
-        Property StatusDescription As String Implements IDTOWithLifecycles.StatusDescription
-        Property StatusStyle1 As String Implements IDTOWithLifecycles.StatusStyle1
-        Property EffectiveFrom As DateTimeOffset? Implements IDTOWithLifecycles.EffectiveFrom
-        Property EffectiveTill As DateTimeOffset? Implements IDTOWithLifecycles.EffectiveTill
-        Property LogHistory As NullableBool Implements IConfigurationalDTO.LogHistory
+        Property AllowModify As AllowModify
+        Property StatusDescription As String
+        Property StatusStyle1 As String
+        Property EffectiveFrom As DateTimeOffset?
+        Property EffectiveTill As DateTimeOffset?
+        Property LogHistory As NullableBool
     End Class
 End Namespace

@@ -59,7 +59,7 @@ Namespace Belmebex.Model
         ''' Exposed to sequencing code as IDTOWithSequence.SequenceNumber. Null means no sequence
         ''' has been assigned.
         ''' </summary>
-        Public Property Sequence As Decimal? Implements IDTOWithSequence.SequenceNumber
+        Public Property Sequence As Decimal? Implements IDTOWithSequence.Sequence
 
         Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
 

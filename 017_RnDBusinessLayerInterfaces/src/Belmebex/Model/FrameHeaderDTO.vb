@@ -43,7 +43,7 @@ Namespace Belmebex.Model
     ''' The workspace short description is the frame value, not Description, and it is Nothing when
     ''' FrameValue is. With no setter, Json.NET writes it but ignores it when deserializing.
     ''' </summary>
-    Public ReadOnly Property ShortDescription As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.ShortDescription
+    Public ReadOnly Property ShortDescription As String
       Get
         Return FrameValue
       End Get
@@ -128,7 +128,7 @@ Namespace Belmebex.Model
 
 #End Region
 
-    Public Property StatusStyle1 As String Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.StatusStyle1
+    Public Property StatusStyle1 As String
 
 #Region "LifeCycleDescription"
 

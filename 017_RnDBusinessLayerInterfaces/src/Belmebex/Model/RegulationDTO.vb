@@ -24,7 +24,7 @@ Public Class RegulationDTO
     ''' This always reports Regulation. The setter discards the value, so assignment or
     ''' deserialization cannot change the type.
     ''' </summary>
-    Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+    Public Property ObjectType As ObjectType
         Get
             Return ObjectType.Regulation
         End Get
@@ -38,7 +38,7 @@ Public Class RegulationDTO
     ''' The workspace interface keys on UNIQUE_ID, not ID. Unlike the nullable ID, this one defaults
     ''' to 0 when unset.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.ID
+    Public Property UNIQUE_ID As Decimal
 
 #Region "IDTOWithLifecycle Implementation"
 
@@ -52,11 +52,11 @@ Public Class RegulationDTO
     Public Property LocalizableProperties As List(Of CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
     <MaxRangeDecimal(12, 0)>
-    Public Property LifeCycle As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.LifeCycle
+    Public Property LifeCycle As System.Nullable(Of Decimal)
     Public Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
-    Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
-    Public Property AllowModify As AllowModify Implements IDTOWithLifecycle.AllowModify
-    Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+    Public Property Active As NullableBool
+    Public Property AllowModify As AllowModify
+    Public Property StatusDescription As String
     Public Property StatusStyle1 As String
     Public Property EffectiveFrom As DateTimeOffset?
     Public Property EffectiveTill As DateTimeOffset?

@@ -146,7 +146,7 @@ Namespace Belmebex.Model
         ''' <summary>
         ''' Always reports Specification. Assigned values are discarded.
         ''' </summary>
-        Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+        Public Property ObjectType As ObjectType
             Get
                 Return ObjectType.Specification
             End Get

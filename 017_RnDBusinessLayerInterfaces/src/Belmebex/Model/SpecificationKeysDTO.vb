@@ -47,15 +47,15 @@ Namespace Belmebex.Model
 		Public Property MaterialDescription() As String
 		Public Property SpecificationType() As Decimal?
 		Public Property LifeCycle() As Decimal?
-		Public Property Context() As Decimal Implements RnD.Common.Interfaces.IHasContextKeys.Context
+		Public Property Context() As Decimal
 		Public Property CONTEXT_KEY1() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY1
 		Public Property CONTEXT_KEY2() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY2
 		Public Property CONTEXT_KEY3() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY3
 		Public Property CONTEXT_KEY4() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY4
 		Public Property CONTEXT_KEY5() As String Implements RnD.Common.Interfaces.IHasContextKeys.CONTEXT_KEY5
-		Public Property ContextKeys() As List(Of RnD.BusinessLayer.Interfaces.Model.ContextKeyDTO) Implements Global.RnD.Common.Interfaces.IHasContextKeys.ContextKeys
+		Public Property ContextKeys() As List(Of RnD.BusinessLayer.Interfaces.Model.ContextKeyDTO)
 		Public Property IsCopyOrNewVersion() As Boolean
-		Public Property Translations() As List(Of RnD.BusinessLayer.Interfaces.Model.TranslationDTO) Implements RnD.Common.Interfaces.IHasContextKeys.Translations
+		Public Property Translations() As List(Of RnD.BusinessLayer.Interfaces.Model.TranslationDTO)
 	End Class
 
 	''' <summary>

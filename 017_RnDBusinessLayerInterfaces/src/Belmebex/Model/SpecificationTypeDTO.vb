@@ -42,12 +42,12 @@ Public Class SpecificationTypeDTO : Inherits BaseDTO
 
     Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
-    Public Property Active As NullableBool Implements IAssignableToWorkspaceDTO.Active
+    Public Property Active As NullableBool
     ''' <summary>
     ''' Unlike MaterialDTO, AllowModify here is stored as set and not derived from Active.
     ''' </summary>
-    Public Property AllowModify As AllowModify Implements IAssignableToWorkspaceDTO.AllowModify
-    Public Property StatusDescription As String Implements IAssignableToWorkspaceDTO.StatusDescription
+    Public Property AllowModify As AllowModify
+    Public Property StatusDescription As String
 
 End Class
 ''' <summary>

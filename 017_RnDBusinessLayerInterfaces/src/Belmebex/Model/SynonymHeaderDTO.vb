@@ -44,12 +44,12 @@ Public Class SynonymHeaderDTO
     ''' The workspace interface keys on UNIQUE_ID, which defaults to 0. IHasId uses the nullable ID
     ''' instead.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.ID
+    Public Property UNIQUE_ID As Decimal
 
     ''' <summary>
     ''' This is fixed to Synonym, and the setter ignores assignments and deserialized values.
     ''' </summary>
-    Public Property ObjectType As ObjectType Implements IAssignableToWorkspaceDTO.ObjectType
+    Public Property ObjectType As ObjectType
         Get
             Return ObjectType.Synonym
         End Get
@@ -63,11 +63,11 @@ Public Class SynonymHeaderDTO
 
 
     <MaxRangeDecimal(12, 0)>
-    Public Property LifeCycle As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.LifeCycle
+    Public Property LifeCycle As System.Nullable(Of Decimal)
     Public Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
-    Public Property Active As NullableBool Implements IDTOWithLifecycle.Active
-    Public Property AllowModify As AllowModify Implements IDTOWithLifecycle.AllowModify
-    Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+    Public Property Active As NullableBool
+    Public Property AllowModify As AllowModify
+    Public Property StatusDescription As String
     Public Property StatusStyle1 As String
     Public Property EffectiveFrom As DateTimeOffset?
     Public Property EffectiveTill As DateTimeOffset?

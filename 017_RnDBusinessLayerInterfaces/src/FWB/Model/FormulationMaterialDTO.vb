@@ -14,7 +14,7 @@ Public Class FormulationMaterialDTO
     Implements IHasSpecificationAndChildMaterials(Of FormulationMaterialDTO)
     Implements IHasQuantitiesIdentifiersParentAndChildren(Of FormulationMaterialDTO, FormulationMaterialDTO)
 
-    Public Property Children As List(Of FormulationMaterialDTO) Implements IHasSpecificationAndChildMaterials(Of FormulationMaterialDTO).Children
+    Public Property Children As List(Of FormulationMaterialDTO) Implements IHasSpecificationAndChildMaterials(Of FormulationMaterialDTO).Children, IHasQuantitiesIdentifiersParentAndChildren(Of FormulationMaterialDTO, FormulationMaterialDTO).Children
 
     ''' <summary>
     ''' Each XML item is named Parameter and read back as FormulationParameterDTO. Read-back
@@ -98,7 +98,7 @@ Public Class FormulationMaterialDTO
     ''' <summary>
     ''' Fixed type tag that identifies this node as a formulation material.
     ''' </summary>
-    Public ReadOnly Property ObjectType As ObjectType Implements IHasQuantitiesIdentifiersParentAndChildren(Of FormulationMaterialDTO, FormulationMaterialDTO).ObjectType
+    Public ReadOnly Property ObjectType As ObjectType
         Get
             Return ObjectType.FormulationMaterial
         End Get

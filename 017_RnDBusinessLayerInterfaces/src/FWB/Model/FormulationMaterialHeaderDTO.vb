@@ -30,7 +30,7 @@ Namespace FWB.Model
         ''' again. Until then the parent branches in the setters below never apply.
         ''' </summary>
         <Newtonsoft.Json.JsonIgnore>
-        Public Property Parent As FormulationMaterialDTO Implements IHasParent(Of FormulationMaterialDTO).Parent
+        Public Property Parent As FormulationMaterialDTO Implements IHasQuantitiesIdentifiersAndParent(Of FormulationMaterialDTO).Parent
         <Validation.Attributes.MaxRangeDecimal(3)>
         Public Property Level As Decimal
         Public Property Specification As Decimal Implements IHasSpecificationInfo.Specification

@@ -66,7 +66,7 @@ Public Class FormulationPriceValuesDTO
         End If
     End Sub
 
-    Public Property Price As Nullable(Of Double) Implements IHasPriceValuesAndCalculatedValues.Quantity
+    Public Property Price As Nullable(Of Double) Implements IHasPriceValuesAndCalculatedValues.Price
         Get
             Return mQuantity
         End Get

@@ -8,7 +8,7 @@ Namespace FWB.Model
 
         Public Property Specification As Decimal Implements IHasSpecificationIdAndVersion.Specification
         Public Property SpecificationVersion As Decimal Implements IHasSpecificationIdAndVersion.SpecificationVersion
-        Public Property MaterialUniqueID As Decimal Implements IHasQuantitiesIdentifiers.MaterialUniqueID
+        Public Property MaterialUniqueID As Decimal
         Public Property Quantity As Double Implements IHasCalculatedQuantities.Quantity
         Public Property RelativeQuantity As Double Implements IHasCalculatedQuantities.RelativeQuantity
         Public Property RolledupQuantity As Double Implements IHasCalculatedQuantities.RolledupQuantity

@@ -92,7 +92,7 @@ Namespace Model.SpreadSheet
         ''' </summary>
         <YAXAttributeForClass()>
         <DataMember(Name:="Index")>
-        Public Property ID As Decimal Implements IBaseDTO.ID
+        Public Property ID As Decimal
 
         ''' <summary>
         ''' Always returns the class name. Values assigned by callers or deserializers are

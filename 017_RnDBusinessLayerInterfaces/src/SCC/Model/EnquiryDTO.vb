@@ -74,7 +74,7 @@ Namespace SCC.Model
 
         Public Property AllowModify As AllowModify
 
-        Public Property StatusDescription As String Implements IDTOWithLifecycle.StatusDescription
+        Public Property StatusDescription As String
 
         ''' <summary>
         ''' Always SCC_Enquiry; the setter discards any assigned value, so the property is writable
