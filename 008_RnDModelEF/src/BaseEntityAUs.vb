@@ -27,6 +27,14 @@ Public Class RndvBomItemAu
     Implements IHasAuditableEntity
 
     Private _SP As Decimal
+    Public Property SP As Decimal
+        Get
+            Return _SP
+        End Get
+        Set(value As Decimal)
+            _SP = value
+        End Set
+    End Property
     Private _VALUE_MAIN As String
     Private _VALUE_COMPUTED As String
 

@@ -273,6 +273,14 @@ Public Class RndvIeAu
     ''' ROOT_PARENT_ID is stored in the field _IE. Renaming one does not rename the other.
     ''' </summary>
     Private _IE As Decimal
+    Public Property IE As Decimal
+        Get
+            Return _IE
+        End Get
+        Set(value As Decimal)
+            _IE = value
+        End Set
+    End Property
     ''' <summary>
     ''' The composite key is ROOT_PARENT_ID then VERSION, in that order.
     ''' </summary>

@@ -32,6 +32,14 @@ Public Class RndvPrMtAu
     Implements IHasAuditableEntity
 
     Private _PR As Decimal
+    Public Property PR As Decimal
+        Get
+            Return _PR
+        End Get
+        Set(value As Decimal)
+            _PR = value
+        End Set
+    End Property
     Private _VALUE_COMPUTED As String
     Private _VALUE_MAIN As String
 

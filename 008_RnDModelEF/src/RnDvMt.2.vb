@@ -144,6 +144,14 @@ Public Class RndvMtAu
     ''' This backing field holds ROOT_PARENT_ID, the first key part ahead of VERSION.
     ''' </summary>
     Private _MT As Decimal
+    Public Property MT As Decimal
+        Get
+            Return _MT
+        End Get
+        Set(value As Decimal)
+            _MT = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Gets or sets the RndvMtAu ROOT_PARENT_ID (PK).

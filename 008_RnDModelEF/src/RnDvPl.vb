@@ -154,6 +154,14 @@ Partial Public Class RndvPl
   Public Property PL As Decimal
 
   Private _PL_VALUE As String
+  Public Property PL_VALUE As String
+      Get
+          Return _PL_VALUE
+      End Get
+      Set(value As String)
+          _PL_VALUE = value
+      End Set
+  End Property
 
   <Filterable>
   Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC

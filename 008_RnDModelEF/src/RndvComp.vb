@@ -89,6 +89,15 @@ Public Class RndvComp
 		End If
 	End Sub
 
+	' The CP column; ID is the same value under the name the interfaces use.
+	Public Property CP As Decimal
+	    Get
+	        Return ID
+	    End Get
+	    Set(value As Decimal)
+	        ID = value
+	    End Set
+	End Property
 	<EntityKey(1)>
 	Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
 

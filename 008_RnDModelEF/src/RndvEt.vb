@@ -179,6 +179,15 @@ Public Class RndvEt
     ''' <summary>
     ''' Gets or sets the Entity TYPE ID
     ''' </summary>
+    ' The ET column; ID is the same value under the name the interfaces use.
+    Public Property ET As Decimal
+        Get
+            Return ID
+        End Get
+        Set(value As Decimal)
+            ID = value
+        End Set
+    End Property
     <EntityKey(1)>
     Public Property ID As Decimal Implements IConfEntityWithNumericId.ID
 

@@ -15,6 +15,14 @@ Public Class RndvEtAu
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
     Private _ET As Decimal
+    Public Property ET As Decimal
+        Get
+            Return _ET
+        End Get
+        Set(value As Decimal)
+            _ET = value
+        End Set
+    End Property
     Private _VERSION As Decimal
     Private _VALUE_COMPUTED As String
     Private _VALUE_MAIN As String
@@ -168,6 +176,14 @@ Public Class RndvSchtAu
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
     Private _SCHT As Decimal
+    Public Property SCHT As Decimal
+        Get
+            Return _SCHT
+        End Get
+        Set(value As Decimal)
+            _SCHT = value
+        End Set
+    End Property
     Private _VERSION As Decimal
     Private _VALUE_COMPUTED As String
     Private _VALUE_MAIN As String

@@ -20,7 +20,23 @@ Public Class RndvFr
 
     Private _AddLanguageInstanceDelegate As AddLanguageInstance
     Private _FR As Decimal
+    Public Property FR As Decimal
+        Get
+            Return _FR
+        End Get
+        Set(value As Decimal)
+            _FR = value
+        End Set
+    End Property
     Private _FR_VERSION As Decimal
+    Public Property FR_VERSION As Decimal
+        Get
+            Return _FR_VERSION
+        End Get
+        Set(value As Decimal)
+            _FR_VERSION = value
+        End Set
+    End Property
     Private _DESCRIPTION_COMPUTED As String
     Private _DESCRIPTION_MAIN As String
     Private _ALLOW_MODIFY_STR As String

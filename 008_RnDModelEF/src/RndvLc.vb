@@ -118,6 +118,15 @@ Public Class RndvLc
 	''' <summary>
 	''' Single-column key; ID is the first and only key part.
 	''' </summary>
+    ' The LC column; ID is the same value under the name the interfaces use.
+    Public Property LC As Decimal
+        Get
+            Return ID
+        End Get
+        Set(value As Decimal)
+            ID = value
+        End Set
+    End Property
 	<EntityKey(1)>
     Public Property ID As Decimal Implements RndCommon.Interfaces.IConfEntityWithNumericId.ID
 

@@ -141,6 +141,14 @@ Public Class RndvLy
 #Region "Entity Key"
 
     Private _LY As Decimal
+    Public Property LY As Decimal
+        Get
+            Return _LY
+        End Get
+        Set(value As Decimal)
+            _LY = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' This is key position 3 and the only key part declared on this class. The value is kept

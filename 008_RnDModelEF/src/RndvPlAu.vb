@@ -24,6 +24,14 @@ Public Class RndvPlAu
    Implements IHasAuditableEntity
 
    Private _PL As Decimal
+   Public Property PL As Decimal
+       Get
+           Return _PL
+       End Get
+       Set(value As Decimal)
+           _PL = value
+       End Set
+   End Property
    Private _VALUE_COMPUTED As String
    Private _VALUE_MAIN As String
 
@@ -231,6 +239,14 @@ Public Class RndvPlIcAu
    Implements IHasAuditableEntity
 
    Private _PL As Decimal
+   Public Property PL As Decimal
+       Get
+           Return _PL
+       End Get
+       Set(value As Decimal)
+           _PL = value
+       End Set
+   End Property
    Private _VALUE_COMPUTED As String
    Private _VALUE_MAIN As String
 

@@ -208,6 +208,14 @@ Public Class RndvPr
 
 #Region "IEntityWithProductVersioning"
     Private _PR As Decimal
+    Public Property PR As Decimal
+        Get
+            Return _PR
+        End Get
+        Set(value As Decimal)
+            _PR = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' ID is stored in _PR and is the first key part for EntityKey.

@@ -374,6 +374,14 @@ Public Class RndvRq
 	Public Property HASH_SC As String
 
 	Private _RQ_VALUE As String
+	Public Property RQ_VALUE As String
+	    Get
+	        Return _RQ_VALUE
+	    End Get
+	    Set(value As String)
+	        _RQ_VALUE = value
+	    End Set
+	End Property
 
 	<Filterable>
 	Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC

@@ -56,10 +56,10 @@ Public Class RndvRqIc
         get
             ' Routed through SHORT_DESC, so interface reads and writes follow the
             ' language-delegate rules rather than touching the main column directly.
-            Return SHORT_DESC
+            Return IC_SHORT_DESC
         End Get
         Set
-            SHORT_DESC = Value
+            IC_SHORT_DESC = Value
         End Set
     End Property
 
@@ -203,7 +203,7 @@ Public Class RndvRqIc
     ''' Gets the value of computed fallback language if the translation is not present in the database for the current language. If thats false, it gets the language representation located in the Entity itself.
     ''' </summary>
     <Attributes.IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
+    Public Property IC_SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             ' With a language delegate attached, reads come from the computed copy, which holds
             ' the translation or fallback. Without one, they come from the main copy stored on the

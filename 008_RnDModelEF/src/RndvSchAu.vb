@@ -116,6 +116,14 @@ Public Class RndvSchAu
 	''' ROOT_PARENT_ID reads and writes _SCH and is the entity key of this class.
 	''' </summary>
 	Private _SCH As Decimal
+	Public Property SCH As Decimal
+	    Get
+	        Return _SCH
+	    End Get
+	    Set(value As Decimal)
+	        _SCH = value
+	    End Set
+	End Property
 	<RnD.Model.EF.Attributes.EntityKey(1)>
 	Public Property ROOT_PARENT_ID As Decimal Implements Common.Interfaces.IAttributeEntity.ROOT_PARENT_ID
 		Get

@@ -63,10 +63,10 @@ Public Class RndvSpIc
 
     Private Property IInfoCardEntity_IC_SHORT_DESC As String Implements IInfoCardEntity.IC_SHORT_DESC
         Get
-            Return Me.SHORT_DESC
+            Return Me.IC_SHORT_DESC
         End Get
         Set(value As String)
-            Me.SHORT_DESC = value
+            Me.IC_SHORT_DESC = value
         End Set
     End Property
     Private Property IInfoCardEntity_LOG_HS As NullableBool Implements IInfoCardEntity.LOG_HS
@@ -201,7 +201,7 @@ Public Class RndvSpIc
 
     End Property
     <IgnoreTrack>
-    Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
+    Public Property IC_SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
 
             ' The getter follows the same switch as the setter: the computed copy while a delegate

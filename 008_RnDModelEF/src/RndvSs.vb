@@ -226,6 +226,14 @@ Public Class RndvSs
     ''' SHORT_DESC reads and writes this field. There is no separate SS_DESC property.
     ''' </summary>
     Private _SS_DESC As String
+    Public Property SS_DESC As String
+        Get
+            Return _SS_DESC
+        End Get
+        Set(value As String)
+            _SS_DESC = value
+        End Set
+    End Property
     Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
             Return _SS_DESC

@@ -20,6 +20,14 @@ Public Class RndvWf
     Implements IEventRules, IEntityWithAccessRights, IHasLanguageEntity, IHasDescriptions, IHasParentLanguageEntity, IEntityWithLifecycle, IAuditable, IHasAuditableEntity, IEntityWithExecDates, IDeactivatableEntity, IHasSequence, IStatusChangingEntity, IEntityWithLastComment
 
     Private _WF_VALUE As String
+    Public Property WF_VALUE As String
+        Get
+            Return _WF_VALUE
+        End Get
+        Set(value As String)
+            _WF_VALUE = value
+        End Set
+    End Property
     Private _WF_TP_SHORT_DESC_COMPUTED As String
     Private _WF_TP_SHORT_DESC_MAIN As String
     Private _DESCRIPTION_COMPUTED As String

@@ -183,6 +183,14 @@ Public Class RndvWs
 #Region "Properties"
 
         Private _WS As Decimal
+        Public Property WS As Decimal
+            Get
+                Return _WS
+            End Get
+            Set(value As Decimal)
+                _WS = value
+            End Set
+        End Property
 
         ''' <summary>
         ''' The key value is held in _WS.
@@ -326,6 +334,14 @@ Public Class RndvWs
         Public Property SS As Nullable(Of Decimal) Implements IEntityWithLifecycle.SS
 
         Private _WS_VALUE As String
+        Public Property WS_VALUE As String
+            Get
+                Return _WS_VALUE
+            End Get
+            Set(value As String)
+                _WS_VALUE = value
+            End Set
+        End Property
 
         ''' <summary>
         ''' SHORT_DESC is backed by _WS_VALUE. It is not localized, unlike WT_SHORT_DESC.

@@ -334,6 +334,14 @@ Public Class RndvIpIeAu
     End Sub
 
     Private _IP As Decimal
+    Public Property IP As Decimal
+        Get
+            Return _IP
+        End Get
+        Set(value As Decimal)
+            _IP = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Key part 1 is stored in _IP, so ROOT_PARENT_ID and that field always hold the same
