@@ -7,12 +7,8 @@ Imports RnD.Model.EF
 Imports RnD.Common
 
 Namespace Approver
-Public Class SpecificationApprover
+Partial Public Class SpecificationApprover
     Inherits EntityApprover(Of RndvSp, RndvSpApproval)
-
-    Public Sub New(aSession As ISession(Of RnDConnection), aEntity As RndvSp)
-        MyBase.New(aSession, aEntity)
-    End Sub
 
     ''' <summary>
     ''' compose list of approvers, including adhocs

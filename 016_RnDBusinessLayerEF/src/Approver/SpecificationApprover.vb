@@ -6,7 +6,7 @@ Namespace Approver
 ''' <summary>
 ''' Approval setup for one specification version (SP, SP_VERSION) when its status changes.
 ''' </summary>
-Public Class SpecificationApprover
+Partial Public Class SpecificationApprover
     Inherits EntityApprover(Of RndvSp, RndvSpApproval)
     Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SpecificationApprover))
 

@@ -189,10 +189,6 @@ Namespace Common
 
         End Class
 
-        Private Class ParameterProfileAssignmentFrequencyHandler
-            Inherits AssignmentFrquencyHandlerBase(Of RndvPp)
-        End Class
-
 #End Region
 
 
