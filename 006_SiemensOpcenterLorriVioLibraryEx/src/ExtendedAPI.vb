@@ -293,18 +293,18 @@ End Function
 
 Public Function GetMtAttributes(aMethod As Decimal, aMethodTypeVersion As Decimal, aAuShortDesc As String) As List(Of String) Implements IExtendedAPI.GetMtAttributes
   Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
-  Dim lValues = DatabaseContext.RndvMtAu.Local.Where(Function(qry) qry.MT = aMethod AndAlso qry.VERSION = aMethodTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  Dim lValues = DatabaseContext.RndvMtAu.Local.Where(Function(qry) qry.ROOT_PARENT_ID = aMethod AndAlso qry.VERSION = aMethodTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
   If Not lValues.Any Then
-    lValues = DatabaseContext.RndvMtAu.Where(Function(lMtAu) lMtAu.MT = aMethod AndAlso lMtAu.VERSION = aMethodTypeVersion AndAlso lMtAu.AU = lAttribute.ID.Value).OrderBy(Function(lMtAu) lMtAu.AUSEQ).Select(Function(lMtAu) lMtAu.VALUE).ToList()
+    lValues = DatabaseContext.RndvMtAu.Where(Function(lMtAu) lMtAu.ROOT_PARENT_ID = aMethod AndAlso lMtAu.VERSION = aMethodTypeVersion AndAlso lMtAu.AU = lAttribute.ID.Value).OrderBy(Function(lMtAu) lMtAu.AUSEQ).Select(Function(lMtAu) lMtAu.VALUE).ToList()
   End If
   Return lValues
 End Function
 
 Public Function GetSampleTypeAttribute(aSampleType As Decimal, aSampleTypeVersion As Decimal, aAuShortDesc As String) As String Implements IExtendedAPI.GetSampleTypeAttribute
   Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
-  Dim lValues = DatabaseContext.RndvStAu.Local.Where(Function(qry) qry.ST = aSampleType AndAlso qry.VERSION = aSampleTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  Dim lValues = DatabaseContext.RndvStAu.Local.Where(Function(qry) qry.ROOT_PARENT_ID = aSampleType AndAlso qry.VERSION = aSampleTypeVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
   If Not lValues.Any Then
-    lValues = DatabaseContext.RndvStAu.Where(Function(lStAu) lStAu.ST = aSampleType AndAlso lStAu.VERSION = aSampleTypeVersion AndAlso lStAu.AU = lAttribute.ID.Value).OrderBy(Function(lStAu) lStAu.AUSEQ).Select(Function(lStAu) lStAu.VALUE).ToList()
+    lValues = DatabaseContext.RndvStAu.Where(Function(lStAu) lStAu.ROOT_PARENT_ID = aSampleType AndAlso lStAu.VERSION = aSampleTypeVersion AndAlso lStAu.AU = lAttribute.ID.Value).OrderBy(Function(lStAu) lStAu.AUSEQ).Select(Function(lStAu) lStAu.VALUE).ToList()
   End If
   Return lValues.FirstOrDefault()
 End Function
@@ -315,9 +315,9 @@ End Function
 
 Public Function GetParameterProfileAttributes(aPp As Decimal, aVersion As Decimal, aAuShortDesc As String) As List(Of String) Implements IExtendedAPI.GetParameterProfileAttributes
   Dim lAttribute As IAttribute = Me.GetAttribute(aAuShortDesc)
-  Dim lValues = DatabaseContext.RndvPpAu.Local.Where(Function(qry) qry.PP = aPp AndAlso qry.VERSION = aVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
+  Dim lValues = DatabaseContext.RndvPpAu.Local.Where(Function(qry) qry.ROOT_PARENT_ID = aPp AndAlso qry.VERSION = aVersion AndAlso qry.AU = lAttribute.ID.Value).OrderBy(Function(qry) qry.AUSEQ).Select(Function(qry) qry.VALUE).ToList()
   If Not lValues.Any Then
-    lValues = DatabaseContext.RndvPpAu.Where(Function(lPpAu) lPpAu.PP = aPp AndAlso lPpAu.VERSION = aVersion AndAlso lPpAu.AU = lAttribute.ID.Value).OrderBy(Function(lPpAu) lPpAu.AUSEQ).Select(Function(lPpAu) lPpAu.VALUE).ToList()
+    lValues = DatabaseContext.RndvPpAu.Where(Function(lPpAu) lPpAu.ROOT_PARENT_ID = aPp AndAlso lPpAu.VERSION = aVersion AndAlso lPpAu.AU = lAttribute.ID.Value).OrderBy(Function(lPpAu) lPpAu.AUSEQ).Select(Function(lPpAu) lPpAu.VALUE).ToList()
   End If
   Return lValues
 End Function

@@ -13,6 +13,7 @@ Public Module Extensions
 	''' <param name="aFieldName">The name of the field to get</param>
 	''' <returns>The value of the field or nothig</returns>
 	''' <remarks>Accesses the whole family tree from parent to grandparent until the value is found.</remarks>
+	<System.Runtime.CompilerServices.Extension>
 	Public Function GetAncestorPrivateFieldValue(Of T)(aTarget As Object, aFieldName As String) As T
 		Dim lReturnValue As T = Nothing
 		Dim lType As Type = aTarget.GetType()

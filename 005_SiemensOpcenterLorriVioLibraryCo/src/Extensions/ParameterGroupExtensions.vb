@@ -55,5 +55,17 @@ Namespace Extensions
 			End If
 		End Sub
 
+		''' <summary>
+		''' The parameter's counterpart of the group's: its access rights are recomputed from those of
+		''' its parameter definition, in the version the parameter uses.
+		''' </summary>
+		<System.Runtime.CompilerServices.Extension>
+		Public Sub ForceProperAccessRights(aPa As IParameter, aApi As IAPI, aDatabaseContext As RnDConnection, aContext As ICustomContext)
+			aApi.EvaluateLifecycle(aPa, aContext.Event)
+			Dim lUps As List(Of IUserProfile) = aApi.UserProfile.GetUserProfiles()
+			Dim lNewAccessRights As List(Of IAccessRight) = aDatabaseContext.RndvPrAc.Where(Function(lPrAc) lPrAc.PR = aPa.Parameter AndAlso lPrAc.VERSION = aPa.Version).Select(Function(lPrAc) lPrAc).ToList().Select(Function(lPrAc) New With {Key .lPrAc = lPrAc, Key .lUp = lUps.SingleOrDefault(Function(aUp) aUp.UserProfileId = lPrAc.UP)}).Where(Function(o) Not (o.lUp Is Nothing)).Select(Function(o) aApi.GetAccesRightInstance(o.lUp, o.lPrAc.AR)).ToList()
+			aApi.UpdateAccessRight(aPa, lNewAccessRights)
+		End Sub
+
 	End Module
 End Namespace

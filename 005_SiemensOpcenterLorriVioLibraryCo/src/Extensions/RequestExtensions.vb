@@ -7,6 +7,7 @@ Public Module RequestExtensions
     ''' <summary>
     ''' aRequest.ID must have a value; reading .Value on an empty ID throws.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function GetParentRequestId(aRequest As IRequest, aRnDConnection As RnDConnection) As Nullable(Of Decimal)
         ' Returns Nothing when no link row names this request as child. With several such rows,
         ' First has no ordering, so which parent is returned is not fixed here.
