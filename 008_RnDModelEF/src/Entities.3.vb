@@ -26,6 +26,7 @@ Public Class RndvFrIp
     #Region "primary properties"
         <EntityKey(1)>
         Public Property [FR] As Decimal
+        Public Property FR_VERSION As Decimal
         Public Property [FR_VALUE] As String
         ''' <summary>
         ''' Key order numbers skip 2 and 6. FR_VALUE and IP_VERSION carry no EntityKey attribute.

@@ -59,6 +59,15 @@ Public Class RndvMtCell
         End Set
     End Property
 
+    ' The VALUE_S column under its own name; VALUE reads and writes it.
+    Public Property VALUE_S As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <IgnoreTrack>
     Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get

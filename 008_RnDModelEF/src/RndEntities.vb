@@ -65,6 +65,15 @@ Public Class RndvSpIcAc
         End Set
     End Property
 
+    ' The AR column as the access right; AccessRight reads and writes it.
+    Public Property AR As AccessRight
+        Get
+            Return AccessRight
+        End Get
+        Set(value As AccessRight)
+            AccessRight = value
+        End Set
+    End Property
     ''' <summary>
     ''' The access rights.
 	''' </summary>
@@ -354,6 +363,15 @@ Public Class RndvSpIiAc
         End Set
     End Property
 
+    ' The AR column as the access right; AccessRight reads and writes it.
+    Public Property AR As AccessRight
+        Get
+            Return AccessRight
+        End Get
+        Set(value As AccessRight)
+            AccessRight = value
+        End Set
+    End Property
     ''' <summary>
     ''' The access rights.
 	''' </summary>

@@ -195,6 +195,15 @@ Imports RnD.Model.EF.Enums
            End Set
        End Property
 
+       ' The DEFAULT_VALUE column under its own name; VALUE reads and writes it.
+       Public Property DEFAULT_VALUE As String
+           Get
+               Return VALUE
+           End Get
+           Set(value As String)
+               VALUE = value
+           End Set
+       End Property
        ''' <summary>
        ''' The public name VALUE maps to the metadata entry and columns named DEFAULT_VALUE. Keep
        ''' both names in sync when renaming.

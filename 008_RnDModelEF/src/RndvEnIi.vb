@@ -80,6 +80,15 @@ Public Class RndvEnIi
     ''' </summary>
     Private Property IIVALUE_COMPUTED_TEMP() As String = IIVALUE_COMPUTED
 
+    ' The IIVALUE column under its own name; VALUE reads and writes it.
+    Public Property IIVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <IgnoreTrack>
     Public Property VALUE() As String Implements IInfoFieldEntity.IIVALUE, IHasLocalizableValue.VALUE
         Get

@@ -146,6 +146,15 @@ Public Class RndvIe
         End Set
     End Property
 
+    ' The IEVALUE column under its own name; VALUE reads and writes it.
+    Public Property IEVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <IgnoreTrack>
     Public Property VALUE As String Implements IHasLocalizableValue.VALUE
         Get

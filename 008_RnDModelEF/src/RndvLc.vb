@@ -38,6 +38,15 @@ Public Class RndvLc
     Implements RndCommon.Interfaces.IEntityWithLastComment
 
 
+    ' The NAME column under its own name; SHORT_DESC reads and writes it.
+    Public Property NAME As String
+        Get
+            Return SHORT_DESC
+        End Get
+        Set(value As String)
+            SHORT_DESC = value
+        End Set
+    End Property
 	<IgnoreTrack>
     Public Property SHORT_DESC As String Implements RndCommon.Interfaces.IHasDescriptions.SHORT_DESC
 		Get
@@ -130,6 +139,15 @@ Public Class RndvLc
 	<EntityKey(1)>
     Public Property ID As Decimal Implements RndCommon.Interfaces.IConfEntityWithNumericId.ID
 
+    ' The LC_LC_VERSION column; VERSION is the same value under the versioning interface name.
+    Public Property LC_LC_VERSION As Decimal
+        Get
+            Return VERSION
+        End Get
+        Set(value As Decimal)
+            VERSION = value
+        End Set
+    End Property
     Public Property VERSION As Decimal Implements RndCommon.Interfaces.IConfigurationalEntityWithVersioning.VERSION
     Public Property EFFECTIVE_FROM As DateTimeOffset? Implements RndCommon.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_FROM
     Public Property EFFECTIVE_TILL As DateTimeOffset? Implements RndCommon.Interfaces.IEntityWithEffectiveDates.EFFECTIVE_TILL

@@ -437,6 +437,15 @@ Public Class RndvLoAu
 #End Region
 
 
+    ' The LO key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+    Public Property LO As Decimal
+        Get
+            Return ROOT_PARENT_ID
+        End Get
+        Set(value As Decimal)
+            ROOT_PARENT_ID = value
+        End Set
+    End Property
     ''' <summary>
     ''' ROOT_PARENT_ID is the entity key for an attribute value row.
     ''' </summary>

@@ -56,6 +56,15 @@ Public Class RndvPpAc
         End Set
     End Property
 
+    ' The AR column as the access right; AccessRight reads and writes it.
+    Public Property AR As AccessRight
+        Get
+            Return AccessRight
+        End Get
+        Set(value As AccessRight)
+            AccessRight = value
+        End Set
+    End Property
     Public Property AccessRight As AccessRight Implements RnD.Common.Interfaces.IAccessRightEntity.AccessRight
         Get
             ' AccessRight is derived from AR_STR on every read. The setter stores the enum

@@ -131,6 +131,15 @@ Public Class RndvPr
         End Set
     End Property
 
+    ' The DEF_VAL column under its own name; VALUE reads and writes it.
+    Public Property DEF_VAL As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     ''' <summary>
     ''' VALUE is excluded from tracking, while DEF_VAL_MAIN and DEF_VAL_COMPUTED hold the stored
     ''' text.
@@ -230,6 +239,15 @@ Public Class RndvPr
         End Set
     End Property
 
+    ' The PR_VERSION column; VERSION is the same value under the versioning interface name.
+    Public Property PR_VERSION As Decimal
+        Get
+            Return VERSION
+        End Get
+        Set(value As Decimal)
+            VERSION = value
+        End Set
+    End Property
     ''' <summary>
     ''' VERSION is declared alongside ID, which together form a version-specific row for the
     ''' versioning interfaces.

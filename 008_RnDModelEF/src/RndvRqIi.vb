@@ -129,6 +129,15 @@ Public Class RndvRqIi
     <Map("RndvRqIiLang", AutoRefresh:=False), ColumnName("exec_pkg.get_pkg_label_value(IIVALUE_COMPUTED_TEMP,IIVALUE_MAIN,:lngId)", True)>
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
+    ' The IIVALUE column under its own name; VALUE reads and writes it.
+    Public Property IIVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     ''' <summary>
     ''' The "IEVALUE" name here must match the IIVALUE to IEVALUE pairing in
     ''' LocalizablePropertyNameMapping.

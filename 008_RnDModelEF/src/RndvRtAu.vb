@@ -137,6 +137,15 @@ Partial Public Class RndvRtAu
 		If aLangEntity IsNot Nothing Then Me.RndvRtAuLang.Add(CType(aLangEntity, RndvRtAuLang))
     End Sub
 
+' The RT key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+Public Property RT As Decimal
+    Get
+        Return ROOT_PARENT_ID
+    End Get
+    Set(value As Decimal)
+        ROOT_PARENT_ID = value
+    End Set
+End Property
 	''' <summary>
 	''' The composite key is ordered ROOT_PARENT_ID first, then VERSION.
 	''' </summary>

@@ -49,6 +49,15 @@ Public Class RndvScAc
         End Set
     End Property
 
+    ' The AR column as the access right; AccessRight reads and writes it.
+    Public Property AR As AccessRight
+        Get
+            Return AccessRight
+        End Get
+        Set(value As AccessRight)
+            AccessRight = value
+        End Set
+    End Property
     ''' <summary>
     ''' This is a typed view over AR_STR. The setter stores the enum description and the getter
     ''' converts it back on each read, so descriptions and stored values must stay matched.

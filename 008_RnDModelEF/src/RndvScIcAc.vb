@@ -37,6 +37,15 @@ Public Class RndvScIcAc
     End Set
   End Property
 
+  ' The AR column as the access right; AccessRight reads and writes it.
+  Public Property AR As AccessRight
+      Get
+          Return AccessRight
+      End Get
+      Set(value As AccessRight)
+          AccessRight = value
+      End Set
+  End Property
   Public Property AccessRight As AccessRight _
     Implements IAccessRightEntity.AccessRight  ''' <value>List value: AccessRight code ( RIC, RICUD, RICUDSV )</value>
     Get

@@ -36,6 +36,15 @@ Public Class RndvScIiAc
          _AR_STR = value
       End Set
    End Property
+   ' The AR column as the access right; AccessRight reads and writes it.
+   Public Property AR As AccessRight
+       Get
+           Return AccessRight
+       End Get
+       Set(value As AccessRight)
+           AccessRight = value
+       End Set
+   End Property
    Public Property AccessRight As RnD.Common.Enums.AccessRight _
              Implements IAccessRightEntity.AccessRight
       Get

@@ -68,6 +68,15 @@ Public Class RndvScMe
             Return LanguageMetadataCache.LocalizablePropertyMappings.GetOrAdd(Me.GetType.Name, New Dictionary(Of PropertyInfo, PropertyInfo) From {{GetType(RndvScMeLang).GetProperty("ME_SHORT_DESC"), GetType(RndvMtLang).GetProperty("SHORT_DESC")}, {GetType(RndvScMeLang).GetProperty("DESCRIPTION"), GetType(RndvMtLang).GetProperty("DESCRIPTION")}})
         End Get
     End Property
+    ' The ME_SHORT_DESC column under its own name; SHORT_DESC reads and writes it.
+    Public Property ME_SHORT_DESC As String
+        Get
+            Return SHORT_DESC
+        End Get
+        Set(value As String)
+            SHORT_DESC = value
+        End Set
+    End Property
     ''' <summary>
     ''' Wrapper property for multilingual SHORT_DESC
     ''' </summary>
@@ -142,6 +151,15 @@ Public Class RndvScMe
     '------------------------------------ VALUE_S data ----------------------------------
     Private Property VALUE_S_COMPUTED_TEMP As String = VALUE_S_COMPUTED
 
+    ' The VALUE_S column under its own name; VALUE reads and writes it.
+    Public Property VALUE_S As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <Filterable, IgnoreTrack>
     Public Property VALUE As String Implements IHasLocalizableValue.Value
         Get

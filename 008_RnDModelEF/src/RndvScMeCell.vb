@@ -70,6 +70,15 @@ Public Class RndvScMeCell
         End Set
     End Property
     Private Property VALUE_S_COMPUTED_TEMP As String
+    ' The VALUE_S column under its own name; VALUE reads and writes it.
+    Public Property VALUE_S As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <Attributes.IgnoreTrack>
     Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
         Get

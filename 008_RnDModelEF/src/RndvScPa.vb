@@ -120,6 +120,15 @@ Partial Public Class RndvScPa
     End Sub
 
 #Region "To define SHORT_DESC"
+    ' The PA_SHORT_DESC column under its own name; SHORT_DESC reads and writes it.
+    Public Property PA_SHORT_DESC As String
+        Get
+            Return SHORT_DESC
+        End Get
+        Set(value As String)
+            SHORT_DESC = value
+        End Set
+    End Property
     <Attributes.IgnoreTrack>
     Public Property SHORT_DESC As String Implements Common.Interfaces.IHasDescriptions.SHORT_DESC
         Get
@@ -185,6 +194,15 @@ Partial Public Class RndvScPa
     ' Therefore we offer as temp solution a additional property which must then be copied into EDMX and to BUR (and language class) 
 
     Private Property VALUE_S_COMPUTED_TEMP As String = VALUE_S_COMPUTED
+    ' The VALUE_S column under its own name; VALUE reads and writes it.
+    Public Property VALUE_S As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <Attributes.IgnoreTrack>
     Public Property VALUE As String Implements Common.Interfaces.IHasLocalizableValue.VALUE
         Get

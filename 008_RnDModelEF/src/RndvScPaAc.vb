@@ -44,6 +44,15 @@ Public Class RndvScPaAc
     End Property
     Private _AR_STR As String
 
+    ' The AR column as the access right; AccessRight reads and writes it.
+    Public Property AR As AccessRight
+        Get
+            Return AccessRight
+        End Get
+        Set(value As AccessRight)
+            AccessRight = value
+        End Set
+    End Property
     Public Overloads Property AccessRight As Common.Enums.AccessRight _
         Implements Common.Interfaces.IAccessRightEntity.AccessRight
         Set(ByVal value As Common.Enums.AccessRight)

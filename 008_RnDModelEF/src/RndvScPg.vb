@@ -85,6 +85,15 @@ Partial Public Class RndvScPg
         End Get
     End Property
 
+    ' The PG_SHORT_DESC column under its own name; SHORT_DESC reads and writes it.
+    Public Property PG_SHORT_DESC As String
+        Get
+            Return SHORT_DESC
+        End Get
+        Set(value As String)
+            SHORT_DESC = value
+        End Set
+    End Property
     <IgnoreTrack>
     Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get
@@ -147,6 +156,15 @@ Partial Public Class RndvScPg
         End Set
     End Property
 
+    ' The VALUE_S column under its own name; VALUE reads and writes it.
+    Public Property VALUE_S As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     ''' <summary>
     '''     Language dependent, editable from the view model
     ''' </summary>

@@ -332,6 +332,15 @@ Public Class RndvScPgAc
       End Set
   End Property
 
+  ' The AR column as the access right; AccessRight reads and writes it.
+  Public Property AR As AccessRight
+      Get
+          Return AccessRight
+      End Get
+      Set(value As AccessRight)
+          AccessRight = value
+      End Set
+  End Property
   ''' <summary>
   ''' The value is kept as description text in AR_STR and read back by
   ''' EdmFunctions.ConvertAccessRight. A round trip only holds while GetDescription and that

@@ -151,6 +151,7 @@ Public Class RndvSp
     Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
 
 
+    Public Property SP_VALUE As String
     <EntityKey(3)>
     <Filterable>
     Public Property SP_VERSION As Decimal

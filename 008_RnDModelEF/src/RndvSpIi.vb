@@ -134,6 +134,15 @@ Public Class RndvSpIi
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
+    ' The IIVALUE column under its own name; VALUE reads and writes it.
+    Public Property IIVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     ''' <summary>
     ''' The explanatory information
     ''' This field is translated.

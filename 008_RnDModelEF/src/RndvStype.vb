@@ -34,6 +34,15 @@ Partial Public Class RndvStype
  Me.RndvStypeLang = New HashSet(Of RndvStypeLang)()
     End Sub
 
+    ' The STYPE_VALUE column under its own name; SHORT_DESC reads and writes it.
+    Public Property STYPE_VALUE As String
+        Get
+            Return SHORT_DESC
+        End Get
+        Set(value As String)
+            SHORT_DESC = value
+        End Set
+    End Property
     <IgnoreTrack>
     Public Property SHORT_DESC As String Implements IHasDescriptions.SHORT_DESC
         Get

@@ -333,6 +333,15 @@ Public Class RndvWfIi
 
     Friend Property [OverridableParentView] As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
+    ' The IIVALUE column under its own name; VALUE reads and writes it.
+    Public Property IIVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
     <CanBeOverridenAttribute("IEVALUE")>
     <IgnoreTrack>
     Public Property VALUE As String Implements IHasLocalizableValue.VALUE

@@ -72,6 +72,15 @@ Public Class RndvWtAu
         End If
     End Sub
 
+    ' The WT key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+    Public Property WT As Decimal
+        Get
+            Return ROOT_PARENT_ID
+        End Get
+        Set(value As Decimal)
+            ROOT_PARENT_ID = value
+        End Set
+    End Property
     ''' <summary>
     ''' The composite key is ROOT_PARENT_ID first and VERSION second.
     ''' </summary>
