@@ -3,7 +3,6 @@ Imports RnD.EventManager.DomainModel.Interfaces
 Imports RnD.EventManager.LifecycleManagement
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports System.Collections.Generic
-Imports System.Linq
 Imports RnD.Common.Enums
 Imports RnD.EventManager.Configuration
 Imports RnD.EventManager.Utils

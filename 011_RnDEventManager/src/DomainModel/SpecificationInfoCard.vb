@@ -12,7 +12,6 @@ Imports RnD.Messages.Interfaces.Data
 Imports RnD.Model.EF
 Imports System.Data.Entity
 Imports System.Collections.Generic
-Imports System.Linq
 
 Namespace DomainModel
   ''' <summary>
