@@ -168,6 +168,26 @@ Namespace Common
     End Function
 
     ''' <summary>
+    ''' The transitions of aEntity's lifecycle (LC and LC_VERSION) that leave its current status,
+    ''' in TR_NO order.
+    ''' </summary>
+    Public Function GetLifecycleTransitions(aEntity As IEntityWithLifecycle, aContext As RnDConnection) As List(Of RndvLcTr)
+      Return GetLCTransitionsFrom(aEntity.SS.Value, aContext).
+        Where(Function(x) x.LC = aEntity.LC AndAlso x.VERSION = aEntity.LC_VERSION).
+        ToList()
+    End Function
+
+    ''' <summary>
+    ''' Loaded without tracking, since the cached rows outlive the context that read them.
+    ''' </summary>
+    Private Function LoadLCTransitionsFrom(aSsFrom As Decimal, aContext As RnDConnection) As List(Of RndvLcTr)
+      Return aContext.RndvLcTr.AsNoTracking().
+        Where(Function(x) x.SS_FROM = aSsFrom).
+        OrderBy(Function(x) x.TR_NO).
+        ToList()
+    End Function
+
+    ''' <summary>
     ''' Load transitions in the SS (Status) aSsFrom and its FARs (Formulas, Actions and Rules)
     ''' </summary>
     ''' <param name="aEntity">To identify all the FARs for this entity</param>
