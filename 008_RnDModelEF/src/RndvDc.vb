@@ -129,6 +129,8 @@ Imports RnD.Common.Enums
         <Attributes.EntityKey(2), Attributes.Filterable()>
         Public Property VERSION As Decimal
 
+        Public Property DC_VALUE As String
+
         Public Property EFFECTIVE_FROM As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_FROM
 
         Public Property EFFECTIVE_TILL As Nullable(Of DateTimeOffset) Implements IEntityWithEffectiveDates.EFFECTIVE_TILL

@@ -70,6 +70,15 @@ Public Class RndvPltAu
         End If
     End Sub
 
+    ' The PT key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+    Public Property PT As Decimal
+        Get
+            Return ROOT_PARENT_ID
+        End Get
+        Set(value As Decimal)
+            ROOT_PARENT_ID = value
+        End Set
+    End Property
     ''' <summary>
     ''' Entity key order is ROOT_PARENT_ID, then VERSION.
     ''' </summary>

@@ -136,6 +136,15 @@ Public Class RndvPpAu
     End If
 
   End Sub
+  ' The PP key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+  Public Property PP As Decimal
+      Get
+          Return ROOT_PARENT_ID
+      End Get
+      Set(value As Decimal)
+          ROOT_PARENT_ID = value
+      End Set
+  End Property
   ''' <summary>
   ''' Key order 1 then 2 (ROOT_PARENT_ID, VERSION). The value is stored in _PP.
   ''' </summary>

@@ -274,6 +274,15 @@ Public Class RndvSchEvIi
     Private Property IIVALUE_COMPUTED_TEMP As String = IIVALUE_COMPUTED
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
 
+    ' The IIVALUE column under its own name; VALUE reads and writes it.
+    Public Property IIVALUE As String
+        Get
+            Return VALUE
+        End Get
+        Set(value As String)
+            VALUE = value
+        End Set
+    End Property
 	''' <summary>
 	''' The override name matches the IIVALUE to IEVALUE pair in LocalizablePropertyNameMapping.
 	''' </summary>

@@ -140,6 +140,15 @@ Partial Public Class RndvStAu
 		If aLangEntity IsNot Nothing Then Me.RndvStAuLang.Add(CType(aLangEntity, RndvStAuLang))
     End Sub
 
+' The ST key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+Public Property ST As Decimal
+    Get
+        Return ROOT_PARENT_ID
+    End Get
+    Set(value As Decimal)
+        ROOT_PARENT_ID = value
+    End Set
+End Property
 	''' <summary>
 	''' The key order is ROOT_PARENT_ID, then VERSION.
 	''' </summary>
