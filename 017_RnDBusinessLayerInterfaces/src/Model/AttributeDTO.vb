@@ -116,7 +116,7 @@ Namespace Model
         ''' Fixed to Attribute for both workspace assignment and versioning; it has no setter and is
         ''' never read from input.
         ''' </summary>
-        ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
+        ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
             Get
                 Return Global.RnD.Common.Enums.ObjectType.Attribute
             End Get

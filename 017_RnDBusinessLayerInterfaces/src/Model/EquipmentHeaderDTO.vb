@@ -69,7 +69,7 @@ Public Class EquipmentHeaderDTO
     ''' <summary>
     ''' Always Equipment, for both workspace assignment and versioning.
     ''' </summary>
-    Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
+    Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
         Get
             Return Global.RnD.Common.Enums.ObjectType.Equipment
         End Get

@@ -45,7 +45,7 @@ Namespace Model
 		''' Position cannot be Nothing and defaults to 0. One value serves both IHasPosition and
 		''' IDTOWithPositionAndSequence, while Sequence may be Nothing.
 		''' </summary>
-		Public Property Position As Decimal Implements IDTOWithPositionAndSequence.Position, Interfaces.IDTOWithPositionAndSequence.Position
+		Public Property Position As Decimal Implements IDTOWithPositionAndSequence.Position
 		Public Property PositionX As Decimal Implements IHasPosition.PositionX
 		Public Property PositionY As Decimal Implements IHasPosition.PositionY
 

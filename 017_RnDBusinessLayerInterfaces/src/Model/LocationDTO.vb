@@ -44,7 +44,7 @@ Public Class LocationHeaderDTO
     ''' One property backs both interface members, so a status set through either interface is seen
     ''' by the other.
     ''' </summary>
-    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
     Public Property Active As NullableBool
     Public Property AllowModify As AllowModify
     Public Property StatusDescription As String

@@ -24,7 +24,7 @@ Public Class MethodDefinitionHeaderDTO
     <IgnoreCompareAttribute>
     <Required>
     <MaxRangeDecimal(12)>
-    Public Property ObjectId As Decimal? Implements ISupportsVersioning.ObjectId, ISupportsVersioning.ObjectId
+    Public Property ObjectId As Decimal? Implements ISupportsVersioning.ObjectId
         Get
             Return _ID
         End Get

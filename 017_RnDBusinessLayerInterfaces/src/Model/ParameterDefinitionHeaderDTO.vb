@@ -153,7 +153,7 @@ Namespace Model
         ''' <summary>
         ''' One stored value backs the status of both the lifecycle and status interfaces.
         ''' </summary>
-        Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Property Status As System.Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
 
         Public Property Active As NullableBool
         ''' <summary>

@@ -36,7 +36,7 @@ Namespace Model
         ''' This is always PlateType. It feeds both the versioning and the workspace interfaces, so
         ''' both see the same object type.
         ''' </summary>
-        Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
+        Public ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
             Get
                 Return RnD.Common.Enums.ObjectType.PlateType
             End Get

@@ -278,7 +278,7 @@ Namespace Model
         ''' One value serves both IDTOWithStatus.Status and IDTOWithLifecycle.Status. Status updates
         ''' made through either interface are seen by both.
         ''' </summary>
-        Public Property Status As Decimal? Implements Interfaces.IDTOWithLifecycle.Status, Interfaces.IDTOWithLifecycle.Status
+        Public Property Status As Decimal? Implements Interfaces.IDTOWithLifecycle.Status
         Public Property StatusDescription As String
 
         ''' <summary>

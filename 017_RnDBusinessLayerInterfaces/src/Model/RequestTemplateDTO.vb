@@ -232,7 +232,7 @@ Namespace Model
         ''' This is always RequestTemplate. One value serves both the versioning and the
         ''' workspace-assignment contracts, so those two cannot disagree.
         ''' </summary>
-        Public Overloads ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType, ISupportsVersioning.ObjectType
+        Public Overloads ReadOnly Property ObjectType As ObjectType Implements ISupportsVersioning.ObjectType
             Get
                 Return ObjectType.RequestTemplate
             End Get

@@ -228,7 +228,7 @@ Namespace Model
         Public Property StatusDescription As String
         Public Property Active As NullableBool
 
-        Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
         ''' <summary>
         ''' Derived from ID only. An ID of 1234 gives 1234, and a missing ID gives 0. The setter

@@ -156,7 +156,7 @@ Namespace Model
 			End Set
 		End Property
 
-		Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+		Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
 		<MaxRangeDecimal(12, 4)>
 		Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion

@@ -107,7 +107,7 @@ Public Class WorksheetTypeHeaderDTO
     ''' Shared by IDTOWithLifecycle and IAssignableToWorkspaceDTO, so the lifecycle status and the
     ''' workspace status are always the same value.
     ''' </summary>
-    Public Property Status As Nullable(Of Decimal) Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+    Public Property Status As Nullable(Of Decimal) Implements IDTOWithLifecycle.Status
 
     Public Property StatusDescription As String
 

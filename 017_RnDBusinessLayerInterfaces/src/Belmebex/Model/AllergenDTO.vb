@@ -48,7 +48,7 @@ Public Class AllergenDTO
     ''' One property backs both IDTOWithLifecycle.Status and IAssignableToWorkspaceDTO.Status, so a
     ''' write through either interface is seen by the other.
     ''' </summary>
-    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+    Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
     Public Property Active As NullableBool
     Public Property AllowModify As AllowModify
     Public Property StatusDescription As String

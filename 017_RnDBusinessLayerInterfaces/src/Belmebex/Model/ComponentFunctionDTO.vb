@@ -48,7 +48,7 @@ Namespace Belmebex.Model
         ''' One backing value serves both the IDTOWithLifecycle and IDTOWithLifecycles views of
         ''' Status, so setting either changes both.
         ''' </summary>
-        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Property Status As Decimal? Implements IDTOWithLifecycle.Status
         Property Active As NullableBool
 
         Property AllowModify As AllowModify

@@ -42,7 +42,7 @@ Namespace Belmebex.Model
         ''' Shared by the IDTOWithLifecycle and IDTOWithLifecycles Status members, so both always
         ''' report the same value.
         ''' </summary>
-        Property Status As Decimal? Implements IDTOWithLifecycle.Status, IDTOWithLifecycle.Status
+        Property Status As Decimal? Implements IDTOWithLifecycle.Status
         Property Active As NullableBool
 
         Property AllowModify As AllowModify
