@@ -697,6 +697,15 @@ Imports RnD.Model.EF.Enums
                _RndvAuSql = value
            End Set
        End Property
+       ' The SQL row under its navigation name; SqlNavigationProperty holds it.
+       Public Property RndvAuSql As RndvAuSql
+           Get
+               Return SqlNavigationProperty
+           End Get
+           Set(value As RndvAuSql)
+               SqlNavigationProperty = value
+           End Set
+       End Property
 
        Public Overridable Property RndvScMeAu As ICollection(Of RndvScMeAu)
 

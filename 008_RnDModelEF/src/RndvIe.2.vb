@@ -737,6 +737,15 @@ Public Class RndvIe
     ''' The related SQL row is reached through this property for IHasSqlEntity(Of RndvIeSql).
     ''' </summary>
     Public Overridable Property SqlNavigationProperty As RndvIeSql Implements IHasSqlEntity(Of RndvIeSql).SqlNavigationProperty
+    ' The SQL row under its navigation name; SqlNavigationProperty holds it.
+    Public Property RndvIeSql As RndvIeSql
+        Get
+            Return SqlNavigationProperty
+        End Get
+        Set(value As RndvIeSql)
+            SqlNavigationProperty = value
+        End Set
+    End Property
     Public Overridable Property RndvIeAu As ICollection(Of RndvIeAu) = New HashSet(Of RndvIeAu)
 
     Public Overridable Property RndvIeLang As ICollection(Of RndvIeLang) = New HashSet(Of RndvIeLang)
