@@ -113,7 +113,7 @@ Public Class Chart
     ''' Shared by IChart and IHasComputedAllowModify, like LastComment and LifeCycleDescription. A
     ''' change to the signature affects both contracts.
     ''' </summary>
-    Public ReadOnly Property ObjectType As Common.Enums.ObjectType Implements IChart.ObjectType, IHasComputedAllowModify.ObjectType
+    Public ReadOnly Property ObjectType As Common.Enums.ObjectType Implements IChart.ObjectType
 
         Get
             Return InternalDTO.ObjectType
@@ -309,7 +309,7 @@ Public Class Chart
         End Get
     End Property
 
-    Public ReadOnly Property LastComment As String Implements IChart.LastComment, IHasComputedAllowModify.LastComment
+    Public ReadOnly Property LastComment As String Implements IChart.LastComment
         Get
             Return InternalDTO.LastComment
         End Get
@@ -327,7 +327,7 @@ Public Class Chart
         End Get
     End Property
 
-    Public ReadOnly Property LifeCycleDescription As String Implements IChart.LifeCycleDescription, IHasComputedAllowModify.LifeCycleDescription
+    Public ReadOnly Property LifeCycleDescription As String Implements IChart.LifeCycleDescription
         Get
             Return InternalDTO.LifeCycleDescription
         End Get
@@ -343,7 +343,7 @@ Public Class Chart
     ''' One member serves both IHasComputedAllowModify and IChart. Changing its type or name has to
     ''' satisfy both interfaces.
     ''' </summary>
-    Public ReadOnly Property AllowModify As Common.Enums.AllowModify Implements IHasComputedAllowModify.AllowModify, IChart.AllowModify
+    Public ReadOnly Property AllowModify As Common.Enums.AllowModify Implements IChart.AllowModify
         Get
             ' DirectCast throws InvalidCastException, rather than returning Nothing, when the DTO
             ' is not a HasComputedAllowModify. It throws NullReferenceException when InternalDTO

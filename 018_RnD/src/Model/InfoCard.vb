@@ -15,7 +15,7 @@ Namespace Model
 ''' Wraps one info card of a sample, request, specification, worksheet, workflow or scheduler event.
 ''' The entity, attribute and field types fix which store the card and its fields come from.
 ''' </summary>
-Friend Class InfoCard(Of TInfoCardEntityType As {Class, IEntity, IInfoCardEntity, IHasLanguageEntity}, TInfoCardAttributeType As {Class, IEntity, IHasLanguageEntity}, TInfoFieldType As {Class, IEntity, IInfoFieldEntity, IHasLanguageEntity})
+Friend Class InfoCard(Of TInfoCardEntityType As {Class, Common.IEntity, IInfoCardEntity, IHasLanguageEntity}, TInfoCardAttributeType As {Class, Common.IEntity, IHasLanguageEntity}, TInfoFieldType As {Class, Common.IEntity, IInfoFieldEntity, IHasLanguageEntity})
   Inherits CustomizationObjectWithChangeTracking(Of InfoCardFullDTO, TInfoCardEntityType)
   Implements IInfoCard, ICustomizationObjectWithLifeCycle
 

@@ -181,14 +181,14 @@ Public Class MethodCell
     ''' <summary>
     ''' The same value serves three interfaces, so all of them read Value_F.
     ''' </summary>
-    Public ReadOnly Property ValueF As Double? Implements IMethodCell.ValueF, ICustomizationObjectHasValues.ValueF
+    Public ReadOnly Property ValueF As Double? Implements IMethodCell.ValueF, BaseTypes.ICustomizationObjectHasValues.ValueF
         Get
             Return InternalDTO.Value_F
         End Get
     End Property
 
 
-    Public ReadOnly Property ValueS As String Implements IMethodCell.ValueS, ICustomizationObjectHasValues.ValueS
+    Public ReadOnly Property ValueS As String Implements IMethodCell.ValueS, BaseTypes.ICustomizationObjectHasValues.ValueS
         Get
             Return InternalDTO.Value_S
         End Get
@@ -198,7 +198,7 @@ Public Class MethodCell
     ''' Value_R holds the raw value. On the save path without ranges it is formatted unless
     ''' formatting is skipped.
     ''' </summary>
-    Public ReadOnly Property ValueR As Double? Implements IMethodCell.ValueR, ICustomizationObjectHasValues.ValueR
+    Public ReadOnly Property ValueR As Double? Implements IMethodCell.ValueR
         Get
             Return InternalDTO.Value_R
         End Get

@@ -168,7 +168,7 @@ Public Class Request
   ''' Overloads hides the base ID; this one reads the DTO.
   ''' </summary>
   <CustomizationProperty()>
-  Public Overloads ReadOnly Property ID() As Decimal? Implements IEntity.ID, Global.RnD.Model.BaseTypes.IRootId.ID
+  Public Overloads ReadOnly Property ID() As Decimal? Implements Global.RnD.Model.BaseTypes.IRootId.ID
     Get
       Return InternalDTO.ID
     End Get

@@ -46,13 +46,13 @@ Namespace Model
         ''' <summary>
         ''' This implements ILifeCycle.LifeCycle but reads the DTO's LifeCycleId member.
         ''' </summary>
-        Public ReadOnly Property LifeCycle As Decimal? Implements ILifeCycle.LifeCycle, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
+        Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
             Get
                 Return InternalDTO.LifeCycleId
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycleVersion As Decimal? Implements ILifeCycle.LifeCycleVersion, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
+        Public ReadOnly Property LifeCycleVersion As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
             Get
                 Return InternalDTO.LifeCycleVersion
             End Get
@@ -82,7 +82,7 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycleDescription As String Implements ILifeCycle.LifeCycleDescription, Global.RnD.Model.ISampleType.LifeCycleDescription
+        Public ReadOnly Property LifeCycleDescription As String Implements Global.RnD.Model.ISampleType.LifeCycleDescription
             Get
                 Return InternalDTO.LifeCycleDescription
             End Get

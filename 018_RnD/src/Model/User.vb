@@ -88,13 +88,13 @@ Namespace Model
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycle As Decimal? Implements ILifeCycle.LifeCycle, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
+        Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
             Get
                 Return InternalDTO.LifeCycleId
             End Get
         End Property
 
-        Public ReadOnly Property LifeCycleVersion As Decimal? Implements ILifeCycle.LifeCycleVersion, Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
+        Public ReadOnly Property LifeCycleVersion As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycleVersion
             Get
                 Return InternalDTO.LifeCycleVersion
             End Get

@@ -288,7 +288,7 @@ Namespace API.Procedures
                         Next
 
                         Dim lSpecificationComponentList As New Model.Belmebex.SpecificationComponentList(lComponentList, aComponentListInfoField, API)
-                        Dim lCustomFunctions As BusinessLayer.EF.Factory.Base.ICustomFunctionResolver = BusinessObjectFactory.mFactorySession.CustomFunctionResolver
+                        Dim lCustomFunctions As BusinessLayer.Interfaces.CustomFunctions.ICustomFunctionResolver = BusinessObjectFactory.mFactorySession.CustomFunctionResolver
                         ' The generator is resolved by the name of
                         ' CustomFunctionType.SpecificationComponentLabelGeneration, so the label
                         ' content comes from whichever implementation the resolver returns for

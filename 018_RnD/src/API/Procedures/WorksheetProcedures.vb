@@ -22,7 +22,7 @@ Namespace API.Procedures
         Inherits Procedure
         Implements IWorksheetProcedures
 
-        Public Sub New(aBusinessFactorySession As EF.Factory.BusinessObjectFactory)
+        Public Sub New(aBusinessFactorySession As BusinessLayer.EF.Factory.BusinessObjectFactory)
             MyBase.New(aBusinessFactorySession)
         End Sub
 
