@@ -97,7 +97,7 @@ Public Class InfoProfileHeaderDTO
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 End Class
 Public Class InfoProfileFullDTO

@@ -126,7 +126,7 @@ Namespace Model
         ''' <summary>
         ''' Non-nullable like Sequence and ChartTypeContext, so it is 0 until assigned.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
         ''' <summary>
         ''' Example: ShortDescription 'XBAR' with Sequence 3 gives 'CY: XBAR Sequence: 3.'; with
         ''' ShortDescription Nothing the name part is empty.

@@ -23,7 +23,7 @@ Namespace Model
         ''' UNIQUE_ID serves as the workspace primary key, while ID is a separate nullable value for
         ''' IHasId.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
         ''' <summary>
         ''' Read-only and fixed to Competence, so every instance reports the same object type.
         ''' </summary>

@@ -29,14 +29,14 @@ Namespace Model
 		<MaxLength(20)>
 		Public Property Constant As String
 		Public Property ManuallyEntered As NullableBool
-		Public Property ValueF As System.Nullable(Of Double)
+		Public Property ValueF As System.Nullable(Of Double) Implements IHasValues.ValueF
 		<MaxLength(2000)>
-		Public Property ValueS As String
+		Public Property ValueS As String Implements IHasValues.ValueS
 		''' <summary>
 		''' Unit and Format carry no MaxLength, so these attributes check no length for them.
 		''' </summary>
-		Public Property Unit As String
-		Public Property Format As String
+		Public Property Unit As String Implements IHasUnitAndFormat.Unit
+		Public Property Format As String Implements IHasUnitAndFormat.Format
 
 		<Validation.Attributes.MaxRangeDecimal(12)>
 		Public Property [Sample] As System.Nullable(Of [Decimal])

@@ -32,7 +32,7 @@ Public Class EquipmentHeaderDTO
     Public Property Description As String
     Public Property Category As String
     Public Property CategoryDescription As String
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
     <MaxLength(255)>
     Public Property StatusStyle1 As String
     Public Property SerialNumber As String

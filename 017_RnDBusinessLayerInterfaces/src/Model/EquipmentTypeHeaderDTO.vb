@@ -18,7 +18,7 @@ Public Class EquipmentTypeHeaderDTO
     Public Property ShortDescription() As String
     <MaxLength(80)>
     Public Property Description() As String
-    Public Property UNIQUE_ID() As Decimal
+    Public Property UNIQUE_ID() As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
     ''' <summary>
     ''' Always EquipmentType, so workspace assignment can tell types apart from equipment records.
     ''' </summary>

@@ -221,7 +221,7 @@ Namespace Model
         'Copy information property
         Public Property Status As Decimal? Implements Interfaces.IDTOWithLifecycle.Status
         Public Property StatusDescription As String
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
         Public Property BillOfMaterial As BillOfMaterialFullDTO
         Public Property ComponentList As ComponentListFullDTO

@@ -454,7 +454,7 @@ Namespace Model
         ''' <summary>
         ''' This is the workspace object id, kept separately from ID and ObjectVersion.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 #End Region ' Properties
 

@@ -159,6 +159,6 @@ Public Class MethodDefinitionHeaderDTO
 
     Public Property AllowModify As AllowModify
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 End Class
 End Namespace 'RnD.BusinessLayer.Interfaces.Model

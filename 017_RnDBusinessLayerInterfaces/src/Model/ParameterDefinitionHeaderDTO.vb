@@ -162,6 +162,6 @@ Namespace Model
         ''' </summary>
         Public Overloads Property AllowModify As AllowModify
 
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
     End Class
 End Namespace

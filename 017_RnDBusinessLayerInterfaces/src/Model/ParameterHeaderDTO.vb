@@ -117,11 +117,11 @@ Namespace Model
         ''' <summary>
         ''' Value in case of float number
         ''' </summary>
-        Public Property ValueF As Nullable(Of Double)
+        Public Property ValueF As Nullable(Of Double) Implements RnD.Common.Interfaces.IHasValues.ValueF
         ''' <summary>
         ''' Value in case of string
         ''' </summary>
-        Public Property ValueS As String
+        Public Property ValueS As String Implements RnD.Common.Interfaces.IHasValues.ValueS
         ''' <summary>
         ''' Validation rule for A Specifications
         ''' </summary>
@@ -202,7 +202,7 @@ Namespace Model
         ''' <summary>
         ''' Unit text
         ''' </summary>
-        Public Property Unit As String
+        Public Property Unit As String Implements RnD.Common.Interfaces.IHasUnitAndFormat.Unit
         ''' <summary>
         ''' Can be measured with any method. Used only for manually entered parameters.
         ''' </summary>
@@ -244,7 +244,7 @@ Namespace Model
         ''' <summary>
         ''' Format generated using PPMask 
         ''' </summary>
-        Public Property Format As String
+        Public Property Format As String Implements RnD.Common.Interfaces.IHasUnitAndFormat.Format
         ''' <summary>
         ''' Lifecycle
         ''' </summary>

@@ -20,9 +20,9 @@ Namespace Model
         <IgnoreCompare> <MaxLength(20)> Public Property CodeMask As String Implements ISupportsCodeMask.CodeMask
         <MaxLength(80)> Public Property Description As String
         Public Property CreationDate As Nullable(Of DateTimeOffset)
-        <MaxRangeDecimal(12, 4)> Public Property TemplateId As Nullable(Of Decimal)
-        <MaxLength(20)> Public Property TemplateShortDescription As String
-        <MaxRangeDecimal(12, 4)> Public Property TemplateVersion As Nullable(Of Decimal)
+        <MaxRangeDecimal(12, 4)> Public Property TemplateId As Nullable(Of Decimal) Implements ISupportsCodeMask.TemplateId
+        <MaxLength(20)> Public Property TemplateShortDescription As String Implements ISupportsCodeMask.TemplateShortDescription
+        <MaxRangeDecimal(12, 4)> Public Property TemplateVersion As Nullable(Of Decimal) Implements ISupportsCodeMask.TemplateVersion
         <MaxLength(255)> Public Property StatusStyle1 As String
         Public Property PlateHeaderCF As String
         <MaxRangeDecimal(12)> Public Property CreatedBy As Nullable(Of Decimal)

@@ -24,13 +24,13 @@ Namespace Model
             ' A new instance reports no children until this is set.
             Me.HasAnyChildren = False
         End Sub
-        Public Property InfoCards As IEnumerable(Of InfoCardFullDTO)
+        Public Property InfoCards As IEnumerable(Of InfoCardFullDTO) Implements Interfaces.IHasInfoCards.InfoCards
         'Note that this info field dto has zero children. No attrs (not needed), not recipe iis (not needed), not others (infocards are needed, but with also full info fields. In info card we have only ids). 
         <YAXDeserializeInto(GetType(List(Of InfoFieldDTO)))> _
         <RnD.Common.Attributes.PreventCustomExport> _
         Public Property InfoFields As IEnumerable(Of InfoFieldDTO)
 
-        Public Property Attributes As IEnumerable(Of AttributeDTO)
+        Public Property Attributes As IEnumerable(Of AttributeDTO) Implements Interfaces.IHasAttributes.Attributes
         ''' <summary>
         ''' YAXDeserializeInto names a concrete List because an interface-typed property cannot be
         ''' instantiated on read.

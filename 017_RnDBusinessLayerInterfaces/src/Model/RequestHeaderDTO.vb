@@ -58,7 +58,7 @@ Namespace Model
         ''' Request context
         ''' </summary>
         <MaxRangeDecimal(12)>
-        Public Property CONTEXT As Decimal?
+        Public Property CONTEXT As Decimal? Implements IHasContext.CONTEXT
         ''' <summary>
         ''' Request context
         ''' </summary>
@@ -298,7 +298,7 @@ Namespace Model
         ''' Returns 0 when ID is Nothing. Assignments are ignored, so setting this never changes ID.
         ''' </summary>
         <Obsolete("This is VB6 legacy. Use ID instead.")>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
             Get
                 Return If(ID, 0)
             End Get

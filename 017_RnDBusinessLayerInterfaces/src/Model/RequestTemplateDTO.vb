@@ -272,7 +272,7 @@ Namespace Model
         Public Overloads Property Status As Decimal? Implements IDTOWithLifecycle.Status
 
 
-        Public Overloads Property UNIQUE_ID As Decimal
+        Public Overloads Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 
     End Class

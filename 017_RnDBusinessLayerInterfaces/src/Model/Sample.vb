@@ -234,7 +234,7 @@ Namespace Model
         ''' Derived from ID only. An ID of 1234 gives 1234, and a missing ID gives 0. The setter
         ''' discards any value written.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
             Get
                 If Not ID.HasValue Then
                     Return 0D

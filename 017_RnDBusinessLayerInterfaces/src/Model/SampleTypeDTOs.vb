@@ -240,7 +240,7 @@ Public Class SampleTypeHeaderDTO
     ''' <summary>
     ''' Internal unique identifier of this object.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 End Class
 

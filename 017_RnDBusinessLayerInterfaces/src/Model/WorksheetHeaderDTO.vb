@@ -31,7 +31,7 @@ Namespace Model
         ''' </summary>
         <IgnoreCompare>
         <MaxLength(20)>
-        Public Property CodeMask() As String Implements         ''' <summary>
+        Public Property CodeMask() As String Implements         , ISupportsCodeMask.CodeMask''' <summary>
         ''' Also serves as IAssignableToWorkspaceDTO.Description.
         ''' </summary>
         <MaxLength(80)>
@@ -44,13 +44,13 @@ Namespace Model
         Public Property CreationDate() As Nullable(Of DateTimeOffset)
 
         <MaxRangeDecimal(12, 4)>
-        Public Property TemplateId() As Nullable(Of Decimal)
+        Public Property TemplateId() As Nullable(Of Decimal) Implements ISupportsCodeMask.TemplateId
 
         <MaxLength(20)>
-        Public Property TemplateShortDescription() As String
+        Public Property TemplateShortDescription() As String Implements ISupportsCodeMask.TemplateShortDescription
 
         <MaxRangeDecimal(12, 4)>
-        Public Property TemplateVersion() As Nullable(Of Decimal)
+        Public Property TemplateVersion() As Nullable(Of Decimal) Implements ISupportsCodeMask.TemplateVersion
 
         <MaxLength(255)>
         Public Property StatusStyle1() As String

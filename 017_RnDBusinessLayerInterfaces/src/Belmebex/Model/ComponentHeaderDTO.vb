@@ -68,7 +68,7 @@ Namespace Belmebex.Model
         ''' <summary>
         ''' Not nullable, so it reads as 0 until assigned. The same applies to Identifier.
         ''' </summary>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
         Public Property Declared As Boolean
 

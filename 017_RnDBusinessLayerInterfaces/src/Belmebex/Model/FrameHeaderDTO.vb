@@ -272,7 +272,7 @@ Namespace Belmebex.Model
     ''' UNIQUE_ID is non-nullable and separate from the nullable ID, so it reads 0 when it is not
     ''' set.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID
 
 #Region "ObjectType"
 

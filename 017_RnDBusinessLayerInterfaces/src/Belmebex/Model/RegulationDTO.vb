@@ -38,7 +38,7 @@ Public Class RegulationDTO
     ''' The workspace interface keys on UNIQUE_ID, not ID. Unlike the nullable ID, this one defaults
     ''' to 0 when unset.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
 #Region "IDTOWithLifecycle Implementation"
 

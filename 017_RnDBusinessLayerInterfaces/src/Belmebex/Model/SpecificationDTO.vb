@@ -154,7 +154,7 @@ Namespace Belmebex.Model
             End Set
         End Property
 
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
         Public Property ModifyReason As String
 
         ''' <summary>

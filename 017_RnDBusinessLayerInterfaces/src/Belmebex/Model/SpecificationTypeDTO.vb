@@ -14,7 +14,7 @@ Public Class SpecificationTypeDTO : Inherits BaseDTO
     Public Property EffectiveFrom As DateTimeOffset?
     Public Property EffectiveTill As DateTimeOffset?
     Public Property LogHistory As NullableBool
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
     ''' <summary>
     ''' Reading always yields SpecificationType, and the setter discards any assigned value.

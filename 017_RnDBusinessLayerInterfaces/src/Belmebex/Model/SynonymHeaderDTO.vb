@@ -44,7 +44,7 @@ Public Class SynonymHeaderDTO
     ''' The workspace interface keys on UNIQUE_ID, which defaults to 0. IHasId uses the nullable ID
     ''' instead.
     ''' </summary>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements IAssignableToWorkspaceDTO.UNIQUE_ID
 
     ''' <summary>
     ''' This is fixed to Synonym, and the setter ignores assignments and deserialized values.
