@@ -28,6 +28,9 @@ namespace RnD.Common.Enums
         False,
         /// <summary>The name the model and the integration layer use for Undefined (same stored code).</summary>
         [Description(null)]
-        Null = Undefined
+        Null = Undefined,
+        /// <summary>The name the event manager (011) and the business layer use for True (same stored code).</summary>
+        [Description("1")]
+        Yes = True
     }
 }
