@@ -44,7 +44,7 @@ Friend Class Mappers
             aSource.Unit,
             aSource.ConversionFactor,
             aSource.ToUnit,
-            aSource.CalculationFlag = Common.Enums.NullableBool.Yes,
+            aSource.CalculationFlag = Common.Enums.NullableBool.True,
             aSource.Yield)
         Destination.StringQuantity = aSource.StringQuantity
         Destination.QuantityFormat = aSource.QuantityFormat

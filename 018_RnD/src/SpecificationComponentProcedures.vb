@@ -50,7 +50,7 @@ Friend Class SpecificationComponentProcedures
 	Function GetComponentToAdd(aComponentId As Decimal) As Model.ISpecificationComponent Implements ISpecificationComponentProcedures.GetComponentToAdd
 		' Only active components count. An unknown or inactive ID returns Nothing.
 		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetHeaders.ToList _
-		.FirstOrDefault(Function(x) x.ID.Equals(aComponentId) AndAlso x.IsActive = NullableBool.Yes)
+		.FirstOrDefault(Function(x) x.ID.Equals(aComponentId) AndAlso x.IsActive = NullableBool.True)
 		If lComponentDto Is Nothing Then
 			Return Nothing
 		End If

@@ -139,11 +139,11 @@ Namespace Model
     Public Overloads Property CalculationFlag As Boolean Implements ISpecificationBomItem.CalculationFlag
       Get
         ' Only Yes reads as True. No and any other stored value read as False.
-        Return InternalDTO.CalculationFlag = Enums.NullableBool.Yes
+        Return InternalDTO.CalculationFlag = Enums.NullableBool.True
       End Get
       Set(value As Boolean)
         ' False stores No, so any other stored value becomes No once this setter runs.
-        SetValue(If(value, Enums.NullableBool.Yes, Enums.NullableBool.No), Utils.GetPropertyName(Of BillOfMaterialItem, Enums.NullableBool)(Function(x) x.CalculationFlag))
+        SetValue(If(value, Enums.NullableBool.True, Enums.NullableBool.False), Utils.GetPropertyName(Of BillOfMaterialItem, Enums.NullableBool)(Function(x) x.CalculationFlag))
       End Set
     End Property
 

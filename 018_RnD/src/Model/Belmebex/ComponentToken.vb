@@ -12,7 +12,7 @@ Public Class ComponentToken
         Type = "Component"
     End Sub
 
-    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Normal)
+    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Default)
         MyBase.New(aValue, aStyle, "Component")
     End Sub
 End Class

@@ -12,7 +12,7 @@ Public Class CrossContaminantToken
         Type = "Cross Contaminant"
     End Sub
 
-    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Normal)
+    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Default)
         MyBase.New(aValue, aStyle, "Cross Contaminant")
     End Sub
 End Class

@@ -13,7 +13,7 @@ Public Class FunctionToken
     Public Sub New()
         Type = "Function"
     End Sub
-    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Normal)
+    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Default)
         MyBase.New(aValue, aStyle, "Function")
 
     End Sub

@@ -10,7 +10,7 @@ Public Class GroupToken
         MyBase.New
         Type = "Group"
     End Sub
-    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Normal)
+    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Default)
         MyBase.New(aValue, aStyle, "Group")
 
     End Sub

@@ -25,7 +25,7 @@ Public Class HTMLLabelStrategy
             Else
 
                 Select Case token.Style
-                    Case TokenStyle.Normal
+                    Case TokenStyle.Default
                         labelTextBuilder.Append(token.Value)
                     Case TokenStyle.Bold
                         labelTextBuilder.AppendFormat(STRONG_TEMPLATE, token.Value)

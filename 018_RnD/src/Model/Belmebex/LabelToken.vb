@@ -12,7 +12,7 @@ Public Class LabelToken
     ''' </summary>
     Public Property Type As String Implements ILabelToken.Type
 
-    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Normal, Optional aType As String = "String")
+    Public Sub New(aValue As String, Optional aStyle As TokenStyle = TokenStyle.Default, Optional aType As String = "String")
         Value = aValue
         Me.Style = aStyle
         Type = aType
@@ -20,7 +20,7 @@ Public Class LabelToken
 
     Public Sub New()
         Value = String.Empty
-        Style = TokenStyle.Normal
+        Style = TokenStyle.Default
         Type = "String"
     End Sub
 
