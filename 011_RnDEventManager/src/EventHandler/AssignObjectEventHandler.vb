@@ -314,7 +314,7 @@ Namespace EventHandler
                         ' places after it that is already in the list. If there is none, or the
                         ' method is not defined, it is appended.
                         For Each lHigherPositionInDb In lParameter.RndvPrMt.Where(Function(x) x.POSITION > lHighestPosition.POSITION).OrderBy(Function(x) x.POSITION)
-                            Dim lNext = aMethods.Where(Function(x) x.Method.Value = lHigherPositionInDb.MT).OrderByDescending(Function(x) x.MethodNode).FirstOrDefault
+                            Dim lNext = aMethods.Where(Function(x) x.Method.Value = lHigherPositionInDb.MT).OrderByDescending(Function(x) x.NodeNumber).FirstOrDefault
 
                             If lNext IsNot Nothing Then
                                 Return aMethods.IndexOf(lNext)
