@@ -29,6 +29,11 @@ namespace RnD.Common.Enums
         /// Access Right Type No Access
         /// </summary>
         [Description("N")]
-        NoAccess = 3
+        NoAccess = 3,
+        /// <summary>
+        /// No modify: the same value as NoAccess.
+        /// </summary>
+        [Description("N")]
+        NoModify = NoAccess
     }
 }

@@ -28,6 +28,42 @@ namespace RnD.Common.Enums
         /// IN Transition
         /// </summary>
         [Description("#")]
-        InTransition = 3
+        InTransition = 3,
+        /// <summary>
+        /// Modify: the same value as Yes.
+        /// </summary>
+        [Description("1")]
+        Modify = Yes,
+        /// <summary>
+        /// Modify allowed: the same value as Yes.
+        /// </summary>
+        [Description("1")]
+        ModifyAllowed = Yes,
+        /// <summary>
+        /// No modify: the same value as No.
+        /// </summary>
+        [Description("0")]
+        NoModify = No,
+        /// <summary>
+        /// Modify not allowed: the same value as No.
+        /// </summary>
+        [Description("0")]
+        ModifyNotAllowed = No,
+        /// <summary>
+        /// Read only: the object itself can't be changed.
+        /// </summary>
+        ReadOnly = 4,
+        /// <summary>
+        /// The object is read only, its children can be changed.
+        /// </summary>
+        VisibleChildsModify = 5,
+        /// <summary>
+        /// Shown only.
+        /// </summary>
+        Visible = 6,
+        /// <summary>
+        /// Taken over from the parent object.
+        /// </summary>
+        Inherit = 7
     }
 }

@@ -26,6 +26,11 @@ namespace RnD.Common.Enums
         True,
         [Description("0")]
         False,
+        /// <summary>
+        /// No: the same value as False.
+        /// </summary>
+        [Description("0")]
+        No = False,
         /// <summary>The name the model and the integration layer use for Undefined (same stored code).</summary>
         [Description(null)]
         Null = Undefined,
