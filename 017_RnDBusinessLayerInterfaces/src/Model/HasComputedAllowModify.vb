@@ -20,6 +20,18 @@ Namespace Model
 		<IgnoreCompare>
 		Private Property StatusAllowModify As AllowModify Implements IHasAllowModify.AllowModify
 
+		''' <summary>
+		''' The object's own value, which ComputedAllowModify composes from when it is NoModify.
+		''' </summary>
+		Public Property AllowModify As AllowModify
+			Get
+				Return mAllowModify
+			End Get
+			Set(value As AllowModify)
+				mAllowModify = value
+			End Set
+		End Property
+
 		Public Overridable Property AccessRight As AccessRight Implements IHasAccessRights.AccessRight
 
 		<IgnoreCompare>
