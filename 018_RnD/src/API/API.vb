@@ -528,15 +528,15 @@ Namespace API
                 Dim wInfocard As IInfoCard = CType(aCustomizationObj, IInfoCard)
                 If (wInfocard.ParentInstance IsNot Nothing AndAlso wInfocard.ParentInstance IsNot Nothing) Then
                     If (TypeOf wInfocard.ParentInstance Is ISample) Then
-                        Return Common.Enums.ObjectType.InfoCard_Sample
+                        Return Common.Enums.ObjectType.SampleInfoCard
                     ElseIf TypeOf wInfocard.ParentInstance Is IRequest Then
-                        Return Common.Enums.ObjectType.InfoCard_Request
+                        Return Common.Enums.ObjectType.RequestInfoCard
                     ElseIf TypeOf wInfocard.ParentInstance Is IWorksheet Then
-                        Return Common.Enums.ObjectType.InfoCard_Worksheet
+                        Return Common.Enums.ObjectType.WorksheetInfoCard
                     ElseIf TypeOf wInfocard.ParentInstance Is IPlate Then
-                        Return Common.Enums.ObjectType.InfoCard_Plate
+                        Return Common.Enums.ObjectType.PlateInfoCard
                     ElseIf TypeOf wInfocard.ParentInstance Is ISpecification Then
-                        Return Common.Enums.ObjectType.InfoCard_Specification
+                        Return Common.Enums.ObjectType.SpecificationInfoCard
                     End If
                 End If
 
@@ -551,15 +551,15 @@ Namespace API
                     Dim wParent As RnD.Model.ICustomizationObjectWithParent = TryCast(wInfocardData.ParentInstance, RnD.Model.ICustomizationObjectWithParent)
                     If (wParent IsNot Nothing) Then
                         If (TypeOf wParent.ParentInstance Is ISample) Then
-                            Return Common.Enums.ObjectType.InfoField_Sample
+                            Return Common.Enums.ObjectType.SampleInfoField
                         ElseIf TypeOf wParent.ParentInstance Is IRequest Then
-                            Return Common.Enums.ObjectType.InfoField_Request
+                            Return Common.Enums.ObjectType.RequestInfoField
                         ElseIf TypeOf wParent.ParentInstance Is IWorksheet Then
-                            Return Common.Enums.ObjectType.InfoField_Worksheet
+                            Return Common.Enums.ObjectType.WorksheetInfoField
                         ElseIf TypeOf wParent.ParentInstance Is IPlate Then
-                            Return Common.Enums.ObjectType.InfoField_Plate
+                            Return Common.Enums.ObjectType.PlateInfoField
                         ElseIf TypeOf wParent.ParentInstance Is ISpecification Then
-                            Return Common.Enums.ObjectType.InfoField_Specification
+                            Return Common.Enums.ObjectType.SpecificationInfoField
                         End If
                     End If
 
@@ -617,7 +617,7 @@ Namespace API
 
             End If
 
-            Return Common.Enums.ObjectType.Unknown
+            Return Common.Enums.ObjectType.Undefined
         End Function
 
 #End Region

@@ -542,7 +542,7 @@ Namespace Model
 
                     Return mBillOfMaterial
 
-                ElseIf InternalDTO.DisplayType = DisplayType.BillofMaterialSpreadsheet Then
+                ElseIf InternalDTO.DisplayType = DisplayType.BillOfMaterial Then
                     ' For this lazy load, the parent must be an IInfoCard. ParentId,
                     ' ParentVersion, NodeNumber and the field's ID must all have values, or .Value
                     ' throws InvalidOperationException.
@@ -590,7 +590,7 @@ Namespace Model
 
                     Return mPPSG
 
-                ElseIf InternalDTO.DisplayType = Enums.DisplayType.ParameterProfileSpecificationGrid Then
+                ElseIf InternalDTO.DisplayType = Enums.DisplayType.ParameterProfileGrid Then
                     Dim lInfoCard As IInfoCard = DirectCast(ParentInstance, IInfoCard)
 
                     Dim lDTO = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoField.GetLazy(lInfoCard.ParentId.Value, lInfoCard.ParentVersion.Value, lInfoCard.NodeNumber.Value, InternalDTO.ID.Value)

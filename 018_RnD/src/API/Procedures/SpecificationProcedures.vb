@@ -312,7 +312,7 @@ Namespace API.Procedures
         ''' </summary>
         Public Function GetCrossContaminants(aCrossConatminantDataPPSG As Model.IInfoField, aMayContainColumnName As String) As List(Of Model.ICrossContaminant) Implements ISpecificationProcedures.GetCrossContaminants
             Dim lApiCrossContaminants As New List(Of Model.ICrossContaminant)
-            If aCrossConatminantDataPPSG IsNot Nothing AndAlso aCrossConatminantDataPPSG.DisplayType = Common.Enums.DisplayType.PPSGTable AndAlso Not String.IsNullOrEmpty(aMayContainColumnName) Then
+            If aCrossConatminantDataPPSG IsNot Nothing AndAlso aCrossConatminantDataPPSG.DisplayType = Common.Enums.DisplayType.ParameterProfileGrid AndAlso Not String.IsNullOrEmpty(aMayContainColumnName) Then
 
 
                 Dim lParameterSpecSetGrid As BusinessLayer.Interfaces.Model.PPSGGridFullDTO = CType(aCrossConatminantDataPPSG, Model.InfoField(Of RnD.Model.EF.RndvSpIi)).InternalDTO.ParameterSpecSetGrid
