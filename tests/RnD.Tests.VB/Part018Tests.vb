@@ -1,0 +1,88 @@
+Imports System.Text
+Imports RnD.Model
+Imports RnD.Model.Belmebex
+Imports Xunit
+
+Public Class Part018Tests
+
+    <Fact>
+    Public Sub BracketFormatterWrapsGroupContentsInParentheses()
+        Dim lLabel As New TextLabel("Sugar ")
+        Dim lFormatter As New FunctionContentEnumeratorInPharanteses()
+        lFormatter.FormatGroupContents(lLabel, Sub() lLabel.Append("glucose, fructose "))
+        Assert.Equal("Sugar (glucose, fructose) ", lLabel.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ColonFormatterPutsTheColonRightAfterTheGroupName()
+        Dim lLabel As New TextLabel("Emulsifier ")
+        Dim lFormatter As New FunctionContentEnumeratorAfterAColon()
+        lFormatter.FormatGroupContents(lLabel, Sub() lLabel.Append("lecithin   "))
+        Assert.Equal("Emulsifier: lecithin ", lLabel.ToString())
+    End Sub
+
+    ''' <summary>
+    ''' A plain-text label: only the members the formatters call do anything.
+    ''' </summary>
+    Private Class TextLabel
+        Implements IComponentLabel
+
+        Private ReadOnly mText As StringBuilder
+
+        Public Sub New(aText As String)
+            mText = New StringBuilder(aText)
+        End Sub
+
+        Public Function Append(aString As String) As IComponentLabel Implements IComponentLabel.Append
+            mText.Append(aString)
+            Return Me
+        End Function
+
+        Public Function TrimEnd() As IComponentLabel Implements IComponentLabel.TrimEnd
+            Dim lTrimmed = mText.ToString().TrimEnd()
+            mText.Clear().Append(lTrimmed)
+            Return Me
+        End Function
+
+        Public Overrides Function ToString() As String Implements IComponentLabel.ToString
+            Return mText.ToString()
+        End Function
+
+        Public ReadOnly Property Language As String Implements IComponentLabel.Language
+        Public ReadOnly Property Tokens As List(Of ILabelToken) Implements IComponentLabel.Tokens
+        Public ReadOnly Property Text As String Implements IComponentLabel.Text
+        Public ReadOnly Property Html As String Implements IComponentLabel.Html
+
+        Public Function Append(aToken As ILabelToken) As IComponentLabel Implements IComponentLabel.Append
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function AppendRange(aTokens As List(Of ILabelToken)) As IComponentLabel Implements IComponentLabel.AppendRange
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function AppendNewLine(aString As String) As IComponentLabel Implements IComponentLabel.AppendNewLine
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function AppendNewLine(aToken As ILabelToken) As IComponentLabel Implements IComponentLabel.AppendNewLine
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function AppendNewLine() As IComponentLabel Implements IComponentLabel.AppendNewLine
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function TrimStart() As IComponentLabel Implements IComponentLabel.TrimStart
+            Throw New NotSupportedException()
+        End Function
+
+        Public Overloads Function ToString(aGenerationStrategy As ILabelTextGenerationStrategy) As String Implements IComponentLabel.ToString
+            Throw New NotSupportedException()
+        End Function
+
+        Public Function ToHtml() As String Implements IComponentLabel.ToHtml
+            Throw New NotSupportedException()
+        End Function
+    End Class
+End Class
