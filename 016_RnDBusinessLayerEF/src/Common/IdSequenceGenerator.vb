@@ -33,5 +33,12 @@ Namespace Common
             Return lResult
         End Function
 
+        ''' <summary>
+        ''' An entity's sequence is keyed by its class name, as the scheduler group's is.
+        ''' </summary>
+        Friend Function GetSequence(Of TEntity)() As Decimal
+            Return GetSequence(GetType(TEntity).Name)
+        End Function
+
     End Class
 End Namespace
