@@ -270,7 +270,7 @@ Namespace EventHandler
             ' This runs when the parameter appears exactly once in the profile. Later-positioned
             ' parameters are checked in order, and the new one goes before the highest-node header
             ' of the first one present.
-            If lPrProfilePositionsInDb.Count(Function(x) x.PR = aParameterToAdd.Parameter.Value) = 1 Then
+            If lPrProfilePositionsInDb.Where(Function(x) x.PR = aParameterToAdd.Parameter.Value).Count() = 1 Then
                 Dim lPrPpDto = lPrProfilePositionsInDb.FirstOrDefault(Function(x) x.PR = aParameterToAdd.Parameter.Value)
 
                 For Each lLowerInDb In lPrProfilePositionsInDb.Where(Function(x) x.POSITION > lPrPpDto.POSITION).OrderBy(Function(x) x.POSITION)
