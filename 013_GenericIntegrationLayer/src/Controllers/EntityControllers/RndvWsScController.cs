@@ -6,7 +6,6 @@ using System.Web.Http;
 using RnD.Model.EF;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.Common;
-using static LorriVio.Logger.EF.AppLogger.AppLoggingUtilities;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
