@@ -23,7 +23,7 @@ Namespace Model
 		''' <summary>
 		''' The object's own value, which ComputedAllowModify composes from when it is NoModify.
 		''' </summary>
-		Public Property AllowModify As AllowModify
+		Public Overridable Property AllowModify As AllowModify
 			Get
 				Return mAllowModify
 			End Get

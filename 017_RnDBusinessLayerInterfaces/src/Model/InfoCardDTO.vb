@@ -250,8 +250,8 @@ Namespace Model
                 ' The list must exist before the loop, so the fields evaluated below are the ones
                 ' kept. Each info field then materializes its own nested collections.
                 Me.InfoFields = Me.InfoFields.ToList
-                For Each infoField In InfoFields
-                    infoField.EvaluateNestedTypes()
+                For Each lInfoField In InfoFields
+                    lInfoField.EvaluateNestedTypes()
                 Next
             End If
         End Sub

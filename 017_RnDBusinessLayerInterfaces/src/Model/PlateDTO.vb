@@ -177,8 +177,8 @@ Namespace Model
                 ' instance this DTO keeps. Evaluating items of an unmaterialized query could act
                 ' on copies that a later enumeration would not return.
                 Me.Samples = Me.Samples.ToList()
-                For Each sample In Me.Samples
-                    sample.EvaluateNestedTypes()
+                For Each lSample In Me.Samples
+                    lSample.EvaluateNestedTypes()
                 Next
             End If
 
@@ -186,8 +186,8 @@ Namespace Model
                 ' As with Samples, the list is stored first so the nested evaluation reaches the
                 ' kept instances.
                 Me.InfoCards = Me.InfoCards.ToList()
-                For Each infoCard In Me.InfoCards
-                    infoCard.EvaluateNestedTypes()
+                For Each lInfoCard In Me.InfoCards
+                    lInfoCard.EvaluateNestedTypes()
                 Next
             End If
         End Sub

@@ -31,7 +31,9 @@ Namespace Model
         ''' </summary>
         <IgnoreCompare>
         <MaxLength(20)>
-        Public Property CodeMask() As String Implements         , ISupportsCodeMask.CodeMask''' <summary>
+        Public Property CodeMask() As String Implements ISupportsCodeMask.CodeMask
+
+        ''' <summary>
         ''' Also serves as IAssignableToWorkspaceDTO.Description.
         ''' </summary>
         <MaxLength(80)>

@@ -136,5 +136,30 @@ Namespace FWB.Model
         <Global.RnD.Common.Attributes.IgnoreCompare>
         Public Property AddedByUser As Boolean
         Public Property RefreshedByUser As Boolean
+
+        ''' <summary>
+        ''' Detaches the parent material so a copy does not take it along. Pass the returned
+        ''' dictionary, keyed by property name, to RestoreDataAfterCopy.
+        ''' </summary>
+        Public Function ClearDataBeforeCopy() As Dictionary(Of String, Object) Implements RnD.Common.Interfaces.IHasSpecialCopy.ClearDataBeforeCopy
+            Dim data As New Dictionary(Of String, Object)
+            data.Add(Global.RnD.Common.Utils.GetPropertyName(Of FormulationMaterialDTO)(Function() Me.Parent), Me.Parent)
+            Me.Parent = Nothing
+            Return data
+        End Function
+
+        ''' <summary>
+        ''' Only the Parent key is read. With null or empty data, Parent stays as it is.
+        ''' </summary>
+        Public Sub RestoreDataAfterCopy(aData As Dictionary(Of String, Object)) Implements RnD.Common.Interfaces.IHasSpecialCopy.RestoreDataAfterCopy
+            If aData IsNot Nothing AndAlso aData.Any Then
+                For Each key In aData.Keys
+                    If key = Global.RnD.Common.Utils.GetPropertyName(Of FormulationMaterialDTO)(Function() Me.Parent) Then
+                        Me.Parent = CType(aData(key), FormulationMaterialDTO)
+                    End If
+                Next
+            End If
+        End Sub
+
     End Class
 End Namespace

@@ -54,7 +54,7 @@ Public Class FormulationParameterHeaderDTO
     Public Function ClearDataBeforeCopy() As Dictionary(Of String, Object) Implements IHasSpecialCopy.ClearDataBeforeCopy
         Dim res = New Dictionary(Of String, Object)
 
-        res.Add(GetPropertyName(Of FormulationMaterialDTO)(Function() MaterialObject), MaterialObject)
+        res.Add(Utils.GetPropertyName(Of FormulationMaterialDTO)(Function() MaterialObject), MaterialObject)
         MaterialObject = Nothing
 
         Return res
@@ -65,7 +65,7 @@ Public Class FormulationParameterHeaderDTO
         ' MaterialObject's name are ignored.
         If (aData IsNot Nothing) AndAlso (aData.Any) Then
             For Each key In aData.Keys
-                If (key = GetPropertyName(Of FormulationMaterialDTO)(Function() MaterialObject)) Then
+                If (key = Utils.GetPropertyName(Of FormulationMaterialDTO)(Function() MaterialObject)) Then
                     MaterialObject = aData(key)
                 End If
             Next
