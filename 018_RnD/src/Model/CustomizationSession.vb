@@ -111,7 +111,7 @@ Public Class CustomizationSession
         Dim lUserProfiles = mObjectFactory.GenericFactorySession.UserProfiles
         Dim lResult = New List(Of IUserProfile)
         For Each lUp In lUserProfiles
-            Dim lUPDTO = mObjectFactory.UserProfile.GetFull(lUp)
+            Dim lUPDTO = mObjectFactory.UserProfile.GetFull(lUp, Nothing)
             ' Profiles for which GetFull returns Nothing are skipped. The result can therefore
             ' hold fewer entries than the session lists.
             If lUPDTO Is Nothing Then Continue For

@@ -181,14 +181,14 @@ Public Class MethodCell
     ''' <summary>
     ''' The same value serves three interfaces, so all of them read Value_F.
     ''' </summary>
-    Public ReadOnly Property ValueF As Double? Implements IMethodCell.ValueF, BaseTypes.ICustomizationObjectHasValues.ValueF
+    Public ReadOnly Property ValueF As Double? Implements IMethodCell.ValueF
         Get
             Return InternalDTO.Value_F
         End Get
     End Property
 
 
-    Public ReadOnly Property ValueS As String Implements IMethodCell.ValueS, BaseTypes.ICustomizationObjectHasValues.ValueS
+    Public ReadOnly Property ValueS As String Implements IMethodCell.ValueS
         Get
             Return InternalDTO.Value_S
         End Get

@@ -98,7 +98,7 @@ Namespace API.Procedures
 
         Public Function CreatePlate(aPlateTypeId As Decimal?, aPlateTypeVersion As Decimal?) As IPlate _
             Implements IPlateProcedures.CreatePlate
-            Dim lResultDTO = BusinessObjectFactory.Plate.CreatePlate(aPlateTypeId, aPlateTypeVersion)
+            Dim lResultDTO = BusinessObjectFactory.Plate.CreatePlate(aPlateTypeId, aPlateTypeVersion, Nothing, Nothing, Nothing)
 
             Dim lSession = DirectCast(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession)
             ' Puts the created DTO into the session cache under its ID, the key GetPlateInternal
