@@ -17,7 +17,7 @@ Imports RnD.Model.EF.Enums
  ''' INHERIT_AU                                      01n3  Y=True ; N=False
  ''' CONFIRM_UID                                     01n3 Y=True ; N=False 
 ''' </summary>
-<Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.Parameter, 38)>
+<Attributes.ObjectType(Global.RnD.Common.Enums.ObjectType.ParameterDefinition, 38)>
 <HistoryTable(GetType(RndvPrHs))>
 <HistoryDetails(GetType(RndvPrHsDetails))>
 Public Class RndvPr

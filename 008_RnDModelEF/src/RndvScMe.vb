@@ -10,7 +10,7 @@ Imports RnD.Common.MetaData
 ''' <summary>
 ''' The history types named here receive this entity's audit rows.
 ''' </summary>
-<ObjectType(ObjectType.SampleMethod, 57), HistoryTable(GetType(RndvScMeHs)), HistoryDetails(GetType(RndvScMeHsDetails))>
+<ObjectType(ObjectType.Method, 57), HistoryTable(GetType(RndvScMeHs)), HistoryDetails(GetType(RndvScMeHsDetails))>
 Public Class RndvScMe
     Inherits BaseEntity
     Implements IHasValueF

@@ -4,7 +4,7 @@ Imports RnD.Common.Enums
 Imports System.ComponentModel
 Imports RnD.Common
 
-<Attributes.ObjectType(ObjectType.SampleParameter, 59)>
+<Attributes.ObjectType(ObjectType.Parameter, 59)>
 <Attributes.HistoryTable(GetType(RndvScPaHs))>
 <Attributes.HistoryDetails(GetType(RndvScPaHsDetails))>
 Partial Public Class RndvScPa

@@ -7,7 +7,7 @@ Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
 
 #Region "IEntity - SC - EV Impl"
-<ObjectType(RnD.Common.Enums.ObjectType.SampleParameterGroup, 60)>
+<ObjectType(RnD.Common.Enums.ObjectType.ParameterGroup, 60)>
 <HistoryTable(GetType(RndvScPgHs))>
 <HistoryDetails(GetType(RndvScPgHsDetails))>
 Partial Public Class RndvScPg

@@ -9,7 +9,7 @@ Imports RnD.Model.EF.Enums
 Imports RnD.Common
 Imports RnD.Common.Interfaces
 
-<ObjectType(ObjectType.Sample, 67)>
+<ObjectType(ObjectType.SampleType, 67)>
 <HistoryTable(GetType(RndvStHs))>
 <HistoryDetails(GetType(RndvStHsDetails))>
 Partial Public Class RndvSt

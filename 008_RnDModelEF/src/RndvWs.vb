@@ -5,7 +5,7 @@ Imports RnD.Common.Enums
 Imports RnD.Common.Interfaces
 Imports RnD.Model.EF.Attributes
 
-<ObjectType(ObjectType.Workspace, 79)>
+<ObjectType(ObjectType.Worksheet, 79)>
 <HistoryTable(GetType(RndvWsHs))>
 <HistoryDetails(GetType(RndvWsHsDetails))>
 Public Class RndvWs
