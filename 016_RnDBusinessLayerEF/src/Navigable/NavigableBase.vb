@@ -18,6 +18,18 @@ Namespace Navigable
         Protected ReadOnly mIncludeInactiveVersions As Boolean
         Protected ReadOnly mNavigableEntity As TNavigableEntity
 
+        ''' <summary>
+        ''' The version a link leads to: the version validator's active version for the stored one
+        ''' (-1 follows the current version). With inactive versions included, a link whose object
+        ''' has no active version keeps the active-or-default version instead of failing.
+        ''' </summary>
+        Protected Function GetVersion(Of TEntity As {Class, Global.RnD.Common.Interfaces.IConfigurationalEntityWithVersioning})(ByVal aId As Decimal, ByVal aVersion As Decimal) As Decimal
+            If mIncludeInactiveVersions Then
+                Return VersionValidator.TryGetActiveOrDefaultVersion(Of TEntity)(aId, aVersion).Version
+            End If
+            Return VersionValidator.GetActiveVersion(Of TEntity)(aId, aVersion)
+        End Function
+
     End Class
 
 End Namespace
