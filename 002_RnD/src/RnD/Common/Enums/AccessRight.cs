@@ -34,6 +34,12 @@ namespace RnD.Common.Enums
         /// No modify: the same value as NoAccess.
         /// </summary>
         [Description("N")]
-        NoModify = NoAccess
+        NoModify = NoAccess,
+        /// <summary>
+        /// The owner's right, read/write: the same value as Write (the right a new info profile
+        /// gets, and the one the event manager (011) copies onto copied info cards).
+        /// </summary>
+        [Description("W")]
+        Owner = Write
     }
 }
