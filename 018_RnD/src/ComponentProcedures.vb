@@ -16,7 +16,7 @@ Class ComponentProcedures
 	''' Can return several components, one for each DTO the short description matches.
 	''' </summary>
 	Public Function GetComponent(aComponentShortDescription As String) As List(Of Model.Belmebex.Component) Implements IComponentProcedures.GetComponent
-		Dim lComponentHeaderDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetComponentFullDto(aComponentShortDescription)
+		Dim lComponentHeaderDTO = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(aComponentShortDescription)
 		Return ComponentMapper(lComponentHeaderDTO)
 	End Function
 

@@ -22,7 +22,7 @@ Friend Class SpecificationComponentProcedures
 	End Sub
 
 	Public Function GetAllergen(aAllergenId As Decimal) As Belmebex.IAllergen Implements ISpecificationComponentProcedures.GetAllergen
-		Dim lAllergenDto As AllergenDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Allergen.GetFull(aAllergenId)
+		Dim lAllergenDto As AllergenDTO = BusinessObjectFactory.Belmebex.Allergen.GetFull(aAllergenId)
 		' Returns Nothing, not an exception, when no allergen has this ID.
 		If lAllergenDto Is Nothing Then
 			Return Nothing
@@ -37,7 +37,7 @@ Friend Class SpecificationComponentProcedures
 
 		' All headers are loaded and filtered in memory. If several share the description, the
 		' first one wins.
-		Dim lAllergenDto = BusinessObjectFactory.BelmebexBusinessObjectFactory.Allergen.GetHeaders.ToList _
+		Dim lAllergenDto = BusinessObjectFactory.Belmebex.Allergen.GetHeaders.ToList _
 			.FirstOrDefault(Function(x) x.ShortDescription = aShortDescription)
 		If lAllergenDto Is Nothing Then
 			Return Nothing
@@ -49,7 +49,7 @@ Friend Class SpecificationComponentProcedures
 
 	Function GetComponentToAdd(aComponentId As Decimal) As Model.ISpecificationComponent Implements ISpecificationComponentProcedures.GetComponentToAdd
 		' Only active components count. An unknown or inactive ID returns Nothing.
-		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetHeaders.ToList _
+		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.Belmebex.Component.GetHeaders.ToList _
 		.FirstOrDefault(Function(x) x.ID.Equals(aComponentId) AndAlso x.IsActive = NullableBool.True)
 		If lComponentDto Is Nothing Then
 			Return Nothing
@@ -57,7 +57,7 @@ Friend Class SpecificationComponentProcedures
 
 		' Adds the component at the version its header lists. First throws if
 		' GetComponentsToAdd returns an empty list.
-		Return New Belmebex.SpecificationComponent(BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.GetComponentsToAdd( _
+		Return New Belmebex.SpecificationComponent(BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentsToAdd( _
 							New List(Of GenericDTOKeys) From {New GenericDTOKeys With {.ID = aComponentId, .Version = lComponentDto.Version.Value}}, Nothing, ObjectType.BulkComponent).First, API)
 	End Function
 
@@ -67,7 +67,7 @@ Friend Class SpecificationComponentProcedures
 		End If
 		' The first header with this description is taken whatever its state. The ID overload
 		' then returns Nothing if that one is inactive.
-		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetHeaders.ToList _
+		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.Belmebex.Component.GetHeaders.ToList _
 			.FirstOrDefault(Function(x) x.ShortDescription = aShortDescription)
 		If lComponentDto Is Nothing Then
 			Return Nothing

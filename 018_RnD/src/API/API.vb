@@ -1376,7 +1376,7 @@ Namespace API
                 Dim wOldIcs As New List(Of InfoCardFullDTO)
                 wIcs.Add(wInfoCard.InternalDTO)
                 wOldIcs.Add(wInfoCard.InitialInternalDTO)
-                _mBusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoCards.UpdateInfoCards(wIcs, wOldIcs, wSpecificationDto.ID, wSpecification.InternalDTO)
+                _mBusinessObjectFactory.Belmebex.SpecificationInfoCards.UpdateInfoCards(wIcs, wOldIcs, wSpecificationDto.ID, wSpecification.InternalDTO)
                 wSpecification.UpdateCopy(wSpecificationDto)
                 wInfoCard.UpdateCopy(wInfoCard.InternalDTO)
             End If
@@ -1483,7 +1483,7 @@ Namespace API
             Dim wFrame = CType(aFrame, RnD.Model.Frame)
             Dim wOldDTO As FrameFullDTO = wFrame.GetInitialInternalDTO(Of FrameFullDTO)
             Dim wDTO As FrameFullDTO = wFrame.GetInternalDTO(Of FrameFullDTO)
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Frame.UpdateFrame(wDTO, wOldDTO)
+            BusinessObjectFactory.Belmebex.Frame.UpdateFrame(wDTO, wOldDTO)
             wFrame.UpdateCopy(wDTO)
         End Sub
 
@@ -1594,7 +1594,7 @@ Namespace API
             Dim wSpecification = CType(aSpecification, Specification)
             Dim wOldDTO = aSpecification.GetInitialInternalDTO(Of SpecificationFullDTO)()
             Dim wDTO = aSpecification.GetInternalDTO(Of SpecificationFullDTO)()
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationAccessRights.UpdateAccessRights(wDTO, wOldDTO)
+            BusinessObjectFactory.Belmebex.SpecificationAccessRights.UpdateAccessRights(wDTO, wOldDTO)
             wSpecification.UpdateCopy(wDTO)
         End Sub
 
@@ -1602,7 +1602,7 @@ Namespace API
             Dim wSpecification = CType(aSpecification, Specification)
             Dim wOldDTO = aSpecification.GetInitialInternalDTO(Of SpecificationFullDTO)()
             Dim wDTO = aSpecification.GetInternalDTO(Of SpecificationFullDTO)()
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationAttributes.UpdateAttributes(wDTO, wOldDTO)
+            BusinessObjectFactory.Belmebex.SpecificationAttributes.UpdateAttributes(wDTO, wOldDTO)
             wSpecification.UpdateCopy(wDTO)
 
         End Sub
@@ -1611,7 +1611,7 @@ Namespace API
             Dim wMaterial = CType(aMaterial, Material)
             Dim wOldDTO = aMaterial.GetInitialInternalDTO(Of MaterialDTO)()
             Dim wDTO = aMaterial.GetInternalDTO(Of MaterialDTO)()
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.MaterialAttributes.UpdateAttributes(wDTO, wOldDTO)
+            BusinessObjectFactory.Belmebex.MaterialAttributes.UpdateAttributes(wDTO, wOldDTO)
             wMaterial.UpdateCopy(wDTO)
 
         End Sub

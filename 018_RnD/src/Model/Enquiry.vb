@@ -63,7 +63,7 @@ Namespace Model
                     ' whose cards were already loaded but came back empty is queried again by each
                     ' new wrapper. Within one wrapper, mInfoCards stops the repeat.
                     If InternalDTO.InfoCards Is Nothing OrElse Not InternalDTO.InfoCards.Any Then
-                        Dim lInfoCards As List(Of InfoCardFullDTO) = InstanceAPI.BusinessObjectFactory.SCCBusinessObjectFactory.EnquiryInfoCards.GetAll(InternalDTO.ID).ToList
+                        Dim lInfoCards As List(Of InfoCardFullDTO) = InstanceAPI.BusinessObjectFactory.SCC.EnquiryInfoCards.GetAll(InternalDTO.ID).ToList
                         'Add the @InfoCards to the Internal DTO so it won't issue a new Query in the next Request
                         InternalDTO.InfoCards = lInfoCards
                         'Initialize so it is considered in HasChanges()

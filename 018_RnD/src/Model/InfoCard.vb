@@ -398,7 +398,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, Common.IEntity, IInfoCar
             lInfoFields = Me.InstanceAPI.BusinessObjectFactory.WorkflowInfoField.GetLazy(Me.ParentId.Value, Me.NodeNumber.Value, False).ToList
 
           ElseIf TypeOf Me.Entity Is RndvSpIc Then
-            lInfoFields = Me.InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoField.GetLazy(Me.ParentId.Value, Me.ParentVersion.Value, Me.NodeNumber.Value, False).ToList
+            lInfoFields = Me.InstanceAPI.BusinessObjectFactory.Belmebex.SpecificationInfoField.GetLazy(Me.ParentId.Value, Me.ParentVersion.Value, Me.NodeNumber.Value, False).ToList
 
           ElseIf TypeOf Me.Entity Is RndvSchEvIc Then
             lInfoFields = Me.InstanceAPI.BusinessObjectFactory.SchedulerEventInfoField.GetLazy(Me.ParentId.Value, Me.ID.Value, Me.NodeNumber.Value, False).ToList

@@ -548,7 +548,7 @@ Namespace Model
                     ' throws InvalidOperationException.
                     Dim lInfoCard As IInfoCard = DirectCast(ParentInstance, IInfoCard)
 
-                    Dim lDTO = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoField.GetLazy(lInfoCard.ParentId.Value, lInfoCard.ParentVersion.Value, lInfoCard.NodeNumber.Value, InternalDTO.ID.Value)
+                    Dim lDTO = InstanceAPI.BusinessObjectFactory.Belmebex.SpecificationInfoField.GetLazy(lInfoCard.ParentId.Value, lInfoCard.ParentVersion.Value, lInfoCard.NodeNumber.Value, InternalDTO.ID.Value)
 
                     ' The loaded grid is stored in the DTO, so the next read takes the first
                     ' branch and reuses the cached wrapper.
@@ -593,7 +593,7 @@ Namespace Model
                 ElseIf InternalDTO.DisplayType = Enums.DisplayType.ParameterProfileGrid Then
                     Dim lInfoCard As IInfoCard = DirectCast(ParentInstance, IInfoCard)
 
-                    Dim lDTO = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoField.GetLazy(lInfoCard.ParentId.Value, lInfoCard.ParentVersion.Value, lInfoCard.NodeNumber.Value, InternalDTO.ID.Value)
+                    Dim lDTO = InstanceAPI.BusinessObjectFactory.Belmebex.SpecificationInfoField.GetLazy(lInfoCard.ParentId.Value, lInfoCard.ParentVersion.Value, lInfoCard.NodeNumber.Value, InternalDTO.ID.Value)
 
                     ' Keeping the loaded grid on the DTO stops every later read from going back to
                     ' the business layer.

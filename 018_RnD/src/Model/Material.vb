@@ -76,7 +76,7 @@ Public Class Material
                 ' Headers are fetched only when the DTO holds no attributes; a non-empty list
                 ' already on the DTO is wrapped as it is.
                 If InternalDTO.Attributes Is Nothing OrElse Not InternalDTO.Attributes.Any Then
-                    Dim lAttributes = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.MaterialAttributes.GetHeaders(InternalDTO.ID).ToList
+                    Dim lAttributes = InstanceAPI.BusinessObjectFactory.Belmebex.MaterialAttributes.GetHeaders(InternalDTO.ID).ToList
                     InternalDTO.Attributes = lAttributes
                     ' A deep copy keeps the initial snapshot apart from the list that later edits
                     ' change.

@@ -91,7 +91,7 @@ Namespace Model
                     If (InternalDTO.Attributes Is Nothing OrElse (Not InternalDTO.Attributes.Any)) Then
                         'when there are no assigned attributes to a specification 
 
-                        Dim lCacheAttributes As List(Of AttributeDTO) = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationAttributes.GetHeaders(InternalDTO.ID, InternalDTO.Version).ToList()
+                        Dim lCacheAttributes As List(Of AttributeDTO) = InstanceAPI.BusinessObjectFactory.Belmebex.SpecificationAttributes.GetHeaders(InternalDTO.ID, InternalDTO.Version).ToList()
 
                         InternalDTO.Attributes = lCacheAttributes
                         ' The baseline gets a deep copy from the same fetch, so later edits to
@@ -132,7 +132,7 @@ Namespace Model
             Get
                 If mInfoCards Is Nothing Then
                     If InternalDTO.InfoCards Is Nothing OrElse Not InternalDTO.InfoCards.Any Then
-                        Dim lDataTransferObjects = InstanceAPI.BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoCards.GetLazy(InternalDTO.ID, InternalDTO.Version).ToList()
+                        Dim lDataTransferObjects = InstanceAPI.BusinessObjectFactory.Belmebex.SpecificationInfoCards.GetLazy(InternalDTO.ID, InternalDTO.Version).ToList()
                         InternalDTO.InfoCards = lDataTransferObjects
                         InitialInternalDTO.InfoCards = GetDeepCopy(lDataTransferObjects)
                     End If
@@ -177,7 +177,7 @@ Namespace Model
                     ' cached access rights are not rebuilt when tracked rows change.
                     If (InternalDTO.AccessRights Is Nothing OrElse (Not InternalDTO.AccessRights.Any)) Then
                         Dim lDTO As List(Of AccessRightDTO) = InstanceAPI.BusinessObjectFactory _
-                            .BelmebexBusinessObjectFactory _
+                            .Belmebex _
                             .SpecificationAccessRights.GetHeaders(InternalDTO.ID, InternalDTO.Version).ToList()
 
                         InternalDTO.AccessRights = lDTO
@@ -357,7 +357,7 @@ Namespace Model
                     ' attributes and access rights.
                     If InternalDTO.Material Is Nothing Then
                         Dim lDTO As MaterialDTO = Me.InstanceAPI.BusinessObjectFactory _
-                                                    .BelmebexBusinessObjectFactory _
+                                                    .Belmebex _
                                                     .SpecificationMaterial.GetHeaders(Me.InternalDTO.ID)
 
 

@@ -25,7 +25,7 @@ Namespace API.Procedures
 
             ' The status is applied to the attribute's InternalDTO, so changes go to the entity
             ' behind the wrapper.
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lAttribute.InternalDTO)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lAttribute.InternalDTO)
 
         End Sub
 

@@ -33,7 +33,7 @@ Namespace API.Procedures
             ' so the list then holds Nothing.
             Dim lEntity As IStatusChangingEntity = Me.GetEntity(aInfoCard)
             ' A single entity is wrapped in a list because the status modifier works on a list.
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, New List(Of IStatusChangingEntity) From {lEntity}, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, New List(Of IStatusChangingEntity) From {lEntity}, aComment)
         End Sub
 
         Public Function GetInfoProfileInfoFieldAttributes(aInfoField As IInfoField, aInfoCard As IInfoCard) As List(Of Model.IAttribute) Implements IInfoCardProcedures.GetInfoProfileInfoFieldAttributes

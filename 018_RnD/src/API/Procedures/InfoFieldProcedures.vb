@@ -29,7 +29,7 @@ Friend Class InfoFieldProcedures
         ' GetEntity returns Nothing when no known interface matches. If the matched entity does
         ' not implement IStatusChangingEntity, this cast throws InvalidCastException.
         Dim wInfoField = CType(GetEntity(aInfoField), IStatusChangingEntity)
-        BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, {wInfoField})
+        BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, {wInfoField})
     End Sub
 
     ''' <summary>
@@ -89,8 +89,8 @@ Friend Class InfoFieldProcedures
             Case GetType(ISpecification)
                 ' The specification is keyed by root ID plus the card's ParentVersion, which must
                 ' not be empty.
-                Dim wSpeccification = CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSpecHeaderDTO(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value, BusinessObjectFactory.BelmebexBusinessObjectFactory)
-                wSpeccification.InfoCards = BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationInfoCards.GetLazy(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value)
+                Dim wSpeccification = CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSpecHeaderDTO(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value, BusinessObjectFactory.Belmebex)
+                wSpeccification.InfoCards = BusinessObjectFactory.Belmebex.SpecificationInfoCards.GetLazy(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value)
                 wSpeccification.InfoCards.Single(Function(x) x.ID.Equals(aInfoField.InfoCard) AndAlso x.InfoCardNodeNumber.Equals(aInfoField.InfoCardNodeNumber.Value)).InfoFields = wInfoFields
                 ' Unlike the other cases, this lookup uses the card's ParentId and ParentVersion.
                 ' It is not keyed by the field's RootId and Id.

@@ -45,7 +45,7 @@ Namespace API.Procedures
                 }
                 erpMaterial.Translations.Add(translationDTO)
             Next
-            Return New RnD.Model.Material(BusinessObjectFactory.BelmebexBusinessObjectFactory.Material.ImportMaterialFromERP(aMaterialShortDesc, erpMaterial), API)
+            Return New RnD.Model.Material(BusinessObjectFactory.Belmebex.Material.ImportMaterialFromERP(aMaterialShortDesc, erpMaterial), API)
         End Function
 
         ''' <summary>
@@ -90,14 +90,14 @@ Namespace API.Procedures
                     }
                 erpMaterial.Translations.Add(translationDTO)
             Next
-            Return New RnD.Model.Material(BusinessObjectFactory.BelmebexBusinessObjectFactory.Material.ImportMaterialFromERP(aMaterialShortDesc, erpMaterial), API)
+            Return New RnD.Model.Material(BusinessObjectFactory.Belmebex.Material.ImportMaterialFromERP(aMaterialShortDesc, erpMaterial), API)
         End Function
 
         Private Function GetMaterialInternal(aMaterialId As Decimal) As RnD.BusinessLayer.Interfaces.Belmebex.Model.MaterialDTO
             ' GenericFactorySession must implement IBusinessLayerSession, or DirectCast throws
             ' InvalidCastException. Reads go through the session cache rather than straight to the
             ' business layer.
-            Return DirectCast(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddMaterialDTO(aMaterialId, BusinessObjectFactory.BelmebexBusinessObjectFactory)
+            Return DirectCast(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddMaterialDTO(aMaterialId, BusinessObjectFactory.Belmebex)
         End Function
 
         Public Sub UpdateMaterial(aMaterial As RnD.Model.IMaterial)
@@ -107,7 +107,7 @@ Namespace API.Procedures
             Dim material As RnD.Model.Material = DirectCast(aMaterial, RnD.Model.Material)
             ' Both the edited DTO and the DTO held as its initial state are handed to the business
             ' layer together.
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Material.UpdateMaterial(material.InternalDTO, material.InitialInternalDTO, Nothing)
+            BusinessObjectFactory.Belmebex.Material.UpdateMaterial(material.InternalDTO, material.InitialInternalDTO, Nothing)
         End Sub
     End Class
 End Namespace

@@ -24,7 +24,7 @@ Namespace API.Procedures
                 BusinessObjectFactory.Comment.AddHistoryComment(lMethod.InternalDTO.GetEntity(Of Model.EF.RndvScMe)(BusinessObjectFactory.GenericFactorySession), aComment, True)
             End If
 
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lMethod.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lMethod.InternalDTO, False, True, aComment)
         End Sub
 
         Public Sub CreateMethodCells(aMethod As IMethod) Implements IMethodProcedures.CreateMethodCells

@@ -35,7 +35,7 @@ Namespace API.Procedures
                 BusinessObjectFactory.Comment.AddHistoryComment(lParameterGroup.InternalDTO.GetEntity(Of Model.EF.RndvScPg)(BusinessObjectFactory.GenericFactorySession), aComment, True)
             End If
 
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lParameterGroup.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lParameterGroup.InternalDTO, False, True, aComment)
         End Sub
 
         ''' <summary>

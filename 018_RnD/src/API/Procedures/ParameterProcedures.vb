@@ -35,7 +35,7 @@ Namespace API.Procedures
                 BusinessObjectFactory.Comment.AddHistoryComment(lParameter.InternalDTO.GetEntity(Of Model.EF.RndvScPa)(BusinessObjectFactory.GenericFactorySession), aComment, True)
             End If
 
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lParameter.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lParameter.InternalDTO, False, True, aComment)
         End Sub
 
         ''' <summary>

@@ -163,7 +163,7 @@ Namespace API.Procedures
             If Not String.IsNullOrEmpty(aComment) Then
                 BusinessObjectFactory.Comment.AddHistoryComment(lRequest.InternalDTO.GetEntity(Of RndvRq)(BusinessObjectFactory.GenericFactorySession), aComment, True)
             End If
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lRequest.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lRequest.InternalDTO, False, True, aComment)
         End Sub
 
         ''' <summary>

@@ -139,7 +139,7 @@ Namespace API.Procedures
                 BusinessObjectFactory.Comment.AddHistoryComment(lSample.InternalDTO.GetEntity(Of Model.EF.RndvSc)(BusinessObjectFactory.GenericFactorySession), aComment, True)
             End If
 
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lSample.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lSample.InternalDTO, False, True, aComment)
         End Sub
 
         Public Sub InitAndCreateDetails(aSample As Model.ISample) Implements ISampleProcedures.InitAndCreateDetails

@@ -36,7 +36,7 @@ Namespace API.Procedures
             End If
             ' Runs after the history comment is added, so that entry exists before the status
             ' transitions run.
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lTypedSpecification.InternalDTO, False, True, aComment)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lTypedSpecification.InternalDTO, False, True, aComment)
         End Sub
 
         ''' <summary>
@@ -44,7 +44,7 @@ Namespace API.Procedures
         ''' throw InvalidOperationException if the returned keys lack either.
         ''' </summary>
         Public Function GetLatestSpecification(ByVal aSpecificationValue As String) As Model.ISpecification Implements ISpecificationProcedures.GetLatestSpecification
-            Dim lSpKeys As SpecificationKeysDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetSpecification(aSpecificationValue, Nothing)
+            Dim lSpKeys As SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.GetSpecification(aSpecificationValue, Nothing)
             If lSpKeys Is Nothing Then
                 Throw New BusinessException(String.Format("No active specification with short description '{0}' was found!", aSpecificationValue))
             End If
@@ -117,7 +117,7 @@ Namespace API.Procedures
             ' ContextKeys must already be a list, because SetContextKeys appends to it.
             SetContextKeys(lFrameDto, aPpContextKeys, aContext)
 
-            Dim lDto As RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.Create(lFrameDto)
+            Dim lDto As RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Create(lFrameDto)
             Return New RnD.Model.Specification(lDto, API)
         End Function
 
@@ -157,7 +157,7 @@ Namespace API.Procedures
         End Sub
 
         Public Function CreateNewVersion(ByVal aSpecificationId As Decimal, ByVal aSpecificationVersion As Decimal) As Model.ISpecification Implements ISpecificationProcedures.CreateNewVersion
-            Dim lSpKeysNewVersion As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.CreateNewVersion(aSpecificationId, aSpecificationVersion)
+            Dim lSpKeysNewVersion As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.CreateNewVersion(aSpecificationId, aSpecificationVersion)
 
             Return New RnD.Model.Specification(lSpKeysNewVersion, API)
         End Function
@@ -168,11 +168,11 @@ Namespace API.Procedures
         ''' </summary>
         Public Sub UpdateSpecification(ByVal aSpecification As Model.ISpecification)
             Dim lSpecification As Model.Specification = CType(aSpecification, Model.Specification)
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.Update(lSpecification.InternalDTO, lSpecification.InitialInternalDTO)
+            BusinessObjectFactory.Belmebex.Specification.Update(lSpecification.InternalDTO, lSpecification.InitialInternalDTO)
         End Sub
 
         Public Function GetBillOfMaterial(aSpecificationValue As String, aSpecificationVersion As Decimal) As List(Of Model.Belmebex.IBillOfMaterial) Implements ISpecificationProcedures.GetBillOfMaterial
-            Dim lBomList As IQueryable(Of BillOfMaterialFullDTO) = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetSpecificationInfoFieldsOfTypeBoMLazy(aSpecificationValue, aSpecificationVersion)
+            Dim lBomList As IQueryable(Of BillOfMaterialFullDTO) = BusinessObjectFactory.Belmebex.Specification.GetSpecificationInfoFieldsOfTypeBoMLazy(aSpecificationValue, aSpecificationVersion)
 
             Dim lApiBomList As New List(Of Model.Belmebex.IBillOfMaterial)
             ' The lazy query executes while this loop enumerates it.
@@ -216,10 +216,10 @@ Namespace API.Procedures
         ''' </summary>
         Public Function GetComponentLists(aSpecificationId As Decimal, aSpecificationVersion As Decimal) As List(Of Model.Belmebex.IComponentList) Implements ISpecificationProcedures.GetComponentLists
             Dim lApiComponentLists As New List(Of Model.Belmebex.IComponentList)()
-            Dim lComponentLists = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetSpecificationInfoFieldsOfTypeComponentListLazy(aSpecificationId, aSpecificationVersion)
+            Dim lComponentLists = BusinessObjectFactory.Belmebex.Specification.GetSpecificationInfoFieldsOfTypeComponentListLazy(aSpecificationId, aSpecificationVersion)
             Dim lComponentFactory As New ComponentProcedures(BusinessObjectFactory)
             For Each lInfoField In lComponentLists
-                Dim lComponents = BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.GetComponentList(aSpecificationId, aSpecificationVersion, Convert.ToDecimal(lInfoField.InfoCardNodeNumber, CultureInfo.InvariantCulture), lInfoField)
+                Dim lComponents = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentList(aSpecificationId, aSpecificationVersion, Convert.ToDecimal(lInfoField.InfoCardNodeNumber, CultureInfo.InvariantCulture), lInfoField)
                 Dim lApiComponentList = New Model.Belmebex.ComponentList()
                 lApiComponentList.Components = lComponentFactory.ComponentMapper(lComponents)
                 lApiComponentList.InfofieldId = lInfoField.ID
@@ -284,7 +284,7 @@ Namespace API.Procedures
                         ' GetComponentFullDto must return the component's version, otherwise
                         ' .Attributes is read on Nothing and throws NullReferenceException.
                         For Each lComponent As RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO In lComponentList.Components
-                            lComponent.Attributes = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetComponentFullDto(lComponent.Shortdescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes.ToList()
+                            lComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.Shortdescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes.ToList()
                         Next
 
                         Dim lSpecificationComponentList As New Model.Belmebex.SpecificationComponentList(lComponentList, aComponentListInfoField, API)
@@ -386,7 +386,7 @@ Namespace API.Procedures
 
                 If lInfoFieldId.HasValue AndAlso lInfoFieldVersion.HasValue Then
                     ' The info field query is run again for every submitted list.
-                    Dim lComponentListInfoFields As IQueryable(Of BusinessLayer.Interfaces.Model.InfoFieldFullDTO) = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetSpecificationInfoFieldsOfTypeComponentListLazy(aSpecificationId, aSpecificationVersion)
+                    Dim lComponentListInfoFields As IQueryable(Of BusinessLayer.Interfaces.Model.InfoFieldFullDTO) = BusinessObjectFactory.Belmebex.Specification.GetSpecificationInfoFieldsOfTypeComponentListLazy(aSpecificationId, aSpecificationVersion)
                     If lComponentListInfoFields.Any() Then
 
                         ' First() throws InvalidOperationException when the id and version pair is
@@ -397,17 +397,17 @@ Namespace API.Procedures
                             ' The two GetHeader calls give two separate header objects. This one
                             ' receives the components currently stored; the one below starts with
                             ' an empty component list.
-                            Dim lNewComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
+                            Dim lNewComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
 
-                            lNewComponentListDto.Components = BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.GetComponentList(aSpecificationId, aSpecificationVersion, Convert.ToDecimal(lInfoFieldToSave.InfoCardNodeNumber, CultureInfo.InvariantCulture), lInfoFieldToSave)
-                            Dim lOldComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
+                            lNewComponentListDto.Components = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentList(aSpecificationId, aSpecificationVersion, Convert.ToDecimal(lInfoFieldToSave.InfoCardNodeNumber, CultureInfo.InvariantCulture), lInfoFieldToSave)
+                            Dim lOldComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
                             lOldComponentListDto.Components = New List(Of BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO)()
 
                             ' The first DTO argument is searched by Identifier, and the second,
                             ' initially empty one receives one entry per submitted component.
                             UpdateComponentListDto(lComponentListDto, lNewComponentListDto, lOldComponentListDto)
 
-                            BusinessObjectFactory.BelmebexBusinessObjectFactory.InfoFieldComponentList.UpdateComponents(lInfoFieldToSave, lOldComponentListDto, lNewComponentListDto)
+                            BusinessObjectFactory.Belmebex.InfoFieldComponentList.UpdateComponents(lInfoFieldToSave, lOldComponentListDto, lNewComponentListDto)
                         Else
                             Throw New BusinessException(String.Format("Componentlist not found on specification {0} version {1}!", aSpecificationId, aSpecificationVersion))
                         End If
@@ -427,7 +427,7 @@ Namespace API.Procedures
         Public Function GetConfiguredInfoProfiles(ByVal aSpecificationId As Decimal, ByVal aSpecificationVersion As Decimal) As List(Of KeyValuePair(Of Decimal, Decimal)) Implements ISpecificationProcedures.GetConfiguredInfoProfiles
             Dim lInfoProfileKeysList As New List(Of KeyValuePair(Of Decimal, Decimal))
 
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetConfiguredInfoProfiles(aSpecificationId, aSpecificationVersion).
+            BusinessObjectFactory.Belmebex.Specification.GetConfiguredInfoProfiles(aSpecificationId, aSpecificationVersion).
                 ForEach(Sub(x) lInfoProfileKeysList.Add(New KeyValuePair(Of Decimal, Decimal)(x.ID.Value, x.Version.Value)))
 
             Return lInfoProfileKeysList
@@ -440,7 +440,7 @@ Namespace API.Procedures
             Dim lNewSpecDto As New BusinessLayer.Interfaces.Belmebex.Model.CreateSpecificationDTO()
             lNewSpecDto.IsCopyOrNewVersion = True
             MapCreateObject(aNewSpecificationInfo, lNewSpecDto)
-            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
+            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
             Return New RnD.Model.Specification(lSpKeysDto, API)
         End Function
 
@@ -449,7 +449,7 @@ Namespace API.Procedures
         ''' version. Only the material value is new.
         ''' </summary>
         Public Function CopySpecification(ByVal aSourceSpecificationId As Decimal, ByVal aSourceSpecificationVersion As Decimal, ByVal aNewMaterialValue As String) As Model.ISpecification Implements ISpecificationProcedures.CopySpecification
-            Dim lSourceSpecValueDTO As BusinessLayer.Interfaces.Belmebex.Model.SourceSpecificationDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.GetSourceSpecificationData(aSourceSpecificationId, aSourceSpecificationVersion)
+            Dim lSourceSpecValueDTO As BusinessLayer.Interfaces.Belmebex.Model.SourceSpecificationDTO = BusinessObjectFactory.Belmebex.Specification.GetSourceSpecificationData(aSourceSpecificationId, aSourceSpecificationVersion)
 
             Dim lNewSpecDto As New BusinessLayer.Interfaces.Belmebex.Model.CreateSpecificationDTO()
             lNewSpecDto.FrameNumber = lSourceSpecValueDTO.FrameShortDescription
@@ -465,7 +465,7 @@ Namespace API.Procedures
             lNewSpecDto.ContextKey4 = lSourceSpecValueDTO.ContextKey4
             lNewSpecDto.ContextKey5 = lSourceSpecValueDTO.ContextKey5
             lNewSpecDto.IsCopyOrNewVersion = True
-            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
+            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
             Return New RnD.Model.Specification(lSpKeysDto, API)
         End Function
 
@@ -478,14 +478,14 @@ Namespace API.Procedures
             Dim lInfoprofileHeaderKeyList As New List(Of RnD.Common.Interfaces.GenericDTOKeys)
             aInfoProfiles.ForEach(Sub(x) lInfoprofileHeaderKeyList.Add(New RnD.Common.Interfaces.GenericDTOKeys() With {.ID = x, .Version = -1D}))
 
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.AddInfoCards(lInfoprofileHeaderKeyList, aSpecId, aSpecVersion)
+            BusinessObjectFactory.Belmebex.Specification.AddInfoCards(lInfoprofileHeaderKeyList, aSpecId, aSpecVersion)
         End Sub
 
         Public Sub AddInfoCard(aSpecId As Decimal, aSpecVersion As Decimal, aInfoProfileId As Decimal) Implements ISpecificationProcedures.AddInfoCard
             Dim lInfoprofileHeaderKeyList As New List(Of RnD.Common.Interfaces.GenericDTOKeys)
             lInfoprofileHeaderKeyList.Add(New RnD.Common.Interfaces.GenericDTOKeys() With {.ID = aInfoProfileId, .Version = -1D})
 
-            BusinessObjectFactory.BelmebexBusinessObjectFactory.Specification.AddInfoCards(lInfoprofileHeaderKeyList, aSpecId, aSpecVersion)
+            BusinessObjectFactory.Belmebex.Specification.AddInfoCards(lInfoprofileHeaderKeyList, aSpecId, aSpecVersion)
         End Sub
 
 
@@ -505,7 +505,7 @@ Namespace API.Procedures
             .BaseQuantity = aBomKey.BaseQuantity,
             .Unit = aBomKey.Unit
         }
-            Return Mappers.Map(BusinessObjectFactory.BelmebexBusinessObjectFactory.BillOfMaterialExplosion.Explode(lBomKey, Nothing, False))
+            Return Mappers.Map(BusinessObjectFactory.Belmebex.BillOfMaterialExplosion.Explode(lBomKey, Nothing, False))
         End Function
 
 
@@ -524,7 +524,7 @@ Namespace API.Procedures
         }
             ' This differs from GetExplosion only by the regulatory quantity calculation strategy
             ' built from the session and "F.3".
-            Return Mappers.Map(BusinessObjectFactory.BelmebexBusinessObjectFactory.BillOfMaterialExplosion.Explode(lBomKey, New RegulatoryBomExplosionQuantityCalculationStrategy(BusinessObjectFactory.GenericFactorySession, "F.3"), False))
+            Return Mappers.Map(BusinessObjectFactory.Belmebex.BillOfMaterialExplosion.Explode(lBomKey, New RegulatoryBomExplosionQuantityCalculationStrategy(BusinessObjectFactory.GenericFactorySession, "F.3"), False))
         End Function
 
         ''' <summary>
@@ -532,7 +532,7 @@ Namespace API.Procedures
         ''' GetComponents arguments are fixed to Nothing and False.
         ''' </summary>
         Public Function GetComponentDeclaration(aSpecId As Decimal, aVersion As Decimal, aComponentLevel As Common.Enums.ComponentLevel, aFormat As String) As Model.Belmebex.IComponentDeclaration Implements ISpecificationProcedures.GetComponentDeclaration
-            Dim lComponentDeclarationDto As BusinessLayer.Interfaces.Model.ComponentDeclarationDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.ComponentDeclaration.GetComponents(aSpecId, aVersion, aComponentLevel, aFormat, Nothing, False)
+            Dim lComponentDeclarationDto As BusinessLayer.Interfaces.Model.ComponentDeclarationDTO = BusinessObjectFactory.Belmebex.ComponentDeclaration.GetComponents(aSpecId, aVersion, aComponentLevel, aFormat, Nothing, False)
             Dim lProductFactory As New ComponentProcedures(BusinessObjectFactory)
 
             Dim lComponentDeclaration As Model.Belmebex.IComponentDeclaration = New Model.Belmebex.ComponentDeclaration() With {
@@ -549,7 +549,7 @@ Namespace API.Procedures
         ''' returned.
         ''' </summary>
         Public Function GetNutritionalCalculation(aSpecId As Decimal, aVersion As Decimal, aPPSGLevel As Common.Enums.PPSGLevel) As Model.Belmebex.INutritionalCalculationResult Implements ISpecificationProcedures.GetNutritionalCalculation
-            Dim lNutritionalCalculationDto As NutritionalCalculationResultDTO = BusinessObjectFactory.BelmebexBusinessObjectFactory.NutritionalCalculation.CalculateNutritionalValues(aSpecId, aVersion, aPPSGLevel, Nothing)
+            Dim lNutritionalCalculationDto As NutritionalCalculationResultDTO = BusinessObjectFactory.Belmebex.NutritionalCalculation.CalculateNutritionalValues(aSpecId, aVersion, aPPSGLevel, Nothing)
 
             Dim lNutritionalCalculation As Model.Belmebex.INutritionalCalculationResult = New Model.Belmebex.NutritionalCalculationResult() With {
                 .ExplosionIsValid = lNutritionalCalculationDto.ExplosionIsValid,
@@ -620,7 +620,7 @@ Namespace API.Procedures
         ''' Reads go through the session cache, keyed by specification id and version.
         ''' </summary>
         Private Function GetSpecificationInternal(ByVal aSpecificationId As Decimal, ByVal aSpecificationVersion As Decimal) As SpecificationFullDTO
-            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSpecHeaderDTO(aSpecificationId, aSpecificationVersion, BusinessObjectFactory.BelmebexBusinessObjectFactory)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSpecHeaderDTO(aSpecificationId, aSpecificationVersion, BusinessObjectFactory.Belmebex)
         End Function
 
         ''' <summary>
@@ -635,7 +635,7 @@ Namespace API.Procedures
 
                     Dim lNewDtoComponent = aOldComponentListFullDto.Components.FirstOrDefault(Function(x) x.Identifier = lComponent.Identifier)
                     If lNewDtoComponent Is Nothing Then
-                        lNewDtoComponent = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetFull(Convert.ToDecimal(lComponent.Id, CultureInfo.InvariantCulture), Convert.ToDecimal(lComponent.Version, CultureInfo.InvariantCulture))
+                        lNewDtoComponent = BusinessObjectFactory.Belmebex.Component.GetFull(Convert.ToDecimal(lComponent.Id, CultureInfo.InvariantCulture), Convert.ToDecimal(lComponent.Version, CultureInfo.InvariantCulture))
                     Else
                         lNewDtoComponent = New BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO
                         lNewDtoComponent.ID = lComponent.Id
@@ -654,7 +654,7 @@ Namespace API.Procedures
                     ' below overlays the submitted values. Attributes that were not submitted keep
                     ' their stored values. If the version is missing, .Attributes is read on
                     ' Nothing and throws NullReferenceException.
-                    lNewDtoComponent.Attributes = BusinessObjectFactory.BelmebexBusinessObjectFactory.Component.GetComponentFullDto(lComponent.ShortDescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes
+                    lNewDtoComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.ShortDescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes
 
                     For Each lApiAttribute As RnD.Model.IAttribute In lComponent.Attributes
 

@@ -43,7 +43,7 @@ Namespace API.Procedures
             ElseIf TypeOf lanParent.ParentInstance Is IWorksheet Then
                 BusinessObjectFactory.WorksheetSpreadSheetInfoField.SetCell(lanInfoFieldDTO, aCellId, lanSheetCell)
             ElseIf TypeOf lanParent.ParentInstance Is ISpecification Then
-                BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationSpreadSheetInfoField.SetCell(lanInfoFieldDTO, aCellId, lanSheetCell)
+                BusinessObjectFactory.Belmebex.SpecificationSpreadSheetInfoField.SetCell(lanInfoFieldDTO, aCellId, lanSheetCell)
             End If
             DirectCast(aInfoField, IHasSpreadSheet).SpreadSheet = lanSheet
         End Sub
@@ -69,7 +69,7 @@ Namespace API.Procedures
             ElseIf TypeOf lanParent.ParentInstance Is IWorksheet Then
                 BusinessObjectFactory.WorksheetSpreadSheetInfoField.SetCells(lanInfoFieldDTO, aCellRangeId, lanSheetCells)
             ElseIf TypeOf lanParent.ParentInstance Is ISpecification Then
-                BusinessObjectFactory.BelmebexBusinessObjectFactory.SpecificationSpreadSheetInfoField.SetCells(lanInfoFieldDTO, aCellRangeId, lanSheetCells)
+                BusinessObjectFactory.Belmebex.SpecificationSpreadSheetInfoField.SetCells(lanInfoFieldDTO, aCellRangeId, lanSheetCells)
             End If
             DirectCast(aInfoField, IHasSpreadSheet).SpreadSheet = lanSheet
         End Sub

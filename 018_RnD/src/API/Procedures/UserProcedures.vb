@@ -25,7 +25,7 @@ Namespace API.Procedures
             Dim lUser = CType(aUser, User)
             ' The status change goes through all transitions and acts on the wrapper's internal
             ' DTO.
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lUser.InternalDTO)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lUser.InternalDTO)
         End Sub
 
         Public Function GetFunctionalAccessRights() As List(Of Model.FunctionalAccessRight) Implements IUserProcedures.GetFunctionalAccessRights

@@ -111,7 +111,7 @@ Namespace API.Procedures
         ''' </summary>
         Public Sub ChangeStatus(aWorkflow As IWorkflow, aStatusId As Decimal) Implements IWorkflowProcedures.ChangeStatus
             Dim lWorkflow = CType(aWorkflow, Model.Workflow)
-            BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId, lWorkflow.InternalDTO)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lWorkflow.InternalDTO)
         End Sub
 
         Private Function GetWorkflowInternal(aWorkflowId As Decimal) As WorkflowFullDTO

@@ -68,7 +68,7 @@ Namespace API.Procedures
             ' throw InvalidCastException.
             Dim lWorksheet = DirectCast(aWorksheet, Worksheet)
 
-            Me.BusinessObjectFactory.StatusModifer.ModifyStatusWithAllTransitions(aStatusId,
+            Me.BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId,
                                                                                   lWorksheet.InternalDTO,
                                                                                   False,
                                                                                   True,
