@@ -36,6 +36,20 @@ Namespace Navigable
         End Sub
     End Class
 
+    Class NavigableRndvRtPpAu
+        Inherits NavigableToAttributeBase(Of RnD.Model.EF.RndvRtPpAu)
+        Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection), aRtPpAu As RnD.Model.EF.RndvRtPpAu, Optional aIncludeInactiveVersions As Boolean = False)
+            MyBase.New(aSession, aRtPpAu, aIncludeInactiveVersions)
+        End Sub
+    End Class
+
+    Class NavigableRndvRtRtAu
+        Inherits NavigableToAttributeBase(Of RnD.Model.EF.RndvRtRtAu)
+        Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection), aRtRtAu As RnD.Model.EF.RndvRtRtAu, Optional aIncludeInactiveVersions As Boolean = False)
+            MyBase.New(aSession, aRtRtAu, aIncludeInactiveVersions)
+        End Sub
+    End Class
+
     Class NavigableRndvWtIpAu
         Inherits NavigableToAttributeBase(Of RnD.Model.EF.RndvWtIpAu)
         Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection), aRndvWtIpAu As RnD.Model.EF.RndvWtIpAu, Optional aIncludeInactiveVersions As Boolean = False)
