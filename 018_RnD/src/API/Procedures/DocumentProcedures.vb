@@ -18,7 +18,7 @@ Namespace API.Procedures
         ''' </summary>
         Public Sub ChangeStatus(aDocument As IDocument, aStatusId As Decimal) Implements IDocumentProcedures.ChangeStatus
             Dim lanDocument = DirectCast(aDocument, Document)
-            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lanDocument.InternalDTO, aForce:=False)
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lanDocument.InternalDTO)
         End Sub
 
         ''' <summary>

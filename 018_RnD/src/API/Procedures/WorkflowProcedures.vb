@@ -23,7 +23,7 @@ Namespace API.Procedures
         ''' A Nothing id throws when it is narrowed to Decimal for GetWorkflowInternal.
         ''' </summary>
         Public Function GetWorkflow(aWorkflowId As Decimal?) As IWorkflow Implements IWorkflowProcedures.GetWorkflow
-            Dim lDto As WorkflowFullDTO = GetWorkflowInternal(aWorkflowId)
+            Dim lDto As WorkflowFullDTO = GetWorkflowInternal(aWorkflowId.Value)
             Dim lReturnValue As Model.Workflow = New Model.Workflow(lDto, API)
             Return lReturnValue
         End Function
