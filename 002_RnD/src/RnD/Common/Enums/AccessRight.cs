@@ -40,6 +40,16 @@ namespace RnD.Common.Enums
         /// gets, and the one the event manager (011) copies onto copied info cards).
         /// </summary>
         [Description("W")]
-        Owner = Write
+        Owner = Write,
+        /// <summary>
+        /// Full access: the same value as Write.
+        /// </summary>
+        [Description("W")]
+        FullAccess = Write,
+        /// <summary>
+        /// Full control: the same value as Write.
+        /// </summary>
+        [Description("W")]
+        FullControl = Write
     }
 }

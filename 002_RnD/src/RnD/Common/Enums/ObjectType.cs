@@ -332,7 +332,110 @@ namespace RnD.Common.Enums
         [Description("dcau")]
         DocumentAttribute,
         [Description("re")]
-        Requirements
+        Requirements,
+        /// <summary>
+        /// SchedulerHeader: the same value as Scheduler.
+        /// </summary>
+        [Description("sch")]
+        SchedulerHeader = Scheduler,
+        /// <summary>
+        /// SchedulerEventHeader: the same value as SchedulerEvent.
+        /// </summary>
+        [Description("schev")]
+        SchedulerEventHeader = SchedulerEvent,
+        /// <summary>
+        /// SchedulerTemplateHeader: the same value as SchedulerTemplate.
+        /// </summary>
+        [Description("scht")]
+        SchedulerTemplateHeader = SchedulerTemplate,
+        /// <summary>
+        /// ParameterDefinitionHeader: the same value as ParameterDefinition.
+        /// </summary>
+        [Description("pr")]
+        ParameterDefinitionHeader = ParameterDefinition,
+        /// <summary>
+        /// TaskDefinitionHeader: the same value as Task.
+        /// </summary>
+        [Description("tk")]
+        TaskDefinitionHeader = Task,
+        /// <summary>
+        /// LayoutHeader: the same value as Layout.
+        /// </summary>
+        [Description("ly")]
+        LayoutHeader = Layout,
+        /// <summary>
+        /// BomItemHeader: the same value as BillOfMaterialItem.
+        /// </summary>
+        [Description("bomitem")]
+        BomItemHeader = BillOfMaterialItem,
+        /// <summary>
+        /// ComponentFunctions: the same value as ComponentFunction.
+        /// </summary>
+        [Description("fn")]
+        ComponentFunctions = ComponentFunction,
+        /// <summary>
+        /// ComponentGroups: the same value as ComponentGroup.
+        /// </summary>
+        [Description("gr")]
+        ComponentGroups = ComponentGroup,
+        /// <summary>
+        /// ICOOB: the same value as Component.
+        /// </summary>
+        [Description("cp")]
+        ICOOB = Component,
+        /// <summary>
+        /// Product: the same value as Material.
+        /// </summary>
+        [Description("ma")]
+        Product = Material,
+        /// <summary>
+        /// FormulationMaterial: the same value as FmMaterial.
+        /// </summary>
+        [Description("fmmat")]
+        FormulationMaterial = FmMaterial,
+        /// <summary>
+        /// FormulationBuilderComponentLine: the same value as FormulationComponent.
+        /// </summary>
+        [Description("fmcp")]
+        FormulationBuilderComponentLine = FormulationComponent,
+        /// <summary>
+        /// FormulationBuilderRolledUpComponentLine: the same value as FormulationRolledupComponent.
+        /// </summary>
+        [Description("fmrcp")]
+        FormulationBuilderRolledUpComponentLine = FormulationRolledupComponent,
+        /// <summary>
+        /// SCC_Enquiry: the same value as Enquiry.
+        /// </summary>
+        [Description("en")]
+        SCC_Enquiry = Enquiry,
+        /// <summary>
+        /// USR: the same value as User.
+        /// </summary>
+        [Description("us")]
+        USR = User,
+        /// <summary>
+        /// TestMethod: the same value as MethodDefinition.
+        /// </summary>
+        [Description("mt")]
+        TestMethod = MethodDefinition,
+        /// <summary>
+        /// ParameterProfileTemplates: the same value as ParameterProfile.
+        /// </summary>
+        [Description("pp")]
+        ParameterProfileTemplates = ParameterProfile,
+        /// <summary>
+        /// RequestClassHierarchy: the same value as RequestTemplateClass.
+        /// </summary>
+        [Description("rtcl")]
+        RequestClassHierarchy = RequestTemplateClass,
+        /// <summary>
+        /// The object a layout or filter itself belongs to; not stored.
+        /// </summary>
+        Self = Requirements + 1,
+        /// <summary>
+        /// A result cell of the result validation grid; not stored.
+        /// </summary>
+        Result = Requirements + 2
     }
 
 }
