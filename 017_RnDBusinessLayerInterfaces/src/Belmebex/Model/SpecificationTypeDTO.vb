@@ -37,7 +37,7 @@ Public Class SpecificationTypeDTO : Inherits BaseDTO
     ''' <summary>
     ''' Only whole numbers of up to 12 integer digits pass validation.
     ''' </summary>
-    <MaxRangeDecimal(MaxIntegerLength:=12, MaxDecimals:=0)>
+    <MaxRangeDecimal(12, 0)>
     Public Property LifeCycle As Decimal?
 
     Public Property Status As Decimal? Implements IDTOWithLifecycle.Status
