@@ -43,7 +43,7 @@ Friend Class SpecificationComponentProcedures
 			Return Nothing
 		End If
 		' Reloads by ID so that the full DTO is returned, not the header.
-		Return GetAllergen(lAllergenDto.ID)
+		Return GetAllergen(lAllergenDto.ID.Value)
 	End Function
 
 
@@ -72,7 +72,7 @@ Friend Class SpecificationComponentProcedures
 		If lComponentDto Is Nothing Then
 			Return Nothing
 		End If
-		Return GetComponentToAdd(lComponentDto.ID)
+		Return GetComponentToAdd(lComponentDto.ID.Value)
 
 	End Function
 
