@@ -923,7 +923,7 @@ Namespace API
                 ' DirectCast requires the event factory to return an RndvEvTimed for this event
                 ' type. Any other entity type throws InvalidCastException before anything is added
                 ' to the context or scheduled.
-                Dim wEV_TIMED = DirectCast(wEventFactory.Create(
+                Dim wEV_TIMED = CType(wEventFactory.Create(
                         wEntityDTO,
                         aEventType,
                         String.Empty,
