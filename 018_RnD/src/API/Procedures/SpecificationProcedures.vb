@@ -118,7 +118,7 @@ Namespace API.Procedures
             SetContextKeys(lFrameDto, aPpContextKeys, aContext)
 
             Dim lDto As RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Create(lFrameDto)
-            Return New RnD.Model.Specification(lDto, API)
+            Return New RnD.Model.Specification(GetSpecificationInternal(lDto.ID.Value, lDto.Version.Value), API)
         End Function
 
 
@@ -159,7 +159,7 @@ Namespace API.Procedures
         Public Function CreateNewVersion(ByVal aSpecificationId As Decimal, ByVal aSpecificationVersion As Decimal) As Model.ISpecification Implements ISpecificationProcedures.CreateNewVersion
             Dim lSpKeysNewVersion As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.CreateNewVersion(aSpecificationId, aSpecificationVersion)
 
-            Return New RnD.Model.Specification(lSpKeysNewVersion, API)
+            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysNewVersion.ID.Value, lSpKeysNewVersion.Version.Value), API)
         End Function
 
         ''' <summary>
@@ -441,7 +441,7 @@ Namespace API.Procedures
             lNewSpecDto.IsCopyOrNewVersion = True
             MapCreateObject(aNewSpecificationInfo, lNewSpecDto)
             Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
-            Return New RnD.Model.Specification(lSpKeysDto, API)
+            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysDto.ID.Value, lSpKeysDto.Version.Value), API)
         End Function
 
         ''' <summary>
@@ -466,7 +466,7 @@ Namespace API.Procedures
             lNewSpecDto.ContextKey5 = lSourceSpecValueDTO.ContextKey5
             lNewSpecDto.IsCopyOrNewVersion = True
             Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
-            Return New RnD.Model.Specification(lSpKeysDto, API)
+            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysDto.ID.Value, lSpKeysDto.Version.Value), API)
         End Function
 
 
