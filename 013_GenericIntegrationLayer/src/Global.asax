@@ -1,0 +1,1 @@
+<%@ Application Inherits="GenericIntegrationLayer.WebApiApplication" Language="C#" %>
