@@ -9,7 +9,7 @@ using RnD.BusinessLayer.Interfaces.Model;
 
 namespace RALSATO.Common.Operations
 {
-    public class RndvDcOperations : LorriVio.Common.Operations.EntityOperations
+    public class RndvDcOperations : RALSATO.Common.Operations.EntityOperations
     {
 
 

@@ -93,13 +93,13 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		protected override void RegisterUnboundControllerFunctionsAndActions(ODataModelBuilder builder)
 		{
 			var createRequestByRequestTypeId = builder.Action("CreateRequestByRequestTypeId");
-			createRequestByRequestTypeId.Parameter<LorriVio.RALSATO.Common.Models.CreateRequestByIdArgument>("argument");
-			createRequestByRequestTypeId.Returns<LorriVio.RALSATO.Common.Models.RequestResponse>();
+			createRequestByRequestTypeId.Parameter<RALSATO.Common.Models.CreateRequestByIdArgument>("argument");
+			createRequestByRequestTypeId.Returns<RALSATO.Common.Models.RequestResponse>();
 
 
 			var createRequestByRequestTypeShortDescription = builder.Action("CreateRequestByRequestTypeShortDescription");
-			createRequestByRequestTypeShortDescription.Parameter<LorriVio.RALSATO.Common.Models.CreateRequestByShortDescArgument>("argument");
-			createRequestByRequestTypeShortDescription.Returns<LorriVio.RALSATO.Common.Models.RequestResponse>();
+			createRequestByRequestTypeShortDescription.Parameter<RALSATO.Common.Models.CreateRequestByShortDescArgument>("argument");
+			createRequestByRequestTypeShortDescription.Returns<RALSATO.Common.Models.RequestResponse>();
         }
 
         /// <summary>
@@ -108,60 +108,60 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         protected override void RegisterBoundControllerFunctionsAndActions(EntityTypeConfiguration<RndvRq> typeConfig)
         {
 			var getNextAvailableStatuses = typeConfig.Function("GetNextAvailableStatuses");
-			getNextAvailableStatuses.Returns<List<LorriVio.RALSATO.Models.NextStatus>>();
+			getNextAvailableStatuses.Returns<List<RALSATO.Models.NextStatus>>();
 
 			var update = typeConfig.Action("Update");
-			update.Parameter<LorriVio.RALSATO.Models.UpdateRqArguments>("arguments");
+			update.Parameter<RALSATO.Models.UpdateRqArguments>("arguments");
 			update.Returns<string>();
 
 			// ChangeStatus declares no return type, so it answers without a payload; the
 			// NextStatus it takes is the same type GetNextAvailableStatuses returns.
 			var changeStatus = typeConfig.Action("ChangeStatus");
-			changeStatus.Parameter<LorriVio.RALSATO.Models.NextStatus>("nextStatus");
+			changeStatus.Parameter<RALSATO.Models.NextStatus>("nextStatus");
 
 			var addAttribute = typeConfig.Action("AddAttribute");
-			addAttribute.Parameter<LorriVio.RALSATO.Common.Models.NewAttribute>("newAttribute");
-			addAttribute.Returns<LorriVio.RALSATO.Common.Models.NewAttributeResult>();
+			addAttribute.Parameter<RALSATO.Common.Models.NewAttribute>("newAttribute");
+			addAttribute.Returns<RALSATO.Common.Models.NewAttributeResult>();
 
 			var removeAttribute = typeConfig.Action("RemoveAttribute");
-			removeAttribute.Parameter<LorriVio.RALSATO.Common.Models.AttributeToRemove>("attribute");
+			removeAttribute.Parameter<RALSATO.Common.Models.AttributeToRemove>("attribute");
             removeAttribute.Returns<string>();
 
 			var updateAttribute = typeConfig.Action("UpdateAttribute");
-			updateAttribute.Parameter<LorriVio.RALSATO.Common.Models.AttributeValue>("attribute");
+			updateAttribute.Parameter<RALSATO.Common.Models.AttributeValue>("attribute");
 			updateAttribute.Returns<string>();
 
 			var initFormulation = typeConfig.Action("InitFormulation");
-			initFormulation.Parameter<LorriVio.RALSATO.Common.Models.FWBInitializationArgument>( "arguments");
+			initFormulation.Parameter<RALSATO.Common.Models.FWBInitializationArgument>( "arguments");
 			initFormulation.Returns<string>();
 
 			var updateFWBMaterials = typeConfig.Action("UpdateFWBMaterials");
-			updateFWBMaterials.Parameter<LorriVio.RALSATO.Common.Models.UpdateFWBMaterialsArgument>("arguments");
+			updateFWBMaterials.Parameter<RALSATO.Common.Models.UpdateFWBMaterialsArgument>("arguments");
 			updateFWBMaterials.Returns<string>();
 
 
 			// Assign and unassign actions declare no return type; specification variants take a
 			// key with a version, the others a key alone.
 			var assignRequest = typeConfig.Action("AssignRequest");
-			assignRequest.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyArgument>("argument");
+			assignRequest.Parameter<RALSATO.Common.Models.EntityKeyArgument>("argument");
 
 			var assignSample = typeConfig.Action("AssignSample");
-			assignSample.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyArgument>("argument");
+			assignSample.Parameter<RALSATO.Common.Models.EntityKeyArgument>("argument");
 
 			var assignSpecification = typeConfig.Action("AssignSpecification");
-			assignSpecification.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyVersionArgument>("argument");
+			assignSpecification.Parameter<RALSATO.Common.Models.EntityKeyVersionArgument>("argument");
 
 			var assignPhantomSpecification = typeConfig.Action("AssignPhantomSpecification");
-			assignPhantomSpecification.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyArgument>("argument");
+			assignPhantomSpecification.Parameter<RALSATO.Common.Models.EntityKeyArgument>("argument");
 
 			var unassignRequest = typeConfig.Action("UnassignRequest");
-			unassignRequest.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyArgument>("argument");
+			unassignRequest.Parameter<RALSATO.Common.Models.EntityKeyArgument>("argument");
 
 			var unassignSample = typeConfig.Action("UnassignSample");
-			unassignSample.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyArgument>("argument");
+			unassignSample.Parameter<RALSATO.Common.Models.EntityKeyArgument>("argument");
 
 			var unassignSpecification = typeConfig.Action("UnassignSpecification");
-			unassignSpecification.Parameter<LorriVio.RALSATO.Common.Models.EntityKeyVersionArgument>("argument");
+			unassignSpecification.Parameter<RALSATO.Common.Models.EntityKeyVersionArgument>("argument");
 
 		}
     }
