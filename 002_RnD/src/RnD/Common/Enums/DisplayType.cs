@@ -186,6 +186,16 @@ namespace RnD.Common.Enums
         /// A SpreadSheet
         /// </summary>
         [Description("_")]
-        SpreadSheet = 33
+        SpreadSheet = 33,
+        /// <summary>
+        /// Single text: the same value as EditField.
+        /// </summary>
+        [Description("I")]
+        SingleText = EditField,
+        /// <summary>
+        /// String: the same value as EditField.
+        /// </summary>
+        [Description("I")]
+        String_T = EditField
     }
 }

@@ -24,6 +24,11 @@ namespace RnD.Common.Enums
         [Description("CELL_TP")]
         CellTp,
         [Description("BUTTON_TP")]
-        ButtonTp
+        ButtonTp,
+        /// <summary>
+        /// A column showing an object property: the same value as AnyTp.
+        /// </summary>
+        [Description("ANY_TP")]
+        ObjectProperty = AnyTp
     }
 }

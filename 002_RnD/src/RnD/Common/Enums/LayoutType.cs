@@ -122,6 +122,16 @@ namespace RnD.Common.Enums
         [Description("bomheader")]
         BomHeader,
         [Description("dclistview")]
-        DocumentListView
+        DocumentListView,
+        /// <summary>
+        /// Component: the same value as ComponentListComponents.
+        /// </summary>
+        [Description("component")]
+        Component = ComponentListComponents,
+        /// <summary>
+        /// Specification: the same value as SpecificationList.
+        /// </summary>
+        [Description("speclist")]
+        Specification = SpecificationList
     }
 }

@@ -62,6 +62,10 @@ namespace RnD.Common.Enums
         pllistPlLy = 53,
         plWellAllCells = 54,
         plWellDisplayLayout = 55,
-        filterInWp = 56
+        filterInWp = 56,
+        /// <summary>
+        /// All preferences, no filter on one of them.
+        /// </summary>
+        All = 57
     }
 }

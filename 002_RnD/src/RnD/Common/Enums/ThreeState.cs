@@ -27,6 +27,11 @@ namespace RnD.Common.Enums
         /// The assignment state of a test plan item that the event manager (011) restores from its
         /// project rather than from the user's selection.
         /// </summary>
-        FromProject
+        FromProject,
+        /// <summary>
+        /// Default: the same value as Undefined.
+        /// </summary>
+        [Description("")]
+        Default = Undefined
     }
 }
