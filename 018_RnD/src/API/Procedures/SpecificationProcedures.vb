@@ -117,8 +117,8 @@ Namespace API.Procedures
             ' ContextKeys must already be a list, because SetContextKeys appends to it.
             SetContextKeys(lFrameDto, aPpContextKeys, aContext)
 
-            Dim lDto As RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Create(lFrameDto)
-            Return New RnD.Model.Specification(GetSpecificationInternal(lDto.ID.Value, lDto.Version.Value), API)
+            Dim lDto As RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO = BusinessObjectFactory.Belmebex.Specification.Create(lFrameDto)
+            Return New RnD.Model.Specification(lDto, API)
         End Function
 
 
@@ -157,9 +157,9 @@ Namespace API.Procedures
         End Sub
 
         Public Function CreateNewVersion(ByVal aSpecificationId As Decimal, ByVal aSpecificationVersion As Decimal) As Model.ISpecification Implements ISpecificationProcedures.CreateNewVersion
-            Dim lSpKeysNewVersion As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.CreateNewVersion(aSpecificationId, aSpecificationVersion)
+            Dim lSpKeysNewVersion As BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO = BusinessObjectFactory.Belmebex.Specification.CreateNewVersion(aSpecificationId, aSpecificationVersion)
 
-            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysNewVersion.ID.Value, lSpKeysNewVersion.Version.Value), API)
+            Return New RnD.Model.Specification(lSpKeysNewVersion, API)
         End Function
 
         ''' <summary>
@@ -440,8 +440,8 @@ Namespace API.Procedures
             Dim lNewSpecDto As New BusinessLayer.Interfaces.Belmebex.Model.CreateSpecificationDTO()
             lNewSpecDto.IsCopyOrNewVersion = True
             MapCreateObject(aNewSpecificationInfo, lNewSpecDto)
-            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
-            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysDto.ID.Value, lSpKeysDto.Version.Value), API)
+            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
+            Return New RnD.Model.Specification(lSpKeysDto, API)
         End Function
 
         ''' <summary>
@@ -465,8 +465,8 @@ Namespace API.Procedures
             lNewSpecDto.ContextKey4 = lSourceSpecValueDTO.ContextKey4
             lNewSpecDto.ContextKey5 = lSourceSpecValueDTO.ContextKey5
             lNewSpecDto.IsCopyOrNewVersion = True
-            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
-            Return New RnD.Model.Specification(GetSpecificationInternal(lSpKeysDto.ID.Value, lSpKeysDto.Version.Value), API)
+            Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
+            Return New RnD.Model.Specification(lSpKeysDto, API)
         End Function
 
 
