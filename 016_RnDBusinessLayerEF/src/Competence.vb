@@ -165,7 +165,7 @@ Partial Public Class Competence
         ' save, no timestamp or transfer flag is set.
         If xChangedRecord IsNot Nothing Then
             xChangedRecord.LAST_MODIFIED = DateTime.UtcNow
-            xChangedRecord.TRANSFERRED = NullableBool.No
+            xChangedRecord.TRANSFERRED = NullableBool.False
         End If
     End Sub
 

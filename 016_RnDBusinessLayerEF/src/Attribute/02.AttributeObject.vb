@@ -346,9 +346,9 @@ Namespace Attribute
 
         ' On update an unknown single-valued flag becomes Nothing, whereas InsertAttribute
         ' defaults it to Yes.
-        lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Nothing)
+        lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.True OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.False, aNewAttribute.IsSingleValued, Nothing)
 
-        lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.Yes)
+        lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.True OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.False, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.True)
 
         lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Global.RnD.Common.Enums.ThreeState.No)
 
@@ -380,9 +380,9 @@ Namespace Attribute
 
       lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Global.RnD.Common.Enums.ThreeState.No)
 
-      lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.IsSingleValued, Global.RnD.Common.Enums.NullableBool.Yes)
+      lAttributeEf.SINGLE_VALUED = If(aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.True OrElse aNewAttribute.IsSingleValued = Global.RnD.Common.Enums.NullableBool.False, aNewAttribute.IsSingleValued, Global.RnD.Common.Enums.NullableBool.True)
 
-      lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.Yes OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.No, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.Yes)
+      lAttributeEf.NEW_VAL_ALLOWED = If(aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.True OrElse aNewAttribute.AllowsNewValues = Global.RnD.Common.Enums.NullableBool.False, aNewAttribute.AllowsNewValues, Global.RnD.Common.Enums.NullableBool.True)
 
       lAttributeEf.INHERIT_AU = If(aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.InheritAttributes = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.InheritAttributes, Global.RnD.Common.Enums.ThreeState.No)
 

@@ -39,8 +39,8 @@ Namespace Authorization
             ' descriptions. The view query above uses SingleOrDefault, so duplicate rows for one
             ' combination raise an exception rather than picking one.
             If lAut Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("ApplicationFeatureTopicNull"), aAplication, aFeature, aTopic))
-            ' Only NullableBool.Ja grants access. Every other FA value returns False.
-            Return lAut.FA = NullableBool.Ja
+            ' Only NullableBool.True grants access. Every other FA value returns False.
+            Return lAut.FA = NullableBool.True
         End Function
 
         ''' <summary>

@@ -167,7 +167,7 @@ Namespace Base
 			For Each lInfoFieldDto As InfoFieldFullDTO In infoFieldFullDtos.OrderBy(Function(x) x.InfoFieldNodeNumber)
 				' Without the GMP license a comment is never required, whatever the field
 				' definition says.
-				lInfoFieldDto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lInfoFieldDto.CommentRequired, NullableBool.No)
+				lInfoFieldDto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lInfoFieldDto.CommentRequired, NullableBool.False)
 				AttachDocumentHeaders(lInfoFieldDto)
 
 				lInfoFieldDto.TabIndexNumber = lInfoFieldTabIdx
@@ -680,7 +680,7 @@ Namespace Base
 				lInfoCardStub.FrequencyType = FrequencyType.Never
 				lInfoCardStub.FrequencyUnit = ""
 				lInfoCardStub.FrequencyValue = 0
-				lInfoCardStub.InvertFrequency = NullableBool.No
+				lInfoCardStub.InvertFrequency = NullableBool.False
 				lInfoCardStub.Sequence = lSequence
 				lInfoCardStub.ParentTemplate = 0
 				lInfoCardStub.ParentTemplateVersion = 0
@@ -728,7 +728,7 @@ Namespace Base
 				.Lifecycle = lIp.SC_LC,
 				.LifeCycleVersion = lIp.SC_LC_VERSION,
 				.LogHistory = lIp.LOG_HS,
-				.IsManuallyAdded = NullableBool.No,
+				.IsManuallyAdded = NullableBool.False,
 				.ImageLink = aInfoCard.ImageLink,
 				.NextInfoField = Nothing,
 				.AllowModify = lIp.ALLOW_MODIFY,
@@ -775,7 +775,7 @@ Namespace Base
 			If aInfoCardStub.IsHidden = ThreeState.NotSet Then
 				Throw New BusinessException(BusinessError.InfoCardHiddenNotSet)
 			End If
-			If aInfoCardStub.IsManuallyAdded = NullableBool.NotSet Then
+			If aInfoCardStub.IsManuallyAdded = NullableBool.Undefined Then
 				Throw New BusinessException(BusinessError.InfoCardManuallyAddedNotSet)
 			End If
 		End Sub

@@ -423,7 +423,7 @@ Namespace Base
                     Common.CustomMapper.Map(tAu, tResult)
                     ' CommentRequired is kept only under the GMP license; otherwise it is forced
                     ' to DontCare.
-                    tResult.CommentRequired = If(Session.Licenses.RnDSuiteGMP, tResult.CommentRequired, NullableBool.DontCare)
+                    tResult.CommentRequired = If(Session.Licenses.RnDSuiteGMP, tResult.CommentRequired, NullableBool.Undefined)
                     tResult.ValueList = AttributeValueList.FillValueList(tAu, tResult.ValueListType, Nothing, tAu.FORMAT)
                     ' SqlValue is filled only for SQL-statement value lists.
                     tResult.SqlValue = If(tResult.ValueListType = ValueListType.SqlStatement, AttributeValueList.GetSqlStatement(tAu), Nothing)

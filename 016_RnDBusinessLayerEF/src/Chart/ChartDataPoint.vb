@@ -86,7 +86,7 @@ Public Class ChartDataPoint
             lNewChartDataPoint.X_VALUE_D = TimeZone.ClientTimeZoneNow()
         End If
 
-        lNewChartDataPoint.ACTIVE = NullableBool.Yes
+        lNewChartDataPoint.ACTIVE = NullableBool.True
 
         ' The entity is complete at this point, because CreateInternal stores it and logs the
         ' insert event as is.

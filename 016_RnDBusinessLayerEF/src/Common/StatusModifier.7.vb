@@ -38,7 +38,7 @@ Namespace Common
         Private Sub VerifyRequiredComment(aTransitions As List(Of Transition), aComment As String)
             ' One transition requiring a comment is enough to demand it. A comment that is only
             ' whitespace counts as missing.
-            If aTransitions.Any(Function(x) x.RndvLcTr.COMMENT_REQUIRED = NullableBool.TrueValue) AndAlso String.IsNullOrWhiteSpace(aComment) Then
+            If aTransitions.Any(Function(x) x.RndvLcTr.COMMENT_REQUIRED = NullableBool.True) AndAlso String.IsNullOrWhiteSpace(aComment) Then
                 ' Throw exception if comment is not entered and required
                 Throw New BusinessException(GetTranslatedException("CommentRequired"))
             End If
@@ -50,17 +50,17 @@ Namespace Common
         ''' <returns>Tru if SignOff is required by at least one transition</returns>
         Private Function VerifySignOffRequired(aTransitions As List(Of Transition)) As Boolean
             ' Returns True as soon as any one of the transitions requires sign-off.
-            Return aTransitions.Any(Function(x) x.RndvLcTr.SIGNOFF_REQUIRED = NullableBool.TrueValue)
+            Return aTransitions.Any(Function(x) x.RndvLcTr.SIGNOFF_REQUIRED = NullableBool.True)
         End Function
 
         Private Function VerifyIsActiveState(aStatus As Nullable(Of Decimal)) As Boolean
             ' A status of Nothing makes .Value throw instead of returning False.
-            Return Session.Context.RndvSs.FindFast(Session.Context, aStatus.Value).ACTIVE = NullableBool.TrueValue
+            Return Session.Context.RndvSs.FindFast(Session.Context, aStatus.Value).ACTIVE = NullableBool.True
         End Function
 
         Private Function VerifyIsRejectState(aStatus As Nullable(Of Decimal)) As Boolean
             ' As above, aStatus must have a value.
-            Return Session.Context.RndvSs.FindFast(Session.Context, aStatus.Value).REJECTED = NullableBool.TrueValue
+            Return Session.Context.RndvSs.FindFast(Session.Context, aStatus.Value).REJECTED = NullableBool.True
         End Function
 
         Private Sub SetEffectiveFromDate(aEntity As RnD.Common.Interfaces.IEntityWithEffectiveDates, aDate As DateTimeOffset)

@@ -20,13 +20,13 @@ Namespace Common
         Private Function GetStatusChangeWhat(aIsManualTransition As NullableBool, aRndvSs As RndvSs) As What
 
             Select Case aIsManualTransition
-                Case NullableBool.Yes
+                Case NullableBool.True
                     Return What.LSCRMT
 
-                Case NullableBool.No
+                Case NullableBool.False
                     ' For a non-manual change, only a version with APPROVED = Yes gets LSCRAP; any
                     ' other APPROVED value gets LSCRDF.
-                    Return If(aRndvSs.APPROVED = NullableBool.Yes, What.LSCRAP, What.LSCRDF)
+                    Return If(aRndvSs.APPROVED = NullableBool.True, What.LSCRAP, What.LSCRDF)
             End Select
         End Function
 

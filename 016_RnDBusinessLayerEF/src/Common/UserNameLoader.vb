@@ -55,9 +55,9 @@ Namespace Common
               mSession.Context.Configuration.AutoDetectChangesEnabled = False
               ' Users already loaded into the context are checked first to avoid a database round
               ' trip.
-              Dim liUser = mSession.Context.RndvUs.Local.FirstOrDefault(Function(x) x.US = userId AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.Y)
+              Dim liUser = mSession.Context.RndvUs.Local.FirstOrDefault(Function(x) x.US = userId AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.True)
               If liUser Is Nothing Then
-                liUser = mSession.Context.RndvUs.FirstOrDefault(Function(x) x.US = userId AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.Y)
+                liUser = mSession.Context.RndvUs.FirstOrDefault(Function(x) x.US = userId AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.True)
               End If
               If liUser Is Nothing Then
                 Log.WarnFormat("No active user '{0}' was found in the database, searching for inactive ones!", userId)

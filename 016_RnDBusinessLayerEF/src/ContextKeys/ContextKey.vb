@@ -265,7 +265,7 @@ Namespace ContextKeys
             For Each lKey In lCk
 
                 Dim lContextDetail = lContext.Where(Function(lCon) lCon.SEQ = lSeq).FirstOrDefault()
-                If lContextDetail IsNot Nothing AndAlso lContextDetail.IS_MANDATORY = NullableBool.Yes AndAlso String.IsNullOrWhiteSpace(lKey) Then
+                If lContextDetail IsNot Nothing AndAlso lContextDetail.IS_MANDATORY = NullableBool.True AndAlso String.IsNullOrWhiteSpace(lKey) Then
                     lMissingKeys.Add(lContextDetail.DESCRIPTION)
                 End If
 

@@ -33,7 +33,7 @@ Public Class DocumentAttributes
             lAttributeDtoHeader.CommentRequired = If(
                 Session.Licenses.RnDSuiteGMP,
                 lAttributeDtoHeader.CommentRequired,
-                NullableBool.NotUsed
+                NullableBool.Undefined
             )
 
             lAttributeDtoHeader = FormatAttributeValueIfPossible(lAttributeDtoHeader)

@@ -125,11 +125,11 @@ Partial Public Class EquipmentInterventions
 
         ' An upfront event needs both WARN_UPFRONT set to Yes and an UPFRONT_VAL; otherwise none
         ' is created and UPFRONT_EV_ID keeps whatever it held.
-        If lDBEquipmentIntervention.WARN_UPFRONT() = NullableBool.Yes AndAlso lDBEquipmentIntervention.UPFRONT_VAL IsNot Nothing Then
+        If lDBEquipmentIntervention.WARN_UPFRONT() = NullableBool.True AndAlso lDBEquipmentIntervention.UPFRONT_VAL IsNot Nothing Then
             lUpfrontPeriodStartDate = lTimeBasedScheduler.GetNextUpfrontStartDate(lExecutionDate, lDBEquipmentIntervention.UPFRONT_UNIT, lDBEquipmentIntervention.UPFRONT_VAL.Value)
         End If
 
-        If lDBEquipmentIntervention.WARN_GRACE() = NullableBool.Yes AndAlso lDBEquipmentIntervention.GRACE_VAL IsNot Nothing Then
+        If lDBEquipmentIntervention.WARN_GRACE() = NullableBool.True AndAlso lDBEquipmentIntervention.GRACE_VAL IsNot Nothing Then
             lGracePeriodEndDate = lTimeBasedScheduler.GetNextGraceEndDate(lExecutionDate, lDBEquipmentIntervention.GRACE_UNIT, lDBEquipmentIntervention.GRACE_VAL.Value)
         End If
 
@@ -431,7 +431,7 @@ Partial Public Class EquipmentInterventions
         Dim lTimedEvent As TimedEvent = New TimedEvent(Session)
 
         ' Grace period pass, so the intervention will be in overdue state. This is the shift event handled by the scheduler
-        If lDbEquipmentIntervention.WARN_GRACE() = NullableBool.Yes AndAlso lDbEquipmentIntervention.GRACE_VAL IsNot Nothing Then
+        If lDbEquipmentIntervention.WARN_GRACE() = NullableBool.True AndAlso lDbEquipmentIntervention.GRACE_VAL IsNot Nothing Then
             ' With a grace period the single event fires at the grace end computed from the
             ' time-out date; otherwise it fires at the time-out date itself.
             Dim lGracePeriodEndDate As DateTimeOffset = lTimeBasedScheduler.GetNextGraceEndDate(lExecutionDate, lDbEquipmentIntervention.GRACE_UNIT, lDbEquipmentIntervention.GRACE_VAL.Value)
@@ -764,7 +764,7 @@ Partial Public Class EquipmentInterventions
             Dim lSample = Sample.CreateInterventionSample(aInterventionDto, ScCreatePg.NoScmmAssigned, lEquipment, Nothing)
 
             'Update parent info of sample in intervention: Parameter Group, Parameter, Method.
-            Dim lMethodMeSample As RndvScMe = Session.Context.RndvScMe.Local.First(Function(aMethod) aMethod.SC = lSample.ID.Value AndAlso aMethod.CALIBRATION = NullableBool.Yes)
+            Dim lMethodMeSample As RndvScMe = Session.Context.RndvScMe.Local.First(Function(aMethod) aMethod.SC = lSample.ID.Value AndAlso aMethod.CALIBRATION = NullableBool.True)
             ' The new sample's method is looked up only among entities tracked by the context, not
             ' in the database. First throws InvalidOperationException when no method of that
             ' sample has CALIBRATION set to Yes.
@@ -906,10 +906,10 @@ Partial Public Class EquipmentInterventions
     ''' of the first three branches and get 0. Every non-zero level calls CreateIntervention.
     ''' </summary>
     Friend Sub ReevaluateCountBasedInterventionWarningLevel(aIntervention As InterventionDTO)
-        If aIntervention.WarningUpfront = NullableBool.Yes AndAlso aIntervention.LastCount >= aIntervention.UpfrontValue AndAlso aIntervention.LastCount < aIntervention.FrequencyValue Then
+        If aIntervention.WarningUpfront = NullableBool.True AndAlso aIntervention.LastCount >= aIntervention.UpfrontValue AndAlso aIntervention.LastCount < aIntervention.FrequencyValue Then
             aIntervention.WarningLevel = 1
             CreateIntervention(aIntervention)
-        ElseIf aIntervention.WarningGrace() = NullableBool.Yes AndAlso aIntervention.LastCount >= aIntervention.FrequencyValue AndAlso aIntervention.LastCount < aIntervention.FrequencyValue + aIntervention.GraceValue Then
+        ElseIf aIntervention.WarningGrace() = NullableBool.True AndAlso aIntervention.LastCount >= aIntervention.FrequencyValue AndAlso aIntervention.LastCount < aIntervention.FrequencyValue + aIntervention.GraceValue Then
             aIntervention.WarningLevel = 2
             CreateIntervention(aIntervention)
         ElseIf aIntervention.LastCount >= aIntervention.FrequencyValue + aIntervention.GraceValue Then

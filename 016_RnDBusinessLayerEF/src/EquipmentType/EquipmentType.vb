@@ -81,7 +81,7 @@ Partial Public Class EquipmentType
 
     If lDbEntity IsNot Nothing Then
       lDbEntity.LAST_MODIFIED = Date.UtcNow
-      lDbEntity.TRANSFERRED = RnD.Common.Enums.NullableBool.None
+      lDbEntity.TRANSFERRED = RnD.Common.Enums.NullableBool.Undefined
     End If
   End Sub
 
@@ -99,7 +99,7 @@ Partial Public Class EquipmentType
       InsertEquipmentType(aNewEquipmentTypeDto)
     Else
       CustomMapper.Map(aNewEquipmentTypeDto, lRecordFromDb)
-      lRecordFromDb.TRANSFERRED = RnD.Common.Enums.NullableBool.None
+      lRecordFromDb.TRANSFERRED = RnD.Common.Enums.NullableBool.Undefined
     End If
   End Sub
 

@@ -356,7 +356,7 @@ Done:
 
             ' History is written only for an explicit Y. Any other value, including the 0 returned
             ' by the parent lookup, yields Nothing.
-            If lLogHistory = NullableBool.Y Then
+            If lLogHistory = NullableBool.True Then
                 Return LogHistoryForEntity(aDbEntityEntry, aAuditableEntity, aWhyReason)
             End If
 

@@ -377,8 +377,8 @@ Namespace InfoField
 						' Text maps to NullableBool this way: Nothing gives NotSet, a
 						' case-insensitive match of the name of True (so "true" or "TRUE") gives
 						' True, and any other text gives False.
-						Dim lOldValue As NullableBool = If(aStringOldValue IsNot Nothing, If(aStringOldValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.NotSet)
-						Dim lNewValue As NullableBool = If(aStringNewValue IsNot Nothing, If(aStringNewValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.NotSet)
+						Dim lOldValue As NullableBool = If(aStringOldValue IsNot Nothing, If(aStringOldValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.Undefined)
+						Dim lNewValue As NullableBool = If(aStringNewValue IsNot Nothing, If(aStringNewValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.Undefined)
 
 						Using stopWatch = New CustomCodeStopwatchScope(Session, aValidationFunction) 'measure the time of the custom function
 							lResult = GetResult(aValidationFunction.ValidateBooleanCell(lNewValue, lOldValue, aComponentProperty, lEditedSpecificationComponent, lEditedInfoField, lInfoCard))
@@ -387,7 +387,7 @@ Namespace InfoField
 						If lTrackedParameterSpecification.ChangeSet.Count > 0 Then
 							For Each changeItem In lTrackedParameterSpecification.ChangeSet
 								If changeItem.Key = aComponentProperty Then
-									Dim lValue As NullableBool = NullableBool.NotSet
+									Dim lValue As NullableBool = NullableBool.Undefined
 									' If the stored value can't be converted, the exception is
 									' swallowed and the value stays NotSet, which is then reported
 									' as "false".
@@ -530,8 +530,8 @@ Namespace InfoField
 								Next
 							End If
 						ElseIf BomCellUtilities.IsNullableBoolProperty(aBomProperty) Then
-							Dim lOldValue As NullableBool = If(aStringOldValue IsNot Nothing, If(aStringOldValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.NotSet)
-							Dim lNewValue As NullableBool = If(aStringNewValue IsNot Nothing, If(aStringNewValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.NotSet)
+							Dim lOldValue As NullableBool = If(aStringOldValue IsNot Nothing, If(aStringOldValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.Undefined)
+							Dim lNewValue As NullableBool = If(aStringNewValue IsNot Nothing, If(aStringNewValue.ToLower = NullableBool.True.ToString.ToLower(), NullableBool.True, NullableBool.False), NullableBool.Undefined)
 
 							Using stopWatch = New CustomCodeStopwatchScope(Session, aValidationFunction) 'measure the time of the custom function
 								lResult = GetResult(aValidationFunction.ValidateBooleanCell(lNewValue, lOldValue, aBomProperty, lEditedBomItem, lEditedInfoField, lInfoCard))
@@ -540,7 +540,7 @@ Namespace InfoField
 							If lTrackedParameterSpecification.ChangeSet.Count > 0 Then
 								For Each changeItem In lTrackedParameterSpecification.ChangeSet
 									If changeItem.Key = aBomProperty Then
-										Dim lValue As NullableBool = NullableBool.NotSet
+										Dim lValue As NullableBool = NullableBool.Undefined
 										Try
 											lValue = CType(changeItem.Value, NullableBool)
 										Catch ex As Exception

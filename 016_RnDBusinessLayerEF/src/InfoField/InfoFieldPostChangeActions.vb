@@ -1106,9 +1106,9 @@ Partial Public Class InfoFieldPostChangeActions
                             ' as Nothing.
                             Select Case CInt(propertyValue)
                                 Case 1
-                                    Return NullableBool.Yes.ToString.ToLower
+                                    Return NullableBool.True.ToString.ToLower
                                 Case 2
-                                    Return NullableBool.No.ToString.ToLower
+                                    Return NullableBool.False.ToString.ToLower
                                 Case Else
                                     Return Nothing
                             End Select
@@ -1156,13 +1156,13 @@ Partial Public Class InfoFieldPostChangeActions
                     ' An empty string stores dNull. "yes" in any case stores Yes. Any other text,
                     ' including "true", stores No.
                     If String.IsNullOrEmpty(aValueS) Then
-                        mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.dNull)
+                        mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.Undefined)
                     Else
                         Select Case aValueS.ToLower
-                            Case RnD.Common.Enums.NullableBool.Yes.ToString.ToLower
-                                mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.Yes)
+                            Case RnD.Common.Enums.NullableBool.True.ToString.ToLower
+                                mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.True)
                             Case Else
-                                mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.No)
+                                mStringProperty.SetValue(mComponent, RnD.Common.Enums.NullableBool.False)
                         End Select
                     End If
                 Else
@@ -1190,9 +1190,9 @@ Partial Public Class InfoFieldPostChangeActions
                     If IsNullableBool Then
                         Select Case CInt(propertyStringValue)
                             Case 1
-                                mInfoFieldChanges.StringValue = NullableBool.Yes.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.True.ToString.ToLower
                             Case 2
-                                mInfoFieldChanges.StringValue = NullableBool.No.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.False.ToString.ToLower
                             Case Else
                                 mInfoFieldChanges.StringValue = Nothing
                         End Select
@@ -1312,9 +1312,9 @@ Partial Public Class InfoFieldPostChangeActions
                         If IsNullableBool Then
                             Select Case CInt(propertyValue)
                                 Case 1
-                                    Return NullableBool.Yes.ToString.ToLower
+                                    Return NullableBool.True.ToString.ToLower
                                 Case 2
-                                    Return NullableBool.No.ToString.ToLower
+                                    Return NullableBool.False.ToString.ToLower
                                 Case Else
                                     Return Nothing
                             End Select
@@ -1372,13 +1372,13 @@ Partial Public Class InfoFieldPostChangeActions
             If HasStringValue Then
                 If IsNullableBool Then
                     If String.IsNullOrEmpty(aValueS) Then
-                        mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.dNull)
+                        mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.Undefined)
                     Else
                         Select Case aValueS.ToLower
-                            Case RnD.Common.Enums.NullableBool.Yes.ToString.ToLower
-                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.Yes)
+                            Case RnD.Common.Enums.NullableBool.True.ToString.ToLower
+                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.True)
                             Case Else
-                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.No)
+                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.False)
                         End Select
                     End If
                 ElseIf IsBoolean Then
@@ -1415,9 +1415,9 @@ Partial Public Class InfoFieldPostChangeActions
                     If IsNullableBool Then
                         Select Case CInt(propertyStringValue)
                             Case 1
-                                mInfoFieldChanges.StringValue = NullableBool.Yes.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.True.ToString.ToLower
                             Case 2
-                                mInfoFieldChanges.StringValue = NullableBool.No.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.False.ToString.ToLower
                             Case Else
                                 mInfoFieldChanges.StringValue = Nothing
                         End Select
@@ -1502,9 +1502,9 @@ Partial Public Class InfoFieldPostChangeActions
                         If IsNullableBool Then
                             Select Case CInt(propertyValue)
                                 Case 1
-                                    Return NullableBool.Yes.ToString.ToLower
+                                    Return NullableBool.True.ToString.ToLower
                                 Case 2
-                                    Return NullableBool.No.ToString.ToLower
+                                    Return NullableBool.False.ToString.ToLower
                                 Case Else
                                     Return Nothing
                             End Select
@@ -1554,13 +1554,13 @@ Partial Public Class InfoFieldPostChangeActions
             If HasStringValue Then
                 If IsNullableBool Then
                     If String.IsNullOrEmpty(aValueS) Then
-                        mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.dNull)
+                        mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.Undefined)
                     Else
                         Select Case aValueS.ToLower
-                            Case RnD.Common.Enums.NullableBool.Yes.ToString.ToLower
-                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.Yes)
+                            Case RnD.Common.Enums.NullableBool.True.ToString.ToLower
+                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.True)
                             Case Else
-                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.No)
+                                mStringProperty.SetValue(mBillOfMaterial, RnD.Common.Enums.NullableBool.False)
                         End Select
                     End If
                 Else
@@ -1588,9 +1588,9 @@ Partial Public Class InfoFieldPostChangeActions
                     If IsNullableBool Then
                         Select Case CInt(propertyStringValue)
                             Case 1
-                                mInfoFieldChanges.StringValue = NullableBool.Yes.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.True.ToString.ToLower
                             Case 2
-                                mInfoFieldChanges.StringValue = NullableBool.No.ToString.ToLower
+                                mInfoFieldChanges.StringValue = NullableBool.False.ToString.ToLower
                             Case Else
                                 mInfoFieldChanges.StringValue = Nothing
                         End Select

@@ -306,8 +306,8 @@ Namespace InfoFieldDefinition
                     lNewInfoField.DisplayRows = 32
                 Case DisplayType.CheckBox
                     lNewInfoField.LookUpPtr = LookUpPtrIE.Sql
-                    ' A new checkbox starts with the description of NullableBool.No as its value.
-                    lNewInfoField.InfoFieldValue = NullableBool.No.GetDescription
+                    ' A new checkbox starts with the description of NullableBool.False as its value.
+                    lNewInfoField.InfoFieldValue = NullableBool.False.GetDescription
                 Case DisplayType.ParameterSpecificationSetGrid
                     lNewInfoField.DisplayLength = 200
                     lNewInfoField.DisplayRows = 150

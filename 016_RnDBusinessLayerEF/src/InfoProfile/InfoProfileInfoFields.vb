@@ -186,8 +186,8 @@ Namespace InfoProfile
           ' searched first to avoid a query. SingleOrDefault throws if more than one active row
           ' exists.
           If lUnit.AU_VERSION = -1 Then
-            Dim lDatabaseBehaviour As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUnit.AU AndAlso x.ACTIVE = NullableBool.Y)
-            If lDatabaseBehaviour Is Nothing Then lDatabaseBehaviour = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUnit.AU AndAlso x.ACTIVE = NullableBool.Y)
+            Dim lDatabaseBehaviour As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUnit.AU AndAlso x.ACTIVE = NullableBool.True)
+            If lDatabaseBehaviour Is Nothing Then lDatabaseBehaviour = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUnit.AU AndAlso x.ACTIVE = NullableBool.True)
             lUnit.RndvAu = lDatabaseBehaviour
           End If
         Next
@@ -474,7 +474,7 @@ Namespace InfoProfile
       ' other value selects that exact version. A definition must be found, because its DSP_TITLE
       ' and IEVALUE are read below.
       If aInfoFieldDefinition.IE_Version = -1 Then
-        lInfoField = Session.Context.RndvIe.Where(Function(lRndvIe) lRndvIe.IE = aInfoFieldDefinition.IE AndAlso lRndvIe.ACTIVE = NullableBool.Y).FirstOrDefault
+        lInfoField = Session.Context.RndvIe.Where(Function(lRndvIe) lRndvIe.IE = aInfoFieldDefinition.IE AndAlso lRndvIe.ACTIVE = NullableBool.True).FirstOrDefault
         If lInfoField Is Nothing Then lInfoField = Session.Context.RndvIe.Where(Function(aRndvIe) aRndvIe.IE = aInfoFieldDefinition.IE).OrderByDescending(Function(x) x.VERSION).FirstOrDefault
       Else
         lInfoField = Session.Context.RndvIe.Where(Function(lRndvIe) lRndvIe.IE = aInfoFieldDefinition.IE AndAlso lRndvIe.VERSION = aInfoFieldDefinition.IE_Version).FirstOrDefault

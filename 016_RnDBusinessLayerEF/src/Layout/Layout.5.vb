@@ -122,7 +122,7 @@ Namespace Layout
             lNewLayout.ALLOW_MODIFY = layoutStateDefaultState.ALLOW_MODIFY
             lNewLayout.ACTIVE = layoutStateDefaultState.ACTIVE
 
-            lNewLayout.TRANSFERRED = NullableBool.No
+            lNewLayout.TRANSFERRED = NullableBool.False
 
             lNewLayout.LC = If(lNewLayout.LC, 1000002D)
             Dim lLcVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lNewLayout.LC, -1D)

@@ -28,8 +28,8 @@ Partial Public Class LifeCycle
     Private Sub AddOrUpdateLifeCycleStatusTransition(ByVal aLifeCycleStatusTransition As StatusTransitionDTO, ByVal aOldLifeCycleStatusTransition As StatusTransitionDTO, ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
         ' This runs before mapping, so the forced StopFurtherEval is part of the new entity and of
         ' the comparison.
-        If aLifeCycleStatusTransition.TransitionOnlyManual = NullableBool.Ruleparam1 Then
-            aLifeCycleStatusTransition.StopFurtherEval = NullableBool.Ruleparam0
+        If aLifeCycleStatusTransition.TransitionOnlyManual = NullableBool.True Then
+            aLifeCycleStatusTransition.StopFurtherEval = NullableBool.False
         End If
 
         Dim aNewEntity As RndvLcTr = CustomMapper.MapDto(aLifeCycleStatusTransition)

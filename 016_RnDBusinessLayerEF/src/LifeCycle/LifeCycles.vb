@@ -31,7 +31,7 @@ Namespace LifeCycle
                 ' and sorted by description; the null checks keep lifecycles without a linked
                 ' lifecycle or status from failing.
                 Return (From t In lRndvLcType.RndvLcLcType.Select(Function(x) x.RndvLc)
-                        Where t.ACTIVE = NullableBool.Yes
+                        Where t.ACTIVE = NullableBool.True
                         Select New LifeCycleDTO With {
                                 .ID = t.LC,
                                 .Version = t.VERSION,

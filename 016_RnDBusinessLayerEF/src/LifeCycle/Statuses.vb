@@ -98,7 +98,7 @@ Namespace LifeCycle
               Order By ss.DESCRIPTION
               Select New StatusDTO With
                   {
-                        .Active = NullableBool.Yes,
+                        .Active = NullableBool.True,
                         .AllowModify = AllowModify.Yes,
                         .Color = ss.COLOR,
                         .Description = ss.DESCRIPTION,

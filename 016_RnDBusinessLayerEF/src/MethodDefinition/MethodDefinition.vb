@@ -422,8 +422,8 @@ Namespace MethodDefinition
             lMethodDefinitionHeader.MT = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvMt)
             lMethodDefinitionHeader.ACTIVE = lFlags.ACTIVE
             lMethodDefinitionHeader.AR = Global.RnD.Common.Enums.AccessRight.Write
-            lMethodDefinitionHeader.AUTORECALC = NullableBool.TrueValue
-            lMethodDefinitionHeader.AUTO_CREATE_CELLS = NullableBool.TrueValue
+            lMethodDefinitionHeader.AUTORECALC = NullableBool.True
+            lMethodDefinitionHeader.AUTO_CREATE_CELLS = NullableBool.True
             lMethodDefinitionHeader.ALLOW_MODIFY = lFlags.ALLOW_MODIFY
             lMethodDefinitionHeader.LC = lDefDc.DEF_LC
             lMethodDefinitionHeader.LC_VERSION = lLifeCycle.VERSION
@@ -434,8 +434,8 @@ Namespace MethodDefinition
             ' it.
             lMethodDefinitionHeader.VERSION = 1
             lMethodDefinitionHeader.INHERIT_AU = ThreeState.TrueValue
-            lMethodDefinitionHeader.ME_RESULT_EDITABLE = NullableBool.TrueValue
-            lMethodDefinitionHeader.CONFIRM_COMPLETE = NullableBool.FalseValue
+            lMethodDefinitionHeader.ME_RESULT_EDITABLE = NullableBool.True
+            lMethodDefinitionHeader.CONFIRM_COMPLETE = NullableBool.False
 
             CustomMapper.Map(lMethodDefinitionHeader, DirectCast(lInstance, MethodDefinitionHeaderDTO))
 
@@ -490,10 +490,10 @@ Namespace MethodDefinition
 
                 ' NoValue is stored as False for these flags. Empty InheritAttribute becomes True.
                 ' ResultEditable is True only when explicitly True.
-                lEntity.AUTORECALC = If(aMethodDefinition.AutoRecalculate = NullableBool.NoValue, NullableBool.FalseValue, aMethodDefinition.AutoRecalculate)
-                lEntity.CONFIRM_COMPLETE = If(aMethodDefinition.ConfirmComplete = NullableBool.NoValue, NullableBool.FalseValue, aMethodDefinition.ConfirmComplete)
+                lEntity.AUTORECALC = If(aMethodDefinition.AutoRecalculate = NullableBool.Undefined, NullableBool.False, aMethodDefinition.AutoRecalculate)
+                lEntity.CONFIRM_COMPLETE = If(aMethodDefinition.ConfirmComplete = NullableBool.Undefined, NullableBool.False, aMethodDefinition.ConfirmComplete)
                 lEntity.INHERIT_AU = If(aMethodDefinition.InheritAttribute = ThreeState.Empty, ThreeState.TrueValue, aMethodDefinition.InheritAttribute)
-                lEntity.ME_RESULT_EDITABLE = If(aMethodDefinition.ResultEditable = NullableBool.TrueValue, NullableBool.TrueValue, NullableBool.FalseValue)
+                lEntity.ME_RESULT_EDITABLE = If(aMethodDefinition.ResultEditable = NullableBool.True, NullableBool.True, NullableBool.False)
                 lEntity.WHAT = What.METHODDEFINITION_EDIT.ToString()
 
                 Session.Context.Entry(lEntity).CurrentValues.SetValues(lEntity)
@@ -527,12 +527,12 @@ Namespace MethodDefinition
             lNewMethodDefinitionEntity.ALLOW_MODIFY = lNewMethodDefinitionFlags.ALLOW_MODIFY
             lNewMethodDefinitionEntity.ACTIVE = lNewMethodDefinitionFlags.ACTIVE
             lNewMethodDefinitionEntity.SS = 1000003
-            lNewMethodDefinitionEntity.CALIBRATION = If(lNewMethodDefinitionEntity.CALIBRATION = NullableBool.NoValue, NullableBool.FalseValue, lNewMethodDefinitionEntity.CALIBRATION)
+            lNewMethodDefinitionEntity.CALIBRATION = If(lNewMethodDefinitionEntity.CALIBRATION = NullableBool.Undefined, NullableBool.False, lNewMethodDefinitionEntity.CALIBRATION)
             lNewMethodDefinitionEntity.IS_TEMPLATE = lNewMethodDefinitionEntity.IS_TEMPLATE
-            lNewMethodDefinitionEntity.AUTO_CREATE_CELLS = If(lNewMethodDefinitionEntity.AUTO_CREATE_CELLS = NullableBool.NoValue, NullableBool.FalseValue, lNewMethodDefinitionEntity.AUTO_CREATE_CELLS)
-            lNewMethodDefinitionEntity.ME_RESULT_EDITABLE = If(lNewMethodDefinitionEntity.ME_RESULT_EDITABLE = NullableBool.TrueValue, NullableBool.TrueValue, NullableBool.FalseValue)
-            lNewMethodDefinitionEntity.AUTORECALC = If(aNewMethodDefinitionDto.AutoRecalculate = NullableBool.NoValue, NullableBool.FalseValue, aNewMethodDefinitionDto.AutoRecalculate)
-            lNewMethodDefinitionEntity.CONFIRM_COMPLETE = If(aNewMethodDefinitionDto.ConfirmComplete = NullableBool.NoValue, NullableBool.FalseValue, aNewMethodDefinitionDto.ConfirmComplete)
+            lNewMethodDefinitionEntity.AUTO_CREATE_CELLS = If(lNewMethodDefinitionEntity.AUTO_CREATE_CELLS = NullableBool.Undefined, NullableBool.False, lNewMethodDefinitionEntity.AUTO_CREATE_CELLS)
+            lNewMethodDefinitionEntity.ME_RESULT_EDITABLE = If(lNewMethodDefinitionEntity.ME_RESULT_EDITABLE = NullableBool.True, NullableBool.True, NullableBool.False)
+            lNewMethodDefinitionEntity.AUTORECALC = If(aNewMethodDefinitionDto.AutoRecalculate = NullableBool.Undefined, NullableBool.False, aNewMethodDefinitionDto.AutoRecalculate)
+            lNewMethodDefinitionEntity.CONFIRM_COMPLETE = If(aNewMethodDefinitionDto.ConfirmComplete = NullableBool.Undefined, NullableBool.False, aNewMethodDefinitionDto.ConfirmComplete)
             ' When no sample life cycle is set, 1000006 is used.
             lNewMethodDefinitionEntity.SC_LC = If(lNewMethodDefinitionEntity.SC_LC.HasValue, lNewMethodDefinitionEntity.SC_LC, 1000006)
 

@@ -252,7 +252,7 @@ Namespace MethodDefinition
                     ' built with SampleMethodCells, the method is confirmed complete and override
                     ' is False.
                     If aWorksheetOverride.HasValue AndAlso mSampleMethodCells IsNot Nothing Then
-                        If aChangedMethod.CONFIRM_COMPLETE = NullableBool.Yes AndAlso Not aWorksheetOverride.Value Then
+                        If aChangedMethod.CONFIRM_COMPLETE = NullableBool.True AndAlso Not aWorksheetOverride.Value Then
                             mSampleMethodCells.HandleMethodCellOutput(lCalculatedMethodCellDto)
                         End If
                     End If

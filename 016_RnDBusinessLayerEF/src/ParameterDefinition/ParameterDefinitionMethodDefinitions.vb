@@ -61,10 +61,10 @@ Namespace ParameterDefinition
 
                 ' Undefined flags get fixed defaults here: allow-add Yes, ignore-other No and
                 ' invert-frequency Yes. A zero accuracy becomes 2.
-                lPrMt.ALLOW_ADD = If(lPrMt.ALLOW_ADD = NullableBool.Undefined, NullableBool.Yes, lPrMt.ALLOW_ADD) 'IDW-1608
-                lPrMt.IGNORE_OTHER = If(lPrMt.IGNORE_OTHER = NullableBool.Undefined, NullableBool.No, lPrMt.IGNORE_OTHER) 'IDW-1608
+                lPrMt.ALLOW_ADD = If(lPrMt.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, lPrMt.ALLOW_ADD) 'IDW-1608
+                lPrMt.IGNORE_OTHER = If(lPrMt.IGNORE_OTHER = NullableBool.Undefined, NullableBool.False, lPrMt.IGNORE_OTHER) 'IDW-1608
                 lPrMt.ACCURACY = If(lPrMt.ACCURACY = 0, 2, lPrMt.ACCURACY) 'IDW-1608
-                lPrMt.INVERT_FREQ = If(lPrMt.INVERT_FREQ = NullableBool.Undefined, NullableBool.Yes, lPrMt.INVERT_FREQ) 'IDW-1608
+                lPrMt.INVERT_FREQ = If(lPrMt.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lPrMt.INVERT_FREQ) 'IDW-1608
                 ' aParentVersion is required; .Value throws when it is Nothing.
                 lPrMt.VERSION = aParentVersion.Value
                 lPrMt.WHAT = What.Ins.ToString
@@ -253,9 +253,9 @@ Namespace ParameterDefinition
             With lRndvPrMt
                 ' The initializer above does not set ALLOW_ADD, so the new row receives the Yes
                 ' default whenever the entity starts as Undefined.
-                .ALLOW_ADD = If(.ALLOW_ADD = NullableBool.Undefined, NullableBool.Yes, .ALLOW_ADD)'IDW-1608
+                .ALLOW_ADD = If(.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, .ALLOW_ADD)'IDW-1608
                 .ACCURACY = If(.ACCURACY Is Nothing, 2, .ACCURACY)'IDW-1608
-                .INVERT_FREQ = If(.INVERT_FREQ = NullableBool.Undefined, NullableBool.Yes, .INVERT_FREQ)'IDW-1608
+                .INVERT_FREQ = If(.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, .INVERT_FREQ)'IDW-1608
                 .WHAT = What.Ins.ToString()
                 AddDescriptionToAudit(lRndvPrMt)
                 ' A stop-counter frequency always stores the unit "sc" and overrides the unit

@@ -39,7 +39,7 @@ Public Class ParameterProfileParameterDefinitions
             Dim lNewParameterDefinition = New RnD.Model.EF.RndvPpPr
             CustomMapper.Map(lParameterDefinition, lNewParameterDefinition)
             ' An unset ALLOW_ADD is stored as R.
-            lNewParameterDefinition.ALLOW_ADD = If(lNewParameterDefinition.ALLOW_ADD = NullableBool.NotSet, NullableBool.R, lNewParameterDefinition.ALLOW_ADD)
+            lNewParameterDefinition.ALLOW_ADD = If(lNewParameterDefinition.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, lNewParameterDefinition.ALLOW_ADD)
             ' aParentVersion must have a value, or .Value throws.
             lNewParameterDefinition.VERSION = aParentVersion.Value
             lNewParameterDefinition.WHAT = What.PARAMETER_DEFINITION_ADD.ToString()
@@ -255,7 +255,7 @@ Public Class ParameterProfileParameterDefinitions
         ' Unset flags get defaults: inherit attributes N, invert frequency R, frequency type M,
         ' IS_PP "0" and measurement count 1.
         lNewParameterDefinition.INHERIT_AU = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.N, aNewParameterDefinition.InheritAttributes)
-        lNewParameterDefinition.INVERT_FREQ = If(lNewParameterDefinition.INVERT_FREQ = NullableBool.NotSet, NullableBool.R, lNewParameterDefinition.INVERT_FREQ)
+        lNewParameterDefinition.INVERT_FREQ = If(lNewParameterDefinition.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lNewParameterDefinition.INVERT_FREQ)
         lNewParameterDefinition.FREQ_TP = If(lNewParameterDefinition.FREQ_TP = FrequencyType.NotSet, FrequencyType.M, lNewParameterDefinition.FREQ_TP)
         lNewParameterDefinition.IS_PP = If(Not String.IsNullOrEmpty(lNewParameterDefinition.IS_PP), lNewParameterDefinition.IS_PP, "0")
         lNewParameterDefinition.PR_VERSION = aNewParameterDefinition.PR_Version
@@ -329,7 +329,7 @@ Public Class ParameterProfileParameterDefinitions
             CustomMapper.Map(aItemFromDb, objUpdated)
             comparisonRes.SetObjectDifferenceOnly(objUpdated)
             objUpdated.InheritAttributes = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.N, aNewParameterDefinition.InheritAttributes)
-            objUpdated.InvertFrequency = If(aNewParameterDefinition.InvertFrequency = NullableBool.NotSet, NullableBool.R, aItemFromDb.INVERT_FREQ)
+            objUpdated.InvertFrequency = If(aNewParameterDefinition.InvertFrequency = NullableBool.Undefined, NullableBool.True, aItemFromDb.INVERT_FREQ)
             objUpdated.IsPP = If(Not String.IsNullOrEmpty(objUpdated.IsPP), aItemFromDb.IS_PP, "0")
             ' A measurement count of 0 is stored as 1.
             objUpdated.NrMeasure = If(objUpdated.NrMeasure = 0, 1, objUpdated.NrMeasure)

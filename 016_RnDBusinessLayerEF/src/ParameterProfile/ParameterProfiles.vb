@@ -372,14 +372,14 @@ Public Class ParameterProfiles
         lNewRndPpForCreation.SS = 1000003
 
         ' Set not nullable properties
-        lNewRndPpForCreation.ALLOW_ANY_PR = If(aNewParameterProfileDto.AllowAnyParameter = NullableBool.NotSet, NullableBool.No, aNewParameterProfileDto.AllowAnyParameter)
+        lNewRndPpForCreation.ALLOW_ANY_PR = If(aNewParameterProfileDto.AllowAnyParameter = NullableBool.Undefined, NullableBool.False, aNewParameterProfileDto.AllowAnyParameter)
         lNewRndPpForCreation.CONTEXT = aNewParameterProfileDto.Context
         lNewRndPpForCreation.CONTEXT_KEY1 = aNewParameterProfileDto.ContextKey1
         lNewRndPpForCreation.CONTEXT_KEY2 = aNewParameterProfileDto.ContextKey2
         lNewRndPpForCreation.CONTEXT_KEY3 = aNewParameterProfileDto.ContextKey3
         lNewRndPpForCreation.CONTEXT_KEY4 = aNewParameterProfileDto.ContextKey4
         lNewRndPpForCreation.CONTEXT_KEY5 = aNewParameterProfileDto.ContextKey5
-        lNewRndPpForCreation.CONFIRM_ASSIGN = If(aNewParameterProfileDto.ConfirmAssignment = NullableBool.NotSet, NullableBool.No, aNewParameterProfileDto.ConfirmAssignment)
+        lNewRndPpForCreation.CONFIRM_ASSIGN = If(aNewParameterProfileDto.ConfirmAssignment = NullableBool.Undefined, NullableBool.False, aNewParameterProfileDto.ConfirmAssignment)
         ' LC and SC_LC default to 1000006 only when the mapped value is Nothing.
         lNewRndPpForCreation.LC = If(lNewRndPpForCreation.LC, 1000006)
         lNewRndPpForCreation.SC_LC = If(lNewRndPpForCreation.SC_LC, 1000006)
@@ -391,7 +391,7 @@ Public Class ParameterProfiles
         lNewRndPpForCreation.SC_LC_VERSION = lScLcVersion
 
         lNewRndPpForCreation.INHERIT_AU = If(aNewParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.Parent, aNewParameterProfileDto.InheritAttribute)
-        lNewRndPpForCreation.NEVER_CREATE_METHODS = NullableBool.No
+        lNewRndPpForCreation.NEVER_CREATE_METHODS = NullableBool.False
 
         ' Set WHAT and HistoricalDate in case of insert new version because of updated translations
         If aBaseEntityVersion IsNot Nothing Then
@@ -506,8 +506,8 @@ Public Class ParameterProfiles
                 lExistingRndPp.SC_LC_VERSION = lScLcVersion
             End If
             ' Set not nullable properties
-            lExistingRndPp.CONFIRM_ASSIGN = If(aParameterProfileDto.ConfirmAssignment = NullableBool.NotSet, NullableBool.No, aParameterProfileDto.ConfirmAssignment)
-            lExistingRndPp.ALLOW_ANY_PR = If(aParameterProfileDto.AllowAnyParameter = NullableBool.NotSet, NullableBool.No, aParameterProfileDto.AllowAnyParameter)
+            lExistingRndPp.CONFIRM_ASSIGN = If(aParameterProfileDto.ConfirmAssignment = NullableBool.Undefined, NullableBool.False, aParameterProfileDto.ConfirmAssignment)
+            lExistingRndPp.ALLOW_ANY_PR = If(aParameterProfileDto.AllowAnyParameter = NullableBool.Undefined, NullableBool.False, aParameterProfileDto.AllowAnyParameter)
             lExistingRndPp.INHERIT_AU = If(aParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.Parent, aParameterProfileDto.InheritAttribute)
 
             ' Update record only

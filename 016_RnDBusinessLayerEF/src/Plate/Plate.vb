@@ -333,7 +333,7 @@ Namespace Plate
                     .PT_SHORT_DESC = aPlateType.SHORT_DESC
                     .ROW_MAX = aPlateType.ROW_MAX
                     .COL_MAX = aPlateType.COL_MAX
-                    .COMPLETE = NullableBool.No
+                    .COMPLETE = NullableBool.False
 
                     .PL_TP = aPlateType.PL_TP
                     .ALLOW_ANY_IP = aPlateType.ALLOW_ANY_IP

@@ -555,7 +555,7 @@ Namespace Plate
 
             Dim lDisplayOnlyCurrentAnalysis As NullableBool
             ' Enum.TryParse is case-sensitive and also accepts any numeric text. Only a value
-            ' equal to NullableBool.Yes adds method cell values, and every other parsed value adds
+            ' equal to NullableBool.True adds method cell values, and every other parsed value adds
             ' none.
             If Not [Enum].TryParse(lPrefLayoutDiplayOnlyCurrentSampleAnalysis.PreferenceValue, lDisplayOnlyCurrentAnalysis) Then
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeFailed"), LayoutType.WellMap, Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString()))
@@ -563,7 +563,7 @@ Namespace Plate
 
             ' When the mode is not Yes, the well gets no method cell values, only the layout
             ' fields.
-            If lDisplayOnlyCurrentAnalysis = NullableBool.Yes Then
+            If lDisplayOnlyCurrentAnalysis = NullableBool.True Then
                 For Each lMethodCell In lAssignedMethodCells
                     Dim cell = lMethodCell.RndvScMeCell
                     Dim lValue = If(cell.VALUE_S = Nothing, String.Empty, cell.VALUE_S)
@@ -653,7 +653,7 @@ Namespace Plate
 
             ' Columns are editable unless ColumnProtected is explicitly Yes, so an unset value
             ' counts as editable.
-            Dim lRetVal As New PlateDetailsColumnDefinition With {.Editable = aLayoutDetail.ColumnProtected <> NullableBool.Yes, .ObjectType = LayoutHelper.DetermineObjectType(aLayoutDetail), .DTOProperty = aLayoutDetail.ComputedPropertySelector, .ComputedIdSelector = aLayoutDetail.ComputedIdSelector, .Hidden = aLayoutDetail.ColumnHidden, .Title = aLayoutDetail.DisplayTitle}
+            Dim lRetVal As New PlateDetailsColumnDefinition With {.Editable = aLayoutDetail.ColumnProtected <> NullableBool.True, .ObjectType = LayoutHelper.DetermineObjectType(aLayoutDetail), .DTOProperty = aLayoutDetail.ComputedPropertySelector, .ComputedIdSelector = aLayoutDetail.ComputedIdSelector, .Hidden = aLayoutDetail.ColumnHidden, .Title = aLayoutDetail.DisplayTitle}
 
             lRetVal.PropertyName = LayoutHelper.GetEntityPropertyName(lRetVal.ObjectType, aLayoutDetail.ComputedPropertySelector)
             ' The title selector is resolved only when the title follows the naming convention,

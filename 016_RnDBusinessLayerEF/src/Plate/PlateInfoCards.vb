@@ -632,7 +632,7 @@ Namespace Plate
                 ' stub does not influence them.
                 .SS = 1000000 'Initial status
                 .ALLOW_MODIFY = AllowModify.Default
-                .ACTIVE = NullableBool.No
+                .ACTIVE = NullableBool.False
                 .LC = aStubToAdd.Lifecycle
                 .LC_VERSION = aStubToAdd.LifeCycleVersion
                 .IMG_LINK = aStubToAdd.ImageLink
@@ -770,7 +770,7 @@ Namespace Plate
             ' The configuration check covers every requested profile before anything is added. A
             ' single unconfigured profile fails the whole call, unless the plate allows any
             ' profile.
-            If Not ((lPlate.ALLOW_ANY_IP = NullableBool.Yes) OrElse areConfigured(lPlate.PT, lPlate.PT_VERSION, aInfoProfiles)) Then
+            If Not ((lPlate.ALLOW_ANY_IP = NullableBool.True) OrElse areConfigured(lPlate.PT, lPlate.PT_VERSION, aInfoProfiles)) Then
                 Throw New BusinessException(GetTranslatedException("InfoProfileNotConfigured"))
             End If
 
@@ -795,7 +795,7 @@ Namespace Plate
 
             'Mark the InfoCard as Manually Added
             For Each lAddedInfoCard In lAddedInfoCardStubs
-                lAddedInfoCard.IsManuallyAdded = NullableBool.Yes
+                lAddedInfoCard.IsManuallyAdded = NullableBool.True
             Next
 
             Return lAddedInfoCardStubs

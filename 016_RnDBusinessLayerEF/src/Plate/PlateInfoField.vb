@@ -105,7 +105,7 @@ Namespace Plate
             ' it. Filling a blank field never needs a comment. Every field passed in must match
             ' exactly one stored row on plate, card, card node, field and field node, because
             ' SingleOrDefault throws on duplicates.
-            Dim mIiNoComment = aInfoFields.Where(Function(mIi) String.IsNullOrWhiteSpace(mIi.Comment)).Select(Function(mIi) New With {.mIi = mIi, .lPlIi = lResult.SingleOrDefault(Function(x) x.IC = mIi.InfoCard.Value AndAlso x.ICNODE = mIi.InfoCardNodeNumber.Value AndAlso x.II = mIi.ID.Value AndAlso x.IINODE = mIi.InfoFieldNodeNumber.Value)}).Where(Function(a) a.lPlIi.COMMENT_REQUIRED = NullableBool.Yes AndAlso Not String.IsNullOrWhiteSpace(a.lPlIi.IIVALUE) AndAlso a.lPlIi.IIVALUE <> a.mIi.InfoFieldValue).Select(Function(a) a.mIi)
+            Dim mIiNoComment = aInfoFields.Where(Function(mIi) String.IsNullOrWhiteSpace(mIi.Comment)).Select(Function(mIi) New With {.mIi = mIi, .lPlIi = lResult.SingleOrDefault(Function(x) x.IC = mIi.InfoCard.Value AndAlso x.ICNODE = mIi.InfoCardNodeNumber.Value AndAlso x.II = mIi.ID.Value AndAlso x.IINODE = mIi.InfoFieldNodeNumber.Value)}).Where(Function(a) a.lPlIi.COMMENT_REQUIRED = NullableBool.True AndAlso Not String.IsNullOrWhiteSpace(a.lPlIi.IIVALUE) AndAlso a.lPlIi.IIVALUE <> a.mIi.InfoFieldValue).Select(Function(a) a.mIi)
 
             ' Stops at the first offending field, so the error names only that field.
             For Each lInfoFieldWithoutComment In mIiNoComment
@@ -130,7 +130,7 @@ Namespace Plate
             lInfoField.POS_X = aInfoProfileInfoField.POS_X
             lInfoField.POS_Y = aInfoProfileInfoField.POS_Y
             lInfoField.ALLOW_MODIFY = AllowModify.Yes
-            lInfoField.ACTIVE = NullableBool.No
+            lInfoField.ACTIVE = NullableBool.False
             lInfoField.COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED
             ' ThreeState.Null on the profile entry means the definition's setting is inherited.
             ' The same applies to MANDATORY and HIDDEN.

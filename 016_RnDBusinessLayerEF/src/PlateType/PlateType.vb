@@ -571,7 +571,7 @@ Namespace PlateType
           .CellRows = New List(Of String) From {lColumn},
           .DataObject = String.Format("Cells.Cell{0}", lIndex),
           .Editable = False,
-          .Hidden = NullableBool.No,
+          .Hidden = NullableBool.False,
           .Style = "color: #000000;"
         })
         lIndex += 1
@@ -716,7 +716,7 @@ Namespace PlateType
       ' The same normalisation as in InsertPlateType applies: INHERIT_AU No is stored as Yes, and
       ' ALLOW_ANY_IP Null is stored as No.
       lPlateType.INHERIT_AU = If(lPlateType.INHERIT_AU = ThreeState.No, ThreeState.Yes, lPlateType.INHERIT_AU)
-      lPlateType.ALLOW_ANY_IP = If(lPlateType.ALLOW_ANY_IP = NullableBool.Null, NullableBool.No, lPlateType.ALLOW_ANY_IP)
+      lPlateType.ALLOW_ANY_IP = If(lPlateType.ALLOW_ANY_IP = NullableBool.Null, NullableBool.False, lPlateType.ALLOW_ANY_IP)
 
       lPlateType.WHAT = What.UPDATE.ToString
 
@@ -740,7 +740,7 @@ Namespace PlateType
       newPlateType.ACTIVE = lStatus.ACTIVE
 
       newPlateType.INHERIT_AU = If(newPlateType.INHERIT_AU = ThreeState.No, ThreeState.Yes, newPlateType.INHERIT_AU)
-      newPlateType.ALLOW_ANY_IP = If(newPlateType.ALLOW_ANY_IP = NullableBool.Null, NullableBool.No, newPlateType.ALLOW_ANY_IP)
+      newPlateType.ALLOW_ANY_IP = If(newPlateType.ALLOW_ANY_IP = NullableBool.Null, NullableBool.False, newPlateType.ALLOW_ANY_IP)
 
       newPlateType.SS = SystemStatus.Active
       newPlateType.PL_LC = If(newPlateType.PL_LC Is Nothing, 1000006, newPlateType.PL_LC)

@@ -61,7 +61,7 @@ Namespace Pricebook
                     Dim lNewAttributeDTO = RnD.BusinessLayer.EF.Common.CustomMapper.RndvPcAu_DtoCompiled(lAttributePrice)
                     ' CommentRequired is kept only under the GMP license; otherwise it is reported
                     ' as UndefinedNull.
-                    lNewAttributeDTO.CommentRequired = If(Me.Session.Licenses.RnDSuiteGMP = True, lNewAttributeDTO.CommentRequired, NullableBool.UndefinedNull)
+                    lNewAttributeDTO.CommentRequired = If(Me.Session.Licenses.RnDSuiteGMP = True, lNewAttributeDTO.CommentRequired, NullableBool.Undefined)
                     lNewAttributeDTO = FormatAttributeValueIfPossible(lNewAttributeDTO)
                     ' Each list starts empty and FillValueList fills them all in one pass over the
                     ' collected attributes.

@@ -464,7 +464,7 @@ Namespace Protocol
             lProtocolDef.ACTIVE = lProtocolSS.ACTIVE
 
             'Set SS in preparation
-            lProtocolDef.INVERT_FREQ = If(lProtocolDef.INVERT_FREQ = NullableBool.None, NullableBool.No, lProtocolDef.INVERT_FREQ)
+            lProtocolDef.INVERT_FREQ = If(lProtocolDef.INVERT_FREQ = NullableBool.Undefined, NullableBool.False, lProtocolDef.INVERT_FREQ)
             lProtocolDef.SS = 1000003D
 
             ' The two-argument If keeps an existing value and fills the default only when the

@@ -196,7 +196,7 @@ Namespace Protocol
                         .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit,
                                         lProtocol.FREQ_UNIT),
                         .FREQ_VAL = aNewInfoProfile.FrequencyValue,
-                        .INVERT_FREQ = If(lProtocol.INVERT_FREQ = NullableBool.NotSpecified, NullableBool.No,
+                        .INVERT_FREQ = If(lProtocol.INVERT_FREQ = NullableBool.Undefined, NullableBool.False,
                                           lProtocol.INVERT_FREQ),
                         .LAST_CNT = aNewInfoProfile.LastCount,
                         .LAST_SCHED = aNewInfoProfile.LastScheduled,

@@ -53,7 +53,7 @@ Namespace Request
                 attributeDTO = CustomMapper.RndvRqIcAu_DtoCompiled.Invoke(rndvRqIcAuRecord)
                 ' Without the GMP license, comments are never required, whatever the attribute
                 ' says.
-                attributeDTO.CommentRequired = If(Session.Licenses.RnDSuiteGMP, attributeDTO.CommentRequired, NullableBool.No)
+                attributeDTO.CommentRequired = If(Session.Licenses.RnDSuiteGMP, attributeDTO.CommentRequired, NullableBool.False)
                 ' Format is taken from the attribute definition, not from the usage row.
                 attributeDTO.Format = rndvRqIcAuRecord.RndvAu.FORMAT
 

@@ -174,7 +174,7 @@ Namespace Request
       ' Calculation formulas are only refreshed for request DTOs that have a formula workbench.
       ' Other IHasInfoCards parents skip this step, and the formulas receive the old DTO state.
       If lRequestParent IsNot Nothing AndAlso
-         lRequestParent.HasFormulaWorkbench = NullableBool.Yes Then
+         lRequestParent.HasFormulaWorkbench = NullableBool.True Then
         FormulaWorkbench.UpdateInfoFieldCalculationFormulas(lRequestParent, aOldInfoCardDTOs)
       End If
 
@@ -666,7 +666,7 @@ Namespace Request
       lRndvRqIc.IC_CLASS = aStubToAdd.InfoCardClass
       lRndvRqIc.LOG_HS = aStubToAdd.LogHistory
       lRndvRqIc.ALLOW_MODIFY = AllowModify.Unknown
-      lRndvRqIc.ACTIVE = NullableBool.No
+      lRndvRqIc.ACTIVE = NullableBool.False
       lRndvRqIc.SS = 1000000D
       lRndvRqIc.LC = aStubToAdd.Lifecycle
       lRndvRqIc.LC_VERSION = aStubToAdd.LifeCycleVersion
@@ -775,7 +775,7 @@ Namespace Request
       ' Unless the request allows any profile, every requested profile must be configured on the
       ' template version. A single unconfigured profile fails the whole call with an exception,
       ' not an entry in aErrors.
-      If lRequest.ALLOW_ANY_IP <> NullableBool.Yes AndAlso Not areConfigured(lRequest.RT, lRequest.RT_VERSION, aInfoProfiles) Then
+      If lRequest.ALLOW_ANY_IP <> NullableBool.True AndAlso Not areConfigured(lRequest.RT, lRequest.RT_VERSION, aInfoProfiles) Then
         Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoProfileNotConfigured"))
       End If
 
@@ -799,7 +799,7 @@ Namespace Request
                           aInitializer.RequestId.Value, aModifyFlag).ToList()
       ' This is set after initialization, so it overrides whatever InitInfoDetails assigned.
       For Each lInfoCardStub In lInfoCardStubs
-        lInfoCardStub.IsManuallyAdded = NullableBool.Yes
+        lInfoCardStub.IsManuallyAdded = NullableBool.True
       Next
 
       Return lInfoCardStubs

@@ -414,7 +414,7 @@ Namespace Request
                                                                 Expression.Condition(
                                                                     Expression.Equal(Expression.Convert(Expression.Property(au, GetType(RndvRqAu).GetMethod("get_RndvAu")), GetType(Object)),
                                                                                      Expression.Constant(Nothing, GetType(Object))),
-                                                                    Expression.Constant(NullableBool.NotSet, GetType(NullableBool)),
+                                                                    Expression.Constant(NullableBool.Undefined, GetType(NullableBool)),
                                                                     Expression.Property(Expression.Property(au, GetType(RndvRqAu).GetMethod("get_RndvAu")), GetType(RndvAu).GetMethod("get_NEW_VAL_ALLOWED")))),
                                                 Expression.Bind(GetType(AttributeDTO).GetMethod("set_IsStoredInDb"),
                                                                 Expression.Condition(

@@ -329,7 +329,7 @@ Namespace RequestTemplate
             lRequestTemplate.SS = lDefaultSubstitutionSyntax.SS_TO
             lRequestTemplate.VERSION = 1
             lRequestTemplate.INHERIT_AU = RnD.Common.Enums.ThreeState.Active
-            lRequestTemplate.HAS_FORMULAWORKBENCH = RnD.Common.Enums.NullableBool.Active
+            lRequestTemplate.HAS_FORMULAWORKBENCH = RnD.Common.Enums.NullableBool.True
 
             CustomMapper.Map(lRequestTemplate, mFrom)
 
@@ -532,13 +532,13 @@ Namespace RequestTemplate
                         If lNewRtClRequestType.Description <> lRTClDefinition.DESCRIPTION Then
 
                             CustomMapper.Map(lNewRtClRequestType, lRTClDefinition)
-                            lRTClDefinition.TRANSFERRED = RnD.Common.Enums.NullableBool.Active
+                            lRTClDefinition.TRANSFERRED = RnD.Common.Enums.NullableBool.True
                             lRTClDefinition.LAST_MODIFIED = DateTime.UtcNow
                             lRTClDefinition.WHAT = RnD.Common.Enums.What.RequestClassDescriptionModified.ToString()
                         End If
                     Else 'New
                         ' A new class is created with LOG_HS inactive and flagged as transferred.
-                        Dim lRndvRt = New RndvRtCl With {.DESCRIPTION = lNewRtClRequestType.Description, .RT_CL = lNewRtClRequestType.RequestType, .TRANSFERRED = RnD.Common.Enums.NullableBool.Active, .LAST_MODIFIED = DateTime.UtcNow, .WHAT = RnD.Common.Enums.What.DefinitionCreated.ToString(), .LOG_HS = RnD.Common.Enums.NullableBool.Inactive}
+                        Dim lRndvRt = New RndvRtCl With {.DESCRIPTION = lNewRtClRequestType.Description, .RT_CL = lNewRtClRequestType.RequestType, .TRANSFERRED = RnD.Common.Enums.NullableBool.True, .LAST_MODIFIED = DateTime.UtcNow, .WHAT = RnD.Common.Enums.What.DefinitionCreated.ToString(), .LOG_HS = RnD.Common.Enums.NullableBool.False}
                         Session.Context.RndvRtCl.AddFast(Session.Context, lRndvRt)
                     End If
 
@@ -552,7 +552,7 @@ Namespace RequestTemplate
                         Dim lResult1 As ComparisonResult = lComparison1.Compare(lNewRtClRequestType.Translations, lOldRTCl.Translations)
                         If Not lResult1.AreEqual Then
                             lRTClDefinition.LAST_MODIFIED = DateTime.UtcNow
-                            lRTClDefinition.TRANSFERRED = RnD.Common.Enums.NullableBool.Active
+                            lRTClDefinition.TRANSFERRED = RnD.Common.Enums.NullableBool.True
                         End If
                     End If
 
@@ -622,7 +622,7 @@ Namespace RequestTemplate
             ' Active or ToBeActivated and otherwise fall back to Active. A Requests frequency
             ' always gets unit "rq".
             lRequestTemplate.INHERIT_AU = If(lRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Active, lRequestTemplate.INHERIT_AU)
-            lRequestTemplate.INVERT_FREQ = If(lRequestTemplate.INVERT_FREQ = NullableBool.NotSet, NullableBool.Active, lRequestTemplate.INVERT_FREQ)
+            lRequestTemplate.INVERT_FREQ = If(lRequestTemplate.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lRequestTemplate.INVERT_FREQ)
             lRequestTemplate.ADD_STPP = If(aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.Active OrElse aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.ToBeActivated, aRequestTemplateDto.AddSampleTypeParameterProfile, ThreeState.Active)
             lRequestTemplate.ALLOW_ANY_ST = If(aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.Active.GetDescription()) OrElse aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.ToBeActivated.GetDescription()), aRequestTemplateDto.AllowAnySampleType, ThreeState.Active.GetDescription())
             lRequestTemplate.FREQ_UNIT = If(lRequestTemplate.FREQ_TP = FrequencyType.Requests, "rq", lRequestTemplate.FREQ_UNIT)
@@ -655,7 +655,7 @@ Namespace RequestTemplate
             lNewRequestTemplate.ALLOW_MODIFY = lStatus.ALLOW_MODIFY
             lNewRequestTemplate.ACTIVE = lStatus.ACTIVE
             lNewRequestTemplate.INHERIT_AU = If(lNewRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Active, lNewRequestTemplate.INHERIT_AU)
-            lNewRequestTemplate.INVERT_FREQ = If(lNewRequestTemplate.INVERT_FREQ = NullableBool.NotSet, NullableBool.Active, lNewRequestTemplate.INVERT_FREQ)
+            lNewRequestTemplate.INVERT_FREQ = If(lNewRequestTemplate.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lNewRequestTemplate.INVERT_FREQ)
             lNewRequestTemplate.SS = 1000003D
             ' Unset life cycles fall back to 1000006, and both life cycles are then pinned to
             ' their active versions.

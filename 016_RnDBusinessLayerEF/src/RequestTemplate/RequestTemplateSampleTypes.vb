@@ -278,7 +278,7 @@ Namespace RequestTemplate
                     .FREQ_UNIT = If(aNewSampleType.FrequencyUnit IsNot Nothing, aNewSampleType.FrequencyUnit, lUvrt.FREQ_UNIT),
                     .FREQ_VAL = aNewSampleType.FrequencyValue,
                     .INHERIT_AU = If(aNewSampleType.InheritAttributes = Nothing, ThreeState.Inherit, aNewSampleType.InheritAttributes),
-                    .INVERT_FREQ = If(lUvrt.INVERT_FREQ = NullableBool.Not_specified, NullableBool.No, lUvrt.INVERT_FREQ),
+                    .INVERT_FREQ = If(lUvrt.INVERT_FREQ = NullableBool.Undefined, NullableBool.False, lUvrt.INVERT_FREQ),
                     .LAST_CNT = aNewSampleType.LastCount,
                     .LAST_SCHED = aNewSampleType.LastScheduled,
                     .LAST_VAL = aNewSampleType.LastValue,

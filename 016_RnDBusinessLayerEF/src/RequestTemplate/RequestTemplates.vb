@@ -114,12 +114,12 @@ Namespace RequestTemplate
             ' trip. SingleOrDefault throws if more than one active row shares the same AU.
             Dim lUvau = Session.Context.RndvAu.Local.
                      SingleOrDefault(Function(x) x.AU = lUvrtau.AU AndAlso
-                                                 x.ACTIVE = NullableBool.Yes)
+                                                 x.ACTIVE = NullableBool.True)
             If lUvau Is Nothing Then
               ' If no active row exists, RndvAu ends up Nothing, and the mapper receives the link
               ' without an attribute.
               lUvau = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUvrtau.AU AndAlso
-                                                                         x.ACTIVE = NullableBool.Yes)
+                                                                         x.ACTIVE = NullableBool.True)
             End If
             lUvrtau.RndvAu = lUvau
           End If

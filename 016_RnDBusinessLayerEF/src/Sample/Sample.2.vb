@@ -48,11 +48,11 @@ Namespace Sample
 				If lParameterGroupStubs.LongCount > 0 Then
 					Dim lPpObjects = From lPpObject In Session.Context.RndvObjects Where lPpObject.DESCRIPTION = "Parameter Profile"
 					' The default comes from the first object described as "Parameter Profile";
-					' only stubs left at NullableBool.None take it.
+					' only stubs left at NullableBool.Undefined take it.
 					Dim lLogHistory = lPpObjects.Select(Function(lPpObject) lPpObject.LOG_HS).FirstOrDefault
 
 					For Each lParameterGroupStub As ParameterGroupStub In lParameterGroupStubs
-						If lParameterGroupStub.LogHistory = NullableBool.None Then
+						If lParameterGroupStub.LogHistory = NullableBool.Undefined Then
 							lParameterGroupStub.LogHistory = lLogHistory
 						End If
 					Next

@@ -144,7 +144,7 @@ Namespace Sample
 
             Dim sample = CreateInternal(initializer, extendedParameters, contextKeyList, aSampleCreationUserPreference, Nothing, Nothing, Nothing)
             Dim rndvSC = Session.Context.RndvSc.FindFast(Session.Context, sample.ID)
-            rndvSC.IS_INTERVENTION = NullableBool.YES
+            rndvSC.IS_INTERVENTION = NullableBool.True
             ' Both MethodDefinition and MethodDefinitionVersion must have values; .Value throws on
             ' Nothing.
             Dim methodDefinition = VersionValidator.GetActiveVersion(Of RndvMt)(aIntervention.MethodDefinition.Value, aIntervention.MethodDefinitionVersion.Value)
@@ -161,7 +161,7 @@ Namespace Sample
 
             ' Marks the method cell as a calibration and ties it to the given equipment ID and
             ' version.
-            calibrationMethodCell.CALIBRATION = NullableBool.YES
+            calibrationMethodCell.CALIBRATION = NullableBool.True
             calibrationMethodCell.EQ = aEquipmentContext.ID
             calibrationMethodCell.EQ_VERSION = aEquipmentContext.Version
 

@@ -37,7 +37,7 @@ Public Class SampleAttributes
 			If (attr.RndvAu Is Nothing) Then Continue For
 			Dim dto = CustomMapper.RndvScAu_DtoCompiled(attr)
 			' Without the GMP license a comment is never required, whatever the attribute says.
-			dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.No)
+			dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.False)
 			dto = FormatAttributeValueIfPossible(dto)
 			' Starts with an empty list that FillValueList fills for all DTOs in one pass.
 			dto.ValueList = New ValueList(Of ValueListBaseDTO)

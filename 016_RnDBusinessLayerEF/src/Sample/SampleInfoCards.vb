@@ -178,7 +178,7 @@ Namespace Sample
             ' New cards start at status 1,000,000, not modifiable and inactive.
             lDbIc.SS = 1000000D
             lDbIc.ALLOW_MODIFY = AllowModify.No
-            lDbIc.ACTIVE = NullableBool.No
+            lDbIc.ACTIVE = NullableBool.False
             lDbIc.LC = aStubToAdd.Lifecycle
             lDbIc.LC_VERSION = aStubToAdd.LifeCycleVersion
             lDbIc.IMG_LINK = aStubToAdd.ImageLink
@@ -285,7 +285,7 @@ Namespace Sample
 
             ' The configuration check applies only when ALLOW_ANY_IP is not Yes. With Yes,
             ' profiles outside the sample type definition can be added.
-            If lDbSample.ALLOW_ANY_IP <> NullableBool.Yes AndAlso Not areConfigured(lDbSample.ST, lDbSample.ST_VERSION, aInfoProfiles) Then
+            If lDbSample.ALLOW_ANY_IP <> NullableBool.True AndAlso Not areConfigured(lDbSample.ST, lDbSample.ST_VERSION, aInfoProfiles) Then
                 Throw New BusinessException(GetTranslatedException("InfoProfilesNotConfigured"))
             End If
 
@@ -308,7 +308,7 @@ Namespace Sample
             For Each item In lNewInfoCards
                 ' Cards created through this path are always marked as manually added, whatever
                 ' InitInfoDetails set.
-                item.IsManuallyAdded = NullableBool.Yes
+                item.IsManuallyAdded = NullableBool.True
             Next
 
             Return lNewInfoCards

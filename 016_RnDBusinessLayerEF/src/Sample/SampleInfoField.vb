@@ -117,7 +117,7 @@ Namespace Sample
                                                                                                               x.ICNODE = mIi.InfoCardNodeNumber.Value AndAlso
                                                                                                               x.II = mIi.ID.Value AndAlso
                                                                                                               x.IINODE = mIi.InfoFieldNodeNumber.Value)}) _
-                .Where(Function(lScIi) lScIi.lScIi.COMMENT_REQUIRED = NullableBool.Ano AndAlso Not String.IsNullOrWhiteSpace(lScIi.lScIi.IIVALUE) AndAlso lScIi.lScIi.IIVALUE <> lScIi.mIi.InfoFieldValue) _
+                .Where(Function(lScIi) lScIi.lScIi.COMMENT_REQUIRED = NullableBool.True AndAlso Not String.IsNullOrWhiteSpace(lScIi.lScIi.IIVALUE) AndAlso lScIi.lScIi.IIVALUE <> lScIi.mIi.InfoFieldValue) _
                 .Select(Function(x) x.mIi)
             ' Only the first offending field is reported, because the loop throws on its first
             ' pass.
@@ -139,7 +139,7 @@ Namespace Sample
                 .POS_X = aInfoProfileInfoField.POS_X,
                 .POS_Y = aInfoProfileInfoField.POS_Y,
                 .ALLOW_MODIFY = AllowModify.ALLOW_MODIFY,
-                .ACTIVE = NullableBool.Ne,
+                .ACTIVE = NullableBool.False,
                 .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.DefaultValue, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED),
                 .MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.DefaultValue, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY),
                 .HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.DefaultValue, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN),

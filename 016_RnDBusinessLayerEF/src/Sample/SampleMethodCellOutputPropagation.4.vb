@@ -92,7 +92,7 @@ Namespace Sample
       lData.ParameterNode = lMethodCellOutputStub.ParameterNode
       lData.Method = lMethodCellOutputStub.Method
       lData.MethodNode = lMethodCellOutputStub.MethodNode
-      lData.ManuallyEntered = NullableBool.Yes
+      lData.ManuallyEntered = NullableBool.True
       Constant.SaveConstantResult(lData)
       UpdateSaveOutput(lMethodCellOutputStub)
     End Sub

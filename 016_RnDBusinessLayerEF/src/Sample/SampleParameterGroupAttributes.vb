@@ -40,7 +40,7 @@ Public Class SampleParameterGroupAttributes
                 Dim dto As AttributeDTO = CustomMapper.RndvScPgAu_DtoCompiled.Invoke(att)
                 ' Without the GMP license the comment requirement is always reported as No,
                 ' whatever the mapped value was.
-                dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.No)
+                dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.False)
                 dto.Format = att.RndvAu.FORMAT
                 dto = FormatAttributeValueIfPossible(dto)
                 result.Add(dto)

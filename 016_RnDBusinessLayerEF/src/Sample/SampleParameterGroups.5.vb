@@ -106,7 +106,7 @@ Partial Public Class SampleParameterGroups
         aParameterGroupStub.ExecutionEndDate = Nothing
         aParameterGroupStub.Executor = Nothing
         aParameterGroupStub.PlannedExecutor = Nothing
-        aParameterGroupStub.ManuallyEntered = NullableBool.NotSet
+        aParameterGroupStub.ManuallyEntered = NullableBool.Undefined
         aParameterGroupStub.AssignDate = TimeZone.ClientTimeZoneNow
         aParameterGroupStub.AssignedBy = Session.User.UserId
         aParameterGroupStub.ManuallyAdded = NullableBool.True

@@ -37,7 +37,7 @@ Namespace Sample
                 Dim OAttribute As AttributeDTO = CustomMapper.RndvScMeAu_DtoCompiled(sampleMethodAttribute)
                 ' Without the GMP licence a comment is never required, whatever the attribute
                 ' says.
-                OAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, OAttribute.CommentRequired, NullableBool.No)
+                OAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, OAttribute.CommentRequired, NullableBool.False)
                 OAttribute.Format = sampleMethodAttribute.RndvAu.FORMAT
                 OAttribute = FormatAttributeValueIfPossible(OAttribute)
                 output.Add(OAttribute)
@@ -67,7 +67,7 @@ Namespace Sample
                     End If
 
                     Dim OAttribute As AttributeDTO = CustomMapper.RndvScMeAu_DtoCompiled(sampleMethodAttribute)
-                    OAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, OAttribute.CommentRequired, NullableBool.No)
+                    OAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, OAttribute.CommentRequired, NullableBool.False)
                     OAttribute.Format = sampleMethodAttribute.RndvAu.FORMAT
                     OAttribute = FormatAttributeValueIfPossible(OAttribute)
                     output.Add(OAttribute)

@@ -51,7 +51,7 @@ Partial Public Class SampleParameters
             For Each lMethodStub In aStub.Methods
                 ' Only method stubs left NotSet take the configured value; an explicit Yes or No
                 ' on a stub is kept.
-                If lMethodStub.LogHistory = NullableBool.NotSet Then
+                If lMethodStub.LogHistory = NullableBool.Undefined Then
                     lMethodStub.LogHistory = lValue
                 End If
             Next
@@ -142,7 +142,7 @@ Partial Public Class SampleParameters
                         SetSlashParameterStub(lNewParameterFromDefinitionParamProf, lNewParameter)
                     Else
                         'if a 'reset assign group' call, then set the parameter with the assignment frequency of the node if required
-                        If lReturnStub.ConfirmAssign = NullableBool.Yes AndAlso lReturnStub.ParameterGroupNode <> NUMBER_ZERO Then
+                        If lReturnStub.ConfirmAssign = NullableBool.True AndAlso lReturnStub.ParameterGroupNode <> NUMBER_ZERO Then
                             ' This replaces the stub built above, and only for a confirmed reset
                             ' assign on a non-zero group node.
                             lNewParameter = GetParameterStubWithAssignmentFrequency(Session.Context.RndvScPg.FindFast(Session.Context, {lReturnStub.SampleId, lReturnStub.ParameterGroup, lReturnStub.ParameterGroupNode}), lNewParameterFromDefinitionParamProf)
@@ -167,7 +167,7 @@ Partial Public Class SampleParameters
                         End If
                     End If
                     ' Applies to slash and regular definitions alike.
-                    lNewParameter.ManuallyAdded = NullableBool.No
+                    lNewParameter.ManuallyAdded = NullableBool.False
                     lNewParameter.NodeNumber = NUMBER_ZERO
                 Else
                     'the parameter inserted on the sample is NOT definition

@@ -168,7 +168,7 @@ Namespace Sample
             aScPa.EXEC_START_DATE = Nothing
             aScPa.EXEC_END_DATE = Nothing
             aScPa.EXECUTOR = Nothing
-            aScPa.MANUALLY_ENTERED = NullableBool.FalseValue
+            aScPa.MANUALLY_ENTERED = NullableBool.False
             aScPa.VALID_SPECSA = ValidationType.NotValidated
             aScPa.VALID_SPECSB = ValidationType.NotValidated
             aScPa.VALID_SPECSC = ValidationType.NotValidated

@@ -31,7 +31,7 @@ Partial Public Class SampleParameters
     ''' <remarks>Manually entered parameters cannot be reevaluated.</remarks>
     Public Sub SaveParameterResult(aParameterToSave As ParameterStub)
         ' Manually entered results are rejected before any change is made.
-        If aParameterToSave.ManuallyEntered = NullableBool.Yes Then
+        If aParameterToSave.ManuallyEntered = NullableBool.True Then
             Throw New BusinessException(BusinessError.CannotSaveManuallyEnteredParameterResult)
         End If
 

@@ -85,7 +85,7 @@ Namespace Sample
             ' Methods are attached here only when assignment is confirmed and at least one method
             ' is given; otherwise the stub keeps whatever InitParameter produced and its position
             ' is not set here.
-            If aMixedParameterDTO.ConfirmAssign = NullableBool.Yes _
+            If aMixedParameterDTO.ConfirmAssign = NullableBool.True _
             AndAlso Not aMixedParameterDTO.Methods Is Nothing _
             AndAlso aMixedParameterDTO.Methods.Any() Then
                 Dim lMethodList = New List(Of MethodStub)
@@ -107,7 +107,7 @@ Namespace Sample
                     CustomMapper.Map(method, lParameterMethod)
                     lParameterMethod.NodeNumber = 0
                     lParameterMethod.ModifyFlag = ModifyFlag.IsNew
-                    lParameterMethod.ManuallyAdded = NullableBool.Yes
+                    lParameterMethod.ManuallyAdded = NullableBool.True
                     lMethodList.Add(lParameterMethod)
                 Next
                 lParameterStub.Position = aMixedParameterDTO.Position
@@ -121,16 +121,16 @@ Namespace Sample
         ''' counts as unset.
         ''' </summary>
         Private Shared Sub ValidateParameterValues(ByVal aParameterStub As ParameterStub)
-            If aParameterStub.ConfirmUid = NullableBool.NotSet Then
+            If aParameterStub.ConfirmUid = NullableBool.Undefined Then
                 Throw New BusinessException(BusinessError.LabwareTrkIdEmpty)
             End If
             If aParameterStub.CalculationMethod = 0 Then
                 Throw New BusinessException(BusinessError.CalculationMethodEmpty)
             End If
-            If aParameterStub.ManuallyEntered = NullableBool.NotSet Then
+            If aParameterStub.ManuallyEntered = NullableBool.Undefined Then
                 Throw New BusinessException(BusinessError.ParameterMustBeManuallyEntered)
             End If
-            If aParameterStub.AllowAnyMethod = NullableBool.NotSet Then
+            If aParameterStub.AllowAnyMethod = NullableBool.Undefined Then
                 Throw New BusinessException(BusinessError.AllowAnyMethodMustBeY)
             End If
         End Sub
@@ -163,10 +163,10 @@ Namespace Sample
             lParameterStub.ExecutionEndDate = Nothing
             lParameterStub.Executor = Nothing
             lParameterStub.PlannedExecutor = Nothing
-            lParameterStub.ManuallyEntered = NullableBool.No
+            lParameterStub.ManuallyEntered = NullableBool.False
             lParameterStub.AssignDate = TimeZone.ClientTimeZoneNow
             lParameterStub.AssignedBy = Session.User.UserId
-            lParameterStub.ManuallyAdded = NullableBool.No
+            lParameterStub.ManuallyAdded = NullableBool.False
             lParameterStub.MethodDefinition = Nothing
             lParameterStub.MethodDefinitionVersion = Nothing
             lParameterStub.MethodDefinitionNrMeasurements = 0
@@ -210,9 +210,9 @@ Namespace Sample
             lParameterStub.CalculationMethod = CalculationMethod.Sum
             ' ConfirmUid and AllowAnyMethod are set explicitly here instead of being left NotSet,
             ' which ValidateParameterValues rejects.
-            lParameterStub.ConfirmUid = NullableBool.No
-            lParameterStub.AllowAnyMethod = NullableBool.Yes
-            lParameterStub.ManuallyAdded = NullableBool.Yes
+            lParameterStub.ConfirmUid = NullableBool.False
+            lParameterStub.AllowAnyMethod = NullableBool.True
+            lParameterStub.ManuallyAdded = NullableBool.True
             lParameterStub.ModifyFlag = ModifyFlag.IsNew
         End Sub
 

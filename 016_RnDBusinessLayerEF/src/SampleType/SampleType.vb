@@ -450,7 +450,7 @@ Namespace SampleType
 
                 ' A NotDefined value is never stored: ALLOW_ANY_PP falls back to False and
                 ' INHERIT_AU to Yes.
-                lSampleType.ALLOW_ANY_PP = If(aNewSampleType.AllowAnyParameterProfile = NullableBool.NotDefined, NullableBool.False, aNewSampleType.AllowAnyParameterProfile)
+                lSampleType.ALLOW_ANY_PP = If(aNewSampleType.AllowAnyParameterProfile = NullableBool.Undefined, NullableBool.False, aNewSampleType.AllowAnyParameterProfile)
                 lSampleType.INHERIT_AU = If(aNewSampleType.InheritAttribute = ThreeState.NotDefined, ThreeState.Yes, aNewSampleType.InheritAttribute)
                 lSampleType.WHAT = What.ObjectLastScheduledUpdated.ToString()
             End If
@@ -487,7 +487,7 @@ Namespace SampleType
 
             lNewSampleType.ALLOW_MODIFY = lDefaultSubsample.ALLOW_MODIFY
             lNewSampleType.ACTIVE = lDefaultSubsample.ACTIVE
-            lNewSampleType.INVERT_FREQ = If(lNewSampleType.INVERT_FREQ = NullableBool.NotDefined, NullableBool.False, lNewSampleType.INVERT_FREQ)
+            lNewSampleType.INVERT_FREQ = If(lNewSampleType.INVERT_FREQ = NullableBool.Undefined, NullableBool.False, lNewSampleType.INVERT_FREQ)
             ' An unset SC_LC falls back to 1000006 before its active version is looked up.
             lNewSampleType.SC_LC = If(lNewSampleType.SC_LC.HasValue, lNewSampleType.SC_LC, 1000006)
 
@@ -502,7 +502,7 @@ Namespace SampleType
             lNewSampleType.SS = 1000003
 
             lNewSampleType.INHERIT_AU = If(aNewSampleTypeDto.InheritAttribute = ThreeState.NotDefined, ThreeState.Yes, aNewSampleTypeDto.InheritAttribute)
-            lNewSampleType.ALLOW_ANY_PP = If(aNewSampleTypeDto.AllowAnyParameterProfile = NullableBool.NotDefined, NullableBool.False, aNewSampleTypeDto.AllowAnyParameterProfile)       'Nov 9, 2019; for New PP change
+            lNewSampleType.ALLOW_ANY_PP = If(aNewSampleTypeDto.AllowAnyParameterProfile = NullableBool.Undefined, NullableBool.False, aNewSampleTypeDto.AllowAnyParameterProfile)       'Nov 9, 2019; for New PP change
 
             If (aBaseEntityVersion.HasValue = True) Then
                 Dim lDescriptionProperties As Dictionary(Of String, Object) = New Dictionary(Of String, Object)

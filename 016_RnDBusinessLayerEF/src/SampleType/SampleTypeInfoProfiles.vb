@@ -274,7 +274,7 @@ Namespace SampleType
             ' SampleCount frequencies always store the unit "sc", whatever unit was supplied.
             lDtoRndvStIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.SampleCount, "sc", aInfoProfile.FrequencyUnit)
             lDtoRndvStIp.FREQ_VAL = aInfoProfile.FrequencyValue
-            lDtoRndvStIp.INVERT_FREQ = If(aInfoProfile.InvertFrequency = NullableBool.Undefined, NullableBool.NotSet, aInfoProfile.InvertFrequency)
+            lDtoRndvStIp.INVERT_FREQ = If(aInfoProfile.InvertFrequency = NullableBool.Undefined, NullableBool.Undefined, aInfoProfile.InvertFrequency)
             lDtoRndvStIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Disabled, aInfoProfile.InheritAttributes)
             lDtoRndvStIp.IS_PROTECTED = If(aInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.Disabled, aInfoProfile.IsProtected)
             lDtoRndvStIp.LAST_CNT = aInfoProfile.LastCount

@@ -123,7 +123,7 @@ Namespace UserManagement
             lContact.LifeCycleVersion = lActiveLifeCycle.VERSION
             ' New contacts start as non-application users, so no user account is created unless
             ' the caller sets the flag.
-            lContact.ApplicationUser = RnD.Common.Enums.NullableBool.No
+            lContact.ApplicationUser = RnD.Common.Enums.NullableBool.False
             lContact.Attributes = New List(Of AttributeDTO)
 
             Return lContact
@@ -225,7 +225,7 @@ Namespace UserManagement
                 InsertContact(aNewContact)
                 ' A user account is created for a new contact only when it is flagged as an
                 ' application user and has a non-empty account name.
-                If aNewContact.ApplicationUser = RnD.Common.Enums.NullableBool.Yes And aNewContact.AccountName <> String.Empty Then
+                If aNewContact.ApplicationUser = RnD.Common.Enums.NullableBool.True And aNewContact.AccountName <> String.Empty Then
                     ContactUser.SubmitContactUser(aNewContact)
                 End If
             Else

@@ -28,7 +28,7 @@ Namespace UserManagement
             For Each userFARItem In (From t In Session.Context.RndvMyFaList Where t.APPLIC = application AndAlso
                                          t.FEATURE = feature)
                 ' Any FA value other than Yes is recorded as no access.
-                If (userFARItem.FA = NullableBool.Yes) Then
+                If (userFARItem.FA = NullableBool.True) Then
                     mFAR.Add(userFARItem.TOPIC, True)
                 Else
                     mFAR.Add(userFARItem.TOPIC, False)
@@ -55,7 +55,7 @@ Namespace UserManagement
                                                           lUserFar.FEATURE), FunctionalAccessRights.FEATURE),
                             .Topic = CType([Enum].Parse(GetType(FunctionalAccessRights.TOPIC),
                                                         lUserFar.TOPIC), FunctionalAccessRights.TOPIC),
-                            .IsEnabled = lUserFar.FA = NullableBool.Yes
+                            .IsEnabled = lUserFar.FA = NullableBool.True
                         }
                     )
                 Catch ex As Exception
@@ -78,7 +78,7 @@ Namespace UserManagement
                                         t.TOPIC = lTopic).FirstOrDefault()
             ' No matching row means no right. When several rows match, only the first returned
             ' decides.
-            Return lUserFarremp IsNot Nothing AndAlso lUserFarremp.FA = NullableBool.Yes
+            Return lUserFarremp IsNot Nothing AndAlso lUserFarremp.FA = NullableBool.True
         End Function
     End Class
 

@@ -57,7 +57,7 @@ Namespace Workflow
                 End If
                 Dim lDto = CustomMapper.RndvWfIcAu_DtoCompiled.Invoke(lRndvWfIcAu)
                 '-- Strip Approval workflow columns for a case when it's turned off
-                lDto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lDto.CommentRequired, NullableBool.None)
+                lDto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lDto.CommentRequired, NullableBool.Undefined)
                 lReturnValue.Add(lDto)
             Next
             ' Value lists are filled once, after every kept entry has been mapped.

@@ -91,11 +91,11 @@ Namespace WorkflowTemplate
                         ' The context's local cache is searched first so that attributes already
                         ' loaded are not queried again. SingleOrDefault throws if more than one
                         ' active version of the same attribute is found.
-                        Dim lRndvAu As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lWfTpAu.AU AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.TrueValue)
+                        Dim lRndvAu As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lWfTpAu.AU AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.True)
                         If lRndvAu Is Nothing Then
                             ' Falls back to a database query when the active version is not yet
                             ' loaded. The result is Nothing if no active version exists.
-                            lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lWfTpAu.AU AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.TrueValue)
+                            lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lWfTpAu.AU AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.True)
                         End If
                         ' Attaching the resolved version lets the mapper read the active attribute
                         ' data.

@@ -39,7 +39,7 @@ Namespace Worksheet
                 If attribute.RndvAu IsNot Nothing Then
                     Dim dto = CustomMapper.RndvWsAu_DtoCompiled.Invoke(attribute)
                     ' Without a GMP licence, a comment is never required.
-                    dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.Neutral)
+                    dto.CommentRequired = If(Session.Licenses.RnDSuiteGMP, dto.CommentRequired, NullableBool.Undefined)
 
                     dto = FormatAttributeValueIfPossible(dto)
 

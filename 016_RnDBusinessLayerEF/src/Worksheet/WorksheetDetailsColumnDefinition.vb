@@ -58,9 +58,9 @@ Namespace Worksheet
 			Public Property MethodAttributes As List(Of MethodAttrs)
 			Public Property MethodCellProperties As List(Of MethodCellProperties)
 			''' <summary>
-			''' Starts as NullableBool.None, not an explicit value, until a row sets it.
+			''' Starts as NullableBool.Undefined, not an explicit value, until a row sets it.
 			''' </summary>
-			Public Property FixedPosition As NullableBool = NullableBool.None
+			Public Property FixedPosition As NullableBool = NullableBool.Undefined
 		End Class
 	End Class
 End Namespace

@@ -270,7 +270,7 @@ Namespace Worksheet
             Return New WorksheetDetailsDataDTO.RowDto With {.RowSeqNumber = Convert.ToInt32(aRowNr),
                                                             .RowOrderNumber = Convert.ToInt32(aRowNr),
                                                             .Cells = lCells,
-                                                            .FixedPosition = NullableBool.No
+                                                            .FixedPosition = NullableBool.False
                                                            }
         End Function
 
@@ -687,9 +687,9 @@ Namespace Worksheet
         Private Function GetAlwaysUsedPropertiesOfMethodCell(aMethodCellProperties As MethodCellProperties) _
                                                     As Dictionary(Of String, Object)
 
-            ' True only when auto-recalc converts to NullableBool.Yes. Auto-recalc and cell type
+            ' True only when auto-recalc converts to NullableBool.True. Auto-recalc and cell type
             ' must be present or their getters throw; the entries below are optional.
-            Dim lReanalysisFrequency = GetAutoRecalculateValue(aMethodCellProperties) = NullableBool.Yes
+            Dim lReanalysisFrequency = GetAutoRecalculateValue(aMethodCellProperties) = NullableBool.True
             Dim lCellType As CellType = GetCellType(aMethodCellProperties)
 
             Dim lReturnedProperties As Dictionary(Of String, Object) = New Dictionary(Of String, Object)() From {
@@ -1113,9 +1113,9 @@ Namespace Worksheet
                     End If
 
                     ' Index is the position in the column list, which is also the n in the
-                    ' "Cell{n}" key created by GetNewRow. Only NullableBool.Yes marks a column
+                    ' "Cell{n}" key created by GetNewRow. Only NullableBool.True marks a column
                     ' hidden.
-                    Dim lColumnDefExtended = New ColumnDefinitionPartial() With {.Index = lColumnDefIdx, .Editable = lColumnDefinition.Editable, .Hidden = lColumnDefinition.Hidden = NullableBool.Yes}
+                    Dim lColumnDefExtended = New ColumnDefinitionPartial() With {.Index = lColumnDefIdx, .Editable = lColumnDefinition.Editable, .Hidden = lColumnDefinition.Hidden = NullableBool.True}
                     mColumnIndex.Add(lKey, lColumnDefExtended)
 
                     Return lColumnDefExtended

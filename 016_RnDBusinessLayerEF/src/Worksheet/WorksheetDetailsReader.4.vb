@@ -68,7 +68,7 @@ Partial Friend Class WorksheetDetailsReader
         Dim lColumnDefinitionsForLayoutDetail As New List(Of WorksheetDetailsColumnDefinition)
 
         Dim lBasePropertyDefinition = New WorksheetDetailsColumnDefinition With
-            {.Editable = (aLayoutDetail.ColumnProtected <> NullableBool.cTrue),
+            {.Editable = (aLayoutDetail.ColumnProtected <> NullableBool.True),
              .ObjectType = LayoutHelper.DetermineObjectType(aLayoutDetail),
              .PropertyName = aLayoutDetail.ComputedPropertySelector,
              .Hidden = aLayoutDetail.ColumnHidden,

@@ -155,7 +155,7 @@ Namespace Worksheet
 
         ''' <summary>
         ''' Returns the FIXED_POSITION of the template row at the sample's row number.
-        ''' NullableBool.None is returned when the worksheet, the sample's ST value or the matching
+        ''' NullableBool.Undefined is returned when the worksheet, the sample's ST value or the matching
         ''' template row is missing, so callers must handle a third state besides True and False.
         ''' </summary>
         Private Function GetFixedPositionFromConfiguration(ByVal aWorksheetId As Decimal, ByVal aWsDetailsRow As WorksheetDetailsData.WorksheetDetailsRow, ByVal aAssignedSampleToRow As RndvWsSc) As NullableBool
@@ -163,7 +163,7 @@ Namespace Worksheet
 
             If (mWsDetail IsNot Nothing) Then
                 ' A sample that is not found, or has no ST value, gives Nothing here. The method
-                ' then falls through to NullableBool.None.
+                ' then falls through to NullableBool.Undefined.
                 Dim assignedLayoutToSample = Session.Context.RndvSc.FirstOrDefault(Function(x) x.SC = aAssignedSampleToRow.SC.Value)?.ST
                 If (assignedLayoutToSample.HasValue) Then
                     ' Template rows are matched on the worksheet template and its version, then on
@@ -178,7 +178,7 @@ Namespace Worksheet
                 End If
             End If
 
-            Return NullableBool.None
+            Return NullableBool.Undefined
 
         End Function
 

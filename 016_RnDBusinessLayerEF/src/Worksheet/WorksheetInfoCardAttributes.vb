@@ -43,7 +43,7 @@ Namespace Worksheet
                     Dim lDtoWorksheetIcAttribute = CustomMapper.RndvWsIcAu_DtoCompiled.Invoke(lWorksheetInfoCardAttribute)
                     ' Without the GMP licence a comment is never required, whatever the attribute
                     ' record says.
-                    lDtoWorksheetIcAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lDtoWorksheetIcAttribute.CommentRequired, NullableBool.No)
+                    lDtoWorksheetIcAttribute.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lDtoWorksheetIcAttribute.CommentRequired, NullableBool.False)
                     lDtoWorksheetIcAttribute.Format = lWorksheetInfoCardAttribute.RndvAu.FORMAT
                     lDtoWorksheetIcAttribute = FormatAttributeValueIfPossible(lDtoWorksheetIcAttribute)
                     lResult.Add(lDtoWorksheetIcAttribute)

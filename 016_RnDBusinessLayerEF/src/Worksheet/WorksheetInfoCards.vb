@@ -552,7 +552,7 @@ Namespace Worksheet
             ' A new card starts with SS = 1,000,000 and inactive.
             lRndvWsIc.SS = 1 * 1000 * 1000
             lRndvWsIc.ALLOW_MODIFY = AllowModify.Modify
-            lRndvWsIc.ACTIVE = NullableBool.No
+            lRndvWsIc.ACTIVE = NullableBool.False
             lRndvWsIc.LC = aStubToAdd.Lifecycle
             lRndvWsIc.LC_VERSION = aStubToAdd.LifeCycleVersion
             lRndvWsIc.IMG_LINK = aStubToAdd.ImageLink
@@ -655,7 +655,7 @@ Namespace Worksheet
             Dim lWorkSheet = Session.Context.RndvWs.FindFast(Session.Context, aInitializer.WorksheetId)
 
             'check that information profiles are configured
-            If (lWorkSheet.ALLOW_ANY_IP <> NullableBool.Yes AndAlso Not areConfigured(lWorkSheet.WT, lWorkSheet.WT_VERSION, aInfoProfiles)) Then
+            If (lWorkSheet.ALLOW_ANY_IP <> NullableBool.True AndAlso Not areConfigured(lWorkSheet.WT, lWorkSheet.WT_VERSION, aInfoProfiles)) Then
                 Throw New BusinessException(GetTranslatedException("InfoProfileNotConfigured"))
             End If
 
@@ -673,7 +673,7 @@ Namespace Worksheet
             Dim lStubs As List(Of InfoCardStub) = InitInfoDetails(lInfoProfileStubs, True, lTimeStamp, ObjectType.Worksheet_Information_Card, aInitializer.WorksheetId.Value, aModifyFlag).ToList
             'imports are always manually added
             For Each stub In lStubs
-                stub.IsManuallyAdded = NullableBool.Yes
+                stub.IsManuallyAdded = NullableBool.True
             Next
             Return lStubs
         End Function

@@ -251,7 +251,7 @@ Namespace WorksheetType
             lWt.VERSION = 1
             lWt.INHERIT_AU = ThreeState.Yes
 
-            lWt.WT_TP = NullableBool.Yes
+            lWt.WT_TP = NullableBool.True
 
             CustomMapper.Map(lWt, lWtDto)
 
@@ -378,7 +378,7 @@ Namespace WorksheetType
                 ' Stored None values are replaced with defaults, the same way InsertWorksheetType
                 ' does.
                 lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.None, ThreeState.Yes, lRndvWt.INHERIT_AU)
-                lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.None, NullableBool.No, lRndvWt.ALLOW_ANY_IP)
+                lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.Undefined, NullableBool.False, lRndvWt.ALLOW_ANY_IP)
                 lRndvWt.WHAT = What.ModifyWtRecord.ToString()
 
                 Session.Context.Entry(lRndvWt).CurrentValues.SetValues(lRndvWt)
@@ -409,7 +409,7 @@ Namespace WorksheetType
             lRndvWt.ALLOW_MODIFY = lLifeCyclesStandard.ALLOW_MODIFY
             lRndvWt.ACTIVE = lLifeCyclesStandard.ACTIVE
             lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.None, ThreeState.Yes, lRndvWt.INHERIT_AU)
-            lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.None, NullableBool.No, lRndvWt.ALLOW_ANY_IP)
+            lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.Undefined, NullableBool.False, lRndvWt.ALLOW_ANY_IP)
             lRndvWt.SS = 1000003
             lRndvWt.WS_LC = If(lRndvWt.WS_LC, 1000006)
             ' A version of -1 resolves to the active version of each lifecycle.

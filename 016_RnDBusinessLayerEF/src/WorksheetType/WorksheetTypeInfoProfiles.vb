@@ -293,7 +293,7 @@ Namespace WorksheetType
                 .FREQ_TP = aNewInfoProfile.FrequencyType,
                 .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit, String.Empty),
                 .FREQ_VAL = aNewInfoProfile.FrequencyValue,
-                .INVERT_FREQ = NullableBool.Unknown,
+                .INVERT_FREQ = NullableBool.Undefined,
                 .LAST_CNT = aNewInfoProfile.LastCount,
                 .LAST_SCHED = aNewInfoProfile.LastScheduled,
                 .LAST_VAL = aNewInfoProfile.LastValue,

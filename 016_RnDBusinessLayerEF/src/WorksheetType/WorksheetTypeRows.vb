@@ -191,7 +191,7 @@ Namespace WorksheetType
     Private Sub AddRow(ByVal aNewRow As WorksheetTypeRowFullDTO, ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
       ' SC_CREATE is False when ST is set, True when only SC is set, and Undefined9 when neither
       ' is set.
-      Dim lNewItemFromDb As New RndvWtRows With {.WT = aParentId, .VERSION = aParentVersion, .ROWNR = aNewRow.RowNr, .FIXED_POSITION = aNewRow.Fixed_Position, .SC = aNewRow.SC, .SC_CREATE = If(Not IsNothing(aNewRow.ST), NullableBool.False, If(Not IsNothing(aNewRow.SC), NullableBool.True, NullableBool.Undefined9)), .ST = aNewRow.ST
+      Dim lNewItemFromDb As New RndvWtRows With {.WT = aParentId, .VERSION = aParentVersion, .ROWNR = aNewRow.RowNr, .FIXED_POSITION = aNewRow.Fixed_Position, .SC = aNewRow.SC, .SC_CREATE = If(Not IsNothing(aNewRow.ST), NullableBool.False, If(Not IsNothing(aNewRow.SC), NullableBool.True, NullableBool.Undefined)), .ST = aNewRow.ST
       }
       Dim lAuditParameters As New Dictionary(Of String, Object)
       ' A row with SC set counts as a C-row even when ST is also set. Such a row gets no

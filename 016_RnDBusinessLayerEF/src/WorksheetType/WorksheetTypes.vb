@@ -57,7 +57,7 @@ Namespace WorksheetType
 		End Function
 
 		Friend Function GetActiveWorksheetType() As IQueryable(Of WorksheetTypeHeaderDTO) Implements IWorksheetTypes.GetActiveWorksheetType
-			Return Session.Context.RndvWt.Where(Function(x) x.ACTIVE = NullableBool.Short1).Select(CustomMapper.RndvWt_HeaderDto)
+			Return Session.Context.RndvWt.Where(Function(x) x.ACTIVE = NullableBool.True).Select(CustomMapper.RndvWt_HeaderDto)
 		End Function
 
 
@@ -95,9 +95,9 @@ Namespace WorksheetType
 					' The context's Local cache is searched first so that attributes already
 					' tracked are reused and the database is queried only on a miss.
 					' SingleOrDefault throws if more than one active row shares an AU.
-					Dim lWitmc = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.Short1)
+					Dim lWitmc = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
 					If lWitmc Is Nothing Then
-						lWitmc = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.Short1)
+						lWitmc = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
 					End If
 					lUvsAu.RndvAu = lWitmc
 				Next
