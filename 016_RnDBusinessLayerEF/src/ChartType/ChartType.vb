@@ -237,7 +237,7 @@ Partial Public Class ChartType
     lNewChartTypeEntity.LC_VERSION = lDefaultChartTypeLifeCycle.VERSION
     lNewChartTypeEntity.LOG_HS = lDefaultBaseObject.LOG_HS
     lNewChartTypeEntity.SS = lDefaultLifeCycleTransition.SS_TO
-    lNewChartTypeEntity.INHERIT_AU = ThreeState.Boolean_True '9.0.1 
+    lNewChartTypeEntity.INHERIT_AU = ThreeState.Yes '9.0.1 
     ' The chart life cycle is left empty when no life cycle object row exists.
     lNewChartTypeEntity.CH_LC = If(lDefaultLifeCycle Is Nothing, Nothing, lDefaultLifeCycle.DEF_LC)
     lNewChartTypeEntity.DATAPOINT_CNT = 30
@@ -301,7 +301,7 @@ Partial Public Class ChartType
       End If
       CustomMapper.Map(aNewChartType, lExistedCy)
       ' Inherit is stored as Boolean_True; other values are stored unchanged.
-      lExistedCy.INHERIT_AU = If(aNewChartType.InheritAttribute = ThreeState.Inherit, ThreeState.Boolean_True, aNewChartType.InheritAttribute)
+      lExistedCy.INHERIT_AU = If(aNewChartType.InheritAttribute = ThreeState.Inherit, ThreeState.Yes, aNewChartType.InheritAttribute)
       lExistedCy.WHAT = CType(What.Edit, What).ToString()
     End If
 
@@ -336,7 +336,7 @@ Partial Public Class ChartType
 
     lNewChartTypeEntity.LC_VERSION = lActiveVersionLC
     lNewChartTypeEntity.CH_LC_VERSION = lActiveVersionChartTypeLC
-    lNewChartTypeEntity.INHERIT_AU = If(aNewChartTypeDto.InheritAttribute = ThreeState.Inherit, ThreeState.Boolean_True, aNewChartTypeDto.InheritAttribute)
+    lNewChartTypeEntity.INHERIT_AU = If(aNewChartTypeDto.InheritAttribute = ThreeState.Inherit, ThreeState.Yes, aNewChartTypeDto.InheritAttribute)
 
     ' Only a new version records its base version in the audit description.
     If aBaseEntityVersion.HasValue Then

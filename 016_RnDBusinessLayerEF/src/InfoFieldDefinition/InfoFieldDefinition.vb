@@ -726,7 +726,7 @@ Namespace InfoFieldDefinition
             lRndvIeInstance.HIDDEN = If(aInfoField.IsHidden = ThreeState.Yes OrElse aInfoField.IsHidden = ThreeState.No, aInfoField.IsHidden, ThreeState.No)
             lRndvIeInstance.MANDATORY = If(aInfoField.IsMandatory = ThreeState.Yes OrElse aInfoField.IsMandatory = ThreeState.No, aInfoField.IsMandatory, ThreeState.No)
             ' Empty inherit-attribute is stored as No. Any other value is kept.
-            lRndvIeInstance.INHERIT_AU = If(aInfoField.InheritAttribute = ThreeState.Empty, ThreeState.No, aInfoField.InheritAttribute)
+            lRndvIeInstance.INHERIT_AU = If(aInfoField.InheritAttribute = ThreeState.Undefined, ThreeState.No, aInfoField.InheritAttribute)
             lRndvIeInstance.WHAT = CType(FieldLevelSecurityWhatOptions.ModifyInfofield, What).ToString
             Session.Context.Entry(lRndvIeInstance).CurrentValues.SetValues(lRndvIeInstance)
         End Sub
@@ -797,7 +797,7 @@ Namespace InfoFieldDefinition
             Dim lSCLcVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lInfoField.SC_LC, -1)
             lInfoField.LC_VERSION = lLcVersion
             lInfoField.SC_LC_VERSION = lSCLcVersion
-            lInfoField.INHERIT_AU = If(aNewInfoField.InheritAttribute = ThreeState.Empty, ThreeState.No, aNewInfoField.InheritAttribute)
+            lInfoField.INHERIT_AU = If(aNewInfoField.InheritAttribute = ThreeState.Undefined, ThreeState.No, aNewInfoField.InheritAttribute)
             lInfoField.SS = 1000003
             ' The base-version audit is set before WHAT is assigned below.
             If aBaseEntityVersion.HasValue Then

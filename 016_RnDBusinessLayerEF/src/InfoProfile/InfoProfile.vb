@@ -463,10 +463,10 @@ Namespace InfoProfile
             an_iprecord.ALLOW_MODIFY = flags.ALLOW_MODIFY
             an_iprecord.ACTIVE = flags.ACTIVE
             an_iprecord.SS = 1000003D
-            ' ThreeState.none is treated as unset and defaults to checked, as HIDDEN is below.
-            an_iprecord.IS_PROTECTED = If(an_iprecord.IS_PROTECTED = ThreeState.none, ThreeState.checked,
+            ' ThreeState.Undefined is treated as unset and defaults to checked, as HIDDEN is below.
+            an_iprecord.IS_PROTECTED = If(an_iprecord.IS_PROTECTED = ThreeState.Undefined, ThreeState.checked,
                                           an_iprecord.IS_PROTECTED)
-            an_iprecord.HIDDEN = If(an_iprecord.HIDDEN = ThreeState.none, ThreeState.checked, an_iprecord.HIDDEN)
+            an_iprecord.HIDDEN = If(an_iprecord.HIDDEN = ThreeState.Undefined, ThreeState.checked, an_iprecord.HIDDEN)
             an_iprecord.IS_TEMPLATE = an_iprecord.IS_TEMPLATE
             an_iprecord.SC_LC = If(an_iprecord.SC_LC Is Nothing, 1000006, an_iprecord.SC_LC)
 

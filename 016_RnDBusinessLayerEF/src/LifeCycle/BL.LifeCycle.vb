@@ -133,7 +133,7 @@ Namespace LifeCycle
             Dim lNxt = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lUnrestricted.SS_TO Select lFlags).FirstOrDefault
             ' Only an active version of the default lifecycle is read. Its version and description
             ' become the parent link.
-            Dim lDefLc = (From lLc In Session.Context.RndvLc Where lLc.LC = lDefRq.DEF_LC And lLc.ACTIVE = ThreeState.True Select lLc).FirstOrDefault
+            Dim lDefLc = (From lLc In Session.Context.RndvLc Where lLc.LC = lDefRq.DEF_LC And lLc.ACTIVE = ThreeState.Yes Select lLc).FirstOrDefault
 
             lRtc.ACTIVE = lNxt.ACTIVE
             lRtc.ALLOW_MODIFY = lNxt.ALLOW_MODIFY
@@ -142,7 +142,7 @@ Namespace LifeCycle
             lRtc.LC_LC_DESC = lDefLc.LC_DESC
             lRtc.LOG_HS = lDefRq.LOG_HS
             lRtc.SS = lUnrestricted.SS_TO
-            lRtc.INHERIT_AU = ThreeState.True
+            lRtc.INHERIT_AU = ThreeState.Yes
             lRtc.IS_TEMPLATE = NullableBool.False
             ' The id comes from the sequence, and every new lifecycle starts at version 1. Nothing
             ' is saved here; the caller gets a prefilled DTO only.

@@ -383,9 +383,9 @@ Namespace MethodDefinition
             CustomMapper.Map(aNewMethodDefinitionMethodCell, lItemToAdd)
             ' HIDDEN maps only None to No, so NotDefined is stored as given. IS_PROTECTED and
             ' MANDATORY map both None and NotDefined to No.
-            lItemToAdd.HIDDEN = If(aNewMethodDefinitionMethodCell.IsHidden = ThreeState.None, ThreeState.No, aNewMethodDefinitionMethodCell.IsHidden)
-            lItemToAdd.IS_PROTECTED = If(aNewMethodDefinitionMethodCell.IsProtected = ThreeState.None Or aNewMethodDefinitionMethodCell.IsProtected = ThreeState.NotDefined, ThreeState.No, aNewMethodDefinitionMethodCell.IsProtected)
-            lItemToAdd.MANDATORY = If(aNewMethodDefinitionMethodCell.IsMandatory = ThreeState.None Or aNewMethodDefinitionMethodCell.IsMandatory = ThreeState.NotDefined, ThreeState.No, aNewMethodDefinitionMethodCell.IsMandatory)
+            lItemToAdd.HIDDEN = If(aNewMethodDefinitionMethodCell.IsHidden = ThreeState.Undefined, ThreeState.No, aNewMethodDefinitionMethodCell.IsHidden)
+            lItemToAdd.IS_PROTECTED = If(aNewMethodDefinitionMethodCell.IsProtected = ThreeState.Undefined Or aNewMethodDefinitionMethodCell.IsProtected = ThreeState.Undefined, ThreeState.No, aNewMethodDefinitionMethodCell.IsProtected)
+            lItemToAdd.MANDATORY = If(aNewMethodDefinitionMethodCell.IsMandatory = ThreeState.Undefined Or aNewMethodDefinitionMethodCell.IsMandatory = ThreeState.Undefined, ThreeState.No, aNewMethodDefinitionMethodCell.IsMandatory)
 
             If aNewMethodDefinitionMethodCell.UseParentParameterAsComponent = ThreeState.Yes Then
                 lItemToAdd.CP = -1

@@ -433,7 +433,7 @@ Namespace MethodDefinition
             ' The DTO starts as version 1 and is not persisted until UpdateMethodDefinition saves
             ' it.
             lMethodDefinitionHeader.VERSION = 1
-            lMethodDefinitionHeader.INHERIT_AU = ThreeState.TrueValue
+            lMethodDefinitionHeader.INHERIT_AU = ThreeState.Yes
             lMethodDefinitionHeader.ME_RESULT_EDITABLE = NullableBool.True
             lMethodDefinitionHeader.CONFIRM_COMPLETE = NullableBool.False
 
@@ -492,7 +492,7 @@ Namespace MethodDefinition
                 ' ResultEditable is True only when explicitly True.
                 lEntity.AUTORECALC = If(aMethodDefinition.AutoRecalculate = NullableBool.Undefined, NullableBool.False, aMethodDefinition.AutoRecalculate)
                 lEntity.CONFIRM_COMPLETE = If(aMethodDefinition.ConfirmComplete = NullableBool.Undefined, NullableBool.False, aMethodDefinition.ConfirmComplete)
-                lEntity.INHERIT_AU = If(aMethodDefinition.InheritAttribute = ThreeState.Empty, ThreeState.TrueValue, aMethodDefinition.InheritAttribute)
+                lEntity.INHERIT_AU = If(aMethodDefinition.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aMethodDefinition.InheritAttribute)
                 lEntity.ME_RESULT_EDITABLE = If(aMethodDefinition.ResultEditable = NullableBool.True, NullableBool.True, NullableBool.False)
                 lEntity.WHAT = What.METHODDEFINITION_EDIT.ToString()
 
@@ -544,7 +544,7 @@ Namespace MethodDefinition
             lNewMethodDefinitionEntity.LC_VERSION = lLivecyleVersion
             lNewMethodDefinitionEntity.SC_LC_VERSION = lScLivecyleVersion
 
-            lNewMethodDefinitionEntity.INHERIT_AU = If(aNewMethodDefinitionDto.InheritAttribute = ThreeState.Empty, ThreeState.TrueValue, aNewMethodDefinitionDto.InheritAttribute)
+            lNewMethodDefinitionEntity.INHERIT_AU = If(aNewMethodDefinitionDto.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aNewMethodDefinitionDto.InheritAttribute)
 
             lNewMethodDefinitionEntity.WHAT = What.ME_NEW.ToString()
 

@@ -254,7 +254,7 @@ Public Class ParameterProfileParameterDefinitions
         lNewParameterDefinition.LAST_VAL = aNewParameterDefinition.LastValue
         ' Unset flags get defaults: inherit attributes N, invert frequency R, frequency type M,
         ' IS_PP "0" and measurement count 1.
-        lNewParameterDefinition.INHERIT_AU = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.N, aNewParameterDefinition.InheritAttributes)
+        lNewParameterDefinition.INHERIT_AU = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.No, aNewParameterDefinition.InheritAttributes)
         lNewParameterDefinition.INVERT_FREQ = If(lNewParameterDefinition.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lNewParameterDefinition.INVERT_FREQ)
         lNewParameterDefinition.FREQ_TP = If(lNewParameterDefinition.FREQ_TP = FrequencyType.NotSet, FrequencyType.M, lNewParameterDefinition.FREQ_TP)
         lNewParameterDefinition.IS_PP = If(Not String.IsNullOrEmpty(lNewParameterDefinition.IS_PP), lNewParameterDefinition.IS_PP, "0")
@@ -328,7 +328,7 @@ Public Class ParameterProfileParameterDefinitions
             ' The merge starts from the stored row and copies only the fields that differ onto it.
             CustomMapper.Map(aItemFromDb, objUpdated)
             comparisonRes.SetObjectDifferenceOnly(objUpdated)
-            objUpdated.InheritAttributes = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.N, aNewParameterDefinition.InheritAttributes)
+            objUpdated.InheritAttributes = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.No, aNewParameterDefinition.InheritAttributes)
             objUpdated.InvertFrequency = If(aNewParameterDefinition.InvertFrequency = NullableBool.Undefined, NullableBool.True, aItemFromDb.INVERT_FREQ)
             objUpdated.IsPP = If(Not String.IsNullOrEmpty(objUpdated.IsPP), aItemFromDb.IS_PP, "0")
             ' A measurement count of 0 is stored as 1.

@@ -102,7 +102,7 @@ Namespace Plate
         Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvPlt) As List(Of AttributeInheriter(Of RndvPlAu, RndvPl, RndvPlt, RndvPlt).AttributeToBeAssigned)
             ' Only type attributes whose INHERIT_AU is TRUE are copied down. A missing attribute
             ' or a null flag counts as False and leaves that attribute out.
-            Dim result = aConfigurationalObject.RndvPltAu.Where(Function(x) If(New Navigable.NavigableRndvPltAu(Me.Session, x, False).RndvAu?.INHERIT_AU = Enums.ThreeState.TRUE, False)).Select(Function(x) New AttributeInheriter(Of RndvPlAu, RndvPl, RndvPlt, RndvPlt).AttributeToBeAssigned(x, AttributeInheriter(Of RndvPlAu, RndvPl, RndvPlt, RndvPlt).AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
+            Dim result = aConfigurationalObject.RndvPltAu.Where(Function(x) If(New Navigable.NavigableRndvPltAu(Me.Session, x, False).RndvAu?.INHERIT_AU = Enums.ThreeState.Yes, False)).Select(Function(x) New AttributeInheriter(Of RndvPlAu, RndvPl, RndvPlt, RndvPlt).AttributeToBeAssigned(x, AttributeInheriter(Of RndvPlAu, RndvPl, RndvPlt, RndvPlt).AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
             NormalizeAttributeVersions(result)
             Return result
 

@@ -73,7 +73,7 @@ Public Class PlateInfoCardAttributes
 
     Protected Overrides Function GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject As RndvPltIp) As List(Of AttributeToBeAssigned)
         Dim aLinkLevelAttributes As IEnumerable(Of RndvPltIpAu) = (From x In (New Navigable.NavigableRndvPltIp(Session, aConfigurationalLinkObject, False)).RndvPltIpAu
-                                                                   Where If(New Navigable.NavigableRndvPltIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.True, False))
+                                                                   Where If(New Navigable.NavigableRndvPltIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.Yes, False))
         Dim attributes As List(Of AttributeToBeAssigned) = (From x In aLinkLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes
@@ -81,7 +81,7 @@ Public Class PlateInfoCardAttributes
 
     Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeToBeAssigned)
         Dim aObjectLevelAttributes As IEnumerable(Of RndvIpAu) = (From x In aConfigurationalObject.RndvIpAu
-                                                                  Where If(New Navigable.NavigableRndvIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.True, False))
+                                                                  Where If(New Navigable.NavigableRndvIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.Yes, False))
         Dim attributes As List(Of AttributeToBeAssigned) = (From x In aObjectLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes

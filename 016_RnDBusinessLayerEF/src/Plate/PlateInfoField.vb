@@ -132,11 +132,11 @@ Namespace Plate
             lInfoField.ALLOW_MODIFY = AllowModify.Yes
             lInfoField.ACTIVE = NullableBool.False
             lInfoField.COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED
-            ' ThreeState.Null on the profile entry means the definition's setting is inherited.
+            ' ThreeState.Undefined on the profile entry means the definition's setting is inherited.
             ' The same applies to MANDATORY and HIDDEN.
-            lInfoField.IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.Null, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
-            lInfoField.MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.Null, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
-            lInfoField.HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.Null, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
+            lInfoField.IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.Undefined, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
+            lInfoField.MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.Undefined, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
+            lInfoField.HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.Undefined, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
             lInfoField.DSP_TITLE = If(String.IsNullOrEmpty(aInfoProfileInfoField.DSP_TITLE), aInfoFieldDefinition.DSP_TITLE, aInfoProfileInfoField.DSP_TITLE)
             lInfoField.DSP_LEN = Convert.ToDecimal(aInfoProfileInfoField.DSP_LEN, CultureInfo.InvariantCulture)
             lInfoField.DSP_ROWS = Convert.ToDecimal(aInfoProfileInfoField.DSP_ROWS, CultureInfo.InvariantCulture)

@@ -234,8 +234,8 @@ Namespace PlateType
                 .IP_VERSION = aNewInfoProfile.IP_Version,
                 .SEQ = aNewInfoProfile.Sequence,
                 .HIDDEN = aNewInfoProfile.IsHidden,
-                .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = Nothing, ThreeState.UndefindNull, aNewInfoProfile.InheritAttributes),
-                .IS_PROTECTED = If(aNewInfoProfile.IsProtected = Nothing, ThreeState.UndefindNull, aNewInfoProfile.IsProtected),
+                .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = Nothing, ThreeState.Undefined, aNewInfoProfile.InheritAttributes),
+                .IS_PROTECTED = If(aNewInfoProfile.IsProtected = Nothing, ThreeState.Undefined, aNewInfoProfile.IsProtected),
                 .IMG_LINK = aNewInfoProfile.ImageLink,
                 .POSITION = aNewInfoProfile.Position
             }
@@ -297,8 +297,8 @@ Namespace PlateType
                 ' lNewInfoProfile starts from the stored row, and only the differences found are
                 ' applied to it.
                 lCompObj.SetObjectDifferenceOnly(lNewInfoProfile)
-                lNewInfoProfile.InheritAttributes = If(aNewInfoProfile.InheritAttributes = Nothing, ThreeState.UndefindNull, aNewInfoProfile.InheritAttributes)
-                lNewInfoProfile.IsProtected = If(aNewInfoProfile.IsProtected = Nothing, ThreeState.UndefindNull, aNewInfoProfile.IsProtected)
+                lNewInfoProfile.InheritAttributes = If(aNewInfoProfile.InheritAttributes = Nothing, ThreeState.Undefined, aNewInfoProfile.InheritAttributes)
+                lNewInfoProfile.IsProtected = If(aNewInfoProfile.IsProtected = Nothing, ThreeState.Undefined, aNewInfoProfile.IsProtected)
                 ' Rows are located by plate type, version, IP and sequence. A changed sequence is
                 ' therefore written by removing the stored row and adding a new one, not by
                 ' editing it in place.

@@ -180,7 +180,7 @@ Namespace Request
                 ' The attribute's own INHERIT_AU = Ja takes precedence. Otherwise each
                 ' request-template link decides: Ja adds the attribute, and Einstellung defers to
                 ' the profile's INHERIT_AU.
-                If lNavigableRndvPpAu.RndvAu IsNot Nothing AndAlso lNavigableRndvPpAu.RndvAu.INHERIT_AU = ThreeState.Ja Then
+                If lNavigableRndvPpAu.RndvAu IsNot Nothing AndAlso lNavigableRndvPpAu.RndvAu.INHERIT_AU = ThreeState.Yes Then
                     lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                            aParameterGroup.ParameterGroupNode,
                                                                            lRndvPpAu))
@@ -188,12 +188,12 @@ Namespace Request
                     ' With several template links, one attribute can be added once per link. The
                     ' Except in the caller collapses these by AU.
                     For Each lNavRndvRtPp In lNavigableRndvPp.GetRndvRtPps(mRequestTemplate)
-                        If lNavRndvRtPp.INHERIT_AU = ThreeState.Ja Then
+                        If lNavRndvRtPp.INHERIT_AU = ThreeState.Yes Then
                             lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                    aParameterGroup.ParameterGroupNode,
                                                                                    lRndvPpAu))
                         ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Einstellung Then
-                            If aParameterProfile.INHERIT_AU = ThreeState.Ja Then
+                            If aParameterProfile.INHERIT_AU = ThreeState.Yes Then
                                 lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode,
                                                                                        aParameterGroup.ParameterGroup,
                                                                                        aParameterGroup.ParameterGroupNode,
@@ -216,16 +216,16 @@ Namespace Request
                 Dim lNavigableRndvRtPp As New NavigableRndvRtPp(Session, lNavRndvRtPp)
                 For Each lRndvRtPpAu In lNavigableRndvRtPp.RndvRtPpAus
                     Dim lNavigableRndvRtPpAu As New NavigableRndvRtPpAu(Session, lRndvRtPpAu, False)
-                    If lNavigableRndvRtPpAu.RndvAu IsNot Nothing AndAlso lNavigableRndvRtPpAu.RndvAu.INHERIT_AU = ThreeState.Ja Then
+                    If lNavigableRndvRtPpAu.RndvAu IsNot Nothing AndAlso lNavigableRndvRtPpAu.RndvAu.INHERIT_AU = ThreeState.Yes Then
                         lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                aParameterGroup.ParameterGroupNode,
                                                                                lRndvRtPpAu))
-                    ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Ja Then
+                    ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Yes Then
                         lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                aParameterGroup.ParameterGroupNode,
                                                                                lRndvRtPpAu))
                     ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Einstellung Then
-                        If aParameterProfile.INHERIT_AU = ThreeState.Ja Then
+                        If aParameterProfile.INHERIT_AU = ThreeState.Yes Then
                             lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                    aParameterGroup.ParameterGroupNode,
                                                                                    lRndvRtPpAu))

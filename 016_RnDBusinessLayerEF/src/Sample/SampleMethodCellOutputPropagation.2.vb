@@ -105,7 +105,7 @@ Namespace Sample
             Dim lOutputsForMethodCells = New MethodCellOutputs(aMethodCells, GetMethodCellOutputs(aMethodCells), GetSpreadSheetCellOutputStubsForAll(aMethodCells))
 
             'If there are no cell outputs, then the method has no value => accordingly it is completed
-            If lOutputsForMethodCells.Count() = 0 AndAlso Not aMethodCells.Any(Function(x) x.IsMandatory = ThreeState.True) Then
+            If lOutputsForMethodCells.Count() = 0 AndAlso Not aMethodCells.Any(Function(x) x.IsMandatory = ThreeState.Yes) Then
                 lResult.MethodIsCompleted = lMethodIsCompleted
                 Return lResult
             End If

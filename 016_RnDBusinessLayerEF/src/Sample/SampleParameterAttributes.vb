@@ -198,7 +198,7 @@ Namespace Sample
 
       ' Only attributes whose definition has INHERIT_AU set to True are mandatory at link level.
       Dim attributesToBeAssigned As List(Of AttributeToBeAssigned) = (From att In (New Navigable.NavigableRndvPpPr(Session, aConfigurationalLinkObject, False)).RndvPpPrAu
-                                        Where New Navigable.NavigableRndvPpPrAu(Session, att, False).RndvAu.INHERIT_AU = ThreeState.True
+                                        Where New Navigable.NavigableRndvPpPrAu(Session, att, False).RndvAu.INHERIT_AU = ThreeState.Yes
                                         Select New AttributeToBeAssigned(att, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
 
       NormalizeAttributeVersions(attributesToBeAssigned)
@@ -212,7 +212,7 @@ Namespace Sample
       ' A row whose attribute definition cannot be navigated counts as not inherited instead of
       ' throwing.
       Dim attributesToBeAssigned As List(Of AttributeToBeAssigned) = (From att In aConfigurationalObject.RndvPrAu
-                                        Where If(New Navigable.NavigableRndvPrAu(Session, att, False).RndvAu?.INHERIT_AU = ThreeState.True, False)
+                                        Where If(New Navigable.NavigableRndvPrAu(Session, att, False).RndvAu?.INHERIT_AU = ThreeState.Yes, False)
                                         Select New AttributeToBeAssigned(att, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
 
       NormalizeAttributeVersions(attributesToBeAssigned)

@@ -43,8 +43,8 @@ Partial Class SampleParameterGroups
         stub.AssignedBy = If(aUserId.HasValue, aUserId, stub.AssignedBy)
         ' Parameters start empty here and are not copied from the profile.
         stub.Parameters = New List(Of ParameterStub)
-        ' Only ThreeState.True marks the group as manually added; every other state gives False.
-        stub.ManuallyAdded = If(aTestPlanItem.AssignmentState = ThreeState.True, NullableBool.True, NullableBool.False)
+        ' Only ThreeState.Yes marks the group as manually added; every other state gives False.
+        stub.ManuallyAdded = If(aTestPlanItem.AssignmentState = ThreeState.Yes, NullableBool.True, NullableBool.False)
         Return stub
     End Function
 

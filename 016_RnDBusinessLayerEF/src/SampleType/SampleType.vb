@@ -451,7 +451,7 @@ Namespace SampleType
                 ' A NotDefined value is never stored: ALLOW_ANY_PP falls back to False and
                 ' INHERIT_AU to Yes.
                 lSampleType.ALLOW_ANY_PP = If(aNewSampleType.AllowAnyParameterProfile = NullableBool.Undefined, NullableBool.False, aNewSampleType.AllowAnyParameterProfile)
-                lSampleType.INHERIT_AU = If(aNewSampleType.InheritAttribute = ThreeState.NotDefined, ThreeState.Yes, aNewSampleType.InheritAttribute)
+                lSampleType.INHERIT_AU = If(aNewSampleType.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aNewSampleType.InheritAttribute)
                 lSampleType.WHAT = What.ObjectLastScheduledUpdated.ToString()
             End If
         End Sub
@@ -501,7 +501,7 @@ Namespace SampleType
             lNewSampleType.SC_LC_VERSION = lSCLCVersion
             lNewSampleType.SS = 1000003
 
-            lNewSampleType.INHERIT_AU = If(aNewSampleTypeDto.InheritAttribute = ThreeState.NotDefined, ThreeState.Yes, aNewSampleTypeDto.InheritAttribute)
+            lNewSampleType.INHERIT_AU = If(aNewSampleTypeDto.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aNewSampleTypeDto.InheritAttribute)
             lNewSampleType.ALLOW_ANY_PP = If(aNewSampleTypeDto.AllowAnyParameterProfile = NullableBool.Undefined, NullableBool.False, aNewSampleTypeDto.AllowAnyParameterProfile)       'Nov 9, 2019; for New PP change
 
             If (aBaseEntityVersion.HasValue = True) Then

@@ -148,7 +148,7 @@ Namespace Scheduler
             Dim lAttribute = New Navigable.NavigableRndvSchtAu(Session, x, False).RndvAu
             ' An attribute is mandatory only when its definition has INHERIT_AU set to Y. An
             ' unresolved definition counts as optional.
-            Return If(lAttribute IsNot Nothing, lAttribute.INHERIT_AU = ThreeState.Y, False)
+            Return If(lAttribute IsNot Nothing, lAttribute.INHERIT_AU = ThreeState.Yes, False)
         End Function
 
     End Class

@@ -130,7 +130,7 @@ Namespace Scheduler
                         .ContextKey4 = item.OBJ_CONTEXT_KEY4,
                         .ContextKey5 = item.OBJ_CONTEXT_KEY5,
                         .Version = item.OBJ_VERSION,
-                        .AssignmentState = ThreeState.NULL,
+                        .AssignmentState = ThreeState.Undefined,
                         .Loaded = If(item.LOADED, False),
                         .HasChildren = If(item.HAS_CHILDREN, False),
                         .IsDefinition = If(item.IS_DEFINITION, False)

@@ -142,7 +142,7 @@ Namespace SchedulerTemplate
             lNewRecord.LOG_HS = lDefLifeCycle.LOG_HS
             lNewRecord.SS = lDefValidTo.SS_TO
             lNewRecord.VERSION = 1D
-            lNewRecord.INHERIT_AU = ThreeState.leTSNo
+            lNewRecord.INHERIT_AU = ThreeState.No
             lNewRecord.SCH_LC = leDefSchedulerLifeCycle.LC
             lNewRecord.SCH_LC_VERSION = leDefSchedulerLifeCycle.VERSION
 
@@ -258,7 +258,7 @@ Namespace SchedulerTemplate
             lNewRecord.ALLOW_MODIFY = lHeaderSs.ALLOW_MODIFY
             lNewRecord.ACTIVE = lHeaderSs.ACTIVE
             ' An undefined INHERIT_AU is stored as No.
-            lNewRecord.INHERIT_AU = If(lNewRecord.INHERIT_AU = ThreeState.leTSUndefined, ThreeState.leTSNo, lNewRecord.INHERIT_AU)
+            lNewRecord.INHERIT_AU = If(lNewRecord.INHERIT_AU = ThreeState.Undefined, ThreeState.No, lNewRecord.INHERIT_AU)
             lNewRecord.SS = 1000003D
 
             ' Lifecycle versions are always re-resolved to the active version, so any versions in
@@ -313,7 +313,7 @@ Namespace SchedulerTemplate
                 ' covered by the comparison keep their database values.
                 aComparisonResult.SetObjectDifferenceOnly(lSchedulerTemplateDto)
                 CustomMapper.Map(lSchedulerTemplateDto, lDBSchedulerTemplate)
-                lDBSchedulerTemplate.INHERIT_AU = If(lDBSchedulerTemplate.INHERIT_AU = ThreeState.leTSUndefined, ThreeState.leTSNo, lDBSchedulerTemplate.INHERIT_AU)
+                lDBSchedulerTemplate.INHERIT_AU = If(lDBSchedulerTemplate.INHERIT_AU = ThreeState.Undefined, ThreeState.No, lDBSchedulerTemplate.INHERIT_AU)
                 ' This is set explicitly so that a version re-resolved after a lifecycle change is
                 ' stored.
                 lDBSchedulerTemplate.SCH_LC_VERSION = aSchedulerTemplateDto.SchedulerLifeCycleVersion

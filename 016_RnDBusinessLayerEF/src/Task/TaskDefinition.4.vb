@@ -87,7 +87,7 @@ Partial Public Class TaskDefinition
             taskNewDb.SetAuditWhatDescription(taskNewDb.WHAT, Session, lOlTaskDb)
         End If
 
-        If aNewtaskDefinition.IsPersonalTask = ThreeState.True Then
+        If aNewtaskDefinition.IsPersonalTask = ThreeState.Yes Then
             taskNewDb.LC = 1000000D
             taskNewDb.LC_VERSION = VersionValidator.GetActiveVersion(Of RndvLc)(taskNewDb.LC, Decimal.MinusOne)
             taskNewDb.SS = 1000006D

@@ -40,7 +40,7 @@ Namespace Task
 			Dim currentTDId = New With {newTD.ID,
 				newTD.Version}
 			newTD.UserId = Session.User.UserId
-			newTD.IsPersonalTask = ThreeState.True
+			newTD.IsPersonalTask = ThreeState.Yes
 			newTD.ID = 0
 			newTD.Version = 1
 			newTD.TaskKeys.ToList().ForEach(

@@ -152,7 +152,7 @@ Namespace Workflow
 
     Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvWfTp) As List(Of AttributeToBeAssigned)
       ' Only attributes whose INHERIT_AU is TRUE are mandatory for the workflow type.
-      Dim results = aConfigurationalObject.RndvWfTpAu.Where(Function(x) New NavigableRndvWfTpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.TRUE).Select(Function(x) New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList()
+      Dim results = aConfigurationalObject.RndvWfTpAu.Where(Function(x) New NavigableRndvWfTpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.Yes).Select(Function(x) New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList()
       NormalizeAttributeVersions(results)
       Return results
     End Function

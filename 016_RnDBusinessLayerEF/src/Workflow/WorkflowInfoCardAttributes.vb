@@ -92,7 +92,7 @@ Namespace Workflow
 
             ' Only attributes whose INHERIT_AU is True count as mandatory. False and any third
             ' state are left out.
-            Dim lTpAu = New NavigableRndvWfTpIp(Session, aConfigurationalLinkObject, False).RndvWfTpIpAu.Where(Function(x) New NavigableRndvWfTpIpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.True)
+            Dim lTpAu = New NavigableRndvWfTpIp(Session, aConfigurationalLinkObject, False).RndvWfTpIpAu.Where(Function(x) New NavigableRndvWfTpIpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.Yes)
             Dim lReturnValue = lTpAu.Select(Function(x) New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
             NormalizeAttributeVersions(lReturnValue)
             Return lReturnValue
@@ -102,7 +102,7 @@ Namespace Workflow
         Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeToBeAssigned)
 
             ' As for link level, only INHERIT_AU True makes an object-level attribute mandatory.
-            Dim lObjAu = aConfigurationalObject.RndvIpAu.Where(Function(x) New NavigableRndvIpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.True)
+            Dim lObjAu = aConfigurationalObject.RndvIpAu.Where(Function(x) New NavigableRndvIpAu(Session, x, False).RndvAu.INHERIT_AU = ThreeState.Yes)
             Dim lReturnValue = lObjAu.Select(Function(x) New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
             NormalizeAttributeVersions(lReturnValue)
             Return lReturnValue

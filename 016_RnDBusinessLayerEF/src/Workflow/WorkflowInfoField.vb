@@ -410,9 +410,9 @@ Namespace Workflow
             aInfoField.ACTIVE = NullableBool.FALSE
             ' A profile value other than NotDefined overrides the definition, and NotDefined takes
             ' the definition's value. MANDATORY and HIDDEN follow the same rule.
-            aInfoField.IS_PROTECTED = If(aInfoPofileInfoField.IS_PROTECTED = ThreeState.NotDefined, aInfoFieldDefinition.IS_PROTECTED, aInfoPofileInfoField.IS_PROTECTED)
-            aInfoField.MANDATORY = If(aInfoPofileInfoField.MANDATORY = ThreeState.NotDefined, aInfoFieldDefinition.MANDATORY, aInfoPofileInfoField.MANDATORY)
-            aInfoField.HIDDEN = If(aInfoPofileInfoField.HIDDEN = ThreeState.NotDefined, aInfoFieldDefinition.HIDDEN, aInfoPofileInfoField.HIDDEN)
+            aInfoField.IS_PROTECTED = If(aInfoPofileInfoField.IS_PROTECTED = ThreeState.Undefined, aInfoFieldDefinition.IS_PROTECTED, aInfoPofileInfoField.IS_PROTECTED)
+            aInfoField.MANDATORY = If(aInfoPofileInfoField.MANDATORY = ThreeState.Undefined, aInfoFieldDefinition.MANDATORY, aInfoPofileInfoField.MANDATORY)
+            aInfoField.HIDDEN = If(aInfoPofileInfoField.HIDDEN = ThreeState.Undefined, aInfoFieldDefinition.HIDDEN, aInfoPofileInfoField.HIDDEN)
             ' An empty or missing profile title falls back to the definition's title.
             aInfoField.DSP_TITLE = If(String.IsNullOrEmpty(aInfoPofileInfoField.DSP_TITLE), aInfoFieldDefinition.DSP_TITLE, aInfoPofileInfoField.DSP_TITLE)
             aInfoField.COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED

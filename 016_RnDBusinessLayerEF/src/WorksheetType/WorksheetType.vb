@@ -377,7 +377,7 @@ Namespace WorksheetType
                 lRndvWt.WS_LC_VERSION = aWorksheetTypeDto.WorksheetLifeCycleVersion
                 ' Stored None values are replaced with defaults, the same way InsertWorksheetType
                 ' does.
-                lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.None, ThreeState.Yes, lRndvWt.INHERIT_AU)
+                lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.Undefined, ThreeState.Yes, lRndvWt.INHERIT_AU)
                 lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.Undefined, NullableBool.False, lRndvWt.ALLOW_ANY_IP)
                 lRndvWt.WHAT = What.ModifyWtRecord.ToString()
 
@@ -408,7 +408,7 @@ Namespace WorksheetType
             ' Force entity to be editable
             lRndvWt.ALLOW_MODIFY = lLifeCyclesStandard.ALLOW_MODIFY
             lRndvWt.ACTIVE = lLifeCyclesStandard.ACTIVE
-            lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.None, ThreeState.Yes, lRndvWt.INHERIT_AU)
+            lRndvWt.INHERIT_AU = If(lRndvWt.INHERIT_AU = ThreeState.Undefined, ThreeState.Yes, lRndvWt.INHERIT_AU)
             lRndvWt.ALLOW_ANY_IP = If(lRndvWt.ALLOW_ANY_IP = NullableBool.Undefined, NullableBool.False, lRndvWt.ALLOW_ANY_IP)
             lRndvWt.SS = 1000003
             lRndvWt.WS_LC = If(lRndvWt.WS_LC, 1000006)

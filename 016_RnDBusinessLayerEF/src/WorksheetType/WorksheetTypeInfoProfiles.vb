@@ -300,8 +300,8 @@ Namespace WorksheetType
                 .IP_VERSION = aNewInfoProfile.IP_Version.Value,
                 .SEQ = aNewInfoProfile.Sequence.Value,
                 .HIDDEN = aNewInfoProfile.IsHidden,
-                .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = ThreeState.Unknown, ThreeState.None, aNewInfoProfile.InheritAttributes),
-                .IS_PROTECTED = If(aNewInfoProfile.IsProtected = ThreeState.Unknown, ThreeState.None, aNewInfoProfile.IsProtected),
+                .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Undefined, aNewInfoProfile.InheritAttributes),
+                .IS_PROTECTED = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.Undefined, aNewInfoProfile.IsProtected),
                 .IMG_LINK = aNewInfoProfile.ImageLink,
                 .POSITION = aNewInfoProfile.Position
             }
@@ -358,8 +358,8 @@ Namespace WorksheetType
                 ' row, so fields the client did not touch keep their stored values.
                 lResult.SetObjectDifferenceOnly(lNewItem)
                 ' Unknown is stored as None, the same rule AddInfoProfile applies.
-                lNewItem.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Unknown, ThreeState.None, aNewInfoProfile.InheritAttributes)
-                lNewItem.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Unknown, ThreeState.None, aNewInfoProfile.IsProtected)
+                lNewItem.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Undefined, aNewInfoProfile.InheritAttributes)
+                lNewItem.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.Undefined, aNewInfoProfile.IsProtected)
                 ' Sequence is part of the row key, so a changed sequence cannot be written in
                 ' place: the stored row is removed and a new row is added carrying the merged
                 ' values. Only the WHAT value changes when the sequence stays the same.
