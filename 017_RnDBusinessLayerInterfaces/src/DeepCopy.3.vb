@@ -696,4 +696,232 @@ Partial Public Class DeepCopy
 
 #End Region
 
+#Region "Copy overloads the dispatcher above calls"
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.ContextKeysWithAllowModifyDTO, target As Model.ContextKeysWithAllowModifyDTO, ParamArray counter() As Integer) As Model.ContextKeysWithAllowModifyDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AllowModify = source.AllowModify
+		target.AccessRight = source.AccessRight
+		target.CONTEXT = source.CONTEXT
+		target.CONTEXT_KEY1 = source.CONTEXT_KEY1
+		target.CONTEXT_KEY2 = source.CONTEXT_KEY2
+		target.CONTEXT_KEY3 = source.CONTEXT_KEY3
+		target.CONTEXT_KEY4 = source.CONTEXT_KEY4
+		target.CONTEXT_KEY5 = source.CONTEXT_KEY5
+		target.ContextDescription = source.ContextDescription
+		target.ContextKey1Description = source.ContextKey1Description
+		target.ContextKey2Description = source.ContextKey2Description
+		target.ContextKey3Description = source.ContextKey3Description
+		target.ContextKey4Description = source.ContextKey4Description
+		target.ContextKey5Description = source.ContextKey5Description
+		target.ContextKey1Type = source.ContextKey1Type
+		target.ContextKey2Type = source.ContextKey2Type
+		target.ContextKey3Type = source.ContextKey3Type
+		target.ContextKey4Type = source.ContextKey4Type
+		target.ContextKey5Type = source.ContextKey5Type
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.MixedMethodDTO, target As Model.MixedMethodDTO, ParamArray counter() As Integer) As Model.MixedMethodDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AllowModify = source.AllowModify
+		target.AccessRight = source.AccessRight
+		target.Sample = source.Sample
+		target.ParameterGroup = source.ParameterGroup
+		target.ParameterGroupNode = source.ParameterGroupNode
+		target.Parameter = source.Parameter
+		target.ParameterNode = source.ParameterNode
+		target.Method = source.Method
+		target.MethodNode = source.MethodNode
+		target.Sequence = source.Sequence
+		target.ShortDescription = source.ShortDescription
+		target.MethodDefinition = source.MethodDefinition
+		target.MethodDefinitionVersion = source.MethodDefinitionVersion
+		target.Description = source.Description
+		target.StatusStyle1 = source.StatusStyle1
+		target.Position = source.Position
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.HasComputedAllowModify, target As Model.HasComputedAllowModify, ParamArray counter() As Integer) As Model.HasComputedAllowModify
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AllowModify = source.AllowModify
+		target.AccessRight = source.AccessRight
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.MixedParameterGroupDTO, target As Model.MixedParameterGroupDTO, ParamArray counter() As Integer) As Model.MixedParameterGroupDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AllowModify = source.AllowModify
+		target.AccessRight = source.AccessRight
+		target.CONTEXT = source.CONTEXT
+		target.CONTEXT_KEY1 = source.CONTEXT_KEY1
+		target.CONTEXT_KEY2 = source.CONTEXT_KEY2
+		target.CONTEXT_KEY3 = source.CONTEXT_KEY3
+		target.CONTEXT_KEY4 = source.CONTEXT_KEY4
+		target.CONTEXT_KEY5 = source.CONTEXT_KEY5
+		target.ContextDescription = source.ContextDescription
+		target.ContextKey1Description = source.ContextKey1Description
+		target.ContextKey2Description = source.ContextKey2Description
+		target.ContextKey3Description = source.ContextKey3Description
+		target.ContextKey4Description = source.ContextKey4Description
+		target.ContextKey5Description = source.ContextKey5Description
+		target.ContextKey1Type = source.ContextKey1Type
+		target.ContextKey2Type = source.ContextKey2Type
+		target.ContextKey3Type = source.ContextKey3Type
+		target.ContextKey4Type = source.ContextKey4Type
+		target.ContextKey5Type = source.ContextKey5Type
+		target.Sample = source.Sample
+		target.ParameterGroup = source.ParameterGroup
+		target.ParameterGroupNode = source.ParameterGroupNode
+		target.ParameterProfileId = source.ParameterProfileId
+		target.ParameterProfileVersion = source.ParameterProfileVersion
+		target.Position = source.Position
+		target.ConfirmAssign = source.ConfirmAssign
+		target.StatusStyle1 = source.StatusStyle1
+		target.Description = source.Description
+		target.ShortDescription = source.ShortDescription
+		target.Parameters = source.Parameters
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.PriceHeaderDTO, target As Model.PriceHeaderDTO, ParamArray counter() As Integer) As Model.PriceHeaderDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AccessRight = source.AccessRight
+		target.ID = source.ID
+		target.PriceableObjectId = source.PriceableObjectId
+		target.PriceableObjectType = source.PriceableObjectType
+		target.PriceableObjectDescription = source.PriceableObjectDescription
+		target.PlantContext = source.PlantContext
+		target.PlantLO = source.PlantLO
+		target.PriceableObjectShortDescription = source.PriceableObjectShortDescription
+		target.Price = source.Price
+		target.Discount = source.Discount
+		target.DiscountString = source.DiscountString
+		target.DiscountedPrice = source.DiscountedPrice
+		target.IsDiscountRelative = source.IsDiscountRelative
+		target.EffectiveFrom = source.EffectiveFrom
+		target.EffectiveTill = source.EffectiveTill
+		target.IsEffectiveTillEditable = source.IsEffectiveTillEditable
+		target.PriceType = source.PriceType
+		target.PriceBehaviour = source.PriceBehaviour
+		target.PriceTypeDescription = source.PriceTypeDescription
+		target.Context = source.Context
+		target.CONTEXT_KEY1 = source.CONTEXT_KEY1
+		target.CONTEXT_KEY2 = source.CONTEXT_KEY2
+		target.CONTEXT_KEY3 = source.CONTEXT_KEY3
+		target.CONTEXT_KEY4 = source.CONTEXT_KEY4
+		target.CONTEXT_KEY5 = source.CONTEXT_KEY5
+		target.ContextKey1Description = source.ContextKey1Description
+		target.ContextKey2Description = source.ContextKey2Description
+		target.ContextKey3Description = source.ContextKey3Description
+		target.ContextKey4Description = source.ContextKey4Description
+		target.ContextKey5Description = source.ContextKey5Description
+		target.PriceContextDescription = source.PriceContextDescription
+		target.ObjectType = source.ObjectType
+		target.PriceableObjectTypeDescription = source.PriceableObjectTypeDescription
+		target.PriceDetails = source.PriceDetails
+		target.Attributes = source.Attributes
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.PriceFullDTO, target As Model.PriceFullDTO, ParamArray counter() As Integer) As Model.PriceFullDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AccessRight = source.AccessRight
+		target.ID = source.ID
+		target.PriceableObjectId = source.PriceableObjectId
+		target.PriceableObjectType = source.PriceableObjectType
+		target.PriceableObjectDescription = source.PriceableObjectDescription
+		target.PlantContext = source.PlantContext
+		target.PlantLO = source.PlantLO
+		target.PriceableObjectShortDescription = source.PriceableObjectShortDescription
+		target.Price = source.Price
+		target.Discount = source.Discount
+		target.DiscountString = source.DiscountString
+		target.DiscountedPrice = source.DiscountedPrice
+		target.IsDiscountRelative = source.IsDiscountRelative
+		target.EffectiveFrom = source.EffectiveFrom
+		target.EffectiveTill = source.EffectiveTill
+		target.IsEffectiveTillEditable = source.IsEffectiveTillEditable
+		target.PriceType = source.PriceType
+		target.PriceBehaviour = source.PriceBehaviour
+		target.PriceTypeDescription = source.PriceTypeDescription
+		target.Context = source.Context
+		target.CONTEXT_KEY1 = source.CONTEXT_KEY1
+		target.CONTEXT_KEY2 = source.CONTEXT_KEY2
+		target.CONTEXT_KEY3 = source.CONTEXT_KEY3
+		target.CONTEXT_KEY4 = source.CONTEXT_KEY4
+		target.CONTEXT_KEY5 = source.CONTEXT_KEY5
+		target.ContextKey1Description = source.ContextKey1Description
+		target.ContextKey2Description = source.ContextKey2Description
+		target.ContextKey3Description = source.ContextKey3Description
+		target.ContextKey4Description = source.ContextKey4Description
+		target.ContextKey5Description = source.ContextKey5Description
+		target.PriceContextDescription = source.PriceContextDescription
+		target.ObjectType = source.ObjectType
+		target.PriceableObjectTypeDescription = source.PriceableObjectTypeDescription
+		target.PriceDetails = source.PriceDetails
+		target.Attributes = source.Attributes
+		Return target
+	End Function
+
+	''' <summary>
+	''' Overwrites target's members with source's, as the other two-argument overloads do.
+	''' </summary>
+	Public Shared Function Copy(source As Model.MixedParameterDTO, target As Model.MixedParameterDTO, ParamArray counter() As Integer) As Model.MixedParameterDTO
+		counter = HandleCounter(counter)
+		If ShouldBreak(counter) Then Return Nothing
+		If source Is Nothing OrElse target Is Nothing Then Return Nothing
+		target.AllowModify = source.AllowModify
+		target.AccessRight = source.AccessRight
+		target.Sample = source.Sample
+		target.ParameterGroup = source.ParameterGroup
+		target.ParameterGroupNode = source.ParameterGroupNode
+		target.Parameter = source.Parameter
+		target.ParameterNode = source.ParameterNode
+		target.ParameterSequence = source.ParameterSequence
+		target.Description = source.Description
+		target.ShortDescription = source.ShortDescription
+		target.ParameterDefinition = source.ParameterDefinition
+		target.ParameterDefinitionVersion = source.ParameterDefinitionVersion
+		target.ParameterDefinitionSequence = source.ParameterDefinitionSequence
+		target.StatusStyle1 = source.StatusStyle1
+		target.Position = source.Position
+		target.ConfirmAssign = source.ConfirmAssign
+		target.Methods = source.Methods
+		Return target
+	End Function
+
+#End Region
+
 End Class
