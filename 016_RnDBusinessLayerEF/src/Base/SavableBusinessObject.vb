@@ -22,6 +22,7 @@ Namespace Base
         Friend Event StubSaved As StubSavedEventHandler
 
 #Region "Ctor & Dtor"
+        Private Shared Log As LorriVio.Logger.ILog
         Shared Sub New()
             ' The shared constructor runs once per closed generic type, and every one of them logs
             ' under the open generic type's name.

@@ -10,7 +10,7 @@ Namespace Common
     Public Class ParameterProfileInformation
         Inherits EF.Base.SessionObject
 
-        Private Shared Log As LorriVio.Logger.Log = LorriVio.Logger.LogManager.GetLogger(GetType(ParameterProfileInformation))
+        Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(ParameterProfileInformation))
         Private mParameterProfile As Decimal
         ''' <summary>
         ''' -1 means no version has been resolved, and the getter returns it when no active version

@@ -16,6 +16,7 @@ Partial Public Class Context
     Inherits BusinessObject
     Implements IContext
 
+    Private Shared Log As LorriVio.Logger.ILog
     Shared Sub New()
         Log = LogManager.GetLogger(GetType(Context))
     End Sub

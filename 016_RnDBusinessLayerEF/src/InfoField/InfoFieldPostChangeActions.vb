@@ -748,6 +748,7 @@ Partial Public Class InfoFieldPostChangeActions
 
 #Region "Constructor and logger"
 
+    Private ReadOnly Log As LorriVio.Logger.ILog
     ''' <summary>
     ''' This constructor does not set PostActionCollection, so it must be assigned before Execute
     ''' runs.

@@ -17,7 +17,7 @@ Namespace ParameterDefinition
         Implements IParameterDefinitionMethodDefinitions
 
         Private mParameterDefinitionMethodDefinitionAttributes As ParameterDefinitionMethodDefinitionAttributes
-        Private Shared Log As LorriVio.Logger.Logger = LorriVio.Logger.LogManager.GetLogger(GetType(ParameterDefinitionMethodDefinitions))
+        Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(ParameterDefinitionMethodDefinitions))
 
         Friend Sub New(ByVal aSession As Interfaces.ISession(Of RndConnection))
             MyBase.New(aSession)

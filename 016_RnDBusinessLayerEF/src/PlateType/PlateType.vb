@@ -26,6 +26,7 @@ Namespace PlateType
     Inherits BusinessObject
     Implements IPlateType
 
+    Private Shared Log As LorriVio.Logger.ILog
     Shared Sub New()
       Log = LogManager.GetLogger(GetType(PlateType))
     End Sub

@@ -9,6 +9,7 @@ Partial Friend Class Request
     Inherits BusinessObject
     Implements IRequest
 
+    Private Shared Log As LorriVio.Logger.ILog
     ''' <summary>
     ''' Runs once, before Request is first used, giving the class its own logger.
     ''' </summary>

@@ -34,6 +34,7 @@ Namespace Sample
             End Get
         End Property
 
+        Private ReadOnly Log As LorriVio.Logger.ILog
         Friend Sub New(aSession As ISession(Of RnDConnection), aLogger As ILog)
             MyBase.New(aSession)
             Log = aLogger

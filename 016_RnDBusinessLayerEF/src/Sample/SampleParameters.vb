@@ -9,7 +9,7 @@ Partial Public Class SampleParameters
     Inherits RnD.BusinessLayer.EF.Base.SavableBusinessObject(Of RnD.BusinessLayer.EF.Stubs.ParameterStubBase, RnD.BusinessLayer.EF.Stubs.ParameterStub, RnD.BusinessLayer.Interfaces.Model.ParameterFullDTO)
     Implements RnD.BusinessLayer.Interfaces.Sample.ISampleParameters
 
-    Private Shared ReadOnly Log As LorriVio.Logger.Logger = LorriVio.Logger.LogManager.GetLogger(GetType(SampleParameters))
+    Private Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SampleParameters))
 
 #Region " Private class members" '----------------
 

@@ -28,7 +28,7 @@ Partial Public Class SampleResultValidation
     End Sub
 
 #Region "Private Variables"
-    Private Shared Log As LorriVio.Logger.LogType = LorriVio.Logger.LogManager.GetLogger(GetType(SampleResultValidation))
+    Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SampleResultValidation))
 
     Private mSample As Sample
     ''' <summary>

@@ -24,6 +24,7 @@ Namespace Sample
         Inherits BusinessObject
         Implements ISamples
 
+        Private Shared Log As LorriVio.Logger.ILog
         ''' <summary>
         ''' Log is set once for the type, keyed to GetType(Sample).
         ''' </summary>

@@ -37,7 +37,7 @@ Namespace Scheduler
         Implements IScheduler
 
 
-        Protected Shared Log As LorriVio.Logger.Logger = LorriVio.Logger.LogManager.GetLogger(GetType(Scheduler))
+        Protected Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(Scheduler))
 
         Public Sub New(ByVal aSession As EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
