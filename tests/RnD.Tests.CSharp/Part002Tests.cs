@@ -89,7 +89,7 @@ namespace RnD.Tests.CSharp
         public void GetDescription_GivesTheDescriptionOrTheValueText()
         {
             Assert.Equal("#", AllowModify.InTransition.GetDescription());
-            Assert.Equal("7", ((AllowModify)7).GetDescription());
+            Assert.Equal("99", ((AllowModify)99).GetDescription());
         }
 
         private class LicensedObject : IHasLicenses
