@@ -127,7 +127,7 @@ Namespace Request
     Public Function GetAll(aRequestId As Decimal?) As IQueryable(Of InfoCardFullDTO) Implements IRequestInfoCards.GetAll
       Dim lList = (From lIC In Session.Context.RndvRqIc
                    Where lIC.RQ = aRequestId
-                   Order By lIC.ICNODE).Select(AddressOf CustomMapper.RndvRqIc_FullDTO).ToList()
+                   Order By lIC.ICNODE).Select(CustomMapper.RndvRqIc_FullDTO).ToList()
       PopulateAdditionalProperties(lList)
       Dim lInfoFields As New List(Of InfoFieldFullDTO)
       For Each lInfoCard In lList
