@@ -429,6 +429,16 @@ namespace RnD.Common.Enums
         [Description("rtcl")]
         RequestClassHierarchy = RequestTemplateClass,
         /// <summary>
+        /// RequestHeader: the same value as Request.
+        /// </summary>
+        [Description("rq")]
+        RequestHeader = Request,
+        /// <summary>
+        /// BomItemProperty: the same value as BillOfMaterialItem (the owner of a bom item's attributes).
+        /// </summary>
+        [Description("bomitem")]
+        BomItemProperty = BillOfMaterialItem,
+        /// <summary>
         /// The object a layout or filter itself belongs to; not stored.
         /// </summary>
         Self = Requirements + 1,
