@@ -18,6 +18,7 @@ Namespace Model
 
         Public Property ID As Nullable(Of Decimal) Implements IHasId.ID
         <IgnoreCompare> <MaxLength(20)> Public Property CodeMask As String Implements ISupportsCodeMask.CodeMask
+        Public Property ShortDescription As String
         <MaxLength(80)> Public Property Description As String
         Public Property CreationDate As Nullable(Of DateTimeOffset)
         <MaxRangeDecimal(12, 4)> Public Property TemplateId As Nullable(Of Decimal) Implements ISupportsCodeMask.TemplateId
