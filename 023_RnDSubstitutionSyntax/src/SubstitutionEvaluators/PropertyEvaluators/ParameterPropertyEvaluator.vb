@@ -66,7 +66,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 "Methods", Function(x, t, p) EvaluateCollectionIndex(Of MethodFullDTO)(t, x.Methods)
             },
             {
-                "Sample", Function(x, t, p) x.Sample
+                "Sample", Function(x, t, p) x.SampleId
             },
             {
                 "ParameterGroup", Function(x, t, p) x.ParameterGroup

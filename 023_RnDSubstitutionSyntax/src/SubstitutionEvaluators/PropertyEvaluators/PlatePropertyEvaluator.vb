@@ -15,7 +15,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
         Public Overrides Function EvaluateObject(aContext As Object, aPropertyName As String, aTemplate As String, aSubsContextFactory As ISubstitutionContextFactory) As Object
             ' The plate's getters are passed to the shared lookup, which receives the context and
             ' template for the nested InfoCards, InfoFields and Attributes expressions.
-            Return GetPropertyValue(aContext, aPropertyName, PlatePropertyMap, aTemplate, aSubsContextFactory)
+            Return GetPropertyValue(Of PlateFullDTO)(aContext, aPropertyName, PlatePropertyMap, aTemplate, aSubsContextFactory)
         End Function
 
 #Region "Init Property Map"
@@ -34,13 +34,13 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 {NameOf(PlateFullDTO.CreatedByUsername), Function(x, t, p) x.CreatedByUsername},
                 {NameOf(PlateFullDTO.CreationDate), Function(x, t, p) x.CreationDate},
                 {NameOf(PlateFullDTO.AllowModify), Function(x, t, p) CType(x, HasComputedAllowModify).AllowModify},
-                {NameOf(PlateFullDTO.IsActive), Function(x, t, p) x.IsActive},
+                {"IsActive", Function(x, t, p) x.Active},
                 {NameOf(PlateFullDTO.Status), Function(x, t, p) x.Status},
                 {NameOf(PlateFullDTO.StatusDescription), Function(x, t, p) x.StatusDescription},
                 {NameOf(PlateFullDTO.LifeCycleDescription), Function(x, t, p) x.LifeCycleDescription},
                 {NameOf(PlateFullDTO.AccessRight), Function(x, t, p) CType(x, HasComputedAllowModify).AccessRight},
                 {NameOf(PlateFullDTO.Description), Function(x, t, p) x.Description},
-                {"LifeCycle", Function(x, t, p) x.LifeCycleID},
+                {"LifeCycle", Function(x, t, p) x.LifeCycle},
                 {NameOf(PlateFullDTO.LifeCycleVersion), Function(x, t, p) x.LifeCycleVersion},
                 {NameOf(PlateFullDTO.ExecutionStartDate), Function(x, t, p) x.ExecutionStartDate},
                 {NameOf(PlateFullDTO.ExecutionEndDate), Function(x, t, p) x.ExecutionEndDate},

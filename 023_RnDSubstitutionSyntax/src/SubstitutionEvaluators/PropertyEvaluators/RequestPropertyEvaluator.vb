@@ -45,7 +45,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             ' comparer is case-sensitive. A duplicate key would make Add throw on first access.
             ' Some keys differ from the field they read, for example LifeCycle reads LifeCycleID.
             mRequestPropertyMap = New Dictionary(Of String, Func(Of RequestFullDTO, String, ISubstitutionContextFactory, Object)) _
-            From {{"InfoCards", Function(x, y, z) EvaluateCurrentExpressionAsInfoCards(y, x, z)},
+            From {{"InfoCards", Function(x, y, z) EvaluateCurrentExpressionAsInfoCards(Of RequestFullDTO)(y, x, z)},
                   {"InfoFields", Function(x, y, z) EvaluateCurrentExpressionAsInfoFields(y, GetInfoFields(x.InfoCards), z)},
                   {"Attributes", Function(x, y, z) EvaluateCurrentExpressionAsAttribute(y, x, z, ObjectType.RequestHeader)},
                   {"Samples", Function(x, y, z) EvaluateCollectionIndex(Of SampleFullDTO)(y, x.Samples)},
@@ -74,9 +74,9 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                   {"Priority", Function(x, t, z) x.Priority},
                   {"LabelFormat", Function(x, t, z) x.LabelFormat},
                   {"ModifyReason", Function(x, t, z) x.ModifyReason},
-                  {"RequestTemplate", Function(x, t, z) x.RequestTemplate},
+                  {"RequestTemplate", Function(x, t, z) x.TemplateId},
                   {"RequestTemplateType", Function(x, t, z) x.RequestTemplateType},
-                  {"RequestTemplateVersion", Function(x, t, z) x.RequestTemplateVersion},
+                  {"RequestTemplateVersion", Function(x, t, z) x.TemplateVersion},
                   {"AllowAnySampleType", Function(x, t, z) x.AllowAnySampleType},
                   {"AllowNewSample", Function(x, t, z) x.AllowNewSample},
                   {"ResponsableForHandlingOfRequest", Function(x, t, z) x.ResponsibleForHandlingOfRequest},

@@ -32,7 +32,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             ' the rest return the DTO field directly. InfoFields are gathered from the
             ' specification's info cards.
             mSpecPropertyMap = New Dictionary(Of String, Func(Of SpecificationFullDTO, String, ISubstitutionContextFactory, Object))() From {
-                {"InfoCards", Function(x, t, p) EvaluateCurrentExpressionAsInfoCards(t, x, p)},
+                {"InfoCards", Function(x, t, p) EvaluateCurrentExpressionAsInfoCards(Of SpecificationFullDTO)(t, x, p)},
                 {"InfoFields", Function(x, t, p) EvaluateCurrentExpressionAsInfoFields(t, GetInfoFields(x.InfoCards), p)},
                 {"Attributes", Function(x, t, p) EvaluateCurrentExpressionAsAttribute(t, x, p, ObjectType.Specification)},
                 {"ID", Function(x, t, p) x.ID},

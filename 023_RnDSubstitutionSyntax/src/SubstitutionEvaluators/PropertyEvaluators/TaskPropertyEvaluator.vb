@@ -16,7 +16,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
         Public ReadOnly SingleKeyIdentifiers() As ObjectType
 
         Public Overrides Function EvaluateObject(ByVal aContext As Object, ByVal aPropertyName As String, ByVal aTemplate As String, ByVal aSubsContextFactory As ISubstitutionContextFactory) As Object
-            Return GetPropertyValue(aContext, aPropertyName, TaskPropertyMap, aTemplate, aSubsContextFactory)
+            Return GetPropertyValue(Of TaskDefinitionFullDTO)(aContext, aPropertyName, TaskPropertyMap, aTemplate, aSubsContextFactory)
         End Function
 
         Public Overrides Function OrderByChildList(aContext As Object) As Decimal

@@ -21,7 +21,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
         End Property
 
         Public Overrides Function EvaluateObject(aContext As Object, aPropertyName As String, aTemplate As String, aSubsContextFactory As ISubstitutionContextFactory) As Object
-            Return GetPropertyValue(aContext, aPropertyName, UserProfilePropertyMap, aTemplate, aSubsContextFactory)
+            Return GetPropertyValue(Of UserProfileHeaderDTO)(aContext, aPropertyName, UserProfilePropertyMap, aTemplate, aSubsContextFactory)
         End Function
 
         Public Overrides Function OrderByChildList(aContext As Object) As Decimal
@@ -37,7 +37,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 {"Description", Function(c, t, p) c.Description},
                 {"EffectiveFrom", Function(c, t, p) c.EffectiveFrom},
                 {"EffectiveTill", Function(c, t, p) c.EffectiveTill},
-                {"IsActive", Function(c, t, p) c.IsActive}
+                {"IsActive", Function(c, t, p) c.Active}
                 }
         End Sub
     End Class
