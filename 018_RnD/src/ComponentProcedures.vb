@@ -29,7 +29,7 @@ Class ComponentProcedures
 		For Each lComponentFullDto In aListComponentFullDto
 			' Attribute order is kept. Each attribute is wrapped with Nothing as its third
 			' argument.
-			Dim lAttributeList = lComponentFullDto.Attributes.Select(Function(lAttribute) New Attribute(Of EF.RndvAu)(lAttribute, API, Nothing)).Cast(Of IAttribute).ToList
+			Dim lAttributeList = lComponentFullDto.Attributes.Select(Function(lAttribute) New Attribute(Of EF.RndvAu)(lAttribute, API, Nothing)).Cast(Of Model.IAttribute).ToList
 			Dim Item = New Model.Belmebex.Component(lComponentFullDto.Identifier, lComponentFullDto.ID, lComponentFullDto.ShortDescription, lComponentFullDto.Description _
 			, lComponentFullDto.Version, lComponentFullDto.Status, lComponentFullDto.Quantity, lComponentFullDto.OrderNumber, lComponentFullDto.ParentIdentifier, lAttributeList)
 			lComponent.Add(Item)

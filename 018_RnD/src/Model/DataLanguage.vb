@@ -40,7 +40,7 @@ Namespace Model
         ''' <summary>
         ''' Replaces the API reference without touching the ID, descriptions or selection.
         ''' </summary>
-        Public Sub SetAPIInstance(aApi As IAPI)
+        Public Sub SetAPIInstance(aApi As IAPI) Implements ICustomizationObject.SetAPIInstance
             Me.API = aApi
         End Sub
     End Class

@@ -54,7 +54,7 @@ Public Class Regulation
     ''' <summary>
     ''' Replaces the API instance given to the constructor. None of this class's properties read it.
     ''' </summary>
-    Public Sub SetAPIInstance(aApi As RnD.API.IAPI)
+    Public Sub SetAPIInstance(aApi As RnD.API.IAPI) Implements ICustomizationObject.SetAPIInstance
         API = aApi
     End Sub
 

@@ -44,7 +44,7 @@ Namespace API.Procedures
             Dim lHeader As RnD.Model.EF.RndvIpIe = BusinessObjectFactory.GenericFactorySession.Context.RndvIpIe.Where(Function(x) x.IP = aInfoCard.ID.Value AndAlso x.VERSION = aInfoCard.InfoProfileVersion.Value AndAlso x.IE = aInfoField.ID.Value AndAlso x.IDENTIFIER = aInfoField.Identifier).ToList.Where(Function(x) x.IE_VERSION.Value = aInfoField.InfoFieldVersion.Value OrElse x.IE_VERSION.Value = -1).FirstOrDefault
             ' If no row matched, lHeader is Nothing and this line throws. Otherwise it builds one
             ' attribute per header row returned.
-            Return (From au In BusinessObjectFactory.InfoProfileInfoFieldAttributes.GetHeaders(lHeader.IP, lHeader.VERSION, lHeader.IE, lHeader.IE_VERSION, lHeader.SEQ) Select New Attribute(Of RnD.Model.EF.RndvAu)(au, API, Nothing)).ToList
+            Return (From au In BusinessObjectFactory.InfoProfileInfoFieldAttributes.GetHeaders(lHeader.IP, lHeader.VERSION, lHeader.IE, lHeader.IE_VERSION, lHeader.SEQ) Select New Attribute(Of RnD.Model.EF.RndvAu)(au, API, Nothing)).Cast(Of Model.IAttribute).ToList
         End Function
 
         ''' <summary>
