@@ -13,7 +13,7 @@ Namespace Attribute
 Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {Class, RnD.Common.History.IAuditable, RnD.Common.Interfaces.IHasLocalizableValue, RnD.Common.Interfaces.IHasAttributeEntity(Of RndvAu), New}, TOperationalEntity As RnD.Common.IEntity, TConfigurationalLinkEntity As RnD.Common.Interfaces.IEntityWithAttributes, TConfigurationalEntity As RnD.Common.Interfaces.IEntityWithAttributes)
     Inherits AttributeBase(Of TAttributeEntityType, TOperationalEntity)
 
-    Private Shared ReadOnly Log As LorriVio.Logger.ILogger = LorriVio.Logger.LogManager.GetLogger(GetType(TAttributeEntityType))
+    Private Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(TAttributeEntityType))
 
     Public Sub New(aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)

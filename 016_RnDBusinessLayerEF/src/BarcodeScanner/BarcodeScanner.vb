@@ -24,7 +24,7 @@ Namespace BarcodeScanner
         Inherits BusinessObject
         Implements IBarcodeScanner
 
-        Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(BarcodeScanner))
+        Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(BarcodeScanner))
 
         Private mPlate As Plate.Plate
         Private ReadOnly Property Plate As Plate.Plate

@@ -19,7 +19,7 @@ Public MustInherit Class InfoFieldBase
     Inherits BusinessObject
 
 #Region " Declarations "
-	Protected Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(InfoFieldBase))
+	Protected Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(InfoFieldBase))
 
     Private mInfoFieldValueList As InfoFieldDefinition.InfoFieldDefinitionValueList
 #End Region

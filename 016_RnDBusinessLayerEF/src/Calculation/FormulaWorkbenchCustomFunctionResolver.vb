@@ -23,7 +23,7 @@ Public Class FormulaWorkbenchCustomFunctionResolver
     Inherits BusinessObject
     Implements IFormulaWorkbenchCustomFunctionResolver
 
-    Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(FormulaWorkbenchCustomFunctionResolver))
+    Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(FormulaWorkbenchCustomFunctionResolver))
 
     Private mRequest As RnD.Model.IRequest = Nothing
 

@@ -17,7 +17,7 @@ Namespace Calculation
         Inherits BusinessObject
         Implements IMethodCellCustomFunctionResolver
 
-        Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(MethodCellCustomFunctionResolver))
+        Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(MethodCellCustomFunctionResolver))
         Private mMethodDTO As MethodFullDTO
         Private mMethod As IMethod
         Private Function GetNumericOrEmpty(aValue As Double?) As IValueType

@@ -34,7 +34,7 @@ Partial Public Class StatusModifier
     Inherits BusinessObject
     Implements IStatusModifier
 
-    Private Shared ReadOnly sLogger As ILogger = LogManager.GetLogger(GetType(StatusModifier))
+    Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(StatusModifier))
 
     Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)

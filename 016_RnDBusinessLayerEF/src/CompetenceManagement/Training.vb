@@ -31,7 +31,7 @@ Namespace CompetenceManagement
 
 #Region "Constants"
 
-		Private Shared Log As ILogger = LogManager.GetLogger(GetType(Training))
+		Private Shared Log As ILog = LogManager.GetLogger(GetType(Training))
 
 #End Region
 

@@ -29,7 +29,7 @@ Namespace CustomFunctions
     ''' </summary>
     Public Class CustomFunction : Inherits BusinessObject : Implements ICustomFunction
 
-        Shared Log As LorriVio.Logger.ILogger = LorriVio.Logger.LogManager.GetLogger(GetType(CustomFunction))
+        Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(CustomFunction))
 
         Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)

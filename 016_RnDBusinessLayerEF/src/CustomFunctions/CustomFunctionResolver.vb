@@ -17,7 +17,7 @@ Namespace CustomFunctions
     Partial Public Class CustomFunctionResolver
         Implements ICustomFunctionResolver
 
-        Private Shared sLogger As ILogger = LogManager.GetLogger(GetType(CustomFunctionResolver))
+        Private Shared sLogger As ILog = LogManager.GetLogger(GetType(CustomFunctionResolver))
 
         Private mSession As ISession(Of Global.RnD.Model.EF.RnDConnection)
 

@@ -21,7 +21,7 @@ Public Class EquipmentDetailedProperties
     Inherits BusinessObject
     Implements IEquipmentDetailedProperties
 
-    Private Shared Log As ILogger = LogManager.GetLogger(GetType(EquipmentDetailedProperties))
+    Private Shared Log As ILog = LogManager.GetLogger(GetType(EquipmentDetailedProperties))
 
     Friend Sub New(aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)

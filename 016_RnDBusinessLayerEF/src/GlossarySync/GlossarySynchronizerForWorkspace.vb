@@ -55,7 +55,7 @@ Namespace GlossarySync
             MyBase.New(aSession)
         End Sub
 
-        Private ReadOnly Shared Log As ILogger = LogManager.GetLogger("RnD.Glossary.Sync")
+        Private ReadOnly Shared Log As ILog = LogManager.GetLogger("RnD.Glossary.Sync")
 
         ''' <summary>
         ''' Per instance, so every lookup must go through the same object that translated the

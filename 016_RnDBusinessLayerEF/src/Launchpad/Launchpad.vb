@@ -14,7 +14,7 @@ Partial Public Class Launchpad
     Inherits Base.BusinessObject
     Implements ILaunchpad
 
-    Private mLogger As ILogger = LogManager.GetLogger(GetType(TaskKeys))
+    Private mLogger As ILog = LogManager.GetLogger(GetType(TaskKeys))
     Private mReport As Report.Report = Nothing
     Private mPreference As UserPreferences = Nothing
     Private mWidgetAssembler As WidgetAssembler = Nothing

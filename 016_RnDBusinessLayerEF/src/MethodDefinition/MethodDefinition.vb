@@ -27,7 +27,7 @@ Namespace MethodDefinition
         Implements IMethodDefinition
 
 #Region "Declarations"
-        Private Shared Log As LorriVio.Logger.ILogger = LorriVio.Logger.LogManager.GetLogger(GetType(RnD.BusinessLayer.EF.AccessRight.AccessRightsManager))
+        Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(RnD.BusinessLayer.EF.AccessRight.AccessRightsManager))
 #End Region
 
 #Region "Ctor"

@@ -33,7 +33,7 @@ Namespace MultiColumn
         ''' <summary>
         ''' Logger instance for logging information and error messages.
         ''' </summary>
-        Private Shared Log As ILogger = LogManager.GetLogger(GetType(MultiColumnValueList))
+        Private Shared Log As ILog = LogManager.GetLogger(GetType(MultiColumnValueList))
 
         ''' <summary>
         ''' Helper class providing default SQL statements for various fields.

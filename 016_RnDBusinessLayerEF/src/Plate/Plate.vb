@@ -38,7 +38,7 @@ Namespace Plate
         ''' <summary>
         ''' Logger to use for this class
         ''' </summary>
-        Private Shared Log As LorriVio.Logger.ILogger = GetLogger(GetType(Plate))
+        Private Shared Log As LorriVio.Logger.ILog = GetLogger(GetType(Plate))
 
         ''' <summary>
         ''' Holds a reference to the Sample business object.

@@ -26,7 +26,7 @@ Namespace Plate
 #Region "Constances"
 
 
-        Private Shared Log As LorriVio.ILogger = LorriVio.Logger.LogManager.GetLogger(GetType(Plate))
+        Private Shared Log As LorriVio.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(Plate))
 
 #End Region
 

@@ -12,7 +12,7 @@ Namespace QueryObject
     Public Class ESqlQueryReaderHelper
         Inherits QueryReaderHelper
 
-        Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(ESqlQueryReaderHelper))
+        Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(ESqlQueryReaderHelper))
 
         Friend Sub New(ByVal aSession As ISession(Of RnDConnection), ByVal aQuery As String,
                        Optional ByVal aSqlQueryMethod As SqlQueryMethods = Nothing, Optional ByVal aContext As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfocardsAndAttributes = Nothing)

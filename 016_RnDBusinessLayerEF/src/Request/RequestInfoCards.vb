@@ -34,7 +34,7 @@ Namespace Request
 
 #Region "Private variables and Log"
 
-    Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(RequestInfoCards))
+    Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(RequestInfoCards))
     Private _mHistory As History.History
     Private mRequestInfoCardAccessRights As RequestInfoCardAccessRights
     Private mRequestInfoCardAttributes As RequestInfoCardAttributes

@@ -7,7 +7,7 @@ Imports RnD.Model.EF
 Namespace RequestTemplate
 Public Class RequestTemplateCodeGenerator
     Inherits UniqueCodeGenerator
-    Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(RequestTemplateCodeGenerator))
+    Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(RequestTemplateCodeGenerator))
 
     Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)

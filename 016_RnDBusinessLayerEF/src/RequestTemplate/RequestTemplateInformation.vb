@@ -63,7 +63,7 @@ Namespace RequestTemplate
 
 #Region "Non-Public properties"
 
-        Private Shared Log As ILogger = LogManager.GetLogger(GetType(RequestTemplateInformation))
+        Private Shared Log As ILog = LogManager.GetLogger(GetType(RequestTemplateInformation))
 
         Private mRequestTemplate As Decimal
 

@@ -40,7 +40,7 @@ Namespace Sample
         ''' <summary>
         ''' Shadows hides the base logger, so entries are logged under this class's type.
         ''' </summary>
-        Private Shared Shadows ReadOnly Log As ILogger = LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
+        Private Shared Shadows ReadOnly Log As ILog = LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
 
         ''' <summary>
         ''' Constructor.

@@ -23,7 +23,7 @@ Namespace Sample
       Inherits SavableBusinessObject(Of InitializerStub, ParameterGroupStub, ParameterGroupFullDTO)
       Implements ISampleParameterGroups
 
-      Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(SampleParameterGroups))
+      Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(SampleParameterGroups))
 
       Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
          MyBase.New(aSession)

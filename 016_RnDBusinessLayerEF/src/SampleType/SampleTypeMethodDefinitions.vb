@@ -20,7 +20,7 @@ Namespace SampleType
         ''' <summary>
         ''' One logger is shared by all instances and created once by the shared constructor.
         ''' </summary>
-        Private Shared mLogger As LorriVio.Logger.Logger
+        Private Shared mLogger As LorriVio.Logger.ILog
 
         Shared Sub New()
             mLogger = LorriVio.Logger.LogManager.GetLogger(GetType(SampleTypeMethodDefinitions))

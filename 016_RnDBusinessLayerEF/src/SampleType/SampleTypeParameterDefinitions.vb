@@ -26,7 +26,7 @@ Public Class SampleTypeParameterDefinitions
     Inherits BusinessObject
     Implements ISampleTypeParameterDefinitions
 
-    Private Shared ReadOnly mLogger As LorriVio.Logger.ILogger = LorriVio.Logger.LogManager.GetLogger(GetType(SampleTypeParameterDefinitions))
+    Private Shared ReadOnly mLogger As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SampleTypeParameterDefinitions))
     Private mMethodDefinition As SampleTypeMethodDefinitions
     Private mDynamicQueryHelper As DynamicQueryHelper
 

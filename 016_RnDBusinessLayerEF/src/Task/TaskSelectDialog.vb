@@ -30,7 +30,7 @@ Namespace Task
         Inherits BusinessObject
         Implements ITaskSelectDialog
 
-        Private Shared Log As ILogger = LogManager.GetLogger(GetType(TaskSelectDialog))
+        Private Shared Log As ILog = LogManager.GetLogger(GetType(TaskSelectDialog))
 
         Public Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)

@@ -13,7 +13,7 @@ Namespace UserManagement
     Inherits BusinessLayer.EF.Base.BusinessObject
     Implements IUserProfile
 
-    Private Shared ReadOnly Log As logging.ILogger = Logging.LogManager.GetLogger(GetType(UserProfile))
+    Private Shared ReadOnly Log As logging.ILog = Logging.LogManager.GetLogger(GetType(UserProfile))
 
     Public Sub New(aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
       MyBase.New(aSession)

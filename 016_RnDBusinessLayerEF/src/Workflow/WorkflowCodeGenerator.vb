@@ -11,7 +11,7 @@ Imports PostSharp.Patterns.Diagnostics
 Namespace Workflow
     Public Class WorkflowCodeGenerator : Inherits BusinessLayer.EF.Common.UniqueCodeGenerator
 
-        Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(WorkflowCodeGenerator))
+        Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(WorkflowCodeGenerator))
 
         Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)

@@ -8,7 +8,7 @@ Namespace Worksheet
 Public Class WorksheetCodeGenerator
   Inherits UniqueCodeGenerator
 
-  Private Shared ReadOnly Log As ILogger = LogManager.GetLogger(GetType(WorksheetCodeGenerator))
+  Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(WorksheetCodeGenerator))
 
 
   Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
