@@ -358,6 +358,22 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As bli.Model.MixedMethodDTO, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodStub
+            aTarget.Method = aSource.Method
+            aTarget.ShortDescription = aSource.ShortDescription
+            aTarget.Parameter = aSource.Parameter
+            aTarget.ParameterNode = aSource.ParameterNode
+            aTarget.ParameterGroup = aSource.ParameterGroup
+            aTarget.ParameterGroupNode = aSource.ParameterGroupNode
+            aTarget.MethodDefinition = aSource.MethodDefinition
+            aTarget.MethodDefinitionVersion = aSource.MethodDefinitionVersion
+            aTarget.Description = aSource.Description
+            aTarget.AllowModify = aSource.AllowModify
+            aTarget.Sequence = aSource.Sequence
+            aTarget.TypeName = aSource.TypeName
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As bli.Model.MixedParameterDTO, aTarget As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub) As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub
             If aTarget Is Nothing Then aTarget = New Global.RnD.BusinessLayer.EF.Stubs.ParameterStub()
             aTarget.ParameterGroupNode = aSource.ParameterGroupNode
@@ -518,6 +534,7 @@ Namespace Common
             aTarget.NodeNumber = aSource.NodeNumber
             aTarget.SC = aSource.SampleId
             aTarget.PG = aSource.ParameterGroup.GetValueOrDefault()
+            aTarget.PGNODE = aSource.ParameterGroupNode.GetValueOrDefault()
             aTarget.PP_VERSION = aSource.ParameterProfileVersion
             aTarget.CONTEXT = aSource.Context
             aTarget.CONTEXT_KEY1 = aSource.ContextKey1
@@ -688,6 +705,33 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As efm.RndvMt, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodStub
+            aTarget.ShortDescription = aSource.SHORT_DESC
+            aTarget.MethodDefinition = aSource.MT
+            aTarget.Description = aSource.DESCRIPTION
+            aTarget.Unit = aSource.UNIT
+            aTarget.Executor = aSource.EXECUTOR
+            aTarget.Format = aSource.FORMAT
+            aTarget.Accuracy = aSource.ACCURACY
+            aTarget.Calibration = aSource.CALIBRATION
+            aTarget.ConfirmComplete = aSource.CONFIRM_COMPLETE
+            aTarget.MethodResultEditable = aSource.ME_RESULT_EDITABLE
+            aTarget.Sop = aSource.SOP
+            aTarget.SopVersion = aSource.SOP_VERSION
+            aTarget.PlausLow = aSource.PLAUS_LOW
+            aTarget.PlausHigh = aSource.PLAUS_HIGH
+            aTarget.WinSizeX = aSource.WINSIZE_X
+            aTarget.WinSizeY = aSource.WINSIZE_Y
+            aTarget.LogHistory = aSource.LOG_HS
+            aTarget.LifeCycle = aSource.LC
+            aTarget.LifeCycleVersion = aSource.LC_VERSION
+            aTarget.AllowModify = aSource.ALLOW_MODIFY
+            aTarget.Status = aSource.SS
+            aTarget.Active = aSource.ACTIVE
+            aTarget.AutoCreateCells = aSource.AUTO_CREATE_CELLS
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As efm.RndvMtCell, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodCellOutputStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodCellOutputStub
             aTarget.SaveParameterProfileVersion = aSource.SAVE_PP_VERSION.GetValueOrDefault()
             aTarget.SaveParameterDefinitionVersion = aSource.SAVE_PR_VERSION.GetValueOrDefault()
@@ -756,8 +800,13 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvScMe, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodStub
             aTarget.NodeNumber = aSource.NodeNumber
             aTarget.SampleId = aSource.SC
+            aTarget.Method = aSource.ME
             aTarget.ShortDescription = aSource.SHORT_DESC
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.MethodClass = aSource.ME_CLASS
             aTarget.Reanalysis = aSource.REANALYSIS
             aTarget.MethodDefinitionVersion = aSource.MT_VERSION
             aTarget.Description = aSource.DESCRIPTION
@@ -785,6 +834,7 @@ Namespace Common
             aTarget.RealTime = aSource.REAL_TIME
             aTarget.Calibration = aSource.CALIBRATION
             aTarget.ConfirmComplete = aSource.CONFIRM_COMPLETE
+            aTarget.MethodResultEditable = aSource.ME_RESULT_EDITABLE
             aTarget.NextCell = aSource.NEXT_CELL
             aTarget.Sop = aSource.SOP
             aTarget.SopVersion = aSource.SOP_VERSION
@@ -804,6 +854,11 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvScMeCell, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodCellStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodCellStub
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.Method = aSource.ME
+            aTarget.MethodNode = aSource.MENODE
             aTarget.Reanalysis = aSource.REANALYSIS
             aTarget.ColumnGroup = aSource.COL_GROUP
             aTarget.RadioButtonGroup = aSource.RADIO_BUTTON_GROUP
@@ -836,17 +891,27 @@ Namespace Common
         End Function
 
         Public Shared Function Map(aSource As efm.RndvScMeCellOutput, aTarget As Global.RnD.BusinessLayer.EF.Stubs.MethodCellOutputStub) As Global.RnD.BusinessLayer.EF.Stubs.MethodCellOutputStub
+            aTarget.SaveParameterGroupNode = aSource.SAVE_PGNODE
             aTarget.SaveParameterProfileVersion = aSource.SAVE_PP_VERSION.GetValueOrDefault()
+            aTarget.SaveParameterNode = aSource.SAVE_PANODE
             aTarget.SaveParameterDefinitionVersion = aSource.SAVE_PR_VERSION.GetValueOrDefault()
+            aTarget.SaveMethodNode = aSource.SAVE_MENODE
             aTarget.SaveMethodDefinitionVersion = aSource.SAVE_MT_VERSION.GetValueOrDefault()
             aTarget.SaveIdNode = aSource.SAVE_IDNODE
             aTarget.SaveReanalysis = aSource.SAVE_REANALYSIS
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.Method = aSource.ME
+            aTarget.MethodNode = aSource.MENODE
             aTarget.Reanalysis = aSource.REANALYSIS
             aTarget.Cell = aSource.CELL
             aTarget.SaveType = aSource.SAVE_TP
             aTarget.SaveParameterGroup = aSource.SAVE_PG.GetValueOrDefault()
+            aTarget.SaveParameter = aSource.SAVE_PA.GetValueOrDefault()
+            aTarget.SaveMethod = aSource.SAVE_ME.GetValueOrDefault()
             aTarget.SaveId = aSource.SAVE_ID
             aTarget.CreateNew = aSource.CREATE_NEW
             Return aTarget
@@ -855,8 +920,12 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvScPa, aTarget As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub) As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub
             If aTarget Is Nothing Then aTarget = New Global.RnD.BusinessLayer.EF.Stubs.ParameterStub()
             aTarget.NodeNumber = aSource.NodeNumber
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.ParameterDefinitionVersion = aSource.PR_VERSION
             aTarget.ConfirmUid = aSource.CONFIRM_UID
+            aTarget.AllowAnyMethod = aSource.ALLOW_ANY_ME
             aTarget.CalculationMethod = aSource.CALC_METHOD
             aTarget.CalcCf = aSource.CALC_CF
             aTarget.AlarmOrder = aSource.ALARM_ORDER
@@ -868,6 +937,7 @@ Namespace Common
             aTarget.ValidTargetC = aSource.VALID_TARGETC
             aTarget.LogExceptions = aSource.LOG_EXCEPTIONS
             aTarget.Reanalysis = aSource.REANALYSIS
+            aTarget.ParameterClass = aSource.PA_CLASS
             aTarget.TD_INFO = aSource.TD_INFO
             aTarget.TD_INFO_UNIT = aSource.TD_INFO_UNIT
             aTarget.SampleId = aSource.SC
@@ -902,6 +972,7 @@ Namespace Common
             aTarget.NeverCreateMethods = aSource.NEVER_CREATE_METHODS
             aTarget.Reanalysis = aSource.REANALYSIS
             aTarget.ParameterGroupClass = aSource.PG_CLASS
+            aTarget.ParameterGroupNode = aSource.PGNODE
             aTarget.NodeNumber = aSource.NodeNumber
             aTarget.SampleId = aSource.SC
             aTarget.Context = aSource.CONTEXT.GetValueOrDefault()

@@ -116,6 +116,9 @@ Namespace Common
         Public Shared ReadOnly RndvChDpPa_FullDto As Expression(Of Func(Of efm.RndvChDpPa, bli.Model.ChartDataPointParameterDTO)) =
             Function(aEntity) New bli.Model.ChartDataPointParameterDTO With {
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
                 .Sample = aEntity.SC,
                 .Chart = aEntity.CH,
                 .DatapointSequence = aEntity.DATAPOINT_SEQ,
@@ -416,7 +419,12 @@ Namespace Common
                 .Unit = aEntity.UNIT,
                 .Format = aEntity.FORMAT,
                 .Sample = aEntity.SC,
-                .ParameterGroup = aEntity.PG}
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
+                .Method = aEntity.ME,
+                .MethodNode = aEntity.MENODE}
         Public Shared ReadOnly RndvEqCt_DtoCompiled As Func(Of efm.RndvEqCt, bli.Model.EquipmentConstantDTO) = RndvEqCt_Dto.Compile()
 
         Private Shared ReadOnly RndvEqInt_Dto As Expression(Of Func(Of efm.RndvEqInt, bli.InterventionDTO)) =
@@ -449,7 +457,12 @@ Namespace Common
                 .MethodDefinition = aEntity.MT,
                 .MethodDefinitionVersion = aEntity.MT_VERSION,
                 .Sample = aEntity.SC,
-                .ParameterGroup = aEntity.PG}
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
+                .Method = aEntity.ME,
+                .MethodNode = aEntity.MENODE}
         Public Shared ReadOnly RndvEqInt_DtoCompiled As Func(Of efm.RndvEqInt, bli.InterventionDTO) = RndvEqInt_Dto.Compile()
 
         Public Shared ReadOnly RndvEqFull_Dto As Expression(Of Func(Of efm.RndvEq, bli.Model.EquipmentFullDTO)) =
@@ -980,6 +993,11 @@ Namespace Common
             Function(aEntity) New bli.Model.MethodCellHeaderDTO With {
                 .SampleId = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
+                .Method = aEntity.ME,
+                .MethodNode = aEntity.MENODE,
                 .ColumnGroup = aEntity.COL_GROUP,
                 .RadioButtonGroup = aEntity.RADIO_BUTTON_GROUP,
                 .CellId = aEntity.CELL,
@@ -1807,7 +1825,10 @@ Namespace Common
                 .ID = aEntity.AU,
                 .ObjectVersion = aEntity.AU_VERSION,
                 .Value = aEntity.VALUE,
-                .ParameterGroup = aEntity.PG}
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE}
         Public Shared ReadOnly RndvScPaAu_DtoCompiled As Func(Of efm.RndvScPaAu, bli.Model.AttributeDTO) = RndvScPaAu_Dto.Compile()
 
         Private Shared ReadOnly RndvScPgAu_Dto As Expression(Of Func(Of efm.RndvScPgAu, bli.Model.AttributeDTO)) =
@@ -1815,13 +1836,15 @@ Namespace Common
                 .ID = aEntity.AU,
                 .ObjectVersion = aEntity.AU_VERSION,
                 .Value = aEntity.VALUE,
-                .ParameterGroup = aEntity.PG}
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE}
         Public Shared ReadOnly RndvScPgAu_DtoCompiled As Func(Of efm.RndvScPgAu, bli.Model.AttributeDTO) = RndvScPgAu_Dto.Compile()
 
         Private Shared ReadOnly RndvScPg_FullDto As Expression(Of Func(Of efm.RndvScPg, bli.Model.ParameterGroupFullDTO)) =
             Function(aEntity) New bli.Model.ParameterGroupFullDTO With {
                 .SampleId = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
                 .ParameterProfileVersion = aEntity.PP_VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .Description = aEntity.DESCRIPTION,
@@ -1863,6 +1886,7 @@ Namespace Common
             Function(aEntity) New bli.Model.MixedParameterGroupDTO With {
                 .Sample = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
                 .ParameterProfileVersion = aEntity.PP_VERSION,
                 .ConfirmAssign = aEntity.CONFIRM_ASSIGN,
                 .Description = aEntity.DESCRIPTION,
@@ -1881,13 +1905,19 @@ Namespace Common
                 .ID = aEntity.AU,
                 .ObjectVersion = aEntity.AU_VERSION,
                 .Value = aEntity.VALUE,
-                .ParameterGroup = aEntity.PG}
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE}
         Public Shared ReadOnly RndvScMeAu_DtoCompiled As Func(Of efm.RndvScMeAu, bli.Model.AttributeDTO) = RndvScMeAu_Dto.Compile()
 
         Private Shared ReadOnly RndvScPa_MxDto As Expression(Of Func(Of efm.RndvScPa, bli.Model.MixedParameterDTO)) =
             Function(aEntity) New bli.Model.MixedParameterDTO With {
                 .Sample = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
                 .Description = aEntity.DESCRIPTION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .ParameterDefinitionVersion = aEntity.PR_VERSION,
@@ -1899,6 +1929,9 @@ Namespace Common
             Function(aEntity) New bli.Model.ParameterHeaderDTO With {
                 .SampleId = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
                 .ConfirmUid = aEntity.CONFIRM_UID,
                 .Description = aEntity.DESCRIPTION,
                 .Executor = aEntity.EXECUTOR,
@@ -1917,6 +1950,7 @@ Namespace Common
                 .ValidTargetB = aEntity.VALID_TARGETB,
                 .ValidTargetC = aEntity.VALID_TARGETC,
                 .Unit = aEntity.UNIT,
+                .AllowAnyMethod = aEntity.ALLOW_ANY_ME,
                 .ManuallyEntered = aEntity.MANUALLY_ENTERED,
                 .ManuallyAdded = aEntity.MANUALLY_ADDED,
                 .AssignDate = aEntity.ASSIGN_DATE,
@@ -1937,6 +1971,9 @@ Namespace Common
             Function(aEntity) New bli.Model.ParameterFullDTO With {
                 .SampleId = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
                 .ConfirmUid = aEntity.CONFIRM_UID,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .Description = aEntity.DESCRIPTION,
@@ -1956,6 +1993,7 @@ Namespace Common
                 .ValidTargetB = aEntity.VALID_TARGETB,
                 .ValidTargetC = aEntity.VALID_TARGETC,
                 .Unit = aEntity.UNIT,
+                .AllowAnyMethod = aEntity.ALLOW_ANY_ME,
                 .ManuallyEntered = aEntity.MANUALLY_ENTERED,
                 .ManuallyAdded = aEntity.MANUALLY_ADDED,
                 .AssignDate = aEntity.ASSIGN_DATE,
@@ -2219,6 +2257,10 @@ Namespace Common
             Function(aEntity) New bli.Model.MethodHeaderDTO With {
                 .SampleId = aEntity.SC,
                 .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
+                .MethodNode = aEntity.MENODE,
                 .ID = aEntity.ME,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .Reanalysis = aEntity.REANALYSIS,
@@ -2549,6 +2591,8 @@ Namespace Common
             Function(aEntity) New bli.FWB.Model.FormulationParameterDTO With {
                 .Header = aEntity.HEADER,
                 .InfoCard = aEntity.IC,
+                .InfoCardNode = aEntity.ICNODE,
+                .InfoFieldNode = aEntity.IINODE,
                 .Request = aEntity.RQ,
                 .ShortDescription = aEntity.SHORT_DESCRIPTION,
                 .Quantity = aEntity.QUANTITY,
@@ -3090,6 +3134,11 @@ Namespace Common
             aTarget.UNIT = aSource.Unit
             aTarget.SC = aSource.Sample
             aTarget.PG = aSource.ParameterGroup
+            aTarget.PGNODE = aSource.ParameterGroupNode
+            aTarget.PA = aSource.Parameter
+            aTarget.PANODE = aSource.ParameterNode
+            aTarget.ME = aSource.Method
+            aTarget.MENODE = aSource.MethodNode
             Return aTarget
         End Function
 
@@ -3541,6 +3590,11 @@ Namespace Common
             aTarget.GRACE_UNIT = aSource.GraceUnit
             aTarget.SC = aSource.Sample
             aTarget.PG = aSource.ParameterGroup
+            aTarget.PGNODE = aSource.ParameterGroupNode
+            aTarget.PA = aSource.Parameter
+            aTarget.PANODE = aSource.ParameterNode
+            aTarget.ME = aSource.Method
+            aTarget.MENODE = aSource.MethodNode
             aTarget.WARN_LEVEL = aSource.WarningLevel
             aTarget.WARN_UPFRONT = aSource.WarningUpfront
             aTarget.UPFRONT_VAL = aSource.UpfrontValue
@@ -4388,6 +4442,9 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvChDpPa, aTarget As bli.Model.ChartDataPointParameterDTO) As bli.Model.ChartDataPointParameterDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ChartDataPointParameterDTO()
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.Sample = aSource.SC
             aTarget.Chart = aSource.CH
             aTarget.DatapointSequence = aSource.DATAPOINT_SEQ
@@ -4757,6 +4814,11 @@ Namespace Common
             aTarget.Format = aSource.FORMAT
             aTarget.Sample = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.Method = aSource.ME
+            aTarget.MethodNode = aSource.MENODE
             Return aTarget
         End Function
 
@@ -4798,6 +4860,11 @@ Namespace Common
             aTarget.MethodDefinitionVersion = aSource.MT_VERSION
             aTarget.Sample = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.Method = aSource.ME
+            aTarget.MethodNode = aSource.MENODE
             Return aTarget
         End Function
 
@@ -6179,6 +6246,26 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As efm.RndvRtIp, aTarget As bli.RequestTemplateInfoProfileHeaderDTO) As bli.RequestTemplateInfoProfileHeaderDTO
+            If aTarget Is Nothing Then aTarget = New bli.RequestTemplateInfoProfileHeaderDTO()
+            aTarget.RT = aSource.RT
+            aTarget.Version = aSource.IP_VERSION
+            aTarget.IP = aSource.IP
+            aTarget.IP_Version = aSource.IP_VERSION
+            aTarget.Sequence = aSource.SEQ
+            aTarget.Position = aSource.POSITION
+            aTarget.IsProtected = aSource.IS_PROTECTED
+            aTarget.IsHidden = aSource.HIDDEN
+            aTarget.FrequencyType = aSource.FREQ_TP
+            aTarget.FrequencyValue = aSource.FREQ_VAL
+            aTarget.FrequencyUnit = aSource.FREQ_UNIT
+            aTarget.InvertFrequency = aSource.INVERT_FREQ
+            aTarget.LastScheduled = aSource.LAST_SCHED
+            aTarget.LastCount = aSource.LAST_CNT
+            aTarget.LastValue = aSource.LAST_VAL
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As efm.RndvRtLo, aTarget As bli.Model.LocationTypeDTO) As bli.Model.LocationTypeDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.LocationTypeDTO()
             aTarget.ID = aSource.LO
@@ -6421,6 +6508,10 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.MethodFullDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.MethodNode = aSource.MENODE
             aTarget.ID = aSource.ME
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Reanalysis = aSource.REANALYSIS
@@ -6457,6 +6548,10 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.MethodHeaderDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.MethodNode = aSource.MENODE
             aTarget.ID = aSource.ME
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Reanalysis = aSource.REANALYSIS
@@ -6495,6 +6590,9 @@ Namespace Common
             aTarget.ObjectVersion = aSource.AU_VERSION
             aTarget.Value = aSource.VALUE
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             Return aTarget
         End Function
 
@@ -6502,6 +6600,11 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.MethodCellHeaderDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
+            aTarget.Method = aSource.ME
+            aTarget.MethodNode = aSource.MENODE
             aTarget.ColumnGroup = aSource.COL_GROUP
             aTarget.RadioButtonGroup = aSource.RADIO_BUTTON_GROUP
             aTarget.CellId = aSource.CELL
@@ -6537,6 +6640,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterFullDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.ConfirmUid = aSource.CONFIRM_UID
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
@@ -6556,6 +6662,7 @@ Namespace Common
             aTarget.ValidTargetB = aSource.VALID_TARGETB
             aTarget.ValidTargetC = aSource.VALID_TARGETC
             aTarget.Unit = aSource.UNIT
+            aTarget.AllowAnyMethod = aSource.ALLOW_ANY_ME
             aTarget.ManuallyEntered = aSource.MANUALLY_ENTERED
             aTarget.ManuallyAdded = aSource.MANUALLY_ADDED
             aTarget.AssignDate = aSource.ASSIGN_DATE
@@ -6579,6 +6686,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterHeaderDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.ConfirmUid = aSource.CONFIRM_UID
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
@@ -6598,6 +6708,7 @@ Namespace Common
             aTarget.ValidTargetB = aSource.VALID_TARGETB
             aTarget.ValidTargetC = aSource.VALID_TARGETC
             aTarget.Unit = aSource.UNIT
+            aTarget.AllowAnyMethod = aSource.ALLOW_ANY_ME
             aTarget.ManuallyEntered = aSource.MANUALLY_ENTERED
             aTarget.ManuallyAdded = aSource.MANUALLY_ADDED
             aTarget.AssignDate = aSource.ASSIGN_DATE
@@ -6623,6 +6734,9 @@ Namespace Common
             aTarget.ObjectVersion = aSource.AU_VERSION
             aTarget.Value = aSource.VALUE
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             Return aTarget
         End Function
 
@@ -6630,6 +6744,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.SpecSetDTO()
             aTarget.Sample = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.LowLimit = aSource.LOW_LIMIT
             aTarget.HighLimit = aSource.HIGH_LIMIT
             aTarget.LowSpec = aSource.LOW_SPEC
@@ -6646,6 +6763,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.SpecSetDTO()
             aTarget.Sample = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.LowLimit = aSource.LOW_LIMIT
             aTarget.HighLimit = aSource.HIGH_LIMIT
             aTarget.LowSpec = aSource.LOW_SPEC
@@ -6662,6 +6782,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.SpecSetDTO()
             aTarget.Sample = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
+            aTarget.Parameter = aSource.PA
+            aTarget.ParameterNode = aSource.PANODE
             aTarget.LowLimit = aSource.LOW_LIMIT
             aTarget.HighLimit = aSource.HIGH_LIMIT
             aTarget.LowSpec = aSource.LOW_SPEC
@@ -6678,6 +6801,7 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterGroupFullDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
             aTarget.ParameterProfileVersion = aSource.PP_VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
@@ -6720,6 +6844,7 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterGroupHeaderDTO()
             aTarget.SampleId = aSource.SC
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
             aTarget.ParameterProfileVersion = aSource.PP_VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
@@ -6764,6 +6889,7 @@ Namespace Common
             aTarget.ObjectVersion = aSource.AU_VERSION
             aTarget.Value = aSource.VALUE
             aTarget.ParameterGroup = aSource.PG
+            aTarget.ParameterGroupNode = aSource.PGNODE
             Return aTarget
         End Function
 
@@ -6916,6 +7042,47 @@ Namespace Common
             aTarget.StatusClass = aSource.SS_CLASS
             aTarget.SsStyle1 = aSource.SS_STYLE1
             aTarget.SsStyle2 = aSource.SS_STYLE2
+            Return aTarget
+        End Function
+
+        Public Shared Function Map(aSource As efm.RndvSt, aTarget As bli.Model.SampleTypeFullDTO) As bli.Model.SampleTypeFullDTO
+            If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeFullDTO()
+            aTarget.ID = aSource.ID
+            aTarget.ObjectVersion = aSource.VERSION
+            aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
+            aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
+            aTarget.Description = aSource.DESCRIPTION
+            aTarget.IsTemplate = aSource.IS_TEMPLATE
+            aTarget.ConfirmUserId = aSource.CONFIRM_USERID
+            aTarget.ShelfLifeValue = aSource.SHELF_LIFE_VAL
+            aTarget.ShelfLifeUnit = aSource.SHELF_LIFE_UNIT
+            aTarget.FrequencyType = aSource.FREQ_TP
+            aTarget.FrequencyValue = aSource.FREQ_VAL
+            aTarget.FrequencyUnit = aSource.FREQ_UNIT
+            aTarget.InvertFrequency = aSource.INVERT_FREQ
+            aTarget.LastScheduled = aSource.LAST_SCHED
+            aTarget.LastCount = aSource.LAST_CNT
+            aTarget.LastValue = aSource.LAST_VAL
+            aTarget.Priority = aSource.PRIORITY
+            aTarget.LabelFormat = aSource.LABEL_FORMAT
+            aTarget.DescriptionDocument = aSource.DESCR_DOC
+            aTarget.DescriptionDocumentVersion = aSource.DESCR_DOC_VERSION
+            aTarget.AllowAnyParameterProfile = aSource.ALLOW_ANY_PP
+            aTarget.AllowAnyInfoProfile = aSource.ALLOW_ANY_IP
+            aTarget.SampleLifeCycleID = aSource.SC_LC
+            aTarget.SampleLifeCycleVersion = aSource.SC_LC_VERSION
+            aTarget.InheritAttribute = aSource.INHERIT_AU
+            aTarget.InheritGroupKey = aSource.INHERIT_GK
+            aTarget.SampleTypeClass = aSource.ST_CLASS
+            aTarget.LogHistory = aSource.LOG_HS
+            aTarget.LifecycleVersion = aSource.LC_VERSION
+            aTarget.ShortDescription = aSource.SHORT_DESC
+            aTarget.LifeCycle = aSource.LC
+            aTarget.Status = aSource.SS
+            aTarget.Active = aSource.ACTIVE
+            aTarget.AllowModify = aSource.ALLOW_MODIFY
+            aTarget.UNIQUE_ID = aSource.UNIQUE_ID
+            aTarget.AccessRight = aSource.AR
             Return aTarget
         End Function
 
@@ -7632,6 +7799,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvScPaSpa()
             aTarget.SC = aSource.Sample.GetValueOrDefault()
             aTarget.PG = aSource.ParameterGroup.GetValueOrDefault()
+            aTarget.PGNODE = aSource.ParameterGroupNode.GetValueOrDefault()
+            aTarget.PA = aSource.Parameter.GetValueOrDefault()
+            aTarget.PANODE = aSource.ParameterNode.GetValueOrDefault()
             aTarget.LOW_LIMIT = aSource.LowLimit
             aTarget.HIGH_LIMIT = aSource.HighLimit
             aTarget.LOW_SPEC = aSource.LowSpec
@@ -7648,6 +7818,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvScPaSpb()
             aTarget.SC = aSource.Sample.GetValueOrDefault()
             aTarget.PG = aSource.ParameterGroup.GetValueOrDefault()
+            aTarget.PGNODE = aSource.ParameterGroupNode.GetValueOrDefault()
+            aTarget.PA = aSource.Parameter.GetValueOrDefault()
+            aTarget.PANODE = aSource.ParameterNode.GetValueOrDefault()
             aTarget.LOW_LIMIT = aSource.LowLimit
             aTarget.HIGH_LIMIT = aSource.HighLimit
             aTarget.LOW_SPEC = aSource.LowSpec
@@ -7664,6 +7837,9 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvScPaSpc()
             aTarget.SC = aSource.Sample.GetValueOrDefault()
             aTarget.PG = aSource.ParameterGroup.GetValueOrDefault()
+            aTarget.PGNODE = aSource.ParameterGroupNode.GetValueOrDefault()
+            aTarget.PA = aSource.Parameter.GetValueOrDefault()
+            aTarget.PANODE = aSource.ParameterNode.GetValueOrDefault()
             aTarget.LOW_LIMIT = aSource.LowLimit
             aTarget.HIGH_LIMIT = aSource.HighLimit
             aTarget.LOW_SPEC = aSource.LowSpec
