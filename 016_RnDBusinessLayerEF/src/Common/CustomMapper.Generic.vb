@@ -61,6 +61,31 @@ Namespace Common
         End Function
 
         ''' <summary>
+        ''' A history row read as a raw record (the merged history queries) maps as an audit entity
+        ''' does, column by column; a DBNull column leaves the property at its default.
+        ''' </summary>
+        Public Shared Function Map(aSource As Global.System.Data.Common.DbDataRecord, aTarget As Global.RnD.BusinessLayer.Interfaces.Model.HistoryDTO) As Global.RnD.BusinessLayer.Interfaces.Model.HistoryDTO
+            If aTarget Is Nothing Then aTarget = New Global.RnD.BusinessLayer.Interfaces.Model.HistoryDTO()
+            aTarget.Who = Convert.ToDecimal(ColumnValue(aSource, "WHO"), Globalization.CultureInfo.InvariantCulture)
+            aTarget.WhoDescription = CStr(ColumnValue(aSource, "WHO_DESCRIPTION"))
+            aTarget.What = CStr(ColumnValue(aSource, "WHAT"))
+            aTarget.WhatDescription = CStr(ColumnValue(aSource, "WHAT_DESCRIPTION"))
+            If ColumnValue(aSource, "LOGDATE") IsNot Nothing Then
+                aTarget.LogDate = CType(ColumnValue(aSource, "LOGDATE"), DateTimeOffset)
+            End If
+            aTarget.Why = CStr(ColumnValue(aSource, "WHY"))
+            If ColumnValue(aSource, "LANG_ID") IsNot Nothing Then
+                aTarget.LanguageId = Convert.ToDecimal(ColumnValue(aSource, "LANG_ID"), Globalization.CultureInfo.InvariantCulture)
+            End If
+            Return aTarget
+        End Function
+
+        Private Shared Function ColumnValue(aRecord As Global.System.Data.Common.DbDataRecord, aColumn As String) As Object
+            Dim lValue As Object = aRecord(aColumn)
+            Return If(DBNull.Value.Equals(lValue), Nothing, lValue)
+        End Function
+
+        ''' <summary>
         ''' The most specific two-parameter Map overload whose source parameter takes aSourceType
         ''' and whose target parameter type passes aTargetFits; Nothing when none is, or when two
         ''' fit and neither is more specific.

@@ -210,7 +210,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvCy_FullDto As Expression(Of Func(Of efm.RndvCy, bli.Model.ChartTypeFullDTO)) =
             Function(aEntity) New bli.Model.ChartTypeFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.CY,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -254,7 +254,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvCy_Dto As Expression(Of Func(Of efm.RndvCy, bli.Model.ChartTypeHeaderDTO)) =
             Function(aEntity) New bli.Model.ChartTypeHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.CY,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -524,7 +524,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvEt_FullDto As Expression(Of Func(Of efm.RndvEt, bli.Model.EventTemplateFullDTO)) =
             Function(aEntity) New bli.Model.EventTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.ET,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -671,7 +671,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvIp_Dto As Expression(Of Func(Of efm.RndvIp, bli.InfoProfileHeaderDTO)) =
             Function(aEntity) New bli.InfoProfileHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.IP,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -697,7 +697,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvIp_FullDto As Expression(Of Func(Of efm.RndvIp, bli.InfoProfileFullDTO)) =
             Function(aEntity) New bli.InfoProfileFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.IP,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -806,7 +806,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvLy_FullDto As Expression(Of Func(Of efm.RndvLy, bli.Model.LayoutFullDTO)) =
             Function(aEntity) New bli.Model.LayoutFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.LY,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .LayoutType = aEntity.LY_TP,
@@ -822,7 +822,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvLyHeaders_Dto As Expression(Of Func(Of efm.RndvLy, bli.Model.LayoutHeaderDTO)) =
             Function(aEntity) New bli.Model.LayoutHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.LY,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .LayoutType = aEntity.LY_TP,
@@ -1030,7 +1030,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvPr_FullDto As Expression(Of Func(Of efm.RndvPr, bli.Model.ParameterDefinitionFullDTO)) =
             Function(aEntity) New bli.Model.ParameterDefinitionFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.PR,
                 .ObjectVersion = aEntity.PR_VERSION,
                 .Description = aEntity.DESCRIPTION,
                 .LogHistory = aEntity.LOG_HS,
@@ -1099,7 +1099,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvPr_Dto As Expression(Of Func(Of efm.RndvPr, bli.Model.ParameterDefinitionFullDTO)) =
             Function(aEntity) New bli.Model.ParameterDefinitionFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.PR,
                 .ObjectVersion = aEntity.PR_VERSION,
                 .Description = aEntity.DESCRIPTION,
                 .LogHistory = aEntity.LOG_HS,
@@ -1301,7 +1301,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvPlt_HeaderDto As Expression(Of Func(Of efm.RndvPlt, bli.Model.PlateTypeHeaderDTO)) =
             Function(aEntity) New bli.Model.PlateTypeHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.PT,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -1337,7 +1337,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvPlt_FullDto As Expression(Of Func(Of efm.RndvPlt, bli.Model.PlateTypeFullDTO)) =
             Function(aEntity) New bli.Model.PlateTypeFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.PT,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -1537,7 +1537,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvRt_Dto As Expression(Of Func(Of efm.RndvRt, bli.Model.RequestTemplateFullDTO)) =
             Function(aEntity) New bli.Model.RequestTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.RT,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -1579,7 +1579,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvRt_FullDto As Expression(Of Func(Of efm.RndvRt, bli.Model.RequestTemplateFullDTO)) =
             Function(aEntity) New bli.Model.RequestTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.RT,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -1667,7 +1667,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvSt_Dto As Expression(Of Func(Of efm.RndvSt, bli.Model.SampleTypeHeaderDTO)) =
             Function(aEntity) New bli.Model.SampleTypeHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.ST,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -2022,7 +2022,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvSt_FullDto As Expression(Of Func(Of efm.RndvSt, bli.Model.SampleTypeFullDTO)) =
             Function(aEntity) New bli.Model.SampleTypeFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.ST,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -2076,7 +2076,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvSt_KeysDto As Expression(Of Func(Of efm.RndvSt, bli.Model.SampleTypeKeysDTO)) =
             Function(aEntity) New bli.Model.SampleTypeKeysDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.ST,
                 .Version = aEntity.VERSION,
                 .Description = aEntity.DESCRIPTION,
                 .ShortDescription = aEntity.SHORT_DESC}
@@ -2106,7 +2106,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvScht_Dto As Expression(Of Func(Of efm.RndvScht, bli.Model.SchedulerTemplateFullDTO)) =
             Function(aEntity) New bli.Model.SchedulerTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.SCHT,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -2126,7 +2126,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvScht_FullDto As Expression(Of Func(Of efm.RndvScht, bli.Model.SchedulerTemplateFullDTO)) =
             Function(aEntity) New bli.Model.SchedulerTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.SCHT,
                 .ObjectVersion = aEntity.VERSION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
                 .EffectiveTill = aEntity.EFFECTIVE_TILL,
@@ -2171,7 +2171,7 @@ Namespace Common
         Public Shared ReadOnly RndvTk_HeaderDto As Expression(Of Func(Of efm.RndvTk, bli.Model.TaskDefinitionHeaderDTO)) =
             Function(aEntity) New bli.Model.TaskDefinitionHeaderDTO With {
                 .ShortDescription = aEntity.SHORT_DESC,
-                .ID = aEntity.ID,
+                .ID = aEntity.TK,
                 .ObjectVersion = aEntity.VERSION,
                 .Description = aEntity.DESCRIPTION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -2231,7 +2231,7 @@ Namespace Common
         Private Shared ReadOnly RndvTk_Dto As Expression(Of Func(Of efm.RndvTk, bli.Model.TaskDefinitionHeaderDTO)) =
             Function(aEntity) New bli.Model.TaskDefinitionHeaderDTO With {
                 .ShortDescription = aEntity.SHORT_DESC,
-                .ID = aEntity.ID,
+                .ID = aEntity.TK,
                 .ObjectVersion = aEntity.VERSION,
                 .Description = aEntity.DESCRIPTION,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -2294,7 +2294,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvWfTp_HeaderDto As Expression(Of Func(Of efm.RndvWfTp, bli.Model.WorkflowTemplateHeaderDTO)) =
             Function(aEntity) New bli.Model.WorkflowTemplateHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.WF_TP,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -2320,7 +2320,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvWfTp_FullDto As Expression(Of Func(Of efm.RndvWfTp, bli.Model.WorkflowTemplateFullDTO)) =
             Function(aEntity) New bli.Model.WorkflowTemplateFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.WF_TP,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -2467,7 +2467,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvWt_HeaderDto As Expression(Of Func(Of efm.RndvWt, bli.Model.WorksheetTypeHeaderDTO)) =
             Function(aEntity) New bli.Model.WorksheetTypeHeaderDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.WT,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -2502,7 +2502,7 @@ Namespace Common
 
         Public Shared ReadOnly RndvWt_FullDto As Expression(Of Func(Of efm.RndvWt, bli.Model.WorksheetTypeFullDTO)) =
             Function(aEntity) New bli.Model.WorksheetTypeFullDTO With {
-                .ID = aEntity.ID,
+                .ID = aEntity.WT,
                 .ObjectVersion = aEntity.VERSION,
                 .ShortDescription = aEntity.SHORT_DESC,
                 .EffectiveFrom = aEntity.EFFECTIVE_FROM,
@@ -4053,6 +4053,7 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvPlt()
             aTarget.SHORT_DESC = aSource.ShortDescription
             aTarget.DESCRIPTION = aSource.Description
+            aTarget.PT = aSource.ID.GetValueOrDefault()
             aTarget.ID = aSource.ID.GetValueOrDefault()
             aTarget.VERSION = aSource.ObjectVersion.GetValueOrDefault()
             aTarget.EFFECTIVE_FROM = aSource.EffectiveFrom
@@ -4592,7 +4593,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvCy, aTarget As bli.Model.ChartTypeFullDTO) As bli.Model.ChartTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ChartTypeFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.CY
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -4637,7 +4638,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvCy, aTarget As bli.Model.ChartTypeHeaderDTO) As bli.Model.ChartTypeHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ChartTypeHeaderDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.CY
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -4884,7 +4885,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvEt, aTarget As bli.Model.EventTemplateFullDTO) As bli.Model.EventTemplateFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.EventTemplateFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.ET
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -4990,7 +4991,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvIp, aTarget As bli.InfoProfileFullDTO) As bli.InfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.InfoProfileFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.IP
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -5018,7 +5019,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvIp, aTarget As bli.InfoProfileHeaderDTO) As bli.InfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.InfoProfileHeaderDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.IP
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -5088,7 +5089,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvLc, aTarget As bli.Model.LifeCycleDTO) As bli.Model.LifeCycleDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.LifeCycleDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.LC
             aTarget.Name = aSource.NAME
             aTarget.Description = aSource.DESCRIPTION
             aTarget.ShortDescription = aSource.SHORT_DESC
@@ -5110,7 +5111,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvLc, aTarget As bli.Model.LifeCycleFullDTO) As bli.Model.LifeCycleFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.LifeCycleFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.LC
             aTarget.Name = aSource.NAME
             aTarget.Description = aSource.DESCRIPTION
             aTarget.ShortDescription = aSource.SHORT_DESC
@@ -5203,7 +5204,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvLy, aTarget As bli.Model.LayoutHeaderDTO) As bli.Model.LayoutHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.LayoutHeaderDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.LY
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.LayoutType = aSource.LY_TP
@@ -5515,7 +5516,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvPlt, aTarget As bli.Model.PlateTypeFullDTO) As bli.Model.PlateTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.PlateTypeFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.PT
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
@@ -5731,7 +5732,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvPr, aTarget As bli.Model.ParameterDefinitionFullDTO) As bli.Model.ParameterDefinitionFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterDefinitionFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.PR
             aTarget.ObjectVersion = aSource.PR_VERSION
             aTarget.Description = aSource.DESCRIPTION
             aTarget.LogHistory = aSource.LOG_HS
@@ -5769,7 +5770,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvPr, aTarget As bli.Model.ParameterDefinitionHeaderDTO) As bli.Model.ParameterDefinitionHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterDefinitionHeaderDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.PR
             aTarget.ObjectVersion = aSource.PR_VERSION
             aTarget.Description = aSource.DESCRIPTION
             aTarget.LogHistory = aSource.LOG_HS
@@ -6175,7 +6176,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvRt, aTarget As bli.Model.RequestTemplateFullDTO) As bli.Model.RequestTemplateFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.RequestTemplateFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.RT
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -6962,7 +6963,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvScht, aTarget As bli.Model.SchedulerTemplateFullDTO) As bli.Model.SchedulerTemplateFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SchedulerTemplateFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.SCHT
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -7047,7 +7048,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvSt, aTarget As bli.Model.SampleTypeFullDTO) As bli.Model.SampleTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.ST
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -7088,7 +7089,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvSt, aTarget As bli.Model.SampleTypeHeaderDTO) As bli.Model.SampleTypeHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeHeaderDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.ST
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -7305,7 +7306,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvTk, aTarget As bli.Model.TaskDefinitionFullDTO) As bli.Model.TaskDefinitionFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.TaskDefinitionFullDTO()
             aTarget.ShortDescription = aSource.SHORT_DESC
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.TK
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.Description = aSource.DESCRIPTION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
@@ -7324,7 +7325,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvTk, aTarget As bli.Model.TaskDefinitionHeaderDTO) As bli.Model.TaskDefinitionHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.TaskDefinitionHeaderDTO()
             aTarget.ShortDescription = aSource.SHORT_DESC
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.TK
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.Description = aSource.DESCRIPTION
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
@@ -7410,7 +7411,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvWfTp, aTarget As bli.Model.WorkflowTemplateFullDTO) As bli.Model.WorkflowTemplateFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.WorkflowTemplateFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.WF_TP
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
@@ -7566,7 +7567,7 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvWt, aTarget As bli.Model.WorksheetTypeFullDTO) As bli.Model.WorksheetTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.WorksheetTypeFullDTO()
-            aTarget.ID = aSource.ID
+            aTarget.ID = aSource.WT
             aTarget.ObjectVersion = aSource.VERSION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
@@ -8073,6 +8074,7 @@ Namespace Common
             aTarget.AR = aSource.AccessRight
             aTarget.LOG_HS = aSource.LogHistory
             aTarget.UNIQUE_ID = aSource.UNIQUE_ID
+            aTarget.WF_TP = aSource.ID.GetValueOrDefault()
             aTarget.ID = aSource.ID.GetValueOrDefault()
             aTarget.VERSION = aSource.ObjectVersion.GetValueOrDefault()
             aTarget.EFFECTIVE_FROM = aSource.EffectiveFrom
