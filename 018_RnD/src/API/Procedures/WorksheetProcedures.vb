@@ -58,7 +58,7 @@ Namespace API.Procedures
             Dim lResult = Me.BusinessObjectFactory.Worksheet.CreateWorksheet(aWorksheetTypeId, aWorksheetTypeVersion, Nothing, Nothing, Nothing)
             ' The new DTO is put in the session cache, so a later GetWorksheet by this ID returns
             ' this instance instead of reloading it.
-            DirectCast(Me.BusinessObjectFactory.GenericFactorySession, EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(lResult.ID.Value, Me.BusinessObjectFactory, lResult)
+            DirectCast(Me.BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(lResult.ID.Value, Me.BusinessObjectFactory, lResult)
             Return New Worksheet(lResult, Me.API)
         End Function
 
@@ -242,7 +242,7 @@ Namespace API.Procedures
         ''' Nothing as the last argument makes the cache load the DTO when it is absent.
         ''' </summary>
         Private Function GetWorksheetInternal(aWorksheetId As Decimal) As WorksheetFullDTO
-            Dim lDTO = DirectCast(Me.BusinessObjectFactory.GenericFactorySession, EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(aWorksheetId, Me.BusinessObjectFactory, Nothing)
+            Dim lDTO = DirectCast(Me.BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(aWorksheetId, Me.BusinessObjectFactory, Nothing)
             Return lDTO
         End Function
 
@@ -265,7 +265,7 @@ Namespace API.Procedures
 
             ' Both lookups go through the session cache, so repeated calls for one worksheet share
             ' the same DTO.
-            Dim lDTO = DirectCast(Me.BusinessObjectFactory.GenericFactorySession, EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(lValue.WS, Me.BusinessObjectFactory, Nothing)
+            Dim lDTO = DirectCast(Me.BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(lValue.WS, Me.BusinessObjectFactory, Nothing)
 
             Return lDTO
         End Function
