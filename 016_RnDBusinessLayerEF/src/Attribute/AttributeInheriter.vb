@@ -24,6 +24,16 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
     Private Property mAttributeDbSet As DbSet(Of TAttributeEntityType) = Nothing
 
     ''' <summary>
+    ''' The attributes each subclass gathers from its configurational link and object, all or only
+    ''' the mandatory ones, and how it adds one inherited attribute to the operational object.
+    ''' </summary>
+    Protected MustOverride Function GetLinkLevelAttributes(aConfigurationalLinkObject As TConfigurationalLinkEntity) As List(Of AttributeToBeAssigned)
+    Protected MustOverride Function GetObjectLevelAttributes(aConfigurationalObject As TConfigurationalEntity) As List(Of AttributeToBeAssigned)
+    Protected MustOverride Function GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject As TConfigurationalLinkEntity) As List(Of AttributeToBeAssigned)
+    Protected MustOverride Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As TConfigurationalEntity) As List(Of AttributeToBeAssigned)
+    Protected MustOverride Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeToBeAssigned, aOperationalObject As TOperationalEntity) As AttributeDTO
+
+    ''' <summary>
     ''' Builds the attribute list for an operational record from its configuration item, and from
     ''' its link when one is given. An optional context filter is applied before the attributes are
     ''' added.
