@@ -40,6 +40,15 @@ Public Class Part016CustomMapperTests
     End Sub
 
     <Fact>
+    Public Sub ListsMapItemByItemIntoTheTargetList()
+        Dim lSource As New List(Of RnD.BusinessLayer.Interfaces.FWB.Model.FormulationComponentDTO) From {
+            New RnD.BusinessLayer.Interfaces.FWB.Model.FormulationComponentDTO With {.ShortDescription = "Water"},
+            New RnD.BusinessLayer.Interfaces.FWB.Model.FormulationComponentDTO With {.ShortDescription = "Salt"}}
+        Dim lTarget As List(Of RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO) = CustomMapper.Map(lSource, New List(Of RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO))
+        Assert.Equal({"Water", "Salt"}, lTarget.Select(Function(aItem) aItem.ShortDescription))
+    End Sub
+
+    <Fact>
     Public Sub ASpecSetDtoMapsToTheTableItsTypeNames()
         Dim lSpec As New SpecSetDTO With {.Type = "B", .Sample = 7D, .ParameterGroupNode = 1D, .LowLimit = 0.5}
         Dim lEntity = Assert.IsType(Of RndvScPaSpb)(CustomMapper.MapDto(lSpec))

@@ -21,10 +21,10 @@ Namespace Common
         End Function
 
         ''' <summary>
-        ''' Maps each item of the source into a new TTarget added to the target list, which is
+        ''' Maps each item of the source list into a new TTarget added to the target list, which is
         ''' returned.
         ''' </summary>
-        Public Shared Function Map(Of TSource, TTarget)(aSource As IEnumerable(Of TSource), aTarget As List(Of TTarget)) As List(Of TTarget)
+        Public Shared Function Map(Of TSource, TTarget)(aSource As List(Of TSource), aTarget As List(Of TTarget)) As List(Of TTarget)
             For Each lItem As TSource In aSource
                 aTarget.Add(Map(lItem, CType(Nothing, TTarget)))
             Next

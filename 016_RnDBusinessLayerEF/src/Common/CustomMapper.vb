@@ -407,6 +407,10 @@ Namespace Common
 
         Public Shared ReadOnly RndvEqMr_Dto As Expression(Of Func(Of efm.RndvEqMr, bli.Model.MeasurementRangesDTO)) =
             Function(aEntity) New bli.Model.MeasurementRangesDTO With {
+                .LDtct = aEntity.L_DETECTION_LIMIT,
+                .LDtrm = aEntity.L_DETERM_LIMIT,
+                .HDtrm = aEntity.H_DETERM_LIMIT,
+                .HDtct = aEntity.H_DETECTION_LIMIT,
                 .Unit = aEntity.UNIT}
 
         Private Shared ReadOnly RndvEqCt_Dto As Expression(Of Func(Of efm.RndvEqCt, bli.Model.EquipmentConstantDTO)) =
@@ -916,6 +920,10 @@ Namespace Common
 
         Public Shared ReadOnly RndvMtMr_Dto As Expression(Of Func(Of efm.RndvMtMr, bli.Model.MeasurementRangesDTO)) =
             Function(aEntity) New bli.Model.MeasurementRangesDTO With {
+                .LDtct = aEntity.L_DETECTION_LIMIT,
+                .LDtrm = aEntity.L_DETERM_LIMIT,
+                .HDtrm = aEntity.H_DETERM_LIMIT,
+                .HDtct = aEntity.H_DETECTION_LIMIT,
                 .Unit = aEntity.UNIT}
 
         Public Shared ReadOnly RndvMtCell_Dto As Expression(Of Func(Of efm.RndvMtCell, bli.Model.MethodCellHeaderDTO)) =
@@ -1268,6 +1276,7 @@ Namespace Common
         Public Shared ReadOnly RndvPl_FullDto As Expression(Of Func(Of efm.RndvPl, bli.Model.PlateFullDTO)) =
             Function(aEntity) New bli.Model.PlateFullDTO With {
                 .ID = aEntity.PL,
+                .ShortDescription = aEntity.SHORT_DESC,
                 .Description = aEntity.DESCRIPTION,
                 .CreationDate = aEntity.CREATION_DATE,
                 .PlateHeaderCF = aEntity.PLATEHEADER_CF,
@@ -3748,6 +3757,26 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As bli.Model.MeasurementRangesDTO, aTarget As efm.RndvEqMr) As efm.RndvEqMr
+            If aTarget Is Nothing Then aTarget = New efm.RndvEqMr()
+            aTarget.L_DETECTION_LIMIT = aSource.LDtct
+            aTarget.L_DETERM_LIMIT = aSource.LDtrm
+            aTarget.H_DETERM_LIMIT = aSource.HDtrm
+            aTarget.H_DETECTION_LIMIT = aSource.HDtct
+            aTarget.UNIT = aSource.Unit
+            Return aTarget
+        End Function
+
+        Public Shared Function Map(aSource As bli.Model.MeasurementRangesDTO, aTarget As efm.RndvMtMr) As efm.RndvMtMr
+            If aTarget Is Nothing Then aTarget = New efm.RndvMtMr()
+            aTarget.L_DETECTION_LIMIT = aSource.LDtct
+            aTarget.L_DETERM_LIMIT = aSource.LDtrm
+            aTarget.H_DETERM_LIMIT = aSource.HDtrm
+            aTarget.H_DETECTION_LIMIT = aSource.HDtct
+            aTarget.UNIT = aSource.Unit
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As bli.Model.MethodDefinitionFullDTO, aTarget As bli.Model.MixedMethodDTO) As bli.Model.MixedMethodDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.MixedMethodDTO()
             aTarget.Sequence = aSource.Sequence.GetValueOrDefault()
@@ -4017,6 +4046,7 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvPl()
             aTarget.DESCRIPTION = aSource.Description
             aTarget.PL = aSource.ID.GetValueOrDefault()
+            aTarget.SHORT_DESC = aSource.ShortDescription
             aTarget.COMPLETE = aSource.Complete
             aTarget.PLATEHEADER_CF = aSource.PlateHeaderCF
             aTarget.CREATION_DATE = aSource.CreationDate
@@ -4871,6 +4901,10 @@ Namespace Common
 
         Public Shared Function Map(aSource As efm.RndvEqMr, aTarget As bli.Model.MeasurementRangesDTO) As bli.Model.MeasurementRangesDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.MeasurementRangesDTO()
+            aTarget.LDtct = aSource.L_DETECTION_LIMIT
+            aTarget.LDtrm = aSource.L_DETERM_LIMIT
+            aTarget.HDtrm = aSource.H_DETERM_LIMIT
+            aTarget.HDtct = aSource.H_DETECTION_LIMIT
             aTarget.Unit = aSource.UNIT
             Return aTarget
         End Function
@@ -5353,6 +5387,16 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As efm.RndvMtMr, aTarget As bli.Model.MeasurementRangesDTO) As bli.Model.MeasurementRangesDTO
+            If aTarget Is Nothing Then aTarget = New bli.Model.MeasurementRangesDTO()
+            aTarget.LDtct = aSource.L_DETECTION_LIMIT
+            aTarget.LDtrm = aSource.L_DETERM_LIMIT
+            aTarget.HDtrm = aSource.H_DETERM_LIMIT
+            aTarget.HDtct = aSource.H_DETECTION_LIMIT
+            aTarget.Unit = aSource.UNIT
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As efm.RndvPl, aTarget As bli.Model.PlateForSampleAssignmentDTO) As bli.Model.PlateForSampleAssignmentDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.PlateForSampleAssignmentDTO()
             aTarget.ShortDescription = aSource.SHORT_DESC
@@ -5362,6 +5406,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPl, aTarget As bli.Model.PlateFullDTO) As bli.Model.PlateFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.PlateFullDTO()
             aTarget.ID = aSource.PL
+            aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
             aTarget.CreationDate = aSource.CREATION_DATE
             aTarget.PlateHeaderCF = aSource.PLATEHEADER_CF
@@ -5398,6 +5443,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPl, aTarget As bli.Model.PlateHeaderDTO) As bli.Model.PlateHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.PlateHeaderDTO()
             aTarget.ID = aSource.PL
+            aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.Description = aSource.DESCRIPTION
             aTarget.CreationDate = aSource.CREATION_DATE
             aTarget.PlateHeaderCF = aSource.PLATEHEADER_CF
