@@ -4,6 +4,8 @@
 // token stream and every token keeps its text.
 grammar Calculation;
 
+options { contextSuperClass = RnD.AntlrFormulaParser.ParserRuleContextWithBounds; }
+
 formula : expr EOF ;
 
 expr

@@ -8,6 +8,8 @@
 // six literal kinds, then the comments).
 grammar TSQLParser;
 
+options { contextSuperClass = RnD.AntlrFormulaParser.ParserRuleContextWithBounds; }
+
 select_statement_standalone : (select_statement | procedure_call) SEMI? EOF ;
 
 procedure_call : (EXEC | EXECUTE) func_proc_name (constant (COMMA constant)*)? ;
