@@ -160,7 +160,7 @@ Public Class BomInfoFieldEvaluator
         End Get
     End Property
 
-    ReadOnly Property ObjectType As CalculationObject Implements IVariable.ObjectType
+    ReadOnly Property ObjectType As CalculationObject Implements IVariableEvaluatorBase.ObjectType
         Get
             Return CalculationObject.BomInfoField
         End Get
@@ -186,7 +186,7 @@ Public Class BomInfoFieldEvaluator
     ''' drops the whole formula, while a duplicate cell drops only that row. No formulas or no rows
     ''' gives an empty list.
     ''' </summary>
-    Public Function GetCalculatedCells() As List(Of ICalculatedCell) Implements IVariableCell.GetCalculatedCells
+    Public Function GetCalculatedCells() As List(Of ICalculatedCell)
         Dim vCalculatedCells As New List(Of ICalculatedCell)
 
         Dim vInfoFieldFormulas = InfoField.CalculationFormulas
@@ -286,11 +286,11 @@ Public Class BomInfoFieldEvaluator
     ''' <summary>
     ''' The field as a whole has no value; only indexed cells and the header do.
     ''' </summary>
-    Function GetValue() As Interfaces.Types.IValueType Implements IVariableEvaluator.GetValue
+    Function GetValue() As IValueType Implements IVariableEvaluator.GetValue
         Throw New NoTerminalValueException
     End Function
 
-    Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO
+    Function GetCellDTO() As Global.RnD.Common.Interfaces.BaseDTO Implements IHasDTO.GetCellDTO
         Return InfoField
     End Function
 End Class

@@ -76,7 +76,7 @@ Public Class CalculatedBomGridCell
     ''' A cell that failed for good reads as empty. A cell not yet computed, or failed and waiting
     ''' for its isnull retry, reads as unresolved.
     ''' </summary>
-    Public Function GetValue() As Interfaces.Types.IValueType Implements IVariableEvaluator.GetValue
+    Public Function GetValue() As IValueType Implements IVariableEvaluator.GetValue
         If Resolved Then
             Return PropertyEvaluator.GetValue()
         Else
@@ -124,7 +124,7 @@ Public Class CalculatedBomGridCell
         Return mInfoFieldDto
     End Function
 
-    ReadOnly Property ObjectType As CalculationObject Implements IVariable.ObjectType
+    ReadOnly Property ObjectType As CalculationObject
         Get
             Return CalculationObject.BomGridCell
         End Get

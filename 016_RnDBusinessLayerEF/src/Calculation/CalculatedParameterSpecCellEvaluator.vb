@@ -210,7 +210,7 @@ Public Class CalculatedParameterSpecCellEvaluator
     End Function
 
     <Log>
-    Public Function GetNumericValue() As Decimal?
+    Public Function GetNumericValue() As Decimal? Implements ICalculatedCell.GetNumericValue
         If Resolved Then
             ' Expects the inner evaluator to expose FloatValue. Returns Nothing until resolved.
             Return Convert.ToDecimal(propertyEvaluator.GetProperty("FloatValue").GetValue().GetValue, System.Globalization.CultureInfo.InvariantCulture)
@@ -220,7 +220,7 @@ Public Class CalculatedParameterSpecCellEvaluator
     End Function
 
     <Log>
-    Public Function GetStringValue() As [String]
+    Public Function GetStringValue() As [String] Implements ICalculatedCell.GetStringValue
         If Resolved Then
             Return propertyEvaluator.GetProperty("StringValue").GetValue.GetValue.ToString
         Else

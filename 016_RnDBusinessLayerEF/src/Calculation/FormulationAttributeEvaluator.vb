@@ -26,14 +26,14 @@ Namespace Calculation
             Id = String.Format("Material_{0}].{1}[{2}]", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID, mAttributeType.GetDescription(), CType(mAttributeDTO, FormulationAttributeHeaderDTO).AttributeId)
         End Sub
 
-        Public ReadOnly Property ObjectType As CalculationObject Implements ICanBeCalculated.ObjectType
+        Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
             Get
                 Return CalculationObject.FormulationAttribute
             End Get
 
         End Property
 
-        Public ReadOnly Property Id As String Implements ICanBeCalculated.Id
+        Public ReadOnly Property Id As String Implements IVariableCell.Id
 
         Public Function GetCellDTO() As BaseDTO Implements IVariableCell.GetCellDTO
 
@@ -65,7 +65,7 @@ Namespace Calculation
         End Function
 
 
-        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements ICanBeCalculated.GetStringProperty
+        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements IVariableCell.GetStringProperty
 
             Throw New NoPropertyOperatorException()
 

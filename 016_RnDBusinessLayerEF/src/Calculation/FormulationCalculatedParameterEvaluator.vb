@@ -23,7 +23,7 @@ Namespace Calculation
             Id = String.Format("Material_{0}.CalculatedParameters[{1}]", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID, CType(mParameterDTO, FormulationParameterHeaderDTO).ParameterID)
         End Sub
 
-        Public ReadOnly Property ObjectType As CalculationObject Implements ICanBeCalculated.ObjectType
+        Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
             Get
                 Return CalculationObject.FormulationCalculatedParameter
             End Get
@@ -119,7 +119,7 @@ Namespace Calculation
 
         End Function
 
-        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements ICanBeCalculated.GetStringProperty
+        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements IVariableCell.GetStringProperty
 
             Throw New NoStringPropertyOperatorException
 
@@ -178,12 +178,12 @@ Namespace Calculation
 
         Public Property RelatedEvaluators As List(Of FormulationCalculatedParameterEvaluator)
 
-        Function GetStringValue() As String Implements IVariableCell.GetStringValue
+        Function GetStringValue() As String Implements ICalculatedCell.GetStringValue
 
             Return mParameterDTO.ValueS
         End Function
 
-        Function GetNumericValue() As Decimal? Implements IVariableCell.GetNumericValue
+        Function GetNumericValue() As Decimal? Implements ICalculatedCell.GetNumericValue
 
             ' A null Quantity maps to Nothing, not zero.
             Dim value As Double? = CType(mParameterDTO, FormulationParameterHeaderDTO).Quantity
@@ -268,7 +268,7 @@ Namespace Calculation
             Id = String.Format("Material_{0}.CalculatedParameters", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID)
         End Sub
 
-        Public ReadOnly Property ObjectType As CalculationObject Implements ICanBeCalculated.ObjectType
+        Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
 
             Get
                 Return CalculationObject.FormulationCalculatedParameter
@@ -276,7 +276,7 @@ Namespace Calculation
 
         End Property
 
-        Public ReadOnly Property Id As String Implements ICanBeCalculated.Id
+        Public ReadOnly Property Id As String Implements IVariableCell.Id
 
         Public Function GetCellDTO() As BaseDTO Implements IVariableCell.GetCellDTO
 
@@ -336,7 +336,7 @@ Namespace Calculation
 
         End Function
 
-        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements ICanBeCalculated.GetStringProperty
+        Public Overridable Function GetStringProperty(aProperty As String) As IVariableEvaluator Implements IVariableCell.GetStringProperty
 
             Throw New NoSpecificPropertyException([aProperty])
 

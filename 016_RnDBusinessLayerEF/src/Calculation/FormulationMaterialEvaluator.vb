@@ -53,7 +53,7 @@ Namespace Calculation
         Public ReadOnly Property Id As String Implements IVariableCell.Id
 
         ' you cannot have new properties for the Formulation Material
-        Public Function GetCellDTO() As RnD.Common.Interfaces.BaseDTO
+        Public Function GetCellDTO() As RnD.Common.Interfaces.BaseDTO Implements IHasDTO.GetCellDTO
             Return mMaterialDTO
         End Function
 

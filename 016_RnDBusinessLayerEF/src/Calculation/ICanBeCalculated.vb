@@ -1,5 +1,10 @@
 Namespace Calculation
 Public Interface ICanBeCalculated
+    Inherits Global.RnD.Calculation.ICellBase
+
+    ReadOnly Property Resolved As Boolean
+    ReadOnly Property Failed As Boolean
+    ReadOnly Property RecalculationNeeded As Boolean
 
     ''' <summary>
     ''' This is read-only here, so only the implementation sets it.

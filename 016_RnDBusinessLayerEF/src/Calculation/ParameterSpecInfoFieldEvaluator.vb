@@ -160,7 +160,7 @@ Namespace Calculation
         ''' An invalid identifier is logged and that formula is skipped, so the other formulas still
         ''' produce cells. Other exceptions propagate.
         ''' </summary>
-        Public Function GetCalculatedCells() As List(Of ICalculatedCell) Implements IVariableCell.GetCalculatedCells
+        Public Function GetCalculatedCells() As List(Of ICalculatedCell)
             Dim res As New List(Of ICalculatedCell)
             If InfoField.CalculationFormulas IsNot Nothing Then
                 For Each lCalc As CalculationFormulaDTO In InfoField.CalculationFormulas
@@ -266,7 +266,7 @@ Namespace Calculation
             Return CType(InfoField, BaseDTO)
         End Function
 
-        Public ReadOnly Property ObjectType() As CalculationObject
+        Public ReadOnly Property ObjectType() As CalculationObject Implements IVariableEvaluatorBase.ObjectType
             Get
                 Return CalculationObject.ParameterSpecInfoField
             End Get

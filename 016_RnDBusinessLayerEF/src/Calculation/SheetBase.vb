@@ -126,12 +126,12 @@ Namespace Calculation
 
     Public MustOverride Function EvaluateFunction(aFunctionName As String, aArguments As List(Of ICellCalculationArgument), aValueSetHandler As RnD.Calculation.IValueSetHandler, aCalculatedCell As ICellBase) As IValueType Implements ISheet.EvaluateFunction
 
-    Public Function GetFailedCells() As List(Of ICalculatedCell) Implements ISheet.GetFailedCells
+    Public Function GetFailedCells() As List(Of ICalculatedCell)
       ' Returns copies, so callers cannot change the sheet's own lists.
       Return FailedCells.ToList()
     End Function
 
-    Public Function GetSuccessFullCells() As List(Of ICalculatedCell) Implements ISheet.GetSuccessFullCells
+    Public Function GetSuccessFullCells() As List(Of ICalculatedCell)
       Return SuccessFullCells.ToList()
     End Function
 

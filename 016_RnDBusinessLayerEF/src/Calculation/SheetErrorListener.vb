@@ -46,11 +46,11 @@ Namespace Calculation
         ''' Each report adds one entry. Position and message are not kept, so only the count of
         ''' errors is known.
         ''' </summary>
-        Public Sub ParseError(ByVal output As System.IO.TextWriter, ByVal recognizer As Antlr4.Runtime.IRecognizer, ByVal offendingSymbol As Antlr4.Runtime.IToken, ByVal line As Integer, ByVal charPositionInLine As Integer, ByVal msg As String, ByVal e As Antlr4.Runtime.RecognitionException) Implements IAntlrErrorListener(Of Antlr4.Runtime.IToken).SyntaxError
+        Public Sub ParseError(ByVal recognizer As Antlr4.Runtime.IRecognizer, ByVal offendingSymbol As Antlr4.Runtime.IToken, ByVal line As Integer, ByVal charPositionInLine As Integer, ByVal msg As String, ByVal e As Antlr4.Runtime.RecognitionException) Implements IAntlrErrorListener(Of Antlr4.Runtime.IToken).SyntaxError
             Errors.Add(New SyntaxError())
         End Sub
 
-        Public Sub SyntaxError(ByVal output As System.IO.TextWriter, ByVal recognizer As Antlr4.Runtime.IRecognizer, ByVal offendingSymbol As Integer, ByVal line As Integer, ByVal charPositionInLine As Integer, ByVal msg As String, ByVal e As Antlr4.Runtime.RecognitionException) Implements IAntlrErrorListener(Of Integer).SyntaxError
+        Public Sub SyntaxError(ByVal recognizer As Antlr4.Runtime.IRecognizer, ByVal offendingSymbol As Integer, ByVal line As Integer, ByVal charPositionInLine As Integer, ByVal msg As String, ByVal e As Antlr4.Runtime.RecognitionException) Implements IAntlrErrorListener(Of Integer).SyntaxError
             Errors.Add(New SyntaxError())
         End Sub
     End Class

@@ -18,7 +18,7 @@ Namespace Calculation
 
         Protected MustOverride Function GetSpreadSheet() As SpreadSheetDTO
 
-        Public MustOverride Function GetCellDTO() As BaseDTO
+        Public MustOverride Function GetCellDTO() As BaseDTO Implements IHasDTO.GetCellDTO
 
         Public Overridable Function AtIndex(aIndex As Integer) As IVariableEvaluator Implements IVariableEvaluator.AtIndex
             Throw New NoIndexOperatorException

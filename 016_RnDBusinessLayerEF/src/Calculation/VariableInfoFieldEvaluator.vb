@@ -91,7 +91,7 @@ Namespace Calculation
         ''' <summary>
         ''' Returns the wrapped DTO instance itself, not a copy.
         ''' </summary>
-        Public Function GetCellDTO() As BaseDTO
+        Public Function GetCellDTO() As BaseDTO Implements IHasDTO.GetCellDTO
             Return Me.InternalDto
         End Function
 
