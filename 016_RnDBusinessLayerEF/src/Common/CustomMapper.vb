@@ -1540,8 +1540,7 @@ Namespace Common
 
         Private Shared ReadOnly RndvRqSp_Dto As Expression(Of Func(Of efm.RndvRqSp, bli.Belmebex.Model.AssignedSpecificationDTO)) =
             Function(aEntity) New bli.Belmebex.Model.AssignedSpecificationDTO With {
-                .ID = aEntity.SP,
-                .Version = aEntity.SP_VERSION}
+                .ID = aEntity.SP}
         Public Shared ReadOnly RndvRqSp_DtoCompiled As Func(Of efm.RndvRqSp, bli.Belmebex.Model.AssignedSpecificationDTO) = RndvRqSp_Dto.Compile()
 
         Public Shared ReadOnly RndvRt_Dto As Expression(Of Func(Of efm.RndvRt, bli.Model.RequestTemplateFullDTO)) =
@@ -1660,7 +1659,7 @@ Namespace Common
         Public Shared ReadOnly RndvRtSt_RTSTFullDto As Expression(Of Func(Of efm.RndvRtSt, bli.Model.RequestTemplateSampleTypeFullDTO)) =
             Function(aEntity) New bli.Model.RequestTemplateSampleTypeFullDTO With {
                 .RT = aEntity.RT,
-                .Version = aEntity.ST_VERSION,
+                .Version = aEntity.VERSION,
                 .ST = aEntity.ST,
                 .ST_Version = aEntity.ST_VERSION,
                 .Delay = aEntity.DELAY,
@@ -2818,8 +2817,7 @@ Namespace Common
 
         Private Shared ReadOnly RndvSpSp_Dto As Expression(Of Func(Of efm.RndvSpSp, bli.Belmebex.Model.AssignedSpecificationDTO)) =
             Function(aEntity) New bli.Belmebex.Model.AssignedSpecificationDTO With {
-                .ID = aEntity.SP,
-                .Version = aEntity.SP_VERSION}
+                .ID = aEntity.SP}
         Public Shared ReadOnly RndvSpSp_DtoCompiled As Func(Of efm.RndvSpSp, bli.Belmebex.Model.AssignedSpecificationDTO) = RndvSpSp_Dto.Compile()
 
         Private Shared ReadOnly RndvSpIcAu_Dto As Expression(Of Func(Of efm.RndvSpIcAu, bli.Model.AttributeDTO)) =
@@ -3703,6 +3701,7 @@ Namespace Common
             aTarget.EFFECTIVE_TILL = aSource.EffectiveTill
             aTarget.IS_TEMPLATE = aSource.IsTemplate
             aTarget.SS_AFTER_REANALYSIS = aSource.StatusAfterReanalysis
+            aTarget.LC_VERSION = aSource.LifecycleVersion
             aTarget.LC_DESC = aSource.LifeCycleDescription
             aTarget.SS = aSource.Status
             aTarget.LOG_HS = aSource.LogHistory
@@ -3870,6 +3869,7 @@ Namespace Common
             aTarget.PR = aSource.ParameterDefinition
             aTarget.VERSION = aSource.Version
             aTarget.CY = aSource.ChartTypeId
+            aTarget.CY_VERSION = aSource.ChartTypeVersion
             aTarget.CONTEXT = aSource.CONTEXT
             aTarget.CONTEXT_KEY1 = aSource.CONTEXT_KEY1
             aTarget.CONTEXT_KEY2 = aSource.CONTEXT_KEY2
@@ -4154,6 +4154,7 @@ Namespace Common
             aTarget.VERSION = aSource.Version.GetValueOrDefault()
             aTarget.SEQ = aSource.Sequence.GetValueOrDefault()
             aTarget.IP = aSource.InfoProfile.GetValueOrDefault()
+            aTarget.IP_VERSION = aSource.InfoProfileVersion.GetValueOrDefault()
             Return aTarget
         End Function
 
@@ -4163,6 +4164,7 @@ Namespace Common
             aTarget.VERSION = aSource.Version.GetValueOrDefault()
             aTarget.SEQ = aSource.Sequence.GetValueOrDefault()
             aTarget.ST = aSource.SampleType.GetValueOrDefault()
+            aTarget.ST_VERSION = aSource.SampleTypeVersion.GetValueOrDefault()
             aTarget.SC_LC = aSource.SampleLifeCycle
             aTarget.SC_LC_VERSION = aSource.SampleLifeCycleVersion
             aTarget.ADD_STPP = aSource.AddStPp
@@ -5082,7 +5084,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvIpIe, aTarget As bli.Model.InfoProfileInfoFieldDefinitionFullDTO) As bli.Model.InfoProfileInfoFieldDefinitionFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.InfoProfileInfoFieldDefinitionFullDTO()
             aTarget.IP = aSource.IP
-            aTarget.Version = aSource.IE_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IE = aSource.IE
             aTarget.IE_Version = aSource.IE_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5103,7 +5105,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvIpIe, aTarget As bli.Model.InfoProfileInfoFieldDefinitionHeaderDTO) As bli.Model.InfoProfileInfoFieldDefinitionHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.InfoProfileInfoFieldDefinitionHeaderDTO()
             aTarget.IP = aSource.IP
-            aTarget.Version = aSource.IE_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IE = aSource.IE
             aTarget.IE_Version = aSource.IE_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5128,7 +5130,7 @@ Namespace Common
             aTarget.Description = aSource.DESCRIPTION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.AllowModify = aSource.ALLOW_MODIFY
-            aTarget.Version = aSource.LC_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.StatusAfterReanalysis = aSource.SS_AFTER_REANALYSIS
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -5150,7 +5152,7 @@ Namespace Common
             aTarget.Description = aSource.DESCRIPTION
             aTarget.ShortDescription = aSource.SHORT_DESC
             aTarget.AllowModify = aSource.ALLOW_MODIFY
-            aTarget.Version = aSource.LC_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.StatusAfterReanalysis = aSource.SS_AFTER_REANALYSIS
             aTarget.EffectiveFrom = aSource.EFFECTIVE_FROM
             aTarget.EffectiveTill = aSource.EFFECTIVE_TILL
@@ -5593,7 +5595,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPltIp, aTarget As bli.PlateTypeInfoProfileFullDTO) As bli.PlateTypeInfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.PlateTypeInfoProfileFullDTO()
             aTarget.PT = aSource.PT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5613,7 +5615,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPltIp, aTarget As bli.PlateTypeInfoProfileHeaderDTO) As bli.PlateTypeInfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.PlateTypeInfoProfileHeaderDTO()
             aTarget.PT = aSource.PT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5734,7 +5736,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPpPr, aTarget As bli.Model.ParameterProfileParameterDefinitionFullDTO) As bli.Model.ParameterProfileParameterDefinitionFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterProfileParameterDefinitionFullDTO()
             aTarget.PP = aSource.PP
-            aTarget.Version = aSource.PR_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.PR = aSource.PR
             aTarget.PR_Version = aSource.PR_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5855,7 +5857,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPrCy, aTarget As bli.Model.ParameterDefinitionChartTypeDTO) As bli.Model.ParameterDefinitionChartTypeDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ParameterDefinitionChartTypeDTO()
             aTarget.ParameterDefinition = aSource.PR
-            aTarget.Version = aSource.CY_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.ChartTypeId = aSource.CY
             aTarget.ChartTypeVersion = aSource.CY_VERSION
             aTarget.CONTEXT = aSource.CONTEXT
@@ -5870,7 +5872,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPrMt, aTarget As bli.ParameterDefinitionMethodDefinitionFullDTO) As bli.ParameterDefinitionMethodDefinitionFullDTO
             If aTarget Is Nothing Then aTarget = New bli.ParameterDefinitionMethodDefinitionFullDTO()
             aTarget.PR = aSource.PR
-            aTarget.Version = aSource.MT_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.Sequence = aSource.SEQ
             aTarget.Position = aSource.POSITION
             aTarget.NrMeasure = aSource.NR_MEASUR
@@ -5894,7 +5896,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPrMt, aTarget As bli.ParameterDefinitionMethodDefinitionHeaderDTO) As bli.ParameterDefinitionMethodDefinitionHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.ParameterDefinitionMethodDefinitionHeaderDTO()
             aTarget.PR = aSource.PR
-            aTarget.Version = aSource.MT_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.Sequence = aSource.SEQ
             aTarget.Position = aSource.POSITION
             aTarget.NrMeasure = aSource.NR_MEASUR
@@ -5982,7 +5984,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPtCellIp, aTarget As bli.Model.ProtocolCellInfoProfileDTO) As bli.Model.ProtocolCellInfoProfileDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ProtocolCellInfoProfileDTO()
             aTarget.Protocol = aSource.PT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.InfoProfile = aSource.IP
             aTarget.InfoProfileVersion = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -5992,7 +5994,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvPtCellSt, aTarget As bli.Model.ProtocolCellSampleTypeFullDTO) As bli.Model.ProtocolCellSampleTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.ProtocolCellSampleTypeFullDTO()
             aTarget.Protocol = aSource.PT
-            aTarget.Version = aSource.ST_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.SampleType = aSource.ST
             aTarget.SampleTypeVersion = aSource.ST_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -6276,7 +6278,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvRtIp, aTarget As bli.RequestTemplateInfoProfileFullDTO) As bli.RequestTemplateInfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.RequestTemplateInfoProfileFullDTO()
             aTarget.RT = aSource.RT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -6296,7 +6298,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvRtIp, aTarget As bli.RequestTemplateInfoProfileHeaderDTO) As bli.RequestTemplateInfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.RequestTemplateInfoProfileHeaderDTO()
             aTarget.RT = aSource.RT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -6344,7 +6346,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvRtSt, aTarget As bli.Model.RequestTemplateSampleTypeFullDTO) As bli.Model.RequestTemplateSampleTypeFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.RequestTemplateSampleTypeFullDTO()
             aTarget.RT = aSource.RT
-            aTarget.Version = aSource.ST_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.ST = aSource.ST
             aTarget.ST_Version = aSource.ST_VERSION
             aTarget.Delay = aSource.DELAY
@@ -6363,7 +6365,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvRtSt, aTarget As bli.Model.RequestTemplateSampleTypeHeaderDTO) As bli.Model.RequestTemplateSampleTypeHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.RequestTemplateSampleTypeHeaderDTO()
             aTarget.RT = aSource.RT
-            aTarget.Version = aSource.ST_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.ST = aSource.ST
             aTarget.ST_Version = aSource.ST_VERSION
             aTarget.Delay = aSource.DELAY
@@ -7177,7 +7179,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvStIp, aTarget As bli.Model.SampleTypeInfoProfileFullDTO) As bli.Model.SampleTypeInfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeInfoProfileFullDTO()
             aTarget.ST = aSource.ST
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7197,7 +7199,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvStIp, aTarget As bli.Model.SampleTypeInfoProfileHeaderDTO) As bli.Model.SampleTypeInfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeInfoProfileHeaderDTO()
             aTarget.ST = aSource.ST
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7224,7 +7226,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvStPp, aTarget As bli.Model.SampleTypeParameterProfileFullDTO) As bli.Model.SampleTypeParameterProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeParameterProfileFullDTO()
             aTarget.ST = aSource.ST
-            aTarget.Version = aSource.PP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.PP = aSource.PP
             aTarget.PP_Version = aSource.PP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7248,7 +7250,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvStPp, aTarget As bli.Model.SampleTypeParameterProfileHeaderDTO) As bli.Model.SampleTypeParameterProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.SampleTypeParameterProfileHeaderDTO()
             aTarget.ST = aSource.ST
-            aTarget.Version = aSource.PP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.PP = aSource.PP
             aTarget.PP_Version = aSource.PP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7478,7 +7480,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvWfTpIp, aTarget As bli.WorkflowTemplateInfoProfileFullDTO) As bli.WorkflowTemplateInfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.WorkflowTemplateInfoProfileFullDTO()
             aTarget.WF_TP = aSource.WF_TP
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7497,7 +7499,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvWfTpIp, aTarget As bli.WorkflowTemplateInfoProfileHeaderDTO) As bli.WorkflowTemplateInfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.WorkflowTemplateInfoProfileHeaderDTO()
             aTarget.WF_TP = aSource.WF_TP
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7643,7 +7645,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvWtIp, aTarget As bli.WorksheetTypeInfoProfileFullDTO) As bli.WorksheetTypeInfoProfileFullDTO
             If aTarget Is Nothing Then aTarget = New bli.WorksheetTypeInfoProfileFullDTO()
             aTarget.WT = aSource.WT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -7663,7 +7665,7 @@ Namespace Common
         Public Shared Function Map(aSource As efm.RndvWtIp, aTarget As bli.WorksheetTypeInfoProfileHeaderDTO) As bli.WorksheetTypeInfoProfileHeaderDTO
             If aTarget Is Nothing Then aTarget = New bli.WorksheetTypeInfoProfileHeaderDTO()
             aTarget.WT = aSource.WT
-            aTarget.Version = aSource.IP_VERSION
+            aTarget.Version = aSource.VERSION
             aTarget.IP = aSource.IP
             aTarget.IP_Version = aSource.IP_VERSION
             aTarget.Sequence = aSource.SEQ
@@ -8056,7 +8058,6 @@ Namespace Common
             If aTarget Is Nothing Then aTarget = New efm.RndvTkRp()
             aTarget.VERSION = aSource.Version
             aTarget.RP = aSource.ID
-            aTarget.RP_VERSION = aSource.Version
             aTarget.SEQ = aSource.Sequence
             aTarget.VISIBLE = aSource.Visible
             Return aTarget
