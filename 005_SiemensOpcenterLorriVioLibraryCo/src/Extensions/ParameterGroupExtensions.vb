@@ -63,7 +63,7 @@ Namespace Extensions
 		Public Sub ForceProperAccessRights(aPa As IParameter, aApi As IAPI, aDatabaseContext As RnDConnection, aContext As ICustomContext)
 			aApi.EvaluateLifecycle(aPa, aContext.Event)
 			Dim lUps As List(Of IUserProfile) = aApi.UserProfile.GetUserProfiles()
-			Dim lNewAccessRights As List(Of IAccessRight) = aDatabaseContext.RndvPrAc.Where(Function(lPrAc) lPrAc.PR = aPa.Parameter AndAlso lPrAc.VERSION = aPa.Version).Select(Function(lPrAc) lPrAc).ToList().Select(Function(lPrAc) New With {Key .lPrAc = lPrAc, Key .lUp = lUps.SingleOrDefault(Function(aUp) aUp.UserProfileId = lPrAc.UP)}).Where(Function(o) Not (o.lUp Is Nothing)).Select(Function(o) aApi.GetAccesRightInstance(o.lUp, o.lPrAc.AR)).ToList()
+			Dim lNewAccessRights As List(Of IAccessRight) = aDatabaseContext.RndvPrAc.Where(Function(lPrAc) lPrAc.PR = aPa.Parameter AndAlso lPrAc.VERSION = aPa.Version).Select(Function(lPrAc) lPrAc).ToList().Select(Function(lPrAc) New With {Key .lPrAc = lPrAc, Key .lUp = lUps.SingleOrDefault(Function(aUp) aUp.UserProfileId = lPrAc.UP)}).Where(Function(o) Not (o.lUp Is Nothing)).Select(Function(o) aApi.GetAccesRightInstance(o.lUp, o.lPrAc.AccessRight)).ToList()
 			aApi.UpdateAccessRight(aPa, lNewAccessRights)
 		End Sub
 
