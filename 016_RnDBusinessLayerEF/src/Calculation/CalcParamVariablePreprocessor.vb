@@ -66,11 +66,11 @@ Public Class CalcParamVariablePreprocessor
                 Case "CalculatedParameters"
                     variableOrFunction = String.Format("Material_{0}.CalculatedParameters", mMaterialUniqueId)
                 Case "Attributes"
-                    variableOrFunction = String.Format("Material_{0}.{1}", mMaterialUniqueId, FormulationAttributeType.Normal.GetDescription())
+                    variableOrFunction = String.Format("Material_{0}.{1}", mMaterialUniqueId, FormulationAttributeType.Specification.GetDescription())
                 Case "Prices"
                     variableOrFunction = String.Format("Material_{0}.Prices", mMaterialUniqueId)
                 Case "BoMAttributes"
-                    variableOrFunction = String.Format("Material_{0}.{1}", mMaterialUniqueId, FormulationAttributeType.BoM.GetDescription())
+                    variableOrFunction = String.Format("Material_{0}.{1}", mMaterialUniqueId, FormulationAttributeType.BillOfMaterial.GetDescription())
             End Select
 
             If variableOrFunction IsNot Nothing Then

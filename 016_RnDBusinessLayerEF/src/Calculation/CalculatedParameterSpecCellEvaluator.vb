@@ -119,7 +119,7 @@ Public Class CalculatedParameterSpecCellEvaluator
         ' non-numeric result. A text cell accepts any non-empty result through ToString.
         Select Case CellValueType
             Case Calculation.CellValueType.Numeric
-                If aResult.ValueType = ValueTypes.Numeric Then
+                If aResult.ValueType = ValueTypes.NumericValue Then
                     Dim value As Double = Convert.ToDouble(aResult.GetValue(), System.Globalization.CultureInfo.InvariantCulture)
                     Dim lResult As Decimal? = Nothing
                     ' The Double to Decimal conversion throws OverflowException for NaN, infinity

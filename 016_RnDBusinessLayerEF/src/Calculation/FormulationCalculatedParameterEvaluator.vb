@@ -205,7 +205,7 @@ Namespace Calculation
 
             ' An EmptyValue result goes through the same numeric conversion as a number.
             If (aResult.ValueType = ValueTypes.NumericValue _
-                 OrElse aResult.ValueType = ValueTypes.EmptyValue) Then
+                 OrElse aResult.ValueType = ValueTypes.Empty) Then
 
                 Dim resultValue As Decimal = Convert.ToDecimal(aResult.GetValue(), CultureInfo.InvariantCulture)
 

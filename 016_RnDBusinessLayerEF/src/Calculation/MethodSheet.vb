@@ -10,6 +10,14 @@ Namespace Calculation
 
         Private MethodCellCustomFunctionResolver As IMethodCellCustomFunctionResolver
 
+        ''' <summary>
+        ''' The sheet finds its cells by Id, so two cells with one Id make ToDictionary throw.
+        ''' </summary>
+        Public Sub New(aCalculatedCells As IEnumerable(Of ICalculatedCell), aVariableReplacer As IVariableReplacer, aVariableResolver As IVariableResolver, aCustomFunctionResolver As IMethodCellCustomFunctionResolver)
+            MyBase.New(aCalculatedCells.ToDictionary(Function(x) x.Id), aVariableReplacer, aVariableResolver)
+            MethodCellCustomFunctionResolver = aCustomFunctionResolver
+        End Sub
+
         Public Overrides Sub AddResult(aCell As ICellBase, aResult As IValueType, aStringValueSet As IValueType, aRawValueSet As IValueType)
 
             Dim lMethodCell = CType(CalculationCells(aCell.Id), ICalculatedMethodCell)
