@@ -3371,13 +3371,10 @@ Namespace Common
             Return aTarget
         End Function
 
-        Public Shared Function Map(aSource As Global.RnD.Common.Interfaces.IAttributeEntity, aTarget As bli.Model.AttributeDTO) As bli.Model.AttributeDTO
-            If aTarget Is Nothing Then aTarget = New bli.Model.AttributeDTO()
-            Return aTarget
-        End Function
-
         Public Shared Function Map(aSource As Global.RnD.Common.History.IExtendedAuditEntity, aTarget As bli.Model.HistoryDetailsDTO) As bli.Model.HistoryDetailsDTO
             If aTarget Is Nothing Then aTarget = New bli.Model.HistoryDetailsDTO()
+            aTarget.TrSeq = aSource.TR_SEQ
+            aTarget.EvSeq = aSource.EV_SEQ
             aTarget.OldValue = aSource.OLD_VALUE
             aTarget.NewValue = aSource.NEW_VALUE
             Return aTarget
@@ -3391,6 +3388,8 @@ Namespace Common
             aTarget.WhatDescription = aSource.WHAT_DESCRIPTION
             aTarget.LogDate = aSource.LOGDATE
             aTarget.Why = aSource.WHY
+            aTarget.TrSeq = aSource.TR_SEQ
+            aTarget.EvSeq = aSource.EV_SEQ
             aTarget.LanguageId = aSource.LANG_ID
             Return aTarget
         End Function
@@ -4945,19 +4944,6 @@ Namespace Common
             aTarget.Location = aSource.LO
             aTarget.Alternative = aSource.ALTERNATIVE
             aTarget.BomUsage = aSource.BOM_USAGE
-            Return aTarget
-        End Function
-
-        Public Shared Function Map(aSource As efm.RndvFmFavorite, aTarget As efm.RndvFmMat) As efm.RndvFmMat
-            If aTarget Is Nothing Then aTarget = New efm.RndvFmMat()
-            aTarget.RQ = aSource.RQ
-            aTarget.UNIQUE_ID = aSource.UNIQUE_ID
-            aTarget.LOG_HS = aSource.LOG_HS
-            aTarget.WHAT = aSource.WHAT
-            aTarget.WHAT_DESCRIPTION = aSource.WHAT_DESCRIPTION
-            aTarget.TR_SEQ = aSource.TR_SEQ
-            aTarget.EV_SEQ = aSource.EV_SEQ
-            aTarget.EnableHistory = aSource.EnableHistory
             Return aTarget
         End Function
 
