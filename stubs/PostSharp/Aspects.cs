@@ -66,4 +66,12 @@ namespace PostSharp.Aspects
         {
         }
     }
+
+    /// <summary>
+    /// Marks a method whose calls a profiler describes. Inert: nothing is woven.
+    /// </summary>
+    [Serializable]
+    public class DescribeMethodProfiling : OnMethodBoundaryAspect
+    {
+    }
 }

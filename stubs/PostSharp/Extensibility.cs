@@ -20,4 +20,12 @@ namespace PostSharp.Extensibility
 
         public MulticastTargets ValidOn { get; }
     }
+
+    /// <summary>The kinds of members a multicast attribute is applied to.</summary>
+    [Flags]
+    public enum MulticastAttributes
+    {
+        Default = 0,
+        UserCode = 1
+    }
 }

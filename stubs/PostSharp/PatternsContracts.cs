@@ -8,4 +8,10 @@ namespace PostSharp.Patterns.Contracts
     public class RequiredAttribute : Attribute
     {
     }
+
+    /// <summary>Marks a parameter, property or field that must not be null. Not checked: nothing is woven.</summary>
+    [AttributeUsage(AttributeTargets.Parameter | AttributeTargets.Property | AttributeTargets.Field | AttributeTargets.ReturnValue)]
+    public class NotNullAttribute : Attribute
+    {
+    }
 }

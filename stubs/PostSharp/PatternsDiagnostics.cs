@@ -9,5 +9,11 @@ namespace PostSharp.Patterns.Diagnostics
     {
         /// <summary>Excludes the marked member from a log attribute set on its type.</summary>
         public bool AttributeExclude { get; set; }
+
+        /// <summary>The members the attribute is multicast to.</summary>
+        public PostSharp.Extensibility.MulticastAttributes AttributeTargetMemberAttributes { get; set; }
+
+        /// <summary>The types the attribute is multicast to (a wildcard pattern).</summary>
+        public string AttributeTargetTypes { get; set; }
     }
 }
