@@ -34,13 +34,13 @@ Namespace Stubs
         ''' <summary>
         ''' Implementing IBaseStub here works only because ISavableStub brings IBaseStub in.
         ''' </summary>
-        Public Property ErrorContainer As ErrorContainer Implements IBaseStub.ErrorContainer
+        Public Property ErrorContainer As ErrorContainer Implements ISavableStub.ErrorContainer
 
         ''' <summary>
         ''' Reads and writes _InfoCardNode directly, so setting NodeNumber changes only that field
         ''' and no other property.
         ''' </summary>
-        Public Property NodeNumber As Decimal
+        Public Property NodeNumber As Decimal Implements ISavableStub.NodeNumber
             Get
                 Return _InfoCardNode
             End Get

@@ -132,15 +132,15 @@ Public Class [MethodCellStub]
 
     Public Property [Version] As [Decimal]?
     Public Property [LayoutId] As [Decimal]?
-    Public Property [ModifyFlag] As ModifyFlag Implements IBaseStub.ModifyFlag
-    Public Property [NodeNumber] As Decimal Implements IBaseStub.NodeNumber
-    Public Property [ErrorContainer] As ErrorContainer Implements IBaseStub.ErrorContainer
+    Public Property [ModifyFlag] As ModifyFlag Implements ISavableStub.ModifyFlag
+    Public Property [NodeNumber] As Decimal Implements ISavableStub.NodeNumber
+    Public Property [ErrorContainer] As ErrorContainer Implements ISavableStub.ErrorContainer
 
     ''' <summary>
     ''' False on a new instance until set.
     ''' </summary>
     Public Property [FirstUse] As Boolean
-    Public Property [TypeName] As String Implements IBaseStub.TypeName
+    Public Property [TypeName] As String Implements IBaseDTO.TypeName
 
 End Class
 

@@ -21,15 +21,15 @@ Namespace Stubs
         ''' <summary>
         ''' Stays Nothing until assigned, so check it before reading errors.
         ''' </summary>
-        Public Property ErrorContainer As ErrorContainer Implements IBaseStub.ErrorContainer
+        Public Property ErrorContainer As ErrorContainer Implements ISavableStub.ErrorContainer
 
         ''' <summary>
         ''' Not nullable, so a new instance holds 0 here until set. WinSizeX and WinSizeY behave the
         ''' same way.
         ''' </summary>
-        Public Property NodeNumber As Decimal
+        Public Property NodeNumber As Decimal Implements ISavableStub.NodeNumber
 
-        Public Property ModifyFlag As ModifyFlag Implements IHasValues.ModifyFlag
+        Public Property ModifyFlag As ModifyFlag Implements ISavableStub.ModifyFlag
 
         Public Property SampleId As Decimal?
         Public Property Method As Decimal?
