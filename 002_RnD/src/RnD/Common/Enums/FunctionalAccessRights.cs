@@ -38,6 +38,40 @@ namespace RnD.Common.Enums
             WfMgt,
             WpMgt,
             WsMgt,
+            // The rights the integration web service (013, 014) checks, under the codes it names.
+            ADDDOC,
+            COCF,
+            Change,
+            CommodityGroupMatrix,
+            CompanyContacts,
+            ConfigureConfigurationModules,
+            DOCUMENTS,
+            Equipment,
+            Firm,
+            INTEGRATION,
+            ListofValues,
+            MDETezDaDe,
+            MassTab,
+            Material,
+            PA_DATA,
+            ParameterDefinition,
+            PartList,
+            REQUEST,
+            REQUESTFULFILLMENT,
+            RND_MATERIAL,
+            Request,
+            SPEC,
+            SPECIFICATION,
+            Sample,
+            SampleManagement,
+            Schematic,
+            SetupView,
+            Specification,
+            Spend,
+            Workflow,
+            Workspace,
+            ICID_REGULATION,
+            PROJECTSPREADSHEET
         }
 
 
@@ -50,7 +84,24 @@ namespace RnD.Common.Enums
             Formulation,
             General,
             Quality,
-            Specification
+            Specification,
+            // The rights the integration web service (013, 014) checks, under the codes it names.
+            DESIGNASSISTANT,
+            DIRECTDATAENTRY,
+            ENTERPRISE,
+            GenericIntegration,
+            Lims,
+            MATERIALS,
+            PA,
+            QLARISSA,
+            RALSATO,
+            RND,
+            R_LIBR,
+            R_SCHC,
+            RecipeDevelopment,
+            SampleDevelopment,
+            ICID_REGULATORY,
+            PROJECTSPREADSHEET
         }
 
 
@@ -215,8 +266,72 @@ namespace RnD.Common.Enums
             WtNew,
             WtNewVersion,
             WtSave,
-            WtScAssign
+            WtScAssign,
+            // The rights the integration web service (013, 014) checks, under the codes it names.
+            ADDDOC,
+            ADDDOCUPL,
+            ASSIGN_OBJECT_TO_REQUEST,
+            CHANGE_STATUS,
+            COPY_SPECIFICATION,
+            CREATE_NEW_VERSION,
+            CREATE_REQUEST,
+            CREATE_SPECIFICATION,
+            Change,
+            Company_Contact,
+            ConfigureConfigurationModules,
+            CreateEditCManageD,
+            CreateSample,
+            Dropbox_Addexistingdocument,
+            Dropbox_Documents,
+            EDIT,
+            EquipmentDefinitionsGeneralMapping,
+            Firm,
+            GET_NEXT_AVAILABLE_STATUSES,
+            GetSampleStatuses,
+            INFOCARD,
+            INITIALIZE_FORMUALTION,
+            ListofValuesIUD,
+            MIDDLEWARE,
+            MaterialDefinitionsRW,
+            Module_ASPDATGILDEF_RALSATO_UpdateCell,
+            PA_ADD_DATA,
+            PA_EDIT_DATA,
+            ParameterDefinitionLists,
+            PartListRW,
+            PriceRW,
+            REQUEST,
+            RND_MATERIAL_CREATING,
+            RND_MATERIAL_EDITING,
+            RequestRW,
+            SampleDevelopment_SampleManagement,
+            SampleDevelopment_SampleManagement_Sub,
+            SampleParameter,
+            SampleStatus,
+            Schematic,
+            SpecificationGeneralData,
+            SpendRW,
+            UPDATE_REQUEST,
+            UPDATE_SPECIFICATION,
+            UpdateSample,
+            UserGroupReadOnly,
+            UserProfileReadOnly,
+            VIEW,
+            WEB,
+            Workflow,
+            WorkspaceRW,
+            ICID_REGULATORY_REGULATIONS,
+            ICID_REGULATORY_SYNONYMS,
+            PROJECTSPREADSHEET
         }
+
+        /// <summary>The project spreadsheet and regulatory rights, as the integration web service (013) names them.</summary>
+        public const APPLIC APPLIC_PROJECTSPREADSHEET = APPLIC.PROJECTSPREADSHEET;
+        public const FEATURE FEATURE_PROJECTSPREADSHEET = FEATURE.PROJECTSPREADSHEET;
+        public const TOPIC TOPIC_PROJECTSPREADSHEET = TOPIC.PROJECTSPREADSHEET;
+        public const APPLIC APPLIC_ICID_REGULATORY = APPLIC.ICID_REGULATORY;
+        public const FEATURE FEATURE_ICID_REGULATION = FEATURE.ICID_REGULATION;
+        public const TOPIC TOPIC_ICID_REGULATORY_REGULATIONS = TOPIC.ICID_REGULATORY_REGULATIONS;
+        public const TOPIC TOPIC_ICID_REGULATORY_SYNONYMS = TOPIC.ICID_REGULATORY_SYNONYMS;
     }
 
 
