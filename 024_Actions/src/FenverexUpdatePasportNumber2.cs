@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using RnD.Attributes;
 using RnD.Common.CustomFunctions;
-using RnD.Common.Enums;
 using RnD.Model;
 using RnD.API;
 using RnD.Model.EF;
@@ -11,7 +10,9 @@ using System.Data.Entity.Infrastructure;
 
 namespace Actions
 {
-    [CustomFunction("fenverexUpdatePasportNumber2", CustomFunctionType.UniversalCustomAction)]
+    using RnD.Common.Enums;
+
+    [CustomFunction("fenverexUpdatePasportNumber2", RnD.Common.Enums.CustomFunctionType.UniversalCustomAction)]
     public class FenverexUpdatePasportNumber2 : AdvancedCustomFunction, ICustomAction<ICustomContext>
     {
         public FenverexUpdatePasportNumber2(IAPI aAPI) : base(aAPI)
