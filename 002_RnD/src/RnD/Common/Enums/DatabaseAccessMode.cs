@@ -34,6 +34,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// No access mode: the session is only looked up to be disposed.
         /// </summary>
-        None
+        None,
+        /// <summary>
+        /// The mode the unit of work (010) opens its session in.
+        /// </summary>
+        User
     }
 }
