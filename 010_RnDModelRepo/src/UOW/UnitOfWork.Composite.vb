@@ -2401,20 +2401,20 @@ Namespace UOW
     End Sub
 
     ''' <summary>
-    ''' Not part of IUnitOfWork, so callers need the concrete type. The event is built by
+    ''' The event is built by
     ''' EventFactory with an empty string as the third argument. With no details passed, the
     ''' ParamArray gives an empty array.
     ''' </summary>
-    Public Sub InsertEvent(aEntityWithLifecycle As IEntityWithLifecycle, aEventType As EventType, ParamArray aEventDetails As CustomKeyValuePair(Of String, Object)())
+    Public Sub InsertEvent(aEntityWithLifecycle As IEntityWithLifecycle, aEventType As EventType, ParamArray aEventDetails As CustomKeyValuePair(Of String, Object)()) Implements IUnitOfWork.InsertEvent
       ' Session and mSession refer to the same object here. Reading EventFactory creates the
       ' factory if this is its first use.
       mSession.EventTree.Insert(Session, EventFactory.Create(aEntityWithLifecycle, aEventType, String.Empty, aEventDetails))
     End Sub
     ''' <summary>
-    ''' Not part of IUnitOfWork. It builds the same event as InsertEvent; only the EventTree method
+    ''' It builds the same event as InsertEvent; only the EventTree method
     ''' that receives it differs.
     ''' </summary>
-    Public Sub InsertEventInNewTransaction(aEntityWithLifecycle As IEntityWithLifecycle, aEventType As EventType, ParamArray aEventDetails As CustomKeyValuePair(Of String, Object)())
+    Public Sub InsertEventInNewTransaction(aEntityWithLifecycle As IEntityWithLifecycle, aEventType As EventType, ParamArray aEventDetails As CustomKeyValuePair(Of String, Object)()) Implements IUnitOfWork.InsertEventInNewTransaction
       mSession.EventTree.InsertEventInNewTransaction(Session, EventFactory.Create(aEntityWithLifecycle, aEventType, String.Empty, aEventDetails))
     End Sub
 
