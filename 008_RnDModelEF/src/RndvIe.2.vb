@@ -41,8 +41,7 @@ Public Class RndvIe
 #Region "Interface implementations"
 
     ''' <summary>
-    ''' The numeric key IE is exposed only through interface members. Callers of the class itself
-    ''' cannot read IE directly.
+    ''' The numeric key IE is also exposed through interface members.
     ''' </summary>
     Public Property DESCRIPTION As String Implements IHasDescriptions.DESCRIPTION
     Friend ReadOnly Property ID As Decimal Implements IParentOfFilterableEntity.ID
@@ -96,11 +95,11 @@ Public Class RndvIe
 #Region "Columns"
 
     ''' <summary>
-    ''' IE is the entity key and is private. It is reachable through IConfEntityWithNumericId.ID and
+    ''' IE is the entity key. It is also reachable through IConfEntityWithNumericId.ID and
     ''' IParentOfFilterableEntity.ID.
     ''' </summary>
     <EntityKey(1)>
-    Private Property IE As Decimal Implements IConfEntityWithNumericId.ID
+    Public Property IE As Decimal Implements IConfEntityWithNumericId.ID
 
     Public Property VERSION As Decimal Implements IConfigurationalEntityWithVersioning.VERSION
 
