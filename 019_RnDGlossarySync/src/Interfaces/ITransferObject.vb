@@ -4,6 +4,11 @@ Namespace Interfaces
 Public Interface ITransferObject
 
     ''' <summary>
+    ''' The source database's description of the object to transfer.
+    ''' </summary>
+    ReadOnly Property SourceSyncObjectDTO As BusinessLayer.Interfaces.Model.SyncObjectDTO
+
+    ''' <summary>
     ''' Checks if transfer object represents an object already in target database.
     ''' </summary>
     ''' <returns>true or false</returns>

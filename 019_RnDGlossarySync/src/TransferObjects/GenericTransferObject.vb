@@ -227,7 +227,7 @@ Namespace TransferObjects
 
 #End Region
 
-        Protected Overridable Property SourceSyncObjectDTO As SyncObjectDTO
+        Protected Overridable Property SourceSyncObjectDTO As SyncObjectDTO Implements ITransferObject.SourceSyncObjectDTO
         Protected Overridable Property SourceUnitOfWork As IUnitOfWork
         Protected Overridable Property TargetUnitOfWork As IUnitOfWork
         Protected Overridable Property SyncCommon As ISyncCommon

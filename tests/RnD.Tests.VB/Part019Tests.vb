@@ -1,0 +1,97 @@
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common.Enums
+Imports RnD.Glossary.Sync.Comparers
+Imports RnD.Glossary.Sync.Interfaces
+Imports RnD.Model.EF
+Imports Xunit
+
+Public Class Part019Tests
+
+    Private Class TransferObject
+        Implements ITransferObject
+
+        Public Sub New(aSourceSyncObjectDTO As SyncObjectDTO)
+            SourceSyncObjectDTO = aSourceSyncObjectDTO
+        End Sub
+
+        Public ReadOnly Property SourceSyncObjectDTO As SyncObjectDTO Implements ITransferObject.SourceSyncObjectDTO
+        Public Function CheckIfMustBeTransfered() As Boolean Implements ITransferObject.CheckIfMustBeTransfered
+            Return True
+        End Function
+        Public Sub CheckTransferability() Implements ITransferObject.CheckTransferability
+        End Sub
+        Public Sub OperationalLifecycleExists() Implements ITransferObject.OperationalLifecycleExists
+        End Sub
+        Public Sub Transfer(aSyncExecutor As RndvUs, aSourceDBName As String, aTargetDBName As String) Implements ITransferObject.Transfer
+        End Sub
+        Public Sub DeactivateOldObjectInTargetDatabase() Implements ITransferObject.DeactivateOldObjectInTargetDatabase
+        End Sub
+        Public Function GetReferencedData() As List(Of ITransferObject) Implements ITransferObject.GetReferencedData
+            Return New List(Of ITransferObject)
+        End Function
+    End Class
+
+    Private Shared Function ParameterProfile(aContextKey1 As String) As SyncObjectDTO
+        Return New SyncObjectDTO With {.Type = ObjectType.ParameterProfile, .ShortDescription = "pH profile", .Version = 2D, .Context = 1D, .ContextKey1 = aContextKey1}
+    End Function
+
+    <Fact>
+    Public Sub AnObjectAlreadyTransferredIsFoundAgainByItsSourceDescription()
+        Dim lAlreadyTransferred As New List(Of ITransferObject) From {New TransferObject(ParameterProfile("LAB1"))}
+
+        Assert.Contains(New TransferObject(ParameterProfile("LAB1")), lAlreadyTransferred, New GenericTransferObjectEqualityComparer)
+        Assert.DoesNotContain(New TransferObject(ParameterProfile("LAB2")), lAlreadyTransferred, New GenericTransferObjectEqualityComparer)
+    End Sub
+
+    <Fact>
+    Public Sub AnObjectAlreadyCheckedIsMatchedOnItsWholeIdentity()
+        Dim lOtherVersion = ParameterProfile("LAB1")
+        lOtherVersion.Version = 3D
+        Dim lOtherLayoutType = ParameterProfile("LAB1")
+        lOtherLayoutType.LayoutType = CType(1, LayoutType)
+
+        Assert.True(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), ParameterProfile("LAB1")))
+        Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), ParameterProfile("LAB2")))
+        Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), lOtherVersion))
+        Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), lOtherLayoutType))
+    End Sub
+
+    <Fact>
+    Public Sub AnAssociatedAttributeIsTransferredOncePerVersion()
+        Dim lAttributes As New HashSet(Of RndvAu)(New AttributeDefinitionComparer) From {
+            New RndvAu With {.AU = 7D, .VERSION = 1D},
+            New RndvAu With {.AU = 7D, .VERSION = 1D},
+            New RndvAu With {.AU = 7D, .VERSION = 2D}}
+
+        Assert.Equal(2, lAttributes.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AStatusIsTransferredOnceWhateverItsOtherColumns()
+        Dim lStatuses As New HashSet(Of RndvSs)(New StatusComparer) From {
+            New RndvSs With {.SS = 3D},
+            New RndvSs With {.SS = 3D, .NAME = "Approved"},
+            New RndvSs With {.SS = 4D}}
+
+        Assert.Equal(2, lStatuses.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AParameterProfileInAnotherContextIsAnotherProfile()
+        Dim lComparer As New ParameterProfileComparer
+        Dim lProfile As New RndvPp With {.PP = 5D, .VERSION = 1D, .CONTEXT = 1D, .CONTEXT_KEY1 = "LAB1"}
+
+        Assert.True(lComparer.Equals(lProfile, New RndvPp With {.PP = 5D, .VERSION = 1D, .CONTEXT = 1D, .CONTEXT_KEY1 = "LAB1"}))
+        Assert.False(lComparer.Equals(lProfile, New RndvPp With {.PP = 5D, .VERSION = 1D, .CONTEXT = 1D, .CONTEXT_KEY1 = "LAB2"}))
+        Assert.False(lComparer.Equals(lProfile, New RndvPp With {.PP = 5D, .VERSION = 1D, .CONTEXT = 2D, .CONTEXT_KEY1 = "LAB1"}))
+    End Sub
+
+    <Fact>
+    Public Sub AnInfoFieldIsMatchedOnItsKeyAndVersion()
+        Dim lComparer As New InfoFieldDefinitionComparer
+
+        Assert.True(lComparer.Equals(New RndvIe With {.IE = 9D, .VERSION = 1D}, New RndvIe With {.IE = 9D, .VERSION = 1D}))
+        Assert.False(lComparer.Equals(New RndvIe With {.IE = 9D, .VERSION = 1D}, New RndvIe With {.IE = 9D, .VERSION = 2D}))
+    End Sub
+
+End Class
