@@ -14,6 +14,13 @@ namespace RnD.Common.Enums
         [Description("NoSync")]
         UpToDate = 2,
         [Description("CantSync")]
-        CantSynchronize = 3
+        CantSynchronize = 3,
+        /// <summary>
+        /// The names 019's synchroniser gives the states: an object (or what it references) must be
+        /// transferred; it cannot be; it and all it references are already in the target.
+        /// </summary>
+        Transferable = SynchronisationNeeded,
+        No_Transferability = CantSynchronize,
+        More_Than_One_Possibility = UpToDate
     };
 }
