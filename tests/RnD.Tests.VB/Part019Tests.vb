@@ -29,6 +29,9 @@ Public Class Part019Tests
         Public Function GetReferencedData() As List(Of ITransferObject) Implements ITransferObject.GetReferencedData
             Return New List(Of ITransferObject)
         End Function
+        Public Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
+            Return New List(Of ITransferObject)
+        End Function
     End Class
 
     Private Shared Function ParameterProfile(aContextKey1 As String) As SyncObjectDTO

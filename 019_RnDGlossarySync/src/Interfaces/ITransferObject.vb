@@ -45,5 +45,10 @@ Public Interface ITransferObject
     ''' </summary>
     Function GetReferencedData() As List(Of ITransferObject)
 
+    ''' <summary>
+    ''' Returns the transfer objects associated with this object (its attributes, layouts, ...).
+    ''' </summary>
+    Function GetAssociatedTransferObjects() As List(Of ITransferObject)
+
 End Interface
 End Namespace

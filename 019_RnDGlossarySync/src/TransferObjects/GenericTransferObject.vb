@@ -189,6 +189,8 @@ Namespace TransferObjects
         Protected Overridable Function GetReferencedData() As List(Of ITransferObject) Implements ITransferObject.GetReferencedData
             Return Nothing
         End Function
+
+        Protected MustOverride Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
 #End Region
 
 #Region "Transfer language entities"
