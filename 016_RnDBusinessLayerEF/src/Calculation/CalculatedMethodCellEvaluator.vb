@@ -65,8 +65,8 @@ Namespace Calculation
             End If
             Failed = True
             ' Cleared so that no value from a previous run outlives the failure.
-            mMethodCell.Value_F = Nothing
-            mMethodCell.Value_S = Nothing
+            mMethodCell.ValueF = Nothing
+            mMethodCell.ValueS = Nothing
             mMethodCell.Value_R = Nothing
         End Sub
 
@@ -150,8 +150,8 @@ Namespace Calculation
             End If
 
             ' The typed Nothing keeps a missing value null in the Double? field.
-            mMethodCell.Value_F = If(aFormatResult.DecimalValue Is Nothing, CType(Nothing, Double?), aFormatResult.DecimalValue)
-            mMethodCell.Value_S = aFormatResult.StringValue
+            mMethodCell.ValueF = If(aFormatResult.DecimalValue Is Nothing, CType(Nothing, Double?), aFormatResult.DecimalValue)
+            mMethodCell.ValueS = aFormatResult.StringValue
             mMethodCell.Value_R = If(aFormatResult.RawValue Is Nothing, CType(Nothing, Double?), aFormatResult.RawValue)
         End Sub
 
@@ -184,14 +184,14 @@ Namespace Calculation
         Public Function GetNumericValue() As Decimal? Implements ICalculatedMethodCell.GetNumericValue
             ' Stored values are returned only while resolved. Values left from an unresolved state
             ' stay hidden.
-            If Resolved AndAlso mMethodCell.Value_F.HasValue Then
-                Return Convert.ToDecimal(mMethodCell.Value_F)
+            If Resolved AndAlso mMethodCell.ValueF.HasValue Then
+                Return Convert.ToDecimal(mMethodCell.ValueF)
             End If
             Return Nothing
         End Function
 
         Public Function GetStringValue() As String Implements ICalculatedMethodCell.GetStringValue
-            Return If(Resolved, mMethodCell.Value_S, Nothing)
+            Return If(Resolved, mMethodCell.ValueS, Nothing)
         End Function
 
         Public Function GetRawValue() As Decimal? Implements IHasRawValue.GetRawValue

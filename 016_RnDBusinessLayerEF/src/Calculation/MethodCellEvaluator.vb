@@ -77,8 +77,8 @@ Namespace Calculation
         End Function
 
         Private Function GetNumericValue() As IValueType
-            If mMethodCell.Value_F IsNot Nothing Then
-                Return New NumericValue(mMethodCell.Value_F)
+            If mMethodCell.ValueF IsNot Nothing Then
+                Return New NumericValue(mMethodCell.ValueF)
             End If
             Return EmptyValue.Instance
         End Function
@@ -91,7 +91,7 @@ Namespace Calculation
         End Function
 
         Private Function GetStringValue() As IValueType
-            Dim lStringValue = mMethodCell.Value_S
+            Dim lStringValue = mMethodCell.ValueS
             ' An empty string is treated like a missing value.
             Return If(String.IsNullOrEmpty(lStringValue), EmptyValue.Instance, New StringValue(lStringValue))
         End Function
