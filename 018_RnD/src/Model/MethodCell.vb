@@ -41,7 +41,7 @@ Public Class MethodCell
 
     Public ReadOnly Property [Sample] As Decimal? Implements IMethodCell.Sample
         Get
-            Return InternalDTO.Sample
+            Return InternalDTO.SampleId
         End Get
     End Property
 
@@ -183,14 +183,14 @@ Public Class MethodCell
     ''' </summary>
     Public ReadOnly Property ValueF As Double? Implements IMethodCell.ValueF
         Get
-            Return InternalDTO.Value_F
+            Return InternalDTO.ValueF
         End Get
     End Property
 
 
     Public ReadOnly Property ValueS As String Implements IMethodCell.ValueS
         Get
-            Return InternalDTO.Value_S
+            Return InternalDTO.ValueS
         End Get
     End Property
 
@@ -552,8 +552,8 @@ Public Class MethodCell
             ' lSampleMethodCell as Nothing, and the range handling then gets Nothing.
             If InternalDTO.Dilution.HasValue Then
                 'Sample.MethodCells(cell).ValueF
-                lSampleMethodCell = API.Sample.GetSample(InternalDTO.Sample.Value).ParameterGroups.Single(Function(lParameterGroup)
-                                                                                                              Return lParameterGroup.Sample.Value = InternalDTO.Sample.Value AndAlso lParameterGroup.ParameterGroup.Value = InternalDTO.ParameterGroup.Value AndAlso lParameterGroup.ParameterGroupNode.Value = InternalDTO.ParameterGroupNode.Value
+                lSampleMethodCell = API.Sample.GetSample(InternalDTO.SampleId.Value).ParameterGroups.Single(Function(lParameterGroup)
+                                                                                                              Return lParameterGroup.Sample.Value = InternalDTO.SampleId.Value AndAlso lParameterGroup.ParameterGroup.Value = InternalDTO.ParameterGroup.Value AndAlso lParameterGroup.ParameterGroupNode.Value = InternalDTO.ParameterGroupNode.Value
                                                                                                           End Function).Parameters.Single(Function(lParameter) lParameter.Parameter.Value = InternalDTO.Parameter.Value AndAlso lParameter.ParameterNode.Value = InternalDTO.ParameterNode.Value).Methods.Single(Function(lMethod) lMethod.Method.Value = InternalDTO.Method.Value AndAlso lMethod.MethodNode.Value = InternalDTO.MethodNode.Value).MethodCells.SingleOrDefault(Function(lMethodCell) lMethodCell.Cell.Value = InternalDTO.CellId.Value AndAlso lMethodCell.CellNode.Value = InternalDTO.CellNode.Value)
             End If
 
@@ -571,12 +571,12 @@ Public Class MethodCell
             Dim lFormattedValue = InstanceAPI.BusinessObjectFactory.MeasurementRanges.HandleMeasurementRanges(lDecimalValue, lSampleMethodCell?.ValueF, InternalDTO)
 
             InternalDTO.Value_R = lFormattedValue.RawValue
-            InternalDTO.Value_F = lFormattedValue.DecimalValue
-            InternalDTO.Value_S = lFormattedValue.StringValue
+            InternalDTO.ValueF = lFormattedValue.DecimalValue
+            InternalDTO.ValueS = lFormattedValue.StringValue
 
             ' Raised directly because the base SaveValue, which would otherwise report the change,
             ' is skipped on this path.
-            OnValueChanged(InternalDTO.Value_F, InternalDTO.Value_S)
+            OnValueChanged(InternalDTO.ValueF, InternalDTO.ValueS)
 
         Else
 
