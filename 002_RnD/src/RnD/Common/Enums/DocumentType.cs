@@ -35,6 +35,12 @@ namespace RnD.Common.Enums
         /// Any class in the application that implements a <see cref="RnD.Common.Ifaces.Documents.IDocumentObject"/>.
         /// </summary>
         [Description("DocumentObject")]
-        DocumentObject = 5
+        DocumentObject = 5,
+
+        /// <summary>
+        /// The general document type the integration web service (013) files documents under.
+        /// </summary>
+        [Description("General")]
+        General = 6
     }
 }
