@@ -27,7 +27,7 @@ Public Class ChartAccessRights
     ''' <param name="aChartId">The unique identifier of the chart you want access rights for</param>
     ''' <returns>List of AccessRightDTO</returns>
     ''' <remarks>FSDP014</remarks>
-    <BooleanAccessLicense>
+    <ChartLicense>
     Public Function GetHeaders(ByVal aChartId As Decimal?) As List(Of AccessRightDTO)
         ' Loads every access-right row of the chart before mapping. A chart with no rows gives an
         ' empty list, not an error.

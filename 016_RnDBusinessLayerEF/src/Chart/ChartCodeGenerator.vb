@@ -26,7 +26,7 @@ Public Class ChartCodeGenerator
     ''' <param name="aContext">context for the unique code, can be substituted by substitution syntax (<see cref="T:RnD.SubstitutionSyntax.ISubstitutionSyntax" />)</param>
     ''' <returns>generated / substituted value</returns>
     ''' <remarks>CHFSD015</remarks>
-    <BooleanAccessLicense>
+    <ChartLicense>
     Public Function Generate(ByVal aContext As ChartFullDTO, ByVal aRndvCy As RndvCy, Optional ByVal aReferenceDate As DateTimeOffset? = Nothing) As String
         Dim lResult As String
         Dim lMask As String = Nothing

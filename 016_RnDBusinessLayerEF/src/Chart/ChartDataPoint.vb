@@ -42,7 +42,7 @@ Public Class ChartDataPoint
     ''' <param name="aParameterDto">ParameterHeaderDTO containing all non-value data.</param>
     ''' <returns>Dto to the created datapoint object.</returns>
     ''' <remarks>CHFSD018</remarks>
-    <BooleanAccessLicense>
+    <ChartLicense>
     Friend Function Create(ByVal aChartId As Decimal, ByVal aDatapointSequence As Decimal, ByVal aMeasurementSequence As Decimal, ByVal aParameterDto As ParameterHeaderDTO) As ChartDataPointParameterDTO Implements IChartDataPoint.Create
 
         ' The chart, datapoint sequence and measurement sequence triple must be unique. The check
@@ -101,7 +101,7 @@ Public Class ChartDataPoint
     ''' <param name="aChDpPa"></param> 
     ''' <returns>ChartDataPointParameterDTO with data of dp</returns>
     ''' <remarks>CHFSD019</remarks>
-    <BooleanAccessLicense>
+    <ChartLicense>
     Private Function CreateInternal(ByVal aChDpPa As RndvChDpPa) As ChartDataPointParameterDTO
         ' The datapoint is added before the insert event is raised, and the event reuses the same
         ' three key values.
@@ -127,7 +127,7 @@ Public Class ChartDataPoint
     ''' <param name="aTemplate">template string</param>
     ''' <param name="aParameter">parameter</param>
     ''' <returns>evaluated substitution template</returns>
-    <BooleanAccessLicense>
+    <ChartLicense>
     Private Function EvaluateSubstitutionTemplate(ByVal aTemplate As String, aParameter As ParameterHeaderDTO) As String
         ' An empty string, not Nothing, is returned when the chart type has no X label, so
         ' X_VALUE_S is never Nothing.

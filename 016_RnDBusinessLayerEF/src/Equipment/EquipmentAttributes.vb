@@ -13,11 +13,11 @@ Public Class EquipmentAttributes
     Inherits AttributeBase(Of RndvEqAu, RndvEq)
     Implements IEquipmentAttributes
 
-    <EnterpriseEdition3LicenseAttribute>
+    <EquipmentManagementLicense>
     Friend Sub New(aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)
     End Sub
-    <EnterpriseEdition3LicenseAttribute>
+    <EquipmentManagementLicense>
     Friend Function GetHeaders(aEquipmentId As Decimal?, aEquipmentVersion As Decimal?) As IQueryable(Of AttributeDTO) Implements IEquipmentAttributes.GetHeaders
         Dim lParent = Session.Context.RndvEq.FindFast(Session.Context, aEquipmentId, aEquipmentVersion)
         Dim lResult As New List(Of AttributeDTO)
