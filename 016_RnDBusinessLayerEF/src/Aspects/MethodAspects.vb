@@ -30,6 +30,12 @@ Public Class TimeAttribute
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>Titles the log entries of the marked method's calls.</summary>
+<Serializable>
+Public Class TitleAttribute
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Logs calls of the marked method at debug level.</summary>
 <Serializable>
 Public Class LogMethodAsDebug
