@@ -1,4 +1,5 @@
 using RALSATO.Common.Attributes;
+using CustomizationPropertyAttribute = RALSATO.Common.Attributes.CustomizationPropertyAttribute;
 using Microsoft.AspNet.OData;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.Model;
