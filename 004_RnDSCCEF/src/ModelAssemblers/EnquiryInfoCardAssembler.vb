@@ -22,7 +22,7 @@ Public Class EnquiryInfoCardAssembler
             .Description = aEnIc.DESCRIPTION
             .WindowSizeX = aEnIc.WINSIZE_X
             .WindowSizeY = aEnIc.WINSIZE_Y
-            .IsActive = aEnIc.ACTIVE
+            .Active = aEnIc.ACTIVE
             .ImageLink = aEnIc.IMG_LINK
             .AllowModify = aEnIc.ALLOW_MODIFY
             .AccessRight = aEnIc.AR
@@ -34,7 +34,7 @@ Public Class EnquiryInfoCardAssembler
             ' When RndvSs is Nothing, the ?. operator sets StatusStyle1 to Nothing instead of
             ' throwing.
             .StatusStyle1 = aEnIc.RndvSs?.SS_STYLE1
-            .LifeCycleID = aEnIc.LC
+            .LifeCycle = aEnIc.LC
             .LifeCycleVersion = aEnIc.LC_VERSION
 
         End With

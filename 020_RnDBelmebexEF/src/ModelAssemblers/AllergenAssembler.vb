@@ -32,10 +32,10 @@ Namespace ModelAssemblers
             ' aSource must not be Nothing, or this first read raises a NullReferenceException.
             aDest.ID = aSource.AL
 
-            aDest.IsActive = aSource.ACTIVE
+            aDest.Active = aSource.ACTIVE
 
             ' Life-cycle id and version are copied from the same source record.
-            aDest.LifeCycleID = aSource.LC
+            aDest.LifeCycle = aSource.LC
             aDest.LifeCycleVersion = aSource.LC_VERSION
 
             aDest.Description = aSource.DESCRIPTION

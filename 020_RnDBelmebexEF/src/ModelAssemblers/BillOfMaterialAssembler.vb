@@ -379,13 +379,13 @@ Public Class BillOfMaterialAssembler
         aDestination.ParentVersion = aSource.SP_VERSION
         aDestination.Sequence = aSource.AUSEQ
         aDestination.ID = aSource.AU
-        aDestination.Version = aSource.AU_VERSION
+        aDestination.ObjectVersion = aSource.AU_VERSION
         aDestination.Value = aSource.VALUE
         ' When the related RndvAu row was not loaded, both descriptions fall back to the attribute
         ' id as text, and Format falls back to an empty string. The DTO is therefore never left
         ' with an empty description.
-        aDestination.Description = If(aSource.RndvAu IsNot Nothing, aSource.RndvAu.DESCRIPTION, aSource.AU.ConvertToString())
-        aDestination.ShortDescription = If(aSource.RndvAu IsNot Nothing, aSource.RndvAu.SHORT_DESC, aSource.AU.ConvertToString())
+        aDestination.Description = If(aSource.RndvAu IsNot Nothing, aSource.RndvAu.DESCRIPTION, ConvertToString(aSource.AU))
+        aDestination.ShortDescription = If(aSource.RndvAu IsNot Nothing, aSource.RndvAu.SHORT_DESC, ConvertToString(aSource.AU))
         aDestination.Format = If(aSource.RndvAu IsNot Nothing, aSource.RndvAu.FORMAT, "")
 
     End Sub

@@ -15,7 +15,7 @@ Public Class SpecificationTypeAssembler
                                         .ID = aRndvStype.STYPE,
                                         .ShortDescription = aRndvStype.STYPE_VALUE,
                                         .Description = aRndvStype.DESCRIPTION,
-                                        .IsActive = aRndvStype.ACTIVE,
+                                        .Active = aRndvStype.ACTIVE,
                                         .RelevantToRegulatoryRollUp = aRndvStype.RELEVANT_TO_REG_ROLLUP
                                     })
         Return myrndvStypeDto

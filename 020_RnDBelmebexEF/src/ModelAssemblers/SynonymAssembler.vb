@@ -20,8 +20,8 @@ Public Class SynonymAssembler
         ' aSource must not be Nothing. Only the identifier, active flag, lifecycle and
         ' descriptions are copied.
         aDest.ID = aSource.SY
-        aDest.IsActive = aSource.ACTIVE
-        aDest.LifeCycleID = aSource.LC
+        aDest.Active = aSource.ACTIVE
+        aDest.LifeCycle = aSource.LC
         aDest.LifeCycleVersion = aSource.LC_VERSION
         aDest.Description = aSource.DESCRIPTION
         aDest.ShortDescription = aSource.SHORT_DESC
