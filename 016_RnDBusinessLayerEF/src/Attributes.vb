@@ -74,7 +74,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
       ' for older tasks, the descriptions have not been populated.
          For Each lAttribute In aAttributes
             ' Only entries with Version -1 get their texts filled; all others keep theirs.
-            If (lAttribute.Version = -1) Then
+            If (lAttribute.ObjectVersion = -1) Then
                ' Local only searches entities this context already tracks, so no database query
                ' runs; SingleOrDefault throws if more than one active version matches.
                Dim lRecord = Session.Context.RndvAu.Local.Where(Function(lAu As RndvAu) lAu.AU = lAttribute.ID.Value AndAlso lAu.ACTIVE = NullableBool.True).SingleOrDefault

@@ -131,10 +131,10 @@ Public Class CompetenceTrainingTemplates
                 ' Taking the matched header out of the list leaves only removed templates for
                 ' Remove.
                 aOldTrainingTemplates.Remove(lOldTrainingTemplateDTO)
-                lOldTrainingTemplateDetailsDTO = aOldTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lOldTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lOldTrainingTemplateDTO.Version).FirstOrDefault()
+                lOldTrainingTemplateDetailsDTO = aOldTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lOldTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lOldTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
             End If
 
-            lNewTrainingTemplateDetailsDTO = aNewTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lNewTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lNewTrainingTemplateDTO.Version).FirstOrDefault()
+            lNewTrainingTemplateDetailsDTO = aNewTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lNewTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lNewTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
             AddOrUpdate(lNewTrainingTemplateDTO, lNewTrainingTemplateDetailsDTO, lOldTrainingTemplateDetailsDTO, lRndvCmRt, aParentId)
         Next
 
@@ -183,7 +183,7 @@ Public Class CompetenceTrainingTemplates
         lNewRndvCmRt.REPLAN = If(aNewTrainingTemplateDetailsDTO.ReplanBeforeExpiration, 0)
         lNewRndvCmRt.WHAT = CType(What.TrainingsAdded, What).GetDescription()
         ' The audit description uses the header's version, while the row itself stores -1.
-        lNewRndvCmRt.SetAuditWhatDescription(lNewRndvCmRt.WHAT, Session, Nothing, GetDescription(aNewTrainingTemplateDTO.ID.Value, aNewTrainingTemplateDTO.Version.Value, aParentId.Value))
+        lNewRndvCmRt.SetAuditWhatDescription(lNewRndvCmRt.WHAT, Session, Nothing, GetDescription(aNewTrainingTemplateDTO.ID.Value, aNewTrainingTemplateDTO.ObjectVersion.Value, aParentId.Value))
         Session.Context.RndvCmRt.AddFast(Session.Context, lNewRndvCmRt)
     End Sub
 

@@ -57,11 +57,11 @@ Namespace Attribute
       lAttribute.EffectiveFrom = Nothing
       lAttribute.EffectiveTill = Nothing
 
-      Dim lOldVersion = lAttribute.Version
-      lAttribute.Version = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvAu)(aId)
+      Dim lOldVersion = lAttribute.ObjectVersion
+      lAttribute.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvAu)(aId)
 
       ' A version number below 2 is rejected.
-      If lAttribute.Version < 2 Then
+      If lAttribute.ObjectVersion < 2 Then
         Throw New Exception(GetTranslatedException("GetMaxVersionAttribute"))
       End If
 
@@ -71,14 +71,14 @@ Namespace Attribute
 
       ' The row just added is read back so the copied value list attaches to the new version. The
       ' old list is passed empty, so all entries are compared against nothing.
-      Dim lLob = Session.Context.RndvAu.FindFast(Session.Context, lAttribute.ID, lAttribute.Version)
+      Dim lLob = Session.Context.RndvAu.FindFast(Session.Context, lAttribute.ID, lAttribute.ObjectVersion)
       AttributeValueList.Update(If(lAttribute.ValueList IsNot Nothing, lAttribute.ValueList, New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)()), New Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO)(), lAttribute.SqlValue, lLob, lAttribute.ValueListType, False)
 
       ' Translations are copied only when the new version is more than one above the source.
       ' Copying version 3 while version 5 exists gives version 6, a gap of 3, so they are copied.
       ' Copying the latest version 5 gives 6, a gap of 1, so they are not copied here.
-      If lAttribute.Version - aVersion > 1 Then
-        AddTranslationsToStandardProperties(aId, aVersion, lAttribute.Version)
+      If lAttribute.ObjectVersion - aVersion > 1 Then
+        AddTranslationsToStandardProperties(aId, aVersion, lAttribute.ObjectVersion)
       End If
       Return lAttribute
     End Function
@@ -146,7 +146,7 @@ Namespace Attribute
                                                          {.IsActive = lUvau.ACTIVE,
                                                           .AllowModify = lUvau.ALLOW_MODIFY,
                                                           .AllowsNewValues = lUvau.NEW_VAL_ALLOWED,
-                                                          .Version = lUvau.VERSION,
+                                                          .ObjectVersion = lUvau.VERSION,
                                                           .CfValue = lUvau.CF_VALUE,
                                                           .DefaultValue = lUvau.DEFAULT_VALUE,
                                                           .Value = lUvau.DEFAULT_VALUE,
@@ -194,14 +194,14 @@ Namespace Attribute
       ' Version 1 with ID 0 marks an unsaved attribute, which gets its ID here. The new ID differs
       ' from the old one, so the comparison below always finds differences and the record is
       ' written.
-      If aNewAttribute.Version.Value = 1 AndAlso aNewAttribute.ID.Value = 0 Then
+      If aNewAttribute.ObjectVersion.Value = 1 AndAlso aNewAttribute.ID.Value = 0 Then
         aNewAttribute.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvAu)
         lIsNewItem = True
       End If
 
       If Not lIsNewItem Then
         Dim lAuStatus = Session.Context.RndvAu.Where(Function(lAu) lAu.AU = aOldAttribute.ID AndAlso
-                                                                   lAu.VERSION = aOldAttribute.Version).
+                                                                   lAu.VERSION = aOldAttribute.ObjectVersion).
                                                Select(Function(lAu) New With {.StatusAllowModify = lAu.ALLOW_MODIFY}).SingleOrDefault
 
         ' A stored version whose ALLOW_MODIFY is not 2 is read-only: only translations and value
@@ -294,7 +294,7 @@ Namespace Attribute
     ''' aAttribute.
     ''' </summary>
     Friend Sub FillValueList(ByRef aAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
-      Dim lRndvVl As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttribute.ID, AttributeValueList.GetCorrectVersion(Of Global.RnD.Model.EF.RndvAu)(aAttribute.ID, aAttribute.Version))
+      Dim lRndvVl As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttribute.ID, AttributeValueList.GetCorrectVersion(Of Global.RnD.Model.EF.RndvAu)(aAttribute.ID, aAttribute.ObjectVersion))
 
       Dim lAttribute = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
       CustomMapper.Map(lRndvVl, lAttribute)
@@ -304,7 +304,7 @@ Namespace Attribute
 
     Friend Function GetValueListForAttribute(aId As Decimal, aVersion As Decimal) As Global.RnD.BusinessLayer.Interfaces.Model.ValueList(Of Global.RnD.BusinessLayer.Interfaces.Model.ValueListBaseDTO) Implements IAttribute.GetValueListForAttribute
       Dim lAttribute = New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO With {.ID = aId,
-                                                    .Version = aVersion
+                                                    .ObjectVersion = aVersion
                                                    }
 
       Me.FillValueList(lAttribute)
@@ -318,7 +318,7 @@ Namespace Attribute
     ''' against the old attribute.
     ''' </summary>
     Private Sub UpdateAttributeRecord(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, aComparisonResult As KellermanSoftware.CompareNetObjects.ComparisonResult, aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
-      Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.Version)
+      Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.ObjectVersion)
 
       If lAttributeEf Is Nothing Then
         'New Version has to be created in the database
@@ -419,7 +419,7 @@ Namespace Attribute
     End Sub
 
     Private Sub UpdateValueListEntries(aNewAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO, aOldAttribute As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO)
-      Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.Version)
+      Dim lAttributeEf = Session.Context.RndvAu.FindFast(Session.Context, aNewAttribute.ID, aNewAttribute.ObjectVersion)
 
       Dim lNumberIsformatted = Not String.IsNullOrWhiteSpace(aNewAttribute.Format) AndAlso aNewAttribute.Format.StartsWith(Utilities.Format.NonLocalizableFixedLengthText.GetDescription)
       Dim lNumberIsNotFormatted = String.IsNullOrWhiteSpace(aOldAttribute.Format) OrElse Not aOldAttribute.Format.StartsWith(Utilities.Format.NonLocalizableFixedLengthText.GetDescription)

@@ -73,7 +73,7 @@ Namespace Attribute
                 ' The definition row is read at the version the attribute carries, resolved
                 ' through GetCorrectVersion, so Version must have a value.
                 Dim lFromDb = Session.Context.RndvAu.FindFast(Session.Context, lCurrentAttribute.ID, _
-                                AttributeValueList.GetCorrectVersion(Of RndvAu)(lCurrentAttribute.ID.Value, lCurrentAttribute.Version.Value))
+                                AttributeValueList.GetCorrectVersion(Of RndvAu)(lCurrentAttribute.ID.Value, lCurrentAttribute.ObjectVersion.Value))
                 lCurrentAttribute.ValueListType = lFromDb.VALUE_LIST_TP
 
                 Dim lValueList = AttributeValueList.FillValueList(lFromDb, lCurrentAttribute.ValueListType, Nothing, lFromDb.FORMAT, False, False)
@@ -137,9 +137,9 @@ Namespace Attribute
             ' back to the active row taken last. A Version of zero or less leaves Format empty, so
             ' the value is not formatted.
             If String.IsNullOrEmpty(aAttribute.Format) Then
-                If aAttribute.Version IsNot Nothing Then
-                    If aAttribute.Version > 0 Then
-                        aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.VERSION = aAttribute.Version).ToList.FirstOrDefault.FORMAT
+                If aAttribute.ObjectVersion IsNot Nothing Then
+                    If aAttribute.ObjectVersion > 0 Then
+                        aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.VERSION = aAttribute.ObjectVersion).ToList.FirstOrDefault.FORMAT
                     End If
                 Else
                     aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.ACTIVE = 1).ToList.LastOrDefault.FORMAT

@@ -177,7 +177,7 @@ Namespace Authorization
 
             Dim lResult As ObjectAuthorization = New ObjectAuthorization()
 
-            Dim lIp As RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aUvip.ID, aUvip.Version)
+            Dim lIp As RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aUvip.ID, aUvip.ObjectVersion)
 
             If lIp Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.ObjectNotFound
@@ -271,7 +271,7 @@ Namespace Authorization
             Dim lResult As ObjectAuthorization
             Dim lResultVal As ObjectAuthorization = New ObjectAuthorization()
 
-            Dim lMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aUvmt.ID, aUvmt.Version)
+            Dim lMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aUvmt.ID, aUvmt.ObjectVersion)
 
             If lMt Is Nothing Then
                 lResultVal.AuthorizationResult = AuthorizationResult.ObjectNotFound

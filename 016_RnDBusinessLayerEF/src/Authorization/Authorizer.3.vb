@@ -21,7 +21,7 @@ Namespace Authorization
 
             Dim lResult As New ObjectAuthorization
 
-            Dim lUvpr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aUvpr.ID, aUvpr.Version)
+            Dim lUvpr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aUvpr.ID, aUvpr.ObjectVersion)
 
             ' No stored row means a new item. The result has no message, and the DTO gets the
             ' configured defaults for ObjectType.PD instead of stored values.
@@ -111,7 +111,7 @@ Namespace Authorization
             ' The lookup key is ID and version plus Context and all five context keys. A profile
             ' with the same ID and version but different context values counts as not existing and
             ' gets defaults.
-            Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aUvpp.ID, aUvpp.Version, aUvpp.Context, aUvpp.ContextKey1, aUvpp.ContextKey2, aUvpp.ContextKey3, aUvpp.ContextKey4, aUvpp.ContextKey5)
+            Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aUvpp.ID, aUvpp.ObjectVersion, aUvpp.Context, aUvpp.ContextKey1, aUvpp.ContextKey2, aUvpp.ContextKey3, aUvpp.ContextKey4, aUvpp.ContextKey5)
 
             If lUvpp Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.ObjectDoesNotExists

@@ -111,7 +111,7 @@ Namespace Authorization
                 Return New ObjectAuthorization With {.AuthorizationResult = AuthorizationResult.Granted}
             End If
 
-            Dim lEquipment = Session.Context.RndvEq.FindFast(Session.Context, aEquipment.ID.Value, aEquipment.Version.Value)
+            Dim lEquipment = Session.Context.RndvEq.FindFast(Session.Context, aEquipment.ID.Value, aEquipment.ObjectVersion.Value)
 
             Dim lObjectAuthorization As New ObjectAuthorization
             If lEquipment IsNot Nothing Then

@@ -68,7 +68,7 @@ Namespace Authorization
         ''' </summary>
         Friend Function GetInfoFieldAuthorization(ByVal aUvie As InfoFieldFullDTO) As ObjectAuthorization
             Dim lResult As New ObjectAuthorization
-            Dim lUvie As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aUvie.ID, aUvie.Version)
+            Dim lUvie As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aUvie.ID, aUvie.ObjectVersion)
 
             If lUvie Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.EntityNotExists

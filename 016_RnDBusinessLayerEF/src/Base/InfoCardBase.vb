@@ -177,7 +177,7 @@ Namespace Base
 				' matches, ValidationCF, Format, LookUpPtr and Align keep the values they came
 				' with.
 				Dim lInfoFieldRecord = Session.Context.RndvIe.Where(Function(lRndvIe) _
-				  lRndvIe.IE = lInfoFieldDto.ID AndAlso lRndvIe.VERSION = lInfoFieldDto.Version).FirstOrDefault()
+				  lRndvIe.IE = lInfoFieldDto.ID AndAlso lRndvIe.VERSION = lInfoFieldDto.ObjectVersion).FirstOrDefault()
 				If lInfoFieldRecord IsNot Nothing Then
 					lInfoFieldDto.ValidationCF = lInfoFieldRecord.VALID_CF
 					lInfoFieldDto.Format = lInfoFieldRecord.FORMAT
@@ -201,7 +201,7 @@ Namespace Base
 			If aInfoFieldDto.DisplayType = DisplayType.List_View Then
 				InfoFields.AttachDocuments(aInfoFieldDto, True)
 
-				Dim lLayoutId = InfoFieldLayouts.GetLayoutId(aInfoFieldDto.ID.Value, aInfoFieldDto.Version.Value)
+				Dim lLayoutId = InfoFieldLayouts.GetLayoutId(aInfoFieldDto.ID.Value, aInfoFieldDto.ObjectVersion.Value)
 				aInfoFieldDto.LayoutDetails = InfoFieldDefinition.GetLayoutDetailsForDocumentListViewInfoField(lLayoutId)
 			Else
 				aInfoFieldDto.DocumentHeaders = New List(Of DocumentHeaderDTO)
@@ -515,9 +515,9 @@ Namespace Base
 			Dim lCurrentInfoField As RndvIe
 
 			For Each lInfoField As InfoFieldDTO In aInfoFields
-				lCurrentInfoField = Session.Context.RndvIe.FindFast(Session.Context, New Object() {lInfoField.ID, InfoCardValueList.GetCorrectVersion(Of RndvIe)(lInfoField.ID.Value, lInfoField.Version.Value)})
+				lCurrentInfoField = Session.Context.RndvIe.FindFast(Session.Context, New Object() {lInfoField.ID, InfoCardValueList.GetCorrectVersion(Of RndvIe)(lInfoField.ID.Value, lInfoField.ObjectVersion.Value)})
 				If lCurrentInfoField Is Nothing Then
-					Log.Error(String.Format("Info field {0} with version {1}", lInfoField.ID, lInfoField.Version))
+					Log.Error(String.Format("Info field {0} with version {1}", lInfoField.ID, lInfoField.ObjectVersion))
 				Else
 					lInfoField.ValueList = If(lInfoField.DisplayType = DisplayType.Combo_Box Or lInfoField.DisplayType = DisplayType.Radio_Buttons Or lInfoField.DisplayType = DisplayType.Multi_Select_List,
 											  InfoCardValueList.FillValueList(lCurrentInfoField,
@@ -536,7 +536,7 @@ Namespace Base
 		''' </summary>
 		Friend Sub FillSqlMetadata(aInfoField As InfoFieldDTO, Optional aCurrentInfoField As RndvIe = Nothing)
 			If aCurrentInfoField Is Nothing Then
-				aCurrentInfoField = Session.Context.RndvIe.FindFast(Session.Context, New Object() {aInfoField.ID, InfoCardValueList.GetCorrectVersion(Of RndvIe)(aInfoField.ID.Value, aInfoField.Version.Value)})
+				aCurrentInfoField = Session.Context.RndvIe.FindFast(Session.Context, New Object() {aInfoField.ID, InfoCardValueList.GetCorrectVersion(Of RndvIe)(aInfoField.ID.Value, aInfoField.ObjectVersion.Value)})
 			End If
 
 			aInfoField.SqlValue = Nothing

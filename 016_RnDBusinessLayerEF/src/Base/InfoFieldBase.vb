@@ -85,7 +85,7 @@ Namespace Base
                     End If
                     ' The versions are set before GetParameterSpecSet and GetCalculationFormulas
                     ' are handed the DTO.
-                    InfoFieldDTO.ParameterSpecSetGrid.InfoFieldVersion = InfoFieldDTO.Version
+                    InfoFieldDTO.ParameterSpecSetGrid.InfoFieldVersion = InfoFieldDTO.ObjectVersion
                     InfoFieldDTO.ParameterSpecSetGrid.InfoCardVersion = InfoFieldDTO.InfoCardVersion
                     InfoFieldDTO.ParameterSpecSetGrid.SpecSet = Me.GetParameterSpecSet(InfoFieldDTO)
                     InfoFieldDTO.CalculationFormulas = GetCalculationFormulas(InfoFieldDTO)
@@ -171,7 +171,7 @@ Namespace Base
                             Dim layoutVersion As Decimal = InfoFieldDTO.ParameterSpecSetGrid.LayoutVersion
                             InfoFieldDTO.ParameterSpecSetGrid.LayoutDetails = Me.Layout.GetLayoutDetailsBasedOnId(layoutId)
                         End If
-                        InfoFieldDTO.ParameterSpecSetGrid.InfoFieldVersion = InfoFieldDTO.Version
+                        InfoFieldDTO.ParameterSpecSetGrid.InfoFieldVersion = InfoFieldDTO.ObjectVersion
                         InfoFieldDTO.ParameterSpecSetGrid.InfoCardVersion = InfoFieldDTO.InfoCardVersion
                         InfoFieldDTO.ParameterSpecSetGrid.SpecSet = Me.GetParameterSpecSet(InfoFieldDTO)
                         InfoFieldDTO.CalculationFormulas = GetCalculationFormulas(InfoFieldDTO)

@@ -76,7 +76,7 @@ Partial Public Class ChartType
 
     If lReturnDto Is Nothing Then Return Nothing
 
-    lReturnDto.Attributes = Attributes.GetHeaders(lReturnDto.ID, lReturnDto.Version)
+    lReturnDto.Attributes = Attributes.GetHeaders(lReturnDto.ID, lReturnDto.ObjectVersion)
     lReturnDto.AccessRights = AccessRights.GetHeaders(aChartTypeId, aChartTypeVersion)
     lReturnDto.Styles = Styles.GetChartTypeStyles(lReturnDto.VisualizationCustomFunction, aChartTypeId, aChartTypeVersion)
     ' Translations are read from the filled DTO, so they must come after the mapping above.
@@ -118,24 +118,24 @@ Partial Public Class ChartType
     lNewVersionDTO.EffectiveFrom = Nothing
     lNewVersionDTO.EffectiveTill = Nothing
 
-    Dim lOldVersion As Decimal? = lNewVersionDTO.Version
+    Dim lOldVersion As Decimal? = lNewVersionDTO.ObjectVersion
     ' The next version must be at least 2, so a stored version 1 must already exist.
-    lNewVersionDTO.Version = VersionValidator.GetNextPossibleVersion(Of RndvCy)(aId.Value)
-    If lNewVersionDTO.Version < 2 Then
+    lNewVersionDTO.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvCy)(aId.Value)
+    If lNewVersionDTO.ObjectVersion < 2 Then
       Throw New BusinessException(String.Format((GetTranslatedException("GetChartTypeFailed"))))
 
     End If
     InsertChartType(lNewVersionDTO, lOldVersion)
-    Dim lNewCyEntity As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, lNewVersionDTO.ID, lNewVersionDTO.Version)
+    Dim lNewCyEntity As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, lNewVersionDTO.ID, lNewVersionDTO.ObjectVersion)
     ' Old lists are empty, so all attributes, access rights and styles of the source are copied
     ' onto the new version.
     Attributes.Update(lNewVersionDTO.Attributes.ToList, New List(Of AttributeDTO), lNewCyEntity)
-    AccessRights.Update(lNewVersionDTO.AccessRights, New List(Of AccessRightDTO), lNewVersionDTO.ID, lNewVersionDTO.Version)
-    Styles.Update(lNewVersionDTO.Styles, New List(Of StyleDto), lNewVersionDTO.ID, lNewVersionDTO.Version)
+    AccessRights.Update(lNewVersionDTO.AccessRights, New List(Of AccessRightDTO), lNewVersionDTO.ID, lNewVersionDTO.ObjectVersion)
+    Styles.Update(lNewVersionDTO.Styles, New List(Of StyleDto), lNewVersionDTO.ID, lNewVersionDTO.ObjectVersion)
     ' Translations are copied explicitly only when the new version is not right after the source,
     ' e.g. source 2 and new 5.
-    If lNewVersionDTO.Version - aVersion > 1 Then
-      AddTranslationsToStandardProperties(aId, aVersion, lNewVersionDTO.Version)
+    If lNewVersionDTO.ObjectVersion - aVersion > 1 Then
+      AddTranslationsToStandardProperties(aId, aVersion, lNewVersionDTO.ObjectVersion)
     End If
     Return lNewVersionDTO
   End Function
@@ -162,14 +162,14 @@ Partial Public Class ChartType
     ' A DTO with version 1 and ID 0 is a chart type not yet stored: it gets a fresh ID, and
     ' lCounter makes the old attribute, access right and style lists count as empty below, so
     ' every entry is inserted.
-    If aNewChartType.Version.Value = 1 AndAlso aNewChartType.ID.Value = 0 Then
+    If aNewChartType.ObjectVersion.Value = 1 AndAlso aNewChartType.ID.Value = 0 Then
       aNewChartType.ID = SequenceGenerator.GetSequence(Of RndvCy)()
       lCounter = True
     Else
       '----related entity  RndvCy 
       Dim lReadOnlyItem = (From lSt In Session.Context.RndvCy
                            Where If(lSt.CY = aOldChartType.ID AndAlso
-                                    lSt.VERSION = aOldChartType.Version, False)
+                                    lSt.VERSION = aOldChartType.ObjectVersion, False)
                            Select New HasComputedAllowModify With {
                                .StatusAllowModify = lSt.ALLOW_MODIFY,
                                .AccessRight = lSt.AR}).SingleOrDefault()
@@ -197,17 +197,17 @@ Partial Public Class ChartType
     If lResult.Differences.Any Then UpdateOrAddChartTypeRecord(aNewChartType, aOldChartType, lResult)
     '----related entity RndvCy
 
-    Dim lRndvCyEntity As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aNewChartType.ID, aNewChartType.Version)
+    Dim lRndvCyEntity As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aNewChartType.ID, aNewChartType.ObjectVersion)
     Attributes.Update(If(aNewChartType.Attributes IsNot Nothing, aNewChartType.Attributes.ToList,
                              New List(Of AttributeDTO)()),
                           If(aOldChartType.Attributes IsNot Nothing AndAlso Not lCounter, aOldChartType.Attributes.ToList(),
                              New List(Of AttributeDTO)()), lRndvCyEntity)
     AccessRights.Update(If(aNewChartType.AccessRights IsNot Nothing, aNewChartType.AccessRights, New List(Of AccessRightDTO)()),
                         If(aOldChartType.AccessRights IsNot Nothing AndAlso Not lCounter, aOldChartType.AccessRights, New List(Of AccessRightDTO)()),
-                        aNewChartType.ID, aNewChartType.Version)
+                        aNewChartType.ID, aNewChartType.ObjectVersion)
     Styles.Update(If(aNewChartType.Styles IsNot Nothing, aNewChartType.Styles, New List(Of StyleDto)()),
                   If(aOldChartType.Styles IsNot Nothing AndAlso Not lCounter, aOldChartType.Styles, New List(Of StyleDto)()),
-                  aNewChartType.ID, aNewChartType.Version)
+                  aNewChartType.ID, aNewChartType.ObjectVersion)
     MultiLanguage.UpdateTranslations(aNewChartType)
 
   End Sub
@@ -277,7 +277,7 @@ Partial Public Class ChartType
 
   Private Sub UpdateOrAddChartTypeRecord(aNewChartType As ChartTypeFullDTO, aOldChartType As ChartTypeFullDTO, aComparisonResult As ComparisonResult)
 
-    Dim lExistedCy As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aNewChartType.ID, aNewChartType.Version)
+    Dim lExistedCy As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aNewChartType.ID, aNewChartType.ObjectVersion)
 
     ' No row yet for this ID and version means an insert. The old access rights are cleared first,
     ' so AccessRights.Update in UpdateChartType writes all new entries for the inserted row.

@@ -56,7 +56,7 @@ Namespace ChartType
     End Function
 
     Friend Function GetChartTypesFull() As IQueryable(Of ChartTypeFullDTO) Implements IChartTypes.GetChartTypesFull
-      Return Session.Context.RndvCy.Select(Function(lCy) lCy).Select(Common.CustomMapper.RndvCy_FullDto).OrderBy(Function(ox) ox.ShortDescription).ThenBy(Function(ox) ox.Version)
+      Return Session.Context.RndvCy.Select(Function(lCy) lCy).Select(Common.CustomMapper.RndvCy_FullDto).OrderBy(Function(ox) ox.ShortDescription).ThenBy(Function(ox) ox.ObjectVersion)
     End Function
 
 #End Region

@@ -61,7 +61,7 @@ Partial Public NotInheritable Class ThreadSafeCache
     End Function
 
     Private Shared Function GetInfoFieldEntity(ByVal aContext As RnDConnection, ByVal ifDTO As InfoFieldDTO) As RndvIe
-        Return aContext.RndvIe.FindFast(aContext, ifDTO.ID, ifDTO.Version)
+        Return aContext.RndvIe.FindFast(aContext, ifDTO.ID, ifDTO.ObjectVersion)
     End Function
 
     Private Shared Function LoadEquipmentFull(ByVal aFactory As BusinessObjectFactory, ByVal aEquipmentId As Decimal, ByVal aEquipmentVersion As Decimal) As EquipmentFullDTO

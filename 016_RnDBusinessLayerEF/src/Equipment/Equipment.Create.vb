@@ -65,11 +65,11 @@ Partial Public Class Equipment
         ' Looked up with the incoming key, before any new id is assigned. Every
         ' LAST_MODIFIED/TRANSFERRED stamp below goes through this reference and is skipped when it
         ' is Nothing.
-        Dim lEquipmentEntity = Session.Context.RndvEq.FindFast(Session.Context, aNewEquipment.ID, aNewEquipment.Version)
+        Dim lEquipmentEntity = Session.Context.RndvEq.FindFast(Session.Context, aNewEquipment.ID, aNewEquipment.ObjectVersion)
 
         ' Id 0 with version 1 means a new equipment, and the id comes from the RndvEq sequence. ID
         ' and Version must both have values, or .Value throws.
-        If aNewEquipment.Version.Value = 1 AndAlso aNewEquipment.ID.Value = 0 Then
+        If aNewEquipment.ObjectVersion.Value = 1 AndAlso aNewEquipment.ID.Value = 0 Then
             aNewEquipment.ID = SequenceGenerator.GetSequence(Of RndvEq)()
             lNewIsEquipment = True
         Else
@@ -121,7 +121,7 @@ Partial Public Class Equipment
         ' Each section follows the same rule: the sub-manager reports whether it changed anything,
         ' and only then is the record stamped with UTC LAST_MODIFIED and marked as not
         ' transferred.
-        Dim lAccessRightsChanged = AccessRights.Update(lNewAccessRights, lOldAccessRights, aNewEquipment.ID, aNewEquipment.Version)
+        Dim lAccessRightsChanged = AccessRights.Update(lNewAccessRights, lOldAccessRights, aNewEquipment.ID, aNewEquipment.ObjectVersion)
 
         If lEquipmentEntity IsNot Nothing Then
             If lAccessRightsChanged Then
@@ -162,7 +162,7 @@ Partial Public Class Equipment
         Dim lOldInterventions = If(aOldEquipment.Interventions IsNot Nothing, aOldEquipment.Interventions.ToList, New List(Of InterventionDTO))
 
         ' By this point ID has a value, because new equipment was given its sequence id above.
-        Dim lInterventionsChanged = Interventions.Update(lNewInterventions, lOldInterventions, aNewEquipment.ID.Value, aNewEquipment.Version.Value)
+        Dim lInterventionsChanged = Interventions.Update(lNewInterventions, lOldInterventions, aNewEquipment.ID.Value, aNewEquipment.ObjectVersion.Value)
 
         If lEquipmentEntity IsNot Nothing Then
             If lInterventionsChanged Then
@@ -188,7 +188,7 @@ Partial Public Class Equipment
         Dim lNewEquipments = If(aNewEquipment.Equipments IsNot Nothing, aNewEquipment.Equipments.ToList, New List(Of EquipmentHeaderDTO))
         Dim lOldEquipments = If(aOldEquipment.Equipments IsNot Nothing, aOldEquipment.Equipments.ToList, New List(Of EquipmentHeaderDTO))
 
-        Dim lChiledEquipmentsChanged = EquipmentEquipments.Update(lNewEquipments, lOldEquipments, aNewEquipment.ID, aNewEquipment.Version)
+        Dim lChiledEquipmentsChanged = EquipmentEquipments.Update(lNewEquipments, lOldEquipments, aNewEquipment.ID, aNewEquipment.ObjectVersion)
 
         If lEquipmentEntity IsNot Nothing Then
             If lChiledEquipmentsChanged Then
@@ -221,12 +221,12 @@ Partial Public Class Equipment
         End If
 
         'Update SOP Document
-        Dim lRndvEqDc = Session.Context.RndvEqDc.FirstOrDefault(Function(x) x.EQ = aNewEquipment.ID.Value AndAlso x.VERSION = aNewEquipment.Version.Value)
+        Dim lRndvEqDc = Session.Context.RndvEqDc.FirstOrDefault(Function(x) x.EQ = aNewEquipment.ID.Value AndAlso x.VERSION = aNewEquipment.ObjectVersion.Value)
 
         ' Rewritten for new equipment, when no SOP document is requested, when none is stored, or
         ' when the stored document differs from the requested one.
         If lNewIsEquipment OrElse (aNewEquipment.SOPDocument Is Nothing OrElse lRndvEqDc Is Nothing OrElse lRndvEqDc.DC <> aNewEquipment.SOPDocument.ID) Then
-            SopDocumentAssigner.UpdateSOPDocument(aNewEquipment.ID.Value, aNewEquipment.Version.Value, aNewEquipment.SOPDocument)
+            SopDocumentAssigner.UpdateSOPDocument(aNewEquipment.ID.Value, aNewEquipment.ObjectVersion.Value, aNewEquipment.SOPDocument)
 
             If lEquipmentEntity IsNot Nothing Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
@@ -359,7 +359,7 @@ Partial Public Class Equipment
     End Function
 
     Friend Sub ReevaluateEquipmentWarningLevel(aEquipment As EquipmentFullDTO) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.ReevaluateEquipmentWarningLevel
-        Dim lEquipment = GetEquipmentEntity(aEquipment.ID, aEquipment.Version)
+        Dim lEquipment = GetEquipmentEntity(aEquipment.ID, aEquipment.ObjectVersion)
 
         If aEquipment.Interventions IsNot Nothing AndAlso aEquipment.Interventions.Any() Then
             ' The equipment's level is the highest intervention level; for example, levels 0, 2
@@ -376,7 +376,7 @@ Partial Public Class Equipment
     End Sub
 
     Private Sub UpdateOrAddEquipmentRecord(aNewEquipment As EquipmentFullDTO, aOldEquipment As EquipmentFullDTO)
-        Dim lNewEquipment = Session.Context.RndvEq.FindFast(Session.Context, aNewEquipment.ID, aNewEquipment.Version)
+        Dim lNewEquipment = Session.Context.RndvEq.FindFast(Session.Context, aNewEquipment.ID, aNewEquipment.ObjectVersion)
 
         If lNewEquipment Is Nothing Then
             ' The access-right step in UpdateEquipment reads aOldEquipment.AccessRights after this
@@ -571,7 +571,7 @@ Partial Public Class Equipment
 
                 If lInAssign IsNot Nothing AndAlso
                    lEquipment.ID.Equals(lInAssign.EquipmentId) AndAlso
-                   lEquipment.Version.Equals(lInAssign.Version) Then
+                   lEquipment.ObjectVersion.Equals(lInAssign.Version) Then
 
                     Return False
                 End If

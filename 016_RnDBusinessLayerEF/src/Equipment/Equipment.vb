@@ -192,9 +192,9 @@ Partial Public Class Equipment
         For Each lEquipment In lEquipments
             ' Entries without an id or version are returned unchanged, with no SOP flag and no
             ' location data.
-            If lEquipment.ID IsNot Nothing AndAlso lEquipment.Version IsNot Nothing Then
-                lEquipment.HasSOP = SopDocumentAssigner.GetSOPDocument(lEquipment.ID.Value, lEquipment.Version.Value) IsNot Nothing
-                Dim lRndvEq As RndvEq = Session.Context.RndvEq.FindFast(Session.Context, lEquipment.ID.Value, lEquipment.Version.Value)
+            If lEquipment.ID IsNot Nothing AndAlso lEquipment.ObjectVersion IsNot Nothing Then
+                lEquipment.HasSOP = SopDocumentAssigner.GetSOPDocument(lEquipment.ID.Value, lEquipment.ObjectVersion.Value) IsNot Nothing
+                Dim lRndvEq As RndvEq = Session.Context.RndvEq.FindFast(Session.Context, lEquipment.ID.Value, lEquipment.ObjectVersion.Value)
                 If lRndvEq IsNot Nothing Then
                     ' IsLocationActive is Null when the equipment has no location record.
                     lEquipment.IsLocationActive = If(lRndvEq.RndvLo IsNot Nothing, lRndvEq.RndvLo.ACTIVE, NullableBool.Null)
@@ -246,8 +246,8 @@ Partial Public Class Equipment
                                                        End Function).ToList()
 
         For Each lEquipment In lEquipments
-            If lEquipment.ID IsNot Nothing AndAlso lEquipment.Version IsNot Nothing Then
-                Dim lRndvEq As RndvEq = Session.Context.RndvEq.FindFast(Session.Context, lEquipment.ID.Value, lEquipment.Version.Value)
+            If lEquipment.ID IsNot Nothing AndAlso lEquipment.ObjectVersion IsNot Nothing Then
+                Dim lRndvEq As RndvEq = Session.Context.RndvEq.FindFast(Session.Context, lEquipment.ID.Value, lEquipment.ObjectVersion.Value)
                 If lRndvEq IsNot Nothing Then
                     lEquipment.IsLocationActive = If(lRndvEq.RndvLo IsNot Nothing, lRndvEq.RndvLo.ACTIVE, NullableBool.Null)
                     lEquipment.Location = lRndvEq.LO

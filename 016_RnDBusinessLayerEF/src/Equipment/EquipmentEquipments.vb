@@ -77,20 +77,20 @@ Namespace Equipment
                 Dim lItemCopy = lItem
                 ' Each item also matches itself, so a count above one means the same ID and
                 ' Version appear twice; this throws before any row is touched.
-                If aNewEquipments.FindAll(Function(x) x.ID.Equals(lItemCopy.ID) AndAlso x.Version.Equals(lItemCopy.Version)).Count > 1 Then
+                If aNewEquipments.FindAll(Function(x) x.ID.Equals(lItemCopy.ID) AndAlso x.ObjectVersion.Equals(lItemCopy.ObjectVersion)).Count > 1 Then
                     Throw New BusinessException(String.Format(GetTranslatedException("MultipleEquipmentEquipment")))
                 End If
             Next
             ' A parent may not be linked to itself. This check also runs before any add, update or
             ' remove, so a rejected list leaves the links unchanged.
-            If aNewEquipments.FirstOrDefault(Function(x) x.ID.Equals(aParentId) AndAlso x.Version.Equals(aParentVersion)) IsNot Nothing Then
+            If aNewEquipments.FirstOrDefault(Function(x) x.ID.Equals(aParentId) AndAlso x.ObjectVersion.Equals(aParentVersion)) IsNot Nothing Then
                 Throw New BusinessException(String.Format(GetTranslatedException("EquipmentAssignFailed")))
             End If
 
             For Each lItem In aNewEquipments
                 Dim lItemCopy = lItem
                 'check if there is an item with the same composite key in the old list
-                Dim lItemOldRes = aOldEquipments.FirstOrDefault(Function(e) e.ID.Equals(lItemCopy.ID) AndAlso e.Version.Equals(lItemCopy.Version))
+                Dim lItemOldRes = aOldEquipments.FirstOrDefault(Function(e) e.ID.Equals(lItemCopy.ID) AndAlso e.ObjectVersion.Equals(lItemCopy.ObjectVersion))
                 Dim lItemFromDb = Session.Context.RndvEqEq.FindFast(Session.Context, aParentId, aParentVersion, lItem.ID)
 
                 If lItemOldRes IsNot Nothing Then
@@ -115,7 +115,7 @@ Namespace Equipment
                 Dim lItemCopy = lItem
                 Dim lItemFromDb = (From lEq In Session.Context.RndvEqEq
                                    Where lEq.EQ = aParentId AndAlso lEq.VERSION = aParentVersion AndAlso
-                                       lEq.EQ_CHILD = lItemCopy.ID AndAlso lEq.EQ_CHILD_VERSION = lItemCopy.Version).FirstOrDefault
+                                       lEq.EQ_CHILD = lItemCopy.ID AndAlso lEq.EQ_CHILD_VERSION = lItemCopy.ObjectVersion).FirstOrDefault
 
                 ' WHAT is set first because it is passed into SetAuditWhatDescription below.
                 lItemFromDb.WHAT = What.RemoveEquipFromEquip.ToString()
@@ -154,7 +154,7 @@ Namespace Equipment
             Dim lEquipment As RndvEqEq
 
             lEquipment = New RndvEqEq() With {.EQ = aParentId.Value, .VERSION = aParentVersion.Value,
-                              .EQ_CHILD = aNewEquipment.ID.Value, .EQ_CHILD_VERSION = aNewEquipment.Version.Value}
+                              .EQ_CHILD = aNewEquipment.ID.Value, .EQ_CHILD_VERSION = aNewEquipment.ObjectVersion.Value}
             lEquipment.WHAT = What.AddLinkToEquip.ToString()
             Dim lAuditAdditionalFields As New Dictionary(Of String, Object)
             lAuditAdditionalFields.Add("EQ_CHILD_SHORT_DESC", aNewEquipment.ShortDescription)

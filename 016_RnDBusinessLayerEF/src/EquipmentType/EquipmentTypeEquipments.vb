@@ -75,7 +75,7 @@ Namespace EquipmentType
         Friend Function GetAssignedEquipmentTypes(aEquipment As EquipmentHeaderDTO) As IEnumerable(Of EquipmentTypeLinkDTO)
             ' The equipment is looked up by both ID and version, so only the links of that version
             ' are listed.
-            Return (From lAssignedEqTp In Session.Context.RndvEq.FindFast(Session.Context, aEquipment.ID, aEquipment.Version).RndvEqEqTp
+            Return (From lAssignedEqTp In Session.Context.RndvEq.FindFast(Session.Context, aEquipment.ID, aEquipment.ObjectVersion).RndvEqEqTp
                     Select lAssignedEqTp, lRndvEqTpInstance = GetOrAddEquipmentType(lAssignedEqTp.EQ_TP)).Select(Function(lAssignedEqTp) New EquipmentTypeLinkDTO With {
                                                                                .ParentId = lAssignedEqTp.lAssignedEqTp.EQ,
                                                                                .ParentVersion = lAssignedEqTp.lAssignedEqTp.VERSION,

@@ -42,7 +42,7 @@ Namespace EventTemplate
 			' dependents.
 			Dim eventTemplate = (From lEvt In Session.Context.RndvEt Where lEvt.ET = aEventTemplateId AndAlso lEvt.VERSION = aEventTemplateVersion).Select(CustomMapper.RndvEt_FullDto).SingleOrDefault
 			If eventTemplate IsNot Nothing Then
-				eventTemplate.Attributes = Attributes.GetHeaders(eventTemplate.ID, eventTemplate.Version)
+				eventTemplate.Attributes = Attributes.GetHeaders(eventTemplate.ID, eventTemplate.ObjectVersion)
 				eventTemplate.AccessRights = AccessRights.GetHeaders(aEventTemplateId, aEventTemplateVersion)
 				eventTemplate.Translations = MultiLanguage.GetTranslations(eventTemplate)
 				eventTemplate.LocalizableProperties = MultiLanguage.GetProperties(eventTemplate)
@@ -140,12 +140,12 @@ Namespace EventTemplate
 			eventTemplate.EffectiveTill = Nothing
 
 			' The source version is kept for the audit description of the new row.
-			Dim baseVersion = eventTemplate.Version
+			Dim baseVersion = eventTemplate.ObjectVersion
 
 			' Update the version
-			eventTemplate.Version = VersionValidator.GetNextPossibleVersion(Of RndvEt)(aId.Value)
+			eventTemplate.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvEt)(aId.Value)
 			' And check to ensure that you have found a version greater than 1
-			If eventTemplate.Version < 2 Then
+			If eventTemplate.ObjectVersion < 2 Then
 				Throw New BusinessException(String.Format(GetTranslatedException("GetEventTemplateFailed"))) 'wrong ID for this version row
 			End If
 
@@ -159,7 +159,7 @@ Namespace EventTemplate
 			' to create a new version HEADER for it.
 			'***********************************************************************************************************
 
-			Dim lNewRndvEt As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, eventTemplate.ID, eventTemplate.Version)
+			Dim lNewRndvEt As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, eventTemplate.ID, eventTemplate.ObjectVersion)
 
 			' ***************************************************************************************************
 			' Insert the dependents.
@@ -167,13 +167,13 @@ Namespace EventTemplate
 			Attributes.Update(eventTemplate.Attributes.ToList, New List(Of AttributeDTO), lNewRndvEt)
 			' An empty old list makes every access right of the source count as new, so all of
 			' them are copied under the new version.
-			AccessRights.Update(eventTemplate.AccessRights, New List(Of AccessRightDTO), eventTemplate.ID, eventTemplate.Version)
+			AccessRights.Update(eventTemplate.AccessRights, New List(Of AccessRightDTO), eventTemplate.ID, eventTemplate.ObjectVersion)
 
 			' Parent translations are copied only when the new version is more than one above the
 			' source version. For example, source 2 with next version 5 copies them, but source 2
 			' with next version 3 does not.
-			If eventTemplate.Version - aVersion > 1 Then
-				AddTranslationsToStandardProperties(aId, aVersion, eventTemplate.Version)
+			If eventTemplate.ObjectVersion - aVersion > 1 Then
+				AddTranslationsToStandardProperties(aId, aVersion, eventTemplate.ObjectVersion)
 			End If
 
 			Return eventTemplate
@@ -218,7 +218,7 @@ Namespace EventTemplate
 
 			' Only ID 0 with version 1 counts as new. A DTO from CreateEventTemplate already
 			' carries a sequence ID, so it is not treated as new here.
-			If aNewEventTemplate.Version.Value = 1 AndAlso aNewEventTemplate.ID.Value = 0 Then
+			If aNewEventTemplate.ObjectVersion.Value = 1 AndAlso aNewEventTemplate.ID.Value = 0 Then
 				' A new event template is to be inserted
 				aNewEventTemplate.ID = SequenceGenerator.GetSequence(Of RndvEt)()
 				' This makes the old attribute and access-right lists below empty, so every
@@ -227,7 +227,7 @@ Namespace EventTemplate
 			Else
 				' Ensure that the user has either write or control rights before proceeding
 				Dim lExistingEventTemplate = (From lSt In Session.Context.RndvEt
-											  Where lSt.ET = aOldEventTemplate.ID AndAlso lSt.VERSION = aOldEventTemplate.Version).Select(Function(lNewSt) New HasComputedAllowModify() With {
+											  Where lSt.ET = aOldEventTemplate.ID AndAlso lSt.VERSION = aOldEventTemplate.ObjectVersion).Select(Function(lNewSt) New HasComputedAllowModify() With {
 											  .StatusAllowModify = lNewSt.ALLOW_MODIFY, .AccessRight = lNewSt.AR}).SingleOrDefault
 				' If no row matches the old ID and version, this check is skipped and the save
 				' continues, ending in an insert in UpdateOrAddEventTemplateRecord.
@@ -259,14 +259,14 @@ Namespace EventTemplate
 				UpdateOrAddEventTemplateRecord(aNewEventTemplate, aOldEventTemplate)
 			End If
 
-			Dim lNewProductProfile As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aNewEventTemplate.ID, aNewEventTemplate.Version)
+			Dim lNewProductProfile As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aNewEventTemplate.ID, aNewEventTemplate.ObjectVersion)
 
 			' A list that is Nothing is treated as empty.
 			Attributes.Update(If(aNewEventTemplate.Attributes Is Nothing, New List(Of AttributeDTO), aNewEventTemplate.Attributes.ToList),
 				If(aOldEventTemplate.Attributes Is Nothing OrElse lIsNewEventTemplate, New List(Of AttributeDTO), aOldEventTemplate.Attributes.ToList), lNewProductProfile)
 			AccessRights.Update(If(aNewEventTemplate.AccessRights Is Nothing, New List(Of AccessRightDTO), aNewEventTemplate.AccessRights),
 				If(aOldEventTemplate.AccessRights Is Nothing OrElse lIsNewEventTemplate, New List(Of AccessRightDTO), aOldEventTemplate.AccessRights),
-				aNewEventTemplate.ID, aNewEventTemplate.Version)
+				aNewEventTemplate.ID, aNewEventTemplate.ObjectVersion)
 			' Translations are always saved, even when the header is unchanged.
 			MultiLanguage.UpdateTranslations(aNewEventTemplate)
 		End Sub
@@ -278,7 +278,7 @@ Namespace EventTemplate
 		''' <param name="aOldEventTemplate">The OLD event template object.</param>
 		Private Sub UpdateOrAddEventTemplateRecord(aNewEventTemplate As EventTemplateFullDTO, aOldEventTemplate As EventTemplateFullDTO)
 
-			Dim lRndvEt As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aNewEventTemplate.ID, aNewEventTemplate.Version)
+			Dim lRndvEt As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aNewEventTemplate.ID, aNewEventTemplate.ObjectVersion)
 
 			' Does not exist
 			If lRndvEt Is Nothing Then

@@ -87,7 +87,7 @@ Namespace InfoCard
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             ' The definition is looked up by the field's ID and version. Its POSTACTION_CF names
             ' the custom function to run.
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
@@ -166,7 +166,7 @@ Namespace InfoCard
         Public Function FillRelatedInfoFieldsInternal(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aRootDTO As IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsInternal
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
@@ -229,7 +229,7 @@ Namespace InfoCard
         Public Function FillRelatedInfoFieldsOnComponentListEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aComponentListAction As ComponentListAction, ByVal aRootDTO As IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnComponentListEdit
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
@@ -359,7 +359,7 @@ Namespace InfoCard
         Public Function FillRelatedInfoFieldsOnBomEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aBomAction As BomAction, ByVal aRootDTO As IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnBomEdit
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
@@ -492,7 +492,7 @@ Namespace InfoCard
             Dim lResult = New QuantityCalculationValidationResult() With {.ErrorCode = -1, .InfoFieldNodeNumber = aInfoFieldNodeNumber}
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
@@ -688,7 +688,7 @@ Namespace InfoCard
         Public Function FillRelatedInfoFieldsOnPPSGEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aPPSGAction As PPSGAction, ByVal aRootDTO As IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnPPSGEdit
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.Version)
+            Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
 
             If (lDvi Is Nothing) Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))

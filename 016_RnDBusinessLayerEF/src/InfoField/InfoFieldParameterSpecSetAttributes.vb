@@ -154,7 +154,7 @@ Namespace InfoField
 
                 ' The format comes from the active or default version of the attribute; when no
                 ' row matches, the mapped format is kept.
-                Dim lActiveVersion = VersionValidator.TryGetActiveOrDefaultVersion(Of RndvAu)(lUvipiepsau.ID.Value, lUvipiepsau.Version.Value, True)
+                Dim lActiveVersion = VersionValidator.TryGetActiveOrDefaultVersion(Of RndvAu)(lUvipiepsau.ID.Value, lUvipiepsau.ObjectVersion.Value, True)
 
                 Dim lAttribute = Session.Context.RndvAu.
                     Where(Function(lAttr) lAttr.AU = lUvipiepsau.ID AndAlso lAttr.VERSION = lActiveVersion.Version).FirstOrDefault

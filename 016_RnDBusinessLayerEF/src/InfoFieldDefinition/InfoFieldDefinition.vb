@@ -104,7 +104,7 @@ Namespace InfoFieldDefinition
                 ' The maximum is taken over all versions of the id. For example, requesting
                 ' version 3 when versions 1, 2 and 4 exist returns version 4. When the id has no
                 ' rows at all, the result is Nothing.
-                lResult = lAllVersions.Where(Function(x) x.Version.Value = lAllVersions.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lResult = lAllVersions.Where(Function(x) x.ObjectVersion.Value = lAllVersions.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
             Return lResult
         End Function
@@ -387,8 +387,8 @@ Namespace InfoFieldDefinition
 
             ' The lookup runs with the incoming id, before a new id is assigned, so a new item
             ' finds no row and skips the modify checks.
-            Dim lOldInstance = Session.Context.RndvIe.FindFast(Session.Context, aNewInfoField.ID, aNewInfoField.Version)
-            If aNewInfoField.Version.Value = 1 AndAlso aNewInfoField.ID.Value = 0 Then
+            Dim lOldInstance = Session.Context.RndvIe.FindFast(Session.Context, aNewInfoField.ID, aNewInfoField.ObjectVersion)
+            If aNewInfoField.ObjectVersion.Value = 1 AndAlso aNewInfoField.ID.Value = 0 Then
                 aNewInfoField.ID = SequenceGenerator.GetSequence(Of RndvIe)()
                 lIsNewItem = True
             Else
@@ -435,8 +435,8 @@ Namespace InfoFieldDefinition
             End If
 
             'Insert an entry for every access right.
-            DefinitionAccessRights.Update(If(aNewInfoField.AccessRights IsNot Nothing, aNewInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO)), If(aOldInfoField.AccessRights IsNot Nothing AndAlso Not lIsNewItem, aOldInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO)), aNewInfoField.ID, aNewInfoField.Version)
-            Dim lRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, aNewInfoField.ID, aNewInfoField.Version)
+            DefinitionAccessRights.Update(If(aNewInfoField.AccessRights IsNot Nothing, aNewInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO)), If(aOldInfoField.AccessRights IsNot Nothing AndAlso Not lIsNewItem, aOldInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO)), aNewInfoField.ID, aNewInfoField.ObjectVersion)
+            Dim lRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, aNewInfoField.ID, aNewInfoField.ObjectVersion)
             DefinitionAttributes.Update(If(aNewInfoField.Attributes IsNot Nothing, aNewInfoField.Attributes.ToList, New List(Of InterfacesModel.AttributeDTO)), If(aOldInfoField.Attributes IsNot Nothing AndAlso Not lIsNewItem, aOldInfoField.Attributes.ToList, New List(Of InterfacesModel.AttributeDTO)), lRndvIeInstance)
 
             'update the value list
@@ -446,7 +446,7 @@ Namespace InfoFieldDefinition
             MultiLanguage.UpdateTranslations(aNewInfoField)
 
             If aNewInfoField.DisplayType = DisplayType.ParameterSpecificationSetGrid Then
-                ParameterSpecificationSet.UpdateDefinition(aNewInfoField.ID.Value, aNewInfoField.Version.Value, aNewInfoField.ParameterSpecSetGrid, aOldInfoField.ParameterSpecSetGrid)
+                ParameterSpecificationSet.UpdateDefinition(aNewInfoField.ID.Value, aNewInfoField.ObjectVersion.Value, aNewInfoField.ParameterSpecSetGrid, aOldInfoField.ParameterSpecSetGrid)
             End If
 
             If aNewInfoField.DisplayType = DisplayType.Bom Then
@@ -465,7 +465,7 @@ Namespace InfoFieldDefinition
                     ' For a new item, the old associations are re-targeted to the new id and
                     ' version and inserted, and nothing is removed. lOldLayouts must not be
                     ' Nothing here.
-                    InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), lOldLayouts.Select(Function(iely) New InterfacesModel.InfoFieldLayoutDTO With {.InfoField = aNewInfoField.ID.Value, .InfoFieldVersion = aNewInfoField.Version.Value, .Layout = iely.Layout, .LayoutVersion = iely.LayoutVersion, .IsDefault = iely.IsDefault}).ToList)
+                    InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), lOldLayouts.Select(Function(iely) New InterfacesModel.InfoFieldLayoutDTO With {.InfoField = aNewInfoField.ID.Value, .InfoFieldVersion = aNewInfoField.ObjectVersion.Value, .Layout = iely.Layout, .LayoutVersion = iely.LayoutVersion, .IsDefault = iely.IsDefault}).ToList)
                 Else
                     Dim lNewLayouts As List(Of InterfacesModel.InfoFieldLayoutDTO) = aNewInfoField.BomItemLayoutAssociations
                     If aNewInfoField.BomItemLayoutAssociations IsNot Nothing And aNewInfoField.BomHeaderLayoutAssociations IsNot Nothing Then
@@ -491,7 +491,7 @@ Namespace InfoFieldDefinition
                         InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), New List(Of InterfacesModel.InfoFieldLayoutDTO) From {
                             New InterfacesModel.InfoFieldLayoutDTO With {
                                 .InfoField = aNewInfoField.ID.Value,
-                                .InfoFieldVersion = aNewInfoField.Version.Value,
+                                .InfoFieldVersion = aNewInfoField.ObjectVersion.Value,
                                 .Layout = aNewInfoField.ComponentList.Layout,
                                 .LayoutVersion = -1,
                                 .IsDefault = False}})
@@ -501,13 +501,13 @@ Namespace InfoFieldDefinition
                         InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO) From {
                             New InterfacesModel.InfoFieldLayoutDTO With {
                                 .InfoField = aOldInfoField.ID.Value,
-                                .InfoFieldVersion = aOldInfoField.Version.Value,
+                                .InfoFieldVersion = aOldInfoField.ObjectVersion.Value,
                                 .Layout = aOldInfoField.ComponentList.Layout,
                                 .LayoutVersion = -1,
                                 .IsDefault = False}}, New List(Of InterfacesModel.InfoFieldLayoutDTO) From {
                             New InterfacesModel.InfoFieldLayoutDTO With {
                                 .InfoField = aNewInfoField.ID.Value,
-                                .InfoFieldVersion = aNewInfoField.Version.Value,
+                                .InfoFieldVersion = aNewInfoField.ObjectVersion.Value,
                                 .Layout = aNewInfoField.ComponentList.Layout,
                                 .LayoutVersion = -1,
                                 .IsDefault = False}})
@@ -515,7 +515,7 @@ Namespace InfoFieldDefinition
                 End If
                 ' The component list is re-read so the caller gets the header matching the saved
                 ' association.
-                aNewInfoField.ComponentList = ComponentList.GetHeader(aNewInfoField.ID.Value, aNewInfoField.Version.Value)
+                aNewInfoField.ComponentList = ComponentList.GetHeader(aNewInfoField.ID.Value, aNewInfoField.ObjectVersion.Value)
             End If
 
             'Save the infofield layout association
@@ -615,13 +615,13 @@ Namespace InfoFieldDefinition
         Private Sub UpdateInfoFieldRecord(aInfoField As InterfacesModel.InfoFieldFullDTO, aComparisonResult As KellermanSoftware.CompareNetObjects.ComparisonResult, aOldInfoField As InterfacesModel.InfoFieldFullDTO)
             ' Without a stored row for this id and version, the record is inserted instead of
             ' updated.
-            Dim lRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, aInfoField.ID, aInfoField.Version)
+            Dim lRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
             Dim lSqlProperty As String = "SqlValue"
             If lRndvIeInstance Is Nothing Then
                 ' Setting a SQL value on a new row also switches the lookup type to Sql before the
                 ' row is mapped.
                 If aComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals(lSqlProperty)) Then
-                    Dim lRndvIeSqlInstance As New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.Version.Value, .SQLTEXT = aInfoField.SqlValue}
+                    Dim lRndvIeSqlInstance As New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
                     lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                     'The Lookup type is changed to sql automatically when the InfoField sql value is set
@@ -631,7 +631,7 @@ Namespace InfoFieldDefinition
                 If aInfoField.DisplayType = DisplayType.ReferenceOtherObject OrElse Not String.IsNullOrEmpty(aInfoField.ReferencedObject) OrElse aInfoField.ReferencedObjectType <> Nothing Then
                     Dim lReference As New RndvIeReference With {
                      .IE = aInfoField.ID.Value,
-                     .VERSION = aInfoField.Version.Value,
+                     .VERSION = aInfoField.ObjectVersion.Value,
                      .REFERENCE = aInfoField.ReferencedObject,
                      .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                      }
@@ -661,13 +661,13 @@ Namespace InfoFieldDefinition
             ' The SQL text is updated in place when a row exists for this version, and added
             ' otherwise.
             If aComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals(lSqlProperty)) Then
-                Dim lRndvIeSqlInstance = Session.Context.RndvIeSql.FindFast(Session.Context, aInfoField.ID, aInfoField.Version)
+                Dim lRndvIeSqlInstance = Session.Context.RndvIeSql.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
                 If lRndvIeSqlInstance IsNot Nothing Then
                     lRndvIeSqlInstance.SQLTEXT = aInfoField.SqlValue
                     lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
                     Session.Context.Entry(lRndvIeSqlInstance).CurrentValues.SetValues(lRndvIeSqlInstance)
                 Else
-                    lRndvIeSqlInstance = New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.Version.Value, .SQLTEXT = aInfoField.SqlValue}
+                    lRndvIeSqlInstance = New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
                     lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                 End If
@@ -679,7 +679,7 @@ Namespace InfoFieldDefinition
                                     x.PropertyName.Equals(".ReferencedObjectType") OrElse
                                     x.PropertyName.Equals("ReferencedObject") OrElse
                                     x.PropertyName.Equals("ReferencedObjectType")) Then
-                Dim lRndvIeReferenceInstance = Session.Context.RndvIeReference.FindFast(Session.Context, aInfoField.ID, aInfoField.Version)
+                Dim lRndvIeReferenceInstance = Session.Context.RndvIeReference.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
                 If lRndvIeReferenceInstance IsNot Nothing Then
                     lRndvIeReferenceInstance.REFERENCE = aInfoField.ReferencedObject
                     lRndvIeReferenceInstance.OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
@@ -690,7 +690,7 @@ Namespace InfoFieldDefinition
                 Else
                     Dim lReference As New RndvIeReference With {
                         .IE = aInfoField.ID.Value,
-                        .VERSION = aInfoField.Version.Value,
+                        .VERSION = aInfoField.ObjectVersion.Value,
                         .REFERENCE = aInfoField.ReferencedObject,
                         .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                         }

@@ -73,16 +73,16 @@ Public Class InfoFieldLayouts
         If aNewLayoutId IsNot Nothing AndAlso aNewInfoField IsNot Nothing AndAlso aNewInfoField.ID IsNot Nothing Then
             Dim lLayout = Layout.GetActiveLayout(aNewLayoutId.Value)
             ' Only the first link of this info field and version is replaced.
-            Dim ly_ie = Session.Context.RndvIeLy.Where(Function(x) x.IE = aNewInfoField.ID AndAlso x.VERSION = aNewInfoField.Version).FirstOrDefault
+            Dim ly_ie = Session.Context.RndvIeLy.Where(Function(x) x.IE = aNewInfoField.ID AndAlso x.VERSION = aNewInfoField.ObjectVersion).FirstOrDefault
             If ly_ie IsNot Nothing Then
                 ' The same layout and version leaves the link as it is, so aIsDefault is ignored
                 ' in that case.
-                If ly_ie.LY = lLayout.ID AndAlso ly_ie.LY_VERSION = lLayout.Version Then
+                If ly_ie.LY = lLayout.ID AndAlso ly_ie.LY_VERSION = lLayout.ObjectVersion Then
                     Exit Sub
                 End If
                 Session.Context.RndvIeLy.Remove(ly_ie)
             End If
-            Session.Context.RndvIeLy.AddFast(Session.Context, New Global.RnD.Model.EF.RndvIeLy With {.IE = aNewInfoField.ID.Value, .VERSION = aNewInfoField.Version.Value, .LY = lLayout.ID.Value, .LY_VERSION = lLayout.Version.Value, .IS_DEFAULT = If(aIsDefault, "1", "0"), .LY_SHORT_DESC = lLayout.ShortDescription, .WHAT = What.Add.ToString})
+            Session.Context.RndvIeLy.AddFast(Session.Context, New Global.RnD.Model.EF.RndvIeLy With {.IE = aNewInfoField.ID.Value, .VERSION = aNewInfoField.ObjectVersion.Value, .LY = lLayout.ID.Value, .LY_VERSION = lLayout.ObjectVersion.Value, .IS_DEFAULT = If(aIsDefault, "1", "0"), .LY_SHORT_DESC = lLayout.ShortDescription, .WHAT = What.Add.ToString})
         End If
     End Sub
 

@@ -63,13 +63,13 @@ Namespace InfoProfile
             newInfoProfile.EffectiveFrom = Nothing
             newInfoProfile.EffectiveTill = Nothing
 
-            Dim oldIpVersion As Decimal? = newInfoProfile.Version
+            Dim oldIpVersion As Decimal? = newInfoProfile.ObjectVersion
 
             ' Version 1 is the first one created, so a new version below 2 means no valid next
             ' number was found.
-            newInfoProfile.Version = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvIp)(aInfoProfileId.Value)
+            newInfoProfile.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvIp)(aInfoProfileId.Value)
 
-            If newInfoProfile.Version < 2 Then
+            If newInfoProfile.ObjectVersion < 2 Then
                 Throw New Exception(String.Format(GetTranslatedException("GetMaxVersionInfoProfile")))
             End If
 
@@ -78,23 +78,23 @@ Namespace InfoProfile
             ' copied.
             InsertInfoProfile(newInfoProfile, oldIpVersion)
 
-            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, newInfoProfile.ID, newInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, newInfoProfile.ID, newInfoProfile.ObjectVersion)
 
             ' Empty old lists make every child of the source version be inserted again under the
             ' new version.
             Attributes.Update(newInfoProfile.Attributes.ToList, New List(Of AttributeDTO), lRndvIp)
             AccessRights.Update(newInfoProfile.AccessRights, New List(Of AccessRightDTO), newInfoProfile.ID,
-                                newInfoProfile.Version)
+                                newInfoProfile.ObjectVersion)
             InfoFields.Update(newInfoProfile.InfoFieldDefinitions.ToList(),
                               New List(Of InfoProfileInfoFieldDefinitionFullDTO), newInfoProfile.ID,
-                              newInfoProfile.Version)
+                              newInfoProfile.ObjectVersion)
 
             'Track missing translations
-            If newInfoProfile.Version - aInfoProfileVersion > 1 Then
+            If newInfoProfile.ObjectVersion - aInfoProfileVersion > 1 Then
                 ' The profile's translations are copied from the source version only when the gap
                 ' is more than one. For example, a source version of 2 and a new version of 5 give
                 ' a gap of 3, so the version 2 language rows are copied to version 5.
-                AddTranslationsToStandardProperties(aInfoProfileId, aInfoProfileVersion, newInfoProfile.Version)
+                AddTranslationsToStandardProperties(aInfoProfileId, aInfoProfileVersion, newInfoProfile.ObjectVersion)
             End If
 
             Return newInfoProfile
@@ -247,12 +247,12 @@ Namespace InfoProfile
 
             ' Version 1 with ID 0 marks a profile that has never been saved. It gets a fresh
             ' sequence ID here. The flag makes every old child list below count as empty.
-            If aNewInfoProfile.Version = 1 AndAlso aNewInfoProfile.ID = 0 Then
+            If aNewInfoProfile.ObjectVersion = 1 AndAlso aNewInfoProfile.ID = 0 Then
                 aNewInfoProfile.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvIp)()
                 insertNewRecord = True
             Else
                 Dim availableToUserInfoProfiles = Session.Context.RndvIp.Where(Function(lIp) _
-                    lIp.IP = aOldInfoProfile.ID AndAlso lIp.VERSION = aOldInfoProfile.Version) _
+                    lIp.IP = aOldInfoProfile.ID AndAlso lIp.VERSION = aOldInfoProfile.ObjectVersion) _
                             .Select(Function(lIp) New HasComputedAllowModify With {
                                 .StatusAllowModify = lIp.ALLOW_MODIFY,
                                 .AccessRight = lIp.AR
@@ -298,7 +298,7 @@ Namespace InfoProfile
             End If
 
             ' The entity is looked up only after the record step, which may have just added it.
-            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aNewInfoProfile.ID, aNewInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aNewInfoProfile.ID, aNewInfoProfile.ObjectVersion)
 
             ' Null lists become empty lists. For a new record, the old lists are ignored, so every
             ' item in the new list is treated as added.
@@ -308,11 +308,11 @@ Namespace InfoProfile
 
             AccessRights.Update(If(aNewInfoProfile.AccessRights IsNot Nothing, aNewInfoProfile.AccessRights, New List(Of AccessRightDTO)),
                                 If((aOldInfoProfile.AccessRights IsNot Nothing AndAlso Not insertNewRecord), aOldInfoProfile.AccessRights,
-                                New List(Of AccessRightDTO)), aNewInfoProfile.ID, aNewInfoProfile.Version)
+                                New List(Of AccessRightDTO)), aNewInfoProfile.ID, aNewInfoProfile.ObjectVersion)
 
             InfoFields.Update(If(aNewInfoProfile.InfoFieldDefinitions IsNot Nothing, aNewInfoProfile.InfoFieldDefinitions.ToList, New List(Of InfoProfileInfoFieldDefinitionFullDTO)),
                             If(aOldInfoProfile.InfoFieldDefinitions IsNot Nothing AndAlso Not insertNewRecord, aOldInfoProfile.InfoFieldDefinitions.ToList, New List(Of InfoProfileInfoFieldDefinitionFullDTO)),
-                              aNewInfoProfile.ID, aNewInfoProfile.Version)
+                              aNewInfoProfile.ID, aNewInfoProfile.ObjectVersion)
 
             MultiLanguage.UpdateTranslations(aNewInfoProfile)
         End Sub
@@ -387,7 +387,7 @@ Namespace InfoProfile
 
         Private Sub UpdateInfoProfileRecord(aInfoProfile As InfoProfileFullDTO, aComparisonResult As CompareNetObjects.ComparisonResult,
                                             aOldInfoProfile As InfoProfileFullDTO)
-            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfile.ID, aInfoProfile.Version)
+            Dim lRndvIp As Global.RnD.Model.EF.RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfile.ID, aInfoProfile.ObjectVersion)
 
             ' No row exists for this ID and version, so this is an insert. Clearing the old access
             ' rights makes the later AccessRights.Update treat every incoming right as new. Old

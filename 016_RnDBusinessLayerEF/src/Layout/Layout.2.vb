@@ -34,29 +34,29 @@ Namespace Layout
       Else
         layout.EffectiveFrom = Nothing
         layout.EffectiveTill = Nothing
-        Dim initialVersion As Decimal? = layout.Version
+        Dim initialVersion As Decimal? = layout.ObjectVersion
         ' The original version is kept first, because InsertLayout needs it after Version is
         ' overwritten.
-        layout.Version = VersionValidator.GetNextPossibleVersion(Of RndvLy)(aLayoutId.Value)
+        layout.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvLy)(aLayoutId.Value)
         ' A next version below 2 is rejected, so a copy is always at least version 2.
-        If layout.Version < 2 Then
+        If layout.ObjectVersion < 2 Then
           Throw New Exception(GetTranslatedException("GetMaxVersionLayout"))
         Else
           ' The header is inserted before its details and preferences, which are written under the
           ' new ID and version.
           InsertLayout(layout, initialVersion, Nothing)
-          LayoutDetails.Update(layout.LayoutDetails.ToList(), New List(Of LayoutDetailDTO), layout.ID, layout.Version, layout.LayoutType)
-          BomHeaderLayoutDetails.Update(layout.BomHeaderLayoutDetails.ToList(), New List(Of BomHeaderLayoutDetailDTO), layout.ID, layout.Version, layout.LayoutType)
-          LayoutPreferences.Update(layout.Preferences.ToList(), New List(Of LayoutPreferenceDTO), layout.ID.Value, layout.Version.Value)
+          LayoutDetails.Update(layout.LayoutDetails.ToList(), New List(Of LayoutDetailDTO), layout.ID, layout.ObjectVersion, layout.LayoutType)
+          BomHeaderLayoutDetails.Update(layout.BomHeaderLayoutDetails.ToList(), New List(Of BomHeaderLayoutDetailDTO), layout.ID, layout.ObjectVersion, layout.LayoutType)
+          LayoutPreferences.Update(layout.Preferences.ToList(), New List(Of LayoutPreferenceDTO), layout.ID.Value, layout.ObjectVersion.Value)
         End If
         ' Header translations are copied from the source version to the new one.
-        AddTranslationsToGridLayoutHeaders(aLayoutId, aLayoutVersion, layout.ID, layout.Version)
-        AddTranslationsToBomHeaderLayoutHeaders(aLayoutId, aLayoutVersion, layout.ID, layout.Version)
+        AddTranslationsToGridLayoutHeaders(aLayoutId, aLayoutVersion, layout.ID, layout.ObjectVersion)
+        AddTranslationsToBomHeaderLayoutHeaders(aLayoutId, aLayoutVersion, layout.ID, layout.ObjectVersion)
         ' Standard property translations are copied only when the new version skips numbers. For
         ' example, copying version 2 while version 4 exists gives version 5, a gap of 3. A gap of
         ' exactly 1 copies nothing here.
-        If layout.Version - aLayoutVersion > 1 Then
-          AddTranslationsToStandardProperties(aLayoutId, aLayoutVersion, layout.Version)
+        If layout.ObjectVersion - aLayoutVersion > 1 Then
+          AddTranslationsToStandardProperties(aLayoutId, aLayoutVersion, layout.ObjectVersion)
         End If
         Return layout
       End If
@@ -77,7 +77,7 @@ Namespace Layout
           If layoutInfo IsNot Nothing Then
             ' ToList runs the query at once, so the returned IQueryable works over an in-memory
             ' list.
-            Return GetLayoutDetails(layoutInfo.ID.Value, layoutInfo.Version.Value).ToList().AsQueryable()
+            Return GetLayoutDetails(layoutInfo.ID.Value, layoutInfo.ObjectVersion.Value).ToList().AsQueryable()
           Else
             Throw New BusinessException(String.Format(GetTranslatedException("LayoutTaskTypeNotFound"), aType, aPreference))
           End If
@@ -140,7 +140,7 @@ Namespace Layout
 
     Public Function GetLayoutDetailsFromPreference(ByVal aPrefType As String, ByVal aPreference As String) As IQueryable(Of LayoutDetailDTO) Implements ILayout.GetLayoutDetailsFromPreference
       Dim layoutDefinition As LayoutHeaderDTO = GetLayoutDefinitionFromPreference(aPrefType, aPreference)
-      Return GetLayoutDetails(layoutDefinition.ID.Value, layoutDefinition.Version.Value).ToList().AsQueryable()
+      Return GetLayoutDetails(layoutDefinition.ID.Value, layoutDefinition.ObjectVersion.Value).ToList().AsQueryable()
     End Function
 #End Region
 
@@ -165,7 +165,7 @@ Namespace Layout
 
     Public Function GetLayoutDetailsBasedOnId(ByVal aId As Decimal) As List(Of LayoutDetailDTO)
       Dim layout As LayoutHeaderDTO = GetActiveLayout(aId)
-      Return GetLayoutDetails(layout.ID.Value, layout.Version.Value).ToList()
+      Return GetLayoutDetails(layout.ID.Value, layout.ObjectVersion.Value).ToList()
     End Function
 
     ''' <summary>

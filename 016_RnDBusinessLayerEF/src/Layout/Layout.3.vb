@@ -22,7 +22,7 @@ Namespace Layout
             Dim lLayoutHeader = GetActiveLayout(aId)
 
 
-            Return GetBomHeaderLayoutDetails(lLayoutHeader.ID.Value, lLayoutHeader.Version.Value).ToList()
+            Return GetBomHeaderLayoutDetails(lLayoutHeader.ID.Value, lLayoutHeader.ObjectVersion.Value).ToList()
 
         End Function
 

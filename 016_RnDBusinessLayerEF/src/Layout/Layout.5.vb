@@ -38,11 +38,11 @@ Namespace Layout
 
             ' A new ID is drawn only when the version is 1 and the ID is 0; ID must have a value
             ' here.
-            If aNewLayout.Version = 1 AndAlso aNewLayout.ID.Value = 0 Then
+            If aNewLayout.ObjectVersion = 1 AndAlso aNewLayout.ID.Value = 0 Then
                 aNewLayout.ID = SequenceGenerator.GetSequence(Of RndvLy)()
                 lIsNewRecord = True
             Else
-                Dim ExistingLayout = Session.Context.RndvLy.Where(Function(lLy) lLy.LY = lDbOldLayout.ID AndAlso lLy.VERSION = lDbOldLayout.Version).SingleOrDefault()
+                Dim ExistingLayout = Session.Context.RndvLy.Where(Function(lLy) lLy.LY = lDbOldLayout.ID AndAlso lLy.VERSION = lDbOldLayout.ObjectVersion).SingleOrDefault()
                 ' A stored version that no longer allows modification rejects the save; if no
                 ' stored row matches, nothing is checked.
                 If (Not ExistingLayout Is Nothing) AndAlso Not ExistingLayout.ALLOW_MODIFY = AllowModify.Yes Then
@@ -61,8 +61,8 @@ Namespace Layout
             If lIsNewRecord Then
                 ' Header translations are copied from the old ID and version only when a new ID
                 ' was drawn.
-                AddTranslationsToGridLayoutHeaders(lDbOldLayout.ID, lDbOldLayout.Version, aNewLayout.ID, aNewLayout.Version)
-                AddTranslationsToBomHeaderLayoutHeaders(lDbOldLayout.ID, lDbOldLayout.Version, aNewLayout.ID, aNewLayout.Version)
+                AddTranslationsToGridLayoutHeaders(lDbOldLayout.ID, lDbOldLayout.ObjectVersion, aNewLayout.ID, aNewLayout.ObjectVersion)
+                AddTranslationsToBomHeaderLayoutHeaders(lDbOldLayout.ID, lDbOldLayout.ObjectVersion, aNewLayout.ID, aNewLayout.ObjectVersion)
             End If
 
             MultiLanguage.UpdateTranslations(aNewLayout)
@@ -71,12 +71,12 @@ Namespace Layout
         Private Sub UpdateOrAddLayoutRecord(aNewLayout As BusinessLayer.Interfaces.Model.LayoutFullDTO, aOldLayout As BusinessLayer.Interfaces.Model.LayoutFullDTO, aComparisonResult As ComparisonResult)
             ' A row with the new ID and version means an in-place update; no row means a new
             ' version is inserted.
-            Dim lDbLayout = Session.Context.RndvLy.FindFast(Session.Context, aNewLayout.ID, aNewLayout.Version)
+            Dim lDbLayout = Session.Context.RndvLy.FindFast(Session.Context, aNewLayout.ID, aNewLayout.ObjectVersion)
             If lDbLayout Is Nothing Then
                 ' These are nullable, so a missing ID or version leaves the result Nothing, which
                 ' counts as False and leads to the update-style insert.
                 Dim lIsLayoutNew As Boolean? = aOldLayout.ID = 0
-                Dim lIsLayoutsFirstVersion As Boolean? = aOldLayout.Version = 1
+                Dim lIsLayoutsFirstVersion As Boolean? = aOldLayout.ObjectVersion = 1
                 Dim lVersionMustBeCreated As Boolean? = lIsLayoutNew AndAlso lIsLayoutsFirstVersion
 
                 If lVersionMustBeCreated Then

@@ -10,11 +10,11 @@ Namespace Layout
 		Private Sub UpdateRelatedProperties(aNewLayout As LayoutFullDTO, aOldLayout As LayoutFullDTO, Optional aCreateNewObj As Boolean = False)
 			' When aCreateNewObj is True the old list is passed empty, so every new detail is
 			' compared against nothing. A null collection on either side becomes an empty list.
-			Me.LayoutDetails.Update(If(aNewLayout.LayoutDetails IsNot Nothing, aNewLayout.LayoutDetails.ToList, New List(Of LayoutDetailDTO)()), If((aOldLayout.LayoutDetails IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.LayoutDetails.ToList, New List(Of LayoutDetailDTO)()), aNewLayout.ID, aNewLayout.Version, aNewLayout.LayoutType)
+			Me.LayoutDetails.Update(If(aNewLayout.LayoutDetails IsNot Nothing, aNewLayout.LayoutDetails.ToList, New List(Of LayoutDetailDTO)()), If((aOldLayout.LayoutDetails IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.LayoutDetails.ToList, New List(Of LayoutDetailDTO)()), aNewLayout.ID, aNewLayout.ObjectVersion, aNewLayout.LayoutType)
 
-			Me.BomHeaderLayoutDetails.Update(If(aNewLayout.BomHeaderLayoutDetails IsNot Nothing, aNewLayout.BomHeaderLayoutDetails.ToList, New List(Of BomHeaderLayoutDetailDTO)()), If((aOldLayout.BomHeaderLayoutDetails IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.BomHeaderLayoutDetails.ToList, New List(Of BomHeaderLayoutDetailDTO)()), aNewLayout.ID, aNewLayout.Version, aNewLayout.LayoutType)
+			Me.BomHeaderLayoutDetails.Update(If(aNewLayout.BomHeaderLayoutDetails IsNot Nothing, aNewLayout.BomHeaderLayoutDetails.ToList, New List(Of BomHeaderLayoutDetailDTO)()), If((aOldLayout.BomHeaderLayoutDetails IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.BomHeaderLayoutDetails.ToList, New List(Of BomHeaderLayoutDetailDTO)()), aNewLayout.ID, aNewLayout.ObjectVersion, aNewLayout.LayoutType)
 
-			Me.LayoutPreferences.Update(If(aNewLayout.Preferences IsNot Nothing, aNewLayout.Preferences.ToList, New List(Of LayoutPreferenceDTO)()), If((aOldLayout.Preferences IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.Preferences.ToList, New List(Of LayoutPreferenceDTO)()), aNewLayout.ID, aNewLayout.Version)
+			Me.LayoutPreferences.Update(If(aNewLayout.Preferences IsNot Nothing, aNewLayout.Preferences.ToList, New List(Of LayoutPreferenceDTO)()), If((aOldLayout.Preferences IsNot Nothing) AndAlso Not aCreateNewObj, aOldLayout.Preferences.ToList, New List(Of LayoutPreferenceDTO)()), aNewLayout.ID, aNewLayout.ObjectVersion)
 
 		End Sub
 
@@ -87,7 +87,7 @@ Namespace Layout
 						.DisplayTitle = " ",
 						.Sequence = 0D,
 						.Layout = aLayout.ID.Value,
-						.LayoutVersion = aLayout.Version.Value
+						.LayoutVersion = aLayout.ObjectVersion.Value
 					}
 
 					Dim detailList = aLayout.LayoutDetails.ToList

@@ -33,8 +33,8 @@ Namespace Layout
       If lLayout IsNot Nothing Then
         ' Rows are filtered by the ID and version of the loaded header, so a -1 request reads the
         ' active version's rows.
-        lLayout.LayoutDetails = (From lLy In Session.Context.RndvLyDetails Where lLy.LY = lLayout.ID AndAlso lLy.VERSION = lLayout.Version).Select(CustomMapper.RndvLyDetails_Dto).ToList
-        lLayout.BomHeaderLayoutDetails = (From lLy In Session.Context.RndvLyBomHeaderDetails Where lLy.LY = lLayout.ID AndAlso lLy.VERSION = lLayout.Version).Select(CustomMapper.RndvLyBomHeaderDetails_Dto).ToList
+        lLayout.LayoutDetails = (From lLy In Session.Context.RndvLyDetails Where lLy.LY = lLayout.ID AndAlso lLy.VERSION = lLayout.ObjectVersion).Select(CustomMapper.RndvLyDetails_Dto).ToList
+        lLayout.BomHeaderLayoutDetails = (From lLy In Session.Context.RndvLyBomHeaderDetails Where lLy.LY = lLayout.ID AndAlso lLy.VERSION = lLayout.ObjectVersion).Select(CustomMapper.RndvLyBomHeaderDetails_Dto).ToList
         GetAdditionalData(lLayout.LayoutDetails.AsEnumerable)
         GetAdditionalData(lLayout.BomHeaderLayoutDetails.AsEnumerable)
         InsertPhantomLayoutDetails(lLayout)

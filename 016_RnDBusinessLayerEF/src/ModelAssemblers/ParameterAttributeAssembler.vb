@@ -31,7 +31,7 @@ Public Class ParameterAttributeAssembler
         Return aAttributes.Select(Function(x) New PPSGAttributeStub() With
                                              {
                                                  .AU = x.ID.Value,
-                                                 .AU_VERSION = x.Version.Value,
+                                                 .AU_VERSION = x.ObjectVersion.Value,
                                                  .VALUE = x.OriginalValue,
                                                  .VALUE_S = x.Value,
                                                  .AU_SEQ = x.Sequence.Value,

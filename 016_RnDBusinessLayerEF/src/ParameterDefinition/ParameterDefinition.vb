@@ -71,12 +71,12 @@ Namespace ParameterDefinition
 
             ' The source version is kept so the insert can record it as the base entity version in
             ' the audit data.
-            Dim lOriginalVersion As Decimal? = lParameterDefinitionFullDto.Version
-            lParameterDefinitionFullDto.Version = VersionValidator.GetNextPossibleVersion(Of RnD.Model.EF.RndvPr)(aParameterDefinitionId.Value)
+            Dim lOriginalVersion As Decimal? = lParameterDefinitionFullDto.ObjectVersion
+            lParameterDefinitionFullDto.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RnD.Model.EF.RndvPr)(aParameterDefinitionId.Value)
 
             ' A next version below 2 is reported with the GetParameterDefMaxVersion message.
             ' Version 1 already exists for any ID being versioned.
-            If lParameterDefinitionFullDto.Version < 2 Then
+            If lParameterDefinitionFullDto.ObjectVersion < 2 Then
                 Throw New Exception(String.Format(GetTranslatedException("GetParameterDefMaxVersion"), aParameterDefinitionId.Value))
             End If
 
@@ -84,20 +84,20 @@ Namespace ParameterDefinition
 
             ' Each child list is copied by passing the loaded entries as new and an empty list as
             ' old, so every entry is inserted under the new version.
-            AccessRights.Update(lParameterDefinitionFullDto.AccessRights, New List(Of AccessRightDTO)(), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.Version)
+            AccessRights.Update(lParameterDefinitionFullDto.AccessRights, New List(Of AccessRightDTO)(), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.ObjectVersion)
 
             ' This runs after InsertParameterDefinition so that the newly added row is the one
             ' looked up.
-            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.Version)
+            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.ObjectVersion)
             Attributes.Update(lParameterDefinitionFullDto.Attributes.ToList, New List(Of AttributeDTO)(), lNewPr)
-            MethodDefinitions.Update(lParameterDefinitionFullDto.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.Version)
-            ChartTypes.Update(lParameterDefinitionFullDto.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)(), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.Version)
+            MethodDefinitions.Update(lParameterDefinitionFullDto.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.ObjectVersion)
+            ChartTypes.Update(lParameterDefinitionFullDto.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)(), lParameterDefinitionFullDto.ID, lParameterDefinitionFullDto.ObjectVersion)
 
             ' Translations are copied only when the new version is more than one above the source.
             ' For example, source 2 with next version 5 copies them from 2 to 5; source 3 with
             ' next version 4 copies nothing.
-            If (lParameterDefinitionFullDto.Version - aParameterDefinitionVersion) > 1 Then
-                AddTranslationsToStandardProperties(aParameterDefinitionId, aParameterDefinitionVersion, lParameterDefinitionFullDto.Version)
+            If (lParameterDefinitionFullDto.ObjectVersion - aParameterDefinitionVersion) > 1 Then
+                AddTranslationsToStandardProperties(aParameterDefinitionId, aParameterDefinitionVersion, lParameterDefinitionFullDto.ObjectVersion)
             End If
 
             Return lParameterDefinitionFullDto
@@ -150,7 +150,7 @@ Namespace ParameterDefinition
 
                 If lActualRndvMt IsNot Nothing Then
                     Dim lMethodDefinitionForParameterDefinitionDTO As New MethodDefinitionHeaderDTO() With {
-                        .ID = lActualRndvMt.MT, .Version = lActualRndvMt.VERSION, .Description = lActualRndvMt.DESCRIPTION,
+                        .ID = lActualRndvMt.MT, .ObjectVersion = lActualRndvMt.VERSION, .Description = lActualRndvMt.DESCRIPTION,
                         .ShortDescription = lActualRndvMt.SHORT_DESC
                     }
 
@@ -170,7 +170,7 @@ Namespace ParameterDefinition
             ' from the sequence and has its method execution counters cleared. The flag set here
             ' makes every old child list below count as empty, so all child rows are inserted
             ' under the new ID.
-            If aNewParameterDefinition.Version.Value = 1 AndAlso aNewParameterDefinition.ID.Value = 0 Then
+            If aNewParameterDefinition.ObjectVersion.Value = 1 AndAlso aNewParameterDefinition.ID.Value = 0 Then
                 aNewParameterDefinition.ID = SequenceGenerator.GetSequence(Of Rndvpr)()
                 ResetAFCounters(aNewParameterDefinition.ParameterDefinitionMethodDefinitions)
                 lSampleLifeCycleIdChanged = True
@@ -178,7 +178,7 @@ Namespace ParameterDefinition
                 ' If no row exists for the old ID and version, no status check happens and the
                 ' record step inserts the definition. This is the case for a DTO from
                 ' CreateParameterDefinition, which already carries a sequence ID.
-                Dim lCurrentObjectStatus As HasComputedAllowModify = Session.Context.RndvPr.Where(Function(lPr) lPr.PR = aOldParameterDefinition.ID AndAlso lPr.VERSION = aOldParameterDefinition.Version).Select(
+                Dim lCurrentObjectStatus As HasComputedAllowModify = Session.Context.RndvPr.Where(Function(lPr) lPr.PR = aOldParameterDefinition.ID AndAlso lPr.VERSION = aOldParameterDefinition.ObjectVersion).Select(
                     Function(lPr) New HasComputedAllowModify() With {
                         .StatusAllowModify = lPr.ALLOW_MODIFY,
                         .AccessRight = lPr.AR}).SingleOrDefault()
@@ -208,12 +208,12 @@ Namespace ParameterDefinition
             End If
 
             ' Null lists on either side are treated as empty.
-            AccessRights.Update(If(aNewParameterDefinition.AccessRights IsNot Nothing, aNewParameterDefinition.AccessRights, New List(Of AccessRightDTO)()), If(aOldParameterDefinition.AccessRights IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.AccessRights, New List(Of AccessRightDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.Version)
+            AccessRights.Update(If(aNewParameterDefinition.AccessRights IsNot Nothing, aNewParameterDefinition.AccessRights, New List(Of AccessRightDTO)()), If(aOldParameterDefinition.AccessRights IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.AccessRights, New List(Of AccessRightDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.ObjectVersion)
 
-            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aNewParameterDefinition.ID, aNewParameterDefinition.Version)
+            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aNewParameterDefinition.ID, aNewParameterDefinition.ObjectVersion)
             Attributes.Update(If(aNewParameterDefinition.Attributes IsNot Nothing, aNewParameterDefinition.Attributes.ToList, New List(Of AttributeDTO)()), If(aOldParameterDefinition.Attributes IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.Attributes.ToList, New List(Of AttributeDTO)()), lNewPr)
-            MethodDefinitions.Update(If(aNewParameterDefinition.ParameterDefinitionMethodDefinitions IsNot Nothing, aNewParameterDefinition.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO)()), If(aOldParameterDefinition.ParameterDefinitionMethodDefinitions IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.Version)
-            ChartTypes.Update(If(aNewParameterDefinition.ParameterDefinitionChartTypes IsNot Nothing, aNewParameterDefinition.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)()), If(aOldParameterDefinition.ParameterDefinitionChartTypes IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.Version)
+            MethodDefinitions.Update(If(aNewParameterDefinition.ParameterDefinitionMethodDefinitions IsNot Nothing, aNewParameterDefinition.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO)()), If(aOldParameterDefinition.ParameterDefinitionMethodDefinitions IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.ParameterDefinitionMethodDefinitions.ToList, New List(Of ParameterDefinitionMethodDefinitionFullDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.ObjectVersion)
+            ChartTypes.Update(If(aNewParameterDefinition.ParameterDefinitionChartTypes IsNot Nothing, aNewParameterDefinition.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)()), If(aOldParameterDefinition.ParameterDefinitionChartTypes IsNot Nothing AndAlso Not lSampleLifeCycleIdChanged, aOldParameterDefinition.ParameterDefinitionChartTypes.ToList, New List(Of ParameterDefinitionChartTypeDTO)()), aNewParameterDefinition.ID, aNewParameterDefinition.ObjectVersion)
 
             ' Translations are saved last, after the record and child rows for this ID and version
             ' are in place.
@@ -268,7 +268,7 @@ Namespace ParameterDefinition
 
         Private Sub UpdateParameterDefinitionRecord(aNewParameterDefinition As ParameterDefinitionFullDTO, aComparisonResult As ComparisonResult, aOldParameterDefinition As ParameterDefinitionFullDTO)
             Dim lOriginalParameterDefinition As ParameterDefinitionFullDTO
-            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aNewParameterDefinition.ID, aNewParameterDefinition.Version)
+            Dim lNewPr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aNewParameterDefinition.ID, aNewParameterDefinition.ObjectVersion)
 
             If lNewPr Is Nothing Then
                 ' The caller keeps this same DTO and later passes its AccessRights as the old

@@ -143,7 +143,7 @@ Namespace ParameterDefinition
             If lUvMtDto Is Nothing Then
                 Dim list = (From lUvMt In Session.Context.RndvMt
                             Where lUvMt.MT = aRndvPrMtAu.MT).Select(CustomMapper.RndvMt_Dto)
-                lUvMtDto = list.Where(Function(x) x.Version.Value = list.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lUvMtDto = list.Where(Function(x) x.ObjectVersion.Value = list.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
 
             End If
 

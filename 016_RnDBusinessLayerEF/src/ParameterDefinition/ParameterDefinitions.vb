@@ -25,7 +25,7 @@ Namespace ParameterDefinition
 
             For Each lRecord In result
                 ' One attribute query per definition; a null ID or Version throws here.
-                lRecord.Attributes = (New ParameterDefinitionAttributes(Session)).GetHeaders(lRecord.ID.Value, lRecord.Version.Value)
+                lRecord.Attributes = (New ParameterDefinitionAttributes(Session)).GetHeaders(lRecord.ID.Value, lRecord.ObjectVersion.Value)
             Next
             Return result.AsQueryable
         End Function

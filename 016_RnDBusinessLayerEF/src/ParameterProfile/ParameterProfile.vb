@@ -103,13 +103,13 @@ Namespace ParameterProfile
 
             ' Holds the source version before Version is overwritten below. It is passed on to
             ' InsertParameterProfile.
-            Dim lVersionOverride As Decimal? = lResult.Version
+            Dim lVersionOverride As Decimal? = lResult.ObjectVersion
 
-            lResult.Version = VersionValidator.GetNextPossibleVersionForParameterProfile(aId.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5)
+            lResult.ObjectVersion = VersionValidator.GetNextPossibleVersionForParameterProfile(aId.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5)
 
             ' Version 1 is what CreateParameterProfile gives a new profile, so any follow-up
             ' version below 2 is treated as a failure.
-            If lResult.Version < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionParameterProfile"))
+            If lResult.ObjectVersion < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionParameterProfile"))
 
             Dim lManager As New ParameterProfiles(Session)
             ' The header row is inserted first so that FindFast below can find the new version's
@@ -120,7 +120,7 @@ Namespace ParameterProfile
             ' number. An empty list is passed as the other side of the comparison.
             AccessRights.Update(lResult.AccessRights, New List(Of AccessRightDTO), lResult)
 
-            Dim LPP As RnD.Model.EF.RndvPp = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, lResult.ID, lResult.Version, lResult.Context, lResult.ContextKey1, lResult.ContextKey2, lResult.ContextKey3, lResult.ContextKey4, lResult.ContextKey5)
+            Dim LPP As RnD.Model.EF.RndvPp = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, lResult.ID, lResult.ObjectVersion, lResult.Context, lResult.ContextKey1, lResult.ContextKey2, lResult.ContextKey3, lResult.ContextKey4, lResult.ContextKey5)
 
             Me.Attributes.Update(lResult.Attributes.ToList, New List(Of AttributeDTO), LPP)
 
@@ -144,10 +144,10 @@ Namespace ParameterProfile
 
             ' Example: copying from version 3 gives a new version of 5, so the difference of 2
             ' triggers the translation copy. 3 to 4 gives 1 and skips it.
-            Dim lMaxVersion = (lResult.Version - aVersion)
+            Dim lMaxVersion = (lResult.ObjectVersion - aVersion)
 
             If lMaxVersion > 1 Then
-                AddTranslationsToStandardProperties(aId, aVersion, lResult.Version)
+                AddTranslationsToStandardProperties(aId, aVersion, lResult.ObjectVersion)
             End If
 
             Return lResult

@@ -42,7 +42,7 @@ Namespace ParameterProfile
 #Region " Update "
 
     Friend Sub Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), aParameterProfile As ParameterProfileFullDTO)
-      Dim lParameterProfile = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, aParameterProfile.ID, aParameterProfile.Version, aParameterProfile.Context,
+      Dim lParameterProfile = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context,
                                                                  KeyOrSpace(aParameterProfile.ContextKey1), KeyOrSpace(aParameterProfile.ContextKey2), KeyOrSpace(aParameterProfile.ContextKey3),
                                                                  KeyOrSpace(aParameterProfile.ContextKey4), KeyOrSpace(aParameterProfile.ContextKey5))
       ' Fails before any access right is changed when no profile matches.

@@ -112,7 +112,7 @@ Public Class ParameterProfileParameterDefinitions
         SequenceCalculator.AssignPositionToNewItems(aNewParameterDefinitions.ToEnumerable())
         ' The flag is true when the stored row count differs from the old list's count. For
         ' example, 5 stored rows against 4 old items gives True.
-        SequenceCalculator.VerifyAndUpdatePositions(aNewParameterDefinitions.ToEnumerable(), GetParameterCount(aParameterProfile.ID, aParameterProfile.Version, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5) <> aOldParameterDefinitions.Count)
+        SequenceCalculator.VerifyAndUpdatePositions(aNewParameterDefinitions.ToEnumerable(), GetParameterCount(aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5) <> aOldParameterDefinitions.Count)
 
         Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer
 
@@ -137,7 +137,7 @@ Public Class ParameterProfileParameterDefinitions
                     lNewParameterDefinition.PR_Version = -1
                 End If
             End If
-            lNewParameterDefinition.Version = aParameterProfile.Version
+            lNewParameterDefinition.Version = aParameterProfile.ObjectVersion
 
             ' Version was just set to the profile version, so an old item only matches when it has
             ' the same PR, PP, profile version and sequence.
@@ -147,7 +147,7 @@ Public Class ParameterProfileParameterDefinitions
                                                                                                 aX.Sequence.Equals(lNewParameterDefinition.Sequence))
 
             ' The profile's ID and Version must have values here, or .Value throws.
-            Dim lItemFromDb = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID.Value, aParameterProfile.Version.Value, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lNewParameterDefinition.PR, lNewParameterDefinition.Sequence)
+            Dim lItemFromDb = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID.Value, aParameterProfile.ObjectVersion.Value, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lNewParameterDefinition.PR, lNewParameterDefinition.Sequence)
 
             ' A matched old item is taken out of the caller's collection. Whatever is left after
             ' the loop was not matched and is deleted below. The caller's list is changed by this
@@ -161,7 +161,7 @@ Public Class ParameterProfileParameterDefinitions
 
         ' Each remaining old item is looked up again in the context. Its attributes are taken from
         ' the old DTO, because the row is about to be removed.
-        For Each lParameterDefinition In aOldParameterDefinitions.Select(Function(lOldParameterDefinition1) New With {Key .lItemFromDatabase = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID, aParameterProfile.Version, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lOldParameterDefinition1.PR, lOldParameterDefinition1.Sequence), .lAttributes = lOldParameterDefinition1.Attributes})
+        For Each lParameterDefinition In aOldParameterDefinitions.Select(Function(lOldParameterDefinition1) New With {Key .lItemFromDatabase = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lOldParameterDefinition1.PR, lOldParameterDefinition1.Sequence), .lAttributes = lOldParameterDefinition1.Attributes})
             If lParameterDefinition.lItemFromDatabase IsNot Nothing Then
                 ' Specs and the audit description are handled while the row is still tracked. Only
                 ' then is the row removed.
@@ -248,7 +248,7 @@ Public Class ParameterProfileParameterDefinitions
         CustomMapper.Map(aNewParameterDefinition, lNewParameterDefinition)
         ' Profile ID, version and context keys always come from the profile, not from the DTO.
         lNewParameterDefinition.PP = aParameterProfile.ID.Value
-        lNewParameterDefinition.VERSION = aParameterProfile.Version.Value
+        lNewParameterDefinition.VERSION = aParameterProfile.ObjectVersion.Value
         lNewParameterDefinition.LAST_CNT = aNewParameterDefinition.LastCount
         lNewParameterDefinition.LAST_SCHED = aNewParameterDefinition.LastScheduled
         lNewParameterDefinition.LAST_VAL = aNewParameterDefinition.LastValue
@@ -285,7 +285,7 @@ Public Class ParameterProfileParameterDefinitions
 
             For Each lAttribute In lAttributes
                 lAttribute.ParentId = aParameterProfile.ID.Value
-                lAttribute.ParentVersion = aParameterProfile.Version.Value
+                lAttribute.ParentVersion = aParameterProfile.ObjectVersion.Value
 
                 lAttribute.Context = aParameterProfile.Context
                 lAttribute.ContextKey1 = aParameterProfile.ContextKey1

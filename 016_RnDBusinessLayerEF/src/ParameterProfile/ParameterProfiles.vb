@@ -166,7 +166,7 @@ Public Class ParameterProfiles
             ParameterProfiles = .RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).Select(CustomMapper.RndvPp_FullDto).ToList
             For Each lParameterProfile In ParameterProfiles
                 ' This runs one extra relations lookup per active profile.
-                lParameterProfile.ParameterDefinitions = New ParameterProfileParameterDefinitions(Session).GetFullRelations(lParameterProfile.ID, lParameterProfile.Version, lParameterProfile.Context, lParameterProfile.ContextKey1, lParameterProfile.ContextKey2, lParameterProfile.ContextKey3, lParameterProfile.ContextKey4, lParameterProfile.ContextKey5, False)
+                lParameterProfile.ParameterDefinitions = New ParameterProfileParameterDefinitions(Session).GetFullRelations(lParameterProfile.ID, lParameterProfile.ObjectVersion, lParameterProfile.Context, lParameterProfile.ContextKey1, lParameterProfile.ContextKey2, lParameterProfile.ContextKey3, lParameterProfile.ContextKey4, lParameterProfile.ContextKey5, False)
             Next
             Return ParameterProfiles.AsQueryable
 
@@ -194,7 +194,7 @@ Public Class ParameterProfiles
 
         CheckPrMtBridgeDuplicates(aNewParameterProfile)
         'Searching for the new Parameter Profile
-        If aNewParameterProfile.Version.Value.Equals(1D) AndAlso aNewParameterProfile.ID.Value.Equals(0D) Then
+        If aNewParameterProfile.ObjectVersion.Value.Equals(1D) AndAlso aNewParameterProfile.ID.Value.Equals(0D) Then
             TryPopulateSpecsAndAttributes(aNewParameterProfile, aOldParameterProfile)
             ' Get new ID
             aNewParameterProfile.ID = SequenceGenerator.GetSequence(Of RndvPp)()
@@ -206,7 +206,7 @@ Public Class ParameterProfiles
             TryPopulateSpecsAndAttributes(aNewParameterProfile, aOldParameterProfile)
             ' A row with the new ID, version and keys already exists, so the move to those keys is
             ' refused.
-            If Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.Version, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5) IsNot Nothing Then
+            If Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5) IsNot Nothing Then
                 Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileItem"), New Object() {aNewParameterProfile.ContextDescription, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5}))
             End If
 
@@ -221,7 +221,7 @@ Public Class ParameterProfiles
             With Session.Context
                 Dim PPQuery = .RndvPp.Where(Function(lPpOld) _
                                                 lPpOld.PP = aOldParameterProfile.ID AndAlso _
-                                                lPpOld.VERSION = aOldParameterProfile.Version AndAlso _
+                                                lPpOld.VERSION = aOldParameterProfile.ObjectVersion AndAlso _
                                                 lPpOld.CONTEXT = aOldParameterProfile.Context AndAlso _
                                                 lPpOld.CONTEXT_KEY1 = aOldParameterProfile.ContextKey1 AndAlso _
                                                 lPpOld.CONTEXT_KEY2 = aOldParameterProfile.ContextKey2 AndAlso _
@@ -254,7 +254,7 @@ Public Class ParameterProfiles
         AccessRights.Update(If(aNewParameterProfile.AccessRights, New List(Of AccessRightDTO)), If(aOldParameterProfile.AccessRights IsNot Nothing AndAlso Not lIsAllowedToInsert, aOldParameterProfile.AccessRights, New List(Of AccessRightDTO)), aNewParameterProfile)
         ' This must run after UpdateParameterProfileRecord, because that step may just have added
         ' this row through InsertParameterProfile.
-        Dim lPpCurrent = Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.Version, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5)
+        Dim lPpCurrent = Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5)
 
 
         Attributes.Update(If(aNewParameterProfile.Attributes IsNot Nothing, aNewParameterProfile.Attributes.ToList, New List(Of AttributeDTO)), If(aOldParameterProfile.Attributes IsNot Nothing AndAlso Not lIsAllowedToInsert, aOldParameterProfile.Attributes.ToList, New List(Of AttributeDTO)), lPpCurrent)
@@ -341,7 +341,7 @@ Public Class ParameterProfiles
             For Each lParameterDefinition In aNewParameterProfile.ParameterDefinitions
                 lParameterDefinition.Context = aNewParameterProfile.Context
                 lParameterDefinition.PP = aNewParameterProfile.ID
-                lParameterDefinition.Version = aNewParameterProfile.Version
+                lParameterDefinition.Version = aNewParameterProfile.ObjectVersion
                 lParameterDefinition.ContextKey1 = aNewParameterProfile.ContextKey1
                 lParameterDefinition.ContextKey2 = aNewParameterProfile.ContextKey2
                 lParameterDefinition.ContextKey3 = aNewParameterProfile.ContextKey3
@@ -361,7 +361,7 @@ Public Class ParameterProfiles
         If Not aBaseEntityVersion.HasValue AndAlso ((aOldParameterProfileDto Is Nothing) Or (aOldParameterProfileDto IsNot Nothing AndAlso Not aNewParameterProfileDto.CompareContextKeys(aOldParameterProfileDto))) Then
             ' this is new insert increate version to 1
             lNewRndPpForCreation.VERSION = 1
-            aNewParameterProfileDto.Version = 1
+            aNewParameterProfileDto.ObjectVersion = 1
         End If
 
         ' Single throws unless exactly one status row has this SS. The new row takes its
@@ -465,7 +465,7 @@ Public Class ParameterProfiles
                                          aComparisonResult As ComparisonResult, _
                                          aOldParameterProfileDto As ParameterProfileFullDTO)
 
-        Dim lExistingRndPp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aParameterProfileDto.ID, aParameterProfileDto.Version, aParameterProfileDto.Context, aParameterProfileDto.ContextKey1, aParameterProfileDto.ContextKey2, aParameterProfileDto.ContextKey3, aParameterProfileDto.ContextKey4, aParameterProfileDto.ContextKey5)
+        Dim lExistingRndPp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aParameterProfileDto.ID, aParameterProfileDto.ObjectVersion, aParameterProfileDto.Context, aParameterProfileDto.ContextKey1, aParameterProfileDto.ContextKey2, aParameterProfileDto.ContextKey3, aParameterProfileDto.ContextKey4, aParameterProfileDto.ContextKey5)
         If lExistingRndPp Is Nothing Then
             ' The old access rights are cleared so that AccessRights.Update treats all rights as
             ' new for the inserted row.

@@ -83,10 +83,10 @@ Namespace Plate
                 ' sequence and version 3 gives {12, 0, 3}.
                 Dim lAttributeHelpers = aNewPlate.Attributes.Select(Function(lPlAu) New AttributeHelper() With {
                             .AttributeId = lPlAu.ID.Value,
-                            .AttributeVersion = lPlAu.Version.Value,
+                            .AttributeVersion = lPlAu.ObjectVersion.Value,
                             .Comment = lPlAu.Comment,
                             .Value = lPlAu.Value,
-                            .PathIds = {lPlAu.ID.Value, If(lPlAu.Sequence.HasValue, lPlAu.Sequence.Value, 0D), lPlAu.Version.Value}
+                            .PathIds = {lPlAu.ID.Value, If(lPlAu.Sequence.HasValue, lPlAu.Sequence.Value, 0D), lPlAu.ObjectVersion.Value}
                             })
                 Attributes.CheckCommentRequired(Of RndvPlAu)(lAttributeHelpers.ToList(), aPlId)
             End If

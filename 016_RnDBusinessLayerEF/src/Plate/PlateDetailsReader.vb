@@ -307,7 +307,7 @@ Namespace Plate
                 Throw New BusinessException(String.Format(GetTranslatedException("NoActivePlateWellLayoutFoundWithID"), (lWellLayoutId)))
             End If
 
-            Dim lLayoutDetailList = lLayoutBL.GetLayoutDetails(lWellLayoutId.Value, lWellLayoutHeader.Version)
+            Dim lLayoutDetailList = lLayoutBL.GetLayoutDetails(lWellLayoutId.Value, lWellLayoutHeader.ObjectVersion)
             lPlateWellColumnDefinitions.PlateWellColumnDefinitions = New List(Of PlateDetailsColumnDefinition)()
             For Each lLayoutDetail In lLayoutDetailList
                 lPlateWellColumnDefinitions.PlateWellColumnDefinitions.Add(GetColumnDefinitionsForLayoutDetail(lLayoutDetail))

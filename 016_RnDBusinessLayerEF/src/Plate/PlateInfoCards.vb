@@ -307,7 +307,7 @@ Namespace Plate
 
             ' The definition is looked up by the DTO's id and version. Its short description and
             ' version also appear in the history text below.
-            Dim lInfoFieldDefinition As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+            Dim lInfoFieldDefinition As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             Dim lInfoFieldStubWithDefaultValues As New RndvIpIe()
             With lInfoFieldStubWithDefaultValues
                 .IE = lInfoField.ID.Value
@@ -330,7 +330,7 @@ Namespace Plate
             ' new field, that limit is passed after about 2147 steps above zero.
             InfoFields.CreateInfoField(lInfoCardStub, lInfoFieldDefinition, lInfoFieldStubWithDefaultValues,
                                            Convert.ToInt32(lInfoFieldNode),
-                                           lInfoFieldsPFId, lInfoField.Version.Value)
+                                           lInfoFieldsPFId, lInfoField.ObjectVersion.Value)
 
             History.AddHistoryToEntity(lPlateInfoCard, RnD.Common.Enums.What.AddInfoFieldManually.GetDescription(), $"Info Field of Info Field Definition '{lInfoFieldDefinition.SHORT_DESC}' with version {lInfoFieldDefinition.VERSION} added manually on ", "InfoField manually added.")
 
@@ -374,7 +374,7 @@ Namespace Plate
 
             aDestination.II = aSource.ID.Value
             aDestination.IINODE = aSource.InfoFieldNodeNumber.Value
-            aDestination.IE_VERSION = aSource.Version
+            aDestination.IE_VERSION = aSource.ObjectVersion
             aDestination.IIVALUE = aSource.InfoFieldValue
 
             aDestination.POS_X = aSource.PositionX
@@ -694,8 +694,8 @@ Namespace Plate
 
             'handle attributes
             Dim lAttributes As List(Of AttributeHelper) = aInfoCards.Where(Function(lIc) (Not lIc.Attributes Is Nothing)).SelectMany(Function(lIc) (lIc.Attributes), Function(lIc As InfoCardFullDTO, lIcAu As AttributeDTO) (
-                    New AttributeHelper() With {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.Version.Value,
-                        .PathIds = New Decimal() {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, Decimal.Zero), lIcAu.Version.Value}})).ToList()
+                    New AttributeHelper() With {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.ObjectVersion.Value,
+                        .PathIds = New Decimal() {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, Decimal.Zero), lIcAu.ObjectVersion.Value}})).ToList()
             Attributes.CheckCommentRequired(Of RndvPlIcAu)(lAttributes, aParentId)
 
         End Sub

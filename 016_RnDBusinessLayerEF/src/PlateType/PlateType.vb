@@ -97,8 +97,8 @@ Namespace PlateType
       If plt Is Nothing = False Then
         plt.Attributes = New List(Of AttributeDTO)
         plt.AccessRights = New List(Of AccessRightDTO)
-        plt.InfoProfiles = InfoProfiles.GetFullRelations(plt.ID, plt.Version)
-        plt.WellDefinitions = WellDefinitions.GetFullRelations(plt.ID, plt.Version)
+        plt.InfoProfiles = InfoProfiles.GetFullRelations(plt.ID, plt.ObjectVersion)
+        plt.WellDefinitions = WellDefinitions.GetFullRelations(plt.ID, plt.ObjectVersion)
         plt.Translations = MultiLanguage.GetTranslations(plt)
         plt.LocalizableProperties = MultiLanguage.GetProperties(plt)
         plt.PlateCodeMask = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of BaseCodeMask)(plt.PlateCodeMask)
@@ -138,11 +138,11 @@ Namespace PlateType
       plt.EffectiveTill = Nothing
 
       ' The source version is kept for the new-version audit entry written in InsertPlateType.
-      Dim oldVersion As Decimal? = plt.Version
+      Dim oldVersion As Decimal? = plt.ObjectVersion
 
-      plt.Version = VersionValidator.GetNextPossibleVersion(Of RndvPlt)(aId.Value)
+      plt.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvPlt)(aId.Value)
       ' GetNextPossibleVersion must give 2 or more, since version 1 is a plate type's first.
-      If plt.Version < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionPlateType"))
+      If plt.ObjectVersion < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionPlateType"))
 
       ' Info profile counters start from zero in the new version instead of continuing from the
       ' source.
@@ -150,7 +150,7 @@ Namespace PlateType
 
       InsertPlateType(plt, oldVersion)
 
-      Dim newPlt As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, plt.ID, plt.Version)
+      Dim newPlt As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, plt.ID, plt.ObjectVersion)
 
       ' The old lists are empty, so everything copied from the source is added under the new
       ' version.
@@ -164,13 +164,13 @@ Namespace PlateType
         End If
       Next
 
-      InfoProfiles.Update(plt.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO), plt.ID, plt.Version)
-      AccessRights.Update(plt.AccessRights, New List(Of AccessRightDTO), plt.ID, plt.Version)
-      WellDefinitions.Update(plt.WellDefinitions.ToList, New List(Of PlateTypeWellDTO), plt.ID, plt.Version)
+      InfoProfiles.Update(plt.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO), plt.ID, plt.ObjectVersion)
+      AccessRights.Update(plt.AccessRights, New List(Of AccessRightDTO), plt.ID, plt.ObjectVersion)
+      WellDefinitions.Update(plt.WellDefinitions.ToList, New List(Of PlateTypeWellDTO), plt.ID, plt.ObjectVersion)
 
       ' Translations are copied here only when the new version is more than one above the source;
       ' for example, source version 1 and new version 4.
-      If plt.Version - aVersion > 1 Then AddTranslationsToStandardProperties(aId, aVersion, plt.Version)
+      If plt.ObjectVersion - aVersion > 1 Then AddTranslationsToStandardProperties(aId, aVersion, plt.ObjectVersion)
 
       Return plt
     End Function
@@ -202,7 +202,7 @@ Namespace PlateType
       Dim Comparer = CompareObjectsUtils.GetObjectComparer(GetType(PlateTypeFullDTO))
 
       'new record
-      If aNewPlateType.Version.Value = 1 AndAlso aNewPlateType.ID.Value = 0 Then
+      If aNewPlateType.ObjectVersion.Value = 1 AndAlso aNewPlateType.ID.Value = 0 Then
         ' Only version 1 with ID 0 is treated as new. It gets its ID from the sequence here and
         ' skips the read-only check below.
         aNewPlateType.ID = SequenceGenerator.GetSequence(Of RndvPlt)
@@ -211,7 +211,7 @@ Namespace PlateType
       Else
 
         Dim lPlateTypeComputed = (From lPlt In Session.Context.RndvPlt
-                 Where lPlt.PT = lOldPlateType.ID AndAlso lPlt.VERSION = lOldPlateType.Version
+                 Where lPlt.PT = lOldPlateType.ID AndAlso lPlt.VERSION = lOldPlateType.ObjectVersion
                  Select New HasComputedAllowModify() With {
                  .StatusAllowModify = lPlt.ALLOW_MODIFY,
                  .AccessRight = lPlt.AR
@@ -246,7 +246,7 @@ Namespace PlateType
         UpdatePlateTypeRecord(aNewPlateType, comparisonResult, lOldPlateType)
       End If
 
-      Dim lPlateType As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aNewPlateType.ID, aNewPlateType.Version)
+      Dim lPlateType As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aNewPlateType.ID, aNewPlateType.ObjectVersion)
 
       ' For a new plate type the old lists are replaced by empty ones, so every attribute,
       ' profile, well and right is treated as added.
@@ -256,9 +256,9 @@ Namespace PlateType
         TryPopulateAttributes(aNewPlateType)
       End If
 
-      InfoProfiles.Update(If(aNewPlateType.InfoProfiles IsNot Nothing, aNewPlateType.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO)), If(lOldPlateType.InfoProfiles IsNot Nothing AndAlso Not isNewPlateType, lOldPlateType.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO)), aNewPlateType.ID, aNewPlateType.Version)
-      WellDefinitions.Update(If(aNewPlateType.WellDefinitions IsNot Nothing, aNewPlateType.WellDefinitions.ToList, New List(Of PlateTypeWellDTO)), If(lOldPlateType.WellDefinitions IsNot Nothing AndAlso Not isNewPlateType, lOldPlateType.WellDefinitions.ToList, New List(Of PlateTypeWellDTO)), aNewPlateType.ID, aNewPlateType.Version)
-      AccessRights.Update(If(aNewPlateType.AccessRights IsNot Nothing, aNewPlateType.AccessRights, New List(Of AccessRightDTO)), If(lOldPlateType.AccessRights IsNot Nothing AndAlso isNewPlateType = False, lOldPlateType.AccessRights, New List(Of AccessRightDTO)), aNewPlateType.ID, aNewPlateType.Version)
+      InfoProfiles.Update(If(aNewPlateType.InfoProfiles IsNot Nothing, aNewPlateType.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO)), If(lOldPlateType.InfoProfiles IsNot Nothing AndAlso Not isNewPlateType, lOldPlateType.InfoProfiles.ToList, New List(Of PlateTypeInfoProfileFullDTO)), aNewPlateType.ID, aNewPlateType.ObjectVersion)
+      WellDefinitions.Update(If(aNewPlateType.WellDefinitions IsNot Nothing, aNewPlateType.WellDefinitions.ToList, New List(Of PlateTypeWellDTO)), If(lOldPlateType.WellDefinitions IsNot Nothing AndAlso Not isNewPlateType, lOldPlateType.WellDefinitions.ToList, New List(Of PlateTypeWellDTO)), aNewPlateType.ID, aNewPlateType.ObjectVersion)
+      AccessRights.Update(If(aNewPlateType.AccessRights IsNot Nothing, aNewPlateType.AccessRights, New List(Of AccessRightDTO)), If(lOldPlateType.AccessRights IsNot Nothing AndAlso isNewPlateType = False, lOldPlateType.AccessRights, New List(Of AccessRightDTO)), aNewPlateType.ID, aNewPlateType.ObjectVersion)
       MultiLanguage.UpdateTranslations(aNewPlateType)
 
     End Sub
@@ -687,7 +687,7 @@ Namespace PlateType
     End Sub
 
     Private Sub UpdatePlateTypeRecord(ByVal aPlateTypeDto As PlateTypeFullDTO, ByVal aComparisonResult As ComparisonResult, ByVal aOldPlateType As PlateTypeFullDTO)
-      Dim lPlateType As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aPlateTypeDto.ID, aPlateTypeDto.Version)
+      Dim lPlateType As RndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aPlateTypeDto.ID, aPlateTypeDto.ObjectVersion)
 
       If lPlateType Is Nothing Then
         ' No stored row exists for this ID and version, so the header is inserted. Clearing the
@@ -767,7 +767,7 @@ Namespace PlateType
         ' Wells are taken from the source only when it has a stored ID, and they replace whatever
         ' the new DTO held.
         If aOldPlateTypeDto.ID <> 0 Then
-          aNewPlateTypeDto.WellDefinitions = WellDefinitions.GetFullRelations(aOldPlateTypeDto.ID, aOldPlateTypeDto.Version)
+          aNewPlateTypeDto.WellDefinitions = WellDefinitions.GetFullRelations(aOldPlateTypeDto.ID, aOldPlateTypeDto.ObjectVersion)
         End If
         newPlateType.SetAuditWhatDescription(newPlateType.WHAT, Session, lOldPlateType, Nothing)
       End If

@@ -105,7 +105,7 @@ Namespace PlateType
             If lRndvIp Is Nothing Then
                 ' The fallback takes the row with the highest version of this profile.
                 Dim lInfoProfiles = (From lUvIp In Me.Session.Context.RndvIp Where lUvIp.IP = alRndvPltIpAu.IP).Select(CustomMapper.RndvIp_Dto)
-                lRndvIp = lInfoProfiles.Where(Function(x) x.Version.Value = lInfoProfiles.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lRndvIp = lInfoProfiles.Where(Function(x) x.ObjectVersion.Value = lInfoProfiles.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
 
             ' If no profile row exists for IP, lRndvIp is still Nothing here and this line throws.

@@ -258,17 +258,17 @@ Namespace Protocol
                 lProtocolDTO.ConditionSets = New List(Of ProtocolConditionSetDTO)
                 lProtocolDTO.AccessRights = New List(Of AccessRightDTO)
 
-                lProtocolDTO.Attributes = Me.Attributes.GetHeaders(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.AccessRights = Me.AccessRights.GetHeaders(lProtocolDTO.ID, lProtocolDTO.Version)
+                lProtocolDTO.Attributes = Me.Attributes.GetHeaders(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.AccessRights = Me.AccessRights.GetHeaders(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
 
-                lProtocolDTO.InfoProfiles = Me.InfoProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.TimePoints = Me.TimePoints.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.ConditionSets = Me.ConditionSets.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.ConditionSetConditions = Me.ConditionSetsCondition.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
+                lProtocolDTO.InfoProfiles = Me.InfoProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.TimePoints = Me.TimePoints.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.ConditionSets = Me.ConditionSets.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.ConditionSetConditions = Me.ConditionSetsCondition.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
 
-                lProtocolDTO.CellInfoProfiles = Me.ProtocolCellInfoProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.CellParameterProfiles = Me.ProtocolCellParameterProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
-                lProtocolDTO.CellSampleTypes = Me.ProtocolCellSampleTypes.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.Version)
+                lProtocolDTO.CellInfoProfiles = Me.ProtocolCellInfoProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.CellParameterProfiles = Me.ProtocolCellParameterProfiles.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
+                lProtocolDTO.CellSampleTypes = Me.ProtocolCellSampleTypes.GetFullRelations(lProtocolDTO.ID, lProtocolDTO.ObjectVersion)
             End If
 
             Return lProtocolDTO
@@ -308,11 +308,11 @@ Namespace Protocol
 
             ' The version being copied is kept to be passed to InsertProtocol for the audit
             ' description.
-            Dim lOldBaseVersion = lProtocol.Version
+            Dim lOldBaseVersion = lProtocol.ObjectVersion
 
             ' Protocols whose version is below 2 are refused with the translated
             ' "ParameterProfileMaxVersion" message.
-            Dim lDiff = lProtocol.Version < 2
+            Dim lDiff = lProtocol.ObjectVersion < 2
 
             If lDiff Then
                 Throw New Exception(String.Format(GetTranslatedException("ParameterProfileMaxVersion")))
@@ -327,19 +327,19 @@ Namespace Protocol
             InsertProtocol(lProtocol, lOldBaseVersion)
 
             'Reinsert protocol relations
-            InfoProfiles.Update(lProtocol.InfoProfiles.ToList(), New List(Of ProtocolInfoProfileDTO), lProtocol.ID, lProtocol.Version)
+            InfoProfiles.Update(lProtocol.InfoProfiles.ToList(), New List(Of ProtocolInfoProfileDTO), lProtocol.ID, lProtocol.ObjectVersion)
             ' Each old list is empty, so every relation of the copy is passed to Update with
             ' nothing to compare against. All relations are stored under the same ID and Version
             ' as the inserted header.
-            TimePoints.Update(lProtocol.TimePoints.ToList(), New List(Of ProtocolTimePointDTO), lProtocol.ID, lProtocol.Version)
-            ConditionSets.Update(lProtocol.ConditionSets.ToList(), New List(Of ProtocolConditionSetDTO), lProtocol.ID, lProtocol.Version)
-            ConditionSetsCondition.Update(lProtocol.ConditionSetConditions.ToList(), New List(Of ProtocolConditionSetConditionDTO), lProtocol.ID, lProtocol.Version)
+            TimePoints.Update(lProtocol.TimePoints.ToList(), New List(Of ProtocolTimePointDTO), lProtocol.ID, lProtocol.ObjectVersion)
+            ConditionSets.Update(lProtocol.ConditionSets.ToList(), New List(Of ProtocolConditionSetDTO), lProtocol.ID, lProtocol.ObjectVersion)
+            ConditionSetsCondition.Update(lProtocol.ConditionSetConditions.ToList(), New List(Of ProtocolConditionSetConditionDTO), lProtocol.ID, lProtocol.ObjectVersion)
 
-            Me.ProtocolCellInfoProfiles.Update(lProtocol.CellInfoProfiles.ToList(), New List(Of ProtocolCellInfoProfileDTO), lProtocol.ID, lProtocol.Version)
-            Me.ProtocolCellParameterProfiles.Update(lProtocol.CellParameterProfiles.ToList(), New List(Of ProtocolCellParameterProfileDTO), lProtocol.ID, lProtocol.Version)
-            Me.ProtocolCellSampleTypes.Update(lProtocol.CellSampleTypes.ToList(), New List(Of ProtocolCellSampleTypeFullDTO), lProtocol.ID, lProtocol.Version)
+            Me.ProtocolCellInfoProfiles.Update(lProtocol.CellInfoProfiles.ToList(), New List(Of ProtocolCellInfoProfileDTO), lProtocol.ID, lProtocol.ObjectVersion)
+            Me.ProtocolCellParameterProfiles.Update(lProtocol.CellParameterProfiles.ToList(), New List(Of ProtocolCellParameterProfileDTO), lProtocol.ID, lProtocol.ObjectVersion)
+            Me.ProtocolCellSampleTypes.Update(lProtocol.CellSampleTypes.ToList(), New List(Of ProtocolCellSampleTypeFullDTO), lProtocol.ID, lProtocol.ObjectVersion)
 
-            AccessRights.Update(lProtocol.AccessRights, New List(Of AccessRightDTO), lProtocol.ID, lProtocol.Version)
+            AccessRights.Update(lProtocol.AccessRights, New List(Of AccessRightDTO), lProtocol.ID, lProtocol.ObjectVersion)
             Return lProtocol
         End Function
 
@@ -366,7 +366,7 @@ Namespace Protocol
             Dim lCompareObjects As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ProtocolFullDTO))
 
             'Set 'primary key' for new versions and update.
-            If aNewProtocol.Version.Value = 1 AndAlso aNewProtocol.ID.Value = 0 Then
+            If aNewProtocol.ObjectVersion.Value = 1 AndAlso aNewProtocol.ID.Value = 0 Then
                 aNewProtocol.ID = SequenceGenerator.GetSequence(Of RndvPt)()
                 ResetAFCounters(aNewProtocol)
                 lSameProtocol = True
@@ -383,15 +383,15 @@ Namespace Protocol
             End If
 
             'Update relations
-            InfoProfiles.Update((If(aNewProtocol.InfoProfiles Is Nothing, New List(Of ProtocolInfoProfileDTO), aNewProtocol.InfoProfiles.ToList())), If(aOldProtocol.InfoProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolInfoProfileDTO), aOldProtocol.InfoProfiles.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            TimePoints.Update((If(aNewProtocol.TimePoints Is Nothing, New List(Of ProtocolTimePointDTO), aNewProtocol.TimePoints.ToList())), If(aOldProtocol.TimePoints Is Nothing OrElse lSameProtocol, New List(Of ProtocolTimePointDTO), aOldProtocol.TimePoints.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            ConditionSets.Update((If(aNewProtocol.ConditionSets Is Nothing, New List(Of ProtocolConditionSetDTO), aNewProtocol.ConditionSets.ToList())), If(aOldProtocol.ConditionSets Is Nothing OrElse lSameProtocol, New List(Of ProtocolConditionSetDTO), aOldProtocol.ConditionSets.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            ConditionSetsCondition.Update((If(aNewProtocol.ConditionSetConditions Is Nothing, New List(Of ProtocolConditionSetConditionDTO), aNewProtocol.ConditionSetConditions.ToList())), If(aOldProtocol.ConditionSetConditions Is Nothing OrElse lSameProtocol, New List(Of ProtocolConditionSetConditionDTO), aOldProtocol.ConditionSetConditions.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            Me.ProtocolCellInfoProfiles.Update((If(aNewProtocol.CellInfoProfiles Is Nothing, New List(Of ProtocolCellInfoProfileDTO), aNewProtocol.CellInfoProfiles.ToList())), If(aOldProtocol.CellInfoProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellInfoProfileDTO), aOldProtocol.CellInfoProfiles.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            Me.ProtocolCellParameterProfiles.Update((If(aNewProtocol.CellParameterProfiles Is Nothing, New List(Of ProtocolCellParameterProfileDTO), aNewProtocol.CellParameterProfiles.ToList())), If(aOldProtocol.CellParameterProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellParameterProfileDTO), aOldProtocol.CellParameterProfiles.ToList()), aNewProtocol.ID, aNewProtocol.Version)
-            Me.ProtocolCellSampleTypes.Update((If(aNewProtocol.CellSampleTypes Is Nothing, New List(Of ProtocolCellSampleTypeFullDTO), aNewProtocol.CellSampleTypes.ToList())), If(aOldProtocol.CellSampleTypes Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellSampleTypeFullDTO), aOldProtocol.CellSampleTypes.ToList()), aNewProtocol.ID, aNewProtocol.Version)
+            InfoProfiles.Update((If(aNewProtocol.InfoProfiles Is Nothing, New List(Of ProtocolInfoProfileDTO), aNewProtocol.InfoProfiles.ToList())), If(aOldProtocol.InfoProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolInfoProfileDTO), aOldProtocol.InfoProfiles.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            TimePoints.Update((If(aNewProtocol.TimePoints Is Nothing, New List(Of ProtocolTimePointDTO), aNewProtocol.TimePoints.ToList())), If(aOldProtocol.TimePoints Is Nothing OrElse lSameProtocol, New List(Of ProtocolTimePointDTO), aOldProtocol.TimePoints.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            ConditionSets.Update((If(aNewProtocol.ConditionSets Is Nothing, New List(Of ProtocolConditionSetDTO), aNewProtocol.ConditionSets.ToList())), If(aOldProtocol.ConditionSets Is Nothing OrElse lSameProtocol, New List(Of ProtocolConditionSetDTO), aOldProtocol.ConditionSets.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            ConditionSetsCondition.Update((If(aNewProtocol.ConditionSetConditions Is Nothing, New List(Of ProtocolConditionSetConditionDTO), aNewProtocol.ConditionSetConditions.ToList())), If(aOldProtocol.ConditionSetConditions Is Nothing OrElse lSameProtocol, New List(Of ProtocolConditionSetConditionDTO), aOldProtocol.ConditionSetConditions.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            Me.ProtocolCellInfoProfiles.Update((If(aNewProtocol.CellInfoProfiles Is Nothing, New List(Of ProtocolCellInfoProfileDTO), aNewProtocol.CellInfoProfiles.ToList())), If(aOldProtocol.CellInfoProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellInfoProfileDTO), aOldProtocol.CellInfoProfiles.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            Me.ProtocolCellParameterProfiles.Update((If(aNewProtocol.CellParameterProfiles Is Nothing, New List(Of ProtocolCellParameterProfileDTO), aNewProtocol.CellParameterProfiles.ToList())), If(aOldProtocol.CellParameterProfiles Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellParameterProfileDTO), aOldProtocol.CellParameterProfiles.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
+            Me.ProtocolCellSampleTypes.Update((If(aNewProtocol.CellSampleTypes Is Nothing, New List(Of ProtocolCellSampleTypeFullDTO), aNewProtocol.CellSampleTypes.ToList())), If(aOldProtocol.CellSampleTypes Is Nothing OrElse lSameProtocol, New List(Of ProtocolCellSampleTypeFullDTO), aOldProtocol.CellSampleTypes.ToList()), aNewProtocol.ID, aNewProtocol.ObjectVersion)
 
-            AccessRights.Update((If(aNewProtocol.AccessRights Is Nothing, New List(Of AccessRightDTO), aNewProtocol.AccessRights)), If(aOldProtocol.AccessRights Is Nothing OrElse lSameProtocol, New List(Of AccessRightDTO), aOldProtocol.AccessRights), aNewProtocol.ID, aNewProtocol.Version)
+            AccessRights.Update((If(aNewProtocol.AccessRights Is Nothing, New List(Of AccessRightDTO), aNewProtocol.AccessRights)), If(aOldProtocol.AccessRights Is Nothing OrElse lSameProtocol, New List(Of AccessRightDTO), aOldProtocol.AccessRights), aNewProtocol.ID, aNewProtocol.ObjectVersion)
         End Sub
 
         '#End Region
@@ -413,7 +413,7 @@ Namespace Protocol
         ' This function updates records in the protocol table.
         Private Sub UpdateProtocolRecord(aProtocolDto As ProtocolFullDTO, aComparisonResult As ComparisonResult, aOldProtocol As ProtocolFullDTO)
             'Try to get existing protocol
-            Dim lProtocolDef = Me.Session.Context.RndvPt.FindFast(Me.Session.Context, aProtocolDto.ID, aProtocolDto.Version)
+            Dim lProtocolDef = Me.Session.Context.RndvPt.FindFast(Me.Session.Context, aProtocolDto.ID, aProtocolDto.ObjectVersion)
 
             'Add if new published version
             If (lProtocolDef Is Nothing) Then

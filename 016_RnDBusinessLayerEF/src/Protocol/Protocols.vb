@@ -79,7 +79,7 @@ Namespace Protocol
             ' filled in.
             Dim lUvrts = (From lUvrt In Session.Context.RndvPt Select New ProtocolFullDTO With {
                           .ID = lUvrt.PT,
-                          .Version = lUvrt.VERSION,
+                          .ObjectVersion = lUvrt.VERSION,
                           .Description = lUvrt.DESCRIPTION,
                           .Status = lUvrt.SS}).ToList
 

@@ -156,10 +156,10 @@ Partial Friend Class Request
             Dim lAttributeHelpers As List(Of AttributeHelper) =
                 aRequest.Attributes.Select(Function(lAu) New AttributeHelper() With {
                     .AttributeId = lAu.ID.Value,
-                    .AttributeVersion = lAu.Version.Value,
+                    .AttributeVersion = lAu.ObjectVersion.Value,
                     .Comment = lAu.Comment,
                     .Value = lAu.Value,
-                    .PathIds = New Decimal() {lAu.ID.Value, If(lAu.Sequence.HasValue, lAu.Sequence.Value, 0D), lAu.Version.Value}
+                    .PathIds = New Decimal() {lAu.ID.Value, If(lAu.Sequence.HasValue, lAu.Sequence.Value, 0D), lAu.ObjectVersion.Value}
                     }).ToList()
             Attributes.CheckCommentRequired(Of Model.EF.RndvRqAu)(lAttributeHelpers, aRequestId)
         End If

@@ -288,7 +288,7 @@ Namespace Request
 
       ' For a new field the DTO's ID and Version identify the info field definition, not a request
       ' field. Both must be set.
-      Dim lIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+      Dim lIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
       ' The layout and flags of the new field come from the DTO, not from an info profile
       ' definition.
       Dim lRndvIpIe As New RndvIpIe With {
@@ -308,7 +308,7 @@ Namespace Request
 
       ' The node is narrowed with CInt, so it must stay within Int32. At 1000000 per step that
       ' allows roughly 2147 steps above zero before CInt throws an OverflowException.
-      InfoFields.CreateInfoField(lInfoCardStub, lIe, lRndvIpIe, CInt(lInfoFieldNode), lRndvObjects, lInfoField.Version.Value)
+      InfoFields.CreateInfoField(lInfoCardStub, lIe, lRndvIpIe, CInt(lInfoFieldNode), lRndvObjects, lInfoField.ObjectVersion.Value)
       History.AddHistoryToEntity(lInfoCard, What.II_ADDED_TO_IC.GetDescription(),
                                  String.Format("Info Field of Info Field Definition '{0}' with version {1} added manually on ", lIe.SHORT_DESC, lIe.VERSION),
                                  "InfoField manually added.")
@@ -354,7 +354,7 @@ Namespace Request
       aDestination.ICNODE = aSource.InfoCardNodeNumber.Value
       aDestination.II = aSource.ID.Value
       aDestination.IINODE = aSource.InfoFieldNodeNumber.Value
-      aDestination.IE_VERSION = aSource.Version
+      aDestination.IE_VERSION = aSource.ObjectVersion
       aDestination.IIVALUE = aSource.InfoFieldValue
       aDestination.POS_X = aSource.PositionX
       aDestination.POS_Y = aSource.PositionY
@@ -538,13 +538,13 @@ Namespace Request
                                                   .AttributeId = lIcAu.ID.Value,
                                                   .Comment = lIcAu.Comment,
                                                   .Value = lIcAu.Value,
-                                                  .AttributeVersion = lIcAu.Version.Value,
+                                                  .AttributeVersion = lIcAu.ObjectVersion.Value,
                                                   .PathIds = New Decimal() {lIc.ID.Value, lIc.InfoCardNodeNumber.Value,
                                                                             lIcAu.ID.Value,
                                                                             If(lIcAu.Sequence.HasValue,
                                                                                lIcAu.Sequence.Value,
                                                                                Decimal.Zero),
-                                                                            lIcAu.Version.Value}
+                                                                            lIcAu.ObjectVersion.Value}
                                                 }).ToList()
       Attributes.CheckCommentRequired(Of RndvRqIcAu)(lAttributes, aParentId)
     End Sub

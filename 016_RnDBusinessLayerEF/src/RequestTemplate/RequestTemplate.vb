@@ -37,17 +37,17 @@ Namespace RequestTemplate
                 lLastObjectDTO.Attributes = New List(Of AttributeDTO)
                 lLastObjectDTO.AccessRights = New List(Of AccessRightDTO)
 
-                lLastObjectDTO.LocationTypes = Locations.GetRequestTemplateLocations(lLastObjectDTO.ID, lLastObjectDTO.Version)
+                lLastObjectDTO.LocationTypes = Locations.GetRequestTemplateLocations(lLastObjectDTO.ID, lLastObjectDTO.ObjectVersion)
 
-                lLastObjectDTO.SampleTypes = SampleTypes.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.Version)
+                lLastObjectDTO.SampleTypes = SampleTypes.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.ObjectVersion)
 
-                lLastObjectDTO.InfoProfiles = InfoProfiles.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.Version)
+                lLastObjectDTO.InfoProfiles = InfoProfiles.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.ObjectVersion)
 
-                lLastObjectDTO.ChildRequests = ChildRequests.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.Version)
+                lLastObjectDTO.ChildRequests = ChildRequests.GetFullRelations(lLastObjectDTO.ID, lLastObjectDTO.ObjectVersion)
                 lLastObjectDTO.Translations = MultiLanguage.GetTranslations(lLastObjectDTO)
                 lLastObjectDTO.LocalizableProperties = MultiLanguage.GetProperties(lLastObjectDTO)
 
-                lLastObjectDTO.AssignedFormulationLayout = AssignedLayouts.GetAssignedLayouts(lLastObjectDTO.ID, lLastObjectDTO.Version)
+                lLastObjectDTO.AssignedFormulationLayout = AssignedLayouts.GetAssignedLayouts(lLastObjectDTO.ID, lLastObjectDTO.ObjectVersion)
                 ' Code masks are passed through the custom function resolver before they are
                 ' returned.
                 lLastObjectDTO.SampleCodeMask = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of RnD.Model.BaseCustomCodeMask)(lLastObjectDTO.SampleCodeMask)
@@ -136,20 +136,20 @@ Namespace RequestTemplate
 
             ' The source version is needed after Version is overwritten. It becomes the base
             ' version in the audit entry and the source for copying favourites.
-            Dim lOldVersion As Decimal? = lLastRequestTemplate.Version
+            Dim lOldVersion As Decimal? = lLastRequestTemplate.ObjectVersion
 
-            lLastRequestTemplate.Version = VersionValidator.GetNextPossibleVersion(Of RequestTemplateRecord)(aId)
+            lLastRequestTemplate.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RequestTemplateRecord)(aId)
 
             ' Whenever a version already exists, the next one is at least 2. A smaller value is
             ' treated as an error.
-            If lLastRequestTemplate.Version < 2 Then
+            If lLastRequestTemplate.ObjectVersion < 2 Then
                 Throw New Exception(GetTranslatedException("GetMaxVersionRequestTemplate"))
             End If
 
             ' The record must be added before the lookup below, because the attributes are
             ' attached to that record.
             InsertRequestTemplate(lLastRequestTemplate, lOldVersion)
-            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, lLastRequestTemplate.ID, lLastRequestTemplate.Version), RequestTemplateRecord)
+            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion), RequestTemplateRecord)
             Attributes.Update(lLastRequestTemplate.Attributes.ToList(), New List(Of AttributeDTO), lRndvRt)
 
             ' These info profiles still carry the keys of the copied version, so empty attribute
@@ -163,29 +163,29 @@ Namespace RequestTemplate
 
             ' Each collection is passed with an empty old list, so every child of the source
             ' version is inserted for the new version.
-            Locations.Update(lLastRequestTemplate.LocationTypes.ToList(), New List(Of LocationTypeDTO), lLastRequestTemplate.ObjectType, lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            Locations.Update(lLastRequestTemplate.LocationTypes.ToList(), New List(Of LocationTypeDTO), lLastRequestTemplate.ObjectType, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
-            SampleTypes.Update(lLastRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            SampleTypes.Update(lLastRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
-            InfoProfiles.Update(lLastRequestTemplate.InfoProfiles.ToList(), New List(Of RequestTemplateInfoProfileFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            InfoProfiles.Update(lLastRequestTemplate.InfoProfiles.ToList(), New List(Of RequestTemplateInfoProfileFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
-            ChildRequests.Update(lLastRequestTemplate.ChildRequests.ToList(), New List(Of RequestTemplateRequestTemplateFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            ChildRequests.Update(lLastRequestTemplate.ChildRequests.ToList(), New List(Of RequestTemplateRequestTemplateFullDTO), lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
-            AccessRights.Update(lLastRequestTemplate.AccessRights, New List(Of AccessRightDTO), lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            AccessRights.Update(lLastRequestTemplate.AccessRights, New List(Of AccessRightDTO), lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
             'adding empty layouts so database records for this layout are not created
             Dim lEmptyLayouts As New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeNodeLayout},
                                                                           .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeComponentLayout},
                                                                           .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeGridFormulationLayout}}
 
-            AssignedLayouts.Update(lLastRequestTemplate.AssignedFormulationLayout, lEmptyLayouts, lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            AssignedLayouts.Update(lLastRequestTemplate.AssignedFormulationLayout, lEmptyLayouts, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
-            Favorites.CopyFavorites(aId.Value, lOldVersion.Value, lLastRequestTemplate.ID, lLastRequestTemplate.Version)
+            Favorites.CopyFavorites(aId.Value, lOldVersion.Value, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
             ' Standard-property translations are copied only when the new version is more than one
             ' above the copied one. For example, copying version 3 when the next free version is 6
             ' gives 6 - 3 = 3 and copies them. Copying version 5 into 6 gives 1 and does not.
-            If (lLastRequestTemplate.Version - aVersion) > 1 Then
-                AddTranslationsToStandardProperties(aId, aVersion, lLastRequestTemplate.Version)
+            If (lLastRequestTemplate.ObjectVersion - aVersion) > 1 Then
+                AddTranslationsToStandardProperties(aId, aVersion, lLastRequestTemplate.ObjectVersion)
             End If
             Return lLastRequestTemplate
         End Function
@@ -357,7 +357,7 @@ Namespace RequestTemplate
             ' Version 1 with ID 0 marks a template that was never saved. It gets a fresh ID and
             ' its scheduling counters are reset. Every old collection below is then replaced by an
             ' empty list, so all children are inserted rather than compared.
-            If aNewRequestTemplate.Version.Value = 1 Then
+            If aNewRequestTemplate.ObjectVersion.Value = 1 Then
                 If aNewRequestTemplate.ID.Value = 0 Then
                     aNewRequestTemplate.ID = SequenceGenerator.GetSequence(Of RequestTemplateRecord)()
                     ResetAFCounters(aNewRequestTemplate)
@@ -367,7 +367,7 @@ Namespace RequestTemplate
 
             If Not lSkipFirstVersion Then
                 Dim lEditableRt As HasComputedAllowModify = Session.Context.RndvRt.
-                    Where(Function(lRt) lRt.RT = aOldRequestTemplate.ID AndAlso lRt.VERSION = aOldRequestTemplate.Version).
+                    Where(Function(lRt) lRt.RT = aOldRequestTemplate.ID AndAlso lRt.VERSION = aOldRequestTemplate.ObjectVersion).
                     Select(Function(lRt) New HasComputedAllowModify() With {.StatusAllowModify = lRt.ALLOW_MODIFY, .AccessRight = lRt.AR}).
                     SingleOrDefault()
 
@@ -402,7 +402,7 @@ Namespace RequestTemplate
 
             ' Fetched after the possible insert above, so attributes attach to the stored or newly
             ' added record.
-            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, aNewRequestTemplate.ID, aNewRequestTemplate.Version), RequestTemplateRecord)
+            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion), RequestTemplateRecord)
             Attributes.Update(If(aNewRequestTemplate.Attributes IsNot Nothing, aNewRequestTemplate.Attributes.ToList(), New List(Of AttributeDTO)), If(aOldRequestTemplate.Attributes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.Attributes.ToList, New List(Of AttributeDTO)), lRndvRt)
 
             ' For new templates, empty info profile attribute lists are filled only after the
@@ -412,7 +412,7 @@ Namespace RequestTemplate
             End If
 
             'LOCATIONS
-            Locations.Update(If(aNewRequestTemplate.LocationTypes IsNot Nothing, aNewRequestTemplate.LocationTypes.ToList(), New List(Of LocationTypeDTO)), If(aOldRequestTemplate.LocationTypes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.LocationTypes.ToList, New List(Of LocationTypeDTO)), aNewRequestTemplate.ObjectType, aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+            Locations.Update(If(aNewRequestTemplate.LocationTypes IsNot Nothing, aNewRequestTemplate.LocationTypes.ToList(), New List(Of LocationTypeDTO)), If(aOldRequestTemplate.LocationTypes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.LocationTypes.ToList, New List(Of LocationTypeDTO)), aNewRequestTemplate.ObjectType, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             'SAMPLE_TYPE_TYPE
             If aNewRequestTemplate.RequestTemplateContext.Equals(aOldRequestTemplate.RequestTemplateContext) Then
@@ -424,17 +424,17 @@ Namespace RequestTemplate
                 aNewRequestTemplate.SampleTypes = Enumerable.Empty(Of RequestTemplateSampleTypeFullDTO)
             End If
 
-            SampleTypes.Update(If(aNewRequestTemplate.SampleTypes IsNot Nothing, aNewRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO)), If(aOldRequestTemplate.SampleTypes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.SampleTypes.ToList, New List(Of RequestTemplateSampleTypeFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+            SampleTypes.Update(If(aNewRequestTemplate.SampleTypes IsNot Nothing, aNewRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO)), If(aOldRequestTemplate.SampleTypes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.SampleTypes.ToList, New List(Of RequestTemplateSampleTypeFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             'Info Profile types
-            InfoProfiles.Update(If(aNewRequestTemplate.InfoProfiles IsNot Nothing, aNewRequestTemplate.InfoProfiles.ToList(), New List(Of RequestTemplateInfoProfileFullDTO)), If(aOldRequestTemplate.InfoProfiles IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.InfoProfiles.ToList, New List(Of RequestTemplateInfoProfileFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.Version)
-            ChildRequests.Update(If(aNewRequestTemplate.ChildRequests IsNot Nothing, aNewRequestTemplate.ChildRequests.ToList(), New List(Of RequestTemplateRequestTemplateFullDTO)), If(aOldRequestTemplate.ChildRequests IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.ChildRequests.ToList, New List(Of RequestTemplateRequestTemplateFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+            InfoProfiles.Update(If(aNewRequestTemplate.InfoProfiles IsNot Nothing, aNewRequestTemplate.InfoProfiles.ToList(), New List(Of RequestTemplateInfoProfileFullDTO)), If(aOldRequestTemplate.InfoProfiles IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.InfoProfiles.ToList, New List(Of RequestTemplateInfoProfileFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
+            ChildRequests.Update(If(aNewRequestTemplate.ChildRequests IsNot Nothing, aNewRequestTemplate.ChildRequests.ToList(), New List(Of RequestTemplateRequestTemplateFullDTO)), If(aOldRequestTemplate.ChildRequests IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.ChildRequests.ToList, New List(Of RequestTemplateRequestTemplateFullDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             'Access Rights
-            AccessRights.Update(If(aNewRequestTemplate.AccessRights IsNot Nothing, aNewRequestTemplate.AccessRights, New List(Of AccessRightDTO)), If(aOldRequestTemplate.AccessRights IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.AccessRights, New List(Of AccessRightDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+            AccessRights.Update(If(aNewRequestTemplate.AccessRights IsNot Nothing, aNewRequestTemplate.AccessRights, New List(Of AccessRightDTO)), If(aOldRequestTemplate.AccessRights IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.AccessRights, New List(Of AccessRightDTO)), aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             'Assigned layouts
-            AssignedLayouts.Update(If(aNewRequestTemplate.AssignedFormulationLayout IsNot Nothing, aNewRequestTemplate.AssignedFormulationLayout, New AssignedFormulationTypeLayouts), If(aOldRequestTemplate.AssignedFormulationLayout IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.AssignedFormulationLayout, New AssignedFormulationTypeLayouts), aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+            AssignedLayouts.Update(If(aNewRequestTemplate.AssignedFormulationLayout IsNot Nothing, aNewRequestTemplate.AssignedFormulationLayout, New AssignedFormulationTypeLayouts), If(aOldRequestTemplate.AssignedFormulationLayout IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.AssignedFormulationLayout, New AssignedFormulationTypeLayouts), aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             ' Translations are saved after all child collections.
             MultiLanguage.UpdateTranslations(aNewRequestTemplate)
@@ -442,7 +442,7 @@ Namespace RequestTemplate
             ' When the ID has changed, as in the new-template path, favourites are copied from the
             ' template it was based on.
             If aNewRequestTemplate.ID <> aOldRequestTemplate.ID Then
-                Favorites.CopyFavorites(aOldRequestTemplate.ID, aOldRequestTemplate.Version, aNewRequestTemplate.ID, aNewRequestTemplate.Version)
+                Favorites.CopyFavorites(aOldRequestTemplate.ID, aOldRequestTemplate.ObjectVersion, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
             End If
 
         End Sub
@@ -587,7 +587,7 @@ Namespace RequestTemplate
 
         <Title>
         Private Sub UpdateRequestTemplateRecord(aRequestTemplateDto As RequestTemplateFullDTO, aComparisonResult As ComparisonResult, aOldRequestTemplate As RequestTemplateFullDTO)
-            Dim lRequestTemplate As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplateDto.ID, aRequestTemplateDto.Version)
+            Dim lRequestTemplate As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplateDto.ID, aRequestTemplateDto.ObjectVersion)
 
             If lRequestTemplate Is Nothing Then
                 ' With the old access rights cleared, the later AccessRights.Update treats every

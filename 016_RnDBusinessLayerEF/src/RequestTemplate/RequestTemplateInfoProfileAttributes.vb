@@ -96,7 +96,7 @@ Namespace RequestTemplate
             ' profile.
             If lRndvIpDto Is Nothing Then
                 Dim lIps As IQueryable(Of InfoProfileHeaderDTO) = (From lUvIp In Me.Session.Context.RndvIp Where lUvIp.IP = aRndvRtIpAu.IP Select lUvIp).Select(CustomMapper.RndvIp_Dto)
-                lRndvIpDto = lIps.Where(Function(x) x.Version.Value = lIps.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lRndvIpDto = lIps.Where(Function(x) x.ObjectVersion.Value = lIps.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
 
             lFormAuDetails.Add("IP_SHORT_DESC", lRndvIpDto.ShortDescription)

@@ -85,7 +85,7 @@ Namespace RequestTemplate
             ' child is used.
             If lHeader Is Nothing Then
                 Dim lHeaders As IQueryable(Of RequestTemplateFullDTO) = Session.Context.RndvRt.Where(Function(lUvRT) lUvRT.RT = aRndvRtRtAu.RT_CHILD).Select(Common.CustomMapper.RndvRt_Dto)
-                lHeader = lHeaders.Where(Function(x) x.Version.Value = lHeaders.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lHeader = lHeaders.Where(Function(x) x.ObjectVersion.Value = lHeaders.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
             audit.Add("RT_CHILD_SHORT_DESC", lHeader.ShortDescription)
 

@@ -100,7 +100,7 @@ Namespace RequestTemplate
             ' If no matching version was found, the highest version of the sample type is used.
             If IsNothing(aSampleTypeHeaderDTO) Then
                 Dim aSampleTypeFullDTOs = Me.Session.Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST).Select(CustomMapper.RndvSt_Dto)
-                aSampleTypeHeaderDTO = aSampleTypeFullDTOs.Where(Function(x) x.Version.Value = aSampleTypeFullDTOs.Max(Function(y) y.Version.Value)).FirstOrDefault()
+                aSampleTypeHeaderDTO = aSampleTypeFullDTOs.Where(Function(x) x.ObjectVersion.Value = aSampleTypeFullDTOs.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault()
             End If
             ' The sample type's short description is the only value recorded in the audit entry.
             result.Add("ST_SHORT_DESC", aSampleTypeHeaderDTO.ShortDescription)

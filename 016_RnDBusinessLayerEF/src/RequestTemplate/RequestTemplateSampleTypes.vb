@@ -134,7 +134,7 @@ Namespace RequestTemplate
                             Where lUvrt.ACTIVE = 1
                             Select New RequestTemplateFullDTO With {
                                       .ID = lUvrt.RT,
-                                      .Version = lUvrt.VERSION,
+                                      .ObjectVersion = lUvrt.VERSION,
                                       .Description = lUvrt.DESCRIPTION,
                                       .Status = lUvrt.SS
                                   }).ToList()

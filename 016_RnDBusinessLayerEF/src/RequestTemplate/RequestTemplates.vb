@@ -50,14 +50,14 @@ Namespace RequestTemplate
       Dim lResult As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestTemplateFullDTO)
 
       Dim lRTs As List(Of RnD.BusinessLayer.Interfaces.Model.RequestTemplateFullDTO) = (From lUvrt In Session.Context.RndvRt
-                                                                                       Select New RnD.BusinessLayer.Interfaces.Model.RequestTemplateFullDTO With {.ID = CType(lUvrt.RT, Nullable(Of Decimal)), .Version = CType(lUvrt.VERSION, Nullable(Of Decimal)),
+                                                                                       Select New RnD.BusinessLayer.Interfaces.Model.RequestTemplateFullDTO With {.ID = CType(lUvrt.RT, Nullable(Of Decimal)), .ObjectVersion = CType(lUvrt.VERSION, Nullable(Of Decimal)),
                                                                                                                                                                .Description = lUvrt.DESCRIPTION, .Status = lUvrt.SS}).ToList
 
       ' Each template runs two more reads, so the cost grows linearly with the number of
       ' templates.
       For Each lRT As RnD.BusinessLayer.Interfaces.Model.RequestTemplateFullDTO In lRTs
-        lRT.Attributes = New RequestTemplateAttributes(Session).GetHeaders(lRT.ID, lRT.Version)
-        lRT.SampleTypes = New RequestTemplateSampleTypes(Session).GetFullRelations(lRT.ID, lRT.Version)
+        lRT.Attributes = New RequestTemplateAttributes(Session).GetHeaders(lRT.ID, lRT.ObjectVersion)
+        lRT.SampleTypes = New RequestTemplateSampleTypes(Session).GetFullRelations(lRT.ID, lRT.ObjectVersion)
         lResult.Add(lRT)
       Next
 

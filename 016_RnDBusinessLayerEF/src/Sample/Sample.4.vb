@@ -61,8 +61,8 @@ Namespace Sample
                                                                                                         .AttributeId = lScAu.ID.Value,
                                                                                                         .Comment = lScAu.Comment,
                                                                                                         .Value = lScAu.Value,
-                                                                                                        .AttributeVersion = lScAu.Version.Value,
-                                                                                                        .PathIds = {lScAu.ID.Value, If(lScAu.Sequence.HasValue, lScAu.Sequence.Value, 0), lScAu.Version.Value}
+                                                                                                        .AttributeVersion = lScAu.ObjectVersion.Value,
+                                                                                                        .PathIds = {lScAu.ID.Value, If(lScAu.Sequence.HasValue, lScAu.Sequence.Value, 0), lScAu.ObjectVersion.Value}
                                                                                                     }
                                                                                                End Function)
                 Attributes.CheckCommentRequired(Of RndvScAu)(lScAuHelper.ToList(), aSampleId)

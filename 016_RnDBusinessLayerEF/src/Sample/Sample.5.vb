@@ -163,7 +163,7 @@ Namespace Sample
             ' version.
             calibrationMethodCell.CALIBRATION = NullableBool.True
             calibrationMethodCell.EQ = aEquipmentContext.ID
-            calibrationMethodCell.EQ_VERSION = aEquipmentContext.Version
+            calibrationMethodCell.EQ_VERSION = aEquipmentContext.ObjectVersion
 
             ' Reloads the sample so the returned DTO includes the intervention and calibration
             ' changes made above.

@@ -37,7 +37,7 @@ Partial Public Class Sample
             If lConfiguredInfoProfile.FREQ_TP = FrequencyType.ONCE_PER_BATCH Or (lConfiguredInfoProfile.FREQ_TP = FrequencyType.ONCE_PER_SAMPLE And Not (AlreadyExist(aSampleId, lConfiguredInfoProfile.IP))) Then
                 ' The same profile and version can be configured more than once, so it is listed
                 ' only once.
-                If lInfoProfilesHeaders.Where(Function(lInfoProfileHeader) lInfoProfileHeader.ID = lConfiguredInfoProfile.IP AndAlso lInfoProfileHeader.Version = lConfiguredInfoProfile.VERSION)?.Any Then Continue For
+                If lInfoProfilesHeaders.Where(Function(lInfoProfileHeader) lInfoProfileHeader.ID = lConfiguredInfoProfile.IP AndAlso lInfoProfileHeader.ObjectVersion = lConfiguredInfoProfile.VERSION)?.Any Then Continue For
                 ' A configured profile that does not resolve to an info profile is skipped.
                 Dim lInfoProfile = New NavigableRndvStIp(Me.Session, lConfiguredInfoProfile, True).RndvIp
                 If lInfoProfile IsNot Nothing Then
@@ -136,7 +136,7 @@ Partial Public Class Sample
         ' that same context are offered.
         Dim lSampletypesCollection = (From lSt In (From lSampleType In SampleTypes.GetSampleHeaders(lCurrentSampleInfo.ST, lCurrentSampleInfo.ST_VERSION) Distinct
                                                    Where lSampleType.IsActive = 1 AndAlso (Not lCurrentSampleInfo.CONTEXT.HasValue OrElse lSampleType.SampleTypeContext = lCurrentSampleInfo.CONTEXT)
-                                                   Select lSampleType.ID, lSampleType.Version, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence).ToList
+                                                   Select lSampleType.ID, lSampleType.ObjectVersion, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence).ToList
                                       Let lCount = lExistingSamples.Count(Function(lExisting) Nullable.Equals(lExisting.Template, lSt.ID) AndAlso Nullable.Equals(lExisting.TemplateVersion, lSt.Version))
                                       Select New AssignableSampleTypeDTO With {.ID = lSt.ID.Value, .Version = lSt.Version.Value, .Description = lSt.Description, .PlannedSamples = lSt.PlannedSamples,
                                                                                .ExistingSamples = lCount, .ShortDescription = lSt.ShortDescription, .Sequence = lSt.Sequence}).OrderBy(Function(x) x.Sequence).ToList.AsQueryable

@@ -483,7 +483,7 @@ Namespace Sample
             Where lIc.InfoFields IsNot Nothing AndAlso lIc.Attributes IsNot Nothing
             From lIcAu As AttributeDTO In lIc.Attributes
             Select New AttributeHelper() With
-                {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.Version.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, CType(0, Decimal)), lIcAu.Version.Value}}).ToList()
+                {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.ObjectVersion.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, CType(0, Decimal)), lIcAu.ObjectVersion.Value}}).ToList()
             Attributes.CheckCommentRequired(Of RndvScIcAu)(lAttributeHelpers, aSampleId)
         End Sub
 #End Region
@@ -554,14 +554,14 @@ Namespace Sample
             Dim lDbInfoCard = Session.Context.RndvScIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
             Dim lDbInfoFieldDefinition As New InfoCardStub() With {.ParentId = aParentId, .ID = aInfoCardId, .NodeNumber = aInfoCardNode, .SpreadSheet = lInfoField.SpreadSheet}
 
-            Dim lDbIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+            Dim lDbIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             Dim lDbInfoFieldDetail = New RndvIpIe() With {.IE = lInfoField.ID.Value, .POS_X = lInfoField.PositionX, .POS_Y = lInfoField.PositionY, .IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden, .DSP_TITLE = lInfoField.DisplayTitle, .DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength, .IDENTIFIER = lInfoField.Identifier, .RADIO_BUTTON_GROUP = lInfoField.RadioButtonGroup}
 
             Dim lDbRndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.RndvScIi, Session.Context)
 
             ' Convert.ToInt32 throws OverflowException once the node passes Int32.MaxValue
             ' (2,147,483,647). At 1,000,000 per step that is past the 2147th node.
-            InfoFields.CreateInfoField(lDbInfoFieldDefinition, lDbIe, lDbInfoFieldDetail, Convert.ToInt32(lInfoFieldNode), lDbRndvObjects, lInfoField.Version.Value)
+            InfoFields.CreateInfoField(lDbInfoFieldDefinition, lDbIe, lDbInfoFieldDetail, Convert.ToInt32(lInfoFieldNode), lDbRndvObjects, lInfoField.ObjectVersion.Value)
 
             History.AddHistoryToEntity(lDbInfoCard, What.SampleInfoField.GetDescription(),
                                        $"Info Field of Info Field Definition '{lDbIe.SHORT_DESC}' with version {lDbIe.VERSION} added manually on ",
@@ -592,7 +592,7 @@ Namespace Sample
             aDestination.ICNODE = aSource.InfoCardNodeNumber.Value
             aDestination.II = aSource.ID.Value
             aDestination.IINODE = aSource.InfoFieldNodeNumber.Value
-            aDestination.IE_VERSION = aSource.Version
+            aDestination.IE_VERSION = aSource.ObjectVersion
             aDestination.IIVALUE = aSource.InfoFieldValue
             aDestination.POS_X = aSource.PositionX
             aDestination.POS_Y = aSource.PositionY

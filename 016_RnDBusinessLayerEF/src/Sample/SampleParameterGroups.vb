@@ -77,9 +77,9 @@ Namespace Sample
          Dim lAttributesList = aParameterGroups.Where(Function(lPg) lPg.Attributes IsNot Nothing).SelectMany(Function(lPg) lPg.Attributes, Function(lPg, lPgAu) New AttributeHelper With {
                                                                                                                .AttributeId = lPgAu.ID.Value,
                                                                                                                .Comment = lPgAu.Comment,
-                                                                                                               .AttributeVersion = lPgAu.Version.Value,
+                                                                                                               .AttributeVersion = lPgAu.ObjectVersion.Value,
                                                                                                                .Value = lPgAu.Value,
-                                                                                                               .PathIds = New Decimal() {lPg.ParameterGroup.Value, lPg.ParameterGroupNode.Value, lPgAu.ID.Value, If(lPgAu.Sequence.HasValue, lPgAu.Sequence.Value, Decimal.Zero), lPgAu.Version.Value}}).ToList
+                                                                                                               .PathIds = New Decimal() {lPg.ParameterGroup.Value, lPg.ParameterGroupNode.Value, lPgAu.ID.Value, If(lPgAu.Sequence.HasValue, lPgAu.Sequence.Value, Decimal.Zero), lPgAu.ObjectVersion.Value}}).ToList
          Attributes.CheckCommentRequired(Of RndvScPgAu)(lAttributesList, aParentId)
          ' Child parameters are checked separately, after all attributes have been checked in one
          ' call.

@@ -30,8 +30,8 @@ Namespace Sample
                                 {.AttributeId = lPaAu.ID,
                                  .Comment = lPaAu.Comment,
                                  .Value = lPaAu.Value,
-                                 .AttributeVersion = lPaAu.Version,
-                                 .PathIds = {lPa.ParameterGroup, lPa.ParameterGroupNode, lPa.Parameter, lPa.ParameterNode, lPaAu.ID, If(lPaAu.Sequence.HasValue, lPaAu.Sequence, 0), lPaAu.Version}}) _
+                                 .AttributeVersion = lPaAu.ObjectVersion,
+                                 .PathIds = {lPa.ParameterGroup, lPa.ParameterGroupNode, lPa.Parameter, lPa.ParameterNode, lPaAu.ID, If(lPaAu.Sequence.HasValue, lPaAu.Sequence, 0), lPaAu.ObjectVersion}}) _
                               .ToList
 
             Attributes.CheckCommentRequired(Of RndvScPaAu)(lAttributes, aParentId)
@@ -49,8 +49,8 @@ Namespace Sample
                                         {.AttributeId = lMeAu.ID,
                                          .Comment = lMeAu.Comment,
                                          .Value = lMeAu.Value,
-                                         .AttributeVersion = lMeAu.Version,
-                                         .PathIds = {lPaMe.ParameterGroup, lPaMe.ParameterGroupNode, lPaMe.Parameter, lPaMe.ParameterNode, lPaMe.ID, lPaMe.MethodNode, lMeAu.ID, If(lMeAu.Sequence.HasValue, lMeAu.Sequence, 0), lMeAu.Version}}) _
+                                         .AttributeVersion = lMeAu.ObjectVersion,
+                                         .PathIds = {lPaMe.ParameterGroup, lPaMe.ParameterGroupNode, lPaMe.Parameter, lPaMe.ParameterNode, lPaMe.ID, lPaMe.MethodNode, lMeAu.ID, If(lMeAu.Sequence.HasValue, lMeAu.Sequence, 0), lMeAu.ObjectVersion}}) _
                                  .ToList
 
             Attributes.CheckCommentRequired(Of RndvScMeAu)(lMeAttributes, aParentId)

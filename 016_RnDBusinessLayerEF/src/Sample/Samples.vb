@@ -475,7 +475,7 @@ Namespace Sample
                                         Function(lAu As RndvScAu) New AttributeDTO() With {
                                             .ParentId = aSource.SC,
                                             .ID = lAu.AU,
-                                            .Version = lAu.AU_VERSION,
+                                            .ObjectVersion = lAu.AU_VERSION,
                                             .Value = lAu.VALUE,
                                             .Format = If(lAu.RndvAu Is Nothing, Nothing, lAu.RndvAu.FORMAT),
                                             .Description = If(lAu.RndvAu Is Nothing, String.Empty, lAu.RndvAu.DESCRIPTION),
@@ -536,7 +536,7 @@ Namespace Sample
                                         Function(lIe As RndvScIi) New InfoFieldDTO() With {
                                             .ParentId = aSource.SC,
                                             .ID = lIe.II,
-                                            .Version = lIe.IE_VERSION,
+                                            .ObjectVersion = lIe.IE_VERSION,
                                             .ShortDescription = lIe.II_SHORT_DESC,
                                             .IsProtected = lIe.IS_PROTECTED,
                                             .DisplayType = lIe.DSP_TP,

@@ -47,8 +47,8 @@ Namespace SampleType
                 lSampleType.AccessRights = New List(Of AccessRightDTO)
                 lSampleType.LocationTypes = Locations.GetSampleTypeLocations(aSampleTypeId, aSampleTypeVersion)
                 lSampleType.ParameterProfiles = ParameterProfiles.GetFullRelations(aSampleTypeId, aSampleTypeVersion)
-                lSampleType.InfoProfiles = InfoProfiles.GetFullRelations(lSampleType.ID, lSampleType.Version)
-                lSampleType.SubSamples = SubSamples.GetFullRelations(lSampleType.ID, lSampleType.Version)
+                lSampleType.InfoProfiles = InfoProfiles.GetFullRelations(lSampleType.ID, lSampleType.ObjectVersion)
+                lSampleType.SubSamples = SubSamples.GetFullRelations(lSampleType.ID, lSampleType.ObjectVersion)
                 lSampleType.Translations = MultiLanguage.GetTranslations(lSampleType)
                 lSampleType.LocalizableProperties = MultiLanguage.GetProperties(lSampleType)
                 lSampleType.SOPDocument = SopDocumentAssigner.GetSOPDocument(aSampleTypeId, aSampleTypeVersion)
@@ -140,23 +140,23 @@ Namespace SampleType
             lCurrentSampleType.EffectiveTill = Nothing
 
             ' The source version is kept for the audit entry written by InsertSampleType.
-            Dim lBaseEntityVersion As Decimal? = lCurrentSampleType.Version
-            lCurrentSampleType.Version = VersionValidator.GetNextPossibleVersion(Of SampleTypeRecord)(aId)
+            Dim lBaseEntityVersion As Decimal? = lCurrentSampleType.ObjectVersion
+            lCurrentSampleType.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of SampleTypeRecord)(aId)
             ' A next version below 2 is rejected with GetMaxVersionSampleType.
-            If lCurrentSampleType.Version < 2 Then
+            If lCurrentSampleType.ObjectVersion < 2 Then
                 Throw New Exception(GetTranslatedException("GetMaxVersionSampleType"))
             End If
             ' The record is inserted before lRndvst is looked up and before the child Update
             ' calls, which all use the new ID and version.
             InsertSampleType(lCurrentSampleType, lBaseEntityVersion)
 
-            Dim lRndvst = Session.Context.RndvSt.FindFast(Session.Context, lCurrentSampleType.ID, lCurrentSampleType.Version)
+            Dim lRndvst = Session.Context.RndvSt.FindFast(Session.Context, lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
 
             'Duplicate Attributes
             Attributes.Update(lCurrentSampleType.Attributes.ToList(), New List(Of AttributeDTO), lRndvst)
             ' Each Update call below gets an empty old list, so nothing is compared against and
             ' every copied item is handed over for the new version.
-            Locations.Update(lCurrentSampleType.LocationTypes.ToList(), New List(Of LocationTypeDTO), lCurrentSampleType.ObjectType, lCurrentSampleType.ID, lCurrentSampleType.Version)
+            Locations.Update(lCurrentSampleType.LocationTypes.ToList(), New List(Of LocationTypeDTO), lCurrentSampleType.ObjectType, lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
 
             ' Only profiles whose Attributes list is non-null and empty are filled. A Nothing list
             ' is left as it is.
@@ -171,15 +171,15 @@ Namespace SampleType
                 End If
             Next
 
-            ParameterProfiles.Update(lCurrentSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.Version)
-            InfoProfiles.Update(lCurrentSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.Version)
-            SopDocumentAssigner.UpdateSOPDocument(lCurrentSampleType.ID.Value, lCurrentSampleType.Version.Value, lCurrentSampleType.SOPDocument)
-            SubSamples.Update(lCurrentSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO), lCurrentSampleType.ID, lCurrentSampleType.Version)
-            AccessRights.Update(lCurrentSampleType.AccessRights, New List(Of AccessRightDTO), lCurrentSampleType.ID, lCurrentSampleType.Version)
+            ParameterProfiles.Update(lCurrentSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
+            InfoProfiles.Update(lCurrentSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
+            SopDocumentAssigner.UpdateSOPDocument(lCurrentSampleType.ID.Value, lCurrentSampleType.ObjectVersion.Value, lCurrentSampleType.SOPDocument)
+            SubSamples.Update(lCurrentSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
+            AccessRights.Update(lCurrentSampleType.AccessRights, New List(Of AccessRightDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
 
             'add translations for standard properties
-            If (lCurrentSampleType.Version - aVersion) > 1 Then
-                AddTranslationsToStandardProperties(aId, aVersion, lCurrentSampleType.Version)
+            If (lCurrentSampleType.ObjectVersion - aVersion) > 1 Then
+                AddTranslationsToStandardProperties(aId, aVersion, lCurrentSampleType.ObjectVersion)
             End If
 
             Return lCurrentSampleType
@@ -235,12 +235,12 @@ Namespace SampleType
             ' Version 1 with ID 0 marks a sample type not yet stored. It gets a new ID from the
             ' sequence, and newSampleTypeCreated makes every Update call below receive an empty
             ' old list, so all child data is inserted rather than compared.
-            If aNewSampleType.Version.Value = 1 AndAlso aNewSampleType.ID.Value = 0 Then
+            If aNewSampleType.ObjectVersion.Value = 1 AndAlso aNewSampleType.ID.Value = 0 Then
                 aNewSampleType.ID = SequenceGenerator.GetSequence(Of SampleTypeRecord)()
                 ResetAFCounters(aNewSampleType)
                 newSampleTypeCreated = True
             Else
-                Dim lSampleType = Session.Context.RndvSt.Where(Function(lSt) lSt.ST = aOldSampleType.ID AndAlso lSt.VERSION = aOldSampleType.Version).
+                Dim lSampleType = Session.Context.RndvSt.Where(Function(lSt) lSt.ST = aOldSampleType.ID AndAlso lSt.VERSION = aOldSampleType.ObjectVersion).
                                            Select(Function(lSt) New HasComputedAllowModify With {.StatusAllowModify = lSt.ALLOW_MODIFY,
                                                                                                 .AccessRight = lSt.AR}).SingleOrDefault()
 
@@ -280,16 +280,16 @@ Namespace SampleType
 
             Dim lRndvst = Session.Context.RndvSt.FindFast(Session.Context,
                                                           aNewSampleType.ID,
-                                                          aNewSampleType.Version)
+                                                          aNewSampleType.ObjectVersion)
 
             Attributes.Update(If(aNewSampleType.Attributes IsNot Nothing, aNewSampleType.Attributes.ToList(), New List(Of AttributeDTO)),
                       If(aOldSampleType.Attributes IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.Attributes.ToList(), New List(Of AttributeDTO)), lRndvst)
 
             Locations.Update(If(aNewSampleType.LocationTypes IsNot Nothing, aNewSampleType.LocationTypes.ToList(), New List(Of LocationTypeDTO)),
-                      If(aOldSampleType.LocationTypes IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.LocationTypes.ToList(), New List(Of LocationTypeDTO)), aNewSampleType.ObjectType, aNewSampleType.ID, aNewSampleType.Version)
+                      If(aOldSampleType.LocationTypes IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.LocationTypes.ToList(), New List(Of LocationTypeDTO)), aNewSampleType.ObjectType, aNewSampleType.ID, aNewSampleType.ObjectVersion)
 
             SubSamples.Update(If(aNewSampleType.SubSamples IsNot Nothing, aNewSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO)),
-                      If(aOldSampleType.SubSamples IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO)), aNewSampleType.ID, aNewSampleType.Version)
+                      If(aOldSampleType.SubSamples IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO)), aNewSampleType.ID, aNewSampleType.ObjectVersion)
 
 
             ' Profiles are validated only while the context is unchanged. After a context change
@@ -307,20 +307,20 @@ Namespace SampleType
                 TryPopulateAttributes(aNewSampleType)
             End If
             ParameterProfiles.Update(If(aNewSampleType.ParameterProfiles IsNot Nothing, aNewSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO)),
-                      If(aOldSampleType.ParameterProfiles IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO)), aNewSampleType.ID, aNewSampleType.Version)
+                      If(aOldSampleType.ParameterProfiles IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO)), aNewSampleType.ID, aNewSampleType.ObjectVersion)
             InfoProfiles.Update(If(aNewSampleType.InfoProfiles IsNot Nothing, aNewSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO)),
-                      If(aOldSampleType.InfoProfiles IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO)), aNewSampleType.ID, aNewSampleType.Version)
+                      If(aOldSampleType.InfoProfiles IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO)), aNewSampleType.ID, aNewSampleType.ObjectVersion)
             AccessRights.Update(If(aNewSampleType.AccessRights IsNot Nothing, aNewSampleType.AccessRights, New List(Of AccessRightDTO)),
-                      If(aOldSampleType.AccessRights IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.AccessRights, New List(Of AccessRightDTO)), aNewSampleType.ID, aNewSampleType.Version)
+                      If(aOldSampleType.AccessRights IsNot Nothing AndAlso newSampleTypeCreated = False, aOldSampleType.AccessRights, New List(Of AccessRightDTO)), aNewSampleType.ID, aNewSampleType.ObjectVersion)
 
             Dim lRndvStDoc As RndvStDc = Session.Context.RndvStDc.FirstOrDefault(Function(x) x.ST = aNewSampleType.ID.Value AndAlso
-                                                                                     x.VERSION = aNewSampleType.Version.Value)
+                                                                                     x.VERSION = aNewSampleType.ObjectVersion.Value)
 
             'skip if nothing is changed - DB trigger should not track changes on the statup
             If newSampleTypeCreated OrElse aNewSampleType.SOPDocument Is Nothing OrElse
                  lRndvStDoc Is Nothing OrElse lRndvStDoc.DC <> aNewSampleType.SOPDocument.ID Then
                 'this code assign new SOP document
-                SopDocumentAssigner.UpdateSOPDocument(aNewSampleType.ID.Value, aNewSampleType.Version.Value, aNewSampleType.SOPDocument)
+                SopDocumentAssigner.UpdateSOPDocument(aNewSampleType.ID.Value, aNewSampleType.ObjectVersion.Value, aNewSampleType.SOPDocument)
             End If
 
             ' Translations are written on every path that reaches this line, including when no
@@ -431,7 +431,7 @@ Namespace SampleType
         ''' </summary>
         Private Sub UpdateOrAddSampleTypeRecord(aNewSampleType As SampleTypeFullDTO, aOldSampleType As SampleTypeFullDTO)
 
-            Dim lSampleType = Session.Context.RndvSt.FindFast(Session.Context, aNewSampleType.ID, aNewSampleType.Version)
+            Dim lSampleType = Session.Context.RndvSt.FindFast(Session.Context, aNewSampleType.ID, aNewSampleType.ObjectVersion)
 
             If lSampleType Is Nothing Then
                 ' Old access rights are cleared whenever a record is inserted here.

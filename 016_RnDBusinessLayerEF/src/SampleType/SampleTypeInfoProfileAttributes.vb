@@ -107,7 +107,7 @@ Namespace SampleType
             ' If no version matched, the profile with the highest version is taken instead.
             If lInfoProfile Is Nothing Then
                 Dim lInfoProfiles = (From lUvIp In Session.Context.RndvIp Where lUvIp.IP = aRndvStIpAu.IP).Select(Common.CustomMapper.RndvIp_Dto)
-                lInfoProfile = lInfoProfiles.Where(Function(x) x.Version.Value = lInfoProfiles.Max(Function(y) y.Version.Value)).FirstOrDefault
+                lInfoProfile = lInfoProfiles.Where(Function(x) x.ObjectVersion.Value = lInfoProfiles.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
 
             lResult.Add("IP_SHORT_DESC", lInfoProfile.ShortDescription)

@@ -42,7 +42,7 @@ Namespace SampleType
             For Each lSampleTypeDto In lDTOlist
                 ' A link whose info profile cannot be resolved makes GetInfoProfiles throw, so one
                 ' such link fails the whole call.
-                GetInfoProfiles(lSampleTypeDto.ID.Value, lSampleTypeDto.Version.Value)
+                GetInfoProfiles(lSampleTypeDto.ID.Value, lSampleTypeDto.ObjectVersion.Value)
                 lSampleTypes.Add(lSampleTypeDto)
             Next
 

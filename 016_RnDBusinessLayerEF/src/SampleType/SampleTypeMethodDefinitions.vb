@@ -61,7 +61,7 @@ Namespace SampleType
                                                             .ShortDescription = mt.SHORT_DESC,
                                                             .IsActive = mt.ACTIVE,
                                                             .ID = mt.MT,
-                                                            .Version = mt.VERSION
+                                                            .ObjectVersion = mt.VERSION
                                                         }
                 lResult.AddRange(lUvmt.ToList)
             Next
@@ -195,7 +195,7 @@ Namespace SampleType
                                                    .ShortDescription = lUvmt.SHORT_DESC,
                                                    .IsActive = lUvmt.ACTIVE,
                                                    .ID = lUvmt.MT,
-                                                   .Version = lUvmt.VERSION
+                                                   .ObjectVersion = lUvmt.VERSION
                                                }).OrderBy(Function(x) x.ShortDescription)
         End Function
 

@@ -246,7 +246,7 @@ Public Class SampleTypeParameterDefinitions
                                                                                                                     .ShortDescription = lPr.SHORT_DESC,
                                                                                                                     .IsActive = lPr.ACTIVE,
                                                                                                                     .ID = lPr.PR,
-                                                                                                                    .Version = lPr.VERSION}).ToList
+                                                                                                                    .ObjectVersion = lPr.VERSION}).ToList
 
                 lResult.AddRange(lUvpr)
             Next
@@ -262,7 +262,7 @@ Public Class SampleTypeParameterDefinitions
                                                                   .ShortDescription = lUvpr.SHORT_DESC,
                                                                   .IsActive = lUvpr.ACTIVE,
                                                                   .ID = lUvpr.PR,
-                                                                  .Version = lUvpr.VERSION}).ToList
+                                                                  .ObjectVersion = lUvpr.VERSION}).ToList
 
         Return lResult
     End Function
@@ -318,7 +318,7 @@ Public Class SampleTypeParameterDefinitions
 
     Private Function GetParameterProfile(aParameterProfileId As Decimal, aVersion As Decimal, aContext As Decimal, aKey1 As String, aKey2 As String, aKey3 As String, aKey4 As String, aKey5 As String) As RndvPp
         Dim lContext As ParameterProfileHeaderDTO = New ParameterProfileHeaderDTO With {.ID = aParameterProfileId,
-                                                                              .Version = aVersion,
+                                                                              .ObjectVersion = aVersion,
                                                                               .Context = aContext,
                                                                               .ContextKey1 = aKey1,
                                                                               .ContextKey2 = aKey2,
@@ -328,7 +328,7 @@ Public Class SampleTypeParameterDefinitions
 
         ' Version.Value cannot fail here because it was set from a non-nullable argument just
         ' above.
-        Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, lContext.ID, lContext.Version.Value, lContext.Context, lContext.ContextKey1, lContext.ContextKey2, lContext.ContextKey3, lContext.ContextKey4, lContext.ContextKey5)
+        Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, lContext.ID, lContext.ObjectVersion.Value, lContext.Context, lContext.ContextKey1, lContext.ContextKey2, lContext.ContextKey3, lContext.ContextKey4, lContext.ContextKey5)
         If lUvpp Is Nothing Then
             Throw New BusinessException(GetTranslatedException("NoParameterProfile"))
         End If

@@ -627,7 +627,7 @@ Namespace SampleType
             Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).
                         Select(Function(lUvpp) New ParameterProfileFullDTO() With {
                             .ID = lUvpp.PP,
-                            .Version = lUvpp.VERSION,
+                            .ObjectVersion = lUvpp.VERSION,
                             .Context = lUvpp.CONTEXT,
                             .ContextKey1 = lUvpp.CONTEXT_KEY1,
                             .ContextKey2 = lUvpp.CONTEXT_KEY2,

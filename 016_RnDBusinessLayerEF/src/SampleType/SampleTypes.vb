@@ -76,7 +76,7 @@ Namespace SampleType
                 'InconsistencyException if the referenced sample type don't exist anymore in the database
                 If lNvSt.RndvStChild Is Nothing Then Throw New InconsistencyException(String.Format(GetTranslatedException("SampleTypeReferencedSampleType"), lUvst.ST_CHILD, lUvst.ST_CHILD_VERSION, lUvst.ST))
                 'Skip current sampletype added another PRRT entry with a deleted child (inconsistency)
-                If mRndvStDTO.Any(Function(x) x.ID.Value = lNvSt.RndvStChild.ST AndAlso x.Version.Value = lNvSt.RndvStChild.VERSION) Then Continue For
+                If mRndvStDTO.Any(Function(x) x.ID.Value = lNvSt.RndvStChild.ST AndAlso x.ObjectVersion.Value = lNvSt.RndvStChild.VERSION) Then Continue For
                 CustomMapper.Map(lNvSt.RndvStChild, lvst)
 
                 'manage already existing scheduling (number of scheduled samples)
@@ -132,7 +132,7 @@ Namespace SampleType
                 Else
                     lvrtst = New SampleTypeHeaderDTO With {
                         .ID = lNvrtSt.RndvSt.ST,
-                        .Version = lNvrtSt.RndvSt.VERSION,
+                        .ObjectVersion = lNvrtSt.RndvSt.VERSION,
                         .EffectiveFrom = lNvrtSt.RndvSt.EFFECTIVE_FROM,
                         .EffectiveTill = lNvrtSt.RndvSt.EFFECTIVE_TILL,
                         .Description = lNvrtSt.RndvSt.DESCRIPTION,
@@ -253,7 +253,7 @@ Namespace SampleType
         ''' <remarks></remarks>
         Public Function GetActiveSampleTypeHeaders() As IQueryable(Of SampleTypeHeaderDTO) Implements ISampleTypes.GetActiveSampleTypeHeaders
             'IQueryable (not IEnumerable) is mandatory in order to put this into an OData response
-            Return Session.Context.RndvSt.Where(Function(lUvSt) lUvSt.ACTIVE = NullableBool.True).Select(CustomMapper.RndvSt_Dto).OrderBy(Function(ox) ox.ShortDescription).ThenBy(Function(ox) ox.Version)
+            Return Session.Context.RndvSt.Where(Function(lUvSt) lUvSt.ACTIVE = NullableBool.True).Select(CustomMapper.RndvSt_Dto).OrderBy(Function(ox) ox.ShortDescription).ThenBy(Function(ox) ox.ObjectVersion)
         End Function
 
         ''' <summary>
@@ -305,7 +305,7 @@ Namespace SampleType
             Dim mRndvSt = Session.Context.RndvSt.Select(Function(lUvst) lUvst).Select(CustomMapper.RndvSt_FullDto).OrderBy(Function(x) x.ShortDescription)
             ' ToList runs the query now. Anything applied to the returned IQueryable then runs in
             ' memory.
-            Return mRndvSt.ThenBy(Function(y) y.Version).ToList.AsQueryable
+            Return mRndvSt.ThenBy(Function(y) y.ObjectVersion).ToList.AsQueryable
         End Function
 
 
@@ -359,9 +359,9 @@ Namespace SampleType
                 ' Each active sample type issues three more lookups (attributes, parameter
                 ' profiles, info profiles), so the cost grows with the number of active sample
                 ' types.
-                mRndvStDTO.Attributes = (New SampleTypeAttributes(Session).GetHeaders(mRndvStDTO.ID, mRndvStDTO.Version))
-                mRndvStDTO.ParameterProfiles = (New SampleTypeParameterProfiles(Session).GetFullRelations(mRndvStDTO.ID, mRndvStDTO.Version))
-                mRndvStDTO.InfoProfiles = (New SampleTypeInfoProfiles(Session).GetFullRelations(mRndvStDTO.ID, mRndvStDTO.Version))
+                mRndvStDTO.Attributes = (New SampleTypeAttributes(Session).GetHeaders(mRndvStDTO.ID, mRndvStDTO.ObjectVersion))
+                mRndvStDTO.ParameterProfiles = (New SampleTypeParameterProfiles(Session).GetFullRelations(mRndvStDTO.ID, mRndvStDTO.ObjectVersion))
+                mRndvStDTO.InfoProfiles = (New SampleTypeInfoProfiles(Session).GetFullRelations(mRndvStDTO.ID, mRndvStDTO.ObjectVersion))
                 mRndvStDTOCollection.Add(mRndvStDTO)
             Next
             Return mRndvStDTOCollection.AsQueryable

@@ -72,26 +72,26 @@ Namespace SchedulerTemplate
             lSchedulerTemplate.EffectiveFrom = Nothing
             lSchedulerTemplate.EffectiveTill = Nothing
 
-            Dim lOldVersion = lSchedulerTemplate.Version
+            Dim lOldVersion = lSchedulerTemplate.ObjectVersion
             ' Version 1 is the first version of a template, so a derived version below 2 means no
             ' valid next version exists.
-            lSchedulerTemplate.Version = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvScht)(aId.Value)
-            If lSchedulerTemplate.Version < 2 Then
+            lSchedulerTemplate.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of Global.RnD.Model.EF.RndvScht)(aId.Value)
+            If lSchedulerTemplate.ObjectVersion < 2 Then
                 Throw New Exception(GetTranslatedException("GetMaxVersionSchedulerTemplate"))
             End If
             'Insert initial SchedulerTemplate
             InsertSchedulerTemplate(lSchedulerTemplate, lOldVersion)
-            Dim lNewDBSchedulerTemplate = Session.Context.RndvScht.FindFast(Session.Context, lSchedulerTemplate.ID, lSchedulerTemplate.Version)
+            Dim lNewDBSchedulerTemplate = Session.Context.RndvScht.FindFast(Session.Context, lSchedulerTemplate.ID, lSchedulerTemplate.ObjectVersion)
             ' The old lists are empty, so every copied attribute, access right and event template
             ' is inserted under the new version.
             Attributes.Update(lSchedulerTemplate.Attributes.ToList, New List(Of AttributeDTO), lNewDBSchedulerTemplate)
-            AccessRights.Update(lSchedulerTemplate.AccessRights, New List(Of AccessRightDTO), lSchedulerTemplate.ID, lSchedulerTemplate.Version)
-            EventTemplates.Update(lSchedulerTemplate.EventTemplates.ToList, New List(Of SchedulerTemplateEventTemplateFullDTO), lSchedulerTemplate.ID, lSchedulerTemplate.Version)
+            AccessRights.Update(lSchedulerTemplate.AccessRights, New List(Of AccessRightDTO), lSchedulerTemplate.ID, lSchedulerTemplate.ObjectVersion)
+            EventTemplates.Update(lSchedulerTemplate.EventTemplates.ToList, New List(Of SchedulerTemplateEventTemplateFullDTO), lSchedulerTemplate.ID, lSchedulerTemplate.ObjectVersion)
             ' Translations are copied only when the new version is more than one step past the
             ' source. For example, source 2 and new 3 copies nothing, while source 2 and new 5
             ' copies them.
-            If (lSchedulerTemplate.Version - aVersion > 1) Then
-                AddTranslationsToStandardProperties(aId, aVersion, lSchedulerTemplate.Version)
+            If (lSchedulerTemplate.ObjectVersion - aVersion > 1) Then
+                AddTranslationsToStandardProperties(aId, aVersion, lSchedulerTemplate.ObjectVersion)
             End If
             Return lSchedulerTemplate
         End Function
@@ -165,12 +165,12 @@ Namespace SchedulerTemplate
             Dim lComparer = CompareObjectsUtils.GetObjectComparer(GetType(SchedulerTemplateFullDTO))
             ' Version 1 with ID 0 is treated as a new template. It gets a sequence ID, and the old
             ' child lists are ignored further down so that all children are inserted.
-            If (aNewSchedulerTemplate.Version.Value = 1 AndAlso aNewSchedulerTemplate.ID.Value = 0) Then
+            If (aNewSchedulerTemplate.ObjectVersion.Value = 1 AndAlso aNewSchedulerTemplate.ID.Value = 0) Then
                 aNewSchedulerTemplate.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvScht)()
                 lInsertCalled = True
             Else
                 Dim lSchedulerTemplate = (From lScht In Session.Context.RndvScht
-                                          Where lScht.SCHT = aOldSchedulerTemplate.ID AndAlso lScht.VERSION = aOldSchedulerTemplate.Version
+                                          Where lScht.SCHT = aOldSchedulerTemplate.ID AndAlso lScht.VERSION = aOldSchedulerTemplate.ObjectVersion
                                           Select New HasComputedAllowModify With {
                                                 .StatusAllowModify = lScht.ALLOW_MODIFY,
                                                 .AccessRight = lScht.AR
@@ -205,7 +205,7 @@ Namespace SchedulerTemplate
                 UpdateSchedulerTemplateRecord(aNewSchedulerTemplate, lComparisonResult, aOldSchedulerTemplate)
             End If
 
-            Dim lSchedulerTemplateDB = Session.Context.RndvScht.FindFast(Session.Context, aNewSchedulerTemplate.ID, aNewSchedulerTemplate.Version)
+            Dim lSchedulerTemplateDB = Session.Context.RndvScht.FindFast(Session.Context, aNewSchedulerTemplate.ID, aNewSchedulerTemplate.ObjectVersion)
 
             ' After an insert, the old lists are replaced by empty ones so every new child is
             ' added rather than compared.
@@ -221,14 +221,14 @@ Namespace SchedulerTemplate
                                 New List(Of AccessRightDTO)),
                             If(aOldSchedulerTemplate.AccessRights IsNot Nothing AndAlso Not lInsertCalled,
                                  aOldSchedulerTemplate.AccessRights,
-                                 New List(Of AccessRightDTO)), aNewSchedulerTemplate.ID, aNewSchedulerTemplate.Version)
+                                 New List(Of AccessRightDTO)), aNewSchedulerTemplate.ID, aNewSchedulerTemplate.ObjectVersion)
 
             EventTemplates.Update(If(aNewSchedulerTemplate.EventTemplates IsNot Nothing,
                                 aNewSchedulerTemplate.EventTemplates.ToList,
                                 New List(Of SchedulerTemplateEventTemplateFullDTO)),
                             If(aOldSchedulerTemplate.EventTemplates IsNot Nothing AndAlso Not lInsertCalled,
                                  aOldSchedulerTemplate.EventTemplates.ToList,
-                                 New List(Of SchedulerTemplateEventTemplateFullDTO)), aNewSchedulerTemplate.ID, aNewSchedulerTemplate.Version)
+                                 New List(Of SchedulerTemplateEventTemplateFullDTO)), aNewSchedulerTemplate.ID, aNewSchedulerTemplate.ObjectVersion)
 
             ' Translations are written on every call, even when nothing else changed.
             MultiLanguage.UpdateTranslations(aNewSchedulerTemplate)
@@ -293,7 +293,7 @@ Namespace SchedulerTemplate
         End Sub
 
         Private Sub UpdateSchedulerTemplateRecord(aSchedulerTemplateDto As SchedulerTemplateFullDTO, aComparisonResult As ComparisonResult, aOldSchedulerTemplate As SchedulerTemplateFullDTO)
-            Dim lDBSchedulerTemplate = Session.Context.RndvScht.FindFast(Session.Context, aSchedulerTemplateDto.ID, aSchedulerTemplateDto.Version)
+            Dim lDBSchedulerTemplate = Session.Context.RndvScht.FindFast(Session.Context, aSchedulerTemplateDto.ID, aSchedulerTemplateDto.ObjectVersion)
 
             If lDBSchedulerTemplate Is Nothing Then
                 ' Clearing the old access rights makes the later AccessRights.Update in

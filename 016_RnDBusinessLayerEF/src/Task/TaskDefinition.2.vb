@@ -47,20 +47,20 @@ Partial Public Class TaskDefinition
         Dim lTaskSequenceUpdatedByAdmin As Boolean = False
         ' An ID of 0 with version 1 marks a new task. Both ID and Version must have values,
         ' because .Value throws on an empty nullable.
-        If aNewtaskDefinition.ID.Value = 0 AndAlso aNewtaskDefinition.Version.Value = 1 Then
+        If aNewtaskDefinition.ID.Value = 0 AndAlso aNewtaskDefinition.ObjectVersion.Value = 1 Then
             ' The new id is copied into every key so the keys point at the task row that is about
             ' to be written.
             aNewtaskDefinition.ID = SequenceGenerator.GetSequence(Of RndvTk)()
             For Each lTaskKey As TaskKeyDTO In aNewtaskDefinition.TaskKeys
                 lTaskKey.Task = aNewtaskDefinition.ID
-                lTaskKey.Version = aNewtaskDefinition.Version
+                lTaskKey.Version = aNewtaskDefinition.ObjectVersion
             Next
             lTaskSequenceUpdatedByAdmin = True
         Else
             ' For an existing task, the lookup uses the old ID and version. If no row matches, the
             ' modify check is skipped. More than one match throws in SingleOrDefault.
             Dim lTkernelEXP As RndvTk = (From lTk As RndvTk In Session.Context.RndvTk
-                                            Where lTk.TK = aOldtaskDefinition.ID AndAlso lTk.VERSION = aOldtaskDefinition.Version).SingleOrDefault()
+                                            Where lTk.TK = aOldtaskDefinition.ID AndAlso lTk.VERSION = aOldtaskDefinition.ObjectVersion).SingleOrDefault()
             If (lTkernelEXP IsNot Nothing) AndAlso lTkernelEXP.ALLOW_MODIFY <> AllowModify.Yes Then
                 Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
             End If
@@ -116,10 +116,10 @@ Partial Public Class TaskDefinition
             Trace.WriteLine(String.Format("No task found for the specified criteria: TaskType={0}, TaskID = {1}", aTaskType, aTaskID))
             Return Nothing
         Else '  fix favor 9603
-            lTaskDefinitionFullDTO.TaskKeys = TaskKeys.GetAll(aTaskType, aTaskID, lTaskDefinitionFullDTO.Version)
+            lTaskDefinitionFullDTO.TaskKeys = TaskKeys.GetAll(aTaskType, aTaskID, lTaskDefinitionFullDTO.ObjectVersion)
 
-            lTaskDefinitionFullDTO.Expression = GetFilterExpression(aTaskID, lTaskDefinitionFullDTO.Version)
-            Dim lTaskPreferences = TaskPreferences.GetPreferencesForTask(aTaskID, lTaskDefinitionFullDTO.Version)
+            lTaskDefinitionFullDTO.Expression = GetFilterExpression(aTaskID, lTaskDefinitionFullDTO.ObjectVersion)
+            Dim lTaskPreferences = TaskPreferences.GetPreferencesForTask(aTaskID, lTaskDefinitionFullDTO.ObjectVersion)
             Dim lJoinedListPreferences = New List(Of TaskPreferenceDTO)
             ' Names ending in "listRqLy" go to layouts, except "rqlistRqLy", which stays a
             ' preference. For example, "xlistRqLy" becomes a layout and "rqlistRqLy" stays a
@@ -129,7 +129,7 @@ Partial Public Class TaskDefinition
             lTaskDefinitionFullDTO.Preferences = (From x In lTaskPreferences
                                                   Where (Not x.Name.EndsWith("listRqLy") OrElse x.Name = "rqlistRqLy")).ToList()
             lTaskDefinitionFullDTO.DefaultPreferenceValues = GetTaskPreferenceDefaultValues(lTaskDefinitionFullDTO.TaskType)
-            lTaskDefinitionFullDTO.Reports = TaskReports.GetReportsForTask(aTaskID, lTaskDefinitionFullDTO.Version)
+            lTaskDefinitionFullDTO.Reports = TaskReports.GetReportsForTask(aTaskID, lTaskDefinitionFullDTO.ObjectVersion)
             Return lTaskDefinitionFullDTO
         End If
     End Function
@@ -145,7 +145,7 @@ Partial Public Class TaskDefinition
             Trace.WriteLine(String.Format("No task found for the specified criteria: TaskID={0}, TaskVersion = {1}", aTaskId, aTaskVersion))
             Return Nothing
         Else
-            Dim lTaskPreferences = TaskPreferences.GetPreferencesForTask(aTaskId, lTaskDefinitionFullDTO.Version)
+            Dim lTaskPreferences = TaskPreferences.GetPreferencesForTask(aTaskId, lTaskDefinitionFullDTO.ObjectVersion)
             lTaskDefinitionFullDTO.Translations = MultiLanguage.GetTranslations(lTaskDefinitionFullDTO)
             lTaskDefinitionFullDTO.LocalizableProperties = MultiLanguage.GetProperties(lTaskDefinitionFullDTO)
             lTaskDefinitionFullDTO.TaskKeys = TaskKeys.GetAllForConfigurational(aTaskId, aTaskVersion)

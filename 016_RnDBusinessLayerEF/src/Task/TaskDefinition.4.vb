@@ -12,12 +12,12 @@ Partial Public Class TaskDefinition
     Implements RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskDefinition
 
     Private Sub UpdateOrAddTaskDefinition(aNewtaskDefinition As TaskDefinitionFullDTO, aOldtaskDefinition As TaskDefinitionFullDTO)
-        Dim taskDb As RndvTk = Session.Context.RndvTk.FindFast(Session.Context, aNewtaskDefinition.ID, aNewtaskDefinition.Version)
+        Dim taskDb As RndvTk = Session.Context.RndvTk.FindFast(Session.Context, aNewtaskDefinition.ID, aNewtaskDefinition.ObjectVersion)
         If taskDb Is Nothing Then
             ' Only an old definition with ID 0 and version 1 is treated as brand new. Anything
             ' else is inserted with the old definition passed in for audit comparison.
             Dim lNewRow As Boolean? = aOldtaskDefinition.ID = 0
-            Dim lUnmodifiedObject As Boolean? = aOldtaskDefinition.Version = 1
+            Dim lUnmodifiedObject As Boolean? = aOldtaskDefinition.ObjectVersion = 1
             lUnmodifiedObject = lNewRow AndAlso lUnmodifiedObject
 
             If lUnmodifiedObject Then
@@ -118,10 +118,10 @@ Partial Public Class TaskDefinition
     ''' Update Related Properties
     ''' </summary>
     Private Sub UpdateRelatedProperties(aNewtaskDefinition As TaskDefinitionFullDTO, aOldtaskDefinition As TaskDefinitionFullDTO, Optional lCreateNewObj As Boolean = False)
-        Me.TaskDefinitionDetails.Update(aNewtaskDefinition.TaskKeys.ToList, aOldtaskDefinition.TaskKeys.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.Version)
-        Me.TaskPreferences.Update(aNewtaskDefinition.Preferences.ToList, aOldtaskDefinition.Preferences.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.Version)
+        Me.TaskDefinitionDetails.Update(aNewtaskDefinition.TaskKeys.ToList, aOldtaskDefinition.TaskKeys.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.ObjectVersion)
+        Me.TaskPreferences.Update(aNewtaskDefinition.Preferences.ToList, aOldtaskDefinition.Preferences.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.ObjectVersion)
         ' Null Reports count as an empty list. TaskKeys and Preferences must not be null.
-        Me.TaskReports.Update(If(aNewtaskDefinition.Reports IsNot Nothing, aNewtaskDefinition.Reports.ToList, New List(Of TaskReportDTO)), aOldtaskDefinition.Reports.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.Version)
+        Me.TaskReports.Update(If(aNewtaskDefinition.Reports IsNot Nothing, aNewtaskDefinition.Reports.ToList, New List(Of TaskReportDTO)), aOldtaskDefinition.Reports.ToList, aNewtaskDefinition.ID, aNewtaskDefinition.ObjectVersion)
         UpdateFilterExpression(aNewtaskDefinition)
     End Sub
 

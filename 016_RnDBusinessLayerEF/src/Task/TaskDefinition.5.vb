@@ -38,11 +38,11 @@ Namespace Task
 			' Keep the original ID and Version before they are reset below. The preference and
 			' report lookups at the end need them, and would otherwise query ID 0, version 1.
 			Dim currentTDId = New With {newTD.ID,
-				newTD.Version}
+				.Version = newTD.ObjectVersion}
 			newTD.UserId = Session.User.UserId
 			newTD.IsPersonalTask = ThreeState.Yes
 			newTD.ID = 0
-			newTD.Version = 1
+			newTD.ObjectVersion = 1
 			newTD.TaskKeys.ToList().ForEach(
 				Sub(x)
 					x.Task = 0
@@ -73,8 +73,8 @@ Namespace Task
 			' version.
 			originalTaskPrefs.ForEach(Sub(x) x.IsPersonalPreference = True)
 			originalTaskReports.ForEach(Sub(x) x.IsPersonalReport = True)
-			TaskPreferences.Update(originalTaskPrefs, New List(Of TaskPreferenceDTO), newTD.ID, newTD.Version)
-			TaskReports.Update(originalTaskReports, New List(Of TaskReportDTO), newTD.ID, newTD.Version)
+			TaskPreferences.Update(originalTaskPrefs, New List(Of TaskPreferenceDTO), newTD.ID, newTD.ObjectVersion)
+			TaskReports.Update(originalTaskReports, New List(Of TaskReportDTO), newTD.ID, newTD.ObjectVersion)
 		End Sub
 
 	End Class

@@ -41,9 +41,9 @@ Partial Public Class TaskDefinition
         If aNewtaskDefinition.Expression Is Nothing Then Exit Sub 'nothing to do
         ' ID and Version must both have values, because .Value throws InvalidOperationException on
         ' an empty Nullable.
-        Dim theExpr = Me.Session.Context.RndvTkFilterExpression.FirstOrDefault(Function(x) x.TK = aNewtaskDefinition.ID.Value AndAlso x.VERSION = aNewtaskDefinition.Version.Value)
+        Dim theExpr = Me.Session.Context.RndvTkFilterExpression.FirstOrDefault(Function(x) x.TK = aNewtaskDefinition.ID.Value AndAlso x.VERSION = aNewtaskDefinition.ObjectVersion.Value)
         If theExpr Is Nothing Then
-            Me.Session.Context.RndvTkFilterExpression.Add(New RndvTkFilterExpression With {.TK = aNewtaskDefinition.ID.Value, .VERSION = aNewtaskDefinition.Version.Value, .EXPR = aNewtaskDefinition.Expression})
+            Me.Session.Context.RndvTkFilterExpression.Add(New RndvTkFilterExpression With {.TK = aNewtaskDefinition.ID.Value, .VERSION = aNewtaskDefinition.ObjectVersion.Value, .EXPR = aNewtaskDefinition.Expression})
         ElseIf theExpr.EXPR Is Nothing OrElse theExpr.EXPR <> aNewtaskDefinition.Expression Then
             theExpr.EXPR = aNewtaskDefinition.Expression
         End If

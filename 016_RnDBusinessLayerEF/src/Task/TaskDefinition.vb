@@ -61,31 +61,31 @@ Partial Public Class TaskDefinition : Inherits BusinessObject
         lTaskDefinition.EffectiveTill = Nothing
         ' Capture the old version before it is overwritten; InsertTaskDefinition and
         ' DuplicateUserTaskPreferences both need the source version.
-        Dim lOldVersion As Decimal? = lTaskDefinition.Version
-        lTaskDefinition.Version = VersionValidator.GetNextPossibleVersion(Of RnD.Model.EF.RndvTk)(aId)
+        Dim lOldVersion As Decimal? = lTaskDefinition.ObjectVersion
+        lTaskDefinition.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RnD.Model.EF.RndvTk)(aId)
 
         ' A next version below 2 means no earlier version exists to copy from, so stop before
         ' inserting anything.
-        If lTaskDefinition.Version < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionLayout"))
+        If lTaskDefinition.ObjectVersion < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionLayout"))
 
         InsertTaskDefinition(lTaskDefinition, lOldVersion, Nothing)
 
-        TaskDefinitionDetails.Update(lTaskDefinition.TaskKeys.ToList, New List(Of TaskKeyDTO), lTaskDefinition.ID, lTaskDefinition.Version)
+        TaskDefinitionDetails.Update(lTaskDefinition.TaskKeys.ToList, New List(Of TaskKeyDTO), lTaskDefinition.ID, lTaskDefinition.ObjectVersion)
 
         UpdateFilterExpression(lTaskDefinition)
 
-        AddTranslationsToTaskKeys(aId, aVersion, lTaskDefinition.Version)
+        AddTranslationsToTaskKeys(aId, aVersion, lTaskDefinition.ObjectVersion)
 
-        TaskPreferences.Update(lTaskDefinition.Preferences.ToList, New List(Of TaskPreferenceDTO), lTaskDefinition.ID, lTaskDefinition.Version)
+        TaskPreferences.Update(lTaskDefinition.Preferences.ToList, New List(Of TaskPreferenceDTO), lTaskDefinition.ID, lTaskDefinition.ObjectVersion)
 
         ' Reports may be Nothing; an empty list is passed then.
-        TaskReports.Update(If(IsNothing(lTaskDefinition.Reports), New List(Of TaskReportDTO), lTaskDefinition.Reports.ToList), New List(Of TaskReportDTO), lTaskDefinition.ID, lTaskDefinition.Version)
+        TaskReports.Update(If(IsNothing(lTaskDefinition.Reports), New List(Of TaskReportDTO), lTaskDefinition.Reports.ToList), New List(Of TaskReportDTO), lTaskDefinition.ID, lTaskDefinition.ObjectVersion)
 
         ' Copies users' preferences from lOldVersion, the loaded version, to the new one.
-        UserTaskPreferences.DuplicateUserTaskPreferences(lTaskDefinition.ID.Value, lOldVersion.Value, lTaskDefinition.Version.Value)
+        UserTaskPreferences.DuplicateUserTaskPreferences(lTaskDefinition.ID.Value, lOldVersion.Value, lTaskDefinition.ObjectVersion.Value)
         ' When the new version is more than one above aVersion: duplicate the translations from aVersion
-        If lTaskDefinition.Version - aVersion > 1 Then
-            AddTranslationsToStandardProperties(aId, aVersion, lTaskDefinition.Version)
+        If lTaskDefinition.ObjectVersion - aVersion > 1 Then
+            AddTranslationsToStandardProperties(aId, aVersion, lTaskDefinition.ObjectVersion)
         End If
         Return lTaskDefinition
     End Function

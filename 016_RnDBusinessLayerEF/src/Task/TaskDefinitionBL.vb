@@ -59,7 +59,7 @@ Namespace Task
                     Select(Function(item) New TaskDefinitionHeaderDTO With {
                         .TaskType = item.TK_TP,
                 .ID = item.TK,
-                .Version = item.VERSION,
+                .ObjectVersion = item.VERSION,
                 .Description = item.DESCRIPTION,
                 .ShortDescription = item.SHORT_DESC,
                 .SqlValue = item.SQLTEXT}).FirstOrDefault()
@@ -69,7 +69,7 @@ Namespace Task
                     Select(Function(item) New TaskDefinitionHeaderDTO With {
                         .TaskType = item.TK_TP,
                 .ID = item.TK,
-                .Version = item.VERSION,
+                .ObjectVersion = item.VERSION,
                 .Description = item.DESCRIPTION,
                 .ShortDescription = item.SHORT_DESC,
                 .SqlValue = item.SQLTEXT,

@@ -24,7 +24,7 @@ Namespace Task
                                          .Select(Function(item) New TaskDefinitionHeaderDTO() With {
                                                                              .TaskType = item.TK_TP,
                                                                              .ID = item.TK,
-                                                                             .Version = item.VERSION,
+                                                                             .ObjectVersion = item.VERSION,
                                                                              .Description = item.DESCRIPTION,
                                                                              .ShortDescription = item.SHORT_DESC,
                                                                              .IsPersonalTask = item.IS_PERSONAL_TASK

@@ -58,7 +58,7 @@ Namespace Task
                 ' Throws if the card has no field with this id and node number. Only the field's
                 ' id and version are used, to read its POSTACTION_CF.
                 Dim infoFieldDto As InfoFieldFullDTO = infoCardDto.InfoFields.First(Function(x) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
-                Dim infoFieldWrapper As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, infoFieldDto.ID, infoFieldDto.Version)
+                Dim infoFieldWrapper As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, infoFieldDto.ID, infoFieldDto.ObjectVersion)
                 If infoFieldWrapper Is Nothing Then Throw New BusinessException(GetTranslatedException("InfoFieldNotFound"))
 
                 Dim customizationObject As ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aRootDTO)

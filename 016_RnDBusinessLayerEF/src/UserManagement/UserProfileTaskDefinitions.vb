@@ -59,7 +59,7 @@ Friend Class UserProfileTaskDefinitions
     End If
 
     For Each lNewTask In aNewTasks
-      Dim lExistingTask = aOldTasks.FirstOrDefault(Function(x) x.ID.Equals(lNewTask.ID) AndAlso x.Version.Equals(lNewTask.Version))
+      Dim lExistingTask = aOldTasks.FirstOrDefault(Function(x) x.ID.Equals(lNewTask.ID) AndAlso x.ObjectVersion.Equals(lNewTask.ObjectVersion))
       ' Only tasks whose enabled state differs from the old state touch the database.
       If lNewTask.OverridenIsEnabled = lExistingTask.OverridenIsEnabled Then
         Continue For

@@ -461,7 +461,7 @@ Public Partial Class Workflow
                         .Select(Function(au As RndvWfAu) New AttributeDTO With
                         {.ParentId = aSource.WF,
                          .ID = au.AU,
-                         .Version = au.AU_VERSION,
+                         .ObjectVersion = au.AU_VERSION,
                          .Value = au.VALUE,
                          .Description = If(au.RndvAu Is Nothing, Nothing, au.RndvAu.DESCRIPTION),
                          .IsProtected = If(au.RndvAu Is Nothing, ThreeState.Yes, au.RndvAu.IS_PROTECTED),
@@ -492,7 +492,7 @@ Public Partial Class Workflow
                         .Select(Function(ie As RndvWfIi) New InfoFieldDTO With
                         {.ParentId = aSource.WF,
                          .ID = ie.II,
-                         .Version = ie.IE_VERSION,
+                         .ObjectVersion = ie.IE_VERSION,
                          .ShortDescription = ie.II_SHORT_DESC,
                          .IsProtected = ie.IS_PROTECTED,
                          .DisplayType = ie.DSP_TP,

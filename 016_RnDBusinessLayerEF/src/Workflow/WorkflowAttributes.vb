@@ -101,7 +101,7 @@ Namespace Workflow
         If attrDto Is Nothing Then Continue For
         ' Matches on both attribute ID and version. Only the first match is used, and DTOs with no
         ' match keep their current value.
-        Dim otherAttribute = aSpecAttributes.Where(Function(spau) spau.AU = attrDto.ID AndAlso spau.AU_VERSION = attrDto.Version).FirstOrDefault()
+        Dim otherAttribute = aSpecAttributes.Where(Function(spau) spau.AU = attrDto.ID AndAlso spau.AU_VERSION = attrDto.ObjectVersion).FirstOrDefault()
         If otherAttribute Is Nothing Then Continue For
 
         attrDto.Value = otherAttribute.VALUE
@@ -128,7 +128,7 @@ Namespace Workflow
       For Each attributeDTO In attributeLeft
         If aAttributeForDelete.Where(Function(frAu) frAu.AU = attributeDTO.ID).Any Then
           attributesForDelete.Remove(attributeDTO)
-          Dim existingWfAu = Session.Context.RndvWfAu.Local.Where(Function(spau) spau.WF = aWorkflow.ID AndAlso spau.AU = attributeDTO.ID AndAlso spau.AU_VERSION = attributeDTO.Version).FirstOrDefault()
+          Dim existingWfAu = Session.Context.RndvWfAu.Local.Where(Function(spau) spau.WF = aWorkflow.ID AndAlso spau.AU = attributeDTO.ID AndAlso spau.AU_VERSION = attributeDTO.ObjectVersion).FirstOrDefault()
           If existingWfAu IsNot Nothing Then Session.Context.RndvWfAu.RemoveFast(Session.Context, existingWfAu)
         End If
       Next

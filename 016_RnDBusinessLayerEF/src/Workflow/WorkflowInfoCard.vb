@@ -366,14 +366,14 @@ Namespace Workflow
 			Dim lIc = Session.Context.RndvWfIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
 			Dim lNewInfoCardStub As New InfoCardStub() With {.ParentId = aParentId, .ID = aInfoCardId,
 				.NodeNumber = aInfoCardNode, .SpreadSheet = lInfoField.SpreadSheet}
-			Dim lIeVersion As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+			Dim lIeVersion As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
 			Dim lIpIe As New RndvIpIe() With {.IE = lInfoField.ID.Value, .POS_X = lInfoField.PositionX,
 				.POS_Y = lInfoField.PositionY,
 				.IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden,
 				.DSP_TITLE = lInfoField.DisplayTitle,
 				.DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength, .IDENTIFIER = lInfoField.Identifier}
 			Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.InformationItem, Session.Context)
-			InfoFields.CreateInfoField(lNewInfoCardStub, lIeVersion, lIpIe, lInfoFieldNode, lRndvObjects, lInfoField.Version.Value)
+			InfoFields.CreateInfoField(lNewInfoCardStub, lIeVersion, lIpIe, lInfoFieldNode, lRndvObjects, lInfoField.ObjectVersion.Value)
 			' The history entry goes on the card, not the workflow.
 			History.AddHistoryToEntity(lIc, What.InfoFieldCreated.GetDescription(), $"Info field of Info field definition with SHORT_DESCRIPTION:{lIeVersion.SHORT_DESC} and VERSION:{lIeVersion.VERSION} added manually.", "InfoCard manually added.")
 

@@ -39,7 +39,7 @@ Namespace WorkflowTemplate
 
                 lWorkflowTemplate.Attributes = New List(Of AttributeDTO)()
                 lWorkflowTemplate.AccessRights = New List(Of AccessRightDTO)()
-                lWorkflowTemplate.InfoProfiles = InfoProfiles.GetFullRelations(lWorkflowTemplate.ID, lWorkflowTemplate.Version)
+                lWorkflowTemplate.InfoProfiles = InfoProfiles.GetFullRelations(lWorkflowTemplate.ID, lWorkflowTemplate.ObjectVersion)
 
                 ' The header must carry a workflow lifecycle id and version, otherwise .Value
                 ' throws InvalidOperationException.
@@ -92,13 +92,13 @@ Namespace WorkflowTemplate
             lWorkflowTemplate.EffectiveFrom = Nothing
             lWorkflowTemplate.EffectiveTill = Nothing
 
-            Dim lBaseVersion = lWorkflowTemplate.Version
+            Dim lBaseVersion = lWorkflowTemplate.ObjectVersion
             ' The new version is the highest existing version plus one, e.g. versions 1, 2 and 4
             ' give 5, whichever version was copied.
-            lWorkflowTemplate.Version = GetNextPossibleVersion(aId.Value)
+            lWorkflowTemplate.ObjectVersion = GetNextPossibleVersion(aId.Value)
 
             ' A result below 2 aborts before any row is written.
-            If lWorkflowTemplate.Version < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionWorkflowTemplate"))
+            If lWorkflowTemplate.ObjectVersion < 2 Then Throw New Exception(GetTranslatedException("GetMaxVersionWorkflowTemplate"))
             ResetAFCounters(lWorkflowTemplate)
             ' The workflow lifecycle is versioned together with the template, and this must happen
             ' before the insert so the new row carries the new lifecycle id and version.
@@ -108,7 +108,7 @@ Namespace WorkflowTemplate
             ' Passing the base version makes the insert write a version-changed audit description
             ' naming the version that was copied.
             InsertWorkflowTemplate(lWorkflowTemplate, lBaseVersion, Nothing)
-            Dim lNewWorkflowTemplate = Session.Context.RndvWfTp.FindFast(Session.Context, lWorkflowTemplate.ID, lWorkflowTemplate.Version)
+            Dim lNewWorkflowTemplate = Session.Context.RndvWfTp.FindFast(Session.Context, lWorkflowTemplate.ID, lWorkflowTemplate.ObjectVersion)
             ' An empty old list makes every attribute an insert for the new version.
             Attributes.Update(lWorkflowTemplate.Attributes.ToList(), New List(Of AttributeDTO), lNewWorkflowTemplate)
 
@@ -120,13 +120,13 @@ Namespace WorkflowTemplate
                 End If
             Next
 
-            InfoProfiles.Update(lWorkflowTemplate.InfoProfiles.ToList(), New List(Of WorkflowTemplateInfoProfileFullDTO), lWorkflowTemplate.ID, lWorkflowTemplate.Version)
+            InfoProfiles.Update(lWorkflowTemplate.InfoProfiles.ToList(), New List(Of WorkflowTemplateInfoProfileFullDTO), lWorkflowTemplate.ID, lWorkflowTemplate.ObjectVersion)
             'We should rewrite Translations and AccessRights or main translations will stay for version 1
-            AccessRights.Update(lWorkflowTemplate.AccessRights, New List(Of AccessRightDTO), lWorkflowTemplate.ID, lWorkflowTemplate.Version)
+            AccessRights.Update(lWorkflowTemplate.AccessRights, New List(Of AccessRightDTO), lWorkflowTemplate.ID, lWorkflowTemplate.ObjectVersion)
             ' Translations are copied explicitly only when the new version skips numbers, e.g.
             ' copying version 2 while version 4 exists gives version 5, a gap of 3.
-            If lWorkflowTemplate.Version - aVersion > 1 Then
-                AddTranslationsToStandardProperties(aId, aVersion, lWorkflowTemplate.Version)
+            If lWorkflowTemplate.ObjectVersion - aVersion > 1 Then
+                AddTranslationsToStandardProperties(aId, aVersion, lWorkflowTemplate.ObjectVersion)
             End If
 
             Return lWorkflowTemplate
@@ -192,7 +192,7 @@ Namespace WorkflowTemplate
             Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(WorkflowTemplateFullDTO))
             ' A new template is recognised only by version 1 together with id 0; .Value throws if
             ' either is Nothing.
-            If aNewWorkflowTemplate.Version.Value = 1 AndAlso aNewWorkflowTemplate.ID.Value = 0 Then
+            If aNewWorkflowTemplate.ObjectVersion.Value = 1 AndAlso aNewWorkflowTemplate.ID.Value = 0 Then
                 ' A new workflow template is created.
                 '  - Generate a new ID.
                 aNewWorkflowTemplate.ID = SequenceGenerator.GetSequence(Of RndvWfTp)()
@@ -213,7 +213,7 @@ Namespace WorkflowTemplate
             Else
                 ' No new workflow template created.
                 ' Check if user has edit permissions
-                Dim lRndvWfTp = Session.Context.RndvWfTp.Where(Function(lWt) lWt.WF_TP = aOldWorkflowTemplate.ID AndAlso lWt.WF_TP_VERSION = aOldWorkflowTemplate.Version).
+                Dim lRndvWfTp = Session.Context.RndvWfTp.Where(Function(lWt) lWt.WF_TP = aOldWorkflowTemplate.ID AndAlso lWt.WF_TP_VERSION = aOldWorkflowTemplate.ObjectVersion).
                     Select(Function(lWt) New HasComputedAllowModify() With {
                         .StatusAllowModify = lWt.ALLOW_MODIFY,
                         .AccessRight = lWt.AR
@@ -343,7 +343,7 @@ Namespace WorkflowTemplate
                 UpdateWorkflowTemplateRecord(aNewWorkflowTemplate, lComparisonResult, aOldWorkflowTemplate)
             End If
 
-            Dim lCurrentWorkflowTemplate = Session.Context.RndvWfTp.FindFast(Session.Context, aNewWorkflowTemplate.ID, aNewWorkflowTemplate.Version)
+            Dim lCurrentWorkflowTemplate = Session.Context.RndvWfTp.FindFast(Session.Context, aNewWorkflowTemplate.ID, aNewWorkflowTemplate.ObjectVersion)
 
             ' Nothing lists are passed as empty lists; an empty old list makes every new entry an
             ' insert.
@@ -362,12 +362,12 @@ Namespace WorkflowTemplate
             InfoProfiles.Update(If(aNewWorkflowTemplate.InfoProfiles IsNot Nothing, aNewWorkflowTemplate.InfoProfiles.ToList(), New List(Of WorkflowTemplateInfoProfileFullDTO)),
                 If(aOldWorkflowTemplate.InfoProfiles IsNot Nothing AndAlso Not lAttributesCleared, aOldWorkflowTemplate.InfoProfiles.ToList(), New List(Of WorkflowTemplateInfoProfileFullDTO)),
                 aNewWorkflowTemplate.ID,
-                aNewWorkflowTemplate.Version)
+                aNewWorkflowTemplate.ObjectVersion)
 
             AccessRights.Update(If(aNewWorkflowTemplate.AccessRights IsNot Nothing, aNewWorkflowTemplate.AccessRights, New List(Of AccessRightDTO)),
                 If(aOldWorkflowTemplate.AccessRights IsNot Nothing AndAlso Not lAttributesCleared, aOldWorkflowTemplate.AccessRights, New List(Of AccessRightDTO)),
                 aNewWorkflowTemplate.ID,
-                aNewWorkflowTemplate.Version)
+                aNewWorkflowTemplate.ObjectVersion)
 
             MultiLanguage.UpdateTranslations(aNewWorkflowTemplate)
         End Sub
@@ -392,7 +392,7 @@ Namespace WorkflowTemplate
         End Sub
 
         Private Sub UpdateWorkflowTemplateRecord(aWorkflowTemplateDto As WorkflowTemplateFullDTO, aComparisonResult As ComparisonResult, aOldWorkflowTemplate As WorkflowTemplateFullDTO)
-            Dim lRndvWfTp = Session.Context.RndvWfTp.FindFast(Session.Context, aWorkflowTemplateDto.ID, aWorkflowTemplateDto.Version)
+            Dim lRndvWfTp = Session.Context.RndvWfTp.FindFast(Session.Context, aWorkflowTemplateDto.ID, aWorkflowTemplateDto.ObjectVersion)
             If lRndvWfTp Is Nothing Then
                 ' This clears the caller's old access rights, which are read again when
                 ' AccessRights.Update runs later in UpdateWorkflowTemplate, so every access right

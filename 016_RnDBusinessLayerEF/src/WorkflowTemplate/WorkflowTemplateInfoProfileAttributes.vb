@@ -108,7 +108,7 @@ Friend Class WorkflowTemplateInfoProfileAttributes
         Dim lInfoProfileHeaders As IQueryable(Of InfoProfileHeaderDTO) = (From lUvIp As RndvIp In Me.Session.Context.RndvIp Where lUvIp.IP = aRndvIpIeAu.IP).Select(CustomMapper.RndvIp_Dto)
         ' The audit uses the short description of the highest profile version, whatever version
         ' the attribute itself belongs to.
-        Dim lInfoProfileHeader As InfoProfileHeaderDTO = lInfoProfileHeaders.Where(Function(x) x.Version.Value = lInfoProfileHeaders.Max(Function(y) y.Version.Value)).FirstOrDefault
+        Dim lInfoProfileHeader As InfoProfileHeaderDTO = lInfoProfileHeaders.Where(Function(x) x.ObjectVersion.Value = lInfoProfileHeaders.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
         lAuditDetails.Add("IP_SHORT_DESC", lInfoProfileHeader.ShortDescription)
         Return lAuditDetails
     End Function

@@ -243,7 +243,7 @@ Namespace Worksheet
         Private Sub CreateNewInfoField(aParentId As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, lInfoField As InfoFieldDTO, lInfoFieldNode As Decimal)
             Dim lInfoCard = Session.Context.RndvWsIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
             Dim lCtx = New InfoCardStub With {.ParentId = aParentId, .ID = aInfoCardId, .NodeNumber = aInfoCardNode, .SpreadSheet = lInfoField.SpreadSheet}
-            Dim lRndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+            Dim lRndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             Dim lIeIp = New RndvIpIe With {.IE = lInfoField.ID.Value, .POS_X = lInfoField.PositionX, .POS_Y = lInfoField.PositionY,
                                            .IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden,
                                            .DSP_TITLE = lInfoField.DisplayTitle, .DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength,
@@ -251,7 +251,7 @@ Namespace Worksheet
             Dim lRndvObject = Session.Cache.GetRndvObjects(ObjectType.Information_Field, Session.Context)
             ' CInt throws OverflowException for a node above 2,147,483,647, which is reached after
             ' 2,147 steps of 1,000,000 from zero.
-            InfoFields.CreateInfoField(lCtx, lRndvIe, lIeIp, CInt(lInfoFieldNode), lRndvObject, lInfoField.Version.Value)
+            InfoFields.CreateInfoField(lCtx, lRndvIe, lIeIp, CInt(lInfoFieldNode), lRndvObject, lInfoField.ObjectVersion.Value)
 
             ' The history entry is written on the card and names the definition's short
             ' description and version.
@@ -298,7 +298,7 @@ Namespace Worksheet
             aDestination.ICNODE = aSource.InfoCardNodeNumber.Value
             aDestination.II = aSource.ID.Value
             aDestination.IINODE = aSource.InfoFieldNodeNumber.Value
-            aDestination.IE_VERSION = aSource.Version
+            aDestination.IE_VERSION = aSource.ObjectVersion
             aDestination.IIVALUE = aSource.InfoFieldValue
             aDestination.POS_X = aSource.PositionX
             aDestination.POS_Y = aSource.PositionY
@@ -604,7 +604,7 @@ Namespace Worksheet
             ' PathIds are ordered card ID, card node, attribute ID, sequence (0 when absent),
             ' version. For example, card 5, node 1,000,000, attribute 12 without sequence, version
             ' 2 gives {5, 1000000, 12, 0, 2}.
-            Dim lAttributeHelpers As List(Of AttributeHelper) = aInfoCards.Where(Function(lIc) lIc.Attributes IsNot Nothing).SelectMany(Function(lIc) lIc.Attributes, Function(lIc, lIcAu) New AttributeHelper() With {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.Version.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, 0D), lIcAu.Version.Value}}).ToList()
+            Dim lAttributeHelpers As List(Of AttributeHelper) = aInfoCards.Where(Function(lIc) lIc.Attributes IsNot Nothing).SelectMany(Function(lIc) lIc.Attributes, Function(lIc, lIcAu) New AttributeHelper() With {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.ObjectVersion.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, 0D), lIcAu.ObjectVersion.Value}}).ToList()
 
             Attributes.CheckCommentRequired(Of RndvWsIcAu)(lAttributeHelpers, aParentId)
         End Sub

@@ -95,8 +95,8 @@ Namespace WorksheetType
                 ' separately with GetHeaders.
                 lWorksheetTypeFullDTO.Attributes = New List(Of AttributeDTO)
                 lWorksheetTypeFullDTO.AccessRights = New List(Of AccessRightDTO)
-                lWorksheetTypeFullDTO.InfoProfiles = InfoProfiles.GetFullRelations(lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
-                lWorksheetTypeFullDTO.Rows = Rows.GetFullRelations(lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
+                lWorksheetTypeFullDTO.InfoProfiles = InfoProfiles.GetFullRelations(lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
+                lWorksheetTypeFullDTO.Rows = Rows.GetFullRelations(lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
                 lWorksheetTypeFullDTO.Translations = MultiLanguage.GetTranslations(lWorksheetTypeFullDTO)
                 lWorksheetTypeFullDTO.LocalizableProperties = MultiLanguage.GetProperties(lWorksheetTypeFullDTO)
                 ' The code mask is normalized before it is returned.
@@ -143,12 +143,12 @@ Namespace WorksheetType
 
             ' The source version must be kept before Version is overwritten, because
             ' InsertWorksheetType records it as the base version in the audit text.
-            Dim lPreviousWorksheetTypeVersion = lWorksheetTypeFullDTO.Version
-            lWorksheetTypeFullDTO.Version = VersionValidator.GetNextPossibleVersion(Of RndvWt)(aId.Value)
+            Dim lPreviousWorksheetTypeVersion = lWorksheetTypeFullDTO.ObjectVersion
+            lWorksheetTypeFullDTO.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvWt)(aId.Value)
 
             ' The type's existing versions mean the next version cannot be below 2. A smaller
             ' value raises GetMaxVersionWorksheetType.
-            If lWorksheetTypeFullDTO.Version < 2 Then
+            If lWorksheetTypeFullDTO.ObjectVersion < 2 Then
                 Throw New Exception(GetTranslatedException("GetMaxVersionWorksheetType"))
             End If
 
@@ -157,7 +157,7 @@ Namespace WorksheetType
             ResetAFCounters(lWorksheetTypeFullDTO)
             InsertWorksheetType(lWorksheetTypeFullDTO, lPreviousWorksheetTypeVersion)
 
-            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
+            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
 
             ' An empty old list makes every copied attribute count as new for the new version.
             Attributes.Update(lWorksheetTypeFullDTO.Attributes.ToList, New List(Of AttributeDTO), lRndvWt)
@@ -170,14 +170,14 @@ Namespace WorksheetType
                 End If
             Next
 
-            InfoProfiles.Update(lWorksheetTypeFullDTO.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
-            AccessRights.Update(lWorksheetTypeFullDTO.AccessRights, New List(Of AccessRightDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
-            Rows.Update(lWorksheetTypeFullDTO.Rows.ToList, New List(Of WorksheetTypeRowFullDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.Version)
+            InfoProfiles.Update(lWorksheetTypeFullDTO.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
+            AccessRights.Update(lWorksheetTypeFullDTO.AccessRights, New List(Of AccessRightDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
+            Rows.Update(lWorksheetTypeFullDTO.Rows.ToList, New List(Of WorksheetTypeRowFullDTO), lWorksheetTypeFullDTO.ID, lWorksheetTypeFullDTO.ObjectVersion)
 
             ' Translations are copied only when versions were skipped. For example, source version
             ' 1 and new version 3 copies them; source 2 and new 3 does not.
-            If lWorksheetTypeFullDTO.Version - aVersion > 1 Then
-                AddTranslationsToStandardProperties(aId, aVersion, lWorksheetTypeFullDTO.Version)
+            If lWorksheetTypeFullDTO.ObjectVersion - aVersion > 1 Then
+                AddTranslationsToStandardProperties(aId, aVersion, lWorksheetTypeFullDTO.ObjectVersion)
             End If
 
             Return lWorksheetTypeFullDTO
@@ -275,13 +275,13 @@ Namespace WorksheetType
 
             ' Version 1 with ID 0 marks an unsaved type, which takes a new ID here. Any other DTO
             ' is checked against its stored row.
-            If aNewWorksheetType.Version.Value = 1 AndAlso aNewWorksheetType.ID.Value = 0 Then
+            If aNewWorksheetType.ObjectVersion.Value = 1 AndAlso aNewWorksheetType.ID.Value = 0 Then
                 aNewWorksheetType.ID = SequenceGenerator.GetSequence(Of RndvWt)
                 ResetAFCounters(aNewWorksheetType)
                 lIsFirstVersion = True
             Else
                 Dim lCurrentWt = (From lWt In Session.Context.RndvWt
-                                  Where lWt.WT = aOldWorksheetType.ID AndAlso lWt.VERSION = aOldWorksheetType.Version).
+                                  Where lWt.WT = aOldWorksheetType.ID AndAlso lWt.VERSION = aOldWorksheetType.ObjectVersion).
                                     Select(Function(lWt) New HasComputedAllowModify With {.StatusAllowModify = lWt.ALLOW_MODIFY, .AccessRight = lWt.AR}).SingleOrDefault
 
                 ' A status that forbids modification still allows a change when the stored access
@@ -315,7 +315,7 @@ Namespace WorksheetType
                 UpdateWorksheetTypeRecord(aNewWorksheetType, lDiff, aOldWorksheetType)
             End If
 
-            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, aNewWorksheetType.ID, aNewWorksheetType.Version)
+            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, aNewWorksheetType.ID, aNewWorksheetType.ObjectVersion)
 
             ' On a first version, the old lists count as empty, so every attribute, info profile,
             ' row and access right is inserted rather than diffed.
@@ -328,11 +328,11 @@ Namespace WorksheetType
                 TryPopulateAttributes(aNewWorksheetType)
             End If
 
-            InfoProfiles.Update(If(aNewWorksheetType.InfoProfiles IsNot Nothing, aNewWorksheetType.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO)), If(aOldWorksheetType.InfoProfiles IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO)), aNewWorksheetType.ID, aNewWorksheetType.Version)
+            InfoProfiles.Update(If(aNewWorksheetType.InfoProfiles IsNot Nothing, aNewWorksheetType.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO)), If(aOldWorksheetType.InfoProfiles IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.InfoProfiles.ToList, New List(Of WorksheetTypeInfoProfileFullDTO)), aNewWorksheetType.ID, aNewWorksheetType.ObjectVersion)
 
-            Rows.Update(If(aNewWorksheetType.Rows IsNot Nothing, aNewWorksheetType.Rows.ToList, New List(Of WorksheetTypeRowFullDTO)), If(aOldWorksheetType.Rows IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.Rows.ToList, New List(Of WorksheetTypeRowFullDTO)), aNewWorksheetType.ID, aNewWorksheetType.Version)
+            Rows.Update(If(aNewWorksheetType.Rows IsNot Nothing, aNewWorksheetType.Rows.ToList, New List(Of WorksheetTypeRowFullDTO)), If(aOldWorksheetType.Rows IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.Rows.ToList, New List(Of WorksheetTypeRowFullDTO)), aNewWorksheetType.ID, aNewWorksheetType.ObjectVersion)
 
-            AccessRights.Update(If(aNewWorksheetType.AccessRights IsNot Nothing, aNewWorksheetType.AccessRights, New List(Of AccessRightDTO)), If(aOldWorksheetType.AccessRights IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.AccessRights, New List(Of AccessRightDTO)), aNewWorksheetType.ID, aNewWorksheetType.Version)
+            AccessRights.Update(If(aNewWorksheetType.AccessRights IsNot Nothing, aNewWorksheetType.AccessRights, New List(Of AccessRightDTO)), If(aOldWorksheetType.AccessRights IsNot Nothing AndAlso Not lIsFirstVersion, aOldWorksheetType.AccessRights, New List(Of AccessRightDTO)), aNewWorksheetType.ID, aNewWorksheetType.ObjectVersion)
 
             MultiLanguage.UpdateTranslations(aNewWorksheetType)
         End Sub
@@ -351,7 +351,7 @@ Namespace WorksheetType
         End Sub
 
         Private Sub UpdateWorksheetTypeRecord(aWorksheetTypeDto As WorksheetTypeFullDTO, aComparisonResult As ComparisonResult, aOldWorksheetType As WorksheetTypeFullDTO)
-            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, aWorksheetTypeDto.ID, aWorksheetTypeDto.Version)
+            Dim lRndvWt = Session.Context.RndvWt.FindFast(Session.Context, aWorksheetTypeDto.ID, aWorksheetTypeDto.ObjectVersion)
 
             If lRndvWt Is Nothing Then
                 ' Clearing the old access rights here also empties the list that

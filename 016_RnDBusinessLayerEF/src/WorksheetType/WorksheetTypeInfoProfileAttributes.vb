@@ -126,7 +126,7 @@ Friend Class WorksheetTypeInfoProfileAttributes
             'return latest version
             Dim lDummyIP = Session.Context().RndvIp.Where(Function(lUvIp) lUvIp.IP = alRndvWtIpAu.IP).Select(CustomMapper.RndvIp_Dto)
             ' Falls back to the highest version of the profile visible through RndvIp.
-            lIPHeader = lDummyIP.Where(Function(x) x.Version.Value = lDummyIP.Max(Function(y) y.Version.Value)).FirstOrDefault()
+            lIPHeader = lDummyIP.Where(Function(x) x.ObjectVersion.Value = lDummyIP.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault()
 
         End If
 

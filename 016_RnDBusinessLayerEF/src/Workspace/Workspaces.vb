@@ -568,11 +568,11 @@ Public Class Workspaces
                   lNewAttributeHelper.AttributeId = lWsAu.ID.Value
                   lNewAttributeHelper.Comment = lWsAu.Comment
                   lNewAttributeHelper.Value = lWsAu.Value
-                  lNewAttributeHelper.AttributeVersion = lWsAu.Version.Value
+                  lNewAttributeHelper.AttributeVersion = lWsAu.ObjectVersion.Value
                   ' PathIds are the attribute id, its sequence (0 when absent) and its version.
                   ' Example: ID 12, Sequence Nothing and Version 2 give {12, 0, 2}. ID and Version
                   ' must have values, or .Value throws.
-                  lNewAttributeHelper.PathIds = New Decimal() {lWsAu.ID.Value, If(lWsAu.Sequence IsNot Nothing, lWsAu.Sequence.Value, 0D), lWsAu.Version.Value}
+                  lNewAttributeHelper.PathIds = New Decimal() {lWsAu.ID.Value, If(lWsAu.Sequence IsNot Nothing, lWsAu.Sequence.Value, 0D), lWsAu.ObjectVersion.Value}
 
                   Return lNewAttributeHelper
               End Function

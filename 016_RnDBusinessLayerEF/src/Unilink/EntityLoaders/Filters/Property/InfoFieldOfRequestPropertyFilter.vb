@@ -33,7 +33,7 @@ Friend Class InfoFieldOfRequestPropertyFilter
             End Sub
          },
          {
-            Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.Version),
+            Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.ObjectVersion),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                aEntityLoader.HandleDecimalParameter(Utils.GetLocalizedPropertyName(Of RndvRqIi, Decimal?)(Function(y) y.IE_VERSION), Decimal.Parse(aValue))
             End Sub
