@@ -20,7 +20,7 @@ Namespace ActionBar
 
         Implements IActionBar
 
-        Private Shared Log As LorriVio.Logger.Interfaces.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(ActionBar))
+        Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(ActionBar))
 
         ''' <summary>
         ''' Task types that always get buttons. Other task types qualify only if they are request

@@ -25,7 +25,7 @@ Namespace Common
         ''' Also used to pad the week number to two digits.
         ''' </summary>
         Const SUBSAMPLE_PATTERN As String = "00"
-        Private Shared ReadOnly Log As LorriVio.Logger.Interfaces.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(UniqueCodeGenerator))
+        Private Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(UniqueCodeGenerator))
 
         Friend Sub New(ByVal aSession As ISession(Of RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)

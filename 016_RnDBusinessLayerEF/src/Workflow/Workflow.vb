@@ -21,7 +21,7 @@ Public Partial Class Workflow
     Inherits BusinessObject
     Implements IWorkflow
 #Region "Vars"
-    Private ReadOnly Shared Log As LorriVio.Logger.ILoggerWrapper = LorriVio.Logger.LogManager.GetLogger(GetType(Workflow))
+    Private ReadOnly Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(Workflow))
 #End Region
 
 #Region "Properties"
