@@ -79,7 +79,7 @@ Public Class [MethodCellStub]
         End Set
     End Property
 
-    Public Property [RawValue] As [Double]? Implements IHasValues.RawValue
+    Public Property [RawValue] As [Double]?
 
     Public Property [DisplayTitle] As String
     Public Property [CellDefinition] As String
@@ -99,10 +99,10 @@ Public Class [MethodCellStub]
     Public Property [EquipmentVersion] As [Decimal]?
     Public Property [DefaultValue] As String
     Public Property [DefaultValueType] As [DefaultValueType]
-    Public Property [Format] As String
+    Public Property [Format] As String Implements IHasValues.Format
     Public Property [Sequence] As [Decimal]?
     Public Property [Align] As String
-    Public Property [Unit] As String
+    Public Property [Unit] As String Implements IHasValues.Unit
     Public Property [CalculationType] As String
     Public Property [CalculationFormula] As String
     Public Property [ValidationFunction] As String
