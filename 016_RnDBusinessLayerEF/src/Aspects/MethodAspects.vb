@@ -30,6 +30,12 @@ Public Class TimeAttribute
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>Hooks the authorization the marked method computes.</summary>
+<Serializable>
+Public Class AuthorizationHook
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Titles the log entries of the marked method's calls.</summary>
 <Serializable>
 Public Class TitleAttribute

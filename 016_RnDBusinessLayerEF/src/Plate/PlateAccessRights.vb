@@ -31,7 +31,7 @@ Namespace Plate
         ''' --------------------------------------------------------------------------------
         ''' <inheritdoc />
         ''' --------------------------------------------------------------------------------
-        Public Function GetHeaders(ByVal aPlateId? As Decimal) As List(Of AccessRightDTO) Implements IAccessRights.GetHeaders
+        Public Function GetHeaders(ByVal aPlateId? As Decimal) As List(Of AccessRightDTO) Implements IPlateAccessRights.GetHeaders
             ' Reads the plate's access-right rows from RndvPlAc and materializes them before
             ' mapping them to DTOs.
             Dim helper As List(Of RndvPlAc) = (From lAr In Session.Context.RndvPlAc Where lAr.PL = aPlateId).ToList

@@ -61,7 +61,7 @@ Namespace Plate
             End If
         End Sub
 
-        Public Sub AssignAttribute(aAttributeDTO As AttributeDTO) Implements IAttributeAware.AssignAttribute
+        Public Sub AssignAttribute(aAttributeDTO As AttributeDTO) Implements IPlateAttributes.AssignAttribute
             Dim lRndvPl = Me.Session.Context.RndvPl.FindFast(Me.Session.Context, aAttributeDTO.ParentId)
 
             ' The attribute cannot be assigned without an existing plate.
@@ -72,7 +72,7 @@ Namespace Plate
             AddAttribute(aAttributeDTO, lRndvPl)
         End Sub
 
-        Public Sub DeleteAttribute(aAttributeDTO As AttributeDTO) Implements IAttributeAware.DeleteAttribute
+        Public Sub DeleteAttribute(aAttributeDTO As AttributeDTO) Implements IPlateAttributes.DeleteAttribute
             RemoveAttribute(aAttributeDTO)
         End Sub
 

@@ -44,7 +44,7 @@ Namespace Pricebook
 #End Region
 
 
-        Public Function GetHeaders(ByVal aPriceId As Decimal?) As IQueryable(Of AttributeDTO) Implements IPriceAttributeBase.GetHeaders
+        Public Function GetHeaders(ByVal aPriceId As Decimal?) As IQueryable(Of AttributeDTO) Implements IPriceAttributes.GetHeaders
             Dim lAttributes = New List(Of AttributeDTO)
             ' Saved rows come first, ordered by AUSEQ. Rows added in this context but not yet
             ' saved are appended after them in change-tracker order, so the list is not sorted by
@@ -84,7 +84,7 @@ Namespace Pricebook
             Return aAttributeDTO
         End Function
 
-        Public Sub DeleteAttribute(ByVal aAttributeDTO As AttributeDTO) Implements IPriceAttributeBase.DeleteAttribute
+        Public Sub DeleteAttribute(ByVal aAttributeDTO As AttributeDTO) Implements IPriceAttributes.DeleteAttribute
             RemoveAttribute(aAttributeDTO)
         End Sub
 

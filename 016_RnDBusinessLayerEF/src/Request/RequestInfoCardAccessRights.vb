@@ -24,7 +24,7 @@ Namespace Request
 		Public Overloads Sub Update(ByVal aNewAccessRightDtos As List(Of AccessRightDTO),
 		                            ByVal aOldAccessRightDtos As List(Of AccessRightDTO),
 		                            ByVal aParentEntity As RndvRqIc) _
-			Implements IAccessRights(Of RndvRqIcAc, RndvRqIc).Update
+			Implements IRequestInfoCardAccessRights.Update
 
 			' This only throws when aParentEntity is Nothing, so the description passed to the
 			' message is always Nothing.
@@ -40,7 +40,7 @@ Namespace Request
 		Public Overloads Function GetHeaders(ByVal aRequestId As Decimal?,
 		                                     ByVal aInfoCardId As Decimal?,
 		                                     ByVal aInfoCardNodeNumber As Decimal?) As IEnumerable(Of AccessRightDTO) _
-		Implements IAccessRights(Of RndvRqIcAc, RndvRqIc).GetHeaders
+		Implements IRequestInfoCardAccessRights.GetHeaders
 
 			' A row is returned only when request, info card and card node all match. ToList runs
 			' the query once before mapping.
