@@ -29,7 +29,7 @@ namespace RALSATO.Common.Operations
 
         public IMaterial GetMaterial(IEventAwareObjectFactory bof, decimal materialId)
         {
-            return bof.GetCustomizationObjectFactory.AdvancedAPI.Material.GetMaterial(materialId);
+            return ((RnD.ICustomizationObjectFactory)bof.GetCustomizationObjectFactory).AdvancedAPI.Material.GetMaterial(materialId);
         }
 
         public IMaterial ImportMaterialFromERP(IEventAwareObjectFactory bof, string oldELRIVELCode, string newERPCode, string description, string ma_source, string unitOfMeasurement, List<MaterialPlant> plants, List<MaterialTranslationArguments> translations)

@@ -16,7 +16,7 @@ namespace RALSATO.Common.Operations
         {
             // Returns null when the group or the parameter is absent; the "?." stops a missing
             // group from throwing. A missing sample is not guarded.
-            return bof.GetCustomizationObjectFactory.AdvancedAPI.Sample.GetSample(entityId).ParameterGroups.FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE)?.Parameters.FirstOrDefault(x => x.Parameter == PA && x.ParameterNode == PANODE);
+            return ((RnD.ICustomizationObjectFactory)bof.GetCustomizationObjectFactory).AdvancedAPI.Sample.GetSample(entityId).ParameterGroups.FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE)?.Parameters.FirstOrDefault(x => x.Parameter == PA && x.ParameterNode == PANODE);
         }
         
         public NewAttributeResult AddAttributeToSampleParameter(IEventAwareObjectFactory uow, decimal SC, decimal PG, decimal PGNODE, decimal PA, decimal PANODE, NewAttribute newAttribute)

@@ -14,7 +14,7 @@ namespace RALSATO.Common.Operations
         public RnD.Model.IParameterGroup GetParameterGroup(IEventAwareObjectFactory bof, decimal entityId, decimal PG, decimal PGNODE)
         {
             // Returns null when no group matches both the group and the group node.
-            return bof.GetCustomizationObjectFactory.AdvancedAPI.Sample.GetSample(entityId).ParameterGroups.FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE);
+            return ((RnD.ICustomizationObjectFactory)bof.GetCustomizationObjectFactory).AdvancedAPI.Sample.GetSample(entityId).ParameterGroups.FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE);
         }
         public NewAttributeResult AddAttributeToSampleParameterGroup(IEventAwareObjectFactory uow, decimal SC, decimal PG, decimal PGNODE, NewAttribute newAttribute)
         {

@@ -14,6 +14,8 @@ using RnD.Model.BaseTypes;
 
 namespace RALSATO.Common.Operations
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     ///     A class providing Specification typed operations
     /// </summary>
