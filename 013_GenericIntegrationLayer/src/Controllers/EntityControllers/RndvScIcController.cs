@@ -17,6 +17,8 @@ using RnD.Model.EF;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// OData controller for info cards keyed by SC, IC and ICNODE. Every action checks functional
     /// access rights and licence before it touches data.

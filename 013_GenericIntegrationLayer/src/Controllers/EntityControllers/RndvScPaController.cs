@@ -19,6 +19,8 @@ using ODataController = Microsoft.AspNet.OData.ODataController;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// OData controller for sample parameters, keyed by the five parts SC, PG, PGNODE, PA and
     /// PANODE; every action below runs its access and licence check before touching data.

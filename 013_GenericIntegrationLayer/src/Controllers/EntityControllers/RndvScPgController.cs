@@ -27,6 +27,8 @@ using RnD.BusinessLayer.Interfaces;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// Represents OData controller class which can be accessed over WebAPI
     /// <remarks>Please use the 'add item' in Visual Studio to generate this code</remarks>
