@@ -7,4 +7,7 @@ Public Interface IProtocolAccessRights
 	''' </summary>
 	Function GetHeaders(aId As decimal?, aVersion As decimal?) As List(Of AccessRightDTO)
 
+    ''' <summary>Saves the access rights: the new list against the old one.</summary>
+    Sub Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), aPtId As Decimal?, aPtVersion As Decimal?)
+
 End Interface

@@ -14,5 +14,10 @@ Namespace Contracts
             Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
         End Function
 
+
+        <OperationContract()>
+        Public Sub Update(aNewAccessRights As List(Of Model.AccessRightDTO), aOldAccessRights As List(Of Model.AccessRightDTO), aId As Decimal?, aVersion As Decimal?) Implements InfoFieldDefinition.IInfoFieldDefinitionAccessRights.Update
+            Throw New NotSupportedException("This method should not be called explicitly, this class is only for interface contract definitions.")
+        End Sub
     End Class
 End Namespace

@@ -145,6 +145,9 @@ Namespace Documents
         ''' Access rights are listed per document id and version.
         ''' </summary>
         Function GetHeaders(aDocumentId As Decimal, aDocumentVersion As Decimal) As List(Of AccessRightDTO)
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aDocumentId As Decimal, aDocumentVersion As Decimal)
+
     End Interface
     Public Interface IDocumentAttributes
         ''' <summary>

@@ -13,5 +13,8 @@ Namespace Equipment
         ''' <param name="aId">Id of equipment</param>
         Function GetHeaders(aId As Decimal?, aVersion As Decimal?) As List(Of AccessRightDTO)
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Function Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), aId As Decimal?, aVersion As Decimal?) As Boolean
+
     End Interface
 End Namespace

@@ -19,5 +19,8 @@ Namespace ParameterDefinition
 
 #End Region
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), aId As Decimal?, aVersion As Decimal?)
+
     End Interface
 End Namespace

@@ -17,5 +17,8 @@ Namespace Request
         ''' <remarks></remarks>
         Function GetHeaders(ByVal aRequestId As Decimal?, ByVal aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?) As IEnumerable(Of AccessRightDTO)
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvRqIc)
+
     End Interface   
 End Namespace

@@ -12,5 +12,8 @@ Namespace Sample
         Function GetHeaders(aSampleId As Decimal, aParameterGroup As Decimal, aParameterGroupNode As Decimal, aParameter As Decimal, aParameterNode As Decimal, aMethod As Decimal, aMethodNode As Decimal) As IEnumerable(Of AccessRightDTO)
 
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvScMe)
+
     End Interface
 End Namespace

@@ -12,6 +12,9 @@ Namespace Scheduler
         Function GetHeaders(aEventId As [Decimal]?, aInfoCardId As [Decimal]?, aInfoCardNode As [Decimal]?) As IEnumerable(Of AccessRightDTO)
 
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvSpIc)
+
     End Interface
 
     Public Interface ISchedulerEventInfoCards

@@ -17,5 +17,8 @@ Namespace Workflow
         Function GetHeaders(ByVal aWorkflowId As Decimal?, ByVal aInfoCardId As Decimal?, ByVal aInfoCardNode As Decimal?) As IEnumerable(Of AccessRightDTO)
 
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvWfIc)
+
     End Interface
 End Namespace

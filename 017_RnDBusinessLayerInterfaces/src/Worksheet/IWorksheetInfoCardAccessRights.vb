@@ -16,5 +16,8 @@ Namespace Worksheet
         Function GetHeaders(ByVal aWorksheetId As Decimal?, ByVal aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?) As IEnumerable(Of AccessRightDTO)
 
 
+        ''' <summary>Saves the access rights: the new list against the old one.</summary>
+        Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvWsIc)
+
     End Interface
 End Namespace
