@@ -28,7 +28,7 @@ Public Class ChartAccessRights
     ''' <returns>List of AccessRightDTO</returns>
     ''' <remarks>FSDP014</remarks>
     <ChartLicense>
-    Public Function GetHeaders(ByVal aChartId As Decimal?) As List(Of AccessRightDTO)
+    Public Function GetHeaders(ByVal aChartId As Decimal?) As List(Of AccessRightDTO) Implements IChartAccessRights.GetHeaders
         ' Loads every access-right row of the chart before mapping. A chart with no rows gives an
         ' empty list, not an error.
         Dim lChartAccessRights = (From lAr In Session.Context.RndvChAc Where lAr.CH = aChartId Select lAr).ToList()

@@ -18,7 +18,7 @@ Public Class SampleAccessRights
         MyBase.New(aSession)
     End Sub
 
-    Public Function GetHeaders(aSampleId As Decimal?) As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.AccessRightDTO)
+    Public Function GetHeaders(aSampleId As Decimal?) As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.AccessRightDTO) Implements ISampleAccessRights.GetHeaders
         Dim lResult = Me.Session.Context.RndvScAc.Where(Function(lAr) lAr.SC = aSampleId).ToList
         ' The query returns only saved rows. Rights added to the context but not yet saved are
         ' appended from the change tracker so callers also see pending additions.

@@ -33,7 +33,7 @@ Namespace Worksheet
         ''' </summary>
         ''' <param name="aWorksheetId">The Worksheet id</param>
         ''' <remarks>Yes this could be moved inside WorksheetReferenceVersion</remarks>
-        Public Function GetHeaders(ByVal aWorksheetId As Decimal?) As List(Of AccessRightDTO)
+        Public Function GetHeaders(ByVal aWorksheetId As Decimal?) As List(Of AccessRightDTO) Implements IWorksheetAccessRights.GetHeaders
 
             ' ToList runs the query against the database here, so MapEntitites works on entities
             ' already loaded into memory.
