@@ -111,7 +111,7 @@ Partial Public Class SpreadSheetBase
     ''' Column letters are capped at the length of the letter for index 49 and row digits at the
     ''' digit count of MAX_ROWS. A four-digit MAX_ROWS, for example, allows one to four digits.
     ''' </summary>
-    Protected Shared ReadOnly CELL_ID_PATTERN As Regex = New Regex("^([A-Z]{1," & Common.SpreadSheetUtilities.ColumnIndexToColumnLetter(49).Length & "})([0-9]{1," & MAX_ROWS.ToString.Length & "})$")
+    Protected Friend Shared ReadOnly CELL_ID_PATTERN As Regex = New Regex("^([A-Z]{1," & Common.SpreadSheetUtilities.ColumnIndexToColumnLetter(49).Length & "})([0-9]{1," & MAX_ROWS.ToString.Length & "})$")
 
 #End Region
 
