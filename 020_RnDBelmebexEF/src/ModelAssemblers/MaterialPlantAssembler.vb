@@ -63,9 +63,9 @@ Public Class MaterialPlantAssembler
         DirectCast(aChild, LocationHeaderDTO).LifeCycleVersion = aParent.LifeCycleVersion
         DirectCast(aChild, LocationHeaderDTO).LifeCycleDescription = aParent.LifeCycleDescription
         DirectCast(aChild, LocationHeaderDTO).StatusStyle1 = aParent.StatusStyle1
-        DirectCast(aChild, LocationHeaderDTO).LifeCycleID = aParent.LifeCycleID
+        DirectCast(aChild, LocationHeaderDTO).LifeCycle = aParent.LifeCycle
         DirectCast(aChild, LocationHeaderDTO).Status = aParent.Status
-        DirectCast(aChild, LocationHeaderDTO).IsActive = aParent.IsActive
+        DirectCast(aChild, LocationHeaderDTO).Active = aParent.Active
         DirectCast(aChild, LocationHeaderDTO).AllowModify = aParent.AllowModify
         DirectCast(aChild, LocationHeaderDTO).StatusDescription = aParent.StatusDescription
 
