@@ -19,7 +19,7 @@ Namespace Specification
   ''' can be inherited from RndvFrIp (link level) and RndvIp (object level).
   ''' </summary>
   Public Class SpecificationInfoCardAttributes
-    Inherits AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp)
+    Inherits AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp)
     Implements _Interfaces.Belmebex.Specifications.ISpecificationInfoCardAttributes
 
 #Region "CONSTRUCTOR"
@@ -74,7 +74,7 @@ Namespace Specification
     ''' returned.
     ''' </summary>
     Public Function AssignAttribute(aAttributeDTO As _Interfaces.Model.AttributeDTO) As _Interfaces.Model.AttributeDTO Implements _Interfaces.Belmebex.Specifications.ISpecificationInfoCardAttributes.AssignAttribute
-      Dim l_ModelEF As ModelEF.SpecificationInfoCardRecord = Me.Session.Context.RndvSpIc.FindFast(Me.Session.Context,
+      Dim l_ModelEF As ModelEF.RndvSpIc = Me.Session.Context.RndvSpIc.FindFast(Me.Session.Context,
                                                                                 aAttributeDTO.ParentId, aAttributeDTO.ParentVersion,
                                                                                 aAttributeDTO.SecondaryParentId, aAttributeDTO.ParentNode)
       If l_ModelEF Is Nothing Then
@@ -90,7 +90,7 @@ Namespace Specification
     ''' The info card lookup only checks that it exists; removal works from the DTO alone.
     ''' </summary>
     Public Sub DeleteAttribute(aAttributeDTO As _Interfaces.Model.AttributeDTO) Implements _Interfaces.Belmebex.Specifications.ISpecificationInfoCardAttributes.DeleteAttribute
-      Dim l_ModelEF As ModelEF.SpecificationInfoCardRecord = Me.Session.Context.RndvSpIc.FindFast(Me.Session.Context,
+      Dim l_ModelEF As ModelEF.RndvSpIc = Me.Session.Context.RndvSpIc.FindFast(Me.Session.Context,
                                                                                 aAttributeDTO.ParentId, aAttributeDTO.ParentVersion,
                                                                                 aAttributeDTO.SecondaryParentId, aAttributeDTO.ParentNode)
       If l_ModelEF Is Nothing Then
@@ -125,7 +125,7 @@ Namespace Specification
     ''' <summary>
     ''' Link-level attributes are tagged with 0, object-level ones with 1.
     ''' </summary>
-    Protected Overrides Function GetLinkLevelAttributes(aConfigurationalLinkObject As RndvFrIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
+    Protected Overrides Function GetLinkLevelAttributes(aConfigurationalLinkObject As RndvFrIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
       Dim l_NavigableRndvFrIp As NavigableRndvFrIp = New NavigableRndvFrIp(Me.Session, aConfigurationalLinkObject, False)
       Dim l_AttributesAdLink As IEnumerable(Of ModelEF.RndvFrIpAu) = l_NavigableRndvFrIp.RndvFrIpAu
       'Merge
@@ -136,7 +136,7 @@ Namespace Specification
       Return l_Result
     End Function
 
-    Protected Overrides Function GetObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
+    Protected Overrides Function GetObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
       Dim l_IpAttributes As ICollection(Of RndvIpAu) = aConfigurationalObject.RndvIpAu
 
       'Merge
@@ -147,7 +147,7 @@ Namespace Specification
       Return l_Result
     End Function
 
-    Protected Overrides Function GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject As ModelEF.RndvFrIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
+    Protected Overrides Function GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject As ModelEF.RndvFrIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
       'All mandatory
       Dim l_NavigableRndvFrIp As NavigableRndvFrIp = New NavigableRndvFrIp(Me.Session, aConfigurationalLinkObject, False)
       Dim l_AttributesAdLink As IEnumerable(Of RndvFrIpAu) = l_NavigableRndvFrIp.RndvFrIpAu
@@ -163,7 +163,7 @@ Namespace Specification
       Return l_Result
     End Function
 
-    Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
+    Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned)
       'All Mandatory
       Dim l_IpAttributes As IEnumerable(Of RndvIpAu) = From i In aConfigurationalObject.RndvIpAu Where (New NavigableRndvIpAu(Me.Session, i, False)).RndvAu.INHERIT_AU = ThreeState.Yes
 
@@ -175,7 +175,7 @@ Namespace Specification
       Return l_Result
     End Function
 
-    Protected Overrides Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned, aOperationalObject As SpecificationInfoCardRecord) As _Interfaces.Model.AttributeDTO
+    Protected Overrides Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned, aOperationalObject As SpecificationInfoCardRecord) As _Interfaces.Model.AttributeDTO
       ' The new row takes its four key parts from the info card it is attached to.
       Dim l_ModelEF As New ModelEF.RndvSpIcAu()
 
@@ -259,8 +259,8 @@ Namespace Specification
       End If
     End Function
 
-    Public Function GetInheritedAttributes(aOperationalObject As ModelEF.SpecificationInfoCardRecord, aConfigurationalLinkObject As ModelEF.RndvFrIp, aConfigurationalObject As ModelEF.RndvIp) As List(Of ModelEF.RndvSpIcAu)
-      Dim l_GatheredAttributes As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.SpecificationInfoCardRecord, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned) = Me.GatherAttributesForInheritance(aOperationalObject, aConfigurationalLinkObject, aConfigurationalObject)
+    Public Function GetInheritedAttributes(aOperationalObject As ModelEF.RndvSpIc, aConfigurationalLinkObject As ModelEF.RndvFrIp, aConfigurationalObject As ModelEF.RndvIp) As List(Of ModelEF.RndvSpIcAu)
+      Dim l_GatheredAttributes As List(Of AttributeInheriter(Of ModelEF.RndvSpIcAu, ModelEF.RndvSpIc, ModelEF.RndvFrIp, ModelEF.RndvIp).AttributeToBeAssigned) = Me.GatherAttributesForInheritance(aOperationalObject, aConfigurationalLinkObject, aConfigurationalObject)
       ' Each gathered attribute is mapped onto a new RndvSpIcAu. These are not added to the
       ' context here.
       Return (From x In l_GatheredAttributes Select DirectCast(x.MapTo(New RndvSpIcAu), RndvSpIcAu)).ToList
