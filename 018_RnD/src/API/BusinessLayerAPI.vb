@@ -22,25 +22,6 @@ Namespace API
 #End Region
 
 
-#Region "Walk from a sample to its groups, parameters and methods"
-
-        ''' <summary>
-        ''' Each step returns Nothing when no child has the given keys.
-        ''' </summary>
-        Private Shared Function GetParameterGroup(aSample As ISample, aParameterGroup As Decimal?, aParameterGroupNode As Decimal?) As IParameterGroup
-            Return aSample.ParameterGroups.FirstOrDefault(Function(x) x.ParameterGroup.Equals(aParameterGroup) AndAlso x.ParameterGroupNode.Equals(aParameterGroupNode))
-        End Function
-
-        Private Shared Function GetParameter(aParameterGroup As IParameterGroup, aParameter As Decimal?, aParameterNode As Decimal?) As IParameter
-            Return aParameterGroup.Parameters.FirstOrDefault(Function(x) x.Parameter.Equals(aParameter) AndAlso x.ParameterNode.Equals(aParameterNode))
-        End Function
-
-        Private Shared Function GetMethod(aParameter As IParameter, aMethod As Decimal?, aMethodNode As Decimal?) As IMethod
-            Return aParameter.Methods.FirstOrDefault(Function(x) x.Method.Equals(aMethod) AndAlso x.MethodNode.Equals(aMethodNode))
-        End Function
-
-#End Region
-
 #Region "Implements based on DTO"
         ''' <summary>
         ''' Works only when aDTO is a BaseCustomisationObject of exactly TDestination; any other
@@ -109,7 +90,7 @@ Namespace API
                     ' A header carries only keys, so the group is found by walking down from its
                     ' sample by group name and node. If a step returns Nothing, the next call in
                     ' the chain throws.
-                    Return GetParameterGroup(Me.Sample.GetSample(lDTO.SampleId), lDTO.ParameterGroup, lDTO.ParameterGroupNode)
+                    Return Me.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode)
                 End If
             ElseIf TypeOf aDTO Is ParameterHeaderDTO Then
                 If TypeOf aDTO Is ParameterFullDTO Then
@@ -117,7 +98,7 @@ Namespace API
                 Else
                     Dim lDTO = DirectCast(aDTO, ParameterHeaderDTO)
                     ' Same walk as for a group, one level deeper, by parameter name and node.
-                    Return GetParameter(GetParameterGroup(Me.Sample.GetSample(lDTO.Sample), lDTO.ParameterGroup, lDTO.ParameterGroupNode), lDTO.Parameter, lDTO.ParameterNode)
+                    Return Me.Sample.GetSample(lDTO.Sample).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode)
                 End If
             ElseIf TypeOf aDTO Is MethodHeaderDTO Then
                 If TypeOf aDTO Is MethodFullDTO Then
@@ -125,7 +106,7 @@ Namespace API
                 Else
                     Dim lDTO = DirectCast(aDTO, MethodHeaderDTO)
                     ' Same walk again, down to the method by its ID and method node.
-                    Return GetMethod(GetParameter(GetParameterGroup(Me.Sample.GetSample(lDTO.SampleId), lDTO.ParameterGroup, lDTO.ParameterGroupNode), lDTO.Parameter, lDTO.ParameterNode), lDTO.ID, lDTO.MethodNode)
+                    Return Me.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode).GetMethod(lDTO.ID, lDTO.MethodNode)
                 End If
             ElseIf TypeOf aDTO Is MethodCellHeaderDTO Then
                 Return GetInstance(Of IMethodCell)(aDTO)
