@@ -5,4 +5,6 @@
 Public Interface ISampleTypeInformation
     ReadOnly Property SampleType As Decimal?
     ReadOnly Property SampleTypeVersion As Decimal?
+    ReadOnly Property Context As Decimal?
+    ReadOnly Property Sequence As Decimal?
 End Interface

@@ -10,6 +10,19 @@ Namespace Request
         Implements IRequest
 
 
+        Private mRequestLocations As LocationLinks
+        Private mRequestAccessRights As RequestAccessRights
+        Private mSamples As Samples
+        Private mDynamicQuery As DynamicQueryHelper
+        Private mParameterGroups As SampleParameterGroups
+        Private mSampleInfoCards As SampleInfoCards
+        Private mAssignmentFrequency As AssignmentFrequency.AssignmentFrequency
+        Private mRequestTemplate As RequestTemplate.RequestTemplate
+        Private mRequests As Requests
+        Private mAssignedSpecs As IRequestSpecifications
+        Private mHistoryManager As History.HistoryManager
+        Private mHistory As History.History
+
         ''' <summary>
         ''' Each helper here is created on first access with the Session value read at that moment,
         ''' then reused for the life of this Request. It keeps that Session even if Session later

@@ -47,6 +47,8 @@ Namespace Request
 
 		Private mPPSGRqAssembler As ParameterSpecSetAssembler = Nothing
 
+		Private mAttributeTranslatorPPSG As AttributeTranslatorPPSG
+
 		Private Property _mInfoFieldFormulas As RequestInfoFieldFormulas = Nothing
 
 		Private ReadOnly Property InfoFieldFormulas As RequestInfoFieldFormulas

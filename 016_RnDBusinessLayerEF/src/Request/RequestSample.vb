@@ -21,6 +21,9 @@ Namespace Request
 
 #End Region
 
+        Private mRequestId As Decimal
+        Private mRequestTemplate As BusinessLayer.Interfaces.IRequestTemplateInformation
+
 #Region " Constructor(s) "
 
         Friend Sub New(ByVal aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRequestId As Decimal, ByVal aRequestTemplate As BusinessLayer.Interfaces.IRequestTemplateInformation)

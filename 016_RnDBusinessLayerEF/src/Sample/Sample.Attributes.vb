@@ -5,7 +5,7 @@ Namespace Sample
 
     Partial Public Class Sample
 
-        Private mSampleAttributes As SampleAttributes
+        Protected mSampleAttributes As SampleAttributes
         Private mSampleLocations As LocationLinks
 
         ''' <summary>

@@ -11,6 +11,16 @@ Namespace Sample
     Partial Public Class SampleMethodCellOutputPropagation
         Inherits BusinessObject
 
+        Private mSampleMethodCells As SampleMethodCells
+        Private mUnitConverter As UnitConverter
+        Private mMethod As SampleParameterMethods
+        Private mParameter As SampleParameters
+        Private mValueList As BusinessLayer.EF.MethodDefinition.MethodCellValueList
+        Private mConstants As EquipmentConstants
+        Private mEquipment As Equipment.Equipment
+        Private mTimeZone As TimeZone.TimeZone
+        Private mSampleSpreadSheetMethodCell As SampleSpreadSheetMethodCell
+
         ''' <summary>
         ''' Each helper is created on first use, bound to this object's Session, and reused for the
         ''' life of this object.

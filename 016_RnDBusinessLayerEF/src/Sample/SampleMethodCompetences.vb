@@ -138,6 +138,8 @@ Namespace Sample
 
 #End Region
 
+        Private mUserCompetences As UserManagement.UserCompetences
+
         Private ReadOnly Property UserCompetences As UserManagement.UserCompetences
             Get
                 ' Created on first use and reused for later calls on this instance.

@@ -19,6 +19,13 @@ Namespace Sample
         Inherits SavableBusinessObject(Of InitializerStub, ParameterGroupStub, ParameterGroupFullDTO)
         Implements ISampleParameterGroups
 
+        Private mSample As Sample
+        Private mAssignmentFrequency As AssignmentFrequency.AssignmentFrequency
+        Private mSampleParameterGroupAttributes As SampleParameterGroupAttributes
+        Private mTimeZone As Timezone.TimeZone
+        Private mContextKeys As ContextKeys.ContextKey
+        Private mSampleParameterGroupAccessRights As SampleParameterGroupAccessRights
+
         ''' <summary>
         ''' Created on first use and then reused for the lifetime of this object, sharing its
         ''' Session. The other helper properties follow the same pattern.

@@ -218,6 +218,19 @@ Namespace Sample
 
 #End Region
 
+        Private mHistory As History.History
+        Private mHistoryManager As History.HistoryManager
+        Private mAssignmentFrequency As RnD.BusinessLayer.EF.AssignmentFrequency.AssignmentFrequency
+        Private mTimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
+        Private mSampleParameterAttributes As SampleParameterAttributes
+        Private mSampleParameterGroups As SampleParameterGroups
+        Private mSampleParameterMethods As SampleParameterMethods
+        Private mSampleMethodCells As SampleMethodCells
+        Private mSampleParameterDocuments As SampleParameterDocuments
+        Private mSample As Sample
+        Private _mSampleParameterAccessRights As SampleParameterAccessRights
+        Private mChart As RnD.BusinessLayer.EF.Chart.Chart
+
         ''' <summary>
         ''' This helper and the ones below are each created on first access with the current Session
         ''' and then reused for the life of this object.

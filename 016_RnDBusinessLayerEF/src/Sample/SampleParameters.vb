@@ -13,7 +13,7 @@ Partial Public Class SampleParameters
 
 #Region " Private class members" '----------------
 
-    Private mSampleParameterSpecs As RnD.BusinessLayer.EF.Sample.SampleParameterSpecs = Nothing
+    Private mSampleParameterSpecs As RnD.BusinessLayer.EF.Sample.SampleParametersSpecs = Nothing
 
     'document direction machine identifiers may change.. be aware
     Protected Overridable Property mDocumenTypeResults As String = "Results"

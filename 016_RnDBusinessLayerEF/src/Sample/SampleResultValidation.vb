@@ -30,6 +30,9 @@ Partial Public Class SampleResultValidation
 #Region "Private Variables"
     Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SampleResultValidation))
 
+    Private mValueFormatter As ValueFormatter
+    Private mResultValidationDataPopulationResults As ResultValidationDataPopulationResults
+
     Private mSample As Sample
     ''' <summary>
     ''' Created on first use and bound to this object's session.

@@ -10,6 +10,12 @@ Partial Public Class SampleTypeInformation
     Inherits Base.SessionObject
     Implements ISampleTypeInformation
 
+    Private mSampleType As Decimal?
+    Private mSampleTypeVersion As Decimal?
+    Private mValidatedSampleTypeVersion As Decimal?
+    Private mSampleTypeEntity As SampleTypeRecord
+    Private mSequence As Decimal?
+
     ''' <summary>
     ''' The version is validated lazily on first read of SampleTypeVersion, not here.
     ''' </summary>

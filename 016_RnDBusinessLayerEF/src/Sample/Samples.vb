@@ -561,6 +561,13 @@ Namespace Sample
 
 #End Region
 
+        Private mAssignmentFrequency As RnD.BusinessLayer.EF.AssignmentFrequency.AssignmentFrequency
+        Private mTimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
+        Private mDynamicQuery As RnD.BusinessLayer.EF.Common.DynamicQueryHelper
+        Private mSampleInfoCard As SampleInfoCards
+        Private mLocation As RnD.BusinessLayer.EF.Location.Locations
+        Private mSampleAttributes As SampleAttributes
+
         ''' <summary>
         ''' Each helper is created on first use and then reused for the life of this object, bound
         ''' to its Session.

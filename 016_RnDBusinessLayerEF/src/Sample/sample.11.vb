@@ -22,6 +22,23 @@ Namespace Sample
 
 #Region "Private members"
 
+        Private mSampleAccessRights As SampleAccessRights
+        Private mTimeZone As Timezone.TimeZone
+        Private mRequest As Request.Request
+        Private mRequestChildElementCodeGenerator As Request.RequestChildElementCodeGenerator
+        Private mSampleCodeGenerator As SampleCodeGenerator
+        Private mSampleParameterGroups As SampleParameterGroups
+        Private mContextKeys As ContextKeys.ContextKey
+        Private mSampleType As SampleType.SampleType
+        Private mSopDocumentAssigner As SampleType.SampleTypeSOPDocument
+        Private mHistoryManager As History.HistoryManager
+        Private mHistory As History.History
+        Private mSamples As Samples
+        Private mSampleTypes As SampleType.SampleTypes
+        Private mSampleSubSampleHandler As SampleSubSampleHandler
+        Private mSampleChildElementCodeGenerator As Request.SampleChildElementCodeGenerator
+        Private mSampleInfoCards As SampleInfoCards
+
         ''' <summary>
         ''' Each helper below is created on first use, bound to this object's Session, and reused
         ''' after that. The creation has no locking.
