@@ -285,6 +285,7 @@ Namespace ParameterProfile
 
         End Sub
 
+        Private mAttributes As ParameterProfileAttributes
         ''' <summary>
         ''' Each helper below is created once per instance on first use and shares this object's
         ''' Session.
@@ -296,6 +297,7 @@ Namespace ParameterProfile
             End Get
         End Property
 
+        Private mParameterDefinitions As ParameterProfileParameterDefinitions
         Private ReadOnly Property ParameterDefinitions As ParameterProfileParameterDefinitions
             Get
                 If mParameterDefinitions Is Nothing Then mParameterDefinitions = New ParameterProfileParameterDefinitions(Session)
@@ -303,6 +305,7 @@ Namespace ParameterProfile
             End Get
         End Property
 
+        Private mParameterProfileAccessRights As ParameterProfileAccessRights
         Private ReadOnly Property AccessRights As ParameterProfileAccessRights
             Get
                 If mParameterProfileAccessRights Is Nothing Then mParameterProfileAccessRights = New ParameterProfileAccessRights(Session)
@@ -310,6 +313,7 @@ Namespace ParameterProfile
             End Get
         End Property
 
+        Private mParameterProfileParameterDefinitionSpecs As ParameterProfileParameterDefinitionSpecs
         Private ReadOnly Property ParameterProfileParameterDefinitionSpecs As ParameterProfileParameterDefinitionSpecs
             Get
                 If mParameterProfileParameterDefinitionSpecs Is Nothing Then mParameterProfileParameterDefinitionSpecs = New ParameterProfileParameterDefinitionSpecs(Session)
@@ -317,6 +321,7 @@ Namespace ParameterProfile
             End Get
         End Property
 
+        Private mParameterProfileParameterDefinitionAttributes As ParameterProfileParameterDefinitionAttributes
         Private ReadOnly Property ParameterProfileParameterDefinitionAttributes As ParameterProfileParameterDefinitionAttributes
             Get
                 If mParameterProfileParameterDefinitionAttributes Is Nothing Then mParameterProfileParameterDefinitionAttributes = New ParameterProfileParameterDefinitionAttributes(Session)

@@ -99,6 +99,8 @@ Namespace Plate
         Private mMethodAssignmentCustomFunctionName As String = "AssignMethodsToPlate.vb"
         Private mRemoveSampleCustomFunctionName As String = "RemoveSampleFromPlate.vb"
         Private mPlateCommonCustomFunctionName As String = "PlateCommonFunctions.vb"
+        ''' <summary>Short description of the plate attribute that holds the plate's method list task id.</summary>
+        Private mPlateMeListTaskIdAttribute As String = "PlateMeListTaskId"
 
         ''' <summary>
         ''' The free-well count is decided entirely by the PlateCommonFunctions.vb custom function.
@@ -842,7 +844,7 @@ Namespace Plate
             Return lPlate
         End Function
 
-        Public Sub RemoveSample(aPlateId As Decimal, aRowNr As Decimal, aColNr As Decimal)
+        Public Sub RemoveSample(aPlateId As Decimal, aRowNr As Decimal, aColNr As Decimal) Implements IPlate.RemoveSample
             Dim lPlSc As RndvPlSc = Session.Context.RndvPlSc.FindFast(Session.Context, aPlateId, aRowNr, aColNr)
 
             ' An empty well is ignored without error.
@@ -862,7 +864,7 @@ Namespace Plate
         End Sub
 
         Public Sub RemoveMethodCellsFromPlate(aPlateId As Decimal, aSampleId As Decimal, aRowNr As Decimal,
-                                              aColumnNr As Decimal)
+                                              aColumnNr As Decimal) Implements IPlate.RemoveMethodCellsFromPlate
             Dim lCell As RndvPl = GetPlate(aPlateId)
 
             Dim lRemoveCell = Session.Context.RndvPlScMeCell _
@@ -917,7 +919,7 @@ Namespace Plate
 
 #End Region
 
-        Public Function GetSamples(aPlateId As Decimal?) As IEnumerable(Of Decimal)
+        Public Function GetSamples(aPlateId As Decimal?) As IEnumerable(Of Decimal) Implements IPlate.GetSamples
             Dim lSamples As IEnumerable(Of Decimal)
             ' Without a plate id, an empty list is returned rather than Nothing.
             If Not aPlateId.HasValue Then

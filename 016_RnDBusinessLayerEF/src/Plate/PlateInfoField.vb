@@ -35,6 +35,7 @@ Namespace Plate
             MyBase.New(aSession)
         End Sub
 
+        Private mPlateInfoCards As PlateInfoCards
         ''' <summary>
         ''' Helpers are created on first use and reused for this instance's session.
         ''' </summary>
@@ -58,6 +59,7 @@ Namespace Plate
             End Get
         End Property
 
+        Private mDocument As Documents.Document
         Public ReadOnly Property Document() As Documents.Document Implements IPlateInfoField.Document
             Get
                 If mDocument Is Nothing Then
@@ -67,6 +69,7 @@ Namespace Plate
             End Get
         End Property
 
+        Private mAssignedDocument As Documents.AssignedDocument(Of RndvPlIiDc, RndvPlIi)
         Public ReadOnly Property AssignedDocument() As AssignedDocument(Of RndvPlIiDc, RndvPlIi) Implements IPlateInfoField.AssignedDocument
             Get
                 If mAssignedDocument Is Nothing Then

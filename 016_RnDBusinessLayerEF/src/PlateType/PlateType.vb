@@ -37,6 +37,7 @@ Namespace PlateType
 
 #Region " Private Properties "
 
+    Private mPlateTypeInfoProfiles As PlateTypeInfoProfiles
     Private ReadOnly Property InfoProfiles() As PlateTypeInfoProfiles
       Get
         ' The object is created once per instance on first use and is bound to this session.
@@ -47,6 +48,7 @@ Namespace PlateType
       End Get
     End Property
 
+    Private mPlateTypeWellDefinitions As PlateTypeWells
     Private ReadOnly Property WellDefinitions() As PlateTypeWells
       Get
         If (mPlateTypeWellDefinitions Is Nothing) Then
@@ -56,6 +58,7 @@ Namespace PlateType
       End Get
     End Property
 
+    Private mPlateTypeAttributes As PlateTypeAttributes
     Private ReadOnly Property Attributes() As PlateTypeAttributes
       Get
         If (mPlateTypeAttributes Is Nothing) Then
@@ -65,6 +68,7 @@ Namespace PlateType
       End Get
     End Property
 
+    Private mPlateTypeAccessRights As PlateTypeAccessRights
     Private ReadOnly Property AccessRights() As PlateTypeAccessRights
       Get
         If (mPlateTypeAccessRights Is Nothing) Then
@@ -74,6 +78,7 @@ Namespace PlateType
       End Get
     End Property
 
+    Private mPlateTypeInfoProfileAttributes As PlateTypeInfoProfileAttributes
     Private ReadOnly Property PlateTypeInfoProfileAttributes() As PlateTypeInfoProfileAttributes
       Get
         If (mPlateTypeInfoProfileAttributes Is Nothing) Then

@@ -384,6 +384,7 @@ Namespace PlateType
             Return lResults.AsQueryable
         End Function
 
+        Private mPlateTypeInfoProfileAttributes As PlateTypeInfoProfileAttributes
         ''' <summary>
         ''' Created on first use and shared by all saves of this instance, bound to the same
         ''' session.

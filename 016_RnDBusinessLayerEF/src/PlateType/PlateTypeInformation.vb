@@ -8,6 +8,10 @@ Namespace PlateType
         Inherits RnD.BusinessLayer.EF.Base.SessionObject
         Implements RnD.BusinessLayer.Interfaces.IPlateTypeInformation
 
+        Private mPlateType As Decimal
+        Private mPlateTypeVersion As Decimal
+        Private mValidatedPlateTypeVersion As Decimal
+
         Public Sub New(aSession As ISession(Of RnDConnection), aPlateType As Decimal, aPlateTypeVersion As Decimal)
             MyBase.New(aSession)
 
@@ -31,7 +35,7 @@ Namespace PlateType
                 ' lookup on every read.
                 If mValidatedPlateTypeVersion = Nothing Then
                     ' Both arguments are non-zero, as the constructor enforces.
-                    mValidatedPlateTypeVersion = Extendible.VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvPlt)(mPlateType, mPlateTypeVersion)
+                    mValidatedPlateTypeVersion = VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvPlt)(mPlateType, mPlateTypeVersion)
                 End If
 
                 Return mValidatedPlateTypeVersion

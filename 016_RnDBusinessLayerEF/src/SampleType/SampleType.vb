@@ -578,6 +578,7 @@ Namespace SampleType
         End Function
 
 
+        Private mParameterProfiles As SampleTypeParameterProfiles
         ''' <summary>
         ''' The helper properties below are each created on first use, share this object's Session,
         ''' and are reused afterwards.
@@ -591,6 +592,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mSampleTypeParameterProfileAttributes As SampleTypeParameterProfileAttributes
         Private ReadOnly Property SampleTypeParameterProfileAttributes As SampleTypeParameterProfileAttributes
             Get
                 If mSampleTypeParameterProfileAttributes Is Nothing Then
@@ -600,6 +602,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mInfoProfiles As SampleTypeInfoProfiles
         Private ReadOnly Property InfoProfiles As SampleTypeInfoProfiles
             Get
                 If mInfoProfiles Is Nothing Then
@@ -609,6 +612,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mSubSamples As SampleTypeSubSamples
         Private ReadOnly Property SubSamples As SampleTypeSubSamples
             Get
                 If mSubSamples Is Nothing Then
@@ -618,6 +622,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mAttributes As SampleTypeAttributes
         Private ReadOnly Property Attributes As SampleTypeAttributes
             Get
                 If mAttributes Is Nothing Then
@@ -627,6 +632,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mLocations As Location.LocationLinks
         Private ReadOnly Property Locations As Location.LocationLinks
             Get
                 If mLocations Is Nothing Then
@@ -636,6 +642,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mSampleTypeAccessRights As SampleTypeAccessRights
         Private ReadOnly Property AccessRights As SampleTypeAccessRights
             Get
                 If mSampleTypeAccessRights Is Nothing Then
@@ -645,6 +652,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mObjectPlanner As ObjectPlanner.ObjectPlanner
         Private ReadOnly Property ObjectPlanner As ObjectPlanner.ObjectPlanner
             Get
                 If mObjectPlanner Is Nothing Then
@@ -654,6 +662,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mSopDocumentAssigner As SampleTypeSOPDocument
         Private ReadOnly Property SopDocumentAssigner As SampleTypeSOPDocument
             Get
                 If mSopDocumentAssigner Is Nothing Then
@@ -663,6 +672,7 @@ Namespace SampleType
             End Get
         End Property
 
+        Private mSampleTypeInfoProfileAttributes As SampleTypeInfoProfileAttributes
         Private ReadOnly Property SampleTypeInfoProfileAttributes As SampleTypeInfoProfileAttributes
             Get
                 If mSampleTypeInfoProfileAttributes Is Nothing Then

@@ -43,6 +43,7 @@ Namespace Scheduler
             MyBase.New(aSession)
         End Sub
 
+        Private mSchAssembler As SchedulerAssembler
         Protected ReadOnly Property Assembler() As SchedulerAssembler
             Get
                 If (mSchAssembler Is Nothing) Then
@@ -122,6 +123,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mTaskKeys As EF.Task.TaskKeys
         Private ReadOnly Property TaskKeys As EF.Task.TaskKeys
             Get
                 If mTaskKeys Is Nothing Then
@@ -130,6 +132,7 @@ Namespace Scheduler
                 Return mTaskKeys
             End Get
         End Property
+        Private mSchedulerAttributes As SchedulerAttributes
         Private ReadOnly Property Attributes As SchedulerAttributes
             Get
                 If mSchedulerAttributes Is Nothing Then

@@ -24,6 +24,7 @@ Namespace Scheduler
 
 #Region "Dependencies"
 
+        Private mSchedulerEventUtils As SchedulerEventUtils
         Private ReadOnly Property SchedulerUtils As SchedulerEventUtils
             Get
                 If mSchedulerEventUtils Is Nothing Then mSchedulerEventUtils = New SchedulerEventUtils()
@@ -31,6 +32,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mSchedulerTestPlan As SchedulerTestPlan
         Private ReadOnly Property EventTestPlan As SchedulerTestPlan
             Get
                 If mSchedulerTestPlan Is Nothing Then mSchedulerTestPlan = New SchedulerTestPlan(Me.Session)
@@ -38,6 +40,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mSchAssembler As SchedulerAssembler
         Protected ReadOnly Property Assembler As SchedulerAssembler
             Get
                 If mSchAssembler Is Nothing Then mSchAssembler = New SchedulerAssembler()
@@ -45,6 +48,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mSchedulerEventInfoCards As SchedulerEventInfoCards
         Protected ReadOnly Property EventInfoCards As SchedulerEventInfoCards
             Get
                 If mSchedulerEventInfoCards Is Nothing Then
@@ -54,6 +58,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mTimeZone As Timezone.TimeZone
         Private ReadOnly Property TimeZone As Timezone.TimeZone
             Get
                 If mTimeZone Is Nothing Then mTimeZone = New Timezone.TimeZone(Me.Session)
@@ -842,6 +847,7 @@ Namespace Scheduler
 
 #Region "Lazy Loading"
 
+        Private mSchedulerEventInfoField As SchedulerEventInfoField
         ''' <summary>
         ''' Built on first use and then reused for the life of this object, bound to this object's
         ''' Session. The other helper properties follow the same pattern.

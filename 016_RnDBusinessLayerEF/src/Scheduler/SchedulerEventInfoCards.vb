@@ -26,6 +26,7 @@ Namespace Scheduler
             MyBase.New(aSession)
         End Sub
 
+        Private _mSchEvIcAccessRights As SchedulerEventInfoCardAccessRights
         Protected ReadOnly Property AccessRights As SchedulerEventInfoCardAccessRights
             Get
                 ' The access-rights helper is created once per instance on first use and reused
@@ -35,6 +36,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private _mInfoCardAssembler As SchedulerEventInfoCardAssembler
         Public ReadOnly Property InfoCardAssembler As SchedulerEventInfoCardAssembler
             Get
                 If _mInfoCardAssembler Is Nothing Then _mInfoCardAssembler = New SchedulerEventInfoCardAssembler()
@@ -43,6 +45,7 @@ Namespace Scheduler
         End Property
 
 
+        Private _mTimeZone As Global.RnD.BusinessLayer.EF.Timezone.TimeZone
         Private ReadOnly Property TimeZone As Global.RnD.BusinessLayer.EF.Timezone.TimeZone
             Get
                 If _mTimeZone Is Nothing Then _mTimeZone = New Global.RnD.BusinessLayer.EF.Timezone.TimeZone(Session)
@@ -56,6 +59,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private _mEventInfoField As SchedulerEventInfoField
         Private ReadOnly Property EventInfoField As SchedulerEventInfoField
             Get
                 If (_mEventInfoField Is Nothing) Then

@@ -27,6 +27,7 @@ Namespace Scheduler
 #End Region
 
 #Region "Private Property"
+        Private mEventInfoCards As SchedulerEventInfoCards
         Private ReadOnly Property EventInfoCards As SchedulerEventInfoCards
             Get
                 If mEventInfoCards Is Nothing Then
@@ -35,6 +36,7 @@ Namespace Scheduler
                 Return mEventInfoCards
             End Get
         End Property
+        Private mSchedulerEventInfoCardAssembler As BusinessLayer.EF.ModelAssemblers.SchedulerEventInfoCardAssembler
         Private ReadOnly Property EventInfoCardAssembler As BusinessLayer.EF.ModelAssemblers.SchedulerEventInfoCardAssembler
             Get
                 If mSchedulerEventInfoCardAssembler Is Nothing Then
@@ -43,6 +45,7 @@ Namespace Scheduler
                 Return mSchedulerEventInfoCardAssembler
             End Get
         End Property
+        Private mDocument As RnD.BusinessLayer.EF.Documents.Document
         Private ReadOnly Property Document As RnD.BusinessLayer.EF.Documents.Document
             Get
                 If mDocument Is Nothing Then
@@ -52,6 +55,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mAssignedDocument As Documents.AssignedDocument(Of Global.RnD.Model.EF.RndvSchEvIiDc, Global.RnD.Model.EF.RndvSchEvIi)
         Private ReadOnly Property AssignedDocument As Documents.AssignedDocument(Of Global.RnD.Model.EF.RndvSchEvIiDc, Global.RnD.Model.EF.RndvSchEvIi)
             Get
                 If mAssignedDocument Is Nothing Then

@@ -34,6 +34,7 @@ Namespace Task
 
 #Region "Props and Methods"
 
+        Private mTaskKeys As TaskKeys
         ''' <summary>
         ''' Created on first access from the current Session, then reused for the lifetime of this
         ''' object.

@@ -67,6 +67,7 @@ Partial Public Class TaskDefinition
     End Sub
 
 #Region "Details"
+    Private mTaskDetails As TaskDefinitionDetails
     ''' <summary>
     ''' Created on first use and reused afterwards, sharing this object's Session. The other helpers
     ''' below follow the same pattern.
@@ -82,6 +83,7 @@ Partial Public Class TaskDefinition
 #End Region
 
 #Region "Preferences"
+    Private mTaskPreferences As TaskPreferences
     Private ReadOnly Property TaskPreferences As TaskPreferences
         Get
             If (mTaskPreferences Is Nothing) Then
@@ -93,6 +95,7 @@ Partial Public Class TaskDefinition
 #End Region
 
 #Region "Reports"
+    Private mTaskReports As TaskReports
     Private ReadOnly Property TaskReports As TaskReports
         Get
             If (mTaskReports Is Nothing) Then
@@ -104,6 +107,7 @@ Partial Public Class TaskDefinition
 #End Region
 
 #Region "User Preferences"
+    Private mUserTaskPreferences As UserTaskPreferences
     Private ReadOnly Property UserTaskPreferences As UserTaskPreferences
         Get
             If (mUserTaskPreferences Is Nothing) Then

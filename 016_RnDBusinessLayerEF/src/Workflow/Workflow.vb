@@ -26,6 +26,7 @@ Public Partial Class Workflow
 
 #Region "Properties"
 #Region "Assemblers"
+    Private mAssembler As ModelAssemblers.WorkflowAssembler
     Public ReadOnly Property Assembler As ModelAssemblers.WorkflowAssembler Implements IWorkflow.Assembler
         Get
             If mAssembler Is Nothing Then
@@ -35,6 +36,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private _mWorkflowInfoFieldAssembler As ModelAssemblers.WorkflowInfoFieldAssembler
     Public ReadOnly Property WorkflowInfoFieldAssembler As ModelAssemblers.WorkflowInfoFieldAssembler _
         Implements IWorkflow.WorkflowInfoFieldAssembler
         Get
@@ -46,6 +48,7 @@ Public Partial Class Workflow
     End Property
 
 #End Region
+    Private mHistoryManager As History.HistoryManager
     ''' <summary>
     ''' Helpers are created on first use and all receive this object's session. This means their
     ''' work shares the same context.
@@ -59,6 +62,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mLifeCycle As LifeCycle.LifeCycle
     Private ReadOnly Property LifeCycle As LifeCycle.LifeCycle
         Get
             If mLifeCycle Is Nothing Then
@@ -68,6 +72,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mDynamicQuery As Common.DynamicQueryHelper
     Private ReadOnly Property DynamicQueryHelper As Common.DynamicQueryHelper
         Get
             If mDynamicQuery Is Nothing Then
@@ -77,6 +82,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mWorksheet As Worksheet.Worksheet
     Private ReadOnly Property Worksheet As Worksheet.Worksheet
         Get
             If mWorksheet Is Nothing Then
@@ -87,6 +93,7 @@ Public Partial Class Workflow
     End Property
 
 
+    Private mWorkflowInfoCards As WorkflowInfoCard
     Private ReadOnly Property WorkflowInfoCards As WorkflowInfoCard
         Get
             If mWorkflowInfoCards Is Nothing Then
@@ -97,6 +104,7 @@ Public Partial Class Workflow
     End Property
 
 
+    Private mWorkflowInfoFields As WorkflowInfoField
     Private ReadOnly Property WorkflowInfoFields As WorkflowInfoField
         Get
             If mWorkflowInfoFields Is Nothing Then
@@ -106,6 +114,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mWorkflowAttributes As WorkflowAttributes
     Friend Overridable ReadOnly Property Attributes As WorkflowAttributes
         Get
             If mWorkflowAttributes Is Nothing Then
@@ -115,6 +124,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mWorkflowAccessRights As WorkflowAccessRights
     Private ReadOnly Property AccessRights As WorkflowAccessRights
         Get
             If mWorkflowAccessRights Is Nothing Then
@@ -125,6 +135,7 @@ Public Partial Class Workflow
     End Property
 
 
+    Private mTimeZone As Timezone.TimeZone
     Private ReadOnly Property TimeZone As Timezone.TimeZone
         Get
             If mTimeZone Is Nothing Then
@@ -134,6 +145,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mStatusModifier As Common.StatusModifier
     Private ReadOnly Property StatusModifierProperty As Common.StatusModifier
         Get
             If mStatusModifier Is Nothing Then
@@ -143,6 +155,7 @@ Public Partial Class Workflow
         End Get
     End Property
 
+    Private mHistory As History.History
     Public ReadOnly Property HistoryObject As History.History
         Get
             If mHistory Is Nothing Then

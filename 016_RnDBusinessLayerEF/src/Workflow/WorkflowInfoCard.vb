@@ -490,6 +490,7 @@ Namespace Workflow
 			End Get
 		End Property
 
+		Private _mHistory As History.History
 		Public ReadOnly Property History As History.History
 			Get
 				If _mHistory Is Nothing Then _mHistory = New History.History(Session)
@@ -505,6 +506,7 @@ Namespace Workflow
 		End Property
 
 #Region "Private Members"
+		Private _mTimeZone As Timezone.TimeZone
 		Private ReadOnly Property TimeZone As Timezone.TimeZone
 			Get
 				If _mTimeZone Is Nothing Then _mTimeZone = New Timezone.TimeZone(Session)

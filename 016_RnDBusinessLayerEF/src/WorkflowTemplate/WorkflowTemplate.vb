@@ -533,6 +533,7 @@ Namespace WorkflowTemplate
             Next
         End Sub
 
+        Private mWorkflowTemplateInfoProfiles As WorkflowTemplateInfoProfiles
         ''' <summary>
         ''' Gets an instance of the WorkflowTemplateInfoProfiles class
         ''' </summary>
@@ -546,6 +547,7 @@ Namespace WorkflowTemplate
             End Get
         End Property
 
+        Private mWorkflowTemplateAttributes As WorkflowTemplateAttributes
         ''' <summary>
         ''' Get an instance of the WorkflowTemplateAttributes class
         ''' </summary>
@@ -558,6 +560,7 @@ Namespace WorkflowTemplate
             End Get
         End Property
 
+        Private mWorkflowTemplateAccessRights As WorkflowTemplateAccessRights
         ''' <summary>
         ''' Gets an instance of the WorkflowTemplateAccessRights class
         ''' </summary>
@@ -570,6 +573,7 @@ Namespace WorkflowTemplate
             End Get
         End Property
 
+        Private mWorkflowTemplateInfoProfileAttributes As WorkflowTemplateInfoProfileAttributes
         ''' <summary>
         ''' Get an instance of the WorkflowTemplateInfoProfileAttributes class
         ''' </summary>
@@ -582,6 +586,7 @@ Namespace WorkflowTemplate
             End Get
         End Property
 
+        Private mLifeCycle As BusinessLayer.EF.LifeCycle.LifeCycle
         ''' <summary>
         ''' Gets an instance of the LifeCycle class
         ''' </summary>

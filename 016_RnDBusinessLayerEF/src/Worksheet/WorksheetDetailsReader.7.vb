@@ -26,6 +26,7 @@ Namespace Worksheet
 
 #Region "Private Properties"
 
+        Private mSamplePropertyReader As SamplePropertyReader
         ''' <summary>
         ''' Each reader and helper is created on first use with the current Session and then reused
         ''' for the life of this object.
@@ -39,6 +40,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mSampleAttributeReader As SampleAttributeReader
         Private ReadOnly Property SampleAttributeReader As SampleAttributeReader
             Get
                 If (mSampleAttributeReader Is Nothing) Then
@@ -48,6 +50,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mSampleInfoFieldReader As SampleInfoFieldReader
         Private ReadOnly Property SampleInfoFieldReader As SampleInfoFieldReader
             Get
                 If (mSampleInfoFieldReader Is Nothing) Then
@@ -57,6 +60,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mReanalyzedMethodPropertyReader As ReanalyzedMethodPropertyReader
         Private ReadOnly Property ReanalyzedMethodPropertyReader As ReanalyzedMethodPropertyReader
             Get
                 If (mReanalyzedMethodPropertyReader Is Nothing) Then
@@ -66,6 +70,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mMethodPropertyReader As MethodPropertyReader
         Private ReadOnly Property MethodPropertyReader As MethodPropertyReader
             Get
                 If (mMethodPropertyReader Is Nothing) Then
@@ -75,6 +80,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mMethodAttributeReader As MethodAttributeReader
         Private ReadOnly Property MethodAttributeReader As MethodAttributeReader
             Get
                 If (mMethodAttributeReader Is Nothing) Then
@@ -84,6 +90,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mMethodCellPropertyReader As MethodCellPropertyReader
         Private ReadOnly Property MethodCellPropertyReader As MethodCellPropertyReader
             Get
                 If (mMethodCellPropertyReader Is Nothing) Then
@@ -93,6 +100,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mReanalyzedMethodCellPropertyReader As ReanalyzedMethodCellPropertyReader
         Private ReadOnly Property ReanalyzedMethodCellPropertyReader As ReanalyzedMethodCellPropertyReader
             Get
                 If (mReanalyzedMethodCellPropertyReader Is Nothing) Then
@@ -102,6 +110,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mLayoutHelper As LayoutHelpers
         Private ReadOnly Property LayoutHelper As LayoutHelpers
             Get
                 If (mLayoutHelper Is Nothing) Then
@@ -111,6 +120,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mSampleMethodCells As SampleMethodCells
         Private ReadOnly Property SampleMethodCells As SampleMethodCells
             Get
                 If (mSampleMethodCells Is Nothing) Then
@@ -120,6 +130,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mSampleParameterMethods As SampleParameterMethods
         Private ReadOnly Property SampleParameterMethods As SampleParameterMethods
             Get
                 If (mSampleParameterMethods Is Nothing) Then
@@ -129,6 +140,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mValueList As MethodCellValueList
         Private ReadOnly Property ValueList As MethodCellValueList
             Get
                 If (mValueList Is Nothing) Then
@@ -138,6 +150,7 @@ Namespace Worksheet
             End Get
         End Property
 
+        Private mSampleMethodCompetences As SampleMethodCompetences
         Private ReadOnly Property Competence As SampleMethodCompetences
             Get
                 If (mSampleMethodCompetences Is Nothing) Then
