@@ -44,7 +44,7 @@ Namespace Authorization
             ' keeps whatever status values the caller gave it.
             If Session.DisableAuthorizationCheck Then
                 lResult = New ObjectAuthorization()
-                lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
+                lResult.AuthorizationResult = AuthorizationResult.Success
             Else
 
                 lSch = Session.Context.RndvSch.FindFast(Session.Context, aScheduler.ID)
@@ -85,13 +85,13 @@ Namespace Authorization
                             Case Global.RnD.Common.Enums.AccessRight.Write
 
                                 Select Case lSch.ALLOW_MODIFY
-                                    Case AllowModify.Allowed
-                                        lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
-                                    Case AllowModify.NotAllowed
+                                    Case AllowModify.Yes
+                                        lResultVal.AuthorizationResult = AuthorizationResult.Success
+                                    Case AllowModify.No
                                         If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                            lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                            lResultVal.AuthorizationResult = AuthorizationResult.Success
                                         Else
-                                            lResultVal.AuthorizationResult = AuthorizationResult.AllowModifyNo
+                                            lResultVal.AuthorizationResult = AuthorizationResult.NotModifiable
                                             lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' scheduler is not modifiable.", lSch.SHORT_DESC)
                                         End If
                                     Case AllowModify.InTransition
@@ -103,21 +103,21 @@ Namespace Authorization
                                         Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTSP.ALLOW_MODIFY column of the '{0}' scheduler has an illegal value: '{1}'", lSch.SHORT_DESC, lSch.ALLOW_MODIFY.ToString()))
                                 End Select
 
-                            Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                            Case Global.RnD.Common.Enums.AccessRight.Read
 
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                    lResultVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResultVal.AuthorizationResult = AuthorizationResult.AccessRightReadOnly
+                                    lResultVal.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                                     lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' scheduler is read-only.", lSch.SHORT_DESC)
                                 End If
 
-                            Case Global.RnD.Common.Enums.AccessRight.No
+                            Case Global.RnD.Common.Enums.AccessRight.NoAccess
 
                                 If Session.Configuration.IsAccessRightCheckDisabled Then
-                                    lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                    lResultVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResultVal.AuthorizationResult = AuthorizationResult.AccessRightNo
+                                    lResultVal.AuthorizationResult = AuthorizationResult.NoAccess
                                     lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following scheduler: '{0}'", lSch.SHORT_DESC)
                                 End If
 
@@ -127,9 +127,9 @@ Namespace Authorization
                                 ' when the status is exactly 1000000. Any other status gives the
                                 ' generic not-authorized result.
                                 If lSch.SS = 1000000D Then
-                                    lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                    lResultVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResultVal.AuthorizationResult = AuthorizationResult.IsNotAuthorized
+                                    lResultVal.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following Scheduler: '{0}'", lSch.SHORT_DESC)
                                 End If
 
@@ -145,7 +145,7 @@ Namespace Authorization
                     Else
                         ' LifeCycleVersion is not reset here, so it keeps the caller's value,
                         ' unlike in the other two methods.
-                        lResultVal.AuthorizationResult = AuthorizationResult.ObjectNotFound
+                        lResultVal.AuthorizationResult = AuthorizationResult.NoObject
                         'Set scheduler default values
                         Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.Scheduler)
                         aScheduler.Active = lDefaultValues.Active
@@ -180,7 +180,7 @@ Namespace Authorization
             Dim lIp As RndvIp = Session.Context.RndvIp.FindFast(Session.Context, aUvip.ID, aUvip.ObjectVersion)
 
             If lIp Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.ObjectNotFound
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
                 'Set IP default values
                 Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.InfoProfile)
                 aUvip.IsActive = lDefaultValues.Active
@@ -201,13 +201,13 @@ Namespace Authorization
                     Case Global.RnD.Common.Enums.AccessRight.Write
 
                         Select Case lIp.ALLOW_MODIFY
-                            Case AllowModify.Allowed
-                                lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
-                            Case AllowModify.NotAllowed
+                            Case AllowModify.Yes
+                                lResult.AuthorizationResult = AuthorizationResult.Success
+                            Case AllowModify.No
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                    lResult.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResult.AuthorizationResult = AuthorizationResult.AllowModifyNo
+                                    lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' InfoProfile is not modifiable.", aUvip.ShortDescription)
                                 End If
                             Case AllowModify.InTransition
@@ -216,30 +216,30 @@ Namespace Authorization
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTIP.ALLOW_MODIFY column of the '{0}' InfoProfile has an illegal value: '{1}'", aUvip.ShortDescription, aUvip.AllowModify.ToString()))
                         End Select
 
-                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.Read
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResult.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResult.AuthorizationResult = AuthorizationResult.AccessRightReadOnly
+                            lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' InfoProfile is read-only.", aUvip.ShortDescription)
                         End If
 
-                    Case Global.RnD.Common.Enums.AccessRight.No
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResult.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResult.AuthorizationResult = AuthorizationResult.AccessRightNo
+                            lResult.AuthorizationResult = AuthorizationResult.NoAccess
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following InfoProfile: '{0}'", aUvip.ShortDescription)
                         End If
                     Case Else
 
                         ' An unrecognized access right is granted only for status 1000000.
                         If lIp.SS = 1000000D Then
-                            lResult.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResult.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResult.AuthorizationResult = AuthorizationResult.IsNotAuthorized
+                            lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following InfoProfile: '{0}'", aUvip.ShortDescription)
                         End If
 
@@ -274,7 +274,7 @@ Namespace Authorization
             Dim lMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aUvmt.ID, aUvmt.ObjectVersion)
 
             If lMt Is Nothing Then
-                lResultVal.AuthorizationResult = AuthorizationResult.ObjectNotFound
+                lResultVal.AuthorizationResult = AuthorizationResult.NoObject
                 'Set MethodDefinition default values
                 Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.InfoProfile)
                 aUvmt.IsActive = lDefaultValues.Active
@@ -292,13 +292,13 @@ Namespace Authorization
                     Case Global.RnD.Common.Enums.AccessRight.Write
 
                         Select Case lMt.ALLOW_MODIFY
-                            Case AllowModify.Allowed
-                                lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
-                            Case AllowModify.NotAllowed
+                            Case AllowModify.Yes
+                                lResultVal.AuthorizationResult = AuthorizationResult.Success
+                            Case AllowModify.No
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                                    lResultVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResultVal.AuthorizationResult = AuthorizationResult.AllowModifyNo
+                                    lResultVal.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' MethodDefinition is not modifiable.", aUvmt.ShortDescription)
                                 End If
                             Case AllowModify.InTransition
@@ -308,30 +308,30 @@ Namespace Authorization
                         End Select
 
                     ' As for info profiles, the access-right switch lifts a ReadOnly right.
-                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.Read
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResultVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResultVal.AuthorizationResult = AuthorizationResult.AccessRightReadOnly
+                            lResultVal.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' MethodDefinition is read-only.", aUvmt.ShortDescription)
                         End If
 
-                    Case Global.RnD.Common.Enums.AccessRight.No
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
 
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResultVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResultVal.AuthorizationResult = AuthorizationResult.AccessRightNo
+                            lResultVal.AuthorizationResult = AuthorizationResult.NoAccess
                             lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following MethodDefinition: '{0}'", aUvmt.ShortDescription)
                         End If
                     Case Else
 
                         ' An unrecognized access right is granted only for status 1000000.
                         If lMt.SS = 1000000D Then
-                            lResultVal.AuthorizationResult = AuthorizationResult.IsAuthorized
+                            lResultVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResultVal.AuthorizationResult = AuthorizationResult.IsNotAuthorized
+                            lResultVal.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lResultVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following MethodDefinition: '{0}'", aUvmt.ShortDescription)
                         End If
 

@@ -26,7 +26,7 @@ Namespace Authorization
             ' No stored row means a new item. The result has no message, and the DTO gets the
             ' configured defaults for ObjectType.PD instead of stored values.
             If lUvpr Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.ObjectDoesNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.PD)
                 aUvpr.IsActive = lOdv.Active
                 aUvpr.StatusAllowModify = lOdv.AllowModify
@@ -39,18 +39,18 @@ Namespace Authorization
             End If
 
             Select Case lUvpr.AR
-                Case Global.RnD.Common.Enums.AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvpr.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
-                        Case AllowModify.NotStart
+                            lResult.AuthorizationResult = AuthorizationResult.Success
+                        Case AllowModify.No
                             ' This configuration override applies only to NotStart. InTransition
                             ' is never overridden here and is left to
                             ' SetInTransitionAuthorisationResult.
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                                lResult.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifyError
+                                lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterDefinition is not modifiable.", aUvpr.ShortDescription)
                             End If
                         Case AllowModify.InTransition
@@ -61,20 +61,20 @@ Namespace Authorization
                             ' the copy below, the DTO's status fields are left unchanged.
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPR.ALLOW_MODIFY column of the '{0}' ParameterDefinition has an illegal value: '{1}'", aUvpr.ID, aUvpr.AllowModify.ToString))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, ReadOnly and Blocked both become
                     ' AllowModifiable. The Case Else branch below ignores this setting.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterDefinition is read-only.", aUvpr.ShortDescription)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAccessible
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following ParameterDefinition: '{0}'", aUvpr.ShortDescription)
                     End If
                 Case Else
@@ -83,9 +83,9 @@ Namespace Authorization
                     ' exactly 1000000 grants modification. Any other status gives NotFound with
                     ' the same text as Blocked, so the message alone cannot tell the two apart.
                     If lUvpr.SS = 1000000 Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotFound
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following ParameterDefinition: '{0}'", aUvpr.ShortDescription)
                     End If
             End Select
@@ -114,7 +114,7 @@ Namespace Authorization
             Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aUvpp.ID, aUvpp.ObjectVersion, aUvpp.Context, aUvpp.ContextKey1, aUvpp.ContextKey2, aUvpp.ContextKey3, aUvpp.ContextKey4, aUvpp.ContextKey5)
 
             If lUvpp Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.ObjectDoesNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.PP)
                 aUvpp.IsActive = lOdv.Active
                 aUvpp.StatusAllowModify = lOdv.AllowModify
@@ -127,17 +127,17 @@ Namespace Authorization
             End If
 
             Select Case lUvpp.AR
-                Case Global.RnD.Common.Enums.AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvpp.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
-                        Case AllowModify.NotStart
+                            lResult.AuthorizationResult = AuthorizationResult.Success
+                        Case AllowModify.No
                             ' Only NotStart can be overridden by configuration. InTransition
                             ' always goes through SetInTransitionAuthorisationResult.
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                                lResult.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifyError
+                                lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterProfile is not modifiable.", aUvpp.ShortDescription)
                             End If
                         Case AllowModify.InTransition
@@ -145,20 +145,20 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPP.ALLOW_MODIFY column of the '{0}' ParameterProfile has an illegal value: '{1}'", aUvpp.ShortDescription, aUvpp.AllowModify.ToString))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     ' Disabling the access-right check lifts both ReadOnly and Blocked, but not
                     ' the Case Else branch.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' ParameterProfile is read-only.", aUvpp.ShortDescription)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAccessible
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following ParameterProfile: '{0}'", aUvpp.ShortDescription)
                     End If
                 Case Else
@@ -166,9 +166,9 @@ Namespace Authorization
                     ' Only a status of exactly 1000000 allows modification when AR has none of the
                     ' three handled values. Otherwise the result is NotFound.
                     If lUvpp.SS = 1000000 Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotFound
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following ParameterProfile: '{0}'", aUvpp.ShortDescription)
                     End If
             End Select
@@ -197,7 +197,7 @@ Namespace Authorization
             Dim lUvst As SampleTypeRecord = Session.Context.RndvSt.FindFast(Session.Context, aUvst.ID, aUvst.Version)
 
             If lUvst Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.ObjectDoesNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ST)
                 aUvst.IsActive = lOdv.Active
                 aUvst.AllowModify = lOdv.AllowModify
@@ -210,16 +210,16 @@ Namespace Authorization
             End If
 
             Select Case lUvst.AR
-                Case Global.RnD.Common.Enums.AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvst.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
-                        Case AllowModify.NotStart
+                            lResult.AuthorizationResult = AuthorizationResult.Success
+                        Case AllowModify.No
                             ' Only NotStart is lifted by the allow-modify override.
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                                lResult.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifyError
+                                lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' SampleType is not modifiable.", aUvst.ShortDescription)
                             End If
                         Case AllowModify.InTransition
@@ -227,20 +227,20 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTST.ALLOW_MODIFY column of the '{0}' SampleType has an illegal value: '{1}'", aUvst.ShortDescription, aUvst.AllowModify.ToString))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, ReadOnly and Blocked both become
                     ' AllowModifiable.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' SampleType is read-only.", aUvst.ShortDescription)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAccessible
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following SampleType: '{0}'", aUvst.ShortDescription)
                     End If
                 Case Else
@@ -248,9 +248,9 @@ Namespace Authorization
                     ' Only a status of exactly 1000000 allows modification for an unhandled AR
                     ' value. Otherwise the result is NotFound.
                     If lUvst.SS = 1000000 Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotFound
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following SampleType: '{0}'", aUvst.ShortDescription)
                     End If
             End Select
@@ -281,7 +281,7 @@ Namespace Authorization
             ' A new template gets the ObjectType.RT defaults written into ACTIVE, ALLOW_MODIFY,
             ' LC, LC_VERSION, LOG_HS and SS, and the result carries no message.
             If lUvrt Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.ObjectDoesNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.RT)
                 aUvrt.ACTIVE = lOdv.Active
                 aUvrt.ALLOW_MODIFY = lOdv.AllowModify
@@ -294,17 +294,17 @@ Namespace Authorization
             End If
 
             Select Case lUvrt.AR
-                Case Global.RnD.Common.Enums.AccessRight.AllowModify
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvrt.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
-                        Case AllowModify.NotStart
+                            lResult.AuthorizationResult = AuthorizationResult.Success
+                        Case AllowModify.No
                             ' Only NotStart is lifted by the allow-modify override. InTransition
                             ' is handled by SetInTransitionAuthorisationResult.
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                                lResult.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lResult.AuthorizationResult = AuthorizationResult.AllowModifyError
+                                lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' RequestTemplate is not modifiable.", aUvrt.SHORT_DESC)
                             End If
                         Case AllowModify.InTransition
@@ -312,20 +312,20 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTRT.ALLOW_MODIFY column of the '{0}' RequestTemplate has an illegal value: '{1}'", aUvrt.SHORT_DESC, aUvrt.ALLOW_MODIFY.ToString))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, both ReadOnly and Blocked become
                     ' AllowModifiable.
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The '{0}' RequestTemplate is read-only.", aUvrt.SHORT_DESC)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Blocked
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotAccessible
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following RequestTemplate: '{0}'", aUvrt.SHORT_DESC)
                     End If
                 Case Else
@@ -333,9 +333,9 @@ Namespace Authorization
                     ' Only a status of exactly 1000000 allows modification for an unhandled AR
                     ' value. Otherwise the result is NotFound.
                     If lUvrt.SS = 1000000 Then
-                        lResult.AuthorizationResult = AuthorizationResult.AllowModifiable
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NotFound
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(Constants.CustomConstants.Culture, "The user does not have access to the following RequestTemplate: '{0}'", aUvrt.SHORT_DESC)
                     End If
             End Select

@@ -26,7 +26,7 @@ Namespace Authorization
             ' With no matching record the result is ObjectIsDisabled, and aUvdc receives the
             ' ObjectDefaultValues settings instead of stored ones.
             If lUvdc Is Nothing Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsDisabled
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lDocumentDefaultValues = New ObjectDefaultValues(Session, ObjectType.Sample)
 
                 aUvdc.ACTIVE = lDocumentDefaultValues.Active
@@ -44,15 +44,15 @@ Namespace Authorization
             ' IsAccessRightCheckDisabled bypasses only ReadOnly and NoAccess. Neither switch
             ' affects the not-assigned branch.
             Select Case lUvdc.AR
-                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvdc.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Case AllowModify.No
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectAllowModifyNo
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' document is not modifiable.", aUvdc.DC_VALUE)
                             End If
                         Case AllowModify.InTransition
@@ -63,18 +63,18 @@ Namespace Authorization
                             ' very strange
                             Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTDC.ALLOW_MODIFY column of the '{0}' document has an illegal value: '{1}'", aUvdc.DC_VALUE, aUvdc.ALLOW_MODIFY.ToString))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' document is read-only.", lUvdc.DC_VALUE)
                     End If
                 Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDeniedSpecific
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following document: '{0}'", lUvdc.DC_VALUE)
                     End If
                 ' Any access right other than the three listed grants only when SS equals 1000000.
@@ -82,9 +82,9 @@ Namespace Authorization
                 ' AccessDeniedSpecific used for NoAccess.
                 Case Else ' Not assigned
                     If lUvdc.SS = 1000000 Then
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDenied
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following document: '{0}'", lUvdc.DC_VALUE)
                     End If
             End Select
@@ -108,7 +108,7 @@ Namespace Authorization
             ' The bypass returns before any lookup, so neither mEquipmentAllowModify nor the cache
             ' is touched.
             If Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization With {.AuthorizationResult = AuthorizationResult.Granted}
+                Return New ObjectAuthorization With {.AuthorizationResult = AuthorizationResult.Success}
             End If
 
             Dim lEquipment = Session.Context.RndvEq.FindFast(Session.Context, aEquipment.ID.Value, aEquipment.ObjectVersion.Value)
@@ -126,15 +126,15 @@ Namespace Authorization
                 mEquipmentAllowModify = lEquipment.ALLOW_MODIFY
 
                 Select Case lEquipment.AR
-                    Case Global.RnD.Common.Enums.AccessRight.ReadWrite
+                    Case Global.RnD.Common.Enums.AccessRight.Write
                         Select Case lEquipment.ALLOW_MODIFY
                             Case AllowModify.Yes
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Case AllowModify.No
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectAllowModifyNo
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' equipment is not modifiable.", lEquipment.SHORT_DESC)
                                 End If
                             Case AllowModify.InTransition
@@ -143,25 +143,25 @@ Namespace Authorization
                                 ' very strange
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndtEq.ALLOW_MODIFY column of the '{0}' equipment has an illegal value: '{1}'", lEquipment.SHORT_DESC, lEquipment.ALLOW_MODIFY.ToString))
                         End Select
-                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.Read
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' equipment is read-only.", lEquipment.SHORT_DESC)
                         End If
                     Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDeniedSpecific
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following equipment: '{0}'", lEquipment.SHORT_DESC)
                         End If
                     Case Else ' Not assigned
                         If lEquipment.SS = 1000000 Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDenied
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following equipment: '{0}'", lEquipment.SHORT_DESC)
                         End If
                 End Select
@@ -171,7 +171,7 @@ Namespace Authorization
                 mEquipmentAuthorizationCache.Add(lEquipment, lObjectAuthorization)
             Else
                 ' equipment is disabled
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsDisabled
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
             End If
 
             Return lObjectAuthorization
@@ -183,7 +183,7 @@ Namespace Authorization
         ''' </summary>
         Friend Function GetSampleAuthorization(aSample As SampleStub, Optional aGetFromParent As Boolean = False) As ObjectAuthorization
             If Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization With {.AuthorizationResult = AuthorizationResult.Granted}
+                Return New ObjectAuthorization With {.AuthorizationResult = AuthorizationResult.Success}
             End If
 
             Dim lObjectAuthorization As New ObjectAuthorization
@@ -220,15 +220,15 @@ Namespace Authorization
                 mSampleAllowModify = lSample.ALLOW_MODIFY
 
                 Select Case lSample.AR
-                    Case Global.RnD.Common.Enums.AccessRight.ReadWrite
+                    Case Global.RnD.Common.Enums.AccessRight.Write
                         Select Case lSample.ALLOW_MODIFY
                             Case AllowModify.Yes
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Case AllowModify.No
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectAllowModifyNo
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' sample is not modifiable.", lSample.SC_VALUE)
                                 End If
                             Case AllowModify.InTransition
@@ -237,27 +237,27 @@ Namespace Authorization
                                 ' very strange
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndtSc.ALLOW_MODIFY column of the '{0}' sample has an illegal value: '{1}'", lSample.SC_VALUE, lSample.ALLOW_MODIFY.ToString))
                         End Select
-                    Case Global.RnD.Common.Enums.AccessRight.ReadOnly
+                    Case Global.RnD.Common.Enums.AccessRight.Read
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsReadOnly
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' sample is read-only.", lSample.SC_VALUE)
                         End If
                     Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDeniedSpecific
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following sample: '{0}'", lSample.SC_VALUE)
                         End If
                     ' As with documents and equipment, an unassigned right grants only at SS
                     ' 1000000.
                     Case Else 'Not assigned
                         If lSample.SS = 1000000 Then
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Granted
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDenied
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following sample: '{0}'", aSample.SampleId)
                         End If
                 End Select
@@ -274,7 +274,7 @@ Namespace Authorization
 
             Else
                 ' sample is disabled
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectIsDisabled
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
 
                 ' The stub's fields are overwritten with defaults, so after the call the stub no
                 ' longer shows what the caller passed in.

@@ -21,11 +21,11 @@ Namespace Authorization
             ' With authorization disabled, a fresh grant is returned. The cache is not read or
             ' filled, and the stub and mSpecificationAllowModify are left untouched.
             If Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.AccessGranted}
+                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.Success}
             End If
 
             Dim lSpec As RndvSp
-            Dim lAR As AccessRight
+            Dim lAR As Global.RnD.Common.Enums.AccessRight
 
             lSpec = Session.Context.RndvSp.FindFast(Session.Context, aSpec.SpecificationId, aSpec.SpecificationVersion)
             If lSpec IsNot Nothing Then
@@ -58,18 +58,18 @@ Namespace Authorization
                 mSpecificationAllowModify = lSpec.ALLOW_MODIFY
                 lAR = lSpec.AR
                 Select Case lAR
-                    Case Global.RnD.Common.Enums.AccessRight.WriteAccess
+                    Case Global.RnD.Common.Enums.AccessRight.Write
                         Select Case lSpec.ALLOW_MODIFY
-                            Case AllowModify.Modifiable
-                                lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
-                            Case AllowModify.NotModifiable
+                            Case AllowModify.Yes
+                                lRetVal.AuthorizationResult = AuthorizationResult.Success
+                            Case AllowModify.No
 
                                 ' Write access on a non-modifiable specification is granted only
                                 ' when the allow-modify check is switched off in configuration.
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                                    lRetVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAllowModify
+                                    lRetVal.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' specification is not modifiable.", lSpec.SP_VALUE)
                                 End If
                             Case AllowModify.InTransition
@@ -80,20 +80,20 @@ Namespace Authorization
                                 ' unchanged.
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTSP.ALLOW_MODIFY column of the '{0}' specification has an illegal value: '{1}'", lSpec.SP_VALUE, lSpec.ALLOW_MODIFY.ToString()))
                         End Select
-                    Case Global.RnD.Common.Enums.AccessRight.ReadAccess
+                    Case Global.RnD.Common.Enums.AccessRight.Read
                         ' Read-only access is refused for modification unless the access-right
                         ' check is switched off.
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' specification is read-only.", lSpec.SP_VALUE)
                         End If
                     Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccessRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following specification: '{0}'", lSpec.SP_VALUE)
                         End If
                     Case Else
@@ -101,9 +101,9 @@ Namespace Authorization
                         ' alone. Only status 1000000 is granted; every other status is refused
                         ' with NoStatusRights.
                         If lSpec.SS = 1000000 Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.NoStatusRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following Specification: '{0}'", lSpec.SP_VALUE)
                         End If
                 End Select
@@ -121,7 +121,7 @@ Namespace Authorization
                 ' An unknown specification gets DefaultAccessGranted and the default specification
                 ' values. LifeCycleVersion and FrameVersion are not set here, so they keep
                 ' whatever the stub already held.
-                lRetVal.AuthorizationResult = AuthorizationResult.DefaultAccessGranted
+                lRetVal.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lDefaultValues As New ObjectDefaultValues(Session, ObjectType.Specification)
                 aSpec.Active = lDefaultValues.Active
                 aSpec.AllowModify = lDefaultValues.AllowModify
@@ -144,10 +144,10 @@ Namespace Authorization
         ''' </summary>
         Friend Function GetWorkflowAuthorization(ByVal aSpec As WorkflowStub) As ObjectAuthorization
             If Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.AccessGranted}
+                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.Success}
             End If
             Dim lWf As RndvWf
-            Dim lAR As AccessRight
+            Dim lAR As Global.RnD.Common.Enums.AccessRight
 
             lWf = Session.Context.RndvWf.FindFast(Session.Context, aSpec.WorkflowId)
             If lWf IsNot Nothing Then
@@ -175,15 +175,15 @@ Namespace Authorization
                 mWorkflowAllowModify = lWf.ALLOW_MODIFY
                 lAR = lWf.AR
                 Select Case lAR
-                    Case Global.RnD.Common.Enums.AccessRight.WriteAccess
+                    Case Global.RnD.Common.Enums.AccessRight.Write
                         Select Case lWf.ALLOW_MODIFY
-                            Case AllowModify.Modifiable
-                                lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
-                            Case AllowModify.NotModifiable
+                            Case AllowModify.Yes
+                                lRetVal.AuthorizationResult = AuthorizationResult.Success
+                            Case AllowModify.No
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                    lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                                    lRetVal.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAllowModify
+                                    lRetVal.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' workflow is not modifiable.", lWf.WF_VALUE)
                                 End If
                             Case AllowModify.InTransition
@@ -191,26 +191,26 @@ Namespace Authorization
                             Case Else
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTWF.ALLOW_MODIFY column of the '{0}' workflow has an illegal value: '{1}'", lWf.WF_VALUE, lWf.ALLOW_MODIFY.ToString()))
                         End Select
-                    Case Global.RnD.Common.Enums.AccessRight.ReadAccess
+                    Case Global.RnD.Common.Enums.AccessRight.Read
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' workflow is read-only.", lWf.WF_VALUE)
                         End If
                     Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccessRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following workflow: '{0}'", lWf.WF_VALUE)
                         End If
                     Case Else
                         ' With an unrecognised access right, only status 1000000 grants access.
                         If lWf.SS = 1000000 Then
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lRetVal.AuthorizationResult = AuthorizationResult.NoStatusRights
+                            lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                             lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following Workflow: '{0}'", lWf.WF_VALUE)
                         End If
                 End Select
@@ -224,7 +224,7 @@ Namespace Authorization
             Else
                 ' Unknown workflows get DefaultAccessGranted. LifeCycleVersion and
                 ' WorkflowTemplateVersion keep the stub's existing values.
-                lRetVal.AuthorizationResult = AuthorizationResult.DefaultAccessGranted
+                lRetVal.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lDefaultValues As New ObjectDefaultValues(Session, ObjectType.Specification)
                 aSpec.Active = lDefaultValues.Active
                 aSpec.AllowModify = lDefaultValues.AllowModify
@@ -249,7 +249,7 @@ Namespace Authorization
         ''' <returns>ObjectAuthorization</returns>        
         Friend Function GetRequestAuthorization(ByVal aRequestId As Decimal) As ObjectAuthorization
             If Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.AccessGranted}
+                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.Success}
             End If
 
             ' Unlike specifications and workflows, the AR of a request is not re-read. The
@@ -267,7 +267,7 @@ Namespace Authorization
             ' An unknown request returns DefaultAccessGranted at once. It is not cached and gets
             ' no default values.
             If lTsop Is Nothing Then
-                lRetVal.AuthorizationResult = AuthorizationResult.DefaultAccessGranted
+                lRetVal.AuthorizationResult = AuthorizationResult.NoObject
                 Return lRetVal
             End If
             ' Validation runs only for an existing request on a cache miss. Cached results skip
@@ -276,17 +276,17 @@ Namespace Authorization
 
             ' mRequestAllowModify is set only on an uncached evaluation of an existing request.
             mRequestAllowModify = lTsop.ALLOW_MODIFY
-            Dim lAR As AccessRight = lTsop.AR
+            Dim lAR As Global.RnD.Common.Enums.AccessRight = lTsop.AR
             Select Case lAR
-                Case Global.RnD.Common.Enums.AccessRight.WriteAccess
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lTsop.ALLOW_MODIFY
-                        Case AllowModify.Modifiable
-                            lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
-                        Case AllowModify.NotModifiable
+                        Case AllowModify.Yes
+                            lRetVal.AuthorizationResult = AuthorizationResult.Success
+                        Case AllowModify.No
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                                lRetVal.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAllowModify
+                                lRetVal.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' request is not modifiable.", lTsop.RQ_VALUE)
                             End If
                         ' In-transition requests get their result from the shared helper, labelled
@@ -296,26 +296,26 @@ Namespace Authorization
                         Case Else
                             Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndvRq.ALLOW_MODIFY column of the '{0}' request has an illegal value: '{1}'", lTsop.RQ_VALUE, lTsop.ALLOW_MODIFY.ToString()))
                     End Select
-                Case Global.RnD.Common.Enums.AccessRight.ReadAccess
+                Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                        lRetVal.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lRetVal.AuthorizationResult = AuthorizationResult.InsufficientAccessRights
+                        lRetVal.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' request is read-only.", lTsop.RQ_VALUE)
                     End If
                 Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                        lRetVal.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lRetVal.AuthorizationResult = AuthorizationResult.NoAccessRights
+                        lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                         lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following request: '{0}'", lTsop.RQ_VALUE)
                     End If
                 Case Else
                     ' With an unrecognised access right, only status 1000000 grants access.
                     If lTsop.SS = 1000000 Then
-                        lRetVal.AuthorizationResult = AuthorizationResult.AccessGranted
+                        lRetVal.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lRetVal.AuthorizationResult = AuthorizationResult.NoStatusRights
+                        lRetVal.AuthorizationResult = AuthorizationResult.NoAccess
                         lRetVal.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following request: '{0}'", lTsop.RQ_VALUE)
                     End If
             End Select

@@ -32,7 +32,7 @@ Namespace Authorization
             Dim lObjectAuthorization As New ObjectAuthorization()
 
             If lWorksheet Is Nothing Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.EntryDeleted
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
             Else
                 Dim lOverallAccessRight = Me.Session.Context.RndvWs.Where(Function(lWs) lWs.WS = lWorksheet.WS).
                     Select(Function(lWs) New With {lWs.AR, lWs.ALLOW_MODIFY}).SingleOrDefault()
@@ -48,7 +48,7 @@ Namespace Authorization
                     ValidateArguments(Session.Configuration, lWorksheet, "Worksheet")
                     mWorksheetAllowModify = lWorksheet.ALLOW_MODIFY
                     Select Case lWorksheet.AR
-                        Case AccessRight.Write
+                        Case Global.RnD.Common.Enums.AccessRight.Write
                             Select Case lWorksheet.ALLOW_MODIFY
                                 Case AllowModify.Yes
                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
@@ -56,7 +56,7 @@ Namespace Authorization
                                     If Session.Configuration.IsAllowModifyCheckDisabled Then
                                         lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                     Else
-                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectNotModifiableError
+                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' Worksheet is not modifiable.", lWorksheet.WS_VALUE)
                                     End If
                                 Case AllowModify.InTransition
@@ -64,25 +64,25 @@ Namespace Authorization
                                 Case Else
                                     Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The RndvWs.ALLOW_MODIFY column of the '{0}' Worksheet has an illegal value: '{1}'", lWorksheet.WS_VALUE, lWorksheet.ALLOW_MODIFY.ToString()))
                             End Select
-                        Case AccessRight.Read
+                        Case Global.RnD.Common.Enums.AccessRight.Read
                             If Session.Configuration.IsAccessRightCheckDisabled Then
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessReadOnlyError
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' Worksheet is read-only.", lWorksheet.WS_VALUE)
                             End If
-                        Case AccessRight.Forbidden
+                        Case Global.RnD.Common.Enums.AccessRight.NoAccess
                             If Session.Configuration.IsAccessRightCheckDisabled Then
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessForbiddenError
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following Worksheet: '{0}'", lWorksheet.WS_VALUE)
                             End If
                         Case Else
                             If lWorksheet.SS = 1000000 Then
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following Worksheet: '{0}'", lWorksheet.WS_VALUE)
                             End If
 
@@ -110,7 +110,7 @@ Namespace Authorization
 
             If lUtsd IsNot Nothing Then
                 Select Case lUtsd.AR
-                    Case AccessRight.Write
+                    Case Global.RnD.Common.Enums.AccessRight.Write
                         Select Case lUtsd.ALLOW_MODIFY
                             Case AllowModify.Yes
                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
@@ -118,7 +118,7 @@ Namespace Authorization
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectNotModifiableError
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' study is not modifiable.", lUtsd.SD_VALUE)
                                 End If
                             Case AllowModify.InTransition
@@ -126,25 +126,25 @@ Namespace Authorization
                             Case Else
                                 Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTSD.ALLOW_MODIFY column of the '{0}' study has an illegal value: '{1}'", lUtsd.SD_VALUE, lUtsd.ALLOW_MODIFY.ToString()))
                         End Select
-                    Case AccessRight.Read
+                    Case Global.RnD.Common.Enums.AccessRight.Read
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessReadOnlyError
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' study is read-only.", lUtsd.SD_VALUE)
                         End If
-                    Case AccessRight.Forbidden
+                    Case Global.RnD.Common.Enums.AccessRight.NoAccess
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessForbiddenError
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following study: '{0}'", lUtsd.SD_VALUE)
                         End If
                     Case Else
                         If lUtsd.SS = 1000000 Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following study: '{0}'", aStudy.Study)
                         End If
 
@@ -168,7 +168,7 @@ Namespace Authorization
                 aStudy.LogHistory = lDefaultValues.LogHistory
                 aStudy.Status = lDefaultValues.Status
 
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.EntryDeleted
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
             End If
 
             Return lObjectAuthorization
@@ -200,31 +200,31 @@ Namespace Authorization
                         Select Case lInfoCard.ALLOW_MODIFY
                             Case AllowModify.Yes
                                 Dim lParentAuthorization = GetSampleAuthorization(lParentSample, False)
-                                If lParentAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse lParentAuthorization.AuthorizationResult = AuthorizationResult.NewEntry Then
+                                If lParentAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse lParentAuthorization.AuthorizationResult = AuthorizationResult.NoObject Then
                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                 Else
                                     'When sample is not modifiable we have to check with CASCADE_RO.
-                                    If lParentAuthorization.AuthorizationResult = AuthorizationResult.AccessReadOnlyError Then
+                                    If lParentAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                                         ' InfoCard is not modifiable because
                                         ' the sample is readonly and CASCADE_RO is true
                                         If SystemConfiguration.CascadeReadOnly Then
-                                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the sample '{1}' is read-only.", lInfoCard.IC_SHORT_DESC, lInfoCard.RndvSc.SC_VALUE)
                                         Else
                                             If mSampleAllowModify <> AllowModify.No Then
                                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                                 If mRequestAllowModify = AllowModify.No Then
                                                 Else
-                                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the request is not modifiable.", lInfoCard.IC_SHORT_DESC)
                                                 End If
                                             Else
-                                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", lInfoCard.IC_SHORT_DESC)
                                             End If
                                         End If
                                     Else
-                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", lInfoCard.IC_SHORT_DESC)
                                     End If
                                 End If
@@ -232,7 +232,7 @@ Namespace Authorization
                                 If Session.Configuration.IsAllowModifyCheckDisabled Then
                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectNotModifiableError
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' info card is not modifiable.", lInfoCard.IC_SHORT_DESC)
                                 End If
                             Case AllowModify.InTransition
@@ -244,21 +244,21 @@ Namespace Authorization
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessReadOnlyError
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' infocard is read-only.", lInfoCard.IC_SHORT_DESC)
                         End If
-                    ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Forbidden Then
+                    ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess Then
                         If Session.Configuration.IsAccessRightCheckDisabled Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessForbiddenError
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following infocard: '{0}'", lInfoCard.IC_SHORT_DESC)
                         End If
                     Else
                         If lInfoCard.SS = 1000000 Then
                             lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following infocard: '{0}'", lInfoCard.IC_SHORT_DESC)
                         End If
                     End If
@@ -273,31 +273,31 @@ Namespace Authorization
 
                 Else
                     Dim lSampleAuth = GetSampleAuthorization(lParentSample, False)
-                    If lSampleAuth.AuthorizationResult = AuthorizationResult.Success OrElse lSampleAuth.AuthorizationResult = AuthorizationResult.NewEntry Then
-                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.EntryDeleted
+                    If lSampleAuth.AuthorizationResult = AuthorizationResult.Success OrElse lSampleAuth.AuthorizationResult = AuthorizationResult.NoObject Then
+                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
                     Else
                         'When sample is not modifiable we have to check with CASCADE_RO.
-                        If lSampleAuth.AuthorizationResult = AuthorizationResult.AccessReadOnlyError Then
+                        If lSampleAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                             ' InfoCard is not modifiable because
                             ' the sample is readonly and CASCADE_RO is true
                             If SystemConfiguration.CascadeReadOnly Then
-                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the sample '{1}' is read-only.", aInfoCard.ShortDescription, aInfoCard.ParentId)
                             Else
                                 If mSampleAllowModify <> AllowModify.No Then
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.EntryDeleted
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
                                     If mRequestAllowModify = AllowModify.No Then
                                     Else
-                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                        lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the request is not modifiable.", aInfoCard.ShortDescription)
                                     End If
                                 Else
-                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                                    lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", aInfoCard.ShortDescription)
                                 End If
                             End If
                         Else
-                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Failed
+                            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", aInfoCard.ShortDescription)
                         End If
                     End If

@@ -56,31 +56,31 @@ Partial Public Class Authorizer
             Return mSpecificationInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card depends on its parent. The card's own Modify right
                         ' is not enough here, and the specification's authorization decides. A
                         ' specification refused only by UDF still lets the card be changed.
-                        Case AllowModify.in_use : Dim lSpecAuth As ObjectAuthorization = GetSpecificationAuthorization(lSpecification)
-                            If (lSpecAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                                lSpecAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
-                            ElseIf (lSpecAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                        Case AllowModify.Yes : Dim lSpecAuth As ObjectAuthorization = GetSpecificationAuthorization(lSpecification)
+                            If (lSpecAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                                lSpecAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
+                            ElseIf (lSpecAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
                                 ' The specification is read-only by access rights. With
                                 ' CascadeReadOnly that read-only state passes down to the card.
                                 ' Otherwise the card stays modifiable unless
                                 ' mSpecificationAllowModify, as it stands after
                                 ' GetSpecificationAuthorization returns, is not_modifiable.
                                 If (SystemConfiguration.CascadeReadOnly) Then
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified because the specification '{1}' is read-only.",
                                                         lDBInfoCard.IC_SHORT_DESC, lDBInfoCard.RndvSp.SP_VALUE)
-                                ElseIf (mSpecificationAllowModify <> AllowModify.not_modifiable) Then
-                                    result.AuthorizationResult = AuthorizationResult.Authorized
+                                ElseIf (mSpecificationAllowModify <> AllowModify.No) Then
+                                    result.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -89,7 +89,7 @@ Partial Public Class Authorizer
                             Else
                                 ' Every other specification result blocks the card, whatever the
                                 ' configuration switches.
-                                result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                     "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -98,8 +98,8 @@ Partial Public Class Authorizer
                         ' A not-modifiable card is decided on the card alone, and the
                         ' specification is not consulted. IsAllowModifyCheckDisabled lifts only
                         ' this case.
-                        Case AllowModify.not_modifiable : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
+                        Case AllowModify.No : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
                             Else
                                 result.AuthorizationResult = AuthorizationResult.NotModifiable
                                 result.AuthorizationResultMessage =
@@ -110,7 +110,7 @@ Partial Public Class Authorizer
                         ' The in-transition result and its message are left entirely to
                         ' SetInTransitionAuthorisationResult, and no configuration switch is
                         ' checked here.
-                        Case AllowModify.in_transition : SetInTransitionAuthorisationResult(result, _
+                        Case AllowModify.InTransition : SetInTransitionAuthorisationResult(result, _
                                                                                             "Info card", _
                                                                                             lDBInfoCard.IC_SHORT_DESC)
                         ' Any ALLOW_MODIFY value other than the three handled above throws, and
@@ -125,20 +125,20 @@ Partial Public Class Authorizer
                     ' IsAccessRightCheckDisabled turns both the Read and the No access rights into
                     ' Authorized, without looking at ALLOW_MODIFY or the parent.
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR
+                        result.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         result.AuthorizationResultMessage =
                             String.Format(CustomConstants.Culture,
                                           "The '{0}' infocard is read-only.",
                                           lDBInfoCard.IC_SHORT_DESC)
                     End If
 
-                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByObjectSecurity
+                        result.AuthorizationResult = AuthorizationResult.NoAccess
                         result.AuthorizationResultMessage =
                             String.Format(CustomConstants.Culture,
                                           "The user does not have access to the following infocard: '{0}'",
@@ -147,8 +147,8 @@ Partial Public Class Authorizer
                 ElseIf (lDBInfoCard.SS = 1000000) Then
                     ' Reached only when AR is none of Modify, Read or No. Then the status alone
                     ' decides, and only status 1000000 authorizes.
-                    result.AuthorizationResult = AuthorizationResult.Authorized
-                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.Success
+                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                         String.Format(CustomConstants.Culture,
                                         "The user does not have access to the following infocard: '{0}'",
@@ -173,13 +173,13 @@ Partial Public Class Authorizer
                 ' No stored card exists, so the specification's authorization alone decides. The
                 ' rules are those of an in-use card, with NewObject in place of Authorized.
                 Dim lSpecAuth As ObjectAuthorization = GetSpecificationAuthorization(lSpecification)
-                If (lSpecAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                    lSpecAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                    result.AuthorizationResult = AuthorizationResult.NewObject
-                ElseIf (lSpecAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                If (lSpecAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                    lSpecAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                    result.AuthorizationResult = AuthorizationResult.NoObject
+                ElseIf (lSpecAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
 
                     If (SystemConfiguration.CascadeReadOnly) Then
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         ' Without a stored row the message shows the parent id, where the stored
                         ' branch shows the specification's SP_VALUE.
                         result.AuthorizationResultMessage =
@@ -187,17 +187,17 @@ Partial Public Class Authorizer
                                             "The info card '{0}' can not be modified because the specification '{1}' is read-only.",
                                             aInfoCard.ShortDescription, aInfoCard.ParentId)
 
-                    ElseIf (mSpecificationAllowModify <> AllowModify.not_modifiable) Then
-                        result.AuthorizationResult = AuthorizationResult.NewObject
+                    ElseIf (mSpecificationAllowModify <> AllowModify.No) Then
+                        result.AuthorizationResult = AuthorizationResult.NoObject
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         result.AuthorizationResultMessage =
                             String.Format(CustomConstants.Culture,
                                             "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                             aInfoCard.ShortDescription)
                     End If
                 Else
-                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                         String.Format(CustomConstants.Culture,
                                         "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -252,34 +252,34 @@ Partial Public Class Authorizer
             Return mSchedulerEventInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card consults the event, and an event refused only by UDF
                         ' still allows the card.
-                        Case AllowModify.in_use : Dim lEventAuth As ObjectAuthorization = GetSchedulerEventAuthorization(lEvent)
-                            If (lEventAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                                lEventAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
-                            ElseIf (lEventAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                        Case AllowModify.Yes : Dim lEventAuth As ObjectAuthorization = GetSchedulerEventAuthorization(lEvent)
+                            If (lEventAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                                lEventAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
+                            ElseIf (lEventAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
                                 ' With CascadeReadOnly a read-only event makes the card read-only.
                                 ' Otherwise mSchedulerEventAllowModify decides.
                                 If (SystemConfiguration.CascadeReadOnly) Then
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified because the Event '{1}' is read-only.",
                                                         lDBInfoCard.IC_SHORT_DESC, lDBInfoCard.RndvSchEv.TITLE)
-                                ElseIf (mSchedulerEventAllowModify <> AllowModify.not_modifiable) Then
-                                    result.AuthorizationResult = AuthorizationResult.Authorized
+                                ElseIf (mSchedulerEventAllowModify <> AllowModify.No) Then
+                                    result.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                                         lDBInfoCard.IC_SHORT_DESC)
                                 End If
                             Else
-                                result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                     "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -287,8 +287,8 @@ Partial Public Class Authorizer
                             End If
                         ' IsAllowModifyCheckDisabled lifts only the not-modifiable case. The
                         ' access-right switch below covers Read and No.
-                        Case AllowModify.not_modifiable : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
+                        Case AllowModify.No : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
                             Else
                                 result.AuthorizationResult = AuthorizationResult.NotModifiable
                                 result.AuthorizationResultMessage =
@@ -296,7 +296,7 @@ Partial Public Class Authorizer
                                                     "The '{0}' info card is not modifiable.",
                                                     lDBInfoCard.IC_SHORT_DESC)
                             End If
-                        Case AllowModify.in_transition : SetInTransitionAuthorisationResult(result, _
+                        Case AllowModify.InTransition : SetInTransitionAuthorisationResult(result, _
                                                                                             "Info card", _
                                                                                             lDBInfoCard.IC_SHORT_DESC)
                         Case Else : Throw New InvalidOperationException(
@@ -307,19 +307,19 @@ Partial Public Class Authorizer
                     End Select
                 ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR
+                        result.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The '{0}' infocard is read-only.",
                                                   lDBInfoCard.IC_SHORT_DESC)
                     End If
-                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByObjectSecurity
+                        result.AuthorizationResult = AuthorizationResult.NoAccess
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The user does not have access to the following infocard: '{0}'",
@@ -328,8 +328,8 @@ Partial Public Class Authorizer
                 ElseIf (lDBInfoCard.SS = 1000000) Then
                     ' Reached only when AR is none of Modify, Read or No, and then only status
                     ' 1000000 authorizes.
-                    result.AuthorizationResult = AuthorizationResult.Authorized
-                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.Success
+                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The user does not have access to the following infocard: '{0}'",
@@ -350,28 +350,28 @@ Partial Public Class Authorizer
                 ' A card without a stored row is judged on the event's authorization alone, giving
                 ' NewObject instead of Authorized.
                 Dim lEventAuth As ObjectAuthorization = GetSchedulerEventAuthorization(lEvent)
-                If (lEventAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                    lEventAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                    result.AuthorizationResult = AuthorizationResult.NewObject
-                ElseIf (lEventAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                If (lEventAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                    lEventAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                    result.AuthorizationResult = AuthorizationResult.NoObject
+                ElseIf (lEventAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
 
                     If (SystemConfiguration.CascadeReadOnly) Then
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The info card '{0}' can not be modified because the event '{1}' is read-only.",
                                                   aInfoCard.ShortDescription, aInfoCard.ParentId)
-                    ElseIf (mSchedulerEventAllowModify <> AllowModify.not_modifiable) Then
-                        result.AuthorizationResult = AuthorizationResult.NewObject
+                    ElseIf (mSchedulerEventAllowModify <> AllowModify.No) Then
+                        result.AuthorizationResult = AuthorizationResult.NoObject
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         result.AuthorizationResultMessage =
                             String.Format(CustomConstants.Culture,
                                             "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                             aInfoCard.ShortDescription)
                     End If
                 Else
-                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                                  String.Format(CustomConstants.Culture,
                                                "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -423,42 +423,42 @@ Partial Public Class Authorizer
             Return mWorkflowInfoCardAuthorizationCache(aInfoCard)
         Else
             If Not (lDBInfoCard Is Nothing) Then
-                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Modify Then
+                If lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
                     Select Case (lDBInfoCard.ALLOW_MODIFY)
                         ' Only an in-use card consults the workflow, and a workflow refused only
                         ' by UDF still allows the card.
-                        Case AllowModify.in_use : Dim lWorkFlowAuth As ObjectAuthorization = GetWorkflowAuthorization(lWorkflow)
-                            If (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                                lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
-                            ElseIf (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                        Case AllowModify.Yes : Dim lWorkFlowAuth As ObjectAuthorization = GetWorkflowAuthorization(lWorkflow)
+                            If (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                                lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
+                            ElseIf (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
                                 ' With CascadeReadOnly a read-only workflow makes the card
                                 ' read-only. Otherwise mWorkflowAllowModify decides.
                                 If (SystemConfiguration.CascadeReadOnly) Then
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified because the workflow '{1}' is read-only.",
                                                         lDBInfoCard.IC_SHORT_DESC, lDBInfoCard.RndvWf.WF_VALUE)
-                                ElseIf (mWorkflowAllowModify <> AllowModify.not_modifiable) Then
-                                    result.AuthorizationResult = AuthorizationResult.Authorized
+                                ElseIf (mWorkflowAllowModify <> AllowModify.No) Then
+                                    result.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                         "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                                         lDBInfoCard.IC_SHORT_DESC)
                                 End If
                             Else
-                                result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                                result.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                     "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                                     lDBInfoCard.IC_SHORT_DESC)
                             End If
                         ' IsAllowModifyCheckDisabled lifts only the not-modifiable case.
-                        Case AllowModify.not_modifiable : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
-                                result.AuthorizationResult = AuthorizationResult.Authorized
+                        Case AllowModify.No : If (Session.Configuration.IsAllowModifyCheckDisabled) Then
+                                result.AuthorizationResult = AuthorizationResult.Success
                             Else
                                 result.AuthorizationResult = AuthorizationResult.NotModifiable
                                 result.AuthorizationResultMessage =
@@ -466,7 +466,7 @@ Partial Public Class Authorizer
                                                     "The '{0}' info card is not modifiable.",
                                                     lDBInfoCard.IC_SHORT_DESC)
                             End If
-                        Case AllowModify.in_transition : SetInTransitionAuthorisationResult(result, _
+                        Case AllowModify.InTransition : SetInTransitionAuthorisationResult(result, _
                                                                                             "Info card", _
                                                                                             lDBInfoCard.IC_SHORT_DESC)
                         Case Else : Throw New InvalidOperationException(
@@ -477,9 +477,9 @@ Partial Public Class Authorizer
                     End Select
                 ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR
+                        result.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The '{0}' infocard is read-only.",
@@ -487,11 +487,11 @@ Partial Public Class Authorizer
 
                     End If
 
-                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.No) Then
+                ElseIf (lDBInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess) Then
                     If (Session.Configuration.IsAccessRightCheckDisabled) Then
-                        result.AuthorizationResult = AuthorizationResult.Authorized
+                        result.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByObjectSecurity
+                        result.AuthorizationResult = AuthorizationResult.NoAccess
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The user does not have access to the following infocard: '{0}'",
@@ -500,8 +500,8 @@ Partial Public Class Authorizer
                 ElseIf (lDBInfoCard.SS = 1000000) Then
                     ' Reached only when AR is none of Modify, Read or No, and then only status
                     ' 1000000 authorizes.
-                    result.AuthorizationResult = AuthorizationResult.Authorized
-                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.Success
+                Else : result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The user does not have access to the following infocard: '{0}'",
@@ -522,28 +522,28 @@ Partial Public Class Authorizer
                 ' A card without a stored row is judged on the workflow's authorization alone,
                 ' giving NewObject instead of Authorized.
                 Dim lWorkFlowAuth As ObjectAuthorization = GetWorkflowAuthorization(lWorkflow)
-                If (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                    lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByUDF) Then
-                    result.AuthorizationResult = AuthorizationResult.NewObject
-                ElseIf (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NotAuthorizedByAR) Then
+                If (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.Success OrElse
+                    lWorkFlowAuth.AuthorizationResult = AuthorizationResult.NoObject) Then
+                    result.AuthorizationResult = AuthorizationResult.NoObject
+                ElseIf (lWorkFlowAuth.AuthorizationResult = AuthorizationResult.ObjectReadOnly) Then
 
                     If (SystemConfiguration.CascadeReadOnly) Then
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The info card '{0}' can not be modified because the workflow '{1}' is read-only.",
                                                   aInfoCard.ShortDescription, aInfoCard.ParentId)
-                    ElseIf (mWorkflowAllowModify <> AllowModify.not_modifiable) Then
-                        result.AuthorizationResult = AuthorizationResult.NewObject
+                    ElseIf (mWorkflowAllowModify <> AllowModify.No) Then
+                        result.AuthorizationResult = AuthorizationResult.NoObject
                     Else
-                        result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                        result.AuthorizationResult = AuthorizationResult.NotAuthorised
                         result.AuthorizationResultMessage =
                                         String.Format(CustomConstants.Culture,
                                                       "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                                       aInfoCard.ShortDescription)
                     End If
                 Else
-                    result.AuthorizationResult = AuthorizationResult.NotAuthorizedByAllowMode
+                    result.AuthorizationResult = AuthorizationResult.NotAuthorised
                     result.AuthorizationResultMessage =
                                     String.Format(CustomConstants.Culture,
                                                   "The info card '{0}' can not be modified due to restrictions on a higher level.",

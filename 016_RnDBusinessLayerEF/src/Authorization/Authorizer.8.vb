@@ -56,50 +56,50 @@ Namespace Authorization
           Return mRequestInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
-        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadWrite Then
+        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
           ' This branch runs only when the user has read-write access. The card's modify setting
           ' then decides, and any value outside the three handled cases throws instead of
           ' defaulting.
           Select Case lInfoCard.ALLOW_MODIFY
-            Case AllowModify.ModifySpecificPhases
+            Case AllowModify.Yes
               ' For phase-specific modification the card follows the request. An authorized or
               ' all-authorized request allows it.
               Dim lRequestAuthorization As ObjectAuthorization = Me.GetRequestAuthorization(aInfoCard.ParentId)
-              If lRequestAuthorization.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                   lRequestAuthorization.AuthorizationResult = AuthorizationResult.AllAuthorized Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
-              ElseIf lRequestAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly Then
+              If lRequestAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+                   lRequestAuthorization.AuthorizationResult = AuthorizationResult.NoObject Then
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
+              ElseIf lRequestAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                 ' With CascadeReadOnly on, a read-only request makes every card unmodifiable. With
                 ' it off, the member mRequestAllowModify decides, not the card's own setting.
                 If Me.SystemConfiguration.CascadeReadOnly Then
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                   lObjectAuthorization.AuthorizationResultMessage =
                     String.Format(CustomConstants.Culture,
                                   "The info card '{0}' can not be modified because the request '{1}' is read-only.",
                                   lInfoCard.IC_SHORT_DESC, lInfoCard.RndvRq.RQ_VALUE)
-                ElseIf mRequestAllowModify <> AllowModify.DoNotAllowModify Then
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+                ElseIf mRequestAllowModify <> AllowModify.No Then
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                 Else
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                   lObjectAuthorization.AuthorizationResultMessage =
                     String.Format(CustomConstants.Culture,
                                   "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                   lInfoCard.IC_SHORT_DESC)
                 End If
               Else
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                 lObjectAuthorization.AuthorizationResultMessage =
                   String.Format(CustomConstants.Culture,
                                 "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                 lInfoCard.IC_SHORT_DESC)
               End If
-            Case AllowModify.DoNotAllowModify
+            Case AllowModify.No
               ' IsAllowModifyCheckDisabled overrides only this modify check. The access right
               ' checks below have their own switch.
               If Me.Session.Configuration.IsAllowModifyCheckDisabled Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
               Else
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDenied
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                 lObjectAuthorization.AuthorizationResultMessage =
                   String.Format(CustomConstants.Culture,
                                 "The '{0}' info card is not modifiable.", lInfoCard.IC_SHORT_DESC)
@@ -112,31 +112,31 @@ Namespace Authorization
                               "The UTRQIC.ALLOW_MODIFY column of the '{0}' info card has an illegal value: '{1}'",
                               lInfoCard.IC_SHORT_DESC, lInfoCard.ALLOW_MODIFY.ToString))
           End Select
-        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadOnly Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read Then
           ' A read-only card gives ReadOnly, not Unauthorized, so callers can tell it apart from a
           ' refusal.
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The '{0}' info card is read-only.", lInfoCard.IC_SHORT_DESC)
           End If
-        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.None Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.InsufficientUserPrivileges
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The user does not have access to the following info card: '{0}'",
                             lInfoCard.IC_SHORT_DESC)
           End If
         ElseIf lInfoCard.SS = 1000000 Then
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
         Else
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
           lObjectAuthorization.AuthorizationResultMessage =
             String.Format(CustomConstants.Culture,
                           "The user does not have access to the following infocard: '{0}'",
@@ -160,29 +160,29 @@ Namespace Authorization
         ' Without a stored card the result is Inherited rather than Authorized. It mirrors the
         ' parent-based rules above.
         Dim lRequestAuthorization As ObjectAuthorization = Me.GetRequestAuthorization(aInfoCard.ParentId)
-        If lRequestAuthorization.AuthorizationResult = AuthorizationResult.Authorized OrElse
-             lRequestAuthorization.AuthorizationResult = AuthorizationResult.AllAuthorized Then
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Inherited
-        ElseIf lRequestAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly Then
+        If lRequestAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+             lRequestAuthorization.AuthorizationResult = AuthorizationResult.NoObject Then
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
+        ElseIf lRequestAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
           If Me.SystemConfiguration.CascadeReadOnly Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
             ' No request entity is loaded on this path, so the message shows the parent ID instead
             ' of the request value.
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The info card '{0}' can not be modified because the request '{1}' is read-only.",
                             aInfoCard.ShortDescription, aInfoCard.ParentId)
-          ElseIf mRequestAllowModify <> AllowModify.DoNotAllowModify Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Inherited
+          ElseIf mRequestAllowModify <> AllowModify.No Then
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The info card '{0}' can not be modified due to restrictions on a higher level.",
                             aInfoCard.ShortDescription)
           End If
         Else
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
           lObjectAuthorization.AuthorizationResultMessage =
             String.Format(CustomConstants.Culture,
                           "The info card '{0}' can not be modified due to restrictions on a higher level.",
@@ -228,44 +228,44 @@ Namespace Authorization
           Return mWorksheetInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
-        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadWrite Then
+        If lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
           ' Any value outside the three handled cases throws, naming the UTWSIC column.
           Select Case lInfoCard.ALLOW_MODIFY
-            Case AllowModify.ModifySpecificPhases
+            Case AllowModify.Yes
               Dim lWorksheetAuthorization As ObjectAuthorization = Me.GetWorksheetAuthorization(aInfoCard.ParentId)
-              If lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.Authorized OrElse
-                   lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.AllAuthorized Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
-              ElseIf lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly Then
+              If lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+                   lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.NoObject Then
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
+              ElseIf lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                 ' With CascadeReadOnly off, mWorksheetAllowModify decides whether a read-only
                 ' worksheet still lets the card change.
                 If Me.SystemConfiguration.CascadeReadOnly Then
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                   lObjectAuthorization.AuthorizationResultMessage =
                     String.Format(CustomConstants.Culture,
                                   "The info card '{0}' can not be modified because the worksheet '{1}' is read-only.",
                                   lInfoCard.IC_SHORT_DESC, lInfoCard.RndvWs.WS_VALUE)
-                ElseIf mWorksheetAllowModify <> AllowModify.DoNotAllowModify Then
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+                ElseIf mWorksheetAllowModify <> AllowModify.No Then
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
                 Else
-                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                  lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                   lObjectAuthorization.AuthorizationResultMessage =
                     String.Format(CustomConstants.Culture,
                                   "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                   lInfoCard.IC_SHORT_DESC)
                 End If
               Else
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                 lObjectAuthorization.AuthorizationResultMessage =
                   String.Format(CustomConstants.Culture,
                                 "The info card '{0}' can not be modified due to restrictions on a higher level.",
                                 lInfoCard.IC_SHORT_DESC)
               End If
-            Case AllowModify.DoNotAllowModify
+            Case AllowModify.No
               If Me.Session.Configuration.IsAllowModifyCheckDisabled Then
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
               Else
-                lObjectAuthorization.AuthorizationResult = AuthorizationResult.AccessDenied
+                lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotModifiable
                 lObjectAuthorization.AuthorizationResultMessage =
                   String.Format(CustomConstants.Culture,
                                 "The '{0}' info card is not modifiable.", lInfoCard.IC_SHORT_DESC)
@@ -278,29 +278,29 @@ Namespace Authorization
                               "The UTWSIC.ALLOW_MODIFY column of the '{0}' info card has an illegal value: '{1}'",
                               lInfoCard.IC_SHORT_DESC, lInfoCard.ALLOW_MODIFY.ToString))
           End Select
-        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.ReadOnly Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The '{0}' info card is read-only.", lInfoCard.IC_SHORT_DESC)
           End If
-        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.None Then
+        ElseIf lInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess Then
           If Me.Session.Configuration.IsAccessRightCheckDisabled Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.InsufficientUserPrivileges
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoAccess
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The user does not have access to the following info card: '{0}'",
                             lInfoCard.IC_SHORT_DESC)
           End If
         ElseIf lInfoCard.SS = 1000000 Then
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Authorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
         Else
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
           lObjectAuthorization.AuthorizationResultMessage =
             String.Format(CustomConstants.Culture,
                           "The user does not have access to the following infocard: '{0}'",
@@ -321,27 +321,27 @@ Namespace Authorization
       Else
         ' Without a stored card the result is Inherited, never Authorized, and it is not cached.
         Dim lWorksheetAuthorization As ObjectAuthorization = Me.GetWorksheetAuthorization(aInfoCard.ParentId)
-        If lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.Authorized OrElse
-             lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.AllAuthorized Then
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Inherited
-        ElseIf lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.ReadOnly Then
+        If lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+             lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.NoObject Then
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
+        ElseIf lWorksheetAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
           If Me.SystemConfiguration.CascadeReadOnly Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The info card '{0}' can not be modified because the worksheet '{1}' is read-only.",
                             aInfoCard.ShortDescription, aInfoCard.ParentId)
-          ElseIf mWorksheetAllowModify <> AllowModify.DoNotAllowModify Then
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Inherited
+          ElseIf mWorksheetAllowModify <> AllowModify.No Then
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
           Else
-            lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+            lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
             lObjectAuthorization.AuthorizationResultMessage =
               String.Format(CustomConstants.Culture,
                             "The info card '{0}' can not be modified due to restrictions on a higher level.",
                             aInfoCard.ShortDescription)
           End If
         Else
-          lObjectAuthorization.AuthorizationResult = AuthorizationResult.Unauthorized
+          lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
           lObjectAuthorization.AuthorizationResultMessage =
             String.Format(CustomConstants.Culture,
                           "The info card '{0}' can not be modified due to restrictions on a higher level.",

@@ -23,6 +23,46 @@ Namespace Authorization
     Partial Public Class Authorizer
         Inherits SessionObject
 
+#Region "Fields"
+
+        Private ReadOnly mStatusModifier As RnD.BusinessLayer.EF.Common.StatusModifier
+
+        ' The caches the constructor creates, one per object kind.
+        Private mWorksheetAuthorizationCache As Dictionary(Of RndvWs, ObjectAuthorization)
+        Private mPlateAuthorizationCache As Dictionary(Of RndvPl, ObjectAuthorization)
+        Private mRequestAuthorizationCache As Dictionary(Of RequestRecord, ObjectAuthorization)
+        Private mSpecificationAuthorizationCache As Dictionary(Of SpecificationStub, ObjectAuthorization)
+        Private mWorkflowAuthorizationCache As Dictionary(Of WorkflowStub, ObjectAuthorization)
+        Private mSchedulerEventAuthorizationCache As Dictionary(Of SchedulerEventStub, ObjectAuthorization)
+        Private mSchedulerAuthorizationCache As Dictionary(Of SchedulerStub, ObjectAuthorization)
+        Private mSampleAuthorizationCache As Dictionary(Of SampleStub, ObjectAuthorization)
+        Private mParameterGroupAuthorizationCache As Dictionary(Of ParameterGroupStub, ObjectAuthorization)
+        Private mParameterAuthorizationCache As Dictionary(Of ParameterStub, ObjectAuthorization)
+        Private mMethodAuthorizationCache As Dictionary(Of MethodStub, ObjectAuthorization)
+        Private mSampleInfoCardAuthorizationCache As Dictionary(Of InfoCardStub, ObjectAuthorization)
+        Private mRequestInfoCardAuthorizationCache As Dictionary(Of RndvRqIc, ObjectAuthorization)
+        Private mSpecificationInfoCardAuthorizationCache As Dictionary(Of InfoCardStub, ObjectAuthorization)
+        Private mWorkflowInfoCardAuthorizationCache As Dictionary(Of InfoCardStub, ObjectAuthorization)
+        Private mSchedulerEventInfoCardAuthorizationCache As Dictionary(Of InfoCardStub, ObjectAuthorization)
+        Private mWorksheetInfoCardAuthorizationCache As Dictionary(Of RndvWsIc, ObjectAuthorization)
+        Private mPlateInfoCardAuthorizationCache As Dictionary(Of RndvPlIc, ObjectAuthorization)
+        Private mEquipmentAuthorizationCache As Dictionary(Of RndvEq, ObjectAuthorization)
+
+        ' The ALLOW_MODIFY of the object of each kind evaluated last; the info card checks read
+        ' their parent's value after authorizing the parent.
+        Private mPlateAllowModify As AllowModify
+        Private mSchedulerAllowModify As AllowModify
+        Private mSchedulerEventAllowModify As AllowModify
+        Private mEquipmentAllowModify As AllowModify
+        Private mSampleAllowModify As AllowModify
+        Private mSpecificationAllowModify As AllowModify
+        Private mWorkflowAllowModify As AllowModify
+        Private mRequestAllowModify As AllowModify
+        Private mWorksheetAllowModify As AllowModify
+        Private mParameterGroupAllowModify As AllowModify
+        Private mParameterAllowModify As AllowModify
+
+#End Region
 
         ''' <summary>
         ''' One cache per object kind lives as long as this authorizer. A cached result is returned
@@ -71,7 +111,7 @@ Namespace Authorization
             Dim lUvie As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aUvie.ID, aUvie.ObjectVersion)
 
             If lUvie Is Nothing Then
-                lResult.AuthorizationResult = AuthorizationResult.EntityNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
 
                 Dim lDefaults As New RnD.BusinessLayer.EF.Common.ObjectDefaultValues(Session, ObjectType.InfoField)
                 aUvie.IsActive = lDefaults.Active
@@ -86,23 +126,23 @@ Namespace Authorization
 
             ' The access right is decided first. ALLOW_MODIFY only matters for ReadWrite.
             Select Case lUvie.AR
-                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lUvie.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                            lResult.AuthorizationResult = AuthorizationResult.Success
                         Case AllowModify.No
                             ' This configuration flag waives only the modifiable check. The Read
                             ' and Hidden branches use IsAccessRightCheckDisabled instead.
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                                lResult.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lResult.AuthorizationResult = AuthorizationResult.ActionNotPermitted
+                                lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lResult.AuthorizationResultMessage = String.Format(
                                     CustomConstants.Culture,
                                     "The '{0}' InfoField is not modifiable.",
                                     aUvie.ShortDescription)
                             End If
-                        Case AllowModify.InProgress
+                        Case AllowModify.InTransition
                             SetInTransitionAuthorisationResult(lResult, "InfoField", aUvie.ShortDescription)
                         Case Else
                             ' An ALLOW_MODIFY value outside Yes, No and InProgress aborts with an
@@ -116,19 +156,19 @@ Namespace Authorization
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.ReadOnlyFK
+                        lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lResult.AuthorizationResultMessage = String.Format(
                             CustomConstants.Culture,
                             "The '{0}' InfoField is read-only.",
                             aUvie.ShortDescription)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Hidden
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.ReadForbiddenFK
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(
                             CustomConstants.Culture,
                             "The user does not have access to the following InfoField: '{0}'",
@@ -138,9 +178,9 @@ Namespace Authorization
                 ' gives ReadForbidden, not the FK variant used for Hidden.
                 Case Else 'InFuture
                     If lUvie.SS = 1000000 Then
-                        lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lResult.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.ReadForbidden
+                        lResult.AuthorizationResult = AuthorizationResult.NoAccess
                         lResult.AuthorizationResultMessage = String.Format(
                             CustomConstants.Culture,
                             "The user does not have access to the following InfoField: '{0}'",
@@ -170,7 +210,7 @@ Namespace Authorization
             ' A missing plate returns EntityNotExists without caching and leaves mPlateAllowModify
             ' unchanged.
             If lPlate Is Nothing Then
-                lVo.AuthorizationResult = AuthorizationResult.EntityNotExists
+                lVo.AuthorizationResult = AuthorizationResult.NoObject
                 Return lVo
             End If
 
@@ -199,21 +239,21 @@ Namespace Authorization
             mPlateAllowModify = lPlate.ALLOW_MODIFY
 
             Select Case lPlate.AR
-                Case Global.RnD.Common.Enums.AccessRight.ReadWrite
+                Case Global.RnD.Common.Enums.AccessRight.Write
                     Select Case lPlate.ALLOW_MODIFY
                         Case AllowModify.Yes
-                            lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
+                            lVo.AuthorizationResult = AuthorizationResult.Success
                         Case AllowModify.No
                             If Session.Configuration.IsAllowModifyCheckDisabled Then
-                                lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
+                                lVo.AuthorizationResult = AuthorizationResult.Success
                             Else
-                                lVo.AuthorizationResult = AuthorizationResult.ActionNotPermitted
+                                lVo.AuthorizationResult = AuthorizationResult.NotModifiable
                                 lVo.AuthorizationResultMessage = String.Format(
                                 CustomConstants.Culture,
                                 "The '{0}' Plate is not modifiable.",
                                 lPlate.PL_VALUE)
                             End If
-                        Case AllowModify.InProgress
+                        Case AllowModify.InTransition
                             SetInTransitionAuthorisationResult(lVo, "Plate", lPlate.PL_VALUE)
                         Case Else
                             Throw New InvalidOperationException(
@@ -225,19 +265,19 @@ Namespace Authorization
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lVo.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lVo.AuthorizationResult = AuthorizationResult.ReadOnlyFK
+                        lVo.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                         lVo.AuthorizationResultMessage = String.Format(
                         CustomConstants.Culture,
                         "The '{0}' Plate is read-only.",
                         lPlate.PL_VALUE)
                     End If
-                Case Global.RnD.Common.Enums.AccessRight.Hidden
+                Case Global.RnD.Common.Enums.AccessRight.NoAccess
                     If Session.Configuration.IsAccessRightCheckDisabled Then
-                        lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lVo.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lVo.AuthorizationResult = AuthorizationResult.ReadForbiddenFK
+                        lVo.AuthorizationResult = AuthorizationResult.NoAccess
                         lVo.AuthorizationResultMessage = String.Format(
                         CustomConstants.Culture,
                         "The user does not have access to the following Plate: '{0}'",
@@ -245,9 +285,9 @@ Namespace Authorization
                     End If
                 Case Else 'InFuture
                     If lPlate.SS = 1000000 Then
-                        lVo.AuthorizationResult = AuthorizationResult.ActionPerformed
+                        lVo.AuthorizationResult = AuthorizationResult.Success
                     Else
-                        lVo.AuthorizationResult = AuthorizationResult.ReadForbidden
+                        lVo.AuthorizationResult = AuthorizationResult.NoAccess
                         lVo.AuthorizationResultMessage = String.Format(
                         CustomConstants.Culture,
                         "The user does not have access to the following Plate: '{0}'",
@@ -271,7 +311,7 @@ Namespace Authorization
             ' The bypass returns before any lookup. Nothing is cached and the status fields of
             ' aEvent are left untouched.
             If Me.Session.DisableAuthorizationCheck Then
-                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.ActionPerformed}
+                Return New ObjectAuthorization() With {.AuthorizationResult = AuthorizationResult.Success}
             End If
 
             Dim lEvent As RndvSchEv = Session.Context.RndvSchEv.FindFast(Session.Context, aEvent.EventID)
@@ -301,7 +341,7 @@ Namespace Authorization
                 ' holds.
                 mSchedulerEventAllowModify = AllowModify.Yes
 
-                lResult.AuthorizationResult = AuthorizationResult.ActionPerformed
+                lResult.AuthorizationResult = AuthorizationResult.Success
 
                 ' These are the event's stored status fields, copied onto the stub so the caller
                 ' sees them.
@@ -313,7 +353,7 @@ Namespace Authorization
                 aEvent.Status = lEvent.SS
 
             Else
-                lResult.AuthorizationResult = AuthorizationResult.EntityNotExists
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
 
                 Dim lDefaults As New RnD.BusinessLayer.EF.Common.ObjectDefaultValues(Session, ObjectType.SchedulerEvent)
                 aEvent.Active = lDefaults.Active

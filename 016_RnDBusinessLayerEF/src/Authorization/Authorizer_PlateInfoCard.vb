@@ -33,47 +33,47 @@ Partial Public Class Authorizer
         If lPlateInfoCard IsNot Nothing AndAlso mPlateInfoCardAuthorizationCache.ContainsKey(lPlateInfoCard) Then
             Return mPlateInfoCardAuthorizationCache(lPlateInfoCard)
         ElseIf lPlateInfoCard IsNot Nothing Then
-            If lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.FULL Then
+            If lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
                 Select Case lPlateInfoCard.ALLOW_MODIFY
-                    Case AllowModify.INHERITED
+                    Case AllowModify.Yes
                         ' The info card follows its plate. A plate that is IN_TRANSITION still
                         ' counts as authorized for the info card.
                         Dim lPlateAuthorization = GetPlateAuthorization(aInfoCard.ParentId)
-                        If lPlateAuthorization.AuthorizationResult = AuthorizationResult.AUTHORIZED OrElse
-                            lPlateAuthorization.AuthorizationResult = AuthorizationResult.IN_TRANSITION Then
-                            lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
-                        ElseIf lPlateAuthorization.AuthorizationResult = AuthorizationResult.READ_ONLY Then
+                        If lPlateAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+                            lPlateAuthorization.AuthorizationResult = AuthorizationResult.Transition Then
+                            lResult.AuthorizationResult = AuthorizationResult.Success
+                        ElseIf lPlateAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                             ' With CascadeReadOnly, a read-only plate always blocks the info card.
                             ' Without it, the mPlateAllowModify field decides.
                             If SystemConfiguration.CascadeReadOnly Then
-                                lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                                lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                                 lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the Plate '{1}' is read-only.", lPlateInfoCard.IC_SHORT_DESC, lPlateInfoCard.RndvPl.PL_VALUE)
                             Else
-                                If mPlateAllowModify <> AllowModify.READONLY Then
-                                    lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
+                                If mPlateAllowModify <> AllowModify.No Then
+                                    lResult.AuthorizationResult = AuthorizationResult.Success
                                 Else
-                                    lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                                    lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", lPlateInfoCard.IC_SHORT_DESC)
                                 End If
                             End If
                         Else
                             ' Any other plate result, such as NOT_AUTHORIZED or
                             ' NOT_SUFFICIENT_ACCESS, refuses the info card.
-                            lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                            lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", lPlateInfoCard.IC_SHORT_DESC)
                         End If
 
-                    Case AllowModify.READONLY
+                    Case AllowModify.No
                         ' This configuration switch lifts only the ALLOW_MODIFY restriction. The
                         ' access right has already been checked as FULL.
                         If Session.Configuration.IsAllowModifyCheckDisabled Then
-                            lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
+                            lResult.AuthorizationResult = AuthorizationResult.Success
                         Else
-                            lResult.AuthorizationResult = AuthorizationResult.NOT_MODIFIABLE
+                            lResult.AuthorizationResult = AuthorizationResult.NotModifiable
                             lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' info card is not modifiable.", lPlateInfoCard.IC_SHORT_DESC)
                         End If
 
-                    Case AllowModify.IN_TRANSITION
+                    Case AllowModify.InTransition
                         SetInTransitionAuthorisationResult(lResult, "Info card", lPlateInfoCard.IC_SHORT_DESC)
                     ' An ALLOW_MODIFY value outside the three known values throws, and nothing is
                     ' cached for that info card.
@@ -82,29 +82,29 @@ Partial Public Class Authorizer
                                                                            lPlateInfoCard.IC_SHORT_DESC, lPlateInfoCard.ALLOW_MODIFY.ToString))
                 End Select
 
-            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.READONLY Then
+            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Read Then
                 ' READONLY and NOACCESS are both authorized when the access right check is
                 ' disabled.
                 If Session.Configuration.IsAccessRightCheckDisabled Then
-                    lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
+                    lResult.AuthorizationResult = AuthorizationResult.Success
                 Else
-                    lResult.AuthorizationResult = AuthorizationResult.READ_ONLY
+                    lResult.AuthorizationResult = AuthorizationResult.ObjectReadOnly
                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' info card is read-only.", lPlateInfoCard.IC_SHORT_DESC)
                 End If
-            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NOACCESS Then
+            ElseIf lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.NoAccess Then
                 If Session.Configuration.IsAccessRightCheckDisabled Then
-                    lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
+                    lResult.AuthorizationResult = AuthorizationResult.Success
                 Else
-                    lResult.AuthorizationResult = AuthorizationResult.NOT_SUFFICIENT_ACCESS
+                    lResult.AuthorizationResult = AuthorizationResult.NoAccess
                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following info card: '{0}'", lPlateInfoCard.IC_SHORT_DESC)
                 End If
             Else
                 ' For any other access right, only status 1000000 authorizes. Every other status
                 ' is refused.
                 If lPlateInfoCard.SS = 1000000D Then
-                    lResult.AuthorizationResult = AuthorizationResult.AUTHORIZED
+                    lResult.AuthorizationResult = AuthorizationResult.Success
                 Else
-                    lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                    lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following infocard: '{0}'", lPlateInfoCard.IC_SHORT_DESC)
                 End If
             End If
@@ -127,25 +127,25 @@ Partial Public Class Authorizer
             ' No row was found, or none was looked up. If the plate allows changes, the result is
             ' INFO_CARD_NOT_APPLICABLE rather than AUTHORIZED.
             Dim lPlateAuthorization = GetPlateAuthorization(aInfoCard.ParentId)
-            If lPlateAuthorization.AuthorizationResult = AuthorizationResult.AUTHORIZED OrElse
-                            lPlateAuthorization.AuthorizationResult = AuthorizationResult.IN_TRANSITION Then
-                lResult.AuthorizationResult = AuthorizationResult.INFO_CARD_NOT_APPLICABLE
-            ElseIf lPlateAuthorization.AuthorizationResult = AuthorizationResult.READ_ONLY Then
+            If lPlateAuthorization.AuthorizationResult = AuthorizationResult.Success OrElse
+                            lPlateAuthorization.AuthorizationResult = AuthorizationResult.Transition Then
+                lResult.AuthorizationResult = AuthorizationResult.NoObject
+            ElseIf lPlateAuthorization.AuthorizationResult = AuthorizationResult.ObjectReadOnly Then
                 If SystemConfiguration.CascadeReadOnly Then
-                    lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                    lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                     ' There is no row to read the plate value from, so the message shows ParentId
                     ' instead.
                     lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the Plate '{1}' is read-only.", aInfoCard.ShortDescription, aInfoCard.ParentId)
                 Else
-                    If mPlateAllowModify <> AllowModify.READONLY Then
-                        lResult.AuthorizationResult = AuthorizationResult.INFO_CARD_NOT_APPLICABLE
+                    If mPlateAllowModify <> AllowModify.No Then
+                        lResult.AuthorizationResult = AuthorizationResult.NoObject
                     Else
-                        lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                        lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                         lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", aInfoCard.ShortDescription)
                     End If
                 End If
             Else
-                lResult.AuthorizationResult = AuthorizationResult.NOT_AUTHORIZED
+                lResult.AuthorizationResult = AuthorizationResult.NotAuthorised
                 lResult.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified due to restrictions on a higher level.", aInfoCard.ShortDescription)
             End If
             ' This check runs after the result is worked out, but the exception stops the defaults

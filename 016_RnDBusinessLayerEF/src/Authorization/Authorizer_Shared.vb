@@ -23,9 +23,9 @@ Partial Public Class Authorizer
     Private Sub SetInTransitionAuthorisationResult(ByRef aAuthorization As ObjectAuthorization, ByVal aObjectType As String, ByVal aShortDescription As String)
         If Session.IsEventManagerSession Then
             ' set for the event manager 
-            aAuthorization.AuthorizationResult = AuthorizationResult.AUTHORIZED
+            aAuthorization.AuthorizationResult = AuthorizationResult.Success
         Else
-            aAuthorization.AuthorizationResult = AuthorizationResult.IN_TRANSITION
+            aAuthorization.AuthorizationResult = AuthorizationResult.Transition
             aAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The '{0}' {1} is in transition.", aShortDescription, aObjectType)
         End If
 

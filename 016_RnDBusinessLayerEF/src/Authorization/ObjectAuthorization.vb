@@ -11,9 +11,9 @@ Namespace Authorization
 #Region "Overrides"
 		Public ReadOnly Property IsAuthorized As Boolean
 			Get
-				' Authorized and Unrestricted both grant access; every other result, including any
-				' result added later, counts as not authorized.
-				Return AuthorizationResult = AuthorizationResult.Authorized OrElse AuthorizationResult = AuthorizationResult.Unrestricted
+				' Success and NoObject (an object not stored yet, which is being created) both grant
+				' access; every other result, including any result added later, counts as not authorized.
+				Return AuthorizationResult = AuthorizationResult.Success OrElse AuthorizationResult = AuthorizationResult.NoObject
 			End Get
 		End Property
 #End Region
