@@ -10,6 +10,9 @@ Imports RnD.Common
 
 Partial Public Class ApplicationLanguage : Inherits RnD.BusinessLayer.EF.Base.BusinessObject : Implements IApplicationLanguage
 
+    ''' <summary>The session user's record; GetUser fills it.</summary>
+    Private mUser As RndvUs
+
     Friend Sub New(aSession As Interfaces.ISession(Of RnDConnection))
         MyBase.New(aSession)
     End Sub

@@ -292,6 +292,7 @@ Partial Public Class Competence
     ''' <summary>
     ''' Created on first use and reused for this instance, sharing the same session.
     ''' </summary>
+    Private mCompetenceTrainingTemplates As CompetenceTrainingTemplates
     Private ReadOnly Property TrainingTemplates As CompetenceTrainingTemplates
         Get
             If mCompetenceTrainingTemplates Is Nothing Then
@@ -302,6 +303,7 @@ Partial Public Class Competence
         End Get
     End Property
 
+    Private mDocumentAssigner As CompetenceDocument
     Private ReadOnly Property DocumentAssigner As CompetenceDocument
         Get
             If mDocumentAssigner Is Nothing Then

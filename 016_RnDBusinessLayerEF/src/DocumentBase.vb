@@ -27,6 +27,7 @@ Public MustInherit Class DocumentBase
         End Get
     End Property
 
+    Private mDocument As Document
     Friend ReadOnly Property Document As Document
         Get
             If mDocument Is Nothing Then

@@ -454,6 +454,7 @@ Namespace Attribute
     ''' <summary>
     ''' Created on first use and reused for the lifetime of this object, sharing its session.
     ''' </summary>
+    Private mAttributeValueList As AttributeValueList
     Private ReadOnly Property AttributeValueList As AttributeValueList
       Get
         If mAttributeValueList Is Nothing Then mAttributeValueList = New AttributeValueList(Session)

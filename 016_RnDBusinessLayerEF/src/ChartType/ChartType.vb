@@ -34,6 +34,7 @@ Partial Public Class ChartType
   ''' <summary>
   ''' Created on first use and bound to this object's Session, so all calls share the same session.
   ''' </summary>
+  Private mAttributes As ChartTypeAttributes
   Private ReadOnly Property Attributes() As ChartTypeAttributes
     Get
       If mAttributes Is Nothing Then
@@ -53,6 +54,7 @@ Partial Public Class ChartType
     End Get
   End Property
 
+  Private mStyles As Style.Styles
   Private ReadOnly Property Styles() As Style.Styles
     Get
       If mStyles Is Nothing Then

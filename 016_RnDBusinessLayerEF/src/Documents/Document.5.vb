@@ -17,6 +17,9 @@ Partial Public Class Document
  Inherits BusinessObject
  Implements IDocument
 
+ ''' <summary>The entity property that holds the document title in the default language.</summary>
+ Private Const mLocalizableMainProperty As String = "DESCRIPTION_MAIN"
+
  Friend Function GetFullAssignedDocument(ByVal aDocumentId As Decimal, ByVal aDocumentVersion As Decimal) As DocumentDTO
   Dim lResult As DocumentDTO = GetAssignedDocument(aDocumentId, aDocumentVersion)
   If lResult IsNot Nothing Then

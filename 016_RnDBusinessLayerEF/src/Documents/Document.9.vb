@@ -40,6 +40,7 @@ Partial Public Class Document
         End Get
     End Property
 
+    Private mDocumentAttributes As DocumentAttributes
     Private ReadOnly Property Attributes As DocumentAttributes
         Get
             If mDocumentAttributes Is Nothing Then

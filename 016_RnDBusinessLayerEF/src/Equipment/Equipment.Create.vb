@@ -604,6 +604,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentAttributes As EquipmentAttributes
     Private ReadOnly Property Attributes() As EquipmentAttributes
         Get
             If mEquipmentAttributes Is Nothing Then
@@ -614,6 +615,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentTypes As EquipmentTypeEquipments
     Private ReadOnly Property EquipmentTypes() As EquipmentTypeEquipments
         Get
             If mEquipmentTypes Is Nothing Then
@@ -624,6 +626,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentInterventions As EquipmentInterventions
     Private ReadOnly Property Interventions() As EquipmentInterventions
         Get
             If mEquipmentInterventions Is Nothing Then
@@ -634,6 +637,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentConstants As EquipmentConstants
     Private ReadOnly Property Constants() As EquipmentConstants
         Get
             If mEquipmentConstants Is Nothing Then
@@ -644,6 +648,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentDetailedProperties As EquipmentDetailedProperties
     Private ReadOnly Property EquipmentDetailedProperties() As EquipmentDetailedProperties
         Get
             If mEquipmentDetailedProperties Is Nothing Then
@@ -654,6 +659,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mEquipmentEquipments As EquipmentEquipments
     Private ReadOnly Property EquipmentEquipments() As EquipmentEquipments
         Get
             If mEquipmentEquipments Is Nothing Then
@@ -664,6 +670,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mMeasurementRanges As EquipmentMeasurementRanges
     Private ReadOnly Property MeasurementRanges() As EquipmentMeasurementRanges
         Get
             If mMeasurementRanges Is Nothing Then
@@ -674,6 +681,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mComment As Comment.Comment
     Private ReadOnly Property Comment() As Comment.Comment
         Get
             If mComment Is Nothing Then
@@ -684,6 +692,7 @@ Partial Public Class Equipment
         End Get
     End Property
 
+    Private mSopDocumentAssigner As EquipmentSOPDocument
     Private ReadOnly Property SopDocumentAssigner() As EquipmentSOPDocument
         Get
             If mSopDocumentAssigner Is Nothing Then

@@ -108,6 +108,7 @@ Namespace Equipment
                 Return mDynamicQuery
             End Get
         End Property
+        Private mEquipmentAttributes As EquipmentAttributes
         Private ReadOnly Property EquipmentsAttributes As EquipmentAttributes
             Get
                 If mEquipmentAttributes Is Nothing Then

@@ -140,6 +140,7 @@ Partial Public Class LifeCycle
     ''' Returns StatusTransitions
     ''' </summary>
     ''' <remarks></remarks>
+    Private mLifeCycleStatusTransitions As StatusTransitions
     Private ReadOnly Property StatusTransitions() As StatusTransitions
         Get
             ' The object is created on first use and reused for the life of this instance, sharing
@@ -153,6 +154,7 @@ Partial Public Class LifeCycle
     ''' Returns StatusTransition
     ''' </summary>
     ''' <remarks></remarks>
+    Private mLifeCycleStatusTransition As StatusTransition
     Private ReadOnly Property StatusTransition() As StatusTransition
         Get
             If mLifeCycleStatusTransition Is Nothing Then mLifeCycleStatusTransition = New StatusTransition(Session)
@@ -160,6 +162,7 @@ Partial Public Class LifeCycle
         End Get
     End Property
 
+    Private mLifeCycleStatuses As Statuses
     Private ReadOnly Property Statuses() As Statuses
         Get
             If mLifeCycleStatuses Is Nothing Then mLifeCycleStatuses = New Statuses(Session)

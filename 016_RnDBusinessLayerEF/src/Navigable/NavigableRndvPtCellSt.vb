@@ -9,6 +9,7 @@ Partial Friend Class NavigableRndvPtCellSt
         MyBase.New(aSession, aPtCellSt, aIncludeInactiveVersions)
     End Sub
 
+    Private mSampleType As SampleTypeRecord
     Public ReadOnly Property RndvSt As SampleTypeRecord
         Get
             ' Caches the resolved sample type for this wrapper. Only a non-Nothing result is kept,

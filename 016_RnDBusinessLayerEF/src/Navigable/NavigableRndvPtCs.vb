@@ -6,6 +6,9 @@ Namespace Navigable
 Partial Public Class NavigableRndvPtCs
     Inherits SessionObject
 
+    Private ReadOnly mPtCs As RndvPtCs
+    Private ReadOnly mIncludeInactiveVersions As Boolean
+
     Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aPtCs As RndvPtCs)
         MyBase.New(aSession)
         mPtCs = aPtCs
@@ -17,6 +20,7 @@ Partial Public Class NavigableRndvPtCs
         mIncludeInactiveVersions = aIncludeInactiveVersions
     End Sub
 
+    Private mConditionSet As RndvCs
     Public ReadOnly Property RndvCs As RndvCs
         Get
             ' Looked up by CS alone with no version argument, unlike NavigableRndvPtCellSt and

@@ -9,6 +9,7 @@ Partial Friend Class NavigableRndvPtIp
         MyBase.New(aSession, aPtIp, aIncludeInactiveVersions)
     End Sub
 
+    Private mInfoProfile As RndvIp
     Public ReadOnly Property RndvIp As RndvIp
         Get
             ' Resolved lazily and kept for this wrapper. Only a non-Nothing result is stored, so a

@@ -5,6 +5,9 @@ Namespace Navigable
 Partial Friend Class NavigableRndvRt
     Inherits SessionObject
 
+    Private ReadOnly mRndvRt As RequestTemplateRecord
+    Private mChildRequestTemplates As IQueryable(Of RequestTemplateRecord)
+
     Public Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection), ByVal aRndvRt As RequestTemplateRecord)
         MyBase.New(aSession)
         mRndvRt = aRndvRt
@@ -20,6 +23,7 @@ Partial Friend Class NavigableRndvRt
         Return mChildRequestTemplates
     End Function
 
+    Private mRndvAu As IEnumerable(Of RndvAu)
     Friend ReadOnly Property RndvAu As IEnumerable(Of RndvAu)
         Get
             If mRndvAu Is Nothing Then

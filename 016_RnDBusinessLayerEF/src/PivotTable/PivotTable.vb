@@ -14,6 +14,7 @@ Namespace PivotTable
             MyBase.New(aSession)
         End Sub
 
+        Private mSampleParameterSpecs As SampleParametersSpecs
         Private ReadOnly Property SampleParameterSpecs As SampleParametersSpecs
             Get
                 If mSampleParameterSpecs Is Nothing Then mSampleParameterSpecs = New SampleParametersSpecs(Session)
@@ -21,6 +22,7 @@ Namespace PivotTable
             End Get
         End Property
 
+        Private mSampleAttributes As SampleAttributes
         Private ReadOnly Property SampleAttributes As SampleAttributes
             Get
                 If mSampleAttributes Is Nothing Then mSampleAttributes = New SampleAttributes(Session)
@@ -35,6 +37,7 @@ Namespace PivotTable
             End Get
         End Property
 
+        Private mSampleParameters As SampleParameters
         Private ReadOnly Property SampleParameters As SampleParameters
             Get
                 If mSampleParameters Is Nothing Then mSampleParameters = New SampleParameters(Session)

@@ -21,6 +21,7 @@ Namespace Protocol
 
         '#Region " PRIVATE PROPERTIES "
 
+        Private mProtocolAttributes As ProtocolAttributes
         Private ReadOnly Property Attributes As ProtocolAttributes
             Get
                 ' Each helper is created on first use and then reused for the lifetime of this
@@ -30,6 +31,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolInfoProfiles As ProtocolInfoProfiles
         Private ReadOnly Property InfoProfiles As ProtocolInfoProfiles
             Get
                 If mProtocolInfoProfiles Is Nothing Then mProtocolInfoProfiles = New ProtocolInfoProfiles(Me.Session)
@@ -37,6 +39,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolTimePoints As ProtocolTimePoints
         Private ReadOnly Property TimePoints As ProtocolTimePoints
             Get
                 If mProtocolTimePoints Is Nothing Then mProtocolTimePoints = New ProtocolTimePoints(Session)
@@ -44,6 +47,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolConditionSets As ProtocolConditionSets
         Private ReadOnly Property ConditionSets As ProtocolConditionSets
             Get
                 If mProtocolConditionSets Is Nothing Then mProtocolConditionSets = New ProtocolConditionSets(Me.Session)
@@ -51,6 +55,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolConditionSetsCondition As ProtocolConditionSetCondition
         Private ReadOnly Property ConditionSetsCondition As ProtocolConditionSetCondition
             Get
                 If mProtocolConditionSetsCondition Is Nothing Then mProtocolConditionSetsCondition = New ProtocolConditionSetCondition(Me.Session)
@@ -58,6 +63,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolCellInfoProfiles As ProtocolCellInfoProfiles
         Private ReadOnly Property ProtocolCellInfoProfiles() As ProtocolCellInfoProfiles
             Get
                 If mProtocolCellInfoProfiles Is Nothing Then mProtocolCellInfoProfiles = New ProtocolCellInfoProfiles(Me.Session)
@@ -65,6 +71,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolCellParameterProfiles As ProtocolCellParameterProfiles
         Private ReadOnly Property ProtocolCellParameterProfiles As ProtocolCellParameterProfiles
             Get
                 If mProtocolCellParameterProfiles Is Nothing Then mProtocolCellParameterProfiles = New ProtocolCellParameterProfiles(Me.Session)
@@ -72,6 +79,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolCellSampleTypes As ProtocolCellSampleTypes
         Private ReadOnly Property ProtocolCellSampleTypes() As ProtocolCellSampleTypes
             Get
                 If mProtocolCellSampleTypes Is Nothing Then mProtocolCellSampleTypes = New ProtocolCellSampleTypes(Me.Session)
@@ -79,6 +87,7 @@ Namespace Protocol
             End Get
         End Property
 
+        Private mProtocolAccesRights As ProtocolAccessRights
         Private ReadOnly Property AccessRights() As ProtocolAccessRights
             Get
                 If mProtocolAccesRights Is Nothing Then mProtocolAccesRights = New ProtocolAccessRights(Me.Session)

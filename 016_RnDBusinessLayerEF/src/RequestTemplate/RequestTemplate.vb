@@ -752,6 +752,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateFavorites As IFormulationTypeFavorites
         Private ReadOnly Property Favorites As IFormulationTypeFavorites
             Get
                 If mRequestTemplateFavorites Is Nothing Then mRequestTemplateFavorites = New FWB.Factory.FWBIoCContainer(Session).Instance.FormulationTypeFavorites
@@ -759,6 +760,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateSampleTypes As RequestTemplateSampleTypes
         Private ReadOnly Property SampleTypes As RequestTemplateSampleTypes
             Get
                 If mRequestTemplateSampleTypes Is Nothing Then mRequestTemplateSampleTypes = New RequestTemplateSampleTypes(Session)
@@ -766,6 +768,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateInfoProfiles As RequestTemplateInfoProfiles
         Private ReadOnly Property InfoProfiles As RequestTemplateInfoProfiles
             Get
                 If mRequestTemplateInfoProfiles Is Nothing Then mRequestTemplateInfoProfiles = New RequestTemplateInfoProfiles(Session)
@@ -773,6 +776,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateAttributes As RequestTemplateAttributes
         Private ReadOnly Property Attributes As RequestTemplateAttributes
             Get
                 If mRequestTemplateAttributes Is Nothing Then mRequestTemplateAttributes = New RequestTemplateAttributes(Session)
@@ -780,6 +784,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mLocations As Location.LocationLinks
         Private ReadOnly Property Locations As Location.LocationLinks
             Get
                 If mLocations Is Nothing Then mLocations = New Location.LocationLinks(Session)
@@ -787,6 +792,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateRequestTemplate As RequestTemplateRequestTemplates
         Private ReadOnly Property ChildRequests As RequestTemplateRequestTemplates
             Get
                 If mRequestTemplateRequestTemplate Is Nothing Then mRequestTemplateRequestTemplate = New RequestTemplateRequestTemplates(Session)
@@ -801,6 +807,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mObjectPlanner As ObjectPlanner.ObjectPlanner
         Private ReadOnly Property ObjectPlanner As ObjectPlanner.ObjectPlanner
             Get
                 If mObjectPlanner Is Nothing Then
@@ -810,6 +817,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateInfoProfileAttributes As RequestTemplateInfoProfileAttributes
         Private ReadOnly Property RequestTemplateInfoProfileAttributes As RequestTemplateInfoProfileAttributes
             Get
                 If mRequestTemplateInfoProfileAttributes Is Nothing Then

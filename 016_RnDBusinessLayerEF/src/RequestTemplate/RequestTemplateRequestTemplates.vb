@@ -402,6 +402,7 @@ Namespace RequestTemplate
         ''' <summary>
         ''' Created on first use and reused for the rest of this instance's lifetime.
         ''' </summary>
+        Private mRequestTemplateRequestTemplateAttributes As RequestTemplateRequestTemplateAttributes
         Private ReadOnly Property Attributes As RequestTemplateRequestTemplateAttributes
             Get
                 If mRequestTemplateRequestTemplateAttributes Is Nothing Then

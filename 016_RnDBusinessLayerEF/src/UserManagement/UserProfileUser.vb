@@ -21,6 +21,7 @@ Namespace UserManagement
             End Get
         End Property
 
+        Private mSpecMgtFAR As FunctionalAccessRightDTO
         Private ReadOnly Property BelmebexFAR As FunctionalAccessRightDTO
             Get
                 If mSpecMgtFAR Is Nothing Then
