@@ -1,8 +1,11 @@
 Imports System.Data.Entity
+Imports System.Linq.Expressions
+Imports RnD.BusinessLayer.EF.Common
 Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.Interfaces
 Imports RnD.BusinessLayer.Interfaces.Layout
+Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.DTO
 Imports RnD.Common.Enums
 Imports RnD.Common.Interfaces
@@ -24,6 +27,14 @@ Namespace Layout
         Private mInfoFields As EF.InfoProfile.InfoProfileInfoFields
         Private mMethodCells As EF.MethodDefinition.MethodDefinitions
         Private mLayoutButtonsFactory As LayoutButtonsFactory
+        ''' <summary>
+        ''' Filled by a subclass's PropertyMetadata on first read.
+        ''' </summary>
+        Protected mPropertyMetadata As List(Of PropertyMetadataDTO)
+        ''' <summary>
+        ''' Filled by a subclass that overrides SupportedColumnOptions; Nothing otherwise.
+        ''' </summary>
+        Protected mSupportedColumnOptions As Dictionary(Of AssignableToLayout, ColumnConfigurationOption())
 
 #End Region
 
@@ -104,7 +115,71 @@ Namespace Layout
             End Get
         End Property
 
+        Public MustOverride ReadOnly Property LayoutType As LayoutType Implements ILayoutConfiguration.LayoutType
+
+        Public MustOverride ReadOnly Property Editable As Boolean Implements ILayoutConfiguration.Editable
+
+        Public MustOverride ReadOnly Property HasDefaultSort As Boolean Implements ILayoutConfiguration.HasDefaultSort
+
+        ''' <summary>
+        ''' Nothing unless a subclass sets the options per assignable element kind.
+        ''' </summary>
+        Public Overridable ReadOnly Property SupportedColumnOptions As Dictionary(Of AssignableToLayout, ColumnConfigurationOption()) Implements ILayoutConfiguration.SupportedColumnOptions
+            Get
+                Return mSupportedColumnOptions
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The standard columns of the layout, in their display order.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property PropertyMetadata As List(Of PropertyMetadataDTO)
+
 #End Region
+
+        ''' <summary>
+        ''' The standard columns with their sequences numbered in list order.
+        ''' </summary>
+        Public Function GetStandardProperties() As IQueryable(Of PropertyMetadataDTO) Implements ILayoutConfiguration.GetStandardProperties
+            Dim lProperties As List(Of PropertyMetadataDTO) = PropertyMetadata
+            SequenceCalculator.VerifyAndUpdateSequences(lProperties, True)
+            Return lProperties.AsQueryable()
+        End Function
+
+        Public Function GetSupportedButtonConfigurations() As IQueryable(Of PropertyMetadataDTO) Implements ILayoutConfiguration.GetSupportedButtonConfigurations
+            Return LayoutButtonsFactory.GetSupportedButtons(LayoutType)
+        End Function
+
+        ''' <summary>
+        ''' Describes the LayoutSource member that aProperty reads (e.g. Function() LayoutSource.Comment):
+        ''' its name, its type (a nullable type by its underlying type) and the column it is shown in.
+        ''' </summary>
+        Protected Function GetPropertyMetadata(Of TProperty)(aProperty As Expression(Of Func(Of TProperty)),
+                                                             Optional columnType As LayoutColumnType = LayoutColumnType.StandardProperty,
+                                                             Optional columnId As LayoutColumnId = LayoutColumnId.AnyTp,
+                                                             Optional columnIdSelector As String = Nothing,
+                                                             Optional columnTypeSelector As String = Nothing,
+                                                             Optional includedInLayout As IncludedInLayout = IncludedInLayout.Optional,
+                                                             Optional displayType As DisplayType = DisplayType.Undefined) As PropertyMetadataDTO
+            Dim lBody As Expression = aProperty.Body
+            ' A value-type member read as Object arrives wrapped in a Convert.
+            If TypeOf lBody Is UnaryExpression Then lBody = DirectCast(lBody, UnaryExpression).Operand
+            Dim lMember As MemberExpression = TryCast(lBody, MemberExpression)
+            If lMember Is Nothing Then
+                Throw New ArgumentException("The expression must read a member of the layout source.", NameOf(aProperty))
+            End If
+            Dim lType As Type = If(Nullable.GetUnderlyingType(GetType(TProperty)), GetType(TProperty))
+            Return New PropertyMetadataDTO With {
+                .Name = lMember.Member.Name,
+                .Type = lType.Name,
+                .ColumnType = columnType.GetDescription(),
+                .ColumnId = columnId.GetDescription(),
+                .ColumnIdSelector = columnIdSelector,
+                .ColumnTypeSelector = columnTypeSelector,
+                .Mandatory = includedInLayout = IncludedInLayout.Mandatory,
+                .DisplayType = displayType
+            }
+        End Function
 
         ''' <summary>
         ''' Maps a cell type to the display type used to render it.

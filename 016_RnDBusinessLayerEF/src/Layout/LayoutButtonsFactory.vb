@@ -8,6 +8,16 @@ Partial Public Class LayoutButtonsFactory
     Inherits SessionObject
 
     ''' <summary>
+    ''' The layouts whose rows carry HasDocumentsInInfofield (sample, request, specification,
+    ''' worksheet and plate headers), the property the documents button reads.
+    ''' </summary>
+    Private Shared ReadOnly mDocumentsButtons As LayoutType() = {LayoutType.SampleList, LayoutType.RequestList, LayoutType.SpecificationList, LayoutType.WorkSheetList, LayoutType.PlateList}
+
+    Public Sub New(aSession As Interfaces.ISession(Of RnD.Model.EF.RnDConnection))
+        MyBase.New(aSession)
+    End Sub
+
+    ''' <summary>
     ''' Returns an empty query for layout types not in mDocumentsButtons. The documents button is
     ''' the only button offered, and it appears at most once.
     ''' </summary>
@@ -27,9 +37,9 @@ Partial Public Class LayoutButtonsFactory
             .Name = resource.GetString("Documents"),
             .Type = "Button",
             .Mandatory = False,
-            .ColumnId = LayoutColumnId.Documents.GetDescription(),
+            .ColumnId = LayoutColumnId.ButtonTp.GetDescription(),
             .ColumnType = LayoutColumnType.Button.GetDescription(),
-            .ColumnTypeSelector = LayoutButtonTypes.Documents.GetDescription()
+            .ColumnTypeSelector = LayoutButtonTypes.DocumentsButton.GetDescription()
         }
     End Function
 End Class

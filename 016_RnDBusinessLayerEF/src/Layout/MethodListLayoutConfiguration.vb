@@ -21,7 +21,7 @@ Namespace Layout
 
         Public Overrides ReadOnly Property LayoutType As RnD.Common.Enums.LayoutType
             Get
-                Return RnD.Common.Enums.LayoutType.MethodListView
+                Return RnD.Common.Enums.LayoutType.MethodList
             End Get
         End Property
 
@@ -55,7 +55,7 @@ Namespace Layout
             Dim metadata = (From activeAttr In activeAttrs Select New PropertyMetadataDTO() With {.Name = activeAttr.ShortDescription,
                                                                                               .Type = "Attribute",
                                                                                               .Mandatory = False,
-                                                                                              .ColumnId = LayoutColumnId.LayoutContainer.GetDescription(),
+                                                                                              .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
                                                                                               .ColumnType = LayoutColumnType.Attribute.GetDescription(),
                                                                                               .ColumnTypeSelector = activeAttr.ID.ToString()}).ToList()
             ' Attributes are not sorted, so sequences follow the order in which the headers were
@@ -75,8 +75,8 @@ Namespace Layout
                             .Type = "MethodCell",
                             .Name = methodCell.Cell,
                             .DisplayType = GetDisplayType(methodCell.CellType),
-                            .ColumnId = LayoutColumnId.PropertyContainer.GetDescription(),
-                            .ColumnType = LayoutColumnType.MethodCell.GetDescription()
+                            .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
+                            .ColumnType = LayoutColumnType.Cell.GetDescription()
                         }).OrderBy(Function(x) x.Name).ToList()
 
             SequenceCalculator.VerifyAndUpdateSequences(metadata, True)
@@ -89,7 +89,7 @@ Namespace Layout
             ' This overwrites each property's container and column type, so the fields show as
             ' Sample columns in the property container.
             For Each prop As PropertyMetadataDTO In properties
-                prop.ColumnId = LayoutColumnId.PropertyContainer.GetDescription()
+                prop.ColumnId = LayoutColumnId.AnyTp.GetDescription()
                 prop.ColumnType = LayoutColumnType.Sample.GetDescription()
             Next
             SequenceCalculator.VerifyAndUpdateSequences(properties, True)
@@ -105,26 +105,26 @@ Namespace Layout
                     ' Float columns and the rest are Field columns. Each lambda names a
                     ' MethodHeaderDTO member instead of a string.
                     mPropertyMetadata = New List(Of PropertyMetadataDTO) From {
-                        GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.SampleShortDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Reanalysis, LayoutColumnType.Float, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Unit, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Format, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.ValueF, LayoutColumnType.Float, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.ValueS, LayoutColumnType.Float, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Version, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.MethodNode, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.ExecutorUsername, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.PlannedExecutorUsername, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.EquipmentShortDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.EquipmentDescription, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.Field, LayoutColumnId.PropertyContainer),
-                        GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.Field, LayoutColumnId.PropertyContainer)
+                        GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.SampleShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Reanalysis, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Unit, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Format, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.ValueF, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.ValueS, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Version, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.MethodNode, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.ExecutorUsername, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.PlannedExecutorUsername, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.EquipmentShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.EquipmentDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp),
+                        GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp)
                     }
                 End If
                 Return mPropertyMetadata

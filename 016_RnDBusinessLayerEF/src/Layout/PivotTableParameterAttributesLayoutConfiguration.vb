@@ -63,8 +63,8 @@ Namespace Layout
                 .Name = activeAttr.ShortDescription,
                 .Type = "Attribute",
                 .Mandatory = False,
-                .ColumnId = LayoutColumnId.Attribute_ColGroup.GetDescription,
-                .ColumnType = LayoutColumnType.AttributePropertyJson.GetDescription,
+                .ColumnId = LayoutColumnId.AnyTp.GetDescription,
+                .ColumnType = LayoutColumnType.Attribute.GetDescription,
                 .ColumnTypeSelector = CStr(activeAttr.ID.Value)
               }).ToList
       ' The list is materialized first so the sequence numbers assigned here stay on the same

@@ -30,7 +30,7 @@ Public Class RequestListLayoutConfiguration
 
     Public Overrides ReadOnly Property LayoutType As LayoutType
         Get
-            Return LayoutType.RequestListLayout
+            Return LayoutType.RequestList
         End Get
     End Property
 
@@ -64,7 +64,7 @@ Public Class RequestListLayoutConfiguration
                 .Name = activeAttr.ShortDescription,
                 .Type = "Attribute",
                 .Mandatory = False,
-                .ColumnId = LayoutColumnId.Normal.GetDescription,
+                .ColumnId = LayoutColumnId.AnyTp.GetDescription,
                 .ColumnType = LayoutColumnType.Attribute.GetDescription,
                 .ColumnTypeSelector = activeAttr.ID.ToString
         }).ToList
@@ -84,7 +84,7 @@ Public Class RequestListLayoutConfiguration
             Function(location) New PropertyMetadataDTO With {
                 .Name = location.Description,
                 .Type = "LocationType",
-                .ColumnId = LayoutColumnId.Normal.GetDescription,
+                .ColumnId = LayoutColumnId.AnyTp.GetDescription,
                 .ColumnType = LayoutColumnType.Location.GetDescription,
                 .ColumnTypeSelector = location.ID.ToString,
                 .Mandatory = False
@@ -103,7 +103,7 @@ Public Class RequestListLayoutConfiguration
             Function(infoField) New InfoFieldMetadataDTO With {
                 .Name = infoField.ShortDescription,
                 .Type = "InfoField",
-                .ColumnId = LayoutColumnId.Normal.GetDescription,
+                .ColumnId = LayoutColumnId.AnyTp.GetDescription,
                 .ColumnType = LayoutColumnType.InfoField.GetDescription,
                 .ColumnTypeSelector = infoField.ID.ToString,
                 .Mandatory = False,
@@ -125,30 +125,30 @@ Public Class RequestListLayoutConfiguration
                 With mPropertyMetadata
                     ' Every standard field uses the Normal column type and id; only the dynamic
                     ' columns use another column type.
-                    .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplateVersion, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocument, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocumentVersion, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.SamplingDate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUsername, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.DueDate, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Date1, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Date2, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Date3, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Date4, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Date5, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Priority, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.LabelFormat, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplateTypeShortDescription, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.Normal, LayoutColumnId.Normal))
-                    .Add(GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.Normal, LayoutColumnId.Normal))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplateVersion, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocument, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocumentVersion, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.SamplingDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUsername, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.DueDate, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Date1, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Date2, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Date3, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Date4, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Date5, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Priority, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.LabelFormat, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.RequestTemplateTypeShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
+                    .Add(GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.StandardProperty, LayoutColumnId.AnyTp))
 
                     End With
 

@@ -20,7 +20,7 @@ Namespace Layout
 
         Public Overrides ReadOnly Property LayoutType() As RnD.Common.Enums.LayoutType
             Get
-                Return RnD.Common.Enums.LayoutType.Sample
+                Return RnD.Common.Enums.LayoutType.SampleList
             End Get
         End Property
 
@@ -56,7 +56,7 @@ Namespace Layout
                 .Name = activeAttr.ShortDescription,
                 .Type = "Attribute",
                 .Mandatory = False,
-                .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                .ColumnId = LayoutColumnId.ScTp.GetDescription(),
                 .ColumnType = LayoutColumnType.Attribute.GetDescription(),
                 .ColumnTypeSelector = activeAttr.ID.ToString()
                 })).ToList()
@@ -78,7 +78,7 @@ Namespace Layout
                 {
                     .Name = location.Description,
                     .Type = "LocationType",
-                    .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                    .ColumnId = LayoutColumnId.ScTp.GetDescription(),
                     .ColumnType = LayoutColumnType.Location.GetDescription(),
                     .ColumnTypeSelector = location.ID.ToString(),
                     .Mandatory = False
@@ -100,7 +100,7 @@ Namespace Layout
                     {
                         .Name = infoField.ShortDescription,
                         .Type = "InfoField",
-                        .ColumnId = LayoutColumnId.Sample.GetDescription(),
+                        .ColumnId = LayoutColumnId.ScTp.GetDescription(),
                         .ColumnType = LayoutColumnType.InfoField.GetDescription(),
                         .ColumnTypeSelector = infoField.ID.ToString(),
                         .Mandatory = False,
@@ -121,42 +121,42 @@ Namespace Layout
                 If mPropertyMetadata Is Nothing Then
                     mPropertyMetadata = New List(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO)
                     With mPropertyMetadata
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        ' Dates in this fixed set are declared as LayoutColumnType.Text like every
-                        ' other fixed field, and all of them are IncludedInLayout.Yes.
-                        .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeShortDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeVersion, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        ' Dates in this fixed set are declared as LayoutColumnType.StandardProperty like every
+                        ' other fixed field, and all of them are IncludedInLayout.Mandatory.
+                        .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeVersion, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Shelf life (value and unit)
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeValue, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeUnit, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.SamplingDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeValue, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeUnit, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.SamplingDate, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM created by
-                        .Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUsername, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUsername, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM execution start date
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM execution end date
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM priority
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Priority, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Priority, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Label format
-                        .Add(GetPropertyMetadata(Function() LayoutSource.LabelFormat, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LabelFormat, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Description document
-                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocument, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocument, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Description document version 
-                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocumentVersion, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.DescriptionDocumentVersion, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Date1/2/3/4/5
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Date1, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Date2, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Date3, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Date4, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Date5, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date1, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date2, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date3, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date4, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Date5, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
 
-                        .Add(GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.Text, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.LastComment, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.Comment, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                     End With
                 End If
                 Return mPropertyMetadata

@@ -39,11 +39,11 @@ Namespace Layout
     Public Overrides ReadOnly Property SupportedColumnOptions As Dictionary(Of AssignableToLayout, ColumnConfigurationOption())
       Get
         ' The dictionary is built on first access and kept for the life of the instance. Only the
-        ' AssignableToLayout.NONE key gets an entry, so any other key has no options here.
+        ' AssignableToLayout.StandardProperty key gets an entry, so any other key has no options here.
         If mSupportedColumnOptions Is Nothing Then
           mSupportedColumnOptions = New Dictionary(Of AssignableToLayout, ColumnConfigurationOption())
-          mSupportedColumnOptions.Add(AssignableToLayout.NONE,
-                                      {ColumnConfigurationOption.Sort, ColumnConfigurationOption.Filter}.ToArray)
+          mSupportedColumnOptions.Add(AssignableToLayout.StandardProperty,
+                                      {ColumnConfigurationOption.Sort, ColumnConfigurationOption.Filterable}.ToArray)
         End If
         Return mSupportedColumnOptions
       End Get
@@ -65,22 +65,22 @@ Namespace Layout
           ' turn inside each group. Adding a new limit value means adding all three selector
           ' entries for it.
           mPropertyMetadata = New List(Of PropertyMetadataDTO) From {
-            New PropertyMetadataDTO With {.Name = UNIT_PROP, .Type = GetType(String).Name, .ColumnType = LayoutColumnType.Property.GetDescription, .ColumnId = LayoutColumnId.Unknown.GetDescription, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False},
-            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.ProductSpecification.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False}}
+            New PropertyMetadataDTO With {.Name = UNIT_PROP, .Type = GetType(String).Name, .ColumnType = LayoutColumnType.StandardProperty.GetDescription, .ColumnId = LayoutColumnId.AnyTp.GetDescription, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = TARGET_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = TARGET_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = LOW_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_LIMIT_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = HIGH_LIMIT_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = LOW_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = LOW_SPEC_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "a", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "b", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False},
+            New PropertyMetadataDTO With {.Name = HIGH_SPEC_PROP, .Type = GetType(Double).Name, .ColumnType = LayoutColumnType.Specification.GetDescription, .ColumnId = LayoutColumnId.SpTp.GetDescription, .ColumnIdSelector = "c", .ColumnTypeSelector = HIGH_SPEC_PROP, .Mandatory = False}}
         End If
         Return mPropertyMetadata
 

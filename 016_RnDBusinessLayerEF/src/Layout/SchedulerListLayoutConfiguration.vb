@@ -55,8 +55,8 @@ Namespace Layout
                                                           .Name = activeAttr.ShortDescription,
                                                           .Type = "Attribute",
                                                           .Mandatory = False,
-                                                          .ColumnId = Enums.LayoutColumnId.Attributes.GetDescription(),
-                                                          .ColumnType = Enums.LayoutColumnType.Custom.GetDescription(),
+                                                          .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription(),
+                                                          .ColumnType = Enums.LayoutColumnType.Attribute.GetDescription(),
                                                           .ColumnTypeSelector = activeAttr.ID.Value
                                                       }).ToList()
             SequenceCalculator.VerifyAndUpdateSequences(vActiveAttributesMetadata.AsEnumerable(), True)
@@ -75,13 +75,13 @@ Namespace Layout
                         ' Every fixed column is a Standard column that is always included in the
                         ' layout.
                         mPropertyMetadata = New List(Of PropertyMetadataDTO)() From {
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.ShortDescription, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.Description, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.StatusDescription, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.CreatedByUsername, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of DateTimeOffset?)(Function() .LayoutSource.CreationDate, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.SchedulerTemplateShortDescription, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal),
-                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.SchedulerGroupDescription, Enums.LayoutColumnType.Standard, Enums.LayoutColumnId.Attributes, Nothing, Nothing, Enums.IncludedInLayout.Always, Enums.DisplayType.Normal)
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.ShortDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.Description, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.StatusDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.CreatedByUsername, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of DateTimeOffset?)(Function() .LayoutSource.CreationDate, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.SchedulerTemplateShortDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined),
+                                .GetPropertyMetadata(Of String)(Function() .LayoutSource.SchedulerGroupDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, Enums.IncludedInLayout.Mandatory, Enums.DisplayType.Undefined)
                         }
                     End With
                 End If

@@ -27,7 +27,7 @@ Namespace Layout
 #Region " Properties "
 
     ''' <inheritdoc />
-    Public Overrides ReadOnly Property LayoutType As LayoutType = LayoutType.SpecificationComponentsList
+    Public Overrides ReadOnly Property LayoutType As LayoutType = LayoutType.SpecificationComponentList
 
     ''' <inheritdoc />
     Public Overrides ReadOnly Property Editable As Boolean = True
@@ -55,7 +55,7 @@ Namespace Layout
                                      New PropertyMetadataDTO() With {.Name = activeAttr.ShortDescription,
                                                                      .Type = NameOf(Attribute),
                                                                      .Mandatory = False,
-                                                                     .ColumnId = LayoutColumnId.Unknown.GetDescription,
+                                                                     .ColumnId = LayoutColumnId.AnyTp.GetDescription,
                                                                      .ColumnType = LayoutColumnType.Attribute.GetDescription,
                                                                      .ColumnTypeSelector = activeAttr.ID}).ToList
 
@@ -82,11 +82,11 @@ Namespace Layout
              GetPropertyMetadata(Function() LayoutSource.ShortDescription),
              GetPropertyMetadata(Function() LayoutSource.Description),
              GetPropertyMetadata(Function() LayoutSource.Quantity),
-             GetPropertyMetadata(Function() LayoutSource.ShowPercent, displayType:=DisplayType.ReadOnly),
-             GetPropertyMetadata(Function() LayoutSource.RelativeChildQuantities, displayType:=DisplayType.ReadOnly),
+             GetPropertyMetadata(Function() LayoutSource.ShowPercent, displayType:=DisplayType.FixedText),
+             GetPropertyMetadata(Function() LayoutSource.RelativeChildQuantities, displayType:=DisplayType.FixedText),
              GetPropertyMetadata(Function() LayoutSource.GroupName),
              GetPropertyMetadata(Function() LayoutSource.FunctionName),
-             GetPropertyMetadata(Function() LayoutSource.Declared, displayType:=DisplayType.ReadOnly)
+             GetPropertyMetadata(Function() LayoutSource.Declared, displayType:=DisplayType.FixedText)
              }
         End If
         Return mPropertyMetadata

@@ -25,7 +25,7 @@ Public Class SpecificationListLayoutConfiguration
 
     Public Overrides ReadOnly Property LayoutType As Enums.LayoutType
         Get
-            Return Enums.LayoutType.Specifications
+            Return Enums.LayoutType.SpecificationList
         End Get
     End Property
 
@@ -58,7 +58,7 @@ Public Class SpecificationListLayoutConfiguration
         Dim activeAttributes As List(Of AttributeDTO) = Attributes.GetActiveHeaders().ToList()
         Dim attributesProperty As List(Of PropertyMetadataDTO) = activeAttributes.Select(Function(activeAttr) New PropertyMetadataDTO With
                 {
-                     .Name = activeAttr.ShortDescription, .Type = "Attribute", .Mandatory = False, .ColumnId = Enums.LayoutColumnId.InformationBlock.GetDescription, .ColumnType = Enums.LayoutColumnType.Attribute.GetDescription, .ColumnTypeSelector = activeAttr.ID.ToString
+                     .Name = activeAttr.ShortDescription, .Type = "Attribute", .Mandatory = False, .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription, .ColumnType = Enums.LayoutColumnType.Attribute.GetDescription, .ColumnTypeSelector = activeAttr.ID.ToString
                 }).ToList
         ' Sequences are checked and set on the built list, so the returned columns carry them.
         SequenceCalculator.VerifyAndUpdateSequences(attributesProperty, True)
@@ -73,7 +73,7 @@ Public Class SpecificationListLayoutConfiguration
         Dim activeLocations As List(Of LocationTypeDTO) = Locations.GetActiveHeaders().ToList()
         Dim locationsProperty As List(Of InfoFieldMetadataDTO) = (From loc In activeLocations Where loc.ID = 1000000 Select New InfoFieldMetadataDTO With
                 {
-                     .Name = loc.Description, .Type = "LocationType", .ColumnId = Enums.LayoutColumnId.InformationBlock.GetDescription, .ColumnType = Enums.LayoutColumnType.Plant.GetDescription, .ColumnTypeSelector = DESCRIPTION, .Mandatory = False
+                     .Name = loc.Description, .Type = "LocationType", .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription, .ColumnType = Enums.LayoutColumnType.Plant.GetDescription, .ColumnTypeSelector = DESCRIPTION, .Mandatory = False
                 }).ToList
         SequenceCalculator.VerifyAndUpdateSequences(locationsProperty, True)
         Return (locationsProperty.AsQueryable)
@@ -87,7 +87,7 @@ Public Class SpecificationListLayoutConfiguration
         Dim layoutInfoFields As List(Of InfoFieldDTO) = InfoFields.GetHeadersForLayout().ToList()
         Dim infoFieldsProperty = layoutInfoFields.Select(Function(infoField) New InfoFieldMetadataDTO With
                 {
-                     .Name = infoField.ShortDescription, .Type = "InfoField", .ColumnId = Enums.LayoutColumnId.InformationBlock.GetDescription, .ColumnType = Enums.LayoutColumnType.InfoField.GetDescription, .ColumnTypeSelector = infoField.ID.ToString, .Mandatory = False, .DisplayType = infoField.DisplayType, .HasPostAction = infoField.PostAction IsNot Nothing, .HasValidation = infoField.ValidationCF IsNot Nothing
+                     .Name = infoField.ShortDescription, .Type = "InfoField", .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription, .ColumnType = Enums.LayoutColumnType.InfoField.GetDescription, .ColumnTypeSelector = infoField.ID.ToString, .Mandatory = False, .DisplayType = infoField.DisplayType, .HasPostAction = infoField.PostAction IsNot Nothing, .HasValidation = infoField.ValidationCF IsNot Nothing
                 }).ToList
         SequenceCalculator.VerifyAndUpdateSequences(infoFieldsProperty, True)
         Return (infoFieldsProperty.AsQueryable)
@@ -105,7 +105,7 @@ Public Class SpecificationListLayoutConfiguration
                 .Select(Function(materialProperty) New PropertyMetadataDTO() With
                     {
                         .Name = If(materialProperty.Name = "Description", "MaterialDescription", materialProperty.Name),
-                        .Type = materialProperty.Type, .DisplayType = materialProperty.DisplayType, .Sequence = materialProperty.Sequence, .Mandatory = False, .ColumnId = Enums.LayoutColumnId.InformationBlock.GetDescription, .ColumnType = Enums.LayoutColumnType.MaterialProperty.GetDescription, .ColumnTypeSelector = materialProperty.ColumnTypeSelector
+                        .Type = materialProperty.Type, .DisplayType = materialProperty.DisplayType, .Sequence = materialProperty.Sequence, .Mandatory = False, .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription, .ColumnType = Enums.LayoutColumnType.Material.GetDescription, .ColumnTypeSelector = materialProperty.ColumnTypeSelector
                     }).ToList
         SequenceCalculator.VerifyAndUpdateSequences(allProperties, True)
         Return (materialProperties.AsQueryable)
@@ -120,7 +120,7 @@ Public Class SpecificationListLayoutConfiguration
         Dim activeAttributes As List(Of AttributeDTO) = Attributes.GetActiveHeaders().ToList()
         Dim attributesProperty As List(Of PropertyMetadataDTO) = activeAttributes.Select(Function(activeAttr) New PropertyMetadataDTO With
                 {
-                     .Name = activeAttr.ShortDescription, .Type = "Attribute", .Mandatory = False, .ColumnId = Enums.LayoutColumnId.InformationBlock.GetDescription, .ColumnType = Enums.LayoutColumnType.MaterialAttribute.GetDescription, .ColumnTypeSelector = activeAttr.ID.ToString
+                     .Name = activeAttr.ShortDescription, .Type = "Attribute", .Mandatory = False, .ColumnId = Enums.LayoutColumnId.AnyTp.GetDescription, .ColumnType = Enums.LayoutColumnType.MaterialAttribute.GetDescription, .ColumnTypeSelector = activeAttr.ID.ToString
                 }).ToList
         SequenceCalculator.VerifyAndUpdateSequences(attributesProperty, True)
         Return (attributesProperty.AsQueryable)
@@ -135,28 +135,28 @@ Public Class SpecificationListLayoutConfiguration
             If (MyBase.mPropertyMetadata Is Nothing) Then
                 Dim metadata = New List(Of PropertyMetadataDTO)
 
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.SpecificationValue, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Version, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Description, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.FrameShortDescription, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastStatusChange, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUserName, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.CreatedOn, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.FrameVersion, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextDescription, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey1, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey2, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey3, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey4, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey5, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastStatusChange, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.SpecificationValue, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Version, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Description, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.FrameShortDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastStatusChange, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.CreatedByUserName, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.CreatedOn, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.FrameVersion, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.StatusDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextDescription, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey1, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey2, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey3, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey4, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.ContextKey5, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastStatusChange, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
                 ' EffectiveFrom is shown as a date only. The other header columns use the default
                 ' display type.
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.EffectiveFrom, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock, Nothing, Nothing, , DisplayType.DateOnly))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Level, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Comment, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
-                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastComment, Enums.LayoutColumnType.Normal, Enums.LayoutColumnId.InformationBlock))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.EffectiveFrom, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp, Nothing, Nothing, , DisplayType.DateControl))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Level, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.Comment, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
+                metadata.Add(GetPropertyMetadata(Function() LayoutSource.LastComment, Enums.LayoutColumnType.StandardProperty, Enums.LayoutColumnId.AnyTp))
 
                 MyBase.mPropertyMetadata = metadata
             End If

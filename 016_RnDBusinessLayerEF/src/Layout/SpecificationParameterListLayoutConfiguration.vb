@@ -68,7 +68,7 @@ Public Class SpecificationParameterListLayoutConfiguration
 																								  .Name = activeAttr.ShortDescription,
 																								  .Type = "Attribute",
 																								  .Mandatory = False,
-																								  .ColumnId = LayoutColumnId.Description.GetDescription(),
+																								  .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
 																								  .ColumnType = LayoutColumnType.Attribute.GetDescription(),
 																								  .ColumnTypeSelector = CStr(activeAttr.ID.Value)
 																							  }
@@ -87,7 +87,7 @@ Public Class SpecificationParameterListLayoutConfiguration
 		' unlike the per-attribute columns.
 		Dim lDynamicAttributeMetaData As List(Of PropertyMetadataDTO) = New List(Of PropertyMetadataDTO)(
 		{
-			New PropertyMetadataDTO() With {.Name = "Dynamic Attribute", .Type = "DynamicAttribute", .Mandatory = False, .ColumnId = LayoutColumnId.Description.GetDescription(), .ColumnType = LayoutColumnType.DynamicAttribute.GetDescription()}
+			New PropertyMetadataDTO() With {.Name = "Dynamic Attribute", .Type = "DynamicAttribute", .Mandatory = False, .ColumnId = LayoutColumnId.AnyTp.GetDescription(), .ColumnType = LayoutColumnType.DynamicAttribute.GetDescription()}
 		})
 
 		Return lDynamicAttributeMetaData.AsQueryable()
@@ -106,7 +106,7 @@ Public Class SpecificationParameterListLayoutConfiguration
 										GetPropertyMetadata(Function() LayoutSource.ParameterDefinitionVersion),
 										GetPropertyMetadata(Function() LayoutSource.ShortDescription),
 										GetPropertyMetadata(Function() LayoutSource.Description),
-										GetPropertyMetadata(Function() LayoutSource.Unit, columnType:=LayoutColumnType.Token),
+										GetPropertyMetadata(Function() LayoutSource.Unit, columnType:=LayoutColumnType.StandardProperty),
 										GetPropertyMetadata(Function() LayoutSource.LowLimit),
 										GetPropertyMetadata(Function() LayoutSource.HighLimit),
 										GetPropertyMetadata(Function() LayoutSource.LowSpec),

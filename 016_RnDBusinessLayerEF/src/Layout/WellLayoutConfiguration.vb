@@ -24,7 +24,7 @@ Namespace Layout
 
     Public Overrides ReadOnly Property LayoutType As LayoutType
       Get
-        Return LayoutType.Well
+        Return LayoutType.PlateWell
       End Get
     End Property
 
@@ -45,8 +45,8 @@ Namespace Layout
       ' objects, so the retagging and renumbering below apply to the items returned.
       Dim ls = (New MethodListLayoutConfiguration(Session)).GetStandardProperties.ToList
       For Each p In ls
-        p.ColumnId = LayoutColumnId.Value.GetDescription
-        p.ColumnType = LayoutColumnType.Plate.GetDescription
+        p.ColumnId = LayoutColumnId.MeTp.GetDescription
+        p.ColumnType = LayoutColumnType.StandardProperty.GetDescription
         ' Every method property gets the same selector.
         p.ColumnIdSelector = "~ANY~"
       Next
@@ -59,8 +59,8 @@ Namespace Layout
       'In this case, all the sample property metadata comes from SampleListLayoutConfiguration class
       Dim ls = (New SampleListLayoutConfiguration(Session)).GetStandardProperties.ToList
       For Each p In ls
-        p.ColumnId = LayoutColumnId.Sample.GetDescription
-        p.ColumnType = LayoutColumnType.Method.GetDescription
+        p.ColumnId = LayoutColumnId.ScTp.GetDescription
+        p.ColumnType = LayoutColumnType.Sample.GetDescription
       Next
       SequenceCalculator.VerifyAndUpdateSequences(ls, True)
       Return ls.AsQueryable()
@@ -70,7 +70,7 @@ Namespace Layout
       'In this case, all the well property metadata comes from WellDTO class
       Dim ls = (New WellLayoutConfigurationHelper(Session)).GetStandardProperties.ToList
       For Each p In ls
-        p.ColumnId = LayoutColumnId.Sample.GetDescription
+        p.ColumnId = LayoutColumnId.ScTp.GetDescription
         p.ColumnType = LayoutColumnType.Well.GetDescription
       Next
       SequenceCalculator.VerifyAndUpdateSequences(ls, True)
@@ -125,11 +125,11 @@ Namespace Layout
               ' Row number is added before column number. GetWellProperties passes this list order
               ' to the sequence check.
               .Add(
-              GetPropertyMetadata(Function() LayoutSource.RowNumber, LayoutColumnType.Plate, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default)
+              GetPropertyMetadata(Function() LayoutSource.RowNumber, LayoutColumnType.Well, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined)
               )
 
               .Add(
-              GetPropertyMetadata(Function() LayoutSource.ColumnNumber, LayoutColumnType.Plate, LayoutColumnId.Sample, Nothing, Nothing, IncludedInLayout.Yes, DisplayType.Default)
+              GetPropertyMetadata(Function() LayoutSource.ColumnNumber, LayoutColumnType.Well, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined)
               )
 
             End With

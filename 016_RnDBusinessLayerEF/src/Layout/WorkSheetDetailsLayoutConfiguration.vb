@@ -68,7 +68,7 @@ Namespace Layout
                                       .Name = activeAttr.ShortDescription,
                                       .Type = "Attribute",
                                       .Mandatory = False,
-                                      .ColumnId = LayoutColumnId.AllProperties.GetDescription(),
+                                      .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
                                       .ColumnType = LayoutColumnType.Attribute.GetDescription(),
                                       .ColumnTypeSelector = activeAttr.ID.ToString
                                     }).ToList()
@@ -92,7 +92,7 @@ Namespace Layout
                                     {
                                       .Name = infoField.ShortDescription,
                                       .Type = "InfoField",
-                                      .ColumnId = LayoutColumnId.AllProperties.GetDescription(),
+                                      .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
                                       .ColumnType = LayoutColumnType.InfoField.GetDescription(),
                                       .ColumnTypeSelector = infoField.ID.ToString,
                                       .Mandatory = False,
@@ -124,8 +124,8 @@ Namespace Layout
 
         ' Method properties get their own column id, while sample properties below go into
         ' AllProperties.
-        tempProperty.ColumnId = LayoutColumnId.MethodProperties.GetDescription()
-        tempProperty.ColumnType = LayoutColumnType.Property.GetDescription()
+        tempProperty.ColumnId = LayoutColumnId.MeTp.GetDescription()
+        tempProperty.ColumnType = LayoutColumnType.StandardProperty.GetDescription()
         tempProperty.ColumnIdSelector = "~ANY~"
 
         ' The match is exact and case-sensitive, so a differently spelled name stays in the
@@ -158,8 +158,8 @@ Namespace Layout
       For Each tempProperty In sampleList
         ' Every sample property goes to AllProperties and is only distinguished by its
         ' SampleProperty column type.
-        tempProperty.ColumnId = LayoutColumnId.AllProperties.GetDescription()
-        tempProperty.ColumnType = LayoutColumnType.SampleProperty.GetDescription()
+        tempProperty.ColumnId = LayoutColumnId.AnyTp.GetDescription()
+        tempProperty.ColumnType = LayoutColumnType.Sample.GetDescription()
       Next
 
       SequenceCalculator.VerifyAndUpdateSequences(sampleList, True)
@@ -185,7 +185,7 @@ Namespace Layout
                                                     .Mandatory = False,
                                                     .Type = "MethodCell",
                                                     .Name = cell.CELL_SHORT_DESC & " : ValueS",
-                                                    .ColumnId = LayoutColumnId.SingleLine.GetDescription(),
+                                                    .ColumnId = LayoutColumnId.AnyTp.GetDescription(),
                                                     .ColumnIdSelector = cell.CELL_SHORT_DESC,
                                                     .ColumnType = LayoutColumnType.Cell.GetDescription(),
                                                     .ColumnTypeSelector = "ValueS",

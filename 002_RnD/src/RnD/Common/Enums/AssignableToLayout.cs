@@ -64,6 +64,14 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Material Attribute
         /// </summary>
-        MaterialAttribute = 14
+        MaterialAttribute = 14,
+        /// <summary>
+        /// Pivot table
+        /// </summary>
+        PivotTable = 15,
+        /// <summary>
+        /// Pivot table exported as an XLSX layout
+        /// </summary>
+        PivotTableXLSXLayout = 16
     }
 }

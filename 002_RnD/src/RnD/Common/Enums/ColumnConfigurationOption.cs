@@ -53,6 +53,11 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The column type.
         /// </summary>
-        DisplayType
+        DisplayType,
+
+        /// <summary>
+        /// If the column should be sortable.
+        /// </summary>
+        Sort
     }
 }

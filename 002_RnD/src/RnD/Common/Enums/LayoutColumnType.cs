@@ -76,6 +76,11 @@ namespace RnD.Common.Enums
         /// material-attribute kind.
         /// </summary>
         [Description("MAAU_VTP")]
-        MaterialAttribute
+        MaterialAttribute,
+        /// <summary>
+        /// A specification limit value; the column id selector names the spec set (a, b or c).
+        /// </summary>
+        [Description("SPEC_VTP")]
+        Specification
     }
 }
