@@ -106,6 +106,15 @@ Public Class RndvChAu
 #End Region
 
 #Region "BaseEntity (TextEntity)"
+    ' The CH key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+    Public Property CH As Decimal
+        Get
+            Return ROOT_PARENT_ID
+        End Get
+        Set(value As Decimal)
+            ROOT_PARENT_ID = value
+        End Set
+    End Property
     <Attributes.EntityKey(1)> _
     Public Property ROOT_PARENT_ID() As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 

@@ -28,10 +28,10 @@ Public Class RndvPcAuLang
     End Property
 
     ''' <summary>
-    ''' Private, so Value is reached only through ILanguageEntityHasValue; a public Value would
-    ''' clash with the VALUE property, since Visual Basic names ignore case.
+    ''' Value of ILanguageEntityHasValue under another name: a property named Value would clash
+    ''' with the VALUE property, since Visual Basic names ignore case.
     ''' </summary>
-    Private Property LanguageValue As String Implements ILanguageEntityHasValue.Value
+    Public Property LanguageValue As String Implements ILanguageEntityHasValue.Value
         Get
             Return VALUE
         End Get

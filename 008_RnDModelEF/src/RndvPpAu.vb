@@ -355,6 +355,15 @@ Public Class RndvPpPrAu
     End If
 
   End Sub
+  ' The PP key column; ROOT_PARENT_ID is the same value under the attribute interface name.
+  Public Property PP As Decimal
+      Get
+          Return ROOT_PARENT_ID
+      End Get
+      Set(value As Decimal)
+          ROOT_PARENT_ID = value
+      End Set
+  End Property
   <EntityKey(1)>
   Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
     Get

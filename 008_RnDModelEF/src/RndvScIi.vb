@@ -134,7 +134,7 @@ Public Class RndvScIi
     ''' Interface writes go through VALUE, so they get the same blank-to-Nothing normalization
     ''' and delegate routing as direct writes.
     ''' </summary>
-    Private Property IIVALUE As String Implements IInfoFieldEntity.IIVALUE
+    Public Property IIVALUE As String Implements IInfoFieldEntity.IIVALUE
         Get
             Return Me.VALUE
         End Get

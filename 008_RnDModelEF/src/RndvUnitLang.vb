@@ -19,7 +19,15 @@ Public Class RndvUnitLang
     Public Property UNIT_ID As Decimal
 
     <EntityKey(2)>
-    Public Property LANG_ID As Decimal Implements ILanguageEntity.LanguageId
+    Public Property LANG_ID As Decimal
+    Public Property LanguageId As Decimal Implements ILanguageEntity.LanguageId
+        Get
+            Return LANG_ID
+        End Get
+        Set(value As Decimal)
+            LANG_ID = value
+        End Set
+    End Property
 
     Public Property UNIT As String
 

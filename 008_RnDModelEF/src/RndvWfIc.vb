@@ -54,7 +54,7 @@ Public Class RndvWfIc
         End Set
     End Property
 
-    Private Property IC_SHORT_DESC As String Implements IInfoCardEntity.IC_SHORT_DESC
+    Public Property IC_SHORT_DESC As String Implements IInfoCardEntity.IC_SHORT_DESC
         Get
             return SHORT_DESC
         End Get

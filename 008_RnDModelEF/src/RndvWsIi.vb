@@ -123,7 +123,7 @@ Public Class RndvWsIi
         End Set
     End Property
 
-    Private Property IIVALUE As String Implements IInfoFieldEntity.IIVALUE
+    Public Property IIVALUE As String Implements IInfoFieldEntity.IIVALUE
         Get
             Return VALUE
         End Get

@@ -119,9 +119,9 @@ Partial Public Class RndvSpIiCompAu
     Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
 
     <Obsolete>
-    Protected Overridable Property VALUE_COMPUTED As String
+    Public Overridable Property VALUE_COMPUTED As String
     <Obsolete>
-    Protected Overridable Property VALUE_MAIN As String
+    Public Overridable Property VALUE_MAIN As String
     Public Property SP As Decimal
     Public Property SP_VERSION As Decimal
     Public Property WHAT As String Implements IAuditable.WHAT

@@ -116,13 +116,13 @@ Partial Public Class RndvSpIiPpsgCell
     Public Property LY As Decimal
     Public Property LY_VERSION As Decimal
     <Obsolete>
-    Protected Overridable Property LY_DSP_TITLE_COMPUTED As String
+    Public Overridable Property LY_DSP_TITLE_COMPUTED As String
     <Obsolete>
-    Protected Overridable Property LY_DSP_TITLE_MAIN As String
+    Public Overridable Property LY_DSP_TITLE_MAIN As String
     <Obsolete>
-    Protected Overridable Property VALUE_S_MAIN As String
+    Public Overridable Property VALUE_S_MAIN As String
     <Obsolete>
-    Protected Overridable Property VALUE_S_COMPUTED As String
+    Public Overridable Property VALUE_S_COMPUTED As String
     ''' <summary>
     ''' Numeric cell value. The localizable text is VALUE_S, which is what implements
     ''' IHasLocalizableValue.VALUE.
