@@ -43,7 +43,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             typeConfig.Property(x => x.DESCRIPTION_COMPUTED).Name = "DESCRIPTION_TRANSLATED";
             // SHORT_DESCRIPTION has no text replacement, so it disappears from the service
             // entirely.
-            typeConfig.Ignore(x => x.SHORT_DESCRIPTION);
+            typeConfig.Ignore(x => x.SHORT_DESC);
             typeConfig.Ignore(x => x.EnableHistory);
             typeConfig.Ignore(x => x.TR_SEQ);
             typeConfig.Ignore(x => x.EV_SEQ);

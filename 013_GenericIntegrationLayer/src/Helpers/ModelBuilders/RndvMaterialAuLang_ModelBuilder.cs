@@ -27,9 +27,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Parent and the localisation helpers are hidden; LANG_ID carries the language
             // instead.
-            typeConfig.Ignore(x => x.Parent);
+            typeConfig.Ignore(x => x.ParentEntity);
             typeConfig.Ignore(x => x.LanguageId);
-            typeConfig.Ignore(x => x.LocalizableValue);
+            typeConfig.Ignore(x => x.LanguageValue);
         }
     }
 }

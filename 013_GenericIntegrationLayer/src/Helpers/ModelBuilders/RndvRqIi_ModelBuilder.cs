@@ -68,7 +68,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders {
             typeConfig.Ignore(x => x.WHAT);
             typeConfig.Ignore(x => x.WHAT_DESCRIPTION); 
             typeConfig.Ignore(x => x.WHY); 
-            typeConfig.Ignore(x => x.IInfoFieldEntity_LOOK_UP_PTR_IE); 
+            typeConfig.Ignore(x => x.LOOK_UP_PTR_IE); 
             
         }
         protected override void BuildRelatedEntities(ODataModelBuilder builder) {

@@ -27,10 +27,10 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // The Parent link and the generic localization members are hidden, so only the stored
             // columns are exposed.
-            typeConfig.Ignore(x => x.Parent);
+            typeConfig.Ignore(x => x.ParentEntity);
 
             typeConfig.Ignore(x => x.LanguageId);
-            typeConfig.Ignore(x => x.LocalizableValue);
+            typeConfig.Ignore(x => x.LanguageValue);
         }
     }
 

@@ -90,7 +90,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             // AR was already ignored above after its string form took the name "AR"; this repeats
             // that ignore.
             typeConfig.Ignore(x => x.AR);
-            typeConfig.Ignore(x => x.IInfoFieldEntity_LOOK_UP_PTR_IE);
+            typeConfig.Ignore(x => x.LOOK_UP_PTR_IE);
         }
 
         /// <summary>

@@ -39,7 +39,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             typeConfig.Ignore(x => x.VALUE);
             typeConfig.Property(x => x.VALUE_MAIN).Name = nameof(RndvScMeAu.VALUE);
-            typeConfig.Property(x => x.VALUE_COMPUTED).Name = nameof(RndvScMeAu.VALUE_TRANSLATED);
+            typeConfig.Property(x => x.VALUE_COMPUTED).Name = "VALUE_TRANSLATED";
 
             // Navigation, history and audit-trail fields stay out of the published shape.
             typeConfig.Ignore(x => x.RndvScMeAuLang);

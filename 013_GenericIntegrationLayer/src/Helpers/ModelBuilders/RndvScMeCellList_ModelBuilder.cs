@@ -40,7 +40,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
             typeConfig.Ignore(x => x.VALUE_S);
             typeConfig.Property(x => x.VALUE_S_MAIN).Name = nameof(RndvScMeCellList.VALUE_S);
-            typeConfig.Property(x => x.VALUE_S_COMPUTED).Name = nameof(RndvScMeCellList.VALUE_S_TRANSLATED);
+            typeConfig.Property(x => x.VALUE_S_COMPUTED).Name = "VALUE_S_TRANSLATED";
 
             // The per-language collection is not published; only the main and computed values are.
             typeConfig.Ignore(x => x.RndvScMeCellListLang);

@@ -67,7 +67,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             typeConfig.Ignore(x => x.RndvScMeCellOutput);
             typeConfig.Ignore(x => x.RndvScMeCellInput);
             typeConfig.Ignore(x => x.RndvScMeCellLang);
-            typeConfig.Ignore(x => x.RndvScMeCellSpreadSheet);
+            typeConfig.Ignore(x => x.SpreadSheet);
 
             typeConfig.Ignore(x => x.LocalizablePropertyNameMapping);
 

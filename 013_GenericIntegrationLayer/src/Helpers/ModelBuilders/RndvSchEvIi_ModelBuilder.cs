@@ -88,7 +88,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             typeConfig.Ignore(x => x.EV_SEQ);
             typeConfig.Ignore(x => x.WHAT);
             typeConfig.Ignore(x => x.WHAT_DESCRIPTION);
-            typeConfig.Ignore(x => x.IInfoFieldEntity_LOOK_UP_PTR_IE);
+            typeConfig.Ignore(x => x.LOOK_UP_PTR_IE);
             typeConfig.Ignore(x => x.WHY);
         }
     }

@@ -12,7 +12,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // NAME is part of the key, so two entries in one spreadsheet must not share a name.
             typeConfig.HasKey(x => x.SS_ID);
-            typeConfig.HasKey(x => x.NAME);
+            typeConfig.HasKey(x => x.Name);
         }
 
         protected override EntitySetConfiguration<RndvSpreadSheetCoName> RegisterEntitySet(ODataModelBuilder builder)

@@ -34,7 +34,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 			// The key mixes a decimal and a string, so the same NAME may occur under different
 			// SS_ID values but not twice under one.
 			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, decimal>>)(x => x.SS_ID));
-			typeConfig.HasKey<string>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, string>>)(x => x.NAME));
+			typeConfig.HasKey<string>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, string>>)(x => x.Name));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpName> RegisterEntitySet(ODataModelBuilder builder)

@@ -30,7 +30,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         protected override void IgnoreProperties(EntityTypeConfiguration<RndvUnitLang> typeConfig)
         {
             // Ignore other properties
-            typeConfig.Ignore(x => x.Parent);
+            typeConfig.Ignore(x => x.ParentEntity);
             // Parent and LanguageId are hidden, so each row carries only its key columns and its
             // text.
             typeConfig.Ignore(x => x.LanguageId);

@@ -13,7 +13,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
     protected override void RegisterEntityKeys(EntityTypeConfiguration<RndvWfTpIp> typeConfig)
     {
       typeConfig.HasKey(x => x.WF_TP);
-      typeConfig.HasKey(x => x.WF_TP_VERSION);
+      typeConfig.HasKey(x => x.VERSION);
       typeConfig.HasKey(x => x.IP);
       typeConfig.HasKey(x => x.SEQ);
     }
