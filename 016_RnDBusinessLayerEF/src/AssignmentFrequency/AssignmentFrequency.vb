@@ -29,7 +29,7 @@ Namespace AssignmentFrequency
         ''' This class object logger
         ''' </summary>
         Private Shared Log As ILog = LogManager.GetLogger(GetType(AssignmentFrequency))
-        Private Shared EmptyContext As Func(Of IStandardCustomizationObject) = Function() Nothing
+        Friend Shared EmptyContext As Func(Of IStandardCustomizationObject) = Function() Nothing
 
 #End Region
 

@@ -20,6 +20,10 @@ Namespace Base
 Partial Public Class AttributeTranslatorPPSG
     Inherits BusinessObject
 
+    Private mAttributeValueList As RnD.BusinessLayer.EF.Attribute.AttributeValueList
+    Private mLanguageCreator As RnD.Model.EF.DataLocalization.LanguageCreator
+    Private ReadOnly mCellType As PPSGCellType
+
     Private ReadOnly Property AttributeValueList As RnD.BusinessLayer.EF.Attribute.AttributeValueList
         Get
             ' Created on first use and then reused for the lifetime of this translator, tied to

@@ -15,6 +15,8 @@ Namespace Base
         Private mLayout As Layout.Layout
         Private mMultiLanguage As MultiLanguage.MultiLanguage
         Private mIdSequenceGenerator As Common.IdSequenceGenerator
+        Private mValueFormatter As Common.ValueFormatter
+        Private mEventFactory As Utilities.EventFactory
 
 #End Region
 

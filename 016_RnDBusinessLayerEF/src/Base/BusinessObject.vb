@@ -19,11 +19,36 @@ Namespace Base
             End Get
         End Property
 
+        ''' <summary>
+        ''' Whether a nested list of an updated DTO has to be saved. A list that only one side holds
+        ''' is set to an empty list there, so that both can be compared; both lists Nothing means
+        ''' nothing to save.
+        ''' </summary>
+        Protected Function CheckAndSetNestedProperty(Of T)(ByRef aNewValue As IEnumerable(Of T), ByRef aOldValue As IEnumerable(Of T)) As Boolean
+            If aNewValue Is Nothing AndAlso aOldValue Is Nothing Then
+                Return False
+            End If
+            If aNewValue Is Nothing Then
+                aNewValue = New List(Of T)
+            End If
+            If aOldValue Is Nothing Then
+                aOldValue = New List(Of T)
+            End If
+            Return Not Utilities.CompareObjectsUtils.GetObjectComparer().Compare(aNewValue.ToList(), aOldValue.ToList()).AreEqual
+        End Function
+
 #End Region
 
 #Region "Property fields"
 
         Private mTaskScheduler As TaskScheduler.TaskScheduler
+
+        ''' <summary>
+        ''' Helpers that derived classes make on first use from the session, behind their own properties.
+        ''' </summary>
+        Protected mTimeZone As Timezone.TimeZone
+        Protected mHistory As History.History
+        Protected mHistoryManager As History.HistoryManager
 
 #End Region
 

@@ -96,6 +96,66 @@ Namespace Base
 			ValidateInfoCardValues(aStubToValidate)
 		End Sub
 
+		''' <summary>
+		''' The info field business object of the parent type.
+		''' </summary>
+		Protected MustOverride ReadOnly Property InfoFields As InfoFieldBase
+
+		''' <summary>
+		''' Loads the spreadsheet of a spreadsheet info field from the parent type's table.
+		''' </summary>
+		Protected MustOverride Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO)
+
+		''' <summary>
+		''' The attributes the card inherits, as they stand in the database.
+		''' </summary>
+		Protected MustOverride Function InitAndSaveInfoCardAttributes(aInfoCardStub As InfoCardStub) As IEnumerable(Of AttributeDTO)
+
+		''' <summary>
+		''' Removes the card from its parent.
+		''' </summary>
+		Protected Overridable Sub DeleteInfoCard(aInfoCardStub As InfoCardStub)
+			Throw New NotSupportedException(GetTranslatedException("FeatureNotSupported"))
+		End Sub
+
+		''' <summary>
+		''' The info profiles that follow the card's profile in the parent's template, in order. None by default.
+		''' </summary>
+		Protected Overridable Function GetNextInfoProfiles(aInfoCardToAdd As InfoCardStub) As List(Of Decimal)
+			Return New List(Of Decimal)
+		End Function
+
+		''' <summary>
+		''' The stubs of the cards to add for the given info profiles; problems go to aErrors.
+		''' </summary>
+		Protected Overridable Function CreateAndAddInfoCards(aInitializer As InitializerStub, aModifyFlag As ModifyFlag, aInfoProfiles As List(Of GenericDTOKeys), ByRef aErrors As List(Of String)) As IEnumerable(Of InfoCardStub)
+			Throw New NotSupportedException(GetTranslatedException("FeatureNotSupported"))
+		End Function
+
+		''' <summary>
+		''' The cards the initializer's parent (request, plate or sample) already holds, in node order, with mapped fields only.
+		''' </summary>
+		Public Overridable Function GetExistingInfoCards(aParams As InitializerStub) As IQueryable(Of InfoCardFullDTO)
+			If aParams.RequestId.HasValue Then
+				Dim lRequestId = aParams.RequestId.Value
+				Return Session.Context.RndvRqIc.Where(Function(lIc) lIc.RQ = lRequestId).OrderBy(Function(lIc) lIc.ICNODE).Select(CustomMapper.RndvRqIc_FullDTO)
+			ElseIf aParams.PlateId.HasValue Then
+				Dim lPlateId = aParams.PlateId.Value
+				Return Session.Context.RndvPlIc.Where(Function(lIc) lIc.PL = lPlateId).OrderBy(Function(lIc) lIc.ICNODE).Select(CustomMapper.RndvPlIc_FullDTO)
+			Else
+				Dim lSampleId = aParams.SampleId
+				Return Session.Context.RndvScIc.Where(Function(lIc) lIc.SC = lSampleId).OrderBy(Function(lIc) lIc.ICNODE).Select(CustomMapper.RndvScIc_FullDTO)
+			End If
+		End Function
+
+		''' <summary>
+		''' Checks that every info field of the cards that needs a comment has one.
+		''' </summary>
+		Public Overridable Sub CheckCommentRequired(aInfoCards As List(Of InfoCardFullDTO), aParentId As Decimal?)
+			Dim lInfoFields = aInfoCards.Where(Function(x) x.InfoFields IsNot Nothing).SelectMany(Function(x) x.InfoFields).ToList()
+			InfoFields.CheckCommentRequired(lInfoFields, aParentId)
+		End Sub
+
 		Protected Overrides Sub InitAndSaveAttributes(aStubToSave As InfoCardStub, aResult As InfoCardFullDTO)
 			'We don't save anything here. We just get a list of inherited attributes that already exist in the database.
 			'These become part of the result.
@@ -137,7 +197,7 @@ Namespace Base
 			' InfoFields is materialized first so that the image, tab index and record values set
 			' below stay on the objects the DTO holds. A deferred query could yield new objects on
 			' every enumeration.
-			For Each infocard In lReturnData
+			For Each infocard As InfoCardFullDTO In lReturnData
 				infocard.InfoFields = infocard.InfoFields.ToList()
 				AttachImage(infocard)
 				infocard.IsCreatedAfterFixRendering = IsObjectCreatedAfterFixRendering(infocard.IpEffectiveDateTime)

@@ -41,6 +41,34 @@ Public MustInherit Class InfoFieldBase
     End Function
 
     ''' <summary>
+    ''' Saves the changed value of one info field.
+    ''' </summary>
+    Friend MustOverride Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO)
+
+    ''' <summary>
+    ''' Checks that every field that needs a comment has one.
+    ''' </summary>
+    Friend MustOverride Sub CheckCommentRequired(aInfoFields As List(Of InfoFieldFullDTO), aParentId As Decimal?)
+
+    ''' <summary>
+    ''' Creates the field of the parent type for a field of the info profile.
+    ''' </summary>
+    Friend MustOverride Function CreateInfoField(aInfoCardStub As InfoCardStub, aInfoFieldDefinition As RndvIe, aInfoProfileInfoField As RndvIpIe, aInfoFieldNodeNumber As Decimal, aDefaultSettings As RndvObjects, aInfoFieldDefinitionVersion As Decimal) As InfoFieldFullDTO
+
+    Friend MustOverride Function UpdateInfoField(aInfoFieldStub As InfoFieldStub, aComparisonResult As KellermanSoftware.CompareNetObjects.ComparisonResult) As InfoFieldDTO
+
+    Protected MustOverride Function GetInfoFieldDefaultValue(aInfoFieldDefinition As RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
+
+    Friend MustOverride Sub AttachDocuments(ByRef lInfoFieldDto As InfoFieldDTO, Optional aHeadersOnly As Boolean = False)
+
+    ''' <summary>
+    ''' Copies the fields of one card from one parent to another.
+    ''' </summary>
+    Friend Overridable Function CopyInfoFields(aInfoCard As Decimal, aInfoCardNode As Decimal, aSourceId As Decimal, aDestinationId As Decimal) As IEnumerable(Of InfoFieldFullDTO)
+        Throw New NotSupportedException(GetTranslatedException("FeatureNotSupported"))
+    End Function
+
+    ''' <summary>
     ''' Creates full info field dto objects for a given info card stub using child info fields defined in the info profile
     ''' </summary>
     ''' <param name="aInfoCardStub"></param>
@@ -275,7 +303,7 @@ Public MustInherit Class InfoFieldBase
 			' column.
 			Dim AllSpecSets = DynamicAttributeUtils.GetConfigSpecSetsOfInfofield(Session, aInfoField.InfoCard, aInfoField.InfoCardVersion, aInfoField.ID)
 
-			For Each layout In aInfoField.ParameterSpecSetGrid.LayoutDetails
+			For Each layout As LayoutDetailDTO In aInfoField.ParameterSpecSetGrid.LayoutDetails
 				If DynamicAttributeUtils.IsDynamicAttributeColumn(layout) Then
 					' The list is rebuilt for each dynamic column, so earlier contents are
 					' discarded.

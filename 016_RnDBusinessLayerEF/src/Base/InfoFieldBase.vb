@@ -28,6 +28,32 @@ Namespace Base
 
 #End Region
 
+#Region "Members of the card type"
+
+        Protected MustOverride Function GetInfoFieldsForInfoCard(aInfoCard As TIc) As List(Of TIi)
+
+        Protected MustOverride Function GetPpsgLayout(aInfoField As TIi) As TLy
+
+        Protected MustOverride Function MapToDTO(aInfoField As TIi) As InfoFieldFullDTO
+
+        Protected MustOverride Function GetParameterSpecSet(aInfoField As InfoFieldFullDTO) As List(Of ParameterPPSGFullDTO)
+
+        Protected MustOverride Function MapInfoFieldToPpsgGrid(aInfoField As TIi) As PPSGGridFullDTO
+
+        Protected MustOverride Function GetSpreadSheet(aInfoField As TIi) As RnD.BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO
+
+        Protected MustOverride Sub PopulateAdditionalInfoFieldProperties(aInfoFieldList As List(Of InfoFieldFullDTO))
+
+        Protected MustOverride Sub FillValueList(aInfoFieldList As List(Of InfoFieldFullDTO))
+
+        Protected MustOverride Function GetCalculationFormulas(aInfoFieldDTO As InfoFieldFullDTO) As List(Of CalculationFormulaDTO)
+
+        Protected MustOverride Sub SetComponentListInformation(ByRef aInfoFieldDTO As InfoFieldFullDTO, aInfoCard As TIc, aInfoField As TIi)
+
+        Protected MustOverride Sub SetBomInformation(ByRef aInfoFieldDTO As InfoFieldFullDTO, aInfoCard As TIc, aInfoField As TIi, Optional aFetchValueList As Boolean = True)
+
+#End Region
+
 #Region "Public Methods Region"
 
         ''' <summary>

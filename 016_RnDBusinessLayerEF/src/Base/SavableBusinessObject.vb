@@ -16,10 +16,17 @@ Imports RnD.Model.EF
 Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Base
+    ''' <summary>
+    ''' Raised after a stub is saved, with the stub's key values, its modify flag and its type.
+    ''' </summary>
+    Friend Delegate Sub StubSavedEventHandler(aIds As Object(), aFlag As ModifyFlag, aType As Type)
+
     Partial Public MustInherit Class SavableBusinessObject(Of TInitializer As IInitializer, TStub As ISavableStub, TResult)
         Inherits BusinessObject
 
         Friend Event StubSaved As StubSavedEventHandler
+
+        Private mContextParent As WeakReference(Of Func(Of IStandardCustomizationObject))
 
 #Region "Ctor & Dtor"
         Private Shared Log As LorriVio.Logger.ILog
@@ -55,6 +62,52 @@ Namespace Base
 
         Protected Overridable Sub CreateAdditionalDetails(aStubs As IEnumerable(Of TStub))
 
+        End Sub
+
+        ''' <summary>
+        ''' The stubs to save for a new object, made from the initializer.
+        ''' </summary>
+        Friend MustOverride Function InitializeDetails(aInitializer As TInitializer, aModifyFlag As ModifyFlag, Optional aContext As List(Of RnD.BusinessLayer.Interfaces.Model.ContextKeyDTO) = Nothing) As ICollection(Of TStub)
+
+        Protected MustOverride Sub CheckVersion(aStubToCheck As TStub)
+
+        Protected MustOverride Function GetAuthorization(aStubToAuthorize As TStub, Optional aGetFromParent As Boolean = False) As ObjectAuthorization
+
+        Protected MustOverride Sub ValidateValues(aStubToValidate As TStub)
+
+        Protected MustOverride Function UpdateEntity(aStubToUpdate As TStub) As TResult
+
+        Protected MustOverride Function AddEntity(aStubToAdd As TStub) As TResult
+
+        Protected MustOverride Sub InitAndSaveAttributes(aStubToSave As TStub, aResult As TResult)
+
+        Protected MustOverride Function GetEventDetails(aStub As TStub) As String
+
+        ''' <summary>
+        ''' Loads the saved entity of a SaveWithDetail stub; classes without that path do not support it.
+        ''' </summary>
+        Protected Overridable Function GetEntity(aStubToGet As TStub) As TResult
+            Throw New NotSupportedException(GetTranslatedException("FeatureNotSupported"))
+        End Function
+
+        ''' <summary>
+        ''' The stubs that still need a node number, each with its entity. Classes without node numbers have none.
+        ''' </summary>
+        Protected Overridable Function GetNewlyAddedInstances(aStubs As IEnumerable(Of TStub)) As List(Of StubEntityPair(Of IHasNodeNumber))
+            Return New List(Of StubEntityPair(Of IHasNodeNumber))
+        End Function
+
+        ''' <summary>
+        ''' The node numbers already stored for the stub's siblings. Classes without node numbers have none.
+        ''' </summary>
+        Protected Overridable Function GetExistingNodeNumbersFromDb(aStub As TStub) As IEnumerable(Of Decimal)
+            Return New List(Of Decimal)
+        End Function
+
+        ''' <summary>
+        ''' Moves the entities that hang under aEntity to its new node number.
+        ''' </summary>
+        Protected Overridable Sub UpdateRelatedEntities(aEntity As IHasNodeNumber, aNewNodeNr As Decimal)
         End Sub
 #End Region
 

@@ -31,7 +31,7 @@ Namespace Base
             End Get
         End Property
 
-        Public ReadOnly Property Session As ISession(Of RnDConnection) Implements ISessionObject.Session
+        Public ReadOnly Property Session As ISession(Of RnDConnection)
             Get
                 Return mSession
             End Get
@@ -47,14 +47,14 @@ Namespace Base
             End Get
         End Property
 
-        Protected ReadOnly Property Licenses As RnD.Common.IRnDSuiteLicenses
+        Protected ReadOnly Property Licenses As RnD.Common.IRnDSuiteLicenses Implements ISessionObject.Licenses
             Get
                 ' Read from the session on every access; not cached.
                 Return Session.Licenses
             End Get
         End Property
 
-        Public ReadOnly Property UserLicenseAuthorization As IUserLicenseAuthorization
+        Public ReadOnly Property UserLicenseAuthorization As IUserLicenseAuthorization Implements ISessionObject.UserLicenseAuthorization
             Get
                 If mUserLicenseAuthorization Is Nothing Then
                     mUserLicenseAuthorization = New UserLicenseAuthorization(mSession)
@@ -100,6 +100,11 @@ Namespace Base
         Private mSession As ISession(Of RnDConnection)
         Private mSystemConfiguration As SystemConfiguration
         Private mUserLicenseAuthorization As IUserLicenseAuthorization
+
+        ''' <summary>
+        ''' The dynamic query helper of the classes that read through one, made on first use from the session.
+        ''' </summary>
+        Protected mDynamicQuery As Common.DynamicQueryHelper
 
 #End Region
 

@@ -156,6 +156,63 @@ Namespace Unilink.EntityLoaders
       Return aEntitySetNameAlias
     End Function
 
+#Region "Filter parameters"
+
+    ' Each handler adds one condition on a column of the main entity (or of a joined set, by its
+    ' alias) to the WHERE clause, with its value as a query parameter.
+
+    Private Shared Function GetPropertyName(aSelector As Expressions.Expression(Of Func(Of RnDConnection, Data.Entity.DbSet(Of TEntity)))) As String
+      Return Utils.GetPropertyName(aSelector)
+    End Function
+
+    ''' <summary>
+    ''' Adds "alias.column = @p" with the value as parameter, or "alias.column IS NULL" when the
+    ''' value is Nothing.
+    ''' </summary>
+    Private Sub AppendParameterCondition(aEntityAlias As String, aColumnName As String, aParameterValue As Object)
+      If aParameterValue Is Nothing Then
+        AppendWhereClause($"{aEntityAlias}.{aColumnName} IS NULL")
+      Else
+        Dim lParameterName = $"p{ObjectParameters.Count}"
+        ObjectParameters.Add(New ObjectParameter(lParameterName, aParameterValue))
+        AppendWhereClause($"{aEntityAlias}.{aColumnName} = @{lParameterName}")
+      End If
+    End Sub
+
+    Public Sub HandleContextKeyParameter(aColumnName As String, aParameterValue As Object) Implements IEntityLoaderWithLoaders.HandleContextKeyParameter
+      AppendParameterCondition(EntityLoaderConstants.MainEntitySetAlias, aColumnName, If(aParameterValue Is Nothing, Nothing, aParameterValue.ToString()))
+    End Sub
+
+    Public Sub HandleStringParameter(aColumnName As String, aParameterValue As Object) Implements IEntityLoaderWithLoaders.HandleStringParameter
+      HandleStringParameter(EntityLoaderConstants.MainEntitySetAlias, aColumnName, aParameterValue)
+    End Sub
+
+    ''' <summary>
+    ''' An empty text filters on an empty column, the same as Nothing.
+    ''' </summary>
+    Public Sub HandleStringParameter(aEntityAlias As String, aColumnName As String, aParameterValue As Object) Implements IEntityLoaderWithLoaders.HandleStringParameter
+      Dim lValue As String = If(aParameterValue Is Nothing, Nothing, aParameterValue.ToString())
+      AppendParameterCondition(aEntityAlias, aColumnName, If(String.IsNullOrEmpty(lValue), Nothing, lValue))
+    End Sub
+
+    Public Sub HandleDateParameter(aColumnName As String, aParameterValue As DateTimeOffset) Implements IEntityLoaderWithLoaders.HandleDateParameter
+      AppendParameterCondition(EntityLoaderConstants.MainEntitySetAlias, aColumnName, aParameterValue)
+    End Sub
+
+    Public Sub HandleDecimalParameter(aColumnName As String, aParameterValue As Decimal?) Implements IEntityLoaderWithLoaders.HandleDecimalParameter
+      AppendParameterCondition(EntityLoaderConstants.MainEntitySetAlias, aColumnName, If(aParameterValue.HasValue, CObj(aParameterValue.Value), Nothing))
+    End Sub
+
+    ''' <summary>
+    ''' The text names a member of TEnum (case ignored); the column holds the member's stored code.
+    ''' </summary>
+    Public Sub HandleEnumParameter(Of TEnum As Structure)(aColumnName As String, aParameterValue As String)
+      Dim lValue As [Enum] = CType([Enum].Parse(GetType(TEnum), aParameterValue, True), [Enum])
+      AppendParameterCondition(EntityLoaderConstants.MainEntitySetAlias, aColumnName, RnD.Common.Enums.EnumExtensions.GetDescription(lValue))
+    End Sub
+
+#End Region
+
 #Region "Get Entity"
 
     ''' <summary>
