@@ -2300,6 +2300,47 @@ Namespace Common
                 .AccessRight = aEntity.AR}
         Public Shared ReadOnly RndvScMe_DtoCompiled As Func(Of efm.RndvScMe, bli.Model.MethodHeaderDTO) = RndvScMe_Dto.Compile()
 
+        ''' <summary>
+        ''' The same columns as RndvScMe_Dto, as the full DTO the sample method worklist pages through.
+        ''' </summary>
+        Public Shared ReadOnly RndvScMe_FullDto As Expression(Of Func(Of efm.RndvScMe, bli.Model.MethodFullDTO)) =
+            Function(aEntity) New bli.Model.MethodFullDTO With {
+                .SampleId = aEntity.SC,
+                .ParameterGroup = aEntity.PG,
+                .ParameterGroupNode = aEntity.PGNODE,
+                .Parameter = aEntity.PA,
+                .ParameterNode = aEntity.PANODE,
+                .MethodNode = aEntity.MENODE,
+                .ID = aEntity.ME,
+                .ShortDescription = aEntity.SHORT_DESC,
+                .Reanalysis = aEntity.REANALYSIS,
+                .Description = aEntity.DESCRIPTION,
+                .ExecutionStartDate = aEntity.EXEC_START_DATE,
+                .ExecutionEndDate = aEntity.EXEC_END_DATE,
+                .Unit = aEntity.UNIT,
+                .Format = aEntity.FORMAT,
+                .ValueF = aEntity.VALUE_F,
+                .ValueS = aEntity.VALUE_S,
+                .Equipment = aEntity.EQ,
+                .EquipmentVersion = aEntity.EQ_VERSION,
+                .LifeCycle = aEntity.LC,
+                .LifecycleVersion = aEntity.LC_VERSION,
+                .ConfirmComplete = aEntity.CONFIRM_COMPLETE,
+                .ManuallyEntered = aEntity.MANUALLY_ENTERED,
+                .ManuallyAdded = aEntity.MANUALLY_ADDED,
+                .AllowAdd = aEntity.ALLOW_ADD,
+                .Calibration = aEntity.CALIBRATION,
+                .LogHistory = aEntity.LOG_HS,
+                .AssignDate = aEntity.ASSIGN_DATE,
+                .AssignedBy = aEntity.ASSIGNED_BY,
+                .Executor = aEntity.EXECUTOR,
+                .PlannedExecutor = aEntity.PLANNED_EXECUTOR,
+                .LastComment = aEntity.LAST_COMMENT,
+                .AllowModify = aEntity.ALLOW_MODIFY,
+                .Active = aEntity.ACTIVE,
+                .Status = aEntity.SS,
+                .AccessRight = aEntity.AR}
+
         Public Shared ReadOnly RndvWfTp_HeaderDto As Expression(Of Func(Of efm.RndvWfTp, bli.Model.WorkflowTemplateHeaderDTO)) =
             Function(aEntity) New bli.Model.WorkflowTemplateHeaderDTO With {
                 .ID = aEntity.WF_TP,

@@ -357,7 +357,7 @@ Namespace MethodDefinition
         ''' Caches spreadsheets per cell id. A dictionary passed in is used directly, so loaded
         ''' sheets are added to the caller's dictionary.
         ''' </summary>
-        Private Class SpreadSheetLoader
+        Friend Class SpreadSheetLoader
             Implements ISpreadSheetLoader
             Private ReadOnly Session As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection)
             Private ReadOnly SpreadSheets As Dictionary(Of Decimal?, BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO)
