@@ -186,28 +186,28 @@ Namespace Layout
         ''' </summary>
         Protected Function GetDisplayType(aType As CellType) As DisplayType
             Select Case aType
-                Case CellType.DropDown
-                    Return DisplayType.Code
-                Case CellType.Link
+                Case CellType.DropDownList
+                    Return DisplayType.DropDownListBox
+                Case CellType.LinkedDoc
                     Return DisplayType.Hyperlink
-                Case CellType.Label
-                    Return DisplayType.DateTime
-                Case CellType.RichText
-                    Return DisplayType.RichText
+                Case CellType.FixedTextBox
+                    Return DisplayType.DateTimeControl
+                Case CellType.RichTextBox
+                    Return DisplayType.RichTextBox
                 Case CellType.CheckBox
                     Return DisplayType.CheckBox
                 Case CellType.InfoField
                     Return DisplayType.InfoField
-                Case CellType.TextBlock
-                    Return DisplayType.Text
+                Case CellType.MultiLineEditBox
+                    Return DisplayType.EditField
                 Case CellType.WebLink
-                    Return DisplayType.WebLink
+                    Return DisplayType.HyperLink
                 Case CellType.Image
                     Return DisplayType.Image
                 ' Any cell type not listed, including values added to CellType later, is shown as
                 ' plain text.
                 Case Else
-                    Return DisplayType.Text
+                    Return DisplayType.EditField
             End Select
         End Function
 

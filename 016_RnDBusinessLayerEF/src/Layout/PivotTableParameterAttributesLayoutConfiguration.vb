@@ -47,11 +47,11 @@ Namespace Layout
 
     Public ReadOnly Property AttributeTypes As LayoutAttributes() Implements IHasAttributesInLayout.AttributeTypes
       Get
-        Return {LayoutAttributes.ParameterAttributes}
+        Return {LayoutAttributes.Any}
       End Get
     End Property
 
-    Public Function GetAttributesMetadata() As IQueryable(Of RnD.BusinessLayer.Interfaces.Model.PropertyMetadataDTO)
+    Public Function GetAttributesMetadata() As IQueryable(Of RnD.BusinessLayer.Interfaces.Model.PropertyMetadataDTO) Implements IHasAttributesInLayout.GetAttributesMetadata
       ' If no attributes are active, the result is empty.
       Dim activeAttributes As List(Of AttributeDTO) = Attributes.GetActiveHeaders.ToList
       ' Every active attribute becomes one column. They all share the attribute column group and

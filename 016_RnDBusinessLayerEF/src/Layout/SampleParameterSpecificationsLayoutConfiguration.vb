@@ -11,6 +11,20 @@ Namespace Layout
     Inherits GenericLayoutConfiguration(Of ParameterHeaderDTO)
 
 
+#Region " Constants "
+
+    ''' <summary>
+    ''' The column names: the parameter's unit and the limit values of its spec sets.
+    ''' </summary>
+    Private Const UNIT_PROP As String = NameOf(ParameterHeaderDTO.Unit)
+    Private Const TARGET_PROP As String = NameOf(SpecSetDTO.Target)
+    Private Const LOW_LIMIT_PROP As String = NameOf(SpecSetDTO.LowLimit)
+    Private Const HIGH_LIMIT_PROP As String = NameOf(SpecSetDTO.HighLimit)
+    Private Const LOW_SPEC_PROP As String = NameOf(SpecSetDTO.LowSpec)
+    Private Const HIGH_SPEC_PROP As String = NameOf(SpecSetDTO.HighSpec)
+
+#End Region
+
 #Region " Constructors "
 
     ''' <summary>

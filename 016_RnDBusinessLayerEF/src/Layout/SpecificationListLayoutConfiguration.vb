@@ -19,6 +19,11 @@ Public Class SpecificationListLayoutConfiguration
     Implements IHasMaterialPropertiesInLayout
     Implements IHasMaterialAttributesInLayout
 
+    ''' <summary>
+    ''' The plant columns are selected by the location's description.
+    ''' </summary>
+    Private Const DESCRIPTION As String = "Description"
+
     Public Sub New(aSession As EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
@@ -41,7 +46,7 @@ Public Class SpecificationListLayoutConfiguration
         End Get
     End Property
 
-    Public Overloads ReadOnly Property AttributeTypes() As Enums.LayoutAttributes()
+    Public Overloads ReadOnly Property AttributeTypes() As Enums.LayoutAttributes() Implements IHasAttributesInLayout.AttributeTypes
         Get
             Return New Enums.LayoutAttributes(0) _
             {}

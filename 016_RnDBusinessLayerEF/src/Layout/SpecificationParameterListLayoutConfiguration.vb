@@ -48,7 +48,7 @@ Public Class SpecificationParameterListLayoutConfiguration
 
 	Public ReadOnly Property DynamicAttributeTypes As LayoutAttributes() Implements IHasDynamicAttributesInLayout.DynamicAttributeTypes
 		Get
-			Return New LayoutAttributes() {LayoutAttributes.DynamicAttributes}
+			Return New LayoutAttributes() {LayoutAttributes.Any}
 		End Get
 	End Property
 

@@ -55,7 +55,7 @@ Namespace Layout
 
     ReadOnly Property AttributeTypes() As RnD.Common.Enums.LayoutAttributes() Implements BusinessLayer.Interfaces.Layout.IHasAttributesInLayout.AttributeTypes
       Get
-        Return {LayoutAttributes.Studies, LayoutAttributes.OriginalScaleSample}
+        Return {LayoutAttributes.Any, LayoutAttributes.Sample}
       End Get
     End Property
     Public Function GetAttributesMetadata() As IQueryable(Of PropertyMetadataDTO) Implements BusinessLayer.Interfaces.Layout.IHasAttributesInLayout.GetAttributesMetadata
