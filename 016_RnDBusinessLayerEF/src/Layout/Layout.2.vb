@@ -148,7 +148,7 @@ Namespace Layout
     ''' <summary>
     ''' This returns the first active row for the ID and throws LayoutNotFound when there is none.
     ''' </summary>
-    Public Function GetActiveLayout(ByVal aId As Decimal) As LayoutHeaderDTO
+    Public Function GetActiveLayout(ByVal aId As Decimal) As LayoutHeaderDTO Implements ILayout.GetActiveLayout
 
       Dim layoutDB As RndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix) ix.LY = aId AndAlso
                                    ix.ACTIVE = 1)
@@ -163,7 +163,7 @@ Namespace Layout
     End Function
 
 
-    Public Function GetLayoutDetailsBasedOnId(ByVal aId As Decimal) As List(Of LayoutDetailDTO)
+    Public Function GetLayoutDetailsBasedOnId(ByVal aId As Decimal) As List(Of LayoutDetailDTO) Implements ILayout.GetLayoutDetailsBasedOnId
       Dim layout As LayoutHeaderDTO = GetActiveLayout(aId)
       Return GetLayoutDetails(layout.ID.Value, layout.ObjectVersion.Value).ToList()
     End Function
@@ -173,7 +173,7 @@ Namespace Layout
     ''' example, columns at POS_X 0 with width 20 and POS_X 30 with width 15 give 45, so 55. If the
     ''' layout version has no bom header details, the maximum is Nothing and the function returns 0.
     ''' </summary>
-    Public Function GetBomHeaderLayoutWidth(ByVal aLayoutTypeId As Decimal, ByVal aLayoutTypeVersion As Decimal) As Decimal
+    Public Function GetBomHeaderLayoutWidth(ByVal aLayoutTypeId As Decimal, ByVal aLayoutTypeVersion As Decimal) As Decimal Implements ILayout.GetBomHeaderLayoutWidth
       ' This value is a right edge, not a column count, despite its name.
       Dim numberOfColumns = (From x In Session.Context.RndvLyBomHeaderDetails
                              Where x.LY = aLayoutTypeId AndAlso x.VERSION = aLayoutTypeVersion).Max(Function(x) x.POS_X + x.DISP_WIDTH)

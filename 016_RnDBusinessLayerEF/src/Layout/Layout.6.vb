@@ -72,9 +72,14 @@ Namespace Layout
 			Next
 		End Sub
 
+		''' <summary>
+		''' The id selector of the parameter-value column a parameter group layout always holds.
+		''' </summary>
+		Private Const PHANTOM_COLUMN As String = "PHANTOM_COLUMN"
+
 		Friend Sub InsertPhantomLayoutDetails(aLayout As LayoutFullDTO)
 			' Other layout types are left unchanged.
-			If aLayout.LayoutType = LayoutType.ParameterGroup Then
+			If aLayout.LayoutType = LayoutType.ParameterGroupList Then
 				' The phantom is recognised by ComputedIdSelector, so calling this again adds no
 				' second one. LayoutDetails must not be Nothing.
 				Dim phantomDetail = aLayout.LayoutDetails.Where(Function(x) x.ComputedIdSelector = PHANTOM_COLUMN).FirstOrDefault

@@ -49,41 +49,41 @@ Partial Public Class Layout
     ''' Built on first access with this object's session, then reused for the lifetime of the
     ''' instance.
     ''' </summary>
-    Private mLayoutDetails As Layout.LayoutDetails
-    Private ReadOnly Property LayoutDetails() As Layout.LayoutDetails
+    Private mLayoutDetails As Global.RnD.BusinessLayer.EF.Layout.LayoutDetails
+    Private ReadOnly Property LayoutDetails() As Global.RnD.BusinessLayer.EF.Layout.LayoutDetails
         Get
             If (mLayoutDetails Is Nothing) Then
-                mLayoutDetails = New Layout.LayoutDetails(Session)
+                mLayoutDetails = New Global.RnD.BusinessLayer.EF.Layout.LayoutDetails(Session)
             End If
             Return mLayoutDetails
         End Get
     End Property
 
-    Private mBomHeaderLayoutDetails As Layout.BomHeaderLayoutDetails
-    Private ReadOnly Property BomHeaderLayoutDetails() As Layout.BomHeaderLayoutDetails
+    Private mBomHeaderLayoutDetails As Global.RnD.BusinessLayer.EF.Layout.BomHeaderLayoutDetails
+    Private ReadOnly Property BomHeaderLayoutDetails() As Global.RnD.BusinessLayer.EF.Layout.BomHeaderLayoutDetails
         Get
             If (mBomHeaderLayoutDetails Is Nothing) Then
-                mBomHeaderLayoutDetails = New Layout.BomHeaderLayoutDetails(Session)
+                mBomHeaderLayoutDetails = New Global.RnD.BusinessLayer.EF.Layout.BomHeaderLayoutDetails(Session)
             End If
             Return mBomHeaderLayoutDetails
         End Get
     End Property
 
-    Private mLayoutPreferences As Layout.LayoutPreferences
-    Private ReadOnly Property LayoutPreferences() As Layout.LayoutPreferences
+    Private mLayoutPreferences As Global.RnD.BusinessLayer.EF.Layout.LayoutPreferences
+    Private ReadOnly Property LayoutPreferences() As Global.RnD.BusinessLayer.EF.Layout.LayoutPreferences
         Get
             If (mLayoutPreferences Is Nothing) Then
-                mLayoutPreferences = New Layout.LayoutPreferences(Session)
+                mLayoutPreferences = New Global.RnD.BusinessLayer.EF.Layout.LayoutPreferences(Session)
             End If
             Return mLayoutPreferences
         End Get
     End Property
 
-    Private mDynamicAttributes As Layout.DynamicAttributes
-    Private ReadOnly Property DynamicAttributes() As Layout.DynamicAttributes
+    Private mDynamicAttributes As Global.RnD.BusinessLayer.EF.Layout.DynamicAttributes
+    Private ReadOnly Property DynamicAttributes() As Global.RnD.BusinessLayer.EF.Layout.DynamicAttributes
         Get
             If (mDynamicAttributes Is Nothing) Then
-                mDynamicAttributes = New Layout.DynamicAttributes(Session)
+                mDynamicAttributes = New Global.RnD.BusinessLayer.EF.Layout.DynamicAttributes(Session)
             End If
             Return mDynamicAttributes
         End Get

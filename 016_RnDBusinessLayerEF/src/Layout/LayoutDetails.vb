@@ -48,7 +48,7 @@ Namespace Layout
         ''' </summary>
         Friend Sub ResequenceLayout(ByRef aLayoutDetails As List(Of LayoutDetailDTO), ByVal aLayoutType As LayoutType)
             'For layouts type of BP the new sequence is calculated by re-sequencing all the columns
-            If aLayoutType = LayoutType.OheBilling Then
+            If aLayoutType = LayoutType.ParameterGroupList Then
                 Dim lColumns = aLayoutDetails
                 Dim lPhantomColumn As LayoutDetailDTO = lColumns.Where(Function(column) column.ComputedIdSelector = "PHANTOM_COLUMN").FirstOrDefault()
 

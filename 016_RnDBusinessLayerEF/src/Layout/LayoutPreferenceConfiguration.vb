@@ -61,7 +61,7 @@ Namespace Layout
             Return New LayoutPreferenceConfigurationDTO() With {
                 .PreferenceOptions = New List(Of LayoutPreferenceOptionDTO) From {
                     New LayoutPreferenceOptionDTO() With {
-                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.WellLayoutGrouping, Global.RnD.Common.Enums.Preferences).ToString() _
+                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.plWellAllCells, Global.RnD.Common.Enums.Preferences).ToString() _
                        , .Values = New List(Of PossibleLayoutPreferenceDTO) From {
                             New PossibleLayoutPreferenceDTO() _
                                     With {
@@ -76,7 +76,7 @@ Namespace Layout
                        }
                     },
                     New LayoutPreferenceOptionDTO() With {
-                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.WellVisualizationMode, Global.RnD.Common.Enums.Preferences).ToString() _
+                        .PreferenceName = CType(Global.RnD.Common.Enums.Preferences.plWellDisplayLayout, Global.RnD.Common.Enums.Preferences).ToString() _
                        , .Values = New List(Of PossibleLayoutPreferenceDTO) From {
                             New PossibleLayoutPreferenceDTO() _
                                     With {

@@ -8,7 +8,7 @@ Namespace Layout
                                                       aPreferenceProvider As IPreferenceProvider) As LayoutPreferenceConfiguration
             Select Case aLayoutType
                 ' Matched against the enum member name, not its description.
-                Case LayoutType.PlateWellLayout.ToString
+                Case LayoutType.PlateWell.ToString
                     Return New PlateWellLayoutPreferenceConfiguration(aLayoutProvider, aPreferenceProvider)
 
                 ' Every other value, Nothing included, gets an empty configuration, never an

@@ -15,6 +15,8 @@ Namespace Layout
         Inherits SessionObject
         Implements RnD.BusinessLayer.Interfaces.Layout.ILayouts
 
+        Private mLayout As Layout
+
         Public Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
         End Sub
@@ -135,7 +137,7 @@ Namespace Layout
         ''' other change.
         ''' </summary>
         <Log>
-        Public Function GetLayoutTypeConfiguration(aLayoutType As LayoutType) As LayoutConfigurationDTO
+        Public Function GetLayoutTypeConfiguration(aLayoutType As LayoutType) As LayoutConfigurationDTO Implements ILayouts.GetLayoutTypeConfiguration
             Dim lLayoutConfig As New LayoutConfigurationDTO With {.LayoutType = aLayoutType}
 
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
@@ -173,7 +175,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetMethodPropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetMethodPropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetMethodPropertiesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             ' For SiUnmixtureSubstance the method-property Comment entry (ME_TP, ~ANY~,
             ' STDPROP_VTP) is left out. Only the first match is removed, and other layout types
@@ -199,7 +201,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetSamplePropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetSamplePropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetSamplePropertiesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If aLayoutType = LayoutType.SiUnmixtureSubstance AndAlso GetType(IHasMethodPropertiesInLayout).IsAssignableFrom(lConfig.GetType()) Then
 
@@ -223,7 +225,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetAttributesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasAttributesInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasAttributesInLayout).GetAttributesMetadata()
@@ -235,7 +237,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetDynamicAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetDynamicAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetDynamicAttributesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasDynamicAttributesInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasDynamicAttributesInLayout).GetDynamicAttributesMetadata()
@@ -247,7 +249,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetLocationsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetLocationsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetLocationsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasLocationsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasLocationsInLayout).GetLocationsMetadata()
@@ -260,7 +262,7 @@ Namespace Layout
 
         <Log>
         Public Function GetSpecSetsForLayoutType(aLayoutType As LayoutType,
-                                                 aSpecSetType As SpecSetType) As IQueryable(Of PropertyMetadataDTO)
+                                                 aSpecSetType As SpecSetType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetSpecSetsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasSpecSetsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Dim lConfigHasSpecSets As IHasSpecSetsInLayout = DirectCast(lConfig, IHasSpecSetsInLayout)
@@ -284,7 +286,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetMethodCellsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetMethodCellsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetMethodCellsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasMethodCellsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasMethodCellsInLayout).GetMethodCellsMetadata()
@@ -295,7 +297,7 @@ Namespace Layout
             End If
         End Function
 
-        Public Function GetInfoFieldsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of InfoFieldMetadataDTO)
+        Public Function GetInfoFieldsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of InfoFieldMetadataDTO) Implements ILayouts.GetInfoFieldsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasInfoFieldsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasInfoFieldsInLayout).GetInfoFieldsMetadata()
@@ -307,7 +309,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetButtonsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetButtonsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetButtonsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasButtonsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 ' The interface check only gates the call. The buttons come from the base
@@ -321,7 +323,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetPlantsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetPlantsForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetPlantsForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasPlantsInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasPlantsInLayout).GetPlantsMetadata()
@@ -334,7 +336,7 @@ Namespace Layout
 
 
         <Log>
-        Public Function GetMaterialPropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetMaterialPropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetMaterialPropertiesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasMaterialPropertiesInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasMaterialPropertiesInLayout).GetMaterialPropertiesMetadata()
@@ -346,7 +348,7 @@ Namespace Layout
         End Function
 
         <Log>
-        Public Function GetMaterialAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO)
+        Public Function GetMaterialAttributesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetMaterialAttributesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
             If GetType(IHasMaterialAttributesInLayout).IsAssignableFrom(lConfig.GetType()) Then
                 Return DirectCast(lConfig, IHasMaterialAttributesInLayout).GetMaterialAttributesMetadata()
@@ -375,7 +377,7 @@ Namespace Layout
             ' aType defaults to Nothing, which is 0 for an enum, and 0 means no type filter.
             If aType <> 0 Then lResult = lResult.Where(Function(x) x.LayoutType = aType)
             ' IsActive = 1 is the only active value; any other value counts as inactive.
-            If aActivesOnly Then lResult = lResult.Where(Function(x) x.IsActive = 1)
+            If aActivesOnly Then lResult = lResult.Where(Function(x) x.Active = NullableBool.True)
             Return lResult.OrderBy(Function(x) x.ShortDescription)
         End Function
 
@@ -425,7 +427,7 @@ Namespace Layout
         ''' </summary>
         <Log>
         Private Sub GetPlateTypeLayoutsWithDefaultPreference(ByRef aResult As List(Of LayoutHeaderDTO))
-            Dim lLayoutType As LayoutType = LayoutType.Plate
+            Dim lLayoutType As LayoutType = LayoutType.PlateWell
             Dim lPrefKey As String = Preferences.DefaultLayoutIDForLayoutType_ _
                                           .ToString()
             ' ToList runs the query once, before the per-layout lookups start.

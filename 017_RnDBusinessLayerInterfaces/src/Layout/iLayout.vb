@@ -114,6 +114,11 @@ Namespace Layout
         Function GetLayoutForTaskType(aType As String, aShortDescription As String, aPreference As String) As LayoutHeaderDTO
 
         ''' <summary>
+        ''' Gets the id of the layout stored in the preferences, given the PreferenceGroupType and Preference
+        ''' </summary>
+        Function GetLayoutIdForTaskType(aType As String, aShortDescription As String, aPreference As String) As Decimal
+
+        ''' <summary>
         ''' Gets the layout defined in the preferences, given the PreferenceGroup and Preference
         ''' </summary>
         ''' <param name="aPrefType"></param>

@@ -29,6 +29,11 @@ namespace RnD.Common.Enums
         /// A column showing an object property: the same value as AnyTp.
         /// </summary>
         [Description("ANY_TP")]
-        ObjectProperty = AnyTp
+        ObjectProperty = AnyTp,
+        /// <summary>
+        /// A column of the parameter (a parameter group layout's parameter value).
+        /// </summary>
+        [Description("PA_TP")]
+        Parameter
     }
 }

@@ -81,6 +81,11 @@ namespace RnD.Common.Enums
         /// A specification limit value; the column id selector names the spec set (a, b or c).
         /// </summary>
         [Description("SPEC_VTP")]
-        Specification
+        Specification,
+        /// <summary>
+        /// A parameter's value.
+        /// </summary>
+        [Description("PA_VTP")]
+        Parameter
     }
 }

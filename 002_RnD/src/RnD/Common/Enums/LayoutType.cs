@@ -124,6 +124,11 @@ namespace RnD.Common.Enums
         [Description("dclistview")]
         DocumentListView,
         /// <summary>
+        /// The substance list of an unmixture.
+        /// </summary>
+        [Description("siunmixturesubstance")]
+        SiUnmixtureSubstance,
+        /// <summary>
         /// Component: the same value as ComponentListComponents.
         /// </summary>
         [Description("component")]

@@ -66,6 +66,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// All preferences, no filter on one of them.
         /// </summary>
-        All = 57
+        All = 57,
+        /// <summary>
+        /// The default layout of a layout type.
+        /// </summary>
+        DefaultLayoutIDForLayoutType_ = 58
     }
 }

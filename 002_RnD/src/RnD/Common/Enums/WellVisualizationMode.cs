@@ -11,6 +11,15 @@ namespace RnD.Common.Enums
         [Description("VALIDATION")]
         Validation,
         [Description("DATA ENTRY")]
-        DataEntry
+        DataEntry,
+        /// <summary>
+        /// The wells show the dose concentration, as a color, or as both.
+        /// </summary>
+        [Description("DOSE CONCENTRATION")]
+        DoseConcentration,
+        [Description("COLOR")]
+        Color,
+        [Description("COLOR DOSE")]
+        Color_Dose
     }
 }
