@@ -100,6 +100,12 @@ Public Class ActivityContextAspect
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>Marks a query method whose result is built from several query expressions (filter, scan, projection).</summary>
+<Serializable>
+Public Class MultiExpressionQuery
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Marks a member that is exposed on purpose although its visibility is narrower.</summary>
 <AttributeUsage(AttributeTargets.All)>
 Public Class IntentionallyExposedAttribute

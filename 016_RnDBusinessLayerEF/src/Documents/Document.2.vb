@@ -21,7 +21,7 @@ Partial Public Class Document
 #Region "Document Related Fucntions"
 
     <MultiExpressionQuery>
-    Public Function GetMimeType(aFileTypeId As Decimal, aExtension As String) As String
+    Public Function GetMimeType(aFileTypeId As Decimal, aExtension As String) As String Implements IDocument.GetMimeType
 
         Dim lMimeType As String
         Dim lFlTpExt As RndvFlTpExt
@@ -78,6 +78,27 @@ Partial Public Class Document
         Return lResult
     End Function
 
+    ''' <summary>
+    ''' The document version as a DTO, without access rights or attributes; Nothing when no such
+    ''' version exists.
+    ''' </summary>
+    Public Function GetHeader(aDocument As Decimal, aDocumentVersion As Decimal) As DocumentDTO Implements IDocument.GetHeader
+        Return Session.Context.RndvDc.Where(Function(x) x.DC = aDocument AndAlso x.VERSION = aDocumentVersion).Select(CustomMapper.RndvDc_Dto).FirstOrDefault()
+    End Function
+
+    ''' <summary>
+    ''' The header with the version's access rights and attributes; Nothing when no such version
+    ''' exists.
+    ''' </summary>
+    Public Function GetFull(aDocument As Decimal, aDocumentVersion As Decimal) As DocumentDTO Implements IDocument.GetFull
+        Dim lResult As DocumentDTO = GetHeader(aDocument, aDocumentVersion)
+        If lResult IsNot Nothing Then
+            lResult.AccessRights = AccessRights.GetHeaders(aDocument, aDocumentVersion).ToList()
+            lResult.Attributes = Attributes.GetHeaders(aDocument, aDocumentVersion)
+        End If
+        Return lResult
+    End Function
+
     Public Function GetHeadersByDocumentType(aDocumentTypeDescription As String) As IQueryable(Of DocumentHeaderDTO) Implements IDocument.GetHeadersByDocumentType
 
         ' The type is matched by exact description, and the first match is used if several types
@@ -98,7 +119,7 @@ Partial Public Class Document
         Return Function(x) x.DC = aScannedElement
     End Function
 
-    Public Function GetExistingFiles(aFileNames As List(Of String)) As IQueryable(Of DocumentHeaderDTO)
+    Public Function GetExistingFiles(aFileNames As List(Of String)) As IQueryable(Of DocumentHeaderDTO) Implements IDocument.GetExistingFiles
 
         ' Duplicate names are removed before the Contains filter. An empty list matches no
         ' documents.
@@ -113,7 +134,7 @@ Partial Public Class Document
 
 
     <MultiExpressionQuery()>
-    Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, Optional aScannedElements() As Decimal = Nothing, Optional aFilterExpression As String = Nothing) As Integer
+    Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, Optional aScannedElements() As Decimal = Nothing, Optional aFilterExpression As String = Nothing) As Integer Implements IDocument.GetCount
 
         ' The scan filter is built the same way as in GetHeaders, so the count covers the same
         ' rows the list returns.

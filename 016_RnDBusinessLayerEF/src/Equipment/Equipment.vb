@@ -48,7 +48,7 @@ Partial Public Class Equipment
     '''     <item>Equipment does not exist.</item>
     ''' </list>
     ''' </exception>
-    Public Function GetFull(aEquipmentId As Decimal, aVersion As Decimal) As EquipmentFullDTO
+    Public Function GetFull(aEquipmentId As Decimal, aVersion As Decimal) As EquipmentFullDTO Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetFull
         ' Each version of an equipment is its own record, so id and version are both needed to
         ' find it.
         Dim lId As New With {.EquipmentId = aEquipmentId, .Version = aVersion}
@@ -117,7 +117,7 @@ Partial Public Class Equipment
     ''' Returns the Currency which could be assigned for Equipment.
     ''' </summary>
     ''' <returns>The Currency which could be assigned for Equipment - <see cref="CurrencyDTO"/>.</returns>
-    Public Function GetCurrency() As List(Of CurrencyDTO)
+    Public Function GetCurrency() As List(Of CurrencyDTO) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetCurrency
         ' Returns every currency row, unfiltered; the caller picks the default by IsDefault.
         Return (From lCurrency In Session.Context.RndvCurrency
                 Select New CurrencyDTO With {
@@ -131,7 +131,7 @@ Partial Public Class Equipment
     ''' Returns the Category which could be assigned for Equipments.
     ''' </summary>
     ''' <returns>The list of Equipments categories <see cref="CategoryDTO"/>.</returns>
-    Public Function GetCategory() As List(Of CategoryDTO)
+    Public Function GetCategory() As List(Of CategoryDTO) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetCategory
         ' Returns every category row, unfiltered.
         Return (From lCategory In Session.Context.RndvEqCat
                 Select New CategoryDTO With {
@@ -144,7 +144,7 @@ Partial Public Class Equipment
     ''' </summary>
     ''' <param name="aMethodId">The <paramref name="aMethodId"/>.</param>
     ''' <returns>The <see cref="EquipmentHeaderDTO"/>.</returns>
-    Public Function GetEquipments(aMethodId As MethodHeaderDTO) As IEnumerable(Of EquipmentHeaderDTO)
+    Public Function GetEquipments(aMethodId As MethodHeaderDTO) As IEnumerable(Of EquipmentHeaderDTO) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetEquipments
         ' The assignable equipment comes from a configurable custom function; if none is
         ' registered, the call fails with a translated error instead of returning an empty list.
         Dim lEquipmentsForMethod = CustomFunctionResolver.GetCustomFunction(Of CustomFunctionTypes.IEquipmentsForMethod)("EquipmentsForMethod")
@@ -211,7 +211,7 @@ Partial Public Class Equipment
     ''' </summary>
     ''' <param name="aMethodCellId">The <paramref name="aMethodCellId"/>.</param>
     ''' <returns>The <see cref="EquipmentHeaderDTO"/>.</returns>
-    Public Function GetEquipments(aMethodCellId As MethodCellHeaderDTO) As IEnumerable(Of EquipmentHeaderDTO)
+    Public Function GetEquipments(aMethodCellId As MethodCellHeaderDTO) As IEnumerable(Of EquipmentHeaderDTO) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetEquipments
         Dim lEquipmentsForMethodCell = CustomFunctionResolver.GetCustomFunction(Of CustomFunctionTypes.IEquipmentsForMethodCell)("EquipmentsForMethodCell")
         If lEquipmentsForMethodCell Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), "EquipmentsForMethodCell"))
@@ -263,7 +263,7 @@ Partial Public Class Equipment
     ''' </summary>
     ''' <param name="aEquipmentTypes">The Equipment Types.</param>
     ''' <returns>The Equipment Constants.</returns>
-    Public Function GetEquipmentConstants(aEquipmentTypes As List(Of EquipmentTypeLinkDTO)) As List(Of String)
+    Public Function GetEquipmentConstants(aEquipmentTypes As List(Of EquipmentTypeLinkDTO)) As List(Of String) Implements RnD.BusinessLayer.Interfaces.Equipment.IEquipment.GetEquipmentConstants
         Dim lEquipmentConstants As New List(Of EquipmentConstantDTO)
         ' For each type, collects the constants of every equipment linked to that type.
         For Each lEquipmentType In aEquipmentTypes
