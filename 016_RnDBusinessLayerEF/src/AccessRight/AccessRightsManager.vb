@@ -101,7 +101,7 @@ Namespace AccessRight
 
             lAR.UP = aUp
             lAR.US = 0
-            lAR.AccessRight = Global.RnD.Common.Enums.AccessRight.View
+            lAR.AccessRight = Global.RnD.Common.Enums.AccessRight.Read
             lAcDbSet.Add(lAR)
         End Sub
 
@@ -109,7 +109,7 @@ Namespace AccessRight
         Friend Sub Initialize(ByVal aDomainObjectWithLifecycle As IEntityWithAccessRights)
             ' An unset (0) access right defaults to View.
             If aDomainObjectWithLifecycle.AccessRight = 0 Or aDomainObjectWithLifecycle.AccessRight = 0 Then
-                aDomainObjectWithLifecycle.AccessRight = Global.RnD.Common.Enums.AccessRight.View
+                aDomainObjectWithLifecycle.AccessRight = Global.RnD.Common.Enums.AccessRight.Read
             End If
 
             Dim lEntityWAccessRights As IEntityWithAccessRights = aDomainObjectWithLifecycle

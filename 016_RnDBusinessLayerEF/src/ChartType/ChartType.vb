@@ -147,7 +147,7 @@ Partial Public Class ChartType
 #Region "GetEditableVersion"
   Friend Function GetEditableVersion(aId As Decimal?) As ChartTypeFullDTO Implements IChartType.GetEditableVersion
     ' SingleOrDefault throws if more than one inactive modifiable version exists for this ID.
-    Dim lEntity As RndvCy = Session.Context.RndvCy.SingleOrDefault(Function(x) x.CY = aId.Value AndAlso x.ALLOW_MODIFY = RnD.Common.Enums.AllowModify.AllowModify AndAlso x.ACTIVE = Active.Inactive)
+    Dim lEntity As RndvCy = Session.Context.RndvCy.SingleOrDefault(Function(x) x.CY = aId.Value AndAlso x.ALLOW_MODIFY = RnD.Common.Enums.AllowModify.Yes AndAlso x.ACTIVE = Active.Inactive)
     Dim lResultDto As ChartTypeFullDTO = Nothing
     If lEntity IsNot Nothing Then
       lResultDto = New ChartTypeFullDTO
@@ -180,8 +180,8 @@ Partial Public Class ChartType
       ' may change when its access right is AccessRight. That path returns early, so other changes
       ' in the same call are dropped.
       If lReadOnlyItem IsNot Nothing Then
-        If lReadOnlyItem.AllowModify <> RnD.Common.Enums.AllowModify.AllowModify Then
-          If lReadOnlyItem.AccessRight = RnD.Common.Enums.AccessRight.AccessRight Then
+        If lReadOnlyItem.AllowModify <> RnD.Common.Enums.AllowModify.Yes Then
+          If lReadOnlyItem.AccessRight = RnD.Common.Enums.AccessRight.Write Then
 
             Dim lTranslationDifferences = lCompareLogic.Compare(aNewChartType.Translations, aOldChartType.Translations).Differences
             If lTranslationDifferences.Any Then
@@ -233,7 +233,7 @@ Partial Public Class ChartType
     Dim lDefaultChartTypeLifeCycle As RndvLc = Session.Context.RndvLc.Where(Function(lLifeCycle) If(lLifeCycle.LC = lDefaultBaseObject.DEF_LC And lLifeCycle.ACTIVE = Active.Active, False)).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
     lNewChartTypeEntity.ACTIVE = lDefaultState.ACTIVE
-    lNewChartTypeEntity.AR = RnD.Common.Enums.AccessRight.AccessRight
+    lNewChartTypeEntity.AR = RnD.Common.Enums.AccessRight.Write
     lNewChartTypeEntity.ALLOW_MODIFY = lDefaultState.ALLOW_MODIFY
     lNewChartTypeEntity.LC = lDefaultBaseObject.DEF_LC
     lNewChartTypeEntity.LC_VERSION = lDefaultChartTypeLifeCycle.VERSION

@@ -301,7 +301,7 @@ Partial Public Class StatusModifier
         Dim lEntityWAr As IEntityWithAccessRights = TryCast(aEntityWAr, IEntityWithAccessRights)
         ' Entities without access rights, or with AccessRight.None, always pass. Profiles are
         ' compared by reference, so they must be the same instances held in Session.UserProfiles.
-        If lEntityWAr IsNot Nothing AndAlso lEntityWAr.AccessRight <> Global.RnD.Common.Enums.AccessRight.None Then
+        If lEntityWAr IsNot Nothing AndAlso lEntityWAr.AccessRight <> Global.RnD.Common.Enums.AccessRight.Undefined Then
             'Lets check if the user has the necessary permissions
             If lEntityWAr.AccessRights.Any(Function(x) Session.UserProfiles.Any(Function(y) y Is x.UserProfile)) Then
                 Return True

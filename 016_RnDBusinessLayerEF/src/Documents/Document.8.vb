@@ -21,7 +21,7 @@ Namespace Documents
             If oDocActive IsNot Nothing Then
                 Return oDocActive
             End If
-            Dim oDocInactive = aDocCandidates.Where(Function(x) x.AllowModify = AllowModify.Update).ToList()
+            Dim oDocInactive = aDocCandidates.Where(Function(x) x.AllowModify = AllowModify.Yes).ToList()
             If oDocInactive.Count > 0 Then
                 ' The Count check guards Max, which throws on an empty sequence. On equal
                 ' versions, the earliest candidate in the list wins.

@@ -76,7 +76,7 @@ Partial Public Class Equipment
             ' An existing record that does not allow modification may only have its translations
             ' changed, and only by a user with Editable rights.
             If lEquipmentEntity IsNot Nothing AndAlso aNewEquipment.AllowModify <> AllowModify.Yes Then
-                If aNewEquipment.AccessRight <> RnD.Common.Enums.AccessRight.Editable Then
+                If aNewEquipment.AccessRight <> RnD.Common.Enums.AccessRight.Write Then
                     Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
                 Else
                     ' Both updates run before the check, so equipment translations and
@@ -442,7 +442,7 @@ Partial Public Class Equipment
             ' Version 1 is half of the id 0 / version 1 pair that UpdateEquipment treats as a new
             ' equipment.
             .VERSION = 1
-            .AR = RnD.Common.Enums.AccessRight.Editable
+            .AR = RnD.Common.Enums.AccessRight.Write
             ' The first category row returned becomes the default.
             .CATEGORY = Session.Context.RndvEqCat.FirstOrDefault.CATEGORY
             .WARN_LEVEL = 0

@@ -191,7 +191,7 @@ Namespace EventTemplate
 			' SingleOrDefault allows at most one active, modifiable version per ET: more than one
 			' throws, and none returns Nothing. Only the header is mapped, without attributes,
 			' access rights or translations.
-			Dim lProductProfile = Session.Context.RndvEt.SingleOrDefault(Function(x) x.ET = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.AllowModify AndAlso x.ACTIVE = AllowModify.AllowModify)
+			Dim lProductProfile = Session.Context.RndvEt.SingleOrDefault(Function(x) x.ET = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = AllowModify.Yes)
 
 			Dim lResult1 As EventTemplateFullDTO = Nothing
 
@@ -235,7 +235,7 @@ Namespace EventTemplate
 					' On a row that does not allow modification, a user with Write access may
 					' change translations and nothing else. Unchanged translations, or any other
 					' access right, are rejected as read-only.
-					If lExistingEventTemplate.AllowModify <> AllowModify.AllowModify Then
+					If lExistingEventTemplate.AllowModify <> AllowModify.Yes Then
 						If lExistingEventTemplate.AccessRight = RnD.Common.Enums.AccessRight.Write Then
 							' Just update the translations
 							If lCompare.Compare(aNewEventTemplate.Translations, aOldEventTemplate.Translations).Differences.Any Then

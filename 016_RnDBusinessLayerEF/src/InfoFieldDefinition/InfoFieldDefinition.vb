@@ -398,7 +398,7 @@ Namespace InfoFieldDefinition
                 ' may change. Any other access right under such a status always throws
                 ' ReadOnlyItem.
                 If lAllowModify IsNot Nothing AndAlso Not lAllowModify.AllowModify = RnD.Common.Enums.AllowModify.Yes Then
-                    If lAllowModify.AccessRight = RnD.Common.Enums.AccessRight.ReadOnly Then
+                    If lAllowModify.AccessRight = RnD.Common.Enums.AccessRight.Read Then
                         Dim lHasTranslationChanges = lInfoFieldComparisonObjects.Compare(aNewInfoField.Translations, aOldInfoField.Translations).Differences.Any()
                         Dim lHasValueChanges As Boolean
                         ' If either value list is Nothing, no value change is detected, so only a

@@ -265,7 +265,7 @@ Namespace InfoProfile
                     ' record, attributes, access rights and info fields. If nothing is updated,
                     ' the save is rejected as read-only. When no stored header is found, the check
                     ' is skipped and the normal update runs.
-                    If lRndvIpHeader.AllowModify <> AllowModify.Editable Then
+                    If lRndvIpHeader.AllowModify <> AllowModify.Yes Then
 
                         If lRndvIpHeader.AccessRight = Enums.AccessRight.Owner Then   'change only translations
                             ' Both translation updates run before the result is tested. Profile

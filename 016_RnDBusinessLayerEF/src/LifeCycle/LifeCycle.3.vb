@@ -40,7 +40,7 @@ Namespace LifeCycle
                     ' Every item gets the same flag, taken from the user's life cycle access
                     ' right.
                     lItem.AllowModify = If(Session.User.FAR.UserHasFar(FunctionalAccessRights.APPLIC.RND, FunctionalAccessRights.FEATURE.LIFE_CYCLES, FunctionalAccessRights.TOPIC.LIFECYCLE) _
-                                           , AllowModify.Allow, AllowModify.NotAllow)
+                                           , AllowModify.Yes, AllowModify.No)
 
                     lItems.Add(lItem)
                 End If

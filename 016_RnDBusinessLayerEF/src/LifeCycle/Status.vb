@@ -41,7 +41,7 @@ Public Class Status
         .SsActive = ss.ACTIVE,
         .SsAllowModify = ss.ALLOW_MODIFY,
         .Active = NullableBool.True,
-        .AllowModify = AllowModify.False,
+        .AllowModify = AllowModify.No,
         .Color = ss.COLOR,
         .Description = ss.DESCRIPTION,
         .Name = ss.NAME,
@@ -59,8 +59,8 @@ Public Class Status
       ' The projection's AllowModify.False is a placeholder; the real value comes from the edit
       ' right.
       lResult.AllowModify = If(Session.User.FAR.UserHasFar(APPLIC.RNDDATATOOL, FEATURE.STATUS, TOPIC.EDIT),
-                               AllowModify.True,
-                               AllowModify.False)
+                               AllowModify.Yes,
+                               AllowModify.No)
       lResult.Translations = MultiLanguage.GetTranslations(lResult)
       lResult.LocalizableProperties = MultiLanguage.GetProperties(lResult)
     End If
@@ -74,8 +74,8 @@ Public Class Status
                                         .NAME = "",
                                         .DESCRIPTION = "",
                                         .SS_STYLE1 = "COLOR=#ffffff",
-                                        .ALLOW_MODIFY = AllowModify.True}, lResult)
-    lResult.AllowModify = AllowModify.True
+                                        .ALLOW_MODIFY = AllowModify.Yes}, lResult)
+    lResult.AllowModify = AllowModify.Yes
     lResult.Active = NullableBool.False
     Return lResult
   End Function
@@ -119,8 +119,8 @@ Public Class Status
     End If
     ' Edit rights are always recomputed from the user's access rights, whatever the caller sent.
     aStatus.AllowModify = If(Session.User.FAR.UserHasFar(APPLIC.RNDDATATOOL, FEATURE.STATUS, TOPIC.EDIT),
-                             AllowModify.True,
-                             AllowModify.False)
+                             AllowModify.Yes,
+                             AllowModify.No)
     Return aStatus
   End Function
 

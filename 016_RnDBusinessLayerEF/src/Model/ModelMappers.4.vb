@@ -115,7 +115,7 @@ Namespace Model
             aOpt.MapFrom(Function(aSrc) aSrc.ALLOW_MODIFY)
          End Sub
 
-         Friend Sub MapAccessRight(aOpt As IMemberConfigurationExpression(Of RndvWsIi, InfoFieldDTO, AccessRight))
+         Friend Sub MapAccessRight(aOpt As IMemberConfigurationExpression(Of RndvWsIi, InfoFieldDTO, Global.RnD.Common.Enums.AccessRight))
             aOpt.MapFrom(Function(aSrc) aSrc.AR)
          End Sub
 

@@ -108,7 +108,7 @@ Namespace ParameterDefinition
         ''' LifeCycleStatus modify mode. Only the header is mapped; child lists stay unset.
         ''' </summary>
         Friend Function GetEditableVersion(aId As Decimal?) As ParameterDefinitionFullDTO Implements IParameterDefinition.GetEditableVersion
-            Dim lEditable As [RnD].[Model].EF.RndvPr = Session.Context.RndvPr.SingleOrDefault(Function(x) x.PR = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.LifeCycleStatus AndAlso x.ACTIVE = ActiveState.Inactive)
+            Dim lEditable As [RnD].[Model].EF.RndvPr = Session.Context.RndvPr.SingleOrDefault(Function(x) x.PR = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = ActiveState.Inactive)
 
             If lEditable IsNot Nothing Then
                 Dim lNewParameterDefinition As New ParameterDefinitionFullDTO()
@@ -184,7 +184,7 @@ Namespace ParameterDefinition
                         .AccessRight = lPr.AR}).SingleOrDefault()
 
                 '3. Update translations which can be changed and are defined on existing translations
-                If lCurrentObjectStatus IsNot Nothing AndAlso lCurrentObjectStatus.AllowModify <> AllowModify.LifeCycleStatus Then
+                If lCurrentObjectStatus IsNot Nothing AndAlso lCurrentObjectStatus.AllowModify <> AllowModify.Yes Then
                     ' Outside the LifeCycleStatus modify mode, only translations may change, and
                     ' only with Write access. Unchanged translations or any other access right end
                     ' in ReadOnlyItem, so no other field or child list is saved.

@@ -230,11 +230,11 @@ Public Class ParameterProfiles
                                                 lPpOld.CONTEXT_KEY5 = aOldParameterProfile.ContextKey5).Select(Function(lPpOld) New HasComputedAllowModify With {.StatusAllowModify = lPpOld.ALLOW_MODIFY, .AccessRight = lPpOld.AR}).SingleOrDefault
                 ' If no row matches the old keys, this guard is skipped.
                 ' UpdateParameterProfileRecord then inserts instead of updating.
-                If PPQuery IsNot Nothing AndAlso PPQuery.AllowModify <> AllowModify.ToItemAllowModifySameCC Then
+                If PPQuery IsNot Nothing AndAlso PPQuery.AllowModify <> AllowModify.Yes Then
                     ' A read-only item may still have its translations changed. In that case only
                     ' the translations are saved and every other difference is dropped by Exit
                     ' Sub. Any other change to a non-modifiable item throws.
-                    If PPQuery.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadOnlyItem AndAlso lCompareLogic.Compare(aNewParameterProfile.Translations, aOldParameterProfile.Translations).Differences.Any() Then
+                    If PPQuery.AccessRight = Global.RnD.Common.Enums.AccessRight.Read AndAlso lCompareLogic.Compare(aNewParameterProfile.Translations, aOldParameterProfile.Translations).Differences.Any() Then
                         MultiLanguage.UpdateTranslations(aNewParameterProfile)
                         Exit Sub
                     Else

@@ -593,7 +593,7 @@ Namespace Plate
                 lEntity.LOG_HS = .LogHistory
                 ' Every update resets ALLOW_MODIFY to Default and marks the card as modified
                 ' manually.
-                lEntity.ALLOW_MODIFY = AllowModify.Default
+                lEntity.ALLOW_MODIFY = AllowModify.Yes
                 lEntity.WHAT = What.ModifyManualInfoCard.GetDescription()
                 lEntity.IMG_LINK = .ImageLink
             End With
@@ -631,7 +631,7 @@ Namespace Plate
                 ' SS and ACTIVE always start with the same values for a manually added card; the
                 ' stub does not influence them.
                 .SS = 1000000 'Initial status
-                .ALLOW_MODIFY = AllowModify.Default
+                .ALLOW_MODIFY = AllowModify.Yes
                 .ACTIVE = NullableBool.False
                 .LC = aStubToAdd.Lifecycle
                 .LC_VERSION = aStubToAdd.LifeCycleVersion
@@ -654,7 +654,7 @@ Namespace Plate
 
             ' The caller of a newly added card gets modify rights and the default access rights
             ' list, not rights read from storage.
-            lResultDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
+            lResultDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
 
             lResultDTO.AccessRights = AccessRights.GetDefaultAccessRights()
             Return lResultDTO

@@ -227,7 +227,7 @@ Namespace PlateType
         ' stored row is found, the update goes on as a normal edit.
         If lPlateTypeComputed IsNot Nothing AndAlso lPlateTypeComputed.AllowModify <> AllowModify.Yes Then
 
-          If lPlateTypeComputed.AccessRight = RnD.Common.Enums.AccessRight.Full Then
+          If lPlateTypeComputed.AccessRight = RnD.Common.Enums.AccessRight.Write Then
             'if the record has read only status the system only allows translation modifications.
             If Comparer.Compare(aNewPlateType.Translations, lOldPlateType.Translations).Differences.Any Then
               MultiLanguage.UpdateTranslations(aNewPlateType)
@@ -631,7 +631,7 @@ Namespace PlateType
       lPlt.ROW_MAX = 8
       lPlt.COL_MAX = 12
       lPlt.PL_LC = If(lDefaultLifeCycleObject Is Nothing, Nothing, lDefaultLifeCycleObject.DEF_LC)
-      lPlt.AR = RnD.Common.Enums.AccessRight.Full
+      lPlt.AR = RnD.Common.Enums.AccessRight.Write
       lPlt.LC = lObjectDefinition.DEF_LC
       lPlt.LC_VERSION = lLifeCycleRecord.VERSION
       lPlt.LOG_HS = lObjectDefinition.LOG_HS

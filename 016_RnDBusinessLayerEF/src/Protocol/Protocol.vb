@@ -227,7 +227,7 @@ Namespace Protocol
             lProtocolDef.PT = SequenceGenerator.GetSequence(Of RndvPt)()
             lProtocolDef.ACTIVE = lDbProtocolStatusses.ACTIVE
             lProtocolDef.ALLOW_MODIFY = lDbProtocolStatusses.ALLOW_MODIFY
-            lProtocolDef.AR = Global.RnD.Common.Enums.AccessRight.ReadWrite
+            lProtocolDef.AR = Global.RnD.Common.Enums.AccessRight.Write
             lProtocolDef.LC = lDbProtocolDef.DEF_LC
             lProtocolDef.LC_VERSION = lProtocolLc.VERSION
             lProtocolDef.LOG_HS = lDbProtocolDef.LOG_HS

@@ -665,7 +665,7 @@ Namespace Request
       lRndvRqIc.NEXT_II = Nothing
       lRndvRqIc.IC_CLASS = aStubToAdd.InfoCardClass
       lRndvRqIc.LOG_HS = aStubToAdd.LogHistory
-      lRndvRqIc.ALLOW_MODIFY = AllowModify.Unknown
+      lRndvRqIc.ALLOW_MODIFY = AllowModify.InTransition
       lRndvRqIc.ACTIVE = NullableBool.False
       lRndvRqIc.SS = 1000000D
       lRndvRqIc.LC = aStubToAdd.Lifecycle
@@ -686,7 +686,7 @@ Namespace Request
       CustomMapper.Map(lRndvRqIc, lInfoCardDto)
       ' The returned DTO reports Modify and default access rights. They are not read back from the
       ' store.
-      lInfoCardDto.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
+      lInfoCardDto.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
       lInfoCardDto.AccessRights = AccessRights.GetDefaultAccessRights()
 
       Return lInfoCardDto

@@ -178,7 +178,7 @@ Public Class RequestInfoField
         lNewRequestInfoField.ICNODE = aInfoCardStub.NodeNumber
         lNewRequestInfoField.POS_X = aInfoProfileInfoField.POS_X
         lNewRequestInfoField.POS_Y = aInfoProfileInfoField.POS_Y
-        lNewRequestInfoField.ALLOW_MODIFY = AllowModify.CanModifyNow
+        lNewRequestInfoField.ALLOW_MODIFY = AllowModify.Yes
         lNewRequestInfoField.ACTIVE = NullableBool.False
         lNewRequestInfoField.SS = 1000000D
         ' UseAsDefined on the profile defers to the definition; any other profile value overrides

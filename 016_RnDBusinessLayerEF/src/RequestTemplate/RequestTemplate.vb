@@ -194,7 +194,7 @@ Namespace RequestTemplate
         Friend Function GetEditableVersion(aId As Decimal?) As RequestTemplateFullDTO Implements IRequestTemplate.GetEditableVersion
             ' Returns Nothing when no version is both editable and waiting to be activated.
             ' SingleOrDefault throws if more than one version is.
-            Dim lRt As RequestTemplateRecord = Session.Context.RndvRt.SingleOrDefault(Function(x) x.RT = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Edit AndAlso x.ACTIVE = RnD.Common.Enums.ThreeState.ToBeActivated)
+            Dim lRt As RequestTemplateRecord = Session.Context.RndvRt.SingleOrDefault(Function(x) x.RT = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = RnD.Common.Enums.ThreeState.ToBeActivated)
             If lRt IsNot Nothing Then
                 Dim lRtDto As New RequestTemplateFullDTO
                 CustomMapper.Map(lRt, lRtDto)
@@ -322,7 +322,7 @@ Namespace RequestTemplate
             ' The request life cycle comes from the life-cycle object definition and is Nothing
             ' when that definition is missing.
             lRequestTemplate.RQ_LC = lDefaultLifeCycleDefinition?.DEF_LC
-            lRequestTemplate.AR = RnD.Common.Enums.AccessRight.Modify
+            lRequestTemplate.AR = RnD.Common.Enums.AccessRight.Write
             lRequestTemplate.LC = lDefinition.DEF_LC
             lRequestTemplate.LC_VERSION = lDefaultLifeCycleVersion.VERSION
             lRequestTemplate.LOG_HS = lDefinition.LOG_HS
@@ -374,8 +374,8 @@ Namespace RequestTemplate
                 ' A stored version whose status does not allow editing can still have its
                 ' translations changed, but only with Modify access. Without Modify it is rejected
                 ' outright. When the version is not stored yet, this check is skipped.
-                If lEditableRt IsNot Nothing AndAlso lEditableRt.AllowModify <> AllowModify.Edit Then
-                    If lEditableRt.AccessRight <> RnD.Common.Enums.AccessRight.Modify Then
+                If lEditableRt IsNot Nothing AndAlso lEditableRt.AllowModify <> AllowModify.Yes Then
+                    If lEditableRt.AccessRight <> RnD.Common.Enums.AccessRight.Write Then
                         Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
                     Else
                         ' This path saves translations and returns before the record or any child

@@ -195,7 +195,7 @@ Namespace Sample
             CustomMapper.Map(lDbIc, ldto)
             ' A newly added card reports Manage and the default access rights instead of reading
             ' stored rights.
-            ldto.AccessRight = Global.RnD.Common.Enums.AccessRight.Manage
+            ldto.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
             ldto.AccessRights = AccessRights.GetDefaultAccessRights()
 
             Return ldto

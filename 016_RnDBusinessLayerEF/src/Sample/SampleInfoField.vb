@@ -138,7 +138,7 @@ Namespace Sample
                 .ICNODE = aInfoCardStub.NodeNumber,
                 .POS_X = aInfoProfileInfoField.POS_X,
                 .POS_Y = aInfoProfileInfoField.POS_Y,
-                .ALLOW_MODIFY = AllowModify.ALLOW_MODIFY,
+                .ALLOW_MODIFY = AllowModify.Yes,
                 .ACTIVE = NullableBool.False,
                 .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.DefaultValue, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED),
                 .MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.DefaultValue, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY),

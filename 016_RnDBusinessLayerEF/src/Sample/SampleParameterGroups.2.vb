@@ -115,9 +115,9 @@ Namespace Sample
             ' Only AllowModify.Ok permits changes. SettingOtherSampleLimsOk and every other value
             ' deny them.
             Select Case lParentEo.ALLOW_MODIFY
-                Case AllowModify.SettingOtherSampleLimsOk
+                Case AllowModify.No
                     Return False
-                Case AllowModify.Ok
+                Case AllowModify.Yes
                     Return True
                 Case Else
                     Return False

@@ -229,7 +229,7 @@ Partial Public Class SampleParameterGroups
         lRndvScPg.SS = aParameterGroup.Status
         ' New groups are stored inactive, with modification locked by status.
         lRndvScPg.ACTIVE = NullableBool.False
-        lRndvScPg.ALLOW_MODIFY = AllowModify.LockStatus
+        lRndvScPg.ALLOW_MODIFY = AllowModify.No
         lRndvScPg.WHAT = EnumExtensions.GetDescription(aEvent)
 
         Session.Context.RndvScPg.AddFast(Session.Context, lRndvScPg)

@@ -161,7 +161,7 @@ Namespace Sample
             Dim aRnDvRScPa = Mapper.Map(Of RndvRScPa)(aScPa)
             Session.Context.RndvRScPa.AddFast(Session.Context, aRnDvRScPa)
             'allow the parameter to be modified
-            aScPa.ALLOW_MODIFY = AllowModify.All
+            aScPa.ALLOW_MODIFY = AllowModify.Yes
             'set parameter's value to null
             aScPa.VALUE_F = Nothing
             aScPa.VALUE_S = Nothing

@@ -109,7 +109,7 @@ Namespace Sample
                     lParameterToUpdate.EXECUTOR = Session.User.UserId
                 End If
                 ' Set only when the value changes.
-                lParameterToUpdate.ALLOW_MODIFY = AllowModify.Invalidated
+                lParameterToUpdate.ALLOW_MODIFY = AllowModify.InTransition
 
                 ' CustomValidate works on this mapped copy, so it must see the new value and
                 ' execution data set above.

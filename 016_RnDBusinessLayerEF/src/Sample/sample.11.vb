@@ -164,7 +164,7 @@ Namespace Sample
             aSample.ACTIVE = NullableBool.False
             '' Set default Sample sequence to 1000000 as default
             aSample.SS = 1000000
-            aSample.ALLOW_MODIFY = AllowModify.True
+            aSample.ALLOW_MODIFY = AllowModify.Yes
 
         End Sub
 

@@ -191,7 +191,7 @@ Namespace SampleType
         ''' </summary>
         Friend Function GetEditableVersion(aId As Decimal?) As SampleTypeFullDTO Implements RnD.BusinessLayer.Interfaces.SampleType.ISampleType.GetEditableVersion
             Dim lSampleType = Session.Context.RndvSt.SingleOrDefault(Function(x) x.ST = aId.Value AndAlso
-                                                                        x.ALLOW_MODIFY = AllowModify.PMAllow AndAlso
+                                                                        x.ALLOW_MODIFY = AllowModify.Yes AndAlso
                                                                         x.ACTIVE = SampleTypeActive.Inactive)
 
             Dim lResult As SampleTypeFullDTO
@@ -247,7 +247,7 @@ Namespace SampleType
                 ' When the stored record does not allow modification, FullControl is only enough
                 ' to save translations, and Exit Sub then skips every other change. Any other
                 ' access right, or unchanged translations, ends in ReadOnlyItem.
-                If lSampleType IsNot Nothing AndAlso lSampleType.AllowModify <> AllowModify.PMAllow Then
+                If lSampleType IsNot Nothing AndAlso lSampleType.AllowModify <> AllowModify.Yes Then
                     If lSampleType.AccessRight = RnD.Common.Enums.AccessRight.FullControl Then
                         If compare.Compare(aNewSampleType.Translations, aOldSampleType.Translations).Differences.Any() Then
                             MultiLanguage.UpdateTranslations(aNewSampleType)

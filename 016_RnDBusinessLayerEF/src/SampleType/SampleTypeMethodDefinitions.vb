@@ -173,7 +173,7 @@ Namespace SampleType
                     ' sequence.
                     lDto.Sequence = lUvprMt.SEQ
 
-                    lDto.StatusAllowModify = AllowModify.Allowed
+                    lDto.StatusAllowModify = AllowModify.Yes
 
                     lResult.Add(lDto)
                 End If
@@ -208,7 +208,7 @@ Namespace SampleType
                         .MethodDefinition = lUvmt.MT,
                         .ShortDescription = lUvmt.SHORT_DESC,
                         .MethodDefinitionVersion = lUvmt.VERSION,
-                        .StatusAllowModify = AllowModify.Allowed
+                        .StatusAllowModify = AllowModify.Yes
                     })
         End Function
 

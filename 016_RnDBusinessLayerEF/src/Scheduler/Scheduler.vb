@@ -237,7 +237,7 @@ Namespace Scheduler
             CustomMapper.Map(lExistScheduler, lNewScheduler)
             ' The creating user gets Modify on the returned DTO regardless of the default access
             ' rights listed with it.
-            lNewScheduler.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
+            lNewScheduler.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
             lNewScheduler.AccessRights = AccessRights.GetDefaultAccessRights().ToList()
             lNewScheduler.Attributes = Me.Attributes.AddAttributes(lExistScheduler, lSchedulerType)
             Return lNewScheduler
@@ -285,7 +285,7 @@ Namespace Scheduler
             ' New schedulers always start inactive.
             aScheduler.ACTIVE = NullableBool.False
             aScheduler.SS = New Decimal?(New Decimal(1000000))
-            aScheduler.ALLOW_MODIFY = AllowModify.Not_inherited
+            aScheduler.ALLOW_MODIFY = AllowModify.Yes
         End Sub
 
         Private Function GetValidatedSchedulerType(ByVal aSchedulerTypeId As Decimal?, ByVal aSchedulerTypeVersion As Decimal?) As RndvScht

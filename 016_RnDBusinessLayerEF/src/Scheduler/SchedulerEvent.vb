@@ -427,17 +427,17 @@ Namespace Scheduler
         End Function
 
         Private Sub OverruleReadOnlyRestrictions(aResult As SchedulerEventFullDTO)
-            aResult.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
+            aResult.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
             aResult.StatusAllowModify = AllowModify.Yes
 
             For Each lCard In aResult.InfoCards
-                lCard.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
+                lCard.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
                 lCard.AllowModify = AllowModify.Yes
                 lCard.IsProtected = ThreeState.Off
                 lCard.IsHidden = ThreeState.Off
 
                 For Each lField In lCard.InfoFields
-                    lField.AccessRight = Global.RnD.Common.Enums.AccessRight.ReadWrite
+                    lField.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
                     lField.StatusAllowModify = AllowModify.Yes
                 Next
             Next

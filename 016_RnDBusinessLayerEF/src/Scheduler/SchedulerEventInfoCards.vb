@@ -133,7 +133,7 @@ Namespace Scheduler
             lFoundEntity.LOG_HS = aStubToUpdate.LogHistory
             lFoundEntity.IMG_LINK = aStubToUpdate.ImageLink
             ' Every update resets ALLOW_MODIFY to ModifyInfoCard, whatever the stub carries.
-            lFoundEntity.ALLOW_MODIFY = Global.RnD.Common.Enums.AllowModify.ModifyInfoCard
+            lFoundEntity.ALLOW_MODIFY = Global.RnD.Common.Enums.AllowModify.Yes
             lFoundEntity.WHAT = What.AdapterChanged.GetDescription
 
             Dim lResult = InfoCardAssembler.MapToFull(lFoundEntity)
@@ -179,7 +179,7 @@ Namespace Scheduler
             lInfoCard = InfoCardAssembler.MapToFull(lEntity)
             ' Unlike UpdateEntity, rights are not read from stored headers here. A new card always
             ' gets AccessRight.All and the default rights.
-            lInfoCard.AccessRight = Global.RnD.Common.Enums.AccessRight.All
+            lInfoCard.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
             lInfoCard.AccessRights = AccessRights.GetDefaultAccessRights()
             Return lInfoCard
         End Function

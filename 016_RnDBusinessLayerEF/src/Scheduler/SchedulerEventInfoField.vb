@@ -191,7 +191,7 @@ Namespace Scheduler
                 .ICNODE = aInfoCardStub.NodeNumber
                 .POS_X = aInfoProfileInfoField.POS_X
                 .POS_Y = aInfoProfileInfoField.POS_Y
-                .ALLOW_MODIFY = AllowModify.all
+                .ALLOW_MODIFY = AllowModify.Yes
                 .ACTIVE = NullableBool.True
                 ' Profile settings override the definition unless they are Not_Set_Use_Default.
                 ' For example, a profile value of Not_Set_Use_Default takes the definition's

@@ -106,7 +106,7 @@ Namespace SchedulerTemplate
             ' The editable draft is the version that allows modification and has ACTIVE = 2.
             ' SingleOrDefault throws if more than one version matches.
             Dim lSchedulerTemplate = Session.Context.RndvScht.SingleOrDefault(Function(x) x.SCHT = aId.Value AndAlso
-                                                                                      x.ALLOW_MODIFY = AllowModify.leAMYes AndAlso
+                                                                                      x.ALLOW_MODIFY = AllowModify.Yes AndAlso
                                                                                       CInt(x.ACTIVE) = 2)
             If (lSchedulerTemplate IsNot Nothing) Then
                 Dim lReturn As New SchedulerTemplateFullDTO
@@ -136,7 +136,7 @@ Namespace SchedulerTemplate
             lNewRecord.SCHT = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvScht)()
             lNewRecord.ACTIVE = lLifeCycleParameters.ACTIVE
             lNewRecord.ALLOW_MODIFY = lLifeCycleParameters.ALLOW_MODIFY
-            lNewRecord.AR = RnD.Common.Enums.AccessRight.leARAll
+            lNewRecord.AR = RnD.Common.Enums.AccessRight.Write
             lNewRecord.LC = lDefLifeCycle.DEF_LC
             lNewRecord.LC_VERSION = lDefaultLfeCycle.VERSION
             lNewRecord.LOG_HS = lDefLifeCycle.LOG_HS
@@ -179,8 +179,8 @@ Namespace SchedulerTemplate
                 ' A non-modifiable version accepts only translation changes, and only when its
                 ' access right is leARAll. If the lookup finds no record, the full update below
                 ' runs instead.
-                If (lSchedulerTemplate IsNot Nothing AndAlso lSchedulerTemplate.AllowModify <> AllowModify.leAMYes) Then
-                    If (lSchedulerTemplate.AccessRight = RnD.Common.Enums.AccessRight.leARAll) Then
+                If (lSchedulerTemplate IsNot Nothing AndAlso lSchedulerTemplate.AllowModify <> AllowModify.Yes) Then
+                    If (lSchedulerTemplate.AccessRight = RnD.Common.Enums.AccessRight.Write) Then
                         Dim lTranslationComparisonResult = lComparer.Compare(aNewSchedulerTemplate.Translations, aOldSchedulerTemplate.Translations)
                         If (lTranslationComparisonResult.Differences.Any) Then
                             ' The early return means any other changes in the DTO are discarded

@@ -119,7 +119,7 @@ Namespace Stubs
         Public Property ExecutionEndDate As DateTimeOffset?
         Public Property StepStatus As Decimal?
 
-        Public Property AccessRight As AccessRight
+        Public Property AccessRight As Global.RnD.Common.Enums.AccessRight
         Public Property OverridableParentView As IHasLanguageEntity
 
 #End Region

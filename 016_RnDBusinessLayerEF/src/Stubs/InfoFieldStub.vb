@@ -140,7 +140,7 @@ Public Class InfoFieldStub
     ''' Non-nullable enum: if never assigned it holds the enum's zero value rather than an absent
     ''' value.
     ''' </summary>
-    Public Property AccessRight As AccessRight
+    Public Property AccessRight As Global.RnD.Common.Enums.AccessRight
 
     ''' <summary>
     ''' The Short description of the infofielddefinition (used in Modelling link infofield,

@@ -71,11 +71,11 @@ Namespace Stubs
         ''' Every read converts the text again, and every write replaces it with the enumeration
         ''' value's description. The stored text therefore always follows that description.
         ''' </summary>
-        Public Property AccessRight As AccessRight
+        Public Property AccessRight As Global.RnD.Common.Enums.AccessRight
             Get
                 Return EdmFunctions.ConvertAccessRight(AccessRight_STR)
             End Get
-            Set(value As AccessRight)
+            Set(value As Global.RnD.Common.Enums.AccessRight)
                 AccessRight_STR = value.GetDescription
             End Set
         End Property

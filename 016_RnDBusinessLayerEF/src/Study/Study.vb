@@ -25,7 +25,7 @@ Public Class Study
         pStudyFull.ID = System.Decimal.One
         ' Both access fields are set through HasComputedAllowModify, so the new study starts out
         ' editable.
-        CType(pStudyFull, HasComputedAllowModify).AccessRight = Global.RnD.Common.Enums.AccessRight.Allow
+        CType(pStudyFull, HasComputedAllowModify).AccessRight = Global.RnD.Common.Enums.AccessRight.Write
         ' Empty lists rather than Nothing, so callers can add to them directly.
         pStudyFull.Attributes = New List(Of AttributeDTO)
         pStudyFull.InfoCards = New List(Of StudyInfoCardDTO)

@@ -91,7 +91,7 @@ Partial Public Class TaskDefinition
             taskNewDb.LC = 1000000D
             taskNewDb.LC_VERSION = VersionValidator.GetActiveVersion(Of RndvLc)(taskNewDb.LC, Decimal.MinusOne)
             taskNewDb.SS = 1000006D
-            taskNewDb.ALLOW_MODIFY = AllowModify.True
+            taskNewDb.ALLOW_MODIFY = AllowModify.Yes
             taskNewDb.ACTIVE = NullableBool.True
         Else
             ' Keeps a lifecycle mapped from the DTO and falls back to 1000002D only when none came

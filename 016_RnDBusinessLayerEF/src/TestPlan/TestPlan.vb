@@ -395,7 +395,7 @@ Public Class TestPlan
             })
 
             ' Flags the sample entity as modified in the session context. Nothing is saved here.
-            Me.Session.Context.RndvSc.FindFast(Me.Session.Context, sample).ALLOW_MODIFY = AllowModify.IsModified
+            Me.Session.Context.RndvSc.FindFast(Me.Session.Context, sample).ALLOW_MODIFY = AllowModify.InTransition
 
         Next
 

@@ -558,7 +558,7 @@ Public Partial Class Workflow
         InsertEvent(lRndvWf, EventType.Creation, New CustomKeyValuePair(Of String, Object)("WF_TP_VERSION", lRndvWf.WF_TP_VERSION))
         lRndvWf.WHAT = What.But704.GetDescription()
         Session.Context.RndvWf.AddFast(Session.Context, lRndvWf)
-        lWorkflowFull.AccessRight = Global.RnD.Common.Enums.AccessRight.CREATE
+        lWorkflowFull.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
         lWorkflowFull.AccessRights = AccessRights.GetDefaultAccessRights().ToList
 
         ' Attributes and info cards are created only after the workflow row is added to the
@@ -674,7 +674,7 @@ Public Partial Class Workflow
         aWorkflow.LC_VERSION = lVersion
         aWorkflow.ACTIVE = False
         aWorkflow.SS = 1000000
-        aWorkflow.ALLOW_MODIFY = AllowModify.Both
+        aWorkflow.ALLOW_MODIFY = AllowModify.Yes
     End Sub
 
     ''' <summary>

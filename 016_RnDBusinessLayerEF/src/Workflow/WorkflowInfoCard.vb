@@ -94,7 +94,7 @@ Namespace Workflow
 			lIc.IMG_LINK = aStubToUpdate.ImageLink
 			' Every header update resets ALLOW_MODIFY and WHAT, so the latest action is what gets
 			' recorded.
-			lIc.ALLOW_MODIFY = AllowModify.IC
+			lIc.ALLOW_MODIFY = AllowModify.Yes
 			lIc.WHAT = What.InfoCardUpdated.GetDescription()
 			Dim lDTO As InfoCardFullDTO = InfoCardAssembler.MapToFull(lIc)
 			lDTO.AccessRights = AccessRights.GetHeaders(lIc.WF, lIc.IC, lIc.ICNODE)
@@ -111,7 +111,7 @@ Namespace Workflow
 			    .DESCRIPTION = aStubToAdd.Description, .WINSIZE_X = aStubToAdd.WinSizeX,
 			    .WINSIZE_Y = aStubToAdd.WinSizeY, .EXEC_START_DATE = aStubToAdd.ExecutionStartDate,
 			    .EXEC_END_DATE = aStubToAdd.ExecutionEndDate, .STEP_SS = aStubToAdd.StepStatus,
-			    .IS_PROTECTED = aStubToAdd.IsProtected, .HIDDEN = aStubToAdd.IsHidden, .LOG_HS = aStubToAdd.LogHistory, .SS = 1000000, .ALLOW_MODIFY = AllowModify.IC, .ACTIVE = NullableBool.True, .LC = aStubToAdd.Lifecycle, .LC_VERSION = aStubToAdd.LifeCycleVersion, .IMG_LINK = aStubToAdd.ImageLink, .WHAT = What.InfoCardCreated.GetDescription(), .DSP_TITLE=aStubToAdd.DisplayTitle, .FREQ_TP = aStubToAdd.FrequencyType, .OverridableParentView = aStubToAdd.OverridableParentView}
+			    .IS_PROTECTED = aStubToAdd.IsProtected, .HIDDEN = aStubToAdd.IsHidden, .LOG_HS = aStubToAdd.LogHistory, .SS = 1000000, .ALLOW_MODIFY = AllowModify.Yes, .ACTIVE = NullableBool.True, .LC = aStubToAdd.Lifecycle, .LC_VERSION = aStubToAdd.LifeCycleVersion, .IMG_LINK = aStubToAdd.ImageLink, .WHAT = What.InfoCardCreated.GetDescription(), .DSP_TITLE=aStubToAdd.DisplayTitle, .FREQ_TP = aStubToAdd.FrequencyType, .OverridableParentView = aStubToAdd.OverridableParentView}
 			Session.Context.RndvWfIc.Add(lNewInfoCard)
 			InsertEvent(lNewInfoCard, EventType.InfoCard,
 				New CustomKeyValuePair(Of String, Object)("IP_VERSION", lNewInfoCard.IP_VERSION))
@@ -119,7 +119,7 @@ Namespace Workflow
 			lDTO = InfoCardAssembler.MapToFull(lNewInfoCard)
 			' The new card's rights are not read back by key; the creator gets Create and the
 			' default set.
-			lDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Create
+			lDTO.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
 			lDTO.AccessRights = AccessRights.GetDefaultAccessRights()
 			Return lDTO
 		End Function

@@ -136,7 +136,7 @@ Namespace WorkflowTemplate
         Friend Function GetEditableVersion(aId As Decimal?) As WorkflowTemplateFullDTO Implements IWorkflowTemplate.GetEditableVersion
             ' SingleOrDefault allows at most one checked-out inactive version per template id and
             ' throws if there are more.
-            Dim lRndvWfTp = Session.Context.RndvWfTp.SingleOrDefault(Function(x) x.WF_TP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.CheckedOutModify AndAlso x.ACTIVE = StatusFlag.Inactive)
+            Dim lRndvWfTp = Session.Context.RndvWfTp.SingleOrDefault(Function(x) x.WF_TP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = StatusFlag.Inactive)
 
             If lRndvWfTp IsNot Nothing Then
                 Dim lWorkflowTemplate As New WorkflowTemplateFullDTO()
@@ -223,7 +223,7 @@ Namespace WorkflowTemplate
                 ' If no stored row matches, the full update runs. A stored row that is not checked
                 ' out for modification accepts only translation changes, and only with Write
                 ' access.
-                If lRndvWfTp IsNot Nothing AndAlso lRndvWfTp.AllowModify <> AllowModify.CheckedOutModify Then
+                If lRndvWfTp IsNot Nothing AndAlso lRndvWfTp.AllowModify <> AllowModify.Yes Then
 
                     If lRndvWfTp.AccessRight <> RnD.Common.Enums.AccessRight.Write Then
                         Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))

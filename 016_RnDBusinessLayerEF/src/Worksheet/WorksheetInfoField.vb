@@ -130,7 +130,7 @@ Namespace Worksheet
                                                 .LC = If(Not aInfoFieldDefinition.SC_LC.HasValue, aDefaultSettings.DEF_LC, aInfoFieldDefinition.SC_LC),
                                                 .II = aInfoProfileInfoField.IE, .IE_VERSION = aInfoFieldDefinitionVersion, .WS = aInfoCardStub.ParentId, .IC = aInfoCardStub.ID,
                                                 .ICNODE = aInfoCardStub.NodeNumber,
-                                                .POS_X = aInfoProfileInfoField.POS_X, .POS_Y = aInfoProfileInfoField.POS_Y, .ALLOW_MODIFY = AllowModify.AUTO_MANUAL,
+                                                .POS_X = aInfoProfileInfoField.POS_X, .POS_Y = aInfoProfileInfoField.POS_Y, .ALLOW_MODIFY = AllowModify.Yes,
                                                 .ACTIVE = NullableBool.TRUE, .COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED,
                                                 .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.USE_DEFAULT, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED),
                                                 .MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.USE_DEFAULT, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY),

@@ -242,7 +242,7 @@ Namespace WorksheetType
 
             ' to prevent failure in Permission Manager - GetObjectPermissions function
             ' the object is not saved in database to have proper version 
-            lWt.AR = Global.RnD.Common.Enums.AccessRight.RW
+            lWt.AR = Global.RnD.Common.Enums.AccessRight.Write
 
             lWt.LC = lWtObject.DEF_LC
             lWt.LC_VERSION = lWcmLc.VERSION
@@ -288,7 +288,7 @@ Namespace WorksheetType
                 ' right is RW, but only to translations. An unchanged translation set raises
                 ' ReadOnlyItem, and every other edit in the DTO is dropped.
                 If lCurrentWt IsNot Nothing AndAlso lCurrentWt.AllowModify <> AllowModify.Yes Then
-                    If Not lCurrentWt.AccessRight = Global.RnD.Common.Enums.AccessRight.RW Then
+                    If Not lCurrentWt.AccessRight = Global.RnD.Common.Enums.AccessRight.Write Then
                         Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
                     End If
 

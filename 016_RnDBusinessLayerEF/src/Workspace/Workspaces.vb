@@ -222,7 +222,7 @@ Public Class Workspaces
         ' An ID of 0 marks the DTO as not yet saved. UpdateWorkspaces relies on this value.
         lWorkspace.ID = 0D
         lWorkspace.IsActive = lStatus.ACTIVE
-        lWorkspace.AccessRight = Global.RnD.Common.Enums.AccessRight.Modify
+        lWorkspace.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
         lWorkspace.StatusAllowModify = lStatus.ALLOW_MODIFY
         lWorkspace.LogHistory = lDefinition.LOG_HS
         lWorkspace.LifeCycleID = lDefinition.DEF_LC
@@ -395,7 +395,7 @@ Public Class Workspaces
         Dim lWorkspace = TryGetWorkspace(aWorkspace)
 
         ' Only a user with Modify access to the workspace may change its status.
-        If lWorkspace.AR <> Global.RnD.Common.Enums.AccessRight.Modify Then
+        If lWorkspace.AR <> Global.RnD.Common.Enums.AccessRight.Write Then
             Throw New BusinessException(String.Format(GetTranslatedException("DeleteWorkspace"), lWorkspace.DESCRIPTION))
         End If
 
@@ -427,7 +427,7 @@ Public Class Workspaces
     Public Sub ReactivateWorkspace(aWorkspace As Decimal) Implements IWorkspaces.ReactivateWorkspace
         Dim lWorkspace = TryGetWorkspace(aWorkspace)
 
-        If lWorkspace.AR <> Global.RnD.Common.Enums.AccessRight.Modify Then
+        If lWorkspace.AR <> Global.RnD.Common.Enums.AccessRight.Write Then
             Throw New BusinessException(String.Format(GetTranslatedException("DeleteWorkspace"), lWorkspace.DESCRIPTION))
         End If
 
@@ -470,7 +470,7 @@ Public Class Workspaces
 
     Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntityObjectType As String, aEntityDetails As String, aEntityUniqueId As Decimal) Implements IWorkspaces.RemoveFromWorkspace
         ' Items can be removed only from an active workspace on which the user has Modify access.
-        If aRndvWp.ACTIVE = NullableBool.False OrElse aRndvWp.AR <> Global.RnD.Common.Enums.AccessRight.Modify Then
+        If aRndvWp.ACTIVE = NullableBool.False OrElse aRndvWp.AR <> Global.RnD.Common.Enums.AccessRight.Write Then
             Throw New BusinessException(String.Format(GetTranslatedException("ReadOnlyWorkspace"), aRndvWp.SHORT_DESC))
         End If
 
@@ -782,7 +782,7 @@ Public Class Workspaces
 
         ' Items cannot be added to an inactive workspace, or to one where the user lacks Modify
         ' access.
-        If aRndvWp.ACTIVE = NullableBool.False OrElse aRndvWp.AR <> Global.RnD.Common.Enums.AccessRight.Modify Then
+        If aRndvWp.ACTIVE = NullableBool.False OrElse aRndvWp.AR <> Global.RnD.Common.Enums.AccessRight.Write Then
             Throw New BusinessException(String.Format(GetTranslatedException("ReadOnlyWorkspace"), aRndvWp.SHORT_DESC))
         End If
 

@@ -15,10 +15,11 @@ Namespace Model
 		Private mAllowModify As AllowModify = AllowModify.NoModify
 
 		''' <summary>
-		''' Private, so it can only be reached through IHasAllowModify.
+		''' The ALLOW_MODIFY of the object's status, which the business layer copies from the stored
+		''' record; IHasAllowModify.AllowModify reaches it too.
 		''' </summary>
 		<IgnoreCompare>
-		Private Property StatusAllowModify As AllowModify Implements IHasAllowModify.AllowModify
+		Public Property StatusAllowModify As AllowModify Implements IHasAllowModify.AllowModify
 
 		''' <summary>
 		''' The object's own value, which ComputedAllowModify composes from when it is NoModify.

@@ -95,7 +95,7 @@ Namespace Unilink.FilterResolvers
           lFilterExpresion.Add("LifeCycleID", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LifeCycleID.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("LifeCycleVersion", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LifeCycleVersion.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("Status", Function(aSource, aFilterValue) aSource.Where(Function(x) x.Status.Value = Decimal.Parse(aFilterValue)))
-          lFilterExpresion.Add("AccessRight", Function(aSource, aFilterValue) aSource.Where(Function(x) x.AccessRight = EnumConverter(Of AccessRight)(aFilterValue)))
+          lFilterExpresion.Add("AccessRight", Function(aSource, aFilterValue) aSource.Where(Function(x) x.AccessRight = EnumConverter(Of Global.RnD.Common.Enums.AccessRight)(aFilterValue)))
           lFilterExpresion.Add("ExecutionStartDate", Function(aSource, aFilterValue) aSource.Where(Function(x) x.ExecutionStartDate.Value = DateTimeOffset.Parse(aFilterValue)))
           lFilterExpresion.Add("ExecutionEndDate", Function(aSource, aFilterValue) aSource.Where(Function(x) x.ExecutionEndDate.Value = DateTimeOffset.Parse(aFilterValue)))
           lFilterExpresion.Add("Description", Function(aSource, aFilterValue) aSource.Where(Function(x) x.Description = aFilterValue))
