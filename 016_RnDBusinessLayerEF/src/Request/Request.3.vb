@@ -23,7 +23,7 @@ Namespace Request
         Implements IRequest
 
         <Log>
-        Public Function GetHeaderItem(aRequestId As Decimal) As List(Of RndSuitePivotTableHeaderCellRowsDTO)
+        Public Function GetHeaderItem(aRequestId As Decimal) As List(Of RndSuitePivotTableHeaderCellRowsDTO) Implements IRequest.GetHeaderItem
 
             Dim lRequestFullDTO = GetInfoDetailsLazy(aRequestId)
             Dim lHeaderLayoutIntermediate = Layout.GetHeaderLayout(Session.Task, Preferences.RequestHeaderLayout)
@@ -97,7 +97,7 @@ Namespace Request
         ''' Load the request template type description for the given <paramref name="aRequestTemplateType"/>.
         ''' </summary>
         <Log>
-        Public Function GetRequestTemplateTypeDescription(ByVal aRequestTemplateType As String) As String
+        Public Function GetRequestTemplateTypeDescription(ByVal aRequestTemplateType As String) As String Implements IRequest.GetRequestTemplateTypeDescription
 
             Dim lDescription As String = Nothing
 

@@ -258,7 +258,7 @@ Partial Class Request
     ''' </summary>
     Public Function CreateSamplingDetailsSequential(ByVal aRequestId As Decimal?,
                                                     ByVal aRequestTemplate As IRequestTemplateInformation,
-                                                    ByVal aReferenceDate As Date) As IEnumerable(Of SampleFullDTO)
+                                                    ByVal aReferenceDate As Date) As IEnumerable(Of SampleFullDTO) Implements IRequest.CreateSamplingDetailsSequential
 
         ' aRequestId must have a value; an empty Decimal? throws on this conversion.
         Dim lRequestId As Decimal = aRequestId

@@ -150,7 +150,7 @@ Namespace Request
     Public Overloads Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO),
                                          aOldInfoCardDTOs As List(Of InfoCardFullDTO),
                                          aParentId As Decimal?,
-                                         aParent As IHasInfoCards)
+                                         aParent As IHasInfoCards) Implements IRequestInfoCards.UpdateInfoCards
       'Update InfoCards
       Dim lInfoCard As RndvRqIc
       ' New and old lists are paired by index. aOldInfoCardDTOs must hold the same cards in the
@@ -567,7 +567,7 @@ Namespace Request
                                                   lNewNodeNr As Decimal)
     End Sub
 
-    Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO)
+    Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO) Implements IRequestInfoCards.TrySetSpreadSheet
       ' Only spreadsheet fields are loaded. When no stored field matches, the DTO is left
       ' unchanged. All key values must be set.
       If aInfoField.DisplayType = DisplayType.SPREAD_SHEET Then

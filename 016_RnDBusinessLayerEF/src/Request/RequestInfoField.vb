@@ -52,7 +52,7 @@ Public Class RequestInfoField
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetLazy(ByVal aRequestId As Decimal, ByVal aInfoCard As Decimal, ByVal aInfoCardNodeNumber As Decimal,
-                            Optional ByVal aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO)
+                            Optional ByVal aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements IRequestInfoField.GetLazy
         Dim lInfoCard As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, aRequestId, aInfoCard, aInfoCardNodeNumber)
 
         Return MyBase.GetInfoFields(lInfoCard, aFetchValueList).AsQueryable()
@@ -388,7 +388,7 @@ Public Class RequestInfoField
     ''' on every call, but the field itself is only rewritten and audited when scalar differences
     ''' exist.
     ''' </summary>
-    Friend Overrides Sub Update(ByVal aNewInfoFieldDTO As InfoFieldDTO, ByVal aOldInfoFieldDTO As InfoFieldDTO)
+    Friend Overrides Sub Update(ByVal aNewInfoFieldDTO As InfoFieldDTO, ByVal aOldInfoFieldDTO As InfoFieldDTO) Implements IRequestInfoField.Update
         Dim lPropertiesToUpdate As KellermanSoftware.CompareNetObjects.ComparisonResult =
                 Utilities.CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO)) _
                     .Compare(aNewInfoFieldDTO, aOldInfoFieldDTO)

@@ -180,8 +180,7 @@ Namespace Request
         ''' </summary>
         Public Sub SetChildInformationOnParentRequest(
                                                       ByVal aParentRq As RequestFullDTO,
-                                                      ByVal aChildRqList As List(Of String)) _
-            Implements IRequests.SetChildInformationOnParentRequest
+                                                      ByVal aChildRqList As List(Of String))
 
             Dim firstChildRqClass As String = aChildRqList.First()
 

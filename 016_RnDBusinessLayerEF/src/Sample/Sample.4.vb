@@ -69,7 +69,7 @@ Namespace Sample
             End If
         End Sub
 
-        Public Function GetSampleInfoCards(aId As Decimal) As SampleFullDTO
+        Public Function GetSampleInfoCards(aId As Decimal) As SampleFullDTO Implements ISample.GetSampleInfoCards
             Dim lOutput = Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(GetHeader(aId))
             ' Only InfoCards is filled in. Other collections keep whatever the header mapping
             ' produced.

@@ -260,7 +260,7 @@ Namespace Sample
         ''' Same as GetFull by ID, but looks the header up by short description. The detail sections
         ''' use the ID from that header.
         ''' </summary>
-        Public Function GetFull(aSampleShortDescription As String) As SampleFullDTO
+        Public Function GetFull(aSampleShortDescription As String) As SampleFullDTO Implements ISample.GetFull
             Dim sampleDTO = GetHeader(aSampleShortDescription)
             Dim fullSample = Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(sampleDTO)
 

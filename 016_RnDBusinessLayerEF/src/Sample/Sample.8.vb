@@ -74,7 +74,7 @@ Namespace Sample
         ''' </summary>
         ''' <param name="aId">The Id of the Sample</param>
         ''' <param name="aObjects">The list of entitites to be assigned to Sample</param>
-        Public Function AssignSampleToSample(aId As Decimal, aObjects As List(Of GenericDTOKeys)) As AssignObjectToSampleResponseDTO Implements ISample.AssignSampleToSample
+        Public Function AssignSampleToSample(aId As Decimal, aObjects As List(Of GenericDTOKeys)) As AssignObjectToSampleResponseDTO
             Dim lResult As New AssignObjectToSampleResponseDTO()
 
             Dim lItem = Session.Context.RndvSc.FindFast(Session.Context, aId)

@@ -206,7 +206,7 @@ Namespace Sample
             Throw New BusinessException(GetTranslatedException("InfoCardsAssignmentFailed"))
         End Function
 
-        Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO)
+        Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO) Implements ISampleInfoCards.TrySetSpreadSheet
             If aInfoField.DisplayType = DisplayType.SpreadSheet Then
                 ' Spreadsheet content is loaded only for fields shown as a spreadsheet, and it is
                 ' looked up by the full five-part field key.
@@ -384,7 +384,7 @@ Namespace Sample
             Next
 
             ' ParentType is set before the value lists of all fields are filled in one call.
-            ParentType = HasInfoCardsAndAttributesImplementations.SampleInfoCard
+            ParentType = HasInfoCardsAndAttributesImplementations.Sample
 
             FillValueList(lInfoFields)
 
@@ -440,7 +440,7 @@ Namespace Sample
         Public Overloads Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO),
                                              aOldInfoCardDTOs As List(Of InfoCardFullDTO),
                                              aParentId As Decimal?,
-                                             aParent As IHasInfoCards) Implements IInfoCards(Of InfoCardFullDTO).UpdateInfoCards
+                                             aParent As IHasInfoCards) Implements ISampleInfoCards.UpdateInfoCards
             ' The new and old lists are matched by index, so they must be in the same order. The
             ' old list must be at least as long as the new one.
             For i As Integer = 0 To aNewInfoCardDTOs.Count - 1
@@ -470,7 +470,7 @@ Namespace Sample
 
 #Region "CheckCommentRequired"
         'CheckCommentRequired
-        Public Overrides Sub CheckCommentRequired(aInfoCards As List(Of InfoCardFullDTO), aSampleId As Decimal?) Implements IInfoCards(Of InfoCardFullDTO).CheckCommentRequired
+        Public Overrides Sub CheckCommentRequired(aInfoCards As List(Of InfoCardFullDTO), aSampleId As Decimal?) Implements ISampleInfoCards.CheckCommentRequired
             Dim lInfoFields = aInfoCards.Where(Function(x) x.InfoFields IsNot Nothing).SelectMany(Function(x) x.InfoFields).ToList()
 
             InfoFields.CheckCommentRequired(lInfoFields, aSampleId)

@@ -34,7 +34,7 @@ Namespace Sample
         Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
         End Sub
-        Friend Overloads Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO)
+        Friend Overloads Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO) Implements ISampleInfoField.Update
             Dim lComparisonResult = CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO)).Compare(aNewInfoFieldDTO, aOldInfoFieldDTO)
             Dim lInfoFieldStub As InfoFieldStub
             ' Scalar properties are written only when the comparison finds a difference. The
@@ -69,7 +69,7 @@ Namespace Sample
         ''' The result is an in-memory list exposed as IQueryable, so further operators run in
         ''' memory, not in the database.
         ''' </summary>
-        Public Function GetLazy(aSampleId As Decimal, aInfoCard As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO)
+        Public Function GetLazy(aSampleId As Decimal, aInfoCard As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements ISampleInfoField.GetLazy
             Dim lInfoFields As List(Of InfoFieldFullDTO) = Me.Session.Context.RndvScIi.Where(Function(infofields) infofields.SC = aSampleId AndAlso
                                                                                                   infofields.IC = aInfoCard AndAlso
                                                                                                   infofields.ICNODE = aInfoCardNodeNumber) _
@@ -93,7 +93,7 @@ Namespace Sample
             End If
             Return lInfoFields.AsQueryable
         End Function
-        Public Sub UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO)
+        Public Sub UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO) Implements ISampleInfoField.UpdateInfoFieldDocuments
             ' The field must exist. Its card's short description is passed with the document
             ' events.
             Dim lInfoFieldEntity = Me.Session.Context.RndvScIi.FindFast(Of RndvScIi)(Me.Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.ID, aNewInfoFieldDto.InfoFieldNodeNumber)

@@ -79,7 +79,7 @@ Namespace Sample
 
         End Function
 
-        Public Function IsReanalysisAllowed(aParameterGroup As ParameterGroupHeaderDTO) As Boolean Implements ISampleParameterGroups.IsReanalysisAllowed
+        Public Function IsReanalysisAllowed(aParameterGroup As ParameterGroupHeaderDTO) As Boolean
 
             ' SampleId, ParameterGroup and ParameterGroupNode must all have values, because .Value
             ' throws when one of them is empty.
@@ -97,7 +97,7 @@ Namespace Sample
             End If
         End Function
 
-        Public Function IsParentModifiable(aParameterGroup As IEntityWithLifecycle) As Boolean Implements ISampleParameterGroups.IsParentModifiable
+        Public Function IsParentModifiable(aParameterGroup As IEntityWithLifecycle) As Boolean
 
             Dim lParameterGroupEo As RndvScPg = DirectCast(aParameterGroup, RndvScPg)
 

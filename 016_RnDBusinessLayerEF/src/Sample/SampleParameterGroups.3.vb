@@ -95,7 +95,7 @@ Namespace Sample
         ''' New and old groups are paired by index, so aOldParameterGroups must hold at least as
         ''' many items as aNewParameterGroups.
         ''' </summary>
-        Public Sub Update(aNewParameterGroups As List(Of ParameterGroupFullDTO), aOldParameterGroups As List(Of ParameterGroupFullDTO))
+        Public Sub Update(aNewParameterGroups As List(Of ParameterGroupFullDTO), aOldParameterGroups As List(Of ParameterGroupFullDTO)) Implements ISampleParameterGroups.Update
             CompareObjectsUtils.GetObjectComparer(GetType(ParameterGroupFullDTO)).Compare(aNewParameterGroups, aOldParameterGroups)
             Dim exceptions As New List(Of Exception)
             Dim pgStubs As New List(Of ParameterGroupStub)
@@ -169,7 +169,7 @@ Namespace Sample
         ''' Cancel parameter group and all contained parameters
         ''' </summary>
         ''' <param name="aParameterGroup">Parameter group to cancel</param>
-        Public Sub Cancel(aParameterGroup As ParameterGroupFullDTO)
+        Public Sub Cancel(aParameterGroup As ParameterGroupFullDTO) Implements ISampleParameterGroups.Cancel
             Dim lStatusModifier As New StatusModifier(Session)
             ' One timestamp is used for both arguments, so both recorded times are identical.
             Dim lNowOffset As DateTimeOffset = TimeZone.ClientTimeZoneNow

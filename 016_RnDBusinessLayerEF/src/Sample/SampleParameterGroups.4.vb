@@ -17,7 +17,7 @@ Partial Class SampleParameterGroups
 
 #Region "Generate from TP Item"
 
-    Public Function MapTestPlanItemToStub(aRndvSc As SampleSequenceRecord, aTestPlanItem As ITestPlanItem, aUserId As Decimal?) As ParameterGroupStub Implements ISampleParameterGroups.MapTestPlanItemToStub
+    Public Function MapTestPlanItemToStub(aRndvSc As SampleSequenceRecord, aTestPlanItem As ITestPlanItem, aUserId As Decimal?) As ParameterGroupStub
         ' SingleOrDefault throws if more than one active row matches the profile, context and all
         ' five keys, so at most one active version may exist per key combination.
         Dim rndvPp = Session.Context.RndvPp.SingleOrDefault(Function(x) x.PP = aTestPlanItem.ParameterProfileId.Value And x.ACTIVE = 1 And x.CONTEXT = aTestPlanItem.Context.Value And x.CONTEXT_KEY1 = aTestPlanItem.ContextKey1 And x.CONTEXT_KEY2 = aTestPlanItem.ContextKey2 And x.CONTEXT_KEY3 = aTestPlanItem.ContextKey3 And x.CONTEXT_KEY4 = aTestPlanItem.ContextKey4 And x.CONTEXT_KEY5 = aTestPlanItem.ContextKey5)

@@ -76,7 +76,7 @@ Partial Public Class SampleParameters
 	''' <summary>
 	''' Passing Nothing returns Nothing without touching the database.
 	''' </summary>
-	Public Function GetFull(aParameter As ParameterFullDTO) As ParameterFullDTO Implements ISampleParameters.GetFull
+	Public Function GetFull(aParameter As ParameterFullDTO) As ParameterFullDTO
 		Dim lReturnedParameter As ParameterFullDTO = Nothing
 		If aParameter IsNot Nothing Then
 			lReturnedParameter = GetAll(aParameter.Sample, aParameter.ParameterGroup, aParameter.ParameterGroupNode, aParameter.Parameter, aParameter.ParameterNode)

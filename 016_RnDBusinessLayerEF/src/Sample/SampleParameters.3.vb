@@ -28,7 +28,7 @@ Partial Class SampleParameters
     ''' </summary>
     ''' <returns>true, if reanalysis is allowed for this parameter. false otherwise.</returns>
     ''' <remarks></remarks>
-    Public Function IsReanalysisAllowed(ByVal aParameter As ParameterHeaderDTO) As Boolean Implements ISampleParameters.IsReanalysisAllowed
+    Public Function IsReanalysisAllowed(ByVal aParameter As ParameterHeaderDTO) As Boolean
         ' The Local cache is searched first so that parameters added or changed in this session,
         ' but not yet saved, are found. The database query below cannot see them.
         Dim lParent = Session.Context.RndvScPa.Local.FirstOrDefault(

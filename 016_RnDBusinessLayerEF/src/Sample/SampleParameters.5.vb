@@ -97,7 +97,7 @@ Namespace Sample
         ''' cancelled on its own, so one failure does not skip the rest. Methods must not be
         ''' Nothing.
         ''' </summary>
-        Public Sub Cancel(aParameterFullDto As ParameterFullDTO)
+        Public Sub Cancel(aParameterFullDto As ParameterFullDTO) Implements ISampleParameters.Cancel
             Dim aStatusModifier = New StatusModifier(Session)
             Dim aNow As DateTimeOffset = TimeZone.ClientTimeZoneNow()
             aStatusModifier.Cancel(aParameterFullDto, aNow, aNow)
@@ -113,6 +113,17 @@ Namespace Sample
                 Throw New AggregateException(aExceptions)
             End If
         End Sub
+
+        ''' <summary>
+        ''' Whether a test plan item of the sample is due, its assignment frequency evaluated with the
+        ''' sample (read lazily) as the context, like a parameter group's.
+        ''' </summary>
+        Public Function GetAssignmentResult(aSampleId As Decimal, aParameter As Global.RnD.Common.Interfaces.ITestPlanItem, aEntity As Global.RnD.Common.AssignmentFrequency.IHasAssignmentFrequency, aReferenceDate As DateTimeOffset?) As Boolean Implements ISampleParameters.GetAssignmentResult
+            Using lFrequencyContext = New AssignmentFrequency.CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, Global.RnD.Model.ISample)(Session, True)
+                lFrequencyContext.SetMapper(Sub(src, dst) Mapper.Map(src, dst)).SetContextSourceObject(Sample.GetLazy(aSampleId, True))
+                Return AssignmentFrequencyProp.GetAssignmentResult(aEntity, ObjectType.Sample, aReferenceDate, lFrequencyContext.ContextResolver, True)
+            End Using
+        End Function
 
         Friend Function ReanalyseParameter(aParameterStub As ParameterStub, aTransitionNumber As Decimal, aMethodReanalysis As Boolean) As ParameterStub
             Dim aScPa = Session.Context.RndvScPa.FindFast(Session.Context, aParameterStub.SampleId, aParameterStub.ParameterGroup, aParameterStub.ParameterGroupNode, aParameterStub.Parameter, aParameterStub.ParameterNode)

@@ -113,12 +113,12 @@ Namespace Sample
             lRowCell.MENODE = aParentLink.MENODE
         End Sub
 
-        Public Sub SetCell(aField As MethodCellHeaderDTO, aCellId As String, aCell As SheetCellDTO)
+        Public Sub SetCell(aField As MethodCellHeaderDTO, aCellId As String, aCell As SheetCellDTO) Implements ISampleSpreadSheetMethodCell.SetCell
             ' The sheet is taken from aField, so aField must not be Nothing.
             SetCellInternal(aField.SpreadSheet, aCellId, aCell)
         End Sub
 
-        Public Sub SetCells(aField As MethodCellHeaderDTO, aCellRangeId As String, aCells As List(Of List(Of SheetCellDTO)))
+        Public Sub SetCells(aField As MethodCellHeaderDTO, aCellRangeId As String, aCells As List(Of List(Of SheetCellDTO))) Implements ISampleSpreadSheetMethodCell.SetCells
             SetCellsInternal(aField.SpreadSheet, aCellRangeId, aCells)
         End Sub
 

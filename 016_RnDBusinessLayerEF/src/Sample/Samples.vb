@@ -249,7 +249,7 @@ Namespace Sample
         ''' rows. There is no workspaceIds parameter, so the override in GetHeaders does not apply
         ''' here.
         ''' </summary>
-        Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aScannedElements() As Decimal, Optional aFilterExpression As String = Nothing, Optional aWorkspaceId As Decimal? = Nothing) As Integer
+        Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aScannedElements() As Decimal, Optional aFilterExpression As String = Nothing, Optional aWorkspaceId As Decimal? = Nothing) As Integer Implements ISamples.GetCount
             Dim lFindSingleSampleById As New DynamicQueryHelper.FindSingleElementById(Of SampleSequenceRecord, Decimal)(AddressOf FindSingleElementByIdImplementation)
             Dim lScanningExpression As Expression(Of Func(Of SampleSequenceRecord, Boolean)) = DynamicQueryHelper.GetScanningExpression(Of SampleSequenceRecord, Decimal)(aScannedElements, lFindSingleSampleById)
             Dim lCount = DynamicQueryHelper.GetCount(Of SampleSequenceRecord, SampleFullDTO)(aTaskFilters, CustomMapper.RndvSc_FullDto, aOrderBy, lScanningExpression, aFilterExpression, aWorkspaceId)
