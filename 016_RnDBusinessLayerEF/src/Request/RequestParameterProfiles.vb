@@ -1,9 +1,12 @@
 Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.EF.Common
 Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.BusinessLayer.EF.Stubs
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.Request
+Imports RnD.Common.Enums
 Imports RnD.Model.EF
+Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Request
 
@@ -29,6 +32,38 @@ Namespace Request
                           lPp.CONTEXT_KEY4 = lRqPp.CONTEXT_KEY4 AndAlso lPp.CONTEXT_KEY5 = lRqPp.CONTEXT_KEY5
                     Order By lRqPp.SEQ
                     Select lPp).Select(CustomMapper.RndvPp_Dto)
+        End Function
+
+        ''' <summary>
+        ''' The parameter profiles the samples of a request get from its template (RndvRtPp of the
+        ''' template version, in their sequence): those whose assignment frequency is due at the
+        ''' reference date, evaluated with the request as the context.
+        ''' </summary>
+        Friend Function InitRqAnalysisDetails(aRequestTemplate As Decimal, aRequestTemplateVersion As Decimal, aRequestId As Decimal, aReferenceDate As DateTimeOffset?) As List(Of ParameterProfileStub)
+            Dim lResult As New List(Of ParameterProfileStub)
+            Dim lTemplateProfiles = Session.Context.RndvRtPp.Where(Function(x) x.RT = aRequestTemplate AndAlso x.VERSION = aRequestTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
+            Dim lAssignmentFrequency As New AssignmentFrequency.AssignmentFrequency(Session)
+            Using lFrequencyContext As New AssignmentFrequency.CustomAssignmentFrequencyContext(Of RequestRecord, RequestFullDTO, Global.RnD.Model.IRequest)(Session, True)
+                lFrequencyContext.SetMapper(Sub(src, dst) CustomMapper.Map(src, dst)).SetContextSourceObject(Session.Context.RndvRq.FindFast(Session.Context, aRequestId))
+                For Each lTemplateProfile In lTemplateProfiles
+                    If Not lAssignmentFrequency.GetAssignmentResult(lTemplateProfile, ObjectType.Request, aReferenceDate, lFrequencyContext.ContextResolver, True) Then
+                        Continue For
+                    End If
+                    lResult.Add(New ParameterProfileStub With {
+                        .ParameterProfile = lTemplateProfile.PP,
+                        .ParameterProfileVersion = lTemplateProfile.PP_VERSION,
+                        .Context = lTemplateProfile.CONTEXT,
+                        .ContextKey1 = lTemplateProfile.CONTEXT_KEY1,
+                        .ContextKey2 = lTemplateProfile.CONTEXT_KEY2,
+                        .ContextKey3 = lTemplateProfile.CONTEXT_KEY3,
+                        .ContextKey4 = lTemplateProfile.CONTEXT_KEY4,
+                        .ContextKey5 = lTemplateProfile.CONTEXT_KEY5,
+                        .Delay = lTemplateProfile.DELAY,
+                        .DelayUnit = lTemplateProfile.DELAY_UNIT,
+                        .InheritAttributes = lTemplateProfile.INHERIT_AU})
+                Next
+            End Using
+            Return lResult
         End Function
 
     End Class
