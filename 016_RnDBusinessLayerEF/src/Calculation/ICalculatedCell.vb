@@ -35,7 +35,14 @@ Namespace Calculation
     ''' SetResult or reports CalculationFailed; the values are read back afterwards.
     ''' </summary>
     Public Interface ICalculatedCell
-        Inherits ICanBeCalculated, IBaseCell, IHasDTO, IHasNumericValue, IHasStringValue
+        Inherits ICanBeCalculated, IBaseCell, IHasDTO, IHasNumericValue, IHasStringValue, IHasNumericAndStringValue
+    End Interface
+
+    ''' <summary>
+    ''' A cell whose calculated value is read back as a number and as text.
+    ''' </summary>
+    Public Interface IHasNumericAndStringValue
+        Inherits IHasNumericValue, IHasStringValue
     End Interface
 
     Public Interface IHasNumericRawAndStringValue

@@ -24,7 +24,7 @@ Namespace Calculation
 
         Private Shared ReadOnly Log As RnD.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(InfoFieldCustomFunctionResolver))
 
-        Private ReadOnly mInfoCardParent As IHasInfoCards
+        Private ReadOnly mInfoCardParent As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards
         Private ReadOnly mInfoCardDTO As InfoCardFullDTO
         Private mInfoCardCustomizationObject As IInfoCard = Nothing
 
@@ -45,7 +45,7 @@ Namespace Calculation
             End Get
         End Property
 
-        Friend Sub New(aSession As ISession(Of RnD.Model.EF.RnDConnection), aInfoCardParent As IHasInfoCards, aInfoCardDTO As InfoCardFullDTO)
+        Friend Sub New(aSession As ISession(Of RnD.Model.EF.RnDConnection), aInfoCardParent As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aInfoCardDTO As InfoCardFullDTO)
             MyBase.New(aSession)
             mInfoCardParent = aInfoCardParent
             mInfoCardDTO = aInfoCardDTO

@@ -220,8 +220,8 @@ Partial Public Class ChartType
   Friend Function CreateChartType() As ChartTypeFullDTO Implements IChartType.CreateChartType
     Dim lReturnDto As New ChartTypeFullDTO
     Dim lNewChartTypeEntity As New RndvCy
-    Dim lDefaultBaseObject As RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.ChartType).Select(Function(lDef) lDef).FirstOrDefault()
-    Dim lDefaultLifeCycle As RndvObjects = Session.Context.RndvObjects.Where(Function(lDefLc) lDefLc.OBJECT = ObjectType.LifeCycle).FirstOrDefault()
+    Dim lDefaultBaseObject As RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = RnD.Common.Enums.ObjectType.ChartType).Select(Function(lDef) lDef).FirstOrDefault()
+    Dim lDefaultLifeCycle As RndvObjects = Session.Context.RndvObjects.Where(Function(lDefLc) lDefLc.OBJECT = RnD.Common.Enums.ObjectType.LifeCycle).FirstOrDefault()
 
     ' Needs the chart type object row and a transition out of status 1000002 in its default life
     ' cycle. The lines below use both without a null check.
@@ -257,7 +257,7 @@ Partial Public Class ChartType
     lReturnDto.LifeCycleDescription = lDefaultChartTypeLifeCycle.NAME
     ' Initial access rights come from the chart type object defaults; attributes start empty,
     ' never Nothing.
-    lReturnDto.AccessRights = accessRightManager.GetInitialAccessRights(ObjectType.ChartType)
+    lReturnDto.AccessRights = accessRightManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.ChartType)
     lReturnDto.Attributes = New List(Of AttributeDTO)
     Return lReturnDto
   End Function

@@ -536,28 +536,28 @@ Namespace CustomizationHelpers
             Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IInfoFieldDefinition)(lInfoFieldD)
         End Function
 
-        Private Function GetInfoPofile(aInfoProfileId As Decimal, aInfoProfileVersion As Decimal) As IInfoProfile
+        Private Function GetInfoPofile(aInfoProfileId As Decimal, aInfoProfileVersion As Decimal) As RnD.Model.IInfoProfile
             Dim lInfoP = Session.Cache.GetOrAddInfoProfile(aInfoProfileId, aInfoProfileVersion, BusinessObjectFactory)
             If lInfoP Is Nothing Then
                 Throw New BusinessException(GetTranslatedException("InfoProfileNotFound"))
             End If
-            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IInfoProfile)(lInfoP)
+            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of RnD.Model.IInfoProfile)(lInfoP)
         End Function
 
-        Private Function GetMethodDefinition(aMethodDefinitionId As Decimal, aMethodDefinitionVersion As Decimal) As IMethodDefinition
+        Private Function GetMethodDefinition(aMethodDefinitionId As Decimal, aMethodDefinitionVersion As Decimal) As RnD.Model.IMethodDefinition
             Dim lMdDTO = Session.Cache.GetOrAddMethodDefinition(aMethodDefinitionId, aMethodDefinitionVersion, BusinessObjectFactory)
             If lMdDTO Is Nothing Then
                 Throw New BusinessException(GetTranslatedException("MethodDefinitionNotFound"))
             End If
-            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IMethodDefinition)(lMdDTO)
+            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of RnD.Model.IMethodDefinition)(lMdDTO)
         End Function
 
-        Private Function GetParameterDefinition(aParameterDefinitionId As Decimal, aParameterDefinitionVersion As Decimal) As IParameterDefinition
+        Private Function GetParameterDefinition(aParameterDefinitionId As Decimal, aParameterDefinitionVersion As Decimal) As RnD.Model.IParameterDefinition
             Dim lMdDTO = Session.Cache.GetOrAddParameterDefinition(aParameterDefinitionId, aParameterDefinitionVersion, BusinessObjectFactory)
             If lMdDTO Is Nothing Then
                 Throw New BusinessException(GetTranslatedException("ParameterDefinitionNotFound"))
             End If
-            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IParameterDefinition)(lMdDTO)
+            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of RnD.Model.IParameterDefinition)(lMdDTO)
         End Function
 
         ''' <summary>

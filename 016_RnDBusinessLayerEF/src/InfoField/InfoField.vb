@@ -33,11 +33,11 @@ Namespace InfoField
 		Friend Function ValidateInfoField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aTargetCf As String, aParentDTO As String) As InfoFieldValidationResult Implements RnD.BusinessLayer.Interfaces.InfoField.IInfoField.ValidateInfoField
 			' This overload takes the parent as serialized text and deserializes it to
 			' IHasInfoCards before delegating.
-			Dim lParentDTO = aParentDTO.Deserialize(Of IHasInfoCards)()
+			Dim lParentDTO = aParentDTO.Deserialize(Of RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards)()
 			Return Me.ValidateInfoField(aInfoFieldId, aInfoFieldNodeNumber, aInfoCardId, aInfoCardNodeNumber, aTargetCf, lParentDTO)
 		End Function
 
-		Public Function ValidateInfoField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aTargetCf As String, aParentDTO As IHasInfoCards) As InfoFieldValidationResult
+		Public Function ValidateInfoField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aTargetCf As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As InfoFieldValidationResult
 
 			Dim lInfoCardDto As InfoCardFullDTO = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
 			Dim lInstance As CustomFunctionTypes.IInfoFieldValidationFunction(Of IInfoCard) = CustomFunctionResolver.GetCustomFunction(Of IInfoFieldValidationFunction(Of IInfoCard))(aTargetCf)
@@ -152,7 +152,7 @@ Namespace InfoField
 		''' property name; otherwise the property decides between the numeric check and the string
 		''' check. Returns Nothing only when no validation function is supplied.
 		''' </summary>
-		Friend Function ValidatePPSGCell(aParentDTO As IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IParameterProfileGridValidationFunction, aParameterSequence As Decimal?, aParameterProperty As String, aAttributeId As Decimal?, aNewValue As Double?, aOldValue As Double?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidatePPSGCell(aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IParameterProfileGridValidationFunction, aParameterSequence As Decimal?, aParameterProperty As String, aAttributeId As Decimal?, aNewValue As Double?, aOldValue As Double?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			Dim lCustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParentDTO)
 			Dim lEditedInfoField As IInfoField = Nothing
@@ -188,7 +188,7 @@ Namespace InfoField
 					If aAttributeId.HasValue Then
 						' The attribute must exist on the specification; otherwise First throws
 						' and the call ends as CustomFunctionInvocationFailed.
-						Dim lAttributeToValidate As IAttribute = lEditedParameterSpecification.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
+						Dim lAttributeToValidate As RnD.Model.IAttribute = lEditedParameterSpecification.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
 
 						Dim lTrackedAttribute As IHasChangeTracking = lAttributeToValidate
 						lTrackedAttribute.DataLayerSyncronizationEnabled = False
@@ -281,7 +281,7 @@ Namespace InfoField
 		''' delegates. A missing card or field throws InfoCardNotFound or InfoFieldInfoCardNotFound
 		''' before the function is resolved.
 		''' </summary>
-		Friend Function ValidatePPSGCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aParameterSequence As Decimal?, aParameterProperty As String, aAttributeId As Decimal?, aTargetCf As String, aParentDTO As IHasInfoCards, aNewValue As Double?, aOldValue As Double?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidatePPSGCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aParameterSequence As Decimal?, aParameterProperty As String, aAttributeId As Decimal?, aTargetCf As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aNewValue As Double?, aOldValue As Double?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			'prepare LFunction and Infocards
 			Dim lInfoCard = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
@@ -295,7 +295,7 @@ Namespace InfoField
 		''' Same flow as ValidatePPSGCell, but for a component list row found by Identifier. Values
 		''' are Decimal here, and there is an extra branch for nullable-boolean properties.
 		''' </summary>
-		Friend Function ValidateSpecificationComponentCell(aParentDTO As IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IComponentListValidationFunction, aUniqueIdentifier As Decimal?, aComponentProperty As String, aAttributeId As Decimal?, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateSpecificationComponentCell(aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IComponentListValidationFunction, aUniqueIdentifier As Decimal?, aComponentProperty As String, aAttributeId As Decimal?, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			Dim lCustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParentDTO)
 			Dim lEditedInfoField As IInfoField = Nothing
@@ -324,7 +324,7 @@ Namespace InfoField
 					lTrackedParameterSpecification.DataLayerSyncronizationEnabled = False
 
 					If aAttributeId.HasValue Then
-						Dim lAttributeToValidate As IAttribute = lEditedSpecificationComponent.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
+						Dim lAttributeToValidate As RnD.Model.IAttribute = lEditedSpecificationComponent.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
 
 						Dim lTrackedAttribute As IHasChangeTracking = lAttributeToValidate
 						lTrackedAttribute.DataLayerSyncronizationEnabled = False
@@ -437,7 +437,7 @@ Namespace InfoField
 			Return Nothing
 		End Function
 
-		Friend Function ValidateSpecificationComponentCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aUniqueIdentifier As Decimal?, aComponentProperty As String, aAttributeId As Decimal?, aTargetCustomFunction As String, aParentDTO As IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateSpecificationComponentCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aUniqueIdentifier As Decimal?, aComponentProperty As String, aAttributeId As Decimal?, aTargetCustomFunction As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			'prepare LFunction and Infocards
 			Dim lInfoCard = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
@@ -451,7 +451,7 @@ Namespace InfoField
 		''' Validates one bill-of-material row cell, found by BomItemId. Attributes are checked
 		''' first, then the property is checked as numeric, nullable boolean, boolean or string.
 		''' </summary>
-		Friend Function ValidateBomCell(aParentDTO As IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IBillOfMaterialValidationFunction, aUniqueIdentifier As Decimal?, aBomProperty As String, aAttributeId As Decimal?, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateBomCell(aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IBillOfMaterialValidationFunction, aUniqueIdentifier As Decimal?, aBomProperty As String, aAttributeId As Decimal?, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			Dim lCustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParentDTO)
 			Dim lEditedInfoField As IInfoField = Nothing
@@ -481,7 +481,7 @@ Namespace InfoField
 					lTrackedParameterSpecification.DataLayerSyncronizationEnabled = False
 
 					If aAttributeId.HasValue Then
-						Dim lAttributeToValidate As IAttribute = lEditedBomItem.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
+						Dim lAttributeToValidate As RnD.Model.IAttribute = lEditedBomItem.Attributes.First(Function(x) x.ID.Value = aAttributeId.Value)
 
 						Dim lTrackedAttribute As IHasChangeTracking = lAttributeToValidate
 						lTrackedAttribute.DataLayerSyncronizationEnabled = False
@@ -610,7 +610,7 @@ Namespace InfoField
 			Return Nothing
 		End Function
 
-		Friend Function ValidateBomCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aUniqueIdentifier As Decimal?, aBomProperty As String, aAttributeId As Decimal?, aTargetCustomFunction As String, aParentDTO As IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateBomCell(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aUniqueIdentifier As Decimal?, aBomProperty As String, aAttributeId As Decimal?, aTargetCustomFunction As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			'prepare LFunction and Infocards
 			Dim lInfoCard = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
@@ -624,7 +624,7 @@ Namespace InfoField
 		''' Validates a bill-of-material header field. The header has no attributes, so there are
 		''' only numeric and string branches.
 		''' </summary>
-		Friend Function ValidateBomField(aParentDTO As IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IBillOfMaterialValidationFunction, aBomProperty As String, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateBomField(aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aInfoField As InfoFieldDTO, aInfoCard As InfoCardFullDTO, aValidationFunction As IBillOfMaterialValidationFunction, aBomProperty As String, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 
 			Dim lCustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aParentDTO)
 			Dim lEditedInfoField As IInfoField = Nothing
@@ -715,7 +715,7 @@ Namespace InfoField
 			Return Nothing
 		End Function
 
-		Friend Function ValidateBomField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aBomProperty As String, aTargetCustomFunction As String, aParentDTO As IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
+		Friend Function ValidateBomField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aBomProperty As String, aTargetCustomFunction As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, aNewValue As Decimal?, aOldValue As Decimal?, aStringNewValue As String, aStringOldValue As String) As InfoFieldValidationResult
 			'prepare LFunction and Infocards
 			Dim lInfoCard = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
 			Dim lInfoField = GetEditedField(aInfoFieldId, aInfoFieldNodeNumber, lInfoCard)
@@ -752,7 +752,7 @@ Namespace InfoField
 			Return lInfoFieldDto
 		End Function
 
-		Private Function GetInfoCard(aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aParentDTO As IHasInfoCards) As InfoCardFullDTO
+		Private Function GetInfoCard(aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As InfoCardFullDTO
 
 			' The card is found by id and node number together, and the not-found message names
 			' the parent's type.

@@ -34,6 +34,21 @@ Partial Public Class InfoFieldPostChangeActions
 
 #Region "Private class properties"
 
+    ''' <summary>
+    ''' The post actions to run, with the card's parent and the sheet variables.
+    ''' </summary>
+    Friend Property PostActionCollection As InfoFieldPostActionCollectionDTO
+
+    ''' <summary>
+    ''' One result per post action, by post action Id.
+    ''' </summary>
+    Private ReadOnly Property Result As New InfoFieldPostActionResults
+
+    ''' <summary>
+    ''' The calculated cells by post action Id, kept so that their values can be formatted.
+    ''' </summary>
+    Private ReadOnly Property CellsToFormat As New Dictionary(Of Integer, IHasNumericAndStringValue)
+
     Private mInfoField As InfoField
 
     Private ReadOnly Property InfoField As InfoField
@@ -53,14 +68,14 @@ Partial Public Class InfoFieldPostChangeActions
         End Get
     End Property
 
-    Private mInfoCardParent As IHasInfoCards
+    Private mInfoCardParent As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards
 
-    Private ReadOnly Property InfoCardParent As IHasInfoCards
+    Private ReadOnly Property InfoCardParent As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards
         Get
             ' The parent is deserialized once from the serialized string and then cached. Every
             ' later step that receives InfoCardParent gets this same instance.
             If mInfoCardParent Is Nothing Then _
-                mInfoCardParent = PostActionCollection.InfoCardParent.ToString().Deserialize(Of IHasInfoCards)()
+                mInfoCardParent = PostActionCollection.InfoCardParent.ToString().Deserialize(Of RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards)()
             Return mInfoCardParent
         End Get
     End Property

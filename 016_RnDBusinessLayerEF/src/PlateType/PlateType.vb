@@ -24,7 +24,7 @@ Namespace PlateType
 
   Partial Public Class PlateType
     Inherits BusinessObject
-    Implements IPlateType
+    Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType
 
     Private Shared Log As LorriVio.Logger.ILog
     Shared Sub New()
@@ -94,7 +94,7 @@ Namespace PlateType
 
 #Region " Get "
 
-    Friend Function GetFull(ByVal aPlateType As Decimal?, ByVal aPlateTypeVersion? As Decimal) As PlateTypeFullDTO Implements IPlateType.GetFull
+    Friend Function GetFull(ByVal aPlateType As Decimal?, ByVal aPlateTypeVersion? As Decimal) As PlateTypeFullDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.GetFull
 
       Dim plt As PlateTypeFullDTO = Mapper.Map(Of PlateTypeHeaderDTO, PlateTypeFullDTO)(GetHeader(aPlateType, aPlateTypeVersion))
       ' Nothing is returned when no header matches. Attributes and access rights are left empty
@@ -113,7 +113,7 @@ Namespace PlateType
 
     End Function
 
-    Friend Function GetHeader(aPlateType? As Decimal, aPlateTypeVersion? As Decimal) As PlateTypeHeaderDTO Implements IPlateType.GetHeader
+    Friend Function GetHeader(aPlateType? As Decimal, aPlateTypeVersion? As Decimal) As PlateTypeHeaderDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.GetHeader
       ' A version of -1 asks for the active version, and aPlateType must then have a value. If no
       ' active version is found, the query below runs with -1 as given.
       If aPlateTypeVersion = -1 Then
@@ -130,7 +130,7 @@ Namespace PlateType
                  Where lPlt.PT = aPlateType AndAlso lPlt.VERSION = aPlateTypeVersion).Select(CustomMapper.RndvPlt_HeaderDto).SingleOrDefault
     End Function
 
-    Friend Function CreateNewVersion(ByVal aId? As Decimal, ByVal aVersion? As Decimal) As PlateTypeFullDTO Implements IPlateType.CreateNewVersion
+    Friend Function CreateNewVersion(ByVal aId? As Decimal, ByVal aVersion? As Decimal) As PlateTypeFullDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.CreateNewVersion
       Dim plt As PlateTypeFullDTO = GetFull(aId, aVersion)
 
       If plt Is Nothing Then Throw New Exception(GetTranslatedException("GetPlateType"))
@@ -180,7 +180,7 @@ Namespace PlateType
       Return plt
     End Function
 
-    Friend Function GetEditableVersion(ByVal aId? As Decimal) As PlateTypeFullDTO Implements IPlateType.GetEditableVersion
+    Friend Function GetEditableVersion(ByVal aId? As Decimal) As PlateTypeFullDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.GetEditableVersion
       ' SingleOrDefault throws if a plate type has more than one modifiable inactive version, so
       ' at most one editable version per plate type is expected.
       Dim lPlt As RndvPlt = Session.Context.RndvPlt.SingleOrDefault(Function(x) x.PT = aId.Value AndAlso
@@ -195,12 +195,12 @@ Namespace PlateType
       Return Nothing
     End Function
 
-    Public Function HasInfoProfileAssigned(ByVal aInfoProfileId? As Decimal) As Boolean Implements IPlateType.HasInfoProfileAssigned
+    Public Function HasInfoProfileAssigned(ByVal aInfoProfileId? As Decimal) As Boolean Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.HasInfoProfileAssigned
       ' The check covers assignments across all plate types and versions.
       Return Session.Context.RndvPltIp.Any(Function(x) x.IP = aInfoProfileId.Value)
     End Function
 
-    Friend Sub UpdatePlateType(ByVal aNewPlateType As PlateTypeFullDTO, ByVal aOldPlateType As PlateTypeFullDTO) Implements IPlateType.UpdatePlateType
+    Friend Sub UpdatePlateType(ByVal aNewPlateType As PlateTypeFullDTO, ByVal aOldPlateType As PlateTypeFullDTO) Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.UpdatePlateType
 
       Dim lOldPlateType As PlateTypeFullDTO = aOldPlateType
       Dim isNewPlateType As Boolean = False
@@ -272,7 +272,7 @@ Namespace PlateType
 
 #Region " Details "
 
-    Friend Sub UpdateDetails(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal, ByVal aModel As PlateTypeDetailsDataDTO) Implements IPlateType.UpdateDetails
+    Friend Sub UpdateDetails(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal, ByVal aModel As PlateTypeDetailsDataDTO) Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.UpdateDetails
       For Each row As PlateTypeDetailsRowDTO In aModel.Rows
 
         Dim lCellsList As Dictionary(Of String, PlateTypeWellGridDTO) = row.Cells
@@ -388,7 +388,7 @@ Namespace PlateType
 
     End Sub
 
-    Public Function GetPlateTypeDetailsData(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal) As PlateTypeDetailsDataDTO Implements IPlateType.GetPlateTypeDetailsData
+    Public Function GetPlateTypeDetailsData(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal) As PlateTypeDetailsDataDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.GetPlateTypeDetailsData
       Dim lPlt As PlateTypeHeaderDTO = GetHeader(aPlateTypeId, aPlateTypeVersion)
       Dim lKvp As New PlateTypeDetailsDataDTO
       Dim lPlateTypeWells = (From plwell As RndvPltWell In Session.Context.RndvPltWell
@@ -558,7 +558,7 @@ Namespace PlateType
       Return lKvp
     End Function
 
-    Public Function GetPlateTypeDetailsHeaders(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal) As RnDSuiteMatrixHeaderDTO Implements IPlateType.GetPlateTypeDetailsHeaders
+    Public Function GetPlateTypeDetailsHeaders(ByVal aPlateTypeId As Decimal, ByVal aPlateTypeVersion As Decimal) As RnDSuiteMatrixHeaderDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.GetPlateTypeDetailsHeaders
       Dim lPltHeader As IPlateHeader = GetPlateTypeDetailsHeader(aPlateTypeId, aPlateTypeVersion)
 
       Return PopulateHeader(lPltHeader)
@@ -597,7 +597,7 @@ Namespace PlateType
 
 #Region " Create "
 
-    Friend Function CreatePlateType() As PlateTypeFullDTO Implements IPlateType.CreatePlateType
+    Friend Function CreatePlateType() As PlateTypeFullDTO Implements RnD.BusinessLayer.Interfaces.PlateType.IPlateType.CreatePlateType
 
       Dim lNewPlateType As New PlateTypeFullDTO
       Dim lPlt As New RndvPlt

@@ -27,7 +27,7 @@ Namespace Request
 ''' <remarks></remarks>
 Partial Friend Class Request
     Inherits BusinessObject
-    Implements IRequest
+    Implements RnD.BusinessLayer.Interfaces.Request.IRequest
 
     Public Function GetAssignedPlates(ByVal aRequestId As Decimal) As IEnumerable(Of PlateFullDTO) Implements IRequest.GetAssignedPlates
 
@@ -48,7 +48,7 @@ Partial Friend Class Request
     ''' <param name="aNewRequest">An object containing the modification to apply</param>
     ''' <param name="aOldRequest">An object representing the current state</param>
     ''' <remarks></remarks>
-    Friend Sub UpdateRequestInfoDetails(ByVal aNewRequest As RequestFullDTO, ByVal aOldRequest As RequestFullDTO) Implements IRequest.UpdateRequestInfoDetails
+    Friend Sub UpdateRequestInfoDetails(ByVal aNewRequest As RequestFullDTO, ByVal aOldRequest As RequestFullDTO) Implements RnD.BusinessLayer.Interfaces.Request.IRequest.UpdateRequestInfoDetails
         Dim oResult As ComparisonResult
         Dim oAuth As ObjectAuthorization
 
@@ -74,7 +74,7 @@ Partial Friend Class Request
     ''' <param name="aNewRequest">An object containing the modification to apply</param>
     ''' <param name="aOldRequest">An object representing the current state</param>
     ''' <remarks></remarks>
-    Friend Sub UpdateRequest(ByVal aNewRequest As RequestFullDTO, ByVal aOldRequest As RequestFullDTO) Implements IRequest.UpdateRequest
+    Friend Sub UpdateRequest(ByVal aNewRequest As RequestFullDTO, ByVal aOldRequest As RequestFullDTO) Implements RnD.BusinessLayer.Interfaces.Request.IRequest.UpdateRequest
         Dim oOldSample As RnD.BusinessLayer.Interfaces.Model.SampleFullDTO
         Dim oNewSample As RnD.BusinessLayer.Interfaces.Model.SampleFullDTO
 
@@ -161,7 +161,7 @@ Partial Friend Class Request
     ''' <param name="aRequestId"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Function GetHeader(ByVal aRequestId As Decimal?) As RequestHeaderDTO Implements IRequest.GetHeader
+    Friend Function GetHeader(ByVal aRequestId As Decimal?) As RequestHeaderDTO Implements RnD.BusinessLayer.Interfaces.Request.IRequest.GetHeader
         Dim oRequest As RequestRecord
         Dim oResult As RequestHeaderDTO
 
@@ -185,7 +185,7 @@ Partial Friend Class Request
     ''' <param name="aShortDescription"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Function GetHeader(ByVal aShortDescription As String) As RequestHeaderDTO Implements IRequest.GetHeader
+    Friend Function GetHeader(ByVal aShortDescription As String) As RequestHeaderDTO Implements RnD.BusinessLayer.Interfaces.Request.IRequest.GetHeader
         Dim oResult As RequestHeaderDTO
 
         ' ToList loads every row with this value before mapping. SingleOrDefault throws if two

@@ -21,14 +21,14 @@ Namespace Request
 
   Partial Friend Class Request
     Inherits BusinessObject
-    Implements IRequest
+    Implements RnD.BusinessLayer.Interfaces.Request.IRequest
 
     ''' <summary>
     ''' Lists the child templates of the request's template that have the given type, ordered by
     ''' SEQ. Each one carries a count of the child requests already made from that template and
     ''' version.
     ''' </summary>
-    Friend Function GetAssignableRequests(aId As Decimal?, aRequestType As String) As IQueryable(Of AssignableRequestTemplateDTO) Implements IRequest.GetAssignableRequests
+    Friend Function GetAssignableRequests(aId As Decimal?, aRequestType As String) As IQueryable(Of AssignableRequestTemplateDTO) Implements RnD.BusinessLayer.Interfaces.Request.IRequest.GetAssignableRequests
       Dim requestEntity As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aId)
       Dim childRequestTemplates = requestEntity.RndvRt.ChildRequestTemplates
       Dim childRequests = requestEntity.ChildRequests

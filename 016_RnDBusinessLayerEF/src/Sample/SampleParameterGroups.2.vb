@@ -33,7 +33,7 @@ Namespace Sample
             If lSampleEfEo Is Nothing Then Throw New BusinessException(GetTranslatedException("SampleCodeNotFound"))
 
             Dim lContextDetails = ContextKeys.GetContextDetails(lSampleEfEo)
-            Dim lContextResolver = New CustomAssignmentFrequencyContext(Of SampleSequenceRecord, SampleFullDTO, ISample)(Session, True)
+            Dim lContextResolver = New CustomAssignmentFrequencyContext(Of SampleSequenceRecord, SampleFullDTO, RnD.Model.ISample)(Session, True)
             lContextResolver.SetMapper(AddressOf CustomMapper.Map).SetContextSourceObject(lSampleEfEo)
 
             SetContextResolver(lContextResolver.ContextResolver)

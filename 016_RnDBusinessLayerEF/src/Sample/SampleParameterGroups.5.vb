@@ -84,7 +84,7 @@ Partial Public Class SampleParameterGroups
     End Function
 
     Public Overloads Function GetAssignmentResult(aParentId As Decimal, aEntity As IHasAssignmentFrequency, aReferenceDate As DateTimeOffset?) As Boolean Implements ISampleParameterGroups.GetAssignmentResult
-        Using lFrequencyContext = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, ISample)(Session, True)
+        Using lFrequencyContext = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, RnD.Model.ISample)(Session, True)
             ' The parent sample is loaded lazily and used as the source object for evaluating the
             ' frequency.
             lFrequencyContext.SetMapper(Sub(src, dst) Copy(src, dst)).SetContextSourceObject(Sample.GetLazy(aParentId, True))

@@ -382,7 +382,7 @@ Namespace Sample
                 aReferenceDate = If(lSample.SAMPLING_DATE.HasValue, lSample.SAMPLING_DATE.Value, TimeZone.ClientTimeZoneNow())
             End If
 
-            Dim lContextStSt = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, ISample)(Session, True)
+            Dim lContextStSt = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, RnD.Model.ISample)(Session, True)
             lContextStSt.SetMapper(Sub(aSource, aDestination)
                                        'set basic columns
                                        aDestination.ID = aSampleId

@@ -43,7 +43,7 @@ Namespace Task
         ''' custom function may change them first.
         ''' </summary>
         <PostSharp.Aspects.DescribeMethodProfiling()> Friend Function OnOpenDialog(aTaskId As Decimal, aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal, aInfoCardNodeNumber As Decimal,
-                                                                                   aRootDTO As IHasInfoCards) As TaskDefinitionFullDTO Implements ITaskSelectDialog.OnOpenDialog
+                                                                                   aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As TaskDefinitionFullDTO Implements ITaskSelectDialog.OnOpenDialog
             Dim taskDefinition As TaskDefinitionFullDTO = New TaskDefinition(Session).GetFull("selectDialog", aTaskId)
 
             If taskDefinition.TaskKeys.Any() Then

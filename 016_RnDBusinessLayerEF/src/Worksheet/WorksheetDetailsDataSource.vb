@@ -313,7 +313,7 @@ Namespace Worksheet
         ''' set, or rows without method properties, get an empty style.
         ''' </summary>
         Private Sub FillInMethodData(ByVal aRowDto As WorksheetDetailsDataDTO.RowDto, aWorksheetDetailsRow As WorksheetDetailsData.WorksheetDetailsRow)
-            Dim lMethodStyles = New Dictionary(Of MethodKeys, String)()
+            Dim lMethodStyles = New Dictionary(Of RnD.BusinessLayer.Interfaces.Model.MethodKeys, String)()
 
             If aWorksheetDetailsRow.MethodProperties IsNot Nothing Then
 
@@ -327,7 +327,7 @@ Namespace Worksheet
                                                              x.Key.ParameterNode.Value = lMethodProperty.Keys.ParameterNode AndAlso
                                                              x.Key.MethodId.Value = lMethodProperty.Keys.MethodId AndAlso
                                                              x.Key.MethodNode.Value = lMethodProperty.Keys.MethodNode) Then
-                            lMethodStyles.Add(New MethodKeys() With {.ParameterGroup = lMethodProperty.Keys.ParameterGroupId,
+                            lMethodStyles.Add(New RnD.BusinessLayer.Interfaces.Model.MethodKeys() With {.ParameterGroup = lMethodProperty.Keys.ParameterGroupId,
                                                                      .ParameterGroupNode = lMethodProperty.Keys.ParameterGroupNode,
                                                                      .Parameter = lMethodProperty.Keys.ParameterId,
                                                                      .ParameterNode = lMethodProperty.Keys.ParameterNode,
@@ -381,7 +381,7 @@ Namespace Worksheet
         ''' columns here. Format and numeric value travel with the result cell. Columns are matched
         ''' per method id.
         ''' </summary>
-        Private Sub FillInMethodProperties(ByVal aRowDto As WorksheetDetailsDataDTO.RowDto, aPropertiesSets As List(Of MethodProperties), aMethodStyles As Dictionary(Of MethodKeys, String))
+        Private Sub FillInMethodProperties(ByVal aRowDto As WorksheetDetailsDataDTO.RowDto, aPropertiesSets As List(Of MethodProperties), aMethodStyles As Dictionary(Of RnD.BusinessLayer.Interfaces.Model.MethodKeys, String))
             Dim lShouldApplyFormat As Boolean
 
             For Each lMethodPropertySet In aPropertiesSets
@@ -500,7 +500,7 @@ Namespace Worksheet
         ''' property name alone, not per method, so with several methods in a row the last set
         ''' written wins.
         ''' </summary>
-        Private Sub FillInMethodAttributes(ByVal aRowDto As WorksheetDetailsDataDTO.RowDto, aAttributesSets As List(Of MethodAttrs), aMethodStyles As Dictionary(Of MethodKeys, String))
+        Private Sub FillInMethodAttributes(ByVal aRowDto As WorksheetDetailsDataDTO.RowDto, aAttributesSets As List(Of MethodAttrs), aMethodStyles As Dictionary(Of RnD.BusinessLayer.Interfaces.Model.MethodKeys, String))
             For Each lMethodAttributeSet In aAttributesSets
                 Dim lStyle As String
                 lStyle = GetMethodStyle(lMethodAttributeSet, aMethodStyles)
@@ -950,7 +950,7 @@ Namespace Worksheet
         ''' <summary>
         ''' Returns an empty string when no style was recorded for the method.
         ''' </summary>
-        Private Function GetMethodStyle(aMethodProperties As MethodProperties, aMethodStyles As Dictionary(Of MethodKeys, String)) As String
+        Private Function GetMethodStyle(aMethodProperties As MethodProperties, aMethodStyles As Dictionary(Of RnD.BusinessLayer.Interfaces.Model.MethodKeys, String)) As String
             Dim lMatchingMethodStatusStyle = From x In aMethodStyles
                                              Where x.Key.ParameterGroup.Value = aMethodProperties.Keys.ParameterGroupId AndAlso
                                                    x.Key.ParameterGroupNode.Value = aMethodProperties.Keys.ParameterGroupNode AndAlso
@@ -970,7 +970,7 @@ Namespace Worksheet
             End If
         End Function
 
-        Private Function GetMethodStyle(aMethodAttributes As MethodAttrs, aMethodStyles As Dictionary(Of MethodKeys, String)) As String
+        Private Function GetMethodStyle(aMethodAttributes As MethodAttrs, aMethodStyles As Dictionary(Of RnD.BusinessLayer.Interfaces.Model.MethodKeys, String)) As String
             Dim lMatchingMethodStatusStyle = From x In aMethodStyles
                                              Where x.Key.ParameterGroup.Value = aMethodAttributes.Keys.ParameterGroupId AndAlso
                                                    x.Key.ParameterGroupNode.Value = aMethodAttributes.Keys.ParameterGroupNode AndAlso

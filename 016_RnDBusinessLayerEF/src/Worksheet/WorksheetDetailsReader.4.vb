@@ -51,7 +51,7 @@ Partial Friend Class WorksheetDetailsReader
 
     End Function
 
-    Private Sub EnsureMethodCellsOfMethods(ByVal aMethodIdSets As IEnumerable(Of MethodKeys))
+    Private Sub EnsureMethodCellsOfMethods(ByVal aMethodIdSets As IEnumerable(Of DataReader.Data.MethodKeys))
 
         For Each lMethodIdSet In aMethodIdSets
             ' Cells are created only when missing, so repeated calls do not duplicate them.
@@ -151,7 +151,7 @@ Partial Friend Class WorksheetDetailsReader
 
 #End Region
 
-    Private Sub FillSampleProperties(ByVal aWorksheetId As Decimal, ByVal aWorksheetDetailsRows As List(Of WorksheetDetailsData.WorksheetDetailsRow), ByVal aAssignedSamples As List(Of RndvWsSc), ByVal aSampleIds As List(Of SampleKeys), ByVal aPropertiesList As List(Of WorksheetDetailsColumnDefinition))
+    Private Sub FillSampleProperties(ByVal aWorksheetId As Decimal, ByVal aWorksheetDetailsRows As List(Of WorksheetDetailsData.WorksheetDetailsRow), ByVal aAssignedSamples As List(Of RndvWsSc), ByVal aSampleIds As List(Of DataReader.Data.SampleKeys), ByVal aPropertiesList As List(Of WorksheetDetailsColumnDefinition))
 
         ' With no columns, rows get neither properties nor a fixed position.
         If aPropertiesList.Any Then
