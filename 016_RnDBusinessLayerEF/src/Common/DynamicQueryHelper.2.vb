@@ -23,7 +23,7 @@ Namespace Common
 
 #Region "Fields"
 
-        Private mTaskSearchWithUpperCasePref As String = Enums.Preferences.RDV_Pref_TaskSearchCaseSensitive.ToString
+        Private mTaskSearchWithUpperCasePref As String = Enums.Preferences.taskSearchWithUpper.ToString
         Private mJoinStatementsForTakKey As List(Of IJoinStatementForTaskKey) = New List(Of IJoinStatementForTaskKey) _
             From {
                         New UserQueryTaskKeyFilter(),

@@ -18,7 +18,7 @@ Public Class InfoFieldLayouts
     End Sub
 
     Public Function GetBomItemLayoutAssociations(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As System.Collections.Generic.List(Of InfoFieldLayoutDTO) Implements IInfoFieldLayouts.GetBomItemLayoutAssociations
-        Return (From x In Session.Context.RndvIeLy Where x.IE = aInfoFieldId AndAlso x.VERSION = aInfoFieldVersion AndAlso x.RndvLy.LY_TP = LayoutType.BomItem).Select(CustomMapper.RndvIeLy_Dto).OrderBy(Function(x) x.ShortDescription).ToList
+        Return (From x In Session.Context.RndvIeLy Where x.IE = aInfoFieldId AndAlso x.VERSION = aInfoFieldVersion AndAlso x.RndvLy.LY_TP = LayoutType.BomItemList).Select(CustomMapper.RndvIeLy_Dto).OrderBy(Function(x) x.ShortDescription).ToList
     End Function
 
     Public Function GetBomHeaderLayoutAssociations(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As System.Collections.Generic.List(Of InfoFieldLayoutDTO) Implements IInfoFieldLayouts.GetBomHeaderLayoutAssociations

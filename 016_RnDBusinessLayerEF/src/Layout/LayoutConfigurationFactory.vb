@@ -81,10 +81,10 @@ Namespace Layout
 
                 ' Pivot-table request and sample layouts map to the RQ and SC header
                 ' configurations, not to the request or sample list ones.
-                Case LayoutType.PivotTableRequest
+                Case LayoutType.PivotTableRQHeader
                     Return New PivotTableRQHeaderLayoutConfiguration(aSession)
 
-                Case LayoutType.PivotTableSample
+                Case LayoutType.PivotTableSCHeader
                     Return New PivotTableSCHeaderLayoutConfiguration(aSession)
 
                 Case LayoutType.ParameterList
@@ -149,7 +149,7 @@ Namespace Layout
 
                 ' This gives the column layout of a plate-well view; its preferences come from
                 ' LayoutPreferenceConfigurationFactory, which keys on the same enum name.
-                Case LayoutType.PlateWellLayout
+                Case LayoutType.PlateWell
                     Return New WellLayoutConfiguration(aSession)
 
                 Case LayoutType.PlateList

@@ -47,7 +47,7 @@ Namespace PivotTable
 
         Public Function GetHeaderDataSource(aRequestId As Decimal, aSkip As Int32, aTake As Int32) As RnDSuitePivotTableHeaderDTO Implements RnD.BusinessLayer.Interfaces.PivotTable.IPivotTable.GetHeaderDataSource
             Dim lSamples = GetSamples(aRequestId, aSkip, aTake)
-            Dim lPivotTableLayoutColumns As List(Of Tuple(Of String, String, String)) = Layout.GetHeaderLayout(Session.Task, Preferences.SampleAttchg)
+            Dim lPivotTableLayoutColumns As List(Of Tuple(Of String, String, String)) = Layout.GetHeaderLayout(Session.Task, Preferences.rqlistScHeaderLy)
             Dim lPivotTableRnDSuiteHeaderDTO = Helpers.PivotTableHelper.GetPivotTableHeaderDataSource(lSamples, lPivotTableLayoutColumns)
             Return lPivotTableRnDSuiteHeaderDTO
         End Function
@@ -104,7 +104,7 @@ Namespace PivotTable
             If lActiveTk Is Nothing Then
                 Throw New RnD.Common.Exceptions.BusinessException($"There's no active task of type '{Session.Task.TaskType}' and id '{Session.Task.Task}' in the database!")
             End If
-            Dim lLyId = Layout.GetLayoutIdForTaskType(Session.Task.TaskType, lActiveTk.SHORT_DESC, Preferences.SampleAttchg.GetDescription())
+            Dim lLyId = Layout.GetLayoutIdForTaskType(Session.Task.TaskType, lActiveTk.SHORT_DESC, Preferences.rqlistScHeaderLy.GetDescription())
             Dim lActiveLayout = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLyId AndAlso x.ACTIVE = 1)
             If lActiveLayout Is Nothing Then
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format("There's no active layout of type '{0}' in the database!", "rnd_sc_header"))

@@ -99,7 +99,7 @@ Namespace Plate
             ' The value of this preference is used as the visualization mode further down and is
             ' compared with the WellVisualizationMode descriptions. It must exist before any well
             ' is processed.
-            If lPrefLayout Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeNotFound"), LayoutType.WellMap, Preferences.ShowFullWellPosition.ToString()))
+            If lPrefLayout Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeNotFound"), LayoutType.PlateWell, Preferences.ShowFullWellPosition.ToString()))
 
             'Process Wells
             Dim lPlateWellDTOList = (From plsc In lRndvPlScList
@@ -551,14 +551,14 @@ Namespace Plate
 
             Dim lPrefLayoutDiplayOnlyCurrentSampleAnalysis = aLayoutPreferences.Find(Function(c) c.PreferenceName = Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString)
 
-            If lPrefLayoutDiplayOnlyCurrentSampleAnalysis Is Nothing Then Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeNotFound"), LayoutType.WellMap, Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString()))
+            If lPrefLayoutDiplayOnlyCurrentSampleAnalysis Is Nothing Then Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeNotFound"), LayoutType.PlateWell, Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString()))
 
             Dim lDisplayOnlyCurrentAnalysis As NullableBool
             ' Enum.TryParse is case-sensitive and also accepts any numeric text. Only a value
             ' equal to NullableBool.True adds method cell values, and every other parsed value adds
             ' none.
             If Not [Enum].TryParse(lPrefLayoutDiplayOnlyCurrentSampleAnalysis.PreferenceValue, lDisplayOnlyCurrentAnalysis) Then
-                Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeFailed"), LayoutType.WellMap, Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString()))
+                Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("PreferenceLayoutTypeFailed"), LayoutType.PlateWell, Preferences.DisplayOnlyCurrentRnDSampleAnalysis.ToString()))
             End If
 
             ' When the mode is not Yes, the well gets no method cell values, only the layout

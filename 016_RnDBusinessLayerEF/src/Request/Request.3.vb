@@ -26,7 +26,7 @@ Namespace Request
         Public Function GetHeaderItem(aRequestId As Decimal) As List(Of RndSuitePivotTableHeaderCellRowsDTO) Implements IRequest.GetHeaderItem
 
             Dim lRequestFullDTO = GetInfoDetailsLazy(aRequestId)
-            Dim lHeaderLayoutIntermediate = Layout.GetHeaderLayout(Session.Task, Preferences.RequestHeaderLayout)
+            Dim lHeaderLayoutIntermediate = Layout.GetHeaderLayout(Session.Task, Preferences.rqlistRqHeaderLy)
             Dim lHeaderItem As List(Of RndSuitePivotTableHeaderCellRowsDTO)
 
             ' The layout above is read even when the request is not found.

@@ -174,9 +174,9 @@ Namespace RequestTemplate
             AccessRights.Update(lLastRequestTemplate.AccessRights, New List(Of AccessRightDTO), lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
             'adding empty layouts so database records for this layout are not created
-            Dim lEmptyLayouts As New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeNodeLayout},
-                                                                          .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeComponentLayout},
-                                                                          .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeGridFormulationLayout}}
+            Dim lEmptyLayouts As New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationNode},
+                                                                          .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.ComponentListComponents},
+                                                                          .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationList}}
 
             AssignedLayouts.Update(lLastRequestTemplate.AssignedFormulationLayout, lEmptyLayouts, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
 
@@ -342,9 +342,9 @@ Namespace RequestTemplate
             mFrom.AccessRights = lAccessRightsManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.RequestTemplate)
             ' These are the same three empty layout types that CreateNewVersion passes as old
             ' layouts.
-            mFrom.AssignedFormulationLayout = New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeNodeLayout},
-                                                                                       .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeComponentLayout},
-                                                                                       .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationTypeGridFormulationLayout}}
+            mFrom.AssignedFormulationLayout = New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationNode},
+                                                                                       .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.ComponentListComponents},
+                                                                                       .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationList}}
             Return mFrom
         End Function
 

@@ -77,7 +77,7 @@ Partial Public Class SampleResultValidation
     Public Function CheckSampleHasResultValidationContext(aSampleId As Decimal) As Boolean Implements ISampleResultValidation.CheckSampleHasResultValidationContext
         ' Decimal.Parse throws if the task id or the stored preference value is not numeric.
         Dim lCurrentTaskId As Decimal = Decimal.Parse(Session.Task.Task)
-        Dim lPreferenceName As String = Preferences.ResultValidationContexts.ToString()
+        Dim lPreferenceName As String = Preferences.resultValPref.ToString()
 
         ' Without a result-validation context preference on the current task, the sample is
         ' treated as having no context.
@@ -251,7 +251,7 @@ Partial Public Class SampleResultValidation
     End Function
 
     Private Function GetResultValidationSampleLayoutFields() As List(Of RndSuitePivotTableHeaderCellRowsDTO)
-        Dim lFullHeaderLayout = Layout.GetHeaderLayout(Session.Task, Preferences.ResultValidationHeader)
+        Dim lFullHeaderLayout = Layout.GetHeaderLayout(Session.Task, Preferences.resultValHeaderLy)
         Dim lHeaderLayout As New List(Of RndSuitePivotTableHeaderCellRowsDTO)
         ' Without a header layout the parameter column has no caption rows.
         If lFullHeaderLayout IsNot Nothing Then
@@ -375,7 +375,7 @@ Partial Public Class SampleResultValidation
     Private Sub PopulateDymanicCells(mInnerData As RnDSuitePivotTableHeaderDTO, aSamples As List(Of SampleFullDTO))
         ' The layout is read once and reused for every sample column.
         Dim lHeaderLayout As List(Of Tuple(Of String, String, String))
-        lHeaderLayout = Layout.GetHeaderLayout(Session.Task, Preferences.ResultValidationHeader)
+        lHeaderLayout = Layout.GetHeaderLayout(Session.Task, Preferences.resultValHeaderLy)
         Dim lCellIndex As Integer = 0
         For Each lSample In aSamples
             mInnerData.Cells.Add(New RndSuitePivotTableHeaderCellDTO() With

@@ -37,13 +37,13 @@ Public Class SampleListPreferenceConfiguration : Inherits TaskPreferenceConfigur
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Dim lPreferences = New TaskPreferenceConfigurationDTO
         lPreferences.PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-            GetLayoutPreferenceOption(Preferences.SC_LY_PR.ToString(), LayoutType.SAMPLE_TRACKING_LAYOUT),
+            GetLayoutPreferenceOption(Preferences.sclistScLy.ToString(), LayoutType.SampleList),
             GetLayoutPreferenceOption(Preferences.SC_STR_LY_PR.ToString(), LayoutType.SAMPLE_STORAGE_LAYOUT),
-            GetLayoutPreferenceOption(Preferences.SC_WS_LY_PR.ToString(), LayoutType.WORKSHEET_ELN_TASK_LIST),
+            GetLayoutPreferenceOption(Preferences.SC_WS_LY_PR.ToString(), LayoutType.WorkSheetList),
             GetLayoutPreferenceOption(Preferences.SC_LIST_STP_LY_PR.ToString(), LayoutType.BASIC_STEP_LAYOUT),
             GetLayoutPreferenceOption(Preferences.SC_LIST_GRID_LY_PR.ToString(), LayoutType.NO_COUNT_GRID_LAYOUT),
             GetLayoutPreferenceOption(Preferences.SC_LIST_PLT_GRID_LY_PR.ToString(), LayoutType.NO_COUNT_PLATE_GRID_LAYOUT),
-            GetTaskPreferenceOption(Preferences.SC_LIST_TT_PR.ToString(), LayoutType.SAMPLE_LIST_TASK.GetDescription())
+            GetTaskPreferenceOption(Preferences.sclistTk.ToString(), LayoutType.SampleList.GetDescription())
         }
 
         Dim lPostPrepScPreference = Preferences.SC_POST_PREP_CTX_PR.ToString()
@@ -59,7 +59,7 @@ Public Class SampleListPreferenceConfiguration : Inherits TaskPreferenceConfigur
             ' condition.
             lPreferences.PreferenceOptions.Add(GetLayoutPreferenceOption(Preferences.RPL_TYPE_PR.ToString(), LayoutType.REPLICATES_BOARD))
             lPreferences.PreferenceOptions.Add(GetLayoutPreferenceOption(Preferences.DC_LY_PR.ToString(), LayoutType.DATA_COLLECTION_LAYOUT))
-            lPreferences.PreferenceOptions.Add(GetLayoutPreferenceOption(Preferences.CREATE_SC_LY_PR.ToString(), LayoutType.SAMPLE_CREATION_LAYOUT))
+            lPreferences.PreferenceOptions.Add(GetLayoutPreferenceOption(Preferences.CREATE_SC_LY_PR.ToString(), LayoutType.SampleCreation))
             lPreferences.PreferenceOptions.Add(GetLayoutPreferenceOption(Preferences.SC_SS_LY_PR.ToString(), LayoutType.DERIVATIVE_SAMPLE_SHIPPING_LAYOUT))
             ' The context option uses the same preference name that decided whether this block
             ' runs.
@@ -93,9 +93,9 @@ Public Class SampleCreationPreferenceConfiguration : Inherits TaskPreferenceConf
         ' not change with the display language.
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                    GetLayoutPreferenceOption(Preferences.SCCR_LY_PR.ToString(), LayoutType.SAMPLE_SHEET_GRID_LAYOUT),
+                    GetLayoutPreferenceOption(Preferences.sccreateScLy.ToString(), LayoutType.SampleCreation),
                     New TaskPreferenceOptionDTO() With {
-                        .PreferenceName = Preferences.SC_CRPG_PR.ToString(),
+                        .PreferenceName = Preferences.scCreatePg.ToString(),
                         .Values = New List(Of PossibleTaskPreferenceDTO) From {
                             New PossibleTaskPreferenceDTO() With {
                                 .DisplayValue = ResourceStringWrapper.Instance.GetResourceString("_OnSampleCreation_"),
@@ -111,7 +111,7 @@ Public Class SampleCreationPreferenceConfiguration : Inherits TaskPreferenceConf
                             }
                         }
                     },
-                    GetTaskPreferenceOption(Preferences.SC_LIST_TT_PR.ToString(), LayoutType.SAMPLE_LIST_TASK.ToString())
+                    GetTaskPreferenceOption(Preferences.sclistTk.ToString(), LayoutType.SampleList.ToString())
                 }
             }
     End Function
@@ -144,7 +144,7 @@ Public Class RequestCreationPreferenceConfiguration : Inherits TaskPreferenceCon
 
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Dim lPreferenceConfiguration = New TaskPreferenceConfigurationDTO
-        Dim lRqListTasktPreference = GetTaskPreferenceOption(Preferences.RQ_LIST_TT_PR.ToString(), LayoutType.REQUEST_LIST_TASK.ToString())
+        Dim lRqListTasktPreference = GetTaskPreferenceOption(Preferences.rqlistTk.ToString(), LayoutType.RequestList.ToString())
 
         ' mTaskType is Nothing unless the four-argument constructor was used. In that case only
         ' the request list task types are offered.
@@ -165,9 +165,9 @@ Public Class RequestCreationPreferenceConfiguration : Inherits TaskPreferenceCon
         ' The options are in this order: layout, creation point, then the task-type option, which
         ' already holds any values merged from mTaskType.
         lPreferenceConfiguration.PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                GetLayoutPreferenceOption(Preferences.RQCR_LY_PR.ToString(), LayoutType.REQUEST_SHEET_GRID_LAYOUT),
+                GetLayoutPreferenceOption(Preferences.rqcreateRqLy.ToString(), LayoutType.RequestCreation),
                 New TaskPreferenceOptionDTO() With {
-                    .PreferenceName = Preferences.RQ_CRATE_SC_PR.ToString(),
+                    .PreferenceName = Preferences.rqCreateSc.ToString(),
                     .Values = New List(Of PossibleTaskPreferenceDTO) From {
                         New PossibleTaskPreferenceDTO() With {
                             .DisplayValue = ResourceStringWrapper.Instance.GetResourceString("_OnRequestCreation_"),
@@ -212,11 +212,11 @@ Public Class RequestListPreferenceConfiguration : Inherits TaskPreferenceConfigu
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Dim lPreferences = New TaskPreferenceConfigurationDTO
         lPreferences.PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-            GetLayoutPreferenceOption(Preferences.RQ_TP_LY_PR.ToString(), LayoutType.REQUEST_TYPE_LAYOUT),
+            GetLayoutPreferenceOption(Preferences.rqlistRqLy.ToString(), LayoutType.RequestList),
             GetLayoutPreferenceOption(Preferences.RQ_STR_LY_PR.ToString(), LayoutType.STORAGE_LAYOUT_TREE),
             GetLayoutPreferenceOption(Preferences.RPL_TYPE_PR.ToString(), LayoutType.REPLICATES_BOARD),
             GetLayoutPreferenceOption(Preferences.RQ_SAMPLE_SS_LY_PR.ToString(), LayoutType.REQUEST_SAMPLE_SHIPPING_LAYOUT),
-            GetLayoutPreferenceOption(Preferences.SC_LY_PR.ToString(), LayoutType.SAMPLE_TRACKING_LAYOUT),
+            GetLayoutPreferenceOption(Preferences.rqlistScLy.ToString(), LayoutType.SampleList),
             GetLayoutPreferenceOption(Preferences.SC_STR_LY_PR.ToString(), LayoutType.SAMPLE_STORAGE_LAYOUT),
             GetLayoutPreferenceOption(Preferences.SC_LIST_GRID_LY_PR.ToString(), LayoutType.NO_COUNT_GRID_LAYOUT),
             GetLayoutPreferenceOption(Preferences.SC_LIST_PLT_GRID_LY_PR.ToString(), LayoutType.NO_COUNT_PLATE_GRID_LAYOUT),
@@ -255,10 +255,10 @@ Public Class WorksheetCreationPreferenceConfiguration : Inherits TaskPreferenceC
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                    GetLayoutPreferenceOption(Preferences.WS_CR_LY_PR.ToString(), LayoutType.WS_CREATION_LAYOUT),
-                    GetTaskPreferenceOption(Preferences.WS_LIST_TT_PR.ToString(), LayoutType.WORKSHEET_ELN_TASK_LIST.ToString()),
+                    GetLayoutPreferenceOption(Preferences.wscreateWsLy.ToString(), LayoutType.WorkSheetCreation),
+                    GetTaskPreferenceOption(Preferences.wslistTk.ToString(), LayoutType.WorkSheetList.ToString()),
                     New TaskPreferenceOptionDTO() With {
-                        .PreferenceName = Preferences.WS_CRPG_PR.ToString(),
+                        .PreferenceName = Preferences.wsCreateSc.ToString(),
                         .Values = New List(Of PossibleTaskPreferenceDTO) From {
                             New PossibleTaskPreferenceDTO() With {
                                 .DisplayValue = ResourceStringWrapper.Instance.GetResourceString("_OnWorksheetCreation_"),
@@ -292,7 +292,7 @@ Public Class WorksheetListPreferenceConfiguration : Inherits TaskPreferenceConfi
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                    GetLayoutPreferenceOption(Preferences.WS_LIST_WS_LY_PR.ToString(), LayoutType.WS_LY)
+                    GetLayoutPreferenceOption(Preferences.wslistWsLy.ToString(), LayoutType.WorkSheetList)
                 }
             }
     End Function
@@ -315,10 +315,10 @@ Public Class PlateCreationPreferenceConfiguration : Inherits TaskPreferenceConfi
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                    GetLayoutPreferenceOption(Preferences.PL_CR_LY_PR.ToString(), LayoutType.PL_CREATION_LAYOUT),
-                    GetTaskPreferenceOption(Preferences.PL_LIST_TT_PR.ToString(), LayoutType.PLATE_LIST_TASK.ToString()),
+                    GetLayoutPreferenceOption(Preferences.plcreatePlLy.ToString(), LayoutType.PlateCreation),
+                    GetTaskPreferenceOption(Preferences.pllistTk.ToString(), LayoutType.PlateList.ToString()),
                     New TaskPreferenceOptionDTO() With {
-                        .PreferenceName = Preferences.PL_CRPG_PR.ToString(),
+                        .PreferenceName = Preferences.plCreateSc.ToString(),
                         .Values = New List(Of PossibleTaskPreferenceDTO) From {
                             New PossibleTaskPreferenceDTO() With {
                                 .DisplayValue = ResourceStringWrapper.Instance.GetResourceString("_OnPlateCreation_"),
@@ -356,7 +356,7 @@ Public Class PlateListPreferenceConfiguration : Inherits TaskPreferenceConfigura
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                    GetLayoutPreferenceOption(Preferences.PL_LIST_PL_LY_PR.ToString(), LayoutType.PL_LY)
+                    GetLayoutPreferenceOption(Preferences.pllistPlLy.ToString(), LayoutType.PlateList)
                 }
             }
     End Function

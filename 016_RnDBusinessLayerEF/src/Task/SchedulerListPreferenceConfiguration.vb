@@ -24,13 +24,13 @@ Namespace Task
     End Sub
 
     ''' <summary>
-    ''' The option key is the name of Preferences.schedulerLy, so renaming that member changes the
+    ''' The option key is the name of Preferences.schlistLy, so renaming that member changes the
     ''' key text.
     ''' </summary>
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
       Return New TaskPreferenceConfigurationDTO With {
         .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-          GetLayoutPreferenceOption(Preferences.schedulerLy.ToString(), LayoutType.SchedulerList)
+          GetLayoutPreferenceOption(Preferences.schlistLy.ToString(), LayoutType.SchedulerList)
         }
       }
     End Function

@@ -24,13 +24,13 @@ Namespace Task
     End Sub
 
     ''' <summary>
-    ''' The option key is the name of Preferences.schedulerTemplateLy, so renaming that member
+    ''' The option key is the name of Preferences.schtlistLy, so renaming that member
     ''' changes the key text.
     ''' </summary>
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
       Return New TaskPreferenceConfigurationDTO With {
         .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-          GetLayoutPreferenceOption(Preferences.schedulerTemplateLy.ToString(), LayoutType.SchedulerTemplateList)
+          GetLayoutPreferenceOption(Preferences.schtlistLy.ToString(), LayoutType.SchedulerTemplateList)
         }
       }
     End Function

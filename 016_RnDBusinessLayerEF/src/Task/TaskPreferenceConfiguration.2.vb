@@ -46,7 +46,7 @@ Namespace Task
       ' without affecting later calls, and nothing here is cached between calls.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("wflistLy", LayoutType.Workflow)}
+                 GetLayoutPreferenceOption("wflistLy", LayoutType.WorkflowList)}
              }
     End Function
 
@@ -83,7 +83,7 @@ Namespace Task
       ' preferences. The task option pairs the name "wflistTk" with the value "wflist".
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("wflistLy", LayoutType.Workflow),
+                 GetLayoutPreferenceOption("wflistLy", LayoutType.WorkflowList),
                  GetTaskPreferenceOption("wflistTk", "wflist")
                }
              }
@@ -158,7 +158,7 @@ Namespace Task
       ' list type. Changing the LayoutType changes which layouts a user can pick for this setting.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("iplistSeLy", LayoutType.InformationProfileDetailsList)
+                 GetLayoutPreferenceOption("iplistSeLy", LayoutType.InfoProfileList)
               }
              }
     End Function
@@ -192,11 +192,11 @@ Namespace Task
 
     <Log()>
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
-      ' "framelistSeLy" selects from LayoutType.DataFrameList. This is the only option for the
+      ' "framelistSeLy" selects from LayoutType.FrameList. This is the only option for the
       ' frame list.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("framelistSeLy", LayoutType.DataFrameList)
+                 GetLayoutPreferenceOption("framelistSeLy", LayoutType.FrameList)
                }
              }
     End Function
@@ -233,7 +233,7 @@ Namespace Task
       ' "chlistChLy" selects from LayoutType.Chart. This is the only option for the chart list.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("chlistChLy", LayoutType.Chart)
+                 GetLayoutPreferenceOption("chlistChLy", LayoutType.ChartList)
                }
              }
     End Function
@@ -271,7 +271,7 @@ Namespace Task
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
                  GetLayoutPreferenceOption("eqlistEqLy", LayoutType.EquipmentList),
-                 GetLayoutPreferenceOption("eqlistIntLy", LayoutType.InventoryList)
+                 GetLayoutPreferenceOption("eqlistIntLy", LayoutType.EquipmentInterventionList)
                }
              }
     End Function
@@ -351,7 +351,7 @@ Namespace Task
       ' option.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption(Preferences.specLy.ToString, LayoutType.Specification),
+                 GetLayoutPreferenceOption(Preferences.speclistLy.ToString, LayoutType.Specification),
                  GetPreferenceCheckBoxPossibleValues(Preferences.spectabAssiStates.ToString)
                              }
              }
@@ -388,8 +388,8 @@ Namespace Task
       ' neither one is tied to a LayoutType.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetSelectDialogPreferenceOption(Preferences.selDialogPoss.ToString),
-                 GetSelectDialogPreferenceOption(Preferences.selDialogPass.ToString)
+                 GetSelectDialogPreferenceOption(Preferences.selectDialogResult.ToString),
+                 GetSelectDialogPreferenceOption(Preferences.SelectDialogMultiS.ToString)
                }
              }
     End Function
@@ -425,17 +425,17 @@ Namespace Task
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
       ' This class holds six layout options, and each preference name is bound to its own
       ' LayoutType. The sc- and pa-prefixed names sit here too, so dropping one from this list
-      ' removes it from the method list options. "paReanalysisLy" maps to LayoutType.Reanalysis,
-      ' but "meReanalysisLy" maps to LayoutType.TaskMeMa. Check that pairing before aligning the
+      ' removes it from the method list options. "paReanalysisLy" maps to LayoutType.ParameterReanalysis,
+      ' but "meReanalysisLy" maps to LayoutType.MethodReanalysis. Check that pairing before aligning the
       ' two.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("melistMeLy", LayoutType.Method),
-                 GetLayoutPreferenceOption("sclistPaLy", LayoutType.Scope),
-                 GetLayoutPreferenceOption("sclistPaMeLy", LayoutType.ExtendedScope),
-                 GetLayoutPreferenceOption("sclistPgLy", LayoutType.Performance),
-                GetLayoutPreferenceOption("paReanalysisLy", LayoutType.Reanalysis),
-                GetLayoutPreferenceOption("meReanalysisLy", LayoutType.TaskMeMa)
+                 GetLayoutPreferenceOption("melistMeLy", LayoutType.MethodList),
+                 GetLayoutPreferenceOption("sclistPaLy", LayoutType.ParameterList),
+                 GetLayoutPreferenceOption("sclistPaMeLy", LayoutType.ParameterMethodList),
+                 GetLayoutPreferenceOption("sclistPgLy", LayoutType.ParameterGroupList),
+                GetLayoutPreferenceOption("paReanalysisLy", LayoutType.ParameterReanalysis),
+                GetLayoutPreferenceOption("meReanalysisLy", LayoutType.MethodReanalysis)
                }
              }
     End Function
@@ -470,7 +470,7 @@ Namespace Task
       ' This list has a single option, "materiallistLy" with LayoutType.Material.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                 GetLayoutPreferenceOption("materiallistLy", LayoutType.Material)
+                 GetLayoutPreferenceOption("materiallistLy", LayoutType.MaterialList)
                }
              }
     End Function
@@ -540,11 +540,11 @@ Namespace Task
 
     <Log()>
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
-      ' "aulistLy" selects from LayoutType.AttributeUnit, even though the class is named for
+      ' "aulistLy" selects from LayoutType.AttributeList, even though the class is named for
       ' attribute lists.
       Return New TaskPreferenceConfigurationDTO() With {
                .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
-                GetLayoutPreferenceOption("aulistLy", LayoutType.AttributeUnit)
+                GetLayoutPreferenceOption("aulistLy", LayoutType.AttributeList)
               }
              }
     End Function

@@ -129,6 +129,22 @@ namespace RnD.Common.Enums
         [Description("siunmixturesubstance")]
         SiUnmixtureSubstance,
         /// <summary>
+        /// The layouts the sample, request and plate task preferences offer; each stored under its name.
+        /// </summary>
+        SAMPLE_STORAGE_LAYOUT,
+        BASIC_STEP_LAYOUT,
+        NO_COUNT_GRID_LAYOUT,
+        NO_COUNT_PLATE_GRID_LAYOUT,
+        REPLICATES_BOARD,
+        DATA_COLLECTION_LAYOUT,
+        DERIVATIVE_SAMPLE_SHIPPING_LAYOUT,
+        STORAGE_LAYOUT_TREE,
+        REQUEST_SAMPLE_SHIPPING_LAYOUT,
+        REQUEST_DATA_COLLECTION_LAYOUT,
+        REQ_WF_LAYOUT,
+        PLT_BOARD_PL,
+        ConfirmationLayoutDetail,
+        /// <summary>
         /// Component: the same value as ComponentListComponents.
         /// </summary>
         [Description("component")]

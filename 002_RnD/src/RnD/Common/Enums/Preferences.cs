@@ -70,6 +70,41 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The default layout of a layout type.
         /// </summary>
-        DefaultLayoutIDForLayoutType_ = 58
+        DefaultLayoutIDForLayoutType_ = 58,
+        /// <summary>
+        /// The preference names the task, layout and sample screens store under their own name.
+        /// </summary>
+        SC_STR_LY_PR = 59,
+        SC_WS_LY_PR = 60,
+        SC_LIST_STP_LY_PR = 61,
+        SC_LIST_GRID_LY_PR = 62,
+        SC_LIST_PLT_GRID_LY_PR = 63,
+        SC_POST_PREP_CTX_PR = 64,
+        RPL_TYPE_PR = 65,
+        DC_LY_PR = 66,
+        CREATE_SC_LY_PR = 67,
+        SC_SS_LY_PR = 68,
+        SC_ACTIVE_CHECKBOX_SELECTION_ENABLED = 69,
+        RQ_STR_LY_PR = 70,
+        RQ_SAMPLE_SS_LY_PR = 71,
+        RQ_DC_LY_PR = 72,
+        RQ_SS_LY_PR = 73,
+        RQ_WF_LY_PR = 74,
+        PLT_GRID_PL = 75,
+        PLT_BOARD_PL = 76,
+        RQ_LIST_ACT_LY_PR = 77,
+        acLayout = 78,
+        enquirylistLy = 79,
+        palistLy = 80,
+        pricebookLy = 81,
+        spectabAssiStates = 82,
+        DisplayOnlyCurrentRnDSampleAnalysis = 83,
+        ShowFullWellPosition = 84,
+        DefaultAttributes = 85,
+        QuickCreateAttributes = 86,
+        Attributes = 87,
+        Parameters = 88,
+        SampleParameterAttributes = 89,
+        LayoutDetail = 90
     }
 }
