@@ -2,6 +2,8 @@ using System;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
+using System.Net.Http.Headers;
+using System.Text;
 using System.Reflection;
 using System.Web.Http;
 using System.Web.Http.Controllers;
@@ -80,6 +82,28 @@ namespace RnD.Tests.CSharp
             Assert.Contains("SHORT_DESC_TRANSLATED", lNames);
             Assert.DoesNotContain("ACTIVE_STR", lNames);
             Assert.DoesNotContain("EV_SEQ", lNames);
+        }
+
+        [Fact]
+        public void Service_AnswersMetadataAndServiceDocumentToTheIntegrationUserOnly()
+        {
+            var lConfig = new HttpConfiguration();
+            GenericIntegrationLayer.WebApiConfig.Register(lConfig);
+            using (var lClient = new HttpClient(new HttpServer(lConfig)))
+            {
+                Assert.Equal(HttpStatusCode.Unauthorized, lClient.GetAsync("http://localhost/odata/").Result.StatusCode);
+
+                lClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.ASCII.GetBytes("ralsato:wrong")));
+                Assert.Equal(HttpStatusCode.Unauthorized, lClient.GetAsync("http://localhost/odata/").Result.StatusCode);
+
+                lClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.ASCII.GetBytes("ralsato:secret")));
+                var lMetadata = lClient.GetAsync("http://localhost/odata/$metadata").Result;
+                Assert.Equal(HttpStatusCode.OK, lMetadata.StatusCode);
+                var lXml = lMetadata.Content.ReadAsStringAsync().Result;
+                Assert.Contains("<EntitySet Name=\"RndvSc\"", lXml);
+                Assert.Contains("<Function Name=\"GetDefaultSystemFormat\"", lXml);
+                Assert.Contains("\"url\":\"RndvSc\"", lClient.GetAsync("http://localhost/odata/").Result.Content.ReadAsStringAsync().Result);
+            }
         }
     }
 }
