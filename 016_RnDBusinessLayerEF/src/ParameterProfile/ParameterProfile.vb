@@ -73,7 +73,7 @@ Namespace ParameterProfile
 
         End Function
 
-        Private Function IParameterProfile_GetFull(ByVal aParameterProfileId As Decimal, ByVal aParameterVersion As Decimal, ByVal aContext As Decimal, ByVal aKey1 As String, ByVal aKey2 As String, ByVal aKey3 As String, ByVal aKey4 As String, ByVal aKey5 As String, ByVal aOverruleParameterProperties As Boolean) As ParameterProfileFullDTO Implements IParameterProfile.GetFull
+        Private Function IParameterProfile_GetFull(ByVal aParameterProfileId As Decimal, ByVal aParameterVersion As Decimal, ByVal aContext As Decimal, ByVal aKey1 As String, ByVal aKey2 As String, ByVal aKey3 As String, ByVal aKey4 As String, ByVal aKey5 As String, Optional ByVal aOverruleParameterProperties As Boolean = False) As ParameterProfileFullDTO Implements IParameterProfile.GetFull
             Return GetFull(aParameterProfileId, aParameterVersion, aContext, aKey1, aKey2, aKey3, aKey4, aKey5, aOverruleParameterProperties)
         End Function
 
@@ -210,7 +210,7 @@ Namespace ParameterProfile
         ''' Builds an unsaved DTO for a brand-new profile. The entity below is only mapped into the
         ''' DTO and never added to the context.
         ''' </summary>
-        Public Function CreateParameterProfile() As ParameterProfileFullDTO
+        Public Function CreateParameterProfile() As ParameterProfileFullDTO Implements IParameterProfile.CreateParameterProfile
 
             'vragen default life cycle op!
             Dim lDEFLIFECYCLE As RnD.Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) CType(lDef.OBJECT, Integer) = 11).Select(Function(lDef) lDef).FirstOrDefault

@@ -177,7 +177,7 @@ Namespace Plate
         ''' Executes the update of the infocards. First updates the current infocard and then updates the IcAus if needed.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Shadows Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO), aOldInfoCardDTOs As List(Of InfoCardFullDTO), aParentId As Decimal?, aParent As IHasInfoCards)
+        Public Shadows Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO), aOldInfoCardDTOs As List(Of InfoCardFullDTO), aParentId As Decimal?, aParent As IHasInfoCards) Implements RnD.BusinessLayer.Interfaces.Plate.IPlateInfoCards.UpdateInfoCards
             ' The old list is read by the same index as the new one. It must hold the same cards
             ' in the same order with at least as many entries, or the pairs mismatch or indexing
             ' throws.

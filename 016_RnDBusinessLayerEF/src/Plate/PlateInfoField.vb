@@ -331,7 +331,7 @@ Namespace Plate
             lInfoFieldDto.DocumentHeaders = lInfoFieldDocumentHeaders.OrderBy(Function(x) x.Description).ToList()
         End Sub
 
-        Sub UpdateInfoFields(aNewInfoFields As IEnumerable(Of InfoFieldDTO), aOldInfoFields As IEnumerable(Of InfoFieldDTO))
+        Sub UpdateInfoFields(aNewInfoFields As IEnumerable(Of InfoFieldDTO), aOldInfoFields As IEnumerable(Of InfoFieldDTO)) Implements IPlateInfoField.UpdateInfoFields
             If Not aNewInfoFields Is Nothing AndAlso Not aOldInfoFields Is Nothing Then
                 ' Old and new fields are paired by position, so both sequences must be in the same
                 ' order. The old one must be at least as long. If either is Nothing, nothing is

@@ -208,7 +208,7 @@ Namespace SampleType
         ''' <summary>
         ''' Sub-samples are returned in SEQ order.
         ''' </summary>
-        Public Function GetSampleTypeSubSamples(aSampleTypeId As Decimal, aVersion As Decimal) As List(Of SampleTypeSampleTypeFullDTO)
+        Public Function GetSampleTypeSubSamples(aSampleTypeId As Decimal, aVersion As Decimal) As List(Of SampleTypeSampleTypeFullDTO) Implements RnD.BusinessLayer.Interfaces.SampleType.ISampleType.GetSampleTypeSubSamples
             Dim result As New List(Of SampleTypeSampleTypeFullDTO)
 
             Dim lList As List(Of RndvStSt) = (From lSt As RndvStSt In Session.Context.RndvStSt

@@ -74,7 +74,7 @@ Namespace SampleType
         ''' aParameterDefinitionId must have a value, because GetParameterDefinition reads .Value on
         ''' it.
         ''' </summary>
-        Public Function GetAll(aParameterDefinitionId As Decimal?, aParameterDefinitionVersion As Decimal?) As IEnumerable(Of MethodDefinitionFullDTO)
+        Public Function GetAll(aParameterDefinitionId As Decimal?, aParameterDefinitionVersion As Decimal?) As IEnumerable(Of MethodDefinitionFullDTO) Implements ISampleTypeMethodDefinitions.GetAll
 
             Dim lResult As New List(Of MethodDefinitionFullDTO)
 
@@ -126,7 +126,7 @@ Namespace SampleType
             Return lResult
         End Function
 
-        Public Function GetAssignableMethodDefinitions(aParameterDefinitionId As Decimal, aParameterDefinitionVersion As Decimal) As IEnumerable(Of MixedMethodDTO)
+        Public Function GetAssignableMethodDefinitions(aParameterDefinitionId As Decimal, aParameterDefinitionVersion As Decimal) As IEnumerable(Of MixedMethodDTO) Implements ISampleTypeMethodDefinitions.GetAssignableMethodDefinitions
             Dim lResult As IEnumerable(Of MixedMethodDTO)
 
             If aParameterDefinitionId = -6 Then

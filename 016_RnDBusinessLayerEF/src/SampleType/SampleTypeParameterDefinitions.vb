@@ -219,7 +219,7 @@ Public Class SampleTypeParameterDefinitions
 
     End Function
 
-    Public Function GetActiveParameterDefinitionHeaderAttribute() As IQueryable(Of ParameterDefinitionFullDTO)
+    Public Function GetActiveParameterDefinitionHeaderAttribute() As IQueryable(Of ParameterDefinitionFullDTO) Implements ISampleTypeParameterDefinitions.GetActiveParameterDefinitionHeaderAttribute
         Return GetParameterDefinitionHeaderAttribute().Where(Function(p) p.IsActive = 1)
     End Function
 

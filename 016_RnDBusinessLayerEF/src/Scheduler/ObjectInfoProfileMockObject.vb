@@ -20,7 +20,7 @@ Namespace Scheduler
     Public Property TR_SEQ As Decimal Implements IHasAssignmentFrequency.TR_SEQ
     Public Property EV_SEQ As Decimal Implements IHasAssignmentFrequency.EV_SEQ
     Public Property EnableHistory As Boolean = False Implements IHasAssignmentFrequency.EnableHistory
-    Property WHAT_DESCRIPTION() As String Implements RnD.Common.Interfaces.IHasLanguageEntity.WHAT_DESCRIPTION
+    Property WHAT_DESCRIPTION() As String Implements IHasAssignmentFrequency.WHAT_DESCRIPTION
 
 
     ''' <summary>

@@ -273,7 +273,7 @@ Namespace Scheduler
             Return lResult
         End Function
 
-        Public Function GetAll(aEventId As Decimal?) As IQueryable(Of InfoCardFullDTO)
+        Public Function GetAll(aEventId As Decimal?) As IQueryable(Of InfoCardFullDTO) Implements ISchedulerEventInfoCards.GetAll
             ' The list is materialized so the unmapped properties and value lists can be filled in
             ' memory. aEventId must have a value, because .Value throws on Nothing.
             Dim lResult As List(Of InfoCardFullDTO) = Session.Context.RndvSchEvIc.Where(Function(lIC) lIC.EV = aEventId.Value).Select(SchedulerEventInfoCardAssembler.RndvSchEvIc_FullDTO).ToList

@@ -114,7 +114,7 @@ Namespace Scheduler
 
 #Region "Update Information"
 
-        Sub UpdateInfoFieldDocuments(ByVal aNewInfoFieldDto As InfoFieldDTO, ByVal aOldInfoFieldDto As InfoFieldDTO)
+        Sub UpdateInfoFieldDocuments(ByVal aNewInfoFieldDto As InfoFieldDTO, ByVal aOldInfoFieldDto As InfoFieldDTO) Implements ISchedulerEventInfoField.UpdateInfoFieldDocuments
             Dim lInfoField = Session.Context.RndvSchEvIi.FindFast(Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.InfoFieldNodeNumber)
             Dim lAdditionalConfigObjectDescKeyValues As New Dictionary(Of String, Object)() From {
                 {"IC_SHORT_DESC", lInfoField.RndvSchEvIc.IC_SHORT_DESC}

@@ -88,7 +88,7 @@ Namespace Task
 
 #Region "Load Task Definition"
 
-        Public Function GetEditableVersion(aId As Decimal?) As TaskDefinitionFullDTO
+        Public Function GetEditableVersion(aId As Decimal?) As TaskDefinitionFullDTO Implements ITaskDefinition.GetEditableVersion
             ' aId.Value throws when aId is Nothing. SingleOrDefault returns Nothing when no row
             ' matches and throws when more than one does, so the flag combination must pick out at
             ' most one row per task.
@@ -105,7 +105,7 @@ Namespace Task
 
         End Function
 
-        Public Function GetActiveVersion(aTaskType As String, aTaskId As Decimal) As TaskDefinitionHeaderDTO
+        Public Function GetActiveVersion(aTaskType As String, aTaskId As Decimal) As TaskDefinitionHeaderDTO Implements ITaskDefinition.GetActiveVersion
             ' SingleOrDefault throws if more than one active row matches this type and id. Nothing
             ' is returned when none match.
             Dim theTk = Session.Context.RndvTk.SingleOrDefault(Function(aTk) aTk.TK_TP = aTaskType And aTk.TK = aTaskId AndAlso aTk.ACTIVE = 1)

@@ -25,7 +25,7 @@ Namespace Task
 		Inherits BusinessObject
 		Implements ITaskDefinition
 
-		Public Sub SaveAsPersonalTask(aTaskDefinition As TaskDefinitionFullDTO)
+		Public Sub SaveAsPersonalTask(aTaskDefinition As TaskDefinitionFullDTO) Implements ITaskDefinition.SaveAsPersonalTask
 			Dim newTD = aTaskDefinition
 
 			Dim context = Session.Context
@@ -75,6 +75,26 @@ Namespace Task
 			originalTaskReports.ForEach(Sub(x) x.IsPersonalReport = True)
 			TaskPreferences.Update(originalTaskPrefs, New List(Of TaskPreferenceDTO), newTD.ID, newTD.ObjectVersion)
 			TaskReports.Update(originalTaskReports, New List(Of TaskReportDTO), newTD.ID, newTD.ObjectVersion)
+		End Sub
+
+		''' <summary>
+		''' Removes every version of a personal task of the session's user, with its keys, translations,
+		''' preferences and reports. A task that is not the user's own personal task is refused.
+		''' </summary>
+		Public Sub DeletePersonalTask(aTaskId As Decimal) Implements ITaskDefinition.DeletePersonalTask
+			Dim lUserId = Session.User.UserId
+			Dim lTasks = Session.Context.RndvTk.Where(Function(tk) tk.TK = aTaskId).ToList()
+			If lTasks.Any(Function(tk) Not tk.US.HasValue OrElse tk.US.Value <> lUserId) Then
+				Throw New BusinessException(GetTranslatedException("UnauthorizedNoUserFar"))
+			End If
+
+			For Each lTask In lTasks
+				TaskPreferences.Update(New List(Of TaskPreferenceDTO), TaskPreferences.GetPreferencesForTask(lTask.TK, lTask.VERSION).ToList(), lTask.TK, lTask.VERSION)
+				TaskReports.Update(New List(Of TaskReportDTO), TaskReports.GetReportsForTask(lTask.TK, lTask.VERSION).ToList(), lTask.TK, lTask.VERSION)
+				Session.Context.RndvTkDetails.RemoveRange(lTask.RndvTkDetails.ToList())
+				Session.Context.RndvTkLang.RemoveRange(lTask.RndvTkLang.ToList())
+				Session.Context.RndvTk.Remove(lTask)
+			Next
 		End Sub
 
 	End Class

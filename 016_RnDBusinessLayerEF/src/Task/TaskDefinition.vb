@@ -90,7 +90,7 @@ Partial Public Class TaskDefinition : Inherits BusinessObject
         Return lTaskDefinition
     End Function
 
-    Public Sub CleanTaskDefinitionColumnId(aNewTaskDefinition As TaskDefinitionFullDTO)
+    Public Sub CleanTaskDefinitionColumnId(aNewTaskDefinition As TaskDefinitionFullDTO) Implements ITaskDefinition.CleanTaskDefinitionColumnId
         For Each lTaskKey In aNewTaskDefinition.TaskKeys
             ' Every ".MAIN" in the ID is removed, e.g. "SAMPLE.MAIN" becomes "SAMPLE".
             lTaskKey.ColumnID = lTaskKey.ColumnID.Replace(".MAIN", "")

@@ -82,7 +82,7 @@ Namespace Task
             Return res
         End Function
 
-        Public Function GetHeader(aTaskId As Decimal, aTaskVersion As Decimal) As TaskDefinitionHeaderDTO
+        Public Function GetHeader(aTaskId As Decimal, aTaskVersion As Decimal) As TaskDefinitionHeaderDTO Implements ITaskDefinition.GetHeader
             Dim lTaskId = aTaskId
             Dim lTaskVersion = aTaskVersion
 

@@ -163,7 +163,7 @@ Namespace Task
         ''' builds no dependencies or display titles, and adds translations and localizable
         ''' properties.
         ''' </summary>
-        Public Function GetAllForConfigurational(ByVal aTaskID As Decimal, ByVal aVersion As Decimal) As List(Of TaskKeyDTO)
+        Public Function GetAllForConfigurational(ByVal aTaskID As Decimal, ByVal aVersion As Decimal) As List(Of TaskKeyDTO) Implements ITaskKeys.GetAllForConfigurational
             Dim lResultList As List(Of TaskKeyDTO)
             ' The task must exist for this ID and version, because lTask is dereferenced below
             ' without a check.

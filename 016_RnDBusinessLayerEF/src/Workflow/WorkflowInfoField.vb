@@ -141,7 +141,7 @@ Namespace Workflow
 #End Region
 
 #Region "Base members Overrides"
-        Friend Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO)
+        Friend Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO) Implements IWorkflowInfoField.Update
             UpdateInternal(aNewInfoFieldDTO, aOldInfoFieldDTO)
             ' Same cache reset as in UpdateInfoFields.
             _mReferencedItemIds = Nothing

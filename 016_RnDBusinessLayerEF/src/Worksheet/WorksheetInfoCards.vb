@@ -118,7 +118,7 @@ Namespace Worksheet
             Return lIcs.AsQueryable()
         End Function
 
-        Public Function GetLazy(ByVal aRequestId As Decimal?) As IQueryable(Of InfoCardFullDTO)
+        Public Function GetLazy(ByVal aRequestId As Decimal?) As IQueryable(Of InfoCardFullDTO) Implements IWorksheetInfoCards.GetLazy
             ' Unlike GetAll, no HIDDEN filter is applied, and the field, access-right and
             ' attribute lists are left empty for the caller to load.
             Dim lIcs = (From lIC In Session.Context.RndvWsIc
@@ -141,7 +141,7 @@ Namespace Worksheet
             Return lIcs.AsQueryable()
         End Function
 
-        Public Shadows Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO), aOldInfoCardDTOs As List(Of InfoCardFullDTO), aParentId As Decimal?, aParent As IHasInfoCards)
+        Public Shadows Sub UpdateInfoCards(aNewInfoCardDTOs As List(Of InfoCardFullDTO), aOldInfoCardDTOs As List(Of InfoCardFullDTO), aParentId As Decimal?, aParent As IHasInfoCards) Implements IWorksheetInfoCards.UpdateInfoCards
             ' New and old lists are paired by index, so aOldInfoCardDTOs must have at least as
             ' many entries, in the same order as aNewInfoCardDTOs.
             For lIndex As Integer = 0 To aNewInfoCardDTOs.Count - 1

@@ -26,5 +26,13 @@ Namespace Scheduler
         ''' aSkipException defaults to False.
         ''' </summary>
         Sub UpdateEvent(aNewEvent As SchedulerEventFullDTO, aOldEvent As SchedulerEventFullDTO, Optional aSkipException As Boolean = False)
+        ''' <summary>
+        ''' True when an occurrence of the event's recurrence falls in the range, both ends included.
+        ''' </summary>
+        Function IsInRange(aStartRange As DateTimeOffset, aEndRange As DateTimeOffset, aEvent As RnD.Model.EF.RndvSchEv) As Boolean
+        ''' <summary>
+        ''' The occurrences of the event's recurrence rule.
+        ''' </summary>
+        Function GetOccurences(aEvent As RnD.Model.EF.RndvSchEv) As IEnumerable(Of Date)
     End Interface
 End Namespace

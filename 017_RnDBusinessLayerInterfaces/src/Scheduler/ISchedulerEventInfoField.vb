@@ -11,5 +11,9 @@ Namespace Scheduler
         ''' The new DTO comes first and the old second.
         ''' </summary>
         Sub UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO)
+        ''' <summary>
+        ''' The info fields of one event, with their values.
+        ''' </summary>
+        Function GetSchedulerEventInfoFields(aEventId As Decimal) As List(Of InfoFieldForSchedulerEventsDTO)
     End Interface
 End Namespace

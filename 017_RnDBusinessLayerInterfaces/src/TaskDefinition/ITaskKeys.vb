@@ -21,5 +21,9 @@ Namespace TaskDefinition
         ''' </summary>
         Function GetFilteredValueListMetadata(ByVal aColumnType As String, ByVal aColumnID As String) As MultiColumnValueListDTO
         Function GetFilteredValueList(apostData As MultiColumnHelperDTO) As MultiColumnValueListDTO
+        ''' <summary>
+        ''' Sets the key's TaskKeyDependencies to the keys of the list that its SQL statement refers to.
+        ''' </summary>
+        Sub AddTaskKeyDependencies(aTaskKey As TaskKeyDTO, aTaskKeysList As List(Of TaskKeyDTO))
     End Interface
 End Namespace
