@@ -613,6 +613,31 @@ Namespace Request
       Return InitRequestInfoDetails(aInitializer, aModifyFlag)
     End Function
 
+        ''' <summary>
+        ''' The info cards of a new request: one per info profile of its request template (RndvRtIp of
+        ''' aInitializer.Template at TemplateVersion, in their sequence), each taken when the link's
+        ''' assignment frequency says it is due at the reference date.
+        ''' </summary>
+        Private Function InitRequestInfoDetails(aInitializer As Stubs.InitializerStub, aModifyFlag As ModifyFlag) As ICollection(Of Stubs.InfoCardStub)
+            Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
+            Dim lTemplateProfiles = Session.Context.RndvRtIp.Where(Function(x) x.RT = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
+            Dim lStubs As New List(Of KeyValuePair(Of Stubs.InfoCardStub, IEntity))
+            For Each lTemplateProfile In lTemplateProfiles
+                Dim lIp = lTemplateProfile.IP, lIpVersion = lTemplateProfile.IP_VERSION
+                ' A link to no fixed version (or a negative one) follows the profile's active version.
+                Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
+                                  Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
+                If lProfile Is Nothing Then Continue For
+                Dim lStub = GetInfoProfileStubs(aInitializer.RequestId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
+                lStub.InfoProfileVersion = If(lIpVersion, -1D)
+                lStub.Sequence = lStubs.Count
+                lStub.ParentTemplate = lTemplate
+                lStub.ParentTemplateVersion = lTemplateVersion
+                lStubs.Add(New KeyValuePair(Of Stubs.InfoCardStub, IEntity)(lStub, lTemplateProfile))
+            Next
+            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.INFO_CARD, aInitializer.RequestId.Value, aModifyFlag).ToList()
+        End Function
+
     Protected Overrides Function UpdateEntity(aStubToUpdate As Stubs.InfoCardStub) As InfoCardFullDTO
       Dim lRndvRqIc As RndvRqIc =
           Session.Context.RndvRqIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)

@@ -127,6 +127,31 @@ Namespace Sample
             Return InitSampleInfoDetails(aInitializer, aModifyFlag)
         End Function
 
+        ''' <summary>
+        ''' The info cards of a new sample: one per info profile of its sample type (RndvStIp of
+        ''' aInitializer.Template at TemplateVersion, in their sequence), each taken when the link's
+        ''' assignment frequency says it is due at the reference date.
+        ''' </summary>
+        Private Function InitSampleInfoDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag) As ICollection(Of InfoCardStub)
+            Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
+            Dim lTypeProfiles = Session.Context.RndvStIp.Where(Function(x) x.ST = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
+            Dim lStubs As New List(Of KeyValuePair(Of InfoCardStub, IEntity))
+            For Each lTypeProfile In lTypeProfiles
+                Dim lIp = lTypeProfile.IP, lIpVersion = lTypeProfile.IP_VERSION
+                ' A link to no fixed version (or a negative one) follows the profile's active version.
+                Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
+                                  Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
+                If lProfile Is Nothing Then Continue For
+                Dim lStub = GetInfoProfileStubs(aInitializer.SampleId, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
+                lStub.InfoProfileVersion = If(lIpVersion, -1D)
+                lStub.Sequence = lStubs.Count
+                lStub.ParentTemplate = lTemplate
+                lStub.ParentTemplateVersion = lTemplateVersion
+                lStubs.Add(New KeyValuePair(Of InfoCardStub, IEntity)(lStub, lTypeProfile))
+            Next
+            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.Sample, aInitializer.SampleId, aModifyFlag).ToList()
+        End Function
+
         Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO
             Dim lDbIc = Session.Context.RndvScIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
 
