@@ -32,7 +32,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
 
     Public Function GetHeaders(ByVal aTaskFilters As System.Collections.Generic.List(Of Global.RnD.BusinessLayer.Interfaces.Model.TaskFilterDTO), ByVal aOrderBy As String, ByVal aSkip As Integer, ByVal aTake As Integer, Optional ByVal aIncludeCount As Boolean = False) As ODataWrapper(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttributes.GetHeaders
         Dim lMapper = CustomMapper.RndvAu_Dto
-        Return DynamicQueryHelper.GetHeaders(Of Model.EF.RndvAu, AttributeDTO)(aTaskFilters, lMapper, aOrderBy, aSkip, aTake, Nothing, aIncludeCount)
+        Return DynamicQueryHelper.GetHeaders(Of RnD.Model.EF.RndvAu, AttributeDTO)(aTaskFilters, lMapper, aOrderBy, aSkip, aTake, Nothing, aIncludeCount)
     End Function
 
    Public Function GetActiveHeaders() As IQueryable(Of AttributeDTO) Implements IAttributes.GetActiveHeaders

@@ -67,7 +67,7 @@ Namespace InfoProfile
 
             ' Version 1 is the first one created, so a new version below 2 means no valid next
             ' number was found.
-            newInfoProfile.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvIp)(aInfoProfileId.Value)
+            newInfoProfile.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RnD.Model.EF.RndvIp)(aInfoProfileId.Value)
 
             If newInfoProfile.ObjectVersion < 2 Then
                 Throw New Exception(String.Format(GetTranslatedException("GetMaxVersionInfoProfile")))
@@ -132,7 +132,7 @@ Namespace InfoProfile
             ' profiles with ACTIVE = 1 are returned.
             Dim qr As IQueryable(Of InfoProfileFullDTO) =
                 Session.Context.RndvIp.Where(Function(ip) _
-                    Not CType(ip.RndvIpIe, IEnumerable(Of Model.EF.RndvIpIe)) _
+                    Not CType(ip.RndvIpIe, IEnumerable(Of RnD.Model.EF.RndvIpIe)) _
                         .Any(Function(x) x.DSP_TP = 27 OrElse x.DSP_TP = 28 OrElse x.DSP_TP = 30 OrElse x.DSP_TP = 33) AndAlso
                           ip.ACTIVE = 1).Select(CustomMapper.RndvIp_FullDto)
 
@@ -145,7 +145,7 @@ Namespace InfoProfile
             aInfoFieldType As Decimal,
             Optional aIncludeCount As Boolean = False) _
             As ODataWrapper(Of InfoProfileHeaderDTO) Implements IInfoProfile.GetHeaders
-            Return DynamicQueryHelper.GetHeaders(Of Model.EF.RndvIp, InfoProfileHeaderDTO)(aTaskFilters,
+            Return DynamicQueryHelper.GetHeaders(Of RnD.Model.EF.RndvIp, InfoProfileHeaderDTO)(aTaskFilters,
                                                                                            CustomMapper.RndvIp_Dto,
                                                                                            aOrderBy, aSkip, aTake,
                                                                                            GetExclusionExpressionForInfoProfile(
@@ -207,7 +207,7 @@ Namespace InfoProfile
 
             ' The ID is drawn from the sequence now, although nothing is added to the context by
             ' this method.
-            lIp.IP = SequenceGenerator.GetSequence(Of Model.EF.RndvIp)()
+            lIp.IP = SequenceGenerator.GetSequence(Of RnD.Model.EF.RndvIp)()
 
             lIp.ACTIVE = flags.ACTIVE
             lIp.AR = Enums.AccessRight.Owner
@@ -248,7 +248,7 @@ Namespace InfoProfile
             ' Version 1 with ID 0 marks a profile that has never been saved. It gets a fresh
             ' sequence ID here. The flag makes every old child list below count as empty.
             If aNewInfoProfile.ObjectVersion = 1 AndAlso aNewInfoProfile.ID = 0 Then
-                aNewInfoProfile.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvIp)()
+                aNewInfoProfile.ID = SequenceGenerator.GetSequence(Of RnD.Model.EF.RndvIp)()
                 insertNewRecord = True
             Else
                 Dim availableToUserInfoProfiles = Session.Context.RndvIp.Where(Function(lIp) _
@@ -412,7 +412,7 @@ Namespace InfoProfile
                 '  If lifeCycle is changed get new version of the sample lifecycle id
                 If aComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals(lSampleLifeCycleID)) Then
                     lRndvIp.SC_LC_VERSION =
-                    VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(aInfoProfile.SampleLifeCycleID, -1D)
+                    VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(aInfoProfile.SampleLifeCycleID, -1D)
                 End If
 
                 ' temp starts as a copy of the stored row. The detected differences are applied
@@ -472,8 +472,8 @@ Namespace InfoProfile
 
             ' Lifecycle versions are always taken as the currently active ones. Any versions in
             ' the DTO are overwritten.
-            Dim cur_obj_lc_version As Decimal = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(an_iprecord.LC, -1D)
-            Dim cur_sc_obj_lc_version As Decimal = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(an_iprecord.SC_LC, -1D)
+            Dim cur_obj_lc_version As Decimal = VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(an_iprecord.LC, -1D)
+            Dim cur_sc_obj_lc_version As Decimal = VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(an_iprecord.SC_LC, -1D)
 
             an_iprecord.LC_VERSION = cur_obj_lc_version
             an_iprecord.SC_LC_VERSION = cur_sc_obj_lc_version
@@ -594,6 +594,10 @@ Namespace InfoProfile
         ''' These helpers are created on first use and share this object's session, so their changes
         ''' go into the same context.
         ''' </summary>
+        Private mInfoProfileAccessRights As InfoProfileAccessRights
+        Private mInfoFields As InfoProfileInfoFields
+        Private mAttributes As InfoProfileAttributes
+
         Private ReadOnly Property AccessRights() As InfoProfileAccessRights
             Get
                 If mInfoProfileAccessRights Is Nothing Then

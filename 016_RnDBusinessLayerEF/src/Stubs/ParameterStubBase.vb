@@ -10,8 +10,8 @@ Namespace Stubs
         Implements IInitializer
 
 
-        Public Property ErrorContainer As Global.RnD.Common.Exceptions.ErrorContainer Implements Global.RnD.Common.Interfaces.IBaseStub.ErrorContainer
-        Public Property ModifyFlag As Global.RnD.Common.Enums.ModifyFlag Implements Global.RnD.Common.Interfaces.IBaseStub.ModifyFlag
+        Public Property ErrorContainer As Global.RnD.Common.Exceptions.ErrorContainer Implements ISavableStub.ErrorContainer
+        Public Property ModifyFlag As Global.RnD.Common.Enums.ModifyFlag Implements ISavableStub.ModifyFlag
 
         ''' <summary>
         ''' Because the constructor is Friend, only code in this assembly can create this class or
@@ -22,7 +22,7 @@ Namespace Stubs
         End Sub
 
 
-        Public Overridable Property NodeNumber As Decimal
+        Public Overridable Property NodeNumber As Decimal Implements ISavableStub.NodeNumber
             Get
                 Dim result As Decimal
                 ' A missing group node reads as 0, so callers of NodeNumber cannot tell an absent
@@ -42,10 +42,10 @@ Namespace Stubs
             End Set
         End Property
 
-        Public Property ReferenceDate As DateTimeOffset? Implements ISavableStub.ReferenceDate
-        Public Property RequestId As Decimal? Implements ISavableStub.RequestId
-        Public Property Template As Decimal?
-        Public Property TemplateVersion As Decimal?
+        Public Property ReferenceDate As DateTimeOffset? Implements IInitializer.ReferenceDate
+        Public Property RequestId As Decimal? Implements IInitializer.RequestId
+        Public Property Template As Decimal? Implements IInitializer.Template
+        Public Property TemplateVersion As Decimal? Implements IInitializer.TemplateVersion
 
         ''' <summary>
         ''' IInitializer.ShortDescription maps to this private property, not to the public
@@ -54,46 +54,46 @@ Namespace Stubs
         ''' </summary>
         Private Property SampleShortDescription As String Implements IInitializer.ShortDescription
 
-        Public Property SampleId As Decimal Implements ISavableStub.SampleId
+        Public Property SampleId As Decimal Implements IInitializer.SampleId
 
         ''' <summary>
         ''' Context and SchedulerId are not nullable and read 0 until set, unlike the other link
         ''' IDs.
         ''' </summary>
-        Public Property Context As Decimal
-        Public Property WorksheetId As Decimal? Implements ISavableStub.WorksheetId
-        Public Property WorkflowId As Decimal? Implements ISavableStub.WorkflowId
-        Public Property ChartId As Decimal? Implements ISavableStub.ChartId
-        Public Property SpecificationId As Decimal? Implements ISavableStub.SpecificationId
-        Public Property SpecificationVersion As Decimal? Implements ISavableStub.SpecificationVersion
-        Public Property EnquiryId As Decimal? Implements ISavableStub.EnquiryId
-        Public Property SchedulerId As Decimal
-        Public Property PlateId As Decimal? Implements ISavableStub.PlateId
+        Public Property Context As Decimal Implements IInitializer.Context
+        Public Property WorksheetId As Decimal? Implements IInitializer.WorksheetId
+        Public Property WorkflowId As Decimal? Implements IInitializer.WorkflowId
+        Public Property ChartId As Decimal? Implements IInitializer.ChartId
+        Public Property SpecificationId As Decimal? Implements IInitializer.SpecificationId
+        Public Property SpecificationVersion As Decimal? Implements IInitializer.SpecificationVersion
+        Public Property EnquiryId As Decimal? Implements IInitializer.EnquiryId
+        Public Property SchedulerId As Decimal Implements IInitializer.SchedulerId
+        Public Property PlateId As Decimal? Implements IInitializer.PlateId
 
         Public Overridable Property ParameterGroupNode As Decimal?
         Public Property ParameterGroup As Decimal?
-        Public Property ShortDescription As String Implements ISavableStub.ShortDescription
+        Public Property ShortDescription As String
         Public Property ParameterProfileVersion As Decimal?
-        Public Property ContextKey1 As String Implements ISavableStub.ContextKey1
-        Public Property ContextKey2 As String Implements ISavableStub.ContextKey2
-        Public Property ContextKey3 As String Implements ISavableStub.ContextKey3
-        Public Property ContextKey4 As String Implements ISavableStub.ContextKey4
-        Public Property ContextKey5 As String Implements ISavableStub.ContextKey5
-        Public Property Description As String Implements ISavableStub.Description
-        Public Property ValueS As String Implements ISavableStub.ValueS
-        Public Property Unit As String Implements ISavableStub.Unit
-        Public Property ValueF As Double? Implements ISavableStub.ValueF
-        Public Property ManuallyEntered As Global.RnD.Common.Enums.NullableBool Implements ISavableStub.ManuallyEntered
+        Public Property ContextKey1 As String
+        Public Property ContextKey2 As String
+        Public Property ContextKey3 As String
+        Public Property ContextKey4 As String
+        Public Property ContextKey5 As String
+        Public Property Description As String Implements IInitializer.Description
+        Public Property ValueS As String
+        Public Property Unit As String
+        Public Property ValueF As Double?
+        Public Property ManuallyEntered As Global.RnD.Common.Enums.NullableBool
         Public Property ManuallyAdded As Global.RnD.Common.Enums.NullableBool
-        Public Property ExecutionStartDate As DateTimeOffset? Implements ISavableStub.ExecutionStartDate
-        Public Property ExecutionEndDate As DateTimeOffset? Implements ISavableStub.ExecutionEndDate
-        Public Property Executor As Decimal? Implements ISavableStub.Executor
+        Public Property ExecutionStartDate As DateTimeOffset?
+        Public Property ExecutionEndDate As DateTimeOffset?
+        Public Property Executor As Decimal?
         Public Property PlannedExecutor As Decimal?
         Public Property AssignDate As DateTimeOffset?
         Public Property AssignedBy As Decimal?
         Public Property Format As String
-        Public Property Delay As Decimal? Implements ISavableStub.Delay
-        Public Property DelayUnit As Global.RnD.Common.Enums.DelayUnit Implements ISavableStub.DelayUnit
+        Public Property Delay As Decimal?
+        Public Property DelayUnit As Global.RnD.Common.Enums.DelayUnit
         Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property LifeCycle As Decimal?
         Public Property LifeCycleVersion As Decimal?
@@ -101,7 +101,7 @@ Namespace Stubs
         Public Property Active As Global.RnD.Common.Enums.NullableBool
 
         Public Property Status As Decimal?
-        Public Property Position As Integer Implements ISavableStub.Position
+        Public Property Position As Integer
         Public Property Sequence As Decimal?
         Public Property TypeName As String
 

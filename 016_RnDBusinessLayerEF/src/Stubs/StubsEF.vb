@@ -28,7 +28,7 @@ Namespace Stubs
         ''' Implementing IBaseStub.AllowModify lets shared code read modification rights from any of
         ''' these stubs without knowing its type.
         ''' </summary>
-        Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
+        Public Property AllowModify As Enums.AllowModify
         Public Property IsActive As Enums.NullableBool
         ''' <summary>
         ''' Nothing here means no life cycle is set; the nullable type keeps that apart from 0.
@@ -108,7 +108,7 @@ Namespace Stubs
         Public Property SampleTypeClass As String
         Public Property ShortDescription As String
         Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
-        Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
+        Public Property AllowModify As Enums.AllowModify
 
         Public Property IsActive As Enums.NullableBool
 
@@ -138,7 +138,7 @@ Namespace Stubs
 #End Region
 
 #Region "Properties"
-        Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
+        Public Property AllowModify As Enums.AllowModify
 
         Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
         Public Property LifeCycle As Decimal?
@@ -185,7 +185,7 @@ Namespace Stubs
         Public Property MinRows As Decimal
         Public Property Complete As Enums.NullableBool
         Public Property InheritAttributes As Enums.ThreeState
-        Public Property AllowModify As Enums.AllowModify Implements IBaseStub.AllowModify
+        Public Property AllowModify As Enums.AllowModify
 
         Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
 

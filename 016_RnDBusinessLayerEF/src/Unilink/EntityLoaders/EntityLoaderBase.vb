@@ -206,7 +206,7 @@ Namespace Unilink.EntityLoaders
     ''' <summary>
     ''' The text names a member of TEnum (case ignored); the column holds the member's stored code.
     ''' </summary>
-    Public Sub HandleEnumParameter(Of TEnum As Structure)(aColumnName As String, aParameterValue As String)
+    Public Sub HandleEnumParameter(Of TEnum As Structure)(aColumnName As String, aParameterValue As String) Implements IEntityLoaderWithLoaders.HandleEnumParameter
       Dim lValue As [Enum] = CType([Enum].Parse(GetType(TEnum), aParameterValue, True), [Enum])
       AppendParameterCondition(EntityLoaderConstants.MainEntitySetAlias, aColumnName, RnD.Common.Enums.EnumExtensions.GetDescription(lValue))
     End Sub

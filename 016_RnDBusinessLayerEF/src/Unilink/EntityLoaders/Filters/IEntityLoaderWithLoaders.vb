@@ -22,6 +22,10 @@ Public Interface IEntityLoaderWithLoaders
     ''' The value is nullable, so a missing number can be passed as Nothing.
     ''' </summary>
     Sub HandleDecimalParameter(ByVal aColumnName As String, ByVal aParameterValue As Decimal?)
+    ''' <summary>
+    ''' The text names a member of TEnum; the column holds the member's stored code.
+    ''' </summary>
+    Sub HandleEnumParameter(Of TEnum As Structure)(ByVal aColumnName As String, ByVal aParameterValue As String)
 End Interface
 
 Friend Interface IFilter(Of T As {Class, IEntity})
