@@ -258,7 +258,7 @@ Namespace Base
 		''' </summary>
 		Friend Overridable Sub AttachDocumentHeaders(aInfoFieldDto As InfoFieldDTO)
 			'Populate the Info field images
-			If aInfoFieldDto.DisplayType = DisplayType.List_View Then
+			If aInfoFieldDto.DisplayType = DisplayType.DocumentListView Then
 				InfoFields.AttachDocuments(aInfoFieldDto, True)
 
 				Dim lLayoutId = InfoFieldLayouts.GetLayoutId(aInfoFieldDto.ID.Value, aInfoFieldDto.ObjectVersion.Value)
@@ -439,7 +439,7 @@ Namespace Base
 
 			For Each lInfoFieldDto As InfoFieldFullDTO In lNewInfoCard.InfoFields
 				Select Case lInfoFieldDto.DisplayType
-					Case DisplayType.Calculated_Info_Field
+					Case DisplayType.CalculatedField
 						Dim calculatedInfoFieldEvaluator = New CalculatedInfoFieldEvaluator(lInfoFieldDto, ValueFormatter, lCellValueTypeGetter)
 						lCalculatedCells.Add(calculatedInfoFieldEvaluator)
 						lVariableEvaluatorStore.Add(calculatedInfoFieldEvaluator.Id, calculatedInfoFieldEvaluator)
@@ -451,7 +451,7 @@ Namespace Base
 						Dim bomInfoFieldEvaluator = New BomInfoFieldEvaluator(lInfoFieldDto, lCellValueTypeGetter)
 						lCalculatedCells.AddRange(bomInfoFieldEvaluator.GetCalculatedCells())
 						lVariableEvaluatorStore.Add(bomInfoFieldEvaluator.Id, bomInfoFieldEvaluator)
-					Case DisplayType.Spreadsheet_Info_Field
+					Case DisplayType.SpreadSheet
 						Dim variableInfoFieldEvaluator = New InfoFieldSpreadSheetEvaluator(lInfoFieldDto)
 						lVariableEvaluatorStore.Add(variableInfoFieldEvaluator.Id, variableInfoFieldEvaluator)
 					Case Else
@@ -579,7 +579,7 @@ Namespace Base
 				If lCurrentInfoField Is Nothing Then
 					Log.Error(String.Format("Info field {0} with version {1}", lInfoField.ID, lInfoField.ObjectVersion))
 				Else
-					lInfoField.ValueList = If(lInfoField.DisplayType = DisplayType.Combo_Box Or lInfoField.DisplayType = DisplayType.Radio_Buttons Or lInfoField.DisplayType = DisplayType.Multi_Select_List,
+					lInfoField.ValueList = If(lInfoField.DisplayType = DisplayType.ComboBox Or lInfoField.DisplayType = DisplayType.RadioButton Or lInfoField.DisplayType = DisplayType.MultiComboBox,
 											  InfoCardValueList.FillValueList(lCurrentInfoField,
 																			  InfoCardValueList.GetValueListType(lInfoField.LookUpPtr),
 																			  GetInfoCardParentObject(Convert.ToDecimal(lInfoField.ParentId, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoField.ParentVersion, CultureInfo.InvariantCulture)),

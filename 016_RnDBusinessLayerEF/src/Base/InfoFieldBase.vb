@@ -95,7 +95,7 @@ Namespace Base
                     InfoFieldDTO.InfoCardVersion = If(lRndvSpIc Is Nothing, CType(Nothing, Nullable(Of Decimal)), lRndvSpIc.IP_VERSION)
                 End If
 
-                If InfoFieldDTO.DisplayType = DisplayType.ParameterSpecSetGrid Then
+                If InfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
                     InfoFieldDTO.ParameterSpecSetGrid = Me.MapInfoFieldToPpsgGrid(InfoField)
                     Dim lPpsgLayoutTable As TLy = Me.GetPpsgLayout(InfoField)
                     ' A layout table row gives both layout id and version. Without one, details
@@ -117,7 +117,7 @@ Namespace Base
                     InfoFieldDTO.CalculationFormulas = GetCalculationFormulas(InfoFieldDTO)
                     ' Runs after the spec set and formulas are filled on the DTO.
                     SetDynamicAttributeIds(InfoFieldDTO)
-                ElseIf InfoFieldDTO.DisplayType = DisplayType.BillOfMaterialGrid Then
+                ElseIf InfoFieldDTO.DisplayType = DisplayType.BillOfMaterial Then
                     Me.SetBomInformation(InfoFieldDTO, aInfoCard, InfoField, aFetchValueList)
                     InfoFieldDTO.CalculationFormulas = GetCalculationFormulas(InfoFieldDTO)
                 ElseIf InfoFieldDTO.DisplayType = DisplayType.ComponentList Then
@@ -181,11 +181,11 @@ Namespace Base
                                                        lRndvSpIc.IP_VERSION)
                     End If
 
-                    If InfoFieldDTO.DisplayType = DisplayType.BillOfMaterialGrid Then
+                    If InfoFieldDTO.DisplayType = DisplayType.BillOfMaterial Then
                         ' Value lists are always fetched for this single field, so True is passed.
                         Me.SetBomInformation(InfoFieldDTO, aInfoCard, InfoField, True)
                         InfoFieldDTO.CalculationFormulas = GetCalculationFormulas(InfoFieldDTO)
-                    ElseIf InfoField.DSP_TP = DisplayType.ParameterSpecSetGrid Then
+                    ElseIf InfoField.DSP_TP = DisplayType.ParameterProfileGrid Then
                         InfoFieldDTO.ParameterSpecSetGrid = Me.MapInfoFieldToPpsgGrid(InfoField)
                         Dim lPpsgLayoutTable As TLy = Me.GetPpsgLayout(InfoField)
                         If lPpsgLayoutTable IsNot Nothing Then

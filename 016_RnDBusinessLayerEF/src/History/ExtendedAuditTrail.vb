@@ -198,7 +198,7 @@ Namespace History
             Dim lDisplayType = HistoryManager.GetValueByPropertyName(lObject, "DSP_TP", lEvalResult)
             If IsNothing(lObject) = False Then
                 Select Case lDisplayType.ToString()
-                    Case DisplayType.FILTERED_LOV.ToString()
+                    Case DisplayType.ListBox.ToString()
                         Dim lCurrentValues = aCurrentValue.ToString().Split(New Char() {";"c})
                         For Each lCurrentValue In lCurrentValues
                             If Not lCurrentValue = "" Then

@@ -157,7 +157,7 @@ Partial Public Class InfoFieldPostChangeActions
                 ' in the collection needs a quantity calculation. EvaluateQuantityCalculations
                 ' casts to this type. That cast holds because any action it handles makes
                 ' HasAnyQuantityCalculation true here.
-                If lInfoField.DisplayType = DisplayType.BOM AndAlso HasAnyQuantityCalculation() Then
+                If lInfoField.DisplayType = DisplayType.BillOfMaterial AndAlso HasAnyQuantityCalculation() Then
                     Result.Results.Add(postAction.Id, New BomPostActionResult With {.CalculationResult = lCalculationSatus})
                 Else
                     Result.Results.Add(postAction.Id, New PostActionResult With {.CalculationResult = lCalculationSatus})
@@ -192,7 +192,7 @@ Partial Public Class InfoFieldPostChangeActions
             If lInfoField Is Nothing Then Continue For
 
             Select Case lInfoField.DisplayType
-                Case DisplayType.Parameter
+                Case DisplayType.ParameterProfileGrid
                     ' A parameter edit without a sequence cannot locate its row, so it is skipped
                     ' and records no old value.
                     If Not postAction.ParameterSequence.HasValue Then
@@ -241,7 +241,7 @@ Partial Public Class InfoFieldPostChangeActions
                     CellOldValues.Add(postAction.Id, cellValue.ValueF)
                     CellOldStringValues.Add(postAction.Id, cellValue.ValueS)
                     cellValue.SetValue(changesToApply.DecimalValue, changesToApply.StringValue)
-                Case DisplayType.BOM
+                Case DisplayType.BillOfMaterial
                     ' DeleteBomItem actions apply an item cell edit. None means a header-only
                     ' edit. Any other BOM action type writes nothing and records no old value.
                     If postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.DeleteBomItem Then
@@ -394,7 +394,7 @@ Partial Public Class InfoFieldPostChangeActions
 
                 ' Quantity calculations run only for BOM fields. For other display types,
                 ' lChangedCard stays Nothing and nothing is reported.
-                If lInfoField.DisplayType = DisplayType.BOM Then
+                If lInfoField.DisplayType = DisplayType.BillOfMaterial Then
                     Try
                         Dim value = InfoCard.CalculateQuantityValuesOnBomEdit(lPostAction.InfoFieldID.Value, lPostAction.InfoFieldNodeNumber.Value, _
                                                           lPostAction.InfoCardId, lPostAction.InfoCardNodeNumber, _
@@ -456,11 +456,11 @@ Partial Public Class InfoFieldPostChangeActions
                 ' Calculated fields are both a cell to evaluate and a variable that other formulas
                 ' can reference.
                 Select Case lInfoField.DisplayType
-                    Case DisplayType.Calculated
+                    Case DisplayType.CalculatedField
                         Dim variable = New CalculatedInfoFieldEvaluator(lInfoField, ValueFormatter, lResolver)
                         allCells.Add(lPostAction.Id, variable)
                         allVariables.Add(variable.Id, variable)
-                    Case DisplayType.Parameter
+                    Case DisplayType.ParameterProfileGrid
                         Dim variable As ParameterSpecInfoFieldEvaluator
                         ' One evaluator is shared per grid or BOM field, so several edited cells
                         ' of the same field use the same variable. The lookup uses the field
@@ -487,7 +487,7 @@ Partial Public Class InfoFieldPostChangeActions
                             ' cell, and its CalculationResult keeps its defaults.
                             Log.Warn(e.ToString())
                         End Try
-                    Case DisplayType.BOM
+                    Case DisplayType.BillOfMaterial
                         Dim variable As BomInfoFieldEvaluator
                         If allVariables.ContainsKey(lInfoField.Identifier) Then
                             variable = allVariables.Item(lInfoField.Identifier)
@@ -512,9 +512,9 @@ Partial Public Class InfoFieldPostChangeActions
         For Each lInfoField As InfoFieldFullDTO In InfoCardDTO.InfoFields
             Dim variable As IVariableCell
             Select Case lInfoField.DisplayType
-                Case DisplayType.Parameter
+                Case DisplayType.ParameterProfileGrid
                     variable = New ParameterSpecInfoFieldEvaluator(lInfoField, ValueFormatter, lResolver)
-                Case DisplayType.BOM
+                Case DisplayType.BillOfMaterial
                     variable = New BomInfoFieldEvaluator(lInfoField, lResolver)
                 Case DisplayType.SpreadsheetSize
                     variable = New InfoFieldSpreadSheetEvaluator(lInfoField)
@@ -577,7 +577,7 @@ Partial Public Class InfoFieldPostChangeActions
                 'Requires separate treatment
 
                 Select Case lInfoField.DisplayType
-                    Case DisplayType.Parameter
+                    Case DisplayType.ParameterProfileGrid
                         ' The old values come from the dictionaries filled before the new values
                         ' were written.
                         lFieldValidationStatus = InfoField.ValidatePPSGCell(lPostAction.InfoFieldID, lPostAction.InfoFieldNodeNumber, _
@@ -597,7 +597,7 @@ Partial Public Class InfoFieldPostChangeActions
 
                             Result.Results(lPostAction.Id).ValidationResult = lFieldValidationStatus
                         End If
-                    Case DisplayType.BOM
+                    Case DisplayType.BillOfMaterial
                         'Header field edit may also be validated
                         If lPostAction.BomItemNumber.HasValue AndAlso lPostAction.BomItemNumber.HasValue Then
                             lFieldValidationStatus = InfoField.ValidateBomCell(lPostAction.InfoFieldID, lPostAction.InfoFieldNodeNumber,
@@ -721,11 +721,11 @@ Partial Public Class InfoFieldPostChangeActions
                 Case DisplayType.ComponentList
                     lResultCard = Me.InfoCard.FillRelatedInfoFieldsOnComponentListEdit(lPostAction.InfoFieldID.Value, lPostAction.InfoFieldNodeNumber.Value,
                                                                                        lPostAction.InfoCardId, lPostAction.InfoCardNodeNumber, lPostAction.ComponentListAction, InfoCardParent)
-                Case DisplayType.BOM
+                Case DisplayType.BillOfMaterial
                     lResultCard = Me.InfoCard.FillRelatedInfoFieldsOnBomEdit(lPostAction.InfoFieldID.Value, lPostAction.InfoFieldNodeNumber.Value,
                                                                              lPostAction.InfoCardId, lPostAction.InfoCardNodeNumber, lPostAction.BomAction, InfoCardParent)
 
-                Case DisplayType.Parameter
+                Case DisplayType.ParameterProfileGrid
                     lResultCard = Me.InfoCard.FillRelatedInfoFieldsOnPPSGEdit(lPostAction.InfoFieldID.Value, lPostAction.InfoFieldNodeNumber.Value,
                                                                               lPostAction.InfoCardId, lPostAction.InfoCardNodeNumber, lPostAction.PPSGAction, InfoCardParent)
                 Case Else
@@ -788,7 +788,7 @@ Partial Public Class InfoFieldPostChangeActions
         Dim lInfoField As InfoFieldFullDTO = GetInfoFieldFor(aPostaction)
 
         Select Case lInfoField.DisplayType
-            Case DisplayType.Parameter
+            Case DisplayType.ParameterProfileGrid
                 Dim parameter As ParameterPPSGFullDTO = _
                    lInfoField.ParameterSpecSetGrid.SpecSet.Where(Function(x) x.Sequence = _
                                                         aPostaction.ParameterSequence.Value).First()
@@ -812,7 +812,7 @@ Partial Public Class InfoFieldPostChangeActions
                         lIObjectWithValue = New SpecificationComponentCellValue(component, changesToApply.Property, aValidationResult)
                     End If
                 End If
-            Case DisplayType.BOM
+            Case DisplayType.BillOfMaterial
                 If aPostaction.BomItemNumber.HasValue Then
                     Dim bomItem As BillOfMaterialItemFullDTO = lInfoField.BillOfMaterial.BomItems.Where(Function(x) x.ItemNumber = aPostaction.BomItemNumber.Value).First()
 
@@ -842,7 +842,7 @@ Partial Public Class InfoFieldPostChangeActions
         If formatAndValue.IsValid Then
             ' A valid TextBox value with no string is stored as an empty string rather than
             ' Nothing.
-            If lInfoField.DisplayType = DisplayType.TextBox AndAlso formatAndValue.StringValue Is Nothing Then
+            If lInfoField.DisplayType = DisplayType.EditField AndAlso formatAndValue.StringValue Is Nothing Then
                 formatAndValue.StringValue = ""
             End If
 

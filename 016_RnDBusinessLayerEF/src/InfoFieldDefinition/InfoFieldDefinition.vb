@@ -156,13 +156,13 @@ Namespace InfoFieldDefinition
             DefinitionAttributes.Update(lInfoField.Attributes.ToList, New List(Of InterfacesModel.AttributeDTO), lNewRndvIeInstance)
             'update the value list
             DefinitionValueList.Update(If(lInfoField.ValueList IsNot Nothing, lInfoField.ValueList.ToList, New InterfacesModel.ValueList(Of InterfacesModel.ValueListBaseDTO)), New InterfacesModel.ValueList(Of InterfacesModel.ValueListBaseDTO), lInfoField.SqlValue, lNewRndvIeInstance, DefinitionValueList.GetValueListType(lInfoField.LookUpPtr), False)
-            If lInfoField.DisplayType = DisplayType.ParameterSpecificationSetGrid Then
+            If lInfoField.DisplayType = DisplayType.ParameterProfileGrid Then
                 ' The copied grid still points at the source version and must be re-parented
                 ' before it is saved.
                 lInfoField.ParameterSpecSetGrid.ParentVersion = lInfoField.Version.Value
                 ParameterSpecificationSet.UpdateDefinition(lInfoField.ID.Value, lInfoField.Version.Value, lInfoField.ParameterSpecSetGrid, Nothing)
             End If
-            If lInfoField.DisplayType = DisplayType.Composition Then
+            If lInfoField.DisplayType = DisplayType.ComponentList Then
                 InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), New List(Of InterfacesModel.InfoFieldLayoutDTO) From {
                     New InterfacesModel.InfoFieldLayoutDTO With {
                         .InfoField = lInfoField.ID.Value,
@@ -171,7 +171,7 @@ Namespace InfoFieldDefinition
                         .LayoutVersion = -1,
                         .IsDefault = False}})
             End If
-            If lInfoField.DisplayType = DisplayType.Bom Then
+            If lInfoField.DisplayType = DisplayType.BillOfMaterial Then
                 ' Both BOM association lists are concatenated directly, so both must be non-null
                 ' on the copied DTO.
                 Dim lLayouts As List(Of InterfacesModel.InfoFieldLayoutDTO) = lInfoField.BomItemLayoutAssociations.Concat(lInfoField.BomHeaderLayoutAssociations).ToList
@@ -296,9 +296,9 @@ Namespace InfoFieldDefinition
             ' These overrides replace the generic defaults set on the row above. Bom and any
             ' unlisted type get NoValueList.
             Select Case aType
-                Case DisplayType.ListOfValues
+                Case DisplayType.ListBox
                     lNewInfoField.LookUpPtr = LookUpPtrIE.ListOfValues
-                Case DisplayType.Hyperlink, DisplayType.TextBox
+                Case DisplayType.Hyperlink, DisplayType.EditField
                     lNewInfoField.LookUpPtr = LookUpPtrIE.ListOfValues
                     lNewInfoField.DisplayRows = 32
                 Case DisplayType.RichTextBox
@@ -308,12 +308,12 @@ Namespace InfoFieldDefinition
                     lNewInfoField.LookUpPtr = LookUpPtrIE.Sql
                     ' A new checkbox starts with the description of NullableBool.False as its value.
                     lNewInfoField.InfoFieldValue = NullableBool.False.GetDescription
-                Case DisplayType.ParameterSpecificationSetGrid
+                Case DisplayType.ParameterProfileGrid
                     lNewInfoField.DisplayLength = 200
                     lNewInfoField.DisplayRows = 150
                     ' The grid is parented to the new id at version 1.
                     lNewInfoField.ParameterSpecSetGrid = New InterfacesModel.PPSGGridSpecificationDTO With {.Parent = lRndvIeInstance.IE, .ParentVersion = lRndvIeInstance.VERSION}
-                Case DisplayType.Composition
+                Case DisplayType.ComponentList
                     lNewInfoField.Format = "F.2"
                     lNewInfoField.DisplayLength = 200
                     lNewInfoField.DisplayRows = 150
@@ -321,7 +321,7 @@ Namespace InfoFieldDefinition
                 Case DisplayType.Hidden
                     lNewInfoField.DisplayLength = 300
                     lNewInfoField.DisplayRows = 200
-                Case DisplayType.CalendarDate
+                Case DisplayType.DateControl
                     lNewInfoField.Format = "F.2"
                     lNewInfoField.RadioButtonGroup = ""
                 Case DisplayType.DocumentListView
@@ -342,11 +342,11 @@ Namespace InfoFieldDefinition
                 Case DisplayType.StatusCodeList
                     lNewInfoField.LookUpPtr = LookUpPtrIE.Sql
                     lNewInfoField.DisplayRows = 32
-                Case DisplayType.FileUpload
+                Case DisplayType.LinkedDocument
                     lNewInfoField.DisplayLength = 160
                 Case DisplayType.Barcode
                     lNewInfoField.DisplayRows = 24
-                Case DisplayType.Bom
+                Case DisplayType.BillOfMaterial
                     lNewInfoField.Format = "F.6"
                     lNewInfoField.LookUpPtr = LookUpPtrIE.NoValueList
                 Case Else
@@ -445,11 +445,11 @@ Namespace InfoFieldDefinition
             ' Translations are saved on every full update, whether or not they changed.
             MultiLanguage.UpdateTranslations(aNewInfoField)
 
-            If aNewInfoField.DisplayType = DisplayType.ParameterSpecificationSetGrid Then
+            If aNewInfoField.DisplayType = DisplayType.ParameterProfileGrid Then
                 ParameterSpecificationSet.UpdateDefinition(aNewInfoField.ID.Value, aNewInfoField.ObjectVersion.Value, aNewInfoField.ParameterSpecSetGrid, aOldInfoField.ParameterSpecSetGrid)
             End If
 
-            If aNewInfoField.DisplayType = DisplayType.Bom Then
+            If aNewInfoField.DisplayType = DisplayType.BillOfMaterial Then
                 ' Whichever of the old item and header lists are non-null are combined. When both
                 ' are Nothing, lOldLayouts stays Nothing.
                 Dim lOldLayouts As List(Of InterfacesModel.InfoFieldLayoutDTO) = aOldInfoField.BomItemLayoutAssociations
@@ -485,7 +485,7 @@ Namespace InfoFieldDefinition
                 End If
             End If
 
-            If aNewInfoField.DisplayType = DisplayType.Composition Then
+            If aNewInfoField.DisplayType = DisplayType.ComponentList Then
                 If aNewInfoField.ComponentList IsNot Nothing Then
                     If lIsNewItem Then
                         InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), New List(Of InterfacesModel.InfoFieldLayoutDTO) From {

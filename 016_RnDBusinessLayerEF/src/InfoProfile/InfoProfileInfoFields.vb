@@ -383,13 +383,13 @@ Namespace InfoProfile
           lAuditTrailAttributes.Add("IE_SHORT_DESC", lIeShortDesc)
           lOldInfoFieldSynced.lItemFromDatabase.SetAuditWhatDescription(lOldInfoFieldSynced.lItemFromDatabase.WHAT, Session, Nothing, lAuditTrailAttributes)
 
-          If lOldInfoField.DSP_TP = DisplayType.EDSSPACER Then
+          If lOldInfoField.DSP_TP = DisplayType.SpreadSheet Then
             ' SingleOrDefault throws if the spacer has more than one spreadsheet row.
             InfoFieldSpreadSheet.Remove(lOldInfoField.RndvIpIeSpreadSheet.SingleOrDefault)
           End If
 
           'Delete Linked Infofield
-          If lOldInfoField.DSP_TP = DisplayType.Documents Then
+          If lOldInfoField.DSP_TP = DisplayType.LinkedDocument Then
             If lOldInfoField.RndvIpIeDc IsNot Nothing Then
               Session.Context.RndvIpIeDc.RemoveRange(lOldInfoField.RndvIpIeDc)
             End If
@@ -405,7 +405,7 @@ Namespace InfoProfile
             Attributes.Update(New List(Of AttributeDTO), lOldInfoFieldSynced.lAttributes.ToList, lOldInfoField)
           End If
 
-          If lOldInfoFieldSynced.lDisplayType = DisplayType.ParameterSpecificationSetGrid Then
+          If lOldInfoFieldSynced.lDisplayType = DisplayType.ParameterProfileGrid Then
             Dim lPPSG As New PPSGGridSpecificationDTO
             lPPSG.SpecSet = New List(Of ParameterPPSGFullDTO)
             ' Reads LayoutDetails, so a deleted grid field needs a ParameterSpecSetGrid in its old
@@ -414,7 +414,7 @@ Namespace InfoProfile
           End If
 
           'Remove Formulas in linked infofield
-          If (lOldInfoFieldSynced.lDisplayType = DisplayType.ParameterSpecificationSetGrid Or lOldInfoFieldSynced.lDisplayType = DisplayType.QuestionAttributeSet) AndAlso
+          If (lOldInfoFieldSynced.lDisplayType = DisplayType.ParameterProfileGrid Or lOldInfoFieldSynced.lDisplayType = DisplayType.QuestionAttributeSet) AndAlso
              lOldInfoFieldSynced.lCalculationFormulas IsNot Nothing AndAlso lOldInfoFieldSynced.lCalculationFormulas.Any Then
             InfoFieldInfoProfileFormulas.Update(New List(Of CalculationFormulaDTO), lOldInfoFieldSynced.lCalculationFormulas.ToList, lOldInfoField)
           End If
@@ -430,7 +430,7 @@ Namespace InfoProfile
       ' cleared.
       If aNewInfoFields.Any(Function(x) x.DisplayType = DisplayType.AddPipingComponentType OrElse x.DisplayType = DisplayType.QuestionAttributeSet) Then
         aInfoProfile.IP_CLASS = ObjectType.InfoTemplate.GetDescription()
-      ElseIf aNewInfoFields.Any(Function(x) x.DisplayType = DisplayType.ParameterSpecificationSetGrid) Then
+      ElseIf aNewInfoFields.Any(Function(x) x.DisplayType = DisplayType.ParameterProfileGrid) Then
         aInfoProfile.IP_CLASS = ObjectType.InfoProfileSpecification.GetDescription()
       ElseIf aNewInfoFields.Any(Function(x) x.DisplayType = DisplayType.BillOfMaterial) Then
         aInfoProfile.IP_CLASS = ObjectType.InfoProfileBOM.GetDescription()
@@ -457,12 +457,12 @@ Namespace InfoProfile
       ' Translations are updated for both new and changed fields.
       MultiLanguage.UpdateTranslations(aNewInfoFieldDefinition)
 
-      If aNewInfoFieldDefinition.DisplayType = DisplayType.EDSSPACER Then
+      If aNewInfoFieldDefinition.DisplayType = DisplayType.SpreadSheet Then
         ' Needs the parent id and version to have values.
         InfoFieldSpreadSheet.AddOrUpdate(aNewInfoFieldDefinition, aParentId.Value, aParentVersion.Value)
       End If
 
-      If aNewInfoFieldDefinition.DisplayType = DisplayType.Documents Then
+      If aNewInfoFieldDefinition.DisplayType = DisplayType.LinkedDocument Then
         UpdateInfoFieldDocuments(aNewInfoFieldDefinition, aOldInfoFieldDefinition)
       End If
 
@@ -526,12 +526,12 @@ Namespace InfoProfile
         Attributes.Update(lAttributes, New List(Of AttributeDTO), lDatabaseinfoFieldSpecification)
       End If
 
-      If aInfoFieldDefinition.DisplayType = DisplayType.ParameterSpecificationSetGrid Then
+      If aInfoFieldDefinition.DisplayType = DisplayType.ParameterProfileGrid Then
         ' A grid field must carry ParameterSpecSetGrid, because LayoutDetails is read.
         ParameterSpecificationSet.Update(aInfoFieldDefinition.ParameterSpecSetGrid, Nothing, lDatabaseinfoFieldSpecification, aInfoFieldDefinition.ParameterSpecSetGrid.LayoutDetails.ToList)
       End If
 
-      If aInfoFieldDefinition.DisplayType = DisplayType.ParameterSpecificationSetGrid Or
+      If aInfoFieldDefinition.DisplayType = DisplayType.ParameterProfileGrid Or
          aInfoFieldDefinition.DisplayType = DisplayType.QuestionAttributeSet Then
 
         InfoFieldInfoProfileFormulas.Update(aInfoFieldDefinition.CalculationFormulas, Nothing, lDatabaseinfoFieldSpecification)
@@ -638,7 +638,7 @@ Namespace InfoProfile
                            lDatabaseInfoFieldDefinitionForAttribute)
 
       'TVS #16352: sync parameter spec set grid
-      If aNewInfoFieldDefinition.DisplayType = DisplayType.ParameterSpecificationSetGrid Then
+      If aNewInfoFieldDefinition.DisplayType = DisplayType.ParameterProfileGrid Then
         lDatabaseInfoFieldDefinitionForAttribute.WHAT = What.ModifyInfoFieldDefinitionPBS.ToString()
         Dim lAuditTrailAttributes As New Dictionary(Of String, Object)
         lAuditTrailAttributes.Add("IE_SHORT_DESC", aNewInfoFieldDefinition.ShortDescription)
@@ -650,7 +650,7 @@ Namespace InfoProfile
         SyncCalculationFormulas(aNewInfoFieldDefinition, aNewInfoFieldDefinition.ParameterSpecSetGrid, aNewInfoFieldDefinition.CalculationFormulas)
       End If
       'Formulas
-      If aNewInfoFieldDefinition.DisplayType = DisplayType.ParameterSpecificationSetGrid Or
+      If aNewInfoFieldDefinition.DisplayType = DisplayType.ParameterProfileGrid Or
                 aNewInfoFieldDefinition.DisplayType = DisplayType.QuestionAttributeSet Then
 
         InfoFieldInfoProfileFormulas.Update(aNewInfoFieldDefinition.CalculationFormulas,
@@ -688,7 +688,7 @@ Namespace InfoProfile
     Private Function TryChangeIeValueThreeState(ByVal aInfoField As InfoProfileInfoFieldDefinitionFullDTO) As InfoProfileInfoFieldDefinitionFullDTO
       Dim lInfoField As InfoProfileInfoFieldDefinitionFullDTO = aInfoField
       If lInfoField.IE_Value IsNot Nothing Then
-        If lInfoField.DisplayType = DisplayType.ThreeState OrElse lInfoField.DisplayType = DisplayType.BoolOrCombo Then
+        If lInfoField.DisplayType = DisplayType.CheckBox OrElse lInfoField.DisplayType = DisplayType.BoolOrCombo Then
           Dim lBoolValues As List(Of String) = New List(Of String) From {"0", "1", "2"}
           If Not lBoolValues.Contains(lInfoField.IE_Value) Then
             ' Enum.Parse throws ArgumentException for a name that is not a ThreeState member.

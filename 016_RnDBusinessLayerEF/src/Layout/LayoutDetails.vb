@@ -132,7 +132,7 @@ Namespace Layout
                         If lDicAu.VALUE_LIST_TP = ValueListType.Single OrElse lDicAu.VALUE_LIST_TP = ValueListType.Multi Then
                             ' A grid column is rejected only when the attribute has a single or
                             ' multi value list and does not allow new values.
-                            If lDicAu.NEW_VAL_ALLOWED = NullableBool.False AndAlso aDisplayType = DisplayType.Grid Then
+                            If lDicAu.NEW_VAL_ALLOWED = NullableBool.False AndAlso aDisplayType = DisplayType.Table Then
                                 Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("SingleAttribute"), lDicAu.DESCRIPTION))
                             End If
                         End If

@@ -417,7 +417,7 @@ Namespace Plate
                 lInfoField.LookUpPtr = lInfoFieldEf.RndvIe.LOOK_UP_PTR_IE
 
                 'Attach Document Headers
-                If lInfoFieldEf.DSP_TP = DisplayType.AttachDocument Then
+                If lInfoFieldEf.DSP_TP = DisplayType.LinkedDocument Then
                     AttachDocumentHeaders(lInfoField)
                 End If
 
@@ -532,7 +532,7 @@ Namespace Plate
         End Sub
 
         Protected Overrides Sub TrySetSpreadSheet(ByVal aInfoField As InfoFieldDTO)
-            If aInfoField.DisplayType = DisplayType.ImportInfoSpreadsheet _
+            If aInfoField.DisplayType = DisplayType.SpreadSheet _
                     Then
                 Dim lEntity As RndvPlIi = Session.Context.RndvPlIi.FindFast(Session.Context, aInfoField.ParentId.Value, aInfoField.InfoCard.Value, aInfoField.InfoCardNodeNumber.Value, aInfoField.ID.Value, aInfoField.InfoFieldNodeNumber.Value)
             End If

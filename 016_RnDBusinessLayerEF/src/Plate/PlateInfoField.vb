@@ -86,7 +86,7 @@ Namespace Plate
 
             If aNewInfoFieldDTO.DisplayType = DisplayType.Spreadsheet Then
                 SpreadSheetInfoField.AddOrUpdate(aNewInfoFieldDTO.SpreadSheet, aNewInfoFieldDTO)
-            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.FileAttachment Then
+            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
                 UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
             End If
 
@@ -180,7 +180,7 @@ Namespace Plate
                 ' spreadsheet.
                 SpreadSheetInfoField.Create(If((lConfigSpreadSheetDto Is Nothing), aInfoCardStub.SpreadSheet, lConfigSpreadSheetDto), lInfoField)
             End If
-            If lInfoField.DSP_TP = DisplayType.FileAttachment Then
+            If lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lDocumentsFromConfigObject As List(Of DocumentHeaderDTO) = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
 
                 Dim lParametersValues As New Dictionary(Of String, Object) From {
@@ -232,7 +232,7 @@ Namespace Plate
             CustomMapper.Map(aInfoFieldStub, lInfoField)
 
             ' Matrix fields are logged with their own event description.
-            If lInfoField.DSP_TP = DisplayType.Matrix Then
+            If lInfoField.DSP_TP = DisplayType.FWBMatrixView Then
                 lInfoField.WHAT = What.EventRnDMtrxIiUpdated.GetDescription()
             Else
                 lInfoField.WHAT = What.EventRnDIiUpdated.GetDescription()

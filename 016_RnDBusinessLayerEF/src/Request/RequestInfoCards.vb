@@ -570,7 +570,7 @@ Namespace Request
     Protected Overrides Sub TrySetSpreadSheet(aInfoField As InfoFieldDTO) Implements IRequestInfoCards.TrySetSpreadSheet
       ' Only spreadsheet fields are loaded. When no stored field matches, the DTO is left
       ' unchanged. All key values must be set.
-      If aInfoField.DisplayType = DisplayType.SPREAD_SHEET Then
+      If aInfoField.DisplayType = DisplayType.SpreadSheet Then
         ' try to load spreadsheet
         Dim lInfoField As RndvRqIi = Session.Context.RndvRqIi.
             FindFast(Session.Context,

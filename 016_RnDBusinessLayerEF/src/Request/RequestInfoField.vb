@@ -239,7 +239,7 @@ Public Class RequestInfoField
         Session.Context.RndvRqIi.AddFast(Session.Context, lNewRequestInfoField)
 
         Select Case lNewRequestInfoField.DSP_TP
-            Case DisplayType.ParameterSpecSet
+            Case DisplayType.ParameterProfileGrid
                 RequestPPSG.Create(aInfoProfileInfoField, lNewRequestInfoField)
                 InfoFieldFormulas.CreateInfoFieldFormulas(aInfoProfileInfoField, lNewRequestInfoField)
             Case DisplayType.SpreadSheet
@@ -250,7 +250,7 @@ Public Class RequestInfoField
                 SpreadSheetInfoField.Create(If(lSpreadSheet Is Nothing, aInfoCardStub.SpreadSheet, lSpreadSheet),
                                             lNewRequestInfoField)
 
-            Case DisplayType.AssignedDocument
+            Case DisplayType.LinkedDocument
                 Dim lAssignedDcToCardDefs As List(Of DocumentHeaderDTO) =
                         AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim lParameters As New Dictionary(Of String, Object)() From
@@ -392,13 +392,13 @@ Public Class RequestInfoField
         Dim lPropertiesToUpdate As KellermanSoftware.CompareNetObjects.ComparisonResult =
                 Utilities.CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO)) _
                     .Compare(aNewInfoFieldDTO, aOldInfoFieldDTO)
-        If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterSpecSet Then
+        If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
             RequestPPSG.Update(aNewInfoFieldDTO.ParameterSpecSetGrid, aOldInfoFieldDTO.ParameterSpecSetGrid,
                                aNewInfoFieldDTO)
         ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.SpreadSheet Then
             ' Only the new spreadsheet is passed; AddOrUpdate decides between insert and update.
             SpreadSheetInfoField.AddOrUpdate(aNewInfoFieldDTO.SpreadSheet, aNewInfoFieldDTO)
-        ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.AssignedDocument Then
+        ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
             UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
         End If
 
@@ -454,7 +454,7 @@ Public Class RequestInfoField
             aInfoField.DSP_ROWS = Convert.ToDecimal(aIpIe.DSP_ROWS, System.Globalization.CultureInfo.InvariantCulture)
         End If
 
-        If Not aIpIe.DSP_TP = DisplayType.Unknown Then
+        If Not aIpIe.DSP_TP = DisplayType.Undefined Then
             aInfoField.DSP_TP = aIpIe.DSP_TP
         End If
         Return aInfoField
@@ -569,7 +569,7 @@ Public Class RequestInfoField
                 ' the navigation keeps the source's spreadsheet row out of the add.
                 lSpreadSheet.ID = Nothing
                 lSampleInfoField.RndvRqIiSpreadSheet = Nothing
-            ElseIf lSampleInfoField.DSP_TP = DisplayType.AssignedDocument Then
+            ElseIf lSampleInfoField.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lSampleInfoFieldDcList As List(Of RndvRqIiDc) =
                         Session.Context.RndvRqIiDc.Where(Function(x) x.RQ = aSourceRequestId AndAlso x.IC = aInfoCard AndAlso
                                                              x.ICNODE = aInfoCardNode AndAlso x.II = lSampleInfoField.II AndAlso
@@ -598,13 +598,13 @@ Public Class RequestInfoField
             Dim lCopiedInfoField As New InfoFieldFullDTO()
             CustomMapper.Map(lSampleInfoField, lCopiedInfoField)
 
-            If lSampleInfoField.DSP_TP = DisplayType.ParameterSpecSet Then
+            If lSampleInfoField.DSP_TP = DisplayType.ParameterProfileGrid Then
                 RequestPPSG.CopyPpsgInfoField(lSampleInfoField.IC, lSampleInfoField.ICNODE, lSampleInfoField.IINODE,
                                               aSourceRequestId, aDestinationRequestId)
             ElseIf lSampleInfoField.DSP_TP = DisplayType.SpreadSheet Then
                 SpreadSheetInfoField.AddOrUpdate(lSpreadSheet, lCopiedInfoField)
                 lCopiedInfoField.SpreadSheet = lSpreadSheet
-            ElseIf lSampleInfoField.DSP_TP = DisplayType.AssignedDocument Then
+            ElseIf lSampleInfoField.DSP_TP = DisplayType.LinkedDocument Then
 
                 Dim lReplacer As Dictionary(Of DocumentsWhatType, What) =
                     New Dictionary(Of DocumentsWhatType, What)() From

@@ -656,7 +656,7 @@ Namespace Sample
                 If lInfoField.DSP_TP = DisplayType.SpreadSheet Then
                     lResultDto.SpreadSheet = SpreadSheetInfoField.GetSpreadSheet(lInfoField)
                 End If
-                If lInfoField.DSP_TP = DisplayType.DocumentUploader Then
+                If lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     AttachDocumentHeaders(lResultDto)
                 End If
                 lResultDtOs.Add(lResultDto)

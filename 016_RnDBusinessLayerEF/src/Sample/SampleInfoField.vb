@@ -46,7 +46,7 @@ Namespace Sample
             End If
 
             ' Documents and spreadsheets are synchronised even when no scalar property changed.
-            If aNewInfoFieldDTO.DisplayType = DisplayType.Document Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
                 UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
             End If
             If aNewInfoFieldDTO.DisplayType = DisplayType.SpreadSheet Then
@@ -182,7 +182,7 @@ Namespace Sample
                 SpreadSheetInfoField.Create(If(SpreadSheet, aInfoCardStub.SpreadSheet), lInfoFieldEntity)
             End If
 
-            If lInfoFieldEntity.DSP_TP = DisplayType.Document Then
+            If lInfoFieldEntity.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lAssignedDocuments = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim AdditionalIdentifierValues = New Dictionary(Of String, Object) From {{"IC_SHORT_DESC", aInfoCardStub.ShortDescription}}
                 Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.SampleAdd, What.InfoCardDocumentCreated}, {DocumentsWhatType.SampleUpdate, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.SampleDeleted, What.SampleInfoCardDocumentDeleted}}
@@ -229,7 +229,7 @@ Namespace Sample
             ' but untracked properties can not be affected (lazy loading)
             lInfoFieldEntity.WHY = lComment
             ' Document reference fields are logged with their own WHAT description.
-            If lInfoFieldEntity.DSP_TP = DisplayType.DocumentReference Then
+            If lInfoFieldEntity.DSP_TP = DisplayType.LinkedDocument Then
                 lInfoFieldEntity.WHAT = What.SampleDynamicInfoFieldUpdated.GetDescription
             Else
                 lInfoFieldEntity.WHAT = What.SampleInfoFieldUpdated.GetDescription
@@ -336,7 +336,7 @@ Namespace Sample
                     ' This detaches the source spreadsheet so the copied row does not reference
                     ' it.
                     lInfoField.RndvScIiSpreadSheet = Nothing
-                ElseIf lInfoField.DSP_TP = DisplayType.Document Then
+                ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim lInfoFieldDocuments = Me.Session.Context.RndvScIiDc.Where(Function(x) x.SC = aSourceSampleId AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = lInfoField.II AndAlso x.IINODE = lInfoField.IINODE).ToList()
                     Dim lInfoCardShortDescription = Me.Session.Context.RndvScIc.FindFast(Of RndvScIc)(Me.Session.Context, aSourceSampleId, aInfoCard, aInfoCardNode).IC_SHORT_DESC
                     lAssignedDocuments = AssignedDocument.GetDocumentsFromConfigObject(lInfoFieldDocuments)
@@ -362,7 +362,7 @@ Namespace Sample
                     ' from the copied row.
                     SpreadSheetInfoField.AddOrUpdate(SpreadSheet, infoFieldNewDTO)
                     infoFieldNewDTO.SpreadSheet = SpreadSheet
-                ElseIf lInfoField.DSP_TP = DisplayType.Document Then
+                ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.SampleAdd, What.InfoCardDocumentCreated}, {DocumentsWhatType.SampleUpdate, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.SampleDeleted, What.SampleInfoCardDocumentDeleted}}
                     ' With an empty old list, all of the source field's documents are attached to
                     ' the copy as new.

@@ -78,7 +78,7 @@ Namespace Scheduler
             End If
             ' Documents are synced even when the comparison found no differences, because document
             ' headers are compared separately by the assigned-document logic.
-            If aNewInfoFieldDTO.DisplayType = DisplayType.Document Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
                 UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
             End If
         End Sub
@@ -233,7 +233,7 @@ Namespace Scheduler
             ' The new row is added before documents are assigned so the document links can refer
             ' to it.
             Session.Context.RndvSchEvIi.AddFast(Session.Context, ldlRndvSchEvIi)
-            If ldlRndvSchEvIi.DSP_TP = DisplayType.Document Then
+            If ldlRndvSchEvIi.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lDocuments As List(Of DocumentHeaderDTO) = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim lAdditionalConfigObjectDescKeyValues As New Dictionary(Of String, Object)() From {
                     {"IC_SHORT_DESC", aInfoCardStub.ShortDescription}

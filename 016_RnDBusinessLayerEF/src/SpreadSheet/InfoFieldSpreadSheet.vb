@@ -79,7 +79,7 @@ Public Class InfoFieldSpreadSheet
     Friend Sub OnCreateNewVersionOrCopy(ByVal aInfoFields As List(Of RnD.BusinessLayer.Interfaces.Model.InfoProfileInfoFieldDefinitionFullDTO))
 
         For Each lInfoField In aInfoFields
-            If lInfoField.DisplayType = DisplayType.InfoFieldSheet Then
+            If lInfoField.DisplayType = DisplayType.SpreadSheet Then
                 ' A missing sheet is loaded from the stored field; IP, Version, IE and Sequence
                 ' must all have values.
                 If (lInfoField.SpreadSheet Is Nothing) Then lInfoField.SpreadSheet = GetSpreadSheet(Session.Context.RndvIpIe.FindFast(Session.Context, lInfoField.IP.Value, lInfoField.Version.Value, lInfoField.IE.Value, lInfoField.Sequence.Value))

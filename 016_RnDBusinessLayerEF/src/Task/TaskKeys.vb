@@ -566,7 +566,7 @@ Namespace Task
                 ' the count. Callers must therefore pass keys already sorted by OrderNumber, and
                 ' both callers sort by ORDER_NR first. A key is paired with the next one when it
                 ' is a TimeStamp or VersionDateRangeColumn and both share ColumnType and ColumnID.
-                If (aTaskKeyDtos(lTaskKeyDtoIndex - 1).DisplayType = DisplayType.TimeStamp OrElse aTaskKeyDtos(lTaskKeyDtoIndex - 1).DisplayType = DisplayType.VersionDateRangeColumn) AndAlso
+                If (aTaskKeyDtos(lTaskKeyDtoIndex - 1).DisplayType = DisplayType.DateTimeControl OrElse aTaskKeyDtos(lTaskKeyDtoIndex - 1).DisplayType = DisplayType.VersionDateRangeColumn) AndAlso
                     (aTaskKeyDtos(lTaskKeyDtoIndex - 1).ColumnType) = (aTaskKeyDtos(lTaskKeyDtoIndex).ColumnType) AndAlso
                     (aTaskKeyDtos(lTaskKeyDtoIndex - 1).ColumnID) = (aTaskKeyDtos(lTaskKeyDtoIndex).ColumnID) Then
 

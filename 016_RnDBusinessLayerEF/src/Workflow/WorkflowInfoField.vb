@@ -175,7 +175,7 @@ Namespace Workflow
             ' Documents are synchronised even when no standard property changed. The
             ' INFO_FIELD_UPDATED event below is written only when the comparison found
             ' differences.
-            If aNewInfoFieldDTO.DisplayType = DisplayType.Document Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
                 UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
             End If
 
@@ -284,7 +284,7 @@ Namespace Workflow
 
                 ' Rich text is HTML-encoded before it is stored. Other display types keep the
                 ' formatted string as it is.
-                If lInfoFieldEntity.DSP_TP.Equals(DisplayType.RichText) Then
+                If lInfoFieldEntity.DSP_TP.Equals(DisplayType.RichTextBox) Then
                     lValue.InfoFieldValue = SanitizeInfoFieldValue(lFormattedValue.StringValue)
                 Else
                     lValue.InfoFieldValue = lFormattedValue.StringValue
@@ -324,7 +324,7 @@ Namespace Workflow
             ' Nothing.
             lInfoField.LC = If(aInfoFieldDefinition.SC_LC, aDefaultSettings.DEF_LC)
             Select Case lInfoField.DSP_TP
-                Case DisplayType.Document
+                Case DisplayType.LinkedDocument
                     Dim lDocumentsAssignedInProfile = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                     Dim lParameters As New Dictionary(Of String, Object)
 
@@ -350,7 +350,7 @@ Namespace Workflow
                 lInfoField.OBJECT_TYPE = lReference.OBJECT_TYPE
             End If
 
-            If lInfoField.DSP_TP = DisplayType.StaticText Then
+            If lInfoField.DSP_TP = DisplayType.FixedText Then
                 If ObjectType.Workfow.ToString.Equals(lInfoField.OBJECT_TYPE) AndAlso Not String.IsNullOrEmpty(lInfoField.REFERENCE) Then
                     ' For StaticText fields pointing at a workflow, REFERENCE holds a workflow id
                     ' here. It is replaced by the id of a new worksheet built from that workflow's
@@ -525,7 +525,7 @@ Namespace Workflow
             WorkflowInfoFieldAssambler.Map(aInfoFieldStub, lInfoField)
             lInfoField.WHY = lComment
             ' Rich text updates are logged with their own WHAT text.
-            lInfoField.WHAT = If(lInfoField.DSP_TP = DisplayType.RichText, RnD.Common.Enums.What.RICH_TEXT_INFO_FIELD_UPDATED.GetDescription, RnD.Common.Enums.What.INFO_FIELD_UPDATED.GetDescription)
+            lInfoField.WHAT = If(lInfoField.DSP_TP = DisplayType.RichTextBox, RnD.Common.Enums.What.RICH_TEXT_INFO_FIELD_UPDATED.GetDescription, RnD.Common.Enums.What.INFO_FIELD_UPDATED.GetDescription)
 
             CustomMapper.Map(aInfoFieldStub, lInfoFieldDTO)
 
@@ -561,7 +561,7 @@ Namespace Workflow
                     ' spreadsheet for the copy instead of sharing the source's.
                     lSpreadSheetInfoField.ID = Nothing
                     lInfoField.RndvWfIiSpreadSheet = Nothing
-                ElseIf lInfoField.DSP_TP = DisplayType.Document Then
+                ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     ' Source documents are read before the copy is added, then attached to the
                     ' copy as new assignments.
                     Dim lSpecDocs = Session.Context.RndvWfIiDc.Where(Function(x) x.WF = aSourceWorkflowId AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = lInfoField.II AndAlso x.IINODE = lInfoField.IINODE).ToList()
@@ -583,7 +583,7 @@ Namespace Workflow
                 If lInfoField.DSP_TP = DisplayType.SpreadSheet Then
                     SpreadSheetInfoField.AddOrUpdate(lSpreadSheetInfoField, lInfoFieldDTO)
                     lInfoFieldDTO.SpreadSheet = lSpreadSheetInfoField
-                ElseIf lInfoField.DSP_TP = DisplayType.Document Then
+                ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim lEventMessages As New Dictionary(Of DocumentsWhatType, RnD.Common.Enums.What)
                     lEventMessages.Add(DocumentsWhatType.CREATE, RnD.Common.Enums.What.DOCUMENT_CREATED_FOR_INFOFIELD)
                     lEventMessages.Add(DocumentsWhatType.UPDATE_DESCRIPTION, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)

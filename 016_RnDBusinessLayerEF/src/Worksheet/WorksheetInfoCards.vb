@@ -345,7 +345,7 @@ Namespace Worksheet
                 If lInfoField.DSP_TP = DisplayType.Spreadsheet Then lNewInfoField.SpreadSheet = SpreadSheetInfoField.GetSpreadSheet(lInfoField)
 
                 'if attribute is a document, retrieve all the required data
-                If lInfoField.DSP_TP = DisplayType.Document Then
+                If lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     AttachDocumentHeaders(lNewInfoField)
                 End If
 

@@ -76,9 +76,9 @@ Namespace Worksheet
             ' The comparison is taken before the spreadsheet or document updates run.
             Dim lComparisonResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO)).Compare(aNewInfoFieldDTO, aOldInfoFieldDTO)
 
-            If aNewInfoFieldDTO.DisplayType = DisplayType.SPREAD_SHEET Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.SpreadSheet Then
                 SpreadSheetInfoField.AddOrUpdate(aNewInfoFieldDTO.SpreadSheet, aNewInfoFieldDTO)
-            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.DOCUMENT Then
+            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.LinkedDocument Then
                 UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
             End If
 
@@ -170,7 +170,7 @@ Namespace Worksheet
             ' given lNewObject.
             Session.Context.RndvWsIi.AddFast(Session.Context, lNewObject)
 
-            If lNewObject.DSP_TP = DisplayType.SPREAD_SHEET Then
+            If lNewObject.DSP_TP = DisplayType.SpreadSheet Then
                 Dim lSpreadSheetDTO = SpreadSheetInfoField.GetConfigurationalInfoFieldObject(aInfoProfileInfoField)
 
                 ' A spreadsheet configured on the profile field takes precedence over the info
@@ -178,7 +178,7 @@ Namespace Worksheet
                 SpreadSheetInfoField.Create(If(lSpreadSheetDTO Is Nothing, aInfoCardStub.SpreadSheet, lSpreadSheetDTO), lNewObject)
             End If
 
-            If lNewObject.DSP_TP = DisplayType.DOCUMENT Then
+            If lNewObject.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lDocumentDTOs As List(Of DocumentHeaderDTO) = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim lCustomColumns = New Dictionary(Of String, Object)() From {{"IC_SHORT_DESC", aInfoCardStub.ShortDescription}}
                 Dim lDocumentWhatTypes = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.GenerateDocument, What.WRKSH_REP},
@@ -377,7 +377,7 @@ Namespace Worksheet
 
             lInfoFields.ForEach(Sub(x)
                                     Dim lRndvWsIi As RndvWsIi
-                                    If x.DisplayType = DisplayType.SPREAD_SHEET Then
+                                    If x.DisplayType = DisplayType.SpreadSheet Then
                                         lRndvWsIi = Session.Context.RndvWsIi.FindFast(Session.Context, x.ParentId, x.InfoCard, x.InfoCardNodeNumber, x.ID, x.InfoFieldNodeNumber)
                                         x.SpreadSheet = SpreadSheetInfoField.GetSpreadSheet(lRndvWsIi)
                                     Else

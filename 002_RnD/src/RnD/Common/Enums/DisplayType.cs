@@ -188,6 +188,33 @@ namespace RnD.Common.Enums
         [Description("_")]
         SpreadSheet = 33,
         /// <summary>
+        /// Display types the info field, info card, task key and workspace code names that no
+        /// CELL_TYPE letter above stands for; each one's code is its name.
+        /// </summary>
+        Info_Field_From_Parameter_Spec = 34,
+        Info_Field_From_BOM = 35,
+        SpreadsheetSize = 36,
+        Hidden = 37,
+        Guid = 38,
+        Barcode = 39,
+        ThreeDViewer = 40,
+        ReferenceOtherObject = 41,
+        StatusCodeList = 42,
+        QuestionAttributeSet = 43,
+        AddPipingComponentType = 44,
+        BoolOrCombo = 45,
+        PivotParameterGroup = 46,
+        Troubleshooting = 47,
+        WorkingCalender = 48,
+        schedulerEventInfoCardSection = 49,
+        SPECIFIC_VALUE_TRANS = 50,
+        VersionDateRangeColumn = 51,
+        ObjectSelect = 52,
+        Fake = 53,
+        FakeWithoutHeader = 54,
+        Fake_Label = 55,
+        InfoField = 56,
+        /// <summary>
         /// Single text: the same value as EditField.
         /// </summary>
         [Description("I")]
