@@ -58,7 +58,7 @@ Friend Class SpecificationComponentProcedures
 		' Adds the component at the version its header lists. First throws if
 		' GetComponentsToAdd returns an empty list.
 		Return New Belmebex.SpecificationComponent(BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentsToAdd( _
-							New List(Of GenericDTOKeys) From {New GenericDTOKeys With {.ID = aComponentId, .Version = lComponentDto.Version.Value}}, Nothing, ObjectType.BulkComponent).First, API)
+							New List(Of GenericDTOKeys) From {New GenericDTOKeys With {.ID = aComponentId, .Version = lComponentDto.ObjectVersion.Value}}, Nothing, ObjectType.BulkComponent).First, API)
 	End Function
 
 	Function GetComponentToAdd(aShortDescription As String) As Model.ISpecificationComponent Implements ISpecificationComponentProcedures.GetComponentToAdd

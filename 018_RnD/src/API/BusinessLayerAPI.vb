@@ -71,7 +71,7 @@ Namespace API
                     Return GetInstance(Of IWorksheet)(aDTO)
                 Else
                     Dim lDTO = DirectCast(aDTO, WorksheetHeaderDTO)
-                    Return Me.Worksheet.GetWorksheet(lDTO.ShortDescription)
+                    Return Me.Worksheet.GetWorksheet(lDTO.CodeMask)
                 End If
             ElseIf TypeOf aDTO Is PlateHeaderDTO Then
                 If TypeOf aDTO Is PlateFullDTO Then
@@ -98,7 +98,7 @@ Namespace API
                 Else
                     Dim lDTO = DirectCast(aDTO, ParameterHeaderDTO)
                     ' Same walk as for a group, one level deeper, by parameter name and node.
-                    Return Me.Sample.GetSample(lDTO.Sample).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode)
+                    Return Me.Sample.GetSample(lDTO.SampleId).GetParameterGroup(lDTO.ParameterGroup, lDTO.ParameterGroupNode).GetParameter(lDTO.Parameter, lDTO.ParameterNode)
                 End If
             ElseIf TypeOf aDTO Is MethodHeaderDTO Then
                 If TypeOf aDTO Is MethodFullDTO Then

@@ -185,7 +185,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey1 As String Implements IAttribute.ContextKey1
             Get
-                Return InternalDTO.ContextKey1
+                Return InternalDTO.CONTEXT_KEY1
             End Get
         End Property
 
@@ -194,7 +194,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey2 As String Implements IAttribute.ContextKey2
             Get
-                Return InternalDTO.ContextKey2
+                Return InternalDTO.CONTEXT_KEY2
             End Get
         End Property
 
@@ -203,7 +203,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey3 As String Implements IAttribute.ContextKey3
             Get
-                Return InternalDTO.ContextKey3
+                Return InternalDTO.CONTEXT_KEY3
             End Get
         End Property
 
@@ -212,7 +212,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey4 As String Implements IAttribute.ContextKey4
             Get
-                Return InternalDTO.ContextKey4
+                Return InternalDTO.CONTEXT_KEY4
             End Get
         End Property
 
@@ -221,7 +221,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey5 As String Implements IAttribute.ContextKey5
             Get
-                Return InternalDTO.ContextKey5
+                Return InternalDTO.CONTEXT_KEY5
             End Get
         End Property
 
@@ -230,7 +230,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements IAttribute.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -284,7 +284,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IAttribute.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -426,7 +426,7 @@ Namespace Model
                             Dim lParameter As BusinessLayer.Interfaces.Model.ParameterFullDTO = CType(ParentInstance, Parameter).InternalDTO
                             ' The parameter key extends the parameter group key with the parameter
                             ' and its node. The parent DTO must be loaded before this runs.
-                            mEntity = MyBase.Context.Set(Of TAttributeEntityType).FindFast(MyBase.Context, lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, InternalDTO.ID, InternalDTO.Sequence)
+                            mEntity = MyBase.Context.Set(Of TAttributeEntityType).FindFast(MyBase.Context, lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, InternalDTO.ID, InternalDTO.Sequence)
 
                         Case GetType(Model.Method)
                             Dim lMethod As BusinessLayer.Interfaces.Model.MethodFullDTO = CType(ParentInstance, Method).InternalDTO

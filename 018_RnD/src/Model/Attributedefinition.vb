@@ -130,7 +130,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements IAttributeDefinition.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -198,7 +198,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IAttributeDefinition.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

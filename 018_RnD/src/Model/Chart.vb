@@ -37,7 +37,7 @@ Public Class Chart
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IChart.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 
@@ -354,7 +354,7 @@ Public Class Chart
 
     Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IChart.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 

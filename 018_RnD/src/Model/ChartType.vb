@@ -29,7 +29,7 @@ Partial Public Class ChartType
 
     Public ReadOnly Property Version As Decimal? Implements IChartType.Version
         Get
-            Return InternalDTO.Version
+            Return InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -39,7 +39,7 @@ Partial Public Class ChartType
     ''' </summary>
     Public ReadOnly Property LifeCycle As Decimal? Implements IChartType.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 
@@ -66,7 +66,7 @@ Partial Public Class ChartType
     ''' </summary>
     Public ReadOnly Property IsActive As NullableBool Implements IChartType.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 

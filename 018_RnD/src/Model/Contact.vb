@@ -54,7 +54,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive() As Enums.NullableBool Implements IContact.IsActive
             Get
-                Return DTO.IsActive
+                Return DTO.Active
             End Get
         End Property
 
@@ -188,7 +188,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle() As Nullable(Of Decimal) Implements IContact.LifeCycle
             Get
-                Return DTO.LifeCycleID
+                Return DTO.LifeCycle
             End Get
         End Property
 

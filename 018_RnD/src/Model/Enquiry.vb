@@ -79,14 +79,14 @@ Namespace Model
         ''' @copydocEx RnD.BusinessLayer.Interfaces.SCC.Model.EnquiryHeaderDTO.IsActive
         Public ReadOnly Property IsActive As NullableBool Implements IEnquiry.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
         ''' @copydocEx RnD.BusinessLayer.Interfaces.SCC.Model.EnquiryHeaderDTO.LifeCycleID
         Public ReadOnly Property LifeCycle As Decimal? Implements IEnquiry.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

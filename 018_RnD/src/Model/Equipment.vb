@@ -29,7 +29,7 @@ Public Class Equipment
 
     Public ReadOnly Property Version As Decimal? Implements IEquipment.Version
         Get
-            Return InternalDTO.Version
+            Return InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -131,7 +131,7 @@ Public Class Equipment
 
     Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 
@@ -155,7 +155,7 @@ Public Class Equipment
 
     Public ReadOnly Property IsActive As RnD.Common.Enums.NullableBool Implements IEquipment.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -175,7 +175,7 @@ Public Class Equipment
                 If (InternalDTO.Attributes Is Nothing) OrElse Not InternalDTO.Attributes.Any Then
                     ' An empty list is treated the same as Nothing. Equipment that has no
                     ' attributes therefore queries the host once, on first read.
-                    Dim lAttributes = InstanceAPI.BusinessObjectFactory.EquipmentAttributes.GetHeaders(InternalDTO.ID, InternalDTO.Version).ToList
+                    Dim lAttributes = InstanceAPI.BusinessObjectFactory.EquipmentAttributes.GetHeaders(InternalDTO.ID, InternalDTO.ObjectVersion).ToList
 
                     InternalDTO.Attributes = lAttributes
                     ' The current and the initial DTO both receive the loaded rows, and the
@@ -201,7 +201,7 @@ Public Class Equipment
                 If (InternalDTO.AccessRights Is Nothing) OrElse Not InternalDTO.AccessRights.Any Then
 
                     ' The headers returned by Get Headers method are without Priority
-                    Dim lAccessRights = InstanceAPI.BusinessObjectFactory.EquipmentAccessRights.GetHeaders(InternalDTO.ID, InternalDTO.Version).ToList
+                    Dim lAccessRights = InstanceAPI.BusinessObjectFactory.EquipmentAccessRights.GetHeaders(InternalDTO.ID, InternalDTO.ObjectVersion).ToList
 
                     ' As with attributes, the baseline gets a separate copy so later edits do not
                     ' change it.
@@ -227,7 +227,7 @@ Public Class Equipment
 
                     ' Convert.ToDecimal turns a Nothing ID or Version into 0. The other two loads
                     ' pass the nullable values unchanged.
-                    Dim lIntervention = InstanceAPI.BusinessObjectFactory.EquipmentInterventions.GetHeaders(Convert.ToDecimal(InternalDTO.ID, System.Globalization.CultureInfo.InvariantCulture), Convert.ToDecimal(InternalDTO.Version, System.Globalization.CultureInfo.InvariantCulture)).ToList
+                    Dim lIntervention = InstanceAPI.BusinessObjectFactory.EquipmentInterventions.GetHeaders(Convert.ToDecimal(InternalDTO.ID, System.Globalization.CultureInfo.InvariantCulture), Convert.ToDecimal(InternalDTO.ObjectVersion, System.Globalization.CultureInfo.InvariantCulture)).ToList
 
                     InternalDTO.Interventions = lIntervention
                     InitialInternalDTO.Interventions = GetDeepCopy(lIntervention)

@@ -35,7 +35,7 @@ Public Class EventTemplate : Inherits CustomizationObject(Of EventTemplateFullDT
 
     Public ReadOnly Property Version As Nullable(Of Decimal) Implements IEventTemplate.Version
         Get
-            Return InternalDTO.Version
+            Return InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -164,7 +164,7 @@ Public Class EventTemplate : Inherits CustomizationObject(Of EventTemplateFullDT
 
     Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IEventTemplate.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -176,7 +176,7 @@ Public Class EventTemplate : Inherits CustomizationObject(Of EventTemplateFullDT
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IEventTemplate.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

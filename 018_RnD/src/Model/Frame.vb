@@ -68,7 +68,7 @@ Public Class Frame : Inherits CustomizationObject(Of FrameFullDTO, RndvFr)
 
     Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IFrame.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -80,7 +80,7 @@ Public Class Frame : Inherits CustomizationObject(Of FrameFullDTO, RndvFr)
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IFrame.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

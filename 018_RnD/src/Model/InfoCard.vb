@@ -125,7 +125,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, Common.IEntity, IInfoCar
 
   Public ReadOnly Property IsActive As NullableBool Implements IInfoCard.IsActive
     Get
-      Return MyBase.InternalDTO.IsActive
+      Return MyBase.InternalDTO.Active
     End Get
   End Property  
   ''' <summary>
@@ -193,7 +193,7 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, Common.IEntity, IInfoCar
 
   Public ReadOnly Property LifeCycle As Decimal? Implements IInfoCard.LifeCycle
     Get
-      Return MyBase.InternalDTO.LifeCycleID
+      Return MyBase.InternalDTO.LifeCycle
     End Get
   End Property
 

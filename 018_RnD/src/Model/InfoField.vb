@@ -119,7 +119,7 @@ Namespace Model
 
         Public ReadOnly Property InfoFieldVersion As Decimal? Implements IInfoField.InfoFieldVersion
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -408,7 +408,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IInfoField.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

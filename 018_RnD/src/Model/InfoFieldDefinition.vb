@@ -46,7 +46,7 @@ Friend Class InfoFieldDefinition
 
     Public ReadOnly Property InfoFieldVersion As Decimal? Implements IInfoFieldDefinition.InfoFieldVersion
         Get
-            Return InternalDTO.Version
+            Return InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -275,7 +275,7 @@ Friend Class InfoFieldDefinition
 
     Public ReadOnly Property IsActive As NullableBool Implements IInfoFieldDefinition.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 

@@ -33,7 +33,7 @@ Friend Class InfoProfile
 
     Public ReadOnly Property Version As Decimal? Implements IInfoProfile.Version
         Get
-            Return InternalDTO.Version
+            Return InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -51,7 +51,7 @@ Friend Class InfoProfile
 
     Public ReadOnly Property IsActive As NullableBool Implements IInfoProfile.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -180,7 +180,7 @@ Friend Class InfoProfile
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IInfoProfile.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

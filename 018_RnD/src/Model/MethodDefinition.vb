@@ -24,7 +24,7 @@ Namespace Model
 
         Public ReadOnly Property ID As Decimal? Implements IMethodDefinition.ID
             Get
-                Return InternalDTO.ID
+                Return InternalDTO.ObjectId
             End Get
         End Property
 
@@ -37,7 +37,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements IMethodDefinition.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -55,7 +55,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycleID As Decimal? Implements IMethodDefinition.LifeCycleID
             Get
-                Return InitialInternalDTO.LifeCycleID
+                Return InitialInternalDTO.LifeCycle
             End Get
         End Property
 
@@ -71,7 +71,7 @@ Namespace Model
             Get
                 ' Taken from InitialInternalDTO like the other lifecycle fields, not from the
                 ' edited InternalDTO.
-                Return InitialInternalDTO.IsActive
+                Return InitialInternalDTO.Active
             End Get
         End Property
 
@@ -80,7 +80,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements IMethodDefinition.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

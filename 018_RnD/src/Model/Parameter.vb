@@ -77,7 +77,7 @@ Namespace Model
                         ' load instance from DTO (if not already done)
                         ' update entity
                         Me.InternalDTO.AccessRights = InstanceAPI.BusinessObjectFactory.SampleParameterAccessRights.GetHeaders(
-                            Me.InternalDTO.Sample.Value,
+                            Me.InternalDTO.SampleId.Value,
                             Me.InternalDTO.ParameterGroup.Value,
                             Me.InternalDTO.ParameterGroupNode.Value,
                             Me.InternalDTO.Parameter.Value,
@@ -120,7 +120,7 @@ Namespace Model
                         ' load instance from DTO (if not already done)
                         ' update entity
                         Me.InternalDTO.Methods = InstanceAPI.BusinessObjectFactory.SampleParameterMethods.GetHeaders(
-                            Me.InternalDTO.Sample,
+                            Me.InternalDTO.SampleId,
                             Me.InternalDTO.ParameterGroup,
                             Me.InternalDTO.ParameterGroupNode,
                             Me.InternalDTO.Parameter,
@@ -132,7 +132,7 @@ Namespace Model
                     mMethods = WrapperConverter.GetMethods(Me.InternalDTO.Methods, Me.API)
                 End If
 
-                Return mMethods.Where(Function(x) x.Sample.Value = Me.InternalDTO.Sample.Value AndAlso x.ParameterGroup.Value = Me.InternalDTO.ParameterGroup.Value AndAlso x.ParameterGroupNode.Value = Me.InternalDTO.ParameterGroupNode.Value AndAlso x.Parameter.Value = Me.InternalDTO.Parameter.Value AndAlso x.ParameterNode.Value = Me.InternalDTO.ParameterNode.Value).ToList()
+                Return mMethods.Where(Function(x) x.Sample.Value = Me.InternalDTO.SampleId.Value AndAlso x.ParameterGroup.Value = Me.InternalDTO.ParameterGroup.Value AndAlso x.ParameterGroupNode.Value = Me.InternalDTO.ParameterGroupNode.Value AndAlso x.Parameter.Value = Me.InternalDTO.Parameter.Value AndAlso x.ParameterNode.Value = Me.InternalDTO.ParameterNode.Value).ToList()
             End Get
         End Property
 
@@ -153,7 +153,7 @@ Namespace Model
                         ' load instance from DTO (if not already done)
                         ' update entity
                         Me.InternalDTO.AllSpecs = InstanceAPI.BusinessObjectFactory.SampleParametersSpecs.GetSpecHeaders(
-                            Me.InternalDTO.Sample,
+                            Me.InternalDTO.SampleId,
                             Me.InternalDTO.ParameterGroup,
                             Me.InternalDTO.ParameterGroupNode,
                             Me.InternalDTO.Parameter,
@@ -312,7 +312,7 @@ Namespace Model
         <DataMember>
         Public ReadOnly Property Sample As Decimal? Implements IParameter.Sample
             Get
-                Return InternalDTO.Sample
+                Return InternalDTO.SampleId
             End Get
         End Property
         ''' <inheritdoc

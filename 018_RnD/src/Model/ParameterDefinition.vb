@@ -31,7 +31,7 @@ Public Class ParameterDefinition
 
     Public ReadOnly Property Version As Decimal? Implements IParameterDefinition.Version
         Get
-            Return Me.InternalDTO.Version
+            Return Me.InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -55,7 +55,7 @@ Public Class ParameterDefinition
 
     Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IParameterDefinition.IsActive
         Get
-            Return Me.InternalDTO.IsActive
+            Return Me.InternalDTO.Active
         End Get
     End Property
 
@@ -65,7 +65,7 @@ Public Class ParameterDefinition
     ''' </summary>
     Public ReadOnly Property LifeCycle As Decimal? Implements IParameterDefinition.LifeCycle
         Get
-            Return Me.InternalDTO.LifeCycleID
+            Return Me.InternalDTO.LifeCycle
         End Get
     End Property
 
@@ -83,7 +83,7 @@ Public Class ParameterDefinition
 
     Public ReadOnly Property LifeCycleID As Decimal? Implements IParameterDefinition.LifeCycleID
         Get
-            Return Me.InternalDTO.LifeCycleID
+            Return Me.InternalDTO.LifeCycle
         End Get
     End Property
 

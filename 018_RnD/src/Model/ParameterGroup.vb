@@ -51,35 +51,35 @@ Namespace Model
     <Index(4, NameOf(Model.ParameterGroup.ContextKey1), shortDescription:="Context_Key1_Short_Desc")>
     Public Overloads ReadOnly Property ContextKey1 As String Implements IParameterGroup.ContextKey1
       Get
-        Return InternalDTO.ContextKey1
+        Return InternalDTO.CONTEXT_KEY1
       End Get
     End Property
 
     <Index(5, NameOf(Model.ParameterGroup.ContextKey2), shortDescription:="Context_Key2_Short_Desc")>
     Public Overloads ReadOnly Property ContextKey2 As String Implements IParameterGroup.ContextKey2
       Get
-        Return InternalDTO.ContextKey2
+        Return InternalDTO.CONTEXT_KEY2
       End Get
     End Property
 
     <Index(6, NameOf(Model.ParameterGroup.ContextKey3), shortDescription:="Context_Key3_Short_Desc")>
     Public Overloads ReadOnly Property ContextKey3 As String Implements IParameterGroup.ContextKey3
       Get
-        Return InternalDTO.ContextKey3
+        Return InternalDTO.CONTEXT_KEY3
       End Get
     End Property
 
     <Index(7, NameOf(Model.ParameterGroup.ContextKey4), shortDescription:="Context_Key4_Short_Desc")>
     Public Overloads ReadOnly Property ContextKey4 As String Implements IParameterGroup.ContextKey4
       Get
-        Return InternalDTO.ContextKey4
+        Return InternalDTO.CONTEXT_KEY4
       End Get
     End Property
 
     <Index(8, NameOf(Model.ParameterGroup.ContextKey5), shortDescription:="Context_Key5_Short_Desc")>
     Public Overloads ReadOnly Property ContextKey5 As String Implements IParameterGroup.ContextKey5
       Get
-        Return InternalDTO.ContextKey5
+        Return InternalDTO.CONTEXT_KEY5
       End Get
     End Property
 

@@ -23,13 +23,13 @@ Namespace Model
 #Region "I_ParameterProfileDtoExtensions"
         Public ReadOnly Property ID As Decimal? Implements IParameterProfile.ID
             Get
-                Return InternalDTO.ID
+                Return InternalDTO.ObjectId
             End Get
         End Property
 
         Public ReadOnly Property Version As Decimal? Implements IParameterProfile.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -47,31 +47,31 @@ Namespace Model
 
         Public ReadOnly Property ContextKey1 As String Implements IParameterProfile.ContextKey1
             Get
-                Return InternalDTO.ContextKey1
+                Return InternalDTO.CONTEXT_KEY1
             End Get
         End Property
 
         Public ReadOnly Property ContextKey2 As String Implements IParameterProfile.ContextKey2
             Get
-                Return InternalDTO.ContextKey2
+                Return InternalDTO.CONTEXT_KEY2
             End Get
         End Property
 
         Public ReadOnly Property ContextKey3 As String Implements IParameterProfile.ContextKey3
             Get
-                Return InternalDTO.ContextKey3
+                Return InternalDTO.CONTEXT_KEY3
             End Get
         End Property
 
         Public ReadOnly Property ContextKey4 As String Implements IParameterProfile.ContextKey4
             Get
-                Return InternalDTO.ContextKey4
+                Return InternalDTO.CONTEXT_KEY4
             End Get
         End Property
 
         Public ReadOnly Property ContextKey5 As String Implements IParameterProfile.ContextKey5
             Get
-                Return InternalDTO.ContextKey5
+                Return InternalDTO.CONTEXT_KEY5
             End Get
         End Property
 
@@ -84,7 +84,7 @@ Namespace Model
         Public ReadOnly Property LifeCycle As Decimal? Implements IParameterProfile.LifeCycle
             Get
                 ' LifeCycle is backed by the DTO's LifeCycleID field.
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -114,7 +114,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As Enums.NullableBool Implements IParameterProfile.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

@@ -39,13 +39,13 @@ Namespace Model
 
     Public ReadOnly Property IsActive As Common.Enums.NullableBool Implements IPlate.IsActive
       Get
-        Return InternalDTO.IsActive
+        Return InternalDTO.Active
       End Get
     End Property
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IPlate.LifeCycle
       Get
-        Return InternalDTO.LifeCycleID
+        Return InternalDTO.LifeCycle
       End Get
     End Property
 
@@ -344,19 +344,19 @@ Namespace Model
 
     Public ReadOnly Property PlateType As Decimal? Implements IPlate.PlateType
       Get
-        Return InternalDTO.PlateType
+        Return InternalDTO.TemplateId
       End Get
     End Property
 
     Public ReadOnly Property PlateTypeDescription As String Implements IPlate.PlateTypeDescription
       Get
-        Return InternalDTO.PlateTypeShortDescription
+        Return InternalDTO.TemplateShortDescription
       End Get
     End Property
 
     Public ReadOnly Property PlateTypeVersion As Decimal? Implements IPlate.PlateTypeVersion
       Get
-        Return InternalDTO.PlateTypeVersion
+        Return InternalDTO.TemplateVersion
       End Get
     End Property
 
@@ -464,9 +464,9 @@ Namespace Model
     Private Shared sCfSetter As New Dictionary(Of Type, Dictionary(Of Decimal, Action(Of IEntity, RnD.Common.Interfaces.IBaseDTO))) From {
       {GetType(PlateFullDTO), New Dictionary(Of Decimal, Action(Of IEntity, RnD.Common.Interfaces.IBaseDTO)) From {
         {ConstantsCF.VIAL_HEADER.PL, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).ShortDescription = CType(aEntity, RndvPl).PL_VALUE},
-        {ConstantsCF.VIAL_HEADER.PT, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).PlateType = CType(aEntity, RndvPl).PT},
-        {ConstantsCF.VIAL_HEADER.PT_SHORT_DESC, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).PlateTypeShortDescription = CType(aEntity, RndvPl).PT_SHORT_DESC},
-        {ConstantsCF.VIAL_HEADER.PT_VERSION, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).PlateTypeVersion = CType(aEntity, RndvPl).PT_VERSION},
+        {ConstantsCF.VIAL_HEADER.PT, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).TemplateId = CType(aEntity, RndvPl).PT},
+        {ConstantsCF.VIAL_HEADER.PT_SHORT_DESC, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).TemplateShortDescription = CType(aEntity, RndvPl).PT_SHORT_DESC},
+        {ConstantsCF.VIAL_HEADER.PT_VERSION, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).TemplateVersion = CType(aEntity, RndvPl).PT_VERSION},
         {ConstantsCF.VIAL_HEADER.ROW_MAX, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).MaxRows = CType(aEntity, RndvPl).ROW_MAX},
         {ConstantsCF.VIAL_HEADER.COL_MAX, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).MaxColumns = CType(aEntity, RndvPl).COL_MAX},
         {ConstantsCF.VIAL_PHENIX.CREATED_BY, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).CreatedBy = CType(aEntity, RndvPl).CREATED_BY},
@@ -481,9 +481,9 @@ Namespace Model
         {ConstantsCF.VIAL_PHENIX.DATE4, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).Date4 = CType(aEntity, RndvPl).DATE4},
         {ConstantsCF.VIAL_PHENIX.DATE5, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).Date5 = CType(aEntity, RndvPl).DATE5},
         {ConstantsCF.VIAL_HEADER.STATUS_ALLOW_MODIFY, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).StatusAllowModify = CType(aEntity, RndvPl).ALLOW_MODIFY},
-        {ConstantsCF.VIAL_HEADER.ACTIVE, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).IsActive = CType(aEntity, RndvPl).ACTIVE},
+        {ConstantsCF.VIAL_HEADER.ACTIVE, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).Active = CType(aEntity, RndvPl).ACTIVE},
         {ConstantsCF.VIAL_HEADER.SS, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).Status = CType(aEntity, RndvPl).SS},
-        {ConstantsCF.VIAL_HEADER.LC, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).LifeCycleID = CType(aEntity, RndvPl).LC},
+        {ConstantsCF.VIAL_HEADER.LC, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).LifeCycle = CType(aEntity, RndvPl).LC},
         {ConstantsCF.VIAL_HEADER.LC_VERSION, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).LifeCycleVersion = CType(aEntity, RndvPl).LC_VERSION},
         {ConstantsCF.VIAL_HEADER.COMPLETE, Sub(aEntity, aDto) CType(aDto, PlateFullDTO).Complete = CType(aEntity, RndvPl).COMPLETE}
         }}}

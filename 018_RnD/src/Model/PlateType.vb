@@ -29,7 +29,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As Enums.NullableBool Implements IPlateType.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -46,7 +46,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements IPlateType.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -68,7 +68,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements IPlateType.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -172,7 +172,7 @@ Namespace Model
 
         Public ReadOnly Property LifeCycleID As Decimal? Implements IPlateType.LifeCycleID
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

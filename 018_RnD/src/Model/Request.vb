@@ -184,7 +184,7 @@ Public Class Request
   <CustomizationProperty()>
   Public ReadOnly Property RequestTemplate() As Decimal? Implements IRequest.RequestTemplate
     Get
-      Return InternalDTO.RequestTemplate
+      Return InternalDTO.TemplateId
     End Get
   End Property
 
@@ -198,7 +198,7 @@ Public Class Request
   <CustomizationProperty()>
   Public ReadOnly Property RequestTemplateVersion() As Decimal? Implements IRequest.RequestTemplateVersion
     Get
-      Return InternalDTO.RequestTemplateVersion
+      Return InternalDTO.TemplateVersion
     End Get
   End Property
 
@@ -254,7 +254,7 @@ Public Class Request
   <CustomizationProperty()>
   Public ReadOnly Property IsActive() As NullableBool Implements IRequest.IsActive
     Get
-      Return InternalDTO.IsActive
+      Return InternalDTO.Active
     End Get
   End Property
 
@@ -303,7 +303,7 @@ Public Class Request
   <CustomizationProperty()>
   Public ReadOnly Property LifeCycle() As Decimal? Implements IRequest.LifeCycle
     Get
-      Return InternalDTO.LifeCycleID
+      Return InternalDTO.LifeCycle
     End Get
   End Property
 

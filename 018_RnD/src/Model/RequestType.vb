@@ -37,7 +37,7 @@ Namespace Model
             Get
                 ' Every header property reads the same DTO cast to RequestTemplateHeaderDTO. A DTO
                 ' of another type makes each access throw.
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).IsActive
+                Return CType(InternalDTO, RequestTemplateHeaderDTO).Active
             End Get
         End Property
 
@@ -50,7 +50,7 @@ Namespace Model
 
         Public ReadOnly Property LifeCycle As Decimal? Implements IRequestType.LifeCycle
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LifeCycleID
+                Return CType(InternalDTO, RequestTemplateHeaderDTO).LifeCycle
             End Get
         End Property
 
@@ -71,7 +71,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements IRequestType.Version
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).Version
+                Return CType(InternalDTO, RequestTemplateHeaderDTO).ObjectVersion
             End Get
         End Property
 

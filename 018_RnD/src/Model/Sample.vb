@@ -34,28 +34,28 @@ Public Class Sample
     ''' <summary>Sample description</summary>
     Public ReadOnly Property ShortDescription As String Implements ISample.ShortDescription
         Get
-            Return InternalDTO.ShortDescription
+            Return InternalDTO.CodeMask
         End Get
     End Property
 
     ''' <summary>Sample type (ST)</summary>
     Public ReadOnly Property SampleType As Decimal? Implements ISample.SampleType
         Get
-            Return InternalDTO.SampleTypeID
+            Return InternalDTO.TemplateId
         End Get
     End Property
 
     ''' <summary>Sample type version (ST_VERSION)</summary>
     Public ReadOnly Property SampleTypeVersion As Decimal? Implements ISample.SampleTypeVersion
         Get
-            Return InternalDTO.SampleTypeVersion
+            Return InternalDTO.TemplateVersion
         End Get
     End Property
 
     ''' <summary>Concatenated Sample Type Identifiers (ST)_(ST_VERSION)</summary>
     Public ReadOnly Property SampleTypeShortDescription As String Implements ISample.SampleTypeShortDescription
         Get
-            Return InternalDTO.SampleTypeShortDescription
+            Return InternalDTO.TemplateShortDescription
         End Get
     End Property
 
@@ -90,7 +90,7 @@ Public Class Sample
     ''' <summary>Indicates if the sample is active</summary>
     Public ReadOnly Property IsActive As NullableBool Implements ISample.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -111,7 +111,7 @@ Public Class Sample
     ''' <summary>LifeCycle identifier</summary>
     Public ReadOnly Property LifeCycle As Decimal? Implements ISample.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

@@ -33,7 +33,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements ISampleType.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -48,7 +48,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
             Get
-                Return InternalDTO.LifeCycleId
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -66,7 +66,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements ISampleType.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 

@@ -58,7 +58,7 @@ Namespace Model
         ''' @copydocEx RnD.BusinessLayer.Interfaces.Model.SchedulerHeaderDTO.IsActive
         Public ReadOnly Property IsActive As NullableBool Implements IScheduler.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -72,7 +72,7 @@ Namespace Model
         ''' @copydocEx RnD.BusinessLayer.Interfaces.Model.SchedulerHeaderDTO.LifeCycleID
         Public ReadOnly Property LifeCycle As Decimal? Implements IScheduler.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

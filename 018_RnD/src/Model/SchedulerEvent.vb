@@ -48,7 +48,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements ISchedulerEvent.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -61,7 +61,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements ISchedulerEvent.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

@@ -37,7 +37,7 @@ Namespace Model
 
         Public ReadOnly Property Version As System.Nullable(Of Decimal) Implements ISchedulerTemplate.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -109,7 +109,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements ISchedulerTemplate.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

@@ -63,31 +63,31 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property ContextKey1 As String Implements ISpecSet.ContextKey1
             Get
-                Return InternalDTO.ContextKey1
+                Return InternalDTO.CONTEXT_KEY1
             End Get
         End Property
 
         Public ReadOnly Property ContextKey2 As String Implements ISpecSet.ContextKey2
             Get
-                Return InternalDTO.ContextKey2
+                Return InternalDTO.CONTEXT_KEY2
             End Get
         End Property
 
         Public ReadOnly Property ContextKey3 As String Implements ISpecSet.ContextKey3
             Get
-                Return InternalDTO.ContextKey3
+                Return InternalDTO.CONTEXT_KEY3
             End Get
         End Property
 
         Public ReadOnly Property ContextKey4 As String Implements ISpecSet.ContextKey4
             Get
-                Return InternalDTO.ContextKey4
+                Return InternalDTO.CONTEXT_KEY4
             End Get
         End Property
 
         Public ReadOnly Property ContextKey5 As String Implements ISpecSet.ContextKey5
             Get
-                Return InternalDTO.ContextKey5
+                Return InternalDTO.CONTEXT_KEY5
             End Get
         End Property
 

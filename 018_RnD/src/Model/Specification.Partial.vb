@@ -318,7 +318,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property IsActive As NullableBool Implements ISpecification.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -327,7 +327,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle As Decimal? Implements ISpecification.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

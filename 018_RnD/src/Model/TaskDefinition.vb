@@ -35,7 +35,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements ITaskDefinition.Version
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 

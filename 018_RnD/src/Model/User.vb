@@ -42,7 +42,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements IUser.IsActive
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 
@@ -90,7 +90,7 @@ Namespace Model
 
         Public ReadOnly Property LifeCycle As Decimal? Implements Global.RnD.Model.Interfaces.ICustomizationObjectWithLifeCycle.LifeCycle
             Get
-                Return InternalDTO.LifeCycleId
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

@@ -56,7 +56,7 @@ Namespace Model
 
         Public ReadOnly Property Active As NullableBool Implements IUserProfile.Active
             Get
-                Return InternalDTO.IsActive
+                Return InternalDTO.Active
             End Get
         End Property
 

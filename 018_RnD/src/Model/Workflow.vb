@@ -125,7 +125,7 @@ Public Class Workflow
     ''' </summary>
     Public ReadOnly Property [IsActive] As NullableBool Implements IWorkflow.IsActive
         Get
-            Return InternalDTO.IsActive
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -152,7 +152,7 @@ Public Class Workflow
     ''' </summary>
     Public ReadOnly Property [LifeCycle] As [Decimal]? Implements IWorkflow.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

@@ -48,13 +48,13 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property IsActive As NullableBool Implements IWorksheet.IsActive
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).IsActive
+            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Active
         End Get
     End Property
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IWorksheet.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 
@@ -231,7 +231,7 @@ Partial Public Class Worksheet
     ''' <summary>Property is readonly</summary>
     Public ReadOnly Property ShortDescription As String Implements IWorksheet.ShortDescription
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).ShortDescription
+            Return DirectCast(InternalDTO, WorksheetHeaderDTO).CodeMask
         End Get
     End Property
 
@@ -269,20 +269,20 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property WorksheetType As Decimal? Implements IWorksheet.WorksheetType
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).WorksheetType
+            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateId
         End Get
     End Property
 
     Public ReadOnly Property WorksheetTypeDescription As String Implements IWorksheet.WorksheetTypeDescription
         Get
             ' Backed by the worksheet type's short description, not a separate long description.
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).WorksheetTypeShortDescription
+            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateShortDescription
         End Get
     End Property
 
     Public ReadOnly Property WorksheetTypeVersion As Decimal? Implements IWorksheet.WorksheetTypeVersion
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).WorksheetTypeVersion
+            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateVersion
         End Get
     End Property
 

@@ -44,7 +44,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements IWorksheetType.IsActive
             Get
-                Return Me.InternalDTO.IsActive
+                Return Me.InternalDTO.Active
             End Get
         End Property
 
@@ -59,7 +59,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycle() As Decimal? Implements IWorksheetType.LifeCycle
             Get
-                Return Me.InternalDTO.LifeCycleID
+                Return Me.InternalDTO.LifeCycle
             End Get
         End Property
 
@@ -77,7 +77,7 @@ Namespace Model
 
         Public ReadOnly Property Version As Decimal? Implements IWorksheetType.Version
             Get
-                Return Me.InternalDTO.Version
+                Return Me.InternalDTO.ObjectVersion
             End Get
         End Property
 
@@ -205,7 +205,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property LifeCycleID As Decimal? Implements IWorksheetType.LifeCycleID
             Get
-                Return Me.InternalDTO.LifeCycleID
+                Return Me.InternalDTO.LifeCycle
             End Get
         End Property
 

@@ -43,7 +43,7 @@ Namespace Model
 
         Public ReadOnly Property IsActive As NullableBool Implements IWorkspace.IsActive
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).IsActive
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Active
             End Get
         End Property
 
@@ -131,7 +131,7 @@ Namespace Model
 
         Public ReadOnly Property LifeCycle() As Decimal? Implements IWorkspace.LifeCycle
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifeCycleID
+                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifeCycle
             End Get
         End Property
 

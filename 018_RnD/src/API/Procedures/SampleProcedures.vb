@@ -192,11 +192,11 @@ Namespace API.Procedures
             lParameterGroup.ParameterProfileVersion = aVersion
 
             lParameterGroup.Context = aParameterProfileContext
-            lParameterGroup.ContextKey1 = aParameterProfileKey1
-            lParameterGroup.ContextKey2 = aParameterProfileKey2
-            lParameterGroup.ContextKey3 = aParameterProfileKey3
-            lParameterGroup.ContextKey4 = aParameterProfileKey4
-            lParameterGroup.ContextKey5 = aParameterProfileKey5
+            lParameterGroup.CONTEXT_KEY1 = aParameterProfileKey1
+            lParameterGroup.CONTEXT_KEY2 = aParameterProfileKey2
+            lParameterGroup.CONTEXT_KEY3 = aParameterProfileKey3
+            lParameterGroup.CONTEXT_KEY4 = aParameterProfileKey4
+            lParameterGroup.CONTEXT_KEY5 = aParameterProfileKey5
 
             Dim lParameterGroupList As New List(Of BusinessLayer.Interfaces.Model.MixedParameterGroupDTO) From {
                 lParameterGroup

@@ -140,19 +140,19 @@ Namespace API.Procedures
             Next
             aFrameObject.Context = aContext
             If aPpContextKeys.Count > 0 Then
-                aFrameObject.ContextKey1 = aPpContextKeys(0).Item2
+                aFrameObject.CONTEXT_KEY1 = aPpContextKeys(0).Item2
             End If
             If aPpContextKeys.Count > 1 Then
-                aFrameObject.ContextKey2 = aPpContextKeys(1).Item2
+                aFrameObject.CONTEXT_KEY2 = aPpContextKeys(1).Item2
             End If
             If aPpContextKeys.Count > 2 Then
-                aFrameObject.ContextKey3 = aPpContextKeys(2).Item2
+                aFrameObject.CONTEXT_KEY3 = aPpContextKeys(2).Item2
             End If
             If aPpContextKeys.Count > 3 Then
-                aFrameObject.ContextKey4 = aPpContextKeys(3).Item2
+                aFrameObject.CONTEXT_KEY4 = aPpContextKeys(3).Item2
             End If
             If aPpContextKeys.Count > 4 Then
-                aFrameObject.ContextKey5 = aPpContextKeys(4).Item2
+                aFrameObject.CONTEXT_KEY5 = aPpContextKeys(4).Item2
             End If
         End Sub
 
@@ -323,7 +323,7 @@ Namespace API.Procedures
                             ' translation lookups below.
                             Dim lParameterDefinition As New BusinessLayer.Interfaces.Model.ParameterDefinitionFullDTO()
                             lParameterDefinition.ID = lParameterSpecSet.ParameterDefinition
-                            lParameterDefinition.Version = lParameterSpecSet.ParameterDefinitionVersion
+                            lParameterDefinition.ObjectVersion = lParameterSpecSet.ParameterDefinitionVersion
                             ' The first attribute whose ShortDescription equals the column name is
                             ' used.
                             Dim lMayContainAttribute As BusinessLayer.Interfaces.Model.AttributeDTO = lParameterSpecSet.Attributes.FirstOrDefault(Function(x) x.ShortDescription = aMayContainColumnName)
@@ -391,16 +391,16 @@ Namespace API.Procedures
 
                         ' First() throws InvalidOperationException when the id and version pair is
                         ' not among this specification's component-list info fields.
-                        Dim lInfoFieldToSave As BusinessLayer.Interfaces.Model.InfoFieldFullDTO = lComponentListInfoFields.Where(Function(lInfoField) lInfoField.ID = lInfoFieldId And lInfoField.Version = lInfoFieldVersion).Select(Function(lInfoField) lInfoField).First()
+                        Dim lInfoFieldToSave As BusinessLayer.Interfaces.Model.InfoFieldFullDTO = lComponentListInfoFields.Where(Function(lInfoField) lInfoField.ID = lInfoFieldId And lInfoField.ObjectVersion = lInfoFieldVersion).Select(Function(lInfoField) lInfoField).First()
 
                         If lInfoFieldToSave IsNot Nothing Then
                             ' The two GetHeader calls give two separate header objects. This one
                             ' receives the components currently stored; the one below starts with
                             ' an empty component list.
-                            Dim lNewComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
+                            Dim lNewComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.ObjectVersion, CultureInfo.InvariantCulture))
 
                             lNewComponentListDto.Components = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentList(aSpecificationId, aSpecificationVersion, Convert.ToDecimal(lInfoFieldToSave.InfoCardNodeNumber, CultureInfo.InvariantCulture), lInfoFieldToSave)
-                            Dim lOldComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.Version, CultureInfo.InvariantCulture))
+                            Dim lOldComponentListDto As BusinessLayer.Interfaces.Model.ComponentListFullDTO = BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetHeader(Convert.ToDecimal(lInfoFieldToSave.ID, CultureInfo.InvariantCulture), Convert.ToDecimal(lInfoFieldToSave.ObjectVersion, CultureInfo.InvariantCulture))
                             lOldComponentListDto.Components = New List(Of BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO)()
 
                             ' The first DTO argument is searched by Identifier, and the second,
@@ -459,11 +459,11 @@ Namespace API.Procedures
             lNewSpecDto.SpecificationType = lSourceSpecValueDTO.SpecificationType
 
             lNewSpecDto.Context = lSourceSpecValueDTO.Context
-            lNewSpecDto.ContextKey1 = lSourceSpecValueDTO.ContextKey1
-            lNewSpecDto.ContextKey2 = lSourceSpecValueDTO.ContextKey2
-            lNewSpecDto.ContextKey3 = lSourceSpecValueDTO.ContextKey3
-            lNewSpecDto.ContextKey4 = lSourceSpecValueDTO.ContextKey4
-            lNewSpecDto.ContextKey5 = lSourceSpecValueDTO.ContextKey5
+            lNewSpecDto.CONTEXT_KEY1 = lSourceSpecValueDTO.ContextKey1
+            lNewSpecDto.CONTEXT_KEY2 = lSourceSpecValueDTO.ContextKey2
+            lNewSpecDto.CONTEXT_KEY3 = lSourceSpecValueDTO.ContextKey3
+            lNewSpecDto.CONTEXT_KEY4 = lSourceSpecValueDTO.ContextKey4
+            lNewSpecDto.CONTEXT_KEY5 = lSourceSpecValueDTO.ContextKey5
             lNewSpecDto.IsCopyOrNewVersion = True
             Dim lSpKeysDto As BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO = BusinessObjectFactory.Belmebex.Specification.Copy(aSourceSpecificationId, aSourceSpecificationVersion, lNewSpecDto)
             Return New RnD.Model.Specification(lSpKeysDto, API)
@@ -592,11 +592,11 @@ Namespace API.Procedures
             aTarget.MaterialDescription = aSource.MaterialDescription
             aTarget.MaterialValue = aSource.MaterialValue
             aTarget.Context = aSource.Context
-            aTarget.ContextKey1 = aSource.ContextKey1
-            aTarget.ContextKey2 = aSource.ContextKey2
-            aTarget.ContextKey3 = aSource.ContextKey3
-            aTarget.ContextKey4 = aSource.ContextKey4
-            aTarget.ContextKey5 = aSource.ContextKey5
+            aTarget.CONTEXT_KEY1 = aSource.ContextKey1
+            aTarget.CONTEXT_KEY2 = aSource.ContextKey2
+            aTarget.CONTEXT_KEY3 = aSource.ContextKey3
+            aTarget.CONTEXT_KEY4 = aSource.ContextKey4
+            aTarget.CONTEXT_KEY5 = aSource.ContextKey5
             aTarget.SpecificationType = aSource.SpecificationType
 
             aTarget.ContextKeys = New List(Of BusinessLayer.Interfaces.Model.ContextKeyDTO)()
@@ -640,7 +640,7 @@ Namespace API.Procedures
                         lNewDtoComponent = New BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO
                         lNewDtoComponent.ID = lComponent.Id
                         lNewDtoComponent.Identifier = Convert.ToDecimal(lComponent.Identifier, CultureInfo.InvariantCulture)
-                        lNewDtoComponent.Version = lComponent.Version
+                        lNewDtoComponent.ObjectVersion = lComponent.Version
                         lNewDtoComponent.Allergens = New List(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO)()
                     End If
 

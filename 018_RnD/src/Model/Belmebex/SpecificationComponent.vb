@@ -190,7 +190,7 @@ Public Class SpecificationComponent
 
     Public ReadOnly Property Version As Decimal? Implements ISpecificationComponent.Version
         Get
-            Return Me.InternalDTO.Version
+            Return Me.InternalDTO.ObjectVersion
         End Get
     End Property
 
@@ -208,7 +208,7 @@ Public Class SpecificationComponent
 
     Public ReadOnly Property IsActive As NullableBool Implements ISpecificationComponent.IsActive
         Get
-            Return Me.InternalDTO.IsActive
+            Return Me.InternalDTO.Active
         End Get
     End Property
 
