@@ -100,7 +100,7 @@ Partial Public Class Document
    lConvertedEntity.WHAT = What.CopyDocument.GetDescription()
    Me.InsertEvent(lConvertedEntity, EventType.CopyDocument)
   Else
-   lConvertedEntity.WHAT = What.NewDocument.GetDescription()
+   lConvertedEntity.WHAT = What.DocumentCreated.GetDescription()
    Me.InsertEvent(lConvertedEntity, EventType.NewDocument)
   End If
   Session.Context.RndvDc.AddFast(Session.Context, lConvertedEntity)

@@ -111,7 +111,7 @@ Partial Public Class Document
 
         lMethodCellAdditionalWhatProperties.Add("CELL_SHORT_DESC", lMethodCell.CELL_SHORT_DESC)
 
-        InsertHistory(lMethodCell, lDocument, What.DocumentDownloadedFromCell, lMethodCellAdditionalWhatProperties)
+        InsertHistory(lMethodCell, lDocument, What.DocumentDownloadedFromMeCell, lMethodCellAdditionalWhatProperties)
 
         ' The document entry gets its own dictionary with the full sample, parameter group,
         ' parameter and method path and their node numbers. DC_VERSION is only in the cell entry.

@@ -85,7 +85,7 @@ Public Class DocumentAttributes
     Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails
         Return New RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails() With
             {
-                .What = CType(What.AttributeDocumentUpdate, RnD.Common.Enums.What).GetDescription()
+                .What = CType(What.DocumentAttributeUpdated, RnD.Common.Enums.What).GetDescription()
             }
     End Function
 
@@ -99,7 +99,7 @@ Public Class DocumentAttributes
     Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails
         Return New RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails() With
            {
-               .What = CType(What.AttributeDocumentDeleted, RnD.Common.Enums.What).GetDescription()
+               .What = CType(What.DocumentAttributeDeleted, RnD.Common.Enums.What).GetDescription()
            }
     End Function
 

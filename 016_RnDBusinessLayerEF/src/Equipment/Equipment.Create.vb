@@ -391,7 +391,7 @@ Partial Public Class Equipment
             CustomMapper.Map(CType(aNewEquipment, EquipmentHeaderDTO), lNewEquipment)
             lNewEquipment.LAST_MODIFIED = DateTime.UtcNow
             lNewEquipment.TRANSFERRED = CInt(NullableBool.False)
-            lNewEquipment.WHAT = What.EquipmentModified.ToString
+            lNewEquipment.WHAT = What.EquipmentUpdated.ToString
         End If
     End Sub
 
@@ -416,7 +416,7 @@ Partial Public Class Equipment
 
         lEquipment.LAST_MODIFIED = DateTime.UtcNow
         lEquipment.TRANSFERRED = CInt(NullableBool.False)
-        lEquipment.WHAT = What.NewEquipment.GetDescription()
+        lEquipment.WHAT = What.EquipmentCreated.GetDescription()
 
         Session.Context.RndvEq.AddFast(Session.Context, lEquipment)
 

@@ -735,9 +735,9 @@ Partial Public Class EquipmentInterventions
 
             'Set what column
             If lOldIntervention.SampleType IsNot Nothing Then
-                lEquipmentIntervention.WHAT = If(aIsManualStartIntervention, What.EquipmentInterventionManuallyStartedWithSample.ToString(), What.EquipmentInterventionStartedWithSample.ToString())
+                lEquipmentIntervention.WHAT = If(aIsManualStartIntervention, What.EquipmentInterventionStartedManuallyWithSampleType.ToString(), What.EquipmentInterventionStartedWithSampleType.ToString())
             Else
-                lEquipmentIntervention.WHAT = If(aIsManualStartIntervention, What.EquipmentInterventionManuallyStartedWithoutSample.ToString(), What.EquipmentInterventionStartedWithoutSample.ToString())
+                lEquipmentIntervention.WHAT = If(aIsManualStartIntervention, What.EquipmentInterventionStartedManuallyWithoutSampleType.ToString(), What.EquipmentInterventionStartedWithoutSampleType.ToString())
             End If
 
             ' SS_FROM is the equipment status read from the entity at the moment the event is
@@ -1184,9 +1184,9 @@ Partial Public Class EquipmentInterventions
             If lItem.lItemFromDatabase IsNot Nothing Then
                 ' The audit description is set before the entity is removed from the context, and
                 ' WHAT after.
-                lItem.lItemFromDatabase.SetAuditWhatDescription(What.EquipmentInterventionDeleted.ToString(), Session, Nothing, Nothing)
+                lItem.lItemFromDatabase.SetAuditWhatDescription(What.EquipmentInterventionRemoved.ToString(), Session, Nothing, Nothing)
                 Session.Context.RndvEqInt.RemoveFast(Session.Context, lItem.lItemFromDatabase)
-                lItem.lItemFromDatabase.WHAT = What.EquipmentInterventionDeleted.ToString()
+                lItem.lItemFromDatabase.WHAT = What.EquipmentInterventionRemoved.ToString()
             End If
         Next
     End Sub
@@ -1262,7 +1262,7 @@ Partial Public Class EquipmentInterventions
             If lComparison.Differences.Any(Function(x) x.PropertyName = "LastScheduled") Then
                 aItemFromDb.WHAT = What.ScheduledInterventionTimeBasedModified.ToString()
             Else
-                aItemFromDb.WHAT = What.EquipmentInterventionChanged.ToString()
+                aItemFromDb.WHAT = What.EquipmentInterventionUpdated.ToString()
             End If
         End If
     End Sub

@@ -94,7 +94,7 @@ Namespace EventTemplate
         ''' <param name="aEntityObject"></param>
         Protected Friend Overrides Function GetAddedState(ByVal aEntityObject As Object) As AttributeAuditDetails
 
-            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateAddAttr)}
+            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateAttributeAdded)}
 
         End Function
 
@@ -108,7 +108,7 @@ Namespace EventTemplate
         ''' <param name="aEntityObject"></param>
         Protected Friend Overrides Function GetDeletedState(ByVal aEntityObject As Object) As AttributeAuditDetails
 
-            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateDeleteAttr)}
+            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateAttributeDeleted)}
 
         End Function
 

@@ -54,15 +54,15 @@ Namespace InfoFieldDefinition
         ''' The audit text depends only on the action. The entity passed in does not change it.
         ''' </summary>
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeUpdate.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeUpdated.GetDescription()}
         End Function
 
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeAdd.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeAdded.GetDescription()}
         End Function
 
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeDelete.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoFieldDefAttributeDeleted.GetDescription()}
         End Function
 
         Protected Overrides Function GetSequenceNumber(aParentInstance As RndvIe) As Decimal

@@ -426,7 +426,7 @@ Namespace InfoProfile
                 lRndvIp.INHERIT_AU = If(aInfoProfile.InheritAttribute = 0, ThreeState.checked, aInfoProfile.InheritAttribute)
                 lRndvIp.IS_PROTECTED = If(aInfoProfile.IsProtected = 0, ThreeState.checked, aInfoProfile.IsProtected)
 
-                lRndvIp.WHAT = What.InfoProfile_Updated.ToString()
+                lRndvIp.WHAT = What.InfoProfileUpdated.ToString()
             End If
         End Sub
 
@@ -486,15 +486,15 @@ Namespace InfoProfile
             If aBaseEntityVersion.HasValue Then
                 Dim customDescriptionProps As New Dictionary(Of String, Object)
                 customDescriptionProps.Add(WhatDescriptionProperties.PreviousVersion.GetDescription, aBaseEntityVersion)
-                an_iprecord.SetAuditWhatDescription(What.InfoProfile_NewVersionCreated.GetDescription, Session,
+                an_iprecord.SetAuditWhatDescription(What.InfoProfileVersionCreated.GetDescription, Session,
                                                     Nothing, customDescriptionProps)
             End If
 
             ' A copy records the source profile as the old record in the audit description.
             If aOldInfoProfileDto Is Nothing Then
-                an_iprecord.WHAT = What.InfoProfile_Created.ToString()
+                an_iprecord.WHAT = What.InfoProfileCreated.ToString()
             Else
-                an_iprecord.WHAT = What.InfoProfile_Copied.ToString()
+                an_iprecord.WHAT = What.InfoProfileCopied.ToString()
                 CustomMapper.Map(aOldInfoProfileDto, oldRecord)
                 an_iprecord.SetAuditWhatDescription(an_iprecord.WHAT, Session, oldRecord, Nothing)
             End If

@@ -46,7 +46,7 @@ Namespace InfoProfile
         lAttributeAuditDetails.Values = GetAuditDetails(lRndvIpIeAu)
       End If
 
-      lAttributeAuditDetails.What = What.ATTRIBUTE_UPDATED.GetDescription
+      lAttributeAuditDetails.What = What.AttributeUpdated.GetDescription
 
       Return lAttributeAuditDetails
     End Function
@@ -61,7 +61,7 @@ Namespace InfoProfile
         lAttributeAuditDetails.Values = GetAuditDetails(lRndvIpIeAu)
       End If
 
-      lAttributeAuditDetails.What = What.ATTRIBUTE_ADDED.GetDescription
+      lAttributeAuditDetails.What = What.AttributeAdded.GetDescription
 
       Return lAttributeAuditDetails
     End Function
@@ -76,7 +76,7 @@ Namespace InfoProfile
         lAttributeAuditDetails.Values = GetAuditDetails(lRndvIpIeAu)
       End If
 
-      lAttributeAuditDetails.What = What.ATTRIBUTE_DELETED.GetDescription
+      lAttributeAuditDetails.What = What.AttributeDeleted.GetDescription
 
       Return lAttributeAuditDetails
     End Function

@@ -94,7 +94,7 @@ Namespace LifeCycle
       For Each lItemFromDatabase In (From lOldLifeCycleType In aOldLifeCycleTypes Select Session.Context.RndvLcLcType.FindFast(Session.Context, aParentId, aParentVersion, lOldLifeCycleType.ID)).Where(Function(x) x IsNot Nothing)
         ' Loads the type so the audit can record its value before the row is deleted.
         lItemFromDatabase.RndvLcType = Session.Context.RndvLcType.FindFast(Session.Context, lItemFromDatabase.LCTYPE)
-        lItemFromDatabase.WHAT = What.LifeCycleTypeRemoved.GetDescription()
+        lItemFromDatabase.WHAT = What.LifeCycleLifeCycleTypeRemoved.GetDescription()
 
         Dim lAdditionalInfo = New Dictionary(Of String, Object) From {
           {"LCTYPE_VALUE", lItemFromDatabase.RndvLcType.LCTYPE_VALUE}
@@ -119,7 +119,7 @@ Namespace LifeCycle
       lLifeCycleUser.VERSION = aParentVersion.Value
       lLifeCycleUser.LCTYPE = aLifeCycleType.ID
       lLifeCycleUser.RndvLcType = Session.Context.RndvLcType.FindFast(Session.Context, aLifeCycleType.ID)
-      lLifeCycleUser.WHAT = What.LifeCycleTypeAdded.GetDescription()
+      lLifeCycleUser.WHAT = What.LifeCycleLifeCycleTypeAdded.GetDescription()
       Session.Context.RndvLcLcType.AddFast(Session.Context, lLifeCycleUser)
     End Sub
 

@@ -103,7 +103,7 @@ Namespace LifeCycle
                     {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lItemFromDatabase.SS).NAME}
                 }
                 ' WHAT must be set first because it is passed into the audit description.
-                lItemFromDatabase.WHAT = CType(What.DELETE_LIFE_CYCLE_STATUS, What).GetDescription
+                lItemFromDatabase.WHAT = CType(What.LifeCycleStatusRemoved, What).GetDescription
                 lItemFromDatabase.SetAuditWhatDescription(lItemFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                 Session.Context.RndvLcSs.RemoveFast(Session.Context, lItemFromDatabase)
             Next
@@ -118,7 +118,7 @@ Namespace LifeCycle
                 Dim lAuditDescriptionMapping = New Dictionary(Of String, Object) From {
                     {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lDTOFromDatabase.SS).NAME}
                 }
-                lDTOFromDatabase.WHAT = CType(What.ADD_LIFE_CYCLE_STATUS, What).GetDescription
+                lDTOFromDatabase.WHAT = CType(What.LifeCycleStatusAdded, What).GetDescription
                 lDTOFromDatabase.SetAuditWhatDescription(lDTOFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                 ' New rows take the parent's ID and version. Both must have a value here, or Value
                 ' throws.
@@ -132,7 +132,7 @@ Namespace LifeCycle
                     Dim lAuditDescriptionMapping = New Dictionary(Of String, Object) From {
                         {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lItemFromDatabase.SS).NAME}
                     }
-                    lItemFromDatabase.WHAT = CType(What.EDIT_LIFE_CYCLE_STATUS, What).GetDescription
+                    lItemFromDatabase.WHAT = CType(What.LifeCycleStatusUpdated, What).GetDescription
                     lItemFromDatabase.SetAuditWhatDescription(lItemFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                     CustomMapper.Map(aLifeCycleStatus, lItemFromDatabase)
                 End If

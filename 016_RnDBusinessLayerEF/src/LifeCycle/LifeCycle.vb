@@ -102,7 +102,7 @@ Namespace LifeCycle
 			newLifecycle.LC_LC_DESC = lc_Desc
 
 			If aBaseEntityVersion IsNot Nothing Then
-				newLifecycle.SetAuditWhatDescription(What.NEW_VERSION.GetDescription, Session, Nothing,
+				newLifecycle.SetAuditWhatDescription(What.NewVersion.GetDescription, Session, Nothing,
 													 New Dictionary(Of String, Object) From {
 													   {WhatDescriptionProperties.VERSION.GetDescription(), aBaseEntityVersion}
 													 })

@@ -99,7 +99,7 @@ Public Class Status
         Dim lRndvObjects = Session.Cache.GetRndvObjects(ObjectType.STATUS, Session.Context)
         ' Without cached settings for the STATUS object type, history logging defaults to on.
         lNewStatus.LOG_HS = If(lRndvObjects IsNot Nothing, lRndvObjects.LOG_HS, NullableBool.True)
-        lNewStatus.WHAT = What.STATUS_CREATED.GetDescription()
+        lNewStatus.WHAT = What.StatusCreated.GetDescription()
         lNewStatus.SS = SequenceGenerator.GetSequence(Of RndvSs)()
         ' The generated ID is copied to the DTO before UpdateTranslations is given aStatus.
         aStatus.ID = lNewStatus.SS
@@ -112,7 +112,7 @@ Public Class Status
     ElseIf CompareObjectsUtils.GetObjectComparer().Compare(lNewStatus, lStatus).Differences.Any() Then
       ' Tracking fields change only when the stored row differs from the submitted values; an
       ' unchanged save writes nothing.
-      lStatus.WHAT = What.STATUS_UPDATED.GetDescription()
+      lStatus.WHAT = What.StatusUpdated.GetDescription()
       lStatus.TRANSFERRED = NullableBool.False
       lStatus.LAST_MODIFIED = DateTime.UtcNow
       CustomMapper.Map(aStatus, lStatus)

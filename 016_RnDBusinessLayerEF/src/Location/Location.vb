@@ -279,7 +279,7 @@ Namespace Location
             End If
 
             If aOldLocation Is Nothing Then
-                Entity2.WHAT = What.LocationInserted.ToString()
+                Entity2.WHAT = What.LocationCreated.ToString()
                 ' LOG_HS is forced on only for fresh inserts; a copy keeps the value mapped from
                 ' the DTO.
                 Entity2.LOG_HS = NullableBool.True

@@ -182,7 +182,7 @@ Public Class MethodCellValueList
     ''' </summary>
     ''' <returns>Updated State of List</returns>
     Protected Overrides Function GetUpdatedState() As String
-        Return What.METHOD_CELL_LIST_UPDATED.ToString()
+        Return What.MethodCellListUpdated.ToString()
     End Function
 
     ''' <summary>

@@ -366,7 +366,7 @@ Namespace MethodDefinition
                     aItemFromDb.CP = -1
                 End If
 
-                aItemFromDb.WHAT = What.MethodCellModification.ToString
+                aItemFromDb.WHAT = What.MethodCellUpdated.ToString
                 Me.Session.Context.Entry(aItemFromDb).CurrentValues.SetValues(aItemFromDb)
             End If
 

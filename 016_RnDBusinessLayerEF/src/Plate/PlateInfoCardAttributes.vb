@@ -101,7 +101,7 @@ Public Class PlateInfoCardAttributes
     End Function
 
     Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-        Return New AttributeAuditDetails With {.What = What.AttributeUpdate.GetDescription}
+        Return New AttributeAuditDetails With {.What = What.AttributeUpdated.GetDescription}
     End Function
 
     Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails

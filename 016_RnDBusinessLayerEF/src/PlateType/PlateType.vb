@@ -760,7 +760,7 @@ Namespace PlateType
         Dim lAttrValued As New Dictionary(Of String, Object) From {
             {WhatDescriptionProperties.base_entity_version.GetDescription, aBaseEntityVersion}
             }
-        newPlateType.SetAuditWhatDescription(What.NEW_VERSION.GetDescription, Session, Nothing, lAttrValued)
+        newPlateType.SetAuditWhatDescription(What.NewVersion.GetDescription, Session, Nothing, lAttrValued)
       End If
 
       If aOldPlateTypeDto Is Nothing Then

@@ -58,7 +58,7 @@ Namespace PlateType
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
 
             Return New AttributeAuditDetails With {
-                .What = Global.RnD.Common.Enums.What.PlateTypeAttributeValueEdited.GetDescription()}
+                .What = Global.RnD.Common.Enums.What.PlateTypeAttributeUpdated.GetDescription()}
 
         End Function
 
@@ -72,7 +72,7 @@ Namespace PlateType
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
 
             Return New AttributeAuditDetails With {
-                .What = Global.RnD.Common.Enums.What.PlateTypeAttDeleted.GetDescription()}
+                .What = Global.RnD.Common.Enums.What.PlateTypeAttributeRemoved.GetDescription()}
 
         End Function
 

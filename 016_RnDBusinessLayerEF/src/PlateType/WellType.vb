@@ -92,9 +92,9 @@ Namespace PlateType
             Common.CustomMapper.Map(aNewWellTypeDto, lNewWellType)
 
             If aOldWellTypeDto Is Nothing Then
-                lNewWellType.WHAT = What.WellTypeAdded.GetDescription()
+                lNewWellType.WHAT = What.WellTypeCreated.GetDescription()
             Else
-                lNewWellType.WHAT = What.WellTypeChanged.GetDescription()
+                lNewWellType.WHAT = What.WellTypeUpdated.GetDescription()
                 Dim lNewPlateTypeDto As New RndvWellType
                 Common.CustomMapper.Map(aOldWellTypeDto, lNewPlateTypeDto)
                 lNewWellType.SetAuditWhatDescription(lNewWellType.WHAT, Session, lNewPlateTypeDto, Nothing)

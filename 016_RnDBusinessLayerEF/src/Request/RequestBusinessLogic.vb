@@ -159,7 +159,7 @@ Namespace Request
             lAddedRndvRqRq.RQ = aFatherRequest.ID.Value
             lAddedRndvRqRq.RQ_CHILD = aChildRequest.ID.Value
             lAddedRndvRqRq.SEQ = aSequence
-            lAddedRndvRqRq.WHAT = What.AssignRequestToRequest.ToString()
+            lAddedRndvRqRq.WHAT = What.RequestAssignedToRequest.ToString()
             Session.Context.RndvRqRq.AddFast(Session.Context, lAddedRndvRqRq)
         End Sub
 

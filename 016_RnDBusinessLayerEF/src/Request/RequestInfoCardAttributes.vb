@@ -142,7 +142,7 @@ Namespace Request
         End Function
 
         Protected Overrides Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeToBeAssigned, aOperationalObject As RndvRqIc) As AttributeDTO
-            Dim attributeInfocard = New RndvRqIcAu() With {.RQ = aOperationalObject.RQ, .IC = aOperationalObject.IC, .ICNODE = aOperationalObject.ICNODE, .WHAT = What.AttributeAddedToInfoCard.GetDescription(), .AddLanguageInstanceDelegate = AddressOf LanguageCreator.UpdateLanguageInstance}
+            Dim attributeInfocard = New RndvRqIcAu() With {.RQ = aOperationalObject.RQ, .IC = aOperationalObject.IC, .ICNODE = aOperationalObject.ICNODE, .WHAT = What.InfoCardAttributeAdded.GetDescription(), .AddLanguageInstanceDelegate = AddressOf LanguageCreator.UpdateLanguageInstance}
             attributeInfocard.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, {aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version})
             ' MapTo must run before the next line, which reads AU, AU_VERSION and VALUE from the
             ' new row.
@@ -162,15 +162,15 @@ Namespace Request
         ''' The audit texts depend only on the kind of change, never on the entity passed in.
         ''' </summary>
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.AttributeChangedInInfoCard.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoCardAttributeUpdated.GetDescription()}
         End Function
 
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.AttributeAddedToInfoCard.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoCardAttributeAdded.GetDescription()}
         End Function
 
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.AttributeDeletedFromInfoCard.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.InfoCardAttributeRemoved.GetDescription()}
         End Function
 
         ''' <summary>

@@ -501,7 +501,7 @@ Namespace Request
         Next
         lRndvRqIc.RndvRqIcLang = lRndvRqIcLangs
 
-        lRndvRqIc.WHAT = What.REQUEST_INFOCARD_ADDED.GetDescription()
+        lRndvRqIc.WHAT = What.RequestInfoCardCreated.GetDescription()
         Session.Context.RndvRqIc.AddFast(Session.Context, lRndvRqIc)
         InsertEvent(lRndvRqIc, EventType.IP_ASSIGNED_TO_RQ,
                     New CustomKeyValuePair(Of String, Object)("IP_VERSION", lRndvRqIc.IP_VERSION))
@@ -657,7 +657,7 @@ Namespace Request
       lRndvRqIc.IC_CLASS = aStubToUpdate.InfoCardClass
       lRndvRqIc.LOG_HS = aStubToUpdate.LogHistory
       lRndvRqIc.IMG_LINK = aStubToUpdate.ImageLink
-      lRndvRqIc.WHAT = What.REQUEST_INFOCARD_UPDATED.GetDescription()
+      lRndvRqIc.WHAT = What.RequestInfoCardUpdated.GetDescription()
 
       Dim lInfoCardDto = New InfoCardFullDTO
       CustomMapper.Map(lRndvRqIc, lInfoCardDto)
@@ -696,7 +696,7 @@ Namespace Request
       lRndvRqIc.LC = aStubToAdd.Lifecycle
       lRndvRqIc.LC_VERSION = aStubToAdd.LifeCycleVersion
       lRndvRqIc.IMG_LINK = aStubToAdd.ImageLink
-      lRndvRqIc.WHAT = What.REQUEST_INFOCARD_ADDED.GetDescription()
+      lRndvRqIc.WHAT = What.RequestInfoCardCreated.GetDescription()
       lRndvRqIc.DSP_TITLE = aStubToAdd.DisplayTitle
       lRndvRqIc.FREQ_TP = aStubToAdd.FrequencyType
       lRndvRqIc.OverridableParentView = aStubToAdd.OverridableParentView

@@ -160,13 +160,13 @@ Namespace Sample
         ''' The What text depends only on the operation, not on the entity passed in.
         ''' </summary>
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.WHAT_SAMPLE_ATTRIBUTE_MODIFIED)}
+            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.SampleAttributeUpdated)}
         End Function
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.WHAT_SAMPLE_ATTRIBUTE_ADDED)}
+            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.SampleAttributeAdded)}
         End Function
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.WHAT_SAMPLE_ATTRIBUTE_DELETED)}
+            Return New AttributeAuditDetails() With {.What = RnD.Common.Enums.EnumExtensions.GetDescription(RnD.Common.Enums.What.SampleAttributeDeleted)}
         End Function
         Protected Overrides Function GetSequenceNumber(aParentInstance As Global.RnD.Model.EF.RndvScMe) As Decimal
 

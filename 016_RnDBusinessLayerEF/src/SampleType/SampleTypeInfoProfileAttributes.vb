@@ -53,7 +53,7 @@ Namespace SampleType
             If Not IsNothing(lRndvStIpAu) Then
                 lResult.Values = getAuditDetails(lRndvStIpAu)
             End If
-            lResult.What = What.sampleTypeInfoProfileAttributeWasUpdated.GetDescription()
+            lResult.What = What.SampleTypeInfoProfileAttributeUpdated.GetDescription()
             Return lResult
         End Function
 
@@ -63,7 +63,7 @@ Namespace SampleType
             If Not IsNothing(lRndvStIpAu) Then
                 lResult.Values = getAuditDetails(lRndvStIpAu)
             End If
-            lResult.What = What.sampleTypeInfoProfileAttributeWasAdded.GetDescription()
+            lResult.What = What.SampleTypeInfoProfileAttributeAdded.GetDescription()
             Return lResult
         End Function
 
@@ -73,7 +73,7 @@ Namespace SampleType
             If Not IsNothing(lRndvStIpAu) Then
                 lResult.Values = getAuditDetails(lRndvStIpAu)
             End If
-            lResult.What = What.sampleTypeInfoProfileAttributeWasDeleted.GetDescription()
+            lResult.What = What.SampleTypeInfoProfileAttributeRemoved.GetDescription()
             Return lResult
         End Function
 

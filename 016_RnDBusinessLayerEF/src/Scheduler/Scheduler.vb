@@ -232,7 +232,7 @@ Namespace Scheduler
             lExistScheduler = Me.GetSchedulerRecord(aParams, lSchedulerType)
             lExistScheduler.RndvScht = lSchedulerType
             Me.InsertEvent(lExistScheduler, EventType.CreateSchedulerType, New CustomKeyValuePair(Of String, Object)("SCHT_VERSION", lExistScheduler.SCHT_VERSION))
-            lExistScheduler.WHAT = What.Scheduler_created.GetDescription()
+            lExistScheduler.WHAT = What.SchedulerCreated.GetDescription()
             Me.Session.Context.RndvSch.AddFast(Me.Session.Context, lExistScheduler)
             CustomMapper.Map(lExistScheduler, lNewScheduler)
             ' The creating user gets Modify on the returned DTO regardless of the default access
@@ -339,7 +339,7 @@ Namespace Scheduler
             ' entered without an ID is created here and its new ID is written back to the entity.
             lScheduerEntityClone.SchedulerGroup = Me.UpdateSchedulerGroup(lScheduerEntityClone.SchedulerGroup, lScheduerEntityClone.SchedulerGroupDescription)
             CustomMapper.Map(lScheduerEntityClone, lScheduler)
-            lScheduler.WHAT = What.Scheduler_attributes_modified.GetDescription()
+            lScheduler.WHAT = What.SchedulerAttributeUpdated.GetDescription()
             Me.InsertEvent(lScheduler, EventType.UpdateSchedulerType, New CustomKeyValuePair(Of String, Object)("SHORT_DESC", lScheduler.SHORT_DESC))
             Me.Session.Context.Entry(lScheduler).CurrentValues.SetValues(lScheduler)
         End Sub

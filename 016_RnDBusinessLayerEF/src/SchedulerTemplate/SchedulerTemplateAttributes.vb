@@ -40,15 +40,15 @@ Namespace SchedulerTemplate
         End Function
 
         Protected Friend Overrides Function GetUpdatedState(ByVal aEntityObject As Object) As Attribute.AttributeAuditDetails
-            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplate_Attribute_Changed.GetDescription}
+            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplateAttributeUpdated.GetDescription}
         End Function
 
         Protected Friend Overrides Function GetAddedState(ByVal aEntityObject As Object) As Attribute.AttributeAuditDetails
-            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplate_Attribute_Added.GetDescription}
+            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplateAttributeAdded.GetDescription}
         End Function
 
         Protected Friend Overrides Function GetDeletedState(ByVal aEntityObject As Object) As Attribute.AttributeAuditDetails
-            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplate_Attribute_Deleted.GetDescription}
+            Return New Attribute.AttributeAuditDetails() With {.What = What.SchedulerTemplateAttributeDeleted.GetDescription}
         End Function
 
         ''' <summary>

@@ -306,8 +306,8 @@ Namespace UserManagement
             Dim lRndvContact As New RndvContact
             CustomMapper.Map(aNewContact, lRndvContact)
             ' WHAT records the audit action for this row.
-            lRndvContact.WHAT = What.AddContact.ToString()
-            lRndvContact.SetAuditWhatDescription(What.AddContact.ToString(), Session, Nothing, Nothing)
+            lRndvContact.WHAT = What.ContactCreated.ToString()
+            lRndvContact.SetAuditWhatDescription(What.ContactCreated.ToString(), Session, Nothing, Nothing)
 
             Session.Context.RndvContact.AddFast(Session.Context, lRndvContact)
         End Sub
@@ -322,7 +322,7 @@ Namespace UserManagement
         ''' </summary>
         Private Sub UpdateContact(aNewContact As ContactFullDTO, ByRef aRndvContactInstance As RndvContact)
             CustomMapper.Map(aNewContact, aRndvContactInstance)
-            aRndvContactInstance.WHAT = What.EditContact.ToString()
+            aRndvContactInstance.WHAT = What.ContactUpdated.ToString()
         End Sub
 
 #End Region

@@ -46,13 +46,13 @@ Namespace UserManagement
 
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As Attribute.AttributeAuditDetails
             Return New Attribute.AttributeAuditDetails() With {
-               .What = What.ContactAttributeCreated.GetDescription
+               .What = What.ContactAttributeAdded.GetDescription
            }
         End Function
 
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As Attribute.AttributeAuditDetails
             Return New Attribute.AttributeAuditDetails() With {
-               .What = What.ContactAttributeDeleted.GetDescription
+               .What = What.ContactAttributeRemoved.GetDescription
            }
         End Function
 

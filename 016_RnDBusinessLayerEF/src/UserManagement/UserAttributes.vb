@@ -40,16 +40,16 @@ Namespace UserManagement
         Protected Friend Overrides Function GetUpdatedState(ByVal aEntityObject As Object) _
             As AttributeAuditDetails
 
-            Return New AttributeAuditDetails() With {.What = What.UserAttributesChanged.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.UserAttributeUpdated.GetDescription()}
 
         End Function
 
         Protected Friend Overrides Function GetAddedState(ByVal aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.UserAttributesAdded.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.UserAttributeAdded.GetDescription()}
         End Function
 
         Protected Friend Overrides Function GetDeletedState(ByVal aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails() With {.What = What.UserAttributesDeleted.GetDescription()}
+            Return New AttributeAuditDetails() With {.What = What.UserAttributeRemoved.GetDescription()}
         End Function
 
         ''' <summary>

@@ -318,7 +318,7 @@ Namespace Workflow
             Dim lInfoField As New Global.RnD.Model.EF.RndvWfIi
             DetermineInfoFieldEntity(lInfoField, aInfoCardStub, aInfoFieldDefinition, aInfoProfileInfoField, aInfoFieldNodeNumber, aInfoFieldDefinitionVersion)
 
-            lInfoField.WHAT = RnD.Common.Enums.What.INFO_FIELD_CREATED.GetDescription
+            lInfoField.WHAT = RnD.Common.Enums.What.InfoFieldCreated.GetDescription
             lInfoField.LOG_HS = aDefaultSettings.LOG_HS
             ' The definition's SC_LC wins. The object default DEF_LC applies only when SC_LC is
             ' Nothing.
@@ -525,7 +525,7 @@ Namespace Workflow
             WorkflowInfoFieldAssambler.Map(aInfoFieldStub, lInfoField)
             lInfoField.WHY = lComment
             ' Rich text updates are logged with their own WHAT text.
-            lInfoField.WHAT = If(lInfoField.DSP_TP = DisplayType.RichTextBox, RnD.Common.Enums.What.RICH_TEXT_INFO_FIELD_UPDATED.GetDescription, RnD.Common.Enums.What.INFO_FIELD_UPDATED.GetDescription)
+            lInfoField.WHAT = If(lInfoField.DSP_TP = DisplayType.RichTextBox, RnD.Common.Enums.What.RICH_TEXT_INFO_FIELD_UPDATED.GetDescription, RnD.Common.Enums.What.InfoFieldUpdated.GetDescription)
 
             CustomMapper.Map(aInfoFieldStub, lInfoFieldDTO)
 
@@ -572,7 +572,7 @@ Namespace Workflow
                 End If
 
                 lInfoField.SS = 1000000D
-                lInfoField.WHAT = RnD.Common.Enums.What.INFO_FIELD_CREATED.GetDescription
+                lInfoField.WHAT = RnD.Common.Enums.What.InfoFieldCreated.GetDescription
                 Session.Context.RndvWfIi.AddFast(Session.Context, lInfoField)
                 ' The event records the definition version carried over from the source.
                 InsertEvent(lInfoField, EventType.INFO_FIELD_ADDED, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))

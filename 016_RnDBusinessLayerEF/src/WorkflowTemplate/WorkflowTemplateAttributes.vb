@@ -42,15 +42,15 @@ Namespace WorkflowTemplate
         ''' Audit entries for changed attributes get this fixed description, whatever the entity.
         ''' </summary>
         Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributesUpdated)}
+            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributeUpdated)}
         End Function
 
         Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributesAdded)}
+            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributeAdded)}
         End Function
 
         Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributesDeleted)}
+            Return New AttributeAuditDetails With {.What = EnumExtensions.GetDescription(What.WorkflowTemplateAttributeRemoved)}
         End Function
 
         ''' <summary>

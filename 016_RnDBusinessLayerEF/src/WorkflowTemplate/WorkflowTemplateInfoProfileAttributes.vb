@@ -66,7 +66,7 @@ Friend Class WorkflowTemplateInfoProfileAttributes
             Dim lAuditDetails As Dictionary(Of String, Object) = GetAuditDetails(lvwWf_tp_Ip_Ie_au)
             lAttributeAuditDetails.Values = lAuditDetails
         End If
-        lAttributeAuditDetails.What = What.WorkflowTemplateInfoProfileAttributeDeleted.GetDescription
+        lAttributeAuditDetails.What = What.WorkflowTemplateInfoProfileAttributeRemoved.GetDescription
         Return lAttributeAuditDetails
     End Function
 

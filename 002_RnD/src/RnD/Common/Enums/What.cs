@@ -3195,6 +3195,1804 @@ namespace RnD.Common.Enums {
         WS_VALIDATION_RESULT,
         X,
         ВнешнОбъем,
-        外箱側標
+        外箱側標,
+
+        // Codes the business layer (016) records as WHAT.
+        /// <summary>
+        /// AA Api
+        /// </summary>
+        AAApi,
+        /// <summary>
+        /// AA Api Remove
+        /// </summary>
+        AAApiRemove,
+        /// <summary>
+        /// AA Api Update
+        /// </summary>
+        AAApiUpdate,
+        /// <summary>
+        /// Adapter Changed
+        /// </summary>
+        AdapterChanged,
+        /// <summary>
+        /// Add Own Task
+        /// </summary>
+        Add_OwnTask,
+        /// <summary>
+        /// Added
+        /// </summary>
+        Added,
+        /// <summary>
+        /// Added746
+        /// </summary>
+        Added746,
+        /// <summary>
+        /// Added748
+        /// </summary>
+        Added748,
+        /// <summary>
+        /// Added New Preferences
+        /// </summary>
+        AddedNewPreferences,
+        /// <summary>
+        /// Add Edsc
+        /// </summary>
+        AddEDSC,
+        /// <summary>
+        /// Add Info Card Manually
+        /// </summary>
+        AddInfoCardManually,
+        /// <summary>
+        /// Add Infofield
+        /// </summary>
+        AddInfofield,
+        /// <summary>
+        /// Add Info Field Definition
+        /// </summary>
+        AddInfoFieldDefinition,
+        /// <summary>
+        /// Add Infofield From Base Version
+        /// </summary>
+        AddInfofieldFromBaseVersion,
+        /// <summary>
+        /// Add Info Field Manually
+        /// </summary>
+        AddInfoFieldManually,
+        /// <summary>
+        /// Add Link To Equip
+        /// </summary>
+        AddLinkToEquip,
+        /// <summary>
+        /// Add Manual Info Card
+        /// </summary>
+        AddManualInfoCard,
+        /// <summary>
+        /// Add Pp Au
+        /// </summary>
+        AddPpAu,
+        /// <summary>
+        /// Add R Tto ST Attribute
+        /// </summary>
+        AddRTtoSTAttribute,
+        /// <summary>
+        /// Adds
+        /// </summary>
+        Adds,
+        /// <summary>
+        /// Add Sample Parameter Group Attribute
+        /// </summary>
+        AddSampleParameterGroupAttribute,
+        /// <summary>
+        /// Add Sample Template Parameter
+        /// </summary>
+        AddSampleTemplateParameter,
+        /// <summary>
+        /// Add Similar Edsc
+        /// </summary>
+        AddSIMILAR_EDSC,
+        /// <summary>
+        /// Add To Collection
+        /// </summary>
+        AddToCollection,
+        /// <summary>
+        /// Add User Profile Overriden Functional Access Rights Entity
+        /// </summary>
+        AddUserProfileOverridenFunctionalAccessRightsEntity,
+        /// <summary>
+        /// Allergen Added
+        /// </summary>
+        AllergenAdded,
+        /// <summary>
+        /// Allergen Removed
+        /// </summary>
+        AllergenRemoved,
+        /// <summary>
+        /// Approval Terminated
+        /// </summary>
+        APPROVAL_TERMINATED,
+        /// <summary>
+        /// Approve
+        /// </summary>
+        APPROVE,
+        /// <summary>
+        /// Approver Approved
+        /// </summary>
+        APPROVER_APPROVED,
+        /// <summary>
+        /// Approver Pending
+        /// </summary>
+        APPROVER_PENDING,
+        /// <summary>
+        /// Approver Signed
+        /// </summary>
+        APPROVER_SIGNED,
+        /// <summary>
+        /// Assigned Document To Info Field
+        /// </summary>
+        AssignedDocumentToInfoField,
+        /// <summary>
+        /// Assigned Document To Info Field For Req
+        /// </summary>
+        AssignedDocumentToInfoFieldForReq,
+        /// <summary>
+        /// Assigned Info Field To Info Card
+        /// </summary>
+        AssignedInfoFieldToInfoCard,
+        /// <summary>
+        /// Assigned Sample Was Removed
+        /// </summary>
+        AssignedSampleWasRemoved,
+        /// <summary>
+        /// Assign Sample Attribute
+        /// </summary>
+        AssignSampleAttribute,
+        /// <summary>
+        /// Attached Document To Info Field
+        /// </summary>
+        AttachedDocumentToInfoField,
+        /// <summary>
+        /// Attrib Edit No Retro
+        /// </summary>
+        AttribEditNoRetro,
+        /// <summary>
+        /// Attribute Value Entered
+        /// </summary>
+        ATTRIBUTE_VALUE_ENTERED,
+        /// <summary>
+        /// Attribute Added
+        /// </summary>
+        AttributeAdded,
+        /// <summary>
+        /// Attribute Assigned
+        /// </summary>
+        AttributeAssigned,
+        /// <summary>
+        /// Attribute Deleted
+        /// </summary>
+        AttributeDeleted,
+        /// <summary>
+        /// Attribute Document Added
+        /// </summary>
+        AttributeDocumentAdded,
+        /// <summary>
+        /// Au74
+        /// </summary>
+        AU74,
+        /// <summary>
+        /// Au75
+        /// </summary>
+        AU75,
+        /// <summary>
+        /// Audit State RTR Added
+        /// </summary>
+        AuditState_RTR_ADDED,
+        /// <summary>
+        /// Audit State RTR Deleted
+        /// </summary>
+        AuditState_RTR_DELETED,
+        /// <summary>
+        /// Audit State RTR Updated
+        /// </summary>
+        AuditState_RTR_UPDATED,
+        /// <summary>
+        /// Auto Cre Ic828
+        /// </summary>
+        AutoCreIc828,
+        /// <summary>
+        /// Body Plan Attribute Added
+        /// </summary>
+        BodyPlanAttributeAdded,
+        /// <summary>
+        /// Body Plan Attribute Deleted
+        /// </summary>
+        BodyPlanAttributeDeleted,
+        /// <summary>
+        /// Body Plan Attribute Updated
+        /// </summary>
+        BodyPlanAttributeUpdated,
+        /// <summary>
+        /// But704
+        /// </summary>
+        But704,
+        /// <summary>
+        /// But712
+        /// </summary>
+        But712,
+        /// <summary>
+        /// But727
+        /// </summary>
+        But727,
+        /// <summary>
+        /// Calculated
+        /// </summary>
+        CALCULATED,
+        /// <summary>
+        /// Card Class Info Field Dc Config
+        /// </summary>
+        CardClassInfoFieldDcConfig,
+        /// <summary>
+        /// Change
+        /// </summary>
+        Change,
+        /// <summary>
+        /// Changed
+        /// </summary>
+        Changed,
+        /// <summary>
+        /// Change Key
+        /// </summary>
+        ChangeKey,
+        /// <summary>
+        /// Changes In Preferences
+        /// </summary>
+        ChangesInPreferences,
+        /// <summary>
+        /// Copy
+        /// </summary>
+        COPY,
+        /// <summary>
+        /// Copy Document
+        /// </summary>
+        CopyDocument,
+        /// <summary>
+        /// Copy Of Parameter
+        /// </summary>
+        CopyOfParameter,
+        /// <summary>
+        /// Copy Sample cs Sppa
+        /// </summary>
+        CopySample_csSPPA,
+        /// <summary>
+        /// Copy Sample cs Sppb
+        /// </summary>
+        CopySample_csSPPB,
+        /// <summary>
+        /// Copy Sample cs Sppc
+        /// </summary>
+        CopySample_csSPPC,
+        /// <summary>
+        /// Create Attribute Assignment to Worksheet
+        /// </summary>
+        Create_Attribute_Assignment_to_Worksheet,
+        /// <summary>
+        /// Created From Request
+        /// </summary>
+        CreatedFromRequest,
+        /// <summary>
+        /// Created New Version
+        /// </summary>
+        CreatedNewVersion,
+        /// <summary>
+        /// Create From Technology Support
+        /// </summary>
+        CreateFromTechnologySupport,
+        /// <summary>
+        /// Create Info C Attribution
+        /// </summary>
+        CreateInfoCAttribution,
+        /// <summary>
+        /// Createitem
+        /// </summary>
+        CREATEITEM,
+        /// <summary>
+        /// Createnewattributeversion
+        /// </summary>
+        CREATENEWATTRIBUTEVERSION,
+        /// <summary>
+        /// Createnewversion
+        /// </summary>
+        CREATENEWVERSION,
+        /// <summary>
+        /// Create New Versionof Infofield
+        /// </summary>
+        CreateNewVersionofInfofield,
+        /// <summary>
+        /// Create New Wt Version
+        /// </summary>
+        CreateNewWtVersion,
+        /// <summary>
+        /// Create Relation
+        /// </summary>
+        CreateRelation,
+        /// <summary>
+        /// Create Spec For LO Parameter cs Sppa
+        /// </summary>
+        CreateSpecForLOParameter_csSPPA,
+        /// <summary>
+        /// Create Spec For LO Parameter cs Sppb
+        /// </summary>
+        CreateSpecForLOParameter_csSPPB,
+        /// <summary>
+        /// Create Spec For LO Parameter cs Sppc
+        /// </summary>
+        CreateSpecForLOParameter_csSPPC,
+        /// <summary>
+        /// Create Wt Record
+        /// </summary>
+        CreateWtRecord,
+        /// <summary>
+        /// Creation
+        /// </summary>
+        CREATION,
+        /// <summary>
+        /// Ct Add
+        /// </summary>
+        CtAdd,
+        /// <summary>
+        /// Ct Changed
+        /// </summary>
+        CtChanged,
+        /// <summary>
+        /// Ct Delete
+        /// </summary>
+        CtDelete,
+        /// <summary>
+        /// Ct Result
+        /// </summary>
+        CtResult,
+        /// <summary>
+        /// Custom Attribute Added
+        /// </summary>
+        customAttributeAdded,
+        /// <summary>
+        /// Custom Attribute Deleted
+        /// </summary>
+        customAttributeDeleted,
+        /// <summary>
+        /// Db What Add Simple
+        /// </summary>
+        DbWhatAddSimple,
+        /// <summary>
+        /// Db What Delete Simple
+        /// </summary>
+        DbWhatDeleteSimple,
+        /// <summary>
+        /// Db What Modify Row Id And Aux
+        /// </summary>
+        DbWhatModifyRowIdAndAux,
+        /// <summary>
+        /// Dc
+        /// </summary>
+        Dc,
+        /// <summary>
+        /// Definition Created
+        /// </summary>
+        DefinitionCreated,
+        /// <summary>
+        /// DEL
+        /// </summary>
+        DEL,
+        /// <summary>
+        /// Delete 001
+        /// </summary>
+        DELETE_001,
+        /// <summary>
+        /// Delete Attribute Assignment to Worksheet
+        /// </summary>
+        Delete_Attribute_Assignment_to_Worksheet,
+        /// <summary>
+        /// Delete Eqdet
+        /// </summary>
+        DELETE_EQDET,
+        /// <summary>
+        /// Delete Request Template Request Template
+        /// </summary>
+        Delete_RequestTemplateRequestTemplate,
+        /// <summary>
+        /// Delete Cy Au Attribute
+        /// </summary>
+        DeleteCyAu_Attribute,
+        /// <summary>
+        /// Deleted Document From Info Field
+        /// </summary>
+        DeletedDocumentFromInfoField,
+        /// <summary>
+        /// Deleted From Technology Support
+        /// </summary>
+        DeletedFromTechnologySupport,
+        /// <summary>
+        /// Deleted GUI
+        /// </summary>
+        DeletedGUI,
+        /// <summary>
+        /// Deleted TAC
+        /// </summary>
+        DeletedTAC,
+        /// <summary>
+        /// Delete Info C Attribution
+        /// </summary>
+        DeleteInfoCAttribution,
+        /// <summary>
+        /// Delete Info Field Definition Definition PBS
+        /// </summary>
+        DeleteInfoFieldDefinitionDefinitionPBS,
+        /// <summary>
+        /// Deletelink
+        /// </summary>
+        DELETELINK,
+        /// <summary>
+        /// Delete Pp Au
+        /// </summary>
+        DeletePpAu,
+        /// <summary>
+        /// Delete Relation
+        /// </summary>
+        DeleteRelation,
+        /// <summary>
+        /// Delete R Tto ST Attribute
+        /// </summary>
+        DeleteRTtoSTAttribute,
+        /// <summary>
+        /// Delete Sample Parameter Group Attribute
+        /// </summary>
+        DeleteSampleParameterGroupAttribute,
+        /// <summary>
+        /// Delete Sample Template Parameter
+        /// </summary>
+        DeleteSampleTemplateParameter,
+        /// <summary>
+        /// Document Assigned TO Spec Infofield
+        /// </summary>
+        DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD,
+        /// <summary>
+        /// Document Assigned TO Spec Infofield Deleted
+        /// </summary>
+        DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED,
+        /// <summary>
+        /// Document Assigned TO Spec Infofield Updated
+        /// </summary>
+        DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED,
+        /// <summary>
+        /// Document Created FOR Infofield
+        /// </summary>
+        DOCUMENT_CREATED_FOR_INFOFIELD,
+        /// <summary>
+        /// Document Downloaded From Method Cell Preview
+        /// </summary>
+        DocumentDownloadedFromMethodCellPreview,
+        /// <summary>
+        /// Document Download From Me Cell Event Added
+        /// </summary>
+        DocumentDownloadFromMeCellEventAdded,
+        /// <summary>
+        /// Document Download From Me Cell Preview Event Added
+        /// </summary>
+        DocumentDownloadFromMeCellPreviewEventAdded,
+        /// <summary>
+        /// Document Download From Plant II Event Added
+        /// </summary>
+        DocumentDownloadFromPlantIIEventAdded,
+        /// <summary>
+        /// Document Download From Request II Event Added
+        /// </summary>
+        DocumentDownloadFromRequestIIEventAdded,
+        /// <summary>
+        /// Document Download From Sample II Event Added
+        /// </summary>
+        DocumentDownloadFromSampleIIEventAdded,
+        /// <summary>
+        /// Document Download From Schedule II Event Added
+        /// </summary>
+        DocumentDownloadFromScheduleIIEventAdded,
+        /// <summary>
+        /// Document Download From Storage Document II Event Added
+        /// </summary>
+        DocumentDownloadFromStorageDocumentIIEventAdded,
+        /// <summary>
+        /// Document Download From Study II Event Added
+        /// </summary>
+        DocumentDownloadFromStudyIIEventAdded,
+        /// <summary>
+        /// Document Download From Workflow II Event Added
+        /// </summary>
+        DocumentDownloadFromWorkflowIIEventAdded,
+        /// <summary>
+        /// Document Template Version Changed
+        /// </summary>
+        DocumentTemplateVersionChanged,
+        /// <summary>
+        /// Done Relation Create
+        /// </summary>
+        DoneRelationCreate,
+        /// <summary>
+        /// Done Relation Delete
+        /// </summary>
+        DoneRelationDelete,
+        /// <summary>
+        /// Done Relation Delete Create
+        /// </summary>
+        DoneRelationDeleteCreate,
+        /// <summary>
+        /// Downloaded
+        /// </summary>
+        Downloaded,
+        /// <summary>
+        /// Downloaded From II
+        /// </summary>
+        DownloadedFromII,
+        /// <summary>
+        /// EC
+        /// </summary>
+        EC,
+        /// <summary>
+        /// Edit
+        /// </summary>
+        Edit,
+        /// <summary>
+        /// Edit Attribute Assignment to Worksheet
+        /// </summary>
+        Edit_Attribute_Assignment_to_Worksheet,
+        /// <summary>
+        /// Edit Customer Task
+        /// </summary>
+        Edit_CustomerTask,
+        /// <summary>
+        /// Edit Own Task
+        /// </summary>
+        Edit_OwnTask,
+        /// <summary>
+        /// Edited
+        /// </summary>
+        Edited,
+        /// <summary>
+        /// Edit Sample Attribute Value
+        /// </summary>
+        EditSampleAttributeValue,
+        /// <summary>
+        /// Edit Spec For LO Parameter cs Sppa
+        /// </summary>
+        EditSpecForLOParameter_csSPPA,
+        /// <summary>
+        /// Edit Spec For LO Parameter cs Sppb
+        /// </summary>
+        EditSpecForLOParameter_csSPPB,
+        /// <summary>
+        /// Edit Spec For LO Parameter cs Sppc
+        /// </summary>
+        EditSpecForLOParameter_csSPPC,
+        /// <summary>
+        /// Elec Sig Verified
+        /// </summary>
+        ElecSigVerified,
+        /// <summary>
+        /// Entities Translations Created
+        /// </summary>
+        EntitiesTranslationsCreated,
+        /// <summary>
+        /// Entities Translations Updated
+        /// </summary>
+        EntitiesTranslationsUpdated,
+        /// <summary>
+        /// EQ Attribut
+        /// </summary>
+        EQ_ATTRIBUT,
+        /// <summary>
+        /// EQ Attribut NEW
+        /// </summary>
+        EQ_ATTRIBUT_NEW,
+        /// <summary>
+        /// EQ Attribut Remove
+        /// </summary>
+        EQ_ATTRIBUT_REMOVE,
+        /// <summary>
+        /// Equipment Intervention Periodic Testing Invalidated
+        /// </summary>
+        EquipmentInterventionPeriodicTestingInvalidated,
+        /// <summary>
+        /// Equipment Intervention Periodic Testing Modified And Invalidated
+        /// </summary>
+        EquipmentInterventionPeriodicTestingModifiedAndInvalidated,
+        /// <summary>
+        /// Equipment Intervention Periodic Testing Modified And Validated
+        /// </summary>
+        EquipmentInterventionPeriodicTestingModifiedAndValidated,
+        /// <summary>
+        /// Equipment Intervention Periodic Testing Validated
+        /// </summary>
+        EquipmentInterventionPeriodicTestingValidated,
+        /// <summary>
+        /// Equipment Intervention Sample Created
+        /// </summary>
+        EquipmentInterventionSampleCreated,
+        /// <summary>
+        /// Equipment Intervention Scheduled By Scheduler
+        /// </summary>
+        EquipmentInterventionScheduledByScheduler,
+        /// <summary>
+        /// Equipment MR Added
+        /// </summary>
+        EquipmentMRAdded,
+        /// <summary>
+        /// Equipment MR Deleted
+        /// </summary>
+        EquipmentMRDeleted,
+        /// <summary>
+        /// Equipment MR Updated
+        /// </summary>
+        EquipmentMRUpdated,
+        /// <summary>
+        /// Equipment Type Delete
+        /// </summary>
+        EquipmentTypeDelete,
+        /// <summary>
+        /// ES
+        /// </summary>
+        ES,
+        /// <summary>
+        /// Event II Document Attached
+        /// </summary>
+        EventIIDocumentAttached,
+        /// <summary>
+        /// Event II Document Lost
+        /// </summary>
+        EventIIDocumentLost,
+        /// <summary>
+        /// Event Iiurl Attached
+        /// </summary>
+        EventIIURLAttached,
+        /// <summary>
+        /// Event Lcurl Attached
+        /// </summary>
+        EventLCURLAttached,
+        /// <summary>
+        /// Event Rn D Ii Created
+        /// </summary>
+        EventRnDIiCreated,
+        /// <summary>
+        /// Event Rn D Ii Updated
+        /// </summary>
+        EventRnDIiUpdated,
+        /// <summary>
+        /// Event Rn D Mtrx Ii Updated
+        /// </summary>
+        EventRnDMtrxIiUpdated,
+        /// <summary>
+        /// Event Template Properties
+        /// </summary>
+        EventTemplateProperties,
+        /// <summary>
+        /// Exec Start Date
+        /// </summary>
+        EXEC_START_DATE,
+        /// <summary>
+        /// Frame Info Profile
+        /// </summary>
+        FrameInfoProfile,
+        /// <summary>
+        /// HDR ADD
+        /// </summary>
+        HDR_ADD,
+        /// <summary>
+        /// HDR DEL NCA
+        /// </summary>
+        HDR_DEL_NCA,
+        /// <summary>
+        /// HDR UPD
+        /// </summary>
+        HDR_UPD,
+        /// <summary>
+        /// I18n218
+        /// </summary>
+        i18n218,
+        /// <summary>
+        /// I18n332
+        /// </summary>
+        i18n332,
+        /// <summary>
+        /// I18n339
+        /// </summary>
+        i18n339,
+        /// <summary>
+        /// I18n375
+        /// </summary>
+        i18n375,
+        /// <summary>
+        /// I18n394
+        /// </summary>
+        i18n394,
+        /// <summary>
+        /// I18n553
+        /// </summary>
+        i18n553,
+        /// <summary>
+        /// I18n557
+        /// </summary>
+        i18n557,
+        /// <summary>
+        /// I18n561
+        /// </summary>
+        i18n561,
+        /// <summary>
+        /// I18n563
+        /// </summary>
+        i18n563,
+        /// <summary>
+        /// IC Added TO RQ Manually
+        /// </summary>
+        IC_ADDED_TO_RQ_MANUALLY,
+        /// <summary>
+        /// II Added TO IC
+        /// </summary>
+        II_ADDED_TO_IC,
+        /// <summary>
+        /// In044 Plate created
+        /// </summary>
+        IN044_Plate_created,
+        /// <summary>
+        /// In045 Sampl assigned to plate
+        /// </summary>
+        IN045_Sampl_assigned_to_plate,
+        /// <summary>
+        /// In046 Plate updated
+        /// </summary>
+        IN046_Plate_updated,
+        /// <summary>
+        /// In051 Sampl removed from plate
+        /// </summary>
+        IN051_Sampl_removed_from_plate,
+        /// <summary>
+        /// In098 Request assign
+        /// </summary>
+        IN098_Request_assign,
+        /// <summary>
+        /// Incremental Version Create
+        /// </summary>
+        INCREMENTAL_VERSION_CREATE,
+        /// <summary>
+        /// Incremental Version Rupdate
+        /// </summary>
+        INCREMENTAL_VERSION_RUPDATE,
+        /// <summary>
+        /// Info Card
+        /// </summary>
+        InfoCard,
+        /// <summary>
+        /// Info Card Added
+        /// </summary>
+        InfoCardAdded,
+        /// <summary>
+        /// Info Card Attached
+        /// </summary>
+        InfoCardAttached,
+        /// <summary>
+        /// Info Card Created
+        /// </summary>
+        InfoCardCreated,
+        /// <summary>
+        /// Info Card Document Created
+        /// </summary>
+        InfoCardDocumentCreated,
+        /// <summary>
+        /// Info Card Updated
+        /// </summary>
+        InfoCardUpdated,
+        /// <summary>
+        /// Info Field
+        /// </summary>
+        InfoField,
+        /// <summary>
+        /// Info Field Created
+        /// </summary>
+        InfoFieldCreated,
+        /// <summary>
+        /// Info Field Dc Config
+        /// </summary>
+        InfoFieldDcConfig,
+        /// <summary>
+        /// Info Field Documents Config
+        /// </summary>
+        InfoFieldDocumentsConfig,
+        /// <summary>
+        /// Info Field Overruled By Info Card
+        /// </summary>
+        InfoFieldOverruledByInfoCard,
+        /// <summary>
+        /// Info Field Overruled By Troubleshooting
+        /// </summary>
+        InfoFieldOverruledByTroubleshooting,
+        /// <summary>
+        /// Infofieldparameterspecsetattribute Added
+        /// </summary>
+        INFOFIELDPARAMETERSPECSETATTRIBUTE_ADDED,
+        /// <summary>
+        /// Infofieldparameterspecsetattribute Deleted
+        /// </summary>
+        INFOFIELDPARAMETERSPECSETATTRIBUTE_DELETED,
+        /// <summary>
+        /// Infofieldparameterspecsetattribute Updated
+        /// </summary>
+        INFOFIELDPARAMETERSPECSETATTRIBUTE_UPDATED,
+        /// <summary>
+        /// Info Profile Ii Dc Config
+        /// </summary>
+        InfoProfileIiDcConfig,
+        /// <summary>
+        /// Ins
+        /// </summary>
+        Ins,
+        /// <summary>
+        /// Ins Del
+        /// </summary>
+        InsDel,
+        /// <summary>
+        /// Insert 000
+        /// </summary>
+        INSERT_000,
+        /// <summary>
+        /// Insert Eqdet
+        /// </summary>
+        INSERT_EQDET,
+        /// <summary>
+        /// Insert Request Template Request Template
+        /// </summary>
+        Insert_RequestTemplateRequestTemplate,
+        /// <summary>
+        /// Insert By Copy
+        /// </summary>
+        InsertByCopy,
+        /// <summary>
+        /// Insert Cy Au Attribute
+        /// </summary>
+        InsertCyAu_Attribute,
+        /// <summary>
+        /// Inserted TAC
+        /// </summary>
+        InsertedTAC,
+        /// <summary>
+        /// Insert Lo
+        /// </summary>
+        InsertLo,
+        /// <summary>
+        /// Insert New Object Version
+        /// </summary>
+        InsertNewObjectVersion,
+        /// <summary>
+        /// Insert Object
+        /// </summary>
+        InsertObject,
+        /// <summary>
+        /// Insert Record
+        /// </summary>
+        InsertRecord,
+        /// <summary>
+        /// Instance Created
+        /// </summary>
+        InstanceCreated,
+        /// <summary>
+        /// Instance Deleted
+        /// </summary>
+        InstanceDeleted,
+        /// <summary>
+        /// Instance Updated
+        /// </summary>
+        InstanceUpdated,
+        /// <summary>
+        /// Last Scheduled Updated
+        /// </summary>
+        LastScheduledUpdated,
+        /// <summary>
+        /// Le Modify
+        /// </summary>
+        leModify,
+        /// <summary>
+        /// Le Modify606
+        /// </summary>
+        leModify606,
+        /// <summary>
+        /// Le New
+        /// </summary>
+        leNew,
+        /// <summary>
+        /// Le Version601
+        /// </summary>
+        leVersion601,
+        /// <summary>
+        /// Libe Appreczone1
+        /// </summary>
+        LibeAppreczone1,
+        /// <summary>
+        /// Libei Lsp Study
+        /// </summary>
+        LibeiLspStudy,
+        /// <summary>
+        /// Link
+        /// </summary>
+        LINK,
+        /// <summary>
+        /// Lrtiip
+        /// </summary>
+        LRTIIP,
+        /// <summary>
+        /// Lrtirt
+        /// </summary>
+        LRTIRT,
+        /// <summary>
+        /// Lrtist
+        /// </summary>
+        LRTIST,
+        /// <summary>
+        /// Lscrap
+        /// </summary>
+        LSCRAP,
+        /// <summary>
+        /// Lscrdf
+        /// </summary>
+        LSCRDF,
+        /// <summary>
+        /// Lscrmt
+        /// </summary>
+        LSCRMT,
+        /// <summary>
+        /// Lstiip
+        /// </summary>
+        LSTIIP,
+        /// <summary>
+        /// Lstipp
+        /// </summary>
+        LSTIPP,
+        /// <summary>
+        /// Lstist
+        /// </summary>
+        LSTIST,
+        /// <summary>
+        /// LY Pref ADD
+        /// </summary>
+        LY_PREF_ADD,
+        /// <summary>
+        /// LY Pref Delete
+        /// </summary>
+        LY_PREF_DELETE,
+        /// <summary>
+        /// LY Pref UPD
+        /// </summary>
+        LY_PREF_UPD,
+        /// <summary>
+        /// ME Edit
+        /// </summary>
+        ME_EDIT,
+        /// <summary>
+        /// ME NEW
+        /// </summary>
+        ME_NEW,
+        /// <summary>
+        /// Method Cell List Filled
+        /// </summary>
+        METHOD_CELL_LIST_FILLED,
+        /// <summary>
+        /// Method Cel Added
+        /// </summary>
+        MethodCelAdded,
+        /// <summary>
+        /// Method Cell Deletion
+        /// </summary>
+        MethodCellDeletion,
+        /// <summary>
+        /// Method Cell Document
+        /// </summary>
+        MethodCellDocument,
+        /// <summary>
+        /// Method Cell Document File
+        /// </summary>
+        MethodCellDocumentFile,
+        /// <summary>
+        /// Method Cell Document Version
+        /// </summary>
+        MethodCellDocumentVersion,
+        /// <summary>
+        /// Method Cell Value List Value Deletion
+        /// </summary>
+        MethodCellValueListValueDeletion,
+        /// <summary>
+        /// Methoddefinition Edit
+        /// </summary>
+        METHODDEFINITION_EDIT,
+        /// <summary>
+        /// Methoddefinition NEW Version From
+        /// </summary>
+        METHODDEFINITION_NEW_VERSION_FROM,
+        /// <summary>
+        /// Method Definition Attribute Added
+        /// </summary>
+        MethodDefinitionAttributeAdded,
+        /// <summary>
+        /// Method Definition Attribute Deleted
+        /// </summary>
+        MethodDefinitionAttributeDeleted,
+        /// <summary>
+        /// Method Definition Attribute Updated
+        /// </summary>
+        MethodDefinitionAttributeUpdated,
+        /// <summary>
+        /// Modification
+        /// </summary>
+        MODIFICATION,
+        /// <summary>
+        /// Modified
+        /// </summary>
+        Modified,
+        /// <summary>
+        /// Modified749
+        /// </summary>
+        Modified749,
+        /// <summary>
+        /// Modify
+        /// </summary>
+        MODIFY,
+        /// <summary>
+        /// Modify Info Field Definition PBS
+        /// </summary>
+        ModifyInfoFieldDefinitionPBS,
+        /// <summary>
+        /// Modify Manual Info Card
+        /// </summary>
+        ModifyManualInfoCard,
+        /// <summary>
+        /// Modify Object
+        /// </summary>
+        ModifyObject,
+        /// <summary>
+        /// Modify Record
+        /// </summary>
+        ModifyRecord,
+        /// <summary>
+        /// Modify User Profile Overriden Functional Access Rights Entity
+        /// </summary>
+        ModifyUserProfileOverridenFunctionalAccessRightsEntity,
+        /// <summary>
+        /// Modify Wt Record
+        /// </summary>
+        ModifyWtRecord,
+        /// <summary>
+        /// New Lot Wft Edited
+        /// </summary>
+        NewLotWftEdited,
+        /// <summary>
+        /// New Lot Wft Inserted
+        /// </summary>
+        NewLotWftInserted,
+        /// <summary>
+        /// New Object
+        /// </summary>
+        NewObject,
+        /// <summary>
+        /// New Variant
+        /// </summary>
+        NewVariant,
+        /// <summary>
+        /// New Version
+        /// </summary>
+        NewVersion,
+        /// <summary>
+        /// New Version Own Task
+        /// </summary>
+        NewVersion_OwnTask,
+        /// <summary>
+        /// New Version Created
+        /// </summary>
+        NewVersionCreated,
+        /// <summary>
+        /// Object Assigned To Sample
+        /// </summary>
+        ObjectAssignedToSample,
+        /// <summary>
+        /// Object Copied
+        /// </summary>
+        ObjectCopied,
+        /// <summary>
+        /// Object Last Scheduled Updated
+        /// </summary>
+        ObjectLastScheduledUpdated,
+        /// <summary>
+        /// Object Modified
+        /// </summary>
+        ObjectModified,
+        /// <summary>
+        /// Object Updated
+        /// </summary>
+        ObjectUpdated,
+        /// <summary>
+        /// Object Version Created
+        /// </summary>
+        ObjectVersionCreated,
+        /// <summary>
+        /// Object Work Space Add
+        /// </summary>
+        ObjectWorkSpaceAdd,
+        /// <summary>
+        /// Object Work Space A Type
+        /// </summary>
+        ObjectWorkSpaceAType,
+        /// <summary>
+        /// Object Work Space Rem
+        /// </summary>
+        ObjectWorkSpaceRem,
+        /// <summary>
+        /// Object Work Space R Type
+        /// </summary>
+        ObjectWorkSpaceRType,
+        /// <summary>
+        /// Origin
+        /// </summary>
+        Origin,
+        /// <summary>
+        /// Parameter Definition ADD
+        /// </summary>
+        PARAMETER_DEFINITION_ADD,
+        /// <summary>
+        /// Parameter Definition Change
+        /// </summary>
+        PARAMETER_DEFINITION_CHANGE,
+        /// <summary>
+        /// Parameter Definition Delete
+        /// </summary>
+        PARAMETER_DEFINITION_DELETE,
+        /// <summary>
+        /// Parameter Definition Attribute Change Ex18
+        /// </summary>
+        ParameterDefinitionAttributeChangeEx18,
+        /// <summary>
+        /// Parameter Definition Attribute Change Ex19
+        /// </summary>
+        ParameterDefinitionAttributeChangeEx19,
+        /// <summary>
+        /// Parameter Definition Attribute Change Ex20
+        /// </summary>
+        ParameterDefinitionAttributeChangeEx20,
+        /// <summary>
+        /// Parameter Group Attached
+        /// </summary>
+        ParameterGroupAttached,
+        /// <summary>
+        /// Parameter Group Copied
+        /// </summary>
+        ParameterGroupCopied,
+        /// <summary>
+        /// Parameter Method
+        /// </summary>
+        ParameterMethod,
+        /// <summary>
+        /// Parameter Profile Context Inserted
+        /// </summary>
+        ParameterProfileContextInserted,
+        /// <summary>
+        /// Parameter Profile Context Removed
+        /// </summary>
+        ParameterProfileContextRemoved,
+        /// <summary>
+        /// Parameter Profile Context Seq Changed
+        /// </summary>
+        ParameterProfileContextSeqChanged,
+        /// <summary>
+        /// Parameter Profile Inserted
+        /// </summary>
+        ParameterProfileInserted,
+        /// <summary>
+        /// Parameter Profile Parameter
+        /// </summary>
+        ParameterProfileParameter,
+        /// <summary>
+        /// Parameter Profile Removed
+        /// </summary>
+        ParameterProfileRemoved,
+        /// <summary>
+        /// Parameter Profile Seq Changed
+        /// </summary>
+        ParameterProfileSeqChanged,
+        /// <summary>
+        /// Pharma Document Download
+        /// </summary>
+        PharmaDocumentDownload,
+        /// <summary>
+        /// Pharma Document Download From Info Profile
+        /// </summary>
+        PharmaDocumentDownloadFromInfoProfile,
+        /// <summary>
+        /// Plate Type Using Attribute
+        /// </summary>
+        PlateTypeUsingAttribute,
+        /// <summary>
+        /// Plau Assigned
+        /// </summary>
+        PLAU_Assigned,
+        /// <summary>
+        /// Plau Changed
+        /// </summary>
+        PLAU_Changed,
+        /// <summary>
+        /// Plau Released
+        /// </summary>
+        PLAU_Released,
+        /// <summary>
+        /// Record Created
+        /// </summary>
+        RecordCreated,
+        /// <summary>
+        /// Record Deleted
+        /// </summary>
+        RecordDeleted,
+        /// <summary>
+        /// Record Inserted
+        /// </summary>
+        RecordInserted,
+        /// <summary>
+        /// Record Updated
+        /// </summary>
+        RecordUpdated,
+        /// <summary>
+        /// Remove
+        /// </summary>
+        Remove,
+        /// <summary>
+        /// Remove Assigned Specification
+        /// </summary>
+        RemoveAssignedSpecification,
+        /// <summary>
+        /// Removed744
+        /// </summary>
+        Removed744,
+        /// <summary>
+        /// Removed745
+        /// </summary>
+        Removed745,
+        /// <summary>
+        /// Remove Equip From Equip
+        /// </summary>
+        RemoveEquipFromEquip,
+        /// <summary>
+        /// Remove From Collection
+        /// </summary>
+        RemoveFromCollection,
+        /// <summary>
+        /// Remove User Profile Overriden Functional Access Rights Entity
+        /// </summary>
+        RemoveUserProfileOverridenFunctionalAccessRightsEntity,
+        /// <summary>
+        /// Request
+        /// </summary>
+        Request,
+        /// <summary>
+        /// Request Class Description Modified
+        /// </summary>
+        RequestClassDescriptionModified,
+        /// <summary>
+        /// Request Location Created
+        /// </summary>
+        RequestLocationCreated,
+        /// <summary>
+        /// Rich Text Info Field Updated
+        /// </summary>
+        RICH_TEXT_INFO_FIELD_UPDATED,
+        /// <summary>
+        /// Rndv Au Attr Val Created
+        /// </summary>
+        RndvAuAttrValCreated,
+        /// <summary>
+        /// Rndv Au Attr Val Updated
+        /// </summary>
+        RndvAuAttrValUpdated,
+        /// <summary>
+        /// Rndv Plt Ip CR
+        /// </summary>
+        RndvPltIp_CR,
+        /// <summary>
+        /// Rndv Plt Ip DE
+        /// </summary>
+        RndvPltIp_DE,
+        /// <summary>
+        /// Rndv Plt Ip UPD
+        /// </summary>
+        RndvPltIp_UPD,
+        /// <summary>
+        /// Rndv Rt Ip Au Added
+        /// </summary>
+        RndvRtIpAuAdded,
+        /// <summary>
+        /// Rndv Rt Ip Au Deleted
+        /// </summary>
+        RndvRtIpAuDeleted,
+        /// <summary>
+        /// Rndv Rt Ip Au Updated
+        /// </summary>
+        RndvRtIpAuUpdated,
+        /// <summary>
+        /// Rndvwftpip Deleted
+        /// </summary>
+        RNDVWFTPIP_DELETED,
+        /// <summary>
+        /// Rndvwftpip Inserted
+        /// </summary>
+        RNDVWFTPIP_INSERTED,
+        /// <summary>
+        /// Rndvwftpip Updated
+        /// </summary>
+        RNDVWFTPIP_UPDATED,
+        /// <summary>
+        /// Rpma DEL
+        /// </summary>
+        RPMA_DEL,
+        /// <summary>
+        /// Rpma INS
+        /// </summary>
+        RPMA_INS,
+        /// <summary>
+        /// Rpma UPD
+        /// </summary>
+        RPMA_UPD,
+        /// <summary>
+        /// Rq Obj Removed
+        /// </summary>
+        RqObjRemoved,
+        /// <summary>
+        /// Rq Rq Created
+        /// </summary>
+        RqRqCreated,
+        /// <summary>
+        /// Rq Samp Assigned
+        /// </summary>
+        RqSampAssigned,
+        /// <summary>
+        /// Rq Spec Assigned
+        /// </summary>
+        RqSpec_Assigned,
+        /// <summary>
+        /// Sample
+        /// </summary>
+        Sample,
+        /// <summary>
+        /// Sample Created In Sample Plan
+        /// </summary>
+        SampleCreatedInSamplePlan,
+        /// <summary>
+        /// Sample Dynamic Info Field Updated
+        /// </summary>
+        SampleDynamicInfoFieldUpdated,
+        /// <summary>
+        /// Sample Header Updated
+        /// </summary>
+        SampleHeaderUpdated,
+        /// <summary>
+        /// Sample Info Card Attribute
+        /// </summary>
+        SampleInfoCardAttribute,
+        /// <summary>
+        /// Sample Info Card Document Created
+        /// </summary>
+        SampleInfoCardDocumentCreated,
+        /// <summary>
+        /// Sample Info Card Document Deleted
+        /// </summary>
+        SampleInfoCardDocumentDeleted,
+        /// <summary>
+        /// Sample Info Card Document Updated
+        /// </summary>
+        SampleInfoCardDocumentUpdated,
+        /// <summary>
+        /// Sample Info Field
+        /// </summary>
+        SampleInfoField,
+        /// <summary>
+        /// Sample Info Profile Assignment
+        /// </summary>
+        SampleInfoProfileAssignment,
+        /// <summary>
+        /// Sample Location Created
+        /// </summary>
+        SampleLocationCreated,
+        /// <summary>
+        /// Sample Parameter Attribute Added
+        /// </summary>
+        SampleParameterAttributeAdded,
+        /// <summary>
+        /// Sample Parameter Attribute Removed
+        /// </summary>
+        SampleParameterAttributeRemoved,
+        /// <summary>
+        /// Sample Parameter Attribute Updated
+        /// </summary>
+        SampleParameterAttributeUpdated,
+        /// <summary>
+        /// Sample Set
+        /// </summary>
+        SampleSet,
+        /// <summary>
+        /// Sampling
+        /// </summary>
+        Sampling,
+        /// <summary>
+        /// Save Info Profile
+        /// </summary>
+        SaveInfoProfile,
+        /// <summary>
+        /// Scheduled Intervention Time Based Modified
+        /// </summary>
+        ScheduledInterventionTimeBasedModified,
+        /// <summary>
+        /// Scheduler Event Info Card Section Updated
+        /// </summary>
+        SchedulerEventInfoCardSectionUpdated,
+        /// <summary>
+        /// Scpa Dc
+        /// </summary>
+        ScpaDc,
+        /// <summary>
+        /// Scpa Dc Removed
+        /// </summary>
+        ScpaDcRemoved,
+        /// <summary>
+        /// SDL Deleted
+        /// </summary>
+        SDL_DELETED,
+        /// <summary>
+        /// SDL Updated
+        /// </summary>
+        SDL_UPDATED,
+        /// <summary>
+        /// Set Sample Parameter Group Attribute
+        /// </summary>
+        SetSampleParameterGroupAttribute,
+        /// <summary>
+        /// Specific Context Delete
+        /// </summary>
+        SPECIFIC_CONTEXT_DELETE,
+        /// <summary>
+        /// Specific Definition Delete
+        /// </summary>
+        SPECIFIC_DEFINITION_DELETE,
+        /// <summary>
+        /// Specific Parameter Profile Delete
+        /// </summary>
+        SPECIFIC_PARAMETER_PROFILE_DELETE,
+        /// <summary>
+        /// Specification In Complex Specification Set Initialized
+        /// </summary>
+        SpecificationInComplexSpecificationSetInitialized,
+        /// <summary>
+        /// Specification Set Initialized
+        /// </summary>
+        SpecificationSetInitialized,
+        /// <summary>
+        /// Stability Study Substance Document
+        /// </summary>
+        StabilityStudySubstanceDocument,
+        /// <summary>
+        /// Standalone Insert
+        /// </summary>
+        StandaloneInsert,
+        /// <summary>
+        /// Status Change Not Allowed
+        /// </summary>
+        StatusChangeNotAllowed,
+        /// <summary>
+        /// ST Deletion
+        /// </summary>
+        STDeletion,
+        /// <summary>
+        /// ST Insertion
+        /// </summary>
+        STInsertion,
+        /// <summary>
+        /// ST Update
+        /// </summary>
+        STUpdate,
+        /// <summary>
+        /// Transisted to status Reanalyzed
+        /// </summary>
+        Transisted_to_status_REANALYZED,
+        /// <summary>
+        /// Transition Added
+        /// </summary>
+        TransitionAdded,
+        /// <summary>
+        /// Transition Became Automatic
+        /// </summary>
+        TransitionBecameAutomatic,
+        /// <summary>
+        /// Transition Condition Added
+        /// </summary>
+        TransitionConditionAdded,
+        /// <summary>
+        /// Transition Condition Changed
+        /// </summary>
+        TransitionConditionChanged,
+        /// <summary>
+        /// Transition Updated
+        /// </summary>
+        TransitionUpdated,
+        /// <summary>
+        /// U
+        /// </summary>
+        U,
+        /// <summary>
+        /// Unassign Sample Attribute
+        /// </summary>
+        UnassignSampleAttribute,
+        /// <summary>
+        /// UPD
+        /// </summary>
+        UPD,
+        /// <summary>
+        /// Update
+        /// </summary>
+        Update,
+        /// <summary>
+        /// Update 002
+        /// </summary>
+        UPDATE_002,
+        /// <summary>
+        /// Update Eqdet
+        /// </summary>
+        UPDATE_EQDET,
+        /// <summary>
+        /// Update Request Template Request Template
+        /// </summary>
+        Update_RequestTemplateRequestTemplate,
+        /// <summary>
+        /// Update By Classification System Change
+        /// </summary>
+        UpdateByClassificationSystemChange,
+        /// <summary>
+        /// Update By Menu Item
+        /// </summary>
+        UpdateByMenuItem,
+        /// <summary>
+        /// Update By Translation
+        /// </summary>
+        UpdateByTranslation,
+        /// <summary>
+        /// Update Cy Au Attribute
+        /// </summary>
+        UpdateCyAu_Attribute,
+        /// <summary>
+        /// Updated custom attribute At26
+        /// </summary>
+        updated_custom_attribute_AT26,
+        /// <summary>
+        /// Update From Cassandra Save
+        /// </summary>
+        UpdateFromCassandraSave,
+        /// <summary>
+        /// Updateitem
+        /// </summary>
+        UPDATEITEM,
+        /// <summary>
+        /// Updatelink
+        /// </summary>
+        UPDATELINK,
+        /// <summary>
+        /// Update Lo
+        /// </summary>
+        UpdateLo,
+        /// <summary>
+        /// Update Lo Commit
+        /// </summary>
+        UpdateLoCommit,
+        /// <summary>
+        /// Update Pp Au
+        /// </summary>
+        UpdatePpAu,
+        /// <summary>
+        /// Update Properties
+        /// </summary>
+        UpdateProperties,
+        /// <summary>
+        /// Update Record
+        /// </summary>
+        UpdateRecord,
+        /// <summary>
+        /// Update Relation
+        /// </summary>
+        UpdateRelation,
+        /// <summary>
+        /// Update R Tto ST Attribute
+        /// </summary>
+        UpdateRTtoSTAttribute,
+        /// <summary>
+        /// Update Sample Parameter Group Attribute
+        /// </summary>
+        UpdateSampleParameterGroupAttribute,
+        /// <summary>
+        /// Update Sample Template Parameter
+        /// </summary>
+        UpdateSampleTemplateParameter,
+        /// <summary>
+        /// Updates In Preferences
+        /// </summary>
+        UpdatesInPreferences,
+        /// <summary>
+        /// Update Wt Record
+        /// </summary>
+        UpdateWtRecord,
+        /// <summary>
+        /// Upd Inf Fld Def
+        /// </summary>
+        UpdInfFldDef,
+        /// <summary>
+        /// User Assigned To Authorization
+        /// </summary>
+        UserAssignedToAuthorization,
+        /// <summary>
+        /// User Assignment Added
+        /// </summary>
+        UserAssignmentAdded,
+        /// <summary>
+        /// User Assignment Changed
+        /// </summary>
+        UserAssignmentChanged,
+        /// <summary>
+        /// User Assignment Removed
+        /// </summary>
+        UserAssignmentRemoved,
+        /// <summary>
+        /// Usercomp Deleted
+        /// </summary>
+        USERCOMP_DELETED,
+        /// <summary>
+        /// Usercomp Inserted
+        /// </summary>
+        USERCOMP_INSERTED,
+        /// <summary>
+        /// Usercomp Update
+        /// </summary>
+        USERCOMP_UPDATE,
+        /// <summary>
+        /// User Has Been Added
+        /// </summary>
+        UserHasBeenAdded,
+        /// <summary>
+        /// User Has Been Deleted
+        /// </summary>
+        UserHasBeenDeleted,
+        /// <summary>
+        /// User Has Been Updated
+        /// </summary>
+        UserHasBeenUpdated,
+        /// <summary>
+        /// User Profile Added
+        /// </summary>
+        UserProfileAdded,
+        /// <summary>
+        /// User Profile Assignment Added
+        /// </summary>
+        UserProfileAssignmentAdded,
+        /// <summary>
+        /// User Profile Assignment Changed
+        /// </summary>
+        UserProfileAssignmentChanged,
+        /// <summary>
+        /// User Profile Assignment Removed
+        /// </summary>
+        UserProfileAssignmentRemoved,
+        /// <summary>
+        /// User Profile Un Assigned
+        /// </summary>
+        UserProfileUnAssigned,
+        /// <summary>
+        /// User Revoked From Authorization
+        /// </summary>
+        UserRevokedFromAuthorization,
+        /// <summary>
+        /// Value List Insert
+        /// </summary>
+        ValueListInsert,
+        /// <summary>
+        /// Value List Update
+        /// </summary>
+        ValueListUpdate,
+        /// <summary>
+        /// W IP Attribute Added
+        /// </summary>
+        W_IP_ATTRIBUTE_ADDED,
+        /// <summary>
+        /// W IP Attribute Deleted
+        /// </summary>
+        W_IP_ATTRIBUTE_DELETED,
+        /// <summary>
+        /// W IP Attribute Updated
+        /// </summary>
+        W_IP_ATTRIBUTE_UPDATED,
+        /// <summary>
+        /// Wft Edited
+        /// </summary>
+        WftEdited,
+        /// <summary>
+        /// Wft Version Changed
+        /// </summary>
+        WftVersionChanged,
+        /// <summary>
+        /// What Sample Method Attribute Added
+        /// </summary>
+        WHAT_SAMPLE_METHOD_ATTRIBUTE_ADDED,
+        /// <summary>
+        /// Worksheet Infocard Attribute
+        /// </summary>
+        WorksheetInfocardAttribute,
+        /// <summary>
+        /// Worksheet Infocard Attribute Deleted
+        /// </summary>
+        WorksheetInfocardAttributeDeleted,
+        /// <summary>
+        /// Worksheet Infocard Attribute Value Changed
+        /// </summary>
+        WorksheetInfocardAttributeValueChanged,
+        /// <summary>
+        /// Worksheet Type Attribute Master Data Added
+        /// </summary>
+        WorksheetTypeAttributeMasterDataAdded,
+        /// <summary>
+        /// Worksheet Type Attribute Master Data Deleted
+        /// </summary>
+        WorksheetTypeAttributeMasterDataDeleted,
+        /// <summary>
+        /// Worksheet Type Attribute Master Data Updated
+        /// </summary>
+        WorksheetTypeAttributeMasterDataUpdated,
+        /// <summary>
+        /// Wp Attribute Added
+        /// </summary>
+        WpAttribute_Added,
+        /// <summary>
+        /// Wp Attribute Removed
+        /// </summary>
+        WpAttribute_Removed,
+        /// <summary>
+        /// Wp Attribute Updated
+        /// </summary>
+        WpAttribute_Updated,
+        /// <summary>
+        /// Wrksh Attch UPD
+        /// </summary>
+        WRKSH_ATTCH_UPD,
+        /// <summary>
+        /// Wrksh INF
+        /// </summary>
+        WRKSH_INF,
+        /// <summary>
+        /// Wrksh INF Translation
+        /// </summary>
+        WRKSH_INF_TRANSLATION,
+        /// <summary>
+        /// Wrksh INF UPD
+        /// </summary>
+        WRKSH_INF_UPD,
+        /// <summary>
+        /// Wrksh REP
+        /// </summary>
+        WRKSH_REP,
+        /// <summary>
+        /// Wrksh REP UPD
+        /// </summary>
+        WRKSH_REP_UPD,
+        /// <summary>
+        /// Wrksh WL UPD
+        /// </summary>
+        WRKSH_WL_UPD,
+        /// <summary>
+        /// WS Info Card
+        /// </summary>
+        WSInfoCard,
+        /// <summary>
+        /// WS Info Card Update
+        /// </summary>
+        WSInfoCardUpdate
     }
 }
