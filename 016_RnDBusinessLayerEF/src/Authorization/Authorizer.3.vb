@@ -27,7 +27,7 @@ Namespace Authorization
             ' configured defaults for ObjectType.PD instead of stored values.
             If lUvpr Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.PD)
+                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ParameterDefinition)
                 aUvpr.IsActive = lOdv.Active
                 aUvpr.StatusAllowModify = lOdv.AllowModify
                 aUvpr.LifeCycleID = lOdv.LifeCycle
@@ -115,7 +115,7 @@ Namespace Authorization
 
             If lUvpp Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.PP)
+                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ParameterProfile)
                 aUvpp.IsActive = lOdv.Active
                 aUvpp.StatusAllowModify = lOdv.AllowModify
                 aUvpp.LifeCycleID = lOdv.LifeCycle
@@ -198,7 +198,7 @@ Namespace Authorization
 
             If lUvst Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ST)
+                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.SampleType)
                 aUvst.IsActive = lOdv.Active
                 aUvst.AllowModify = lOdv.AllowModify
                 aUvst.LifeCycleID = lOdv.LifeCycle
@@ -282,7 +282,7 @@ Namespace Authorization
             ' LC, LC_VERSION, LOG_HS and SS, and the result carries no message.
             If lUvrt Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.RT)
+                Dim lOdv As New ObjectDefaultValues(Session, ObjectType.RequestTemplate)
                 aUvrt.ACTIVE = lOdv.Active
                 aUvrt.ALLOW_MODIFY = lOdv.AllowModify
                 aUvrt.LC = lOdv.LifeCycle

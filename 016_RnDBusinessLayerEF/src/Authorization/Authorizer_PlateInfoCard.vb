@@ -155,7 +155,7 @@ Partial Public Class Authorizer
             End If
 
             ' Set default values 
-            Dim lDefaultValues = New ObjectDefaultValues(Session, ObjectType.INFO_CARD)
+            Dim lDefaultValues = New ObjectDefaultValues(Session, ObjectType.InfoCard)
             ' Lifecycle, LifeCycleVersion and InfoProfileVersion are not touched here, so they
             ' keep the values the caller supplied.
             aInfoCard.IsActive = lDefaultValues.Active

@@ -18,14 +18,14 @@ Namespace EventManager
         Dim mEventSequence As Decimal
 
         Public Sub New()
-            mRoot = New DefaultNode(ObjectType.NotSet)
+            mRoot = New DefaultNode(ObjectType.Undefined)
         End Sub
 
         <Profiling>
         Public Sub Reset()
             ' Only the nodes are dropped. mEventSequence is kept, so numbering continues after a
             ' reset.
-            mRoot = New DefaultNode(ObjectType.NotSet)
+            mRoot = New DefaultNode(ObjectType.Undefined)
         End Sub
 
         Public Sub Insert(ByVal aSession As ISession(Of RnDConnection), ByVal aInsertValue As EventData)

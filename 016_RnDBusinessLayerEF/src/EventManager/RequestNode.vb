@@ -43,11 +43,11 @@ Namespace EventManager
 			End If
 
 			Select Case aInsertValue.ObjectType
-				Case ObjectType.RqSc
+				Case ObjectType.RequestSample
 					' Returning False rejects the join, since the request's sample links come from
 					' the query in InitChildIds.
 					Return False 'continue, currently all joins are handled at once
-				Case ObjectType.Sa
+				Case ObjectType.Sample
 					Return TryAddSample(aInsertValue, aSession)
 				Case Else
 					Return TryAddSampleChild(aInsertValue, aSession)

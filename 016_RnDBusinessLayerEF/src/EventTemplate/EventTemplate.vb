@@ -82,7 +82,7 @@ Namespace EventTemplate
 			Dim lNewEventTemplate As New EventTemplateFullDTO
 			Dim lNewRndvEt As New RndvEt
 
-			Dim lDef = (From x In Session.Context.RndvObjects Where x.OBJECT = ObjectType.EventTempl Select x).FirstOrDefault
+			Dim lDef = (From x In Session.Context.RndvObjects Where x.OBJECT = ObjectType.EventTemplate Select x).FirstOrDefault
 			' The initial status is the target of the transition from status 1000002 in the
 			' default lifecycle. The new row takes that status's ACTIVE and ALLOW_MODIFY flags.
 			Dim lSs = (From x In Session.Context.RndvLcTr Where (x.LC = lDef.DEF_LC AndAlso x.SS_FROM = 1000002D) Select x).FirstOrDefault
@@ -111,7 +111,7 @@ Namespace EventTemplate
 
 			Dim lAccessRightManager = New AccessRightsManager(Session)
 			lNewEventTemplate.LifeCycleDescription = lLifeCycle.NAME
-			lNewEventTemplate.AccessRights = lAccessRightManager.GetInitialAccessRights(ObjectType.EventTempl)
+			lNewEventTemplate.AccessRights = lAccessRightManager.GetInitialAccessRights(ObjectType.EventTemplate)
 			lNewEventTemplate.Attributes = New List(Of AttributeDTO)
 
 			Return lNewEventTemplate

@@ -73,7 +73,7 @@ Namespace History
 
                 ' Request class history ignores the id, version and context keys and reads the
                 ' whole RndvRtClHs view.
-                If (historyObjectType = ObjectType.RequestClass) Then
+                If (historyObjectType = ObjectType.RequestTemplateClass) Then
                     result = GetRequestClassHistory(aSkip, aTake).ToList()
                 Else
                     aAuditableEntity = GetAuditableEntity(aObjectId, aObjectVersion, historyObjectType, aContextKeys)
@@ -139,7 +139,7 @@ Namespace History
                 historyObjectType = DirectCast([Enum].Parse(GetType(ObjectType), aObjectType), ObjectType)
 
                 ' This branch must mirror GetHistory so that the count matches the paged list.
-                If (historyObjectType = ObjectType.RequestClass) Then
+                If (historyObjectType = ObjectType.RequestTemplateClass) Then
                     result = GetRequestClassHistory().Count()
                 Else
                     aAuditableEntity = GetAuditableEntity(aObjectId, aObjectVersion, historyObjectType, aContextKeys)

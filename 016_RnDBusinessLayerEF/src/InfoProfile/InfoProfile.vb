@@ -186,11 +186,11 @@ Namespace InfoProfile
             Dim lIp As New Global.RnD.Model.EF.RndvIp
             ' The new profile takes the target state of this lifecycle's transition from the given
             ' start state. Its ACTIVE and ALLOW_MODIFY flags come from that state.
-            Dim defObj As Global.RnD.Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.IP) _
+            Dim defObj As Global.RnD.Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.InfoProfile) _
                     .Select(Function(lDef) lDef).FirstOrDefault()
 
             Dim defaultLifeCycle As Global.RnD.Model.EF.RndvObjects =
-                    Session.Context.RndvObjects.Where(Function(lDefaultLifeCycle) lDefaultLifeCycle.OBJECT = ObjectType.MK) _
+                    Session.Context.RndvObjects.Where(Function(lDefaultLifeCycle) lDefaultLifeCycle.OBJECT = ObjectType.Sample) _
                         .FirstOrDefault()
 
             Dim ss As Global.RnD.Model.EF.RndvLcTr =
@@ -228,7 +228,7 @@ Namespace InfoProfile
             fld.LifeCycleDescription = ls.NAME
 
             Dim lManager As New AccessRight.AccessRightsManager(Session)
-            fld.AccessRights = lManager.GetInitialAccessRights(ObjectType.IP)
+            fld.AccessRights = lManager.GetInitialAccessRights(ObjectType.InfoProfile)
 
             ' A new profile starts with no attributes, but with the initial access rights for its
             ' object type.

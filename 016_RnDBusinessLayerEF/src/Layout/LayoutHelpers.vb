@@ -73,9 +73,9 @@ Public Class LayoutHelpers
         Else
             Dim lDictionary As Dictionary(Of String, String)
             Select Case aObjectType
-                Case ObjectType.rndv_sc
+                Case ObjectType.Sample
                     lDictionary = SamplePropertyDictionary
-                Case ObjectType.rndv_scme
+                Case ObjectType.SampleMethod
                     lDictionary = MethodPropertyDictionary
                 Case Else
                     Throw New BusinessException(String.Format("ObjectType {0} is not supported by the LayoutHelper.", aObjectType.GetDescription))
@@ -97,11 +97,11 @@ Public Class LayoutHelpers
 
         Dim res As Dictionary(Of String, String)
         Select Case aObjectType
-            Case ObjectType.rndv_sc
+            Case ObjectType.Sample
                 res = SamplePropertyDictionary
-            Case ObjectType.rndv_scme
+            Case ObjectType.SampleMethod
                 res = MethodPropertyDictionary
-            Case ObjectType.rndv_scme_ve
+            Case ObjectType.MethodCell
                 res = CellPropertyDictionary
             Case ObjectType.rndv_scwell
                 res = WellPropertyDictionary
@@ -131,7 +131,7 @@ Public Class LayoutHelpers
                 Return ObjectType.rndv_vp
 
             Case LayoutColumnType.ParameterGroupInfoFieldValue
-                Return ObjectType.rndv_sc
+                Return ObjectType.Sample
 
             Case LayoutColumnType.SampleWellInfoFieldValue
                 Return ObjectType.rndv_scwell
@@ -144,9 +144,9 @@ Public Class LayoutHelpers
             Case Else
                 Select Case lId
                     Case LayoutColumnId.Method
-                        Return ObjectType.rndv_scme
+                        Return ObjectType.SampleMethod
                     Case LayoutColumnId.Cell
-                        Return ObjectType.rndv_scme_ve
+                        Return ObjectType.MethodCell
                     Case Else
                         Throw New BusinessException(String.Format("Bad configuration!"))
                 End Select

@@ -122,7 +122,7 @@ Namespace LifeCycle
 			If (From lLc In Session.Context.RndvLc Where (lLc.NAME.ToLower = newLifecycle.NAME.ToLower OrElse (Not String.IsNullOrEmpty(newLifecycle.LC_DESC) AndAlso lLc.LC_DESC = newLifecycle.LC_DESC)) AndAlso lLc.LC <> newLifecycle.LC).Select(Function(lLc) lLc).Any() Then
 				Throw New BusinessException(GetTranslatedException("SameObjectNameAndShortDesc"))
 			End If
-			Dim rndvObject = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.LC, Session.Context)
+			Dim rndvObject = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.LifeCycle, Session.Context)
 			' Falls back to TRUE when the cache has no entry for this object type.
 			newLifecycle.LOG_HS = If(rndvObject IsNot Nothing, rndvObject.LOG_HS, NullableBool.TRUE)
 			' WHAT always ends as the INSERT description. The values set above only feed

@@ -115,7 +115,7 @@ Namespace LifeCycle
                         .Approved = ss.APPROVED,
                         .Historic = ss.HISTORIC,
                         .Rejected = ss.REJECTED,
-                        .ObjectType = ObjectType.Statuses,
+                        .ObjectType = ObjectType.Status,
                         .UNIQUE_ID = ss.UNIQUE_ID
                   })
     End Function

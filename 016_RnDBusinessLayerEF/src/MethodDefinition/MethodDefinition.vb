@@ -400,11 +400,11 @@ Namespace MethodDefinition
             ' flags and the active life cycle must all exist. They are dereferenced without
             ' checks. Only the default sample life cycle may be missing.
             Dim lDefDc = (From lDef In Session.Context.RndvObjects
-                          Where lDef.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.ME_OHD, Integer)
+                          Where lDef.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.MethodDefinition, Integer)
                           Select lDef).FirstOrDefault
 
             Dim lDefaultLifeCycle = (From lDefLc In Session.Context.RndvObjects
-                                     Where lDefLc.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.METHOD_DEFAULT_LF, Integer)).FirstOrDefault
+                                     Where lDefLc.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.Sample, Integer)).FirstOrDefault
 
             Dim lLifeCycleSs = (From lSs In Session.Context.RndvLcTr
                                 Where lSs.LC = lDefDc.DEF_LC AndAlso lSs.SS_FROM = 1000002
@@ -445,7 +445,7 @@ Namespace MethodDefinition
 
             ' Access rights start from the configured defaults for ME_OHD. Attributes and
             ' equipment types start as empty lists rather than Nothing.
-            lInstance.AccessRights = lAccessRightsManager.GetInitialAccessRights(Global.RnD.Common.Enums.ObjectType.ME_OHD)
+            lInstance.AccessRights = lAccessRightsManager.GetInitialAccessRights(Global.RnD.Common.Enums.ObjectType.MethodDefinition)
             lInstance.Attributes = New List(Of AttributeDTO)
             lInstance.EquipmentTypes = New List(Of EquipmentTypeLinkDTO)
 

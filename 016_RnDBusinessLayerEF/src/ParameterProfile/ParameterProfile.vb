@@ -247,7 +247,7 @@ Namespace ParameterProfile
 
             Dim lManager As New RnD.BusinessLayer.EF.AccessRight.AccessRightsManager(Me.Session)
             lResult.LifeCycleDescription = lLifeCycle.NAME
-            lResult.AccessRights = lManager.GetInitialAccessRights(ObjectType.Parameter_Profile)
+            lResult.AccessRights = lManager.GetInitialAccessRights(ObjectType.ParameterProfile)
             lResult.Attributes = New List(Of AttributeDTO)
 
             Return lResult

@@ -300,7 +300,7 @@ Partial Public Class PlateAssignProcedures
             Case "SampleMethod"
                 lObjectType = RnD.Common.Enums.ObjectType.Method
             Case Else
-                lObjectType = RnD.Common.Enums.ObjectType.NONE
+                lObjectType = RnD.Common.Enums.ObjectType.Undefined
         End Select
 
         Return lObjectType

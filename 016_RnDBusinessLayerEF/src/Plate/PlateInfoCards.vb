@@ -324,7 +324,7 @@ Namespace Plate
 
             ' The info field profile object comes from the session cache, not from a query of its
             ' own.
-            Dim lInfoFieldsPFId As RndvObjects = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.InfoFieldPofile, Session.Context)
+            Dim lInfoFieldsPFId As RndvObjects = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.PlateInfoField, Session.Context)
 
             ' Convert.ToInt32 throws OverflowException for a node above 2147483647. At 1000000 per
             ' new field, that limit is passed after about 2147 steps above zero.
@@ -791,7 +791,7 @@ Namespace Plate
             Dim lNewInfoCards = GetInfoProfileStubs(aInitializer.PlateId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, lfilteredInfoProfilesToAdd)
 
             Dim lAddedInfoCardStubs = InitInfoDetails(lNewInfoCards, True,
-                                                           lReferenceDate, ObjectType.InfoCardOnPlate, aInitializer.PlateId.Value, aModifyFlag).ToList()
+                                                           lReferenceDate, ObjectType.PlateInfoCard, aInitializer.PlateId.Value, aModifyFlag).ToList()
 
             'Mark the InfoCard as Manually Added
             For Each lAddedInfoCard In lAddedInfoCardStubs

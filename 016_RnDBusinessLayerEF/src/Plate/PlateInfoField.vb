@@ -268,7 +268,7 @@ Namespace Plate
                                                Order By lUvpltau.AUSEQ).Select(Function(lUvpltau) lUvpltau.VALUE).FirstOrDefault()
 
                         lDefaultValueString = If(String.IsNullOrEmpty(lDefaultValueString), String.Empty, lDefaultValueString)
-                    ElseIf aInfoFieldDefinition.DEF_AU_LEVEL = ObjectType.Plates.GetDescription() Then
+                    ElseIf aInfoFieldDefinition.DEF_AU_LEVEL = ObjectType.Plate.GetDescription() Then
                         Dim lDefaultPlateValue = (From lUvplau In Session.Context.RndvPlAu
                                                   Where lUvplau.PL = aParentId AndAlso lUvplau.AU = lDefaultValueAsAu
                                                   Order By lUvplau.AUSEQ).Select(Function(lUvplau) lUvplau.VALUE).FirstOrDefault()

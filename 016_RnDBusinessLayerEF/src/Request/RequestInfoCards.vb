@@ -304,7 +304,7 @@ Namespace Request
               .IDENTIFIER = lInfoField.Identifier
               }
 
-      Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.INFO_FIELD, Session.Context)
+      Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.InfoField, Session.Context)
 
       ' The node is narrowed with CInt, so it must stay within Int32. At 1000000 per step that
       ' allows roughly 2147 steps above zero before CInt throws an OverflowException.
@@ -820,7 +820,7 @@ Namespace Request
       Dim lInfoProfileStubs = GetInfoProfileStubs(aInitializer.RequestId.Value, Nothing, aInitializer.ShortDescription,
                                                   aInitializer.Context, lInfoProfilesToAdd)
       Dim lInfoCardStubs As List(Of Stubs.InfoCardStub) =
-          InitInfoDetails(lInfoProfileStubs, True, newInfocardTime, ObjectType.INFO_CARD,
+          InitInfoDetails(lInfoProfileStubs, True, newInfocardTime, ObjectType.InfoCard,
                           aInitializer.RequestId.Value, aModifyFlag).ToList()
       ' This is set after initialization, so it overrides whatever InitInfoDetails assigned.
       For Each lInfoCardStub In lInfoCardStubs

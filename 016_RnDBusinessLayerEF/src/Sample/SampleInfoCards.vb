@@ -582,7 +582,7 @@ Namespace Sample
             Dim lDbIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             Dim lDbInfoFieldDetail = New RndvIpIe() With {.IE = lInfoField.ID.Value, .POS_X = lInfoField.PositionX, .POS_Y = lInfoField.PositionY, .IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden, .DSP_TITLE = lInfoField.DisplayTitle, .DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength, .IDENTIFIER = lInfoField.Identifier, .RADIO_BUTTON_GROUP = lInfoField.RadioButtonGroup}
 
-            Dim lDbRndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.RndvScIi, Session.Context)
+            Dim lDbRndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.SampleInfoField, Session.Context)
 
             ' Convert.ToInt32 throws OverflowException once the node passes Int32.MaxValue
             ' (2,147,483,647). At 1,000,000 per step that is past the 2147th node.

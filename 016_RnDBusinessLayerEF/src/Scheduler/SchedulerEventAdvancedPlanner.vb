@@ -75,7 +75,7 @@ Public Class SchedulerEventAdvancedPlanner
             Dim lNewSampleId = lAssignTestPlan.Key
             Dim lTestPlan = lAssignTestPlan.Value
             Try
-                TestPlanService.AssignTestPlan(ObjectType.SAMPL, lNewSampleId.ToString(), lTestPlan)
+                TestPlanService.AssignTestPlan(ObjectType.Sample, lNewSampleId.ToString(), lTestPlan)
                 Session.Context.SaveChanges()
             Catch ex As Exception
                 RestoreAllEntities(Session.Context)

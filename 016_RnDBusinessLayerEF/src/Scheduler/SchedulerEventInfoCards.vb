@@ -237,7 +237,7 @@ Namespace Scheduler
             Dim lInfoCardList As List(Of InfoCardStub) = InitInfoDetails(lInfoCardStubs,
                 aFilterFrequency,
                 lActualDate,
-                ObjectType.SchedulerEventInfoField_102,
+                ObjectType.SchedulerEventInfoField,
                 aInitializer.EventId,
                 aModifyFlag).ToList
 

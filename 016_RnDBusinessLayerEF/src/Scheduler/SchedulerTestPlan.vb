@@ -20,7 +20,7 @@ Namespace Scheduler
                 Me.Session.Context.RndvSchEvTestPlan.RemoveRange(From x In Me.Session.Context.RndvSchEvTestPlan Where x.EV = aNewEvent.ID.Value)
 
                 '   default selection levels (20: State, 11: Parameters profiles, 9: Parameters definitions, 25: Methods)
-                Dim testPlanToSave = ProcessTestPlan(aNewEvent.ID.Value, 0, New ObjectType() {ObjectType.State, ObjectType.Pp, ObjectType.Pr, ObjectType.Mt}, Nothing, Nothing, aNewEvent.TestPlan)
+                Dim testPlanToSave = ProcessTestPlan(aNewEvent.ID.Value, 0, New ObjectType() {ObjectType.SampleType, ObjectType.ParameterProfile, ObjectType.ParameterDefinition, ObjectType.MethodDefinition}, Nothing, Nothing, aNewEvent.TestPlan)
 
                 Me.Session.Context.RndvSchEvTestPlan.AddRange(testPlanToSave)
             End If
@@ -102,8 +102,8 @@ Namespace Scheduler
 
             ' Only items below the first State row are flattened. The State row itself is never
             ' returned.
-            Dim testPlanWithoutState = aEvent.RndvSchEvTestPlan.Where(Function(x) x.OBJ_TYPE <> ObjectType.State).ToList
-            Dim testPlanStateLvl = aEvent.RndvSchEvTestPlan.FirstOrDefault(Function(x) x.OBJ_TYPE = ObjectType.State)
+            Dim testPlanWithoutState = aEvent.RndvSchEvTestPlan.Where(Function(x) x.OBJ_TYPE <> ObjectType.SampleType).ToList
+            Dim testPlanStateLvl = aEvent.RndvSchEvTestPlan.FirstOrDefault(Function(x) x.OBJ_TYPE = ObjectType.SampleType)
 
             testPlanList.AddRange(ProcessFlatList(testPlanWithoutState, testPlanStateLvl.ID, Nothing))
 
@@ -137,13 +137,13 @@ Namespace Scheduler
                     }
                 With itemToReturn
                     Select Case item.OBJ_TYPE
-                        Case ObjectType.Pp
+                        Case ObjectType.ParameterProfile
                             .ParameterProfileId = item.OBJ_ID
                             ' The sibling position is zero based. For example, the second profile
                             ' under the state gets sequence 1.
                             .ParameterProfileSeq = i
                             .ParameterGroupNode = item.OBJ_NODE
-                        Case ObjectType.Pr
+                        Case ObjectType.ParameterDefinition
                             ' Parameters and methods copy the profile, and for methods also the
                             ' parameter, from aParent, so each row carries its full path.
                             .ParameterProfileId = aParent.ParameterProfileId
@@ -152,7 +152,7 @@ Namespace Scheduler
                             .ParameterDefinitionId = item.OBJ_ID
                             .ParameterDefinitionSeq = i
                             .ParameterNode = item.OBJ_NODE
-                        Case ObjectType.Mt
+                        Case ObjectType.MethodDefinition
                             .ParameterProfileId = aParent.ParameterProfileId
                             .ParameterProfileSeq = aParent.ParameterProfileSeq
                             .ParameterGroupNode = aParent.ParameterGroupNode

@@ -117,7 +117,7 @@ Namespace SchedulerTemplate
             End If
         End Function
         Friend Function CreateSchedulerTemplate() As SchedulerTemplateFullDTO Implements ISchedulerTemplate.CreateSchedulerTemplate
-            Dim lDefLifeCycle = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.leSchedulerTemplate).Select(Function(lDef) lDef).FirstOrDefault()
+            Dim lDefLifeCycle = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.SchedulerTemplate).Select(Function(lDef) lDef).FirstOrDefault()
             ' This is the transition leaving status 1000002D in the default lifecycle. Its target
             ' status supplies ACTIVE, ALLOW_MODIFY and SS for the new record.
             Dim lDefValidTo = (From lSs In Session.Context.RndvLcTr
@@ -157,7 +157,7 @@ Namespace SchedulerTemplate
             'We calculate the allowed AR
             Dim lAccessRigthManager As New AccessRight.AccessRightsManager(Session)
             lNewSchedulerTemplate.Attributes = New List(Of AttributeDTO)
-            lNewSchedulerTemplate.AccessRights = lAccessRigthManager.GetInitialAccessRights(ObjectType.leSchedulerTemplate)
+            lNewSchedulerTemplate.AccessRights = lAccessRigthManager.GetInitialAccessRights(ObjectType.SchedulerTemplate)
             Return lNewSchedulerTemplate
         End Function
         Friend Sub UpdateSchedulerTemplate(aNewSchedulerTemplate As SchedulerTemplateFullDTO, aOldSchedulerTemplate As SchedulerTemplateFullDTO) Implements ISchedulerTemplate.UpdateSchedulerTemplate

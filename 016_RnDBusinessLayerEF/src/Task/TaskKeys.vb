@@ -483,14 +483,14 @@ Namespace Task
         ''' the text, and no match leaves ShortDescription unchanged.
         ''' </summary>
         Friend Sub SetShortDescription(ByVal aTaskKeyDTO As TaskKeyDTO)
-            If {ObjectType.Au, ObjectType.Ie, ObjectType.LoType}.Any(
+            If {ObjectType.Attribute, ObjectType.InfoFieldDefinition, ObjectType.LocationType}.Any(
                                         Function(x) aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(x.GetDescription)) AndAlso
                                             aTaskKeyDTO.ColumnType <> "RndvAu" AndAlso
                                             aTaskKeyDTO.ColumnType <> "RndvIe" AndAlso
                                             aTaskKeyDTO.ColumnType <> "RndvLo" Then
                 Dim lKey As Decimal
                 If Decimal.TryParse(aTaskKeyDTO.ColumnID, lKey) Then
-                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.Au.GetDescription()) Then
+                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.Attribute.GetDescription()) Then
 
                         Dim lAu = (From Au As RndvAu In Session.Context.RndvAu
                                    Where Au.AU = lKey And Au.ACTIVE = 1
@@ -502,7 +502,7 @@ Namespace Task
                         End If
                     End If
 
-                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.Ie.GetDescription()) Then
+                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.InfoFieldDefinition.GetDescription()) Then
 
                         Dim lIe = (From Ie As RndvIe In Session.Context.RndvIe
                                    Where Ie.IE = lKey And Ie.ACTIVE = 1
@@ -513,7 +513,7 @@ Namespace Task
                         End If
                     End If
 
-                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.LoType.GetDescription()) Then
+                    If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.LocationType.GetDescription()) Then
 
                         Dim lLoType = (From LoType As RndvLoType In Session.Context.RndvLoType
                                        Where LoType.LO_TYPE = lKey And LoType.ACTIVE = 1

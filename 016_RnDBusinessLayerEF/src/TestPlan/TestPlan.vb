@@ -387,7 +387,7 @@ Public Class TestPlan
             'Create event after successful assignments
             InsertEventInNewTransaction(New List(Of PrimaryKey) From {
                     New PrimaryKey With {.Name = "SC", .Value = sample}
-            }, ObjectType.RnDvSc, sample, EventType.TestPlanItemAssigned, New CustomKeyValuePair(Of String, Object)() {
+            }, ObjectType.Sample, sample, EventType.TestPlanItemAssigned, New CustomKeyValuePair(Of String, Object)() {
                 New CustomKeyValuePair(Of String, Object)() With {
                     .Key = "TestPlanItem",
                     .Value = testPlanItemDtoList

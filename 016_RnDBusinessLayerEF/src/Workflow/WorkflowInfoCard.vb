@@ -372,7 +372,7 @@ Namespace Workflow
 				.IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden,
 				.DSP_TITLE = lInfoField.DisplayTitle,
 				.DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength, .IDENTIFIER = lInfoField.Identifier}
-			Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.InformationItem, Session.Context)
+			Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.InfoField, Session.Context)
 			InfoFields.CreateInfoField(lNewInfoCardStub, lIeVersion, lIpIe, lInfoFieldNode, lRndvObjects, lInfoField.ObjectVersion.Value)
 			' The history entry goes on the card, not the workflow.
 			History.AddHistoryToEntity(lIc, What.InfoFieldCreated.GetDescription(), $"Info field of Info field definition with SHORT_DESCRIPTION:{lIeVersion.SHORT_DESC} and VERSION:{lIeVersion.VERSION} added manually.", "InfoCard manually added.")

@@ -351,7 +351,7 @@ Namespace Workflow
             End If
 
             If lInfoField.DSP_TP = DisplayType.FixedText Then
-                If ObjectType.Workfow.ToString.Equals(lInfoField.OBJECT_TYPE) AndAlso Not String.IsNullOrEmpty(lInfoField.REFERENCE) Then
+                If ObjectType.Workflow.ToString.Equals(lInfoField.OBJECT_TYPE) AndAlso Not String.IsNullOrEmpty(lInfoField.REFERENCE) Then
                     ' For StaticText fields pointing at a workflow, REFERENCE holds a workflow id
                     ' here. It is replaced by the id of a new worksheet built from that workflow's
                     ' active version, so after creation it no longer names the workflow.

@@ -248,7 +248,7 @@ Namespace Worksheet
                                            .IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden,
                                            .DSP_TITLE = lInfoField.DisplayTitle, .DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength,
                                            .IDENTIFIER = lInfoField.Identifier}
-            Dim lRndvObject = Session.Cache.GetRndvObjects(ObjectType.Information_Field, Session.Context)
+            Dim lRndvObject = Session.Cache.GetRndvObjects(ObjectType.InfoField, Session.Context)
             ' CInt throws OverflowException for a node above 2,147,483,647, which is reached after
             ' 2,147 steps of 1,000,000 from zero.
             InfoFields.CreateInfoField(lCtx, lRndvIe, lIeIp, CInt(lInfoFieldNode), lRndvObject, lInfoField.ObjectVersion.Value)
@@ -670,7 +670,7 @@ Namespace Worksheet
 
 
             Dim lInfoProfileStubs As List(Of KeyValuePair(Of InfoCardStub, IEntity)) = GetInfoProfileStubs(aInitializer.WorksheetId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, lInfoProfilesToAdd)
-            Dim lStubs As List(Of InfoCardStub) = InitInfoDetails(lInfoProfileStubs, True, lTimeStamp, ObjectType.Worksheet_Information_Card, aInitializer.WorksheetId.Value, aModifyFlag).ToList
+            Dim lStubs As List(Of InfoCardStub) = InitInfoDetails(lInfoProfileStubs, True, lTimeStamp, ObjectType.WorksheetInfoCard, aInitializer.WorksheetId.Value, aModifyFlag).ToList
             'imports are always manually added
             For Each stub In lStubs
                 stub.IsManuallyAdded = NullableBool.True

@@ -445,7 +445,221 @@ namespace RnD.Common.Enums
         /// <summary>
         /// A result cell of the result validation grid; not stored.
         /// </summary>
-        Result = Requirements + 2
+        Result = Requirements + 2,
+
+        // Object types the business layer (016) names that have no stored code here; numbered after Result, so no stored number moves.
+        /// <summary>
+        /// Alwp
+        /// </summary>
+        Alwp,
+        /// <summary>
+        /// Area
+        /// </summary>
+        Area,
+        /// <summary>
+        /// Attribute Definition
+        /// </summary>
+        AttributeDefinition,
+        /// <summary>
+        /// Attribute Definition Method
+        /// </summary>
+        AttributeDefinitionMethod,
+        /// <summary>
+        /// C RQ
+        /// </summary>
+        c_RQ,
+        /// <summary>
+        /// C RT
+        /// </summary>
+        c_RT,
+        /// <summary>
+        /// Event Part
+        /// </summary>
+        EventPart,
+        /// <summary>
+        /// Fake
+        /// </summary>
+        Fake,
+        /// <summary>
+        /// Info Profile BOM
+        /// </summary>
+        InfoProfileBOM,
+        /// <summary>
+        /// Info Profile Specification
+        /// </summary>
+        InfoProfileSpecification,
+        /// <summary>
+        /// Info Template
+        /// </summary>
+        InfoTemplate,
+        /// <summary>
+        /// Instr Config
+        /// </summary>
+        InstrConfig,
+        /// <summary>
+        /// Instrument
+        /// </summary>
+        Instrument,
+        /// <summary>
+        /// Internal Storage Document
+        /// </summary>
+        InternalStorageDocument,
+        /// <summary>
+        /// Item
+        /// </summary>
+        Item,
+        /// <summary>
+        /// Material Requirement
+        /// </summary>
+        MATERIAL_REQUIREMENT,
+        /// <summary>
+        /// Method Definition Property
+        /// </summary>
+        MethodDefinitionProperty,
+        /// <summary>
+        /// Method Property
+        /// </summary>
+        MethodProperty,
+        /// <summary>
+        /// Object Field Data
+        /// </summary>
+        ObjectFieldData,
+        /// <summary>
+        /// Objects
+        /// </summary>
+        Objects,
+        /// <summary>
+        /// Plant
+        /// </summary>
+        Plant,
+        /// <summary>
+        /// Plate Method Cell
+        /// </summary>
+        PlateMethodCell,
+        /// <summary>
+        /// Plate Type Life Cycle
+        /// </summary>
+        PlateTypeLifeCycle,
+        /// <summary>
+        /// Request Responses
+        /// </summary>
+        RequestResponses,
+        /// <summary>
+        /// Request Schedule
+        /// </summary>
+        RequestSchedule,
+        /// <summary>
+        /// Request Type
+        /// </summary>
+        RequestType,
+        /// <summary>
+        /// Rnd Request Request
+        /// </summary>
+        RndRequestRequest,
+        /// <summary>
+        /// Rn D Rnd Rq Sc
+        /// </summary>
+        RnDRndRqSc,
+        /// <summary>
+        /// Rndv scwell
+        /// </summary>
+        rndv_scwell,
+        /// <summary>
+        /// Rndv sm
+        /// </summary>
+        rndv_sm,
+        /// <summary>
+        /// Rndv smpr
+        /// </summary>
+        rndv_smpr,
+        /// <summary>
+        /// Rndv vp
+        /// </summary>
+        rndv_vp,
+        /// <summary>
+        /// Rndv wofv
+        /// </summary>
+        rndv_wofv,
+        /// <summary>
+        /// Sample Comment
+        /// </summary>
+        SampleComment,
+        /// <summary>
+        /// Sample Subtype
+        /// </summary>
+        SampleSubtype,
+        /// <summary>
+        /// Sample Sheet
+        /// </summary>
+        SAMPLE_SHEET,
+        /// <summary>
+        /// Sampling
+        /// </summary>
+        Sampling,
+        /// <summary>
+        /// Schedule
+        /// </summary>
+        Schedule,
+        /// <summary>
+        /// So
+        /// </summary>
+        So,
+        /// <summary>
+        /// Standard Info Profile
+        /// </summary>
+        StandardInfoProfile,
+        /// <summary>
+        /// Sto
+        /// </summary>
+        Sto,
+        /// <summary>
+        /// Sub Sample
+        /// </summary>
+        SubSample,
+        /// <summary>
+        /// Subsampling
+        /// </summary>
+        Subsampling,
+        /// <summary>
+        /// Substance
+        /// </summary>
+        Substance,
+        /// <summary>
+        /// Tplan
+        /// </summary>
+        TPLAN,
+        /// <summary>
+        /// Version
+        /// </summary>
+        Version,
+        /// <summary>
+        /// Version Part
+        /// </summary>
+        VersionPart,
+        /// <summary>
+        /// Version Request
+        /// </summary>
+        VersionRequest,
+        /// <summary>
+        /// Vu So
+        /// </summary>
+        vuSo,
+        /// <summary>
+        /// Vu Sto
+        /// </summary>
+        vuSto,
+        /// <summary>
+        /// Workfloworrarea
+        /// </summary>
+        Workfloworrarea,
+        /// <summary>
+        /// Worksheet Cell
+        /// </summary>
+        WorksheetCell,
+        /// <summary>
+        /// Work List
+        /// </summary>
+        WORK_LIST
     }
 
 }
