@@ -183,8 +183,8 @@ Namespace ParameterProfile
                                  AndAlso x.CONTEXT_KEY3 = lHeader.ContextKey3 _
                                  AndAlso x.CONTEXT_KEY4 = lHeader.ContextKey4 _
                                  AndAlso x.CONTEXT_KEY5 = lHeader.ContextKey5 _
-                                 AndAlso x.ALLOW_MODIFY = DbEnums.AllowModify.Allow _
-                                 AndAlso x.ACTIVE = DbEnums.Active.Active)
+                                 AndAlso x.ALLOW_MODIFY = AllowModify.Yes _
+                                 AndAlso x.ACTIVE = NullableBool.True)
 
             Dim lReturnValue As ParameterProfileFullDTO
 
@@ -229,7 +229,7 @@ Namespace ParameterProfile
             Dim lRNDVPP As New RnD.Model.EF.RndvPp
             lRNDVPP.PP = SequenceGenerator.GetSequence(Of RnD.Model.EF.RndvPp)()
             lRNDVPP.ACTIVE = lFlags.ACTIVE
-            lRNDVPP.AR = DbEnums.AccessRight.No_Access
+            lRNDVPP.AR = RnD.Common.Enums.AccessRight.NoAccess
             lRNDVPP.ALLOW_MODIFY = lFlags.ALLOW_MODIFY
             lRNDVPP.LC = lDEFLIFECYCLE.DEF_LC
             lRNDVPP.LC_VERSION = lLifeCycle.VERSION
@@ -237,11 +237,11 @@ Namespace ParameterProfile
             lRNDVPP.SS = CType(lDefaultStatus.SS_TO, Decimal?)
             ' CreateNewVersion relies on the first version being 1.
             lRNDVPP.VERSION = 1
-            lRNDVPP.NEVER_CREATE_METHODS = DbEnums.NeverCreateMethods.NotSet
-            lRNDVPP.INHERIT_AU = CType(DbEnums.InheritAu.No, ThreeState)
+            lRNDVPP.NEVER_CREATE_METHODS = NullableBool.Undefined
+            lRNDVPP.INHERIT_AU = ThreeState.No
             lRNDVPP.SC_LC = If(lDefaultLifeCycle Is Nothing, CType(Nothing, Decimal?), lDefaultLifeCycle.DEF_LC)
-            lRNDVPP.ALLOW_ANY_PR = DbEnums.AllowAnyPr.NotSet
-            lRNDVPP.CONFIRM_ASSIGN = CType(DbEnums.ConfirmAssign.[No], NullableBool)
+            lRNDVPP.ALLOW_ANY_PR = NullableBool.Undefined
+            lRNDVPP.CONFIRM_ASSIGN = NullableBool.No
 
             CustomMapper.Map(lRNDVPP, lResult)
 

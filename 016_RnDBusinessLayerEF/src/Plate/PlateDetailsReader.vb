@@ -25,8 +25,15 @@ Namespace Plate
 
 #Region "Constances"
 
+        ''' <summary>
+        ''' The custom functions that style the wells in each visualization mode, named after the
+        ''' custom function type each implements.
+        ''' </summary>
+        Private Const AssignmentVisualizationCustomFunction As String = "PlateAssignmentStyle.vb"
+        Private Const ValidationVisualizationCustomFunction As String = "PlateValidationStyle.vb"
+        Private Const DataEntryVisualizationCustomFunction As String = "PlateDataEntryStyle.vb"
 
-        Private Shared Log As LorriVio.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(Plate))
+        Private Shared Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(Plate))
 
 #End Region
 

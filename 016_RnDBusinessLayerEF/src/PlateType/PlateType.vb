@@ -185,7 +185,7 @@ Namespace PlateType
       ' at most one editable version per plate type is expected.
       Dim lPlt As RndvPlt = Session.Context.RndvPlt.SingleOrDefault(Function(x) x.PT = aId.Value AndAlso
                                                                         x.ALLOW_MODIFY = AllowModify.Yes AndAlso
-                                                                        x.ACTIVE = ActiveState.No)
+                                                                        x.ACTIVE = NullableBool.False)
 
       If lPlt IsNot Nothing Then
         Dim lRecord As New PlateTypeFullDTO
@@ -618,7 +618,7 @@ Namespace PlateType
                                     Select lFlags).FirstOrDefault
       Dim lLifeCycleRecord As RndvLc = (From lLifeCycle In Session.Context.RndvLc
                                         Where lLifeCycle.LC = lObjectDefinition.DEF_LC And
-                                              lLifeCycle.ACTIVE = ActiveState.Yes
+                                              lLifeCycle.ACTIVE = NullableBool.True
                                         Select lLifeCycle).FirstOrDefault
 
       ' The ID is drawn from the sequence now, before anything is saved, so it is used up even if

@@ -192,7 +192,7 @@ Namespace SampleType
         Friend Function GetEditableVersion(aId As Decimal?) As SampleTypeFullDTO Implements RnD.BusinessLayer.Interfaces.SampleType.ISampleType.GetEditableVersion
             Dim lSampleType = Session.Context.RndvSt.SingleOrDefault(Function(x) x.ST = aId.Value AndAlso
                                                                         x.ALLOW_MODIFY = AllowModify.Yes AndAlso
-                                                                        x.ACTIVE = SampleTypeActive.Inactive)
+                                                                        x.ACTIVE = NullableBool.False)
 
             Dim lResult As SampleTypeFullDTO
             If lSampleType IsNot Nothing Then
@@ -387,7 +387,7 @@ Namespace SampleType
                 Select(Function(lFlags) lFlags).FirstOrDefault()
 
             Dim lDefaultLifeCycleDTO = Session.Context.RndvLc.
-                Where(Function(lLifeCycle) lLifeCycle.LC = lDefaultSampleType.DEF_LC And lLifeCycle.ACTIVE = SampleTypeActive.Active).
+                Where(Function(lLifeCycle) lLifeCycle.LC = lDefaultSampleType.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).
                 Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
 
@@ -570,7 +570,7 @@ Namespace SampleType
         ''' there is none.
         ''' </summary>
         Public Function GetSampleTypeIdByShortDescription(aShortDesc As String) As Decimal? Implements RnD.BusinessLayer.Interfaces.SampleType.ISampleType.GetSampleTypeIdByShortDescription
-            Dim lSampleType As SampleTypeRecord = Session.Context.RndvSt.FirstOrDefault(Function(x) (x.ACTIVE = SampleTypeActive.Active AndAlso x.SHORT_DESC.Equals(aShortDesc)))
+            Dim lSampleType As SampleTypeRecord = Session.Context.RndvSt.FirstOrDefault(Function(x) (x.ACTIVE = NullableBool.True AndAlso x.SHORT_DESC.Equals(aShortDesc)))
             If lSampleType Is Nothing Then
                 Throw New BusinessException(String.Format(GetTranslatedException("SampleTypeNotFoundOrHasNoActiveVersion"), aShortDesc))
             End If

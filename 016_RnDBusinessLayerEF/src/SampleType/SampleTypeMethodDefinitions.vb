@@ -55,7 +55,7 @@ Namespace SampleType
             For Each lUvprMt In lUvpr.RndvPrMt
                 ' Every active row with this method ID is added, whatever its version. Adding
                 ' inside the loop keeps the results in link order.
-                Dim lUvmt = From mt In Session.Context.RndvMt Where mt.MT = lUvprMt.MT AndAlso mt.ACTIVE = GlobalConstants.dbTrue
+                Dim lUvmt = From mt In Session.Context.RndvMt Where mt.MT = lUvprMt.MT AndAlso mt.ACTIVE = NullableBool.True
                                                         Select New MethodDefinitionHeaderDTO With {
                                                             .Description = mt.DESCRIPTION,
                                                             .ShortDescription = mt.SHORT_DESC,
@@ -82,7 +82,7 @@ Namespace SampleType
 
             ' With ALLOW_ANY_MT the linked methods are ignored. The list then comes back sorted by
             ' short description, not by description.
-            If lUvpr.ALLOW_ANY_MT = GlobalConstants.dbTrue Then
+            If lUvpr.ALLOW_ANY_MT = NullableBool.True Then
                 Return GetAllPossibleMethodDefinitions()
             End If
 
@@ -146,7 +146,7 @@ Namespace SampleType
 
         Private Function GetMixedMethodDTOs(lUvpr As RndvPr) As IEnumerable(Of MixedMethodDTO)
 
-            If lUvpr.ALLOW_ANY_MT = GlobalConstants.dbTrue Then
+            If lUvpr.ALLOW_ANY_MT = NullableBool.True Then
                 Return GetAllPossibleMixedMethodDefinitions()
             End If
 
@@ -189,7 +189,7 @@ Namespace SampleType
         ''' </summary>
         Private Function GetAllPossibleMethodDefinitions() As IEnumerable(Of MethodDefinitionFullDTO)
             Return (From lUvmt In Session.Context.RndvMt
-                                               Where lUvmt.ACTIVE = GlobalConstants.dbTrue
+                                               Where lUvmt.ACTIVE = NullableBool.True
                                                Select New MethodDefinitionFullDTO With {
                                                    .Description = lUvmt.DESCRIPTION,
                                                    .ShortDescription = lUvmt.SHORT_DESC,
@@ -201,7 +201,7 @@ Namespace SampleType
 
         Private Function GetAllPossibleMixedMethodDefinitions() As IEnumerable(Of MixedMethodDTO)
             Return (From lUvmt In Session.Context.RndvMt
-                    Where lUvmt.ACTIVE = GlobalConstants.dbTrue
+                    Where lUvmt.ACTIVE = NullableBool.True
                     Order By lUvmt.DESCRIPTION
                     Select New MixedMethodDTO With {
                         .Description = lUvmt.DESCRIPTION,
@@ -267,7 +267,7 @@ Namespace SampleType
                     Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, Uvstpp.PP, lPpVersion.Version, Uvstpp.CONTEXT, Uvstpp.CONTEXT_KEY1, Uvstpp.CONTEXT_KEY2, Uvstpp.CONTEXT_KEY3, Uvstpp.CONTEXT_KEY4, Uvstpp.CONTEXT_KEY5)
 
                     ' Add the active assigned property pages to the list
-                    If lUvpp.ACTIVE = GlobalConstants.dbTrue Then
+                    If lUvpp.ACTIVE = NullableBool.True Then
                         lAssignedSamplePropPages.Add(lUvpp)
                     End If
                 End If
@@ -285,7 +285,7 @@ Namespace SampleType
                     If Not lPrVersion Is Nothing Then
                         Dim lUvpr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, uvstppupr.PR, lPrVersion.Version)
                         ' Only active parameters are kept
-                        If lUvpr.ACTIVE = GlobalConstants.dbTrue Then
+                        If lUvpr.ACTIVE = NullableBool.True Then
                             lAssignedSamplePropPageParameters.Add(lUvpr)
                         End If
                     End If
@@ -302,7 +302,7 @@ Namespace SampleType
                     ' Check if the mt is active, otherwise we are ignoring it
                     If Not lMtVersion Is Nothing Then
                         Dim activeMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, uvpruvmt.MT, lMtVersion.Version)
-                        If lAssignedSamplePropPageParameter.ACTIVE = GlobalConstants.dbTrue Then
+                        If lAssignedSamplePropPageParameter.ACTIVE = NullableBool.True Then
 
                             ' De-duplication is by MT alone, so the first version found for an ID
                             ' wins. Later versions reached through other parameters are ignored.

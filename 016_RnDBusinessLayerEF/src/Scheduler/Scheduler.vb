@@ -53,6 +53,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mSchedulerEventInfoCards As SchedulerEventInfoCards
         ''' <summary>
         ''' Helpers are created on first use and share this object's session, so they work in the
         ''' same context as the scheduler itself.
@@ -105,6 +106,7 @@ Namespace Scheduler
 
             Return aResult
         End Function
+        Private mTimeZone As EF.Timezone.TimeZone
         Private ReadOnly Property TimeZone As EF.Timezone.TimeZone
             Get
                 If Me.mTimeZone Is Nothing Then
@@ -114,6 +116,7 @@ Namespace Scheduler
             End Get
         End Property
 
+        Private mSchedulerAccessRights As SchedulerAccessRights
         Private ReadOnly Property AccessRights() As SchedulerAccessRights
             Get
                 If Me.mSchedulerAccessRights Is Nothing Then

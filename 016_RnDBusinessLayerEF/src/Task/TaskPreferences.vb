@@ -26,7 +26,7 @@ Public Class TaskPreferences
 
 
     Public Sub Update(newPreferences As List(Of TaskPreferenceDTO), oldPreferences As List(Of TaskPreferenceDTO), aParentID As Decimal?, aParentVersion As Decimal?) Implements ITaskPreferences.Update
-        Dim objectsComparer As CompareObjects = CompareObjectsUtils.GetObjectComparer()
+        Dim objectsComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
 
         ' When the two lists have no differences, nothing is added, changed or removed.
         If Not objectsComparer.Compare(newPreferences, oldPreferences).Differences.Any() Then
@@ -95,7 +95,7 @@ Public Class TaskPreferences
 
     Private Sub UpdateTaskPreference(aNewTaskPreference As TaskPreferenceDTO, aOldTaskPreference As TaskPreferenceDTO,
                                             aItemFromDb As RndvTkPref)
-        Dim objectsComparer As CompareObjects = CompareObjectsUtils.GetObjectComparer(GetType(TaskKeyDTO))
+        Dim objectsComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(TaskKeyDTO))
 
         ' A preference whose values are unchanged leaves the tracked entity untouched.
         If Not objectsComparer.Compare(aNewTaskPreference, aOldTaskPreference).Differences.Any() Then

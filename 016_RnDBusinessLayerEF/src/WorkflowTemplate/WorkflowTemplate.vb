@@ -136,7 +136,7 @@ Namespace WorkflowTemplate
         Friend Function GetEditableVersion(aId As Decimal?) As WorkflowTemplateFullDTO Implements IWorkflowTemplate.GetEditableVersion
             ' SingleOrDefault allows at most one checked-out inactive version per template id and
             ' throws if there are more.
-            Dim lRndvWfTp = Session.Context.RndvWfTp.SingleOrDefault(Function(x) x.WF_TP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = StatusFlag.Inactive)
+            Dim lRndvWfTp = Session.Context.RndvWfTp.SingleOrDefault(Function(x) x.WF_TP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = NullableBool.False)
 
             If lRndvWfTp IsNot Nothing Then
                 Dim lWorkflowTemplate As New WorkflowTemplateFullDTO()
@@ -158,7 +158,7 @@ Namespace WorkflowTemplate
 
             Dim lWorkflowTemplate As New WorkflowTemplateFullDTO()
             Dim lRndvWfTp As New RndvWfTp()
-            Dim lRndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lObjDef.DEF_LC And lLifeCycle.ACTIVE = StatusFlag.Active Select lLifeCycle).FirstOrDefault()
+            Dim lRndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lObjDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True Select lLifeCycle).FirstOrDefault()
             lRndvWfTp.WF_TP = SequenceGenerator.GetSequence(Of RndvWfTp)()
             lRndvWfTp.ACTIVE = lStatusFlags.ACTIVE
             lRndvWfTp.ALLOW_MODIFY = lStatusFlags.ALLOW_MODIFY

@@ -24,6 +24,18 @@ Namespace Worksheet
 		''' Defaults to True, so formatting is applied unless a definition turns it off.
 		''' </summary>
 		Public Property ShouldApplyFormat As Boolean = True
+		''' <summary>
+		''' The keys of the sample method (and its reanalysis) whose properties give the column its
+		''' title when TitlePropertySelector is set.
+		''' </summary>
+		Public Property SampleBasedMethodId As Decimal?
+		Public Property ParameterGroupId As Decimal?
+		Public Property ParameterGroupNode As Decimal?
+		Public Property ParameterId As Decimal?
+		Public Property ParameterNode As Decimal?
+		Public Property MethodId As Decimal?
+		Public Property MethodNode As Decimal?
+		Public Property Reanalysis As Decimal?
 	End Class
 
 	''' <summary>

@@ -119,6 +119,31 @@ Namespace Worksheet
 
 #Region "Class Members"
 
+        ''' <summary>
+        ''' Keys of the extended properties a grid cell carries to the client. Those the client sends
+        ''' back are named as the savable cell's properties (NumericValue, RawValue, CommentRequired,
+        ''' Equipment, EquipmentVersion).
+        ''' </summary>
+        Private Const NumericValuePropertyName As String = "NumericValue"
+        Private Const RawValuePropertyName As String = "RawValue"
+        Private Const CellCommentRequired As String = "CommentRequired"
+        Private Const UsedEquipmentIdPropertyName As String = "Equipment"
+        Private Const UsedEquipmentVersionPropertyName As String = "EquipmentVersion"
+        Private Const AutoRecalculatePropertyName As String = "AutoRecalculate"
+        Private Const CellTypePropertyName As String = "CellType"
+        Private Const CellShortDescriptionPropertyName As String = "CellShortDescription"
+        Private Const CellReanalysisPropertyName As String = "Reanalysis"
+        Private Const VersionPropertyName As String = "Version"
+        Private Const RadioButtonGroup As String = "RadioButtonGroup"
+        Private Const MethodCellInputSourcePropertyName As String = "InputSource"
+        Private Const MethodCellInputTypePropertyName As String = "InputType"
+        Private Const MethodShortDescriptionPropertyName As String = "MethodShortDescription"
+        Private Const MethodSampleShortDescriptionPropertyName As String = "SampleShortDescription"
+        Private Const IsMethodResultPropertyName As String = "IsMethodResult"
+        Private Const MethodAllowModifyProperty As String = "MethodAllowModify"
+        Private Const TrainingModeProperty As String = "TrainingMode"
+        Private Const CompetenceCertificationProperty As String = "CompetenceCertification"
+
         Private Enum WorksheetCellValueFormat
             Formatted
             Raw

@@ -19,6 +19,20 @@ Namespace Worksheet
         End Sub
 
         ''' <summary>
+        ''' An enum-typed entity property is stored through its string twin, the property of the same
+        ''' name with this suffix (ALLOW_MODIFY_STR for ALLOW_MODIFY).
+        ''' </summary>
+        Protected Const EnumSuffix As String = "_STR"
+
+        ''' <summary>
+        ''' Keys under which the configured value list, its type and the component join a method
+        ''' cell's items; WorksheetDetailsDataSource reads them under these names.
+        ''' </summary>
+        Protected Const ValueListProperty As String = "ValueList"
+        Protected Const ValueListTypeProperty As String = "ValueListType"
+        Protected Const MethodCellComponentProperty As String = "Component"
+
+        ''' <summary>
         ''' Entity set names are taken from the DbSet properties of RnDConnection, not from the
         ''' entity types.
         ''' </summary>
