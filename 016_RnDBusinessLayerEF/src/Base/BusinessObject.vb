@@ -48,7 +48,7 @@ Namespace Base
         ''' </summary>
         Protected mTimeZone As Timezone.TimeZone
         Protected mHistory As History.History
-        Protected mHistoryManager As History.HistoryManager
+        Friend mHistoryManager As History.HistoryManager
 
 #End Region
 
