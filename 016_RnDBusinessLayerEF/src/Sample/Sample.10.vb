@@ -31,7 +31,7 @@ Namespace Sample
         ''' This function is used by the event processor service, because the session is not initialized there, and no interface is used.
         ''' </summary>
         ''' <returns></returns>
-        Private Function CreateInternal(aParams As InitializerStub, aExtendedParameters As List(Of ExtendedParameter), Optional aContext As List(Of ContextKeyDTO) = Nothing, Optional aSampleCreationUserPreference As ScCreatePg = Nothing, Optional aInfoCards As ICollection(Of InfoCardStub) = Nothing,
+        Friend Function CreateInternal(aParams As InitializerStub, aExtendedParameters As List(Of ExtendedParameter), Optional aContext As List(Of ContextKeyDTO) = Nothing, Optional aSampleCreationUserPreference As ScCreatePg = Nothing, Optional aInfoCards As ICollection(Of InfoCardStub) = Nothing,
                                         Optional aParameterGroups As ICollection(Of ParameterGroupStub) = Nothing, Optional aConfigurationalLinkObject As RndvRtSt = Nothing) As SampleFullDTO
             Dim lResult As New SampleFullDTO
             Dim lInfoCardStubs As ICollection(Of InfoCardStub)
@@ -88,7 +88,7 @@ Namespace Sample
 
             Dim lAfCustomContext = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, Global.RnD.Model.ISample)(Session, True)
 
-            lAfCustomContext.SetMapper(Sub(lSrc, dst) Copy(lSrc, dst)).SetContextSourceObject(lResult)
+            lAfCustomContext.SetMapper(Sub(lSrc, dst) Global.RnD.BusinessLayer.Interfaces.DeepCopy.Copy(lSrc, dst)).SetContextSourceObject(lResult)
 
             If aInfoCards Is Nothing Then
                 InfoCards.SetContextResolver(lAfCustomContext.ContextResolver)

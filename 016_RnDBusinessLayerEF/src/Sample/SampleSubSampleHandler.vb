@@ -136,6 +136,33 @@ Namespace Sample
             Return lTasks
         End Function
 
+        ''' <summary>
+        ''' Creates one sub-sample of aParentSample from the details prepared on the calling thread
+        ''' (its initializer, info cards and parameter groups), in a session of its own that is added
+        ''' to aSessions and saved later by Save. The new sample shares this handler, so its own
+        ''' sub-samples are collected here too. The parent-child links, and their sequence, are
+        ''' written by Save (AssignSampleToSample), so aSequenceNumber is not stored here.
+        ''' </summary>
+        Public Function CreateChildSample(ByVal aParentSample As SampleSequenceRecord,
+                                          ByVal aChildSampleTypeInformation As SampleTypeInformation,
+                                          ByVal aInitializer As Stubs.InitializerStub,
+                                          ByVal aReferenceDate As DateTimeOffset,
+                                          ByVal aSequenceNumber As Decimal,
+                                          ByVal aSessions As ConcurrentBag(Of OrderedSession),
+                                          ByVal aInfoCards As ICollection(Of Stubs.InfoCardStub),
+                                          ByVal aParameterGroups As ICollection(Of Stubs.ParameterGroupStub)) As SubSampleCreationResult
+            aInitializer.ReferenceDate = aReferenceDate
+            aInitializer.Template = aChildSampleTypeInformation.SampleType
+            aInitializer.TemplateVersion = aChildSampleTypeInformation.SampleTypeVersion
+            Return Sessions.CreateNewOrUseExistingForTask(Session.CurrentUser, aSessions).InvokeMethodInSession(
+                Function(lSession)
+                    Dim lSample As New Sample(lSession) With {.SampleSubSampleHandler = Me}
+                    Dim lSubSampleDto = lSample.CreateInternal(aInitializer, New List(Of ExtendedParameter), Nothing, Nothing, aInfoCards, aParameterGroups)
+                    Dim lSubSample = lSession.Context.RndvSc.Local.First(Function(x) x.SC = aInitializer.SampleId)
+                    Return New SubSampleCreationResult(lSubSampleDto, aParentSample, lSubSample)
+                End Function)
+        End Function
+
         Public Function Save() As List(Of SampleFullDTO)
             ' A span of -1 milliseconds means an infinite timeout, so WaitAll blocks until every
             ' task ends.
