@@ -31,7 +31,7 @@ Public Class EnquiryComponentAssembler
             .ICNODE = Convert.ToDecimal(aInfoField.InfoCardNodeNumber, System.Globalization.CultureInfo.InvariantCulture)
             .IINODE = Convert.ToDecimal(aInfoField.InfoFieldNodeNumber, System.Globalization.CultureInfo.InvariantCulture)
             .CP = Convert.ToDecimal(aComponent.ID, System.Globalization.CultureInfo.InvariantCulture)
-            .CP_VERSION = Convert.ToDecimal(aComponent.Version, System.Globalization.CultureInfo.InvariantCulture)
+            .CP_VERSION = Convert.ToDecimal(aComponent.ObjectVersion, System.Globalization.CultureInfo.InvariantCulture)
             .SHORT_DESC = aComponent.ShortDescription
             .DESCRIPTION = aComponent.Description
             .QUANTITY = aComponent.Quantity

@@ -321,7 +321,7 @@ Public Class EnquiryInfoCards
 
         lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
 
-        Dim lInfoFieldDefinition As Model.EF.RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+        Dim lInfoFieldDefinition As Model.EF.RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
         ' This RndvIpIe is built only to carry the layout from the DTO into CreateInfoField
         ' and is not added to the context here.
         Dim lEnicIe As Model.EF.RndvIpIe = New Model.EF.RndvIpIe
@@ -338,7 +338,7 @@ Public Class EnquiryInfoCards
 
         Dim lInfoFieldRndvObject As Model.EF.RndvObjects = Me.Session.Cache.GetRndvObjects(Common.Enums.ObjectType.InfoField, Session.Context)
 
-        InfoFields.CreateInfoField(lInfoCardStub, lInfoFieldDefinition, lEnicIe, Convert.ToInt32(lInfoFieldNode), lInfoFieldRndvObject, Convert.ToDecimal(lInfoField.Version, Globalization.CultureInfo.InvariantCulture))
+        InfoFields.CreateInfoField(lInfoCardStub, lInfoFieldDefinition, lEnicIe, Convert.ToInt32(lInfoFieldNode), lInfoFieldRndvObject, Convert.ToDecimal(lInfoField.ObjectVersion, Globalization.CultureInfo.InvariantCulture))
 
         ' History is written on the card after the field has been created.
         History.AddHistoryToEntity(lEnic, Common.Enums.What.SSAdded.GetDescription(),

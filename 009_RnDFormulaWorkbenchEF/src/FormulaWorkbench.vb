@@ -137,7 +137,7 @@ Public Class FormulaWorkbench
             Dim lFormulationLayout = FormulationAssignedLayouts.GetAssignedFormulationLayouts(aRequest.ID).FirstOrDefault(Function(x) x.LayoutType = LayoutType.FormulationCalculations)
             If lFormulationLayout Is Nothing Then
                 Log.Warn($"Request {aRequest.ID} is configured to have FWB, but has no layouts defined. 
-                           Make sure that RT {aRequest.RequestTemplate} version {aRequest.RequestTemplateVersion} has FWB layouts assigned")
+                           Make sure that RT {aRequest.TemplateId} version {aRequest.TemplateVersion} has FWB layouts assigned")
                 Exit Sub
             End If
 

@@ -226,7 +226,7 @@ Public Class FormulationAssignedLayouts
         Dim lRet As New FormulationLayoutDTO()
         lRet.Request = aRequestId
         lRet.Layout = aLayout.ID.Value
-        lRet.LayoutVersion = aLayout.Version.Value
+        lRet.LayoutVersion = aLayout.ObjectVersion.Value
         lRet.LayoutType = aLayout.LayoutType
         'add details on layout
         If aLayout.LayoutDetails IsNot Nothing AndAlso aLayout.LayoutDetails.Count > 0 Then

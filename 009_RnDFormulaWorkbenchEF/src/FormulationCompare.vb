@@ -702,7 +702,7 @@ Public Class FormulationCompare
             Dim lColumnttype = lIntermColumnType(0)
             Dim lAttId As String = lIntermColumnType(1)
 
-            Dim lComponentHierarchy As FormulationComponentDetailsDTO = New FormulationComponentDetailsDTO With {.ID = aRolledupComp.ID, .Version = aRolledupComp.Version}
+            Dim lComponentHierarchy As FormulationComponentDetailsDTO = New FormulationComponentDetailsDTO With {.ID = aRolledupComp.ID, .Version = aRolledupComp.ObjectVersion}
 
             ' Component details are loaded again for every attribute column.
             Components.LoadDetails(lComponentHierarchy)
@@ -735,7 +735,7 @@ Public Class FormulationCompare
             Dim lColumnttype = lIntermColumnType(0)
             Dim lAttId As String = lIntermColumnType(1)
 
-            Dim lComponentHierarchy As FormulationComponentDetailsDTO = New FormulationComponentDetailsDTO With {.ID = aRolledupComp.ID, .Version = aRolledupComp.Version}
+            Dim lComponentHierarchy As FormulationComponentDetailsDTO = New FormulationComponentDetailsDTO With {.ID = aRolledupComp.ID, .Version = aRolledupComp.ObjectVersion}
 
             Components.LoadDetails(lComponentHierarchy)
 

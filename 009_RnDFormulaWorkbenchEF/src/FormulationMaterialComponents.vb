@@ -170,7 +170,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                 'First match the components by MAT, RQ, CP, CP_VERSION
                 'Then, if for any reason, more than one matching component is found, the hit is the one among those that has the same value in the PARENT_IDENTIFIER column (could be NULL) as the PARENT_IDENTIFIER property of FormulationComponentDTO
                 Dim iMat As Decimal = Convert.ToDecimal(lComponentDTO.ID, Globalization.CultureInfo.InvariantCulture)
-                Dim iMatVers As Decimal = Convert.ToDecimal(lComponentDTO.Version, Globalization.CultureInfo.InvariantCulture)
+                Dim iMatVers As Decimal = Convert.ToDecimal(lComponentDTO.ObjectVersion, Globalization.CultureInfo.InvariantCulture)
                 Dim iParent As Nullable(Of Decimal) = lComponentDTO.ParentIdentifier
                 ' The match key is material, request, CP, CP_VERSION and PARENT_IDENTIFIER.
                 ' Nullable.Equals treats two nulls as equal, so top-level components match
@@ -245,7 +245,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                                                             .SP = aMaterialDTO.Specification, _
                                                             .SP_VERSION = aMaterialDTO.SpecificationVersion, _
                                                             .CP = aComponentDTO.ID.Value, _
-                                                            .CP_VERSION = aComponentDTO.Version.Value, _
+                                                            .CP_VERSION = aComponentDTO.ObjectVersion.Value, _
                                                             .IC = If(aComponentDTO.InfoCard <> 0, aComponentDTO.InfoCard, aInfoCard), _
                                                             .ICNODE = If(aComponentDTO.InfoCardNode <> 0, aComponentDTO.InfoCardNode, aInfoCardNodeNumber), _
                                                             .IINODE = If(aComponentDTO.InfoFieldNode <> 0, aComponentDTO.InfoFieldNode, aInfoFieldNodeNumber), _
@@ -302,7 +302,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                 'First match the rolledup components by MAT, RQ, CP, CP_VERSION
                 'Then, if for any reason, more than one matching rolledup component is found, the hit is the one among those that has the same value in the PARENT_IDENTIFIER column (could be NULL) as the PARENT_IDENTIFIER property of FormulationRolledupComponentDTO
                 Dim iMat As Decimal = Convert.ToDecimal(lRolledupComponentDTO.ID, Globalization.CultureInfo.InvariantCulture)
-                Dim iMatVers As Decimal = Convert.ToDecimal(lRolledupComponentDTO.Version, Globalization.CultureInfo.InvariantCulture)
+                Dim iMatVers As Decimal = Convert.ToDecimal(lRolledupComponentDTO.ObjectVersion, Globalization.CultureInfo.InvariantCulture)
                 Dim iParent As Nullable(Of Decimal) = lRolledupComponentDTO.ParentIdentifier
                 ' Same key and null handling as for direct components.
                 Dim lRolledupComponentFromDb As RndvFmRolledupComp = lRolledupComponentsFromDb.FirstOrDefault(Function(x) x.MAT = aMaterialDTO.MaterialUniqueID AndAlso x.RQ = aMaterialDTO.Request AndAlso x.CP = iMat AndAlso x.CP_VERSION = iMatVers AndAlso Nullable.Equals(x.PARENT_IDENTIFIER, iParent))
@@ -346,7 +346,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                                                                             .SP = aMaterialDTO.Specification, _
                                                                             .SP_VERSION = aMaterialDTO.SpecificationVersion, _
                                                                             .CP = aRolledupComponentDTO.ID.Value, _
-                                                                            .CP_VERSION = aRolledupComponentDTO.Version.Value, _
+                                                                            .CP_VERSION = aRolledupComponentDTO.ObjectVersion.Value, _
                                                                             .IC = If(aRolledupComponentDTO.InfoCard <> 0, aRolledupComponentDTO.InfoCard, aInfoCard), _
                                                                             .ICNODE = If(aRolledupComponentDTO.InfoCardNode <> 0, aRolledupComponentDTO.InfoCardNode, aInfoCardNodeNumber), _
                                                                             .IINODE = If(aRolledupComponentDTO.InfoFieldNode <> 0, aRolledupComponentDTO.InfoFieldNode, aInfoFieldNodeNumber), _
@@ -434,13 +434,13 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
             ' The query is lazy and AddRange inserts while enumerating it, so a pair repeated
             ' within the same list is also added only once. A null ID or Version on any
             ' component or detail throws InvalidOperationException.
-            Dim lDetailsOfExistingRolledupComponents = (From lComp In aMaterial.RolledupComponents Where Not aExistingComponentDetails.Any(Function(aCompDetail) aCompDetail.ID.Value = lComp.ID.Value AndAlso aCompDetail.Version.Value = lComp.Version.Value) Select New FormulationComponentDetailsDTO() With {.ID = lComp.ID, .Version = lComp.Version})
+            Dim lDetailsOfExistingRolledupComponents = (From lComp In aMaterial.RolledupComponents Where Not aExistingComponentDetails.Any(Function(aCompDetail) aCompDetail.ID.Value = lComp.ID.Value AndAlso aCompDetail.Version.Value = lComp.ObjectVersion.Value) Select New FormulationComponentDetailsDTO() With {.ID = lComp.ID, .Version = lComp.ObjectVersion})
             aExistingComponentDetails.AddRange(lDetailsOfExistingRolledupComponents)
         End If
 
         'the direct components of the material
         If aMaterial.Components IsNot Nothing Then
-            Dim lDetailsOfExistingComponents = (From lComp In aMaterial.Components Where Not aExistingComponentDetails.Any(Function(aCompDetail) aCompDetail.ID.Value = lComp.ID.Value AndAlso aCompDetail.Version.Value = lComp.Version.Value) Select New FormulationComponentDetailsDTO() With {.ID = lComp.ID, .Version = lComp.Version})
+            Dim lDetailsOfExistingComponents = (From lComp In aMaterial.Components Where Not aExistingComponentDetails.Any(Function(aCompDetail) aCompDetail.ID.Value = lComp.ID.Value AndAlso aCompDetail.Version.Value = lComp.ObjectVersion.Value) Select New FormulationComponentDetailsDTO() With {.ID = lComp.ID, .Version = lComp.ObjectVersion})
             aExistingComponentDetails.AddRange(lDetailsOfExistingComponents)
         End If
 

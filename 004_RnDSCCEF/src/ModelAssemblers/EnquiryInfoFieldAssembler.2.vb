@@ -22,7 +22,7 @@ Public Class EnquiryInfoFieldAssembler
         aDTO.AccessRight = aRndvEnIi.AR
         aDTO.ShortDescription = aRndvEnIi.II_SHORT_DESC
         aDTO.InfoFieldNodeNumber = aRndvEnIi.IINODE
-        aDTO.Version = aRndvEnIi.IE_VERSION
+        aDTO.ObjectVersion = aRndvEnIi.IE_VERSION
         aDTO.InfoFieldValue = aRndvEnIi.IIVALUE
         aDTO.InfoFieldValueF = aRndvEnIi.IIVALUEF
         aDTO.PositionX = aRndvEnIi.POS_X
@@ -36,7 +36,7 @@ Public Class EnquiryInfoFieldAssembler
         aDTO.DisplayRows = aRndvEnIi.DSP_ROWS
         aDTO.InfoFieldClass = aRndvEnIi.II_CLASS
         aDTO.LogHistory = aRndvEnIi.LOG_HS
-        aDTO.IsActive = aRndvEnIi.ACTIVE
+        aDTO.Active = aRndvEnIi.ACTIVE
         aDTO.LifeCycleID = aRndvEnIi.LC
         aDTO.LifeCycleVersion = aRndvEnIi.LC_VERSION
         aDTO.Status = aRndvEnIi.SS
@@ -109,7 +109,7 @@ Public Class EnquiryInfoFieldAssembler
         aDestination.ICNODE = Convert.ToDecimal(aSource.InfoCardNodeNumber, CultureInfo.InvariantCulture)
         aDestination.II = Convert.ToDecimal(aSource.ID, CultureInfo.InvariantCulture)
         aDestination.IINODE = Convert.ToDecimal(aSource.InfoFieldNodeNumber, CultureInfo.InvariantCulture)
-        aDestination.IE_VERSION = aSource.Version
+        aDestination.IE_VERSION = aSource.ObjectVersion
         aDestination.IIVALUE = aSource.InfoFieldValue
         aDestination.POS_X = aSource.PositionX
         aDestination.POS_Y = aSource.PositionY
@@ -121,7 +121,7 @@ Public Class EnquiryInfoFieldAssembler
         aDestination.DSP_TP = aSource.DisplayType
         aDestination.DSP_ROWS = aSource.DisplayRows
         aDestination.II_CLASS = aSource.InfoFieldClass
-        aDestination.ACTIVE = aSource.IsActive
+        aDestination.ACTIVE = aSource.Active
         aDestination.LC = aSource.LifeCycleID
         aDestination.LC_VERSION = aSource.LifeCycleVersion
         aDestination.SS = aSource.Status

@@ -49,7 +49,7 @@ Namespace Formulation
             With aNewParameter
                 .Request = aMat.Request
                 .ParameterID = aParamDefinition.ID.Value
-                .ParameterVersion = aParamDefinition.Version.Value
+                .ParameterVersion = aParamDefinition.ObjectVersion.Value
                 .Header = aHeader
                 .ParameterSequence = aParamDefinition.Sequence
                 ' Default parameters have no specification behind them, so the info card, card

@@ -126,7 +126,7 @@ Partial Public Class FormulationMaterials
 
             ' ID and Version must have values, or .Value throws. A missing Quantity stays Nothing,
             ' and a present one is converted with the invariant culture.
-            Dim lSpIiComp = New RndvSpIiComp With {.SP = aMaterial.Specification, .SP_VERSION = aMaterial.SpecificationVersion, .IC = iInfoCard, .ICNODE = iInfoCardNode, .IINODE = iInfoFieldNode, .CP = lCompItem.ID.Value, .CP_VERSION = lCompItem.Version.Value, .SHORT_DESC = lCompItem.ShortDescription, .DESCRIPTION = lCompItem.Description, .QUANTITY = If(lCompItem.Quantity.HasValue, Convert.ToDecimal(lCompItem.Quantity, CultureInfo.InvariantCulture), CType(Nothing, Decimal?)), .UNIQUE_ID = lDictionary(lCompItem.Identifier), .ORDER_NUMBER = lCompItem.OrderNumber, .DECLARED = lCompItem.Declared}
+            Dim lSpIiComp = New RndvSpIiComp With {.SP = aMaterial.Specification, .SP_VERSION = aMaterial.SpecificationVersion, .IC = iInfoCard, .ICNODE = iInfoCardNode, .IINODE = iInfoFieldNode, .CP = lCompItem.ID.Value, .CP_VERSION = lCompItem.ObjectVersion.Value, .SHORT_DESC = lCompItem.ShortDescription, .DESCRIPTION = lCompItem.Description, .QUANTITY = If(lCompItem.Quantity.HasValue, Convert.ToDecimal(lCompItem.Quantity, CultureInfo.InvariantCulture), CType(Nothing, Decimal?)), .UNIQUE_ID = lDictionary(lCompItem.Identifier), .ORDER_NUMBER = lCompItem.OrderNumber, .DECLARED = lCompItem.Declared}
             If lCompItem.ParentIdentifier.HasValue Then
                 ' A parent identifier must belong to one of the material's components, or the
                 ' lookup throws KeyNotFoundException.

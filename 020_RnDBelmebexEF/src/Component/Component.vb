@@ -167,7 +167,7 @@ Namespace Component
             ' with that pair. It gets a fresh ID from the sequence, and lNeedToAddNewEntityEF
             ' makes UpdateRelatedProperties treat every old related list as empty, so all links
             ' are added.
-            If (aNewComponent.Version = 1) AndAlso (aNewComponent.ID = 0) Then
+            If (aNewComponent.ObjectVersion = 1) AndAlso (aNewComponent.ID = 0) Then
                 aNewComponent.ID = SequenceGenerator.GetSequence(Of Model.EF.RndvComp)()
                 lNeedToAddNewEntityEF = True
             End If
@@ -279,7 +279,7 @@ Namespace Component
                 lComponentDTO.Functions = GetFunctions(id, version)
 
                 'Attributes
-                lComponentDTO.Attributes = Attributes.GetFull(lComponentDTO.ID, lComponentDTO.Version)
+                lComponentDTO.Attributes = Attributes.GetFull(lComponentDTO.ID, lComponentDTO.ObjectVersion)
 
                 PopulateReconstitutionData(lComponentDTO)
                 Return lComponentDTO
@@ -339,7 +339,7 @@ Namespace Component
                     lComponentDTO.Functions = GetFunctions(lItem.CP, lItem.VERSION)
 
                     'Attributes
-                    lComponentDTO.Attributes = Attributes.GetHeaders(lComponentDTO.ID, lComponentDTO.Version, False)
+                    lComponentDTO.Attributes = Attributes.GetHeaders(lComponentDTO.ID, lComponentDTO.ObjectVersion, False)
 
                     PopulateReconstitutionData(lComponentDTO)
 
@@ -356,15 +356,15 @@ Namespace Component
             If lObj Is Nothing Then
                 Throw New Exception(GetTranslatedException("GetComponentFailed"))
             End If
-            Dim lOldVersion As Decimal? = lObj.Version
+            Dim lOldVersion As Decimal? = lObj.ObjectVersion
             ' The new version must not inherit the effective dates of its source.
             lObj.EffectiveFrom = Nothing
             lObj.EffectiveTill = Nothing
-            lObj.Version = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvComp)(aId)
+            lObj.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of Model.EF.RndvComp)(aId)
 
             ' Version 1 always exists for a component that GetFull found, so a next version below
             ' 2 means the lookup failed.
-            If lObj.Version < 2 Then
+            If lObj.ObjectVersion < 2 Then
                 'oops, something went wrong.
                 Throw New Exception(GetTranslatedException("GetMaxVersionComponentFailed"))
             End If
@@ -373,21 +373,21 @@ Namespace Component
 
             ' Empty old lists make Save add every allergen, synonym, group and function as a new
             ' link under the new version. The rows of the source version are left alone.
-            UpdateAllergens(lObj.DirectAllergens.ToList(), New List(Of AllergenDTO)(), lObj.ID, lObj.Version)
-            UpdateSynonyms(lObj.Synonyms.ToList(), New List(Of SynonymFullDTO)(), lObj.ID, lObj.Version)
-            UpdateGroups(lObj.Groups.ToList(), New List(Of ComponentGroupDTO)(), lObj.ID, lObj.Version)
-            UpdateFunctions(lObj.Functions.ToList(), New List(Of ComponentFunctionDTO)(), lObj.ID, lObj.Version)
+            UpdateAllergens(lObj.DirectAllergens.ToList(), New List(Of AllergenDTO)(), lObj.ID, lObj.ObjectVersion)
+            UpdateSynonyms(lObj.Synonyms.ToList(), New List(Of SynonymFullDTO)(), lObj.ID, lObj.ObjectVersion)
+            UpdateGroups(lObj.Groups.ToList(), New List(Of ComponentGroupDTO)(), lObj.ID, lObj.ObjectVersion)
+            UpdateFunctions(lObj.Functions.ToList(), New List(Of ComponentFunctionDTO)(), lObj.ID, lObj.ObjectVersion)
 
             ' The attributes need the component entity, so it is fetched only after
             ' InsertComponent has added it.
-            Dim lEntDef As Model.EF.RndvComp = Session.Context.RndvComp.FindFast(Session.Context, lObj.ID, lObj.Version)
+            Dim lEntDef As Model.EF.RndvComp = Session.Context.RndvComp.FindFast(Session.Context, lObj.ID, lObj.ObjectVersion)
             Attributes.Update(lObj.Attributes.ToList(), New List(Of AttributeDTO)(), lEntDef)
             ' Translations are copied from the parent only when the new version skips at least one
             ' number. From version 3 to 5 they are copied; from 3 to 4 nothing is copied here.
             ' With aVersion Nothing the comparison is Nothing, which counts as False.
-            If lObj.Version - aVersion > 1 Then
+            If lObj.ObjectVersion - aVersion > 1 Then
                 'No optimization for batch creation - OUTER JOIN is applied to a huge tables SPEC_LANG, SYN_LANG itd        
-                AddTranslationsToStandardProperties(aId, aVersion, lObj.Version)
+                AddTranslationsToStandardProperties(aId, aVersion, lObj.ObjectVersion)
             End If
             Return lObj
         End Function
@@ -430,13 +430,13 @@ Namespace Component
         ''' </summary>
         Private Sub UpdateOrAddComponentRecord(ByVal aNewComponent As ComponentFullDTO, ByVal aOldComponent As ComponentFullDTO)
             'Find in diagrams entity will be updated or added
-            Dim lRndvComp = Session.Context.RndvComp.FindFast(Session.Context, aNewComponent.ID, aNewComponent.Version)
+            Dim lRndvComp = Session.Context.RndvComp.FindFast(Session.Context, aNewComponent.ID, aNewComponent.ObjectVersion)
 
             If lRndvComp Is Nothing Then
                 ' ID 0 with Version 1 means the old DTO was never saved, so the insert is audited
                 ' as a creation with no before-values. Any other missing row is inserted as an
                 ' update of the old component.
-                If (aOldComponent.ID = 0 AndAlso aOldComponent.Version = 1) Then
+                If (aOldComponent.ID = 0 AndAlso aOldComponent.ObjectVersion = 1) Then
                     InsertComponent(aNewComponent, Nothing, Nothing)
                 Else
                     InsertComponent(aNewComponent, Nothing, aOldComponent)
@@ -783,23 +783,23 @@ Namespace Component
             'Edit active specification - we should fisrt update properties which can influence on codes to be correct       
             UpdateAllergens(If(aNewComponent.DirectAllergens Is Nothing, New List(Of AllergenDTO)(), aNewComponent.DirectAllergens.ToList()) _
             , If(aOldComponent.DirectAllergens Is Nothing OrElse aCreateNewObj, New List(Of AllergenDTO)(), aOldComponent.DirectAllergens.ToList()) _
-            , aNewComponent.ID, aNewComponent.Version)
+            , aNewComponent.ID, aNewComponent.ObjectVersion)
 
             UpdateSynonyms(If(aNewComponent.Synonyms Is Nothing, New List(Of SynonymFullDTO)(), aNewComponent.Synonyms.ToList()) _
                 , If(aOldComponent.Synonyms Is Nothing OrElse aCreateNewObj, New List(Of SynonymFullDTO)(), aOldComponent.Synonyms.ToList()) _
-                , aNewComponent.ID, aNewComponent.Version)
+                , aNewComponent.ID, aNewComponent.ObjectVersion)
 
             UpdateGroups(If(aNewComponent.Groups Is Nothing, New List(Of ComponentGroupDTO)(), aNewComponent.Groups.ToList()) _
            , If(aOldComponent.Groups Is Nothing OrElse aCreateNewObj, New List(Of ComponentGroupDTO)(), aOldComponent.Groups.ToList()) _
-           , aNewComponent.ID, aNewComponent.Version)
+           , aNewComponent.ID, aNewComponent.ObjectVersion)
 
             UpdateFunctions(If(aNewComponent.Functions Is Nothing, New List(Of ComponentFunctionDTO)(), aNewComponent.Functions.ToList()) _
           , If(aOldComponent.Functions Is Nothing OrElse aCreateNewObj, New List(Of ComponentFunctionDTO)(), aOldComponent.Functions.ToList()) _
-          , aNewComponent.ID, aNewComponent.Version)
+          , aNewComponent.ID, aNewComponent.ObjectVersion)
 
             ' The attributes need the component entity itself, so they are updated last, after the
             ' record and the other links.
-            Dim lEntDef As Model.EF.RndvComp = Session.Context.RndvComp.FindFast(Session.Context, aNewComponent.ID, aNewComponent.Version)
+            Dim lEntDef As Model.EF.RndvComp = Session.Context.RndvComp.FindFast(Session.Context, aNewComponent.ID, aNewComponent.ObjectVersion)
             Attributes.Update(If(aNewComponent.Attributes Is Nothing, New List(Of AttributeDTO)(), aNewComponent.Attributes.ToList()) _
                               , If(aOldComponent.Attributes Is Nothing OrElse aCreateNewObj, New List(Of AttributeDTO)(), aOldComponent.Attributes.ToList()), lEntDef)
 

@@ -199,7 +199,7 @@ Namespace Frame
         Dim lHeaders As IQueryable(Of InfoProfileHeaderDTO) = Session.Context.RndvIp.Where(Function(lUvIp) lUvIp.IP = aRndvFrIpAu.IP).Select(RndvIp_Dto)
         ' Fallback takes the row with the highest version of the profile. The inner Max is
         ' evaluated as part of the same query.
-        lHeader = lHeaders.Where(Function(x) x.Version.Value = lHeaders.Max(Function(y) y.Version.Value)).FirstOrDefault
+        lHeader = lHeaders.Where(Function(x) x.ObjectVersion.Value = lHeaders.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
       End If
 
       ' Set IP 

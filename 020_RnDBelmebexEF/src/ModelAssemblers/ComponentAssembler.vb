@@ -61,13 +61,13 @@ Namespace ModelAssemblers
             'Map from Rndv_Comp entity
 
             aDestination.ID = aSource.CP
-            aDestination.Version = aSource.VERSION
+            aDestination.ObjectVersion = aSource.VERSION
             aDestination.Description = aSource.DESCRIPTION
             aDestination.ShortDescription = aSource.SHORT_DESC
-            aDestination.LifeCycleID = aSource.LC
+            aDestination.LifeCycle = aSource.LC
             aDestination.LifeCycleVersion = aSource.LC_VERSION
             aDestination.Status = aSource.SS
-            aDestination.IsActive = aSource.ACTIVE
+            aDestination.Active = aSource.ACTIVE
             aDestination.AllowModify = aSource.ALLOW_MODIFY
             aDestination.StatusDescription = If(aSource.RndvSs Is Nothing, Nothing, aSource.RndvSs.DESCRIPTION)
             aDestination.StatusStyle1 = If(aSource.RndvSs Is Nothing, Nothing, aSource.RndvSs.SS_STYLE1)
@@ -101,13 +101,13 @@ Namespace ModelAssemblers
             'Map from ComponentHeaderDTO object
 
             aDestination.CP = aSource.ID
-            aDestination.VERSION = aSource.Version
+            aDestination.VERSION = aSource.ObjectVersion
             aDestination.SHORT_DESC = aSource.ShortDescription
             aDestination.DESCRIPTION = aSource.Description
-            aDestination.LC = aSource.LifeCycleID
+            aDestination.LC = aSource.LifeCycle
             aDestination.LC_VERSION = aSource.LifeCycleVersion
             aDestination.SS = aSource.Status
-            aDestination.ACTIVE = aSource.IsActive
+            aDestination.ACTIVE = aSource.Active
             aDestination.ALLOW_MODIFY = aSource.AllowModify
             aDestination.EFFECTIVE_FROM = aSource.EffectiveFrom
             aDestination.LOG_HS = aSource.LogHistory
@@ -210,7 +210,7 @@ Namespace ModelAssemblers
 
             'Header Properties
             aDestination.ID = aSource.ID
-            aDestination.Version = aSource.Version
+            aDestination.ObjectVersion = aSource.ObjectVersion
             aDestination.ShortDescription = aSource.ShortDescription
             aDestination.Description = aSource.Description
 
@@ -226,11 +226,11 @@ Namespace ModelAssemblers
             aDestination.Translations = aSource.Translations
 
             'Other Configurable info
-            aDestination.LifeCycleID = aSource.LifeCycleID
+            aDestination.LifeCycle = aSource.LifeCycle
             aDestination.LifeCycleVersion = aSource.LifeCycleVersion
             aDestination.LifeCycleDescription = aSource.LifeCycleDescription
             aDestination.Status = aSource.Status
-            aDestination.IsActive = aSource.IsActive
+            aDestination.Active = aSource.Active
             aDestination.AllowModify = aSource.AllowModify
             aDestination.StatusDescription = aSource.StatusDescription
             aDestination.StatusStyle1 = aSource.StatusStyle1
@@ -267,7 +267,7 @@ Namespace ModelAssemblers
             lRet.ICNODE = aInfoField.InfoCardNodeNumber
             lRet.IINODE = aInfoField.InfoFieldNodeNumber
             lRet.CP = aComponent.ID
-            lRet.CP_VERSION = aComponent.Version
+            lRet.CP_VERSION = aComponent.ObjectVersion
             lRet.SHORT_DESC = aComponent.ShortDescription
             lRet.DESCRIPTION = aComponent.Description
             lRet.QUANTITY = aComponent.Quantity

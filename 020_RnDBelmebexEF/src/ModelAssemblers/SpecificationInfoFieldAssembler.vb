@@ -23,7 +23,7 @@ Namespace ModelAssemblers
             lDto.AccessRight = aRndvSpIi.AR
             lDto.ShortDescription = aRndvSpIi.II_SHORT_DESC
             lDto.InfoFieldNodeNumber = aRndvSpIi.IINODE
-            lDto.Version = aRndvSpIi.IE_VERSION
+            lDto.ObjectVersion = aRndvSpIi.IE_VERSION
             lDto.InfoFieldValue = aRndvSpIi.IIVALUE
             lDto.InfoFieldValueF = aRndvSpIi.IIVALUEF
             lDto.PositionX = aRndvSpIi.POS_X
@@ -37,7 +37,7 @@ Namespace ModelAssemblers
             lDto.DisplayRows = aRndvSpIi.DSP_ROWS
             lDto.InfoFieldClass = aRndvSpIi.II_CLASS
             lDto.LogHistory = aRndvSpIi.LOG_HS
-            lDto.IsActive = aRndvSpIi.ACTIVE
+            lDto.Active = aRndvSpIi.ACTIVE
             lDto.LifeCycleID = aRndvSpIi.LC
             lDto.LifeCycleVersion = aRndvSpIi.LC_VERSION
             lDto.Status = aRndvSpIi.SS
@@ -128,7 +128,7 @@ Namespace ModelAssemblers
             aDestination.ICNODE = aSource.InfoCardNodeNumber.Value
             aDestination.II = aSource.ID.Value
             aDestination.IINODE = aSource.InfoFieldNodeNumber.Value
-            aDestination.IE_VERSION = aSource.Version
+            aDestination.IE_VERSION = aSource.ObjectVersion
             aDestination.IIVALUE = aSource.InfoFieldValue
             aDestination.IIVALUEF = aSource.InfoFieldValueF
             aDestination.POS_X = aSource.PositionX
@@ -141,7 +141,7 @@ Namespace ModelAssemblers
             aDestination.DSP_TP = aSource.DisplayType
             aDestination.DSP_ROWS = aSource.DisplayRows
             aDestination.II_CLASS = aSource.InfoFieldClass
-            aDestination.ACTIVE = aSource.IsActive
+            aDestination.ACTIVE = aSource.Active
             aDestination.LC = aSource.LifeCycleID
             aDestination.LC_VERSION = aSource.LifeCycleVersion
             aDestination.SS = aSource.Status

@@ -111,7 +111,7 @@ Namespace Specification
             If aCustomConfiguration IsNot Nothing Then
                 ' A match needs ID, version and node number all equal. If none match, the DTO
                 ' still comes back with the plug-in's value column and no grid.
-                Return New NutritionalGridConfigurationDTO With {.ParameterProfileGridInfoField = aPPGrids.FirstOrDefault(Function(x) x.ID.Value = aCustomConfiguration.NutritionalGrid.ID.Value AndAlso x.Version.Value = aCustomConfiguration.NutritionalGrid.InfoFieldVersion.Value AndAlso x.InfoFieldNodeNumber.Value = aCustomConfiguration.NutritionalGrid.InfoFieldNodeNumber.Value),
+                Return New NutritionalGridConfigurationDTO With {.ParameterProfileGridInfoField = aPPGrids.FirstOrDefault(Function(x) x.ID.Value = aCustomConfiguration.NutritionalGrid.ID.Value AndAlso x.ObjectVersion.Value = aCustomConfiguration.NutritionalGrid.InfoFieldVersion.Value AndAlso x.InfoFieldNodeNumber.Value = aCustomConfiguration.NutritionalGrid.InfoFieldNodeNumber.Value),
                                                                  .ValueColumn = aCustomConfiguration.ValueColumn}
             End If
             Return Nothing

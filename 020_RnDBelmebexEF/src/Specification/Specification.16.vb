@@ -32,11 +32,11 @@ Namespace Specification
             Dim lSpecificationHeaderDTO = (New SpecificationFullDTO With
             {
                 .Context = aObject.Context,
-                .ContextKey1 = aObject.ContextKey1,
-                .ContextKey2 = aObject.ContextKey2,
-                .ContextKey3 = aObject.ContextKey3,
-                .ContextKey4 = aObject.ContextKey4,
-                .ContextKey5 = aObject.ContextKey5,
+                .ContextKey1 = aObject.CONTEXT_KEY1,
+                .ContextKey2 = aObject.CONTEXT_KEY2,
+                .ContextKey3 = aObject.CONTEXT_KEY3,
+                .ContextKey4 = aObject.CONTEXT_KEY4,
+                .ContextKey5 = aObject.CONTEXT_KEY5,
                 .FrameShortDescription = aObject.FrameNumber,
                 .Description = aObject.MaterialDescription,
                 .LifeCycleID = aObject.LifeCycle
@@ -119,7 +119,7 @@ Namespace Specification
                     .SpecificationId = aNewSpecification.ID.Value,
                     .SpecificationVersion = aNewSpecification.Version.Value,
                     .AllowModify = aNewSpecification.AllowModify,
-                    .LifeCycle = aNewSpecification.LifeCycleID,
+                    .LifeCycle = aNewSpecification.LifeCycle,
                     .LifeCycleVersion = aNewSpecification.LifeCycleVersion,
                     .Status = aNewSpecification.Status
                 }

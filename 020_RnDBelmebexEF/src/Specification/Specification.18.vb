@@ -66,11 +66,11 @@ Namespace Specification
     Private Sub SetPpKeyValues(aCreationObject As CreateSpecificationDTO)
       ' Context 0 blanks all five slot strings, so every slot below becomes an empty key.
       If aCreationObject.Context = 0 Then
-        aCreationObject.ContextKey1 = String.Empty
-        aCreationObject.ContextKey2 = String.Empty
-        aCreationObject.ContextKey3 = String.Empty
-        aCreationObject.ContextKey4 = String.Empty
-        aCreationObject.ContextKey5 = String.Empty
+        aCreationObject.CONTEXT_KEY1 = String.Empty
+        aCreationObject.CONTEXT_KEY2 = String.Empty
+        aCreationObject.CONTEXT_KEY3 = String.Empty
+        aCreationObject.CONTEXT_KEY4 = String.Empty
+        aCreationObject.CONTEXT_KEY5 = String.Empty
       End If
 
       Dim lContextKeyList = New List(Of ContextKeyDTO)(5)
@@ -84,11 +84,11 @@ Namespace Specification
         lContextKeyList.AddRange(Enumerable.Repeat(Of ContextKeyDTO)(Nothing, 5))
       End If
 
-      AddContextKeyValue(1, lContextKeyList, aCreationObject.ContextKey1)
-      AddContextKeyValue(2, lContextKeyList, aCreationObject.ContextKey2)
-      AddContextKeyValue(3, lContextKeyList, aCreationObject.ContextKey3)
-      AddContextKeyValue(4, lContextKeyList, aCreationObject.ContextKey4)
-      AddContextKeyValue(5, lContextKeyList, aCreationObject.ContextKey5)
+      AddContextKeyValue(1, lContextKeyList, aCreationObject.CONTEXT_KEY1)
+      AddContextKeyValue(2, lContextKeyList, aCreationObject.CONTEXT_KEY2)
+      AddContextKeyValue(3, lContextKeyList, aCreationObject.CONTEXT_KEY3)
+      AddContextKeyValue(4, lContextKeyList, aCreationObject.CONTEXT_KEY4)
+      AddContextKeyValue(5, lContextKeyList, aCreationObject.CONTEXT_KEY5)
 
       aCreationObject.ContextKeys = lContextKeyList
     End Sub

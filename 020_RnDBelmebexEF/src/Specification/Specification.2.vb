@@ -162,7 +162,7 @@ Partial Public Class Specification
             If lContainsEffFrom Then
                 ' PreActiveStatus is only computed when the layout contains the EffectiveFrom
                 ' column. Otherwise it keeps its default value and no PED limits are set.
-                DirectCast(lHeader, SpecificationHeaderDTO).PreActiveStatus = IsPreActiveStatus(DirectCast(lHeader, SpecificationHeaderDTO).LifeCycleID, DirectCast(lHeader, SpecificationHeaderDTO).LifeCycleVersion, DirectCast(lHeader, SpecificationHeaderDTO).Status)
+                DirectCast(lHeader, SpecificationHeaderDTO).PreActiveStatus = IsPreActiveStatus(DirectCast(lHeader, SpecificationHeaderDTO).LifeCycle, DirectCast(lHeader, SpecificationHeaderDTO).LifeCycleVersion, DirectCast(lHeader, SpecificationHeaderDTO).Status)
 
                 ' change requested 10.02.2014 pre-active projects
                 If DirectCast(lHeader, SpecificationHeaderDTO).PreActiveStatus Then

@@ -138,7 +138,7 @@ Namespace Specification
             ' save audit and cascade for updated records
 
             ' new function LifeCycleID - change event 213
-            If aOldSpecification.LifeCycleID <> aNewSpecification.LifeCycleID Then
+            If aOldSpecification.LifeCycle <> aNewSpecification.LifeCycle Then
 
                 Dim strFunctionalAccessRightsErrorMessage As String = "NoFARToChangeLifeCycle"
                 ' Throws when the right is missing, so no status change or event happens.
@@ -147,7 +147,7 @@ Namespace Specification
                 ' A changed life cycle resets the status and takes that life cycle's active
                 ' version.
                 aNewSpecification.Status = 1000002D
-                aNewSpecification.LifeCycleVersion = VersionValidator.GetActiveVersion(Of RndvLc)(aNewSpecification.LifeCycleID.Value, -1D)
+                aNewSpecification.LifeCycleVersion = VersionValidator.GetActiveVersion(Of RndvLc)(aNewSpecification.LifeCycle.Value, -1D)
                 ' The record passed still holds the saved values, because the mapping happens only
                 ' at the end.
                 InsertEvent(updatedRecord, EventType.BeforeLifeCycleChange)

@@ -23,7 +23,7 @@ Namespace Specification
         Public Function GetFull(aSpecId As Decimal, aVersion As Decimal, Optional aIsNewSpec As Boolean = False) As SpecificationFullDTO Implements ISpecification.GetFull
             Dim lSpHeader = Me.GetHeader(aSpecId, aVersion)
             Dim lResult As SpecificationFullDTO = Me.Assembler.Map(lSpHeader)
-            lResult.PreActiveStatus = Me.IsPreActiveStatus(lResult.LifeCycleID, lResult.LifeCycleVersion, lResult.Status)
+            lResult.PreActiveStatus = Me.IsPreActiveStatus(lResult.LifeCycle, lResult.LifeCycleVersion, lResult.Status)
             If lResult.PreActiveStatus Then
                 Me.SetPEDLimits(lResult)
             End If

@@ -64,7 +64,7 @@ Partial Public Class Specification
         Dim iSpec As SpecificationHeaderDTO = GetHeader(aId, aVersion)
         Dim iResultSpec As SpecificationFullDTO = Mapper.Map(Of SpecificationHeaderDTO, SpecificationFullDTO)(iSpec)
         If iResultSpec IsNot Nothing Then
-            iResultSpec.PreActiveStatus = IsPreActiveStatus(iResultSpec.LifeCycleID, iResultSpec.LifeCycleVersion, iResultSpec.Status)
+            iResultSpec.PreActiveStatus = IsPreActiveStatus(iResultSpec.LifeCycle, iResultSpec.LifeCycleVersion, iResultSpec.Status)
             iResultSpec.Attributes = New List(Of AttributeDTO)      'Skipping attributes, will be loaded as default values at UI
             iResultSpec.InfoCards = New List(Of InfoCardFullDTO)    'Skipping info-cards, will be loaded on demand
             iResultSpec.AccessRights = New List(Of AccessRightDTO)  'Skipping access-rights, will be loaded on demand

@@ -50,7 +50,7 @@ Namespace Specification
                 End If
                 ' First tier: an original matching on every key and layout property, including
                 ' Context.
-                Dim lFoundInfoField As InfoFieldDTO = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.Version = lComparedInfoField.Version AndAlso aInfoField.PositionX = lComparedInfoField.PositionX AndAlso aInfoField.PositionY = lComparedInfoField.PositionY AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier AndAlso aInfoField.NodeNumber = lComparedInfoField.NodeNumber AndAlso aInfoField.InzNodeNumber = lComparedInfoField.InzNodeNumber AndAlso aInfoField.DisplayLength = lComparedInfoField.DisplayLength AndAlso aInfoField.DisplayRows = lComparedInfoField.DisplayRows AndAlso aInfoField.DisplayTitle = lComparedInfoField.DisplayTitle AndAlso aInfoField.ListOfValues = lComparedInfoField.ListOfValues AndAlso aInfoField.IsProtected = lComparedInfoField.IsProtected AndAlso aInfoField.Context = lComparedInfoField.Context AndAlso aInfoField.IdentifierClassification = lComparedInfoField.IdentifierClassification).FirstOrDefault
+                Dim lFoundInfoField As InfoFieldDTO = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.ObjectVersion = lComparedInfoField.ObjectVersion AndAlso aInfoField.PositionX = lComparedInfoField.PositionX AndAlso aInfoField.PositionY = lComparedInfoField.PositionY AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier AndAlso aInfoField.NodeNumber = lComparedInfoField.NodeNumber AndAlso aInfoField.InzNodeNumber = lComparedInfoField.InzNodeNumber AndAlso aInfoField.DisplayLength = lComparedInfoField.DisplayLength AndAlso aInfoField.DisplayRows = lComparedInfoField.DisplayRows AndAlso aInfoField.DisplayTitle = lComparedInfoField.DisplayTitle AndAlso aInfoField.ListOfValues = lComparedInfoField.ListOfValues AndAlso aInfoField.IsProtected = lComparedInfoField.IsProtected AndAlso aInfoField.Context = lComparedInfoField.Context AndAlso aInfoField.IdentifierClassification = lComparedInfoField.IdentifierClassification).FirstOrDefault
                 If lFoundInfoField IsNot Nothing Then
                     If SpecificationInfoFields.CompareInfoFieldsLazy(lFoundInfoField, lComparedInfoField) Then
                         Return True
@@ -62,7 +62,7 @@ Namespace Specification
                 Else
                     ' Second tier: the same match without Context. If several originals qualify,
                     ' only the first is used.
-                    Dim lFoundInfoFieldsMinusContext As List(Of InfoFieldDTO) = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.Version = lComparedInfoField.Version AndAlso aInfoField.PositionX = lComparedInfoField.PositionX AndAlso aInfoField.PositionY = lComparedInfoField.PositionY AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier AndAlso aInfoField.NodeNumber = lComparedInfoField.NodeNumber AndAlso aInfoField.InzNodeNumber = lComparedInfoField.InzNodeNumber AndAlso aInfoField.DisplayLength = lComparedInfoField.DisplayLength AndAlso aInfoField.DisplayRows = lComparedInfoField.DisplayRows AndAlso aInfoField.DisplayTitle = lComparedInfoField.DisplayTitle AndAlso aInfoField.ListOfValues = lComparedInfoField.ListOfValues AndAlso aInfoField.IsProtected = lComparedInfoField.IsProtected AndAlso aInfoField.IdentifierClassification = lComparedInfoField.IdentifierClassification).ToList
+                    Dim lFoundInfoFieldsMinusContext As List(Of InfoFieldDTO) = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.ObjectVersion = lComparedInfoField.ObjectVersion AndAlso aInfoField.PositionX = lComparedInfoField.PositionX AndAlso aInfoField.PositionY = lComparedInfoField.PositionY AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier AndAlso aInfoField.NodeNumber = lComparedInfoField.NodeNumber AndAlso aInfoField.InzNodeNumber = lComparedInfoField.InzNodeNumber AndAlso aInfoField.DisplayLength = lComparedInfoField.DisplayLength AndAlso aInfoField.DisplayRows = lComparedInfoField.DisplayRows AndAlso aInfoField.DisplayTitle = lComparedInfoField.DisplayTitle AndAlso aInfoField.ListOfValues = lComparedInfoField.ListOfValues AndAlso aInfoField.IsProtected = lComparedInfoField.IsProtected AndAlso aInfoField.IdentifierClassification = lComparedInfoField.IdentifierClassification).ToList
                     If lFoundInfoFieldsMinusContext IsNot Nothing AndAlso lFoundInfoFieldsMinusContext.Count > 0 Then
                         If SpecificationInfoFields.CompareInfoFieldsLazy(lFoundInfoFieldsMinusContext.First, lComparedInfoField) Then
                             Return True
@@ -73,7 +73,7 @@ Namespace Specification
                         ' Last tier: only ID, Version, BlockIdentifier and Identifier have to
                         ' agree, so a field that moved or changed its display settings still pairs
                         ' with its original.
-                        lFoundInfoField = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.Version = lComparedInfoField.Version AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier).FirstOrDefault
+                        lFoundInfoField = lOriginalInfoFields.Where(Function(aInfoField As InfoFieldDTO) aInfoField.ID = lComparedInfoField.ID AndAlso aInfoField.ObjectVersion = lComparedInfoField.ObjectVersion AndAlso aInfoField.BlockIdentifier = lComparedInfoField.BlockIdentifier AndAlso aInfoField.Identifier = lComparedInfoField.Identifier).FirstOrDefault
                         If lFoundInfoField IsNot Nothing Then
                             If SpecificationInfoFields.CompareInfoFieldsLazy(lFoundInfoField, lComparedInfoField) Then
                                 Return True
@@ -119,7 +119,7 @@ Namespace Specification
             lInfoCardStub.InfoCardNode = aInfoCardNode
             lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
 
-            Dim lRndvIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+            Dim lRndvIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
 
             'create object to store infofield data
             Dim lRndvIpIe As New RndvIpIe
@@ -138,7 +138,7 @@ Namespace Specification
             lRndvIpIe.IDENTIFIER = lInfoField.Identifier
             Dim lRndvObj As RndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.TS, Session.Context)
 
-            InfoFields.CreateInfoField(lInfoCardStub, lRndvIe, lRndvIpIe, lInfoFieldNode, lRndvObj, lInfoField.Version.Value)
+            InfoFields.CreateInfoField(lInfoCardStub, lRndvIe, lRndvIpIe, lInfoFieldNode, lRndvObj, lInfoField.ObjectVersion.Value)
 
             ' The history entry goes on the info card record, not on the new field, and names the
             ' field definition's SHORT_DESC and VERSION.

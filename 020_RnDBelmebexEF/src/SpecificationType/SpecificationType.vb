@@ -97,7 +97,7 @@ Namespace SpecificationType
                 CustomMapper.Map(lSpecificationTypeEntity, lnewLOV)
                 ' Only a type whose stored row is active may be edited. An inactive one raises
                 ' ReadOnlyItem.
-                If lSpecificationTypeEntity IsNot Nothing AndAlso lnewLOV.IsActive <> EOmnisBool.Yes Then Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
+                If lSpecificationTypeEntity IsNot Nothing AndAlso lnewLOV.Active <> EOmnisBool.Yes Then Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
             End If
 
             '   1.2. Update or Add the Specification fields

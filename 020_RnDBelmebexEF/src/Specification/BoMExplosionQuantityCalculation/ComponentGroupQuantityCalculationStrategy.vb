@@ -154,7 +154,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
             ' the explosion item's group.
             Dim groupDTO = item.GroupBy
 
-            groupDTO.Attributes = Attributes.GetFull(groupDTO.ID, groupDTO.Version)
+            groupDTO.Attributes = Attributes.GetFull(groupDTO.ID, groupDTO.ObjectVersion)
             ' The group Identifier comes from the same sequence as component rows.
             groupDTO.Identifier = SequenceGenerator.GetSequence(Of RndvSpIiComp)()
             groupDTO.ParentIdentifier = aParentGroup?.Data?.Identifier
