@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryTable(GetType(RndvUsHs)), HistoryDetails(GetType(RndvUsAuHsDetails))>
 Partial Public Class RndvUsAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.IEntity, IHasLocalizableValue, IAttributeEntity, IAuditable, IHasAuditableEntity
 
     Public Sub New()
@@ -158,7 +159,7 @@ Partial Public Class RndvUsAu
     End Property
 
     Public Overridable Property RndvUs As RndvUs
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvUsAuLang As ICollection(Of RndvUsAuLang)
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
@@ -168,6 +169,7 @@ End Class
 <HistoryTable(GetType(RndvWtHs)), HistoryDetails(GetType(RndvWtIpAuHsDetails))>
 Partial Public Class RndvWtIpAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.IEntity, IHasLocalizableValue, IAttributeEntity, IAuditable, IHasAuditableEntity
 
     Public Sub New()
@@ -304,7 +306,7 @@ Partial Public Class RndvWtIpAu
 
     Public Overridable Property RndvWtIp As RndvWtIp
     Public Overridable Property RndvWtIpAuLang As ICollection(Of RndvWtIpAuLang)
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
@@ -315,6 +317,7 @@ End Class
 <HistoryTable(GetType(RndvContactHs)), HistoryDetails(GetType(RndvContactAuHsDetails))>
 Partial Public Class RndvContactAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.IEntity, IHasLocalizableValue, IAttributeEntity, IAuditable, IHasAuditableEntity
 
     Public Sub New()
@@ -439,7 +442,7 @@ Partial Public Class RndvContactAu
         End Get
     End Property
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvContactAuLang As ICollection(Of RndvContactAuLang)
     Public Overridable Property RndvContact As RndvContact
     Public Overrides Function ToString() As String

@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvCyAuHsDetails))>
 Partial Public Class RndvCyAu
   Inherits BaseEntity
+  Implements IHasAttributeEntity(Of RndvAu)
   Implements Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IEntityWithFormat
 
   ''' <summary>
@@ -220,7 +221,7 @@ Partial Public Class RndvCyAu
   ''' <summary>
   ''' Identity predecessor for AUDIT trail
   ''' </summary>
-  Public Overridable Property RndvAu() As RndvAu
+  Public Overridable Property RndvAu() As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
   Public Overridable Property RndvCy() As RndvCy
 

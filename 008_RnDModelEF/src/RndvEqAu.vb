@@ -9,6 +9,7 @@ Imports RnD.Model.EF.Attributes
  HistoryDetails(GetType(RndvEqAuHsDetails))>
 Partial Public Class RndvEqAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IEventRules, IFilterableEntity, IHasLocalizableValue, IAttributeEntity, IEntity, IAuditable, IHasAuditableEntity
 
     Sub New()
@@ -174,7 +175,7 @@ Partial Public Class RndvEqAu
 #Region "Referencing Navigation Properties"
     Public Overridable Property RndvEq As RndvEq
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvEqAuLang As ICollection(Of RndvEqAuLang)
 

@@ -11,6 +11,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvEtAuHsDetails))>
 Public Class RndvEtAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.History.IAuditable
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
@@ -155,7 +156,7 @@ Public Class RndvEtAu
         End Get
     End Property
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvEt As RndvEt
     Public Overridable Property RndvEtAuLang As ICollection(Of RndvEtAuLang)
 
@@ -172,6 +173,7 @@ End Class
 <HistoryDetails(GetType(RndvSchtAuHsDetails))>
 Public Class RndvSchtAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.History.IAuditable
     Implements IAttributeEntity, IHasAuditableEntity, IHasLocalizableValue
 
@@ -301,7 +303,7 @@ Public Class RndvSchtAu
         End Get
     End Property
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvScht As RndvScht
     Public Overridable Property RndvSchtAuLang As ICollection(Of RndvSchtAuLang)
 

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <Attributes.HistoryDetails(GetType(RndvIpIePsAuHsDetails))>
 Partial Public Class RndvIpIePsAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.History.IAuditable
     Implements IHasLanguageEntity
     Implements IHasLocalizableValue
@@ -160,7 +161,7 @@ Partial Public Class RndvIpIePsAu
     Public Property TR_SEQ As Decimal Implements Common.History.IAuditable.TR_SEQ
     Public Property EV_SEQ As Decimal Implements Common.History.IAuditable.EV_SEQ
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvIpIePs As RndvIpIePs
 

@@ -12,6 +12,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvPcAuHsDetails))>
 Partial Public Class RndvPcAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IFilterableEntity, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
 
     Public Sub New()
@@ -215,7 +216,7 @@ Partial Public Class RndvPcAu
 
     Overridable Property RndvPc As RndvPc
 
-    Overridable Property RndvAu As RndvAu
+    Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Overridable Property RndvPcAuLang As ICollection(Of RndvPcAuLang)
 
@@ -236,6 +237,7 @@ End Class
 <HistoryDetails(GetType(RndvDcAuHsDetails))>
 Partial Public Class RndvDcAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IFilterableEntity, IHasLocalizableValue, IAttributeEntity, IEntity, IAuditable, IHasAuditableEntity
 
     ''' <summary>
@@ -411,7 +413,7 @@ Partial Public Class RndvDcAu
 
 #Region "#DesignTime"
 
-    Overridable Property RndvAu As RndvAu
+    Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Overridable Property RndvDcAuLang As ICollection(Of RndvDcAuLang)
 

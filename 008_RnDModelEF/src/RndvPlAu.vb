@@ -12,6 +12,7 @@ Imports System.Reflection
 <ObjectType(ObjectType.PlateAttribute, 33), HistoryTable(GetType(RndvPlHs)), HistoryDetails(GetType(RndvPlAuHsDetails))>
 Public Class RndvPlAu
    Inherits BaseEntity
+   Implements IHasAttributeEntity(Of RndvAu)
 
    Implements IEntityWithComment
    Implements IEventRules
@@ -193,7 +194,7 @@ Public Class RndvPlAu
 
    Public Overridable Property RndvPl As RndvPl
 
-   Public Overridable Property RndvAu As RndvAu
+   Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
    Public Overridable Property RndvPlAuLang As ICollection(Of RndvPlAuLang)
 
@@ -227,6 +228,7 @@ End Class
 <HistoryDetails(GetType(RndvPlIcAuHsDetails))>
 Public Class RndvPlIcAu
    Inherits BaseEntity
+   Implements IHasAttributeEntity(Of RndvAu)
 
    Implements IEntityWithComment
    Implements IEventRules
@@ -390,7 +392,7 @@ Public Class RndvPlIcAu
 
    Public Overridable Property RndvPlIc As RndvPlIc
 
-   Public Overridable Property RndvAu As RndvAu
+   Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
    Public Overridable Property RndvPlIcAuLang As ICollection(Of RndvPlIcAuLang)
 

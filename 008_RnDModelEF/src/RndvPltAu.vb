@@ -13,6 +13,8 @@ Imports RnD.Common.History
 <HistoryDetails(GetType(RndvPltAuHsDetails))>
 Public Class RndvPltAu
     Inherits BaseEntity
+    Implements IAuditable
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IFilterableEntity
     Implements IHasLocalizableValue
     Implements IAttributeEntity
@@ -114,7 +116,7 @@ Public Class RndvPltAu
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -123,10 +125,10 @@ Public Class RndvPltAu
             If mWHAT <> Global.RnD.Common.Enums.What.UNDEFINED.GetDescription() Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
@@ -135,7 +137,7 @@ Public Class RndvPltAu
     End Property
 
     Public Overridable Property RndvPlt As RndvPlt
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvPltAuLang As ICollection(Of RndvPltAuLang)
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

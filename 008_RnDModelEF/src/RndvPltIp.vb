@@ -273,6 +273,7 @@ End Class
 <HistoryDetails(GetType(RndvPltIpAuHsDetails))>
 Public Class RndvPltIpAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IHasAuditableEntity
     Implements IAttributeEntity, IHasLocalizableValue, IAuditable
 
@@ -430,7 +431,7 @@ Public Class RndvPltIpAu
 
     Public Overridable Property RndvPltIp As RndvPltIp
     Public Overridable Property RndvPltIpAuLang As ICollection(Of RndvPltIpAuLang)
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

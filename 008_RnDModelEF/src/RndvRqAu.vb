@@ -6,6 +6,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRqAuHsDetails))>
 Partial Public Class RndvRqAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.Interfaces.IHasAuditableEntity
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IEntityWithComment
@@ -171,7 +172,7 @@ Partial Public Class RndvRqAu
         End Get
     End Property
     Public Overridable Property RndvRq As RndvRq
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvRqAuLang As ICollection(Of RndvRqAuLang) = New HashSet(Of RndvRqAuLang)
     Public Overrides Function ToString() As String

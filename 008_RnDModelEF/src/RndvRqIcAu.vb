@@ -8,6 +8,8 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvRqIcAuHsDetails))>
 Partial Public Class RndvRqIcAu
     Inherits BaseEntity
+	Implements IHasAttributeEntity(Of RndvAu)
+	Implements RnD.Common.History.IAuditable
 	Implements IHasLocalizableValue
 	Implements RnD.Common.Interfaces.IHasAuditableEntity
 	Implements IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
@@ -169,7 +171,7 @@ Partial Public Class RndvRqIcAu
 
     Private Property [mWHAT] As String
 
-    Property [WHAT] As String
+    Property [WHAT] As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return Me.[mWHAT]
         End Get
@@ -181,11 +183,11 @@ Partial Public Class RndvRqIcAu
             End If
         End Set
     End Property
-	Public Property [WHAT_DESCRIPTION] As String
-	Public Property [TR_SEQ] As Decimal
-	Public Property [EV_SEQ] As Decimal
+	Public Property [WHAT_DESCRIPTION] As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+	Public Property [TR_SEQ] As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+	Public Property [EV_SEQ] As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
@@ -193,7 +195,7 @@ Partial Public Class RndvRqIcAu
     End Property
 
     Public Overridable Property [RndvRqIc] As RndvRqIc
-	Public Overridable Property [RndvAu] As RndvAu
+	Public Overridable Property [RndvAu] As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property [RndvRqIcAuLang] As ICollection(Of RndvRqIcAuLang)
 
     Public Overrides Function toString() As String

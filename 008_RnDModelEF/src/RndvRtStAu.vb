@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvRtStAuHsDetails))>
 Partial Public Class RndvRtStAu
     Inherits BaseEntity
+    Implements IAuditable
     Implements IHasAuditableEntity
     Implements IHasInternalAttributeEntity(Of RndvAu)
     Implements IHasLocalizableValue
@@ -194,7 +195,7 @@ Partial Public Class RndvRtStAu
 
     Private Property mWHAT As String
 
-    Public Overloads Property WHAT As String
+    Public Overloads Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -207,11 +208,11 @@ Partial Public Class RndvRtStAu
             End If
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
-    Public Property TR_SEQ As [Decimal]
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
+    Public Property TR_SEQ As [Decimal] Implements IAuditable.TR_SEQ
 
-    Public Overloads Property EV_SEQ As [Decimal]
-    Public Overloads Property EnableHistory As Boolean = True
+    Public Overloads Property EV_SEQ As [Decimal] Implements IAuditable.EV_SEQ
+    Public Overloads Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

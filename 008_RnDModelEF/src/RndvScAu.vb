@@ -6,6 +6,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvScAuHsDetails))>
 Partial Public Class RndvScAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.Interfaces.IHasAuditableEntity
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IEntityWithComment
@@ -171,7 +172,7 @@ Partial Public Class RndvScAu
     End Property
 
     Public Overridable Property RndvSc As RndvSc
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvScAuLang As ICollection(Of RndvScAuLang) = New HashSet(Of RndvScAuLang)
     Public Overrides Function ToString() As String

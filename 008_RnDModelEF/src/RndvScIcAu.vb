@@ -4,6 +4,7 @@ Imports RnD.Common.Enums
 <Attributes.HistoryDetails(GetType(RndvScIcAuHsDetails))>
 Public Class RndvScIcAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.Interfaces.IEntityWithComment
     Implements Common.Interfaces.IEventRules
     Implements Common.Interfaces.IHasLocalizableValue
@@ -179,7 +180,7 @@ Public Class RndvScIcAu
 
     Public Overridable Property RndvScIc As RndvScIc
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvScIcAuLang As ICollection(Of RndvScIcAuLang)
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)

@@ -17,6 +17,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvScMeAuHsDetails))>
 Partial Public Class RndvScMeAu
   Inherits BaseEntity
+  Implements IHasAttributeEntity(Of RndvAu)
   Implements IEntityWithComment
   Implements IEventRules
   Implements IFilterableEntity
@@ -342,7 +343,7 @@ Public Overridable Property RndvScMe As RndvScMe
 
 #End Region
 #Region "Custom Properties"
-Public Overridable Property RndvAu As RndvAu
+Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 #End Region
 #Region "Custom Properties"
 Public Overridable Property RndvScMeAuLang As ICollection(Of RndvScMeAuLang)

@@ -16,6 +16,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvScPaAuHsDetails))>
 Partial Public Class RndvScPaAu
   Inherits BaseEntity
+  Implements IHasAttributeEntity(Of RndvAu)
   Implements IEntityWithComment
   Implements IEventRules
   Implements IHasLocalizableValue
@@ -294,7 +295,7 @@ End Property
 #End Region
 #Region " ParentRelation "
 #Region "Custom Properties"
-Public Overridable Property RndvAu As RndvAu
+Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 #End Region
 #Region "Custom Properties"
 Public Overridable Property RndvScPaAuLang As ICollection(Of RndvScPaAuLang)

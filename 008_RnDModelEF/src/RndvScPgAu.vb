@@ -8,6 +8,8 @@ Imports RnD.Common.MetaData
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvScPgAuHsDetails))>
 Partial Public Class RndvScPgAu
     Inherits BaseEntity
+	Implements IHasAttributeEntity(Of RndvAu)
+	Implements RnD.Common.History.IAuditable
 	Implements IHasLocalizableValue
 	Implements RnD.Common.Interfaces.IHasAuditableEntity
 	Implements IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
@@ -169,7 +171,7 @@ Partial Public Class RndvScPgAu
 
     Private Property [mWHAT] As String
 
-    Property [WHAT] As String
+    Property [WHAT] As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return Me.[mWHAT]
         End Get
@@ -181,18 +183,18 @@ Partial Public Class RndvScPgAu
             End If
         End Set
     End Property
-	Public Property [WHAT_DESCRIPTION] As String
-	Public Property [TR_SEQ] As Decimal
-	Public Property [EV_SEQ] As Decimal
+	Public Property [WHAT_DESCRIPTION] As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
+	Public Property [TR_SEQ] As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
+	Public Property [EV_SEQ] As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As RnD.Common.History.IAuditable Implements RnD.Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             Return Me
         End Get
     End Property
 
-	Public Overridable Property [RndvAu] As RndvAu
+	Public Overridable Property [RndvAu] As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property [RndvScPgAuLang] As ICollection(Of RndvScPgAuLang)
 
     Public Overrides Function toString() As String

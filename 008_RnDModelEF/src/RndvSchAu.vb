@@ -9,6 +9,7 @@ Imports RnD.Common.Enums
 <RnD.Model.EF.Attributes.HistoryDetails(GetType(RndvSchAuHsDetails))>
 Public Class RndvSchAu
 	Inherits BaseEntity : Implements Common.Interfaces.IEventRules, Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, RnD.Common.IEntity, RnD.Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
+	Implements IHasAttributeEntity(Of RndvAu)
 
 	Private _AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
 
@@ -200,7 +201,7 @@ Public Class RndvSchAu
 	End Function
 
 	#Region "Navigation Properties"
-	Overridable Property RndvAu() As RndvAu
+	Overridable Property RndvAu() As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Overridable Property RndvSch() As RndvSch
 	Overridable Property RndvSchAuLang() As ICollection(Of RndvSchAuLang)
 	#End Region

@@ -8,6 +8,7 @@ Imports RnD.Model.EF.Attributes
 <HistoryDetails(GetType(RndvUpAuHsDetails))>
 Partial Public Class RndvUpAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
     ''' <summary>
     ''' The working copy takes the computed value at construction; the VALUE_COMPUTED setter
@@ -193,7 +194,7 @@ Partial Public Class RndvUpAu
             _RndvUp = value
         End Set
     End Property
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Private _RndvUpAuLang As ICollection(Of RndvUpAuLang)
     Public Overridable Property RndvUpAuLang As ICollection(Of RndvUpAuLang)
         Get

@@ -1,6 +1,6 @@
 <Attributes.HistoryTable(GetType(RndvWfHs))>
 <Attributes.HistoryDetails(GetType(RndvWfAuHsDetails))>
-Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Common.Interfaces.IEventRules, Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity
+Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Common.Interfaces.IEventRules, Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, Common.Interfaces.IHasOverridableLanguageEntity, Common.Interfaces.IHasParentLanguageEntity, Common.IEntity, Common.History.IAuditable, Common.Interfaces.IHasAuditableEntity, Common.Interfaces.IHasAttributeEntity(Of RndvAu)
     Public Sub New()
         ' Seeds the read cache before any property is assigned.
         VALUE_COMPUTED_TEMP = VALUE_COMPUTED
@@ -174,7 +174,7 @@ Partial Public Class RndvWfAu : Inherits RnD.Model.EF.BaseEntity : Implements Co
 
 #Region "Parent Objects"
     Public Overridable Property RndvWf As RndvWf
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements Common.Interfaces.IHasAttributeEntity(Of RndvAu).RndvAu
 #End Region
 
 #Region "Child Objects"

@@ -11,6 +11,7 @@ Imports RnD.Common.MetaData
 <HistoryTable(GetType(RndvWfIcHs)), HistoryDetails(GetType(RndvWfIcAuHsDetails))>
 Partial Public Class RndvWfIcAu
   Inherits BaseEntity
+  Implements IHasAttributeEntity(Of RndvAu)
   Implements IEventRules
   Implements IHasLocalizableValue
   Implements IAttributeEntity
@@ -183,7 +184,7 @@ Partial Public Class RndvWfIcAu
     End Get
   End Property
 
-  Public Overridable Property RndvAu As RndvAu
+  Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
   Public Overridable Property RndvWfIcAuLang As ICollection(Of RndvWfIcAuLang)
   Public Overridable Property RndvWfIc As RndvWfIc
 

@@ -8,6 +8,7 @@ Imports RnD.Common.Enums
 <Attributes.HistoryDetails(GetType(RndvWfTpIpAuHsDetails))>
 Partial Public Class RndvWfTpIpAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements Common.Interfaces.IHasLocalizableValue
     Implements Common.Interfaces.IAttributeEntity
     Implements RnD.Common.IEntity
@@ -161,7 +162,7 @@ Partial Public Class RndvWfTpIpAu
 
     Public Overridable Property RndvWfTpIp As RndvWfTpIp
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     ''' <summary>
     ''' Kan være fler språk for 1 entitet

@@ -9,6 +9,7 @@ Imports RnD.Common
 <HistoryDetails(GetType(RndvWpAuHsDetails))>
 Partial Public Class RndvWpAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IEntityWithComment
     Implements IHasLocalizableValue
     Implements IAttributeEntity
@@ -195,7 +196,7 @@ Partial Public Class RndvWpAu
 
     Public Overridable Property RndvWp As RndvWp
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 #End Region
 
 #Region "Child entities"

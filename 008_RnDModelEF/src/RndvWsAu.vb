@@ -9,6 +9,7 @@ Imports RnD.Common.MetaData
 <HistoryDetails(GetType(RndvWsAuHsDetails))>
 Partial Public Class RndvWsAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IHasAuditableEntity
     Implements IAuditable
     Implements IEntityWithComment, IEventRules, IFilterableEntity, IUiSynchronizable, IHasLocalizableValue, IAttributeEntity
@@ -261,7 +262,7 @@ Partial Public Class RndvWsAu
 #Region "Navigation Proprerty"
     Public Overridable Property RndvWs As RndvWs
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvWsAuLang As Generic.ICollection(Of RndvWsAuLang)
 

@@ -8,6 +8,7 @@ Imports RnD.Common.MetaData
 <HistoryDetails(GetType(RndvWsIcAuHsDetails))>
 Partial Public Class RndvWsIcAu
     Inherits BaseEntity
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IHasAuditableEntity
     Implements IAuditable
     Implements IEntityWithComment, IEventRules, IHasLocalizableValue, IAttributeEntity,
@@ -253,7 +254,7 @@ Partial Public Class RndvWsIcAu
 
     Public Overridable Property RndvWsIc As RndvWsIc
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvWsIcAuLang As Generic.ICollection(Of RndvWsIcAuLang)
 

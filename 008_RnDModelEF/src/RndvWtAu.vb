@@ -13,6 +13,8 @@ Imports RnD.Common.History
 <HistoryDetails(GetType(RndvWtAuHsDetails))>
 Public Class RndvWtAu
     Inherits BaseEntity
+    Implements IAuditable
+    Implements IHasAttributeEntity(Of RndvAu)
     Implements IFilterableEntity
     Implements IHasLocalizableValue
     Implements IAttributeEntity
@@ -115,7 +117,7 @@ Public Class RndvWtAu
         End Set
     End Property
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -125,11 +127,11 @@ Public Class RndvWtAu
             If mWHAT <> Global.RnD.Common.Enums.What.UNDEFINED.GetDescription() Then mWHAT = value
         End Set
     End Property
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ As Decimal
-    Public Property EV_SEQ As Decimal
-    Public Property EnableHistory As Boolean
+    Public Property TR_SEQ As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ As Decimal Implements IAuditable.EV_SEQ
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
@@ -137,7 +139,7 @@ Public Class RndvWtAu
     End Property
     Public Overridable Property RndvWt As RndvWt
     Public Overridable Property RndvWtAuLang As ICollection(Of RndvWtAuLang)
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overrides Function ToString() As String
         Return RnDConnection.GetStringFunction(Me)
     End Function
