@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Attributes
 
 Public Class RndvPref
     Inherits BaseEntity
+    Implements IEntity
 
     ''' <summary>
     ''' The key is type, name and SEQ, so one type and name can hold several rows told apart by

@@ -10,6 +10,7 @@ Partial Public Class RndvPtAu
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity
+    Implements IAttributeEntity
 
     ''' <summary>
     ''' History recording is on by default. Rows are recorded in RndvPtHs, which RndvPtCellStAu also
@@ -25,7 +26,7 @@ Partial Public Class RndvPtAu
     ''' reads and writes _PT.
     ''' </summary>
     <EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _PT
         End Get
@@ -43,10 +44,10 @@ Partial Public Class RndvPtAu
             _VERSION = value
         End Set
     End Property
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
-    Public Property VALUE As String
+    Public Property AU As Decimal Implements IAttributeEntity.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntity.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
+    Public Property VALUE As String Implements IAttributeEntity.VALUE
 
     Private Property mWHAT As String
     Public Property WHAT As String Implements IAuditable.WHAT

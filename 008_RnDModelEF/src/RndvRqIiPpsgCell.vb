@@ -14,6 +14,7 @@ Public Class RndvRqIiPpsgCell
     Implements RnD.Common.History.IAuditable
     Implements RnD.Common.Interfaces.IEventRules, RnD.Common.Interfaces.IHasLocalizableValue
     Implements RnD.Common.Interfaces.IPPSGCellEntityWithAttributes, RnD.Common.Interfaces.IHasPpsgInfoFieldParent
+    Implements RnD.Common.Interfaces.IPPSGCellEntity, RnD.Common.Interfaces.IPPSGEntity
 
 
 #Region "Constructors"
@@ -74,7 +75,7 @@ Public Class RndvRqIiPpsgCell
 
 #End Region
     <IgnoreTrack> _
-    Public Property VALUE_S As String Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE
+    Public Property VALUE_S As String Implements RnD.Common.Interfaces.IHasLocalizableValue.VALUE, RnD.Common.Interfaces.IPPSGCellEntity.VALUE_S
         Get
             ' While a language delegate is attached, reads come from VALUE_S_COMPUTED_TEMP,
             ' not VALUE_S_COMPUTED. That way a value assigned through this setter reads back
@@ -130,7 +131,7 @@ Public Class RndvRqIiPpsgCell
     Public Property IINODE As Decimal
     <EntityKey(5)> _
     Public Property PR_SEQ As Decimal
-    Public Property LY_SEQ As Decimal
+    Public Property LY_SEQ As Decimal Implements RnD.Common.Interfaces.IPPSGCellEntity.LY_SEQ
     Public Property LY As Decimal
     Public Property LY_VERSION As Decimal
 
@@ -180,8 +181,8 @@ Public Class RndvRqIiPpsgCell
             VALUE_S_COMPUTED_TEMP = value
         End Set
     End Property
-    Public Property VALUE As Double?
-    Public Property COL_TP As String
+    Public Property VALUE As Double? Implements RnD.Common.Interfaces.IPPSGCellEntity.VALUE
+    Public Property COL_TP As String Implements RnD.Common.Interfaces.IPPSGCellEntity.COL_TP
     Private Property mWHAT As String
     Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
@@ -229,6 +230,7 @@ Public Class RndvRqIiPpsgRow
     Implements RnD.Common.Interfaces.IEventRules
     Implements RnD.Common.Interfaces.IHasLanguageEntity, RnD.Common.Interfaces.IHasDescriptions
     Implements RnD.Common.Interfaces.IHasPpsgInfoFieldParent
+    Implements RnD.Common.Interfaces.IPPSGEntity
 
 
 #Region "Constructors"

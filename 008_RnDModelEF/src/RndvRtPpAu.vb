@@ -3,6 +3,7 @@ Imports RnD.Common.Interfaces
 Partial Public Class RndvRtPpAu
     Inherits BaseEntity
     Implements Common.IEntity, IConfigurationalEntityWithContext
+    Implements IAttributeEntity
     Public Sub New()
     End Sub
     Public Property RT As Decimal
@@ -10,7 +11,7 @@ Partial Public Class RndvRtPpAu
     ''' ROOT_PARENT_ID is stored in _RT. It is the first of the entity key parts.
     ''' </summary>
     <Model.EF.Attributes.EntityKey(1)>
-    Public Property ROOT_PARENT_ID As Decimal
+    Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
         Get
             Return _RT
         End Get
@@ -50,10 +51,10 @@ Partial Public Class RndvRtPpAu
     Public Property CONTEXT_KEY4 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY4
     Public Property CONTEXT_KEY5 As String Implements IConfigurationalEntityWithContext.CONTEXT_KEY5
 
-    Public Property AU As Decimal
-    Public Property AU_VERSION As Decimal
-    Public Property AUSEQ As Decimal
-    Public Property VALUE As String
+    Public Property AU As Decimal Implements IAttributeEntity.AU
+    Public Property AU_VERSION As Decimal Implements IAttributeEntity.AU_VERSION
+    Public Property AUSEQ As Decimal Implements IAttributeEntity.AUSEQ
+    Public Property VALUE As String Implements IAttributeEntity.VALUE
     ''' <summary>
     ''' The key ordinal jumps from 3 to 15. SEQ is still part of the key, ordered after
     ''' ROOT_PARENT_ID, VERSION and PP.
