@@ -37,7 +37,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
 
    Public Function GetActiveHeaders() As IQueryable(Of AttributeDTO) Implements IAttributes.GetActiveHeaders
       Dim lAttributes = Session.Context.RndvAu.Select(CustomMapper.RndvAu_Dto)
-      Return lAttributes.Where(Function(x) x.IsActive = NullableBool.True).OrderBy(Function(x) x.ShortDescription)
+      Return lAttributes.Where(Function(x) x.Active = NullableBool.True).OrderBy(Function(x) x.ShortDescription)
    End Function
 
    Public Function GetFilteredHeaders(ByVal aFilter As String, ByVal aSkip As Integer, ByVal aTake As Integer) As IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttributes.GetFilteredHeaders

@@ -52,7 +52,7 @@ Public Class CompetenceTrainingTemplates
             For Each lRndvCmRt As RndvCmRt In lRndvCm.RndvCmRt
                 Dim lDTO As TrainingTemplateDetailsDTO = New TrainingTemplateDetailsDTO With
                     {
-                        .TrainingID = lRndvCmRt.RT,
+                        .ID = lRndvCmRt.RT,
                         .TrainingVersion = VersionValidator.GetActiveVersion(Of RndvRt)(lRndvCmRt.RT, lRndvCmRt.RT_VERSION),
                         .ValidityInDays = lRndvCmRt.VALID_IN_DAYS,
                         .ReplanBeforeExpiration = lRndvCmRt.REPLAN
@@ -73,7 +73,7 @@ Public Class CompetenceTrainingTemplates
         lResult = New List(Of TrainingTemplateDetailsDTO)
         Dim lDTO As TrainingTemplateDetailsDTO = New TrainingTemplateDetailsDTO With
             {
-                .TrainingID = aTrainingId,
+                .ID = aTrainingId,
                 .TrainingVersion = aTrainingVersion
             }
         lResult.Add(lDTO)
@@ -131,10 +131,10 @@ Public Class CompetenceTrainingTemplates
                 ' Taking the matched header out of the list leaves only removed templates for
                 ' Remove.
                 aOldTrainingTemplates.Remove(lOldTrainingTemplateDTO)
-                lOldTrainingTemplateDetailsDTO = aOldTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lOldTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lOldTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
+                lOldTrainingTemplateDetailsDTO = aOldTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.ID = lOldTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lOldTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
             End If
 
-            lNewTrainingTemplateDetailsDTO = aNewTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.TrainingID = lNewTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lNewTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
+            lNewTrainingTemplateDetailsDTO = aNewTrainingTemplatesDetails.Where(Function(lTrDetails) lTrDetails.ID = lNewTrainingTemplateDTO.ID AndAlso lTrDetails.TrainingVersion = lNewTrainingTemplateDTO.ObjectVersion).FirstOrDefault()
             AddOrUpdate(lNewTrainingTemplateDTO, lNewTrainingTemplateDetailsDTO, lOldTrainingTemplateDetailsDTO, lRndvCmRt, aParentId)
         Next
 

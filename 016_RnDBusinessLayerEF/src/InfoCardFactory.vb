@@ -52,8 +52,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status,
             .UNIQUE_ID = aDto.UNIQUE_ID
@@ -68,7 +68,7 @@ Public Class InfoCardFactory
     Private Function CreateSpecificationInfoCard(ByVal aDto As InfoCardFullDTO) As RndvSpIc
         Dim TmpSpecInfocard As New RndvSpIc() With {
                             .SP = aDto.ParentID.Value,
-                .SP_VERSION = aDto.ParentVersion.Value,
+                .SP_VERSION = aDto.Version.Value,
             .IC = aDto.ID.Value,
             .IP_VERSION = aDto.InfoProfileVersion,
             .DESCRIPTION = aDto.Description,
@@ -82,8 +82,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status
                         }
@@ -109,8 +109,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status,
             .UNIQUE_ID = aDto.UNIQUE_ID
@@ -137,8 +137,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status
             }
@@ -165,8 +165,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status
             }
@@ -193,8 +193,8 @@ Public Class InfoCardFactory
             .LOG_HS = aDto.LogHistory,
             .ALLOW_MODIFY = aDto.AllowModify,
             .AR = aDto.AccessRight,
-            .ACTIVE = aDto.IsActive,
-            .LC = aDto.LifeCycleID,
+            .ACTIVE = aDto.Active,
+            .LC = aDto.LifeCycle,
             .LC_VERSION = aDto.LifeCycleVersion,
             .SS = aDto.Status,
             .STEP_SS = aDto.StepStatus,

@@ -33,6 +33,11 @@ Public Class WorkspaceObjectDTO
     Public Property Sequence As Decimal?
 
     ''' <summary>
+    ''' The workspace (WP) whose content row this object was read from.
+    ''' </summary>
+    Public Property Workspace As Decimal?
+
+    ''' <summary>
     ''' Unlike ID, UNIQUE_ID and Version are not nullable, so an unfilled object reports 0 for them.
     ''' </summary>
     Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IAssignableToWorkspaceDTO.UNIQUE_ID

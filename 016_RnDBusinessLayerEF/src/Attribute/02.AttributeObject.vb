@@ -143,7 +143,7 @@ Namespace Attribute
       Return Session.Context.RndvAu.Where(Function(lUvau) lUvau.AU = aAttributeId AndAlso
                                                           lUvau.VERSION = aAttributeVersion).
                                     Select(Function(lUvau) New Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO With
-                                                         {.IsActive = lUvau.ACTIVE,
+                                                         {.Active = lUvau.ACTIVE,
                                                           .AllowModify = lUvau.ALLOW_MODIFY,
                                                           .AllowsNewValues = lUvau.NEW_VAL_ALLOWED,
                                                           .ObjectVersion = lUvau.VERSION,
@@ -166,7 +166,7 @@ Namespace Attribute
                                                           .Status = lUvau.SS,
                                                           .StatusStyle1 = If(lUvau.RndvSs IsNot Nothing, lUvau.RndvSs.SS_STYLE1, Nothing),
                                                           .StatusDescription = If(lUvau.RndvSs IsNot Nothing, lUvau.RndvSs.DESCRIPTION, Nothing),
-                                                          .LifeCycleID = lUvau.LC,
+                                                          .LifeCycle = lUvau.LC,
                                                           .LifeCycleDescription = If(lUvau.RndvLc IsNot Nothing, lUvau.RndvLc.DESCRIPTION, Nothing),
                                                           .LifeCycleVersion = lUvau.LC_VERSION,
                                                           .LogHistory = lUvau.LOG_HS,
@@ -337,7 +337,7 @@ Namespace Attribute
 
         ' LC_VERSION is reset to the active lifecycle version on every update, even when the
         ' lifecycle itself did not change.
-        Dim lLcVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeDto.LifeCycleID, -1)
+        Dim lLcVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeDto.LifeCycle, -1)
         lAttributeEf.LC_VERSION = lLcVersion
 
         ' Flag values other than Yes or No are normalised here and override what the difference

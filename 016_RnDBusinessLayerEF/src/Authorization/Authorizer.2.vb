@@ -183,9 +183,9 @@ Namespace Authorization
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
                 'Set IP default values
                 Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.InfoProfile)
-                aUvip.IsActive = lDefaultValues.Active
+                aUvip.Active = lDefaultValues.Active
                 aUvip.StatusAllowModify = lDefaultValues.AllowModify
-                aUvip.LifeCycleID = lDefaultValues.LifeCycle
+                aUvip.LifeCycle = lDefaultValues.LifeCycle
                 aUvip.LifeCycleVersion = lDefaultValues.LifeCycleVersion
                 aUvip.LogHistory = lDefaultValues.LogHistory
                 ' The default status is converted so it can be stored in the same Decimal property
@@ -248,9 +248,9 @@ Namespace Authorization
                 ' Only these six status fields are overwritten from the stored record. They are
                 ' copied after the decision, so the outcome never depends on what the caller sent
                 ' in them.
-                aUvip.IsActive = lIp.ACTIVE
+                aUvip.Active = lIp.ACTIVE
                 aUvip.StatusAllowModify = lIp.ALLOW_MODIFY
-                aUvip.LifeCycleID = lIp.LC
+                aUvip.LifeCycle = lIp.LC
                 aUvip.LifeCycleVersion = lIp.LC_VERSION
                 aUvip.LogHistory = lIp.LOG_HS
                 aUvip.Status = lIp.SS
@@ -271,15 +271,15 @@ Namespace Authorization
             Dim lResult As ObjectAuthorization
             Dim lResultVal As ObjectAuthorization = New ObjectAuthorization()
 
-            Dim lMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aUvmt.ID, aUvmt.ObjectVersion)
+            Dim lMt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aUvmt.ObjectId, aUvmt.ObjectVersion)
 
             If lMt Is Nothing Then
                 lResultVal.AuthorizationResult = AuthorizationResult.NoObject
                 'Set MethodDefinition default values
                 Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.InfoProfile)
-                aUvmt.IsActive = lDefaultValues.Active
+                aUvmt.Active = lDefaultValues.Active
                 aUvmt.StatusAllowModify = lDefaultValues.AllowModify
-                aUvmt.LifeCycleID = lDefaultValues.LifeCycle
+                aUvmt.LifeCycle = lDefaultValues.LifeCycle
                 aUvmt.LifeCycleVersion = lDefaultValues.LifeCycleVersion
                 aUvmt.LogHistory = lDefaultValues.LogHistory
                 aUvmt.Status = CType(lDefaultValues.Status, Decimal)
@@ -339,9 +339,9 @@ Namespace Authorization
 
                 ' Only these six status fields are overwritten from the stored record, after the
                 ' decision has been made.
-                aUvmt.IsActive = lMt.ACTIVE
+                aUvmt.Active = lMt.ACTIVE
                 aUvmt.StatusAllowModify = lMt.ALLOW_MODIFY
-                aUvmt.LifeCycleID = lMt.LC
+                aUvmt.LifeCycle = lMt.LC
                 aUvmt.LifeCycleVersion = lMt.LC_VERSION
                 aUvmt.LogHistory = lMt.LOG_HS
                 aUvmt.Status = lMt.SS

@@ -28,9 +28,9 @@ Namespace Authorization
             If lUvpr Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ParameterDefinition)
-                aUvpr.IsActive = lOdv.Active
+                aUvpr.Active = lOdv.Active
                 aUvpr.StatusAllowModify = lOdv.AllowModify
-                aUvpr.LifeCycleID = lOdv.LifeCycle
+                aUvpr.LifeCycle = lOdv.LifeCycle
                 aUvpr.LifeCycleVersion = lOdv.LifeCycleVersion
                 aUvpr.LogHistory = lOdv.LogHistory
                 aUvpr.Status = lOdv.Status
@@ -92,9 +92,9 @@ Namespace Authorization
 
             ' These fields are copied after the Select, so the DTO carries the stored status even
             ' when access is denied.
-            aUvpr.IsActive = lUvpr.ACTIVE
+            aUvpr.Active = lUvpr.ACTIVE
             aUvpr.StatusAllowModify = lUvpr.ALLOW_MODIFY
-            aUvpr.LifeCycleID = lUvpr.LC
+            aUvpr.LifeCycle = lUvpr.LC
             aUvpr.LifeCycleVersion = lUvpr.LC_VERSION
             aUvpr.LogHistory = lUvpr.LOG_HS
             aUvpr.Status = lUvpr.SS
@@ -111,14 +111,14 @@ Namespace Authorization
             ' The lookup key is ID and version plus Context and all five context keys. A profile
             ' with the same ID and version but different context values counts as not existing and
             ' gets defaults.
-            Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aUvpp.ID, aUvpp.ObjectVersion, aUvpp.Context, aUvpp.ContextKey1, aUvpp.ContextKey2, aUvpp.ContextKey3, aUvpp.ContextKey4, aUvpp.ContextKey5)
+            Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aUvpp.ObjectId, aUvpp.ObjectVersion, aUvpp.Context, aUvpp.CONTEXT_KEY1, aUvpp.CONTEXT_KEY2, aUvpp.CONTEXT_KEY3, aUvpp.CONTEXT_KEY4, aUvpp.CONTEXT_KEY5)
 
             If lUvpp Is Nothing Then
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lOdv As New ObjectDefaultValues(Session, ObjectType.ParameterProfile)
-                aUvpp.IsActive = lOdv.Active
+                aUvpp.Active = lOdv.Active
                 aUvpp.StatusAllowModify = lOdv.AllowModify
-                aUvpp.LifeCycleID = lOdv.LifeCycle
+                aUvpp.LifeCycle = lOdv.LifeCycle
                 aUvpp.LifeCycleVersion = lOdv.LifeCycleVersion
                 aUvpp.LogHistory = lOdv.LogHistory
                 aUvpp.Status = lOdv.Status
@@ -175,9 +175,9 @@ Namespace Authorization
 
             ' The stored status overwrites the DTO whatever the result is. The exception path
             ' above skips this copy.
-            aUvpp.IsActive = lUvpp.ACTIVE
+            aUvpp.Active = lUvpp.ACTIVE
             aUvpp.StatusAllowModify = lUvpp.ALLOW_MODIFY
-            aUvpp.LifeCycleID = lUvpp.LC
+            aUvpp.LifeCycle = lUvpp.LC
             aUvpp.LifeCycleVersion = lUvpp.LC_VERSION
             aUvpp.LogHistory = lUvpp.LOG_HS
             aUvpp.Status = lUvpp.SS

@@ -114,9 +114,9 @@ Namespace Authorization
                 lResult.AuthorizationResult = AuthorizationResult.NoObject
 
                 Dim lDefaults As New RnD.BusinessLayer.EF.Common.ObjectDefaultValues(Session, ObjectType.InfoField)
-                aUvie.IsActive = lDefaults.Active
+                aUvie.Active = lDefaults.Active
                 aUvie.StatusAllowModify = lDefaults.AllowModify
-                aUvie.LifeCycleID = lDefaults.LifeCycle
+                aUvie.LifeCycle = lDefaults.LifeCycle
                 aUvie.LifeCycleVersion = lDefaults.LifeCycleVersion
                 aUvie.LogHistory = lDefaults.LogHistory
                 aUvie.Status = lDefaults.Status
@@ -189,9 +189,9 @@ Namespace Authorization
             End Select
             ' The stored status fields overwrite the DTO only for an existing field. The early
             ' return above leaves the defaults in place.
-            aUvie.IsActive = lUvie.ACTIVE
+            aUvie.Active = lUvie.ACTIVE
             aUvie.StatusAllowModify = lUvie.ALLOW_MODIFY
-            aUvie.LifeCycleID = lUvie.LC
+            aUvie.LifeCycle = lUvie.LC
             aUvie.LifeCycleVersion = lUvie.LC_VERSION
             aUvie.LogHistory = lUvie.LOG_HS
             aUvie.Status = lUvie.SS

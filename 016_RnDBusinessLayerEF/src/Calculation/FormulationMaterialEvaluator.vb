@@ -99,7 +99,7 @@ Namespace Calculation
 
                 Case NameOf(FormulationMaterialDTO.Attributes)
                     Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.Formulation)
-                Case NameOf(FormulationMaterialDTO.BoMAttributes)
+                Case CalcConsts.FormulationMaterial.BoMAttributes
                     Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.BoM)
                 Case NameOf(FormulationMaterialDTO.Prices)
                     ' With no BOM header, location -1 is passed to the price lookup.

@@ -64,7 +64,7 @@ Public Class ChartDataPoint
         lNewChartDataPoint.MEASURE_SEQ = aMeasurementSequence
         ' Sample, parameter group, group node, parameter and parameter node must all be set.
         ' Reading Value from an empty Nullable throws InvalidOperationException.
-        lNewChartDataPoint.SC = aParameterDto.Sample.Value
+        lNewChartDataPoint.SC = aParameterDto.SampleId.Value
         lNewChartDataPoint.PG = aParameterDto.ParameterGroup.Value
         lNewChartDataPoint.PGNODE = aParameterDto.ParameterGroupNode.Value
         lNewChartDataPoint.PA = aParameterDto.Parameter.Value
@@ -140,7 +140,7 @@ Public Class ChartDataPoint
             Dim lSample As New SampleFullDTO
             ' The sample header is looked up by the parameter's sample id and made available to
             ' the template alongside the parameter.
-            AutoMapper.Mapper.Map(Sample.GetHeader(aParameter.Sample), lSample)
+            AutoMapper.Mapper.Map(Sample.GetHeader(aParameter.SampleId), lSample)
             lContext.Parameter = lParameter
             lContext.Sample = lSample
 

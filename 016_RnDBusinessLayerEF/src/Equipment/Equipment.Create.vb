@@ -225,8 +225,8 @@ Partial Public Class Equipment
 
         ' Rewritten for new equipment, when no SOP document is requested, when none is stored, or
         ' when the stored document differs from the requested one.
-        If lNewIsEquipment OrElse (aNewEquipment.SOPDocument Is Nothing OrElse lRndvEqDc Is Nothing OrElse lRndvEqDc.DC <> aNewEquipment.SOPDocument.ID) Then
-            SopDocumentAssigner.UpdateSOPDocument(aNewEquipment.ID.Value, aNewEquipment.ObjectVersion.Value, aNewEquipment.SOPDocument)
+        If lNewIsEquipment OrElse (aNewEquipment.AssignedDocument Is Nothing OrElse lRndvEqDc Is Nothing OrElse lRndvEqDc.DC <> aNewEquipment.AssignedDocument.ID) Then
+            SopDocumentAssigner.UpdateSOPDocument(aNewEquipment.ID.Value, aNewEquipment.ObjectVersion.Value, aNewEquipment.AssignedDocument)
 
             If lEquipmentEntity IsNot Nothing Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
@@ -401,7 +401,7 @@ Partial Public Class Equipment
 
         ' The current life cycle version is resolved before mapping so that the entity receives
         ' it.
-        aNewEquipmentDto.LifeCycleVersion = Session.Cache.GetCurrentLifeCycleVersion(aNewEquipmentDto.LifeCycleID, Session.Context)
+        aNewEquipmentDto.LifeCycleVersion = Session.Cache.GetCurrentLifeCycleVersion(aNewEquipmentDto.LifeCycle, Session.Context)
 
         CustomMapper.Map(CType(aNewEquipmentDto, EquipmentHeaderDTO), lEquipment)
 
@@ -546,7 +546,7 @@ Partial Public Class Equipment
 
             Dim lEquipment = GetHeader(aMethodToSave.Equipment.Value, aMethodToSave.EquipmentVersion.Value)
             ' Inactive equipment fails the save instead of being silently skipped.
-            If lEquipment.IsActive <> NullableBool.True Then
+            If lEquipment.Active <> NullableBool.True Then
                 Throw New BusinessException(String.Format(GetTranslatedException("EquipmentNotActive"), lEquipment.ShortDescription))
             End If
 
@@ -577,7 +577,7 @@ Partial Public Class Equipment
                 End If
             End If
 
-            If lEquipment.IsActive <> NullableBool.True Then
+            If lEquipment.Active <> NullableBool.True Then
                 Throw New BusinessException(String.Format(GetTranslatedException("EquipmentNotActive"), lEquipment.ShortDescription))
             End If
 

@@ -83,7 +83,7 @@ Partial Public Class Equipment
         ' Measurement ranges are queried directly for this id/version and projected with the
         ' RndvEqMr_Dto mapping; ToList runs the query now, not when the DTO is read.
         lEquipmentDTO.MeasurementRanges = Session.Context.RndvEqMr.Where(Function(x) x.EQ = lId.EquipmentId AndAlso x.VERSION = lId.Version).Select(CustomMapper.RndvEqMr_Dto).ToList()
-        lEquipmentDTO.SOPDocument = SopDocumentAssigner.GetSOPDocument(lId.EquipmentId, lId.Version)
+        lEquipmentDTO.AssignedDocument = SopDocumentAssigner.GetSOPDocument(lId.EquipmentId, lId.Version)
 
         Return lEquipmentDTO
     End Function
@@ -216,7 +216,7 @@ Partial Public Class Equipment
         If lEquipmentsForMethodCell Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("CustomizationFunction"), "EquipmentsForMethodCell"))
         End If
-        Dim lMethodCell As RndvScMeCell = Session.Context.RndvScMeCell.FindFast(Session.Context, aMethodCellId.Sample, aMethodCellId.ParameterGroup,
+        Dim lMethodCell As RndvScMeCell = Session.Context.RndvScMeCell.FindFast(Session.Context, aMethodCellId.SampleId, aMethodCellId.ParameterGroup,
                                                                                 aMethodCellId.ParameterGroupNode, aMethodCellId.Parameter, aMethodCellId.ParameterNode,
                                                                                 aMethodCellId.Method, aMethodCellId.MethodNode, aMethodCellId.CellId)
 

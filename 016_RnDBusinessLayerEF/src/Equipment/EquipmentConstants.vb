@@ -101,7 +101,7 @@ Namespace Equipment
             Dim lstrValueSfield As Reflection.FieldInfo = GetType(RndvEqCt).GetField("_VALUE_S_MAIN", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
             ' This writes the private backing field directly, bypassing any property setter. If
             ' the field does not exist, the value is silently not copied.
-            If lstrValueSfield IsNot Nothing Then lstrValueSfield.SetValue(lOldConstant, aConstant.Value_S)
+            If lstrValueSfield IsNot Nothing Then lstrValueSfield.SetValue(lOldConstant, aConstant.ValueS)
 
             lOldConstant.WHAT = What.CtResult.ToString()
             InsertEvent(lOldConstant.RndvEq, EventType.ConstantResultChanged,
@@ -128,7 +128,7 @@ Namespace Equipment
                     aOldConstants.Remove(lStoredConstant)
 
                     'If new constant value (Value_F) is different from the value before save (lStoredConstant.Value_F) then a ConstantValueChangeNotification is created for general use.
-                    If lNewConstant.Value_F <> lStoredConstant.Value_F Then
+                    If lNewConstant.ValueF <> lStoredConstant.ValueF Then
                         lConstantsWithValueChange.Add(lNewConstant)
                     End If
                 End If

@@ -42,13 +42,13 @@ Namespace Launchpad
                 For Each item In oldItems
                     ' A request class whose Value is absent from the new list has its widgets
                     ' removed.
-                    If newItems.Select(Function(rtcl) rtcl).SingleOrDefault(Function(x) x.Value = item.Value) Is Nothing Then
+                    If newItems.Select(Function(rtcl) rtcl).SingleOrDefault(Function(x) x.RequestType = item.RequestType) Is Nothing Then
                         RemoveRequestClassWidgets(item)
                     End If
                 Next
 
                 For Each item In newItems
-                    Dim oldItem = oldItems.Select(Function(rtcl) rtcl).SingleOrDefault(Function(x) x.Value = item.Value)
+                    Dim oldItem = oldItems.Select(Function(rtcl) rtcl).SingleOrDefault(Function(x) x.RequestType = item.RequestType)
                     If oldItem IsNot Nothing Then
                         Dim objectComparer = CompareObjectsUtils.GetObjectComparer(GetType(RequestClassDTO))
                         Dim comparisonResult = objectComparer.Compare(item, oldItem)
@@ -80,7 +80,7 @@ Namespace Launchpad
 
                 For Each newWidget In aNewLaunchpad.Widgets
                     ' Widgets are matched by WidgetID. If IDs repeat, the first match wins.
-                    Dim oldWidget = lOldLaunchpad.Widgets.FirstOrDefault(Function(x) x.WidgetID = newWidget.WidgetID)
+                    Dim oldWidget = lOldLaunchpad.Widgets.FirstOrDefault(Function(x) x.ID = newWidget.ID)
 
                     If oldWidget Is Nothing Then
                         CreateWidgetIfNeeded(newWidget)
@@ -92,7 +92,7 @@ Namespace Launchpad
 
                 ' Removal runs after the filtering above, so it also covers widgets dropped there.
                 For Each oldWidget In lOldLaunchpad.Widgets
-                    Dim newWidget = aNewLaunchpad.Widgets.FirstOrDefault(Function(x) x.WidgetID = oldWidget.WidgetID)
+                    Dim newWidget = aNewLaunchpad.Widgets.FirstOrDefault(Function(x) x.ID = oldWidget.ID)
 
                     If (newWidget Is Nothing) Then
                         RemoveWidgetFromLaunchpad(oldWidget, lLaunchpadId)

@@ -21,7 +21,7 @@ Partial Public Class LifeCycle
         ' composite key (life cycle, version, status from, status to, transition number, type).
         For Each lAuthorization As TransitionAuthorizationDTO In aNewTransitionAuthorizations
             ' Извлечь из старого списка авторизаций старый вариант новой
-            Dim lOldAuthorization As TransitionAuthorizationDTO = aOldTransitionAuthorizations.FirstOrDefault(Function(a) lAuthorization.Id = a.Id)
+            Dim lOldAuthorization As TransitionAuthorizationDTO = aOldTransitionAuthorizations.FirstOrDefault(Function(a) lAuthorization.AuthorizationId = a.AuthorizationId)
             ' The matched old entry is taken out of the caller's list, so after this loop that
             ' list holds only the entries to delete.
             If lOldAuthorization IsNot Nothing Then

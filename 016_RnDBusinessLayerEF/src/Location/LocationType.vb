@@ -98,7 +98,7 @@ Namespace Location
 		''' </summary>
 		''' <returns>List of active Location Type DTOs (header)</returns>
 		Public Function GetActiveHeaders() As IQueryable(Of LocationTypeDTO) Implements ILocationType.GetActiveHeaders
-			Return GetHeaders().Where(Function(x) x.IsActive = NullableBool.TRUE)
+			Return GetHeaders().Where(Function(x) x.Active = NullableBool.TRUE)
 		End Function
 
 		''' <summary>
@@ -189,7 +189,7 @@ Namespace Location
 
 			' Whatever life cycle version the caller set is replaced by the currently active
 			' version.
-			Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvLc)(aNewLocationType.LifeCycleID, -1D)
+			Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvLc)(aNewLocationType.LifeCycle, -1D)
 			aNewLocationType.LifeCycleVersion = lActiveLcVersion
 
 			Common.CustomMapper.Map(aNewLocationType, Entity2)

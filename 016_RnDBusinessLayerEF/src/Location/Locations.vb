@@ -29,7 +29,7 @@ Namespace Location
     <Log>
     Public Function GetActiveHeaders() As IQueryable(Of LocationHeaderDTO)
       ' Only IsActive = 1 counts as active; any other value is left out.
-      Return GetHeaders().Where(Function(x) x.IsActive = 1)
+      Return GetHeaders().Where(Function(x) x.Active = 1)
     End Function
 
     <Log>

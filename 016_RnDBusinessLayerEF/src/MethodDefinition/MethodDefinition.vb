@@ -61,7 +61,7 @@ Namespace MethodDefinition
                 ' Cells are ordered by Sequence before being exposed as a queryable over the
                 ' in-memory list.
                 lResult.MethodCells = MethodCells.GetHeaders(aMethodDefinitionId, aMethodDefinitionVersion).OrderBy(Function(aX As MethodDefinitionMethodCellDTO) aX.Sequence).AsQueryable
-                lResult.SOPDocument = SopDocumentAssigner.GetSOPDocument(aMethodDefinitionId, aMethodDefinitionVersion)
+                lResult.AssignedDocument = SopDocumentAssigner.GetSOPDocument(aMethodDefinitionId, aMethodDefinitionVersion)
                 ' Translations and localizable properties are read from the already mapped header,
                 ' so the header must be filled first.
                 lResult.Translations = Me.MultiLanguage.GetTranslations(lResult)
@@ -115,26 +115,26 @@ Namespace MethodDefinition
             Me.InsertMethodDefinition(lMethodDefinition, lCurrentVersion)
 
             ' create access rights
-            AccessRights.Update(lMethodDefinition.AccessRights.ToList(), New List(Of AccessRightDTO), lMethodDefinition.ID, lMethodDefinition.ObjectVersion)
+            AccessRights.Update(lMethodDefinition.AccessRights.ToList(), New List(Of AccessRightDTO), lMethodDefinition.ObjectId, lMethodDefinition.ObjectVersion)
 
             ' create attributes
-            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, lMethodDefinition.ID, lMethodDefinition.ObjectVersion)
+            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, lMethodDefinition.ObjectId, lMethodDefinition.ObjectVersion)
 
             ' Each child update gets an empty old list, so every loaded child is written again
             ' under the new version.
             Me.Attributes.Update(lMethodDefinition.Attributes.ToList(), New List(Of AttributeDTO), lMethodDefinitionVersion)
 
             ' copy method cells
-            Me.MethodCells.Update(lMethodDefinition.MethodCells.ToList(), New List(Of MethodDefinitionMethodCellDTO), lMethodDefinition.ID, lMethodDefinition.ObjectVersion)
+            Me.MethodCells.Update(lMethodDefinition.MethodCells.ToList(), New List(Of MethodDefinitionMethodCellDTO), lMethodDefinition.ObjectId, lMethodDefinition.ObjectVersion)
 
             ' copy measurement ranges
             Me.MeasurementRanges.UpdateMeasurementRanges(lMethodDefinition.MeasurementRanges.ToList(), New List(Of MeasurementRangesDTO), lMethodDefinitionVersion)
 
-            Me.MethodDefinitionEquipmentTypes.Update(If(lMethodDefinition.EquipmentTypes IsNot Nothing, lMethodDefinition.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)), New List(Of EquipmentTypeLinkDTO), lMethodDefinition.ID, lMethodDefinition.ObjectVersion)
+            Me.MethodDefinitionEquipmentTypes.Update(If(lMethodDefinition.EquipmentTypes IsNot Nothing, lMethodDefinition.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)), New List(Of EquipmentTypeLinkDTO), lMethodDefinition.ObjectId, lMethodDefinition.ObjectVersion)
 
-            SopDocumentAssigner.UpdateSOPDocument(lMethodDefinition.ID.Value, lMethodDefinition.ObjectVersion.Value, lMethodDefinition.SOPDocument)
+            SopDocumentAssigner.UpdateSOPDocument(lMethodDefinition.ObjectId.Value, lMethodDefinition.ObjectVersion.Value, lMethodDefinition.AssignedDocument)
 
-            Competences.Update(lMethodDefinition.Competences.ToList, New List(Of CompetenceFullDTO), lMethodDefinition.ID, lMethodDefinition.ObjectVersion)
+            Competences.Update(lMethodDefinition.Competences.ToList, New List(Of CompetenceFullDTO), lMethodDefinition.ObjectId, lMethodDefinition.ObjectVersion)
 
             ' Translations are copied only when versions were skipped. Example: copying version 2
             ' when version 5 already exists gives version 6, and 6 - 2 = 4 > 1, so the rows of
@@ -215,8 +215,8 @@ Namespace MethodDefinition
             ' Only a version-1 DTO with ID 0 gets a sequence ID here. The DTO from
             ' CreateMethodDefinition already carries one.
             If aNewMethodDefinition.ObjectVersion.Value = 1 Then
-                If aNewMethodDefinition.ID.Value = 0 Then
-                    aNewMethodDefinition.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvMt)
+                If aNewMethodDefinition.ObjectId.Value = 0 Then
+                    aNewMethodDefinition.ObjectId = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvMt)
                     lIsObjectCreatedWithThisVersion = True
                 End If
             End If
@@ -225,7 +225,7 @@ Namespace MethodDefinition
             ' found, or AllowModify is Yes, the full update below proceeds.
             If Not lIsObjectCreatedWithThisVersion Then
                 Dim lEditableVersion = (From lMt In Me.Session.Context.RndvMt
-                                        Where CType(lMt.MT, Decimal?) = aOldMethodDefinition.ID AndAlso lMt.VERSION = aOldMethodDefinition.ObjectVersion
+                                        Where CType(lMt.MT, Decimal?) = aOldMethodDefinition.ObjectId AndAlso lMt.VERSION = aOldMethodDefinition.ObjectVersion
                                         Select New HasComputedAllowModify With {.StatusAllowModify = lMt.ALLOW_MODIFY, .AccessRight = lMt.AR}).SingleOrDefault
 
                 If lEditableVersion IsNot Nothing Then
@@ -265,10 +265,10 @@ Namespace MethodDefinition
             ' create access rights
             AccessRights.Update(If(aNewMethodDefinition.AccessRights IsNot Nothing, aNewMethodDefinition.AccessRights, New List(Of AccessRightDTO)),
                                 If(aOldMethodDefinition.AccessRights IsNot Nothing AndAlso Not lIsObjectCreatedWithThisVersion, aOldMethodDefinition.AccessRights, New List(Of AccessRightDTO)),
-                                aNewMethodDefinition.ID, aNewMethodDefinition.ObjectVersion)
+                                aNewMethodDefinition.ObjectId, aNewMethodDefinition.ObjectVersion)
 
             ' create attributes
-            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aNewMethodDefinition.ID, aNewMethodDefinition.ObjectVersion)
+            Dim lMethodDefinitionVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aNewMethodDefinition.ObjectId, aNewMethodDefinition.ObjectVersion)
 
             ' For an object created in this call, the old lists are replaced by empty ones, so
             ' every child is inserted. A missing new collection is passed as an empty list.
@@ -279,7 +279,7 @@ Namespace MethodDefinition
             ' copy method cells
             Me.MethodCells.Update(If(aNewMethodDefinition.MethodCells IsNot Nothing, aNewMethodDefinition.MethodCells.ToList, New List(Of MethodDefinitionMethodCellDTO)),
                                   If(aOldMethodDefinition.MethodCells IsNot Nothing AndAlso Not lIsObjectCreatedWithThisVersion, aOldMethodDefinition.MethodCells.ToList, New List(Of MethodDefinitionMethodCellDTO)),
-                                  aNewMethodDefinition.ID, aNewMethodDefinition.ObjectVersion)
+                                  aNewMethodDefinition.ObjectId, aNewMethodDefinition.ObjectVersion)
 
             ' copy translations
             Me.MultiLanguage.UpdateTranslations(aNewMethodDefinition)
@@ -291,20 +291,20 @@ Namespace MethodDefinition
 
             Me.MethodDefinitionEquipmentTypes.Update(If(aNewMethodDefinition.EquipmentTypes IsNot Nothing, aNewMethodDefinition.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)),
                                                      If(aOldMethodDefinition.EquipmentTypes IsNot Nothing AndAlso Not lIsObjectCreatedWithThisVersion, aOldMethodDefinition.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)),
-                                                     aNewMethodDefinition.ID, aNewMethodDefinition.ObjectVersion)
+                                                     aNewMethodDefinition.ObjectId, aNewMethodDefinition.ObjectVersion)
 
-            Dim lSOPDocument = Session.Context.RndvMtDc.FirstOrDefault(Function(x) x.MT = aNewMethodDefinition.ID.Value AndAlso x.VERSION = aNewMethodDefinition.ObjectVersion.Value)
+            Dim lSOPDocument = Session.Context.RndvMtDc.FirstOrDefault(Function(x) x.MT = aNewMethodDefinition.ObjectId.Value AndAlso x.VERSION = aNewMethodDefinition.ObjectVersion.Value)
 
             ' OrElse short-circuits, so DC is read only when both the stored and the new document
             ' exist. The document is rewritten for a new object, when none is sent, when none is
             ' stored, or when the ID differs.
-            If lIsObjectCreatedWithThisVersion OrElse aNewMethodDefinition.SOPDocument Is Nothing OrElse lSOPDocument Is Nothing OrElse lSOPDocument.DC <> aNewMethodDefinition.SOPDocument.ID Then
-                SopDocumentAssigner.UpdateSOPDocument(aNewMethodDefinition.ID.Value, aNewMethodDefinition.ObjectVersion.Value, aNewMethodDefinition.SOPDocument)
+            If lIsObjectCreatedWithThisVersion OrElse aNewMethodDefinition.AssignedDocument Is Nothing OrElse lSOPDocument Is Nothing OrElse lSOPDocument.DC <> aNewMethodDefinition.AssignedDocument.ID Then
+                SopDocumentAssigner.UpdateSOPDocument(aNewMethodDefinition.ObjectId.Value, aNewMethodDefinition.ObjectVersion.Value, aNewMethodDefinition.AssignedDocument)
             End If
 
             Competences.Update(If(aNewMethodDefinition.Competences IsNot Nothing, aNewMethodDefinition.Competences.ToList, New List(Of CompetenceFullDTO)),
                                If(aOldMethodDefinition.Competences IsNot Nothing AndAlso Not lIsObjectCreatedWithThisVersion, aOldMethodDefinition.Competences.ToList, New List(Of CompetenceFullDTO)),
-                               aNewMethodDefinition.ID, aNewMethodDefinition.ObjectVersion)
+                               aNewMethodDefinition.ObjectId, aNewMethodDefinition.ObjectVersion)
 
         End Sub
 #End Region
@@ -457,7 +457,7 @@ Namespace MethodDefinition
 #Region "CRUD Operations"
 
         Private Sub UpdateMethodDefinitionRecord(aMethodDefinition As MethodDefinitionFullDTO, aComparisonResult As ComparisonResult, aOldMethodDefinition As MethodDefinitionFullDTO)
-            Dim lEntity = Session.Context.RndvMt.FindFast(Session.Context, aMethodDefinition.ID, aMethodDefinition.ObjectVersion)
+            Dim lEntity = Session.Context.RndvMt.FindFast(Session.Context, aMethodDefinition.ObjectId, aMethodDefinition.ObjectVersion)
 
             If lEntity Is Nothing Then
                 ' This replaces the caller's old access-rights list. The AccessRights.Update call
@@ -466,7 +466,7 @@ Namespace MethodDefinition
                 aOldMethodDefinition.AccessRights = New List(Of AccessRightDTO)
                 ' With the same ID the row is inserted as new. A different ID means the old DTO is
                 ' kept for the edit audit.
-                If aMethodDefinition.ID = aOldMethodDefinition.ID Then
+                If aMethodDefinition.ObjectId = aOldMethodDefinition.ObjectId Then
                     InsertMethodDefinition(aMethodDefinition)
                 Else
                     InsertMethodDefinition(aMethodDefinition, Nothing, aOldMethodDefinition)

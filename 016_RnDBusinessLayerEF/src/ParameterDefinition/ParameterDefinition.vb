@@ -150,7 +150,7 @@ Namespace ParameterDefinition
 
                 If lActualRndvMt IsNot Nothing Then
                     Dim lMethodDefinitionForParameterDefinitionDTO As New MethodDefinitionHeaderDTO() With {
-                        .ID = lActualRndvMt.MT, .ObjectVersion = lActualRndvMt.VERSION, .Description = lActualRndvMt.DESCRIPTION,
+                        .ObjectId = lActualRndvMt.MT, .ObjectVersion = lActualRndvMt.VERSION, .Description = lActualRndvMt.DESCRIPTION,
                         .ShortDescription = lActualRndvMt.SHORT_DESC
                     }
 

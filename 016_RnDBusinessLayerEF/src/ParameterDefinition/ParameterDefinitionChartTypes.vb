@@ -124,9 +124,9 @@ Namespace ParameterDefinition
             ' the new list aborts the save, and this happens before any add or delete, so a
             ' rejected list leaves the context untouched.
             If temp.Any(Function(x) x.ChartTypeId = dto.ChartTypeId AndAlso x.Context = dto.Context _
-               AndAlso x.ContextKey1 = dto.ContextKey1 AndAlso x.ContextKey2 = dto.ContextKey2 AndAlso
-               x.ContextKey3 = dto.ContextKey3 AndAlso x.ContextKey4 = dto.ContextKey4 AndAlso
-               x.ContextKey5 = dto.ContextKey5) Then
+               AndAlso x.CONTEXT_KEY1 = dto.CONTEXT_KEY1 AndAlso x.CONTEXT_KEY2 = dto.CONTEXT_KEY2 AndAlso
+               x.CONTEXT_KEY3 = dto.CONTEXT_KEY3 AndAlso x.CONTEXT_KEY4 = dto.CONTEXT_KEY4 AndAlso
+               x.CONTEXT_KEY5 = dto.CONTEXT_KEY5) Then
                Throw New BusinessException(GetTranslatedException("DuplicateContextConfiguration"))
             End If
 
@@ -138,9 +138,9 @@ Namespace ParameterDefinition
          For Each persistedDto In aNewDtos
             Dim oldDto = aOldDtos.FirstOrDefault(Function(x) x.ParameterDefinition = persistedDto.ParameterDefinition AndAlso
                                                     x.Version = persistedDto.Version AndAlso x.ChartTypeId = persistedDto.ChartTypeId AndAlso
-                                                    x.Context = persistedDto.Context AndAlso x.ContextKey1 = persistedDto.ContextKey1 AndAlso
-                                                    x.ContextKey2 = persistedDto.ContextKey2 AndAlso x.ContextKey3 = persistedDto.ContextKey3 AndAlso
-                                                    x.ContextKey4 = persistedDto.ContextKey4 AndAlso x.ContextKey5 = persistedDto.ContextKey5)
+                                                    x.Context = persistedDto.Context AndAlso x.CONTEXT_KEY1 = persistedDto.CONTEXT_KEY1 AndAlso
+                                                    x.CONTEXT_KEY2 = persistedDto.CONTEXT_KEY2 AndAlso x.CONTEXT_KEY3 = persistedDto.CONTEXT_KEY3 AndAlso
+                                                    x.CONTEXT_KEY4 = persistedDto.CONTEXT_KEY4 AndAlso x.CONTEXT_KEY5 = persistedDto.CONTEXT_KEY5)
 
             ' This removes the match from the caller's old list. Whatever is left after this loop
             ' is the set of links that get deleted.
@@ -148,7 +148,7 @@ Namespace ParameterDefinition
             ' Version -1 matches the value AddChartType stamps on new links. A link that already
             ' exists is left as it is, so only missing links get added here.
             Dim entity = Session.Context.RndvPrCy.FindFast(Session.Context, aParentId, aParentVersion, persistedDto.ChartTypeId,
-                                                            -1, persistedDto.Context, persistedDto.ContextKey1, persistedDto.ContextKey2, persistedDto.ContextKey3, persistedDto.ContextKey4, persistedDto.ContextKey5)
+                                                            -1, persistedDto.Context, persistedDto.CONTEXT_KEY1, persistedDto.CONTEXT_KEY2, persistedDto.CONTEXT_KEY3, persistedDto.CONTEXT_KEY4, persistedDto.CONTEXT_KEY5)
             If entity Is Nothing Then
                AddChartType(persistedDto, aParentId, aParentVersion)
             End If
@@ -159,7 +159,7 @@ Namespace ParameterDefinition
             ' This lookup uses the DTO's own parameter definition and version, not the parent id
             ' and version passed in.
             Dim entity = Session.Context.RndvPrCy.FindFast(Session.Context, dto.ParameterDefinition, dto.Version, dto.ChartTypeId,
-                                                       -1, dto.Context, dto.ContextKey1, dto.ContextKey2, dto.ContextKey3, dto.ContextKey4, dto.ContextKey5)
+                                                       -1, dto.Context, dto.CONTEXT_KEY1, dto.CONTEXT_KEY2, dto.CONTEXT_KEY3, dto.CONTEXT_KEY4, dto.CONTEXT_KEY5)
             If entity IsNot Nothing Then
                entity.WHAT = RnD.Common.Enums.What.Deleted.GetDescription
                Dim rndChartType = New NavigableRndvPrCy(Session, entity, True).RndvCy
@@ -237,9 +237,9 @@ Namespace ParameterDefinition
                                   aParentVersion As Decimal)
 
          Dim rndParameterChartType = Session.Context.RndvPrCy.FindFast(Session.Context, aParentId, aParentVersion, aNewParameterDefinitionChartType.ChartTypeId,
-                                                            -1, aNewParameterDefinitionChartType.Context, aNewParameterDefinitionChartType.ContextKey1,
-                                                                aNewParameterDefinitionChartType.ContextKey2, aNewParameterDefinitionChartType.ContextKey3, aNewParameterDefinitionChartType.ContextKey4,
-                                                                aNewParameterDefinitionChartType.ContextKey5)
+                                                            -1, aNewParameterDefinitionChartType.Context, aNewParameterDefinitionChartType.CONTEXT_KEY1,
+                                                                aNewParameterDefinitionChartType.CONTEXT_KEY2, aNewParameterDefinitionChartType.CONTEXT_KEY3, aNewParameterDefinitionChartType.CONTEXT_KEY4,
+                                                                aNewParameterDefinitionChartType.CONTEXT_KEY5)
 
          Dim compareLogic As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ParameterDefinitionChartTypeDTO))
          Dim old As ParameterDefinitionChartTypeDTO

@@ -40,11 +40,11 @@ Namespace ParameterProfile
             ' raw arguments.
             Dim lHeader As IHasContextKeys = New ParameterProfileHeaderDTO With {
              .Context = lContext,
-             .ContextKey1 = aKey1,
-             .ContextKey2 = aKey2,
-             .ContextKey3 = aKey3,
-             .ContextKey4 = aKey4,
-             .ContextKey5 = aKey5
+             .CONTEXT_KEY1 = aKey1,
+             .CONTEXT_KEY2 = aKey2,
+             .CONTEXT_KEY3 = aKey3,
+             .CONTEXT_KEY4 = aKey4,
+             .CONTEXT_KEY5 = aKey5
          }
 
             Dim lResult As ParameterProfileFullDTO = (From lUvpp In Me.Session.Context.RndvPp.Include(RnD.Common.Utils.GetPropertyName(Of RnD.Model.EF.RndvPp, RnD.Model.EF.RndvContext)(Function(x) x.RndvContext))
@@ -80,23 +80,23 @@ Namespace ParameterProfile
         Friend Function CreateNewVersion(ByVal aId As Decimal?, ByVal aContext As Decimal, ByVal akey1 As String, ByVal akey2 As String, ByVal akey3 As String, ByVal akey4 As String, ByVal akey5 As String, ByVal aVersion As Decimal?) As ParameterProfileFullDTO
 
             Dim lHeader = New ParameterProfileHeaderDTO With {
-                .ContextKey1 = akey1,
-                .ContextKey2 = akey2,
-                .ContextKey3 = akey3,
-                .ContextKey4 = akey4,
-                .ContextKey5 = akey5
+                .CONTEXT_KEY1 = akey1,
+                .CONTEXT_KEY2 = akey2,
+                .CONTEXT_KEY3 = akey3,
+                .CONTEXT_KEY4 = akey4,
+                .CONTEXT_KEY5 = akey5
             }
 
             ' aId and aVersion must have values. The source version is loaded without overruling
             ' parameter properties.
-            Dim lResult As ParameterProfileFullDTO = Me.GetFull(aId.Value, aVersion.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5, False)
+            Dim lResult As ParameterProfileFullDTO = Me.GetFull(aId.Value, aVersion.Value, aContext, lHeader.CONTEXT_KEY1, lHeader.CONTEXT_KEY2, lHeader.CONTEXT_KEY3, lHeader.CONTEXT_KEY4, lHeader.CONTEXT_KEY5, False)
 
             If lResult Is Nothing Then Throw New Exception(GetTranslatedException("GetParameterProfile"))
 
             ' GetFull leaves these lists empty, so they are read from the source version before
             ' being copied.
-            lResult.AccessRights = AccessRights.GetHeaders(aId.Value, aVersion.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5)
-            lResult.Attributes = Attributes.GetHeaders(aId.Value, aVersion.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5)
+            lResult.AccessRights = AccessRights.GetHeaders(aId.Value, aVersion.Value, aContext, lHeader.CONTEXT_KEY1, lHeader.CONTEXT_KEY2, lHeader.CONTEXT_KEY3, lHeader.CONTEXT_KEY4, lHeader.CONTEXT_KEY5)
+            lResult.Attributes = Attributes.GetHeaders(aId.Value, aVersion.Value, aContext, lHeader.CONTEXT_KEY1, lHeader.CONTEXT_KEY2, lHeader.CONTEXT_KEY3, lHeader.CONTEXT_KEY4, lHeader.CONTEXT_KEY5)
             ' The new version starts with no effective period.
             lResult.EffectiveFrom = Nothing
             lResult.EffectiveTill = Nothing
@@ -105,7 +105,7 @@ Namespace ParameterProfile
             ' InsertParameterProfile.
             Dim lVersionOverride As Decimal? = lResult.ObjectVersion
 
-            lResult.ObjectVersion = VersionValidator.GetNextPossibleVersionForParameterProfile(aId.Value, aContext, lHeader.ContextKey1, lHeader.ContextKey2, lHeader.ContextKey3, lHeader.ContextKey4, lHeader.ContextKey5)
+            lResult.ObjectVersion = VersionValidator.GetNextPossibleVersionForParameterProfile(aId.Value, aContext, lHeader.CONTEXT_KEY1, lHeader.CONTEXT_KEY2, lHeader.CONTEXT_KEY3, lHeader.CONTEXT_KEY4, lHeader.CONTEXT_KEY5)
 
             ' Version 1 is what CreateParameterProfile gives a new profile, so any follow-up
             ' version below 2 is treated as a failure.
@@ -120,7 +120,7 @@ Namespace ParameterProfile
             ' number. An empty list is passed as the other side of the comparison.
             AccessRights.Update(lResult.AccessRights, New List(Of AccessRightDTO), lResult)
 
-            Dim LPP As RnD.Model.EF.RndvPp = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, lResult.ID, lResult.ObjectVersion, lResult.Context, lResult.ContextKey1, lResult.ContextKey2, lResult.ContextKey3, lResult.ContextKey4, lResult.ContextKey5)
+            Dim LPP As RnD.Model.EF.RndvPp = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, lResult.ObjectId, lResult.ObjectVersion, lResult.Context, lResult.CONTEXT_KEY1, lResult.CONTEXT_KEY2, lResult.CONTEXT_KEY3, lResult.CONTEXT_KEY4, lResult.CONTEXT_KEY5)
 
             Me.Attributes.Update(lResult.Attributes.ToList, New List(Of AttributeDTO), LPP)
 
@@ -133,11 +133,11 @@ Namespace ParameterProfile
                 ' fetched header is skipped as the one already present. Example: 1 held and 3
                 ' fetched gives 3 specs. With 0 or more than 1, the list is kept as is.
                 If lSpecs.Count = 1 Then
-                    lSpecs.AddRange(ParameterProfileParameterDefinitionSpecs.GetHeaders(lparameterDefinition.PP, lparameterDefinition.Version, lparameterDefinition.Context, lparameterDefinition.ContextKey1, lparameterDefinition.ContextKey2, lparameterDefinition.ContextKey3, lparameterDefinition.ContextKey4, lparameterDefinition.ContextKey5, lparameterDefinition.PR, lparameterDefinition.Sequence).Skip(1).ToList)
+                    lSpecs.AddRange(ParameterProfileParameterDefinitionSpecs.GetHeaders(lparameterDefinition.PP, lparameterDefinition.Version, lparameterDefinition.Context, lparameterDefinition.CONTEXT_KEY1, lparameterDefinition.CONTEXT_KEY2, lparameterDefinition.CONTEXT_KEY3, lparameterDefinition.CONTEXT_KEY4, lparameterDefinition.CONTEXT_KEY5, lparameterDefinition.PR, lparameterDefinition.Sequence).Skip(1).ToList)
                 End If
 
                 lparameterDefinition.Specs = lSpecs
-                lparameterDefinition.Attributes = ParameterProfileParameterDefinitionAttributes.GetHeaders(lparameterDefinition.PP, lparameterDefinition.Version, lparameterDefinition.Context, lparameterDefinition.ContextKey1, lparameterDefinition.ContextKey2, lparameterDefinition.ContextKey3, lparameterDefinition.ContextKey4, lparameterDefinition.ContextKey5, lparameterDefinition.PR, lparameterDefinition.PR_Version, lparameterDefinition.Sequence)
+                lparameterDefinition.Attributes = ParameterProfileParameterDefinitionAttributes.GetHeaders(lparameterDefinition.PP, lparameterDefinition.Version, lparameterDefinition.Context, lparameterDefinition.CONTEXT_KEY1, lparameterDefinition.CONTEXT_KEY2, lparameterDefinition.CONTEXT_KEY3, lparameterDefinition.CONTEXT_KEY4, lparameterDefinition.CONTEXT_KEY5, lparameterDefinition.PR, lparameterDefinition.PR_Version, lparameterDefinition.Sequence)
             Next
             ' The definitions are written under lResult, the new profile version.
             ParameterDefinitions.Update(lResult.ParameterDefinitions.ToList, New List(Of ParameterProfileParameterDefinitionFullDTO), lResult)
@@ -167,22 +167,22 @@ Namespace ParameterProfile
             ' Unlike GetFull, Nothing keys are turned into empty strings before the comparison.
             Dim lHeader = New ParameterProfileHeaderDTO With {
                 .Context = aContext,
-                .ContextKey1 = If(akey1, String.Empty),
-                .ContextKey2 = If(akey2, String.Empty),
-                .ContextKey3 = If(akey3, String.Empty),
-                .ContextKey4 = If(akey4, String.Empty),
-                .ContextKey5 = If(akey5, String.Empty)
+                .CONTEXT_KEY1 = If(akey1, String.Empty),
+                .CONTEXT_KEY2 = If(akey2, String.Empty),
+                .CONTEXT_KEY3 = If(akey3, String.Empty),
+                .CONTEXT_KEY4 = If(akey4, String.Empty),
+                .CONTEXT_KEY5 = If(akey5, String.Empty)
             }
 
             ' There is no version filter. SingleOrDefault throws if more than one version of the
             ' same profile and context is active and modifiable at once.
             Dim lResult = Me.Session.Context.RndvPp.SingleOrDefault(Function(x) x.PP = aId.Value _
                                  AndAlso x.CONTEXT = lHeader.Context _
-                                 AndAlso x.CONTEXT_KEY1 = lHeader.ContextKey1 _
-                                 AndAlso x.CONTEXT_KEY2 = lHeader.ContextKey2 _
-                                 AndAlso x.CONTEXT_KEY3 = lHeader.ContextKey3 _
-                                 AndAlso x.CONTEXT_KEY4 = lHeader.ContextKey4 _
-                                 AndAlso x.CONTEXT_KEY5 = lHeader.ContextKey5 _
+                                 AndAlso x.CONTEXT_KEY1 = lHeader.CONTEXT_KEY1 _
+                                 AndAlso x.CONTEXT_KEY2 = lHeader.CONTEXT_KEY2 _
+                                 AndAlso x.CONTEXT_KEY3 = lHeader.CONTEXT_KEY3 _
+                                 AndAlso x.CONTEXT_KEY4 = lHeader.CONTEXT_KEY4 _
+                                 AndAlso x.CONTEXT_KEY5 = lHeader.CONTEXT_KEY5 _
                                  AndAlso x.ALLOW_MODIFY = AllowModify.Yes _
                                  AndAlso x.ACTIVE = NullableBool.True)
 

@@ -42,9 +42,9 @@ Namespace ParameterProfile
 #Region " Update "
 
     Friend Sub Update(aNewAccessRights As List(Of AccessRightDTO), aOldAccessRights As List(Of AccessRightDTO), aParameterProfile As ParameterProfileFullDTO)
-      Dim lParameterProfile = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context,
-                                                                 KeyOrSpace(aParameterProfile.ContextKey1), KeyOrSpace(aParameterProfile.ContextKey2), KeyOrSpace(aParameterProfile.ContextKey3),
-                                                                 KeyOrSpace(aParameterProfile.ContextKey4), KeyOrSpace(aParameterProfile.ContextKey5))
+      Dim lParameterProfile = Me.Session.Context.RndvPp.FindFast(Me.Session.Context, aParameterProfile.ObjectId, aParameterProfile.ObjectVersion, aParameterProfile.Context,
+                                                                 KeyOrSpace(aParameterProfile.CONTEXT_KEY1), KeyOrSpace(aParameterProfile.CONTEXT_KEY2), KeyOrSpace(aParameterProfile.CONTEXT_KEY3),
+                                                                 KeyOrSpace(aParameterProfile.CONTEXT_KEY4), KeyOrSpace(aParameterProfile.CONTEXT_KEY5))
       ' Fails before any access right is changed when no profile matches.
       If lParameterProfile Is Nothing Then
         Throw New BusinessException(GetTranslatedException("ParameterProfileAccessRights"))

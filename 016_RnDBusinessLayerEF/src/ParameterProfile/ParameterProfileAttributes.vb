@@ -35,11 +35,11 @@ Public Class ParameterProfileAttributes
                 lAttributeDTO.ParentId = aParameterProfileId
                 lAttributeDTO.ParentVersion = aParameterProfileVersion
                 lAttributeDTO.Context = lRndvPpAuEntity.CONTEXT
-                lAttributeDTO.ContextKey1 = lRndvPpAuEntity.CONTEXT_KEY1
-                lAttributeDTO.ContextKey2 = lRndvPpAuEntity.CONTEXT_KEY2
-                lAttributeDTO.ContextKey3 = lRndvPpAuEntity.CONTEXT_KEY3
-                lAttributeDTO.ContextKey4 = lRndvPpAuEntity.CONTEXT_KEY4
-                lAttributeDTO.ContextKey5 = lRndvPpAuEntity.CONTEXT_KEY5
+                lAttributeDTO.CONTEXT_KEY1 = lRndvPpAuEntity.CONTEXT_KEY1
+                lAttributeDTO.CONTEXT_KEY2 = lRndvPpAuEntity.CONTEXT_KEY2
+                lAttributeDTO.CONTEXT_KEY3 = lRndvPpAuEntity.CONTEXT_KEY3
+                lAttributeDTO.CONTEXT_KEY4 = lRndvPpAuEntity.CONTEXT_KEY4
+                lAttributeDTO.CONTEXT_KEY5 = lRndvPpAuEntity.CONTEXT_KEY5
                 lAttributes.Add(lAttributeDTO)
 
             Next

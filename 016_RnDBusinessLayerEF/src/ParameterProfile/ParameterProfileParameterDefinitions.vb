@@ -112,7 +112,7 @@ Public Class ParameterProfileParameterDefinitions
         SequenceCalculator.AssignPositionToNewItems(aNewParameterDefinitions.ToEnumerable())
         ' The flag is true when the stored row count differs from the old list's count. For
         ' example, 5 stored rows against 4 old items gives True.
-        SequenceCalculator.VerifyAndUpdatePositions(aNewParameterDefinitions.ToEnumerable(), GetParameterCount(aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5) <> aOldParameterDefinitions.Count)
+        SequenceCalculator.VerifyAndUpdatePositions(aNewParameterDefinitions.ToEnumerable(), GetParameterCount(aParameterProfile.ObjectId, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.CONTEXT_KEY1, aParameterProfile.CONTEXT_KEY2, aParameterProfile.CONTEXT_KEY3, aParameterProfile.CONTEXT_KEY4, aParameterProfile.CONTEXT_KEY5) <> aOldParameterDefinitions.Count)
 
         Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer
 
@@ -147,7 +147,7 @@ Public Class ParameterProfileParameterDefinitions
                                                                                                 aX.Sequence.Equals(lNewParameterDefinition.Sequence))
 
             ' The profile's ID and Version must have values here, or .Value throws.
-            Dim lItemFromDb = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID.Value, aParameterProfile.ObjectVersion.Value, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lNewParameterDefinition.PR, lNewParameterDefinition.Sequence)
+            Dim lItemFromDb = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ObjectId.Value, aParameterProfile.ObjectVersion.Value, aParameterProfile.Context, aParameterProfile.CONTEXT_KEY1, aParameterProfile.CONTEXT_KEY2, aParameterProfile.CONTEXT_KEY3, aParameterProfile.CONTEXT_KEY4, aParameterProfile.CONTEXT_KEY5, lNewParameterDefinition.PR, lNewParameterDefinition.Sequence)
 
             ' A matched old item is taken out of the caller's collection. Whatever is left after
             ' the loop was not matched and is deleted below. The caller's list is changed by this
@@ -161,7 +161,7 @@ Public Class ParameterProfileParameterDefinitions
 
         ' Each remaining old item is looked up again in the context. Its attributes are taken from
         ' the old DTO, because the row is about to be removed.
-        For Each lParameterDefinition In aOldParameterDefinitions.Select(Function(lOldParameterDefinition1) New With {Key .lItemFromDatabase = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ID, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.ContextKey1, aParameterProfile.ContextKey2, aParameterProfile.ContextKey3, aParameterProfile.ContextKey4, aParameterProfile.ContextKey5, lOldParameterDefinition1.PR, lOldParameterDefinition1.Sequence), .lAttributes = lOldParameterDefinition1.Attributes})
+        For Each lParameterDefinition In aOldParameterDefinitions.Select(Function(lOldParameterDefinition1) New With {Key .lItemFromDatabase = Session.Context.RndvPpPr.FindFast(Session.Context, aParameterProfile.ObjectId, aParameterProfile.ObjectVersion, aParameterProfile.Context, aParameterProfile.CONTEXT_KEY1, aParameterProfile.CONTEXT_KEY2, aParameterProfile.CONTEXT_KEY3, aParameterProfile.CONTEXT_KEY4, aParameterProfile.CONTEXT_KEY5, lOldParameterDefinition1.PR, lOldParameterDefinition1.Sequence), .lAttributes = lOldParameterDefinition1.Attributes})
             If lParameterDefinition.lItemFromDatabase IsNot Nothing Then
                 ' Specs and the audit description are handled while the row is still tracked. Only
                 ' then is the row removed.
@@ -247,7 +247,7 @@ Public Class ParameterProfileParameterDefinitions
         Dim lNewParameterDefinition = New RnD.Model.EF.RndvPpPr
         CustomMapper.Map(aNewParameterDefinition, lNewParameterDefinition)
         ' Profile ID, version and context keys always come from the profile, not from the DTO.
-        lNewParameterDefinition.PP = aParameterProfile.ID.Value
+        lNewParameterDefinition.PP = aParameterProfile.ObjectId.Value
         lNewParameterDefinition.VERSION = aParameterProfile.ObjectVersion.Value
         lNewParameterDefinition.LAST_CNT = aNewParameterDefinition.LastCount
         lNewParameterDefinition.LAST_SCHED = aNewParameterDefinition.LastScheduled
@@ -260,11 +260,11 @@ Public Class ParameterProfileParameterDefinitions
         lNewParameterDefinition.IS_PP = If(Not String.IsNullOrEmpty(lNewParameterDefinition.IS_PP), lNewParameterDefinition.IS_PP, "0")
         lNewParameterDefinition.PR_VERSION = aNewParameterDefinition.PR_Version
         lNewParameterDefinition.CONTEXT = aParameterProfile.Context
-        lNewParameterDefinition.CONTEXT_KEY1 = aParameterProfile.ContextKey1
-        lNewParameterDefinition.CONTEXT_KEY2 = aParameterProfile.ContextKey2
-        lNewParameterDefinition.CONTEXT_KEY3 = aParameterProfile.ContextKey3
-        lNewParameterDefinition.CONTEXT_KEY4 = aParameterProfile.ContextKey4
-        lNewParameterDefinition.CONTEXT_KEY5 = aParameterProfile.ContextKey5
+        lNewParameterDefinition.CONTEXT_KEY1 = aParameterProfile.CONTEXT_KEY1
+        lNewParameterDefinition.CONTEXT_KEY2 = aParameterProfile.CONTEXT_KEY2
+        lNewParameterDefinition.CONTEXT_KEY3 = aParameterProfile.CONTEXT_KEY3
+        lNewParameterDefinition.CONTEXT_KEY4 = aParameterProfile.CONTEXT_KEY4
+        lNewParameterDefinition.CONTEXT_KEY5 = aParameterProfile.CONTEXT_KEY5
         lNewParameterDefinition.NR_MEASUR = If(lNewParameterDefinition.NR_MEASUR = 0, 1, lNewParameterDefinition.NR_MEASUR)
         lNewParameterDefinition.WHAT = What.PARAMETER_DEFINITION_ADD.GetDescription()
         ' For frequency type Q the frequency unit is always "sc".
@@ -284,20 +284,20 @@ Public Class ParameterProfileParameterDefinitions
             Dim lAttributes = aNewParameterDefinition.Attributes.ToList
 
             For Each lAttribute In lAttributes
-                lAttribute.ParentId = aParameterProfile.ID.Value
+                lAttribute.ParentId = aParameterProfile.ObjectId.Value
                 lAttribute.ParentVersion = aParameterProfile.ObjectVersion.Value
 
                 lAttribute.Context = aParameterProfile.Context
-                lAttribute.ContextKey1 = aParameterProfile.ContextKey1
-                lAttribute.ContextKey2 = aParameterProfile.ContextKey2
-                lAttribute.ContextKey3 = aParameterProfile.ContextKey3
-                lAttribute.ContextKey4 = aParameterProfile.ContextKey4
-                lAttribute.ContextKey5 = aParameterProfile.ContextKey5
+                lAttribute.CONTEXT_KEY1 = aParameterProfile.CONTEXT_KEY1
+                lAttribute.CONTEXT_KEY2 = aParameterProfile.CONTEXT_KEY2
+                lAttribute.CONTEXT_KEY3 = aParameterProfile.CONTEXT_KEY3
+                lAttribute.CONTEXT_KEY4 = aParameterProfile.CONTEXT_KEY4
+                lAttribute.CONTEXT_KEY5 = aParameterProfile.CONTEXT_KEY5
             Next
 
             ' The row just added is looked up by the DTO's keys so the attributes can be attached
             ' to it.
-            Dim lNewParameterDefinitionToSave = Session.Context.RndvPpPr.FindFast(Session.Context, aNewParameterDefinition.PP, aNewParameterDefinition.Version, aNewParameterDefinition.Context, aNewParameterDefinition.ContextKey1, aNewParameterDefinition.ContextKey2, aNewParameterDefinition.ContextKey3, aNewParameterDefinition.ContextKey4, aNewParameterDefinition.ContextKey5, aNewParameterDefinition.PR, aNewParameterDefinition.Sequence)
+            Dim lNewParameterDefinitionToSave = Session.Context.RndvPpPr.FindFast(Session.Context, aNewParameterDefinition.PP, aNewParameterDefinition.Version, aNewParameterDefinition.Context, aNewParameterDefinition.CONTEXT_KEY1, aNewParameterDefinition.CONTEXT_KEY2, aNewParameterDefinition.CONTEXT_KEY3, aNewParameterDefinition.CONTEXT_KEY4, aNewParameterDefinition.CONTEXT_KEY5, aNewParameterDefinition.PR, aNewParameterDefinition.Sequence)
             Attributes.Update(lAttributes, New List(Of AttributeDTO), lNewParameterDefinitionToSave)
 
         End If
@@ -387,7 +387,7 @@ Public Class ParameterProfileParameterDefinitions
 
         ' The row is looked up by the new DTO's keys, so after a sequence change the attributes
         ' attach to the newly inserted row, not the removed one.
-        Dim lNewParameterDefinitionToSave = Session.Context.RndvPpPr.FindFast(Session.Context, aNewParameterDefinition.PP, aNewParameterDefinition.Version, aNewParameterDefinition.Context, aNewParameterDefinition.ContextKey1, aNewParameterDefinition.ContextKey2, aNewParameterDefinition.ContextKey3, aNewParameterDefinition.ContextKey4, aNewParameterDefinition.ContextKey5, aNewParameterDefinition.PR, aNewParameterDefinition.Sequence)
+        Dim lNewParameterDefinitionToSave = Session.Context.RndvPpPr.FindFast(Session.Context, aNewParameterDefinition.PP, aNewParameterDefinition.Version, aNewParameterDefinition.Context, aNewParameterDefinition.CONTEXT_KEY1, aNewParameterDefinition.CONTEXT_KEY2, aNewParameterDefinition.CONTEXT_KEY3, aNewParameterDefinition.CONTEXT_KEY4, aNewParameterDefinition.CONTEXT_KEY5, aNewParameterDefinition.PR, aNewParameterDefinition.Sequence)
 
         Attributes.Update(If(aNewParameterDefinition.Attributes IsNot Nothing, aNewParameterDefinition.Attributes.ToList(), New List(Of AttributeDTO)), If(aOldParameterDefinition IsNot Nothing AndAlso aOldParameterDefinition.Attributes IsNot Nothing, aOldParameterDefinition.Attributes.ToList(), New List(Of AttributeDTO)), lNewParameterDefinitionToSave)
 
@@ -412,11 +412,11 @@ Public Class ParameterProfileParameterDefinitions
                 lSpec.Sequence = aNewParameterDefinition.Sequence
                 lSpec.ParameterProfile = aNewParameterDefinition.PP
                 lSpec.Version = aNewParameterDefinition.Version.Value
-                lSpec.ContextKey1 = aNewParameterDefinition.ContextKey1
-                lSpec.ContextKey2 = aNewParameterDefinition.ContextKey2
-                lSpec.ContextKey3 = aNewParameterDefinition.ContextKey3
-                lSpec.ContextKey4 = aNewParameterDefinition.ContextKey4
-                lSpec.ContextKey5 = aNewParameterDefinition.ContextKey5
+                lSpec.CONTEXT_KEY1 = aNewParameterDefinition.CONTEXT_KEY1
+                lSpec.CONTEXT_KEY2 = aNewParameterDefinition.CONTEXT_KEY2
+                lSpec.CONTEXT_KEY3 = aNewParameterDefinition.CONTEXT_KEY3
+                lSpec.CONTEXT_KEY4 = aNewParameterDefinition.CONTEXT_KEY4
+                lSpec.CONTEXT_KEY5 = aNewParameterDefinition.CONTEXT_KEY5
                 lSpec.Context = aNewParameterDefinition.Context
             Next
         End If

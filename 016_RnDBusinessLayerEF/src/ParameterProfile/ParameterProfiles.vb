@@ -166,7 +166,7 @@ Public Class ParameterProfiles
             ParameterProfiles = .RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).Select(CustomMapper.RndvPp_FullDto).ToList
             For Each lParameterProfile In ParameterProfiles
                 ' This runs one extra relations lookup per active profile.
-                lParameterProfile.ParameterDefinitions = New ParameterProfileParameterDefinitions(Session).GetFullRelations(lParameterProfile.ID, lParameterProfile.ObjectVersion, lParameterProfile.Context, lParameterProfile.ContextKey1, lParameterProfile.ContextKey2, lParameterProfile.ContextKey3, lParameterProfile.ContextKey4, lParameterProfile.ContextKey5, False)
+                lParameterProfile.ParameterDefinitions = New ParameterProfileParameterDefinitions(Session).GetFullRelations(lParameterProfile.ObjectId, lParameterProfile.ObjectVersion, lParameterProfile.Context, lParameterProfile.CONTEXT_KEY1, lParameterProfile.CONTEXT_KEY2, lParameterProfile.CONTEXT_KEY3, lParameterProfile.CONTEXT_KEY4, lParameterProfile.CONTEXT_KEY5, False)
             Next
             Return ParameterProfiles.AsQueryable
 
@@ -194,10 +194,10 @@ Public Class ParameterProfiles
 
         CheckPrMtBridgeDuplicates(aNewParameterProfile)
         'Searching for the new Parameter Profile
-        If aNewParameterProfile.ObjectVersion.Value.Equals(1D) AndAlso aNewParameterProfile.ID.Value.Equals(0D) Then
+        If aNewParameterProfile.ObjectVersion.Value.Equals(1D) AndAlso aNewParameterProfile.ObjectId.Value.Equals(0D) Then
             TryPopulateSpecsAndAttributes(aNewParameterProfile, aOldParameterProfile)
             ' Get new ID
-            aNewParameterProfile.ID = SequenceGenerator.GetSequence(Of RndvPp)()
+            aNewParameterProfile.ObjectId = SequenceGenerator.GetSequence(Of RndvPp)()
 
             ' If we inserted new version, then reset last count status
             ResetAssignmentFrequencyCounters(aNewParameterProfile.ParameterDefinitions)
@@ -206,8 +206,8 @@ Public Class ParameterProfiles
             TryPopulateSpecsAndAttributes(aNewParameterProfile, aOldParameterProfile)
             ' A row with the new ID, version and keys already exists, so the move to those keys is
             ' refused.
-            If Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5) IsNot Nothing Then
-                Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileItem"), New Object() {aNewParameterProfile.ContextDescription, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5}))
+            If Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ObjectId, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5) IsNot Nothing Then
+                Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileItem"), New Object() {aNewParameterProfile.ContextDescription, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5}))
             End If
 
             ' If we inserted new version, then reset last count status
@@ -220,14 +220,14 @@ Public Class ParameterProfiles
             ' Update the existing one if it's the same version
             With Session.Context
                 Dim PPQuery = .RndvPp.Where(Function(lPpOld) _
-                                                lPpOld.PP = aOldParameterProfile.ID AndAlso _
+                                                lPpOld.PP = aOldParameterProfile.ObjectId AndAlso _
                                                 lPpOld.VERSION = aOldParameterProfile.ObjectVersion AndAlso _
                                                 lPpOld.CONTEXT = aOldParameterProfile.Context AndAlso _
-                                                lPpOld.CONTEXT_KEY1 = aOldParameterProfile.ContextKey1 AndAlso _
-                                                lPpOld.CONTEXT_KEY2 = aOldParameterProfile.ContextKey2 AndAlso _
-                                                lPpOld.CONTEXT_KEY3 = aOldParameterProfile.ContextKey3 AndAlso _
-                                                lPpOld.CONTEXT_KEY4 = aOldParameterProfile.ContextKey4 AndAlso _
-                                                lPpOld.CONTEXT_KEY5 = aOldParameterProfile.ContextKey5).Select(Function(lPpOld) New HasComputedAllowModify With {.StatusAllowModify = lPpOld.ALLOW_MODIFY, .AccessRight = lPpOld.AR}).SingleOrDefault
+                                                lPpOld.CONTEXT_KEY1 = aOldParameterProfile.CONTEXT_KEY1 AndAlso _
+                                                lPpOld.CONTEXT_KEY2 = aOldParameterProfile.CONTEXT_KEY2 AndAlso _
+                                                lPpOld.CONTEXT_KEY3 = aOldParameterProfile.CONTEXT_KEY3 AndAlso _
+                                                lPpOld.CONTEXT_KEY4 = aOldParameterProfile.CONTEXT_KEY4 AndAlso _
+                                                lPpOld.CONTEXT_KEY5 = aOldParameterProfile.CONTEXT_KEY5).Select(Function(lPpOld) New HasComputedAllowModify With {.StatusAllowModify = lPpOld.ALLOW_MODIFY, .AccessRight = lPpOld.AR}).SingleOrDefault
                 ' If no row matches the old keys, this guard is skipped.
                 ' UpdateParameterProfileRecord then inserts instead of updating.
                 If PPQuery IsNot Nothing AndAlso PPQuery.AllowModify <> AllowModify.Yes Then
@@ -254,7 +254,7 @@ Public Class ParameterProfiles
         AccessRights.Update(If(aNewParameterProfile.AccessRights, New List(Of AccessRightDTO)), If(aOldParameterProfile.AccessRights IsNot Nothing AndAlso Not lIsAllowedToInsert, aOldParameterProfile.AccessRights, New List(Of AccessRightDTO)), aNewParameterProfile)
         ' This must run after UpdateParameterProfileRecord, because that step may just have added
         ' this row through InsertParameterProfile.
-        Dim lPpCurrent = Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ID, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5)
+        Dim lPpCurrent = Session.Context.RndvPp.FindFast(Session.Context, aNewParameterProfile.ObjectId, aNewParameterProfile.ObjectVersion, aNewParameterProfile.Context, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5)
 
 
         Attributes.Update(If(aNewParameterProfile.Attributes IsNot Nothing, aNewParameterProfile.Attributes.ToList, New List(Of AttributeDTO)), If(aOldParameterProfile.Attributes IsNot Nothing AndAlso Not lIsAllowedToInsert, aOldParameterProfile.Attributes.ToList, New List(Of AttributeDTO)), lPpCurrent)
@@ -320,7 +320,7 @@ Public Class ParameterProfiles
                 If lSpecs.Count = 1 Then
 
                     'Add default spec
-                    lSpecs.AddRange(ParameterProfileParameterDefinitionSpecs.GetHeaders(lParameterProfileParameterDefinitionFullDTO.PP, lParameterProfileParameterDefinitionFullDTO.Version, aOldParampeterProfile.Context, aOldParampeterProfile.ContextKey1, aOldParampeterProfile.ContextKey2, aOldParampeterProfile.ContextKey3, aOldParampeterProfile.ContextKey4, aOldParampeterProfile.ContextKey5, lParameterProfileParameterDefinitionFullDTO.PR, lParameterProfileParameterDefinitionFullDTO.Sequence).Skip(1).ToList)
+                    lSpecs.AddRange(ParameterProfileParameterDefinitionSpecs.GetHeaders(lParameterProfileParameterDefinitionFullDTO.PP, lParameterProfileParameterDefinitionFullDTO.Version, aOldParampeterProfile.Context, aOldParampeterProfile.CONTEXT_KEY1, aOldParampeterProfile.CONTEXT_KEY2, aOldParampeterProfile.CONTEXT_KEY3, aOldParampeterProfile.CONTEXT_KEY4, aOldParampeterProfile.CONTEXT_KEY5, lParameterProfileParameterDefinitionFullDTO.PR, lParameterProfileParameterDefinitionFullDTO.Sequence).Skip(1).ToList)
                 End If
 
                 lParameterProfileParameterDefinitionFullDTO.Specs = lSpecs
@@ -328,7 +328,7 @@ Public Class ParameterProfiles
             ' Only an empty list is refilled from the store. A list that is Nothing is left as
             ' Nothing.
             If lParameterProfileParameterDefinitionFullDTO.Attributes IsNot Nothing AndAlso Not lParameterProfileParameterDefinitionFullDTO.Attributes.Any() Then
-                lParameterProfileParameterDefinitionFullDTO.Attributes = ParameterProfileParameterDefinitionAttributes.GetHeaders(lParameterProfileParameterDefinitionFullDTO.PP, lParameterProfileParameterDefinitionFullDTO.Version, aOldParampeterProfile.Context, aOldParampeterProfile.ContextKey1, aOldParampeterProfile.ContextKey2, aOldParampeterProfile.ContextKey3, aOldParampeterProfile.ContextKey4, aOldParampeterProfile.ContextKey5, lParameterProfileParameterDefinitionFullDTO.PR, lParameterProfileParameterDefinitionFullDTO.PR_Version, lParameterProfileParameterDefinitionFullDTO.Sequence)
+                lParameterProfileParameterDefinitionFullDTO.Attributes = ParameterProfileParameterDefinitionAttributes.GetHeaders(lParameterProfileParameterDefinitionFullDTO.PP, lParameterProfileParameterDefinitionFullDTO.Version, aOldParampeterProfile.Context, aOldParampeterProfile.CONTEXT_KEY1, aOldParampeterProfile.CONTEXT_KEY2, aOldParampeterProfile.CONTEXT_KEY3, aOldParampeterProfile.CONTEXT_KEY4, aOldParampeterProfile.CONTEXT_KEY5, lParameterProfileParameterDefinitionFullDTO.PR, lParameterProfileParameterDefinitionFullDTO.PR_Version, lParameterProfileParameterDefinitionFullDTO.Sequence)
             End If
         Next
     End Sub
@@ -340,13 +340,13 @@ Public Class ParameterProfiles
         If aNewParameterProfile.ParameterDefinitions IsNot Nothing Then
             For Each lParameterDefinition In aNewParameterProfile.ParameterDefinitions
                 lParameterDefinition.Context = aNewParameterProfile.Context
-                lParameterDefinition.PP = aNewParameterProfile.ID
+                lParameterDefinition.PP = aNewParameterProfile.ObjectId
                 lParameterDefinition.Version = aNewParameterProfile.ObjectVersion
-                lParameterDefinition.ContextKey1 = aNewParameterProfile.ContextKey1
-                lParameterDefinition.ContextKey2 = aNewParameterProfile.ContextKey2
-                lParameterDefinition.ContextKey3 = aNewParameterProfile.ContextKey3
-                lParameterDefinition.ContextKey4 = aNewParameterProfile.ContextKey4
-                lParameterDefinition.ContextKey5 = aNewParameterProfile.ContextKey5
+                lParameterDefinition.CONTEXT_KEY1 = aNewParameterProfile.CONTEXT_KEY1
+                lParameterDefinition.CONTEXT_KEY2 = aNewParameterProfile.CONTEXT_KEY2
+                lParameterDefinition.CONTEXT_KEY3 = aNewParameterProfile.CONTEXT_KEY3
+                lParameterDefinition.CONTEXT_KEY4 = aNewParameterProfile.CONTEXT_KEY4
+                lParameterDefinition.CONTEXT_KEY5 = aNewParameterProfile.CONTEXT_KEY5
             Next
         End If
     End Sub
@@ -374,11 +374,11 @@ Public Class ParameterProfiles
         ' Set not nullable properties
         lNewRndPpForCreation.ALLOW_ANY_PR = If(aNewParameterProfileDto.AllowAnyParameter = NullableBool.Undefined, NullableBool.False, aNewParameterProfileDto.AllowAnyParameter)
         lNewRndPpForCreation.CONTEXT = aNewParameterProfileDto.Context
-        lNewRndPpForCreation.CONTEXT_KEY1 = aNewParameterProfileDto.ContextKey1
-        lNewRndPpForCreation.CONTEXT_KEY2 = aNewParameterProfileDto.ContextKey2
-        lNewRndPpForCreation.CONTEXT_KEY3 = aNewParameterProfileDto.ContextKey3
-        lNewRndPpForCreation.CONTEXT_KEY4 = aNewParameterProfileDto.ContextKey4
-        lNewRndPpForCreation.CONTEXT_KEY5 = aNewParameterProfileDto.ContextKey5
+        lNewRndPpForCreation.CONTEXT_KEY1 = aNewParameterProfileDto.CONTEXT_KEY1
+        lNewRndPpForCreation.CONTEXT_KEY2 = aNewParameterProfileDto.CONTEXT_KEY2
+        lNewRndPpForCreation.CONTEXT_KEY3 = aNewParameterProfileDto.CONTEXT_KEY3
+        lNewRndPpForCreation.CONTEXT_KEY4 = aNewParameterProfileDto.CONTEXT_KEY4
+        lNewRndPpForCreation.CONTEXT_KEY5 = aNewParameterProfileDto.CONTEXT_KEY5
         lNewRndPpForCreation.CONFIRM_ASSIGN = If(aNewParameterProfileDto.ConfirmAssignment = NullableBool.Undefined, NullableBool.False, aNewParameterProfileDto.ConfirmAssignment)
         ' LC and SC_LC default to 1000006 only when the mapped value is Nothing.
         lNewRndPpForCreation.LC = If(lNewRndPpForCreation.LC, 1000006)
@@ -422,7 +422,7 @@ Public Class ParameterProfiles
 
         Using lNewDatabaseSession = SessionFactoryLocator.Factory.Create(Session)
             ' Check that there are no duplicates
-            Dim lParameterProfilesOfSameShortDescs = lNewDatabaseSession.Context.RndvPp.Where(Function(lPp) lPp.SHORT_DESC = lNewRndPpForCreation.SHORT_DESC AndAlso lPp.PP <> lNewRndPpForCreation.PP AndAlso lPp.CONTEXT = aNewParameterProfileDto.Context AndAlso lPp.CONTEXT_KEY1 = aNewParameterProfileDto.ContextKey1 AndAlso lPp.CONTEXT_KEY2 = aNewParameterProfileDto.ContextKey2 AndAlso lPp.CONTEXT_KEY3 = aNewParameterProfileDto.ContextKey3 AndAlso lPp.CONTEXT_KEY4 = aNewParameterProfileDto.ContextKey4 AndAlso lPp.CONTEXT_KEY5 = aNewParameterProfileDto.ContextKey5)
+            Dim lParameterProfilesOfSameShortDescs = lNewDatabaseSession.Context.RndvPp.Where(Function(lPp) lPp.SHORT_DESC = lNewRndPpForCreation.SHORT_DESC AndAlso lPp.PP <> lNewRndPpForCreation.PP AndAlso lPp.CONTEXT = aNewParameterProfileDto.Context AndAlso lPp.CONTEXT_KEY1 = aNewParameterProfileDto.CONTEXT_KEY1 AndAlso lPp.CONTEXT_KEY2 = aNewParameterProfileDto.CONTEXT_KEY2 AndAlso lPp.CONTEXT_KEY3 = aNewParameterProfileDto.CONTEXT_KEY3 AndAlso lPp.CONTEXT_KEY4 = aNewParameterProfileDto.CONTEXT_KEY4 AndAlso lPp.CONTEXT_KEY5 = aNewParameterProfileDto.CONTEXT_KEY5)
             If lParameterProfilesOfSameShortDescs.Select(Function(lPp) lPp).ToList().Any() Then
                 Throw New BusinessException("An object with the same short description already exists.")
             End If
@@ -435,7 +435,7 @@ Public Class ParameterProfiles
             'Only one ID should be found. This can always be translated or rather if more than one are found that would mean that we have 2 entries with the same SHORT_DESC but different
             'ids that can most likely not be translated. This case should be as rare as possible however it is possible that this message could appear.
             If lParameterProfilesOfSameShortDescCCKFullIDs.Count() = 1 Then
-                aNewParameterProfileDto.ID = lParameterProfilesOfSameShortDescCCKFullIDs.First()
+                aNewParameterProfileDto.ObjectId = lParameterProfilesOfSameShortDescCCKFullIDs.First()
                 lNewRndPpForCreation.PP = lParameterProfilesOfSameShortDescCCKFullIDs.First()
             ElseIf lParameterProfilesOfSameShortDescCCKFullIDs.Count() > 1 Then
                 Throw New BusinessException("Inconsistent data. The same short description is assigned to multiple Parameter Profiles with different IDs!")
@@ -465,7 +465,7 @@ Public Class ParameterProfiles
                                          aComparisonResult As ComparisonResult, _
                                          aOldParameterProfileDto As ParameterProfileFullDTO)
 
-        Dim lExistingRndPp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aParameterProfileDto.ID, aParameterProfileDto.ObjectVersion, aParameterProfileDto.Context, aParameterProfileDto.ContextKey1, aParameterProfileDto.ContextKey2, aParameterProfileDto.ContextKey3, aParameterProfileDto.ContextKey4, aParameterProfileDto.ContextKey5)
+        Dim lExistingRndPp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aParameterProfileDto.ObjectId, aParameterProfileDto.ObjectVersion, aParameterProfileDto.Context, aParameterProfileDto.CONTEXT_KEY1, aParameterProfileDto.CONTEXT_KEY2, aParameterProfileDto.CONTEXT_KEY3, aParameterProfileDto.CONTEXT_KEY4, aParameterProfileDto.CONTEXT_KEY5)
         If lExistingRndPp Is Nothing Then
             ' The old access rights are cleared so that AccessRights.Update treats all rights as
             ' new for the inserted row.
@@ -473,7 +473,7 @@ Public Class ParameterProfiles
             ' Same ID and same keys with no stored row: the profile is inserted as a standalone
             ' profile and its version is set to 1. In every other case the old DTO is passed, so
             ' the audit text can tell a classification change from a menu update.
-            If aParameterProfileDto.ID.Equals(aOldParameterProfileDto.ID) _
+            If aParameterProfileDto.ObjectId.Equals(aOldParameterProfileDto.ObjectId) _
             AndAlso aParameterProfileDto.CompareContextKeys(aOldParameterProfileDto) Then
                 InsertParameterProfile(aParameterProfileDto)
             Else
@@ -490,7 +490,7 @@ Public Class ParameterProfiles
             aComparisonResult.SetObjectDifferenceOnly(lSrcPpForUpdate)
 
             ' VERSION validation for LC ID
-            Dim lLVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lSrcPpForUpdate.LifeCycleID, -1)
+            Dim lLVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lSrcPpForUpdate.LifeCycle, -1)
             lSrcPpForUpdate.LifeCycleVersion = lLVersion
 
             ' Update from DTO to DB

@@ -409,8 +409,8 @@ Namespace Plate
                     ' A later well whose sample type differs from the shared sample's type aborts
                     ' the whole creation. The check is skipped when either side has no sample
                     ' type.
-                    If lSampleWithIdentification.SampleTypeID.HasValue And lFreeWell.ST.HasValue AndAlso lSampleWithIdentification.SampleTypeID <> lFreeWell.ST Then
-                        Throw New BusinessException(String.Format(GetTranslatedException("SampleTypeinPlateMissconfig"), lSampleWithIdentification.SampleTypeID, lFreeWell.ST))
+                    If lSampleWithIdentification.TemplateId.HasValue And lFreeWell.ST.HasValue AndAlso lSampleWithIdentification.TemplateId <> lFreeWell.ST Then
+                        Throw New BusinessException(String.Format(GetTranslatedException("SampleTypeinPlateMissconfig"), lSampleWithIdentification.TemplateId, lFreeWell.ST))
                     End If
                 End If
                 '''''''''''''''''''''''''''''''''''''''''''
@@ -691,7 +691,7 @@ Namespace Plate
         End Sub
 
         Private Function GeneratePlateCode(aContext As PlateFullDTO, aReferenceDate As DateTimeOffset) As String
-            Dim lPltType = GetPlateType(aContext.PlateType, aContext.PlateTypeVersion)
+            Dim lPltType = GetPlateType(aContext.TemplateId, aContext.TemplateVersion)
             Return PlateCodeGenerator.Generate(aContext, lPltType, aReferenceDate)
         End Function
 

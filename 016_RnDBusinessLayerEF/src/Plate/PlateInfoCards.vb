@@ -390,8 +390,8 @@ Namespace Plate
             aDestination.DSP_ROWS = aSource.DisplayRows
 
             aDestination.II_CLASS = aSource.InfoFieldClass
-            aDestination.ACTIVE = aSource.IsActive
-            aDestination.LC = aSource.LifeCycleID
+            aDestination.ACTIVE = aSource.Active
+            aDestination.LC = aSource.LifeCycle
             aDestination.LC_VERSION = aSource.LifeCycleVersion
             aDestination.SS = aSource.Status
             aDestination.AR = aSource.AccessRight

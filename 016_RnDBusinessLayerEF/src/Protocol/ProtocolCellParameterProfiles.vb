@@ -97,11 +97,11 @@ Namespace Protocol
                             AndAlso (aX.ParameterProfile.Equals(lNewProtocolCellParameterProfile.ParameterProfile)) _
                             AndAlso (aX.ParameterProfileVersion.Equals(lNewProtocolCellParameterProfile.ParameterProfileVersion)) _
                             AndAlso (aX.Context.Equals(lNewProtocolCellParameterProfile.Context)) _
-                            AndAlso (aX.ContextKey1.Equals(lNewProtocolCellParameterProfile.ContextKey1)) _
-                            AndAlso (aX.ContextKey2.Equals(lNewProtocolCellParameterProfile.ContextKey2)) _
-                            AndAlso (aX.ContextKey3.Equals(lNewProtocolCellParameterProfile.ContextKey3)) _
-                            AndAlso (aX.ContextKey4.Equals(lNewProtocolCellParameterProfile.ContextKey4)) _
-                            AndAlso (aX.ContextKey5.Equals(lNewProtocolCellParameterProfile.ContextKey5)))
+                            AndAlso (aX.CONTEXT_KEY1.Equals(lNewProtocolCellParameterProfile.CONTEXT_KEY1)) _
+                            AndAlso (aX.CONTEXT_KEY2.Equals(lNewProtocolCellParameterProfile.CONTEXT_KEY2)) _
+                            AndAlso (aX.CONTEXT_KEY3.Equals(lNewProtocolCellParameterProfile.CONTEXT_KEY3)) _
+                            AndAlso (aX.CONTEXT_KEY4.Equals(lNewProtocolCellParameterProfile.CONTEXT_KEY4)) _
+                            AndAlso (aX.CONTEXT_KEY5.Equals(lNewProtocolCellParameterProfile.CONTEXT_KEY5)))
                 ' The stored row is looked up with aParentId and aParentVersion, not with the
                 ' DTO's own Protocol and Version.
                 lItemFromDb = Session.Context.RndvPtCellPp.FindFast(
@@ -110,9 +110,9 @@ Namespace Protocol
                     lNewProtocolCellParameterProfile.ProtocolRow, lNewProtocolCellParameterProfile.ProtocolColumn,
                     lNewProtocolCellParameterProfile.Sequence,
                     lNewProtocolCellParameterProfile.ParameterProfile, lNewProtocolCellParameterProfile.ParameterProfileVersion,
-                    lNewProtocolCellParameterProfile.Context, lNewProtocolCellParameterProfile.ContextKey1,
-                    lNewProtocolCellParameterProfile.ContextKey2, lNewProtocolCellParameterProfile.ContextKey3,
-                    lNewProtocolCellParameterProfile.ContextKey4, lNewProtocolCellParameterProfile.ContextKey5)
+                    lNewProtocolCellParameterProfile.Context, lNewProtocolCellParameterProfile.CONTEXT_KEY1,
+                    lNewProtocolCellParameterProfile.CONTEXT_KEY2, lNewProtocolCellParameterProfile.CONTEXT_KEY3,
+                    lNewProtocolCellParameterProfile.CONTEXT_KEY4, lNewProtocolCellParameterProfile.CONTEXT_KEY5)
                 If lOldProtocolCellParameterProfile IsNot Nothing Then
                     ' Removing the match marks that old entry as kept, and whatever is left
                     ' afterwards is deleted by the loop below. This changes the list the caller
@@ -134,9 +134,9 @@ Namespace Protocol
                      aParentId, aParentVersion, lOldItem.ProtocolRow,
                      lOldItem.ProtocolColumn, lOldItem.Sequence,
                      lOldItem.ParameterProfile, lOldItem.ParameterProfileVersion,
-                     lOldItem.Context, lOldItem.ContextKey1,
-                     lOldItem.ContextKey2, lOldItem.ContextKey3,
-                     lOldItem.ContextKey4, lOldItem.ContextKey5)
+                     lOldItem.Context, lOldItem.CONTEXT_KEY1,
+                     lOldItem.CONTEXT_KEY2, lOldItem.CONTEXT_KEY3,
+                     lOldItem.CONTEXT_KEY4, lOldItem.CONTEXT_KEY5)
                  Where lItemFromDatabase IsNot Nothing)
                 ' The tag is set before removal so the audit records the row as removed from the
                 ' collection.
@@ -177,11 +177,11 @@ Namespace Protocol
                                                                        .PP = aNewProtocolCellParameterProfile.ParameterProfile.Value,
                                                                        .PP_VERSION = aNewProtocolCellParameterProfile.ParameterProfileVersion.Value,
                                                                        .CONTEXT = aNewProtocolCellParameterProfile.Context,
-                                                                       .CONTEXT_KEY1 = aNewProtocolCellParameterProfile.ContextKey1,
-                                                                       .CONTEXT_KEY2 = aNewProtocolCellParameterProfile.ContextKey2,
-                                                                       .CONTEXT_KEY3 = aNewProtocolCellParameterProfile.ContextKey3,
-                                                                       .CONTEXT_KEY4 = aNewProtocolCellParameterProfile.ContextKey4,
-                                                                       .CONTEXT_KEY5 = aNewProtocolCellParameterProfile.ContextKey5
+                                                                       .CONTEXT_KEY1 = aNewProtocolCellParameterProfile.CONTEXT_KEY1,
+                                                                       .CONTEXT_KEY2 = aNewProtocolCellParameterProfile.CONTEXT_KEY2,
+                                                                       .CONTEXT_KEY3 = aNewProtocolCellParameterProfile.CONTEXT_KEY3,
+                                                                       .CONTEXT_KEY4 = aNewProtocolCellParameterProfile.CONTEXT_KEY4,
+                                                                       .CONTEXT_KEY5 = aNewProtocolCellParameterProfile.CONTEXT_KEY5
                                                                        }
             lProtocolCellParameterProfileToAdd.WHAT = What.AddToCollection.ToString()
             Session.Context.RndvPtCellPp.AddFast(Session.Context, lProtocolCellParameterProfileToAdd)

@@ -88,15 +88,15 @@ Namespace Protocol
             For Each lUvrt In lUvrts
                 ' A protocol is identified by its ID together with its Version, so every relation
                 ' is fetched for that pair.
-                lUvrt.Attributes = (New ProtocolAttributes(Session)).GetHeaders(lUvrt.ID, lUvrt.Version)
-                lUvrt.AccessRights = (New ProtocolAccessRights(Session)).GetHeaders(lUvrt.ID, lUvrt.Version)
-                lUvrt.InfoProfiles = (New ProtocolInfoProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.TimePoints = (New ProtocolTimePoints(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.ConditionSets = (New ProtocolConditionSets(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.ConditionSetConditions = (New ProtocolConditionSetCondition(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.CellInfoProfiles = (New ProtocolCellInfoProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.CellParameterProfiles = (New ProtocolCellParameterProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
-                lUvrt.CellSampleTypes = (New ProtocolCellSampleTypes(Session)).GetFullRelations(lUvrt.ID, lUvrt.Version)
+                lUvrt.Attributes = (New ProtocolAttributes(Session)).GetHeaders(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.AccessRights = (New ProtocolAccessRights(Session)).GetHeaders(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.InfoProfiles = (New ProtocolInfoProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.TimePoints = (New ProtocolTimePoints(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.ConditionSets = (New ProtocolConditionSets(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.ConditionSetConditions = (New ProtocolConditionSetCondition(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.CellInfoProfiles = (New ProtocolCellInfoProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.CellParameterProfiles = (New ProtocolCellParameterProfiles(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
+                lUvrt.CellSampleTypes = (New ProtocolCellSampleTypes(Session)).GetFullRelations(lUvrt.ID, lUvrt.ObjectVersion)
                 lResult.Add(lUvrt)
             Next
 

@@ -82,8 +82,8 @@ Namespace Request
             ' build a code before the sample exists.
             Dim lFakeSample As New SampleFullDTO With {
                 .ID = lSampleId,
-                .SampleTypeID = lSampleTypeInfo.SampleType,
-                .SampleTypeVersion = lSampleTypeInfo.SampleTypeVersion
+                .TemplateId = lSampleTypeInfo.SampleType,
+                .TemplateVersion = lSampleTypeInfo.SampleTypeVersion
             }
             ' Nothing or empty means generate a code. Any other value is used verbatim, with no
             ' uniqueness check here.
@@ -190,8 +190,8 @@ Namespace Request
                                                           .TemplateVersion = lSampleTypeInfo.SampleTypeVersion}
             Dim lFakeSample As New SampleFullDTO With {
                 .ID = lSampleId,
-                .SampleTypeID = lSampleTypeInfo.SampleType,
-                .SampleTypeVersion = lSampleTypeInfo.SampleTypeVersion
+                .TemplateId = lSampleTypeInfo.SampleType,
+                .TemplateVersion = lSampleTypeInfo.SampleTypeVersion
             }
 
             Dim lChildSampleShortDescription As String

@@ -132,7 +132,7 @@ Namespace Request
                 If aParentRequest Is Nothing OrElse (aParentRequest IsNot Nothing AndAlso aParentRequest.ShortDescription Is Nothing) Then
                     lRequest.RQ_VALUE = RequestCodeGenerator.Generate(lRequestDTO, aRequestTemplate, lReferenceDate)
                 Else
-                    Dim lParentRequestTemplate = GetValidatedRequestTemplate(aParentRequest.RequestTemplate, aParentRequest.RequestTemplateVersion)
+                    Dim lParentRequestTemplate = GetValidatedRequestTemplate(aParentRequest.TemplateId, aParentRequest.TemplateVersion)
                     If lParentRequestTemplate Is Nothing Then
                         Throw New BusinessException(GetTranslatedException("RequestTemplateNotFound"))
                     End If

@@ -21,7 +21,7 @@ Namespace Request
             ' Existing samples are counted per ID and version together, so samples of an older
             ' version of a type do not count toward its current version. aId must have a value
             ' here.
-            Dim lExistingSTs = Samples.GetHeaders(aId.Value).Select(Function(lSample) New With {.Template = lSample.SampleTypeID, .TemplateVersion = lSample.SampleTypeVersion}).ToList()
+            Dim lExistingSTs = Samples.GetHeaders(aId.Value).Select(Function(lSample) New With {.Template = lSample.TemplateId, .TemplateVersion = lSample.TemplateVersion}).ToList()
 
             ' Only the string "1" allows any type. Any other value, including Nothing, limits the
             ' list to the request template's types, which are joined on ID and then kept only
@@ -33,10 +33,10 @@ Namespace Request
                 ' the request has a context, types without one are dropped. A request without a
                 ' context accepts every active type. ToList runs the filter before the counts are
                 ' taken against the in-memory list.
-                lReturn = lAllSTs.Where(Function(x) CInt(x.IsActive) = 1 AndAlso (Not lRq.CONTEXT.HasValue OrElse ((x.SampleTypeContext = lRq.CONTEXT).HasValue AndAlso (x.SampleTypeContext = lRq.CONTEXT).Value))).ToList() _
-                                 .Select(Function(lSampleType) New With {.lSt = lSampleType, .lCount = lExistingSTs.Where(Function(x) x.Template = lSampleType.ID AndAlso x.TemplateVersion = lSampleType.Version).Count()}) _
+                lReturn = lAllSTs.Where(Function(x) CInt(x.Active) = 1 AndAlso (Not lRq.CONTEXT.HasValue OrElse ((x.SampleTypeContext = lRq.CONTEXT).HasValue AndAlso (x.SampleTypeContext = lRq.CONTEXT).Value))).ToList() _
+                                 .Select(Function(lSampleType) New With {.lSt = lSampleType, .lCount = lExistingSTs.Where(Function(x) x.Template = lSampleType.ID AndAlso x.TemplateVersion = lSampleType.ObjectVersion).Count()}) _
                                  .Select(Function(lSampleTypeAndCount) New AssignableSampleTypeDTO() With {.ID = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).ID.Value,
-                                                                                                           .Version = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).Version.Value,
+                                                                                                           .Version = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).ObjectVersion.Value,
                                                                                                            .Description = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).Description,
                                                                                                            .PlannedSamples = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).PlannedSamples,
                                                                                                            .ExistingSamples = lSampleTypeAndCount.lCount,
@@ -45,11 +45,11 @@ Namespace Request
 
                 ' Get active STs and filter them based on request context
                 Dim lAllSTs = SampleTypes.GetHeaders(lRq.RT, lRq.RT_VERSION).
-                    Where(Function(lSampleType) CInt(lSampleType.IsActive) = 1 AndAlso (Not lRq.CONTEXT.HasValue OrElse ((lSampleType.SampleTypeContext = lRq.CONTEXT).HasValue AndAlso (lSampleType.SampleTypeContext = lRq.CONTEXT).Value)))
+                    Where(Function(lSampleType) CInt(lSampleType.Active) = 1 AndAlso (Not lRq.CONTEXT.HasValue OrElse ((lSampleType.SampleTypeContext = lRq.CONTEXT).HasValue AndAlso (lSampleType.SampleTypeContext = lRq.CONTEXT).Value)))
 
                 ' Populate DTO objects
                 Dim lAssignableSamples As IEnumerable(Of AssignableSampleTypeDTO) = lAllSTs _
-                    .Select(Function(lSampleType) New With {lSampleType.ID, lSampleType.Version, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence}).ToList() _
+                    .Select(Function(lSampleType) New With {lSampleType.ID, .Version = lSampleType.ObjectVersion, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence}).ToList() _
                     .Join(New RequestTemplate.RequestTemplateSampleTypes(Session).GetFullRelations(lRq.RT, lRq.RT_VERSION), Function(lSt) lSt.ID, Function(lRtSt) CType(lRtSt, RequestTemplateSampleTypeHeaderDTO).ST, Function(lSt, lRtSt) New With {lSt, lRtSt}) _
                     .Where(Function(p) CType(p.lRtSt, RequestTemplateSampleTypeHeaderDTO).Sequence = p.lSt.Sequence) _
                     .Select(Function(p) New With {.lStAndRtSt = p, .lCount = lExistingSTs.Where(Function(x) x.Template = p.lSt.ID AndAlso x.TemplateVersion = p.lSt.Version).Count()}) _

@@ -174,7 +174,7 @@ Partial Friend Class Request
 
     Public Function GetInfoDetailsLazy(aRequestId As Decimal) As RequestFullDTO Implements IRequest.GetInfoDetailsLazy
         Dim lRq As RequestHeaderDTO = GetHeader(aRequestId)
-        Requests.SetAssignableRequestTypes(lRq, Session.Context.RndvRt.Where(Function(x) lRq.RequestTemplate.Value = x.RT).ToList())
+        Requests.SetAssignableRequestTypes(lRq, Session.Context.RndvRt.Where(Function(x) lRq.TemplateId.Value = x.RT).ToList())
 
         Dim lRequestDetail As RequestFullDTO = Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(lRq)
         If Not lRequestDetail Is Nothing Then

@@ -261,7 +261,7 @@ Partial Friend Class Request
                             AddRequestInRequestSpecificEntities(aFatherRequest, oMyselfElaborated, oRequestRequestId)
                             aFatherRequest.ChildRequests.Add(oMyselfElaborated)
                             'CREATE FIGLI 
-                            Dim oRequest = Session.Context.RndvRt.FindFast(Session.Context, oMyselfElaborated.RequestTemplate, oMyselfElaborated.RequestTemplateVersion)
+                            Dim oRequest = Session.Context.RndvRt.FindFast(Session.Context, oMyselfElaborated.TemplateId, oMyselfElaborated.TemplateVersion)
                             ' When a child's template has templates of its own, the child becomes
                             ' the father in CreateRequest. The nesting goes as deep as the
                             ' templates do.

@@ -85,8 +85,8 @@ Namespace Request
                         ' The last scheduled date is written only after a request was actually
                         ' created. It uses the template and version recorded on the created
                         ' request, not the arguments, and .Value throws if either is empty.
-                        RequestTemplate.UpdateLastScheduled(_rCreated.RequestTemplate.Value,
-                                                            _rCreated.RequestTemplateVersion.Value, aReferenceDate)
+                        RequestTemplate.UpdateLastScheduled(_rCreated.TemplateId.Value,
+                                                            _rCreated.TemplateVersion.Value, aReferenceDate)
                         _retval.Add(_rCreated)
 
                         If _template.ChildRequestTemplates.Any Then

@@ -58,7 +58,7 @@ Namespace Request
                 ' has none yet. Only the first config per IP is kept.
                 If (lConfig.FREQ_TP = FrequencyType.One_Time Or
                     (lConfig.FREQ_TP = FrequencyType.Periodic And Not AlreadyExist(aRequestId, lConfig.IP))) AndAlso
-                    Not result.Where(Function(x) x.IP = lConfig.IP).Any() Then
+                    Not result.Where(Function(x) x.ID = lConfig.IP).Any() Then
 
                     ' Configs whose info profile resolves to Nothing are skipped rather than
                     ' failing the whole list.

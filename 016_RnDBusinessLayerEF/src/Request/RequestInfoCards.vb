@@ -80,8 +80,8 @@ Namespace Request
                                         .LogHistory = lIC.LOG_HS,
                                         .AllowModify = lIC.ALLOW_MODIFY,
                                         .AccessRight = lIC.AR,
-                                        .IsActive = lIC.ACTIVE,
-                                        .LifeCycleID = lIC.LC,
+                                        .Active = lIC.ACTIVE,
+                                        .LifeCycle = lIC.LC,
                                         .LifeCycleVersion = lIC.LC_VERSION,
                                         .Status = lIC.SS,
                                         .IpEffectiveDateTime = If(lIC.RndvIp IsNot Nothing, lIC.RndvIp.EFFECTIVE_FROM, Nothing)
@@ -366,8 +366,8 @@ Namespace Request
       aDestination.DSP_TP = aSource.DisplayType
       aDestination.DSP_ROWS = aSource.DisplayRows
       aDestination.II_CLASS = aSource.InfoFieldClass
-      aDestination.ACTIVE = aSource.IsActive
-      aDestination.LC = aSource.LifeCycleID
+      aDestination.ACTIVE = aSource.Active
+      aDestination.LC = aSource.LifeCycle
       aDestination.LC_VERSION = aSource.LifeCycleVersion
       aDestination.SS = aSource.Status
       aDestination.AR = aSource.AccessRight

@@ -306,14 +306,14 @@ Namespace Request
         ''' matches, AssignableRequestTypes stays untouched.
         ''' </summary>
         Friend Sub SetAssignableRequestTypes(aRequest As RequestHeaderDTO, aLoadedRequestTemplates As IEnumerable(Of RequestTemplateRecord))
-            Dim requestTemplateId As Decimal? = aRequest.RequestTemplate
+            Dim requestTemplateId As Decimal? = aRequest.TemplateId
             'only set assignable request types when the RT is loaded
             If Not requestTemplateId Is Nothing Then
-                Dim rtVersion As Decimal? = aRequest.RequestTemplateVersion
+                Dim rtVersion As Decimal? = aRequest.TemplateVersion
                 If Not rtVersion Is Nothing Then
                     Dim lRt As RequestTemplateRecord =
                             aLoadedRequestTemplates.FirstOrDefault(
-                                Function(x) x.RT = aRequest.RequestTemplate.Value AndAlso x.VERSION = aRequest.RequestTemplateVersion.Value)
+                                Function(x) x.RT = aRequest.TemplateId.Value AndAlso x.VERSION = aRequest.TemplateVersion.Value)
 
                     'only set assignable types if rt is in the list
                     If Not lRt Is Nothing Then

@@ -37,7 +37,7 @@ Namespace Request
                 Return lCodeMask
             Else
                 ' Default code mask for a child element is Parent code plus "-" plus a progressive number
-                Dim lPattern As String = aParentContext.ShortDescription & "-{[Rq]Seq1}"
+                Dim lPattern As String = aParentContext.CodeMask & "-{[Rq]Seq1}"
                 Return MyBase.Generate(aParentContext, lPattern, aReferenceDate, ObjectType.SubSample.GetDescription())
             End If
         End Function

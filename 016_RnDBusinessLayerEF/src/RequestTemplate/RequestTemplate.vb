@@ -415,11 +415,11 @@ Namespace RequestTemplate
             Locations.Update(If(aNewRequestTemplate.LocationTypes IsNot Nothing, aNewRequestTemplate.LocationTypes.ToList(), New List(Of LocationTypeDTO)), If(aOldRequestTemplate.LocationTypes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.LocationTypes.ToList, New List(Of LocationTypeDTO)), aNewRequestTemplate.ObjectType, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
 
             'SAMPLE_TYPE_TYPE
-            If aNewRequestTemplate.RequestTemplateContext.Equals(aOldRequestTemplate.RequestTemplateContext) Then
+            If aNewRequestTemplate.CONTEXT.Equals(aOldRequestTemplate.CONTEXT) Then
                 ' Runs only when the context is unchanged. A changed context empties the sample
                 ' type list in the Else branch, and the update below then removes every stored
                 ' sample type.
-                SampleTypes.ValidateSampleTypes(aNewRequestTemplate.RequestTemplateContext, If(aNewRequestTemplate.SampleTypes IsNot Nothing, aNewRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO)))
+                SampleTypes.ValidateSampleTypes(aNewRequestTemplate.CONTEXT, If(aNewRequestTemplate.SampleTypes IsNot Nothing, aNewRequestTemplate.SampleTypes.ToList(), New List(Of RequestTemplateSampleTypeFullDTO)))
             Else
                 aNewRequestTemplate.SampleTypes = Enumerable.Empty(Of RequestTemplateSampleTypeFullDTO)
             End If

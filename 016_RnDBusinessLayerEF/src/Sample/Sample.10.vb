@@ -220,7 +220,7 @@ Namespace Sample
             ' The ID is drawn first because the code generator receives it in the child DTO.
             lChildSampleId = SequenceGenerator.GetSequence(Of RndvSc)()
             lChildSampleParameters = New InitializerStub With {.SampleId = lChildSampleId, .ReferenceDate = aReferenceDate, .Template = aChildSampleTypeInformation.SampleType, .TemplateVersion = aChildSampleTypeInformation.SampleTypeVersion}
-            lChildSampleIdValue = SampleChildElementCodeGenerator.Generate(lParentSampleFullDto, lSampleTypeRecord, New SampleFullDTO With {.ID = lChildSampleId, .SampleTypeID = aChildSampleTypeInformation.SampleType, .SampleTypeVersion = aChildSampleTypeInformation.SampleTypeVersion}, lChildSampleTypeRecord, aReferenceDate)
+            lChildSampleIdValue = SampleChildElementCodeGenerator.Generate(lParentSampleFullDto, lSampleTypeRecord, New SampleFullDTO With {.ID = lChildSampleId, .TemplateId = aChildSampleTypeInformation.SampleType, .TemplateVersion = aChildSampleTypeInformation.SampleTypeVersion}, lChildSampleTypeRecord, aReferenceDate)
 
             lChildSampleParameters.ShortDescription = lChildSampleIdValue
 

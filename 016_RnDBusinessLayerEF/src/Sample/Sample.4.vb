@@ -115,7 +115,7 @@ Namespace Sample
                 Dim lSample = CreateInternal(lSampleStub, lExtParameters, lContextKeys, Nothing, Nothing, Nothing, Nothing)
                 ' The last-scheduled date is updated after each sample, using the reference date
                 ' rather than the current time.
-                SampleType.UpdateLastScheduled(lSample.SampleTypeID.Value, lSample.SampleTypeVersion.Value, aReferenceDate)
+                SampleType.UpdateLastScheduled(lSample.TemplateId.Value, lSample.TemplateVersion.Value, aReferenceDate)
                 lOutput.Add(lSample)
 
             Next

@@ -235,8 +235,8 @@ Namespace Sample
                 sample.AccessRights = New List(Of AccessRightDTO)
                 ' HasSOP is set only when both sample type ID and version are known; otherwise it
                 ' keeps its default.
-                If sample.SampleTypeID.HasValue AndAlso sample.SampleTypeVersion.HasValue Then
-                    sample.HasSOP = SopDocumentAssigner.GetSOPDocument(sample.SampleTypeID.Value, sample.SampleTypeVersion.Value) IsNot Nothing
+                If sample.TemplateId.HasValue AndAlso sample.TemplateVersion.HasValue Then
+                    sample.HasSOP = SopDocumentAssigner.GetSOPDocument(sample.TemplateId.Value, sample.TemplateVersion.Value) IsNot Nothing
                 End If
             End If
 

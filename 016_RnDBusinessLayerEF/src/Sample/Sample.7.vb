@@ -131,11 +131,11 @@ Partial Public Class Sample
 
         Dim lCurrentSampleInfo = Me.Session.Context.RndvSc.FindFast(Me.Session.Context, aId)
         Dim lSamples = Me.Samples.GetChildSamplesHeaders(aId)
-        Dim lExistingSamples = (From lSc In lSamples Select Template = lSc.SampleTypeID, TemplateVersion = lSc.SampleTypeVersion).ToList
+        Dim lExistingSamples = (From lSc In lSamples Select Template = lSc.TemplateId, TemplateVersion = lSc.TemplateVersion).ToList
         ' Only active sample types are offered. When the sample has a context, only types with
         ' that same context are offered.
         Dim lSampletypesCollection = (From lSt In (From lSampleType In SampleTypes.GetSampleHeaders(lCurrentSampleInfo.ST, lCurrentSampleInfo.ST_VERSION) Distinct
-                                                   Where lSampleType.IsActive = 1 AndAlso (Not lCurrentSampleInfo.CONTEXT.HasValue OrElse lSampleType.SampleTypeContext = lCurrentSampleInfo.CONTEXT)
+                                                   Where lSampleType.Active = 1 AndAlso (Not lCurrentSampleInfo.CONTEXT.HasValue OrElse lSampleType.SampleTypeContext = lCurrentSampleInfo.CONTEXT)
                                                    Select lSampleType.ID, lSampleType.ObjectVersion, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence).ToList
                                       Let lCount = lExistingSamples.Count(Function(lExisting) Nullable.Equals(lExisting.Template, lSt.ID) AndAlso Nullable.Equals(lExisting.TemplateVersion, lSt.Version))
                                       Select New AssignableSampleTypeDTO With {.ID = lSt.ID.Value, .Version = lSt.Version.Value, .Description = lSt.Description, .PlannedSamples = lSt.PlannedSamples,

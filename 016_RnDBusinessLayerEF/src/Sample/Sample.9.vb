@@ -101,18 +101,18 @@ Namespace Sample
                 Else
                     Dim lRqT As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, lRndvRq.RT, lRndvRq.RT_VERSION)
                     Dim lRqH As RequestHeaderDTO = Request.GetHeader(lRndvRq.RQ)
-                    lSampleDTO.ShortDescription = RequestChildElementCodeGenerator.Generate(lRqH, lRqT, lSampleDTO, lSampleTemplate, lSolutionNow)
+                    lSampleDTO.CodeMask = RequestChildElementCodeGenerator.Generate(lRqH, lRqT, lSampleDTO, lSampleTemplate, lSolutionNow)
                 End If
             Else
                 ' With no request links, the code comes from the sample template and the source
                 ' header alone.
                 Dim lParentElement As SampleFullDTO = Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(lSampleHeaderDTO)
-                lSampleDTO.ShortDescription = SampleCodeGenerator.Generate(lParentElement, lSampleTemplate, lSolutionNow)
+                lSampleDTO.CodeMask = SampleCodeGenerator.Generate(lParentElement, lSampleTemplate, lSolutionNow)
             End If
 
 
             ' 2.23.3 add default value of RV_SC.VALUE with short description
-            aCurrentSample.SC_VALUE = lSampleDTO.ShortDescription
+            aCurrentSample.SC_VALUE = lSampleDTO.CodeMask
             ' The record is added only after the code is generated, because SC_VALUE and the
             ' creation event both carry that code.
             Session.Context.RndvSc.AddFast(Session.Context, aCurrentSample)
@@ -131,7 +131,7 @@ Namespace Sample
 
             If lSampleRecord Is Nothing Then
                 'throw exception
-                Throw New ArgumentException(String.Format(GetTranslatedException("SampleDescNotFound"), aSampleHeaderDTO.ShortDescription))
+                Throw New ArgumentException(String.Format(GetTranslatedException("SampleDescNotFound"), aSampleHeaderDTO.CodeMask))
             End If
 
 

@@ -629,8 +629,8 @@ Namespace Sample
             aDestination.DSP_TP = aSource.DisplayType
             aDestination.DSP_ROWS = aSource.DisplayRows
             aDestination.II_CLASS = aSource.InfoFieldClass
-            aDestination.ACTIVE = aSource.IsActive
-            aDestination.LC = aSource.LifeCycleID
+            aDestination.ACTIVE = aSource.Active
+            aDestination.LC = aSource.LifeCycle
             aDestination.LC_VERSION = aSource.LifeCycleVersion
             aDestination.SS = aSource.Status
             aDestination.AR = aSource.AccessRight

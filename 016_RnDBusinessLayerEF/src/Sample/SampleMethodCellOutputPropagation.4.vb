@@ -83,8 +83,8 @@ Namespace Sample
       ' unit and format.
       TryOverrideFormatAndUnit(lData, lMethodCellOutputStub.Format, lMethodCellOutputStub.Unit)
       Dim formattedValue = TransformResult(lMethodCellOutputStub, lMethodCellOutputStub.Unit, lMethodCellOutputStub.Format, lData.Unit, lData.Format)
-      lData.Value_S = formattedValue.StringValue
-      lData.Value_F = formattedValue.DecimalValue
+      lData.ValueS = formattedValue.StringValue
+      lData.ValueF = formattedValue.DecimalValue
       lData.Sample = lMethodCellOutputStub.SampleId.Value
       lData.ParameterGroup = lMethodCellOutputStub.ParameterGroup
       lData.ParameterGroupNode = lMethodCellOutputStub.ParameterGroupNode

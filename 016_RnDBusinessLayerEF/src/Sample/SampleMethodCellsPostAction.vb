@@ -75,10 +75,10 @@ Namespace Sample
                     lCalculationResultDTO.Succeeded = False
                 Else
                     lCalculationResultDTO.Succeeded = True
-                    selectedCell.Value_F = calculationResult.ValueF
+                    selectedCell.ValueF = calculationResult.ValueF
                     If calculationResult.ValueS IsNot Nothing Then
                         newValueS = True
-                        selectedCell.Value_S = calculationResult.ValueS
+                        selectedCell.ValueS = calculationResult.ValueS
 
                     End If
                     If calculationResult.ValueR IsNot Nothing Then
@@ -135,7 +135,7 @@ Namespace Sample
                     ' the dilution cell's value. All other cells go through the plain formatter.
                     If selectedCell.Component IsNot Nothing Then
                         Dim fixedDilutionValue = GetDilutionValue(aMethod, selectedCell.Dilution)
-                        formatResult = New MeasurementRanges.MeasurementRanges(Session).HandleMeasurementRanges(selectedCell.Value_F, fixedDilutionValue, selectedCell)
+                        formatResult = New MeasurementRanges.MeasurementRanges(Session).HandleMeasurementRanges(selectedCell.ValueF, fixedDilutionValue, selectedCell)
                     Else
                         formatResult = FormatValue(validationResult, aMethod, aSelectedCellId)
                     End If
@@ -178,7 +178,7 @@ Namespace Sample
         Public Function GetDilutionValue(aMethodFromFrontEnd As MethodFullDTO, aDilutionCellId As Decimal?) As Double?
             If aDilutionCellId Is Nothing Then Return Nothing
             Dim fixedDilutionCell = aMethodFromFrontEnd.MethodCells.FirstOrDefault(Function(x) x.CellId = aDilutionCellId)
-            If fixedDilutionCell IsNot Nothing Then Return fixedDilutionCell.Value_F
+            If fixedDilutionCell IsNot Nothing Then Return fixedDilutionCell.ValueF
             Return Nothing
         End Function
 
@@ -278,16 +278,16 @@ Namespace Sample
             Else
                 cellHeader = aMethod.MethodCells.First(Function(x) x.CellId = aSelectedCellId)
             End If
-            Dim formatResult = New ValueFormatter(Session).FormatResult(cellHeader.Value_F, cellHeader.Value_S,
+            Dim formatResult = New ValueFormatter(Session).FormatResult(cellHeader.ValueF, cellHeader.ValueS,
                                                                         cellHeader.Format)
 
             'Original value is valid, so copy values to a method
             If formatResult.IsValid Then
                 ' A null DecimalValue keeps the existing Value_F. Otherwise the decimal is
                 ' converted, e.g. 12.50D becomes 12.5.
-                cellHeader.Value_F = If(formatResult.DecimalValue Is Nothing, cellHeader.Value_F,
+                cellHeader.ValueF = If(formatResult.DecimalValue Is Nothing, cellHeader.ValueF,
                                         If(formatResult.DecimalValue Is Nothing, Nothing, Convert.ToDouble(formatResult.DecimalValue.GetValueOrDefault)))
-                cellHeader.Value_S = formatResult.StringValue
+                cellHeader.ValueS = formatResult.StringValue
             End If
             Return formatResult
         End Function

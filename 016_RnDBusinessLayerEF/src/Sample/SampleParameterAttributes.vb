@@ -149,7 +149,7 @@ Namespace Sample
 
       Dim preferenceAttributeIds = GetLayoutBasedAttributeIds(aPreference)
       ' All five key fields of the DTO must have values, because each one is read through .Value.
-      Dim layoutBasedAttributesExist = Session.Context.RndvScPaAu.Any(Function(i) i.SC = aDto.Sample.Value AndAlso i.PG = aDto.ParameterGroup.Value AndAlso i.PGNODE = aDto.ParameterGroupNode.Value _
+      Dim layoutBasedAttributesExist = Session.Context.RndvScPaAu.Any(Function(i) i.SC = aDto.SampleId.Value AndAlso i.PG = aDto.ParameterGroup.Value AndAlso i.PGNODE = aDto.ParameterGroupNode.Value _
            AndAlso i.PA = aDto.Parameter.Value AndAlso i.PANODE = aDto.ParameterNode.Value AndAlso preferenceAttributeIds.Contains(i.AU))
       Return layoutBasedAttributesExist
     End Function

@@ -63,7 +63,7 @@ Public Class SampleParameterDocuments
     Public Function AddAndAssignDocument(ByVal aDocument As RnD.BusinessLayer.Interfaces.Model.ParameterDocumentDTO) As RnD.BusinessLayer.Interfaces.Model.ParameterDocumentDTO Implements RnD.BusinessLayer.Interfaces.Sample.ISampleParameterDocuments.AddAndAssignDocument
         CheckMandatoryProperties(aDocument)
 
-        If Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.Sample, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version) IsNot Nothing Then Return aDocument
+        If Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.SampleId, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version) IsNot Nothing Then Return aDocument
 
         Dim lDocumentType = Session.Context.RndvDcTp.FindFast(Session.Context, aDocument.Document.DocumentTypeId)
 
@@ -120,7 +120,7 @@ Public Class SampleParameterDocuments
     End Function
 
     Public Sub RemoveDocument(aDocument As ParameterDocumentDTO) Implements ISampleParameterDocuments.RemoveDocument
-        Dim lScPa = Session.Context.RndvScPa.FindFast(Session.Context, aDocument.Sample, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode)
+        Dim lScPa = Session.Context.RndvScPa.FindFast(Session.Context, aDocument.SampleId, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode)
         If lScPa Is Nothing Then Throw New BusinessException(GetTranslatedException("ParameterNotFound"))
         Dim lParameterStub = New ParameterStub()
         CustomMapper.Map(lScPa, lParameterStub)
@@ -128,7 +128,7 @@ Public Class SampleParameterDocuments
         If lAuthParameter.IsAuthorized = True Then
 
             InsertEvent(lScPa, EventType.DeleteParameterDocument, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
-            Dim lScPaDc = Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.Sample, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version)
+            Dim lScPaDc = Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.SampleId, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version)
             lScPaDc.SetAuditWhatDescription(What.ScpaDcRemoved.ToString(), Session, lScPaDc, Nothing)
 
             If Not lScPaDc Is Nothing Then
@@ -171,7 +171,7 @@ Public Class SampleParameterDocuments
                                                                     .ParameterNode = lScPaDc.PANODE,
                                                                     .ParameterGroup = lScPaDc.PG,
                                                                     .ParameterGroupNode = lScPaDc.PGNODE,
-                                                                    .Sample = lScPaDc.SC
+                                                                    .SampleId = lScPaDc.SC
                                                                 }).ToList
 
         For Each lDocument As ParameterDocumentDTO In lScPaDcList

@@ -32,11 +32,11 @@ Partial Class SampleParameterGroups
             .ParameterGroupNode = aTestPlanItem.ParameterGroupNode,
             .ParameterProfileVersion = rndvPp.VERSION,
             .Context = If(aTestPlanItem.Context, 0),
-            .ContextKey1 = aTestPlanItem.ContextKey1,
-            .ContextKey2 = aTestPlanItem.ContextKey2,
-            .ContextKey3 = aTestPlanItem.ContextKey3,
-            .ContextKey4 = aTestPlanItem.ContextKey4,
-            .ContextKey5 = aTestPlanItem.ContextKey5
+            .CONTEXT_KEY1 = aTestPlanItem.ContextKey1,
+            .CONTEXT_KEY2 = aTestPlanItem.ContextKey2,
+            .CONTEXT_KEY3 = aTestPlanItem.ContextKey3,
+            .CONTEXT_KEY4 = aTestPlanItem.ContextKey4,
+            .CONTEXT_KEY5 = aTestPlanItem.ContextKey5
         }
         Dim stub = Me.GetParameterGroupStubFromParameterProfile(paramProfile, aRndvSc)
         ' Without a user id, the AssignedBy already set on the stub is kept.

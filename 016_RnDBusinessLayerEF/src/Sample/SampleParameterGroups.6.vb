@@ -188,16 +188,16 @@ Namespace Sample
                 Return lDefaultParameterGroupStub
             End If
 
-            Dim lPpStub = Session.Context.RndvPp.FindFast(Session.Context, aAssignableParameterProfileDTO.ParameterProfileId, aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.Context, aAssignableParameterProfileDTO.ContextKey1, aAssignableParameterProfileDTO.ContextKey2, aAssignableParameterProfileDTO.ContextKey3, aAssignableParameterProfileDTO.ContextKey4, aAssignableParameterProfileDTO.ContextKey5)
+            Dim lPpStub = Session.Context.RndvPp.FindFast(Session.Context, aAssignableParameterProfileDTO.ParameterProfileId, aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.Context, aAssignableParameterProfileDTO.CONTEXT_KEY1, aAssignableParameterProfileDTO.CONTEXT_KEY2, aAssignableParameterProfileDTO.CONTEXT_KEY3, aAssignableParameterProfileDTO.CONTEXT_KEY4, aAssignableParameterProfileDTO.CONTEXT_KEY5)
             If lPpStub Is Nothing Then
-                Dim errorText = $"Parameter profile with Id '{aAssignableParameterProfileDTO.ParameterProfileId}', version '{aAssignableParameterProfileDTO.ParameterProfileVersion}', ppkey1 '{aAssignableParameterProfileDTO.ContextKey1}', ppkey2 '{aAssignableParameterProfileDTO.ContextKey2}', ppkey3 '{aAssignableParameterProfileDTO.ContextKey3}', ppkey4 '{aAssignableParameterProfileDTO.ContextKey4}' and ppkey5 '{aAssignableParameterProfileDTO.ContextKey5}' was not found!"
+                Dim errorText = $"Parameter profile with Id '{aAssignableParameterProfileDTO.ParameterProfileId}', version '{aAssignableParameterProfileDTO.ParameterProfileVersion}', ppkey1 '{aAssignableParameterProfileDTO.CONTEXT_KEY1}', ppkey2 '{aAssignableParameterProfileDTO.CONTEXT_KEY2}', ppkey3 '{aAssignableParameterProfileDTO.CONTEXT_KEY3}', ppkey4 '{aAssignableParameterProfileDTO.CONTEXT_KEY4}' and ppkey5 '{aAssignableParameterProfileDTO.CONTEXT_KEY5}' was not found!"
                 ' The log text includes the profile id. The translated message is what the caller
                 ' sees.
                 Log.ErrorFormat(errorText)
-                Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileNotFound"), aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.ContextKey1, aAssignableParameterProfileDTO.ContextKey2, aAssignableParameterProfileDTO.ContextKey3, aAssignableParameterProfileDTO.ContextKey4, aAssignableParameterProfileDTO.ContextKey5))
+                Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileNotFound"), aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.CONTEXT_KEY1, aAssignableParameterProfileDTO.CONTEXT_KEY2, aAssignableParameterProfileDTO.CONTEXT_KEY3, aAssignableParameterProfileDTO.CONTEXT_KEY4, aAssignableParameterProfileDTO.CONTEXT_KEY5))
             End If
 
-            Dim lPpInfo = New ParameterProfileInformation(Session, aAssignableParameterProfileDTO.ParameterProfileId, aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.Context, aAssignableParameterProfileDTO.ContextKey1, aAssignableParameterProfileDTO.ContextKey2, aAssignableParameterProfileDTO.ContextKey3, aAssignableParameterProfileDTO.ContextKey4, aAssignableParameterProfileDTO.ContextKey5)
+            Dim lPpInfo = New ParameterProfileInformation(Session, aAssignableParameterProfileDTO.ParameterProfileId, aAssignableParameterProfileDTO.ParameterProfileVersion, aAssignableParameterProfileDTO.Context, aAssignableParameterProfileDTO.CONTEXT_KEY1, aAssignableParameterProfileDTO.CONTEXT_KEY2, aAssignableParameterProfileDTO.CONTEXT_KEY3, aAssignableParameterProfileDTO.CONTEXT_KEY4, aAssignableParameterProfileDTO.CONTEXT_KEY5)
 
             ' A negative resolved version means there is no usable profile version. Returning
             ' Nothing makes GetParameterGroupStubWithAssignmentFrequency return Nothing as well,
@@ -244,11 +244,11 @@ Namespace Sample
             lDefaultParameterGroupStub.ShortDescription = "/"
             lDefaultParameterGroupStub.ParameterProfileVersion = aAssignableParameterProfileDTO.ParameterProfileVersion
             lDefaultParameterGroupStub.Context = aAssignableParameterProfileDTO.Context
-            lDefaultParameterGroupStub.ContextKey1 = aAssignableParameterProfileDTO.ContextKey1
-            lDefaultParameterGroupStub.ContextKey2 = aAssignableParameterProfileDTO.ContextKey2
-            lDefaultParameterGroupStub.ContextKey3 = aAssignableParameterProfileDTO.ContextKey3
-            lDefaultParameterGroupStub.ContextKey4 = aAssignableParameterProfileDTO.ContextKey4
-            lDefaultParameterGroupStub.ContextKey5 = aAssignableParameterProfileDTO.ContextKey5
+            lDefaultParameterGroupStub.ContextKey1 = aAssignableParameterProfileDTO.CONTEXT_KEY1
+            lDefaultParameterGroupStub.ContextKey2 = aAssignableParameterProfileDTO.CONTEXT_KEY2
+            lDefaultParameterGroupStub.ContextKey3 = aAssignableParameterProfileDTO.CONTEXT_KEY3
+            lDefaultParameterGroupStub.ContextKey4 = aAssignableParameterProfileDTO.CONTEXT_KEY4
+            lDefaultParameterGroupStub.ContextKey5 = aAssignableParameterProfileDTO.CONTEXT_KEY5
             lDefaultParameterGroupStub.NeverCreateMethods = NullableBool.False
             lDefaultParameterGroupStub.Delay = 0
             lDefaultParameterGroupStub.DelayUnit = DelayUnit.Day

@@ -43,17 +43,17 @@ Partial Public Class SampleParameters
 			lFullLoader.Load(lParameter)
 
 			lPH.Unit = UnitPropertyHandler.GetTranslatedUnit(lPH.Unit)
-			lParameter.Methods = Methods.GetAll(lPH.Sample, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode, aIncludeMethodCells, aMethodLayoutFields)
+			lParameter.Methods = Methods.GetAll(lPH.SampleId, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode, aIncludeMethodCells, aMethodLayoutFields)
 			' The list overload leaves AllSpecs empty; only the single-parameter overload fills it
 			' from GetSpecHeaders.
 			lParameter.AllSpecs = New List(Of SpecSetDTO)
-			lParameter.Specs = SampleParameterSpecs.GetHeader(lPH.Sample, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode, lPH.Format)
-			lParameter.Documents = Documents.GetDocuments(lPH.Sample, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode)
+			lParameter.Specs = SampleParameterSpecs.GetHeader(lPH.SampleId, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode, lPH.Format)
+			lParameter.Documents = Documents.GetDocuments(lPH.SampleId, lPH.ParameterGroup, lPH.ParameterGroupNode, lPH.Parameter, lPH.ParameterNode)
 			lParameter.HasDocuments = lParameter.Documents.Any(AddressOf IsDocumentTypeMatch)
 			' AccessRights is set to an empty list, not Nothing.
 			lParameter.AccessRights = New List(Of AccessRightDTO)
-			Utils.CheckNullable(lL.ParameterGroup, lL.Sample, lL.Parameter, lL.ParameterNode)
-			lParameter.Attributes = Attributes.GetAll(Convert.ToDecimal(lPH.Sample, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterGroup, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterGroupNode, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.Parameter, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterNode, CultureInfo.InvariantCulture))
+			Utils.CheckNullable(lL.ParameterGroup, lL.SampleId, lL.Parameter, lL.ParameterNode)
+			lParameter.Attributes = Attributes.GetAll(Convert.ToDecimal(lPH.SampleId, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterGroup, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterGroupNode, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.Parameter, CultureInfo.InvariantCulture), Convert.ToDecimal(lPH.ParameterNode, CultureInfo.InvariantCulture))
 		Next
 
 		' This queryable wraps the in-memory list, so further operators on it run in memory, not
@@ -67,9 +67,9 @@ Partial Public Class SampleParameters
 		Dim lParameter = AutoMapper.Mapper.Map(Of ParameterHeaderDTO, ParameterFullDTO)(GetHeaders(aSampleCode, aParameterGroup, aParameterGroupNode).
 																	 FirstOrDefault(Function(aX) aX.Parameter.Value = aParameter.Value AndAlso aX.ParameterNode.Value = aParameterNode.Value))
 		' This overload always includes method cells and applies no layout-field filter.
-		lParameter.Methods = Methods.GetAll(lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, True, Nothing)
-		lParameter.AllSpecs = SampleParameterSpecs.GetSpecHeaders(lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode)
-		lParameter.Specs = SampleParameterSpecs.GetHeader(lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, lParameter.Format)
+		lParameter.Methods = Methods.GetAll(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, True, Nothing)
+		lParameter.AllSpecs = SampleParameterSpecs.GetSpecHeaders(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode)
+		lParameter.Specs = SampleParameterSpecs.GetHeader(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, lParameter.Format)
 		Return lParameter
 	End Function
 
@@ -79,7 +79,7 @@ Partial Public Class SampleParameters
 	Public Function GetFull(aParameter As ParameterFullDTO) As ParameterFullDTO
 		Dim lReturnedParameter As ParameterFullDTO = Nothing
 		If aParameter IsNot Nothing Then
-			lReturnedParameter = GetAll(aParameter.Sample, aParameter.ParameterGroup, aParameter.ParameterGroupNode, aParameter.Parameter, aParameter.ParameterNode)
+			lReturnedParameter = GetAll(aParameter.SampleId, aParameter.ParameterGroup, aParameter.ParameterGroupNode, aParameter.Parameter, aParameter.ParameterNode)
 			' HasAttributes is computed from the DTO passed in, not from the reloaded one.
 			lReturnedParameter.HasAttributes = Attributes.HasLayoutBasedAttributes(aParameter, Preferences.Parameters Or Preferences.Attributes)
 		End If

@@ -32,11 +32,11 @@ Partial Class SampleParameters
         ' The Local cache is searched first so that parameters added or changed in this session,
         ' but not yet saved, are found. The database query below cannot see them.
         Dim lParent = Session.Context.RndvScPa.Local.FirstOrDefault(
-            Function(x) x.SC = aParameter.Sample.Value AndAlso x.PG = aParameter.ParameterGroup.Value AndAlso x.PGNODE = aParameter.ParameterGroupNode.Value AndAlso
+            Function(x) x.SC = aParameter.SampleId.Value AndAlso x.PG = aParameter.ParameterGroup.Value AndAlso x.PGNODE = aParameter.ParameterGroupNode.Value AndAlso
                         x.PA = aParameter.Parameter.Value AndAlso x.PANODE = aParameter.ParameterNode.Value)
 
         If lParent Is Nothing Then
-            lParent = Session.Context.RndvScPa.FirstOrDefault(Function(x) x.SC = aParameter.Sample.Value AndAlso
+            lParent = Session.Context.RndvScPa.FirstOrDefault(Function(x) x.SC = aParameter.SampleId.Value AndAlso
                                                                          x.PG = aParameter.ParameterGroup.Value AndAlso
                                                                          x.PGNODE = aParameter.ParameterGroupNode.Value AndAlso
                                                                          x.PA = aParameter.Parameter.Value AndAlso

@@ -41,7 +41,7 @@ Namespace Sample
                 Dim aOldParameter As ParameterFullDTO = aOldParameters(i)
                 Dim aDifferences As IEnumerable(Of Difference) = CompareObjectsUtils.GetObjectComparer().Compare(aNewParameter, aOldParameter).Differences
                 If (aDifferences.Any()) Then
-                    Dim aInitialScPa = Session.Context.RndvScPa.FindFast(Session.Context, aNewParameter.Sample, aNewParameter.ParameterGroup, aNewParameter.ParameterGroupNode, aNewParameter.Parameter, aNewParameter.ParameterNode)
+                    Dim aInitialScPa = Session.Context.RndvScPa.FindFast(Session.Context, aNewParameter.SampleId, aNewParameter.ParameterGroup, aNewParameter.ParameterGroupNode, aNewParameter.Parameter, aNewParameter.ParameterNode)
                     'save attributes
                     If (aNewParameter.Attributes IsNot Nothing AndAlso aOldParameter.Attributes IsNot Nothing) Then
                         Attributes.Update(aNewParameter.Attributes.ToList(), If(aOldParameter.Attributes Is Nothing, New List(Of AttributeDTO)(), aOldParameter.Attributes.ToList()), aInitialScPa)

@@ -106,7 +106,7 @@ Partial Public Class SampleParameters
     End Function
 
     Friend Function AssignDocument(aParameterDocument As ParameterDocumentDTO) As ParameterDocumentDTO Implements ISampleParameters.AssignDocument
-        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDocument.Sample, aParameterDocument.ParameterGroup, aParameterDocument.ParameterGroupNode, aParameterDocument.Parameter, aParameterDocument.ParameterNode)
+        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDocument.SampleId, aParameterDocument.ParameterGroup, aParameterDocument.ParameterGroupNode, aParameterDocument.Parameter, aParameterDocument.ParameterNode)
         Dim lParameterStub As ParameterStub = New ParameterStub()
         CustomMapper.Map(lParameter, lParameterStub)
         Dim lParameterAuthorization = GetAuthorization(lParameterStub, False)
@@ -119,7 +119,7 @@ Partial Public Class SampleParameters
     End Function
 
     Friend Sub RemoveDocument(aParameterDocument As ParameterDocumentDTO) Implements ISampleParameters.RemoveDocument
-        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDocument.Sample, aParameterDocument.ParameterGroup, aParameterDocument.ParameterGroupNode, aParameterDocument.Parameter, aParameterDocument.ParameterNode)
+        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDocument.SampleId, aParameterDocument.ParameterGroup, aParameterDocument.ParameterGroupNode, aParameterDocument.Parameter, aParameterDocument.ParameterNode)
         Dim lParameterStub As ParameterStub = New ParameterStub()
         CustomMapper.Map(lParameter, lParameterStub)
         Dim lParameterAuthorization = GetAuthorization(lParameterStub, False)
@@ -137,7 +137,7 @@ Partial Public Class SampleParameters
 
         ' The parameter must already exist in the database; its ALARM_ORDER is used for the
         ' result.
-        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDTO.Sample, aParameterDTO.ParameterGroup, aParameterDTO.ParameterGroupNode, aParameterDTO.Parameter, aParameterDTO.ParameterNode)
+        Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aParameterDTO.SampleId, aParameterDTO.ParameterGroup, aParameterDTO.ParameterGroupNode, aParameterDTO.Parameter, aParameterDTO.ParameterNode)
 
         If lParameter Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("ParameterDatabase"), aParameterDTO.ShortDescription))

@@ -67,7 +67,7 @@ Namespace Sample
         ''' </summary>
         Private Function GetModifiedParameter(aParameterHeaderDTO As ParameterHeaderDTO, aHeaderComparisonResult As ComparisonResult) As ParameterHeaderDTO
             Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context,
-                                                               aParameterHeaderDTO.Sample,
+                                                               aParameterHeaderDTO.SampleId,
                                                                aParameterHeaderDTO.ParameterGroup,
                                                                aParameterHeaderDTO.ParameterGroupNode,
                                                                aParameterHeaderDTO.Parameter,

@@ -92,7 +92,7 @@ Partial Public Class SampleParameters
 
         ' Single throws when no row or more than one row matches, so the DTO must identify exactly
         ' one stored parameter.
-        Dim lPa = Me.Session.Context.RndvScPa.Where(Function(lUvscpa) lUvscpa.SC = aParameterFullDto.Sample AndAlso
+        Dim lPa = Me.Session.Context.RndvScPa.Where(Function(lUvscpa) lUvscpa.SC = aParameterFullDto.SampleId AndAlso
                                                                        lUvscpa.PG = aParameterFullDto.ParameterGroup AndAlso
                                                                        lUvscpa.PGNODE = aParameterFullDto.ParameterGroupNode AndAlso
                                                                        lUvscpa.PA = aParameterFullDto.Parameter AndAlso
@@ -160,8 +160,8 @@ Partial Public Class SampleParameters
                                                                                      Order By lUvscpa.PANODE).
                                                                                                             Select(Common.CustomMapper.RndvScPa_FullDto).ToList()
         For Each lParameter In lDTOs
-            lParameter.AllSpecs = SampleParameterSpecs.GetSpecHeaders(lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode)
-            lParameter.Specs = SampleParameterSpecs.GetHeader(lParameter.Sample, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, lParameter.Format)
+            lParameter.AllSpecs = SampleParameterSpecs.GetSpecHeaders(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode)
+            lParameter.Specs = SampleParameterSpecs.GetHeader(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, lParameter.Format)
             lParameter.HasAttributes = Me.Attributes.HasLayoutBasedAttributes(lParameter, RnD.Common.Enums.Preferences.SampleParameterAttributes)
             lParameter.ReanalysisAllowed = IsReanalysisAllowed(lParameter)
         Next

@@ -319,7 +319,7 @@ Namespace Sample
                 ' The keys come from the first row only, so every row in the list is assumed to
                 ' belong to the same sample and parameter. Each key must have a value, or .Value
                 ' throws when the query runs.
-                Dim lSample = aReanalysisParameterList.First.Sample
+                Dim lSample = aReanalysisParameterList.First.SampleId
                 Dim lParameterGroup = aReanalysisParameterList.First.ParameterGroup
                 Dim lParameterGroupNode = aReanalysisParameterList.First.ParameterGroupNode
                 Dim lParameter = aReanalysisParameterList.First.Parameter

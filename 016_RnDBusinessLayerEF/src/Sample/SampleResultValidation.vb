@@ -303,7 +303,7 @@ Partial Public Class SampleResultValidation
 
         Dim lLayoutDetails = GetLayoutDetails(LayoutType.ConfirmationLayoutDetail, Preferences.LayoutDetail.ToString)
         For Each lSample In lSamples
-            Dim lSampeResult As IEnumerable(Of ParameterFullDTO) = lParameters.Where(Function(x) x.Sample = lSample.ID)
+            Dim lSampeResult As IEnumerable(Of ParameterFullDTO) = lParameters.Where(Function(x) x.SampleId = lSample.ID)
             If lSampeResult IsNot Nothing Then
                 For Each lParameter In lSampeResult
                     Dim lRow As ResultValidationGridDTO.RowDto = Nothing
@@ -415,8 +415,8 @@ Partial Public Class SampleResultValidation
                    {
                        New RndSuitePivotTableHeaderCellRowsDTO() With
                        {
-                           .LYPropertyCaption = aSampleHeaderDto.ShortDescription,
-                           .DisplayedValue = aSampleHeaderDto.ShortDescription,
+                           .LYPropertyCaption = aSampleHeaderDto.CodeMask,
+                           .DisplayedValue = aSampleHeaderDto.CodeMask,
                            .FormatValue = ""
                        }
                    }
@@ -486,7 +486,7 @@ Partial Public Class SampleResultValidation
         ' None.
         If aLayoutDetails.Count <> 0 Then
             Dim lParameterChart As ChartFullDTO = Chart.GetFullChartsForParameterWithActiveDataPoints(
-                aParameter.Sample,
+                aParameter.SampleId,
                 aParameter.ParameterGroup, aParameter.ParameterGroupNode,
                 aParameter.Parameter, aParameter.ParameterNode).FirstOrDefault()
             ' Statistics column IDs start at -1 and count down.

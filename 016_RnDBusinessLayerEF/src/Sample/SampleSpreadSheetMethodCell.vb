@@ -88,7 +88,7 @@ Namespace Sample
                 ' .Value and throw if any is empty.
                 Dim lParentLink As New RndvScMeCellSpreadSheet With {
                         .ID = aSpreadSheet.ID.GetValueOrDefault,
-                        .SC = aParent.Sample.Value,
+                        .SC = aParent.SampleId.Value,
                         .PG = aParent.ParameterGroup.Value,
                         .PGNODE = aParent.ParameterGroupNode.Value,
                         .PA = aParent.Parameter.Value,

@@ -273,7 +273,7 @@ Namespace Sample
 
                     ' The generated code is both the DTO's short description and the new sample's
                     ' code passed to CloneSc.
-                    mSampleDTO.ShortDescription = lNewSCname
+                    mSampleDTO.CodeMask = lNewSCname
                     lResultList.Add(mSampleDTO)
 
                     ' This is set only after the first copy has been named and added, so the

@@ -300,8 +300,8 @@ Namespace Sample
                                    'set basic columns
                                    dst.ID = aRequest
                                    dst.SamplingDate = aReferenceDate
-                                   dst.RequestTemplate = aRequestTemplate
-                                   dst.RequestTemplateVersion = aRequestTemplateVersion
+                                   dst.TemplateId = aRequestTemplate
+                                   dst.TemplateVersion = aRequestTemplateVersion
 
                                End Sub)
 
@@ -387,8 +387,8 @@ Namespace Sample
                                        'set basic columns
                                        aDestination.ID = aSampleId
                                        aDestination.SamplingDate = aReferenceDate
-                                       aDestination.SampleTypeID = aSampleTemplate
-                                       aDestination.SampleTypeVersion = aSampleTemplateVersion
+                                       aDestination.TemplateId = aSampleTemplate
+                                       aDestination.TemplateVersion = aSampleTemplateVersion
 
                                    End Sub)
 

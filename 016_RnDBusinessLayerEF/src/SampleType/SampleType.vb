@@ -51,7 +51,7 @@ Namespace SampleType
                 lSampleType.SubSamples = SubSamples.GetFullRelations(lSampleType.ID, lSampleType.ObjectVersion)
                 lSampleType.Translations = MultiLanguage.GetTranslations(lSampleType)
                 lSampleType.LocalizableProperties = MultiLanguage.GetProperties(lSampleType)
-                lSampleType.SOPDocument = SopDocumentAssigner.GetSOPDocument(aSampleTypeId, aSampleTypeVersion)
+                lSampleType.AssignedDocument = SopDocumentAssigner.GetSOPDocument(aSampleTypeId, aSampleTypeVersion)
                 ' The code mask is passed through the custom function resolver before it is
                 ' returned.
                 lSampleType.SampleCodeMask = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of BaseCustomCodeMask)(lSampleType.SampleCodeMask)
@@ -173,7 +173,7 @@ Namespace SampleType
 
             ParameterProfiles.Update(lCurrentSampleType.ParameterProfiles.ToList(), New List(Of SampleTypeParameterProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
             InfoProfiles.Update(lCurrentSampleType.InfoProfiles.ToList(), New List(Of SampleTypeInfoProfileFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
-            SopDocumentAssigner.UpdateSOPDocument(lCurrentSampleType.ID.Value, lCurrentSampleType.ObjectVersion.Value, lCurrentSampleType.SOPDocument)
+            SopDocumentAssigner.UpdateSOPDocument(lCurrentSampleType.ID.Value, lCurrentSampleType.ObjectVersion.Value, lCurrentSampleType.AssignedDocument)
             SubSamples.Update(lCurrentSampleType.SubSamples.ToList(), New List(Of SampleTypeSampleTypeFullDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
             AccessRights.Update(lCurrentSampleType.AccessRights, New List(Of AccessRightDTO), lCurrentSampleType.ID, lCurrentSampleType.ObjectVersion)
 
@@ -317,10 +317,10 @@ Namespace SampleType
                                                                                      x.VERSION = aNewSampleType.ObjectVersion.Value)
 
             'skip if nothing is changed - DB trigger should not track changes on the statup
-            If newSampleTypeCreated OrElse aNewSampleType.SOPDocument Is Nothing OrElse
-                 lRndvStDoc Is Nothing OrElse lRndvStDoc.DC <> aNewSampleType.SOPDocument.ID Then
+            If newSampleTypeCreated OrElse aNewSampleType.AssignedDocument Is Nothing OrElse
+                 lRndvStDoc Is Nothing OrElse lRndvStDoc.DC <> aNewSampleType.AssignedDocument.ID Then
                 'this code assign new SOP document
-                SopDocumentAssigner.UpdateSOPDocument(aNewSampleType.ID.Value, aNewSampleType.ObjectVersion.Value, aNewSampleType.SOPDocument)
+                SopDocumentAssigner.UpdateSOPDocument(aNewSampleType.ID.Value, aNewSampleType.ObjectVersion.Value, aNewSampleType.AssignedDocument)
             End If
 
             ' Translations are written on every path that reaches this line, including when no

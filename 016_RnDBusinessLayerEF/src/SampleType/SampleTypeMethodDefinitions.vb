@@ -59,8 +59,8 @@ Namespace SampleType
                                                         Select New MethodDefinitionHeaderDTO With {
                                                             .Description = mt.DESCRIPTION,
                                                             .ShortDescription = mt.SHORT_DESC,
-                                                            .IsActive = mt.ACTIVE,
-                                                            .ID = mt.MT,
+                                                            .Active = mt.ACTIVE,
+                                                            .ObjectId = mt.MT,
                                                             .ObjectVersion = mt.VERSION
                                                         }
                 lResult.AddRange(lUvmt.ToList)
@@ -193,8 +193,8 @@ Namespace SampleType
                                                Select New MethodDefinitionFullDTO With {
                                                    .Description = lUvmt.DESCRIPTION,
                                                    .ShortDescription = lUvmt.SHORT_DESC,
-                                                   .IsActive = lUvmt.ACTIVE,
-                                                   .ID = lUvmt.MT,
+                                                   .Active = lUvmt.ACTIVE,
+                                                   .ObjectId = lUvmt.MT,
                                                    .ObjectVersion = lUvmt.VERSION
                                                }).OrderBy(Function(x) x.ShortDescription)
         End Function

@@ -202,11 +202,11 @@ Public Class SampleTypeParameterDefinitions
             ' The keys go through the IHasContextKeys view of the DTO, so FindFast receives its
             ' CONTEXT_KEYn values rather than the raw arguments.
             Dim lContext As IHasContextKeys = New ParameterProfileHeaderDTO With {
-                                                        .ContextKey1 = aKey1,
-                                                        .ContextKey2 = aKey2,
-                                                        .ContextKey3 = aKey3,
-                                                        .ContextKey4 = aKey4,
-                                                        .ContextKey5 = aKey5
+                                                        .CONTEXT_KEY1 = aKey1,
+                                                        .CONTEXT_KEY2 = aKey2,
+                                                        .CONTEXT_KEY3 = aKey3,
+                                                        .CONTEXT_KEY4 = aKey4,
+                                                        .CONTEXT_KEY5 = aKey5
                                                         }
             Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aParameterProfileId, aParameterProfileVersion, aContext, lContext.CONTEXT_KEY1, lContext.CONTEXT_KEY2, lContext.CONTEXT_KEY3, lContext.CONTEXT_KEY4, lContext.CONTEXT_KEY5)
 
@@ -220,7 +220,7 @@ Public Class SampleTypeParameterDefinitions
     End Function
 
     Public Function GetActiveParameterDefinitionHeaderAttribute() As IQueryable(Of ParameterDefinitionFullDTO) Implements ISampleTypeParameterDefinitions.GetActiveParameterDefinitionHeaderAttribute
-        Return GetParameterDefinitionHeaderAttribute().Where(Function(p) p.IsActive = 1)
+        Return GetParameterDefinitionHeaderAttribute().Where(Function(p) p.Active = 1)
     End Function
 
     Friend Function GetHeaders(aParameterProfileId As Decimal?) As IEnumerable(Of ParameterDefinitionHeaderDTO) Implements ISampleTypeParameterDefinitions.GetHeaders
@@ -244,7 +244,7 @@ Public Class SampleTypeParameterDefinitions
                                                                       Where lPr.PR = lLink.PR AndAlso lPr.ACTIVE = 1
                                                                       Select New ParameterDefinitionHeaderDTO With {.Description = lPr.DESCRIPTION,
                                                                                                                     .ShortDescription = lPr.SHORT_DESC,
-                                                                                                                    .IsActive = lPr.ACTIVE,
+                                                                                                                    .Active = lPr.ACTIVE,
                                                                                                                     .ID = lPr.PR,
                                                                                                                     .ObjectVersion = lPr.VERSION}).ToList
 
@@ -260,7 +260,7 @@ Public Class SampleTypeParameterDefinitions
                       Where lUvpr.ACTIVE = 1
                       Select New ParameterDefinitionFullDTO With {.Description = lUvpr.DESCRIPTION,
                                                                   .ShortDescription = lUvpr.SHORT_DESC,
-                                                                  .IsActive = lUvpr.ACTIVE,
+                                                                  .Active = lUvpr.ACTIVE,
                                                                   .ID = lUvpr.PR,
                                                                   .ObjectVersion = lUvpr.VERSION}).ToList
 
@@ -317,18 +317,18 @@ Public Class SampleTypeParameterDefinitions
     End Function
 
     Private Function GetParameterProfile(aParameterProfileId As Decimal, aVersion As Decimal, aContext As Decimal, aKey1 As String, aKey2 As String, aKey3 As String, aKey4 As String, aKey5 As String) As RndvPp
-        Dim lContext As ParameterProfileHeaderDTO = New ParameterProfileHeaderDTO With {.ID = aParameterProfileId,
+        Dim lContext As ParameterProfileHeaderDTO = New ParameterProfileHeaderDTO With {.ObjectId = aParameterProfileId,
                                                                               .ObjectVersion = aVersion,
                                                                               .Context = aContext,
-                                                                              .ContextKey1 = aKey1,
-                                                                              .ContextKey2 = aKey2,
-                                                                              .ContextKey3 = aKey3,
-                                                                              .ContextKey4 = aKey4,
-                                                                              .ContextKey5 = aKey5}
+                                                                              .CONTEXT_KEY1 = aKey1,
+                                                                              .CONTEXT_KEY2 = aKey2,
+                                                                              .CONTEXT_KEY3 = aKey3,
+                                                                              .CONTEXT_KEY4 = aKey4,
+                                                                              .CONTEXT_KEY5 = aKey5}
 
         ' Version.Value cannot fail here because it was set from a non-nullable argument just
         ' above.
-        Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, lContext.ID, lContext.ObjectVersion.Value, lContext.Context, lContext.ContextKey1, lContext.ContextKey2, lContext.ContextKey3, lContext.ContextKey4, lContext.ContextKey5)
+        Dim lUvpp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, lContext.ObjectId, lContext.ObjectVersion.Value, lContext.Context, lContext.CONTEXT_KEY1, lContext.CONTEXT_KEY2, lContext.CONTEXT_KEY3, lContext.CONTEXT_KEY4, lContext.CONTEXT_KEY5)
         If lUvpp Is Nothing Then
             Throw New BusinessException(GetTranslatedException("NoParameterProfile"))
         End If

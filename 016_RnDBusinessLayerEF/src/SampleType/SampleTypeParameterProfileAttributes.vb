@@ -29,11 +29,11 @@ Namespace SampleType
                     AndAlso lUvstppau.PP = lProfile.PP _
                     AndAlso lUvstppau.PP_VERSION = lProfile.PP_Version _
                     AndAlso lUvstppau.CONTEXT = lProfile.Context _
-                    AndAlso lUvstppau.CONTEXT_KEY1 = lProfile.ContextKey1 _
-                    AndAlso lUvstppau.CONTEXT_KEY2 = lProfile.ContextKey2 _
-                    AndAlso lUvstppau.CONTEXT_KEY3 = lProfile.ContextKey3 _
-                    AndAlso lUvstppau.CONTEXT_KEY4 = lProfile.ContextKey4 _
-                    AndAlso lUvstppau.CONTEXT_KEY5 = lProfile.ContextKey5 _
+                    AndAlso lUvstppau.CONTEXT_KEY1 = lProfile.CONTEXT_KEY1 _
+                    AndAlso lUvstppau.CONTEXT_KEY2 = lProfile.CONTEXT_KEY2 _
+                    AndAlso lUvstppau.CONTEXT_KEY3 = lProfile.CONTEXT_KEY3 _
+                    AndAlso lUvstppau.CONTEXT_KEY4 = lProfile.CONTEXT_KEY4 _
+                    AndAlso lUvstppau.CONTEXT_KEY5 = lProfile.CONTEXT_KEY5 _
                     AndAlso lUvstppau.SEQ = lProfile.Sequence
                 Order By lUvstppau.AUSEQ
                 Select lUvstppau

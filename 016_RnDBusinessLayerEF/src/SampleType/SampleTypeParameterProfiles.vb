@@ -353,11 +353,11 @@ Namespace SampleType
                                                                           AndAlso aX.PP.Value = lNewParameterProfile.PP.Value _
                                                                           AndAlso aX.Sequence.Value = lNewParameterProfile.Sequence.Value _
                                                                           AndAlso aX.Context = lNewParameterProfile.Context _
-                                                                          AndAlso aX.ContextKey1 = lNewParameterProfile.ContextKey1 _
-                                                                          AndAlso aX.ContextKey2 = lNewParameterProfile.ContextKey2 _
-                                                                          AndAlso aX.ContextKey3 = lNewParameterProfile.ContextKey3 _
-                                                                          AndAlso aX.ContextKey4 = lNewParameterProfile.ContextKey4 _
-                                                                          AndAlso aX.ContextKey5 = lNewParameterProfile.ContextKey5)
+                                                                          AndAlso aX.CONTEXT_KEY1 = lNewParameterProfile.CONTEXT_KEY1 _
+                                                                          AndAlso aX.CONTEXT_KEY2 = lNewParameterProfile.CONTEXT_KEY2 _
+                                                                          AndAlso aX.CONTEXT_KEY3 = lNewParameterProfile.CONTEXT_KEY3 _
+                                                                          AndAlso aX.CONTEXT_KEY4 = lNewParameterProfile.CONTEXT_KEY4 _
+                                                                          AndAlso aX.CONTEXT_KEY5 = lNewParameterProfile.CONTEXT_KEY5)
 
                 ' The database row is looked up under the parent id and version passed in, not the
                 ' DTO's own ST and Version. When no row is found, the entry is added as new.
@@ -372,7 +372,7 @@ Namespace SampleType
             Next
 
             For Each lOldSampleTypePpParam In aOldParameterProfiles
-                Dim lOldFromDabase = New With {.lItemFromDatabase = Session.Context.RndvStPp.FindFast(Session.Context, aParentId, aParentVersion, lOldSampleTypePpParam.PP, lOldSampleTypePpParam.Context, lOldSampleTypePpParam.ContextKey1, lOldSampleTypePpParam.ContextKey2, lOldSampleTypePpParam.ContextKey3, lOldSampleTypePpParam.ContextKey4, lOldSampleTypePpParam.ContextKey5, lOldSampleTypePpParam.Sequence),
+                Dim lOldFromDabase = New With {.lItemFromDatabase = Session.Context.RndvStPp.FindFast(Session.Context, aParentId, aParentVersion, lOldSampleTypePpParam.PP, lOldSampleTypePpParam.Context, lOldSampleTypePpParam.CONTEXT_KEY1, lOldSampleTypePpParam.CONTEXT_KEY2, lOldSampleTypePpParam.CONTEXT_KEY3, lOldSampleTypePpParam.CONTEXT_KEY4, lOldSampleTypePpParam.CONTEXT_KEY5, lOldSampleTypePpParam.Sequence),
                                                .lAttributes = lOldSampleTypePpParam.Attributes}
 
                 If Not lOldFromDabase.lItemFromDatabase Is Nothing Then
@@ -478,7 +478,7 @@ Namespace SampleType
             End If
 
             ''التأكد من عدم اي تغيير في الاتربيوت سواء اضافة جديد او تعديل باستخدام طريقة الجرد والتفرقة ما بين نتائج الجرد لاي اختلاف بين القركوئست والداتا اللي جابيينها من الداتا بيز
-            Dim lRndvPpParam = Session.Context.RndvStPp.FindFast(Session.Context, aNewParameterProfile.ST, aNewParameterProfile.Version, aNewParameterProfile.PP, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5, aNewParameterProfile.Sequence)
+            Dim lRndvPpParam = Session.Context.RndvStPp.FindFast(Session.Context, aNewParameterProfile.ST, aNewParameterProfile.Version, aNewParameterProfile.PP, aNewParameterProfile.Context, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5, aNewParameterProfile.Sequence)
             ' Attribute changes are applied to the row found under the new DTO's key. That row is
             ' the one added above when the sequence changed.
             Attributes.Update(If(aNewParameterProfile.Attributes Is Nothing, New List(Of AttributeDTO), aNewParameterProfile.Attributes.ToList), If(aOldParameterProfile.Attributes Is Nothing, New List(Of AttributeDTO), aOldParameterProfile.Attributes.ToList), lRndvPpParam)
@@ -496,11 +496,11 @@ Namespace SampleType
                                              .PP = aNewParameterProfile.PP.Value,
                                              .PP_VERSION = aNewParameterProfile.PP_Version,
                                              .CONTEXT = aNewParameterProfile.Context,
-                                             .CONTEXT_KEY1 = aNewParameterProfile.ContextKey1,
-                                             .CONTEXT_KEY2 = aNewParameterProfile.ContextKey2,
-                                             .CONTEXT_KEY3 = aNewParameterProfile.ContextKey3,
-                                             .CONTEXT_KEY4 = aNewParameterProfile.ContextKey4,
-                                             .CONTEXT_KEY5 = aNewParameterProfile.ContextKey5,
+                                             .CONTEXT_KEY1 = aNewParameterProfile.CONTEXT_KEY1,
+                                             .CONTEXT_KEY2 = aNewParameterProfile.CONTEXT_KEY2,
+                                             .CONTEXT_KEY3 = aNewParameterProfile.CONTEXT_KEY3,
+                                             .CONTEXT_KEY4 = aNewParameterProfile.CONTEXT_KEY4,
+                                             .CONTEXT_KEY5 = aNewParameterProfile.CONTEXT_KEY5,
                                              .FREQ_UNIT = aNewParameterProfile.FrequencyUnit,
                                              .FREQ_VAL = aNewParameterProfile.FrequencyValue,
                                              .INVERT_FREQ = If(lUvst.INVERT_FREQ <> NullableBool.Undefined, lUvst.INVERT_FREQ, NullableBool.False),
@@ -526,7 +526,7 @@ Namespace SampleType
 
                 ' The row is looked up again by the same full key used when it was added, and the
                 ' attributes are attached to it.
-                Dim lRndvPpParam = Session.Context.RndvStPp.FindFast(Session.Context, aParentId, aParentVersion, aNewParameterProfile.PP, aNewParameterProfile.Context, aNewParameterProfile.ContextKey1, aNewParameterProfile.ContextKey2, aNewParameterProfile.ContextKey3, aNewParameterProfile.ContextKey4, aNewParameterProfile.ContextKey5, aNewParameterProfile.Sequence)
+                Dim lRndvPpParam = Session.Context.RndvStPp.FindFast(Session.Context, aParentId, aParentVersion, aNewParameterProfile.PP, aNewParameterProfile.Context, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5, aNewParameterProfile.Sequence)
 
                 ''التأكد من عدم اي تغيير في الاتربيوت سواء اضافة جديد او تعديل باستخدام طريقة الجرد والتفرقة ما بين نتائج الجرد لاي اختلاف بين القركوئست والداتا اللي جابيينها من الداتا بيز
                 Attributes.Update(lAttributes, New List(Of AttributeDTO), lRndvPpParam)
@@ -563,11 +563,11 @@ Namespace SampleType
             aRndvStPp.SetAuditWhatDescription(aRndvStPp.WHAT, Me.Session, Nothing, lAdditionalWhatDescFields)
 
             Dim lContextKeys = ""
-            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.ContextKey1, aSampleTypeParameterProfileDTO.ContextKey1Description)
-            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.ContextKey2, aSampleTypeParameterProfileDTO.ContextKey2Description)
-            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.ContextKey3, aSampleTypeParameterProfileDTO.ContextKey3Description)
-            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.ContextKey4, aSampleTypeParameterProfileDTO.ContextKey4Description)
-            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.ContextKey5, aSampleTypeParameterProfileDTO.ContextKey5Description)
+            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.CONTEXT_KEY1, aSampleTypeParameterProfileDTO.ContextKey1Description)
+            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.CONTEXT_KEY2, aSampleTypeParameterProfileDTO.ContextKey2Description)
+            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.CONTEXT_KEY3, aSampleTypeParameterProfileDTO.ContextKey3Description)
+            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.CONTEXT_KEY4, aSampleTypeParameterProfileDTO.ContextKey4Description)
+            lContextKeys += GetContextKeyWithDescription(aSampleTypeParameterProfileDTO.CONTEXT_KEY5, aSampleTypeParameterProfileDTO.ContextKey5Description)
 
             ' WHAT_DESCRIPTION is used as a format string, and its {0} receives the context keys.
             ' Example: key1 "A" with description "Lab", plus key2 "B" with no description, gives
@@ -608,11 +608,11 @@ Namespace SampleType
                             .Context = lUvpp.CONTEXT,
                             .ParameterProfileId = lUvpp.PP,
                             .ParameterProfileVersion = lUvpp.VERSION,
-                            .ContextKey1 = lUvpp.CONTEXT_KEY1,
-                            .ContextKey2 = lUvpp.CONTEXT_KEY2,
-                            .ContextKey3 = lUvpp.CONTEXT_KEY3,
-                            .ContextKey4 = lUvpp.CONTEXT_KEY4,
-                            .ContextKey5 = lUvpp.CONTEXT_KEY5,
+                            .CONTEXT_KEY1 = lUvpp.CONTEXT_KEY1,
+                            .CONTEXT_KEY2 = lUvpp.CONTEXT_KEY2,
+                            .CONTEXT_KEY3 = lUvpp.CONTEXT_KEY3,
+                            .CONTEXT_KEY4 = lUvpp.CONTEXT_KEY4,
+                            .CONTEXT_KEY5 = lUvpp.CONTEXT_KEY5,
                             .ShortDescription = lUvpp.SHORT_DESC,
                             .Description = If(String.IsNullOrEmpty(lUvpp.DESCRIPTION), If(String.IsNullOrEmpty(lUvpp.SHORT_DESC), SqlFunctions.StringConvert(CType(lUvpp.PP, Nullable(Of Decimal))), lUvpp.SHORT_DESC), lUvpp.DESCRIPTION),
                             .ConfirmAssign = lUvpp.CONFIRM_ASSIGN,
@@ -626,14 +626,14 @@ Namespace SampleType
             ' Materialized immediately with ToList.
             Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).
                         Select(Function(lUvpp) New ParameterProfileFullDTO() With {
-                            .ID = lUvpp.PP,
+                            .ObjectId = lUvpp.PP,
                             .ObjectVersion = lUvpp.VERSION,
                             .Context = lUvpp.CONTEXT,
-                            .ContextKey1 = lUvpp.CONTEXT_KEY1,
-                            .ContextKey2 = lUvpp.CONTEXT_KEY2,
-                            .ContextKey3 = lUvpp.CONTEXT_KEY3,
-                            .ContextKey4 = lUvpp.CONTEXT_KEY4,
-                            .ContextKey5 = lUvpp.CONTEXT_KEY5,
+                            .CONTEXT_KEY1 = lUvpp.CONTEXT_KEY1,
+                            .CONTEXT_KEY2 = lUvpp.CONTEXT_KEY2,
+                            .CONTEXT_KEY3 = lUvpp.CONTEXT_KEY3,
+                            .CONTEXT_KEY4 = lUvpp.CONTEXT_KEY4,
+                            .CONTEXT_KEY5 = lUvpp.CONTEXT_KEY5,
                             .Description = lUvpp.DESCRIPTION
                             })).ToList
 

@@ -161,8 +161,8 @@ Namespace SampleType
                         .SampleTypeClass = lNvrtSt.RndvSt.ST_CLASS,
                         .LogHistory = lNvrtSt.RndvSt.LOG_HS,
                         .StatusAllowModify = lNvrtSt.RndvSt.ALLOW_MODIFY,
-                        .IsActive = lNvrtSt.RndvSt.ACTIVE,
-                        .LifeCycleID = lNvrtSt.RndvSt.LC,
+                        .Active = lNvrtSt.RndvSt.ACTIVE,
+                        .LifeCycle = lNvrtSt.RndvSt.LC,
                         .LifeCycleVersion = lNvrtSt.RndvSt.LC_VERSION,
                         .LifeCycleDescription = lNvrtSt.RndvSt.RndvLc?.DESCRIPTION
                     }

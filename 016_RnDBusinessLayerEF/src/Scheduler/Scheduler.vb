@@ -309,7 +309,7 @@ Namespace Scheduler
                     .SchedulerTemplate = aNewScheduler.SchedulerTemplate,
                     .SchedulerTemplateVersion = aNewScheduler.SchedulerTemplateVersion,
                     .AllowModify = aNewScheduler.AllowModify,
-                    .LifeCycle = aNewScheduler.LifeCycleID,
+                    .LifeCycle = aNewScheduler.LifeCycle,
                     .LifeCycleVersion = aNewScheduler.LifeCycleVersion,
                     .Status = aNewScheduler.Status
                 }

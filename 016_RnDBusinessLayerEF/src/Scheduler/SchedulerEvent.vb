@@ -532,7 +532,7 @@ Namespace Scheduler
                        .EventTemplate = aNewEvent.EventTemplate,
                        .EventTempaltVersion = aNewEvent.EventTemplateVersion,
                        .AllowModify = aNewEvent.AllowModify,
-                       .LifeCycle = aNewEvent.LifeCycleID,
+                       .LifeCycle = aNewEvent.LifeCycle,
                        .LifeCycleVersion = aNewEvent.LifeCycleVersion,
                        .Status = aNewEvent.Status
              }
@@ -681,9 +681,9 @@ Namespace Scheduler
             ' A lifecycle change resets the status and switches to the lifecycle's active version.
             ' This happens before the DTO is mapped onto the entity, so the mapping writes these
             ' new values.
-            If (aOldEvent.LifeCycleID <> aNewEvent.LifeCycleID).GetValueOrDefault() Then
+            If (aOldEvent.LifeCycle <> aNewEvent.LifeCycle).GetValueOrDefault() Then
                 aNewEvent.Status = 1000002D
-                aNewEvent.LifeCycleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aNewEvent.LifeCycleID, -1D)
+                aNewEvent.LifeCycleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aNewEvent.LifeCycle, -1D)
                 InsertEvent(lEvent, EventType.ChangeLifeCycleState)
             End If
 

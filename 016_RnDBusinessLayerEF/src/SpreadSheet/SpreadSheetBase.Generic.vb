@@ -259,7 +259,7 @@ Namespace SpreadSheet
             aCol.WorkSheetID = aWs.ID
             ' Columns are matched by letter, not by ID. A letter with no match becomes a new
             ' column added on its own rather than through the sheet entity.
-            Dim vExistingCol = aColumns.SingleOrDefault(Function(c) c.ColumnLetter = aCol.ColumnLetter)
+            Dim vExistingCol = aColumns.SingleOrDefault(Function(c) c.ID = aCol.ID)
             If vExistingCol Is Nothing Then
                 AddWorkSheetColDto(aCol, aWs)
             Else

@@ -115,11 +115,11 @@ Namespace UserManagement
             ' The ID is taken from the sequence up front so the image and attributes can be keyed
             ' to it before the row exists; InsertContact rejects a zero ID.
             lContact.ID = RnD.Common.SequenceGenerator.GetSequence(Of RndvContact)()
-            lContact.IsActive = lStatus.ACTIVE
+            lContact.Active = lStatus.ACTIVE
             lContact.StatusAllowModify = lStatus.ALLOW_MODIFY
             lContact.Status = lStatus.SS
             lContact.LogHistory = lObjectDef.LOG_HS
-            lContact.LifeCycleID = lObjectDef.DEF_LC
+            lContact.LifeCycle = lObjectDef.DEF_LC
             lContact.LifeCycleVersion = lActiveLifeCycle.VERSION
             ' New contacts start as non-application users, so no user account is created unless
             ' the caller sets the flag.
@@ -170,12 +170,12 @@ Namespace UserManagement
                                 .ID = lContacts.CONTACT,
                                 .FunctionName = lContacts.FUNCTION_NAME,
                                 .StatusAllowModify = lContacts.ALLOW_MODIFY,
-                                .LifeCycleID = lContacts.LC,
+                                .LifeCycle = lContacts.LC,
                                 .LifeCycleVersion = lContacts.LC_VERSION,
                                 .Status = lContacts.SS,
                                 .StatusStyle1 = If(lContacts.RndvSs IsNot Nothing, lContacts.RndvSs.SS_STYLE1, Nothing),
                                 .StatusDescription = If(lContacts.RndvSs IsNot Nothing, lContacts.RndvSs.DESCRIPTION, String.Empty),
-                                .IsActive = lContacts.ACTIVE,
+                                .Active = lContacts.ACTIVE,
                                 .PrimaryEmail = lContacts.PRIMARY_EMAIL,
                                 .AccountName = If(lContacts.RndvUs IsNot Nothing, lContacts.RndvUs.USERNAME, String.Empty),
                                 .CompanyDescription = If(lContacts.RndvLo IsNot Nothing, lContacts.RndvLo.DESCRIPTION, String.Empty)

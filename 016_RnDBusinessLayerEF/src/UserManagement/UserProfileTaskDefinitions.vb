@@ -49,7 +49,7 @@ Friend Class UserProfileTaskDefinitions
       For Each lTask In aOldTasks
         Dim lOldUpTask = lOldUpTasks.Where(Function(item) item.UP = aOldUserProfile AndAlso item.VERSION = aOldUserProfileVersion AndAlso item.TK = lTask.ID).FirstOrDefault()
         lOldUpTasks.Remove(lOldUpTask)
-        lTask.OverridenIsEnabled = If(lOldUpTask Is Nothing, lTask.IsActive, lOldUpTask.IS_ENABLED)
+        lTask.OverridenIsEnabled = If(lOldUpTask Is Nothing, lTask.Active, lOldUpTask.IS_ENABLED)
       Next
     End If
 

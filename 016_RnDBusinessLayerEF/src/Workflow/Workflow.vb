@@ -366,10 +366,10 @@ Public Partial Class Workflow
             lWf.InfoCards = New List(Of InfoCardFullDTO)
             lWf.AccessRights = New List(Of AccessRightDTO)
             lWf.StatusTransitions =
-                LifeCycle.GetStatusTransitionHeaders(lWf.LifeCycleID.Value, lWf.LifeCycleVersion.Value).ToList
+                LifeCycle.GetStatusTransitionHeaders(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value).ToList
             lWf.Statuses =
-                LifeCycle.GetLifeCycleStatuses(lWf.LifeCycleID.Value, lWf.LifeCycleVersion.Value,
-                                               GetStatusIds(lWf.LifeCycleID.Value, lWf.LifeCycleVersion.Value,
+                LifeCycle.GetLifeCycleStatuses(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value,
+                                               GetStatusIds(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value,
                                                             lWf.StatusTransitions))
         End If
         Return lWf
@@ -411,7 +411,7 @@ Public Partial Class Workflow
                 {.WorkflowTemplateId = aNewWorkflow.WorkflowTemplate,
                  .WorkflowTemplateVersion = aNewWorkflow.WorkflowTemplateVersion, .WorkflowId = aNewWorkflow.ID.Value,
                 .AllowModify = aNewWorkflow.AllowModify,
-                 .LifeCycle = aNewWorkflow.LifeCycleID, .LifeCycleVersion = aNewWorkflow.LifeCycleVersion,
+                 .LifeCycle = aNewWorkflow.LifeCycle, .LifeCycleVersion = aNewWorkflow.LifeCycleVersion,
                  .Status = aNewWorkflow.Status}
 
         Dim lRndvWf As RndvWf = Session.Context.RndvWf.FindFast(Session.Context, aNewWorkflow.ID)

@@ -258,9 +258,9 @@ Namespace Workflow
                 ' One formatted result fills the decimal, raw and string columns, so the three
                 ' stay consistent with the cell's own format.
                 Dim lFormattedValue = ValueFormatter.FormatResult(Nothing, aValue, lMethodCell.Format)
-                lMethodCell.Value_F = lFormattedValue.DecimalValue
+                lMethodCell.ValueF = lFormattedValue.DecimalValue
                 lMethodCell.Value_R = lFormattedValue.RawValue
-                lMethodCell.Value_S = lFormattedValue.StringValue
+                lMethodCell.ValueS = lFormattedValue.StringValue
                 SampleMethodCells.Update(lMethodCell, SampleMethodCells.CheckAllCellCompleted(lMethod).MethodIsCompleted)
             End If
         End Sub

@@ -198,7 +198,7 @@ Public Class Workspaces
         lWorkspace.ShortDescription = aShortDescription
         ' The short description is also used as the full description.
         lWorkspace.Description = aShortDescription
-        lWorkspace.LifeCycleID = If(aLifeCycleId.HasValue, aLifeCycleId, lWorkspace.LifeCycleID)
+        lWorkspace.LifeCycle = If(aLifeCycleId.HasValue, aLifeCycleId, lWorkspace.LifeCycle)
         lWorkspace.LifecycleVersion = If(aLifecycleVersion.HasValue, aLifecycleVersion, lWorkspace.LifecycleVersion)
 
         CreateWorkspace(lWorkspace)
@@ -221,11 +221,11 @@ Public Class Workspaces
 
         ' An ID of 0 marks the DTO as not yet saved. UpdateWorkspaces relies on this value.
         lWorkspace.ID = 0D
-        lWorkspace.IsActive = lStatus.ACTIVE
+        lWorkspace.Active = lStatus.ACTIVE
         lWorkspace.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
         lWorkspace.StatusAllowModify = lStatus.ALLOW_MODIFY
         lWorkspace.LogHistory = lDefinition.LOG_HS
-        lWorkspace.LifeCycleID = lDefinition.DEF_LC
+        lWorkspace.LifeCycle = lDefinition.DEF_LC
         lWorkspace.LifecycleVersion = lLc.VERSION
         lWorkspace.Status = lTransition.SS_TO
         lWorkspace.CreatedBy = Session.User.UserId
@@ -502,7 +502,7 @@ Public Class Workspaces
             Throw New BusinessException(GetTranslatedException("NotNull"))
         End If
 
-        RemoveFromWorkspace(aRndvWp, aEntity.EntityObjectType, aEntity.ToString(), aEntity.UniqueObjectId)
+        RemoveFromWorkspace(aRndvWp, aEntity.EntityObjectType, aEntity.ToString(), aEntity.UNIQUE_ID)
     End Sub
 
     ''' <summary>
@@ -884,7 +884,7 @@ Public Class Workspaces
                 End If
 
                 lRes.Sequence = lWpContent.SEQ
-                lRes.UniqueObjectId = lWpContent.UNIQUE_ID
+                lRes.UNIQUE_ID = lWpContent.UNIQUE_ID
                 lRes.EntityObjectType = lWpContent.OBJECT_TYPE
                 lRes.Workspace = lWpContent.WP
                 lRes.PrimaryKeys = lEntity.GetPrimaryKey()

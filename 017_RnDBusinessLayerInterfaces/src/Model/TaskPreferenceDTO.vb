@@ -10,5 +10,9 @@ Public Class TaskPreferenceDTO
     Public Property TaskVersion As Decimal
     Public Property DisplayedValue As String
     Public Property DisplayedName As String
+    ''' <summary>
+    ''' Set on the copies of a task's preferences that are stored against a personal copy of the task.
+    ''' </summary>
+    Public Property IsPersonalPreference As Boolean
 End Class
 End Namespace

@@ -12,5 +12,9 @@ Public Class TaskReportDTO
     ''' Visible is a String, not a Boolean, so compare its text rather than casting it.
     ''' </summary>
     Public Property Visible As String
+    ''' <summary>
+    ''' Set on the copies of a task's reports that are stored against a personal copy of the task.
+    ''' </summary>
+    Public Property IsPersonalReport As Boolean
 End Class
 End Namespace

@@ -333,8 +333,8 @@ Namespace PivotTable.Helpers
         Else
           lResult = New List(Of RndSuitePivotTableHeaderCellRowsDTO) From {
             New RndSuitePivotTableHeaderCellRowsDTO With {
-              .LYPropertyCaption = aSampleFullDto.ShortDescription,
-              .DisplayedValue = aSampleFullDto.ShortDescription,
+              .LYPropertyCaption = aSampleFullDto.CodeMask,
+              .DisplayedValue = aSampleFullDto.CodeMask,
               .FormatValue = "C20"}}
         End If
         Return lResult

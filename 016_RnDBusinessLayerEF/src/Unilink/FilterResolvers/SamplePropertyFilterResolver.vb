@@ -62,12 +62,12 @@ Namespace Unilink.FilterResolvers
         ' Entries must not capture instance state such as mParentId.
         If mFilterExpresion Is Nothing Then
           Dim lFilterExpresion = New Dictionary(Of String, Func(Of IEnumerable(Of SampleFullDTO), String, IEnumerable(Of SampleFullDTO)))
-          lFilterExpresion.Add("SampleTypeShortDescription", Function(aSource, aFilterValue) aSource.Where(Function(x) x.SampleTypeShortDescription = aFilterValue))
-          lFilterExpresion.Add("ShortDescription", Function(aSource, aFilterValue) aSource.Where(Function(x) x.ShortDescription = aFilterValue))
+          lFilterExpresion.Add("SampleTypeShortDescription", Function(aSource, aFilterValue) aSource.Where(Function(x) x.TemplateShortDescription = aFilterValue))
+          lFilterExpresion.Add("ShortDescription", Function(aSource, aFilterValue) aSource.Where(Function(x) x.CodeMask = aFilterValue))
           ' Parsing runs inside Where, so a malformed value throws FormatException only when the
           ' result is enumerated. The text is also parsed again for every row.
-          lFilterExpresion.Add("SampleTypeID", Function(aSource, aFilterValue) aSource.Where(Function(x) x.SampleTypeID.Value = Decimal.Parse(aFilterValue)))
-          lFilterExpresion.Add("SampleTypeVersion", Function(aSource, aFilterValue) aSource.Where(Function(x) x.SampleTypeVersion.Value = Decimal.Parse(aFilterValue)))
+          lFilterExpresion.Add("SampleTypeID", Function(aSource, aFilterValue) aSource.Where(Function(x) x.TemplateId.Value = Decimal.Parse(aFilterValue)))
+          lFilterExpresion.Add("SampleTypeVersion", Function(aSource, aFilterValue) aSource.Where(Function(x) x.TemplateVersion.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("SampleContext", Function(aSource, aFilterValue) aSource.Where(Function(x) x.SampleContext.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("ShelfLifeValue", Function(aSource, aFilterValue) aSource.Where(Function(x) x.ShelfLifeValue.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("ShelfLifeUnit", Function(aSource, aFilterValue) aSource.Where(Function(x) x.ShelfLifeUnit = aFilterValue))
@@ -91,8 +91,8 @@ Namespace Unilink.FilterResolvers
           lFilterExpresion.Add("SampleClass", Function(aSource, aFilterValue) aSource.Where(Function(x) x.SampleClass = aFilterValue))
           lFilterExpresion.Add("LogHistory", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LogHistory = EnumConverter(Of NullableBool)(aFilterValue)))
           lFilterExpresion.Add("AllowModify", Function(aSource, aFilterValue) aSource.Where(Function(x) x.AllowModify = EnumConverter(Of AllowModify)(aFilterValue)))
-          lFilterExpresion.Add("IsActive", Function(aSource, aFilterValue) aSource.Where(Function(x) x.IsActive = EnumConverter(Of NullableBool)(aFilterValue)))
-          lFilterExpresion.Add("LifeCycleID", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LifeCycleID.Value = Decimal.Parse(aFilterValue)))
+          lFilterExpresion.Add("IsActive", Function(aSource, aFilterValue) aSource.Where(Function(x) x.Active = EnumConverter(Of NullableBool)(aFilterValue)))
+          lFilterExpresion.Add("LifeCycleID", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LifeCycle.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("LifeCycleVersion", Function(aSource, aFilterValue) aSource.Where(Function(x) x.LifeCycleVersion.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("Status", Function(aSource, aFilterValue) aSource.Where(Function(x) x.Status.Value = Decimal.Parse(aFilterValue)))
           lFilterExpresion.Add("AccessRight", Function(aSource, aFilterValue) aSource.Where(Function(x) x.AccessRight = EnumConverter(Of Global.RnD.Common.Enums.AccessRight)(aFilterValue)))

@@ -18,7 +18,7 @@ Namespace Unilink.EntityLoaders.Filters.UniqueKey
         ''' </summary>
         Sub New(aPropertyFilters As Dictionary(Of String, String))
             MyBase.New(aPropertyFilters)
-            _mUniqueKeyPropertyName = Utils.GetLocalizedPropertyName(Of SampleFullDTO, String)(Function(x) x.ShortDescription)
+            _mUniqueKeyPropertyName = Utils.GetLocalizedPropertyName(Of SampleFullDTO, String)(Function(x) x.CodeMask)
             ' SC_VALUE receives the raw key string, unparsed. Samples have no node condition.
             _mUniqueKeyColumnName = Utils.GetLocalizedPropertyName(Of SampleSequenceRecord, String)(Function(x) x.SC_VALUE)
         End Sub
