@@ -13,7 +13,26 @@ Namespace DataReader
 
 #Region "Members"
         Private _ChildEntityIds As List(Of Decimal)
+        ''' <summary>
+        ''' The properties read, set on first use of Properties.
+        ''' </summary>
+        Protected mProperties As List(Of String)
 #End Region
+
+        ''' <summary>
+        ''' The property holding the child's id (e.g. the attribute id); the column after the keys.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property ChildEntityIdProperty As String
+
+        ''' <summary>
+        ''' The property holding the child's value; the column after the child's id.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property ChildEntityValueProperty As String
+
+        ''' <summary>
+        ''' Finds the data item of the business object a data record belongs to.
+        ''' </summary>
+        Protected MustOverride Function GetDataItemSelector(aDbDataRecord As DbDataRecord) As Func(Of TData, Boolean)
 
 #Region "Properties"
 

@@ -73,6 +73,47 @@ Namespace DataReader
         End Sub
 
         ''' <summary>
+        ''' The keys of the business object a data record belongs to, in a new TData.
+        ''' </summary>
+        Protected MustOverride Function ExtractEntityKeys(ByVal aDbDataRecord As DbDataRecord) As TData
+
+        ''' <summary>
+        ''' Puts the values of one key set into the dictionary, by key property name.
+        ''' </summary>
+        Protected MustOverride Sub SetKeyValuesInDictionary(ByVal aKeySet As Dictionary(Of String, Decimal), ByVal aIdSet As TKeys)
+
+        ''' <summary>
+        ''' The key properties of the main entity; they are the first columns of every record.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property KeyProperties As String()
+
+        ''' <summary>
+        ''' The main entity set of the context.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property MainEntitySelectorExpression As Linq.Expressions.Expression(Of Func(Of RnDConnection, DbSet(Of TEntity)))
+
+        ''' <summary>
+        ''' A query builder for the key sets that selects the given properties of the main entity.
+        ''' </summary>
+        Private Function PrepareQueryBuilder(ByVal aIdSets As IEnumerable(Of TKeys), ByVal aEntityProperties As List(Of String)) As EntityQueryBuilder
+            Dim lEntityQueryBuilder As EntityQueryBuilder = CreateQueryBuilder(aIdSets)
+            lEntityQueryBuilder.SelectProperties(aEntityProperties)
+            Return lEntityQueryBuilder
+        End Function
+
+        ''' <summary>
+        ''' A query builder for the key sets that selects the given properties of each entity set
+        ''' (the dictionary's key).
+        ''' </summary>
+        Private Function PrepareQueryBuilder(ByVal aIdSets As IEnumerable(Of TKeys), ByVal aEntityProperties As Dictionary(Of String, List(Of String))) As EntityQueryBuilder
+            Dim lEntityQueryBuilder As EntityQueryBuilder = CreateQueryBuilder(aIdSets)
+            For Each lEntitySetProperties In aEntityProperties
+                lEntityQueryBuilder.SelectProperties(lEntitySetProperties.Value, lEntitySetProperties.Key)
+            Next
+            Return lEntityQueryBuilder
+        End Function
+
+        ''' <summary>
         ''' Returns specified properties for each objects with given keys.
         ''' </summary>
         Private Function ReadProperties(ByVal aEntityQueryBuilder As EntityQueryBuilder) As List(Of TData)
@@ -181,6 +222,11 @@ Namespace DataReader
 
         ' Main Entity Set name of current query
         Private ReadOnly mEntitySetName As String
+
+        ''' <summary>
+        ''' The key properties, set by the derived class on first use of KeyProperties.
+        ''' </summary>
+        Protected mKeyProperties As String()
 
 #End Region
     End Class
