@@ -66,6 +66,12 @@ Public Class TransactionAttribute
     Public ReadOnly Property ScopeOption As TransactionScopeOption
 End Class
 
+''' <summary>Monitors the task the marked method's calls run in.</summary>
+<Serializable>
+Public Class TaskMonitor
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Opens the business session the marked method works in.</summary>
 <Serializable>
 Public Class SessionAspect

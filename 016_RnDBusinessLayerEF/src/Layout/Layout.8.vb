@@ -25,7 +25,7 @@ Partial Public Class Layout
             Select Case bomHeaderLayoutDetail.ComputedPropertyType
                 ' For these column types the selector doubles as the type description. Other types
                 ' keep whatever description they already had.
-                Case LayoutColumnType.Boolean, LayoutColumnType.NumericFixed, LayoutColumnType.Timeline, LayoutColumnType.Text, LayoutColumnType.Enumerator, LayoutColumnType.Booleanator
+                Case LayoutColumnType.StandardProperty
                     bomHeaderLayoutDetail.ColumnTypeDescription = bomHeaderLayoutDetail.ComputedPropertySelector
             End Select
             ' Translations and localizable properties are attached to every detail, whatever its

@@ -143,9 +143,9 @@ Public Class LayoutHelpers
 
             Case Else
                 Select Case lId
-                    Case LayoutColumnId.Method
+                    Case LayoutColumnId.MeTp
                         Return ObjectType.SampleMethod
-                    Case LayoutColumnId.Cell
+                    Case LayoutColumnId.CellTp
                         Return ObjectType.MethodCell
                     Case Else
                         Throw New BusinessException(String.Format("Bad configuration!"))

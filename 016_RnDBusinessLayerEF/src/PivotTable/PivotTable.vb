@@ -134,7 +134,7 @@ Namespace PivotTable
                     Dim iField = iCol_TP_Parts(1)
 
                     'column type is attributes
-                    If lType = LayoutColumnType.Attributes.GetDescription() Then
+                    If lType = LayoutColumnType.Attribute.GetDescription() Then
                         If lRndvLyDetails.COL_ASC = "A" Then
                             ' Example: field "Name" ascending, then "Date" descending, builds
                             ' "Name,Date desc,". The trailing comma is removed below.

@@ -30,7 +30,7 @@ Partial Friend Class WorksheetDetailsReader
         ' columns read it below.
         Dim lAllDistinctAssignedMethodDefinitionIds As List(Of Decimal) = Nothing
 
-        If lLayoutDetailResults.Any(Function(x) x.ComputedIdSelector = "~ANY~" AndAlso x.ComputedTypeId = LayoutColumnId.cMethodProperties) Then
+        If lLayoutDetailResults.Any(Function(x) x.ComputedIdSelector = "~ANY~" AndAlso x.ComputedTypeId = LayoutColumnId.MeTp) Then
 
             ' Passing the caller's assigned methods skips the database query. When Nothing is
             ' passed, the methods are read for this worksheet.

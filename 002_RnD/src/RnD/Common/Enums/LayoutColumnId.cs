@@ -34,6 +34,12 @@ namespace RnD.Common.Enums
         /// A column of the parameter (a parameter group layout's parameter value).
         /// </summary>
         [Description("PA_TP")]
-        Parameter
+        Parameter = ButtonTp + 1,
+        /// <summary>
+        /// Column ids the layout details and the layout helper name that no code above stands
+        /// for; each one's code is its name.
+        /// </summary>
+        IESelector = ButtonTp + 2,
+        SubmittedMethod = ButtonTp + 3
     }
 }

@@ -86,6 +86,22 @@ namespace RnD.Common.Enums
         /// A parameter's value.
         /// </summary>
         [Description("PA_VTP")]
-        Parameter
+        Parameter,
+        /// <summary>
+        /// Column types the layout details and the layout helper name that no code above stands
+        /// for; each one's code is its name.
+        /// </summary>
+        ButtonProperties,
+        DropdownFromSubstitution,
+        DropdownFromFormulas,
+        DropdownFromParameter,
+        DropdownListProperties,
+        Title,
+        SubmittedMethodJoinCalculatedFormulaResultValue,
+        CalculatedValuesByMethodCustomProcedure,
+        ParameterGroupInfoFieldValue,
+        SampleWellInfoFieldValue,
+        WorkOrderInfoFieldValue,
+        LmsAnnotation
     }
 }
