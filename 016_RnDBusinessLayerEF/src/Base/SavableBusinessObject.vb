@@ -253,7 +253,7 @@ Namespace Base
         End Sub
 
 #Region "Try Insert Event"
-        Protected Function TryInsertEvent(aStubToSave As TStub, Optional aEventType As EventType = EventType.None) As Boolean
+        Protected Function TryInsertEvent(aStubToSave As TStub, Optional aEventType As EventType = EventType.Undefined) As Boolean
             If aStubToSave.ModifyFlag = ModifyFlag.Delete Then
                 GetEventDetails(aStubToSave)
             Else

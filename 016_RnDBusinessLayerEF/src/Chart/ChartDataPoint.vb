@@ -113,7 +113,7 @@ Public Class ChartDataPoint
         ' The two sequence numbers are passed again as additional event info, next to the primary
         ' keys.
         Dim lAddInfo() As CustomKeyValuePair(Of String, Object) = {New CustomKeyValuePair(Of String, Object)("DATAPOINT_SEQ", aChDpPa.DATAPOINT_SEQ), New CustomKeyValuePair(Of String, Object)("MEASURE_SEQ", aChDpPa.MEASURE_SEQ)}
-        InsertEvent(lPrimKeys, ObjectType.DataPoint, aChDpPa.CH, EventType.INSERT_CHART_DATAPOINT, lAddInfo)
+        InsertEvent(lPrimKeys, ObjectType.DataPoint, aChDpPa.CH, EventType.ChartDatapointAssigned, lAddInfo)
         Dim lNewDto As New ChartDataPointParameterDTO
         ' The DTO is mapped from the stored entity, so it carries the computed X values and the
         ' ACTIVE flag.

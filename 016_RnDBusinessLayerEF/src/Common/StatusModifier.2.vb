@@ -330,7 +330,7 @@ Partial Public Class StatusModifier
         lAdditionalInformation(4) = New CustomKeyValuePair(Of String, Object)("TR_NO", aTrNo)
 
 
-        Me.Session.EventTree.Insert(Me.Session, EventFactory.Create(aEntity, EventType.Status_change, String.Empty, lAdditionalInformation))
+        Me.Session.EventTree.Insert(Me.Session, EventFactory.Create(aEntity, EventType.ObjectStatusChanged, String.Empty, lAdditionalInformation))
 
     End Sub
 

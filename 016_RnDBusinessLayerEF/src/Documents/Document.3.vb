@@ -52,7 +52,7 @@ Partial Public Class Document
         ' These fields are set before InsertEvent, so the event is inserted after the entity
         ' already carries the new values.
         lDocumentEf.WHAT = What.DocumentTemplateVersionChanged.GetDescription()
-        InsertEvent(lDocumentEf, EventType.Updated)
+        InsertEvent(lDocumentEf, EventType.DocumentUpdated)
     End Sub
 
 

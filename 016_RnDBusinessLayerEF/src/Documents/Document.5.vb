@@ -101,7 +101,7 @@ Partial Public Class Document
    Me.InsertEvent(lConvertedEntity, EventType.CopyDocument)
   Else
    lConvertedEntity.WHAT = What.DocumentCreated.GetDescription()
-   Me.InsertEvent(lConvertedEntity, EventType.NewDocument)
+   Me.InsertEvent(lConvertedEntity, EventType.DocumentCreated)
   End If
   Session.Context.RndvDc.AddFast(Session.Context, lConvertedEntity)
   ' Maps back so the caller sees the values set here, such as LC_VERSION, SS, the flags and WHAT.

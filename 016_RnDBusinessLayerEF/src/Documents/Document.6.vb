@@ -52,7 +52,7 @@ Partial Public Class Document
         CustomMapper.Map(lDocumentNewDTO, lDocument)
         lDocument.WHAT = What.Modified.GetDescription
 
-        Me.InsertEvent(lDocument, EventType.Updated)
+        Me.InsertEvent(lDocument, EventType.DocumentUpdated)
 
         Session.Context.Entry(lDocument).CurrentValues.SetValues(lDocument)
     End Sub

@@ -421,7 +421,7 @@ Partial Public Class Equipment
         Session.Context.RndvEq.AddFast(Session.Context, lEquipment)
 
         ' The insert event records the new id and version.
-        InsertEvent(lEquipment, EventType.NewEquipment, New CustomKeyValuePair(Of String, Object)("EQ", lEquipment.EQ), New CustomKeyValuePair(Of String, Object)("VERSION", lEquipment.VERSION))
+        InsertEvent(lEquipment, EventType.EquipmentCreated, New CustomKeyValuePair(Of String, Object)("EQ", lEquipment.EQ), New CustomKeyValuePair(Of String, Object)("VERSION", lEquipment.VERSION))
     End Sub
 
     ''' <summary>

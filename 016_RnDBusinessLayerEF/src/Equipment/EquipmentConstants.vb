@@ -104,7 +104,7 @@ Namespace Equipment
             If lstrValueSfield IsNot Nothing Then lstrValueSfield.SetValue(lOldConstant, aConstant.ValueS)
 
             lOldConstant.WHAT = What.CtResult.ToString()
-            InsertEvent(lOldConstant.RndvEq, EventType.ConstantResultChanged,
+            InsertEvent(lOldConstant.RndvEq, EventType.EquipmentConstantResultUpdated,
                         New CustomKeyValuePair(Of String, Object)(NameOf(RndvEqCt.EQ), lOldConstant.EQ),
                         New CustomKeyValuePair(Of String, Object)(NameOf(RndvEqCt.VERSION), lOldConstant.VERSION),
                         New CustomKeyValuePair(Of String, Object)(NameOf(RndvEqCt.CT), lOldConstant.CT)

@@ -126,7 +126,7 @@ Namespace Equipment
                 lItemFromDb.SetAuditWhatDescription(lItemFromDb.WHAT, Session, Nothing, lAuditAdditionalFields)
                 ' The event needs the parent entity; without it the link is removed with no event.
                 If Not lItemFromDb.RndvEq Is Nothing Then
-                    MyBase.InsertEvent(lItemFromDb.RndvEq, EventType.EquipEquipRemove,
+                    MyBase.InsertEvent(lItemFromDb.RndvEq, EventType.EquipmentRemovedFromEquipment,
                         New CustomKeyValuePair(Of String, Object)("EQ_CHILD", lItemFromDb.EQ_CHILD),
                         New CustomKeyValuePair(Of String, Object)("EQ_CHILD_VERSION", lItemFromDb.EQ_CHILD_VERSION))
                 End If
@@ -165,7 +165,7 @@ Namespace Equipment
             ' linked equipment.
             lEquipment.RndvEqChild = Session.Context.RndvEq.FindFast(Session.Context, lEquipment.EQ_CHILD, lEquipment.EQ_CHILD_VERSION)
             If Not lEquipment.RndvEq Is Nothing Then
-                MyBase.InsertEvent(lEquipment.RndvEq, EventType.EquipEquipAdd,
+                MyBase.InsertEvent(lEquipment.RndvEq, EventType.EquipmentAssignedToEquipment,
                     New CustomKeyValuePair(Of String, Object)("EQ_CHILD", lEquipment.EQ_CHILD),
                     New CustomKeyValuePair(Of String, Object)("EQ_CHILD_VERSION", lEquipment.EQ_CHILD_VERSION))
             End If

@@ -148,7 +148,7 @@ Partial Public Class EquipmentInterventions
             .ClientId = Session.User.DatabaseUser,
             .CreatedOn = TimeZone.ClientTimeZoneNow(),
             .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)},
-            .EventType = EventType.UpfrontPeriodReached,
+            .EventType = EventType.EquipmentInterventionUpfrontPeriodReachedTimeOut,
             .ExecuteAt = lUpfrontPeriodStartDate.Value,
             .ObjectId = lDBEquipment.EQ,
             .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -171,7 +171,7 @@ Partial Public Class EquipmentInterventions
             .ClientId = Session.User.DatabaseUser,
             .CreatedOn = TimeZone.ClientTimeZoneNow(),
             .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)},
-            .EventType = EventType.GracePeriodReached,
+            .EventType = EventType.EquipmentInterventionGracePeriodReachedTimeOut,
             .ExecuteAt = lExecutionDate,
             .ObjectId = lDBEquipment.EQ,
             .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -189,7 +189,7 @@ Partial Public Class EquipmentInterventions
             .ClientId = Session.User.DatabaseUser,
             .CreatedOn = TimeZone.ClientTimeZoneNow(),
             .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)},
-            .EventType = EventType.FrequencyReached,
+            .EventType = EventType.EquipmentInterventionTimedOut,
             .ExecuteAt = lGracePeriodEndDate.Value,
             .ObjectId = lDBEquipment.EQ,
             .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -206,7 +206,7 @@ Partial Public Class EquipmentInterventions
                 .ClientId = Session.User.DatabaseUser,
                 .CreatedOn = TimeZone.ClientTimeZoneNow(),
                 .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)},
-                .EventType = EventType.FrequencyReached,
+                .EventType = EventType.EquipmentInterventionTimedOut,
                 .ExecuteAt = lExecutionDate,
                 .ObjectId = lDBEquipment.EQ,
                 .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -280,7 +280,7 @@ Partial Public Class EquipmentInterventions
                                                     {
                                                         New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)
                                                     },
-                                                    .EventType = EventType.UpfrontPeriodReached,
+                                                    .EventType = EventType.EquipmentInterventionUpfrontPeriodReachedTimeOut,
                                                     .ExecuteAt = lUpfrontPeriodStartDateSeenInLocalTime,
                                                     .ObjectId = lDBEquipment.EQ,
                                                     .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -314,7 +314,7 @@ Partial Public Class EquipmentInterventions
                                                             {
                                                                 New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)
                                                             },
-                                                            .EventType = EventType.GracePeriodReached,
+                                                            .EventType = EventType.EquipmentInterventionGracePeriodReachedTimeOut,
                                                             .ExecuteAt = lExecutionDateSeenInLocalTime,
                                                             .ObjectId = lDBEquipment.EQ,
                                                             .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -340,7 +340,7 @@ Partial Public Class EquipmentInterventions
                                                     {
                                                         New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)
                                                     },
-                                                    .EventType = EventType.FrequencyReached,
+                                                    .EventType = EventType.EquipmentInterventionTimedOut,
                                                     .ExecuteAt = lGracePeriodEndDateSeenInLocalTime,
                                                     .ObjectId = lDBEquipment.EQ,
                                                     .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -366,7 +366,7 @@ Partial Public Class EquipmentInterventions
                                                     {
                                                         New CustomKeyValuePair(Of [String], Object)("InterventionId", lDBEquipmentIntervention.INTERVENTION)
                                                     },
-                                                    .EventType = EventType.FrequencyReached,
+                                                    .EventType = EventType.EquipmentInterventionTimedOut,
                                                     .ExecuteAt = lExecutionDateSeenInLocalTime,
                                                     .ObjectId = lDBEquipment.EQ,
                                                     .ObjectIds = lDBEquipment.GetPrimaryKey(),
@@ -440,7 +440,7 @@ Partial Public Class EquipmentInterventions
                 .ClientId = Session.User.DatabaseUser,
                 .CreatedOn = TimeZone.ClientTimeZoneNow(),
                 .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDbEquipmentIntervention.INTERVENTION)},
-                .EventType = EventType.FrequencyReached,
+                .EventType = EventType.EquipmentInterventionTimedOut,
                 .ExecuteAt = lGracePeriodEndDate,
                 .ObjectId = lDbEquipment.EQ,
                 .ObjectIds = lDbEquipment.GetPrimaryKey(),
@@ -457,7 +457,7 @@ Partial Public Class EquipmentInterventions
                 .ClientId = Session.User.DatabaseUser,
                 .CreatedOn = TimeZone.ClientTimeZoneNow(),
                 .EventDetails = New List(Of CustomKeyValuePair(Of [String], Object)) From {New CustomKeyValuePair(Of [String], Object)("InterventionId", lDbEquipmentIntervention.INTERVENTION)},
-                .EventType = EventType.FrequencyReached,
+                .EventType = EventType.EquipmentInterventionTimedOut,
                 .ExecuteAt = lExecutionDate,
                 .ObjectId = lDbEquipment.EQ,
                 .ObjectIds = lDbEquipment.GetPrimaryKey(),

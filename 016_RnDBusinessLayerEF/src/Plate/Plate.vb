@@ -281,7 +281,7 @@ Namespace Plate
             Session.Context.RndvPl.AddFast(Session.Context, lPlate)
 
             ' The creation event records the plate type version the plate was built from.
-            InsertEvent(lPlate, EventType.PLCreate,
+            InsertEvent(lPlate, EventType.PlateCreated,
                         New CustomKeyValuePair(Of String, Object)("PT_VERSION", lPlate.PT_VERSION))
 
             Return lPlate
@@ -451,7 +451,7 @@ Namespace Plate
             End If
 
             Dim lSampleToRead As SampleSequenceRecord = Session.Context.RndvSc.FindFast(Session.Context, result.ID.Value)
-            InsertEvent(lSampleToRead, EventType.SCCreate)
+            InsertEvent(lSampleToRead, EventType.PlSampleCreated)
 
             Return result
         End Function
@@ -819,7 +819,7 @@ Namespace Plate
 
             lPlate.WHAT = What.IN046_Plate_updated.GetDescription()
             ' The update event records the plate's current plate type version.
-            InsertEvent(lPlate, EventType.PLUpdate, New CustomKeyValuePair(Of String, Object)("PT_VERSION", lPlate.PT_VERSION))
+            InsertEvent(lPlate, EventType.PlateUpdated, New CustomKeyValuePair(Of String, Object)("PT_VERSION", lPlate.PT_VERSION))
             Session.Context.Entry(lPlate).CurrentValues.SetValues(lPlate)
         End Sub
 
@@ -875,7 +875,7 @@ Namespace Plate
                 ' ToList materializes the matches first, so rows can be removed while iterating.
                 ' Each removed cell gets its own PLSCMECellDrop event, logged against the plate.
                 For Each lCellRow In lRemoveCell.ToList()
-                    InsertEvent(lCell, EventType.PLSCMECellDrop,
+                    InsertEvent(lCell, EventType.PlateCellRemoved,
                                 New CustomKeyValuePair(Of String, Object)("PL", aPlateId),
                                 New CustomKeyValuePair(Of String, Object)("SC", aSampleId),
                                 New CustomKeyValuePair(Of String, Object)("PG", lCellRow.PG),
@@ -1101,7 +1101,7 @@ Namespace Plate
             Dim lCustomFunction = PlateCustomFunctions.TryGetRemoveSampleCustomFunction(lCustomFunctionName)
             PlateCustomFunctions.TryExecutePlateSampleRemoveCustomFunction(lCustomFunction, lPlate, aSampleId, lCustomFunctionName)
             lPlate.WHAT = What.IN051_Sampl_removed_from_plate.GetDescription()
-            InsertEvent(lPlate, EventType.PLSCDrop, New CustomKeyValuePair(Of String, Object)("PL", lPlate.PL),
+            InsertEvent(lPlate, EventType.PlateSampleRemoved, New CustomKeyValuePair(Of String, Object)("PL", lPlate.PL),
                         New CustomKeyValuePair(Of String, Object)("SC", aSampleId))
         End Sub
 

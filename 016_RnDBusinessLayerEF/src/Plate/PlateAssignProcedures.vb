@@ -105,7 +105,7 @@ Partial Public Class PlateAssignProcedures
         ' lPlate.PL_VALUE and a list. The two custom function calls are different overloads and
         ' are not interchangeable.
         PlateCustomFunctions.TryExecutePlateSampleAssignmentCustomFunction(lPlateSampleAssignmentCustomFunction, lPlate.PL, lPlateTypeWell, aSampleId)
-        InsertEvent(lPlate, RnD.Common.Enums.EventType.AssignSampleToWell, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
+        InsertEvent(lPlate, RnD.Common.Enums.EventType.PlateSampleAssigned, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
     End Sub
 
     ''' <summary>
@@ -125,7 +125,7 @@ Partial Public Class PlateAssignProcedures
         Plate.CheckAuthorization(aPlateId, "Cannot assign Sample to Plate")
         Dim lSamplesToAssign As List(Of RnD.Model.ISample) = GetSampleEntitiesForCustomization(aSamples)
         PlateCustomFunctions.TryExecutePlateSampleAssignmentCustomFunction(lPlateSampleAssignmentCustomFunction, lPlate.PL_VALUE, lSamplesToAssign, lAssignmentCustomFunctionName)
-        InsertEvent(lPlate, RnD.Common.Enums.EventType.AssignSampleToPlate, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
+        InsertEvent(lPlate, RnD.Common.Enums.EventType.PlateSamplesAssigned, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
     End Sub
 
     ''' <summary>
@@ -150,7 +150,7 @@ Partial Public Class PlateAssignProcedures
         ' The event is written whenever the custom function returns, even if some samples appear
         ' in FailedSampleIds. Callers learn about partial failure only from the returned message
         ' and AssignedSampleIds.
-        InsertEvent(lPlate, RnD.Common.Enums.EventType.AssignSampleToPlate, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
+        InsertEvent(lPlate, RnD.Common.Enums.EventType.PlateSamplesAssigned, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
         Return lResult
     End Function
     ''' <summary>
@@ -168,7 +168,7 @@ Partial Public Class PlateAssignProcedures
         Plate.CheckAuthorization(aPlateId, "Cannot assign Request to Plate")
         Dim lRequestsForAssignment As List(Of RnD.Model.IRequest) = GetRequestEntitiesForCustomization(aRequests)
         PlateCustomFunctions.TryExecutePlateRequestAssignmentCustomFunction(lPlateRequestAssignmentCustomFunction, lPlate.PL_VALUE, lRequestsForAssignment, lRequestAssignmentCustomFunctionName)
-        InsertEvent(lPlate, RnD.Common.Enums.EventType.AssignRequestToPlate, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
+        InsertEvent(lPlate, RnD.Common.Enums.EventType.PlateRequestsAssigned, New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("PL", lPlate.PL))
     End Sub
 
     ''' <summary>

@@ -646,7 +646,7 @@ Namespace Plate
 
             Session.Context.RndvPlIc.AddFast(Session.Context, lEntity)
 
-            InsertEvent(lEntity, EventType.AddManuallyAddedInfoCardToPlate,
+            InsertEvent(lEntity, EventType.PlateInfoCardCreated,
                         New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
 
             Dim lResultDTO As New InfoCardFullDTO
@@ -720,7 +720,7 @@ Namespace Plate
                 Throw New BusinessException(GetTranslatedException("NoInfoCard"))
             End If
             ' The event carries the plate id under the key SC, together with IC and ICNODE.
-            InsertEvent(lPlateInfoCard, EventType.DeleteInfoCardFromPlate, New CustomKeyValuePair(Of String, Object)("SC", lPlateInfoCard.PL), New CustomKeyValuePair(Of String, Object)("IC", lPlateInfoCard.IC), New CustomKeyValuePair(Of String, Object)("ICNODE", lPlateInfoCard.ICNODE))
+            InsertEvent(lPlateInfoCard, EventType.DeleteInfoCard, New CustomKeyValuePair(Of String, Object)("SC", lPlateInfoCard.PL), New CustomKeyValuePair(Of String, Object)("IC", lPlateInfoCard.IC), New CustomKeyValuePair(Of String, Object)("ICNODE", lPlateInfoCard.ICNODE))
 
         End Sub
 

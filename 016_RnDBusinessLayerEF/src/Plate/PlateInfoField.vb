@@ -198,7 +198,7 @@ Namespace Plate
             End If
 
             ' Raised after the spreadsheet and documents exist.
-            InsertEvent(lInfoField, EventType.RnDIiCreated, New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
+            InsertEvent(lInfoField, EventType.InfoFieldCreated, New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
 
             Dim lFullDto = New InfoFieldFullDTO
             CustomMapper.Map(lInfoField, lFullDto)
@@ -239,7 +239,7 @@ Namespace Plate
             End If
 
             ' The event carries the definition version the field was built from.
-            InsertEvent(lInfoField, EventType.RnDIiUpdated, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
+            InsertEvent(lInfoField, EventType.InfoFieldUpdated, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
             InfoCardValueList.UpdateLocalizableValues(lInfoField, lInfoField.RndvIe, lValueList, lValueListType, False)
             Return lInfoFieldDTO
         End Function

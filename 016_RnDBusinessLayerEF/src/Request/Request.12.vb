@@ -95,7 +95,7 @@ Namespace Request
       lMyRequest.RQ_VALUE = lRq.ShortDescription
       lRq = RndvRq_FullDtoCompiled(lMyRequest)
       Session.Context.RndvRq.AddFast(Session.Context, lMyRequest)
-      InsertEvent(lMyRequest, EventType.Insert, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)("RT_VERSION", lMyRequest.RT_VERSION)})
+      InsertEvent(lMyRequest, EventType.RequestCreated, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)("RT_VERSION", lMyRequest.RT_VERSION)})
       ' The formula workbench is copied only when the flag is True. It is not copied for False or
       ' null.
       If lMyRequest.HAS_FORMULAWORKBENCH = NullableBool.True Then

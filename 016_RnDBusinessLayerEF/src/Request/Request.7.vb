@@ -137,7 +137,7 @@ Namespace Request
                                                  String.Format(lDescription, String.Join(", ", retval.AssignedItems)),
                                                  lWhat.ToString)
 
-                InsertEvent(lRequest, EventType.RQObjectAssigned, New CustomKeyValuePair(Of String, Object)("RQ", aId))
+                InsertEvent(lRequest, EventType.ObjectsAssignedToRequest, New CustomKeyValuePair(Of String, Object)("RQ", aId))
             End If
 
             Return retval
@@ -183,7 +183,7 @@ Namespace Request
 
             ' Here the "RQ" pair carries the removed object's id, whereas the assign event carries
             ' the parent request id.
-            InsertEvent(lRequest, EventType.RQObjectRemoved, New CustomKeyValuePair(Of String, Object)("RQ", aObjectId))
+            InsertEvent(lRequest, EventType.ObjectsRemovedFromRequest, New CustomKeyValuePair(Of String, Object)("RQ", aObjectId))
         End Sub
 
     End Class

@@ -266,7 +266,7 @@ Namespace Request
       ' Only events are inserted here, each carrying the field's IE_VERSION. This method does not
       ' remove the entities from the context.
       For Each lInfoField As RndvRqIi In lInfoFieldsToDelete
-        InsertEvent(lInfoField, EventType.II_DELETED_FROM_IC_DEF, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
+        InsertEvent(lInfoField, EventType.DeleteInfoField, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
       Next lInfoField
     End Sub
 
@@ -503,7 +503,7 @@ Namespace Request
 
         lRndvRqIc.WHAT = What.RequestInfoCardCreated.GetDescription()
         Session.Context.RndvRqIc.AddFast(Session.Context, lRndvRqIc)
-        InsertEvent(lRndvRqIc, EventType.IP_ASSIGNED_TO_RQ,
+        InsertEvent(lRndvRqIc, EventType.RequestInfoCardCreated,
                     New CustomKeyValuePair(Of String, Object)("IP_VERSION", lRndvRqIc.IP_VERSION))
 
         '' return info card DTO
@@ -635,7 +635,7 @@ Namespace Request
                 lStub.ParentTemplateVersion = lTemplateVersion
                 lStubs.Add(New KeyValuePair(Of Stubs.InfoCardStub, IEntity)(lStub, lTemplateProfile))
             Next
-            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.INFO_CARD, aInitializer.RequestId.Value, aModifyFlag).ToList()
+            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.InfoCard, aInitializer.RequestId.Value, aModifyFlag).ToList()
         End Function
 
     Protected Overrides Function UpdateEntity(aStubToUpdate As Stubs.InfoCardStub) As InfoCardFullDTO
@@ -664,7 +664,7 @@ Namespace Request
       ' Access rights in the returned DTO are read from the stored card rows.
       lInfoCardDto.AccessRights = AccessRights.GetHeaders(lRndvRqIc.RQ, lRndvRqIc.IC, lRndvRqIc.ICNODE)
 
-      InsertEvent(lRndvRqIc, EventType.REQUEST_INFOCARD_UPDATED,
+      InsertEvent(lRndvRqIc, EventType.RequestInfoCardUpdated,
                   New CustomKeyValuePair(Of String, Object)("IP_VERSION", lRndvRqIc.IP_VERSION))
 
       Return lInfoCardDto
@@ -703,7 +703,7 @@ Namespace Request
 
       Session.Context.RndvRqIc.AddFast(Session.Context, lRndvRqIc)
 
-      InsertEvent(lRndvRqIc, EventType.IP_ASSIGNED_TO_RQ,
+      InsertEvent(lRndvRqIc, EventType.RequestInfoCardCreated,
                   New CustomKeyValuePair(Of String, Object)("IP_VERSION", lRndvRqIc.IP_VERSION))
 
       Dim lInfoCardDto As New InfoCardFullDTO
@@ -755,7 +755,7 @@ Namespace Request
       End If
 
       ' The event records RQ, IC and ICNODE of the card. A missing card raises NoInfoCard.
-      InsertEvent(lRndvRqIc, EventType.DELETE_IP_FROM_RQ_ON_BASE_OF_RT,
+      InsertEvent(lRndvRqIc, EventType.DeleteInfoCard,
                   New CustomKeyValuePair(Of String, Object)("RQ", lRndvRqIc.RQ),
                   New CustomKeyValuePair(Of String, Object)("IC", lRndvRqIc.IC),
                   New CustomKeyValuePair(Of String, Object)("ICNODE", lRndvRqIc.ICNODE))

@@ -44,7 +44,7 @@ Namespace Sample
                                                  lMsg.ToString)
                 ' The event key "SC" carries the parent ID here. The remove event carries the
                 ' child ID instead.
-                InsertEvent(lCurrentSample, EventType.ET_SC_ASSIGN_TO_SAMPLE, New CustomKeyValuePair(Of String, Object)("SC", aId))
+                InsertEvent(lCurrentSample, EventType.ObjectsAssignedToSample, New CustomKeyValuePair(Of String, Object)("SC", aId))
             End If
             Return lResult
         End Function
@@ -66,7 +66,7 @@ Namespace Sample
             Dim lHistoryDescription As String = HistoryManagerObject.GetWhatDescription(lItem, lMsg.ToString())
             HistoryObject.AddHistoryToEntity(lItem, lMsg.GetDescription(), String.Format(lHistoryDescription, "Sample", aDescription), lMsg.ToString())
             ' Unlike the assign event, "SC" carries the ID of the removed child.
-            InsertEvent(lItem, EventType.ET_SC_REMOVED_FROM_SAMPLE, New CustomKeyValuePair(Of String, Object)("SC", aObjectId))
+            InsertEvent(lItem, EventType.SampleRemovedFromSample, New CustomKeyValuePair(Of String, Object)("SC", aObjectId))
         End Sub
 
         ''' <summary>

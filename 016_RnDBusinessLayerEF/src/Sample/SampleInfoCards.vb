@@ -177,7 +177,7 @@ Namespace Sample
             CustomMapper.Map(lDbIc, lDto)
             lDto.AccessRights = AccessRights.GetHeaders(lDbIc.SC, lDbIc.IC, lDbIc.ICNODE)
 
-            InsertEvent(lDbIc, EventType.ModifySampleInfoCard, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lDbIc.IP_VERSION))
+            InsertEvent(lDbIc, EventType.SampleInfoCardUpdated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lDbIc.IP_VERSION))
 
             Return lDto
         End Function
@@ -214,7 +214,7 @@ Namespace Sample
 
 
             Session.Context.RndvScIc.AddFast(Session.Context, lDbIc)
-            InsertEvent(lDbIc, EventType.CreateSampleInfoCard, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lDbIc.IP_VERSION))
+            InsertEvent(lDbIc, EventType.SampleInfoCardCreated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lDbIc.IP_VERSION))
 
             Dim ldto = New InfoCardFullDTO()
             CustomMapper.Map(lDbIc, ldto)
@@ -276,7 +276,7 @@ Namespace Sample
 
             ' No row is removed here. Only the DeleteSampleInfoCard event is recorded, with the
             ' card's SC, IC and ICNODE.
-            InsertEvent(lDbInfoCard, EventType.DeleteSampleInfoCard, New CustomKeyValuePair(Of String, Object)("SC", lDbInfoCard.SC), New CustomKeyValuePair(Of String, Object)("IC", lDbInfoCard.IC), New CustomKeyValuePair(Of String, Object)("ICNODE", lDbInfoCard.ICNODE))
+            InsertEvent(lDbInfoCard, EventType.DeleteInfoCard, New CustomKeyValuePair(Of String, Object)("SC", lDbInfoCard.SC), New CustomKeyValuePair(Of String, Object)("IC", lDbInfoCard.IC), New CustomKeyValuePair(Of String, Object)("ICNODE", lDbInfoCard.ICNODE))
         End Sub
 
         Protected Overrides Function GetNextInfoProfiles(aInfoCardToAdd As InfoCardStub) As List(Of Decimal)
@@ -374,7 +374,7 @@ Namespace Sample
 
                 Session.Context.RndvScIc.AddFast(Session.Context, lInfoCard)
 
-                InsertEvent(lInfoCard, EventType.CreateSampleInfoCard, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lInfoCard.IP_VERSION))
+                InsertEvent(lInfoCard, EventType.SampleInfoCardCreated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lInfoCard.IP_VERSION))
 
                 Dim lDto = New InfoCardFullDTO()
                 CustomMapper.Map(lInfoCard, lDto)
@@ -553,7 +553,7 @@ Namespace Sample
 
             ' UpdateSampleInfoFields is recorded on every call. UpdateSampleInfoData is recorded
             ' only when some field's layout or title changed.
-            InsertEvent(lDbInfoCard, EventType.UpdateSampleInfoFields)
+            InsertEvent(lDbInfoCard, EventType.SampleInfoFieldUpdated)
 
             If lChanged Then
                 InsertEvent(lDbInfoCard, EventType.UpdateSampleInfoData)
@@ -571,7 +571,7 @@ Namespace Sample
             For Each lInfoFieldToDelete In lInfoFieldsToDelete
                 ' As with cards, only a DeleteSampleInfoFields event is recorded for each field,
                 ' carrying its IE_VERSION.
-                InsertEvent(lInfoFieldToDelete, EventType.DeleteSampleInfoFields, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoFieldToDelete.IE_VERSION})
+                InsertEvent(lInfoFieldToDelete, EventType.DeleteInfoField, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoFieldToDelete.IE_VERSION})
             Next
         End Sub
 

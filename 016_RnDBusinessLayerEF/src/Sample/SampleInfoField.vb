@@ -190,7 +190,7 @@ Namespace Sample
                 AssignedDocument.UpdateAssignedDocuments(lAssignedDocuments, New List(Of DocumentHeaderDTO), lInfoFieldEntity, whats, AdditionalIdentifierValues)
             End If
             ' The event records the definition version the field was created from.
-            InsertEvent(lInfoFieldEntity, EventType.SampleInfoFieldAdded, New CustomKeyValuePair(Of String, Object)() {
+            InsertEvent(lInfoFieldEntity, EventType.SampleInfoFieldCreated, New CustomKeyValuePair(Of String, Object)() {
                         New CustomKeyValuePair(Of String, Object) With {
                              .Key = "IE_VERSION",
                              .Value = lInfoFieldEntity.IE_VERSION}})
@@ -351,7 +351,7 @@ Namespace Sample
                 lInfoField.WHAT = What.SampleInfoFieldCreated.GetDescription
                 Me.Session.Context.RndvScIi.AddFast(Me.Session.Context, lInfoField)
 
-                InsertEvent(lInfoField, EventType.SampleInfoFieldAdded, New CustomKeyValuePair(Of String, Object)() {
+                InsertEvent(lInfoField, EventType.SampleInfoFieldCreated, New CustomKeyValuePair(Of String, Object)() {
                         New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION)})
 
                 Dim infoFieldNewDTO = New InfoFieldFullDTO()

@@ -127,7 +127,7 @@ Public Class SampleParameterDocuments
         Dim lAuthParameter As ObjectAuthorization = Session.Authorizer.GetParameterAuthorization(lParameterStub, False)
         If lAuthParameter.IsAuthorized = True Then
 
-            InsertEvent(lScPa, EventType.DeleteParameterDocument, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
+            InsertEvent(lScPa, EventType.ObjectDocumentRemoved, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
             Dim lScPaDc = Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.SampleId, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version)
             lScPaDc.SetAuditWhatDescription(What.ScpaDcRemoved.ToString(), Session, lScPaDc, Nothing)
 
@@ -226,7 +226,7 @@ Public Class SampleParameterDocuments
 
         End If
 
-        InsertEvent(lScPa, EventType.InsertParameterDocument, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
+        InsertEvent(lScPa, EventType.ObjectDocumentLinked, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
         Session.Context.RndvScPaDc.AddFast(Session.Context, aRndvScPaDc)
 
     End Sub

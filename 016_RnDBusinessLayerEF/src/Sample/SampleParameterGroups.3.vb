@@ -76,7 +76,7 @@ Namespace Sample
                     End Try
                 Next
                 ' SS_FROM and LC_SS_FROM both take the same value, lPg.SS as read at this point.
-                InsertEvent(lPg, EventType.ReanalyzeParameterGroup, New CustomKeyValuePair(Of String, Object)("TR_NO", SS_TRANS_NO), New CustomKeyValuePair(Of String, Object)("SS_FROM", lPg.SS), New CustomKeyValuePair(Of String, Object)("LC_SS_FROM", lPg.SS), New CustomKeyValuePair(Of String, Object)("PP_VERSION", lPg.PP_VERSION))
+                InsertEvent(lPg, EventType.ParameterGroupReanalysed, New CustomKeyValuePair(Of String, Object)("TR_NO", SS_TRANS_NO), New CustomKeyValuePair(Of String, Object)("SS_FROM", lPg.SS), New CustomKeyValuePair(Of String, Object)("LC_SS_FROM", lPg.SS), New CustomKeyValuePair(Of String, Object)("PP_VERSION", lPg.PP_VERSION))
             Else
                 Throw New BusinessException(objectAuthorization.AuthorizationResultMessage)
             End If

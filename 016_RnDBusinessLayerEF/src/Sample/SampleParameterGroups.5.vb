@@ -66,7 +66,7 @@ Partial Public Class SampleParameterGroups
 
             Session.Context.RndvScPg.AddFast(Session.Context, lSampleInfoCard)
             ' The creation event records the profile version and an empty target status.
-            InsertEvent(lSampleInfoCard, EventType.CreateParameterGroup, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lSampleInfoCard.PP_VERSION),
+            InsertEvent(lSampleInfoCard, EventType.ParameterGroupCreated, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lSampleInfoCard.PP_VERSION),
                         New CustomKeyValuePair(Of String, Object)("SS_TO", Nothing))
 
             Dim lParameterGroupDto = New ParameterGroupFullDTO()
@@ -240,7 +240,7 @@ Partial Public Class SampleParameterGroups
         If lSample IsNot Nothing Then
             lSample.RndvScPg.Add(lRndvScPg)
         End If
-        InsertEvent(lRndvScPg, EventType.CreateParameterGroup, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lRndvScPg.PP_VERSION),
+        InsertEvent(lRndvScPg, EventType.ParameterGroupCreated, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lRndvScPg.PP_VERSION),
                     New CustomKeyValuePair(Of String, Object)("SS_TO", Nothing))
 
         Dim lParameterGroupDto As New ParameterGroupFullDTO

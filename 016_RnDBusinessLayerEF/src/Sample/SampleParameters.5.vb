@@ -132,7 +132,7 @@ Namespace Sample
             End If
             ' A missing counter counts as 0, so the first reanalysis becomes 1.
             Dim aReanalysis = If(aScPa.REANALYSIS, 0) + 1
-            Dim aEventType = EventType.ReanalyseParameter
+            Dim aEventType = EventType.ParameterReanalysis
             If (Not aMethodReanalysis) Then
                 aEventType = EventType.ReanalyseOnTransition
                 ' On a transition the counter may jump to the highest method reanalysis, e.g.

@@ -234,7 +234,7 @@ Namespace Scheduler
 
             lExistScheduler = Me.GetSchedulerRecord(aParams, lSchedulerType)
             lExistScheduler.RndvScht = lSchedulerType
-            Me.InsertEvent(lExistScheduler, EventType.CreateSchedulerType, New CustomKeyValuePair(Of String, Object)("SCHT_VERSION", lExistScheduler.SCHT_VERSION))
+            Me.InsertEvent(lExistScheduler, EventType.SchedulerCreated, New CustomKeyValuePair(Of String, Object)("SCHT_VERSION", lExistScheduler.SCHT_VERSION))
             lExistScheduler.WHAT = What.SchedulerCreated.GetDescription()
             Me.Session.Context.RndvSch.AddFast(Me.Session.Context, lExistScheduler)
             CustomMapper.Map(lExistScheduler, lNewScheduler)
@@ -343,7 +343,7 @@ Namespace Scheduler
             lScheduerEntityClone.SchedulerGroup = Me.UpdateSchedulerGroup(lScheduerEntityClone.SchedulerGroup, lScheduerEntityClone.SchedulerGroupDescription)
             CustomMapper.Map(lScheduerEntityClone, lScheduler)
             lScheduler.WHAT = What.SchedulerAttributeUpdated.GetDescription()
-            Me.InsertEvent(lScheduler, EventType.UpdateSchedulerType, New CustomKeyValuePair(Of String, Object)("SHORT_DESC", lScheduler.SHORT_DESC))
+            Me.InsertEvent(lScheduler, EventType.SchedulerUpdated, New CustomKeyValuePair(Of String, Object)("SHORT_DESC", lScheduler.SHORT_DESC))
             Me.Session.Context.Entry(lScheduler).CurrentValues.SetValues(lScheduler)
         End Sub
 

@@ -207,7 +207,7 @@ Namespace Scheduler
             Next
             lEvent.START_DATE = Nothing
             lEvent.END_DATE = Nothing
-            InsertEvent(lEvent, EventType.DeleteEventByArchitect)
+            InsertEvent(lEvent, EventType.DeleteSchedulerEvent)
         End Sub
 #End Region
 

@@ -140,7 +140,7 @@ Namespace Scheduler
 
             lResult.AccessRights = AccessRights.GetHeaders(lFoundEntity.EV, lFoundEntity.IC, lFoundEntity.ICNODE)
             ' The edit event records the profile version the card was built from.
-            InsertEvent(lFoundEntity, EventType.InfoCardEdited_283, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lFoundEntity.IP_VERSION))
+            InsertEvent(lFoundEntity, EventType.InfoCardUpdated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lFoundEntity.IP_VERSION))
             Return lResult
         End Function
 
@@ -173,7 +173,7 @@ Namespace Scheduler
             Session.Context.RndvSchEvIc.Add(lEntity)
             ' The add event is queued on the same context as the entity, so both go through one
             ' save.
-            InsertEvent(lEntity, EventType.AutoInfoCardAdded_828, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
+            InsertEvent(lEntity, EventType.SchedulerEventInfoCardCreated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
 
             Dim lInfoCard = New InfoCardFullDTO()
             lInfoCard = InfoCardAssembler.MapToFull(lEntity)
@@ -210,7 +210,7 @@ Namespace Scheduler
                     lEventInfo.Add(New CustomKeyValuePair(Of String, Object)(lNextNodeKey & lCntr.ToString, lSpecIc.ICNODE))
                     lCntr += 1
                 Next
-                InsertEvent(aSpec, EventType.InfoCardDeleted_190, lEventInfo.ToArray)
+                InsertEvent(aSpec, EventType.DeleteInfoCard, lEventInfo.ToArray)
             End If
         End Sub
 

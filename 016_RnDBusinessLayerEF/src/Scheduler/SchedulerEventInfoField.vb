@@ -248,7 +248,7 @@ Namespace Scheduler
                 ' assigned to the new field.
                 AssignedDocument.UpdateAssignedDocuments(lDocuments, New List(Of DocumentHeaderDTO)(), ldlRndvSchEvIi, lWhatConverter, lAdditionalConfigObjectDescKeyValues)
             End If
-            InsertEvent(ldlRndvSchEvIi, EventType.SchedulerEventInfoFieldCreated, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = ldlRndvSchEvIi.IE_VERSION}})
+            InsertEvent(ldlRndvSchEvIi, EventType.InfoFieldCreated, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = ldlRndvSchEvIi.IE_VERSION}})
             Dim ldlSchedulerEventInfoFieldDTO = New InfoFieldFullDTO()
             ModelAssemblers.SchedulerEventInfoCardAssembler.Map(ldlRndvSchEvIi, ldlSchedulerEventInfoFieldDTO)
             Return ldlSchedulerEventInfoFieldDTO
@@ -288,7 +288,7 @@ Namespace Scheduler
             End If
             ' The event is inserted after the entity holds its new values, so the audit records
             ' the state after the change.
-            InsertEvent(lInfoField, EventType.SchedulerEventInfoFieldUpdated, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION)})
+            InsertEvent(lInfoField, EventType.InfoFieldUpdated, New CustomKeyValuePair(Of String, Object)() {New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION)})
 
             CustomMapper.Map(aInfoFieldStub, lNewInfoFieldDto)
 

@@ -555,7 +555,7 @@ Public Partial Class Workflow
         ' CreateWorkflowDetails.
         aParams.ShortDescription = lWorkflowFull.ShortDescription
         'Log History
-        InsertEvent(lRndvWf, EventType.Creation, New CustomKeyValuePair(Of String, Object)("WF_TP_VERSION", lRndvWf.WF_TP_VERSION))
+        InsertEvent(lRndvWf, EventType.WorkflowCreated, New CustomKeyValuePair(Of String, Object)("WF_TP_VERSION", lRndvWf.WF_TP_VERSION))
         lRndvWf.WHAT = What.But704.GetDescription()
         Session.Context.RndvWf.AddFast(Session.Context, lRndvWf)
         lWorkflowFull.AccessRight = Global.RnD.Common.Enums.AccessRight.Write

@@ -100,7 +100,7 @@ Namespace Workflow
 			lDTO.AccessRights = AccessRights.GetHeaders(lIc.WF, lIc.IC, lIc.ICNODE)
 			' The event carries the profile version, so the event log shows which version the card
 			' was built from.
-			InsertEvent(lIc, EventType.InfoCardHeaderUpdated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lIc.IP_VERSION))
+			InsertEvent(lIc, EventType.InfoCardUpdated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lIc.IP_VERSION))
 			Return lDTO
 		End Function
 
@@ -113,7 +113,7 @@ Namespace Workflow
 			    .EXEC_END_DATE = aStubToAdd.ExecutionEndDate, .STEP_SS = aStubToAdd.StepStatus,
 			    .IS_PROTECTED = aStubToAdd.IsProtected, .HIDDEN = aStubToAdd.IsHidden, .LOG_HS = aStubToAdd.LogHistory, .SS = 1000000, .ALLOW_MODIFY = AllowModify.Yes, .ACTIVE = NullableBool.True, .LC = aStubToAdd.Lifecycle, .LC_VERSION = aStubToAdd.LifeCycleVersion, .IMG_LINK = aStubToAdd.ImageLink, .WHAT = What.InfoCardCreated.GetDescription(), .DSP_TITLE=aStubToAdd.DisplayTitle, .FREQ_TP = aStubToAdd.FrequencyType, .OverridableParentView = aStubToAdd.OverridableParentView}
 			Session.Context.RndvWfIc.Add(lNewInfoCard)
-			InsertEvent(lNewInfoCard, EventType.InfoCard,
+			InsertEvent(lNewInfoCard, EventType.WorkflowInfoCardCreated,
 				New CustomKeyValuePair(Of String, Object)("IP_VERSION", lNewInfoCard.IP_VERSION))
 			Dim lDTO As InfoCardFullDTO = New InfoCardFullDTO()
 			lDTO = InfoCardAssembler.MapToFull(lNewInfoCard)

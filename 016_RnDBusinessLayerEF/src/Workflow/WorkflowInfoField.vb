@@ -186,7 +186,7 @@ Namespace Workflow
                 Dim lNewInfoField = Session.Context.RndvWfIi.FirstOrDefault(Function(x) x.WF = aNewInfoFieldDTO.ParentId.Value AndAlso
                                                                                         x.ICNODE = aNewInfoFieldDTO.InfoCardNodeNumber.Value AndAlso
                                                                                         x.IINODE = aNewInfoFieldDTO.InfoFieldNodeNumber.Value)
-                InsertEvent(lNewInfoField, EventType.INFO_FIELD_UPDATED)
+                InsertEvent(lNewInfoField, EventType.WorkflowInfoFieldUpdated)
             End If
             Return lUpdateSuccess
         End Function
@@ -377,7 +377,7 @@ Namespace Workflow
             End If
 
             Session.Context.RndvWfIi.AddFast(Session.Context, lInfoField)
-            InsertEvent(lInfoField, RnD.Common.Enums.EventType.INFO_FIELD_ADDED, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
+            InsertEvent(lInfoField, RnD.Common.Enums.EventType.WorkflowInfoFieldCreated, New CustomKeyValuePair(Of String, Object)() With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION})
 
             Dim lInfoFieldDTO As New InfoFieldFullDTO
             Return WorkflowInfoFieldAssambler.Map(lInfoField)
@@ -575,7 +575,7 @@ Namespace Workflow
                 lInfoField.WHAT = RnD.Common.Enums.What.InfoFieldCreated.GetDescription
                 Session.Context.RndvWfIi.AddFast(Session.Context, lInfoField)
                 ' The event records the definition version carried over from the source.
-                InsertEvent(lInfoField, EventType.INFO_FIELD_ADDED, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
+                InsertEvent(lInfoField, EventType.WorkflowInfoFieldCreated, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
 
                 Dim lInfoFieldDTO As New InfoFieldFullDTO
                 lInfoFieldDTO = WorkflowInfoFieldAssambler.Map(lInfoField)

@@ -152,7 +152,7 @@ Namespace WorkflowTemplate
             ' This requires an object definition for ICMWorkflowCollection, a transition leaving
             ' status 1000002 in its default lifecycle, the target status row and an active
             ' lifecycle; the code does not check for missing rows.
-            Dim lObjDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = RnD.Common.Enums.ObjectType.ICMWorkflowCollection Select lDef).FirstOrDefault()
+            Dim lObjDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = RnD.Common.Enums.ObjectType.WorkflowTemplate Select lDef).FirstOrDefault()
             Dim lObjectStatusTransition = (From lSs In Session.Context.RndvLcTr Where lSs.LC = lObjDef.DEF_LC AndAlso lSs.SS_FROM = 1000002 Select lSs).FirstOrDefault()
             Dim lStatusFlags = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lObjectStatusTransition.SS_TO Select lFlags).FirstOrDefault()
 
@@ -180,7 +180,7 @@ Namespace WorkflowTemplate
 
             ' Initialize empty list of attributes
             lWorkflowTemplate.Attributes = New List(Of AttributeDTO)
-            lWorkflowTemplate.AccessRights = lManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.ICMWorkflowCollection)
+            lWorkflowTemplate.AccessRights = lManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.WorkflowTemplate)
 
             Return lWorkflowTemplate
         End Function

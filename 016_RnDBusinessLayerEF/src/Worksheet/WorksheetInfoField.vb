@@ -190,7 +190,7 @@ Namespace Worksheet
                 AssignedDocument.UpdateAssignedDocuments(lDocumentDTOs, New List(Of DocumentHeaderDTO), lNewObject, lDocumentWhatTypes, lCustomColumns)
             End If
 
-            InsertEvent(lNewObject, EventType.WSINF_CRE,
+            InsertEvent(lNewObject, EventType.InfoFieldCreated,
                         New CustomKeyValuePair(Of String, Object)() {
                             New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lNewObject.IE_VERSION}})
 
@@ -245,7 +245,7 @@ Namespace Worksheet
                 lInfoField.WHAT = What.WRKSH_INF_UPD.GetDescription()
             End If
 
-            InsertEvent(lInfoField, EventType.WSINF_UPD, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
+            InsertEvent(lInfoField, EventType.InfoFieldUpdated, New CustomKeyValuePair(Of String, Object)("IE_VERSION", lInfoField.IE_VERSION))
 
             InfoCardValueList.UpdateLocalizableValues(lInfoField, lInfoField.RndvIe, lInfoFieldValueList, lValueListType, False)
 

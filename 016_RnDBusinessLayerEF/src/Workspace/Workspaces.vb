@@ -491,7 +491,7 @@ Public Class Workspaces
         End If
 
         Session.Context.RndvWpContent.RemoveFast(Session.Context, lWorkspaceContent)
-        InsertEvent(aRndvWp, EventType.WorkspaceEntry_OBJECT_ADDED,
+        InsertEvent(aRndvWp, EventType.WorkspaceContentChanged,
                     New CustomKeyValuePair(Of String, Object)("WP", aRndvWp.WP),
                     New CustomKeyValuePair(Of String, Object)("OBJECT_TYPE", aEntityObjectType),
                     New CustomKeyValuePair(Of String, Object)("UNIQUE_ID", aEntityUniqueId))
@@ -553,7 +553,7 @@ Public Class Workspaces
         AddAuditDescription(aEntity, lWorkspaceContent, AuditActions.Added)
 
         Session.Context.RndvWpContent.AddFast(Session.Context, lWorkspaceContent)
-        InsertEvent(aRndvWp, EventType.WorkspaceEntry_OBJECT_ADDED,
+        InsertEvent(aRndvWp, EventType.WorkspaceContentChanged,
                     New CustomKeyValuePair(Of String, Object)("WP", aRndvWp.WP),
                     New CustomKeyValuePair(Of String, Object)("OBJECT_TYPE", ObjectContext.GetObjectType(aEntity.GetType()).Name),
                     New CustomKeyValuePair(Of String, Object)("UNIQUE_ID", aEntity.UNIQUE_ID))

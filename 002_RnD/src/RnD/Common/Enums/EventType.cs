@@ -669,5 +669,242 @@ namespace RnD.Common.Enums
         WorksheetMethodAssigned = 284,
         [Description("WorksheetMethodResultUpdated")]
         WorksheetMethodResultUpdated = 285,
+
+        // Events the business layer (016) raises, numbered on from the last stored one; each code is its name.
+        /// <summary>
+        /// Add
+        /// </summary>
+        [Description("Add")]
+        Add = 286,
+        /// <summary>
+        /// Add Specification Group
+        /// </summary>
+        [Description("AddSpecificationGroup")]
+        AddSpecificationGroup = 287,
+        /// <summary>
+        /// Add User Task
+        /// </summary>
+        [Description("AddUserTask")]
+        AddUserTask = 288,
+        /// <summary>
+        /// Add Version
+        /// </summary>
+        [Description("AddVersion")]
+        AddVersion = 289,
+        /// <summary>
+        /// Approve
+        /// </summary>
+        [Description("Approve")]
+        Approve = 290,
+        /// <summary>
+        /// Calculate Critical Tasks Event
+        /// </summary>
+        [Description("CalculateCriticalTasksEvent")]
+        CalculateCriticalTasksEvent = 291,
+        /// <summary>
+        /// Calculate Working Avg Day Log
+        /// </summary>
+        [Description("CalculateWorkingAvgDayLog")]
+        CalculateWorkingAvgDayLog = 292,
+        /// <summary>
+        /// Calculate Working Days Log
+        /// </summary>
+        [Description("CalculateWorkingDaysLog")]
+        CalculateWorkingDaysLog = 293,
+        /// <summary>
+        /// Canceled Configuration Element Activation
+        /// </summary>
+        [Description("CanceledConfigurationElementActivation")]
+        CanceledConfigurationElementActivation = 294,
+        /// <summary>
+        /// Change Life Cycle State
+        /// </summary>
+        [Description("ChangeLifeCycleState")]
+        ChangeLifeCycleState = 295,
+        /// <summary>
+        /// Changes In Assignment
+        /// </summary>
+        [Description("ChangesInAssignment")]
+        ChangesInAssignment = 296,
+        /// <summary>
+        /// Competence Training Differences
+        /// </summary>
+        [Description("CompetenceTrainingDifferences")]
+        CompetenceTrainingDifferences = 297,
+        /// <summary>
+        /// Complete
+        /// </summary>
+        [Description("Complete")]
+        Complete = 298,
+        /// <summary>
+        /// Copy Document
+        /// </summary>
+        [Description("CopyDocument")]
+        CopyDocument = 299,
+        /// <summary>
+        /// Copy Parameter
+        /// </summary>
+        [Description("CopyParameter")]
+        CopyParameter = 300,
+        /// <summary>
+        /// Delete Plate Info Fields
+        /// </summary>
+        [Description("DeletePlateInfoFields")]
+        DeletePlateInfoFields = 301,
+        /// <summary>
+        /// Edit
+        /// </summary>
+        [Description("Edit")]
+        Edit = 302,
+        /// <summary>
+        /// Edit Version
+        /// </summary>
+        [Description("EditVersion")]
+        EditVersion = 303,
+        /// <summary>
+        /// Equipment Sample Created By Intervention
+        /// </summary>
+        [Description("EquipmentSampleCreatedByIntervention")]
+        EquipmentSampleCreatedByIntervention = 304,
+        /// <summary>
+        /// Equipment Used For Intervention Sample
+        /// </summary>
+        [Description("EquipmentUsedForInterventionSample")]
+        EquipmentUsedForInterventionSample = 305,
+        /// <summary>
+        /// IC II Updated
+        /// </summary>
+        [Description("IC_II_UPDATED")]
+        IC_II_UPDATED = 306,
+        /// <summary>
+        /// Import Attachment
+        /// </summary>
+        [Description("ImportAttachment")]
+        ImportAttachment = 307,
+        /// <summary>
+        /// Info Field Overruled Info Card
+        /// </summary>
+        [Description("InfoFieldOverruledInfoCard")]
+        InfoFieldOverruledInfoCard = 308,
+        /// <summary>
+        /// Info Field Revision Created
+        /// </summary>
+        [Description("InfoFieldRevisionCreated")]
+        InfoFieldRevisionCreated = 309,
+        /// <summary>
+        /// Info Value Changed
+        /// </summary>
+        [Description("INFO_VALUE_CHANGED")]
+        INFO_VALUE_CHANGED = 310,
+        /// <summary>
+        /// Insert Document Header
+        /// </summary>
+        [Description("InsertDocumentHeader")]
+        InsertDocumentHeader = 311,
+        /// <summary>
+        /// Insert Plate Info Fields
+        /// </summary>
+        [Description("InsertPlateInfoFields")]
+        InsertPlateInfoFields = 312,
+        /// <summary>
+        /// IWF Tasks Assign To Committee
+        /// </summary>
+        [Description("IWFTasksAssignToCommittee")]
+        IWFTasksAssignToCommittee = 313,
+        /// <summary>
+        /// IWF Tasks Assign To Committee By Scenario
+        /// </summary>
+        [Description("IWFTasksAssignToCommitteeByScenario")]
+        IWFTasksAssignToCommitteeByScenario = 314,
+        /// <summary>
+        /// Parameter Value Entry
+        /// </summary>
+        [Description("ParameterValueEntry")]
+        ParameterValueEntry = 315,
+        /// <summary>
+        /// Photo Canceled
+        /// </summary>
+        [Description("PhotoCanceled")]
+        PhotoCanceled = 316,
+        /// <summary>
+        /// Reanalyse On Transition
+        /// </summary>
+        [Description("ReanalyseOnTransition")]
+        ReanalyseOnTransition = 317,
+        /// <summary>
+        /// Remove Assigned Request Specification
+        /// </summary>
+        [Description("RemoveAssignedRequestSpecification")]
+        RemoveAssignedRequestSpecification = 318,
+        /// <summary>
+        /// Request Sample Changed
+        /// </summary>
+        [Description("RequestSampleChanged")]
+        RequestSampleChanged = 319,
+        /// <summary>
+        /// Requirements Canceled
+        /// </summary>
+        [Description("RequirementsCanceled")]
+        RequirementsCanceled = 320,
+        /// <summary>
+        /// Sample Created In Sample Plan
+        /// </summary>
+        [Description("SampleCreatedInSamplePlan")]
+        SampleCreatedInSamplePlan = 321,
+        /// <summary>
+        /// Sample Details Created
+        /// </summary>
+        [Description("SampleDetailsCreated")]
+        SampleDetailsCreated = 322,
+        /// <summary>
+        /// Scoring Canceled
+        /// </summary>
+        [Description("ScoringCanceled")]
+        ScoringCanceled = 323,
+        /// <summary>
+        /// Scoring Measure Canceled
+        /// </summary>
+        [Description("ScoringMeasureCanceled")]
+        ScoringMeasureCanceled = 324,
+        /// <summary>
+        /// Scoring Text Canceled
+        /// </summary>
+        [Description("ScoringTextCanceled")]
+        ScoringTextCanceled = 325,
+        /// <summary>
+        /// Submit
+        /// </summary>
+        [Description("Submit")]
+        Submit = 326,
+        /// <summary>
+        /// Test Plan Item Assigned
+        /// </summary>
+        [Description("TestPlanItemAssigned")]
+        TestPlanItemAssigned = 327,
+        /// <summary>
+        /// Update Manually Added Info Card
+        /// </summary>
+        [Description("UpdateManuallyAddedInfoCard")]
+        UpdateManuallyAddedInfoCard = 328,
+        /// <summary>
+        /// Update Plate Info Fields
+        /// </summary>
+        [Description("UpdatePlateInfoFields")]
+        UpdatePlateInfoFields = 329,
+        /// <summary>
+        /// Update Sample Info Data
+        /// </summary>
+        [Description("UpdateSampleInfoData")]
+        UpdateSampleInfoData = 330,
+        /// <summary>
+        /// Update Specification Group
+        /// </summary>
+        [Description("UpdateSpecificationGroup")]
+        UpdateSpecificationGroup = 331,
+        /// <summary>
+        /// Update User Task
+        /// </summary>
+        [Description("UpdateUserTask")]
+        UpdateUserTask = 332
     }
 }

@@ -4993,6 +4993,43 @@ namespace RnD.Common.Enums {
         /// <summary>
         /// WS Info Card Update
         /// </summary>
-        WSInfoCardUpdate
+        WSInfoCardUpdate,
+
+        /// <summary>
+        /// Add Pp Pr Au
+        /// </summary>
+        AddPpPrAu,
+        /// <summary>
+        /// Delete Pp Pr Au
+        /// </summary>
+        DeletePpPrAu,
+        /// <summary>
+        /// Specific Context ADD
+        /// </summary>
+        SPECIFIC_CONTEXT_ADD,
+        /// <summary>
+        /// Specific Context Change
+        /// </summary>
+        SPECIFIC_CONTEXT_CHANGE,
+        /// <summary>
+        /// Specific Definition ADD
+        /// </summary>
+        SPECIFIC_DEFINITION_ADD,
+        /// <summary>
+        /// Specific Definition Change
+        /// </summary>
+        SPECIFIC_DEFINITION_CHANGE,
+        /// <summary>
+        /// Specific Parameter Profile ADD
+        /// </summary>
+        SPECIFIC_PARAMETER_PROFILE_ADD,
+        /// <summary>
+        /// Specific Parameter Profile Change
+        /// </summary>
+        SPECIFIC_PARAMETER_PROFILE_CHANGE,
+        /// <summary>
+        /// Update Pp Pr Au
+        /// </summary>
+        UpdatePpPrAu
     }
 }
