@@ -16,6 +16,43 @@ Namespace Request
 
 #Region "Create new request"
 
+        ''' <summary>
+        ''' Creates a request from aParams (its id, template, version, reference date, short
+        ''' description and description): the request record with the template's data and a code
+        ''' (a child's from its father's template when aFatherRequest is given), the template's
+        ''' parameter profiles, attributes (with those of the template link aLink), locations and info
+        ''' cards, and the default access rights. Samples are created later (CreateSamplingDetails).
+        ''' </summary>
+        Friend Function CreateRequestInternal(aParams As Stubs.InitializerStub,
+                                              aExtendedParameters As List(Of Common.ExtendedParameter),
+                                              aPreference As RqCreateSc,
+                                              aContext As List(Of BusinessLayer.Interfaces.Model.ContextKeyDTO),
+                                              Optional aLink As RequestTemplateRelation = Nothing,
+                                              Optional aFatherRequest As BusinessLayer.Interfaces.Model.RequestHeaderDTO = Nothing) As BusinessLayer.Interfaces.Model.RequestFullDTO
+            Dim lTemplate = GetValidatedRequestTemplate(aParams.Template, aParams.TemplateVersion)
+            If lTemplate Is Nothing Then Throw New BusinessException(GetTranslatedException("RequestTemplateNotFound"))
+            If Session.Context.RndvRq.FindFast(Session.Context, aParams.RequestId) IsNot Nothing Then
+                Throw New BusinessException(String.Format(GetTranslatedException("RequestExists"), aParams.ShortDescription))
+            End If
+
+            Dim lRequest = GetRequestRecord(aParams, lTemplate, aPreference, aFatherRequest)
+            lRequest.RT = lTemplate.RT
+            lRequest.RT_VERSION = lTemplate.VERSION
+            aParams.ShortDescription = lRequest.RQ_VALUE
+            InsertEvent(lRequest, EventType.RequestCreated, New CustomKeyValuePair(Of String, Object)("RT_VERSION", lRequest.RT_VERSION))
+            Session.Context.RndvRq.AddFast(Session.Context, lRequest)
+            CreateParameterProfilesBasedOnRequestTemplate(lTemplate.RT, lTemplate.VERSION, lRequest.RQ)
+
+            Dim lResult As New BusinessLayer.Interfaces.Model.RequestFullDTO
+            Common.CustomMapper.Map(lRequest, lResult)
+            lResult.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
+            lResult.AccessRights = AccessRights.GetDefaultAccessRights().ToList()
+            lResult.Attributes = Attributes.InheritAttributes(lRequest.RQ, lTemplate, aLink, aContext)
+            lResult.LocationTypes = Locations.AddRequestLocations(lRequest.RQ, lTemplate, aContext)
+            lResult.InfoCards = InfoCards.CreateDetails(InfoCards.InitializeDetails(aParams, -1 * ModifyFlag.DESC, aContext)).AsQueryable
+            Return lResult
+        End Function
+
 
 #Region "Request creation helper methods"
 

@@ -136,6 +136,13 @@ Partial Friend Class Request
     End Function
 
     ''' <summary>
+    ''' A link of the request that was added in this context and is not saved yet.
+    ''' </summary>
+    Private Shared Function IsSameRndvRqSc(aEntry As Infrastructure.DbEntityEntry(Of Global.RnD.Model.EF.RndvRqSc), aRequestId As Decimal?) As Boolean
+        Return aEntry.State = EntityState.Added AndAlso aEntry.Entity.RQ = aRequestId
+    End Function
+
+    ''' <summary>
     ''' Child requests are checked first, each recursively with its own ID, then this request's info
     ''' cards, attributes and samples. Empty sections are skipped.
     ''' </summary>

@@ -58,6 +58,13 @@ Namespace Request
     End Function
 
     ''' <summary>
+    ''' The child template a template link leads to, at the version in force.
+    ''' </summary>
+    Private Function NavigateRndvRtChild(aLink As RequestTemplateRelation) As RequestTemplateRecord
+      Return New Navigable.NavigableRndvRtRt(Session, aLink).RndvRtChild
+    End Function
+
+    ''' <summary>
     ''' Returns the highest existing SEQ for the request plus 1, or 1 when there is none. For
     ''' example, SEQs 1, 2 and 5 give 6, and gaps are never reused.
     ''' </summary>
