@@ -40,10 +40,10 @@ Namespace Sample
 					Log.ErrorFormat("Sample with Id '{0}' was not found!", lFirstMix.Sample)
 					Throw New BusinessException(String.Format(GetTranslatedException("SampleNotFound")))
 				End If
-				' Entries that Translate.ToParameterGroup maps to Nothing are dropped before
+				' Entries that GetParameterGroupStub maps to Nothing are dropped before
 				' saving.
 				Dim lParameterGroupStubs =
-					(From aX In aMixedParameterGroup Order By aX.Position Select Translate.ToParameterGroup(aX)).Where(Function(x) x IsNot Nothing).ToList
+					(From aX In aMixedParameterGroup Order By aX.Position Select ParameterGroups.GetParameterGroupStub(lSample, aX)).Where(Function(x) x IsNot Nothing).ToList
 
 				If lParameterGroupStubs.LongCount > 0 Then
 					Dim lPpObjects = From lPpObject In Session.Context.RndvObjects Where lPpObject.DESCRIPTION = "Parameter Profile"

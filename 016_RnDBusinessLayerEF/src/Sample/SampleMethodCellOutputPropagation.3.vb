@@ -37,6 +37,22 @@ Partial Public Class SampleMethodCellOutputPropagation
         Return Not lNotCompletedCells.Any
     End Function
 
+    ''' <summary>
+    ''' Cells whose content is a table or a sheet, not one value: they do not count in the check of
+    ''' single-valued mandatory cells.
+    ''' </summary>
+    Private Shared ReadOnly MultiValueCellTypes As RnD.Common.Enums.CellType() = {RnD.Common.Enums.CellType.TableInput, RnD.Common.Enums.CellType.SpreadSheet}
+
+    ''' <summary>
+    ''' The output row of the method cell: same sample, group, parameter and method (with their
+    ''' nodes) and cell.
+    ''' </summary>
+    Private Shared Function CellIdentifierMatch(aOutput As Global.RnD.Model.EF.RndvScMeCellOutput, aCell As Stubs.MethodCellStub) As Boolean
+        Return aOutput.SC = aCell.SampleId AndAlso aOutput.PG = aCell.ParameterGroup AndAlso aOutput.PGNODE = aCell.ParameterGroupNode AndAlso
+               aOutput.PA = aCell.Parameter AndAlso aOutput.PANODE = aCell.ParameterNode AndAlso aOutput.ME = aCell.Method AndAlso
+               aOutput.MENODE = aCell.MethodNode AndAlso aOutput.CELL = aCell.Cell
+    End Function
+
     Private Shared Function CellsHasValue(aCell As Stubs.MethodCellStub) As Boolean
         ' A ValueF of 0 counts as a value, while a whitespace-only ValueS does not.
         Return aCell.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aCell.ValueS)

@@ -194,6 +194,18 @@ Namespace Sample
 
         End Sub
 
+        ''' <summary>
+        ''' The parameters of the output's parameter group node in node order, the new parameter
+        ''' last, so the save numbers it after them.
+        ''' </summary>
+        Private Shared Function GetOrderedParameterStubList(aExistingParameters As List(Of ParameterStub), aNewParameter As ParameterStub, aMethodCellOutput As MethodCellOutputStub) As List(Of ParameterStub)
+            Dim lGroupNode = If(aMethodCellOutput.SaveParameterGroupNode, 0D)
+            Dim lResult = aExistingParameters.Where(Function(x) x.ParameterGroup = aMethodCellOutput.SaveParameterGroup AndAlso x.ParameterGroupNode = lGroupNode).
+                OrderBy(Function(x) x.ParameterNode).ToList()
+            lResult.Add(aNewParameter)
+            Return lResult
+        End Function
+
 #End Region
 
 #End Region

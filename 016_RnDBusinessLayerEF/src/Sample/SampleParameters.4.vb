@@ -17,6 +17,14 @@ Partial Public Class SampleParameters
     Inherits SavableBusinessObject(Of ParameterStubBase, ParameterStub, ParameterFullDTO)
     Implements ISampleParameters
 
+    ''' <summary>
+    ''' The numbers the assignment rules compare with: no minimum number of results (-1), the
+    ''' slash ('/') parameter placeholder (-6) and no node or id yet (0).
+    ''' </summary>
+    Private Const NUMBER_MINUS_ONE As Decimal = -1D
+    Private Const NUMBER_MINUS_SIX As Decimal = -6D
+    Private Const NUMBER_ZERO As Decimal = 0D
+
 #Region "IPersistable Implementation"
 
     Protected Overrides Function UpdateEntity(aStubToUpdate As ParameterStub) As ParameterFullDTO

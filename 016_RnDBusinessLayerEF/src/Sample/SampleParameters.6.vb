@@ -59,7 +59,7 @@ Partial Public Class SampleParameters
             aParameterToSave.Reanalysis = lParameterForReanalysis.Reanalysis
         End If
 
-        aParameterToSave.ExecutionEndDate = ClientTimeZoneNow()
+        aParameterToSave.ExecutionEndDate = TimeZone.ClientTimeZoneNow()
         UpdateParameter(aParameterToSave, EventType.ParameterValueEntry)
     End Sub
 
@@ -78,7 +78,7 @@ Partial Public Class SampleParameters
             lParameterToCopy.VALUE_S = Nothing
             lParameterToCopy.EXEC_END_DATE = Nothing
             lParameterToCopy.EXEC_START_DATE = Nothing
-            lParameterToCopy.ASSIGN_DATE = ClientTimeZoneNow()
+            lParameterToCopy.ASSIGN_DATE = TimeZone.ClientTimeZoneNow()
             ' The copy always gets this fixed SS value, whatever the source had.
             lParameterToCopy.SS = 1000000D
             ' The version is cached per LC in the session, so the first parameter copied with a

@@ -174,6 +174,21 @@ Namespace Sample
             End If
         End Sub
 
+        ''' <summary>
+        ''' A document of the parameter's results (its type is the results document type).
+        ''' </summary>
+        Private Function IsDocumentTypeMatch(aDocument As ParameterDocumentDTO) As Boolean
+            Return aDocument?.Document?.DocumentType IsNot Nothing AndAlso
+                String.Equals(aDocument.Document.DocumentType.Description, mDocumenTypeResults, StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        ''' <summary>
+        ''' An entity added in this context and not saved yet.
+        ''' </summary>
+        Private Function IsAdded(aEntity As Object) As Boolean
+            Return Session.Context.Entry(aEntity).State = System.Data.Entity.EntityState.Added
+        End Function
+
     End Class
 
 End Namespace
