@@ -79,7 +79,7 @@ Namespace Common
 		''' <param name="aValue">The value.</param>
 		''' <param name="aTextValue">The text value.</param>
 		''' <param name="aFormat">A format string to use to format the result (the default LorriVio formatting is used if absent)</param>
-		Public Function FormatResult(aValue As Decimal?, aTextValue As String, aFormat As String) As FormattedValueDTO
+		Public Function FormatResult(aValue As Decimal?, aTextValue As String, aFormat As String) As FormattedValueDTO Implements IValueFormatter.FormatResult
 			Dim lFormat As String
 			Dim lFormatType As Format
 			Dim lFormatValue As String
@@ -230,7 +230,7 @@ Namespace Common
 			Return lLookUpResult
 		End Function
 
-		Public Function GetLookUpValues() As ValueList(Of LookUpDTO)
+		Public Function GetLookUpValues() As ValueList(Of LookUpDTO) Implements IValueFormatter.GetLookUpValues
 			Dim lLookUpResult As New ValueList(Of LookUpDTO)
 			Dim lLookUpRDTO As LookUpDTO
 			Dim lLookUpList As List(Of RndvLu)
