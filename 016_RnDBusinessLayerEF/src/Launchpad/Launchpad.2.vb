@@ -105,7 +105,7 @@ Namespace Launchpad
         ''' Creates a global launchpad
         ''' </summary>
         ''' <param name="aLaunchpad">Launchpad to be created</param>
-        Public Sub CreateGlobalLaunchpad(aLaunchpad As LaunchpadDTO)
+        Public Sub CreateGlobalLaunchpad(aLaunchpad As LaunchpadDTO) Implements ILaunchpad.CreateGlobalLaunchpad
             ' The ID is assigned before mapping so the launchpad row and its widget links share
             ' it.
             aLaunchpad.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvLp)
@@ -132,7 +132,7 @@ Namespace Launchpad
             Next
         End Sub
 
-        Public Sub DiscardGlobalLaunchpad(launchpadId As Decimal)
+        Public Sub DiscardGlobalLaunchpad(launchpadId As Decimal) Implements ILaunchpad.DiscardGlobalLaunchpad
             Dim userLaunchpad = Session.Context.RndvLp.FindFast(Session.Context, launchpadId)
 
             ' The links are loaded into memory before they are removed along with the launchpad.
@@ -148,7 +148,7 @@ Namespace Launchpad
         ''' <summary>
         ''' Creates a custom launchpad or updates the widgets of an existing custom launchpad
         ''' </summary>
-        Public Sub CreateCustomLaunchpad(launchpad As LaunchpadDTO)
+        Public Sub CreateCustomLaunchpad(launchpad As LaunchpadDTO) Implements ILaunchpad.CreateCustomLaunchpad
             Dim currentUserId = Session.User.UserId
             'Check to see if the user already has a custom launchpad
             Dim existingLaunchpad = Session.Context.RndvLp.Where(Function(x) x.SHORT_DESC = "CUSTOM" AndAlso x.OWNER.Value = currentUserId)
@@ -172,7 +172,7 @@ Namespace Launchpad
                     Next
                 End If
 
-                SetLaunchpadUsPref(lLaunchpadId, currentUserId)
+                SetLaunchpadUsPref(lLaunchpadId, {currentUserId})
             Else
                 ' These values are set before mapping so the new row carries them.
                 launchpad.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvLp)
@@ -194,7 +194,7 @@ Namespace Launchpad
                 Next
 
                 'Set the new created Launchpad as the User Defined Launchpd for the current User
-                SetLaunchpadUsPref(launchpad.ID, currentUserId)
+                SetLaunchpadUsPref(launchpad.ID, {currentUserId})
 
                 ' The user-launchpad record is added only when the custom launchpad is first
                 ' created.

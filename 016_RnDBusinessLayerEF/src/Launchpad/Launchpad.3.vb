@@ -22,11 +22,11 @@ Namespace Launchpad
 #Region "Global Launchpad"
 
         <Log>
-        Public Sub DiscardCustomLaunchpad()
+        Public Sub DiscardCustomLaunchpad() Implements ILaunchpad.DiscardCustomLaunchpad
             Dim currentUserId As Decimal = Session.User.UserId
             ' Assumes the current user owns at most one custom launchpad, because SingleOrDefault
             ' throws if there is more than one.
-            Dim customLaunchpad = Session.Context.RndvLp.SingleOrDefault(Function(x) x.OWNER = currentUserId AndAlso x.TYPE = LauchpadType.Custom)
+            Dim customLaunchpad = Session.Context.RndvLp.SingleOrDefault(Function(x) x.OWNER = currentUserId AndAlso x.TYPE = LaunchpadType.Personal)
             Dim customWidgets = Session.Context.RndvLpWdg.Where(Function(x) x.LP = customLaunchpad.LP).ToList()
 
             RemoveLaunchpadData(customWidgets, customLaunchpad)

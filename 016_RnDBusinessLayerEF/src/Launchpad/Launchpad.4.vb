@@ -23,7 +23,7 @@ Partial Public Class Launchpad
             Throw New BusinessException(String.Format(GetTranslatedException("GetTaskDefinitionFailed")))
         End If
 
-        For Each filter In aWidget.FilterList
+        For Each filter As TaskFilterDTO In aWidget.FilterList
             If filter.Sequence Is Nothing Then
                 ' Max is re-evaluated on every pass and sees numbers already assigned, so missing
                 ' sequences get distinct increasing values. For example, 1, null, 3, null becomes
@@ -48,7 +48,7 @@ Partial Public Class Launchpad
 
         Dim efWidgetFilterList As New List(Of RndvWdgTkShortcut)
         Dim taskKeys = Me.Session.Context.RndvTkDetails.Where(Function(x) x.TK = taskDefinition.TK AndAlso x.VERSION = taskDefinition.VERSION).OrderBy(Function(x) x.ORDER_NR).ToList()
-        For Each filter In aWidget.FilterList
+        For Each filter As TaskFilterDTO In aWidget.FilterList
             Dim filterItem As New RndvWdgTkShortcut() With {
                 .WDG = aWidget.ID,
                 .TK = aWidget.Task,

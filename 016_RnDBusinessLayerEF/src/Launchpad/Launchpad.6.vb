@@ -47,7 +47,7 @@ Namespace Launchpad
             ' For a Description of "Stability", this tile's URL is
             ' "Wizards/CreateRequestWizard/Stability" and its DESCRIPTION is the localized
             ' Widget.Create text followed by "Stability".
-            Dim widgetCreate = New RndvWdg() With
+            Dim widgetCreate = New Global.RnD.Model.EF.RndvWdg() With
             {
                 .ACTION = WidgetAction.Create,
                 .APPLIC = "General",
@@ -63,10 +63,10 @@ Namespace Launchpad
                 .TOPIC = "RqNew",
                 .UNIQUE_ID = UniqueID,
                 .URL = $"Wizards/CreateRequestWizard/{item.Description}",
-                .WDG = SequenceGenerator.GetSequence(Of RndvWdg)()
+                .WDG = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvWdg)()
             }
 
-            Dim widgetOpen = New RndvWdg() With
+            Dim widgetOpen = New Global.RnD.Model.EF.RndvWdg() With
             {
                 .ACTION = WidgetAction.Open,
                 .APPLIC = "General",
@@ -82,7 +82,7 @@ Namespace Launchpad
                 .UNIQUE_ID = UniqueID,
                 .TOPIC = "RqOpen",
                 .URL = $"Wizards/OpenRequestWizard/{item.Description}",
-                .WDG = SequenceGenerator.GetSequence(Of RndvWdg)()
+                .WDG = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvWdg)()
             }
             Session.Context.RndvWdg.AddFast(Session.Context, widgetCreate)
             Session.Context.RndvWdg.AddFast(Session.Context, widgetOpen)

@@ -32,7 +32,7 @@ Partial Public Class Launchpad
                                                   AndAlso x.TYPE <> 3 _
                                                   AndAlso x.TYPE <> 4).Select(WidgetAssembler.RndvWdg_Dto).OrderBy(Function(x) x.Title).ToList()
 
-        lWidgets = (lWidgets.Where(AddressOf IsWidgetAccessible)).ToList()
+        lWidgets = (lWidgets.Where(AddressOf UserHasAccessToWidget)).ToList()
 
         For Each lWidget In lWidgets
             lWidget.Enabled = GetEnabledState(lWidget)

@@ -14,6 +14,16 @@ Partial Public Class Launchpad
     Inherits Base.BusinessObject
     Implements ILaunchpad
 
+    ''' <summary>
+    ''' The ids of the global launchpads a user without a saved launchpad gets, by licence: both
+    ''' quality and specification management, quality management, specification management, and
+    ''' the quality task alone.
+    ''' </summary>
+    Private Const FullLaunchpadId As Integer = 1
+    Private Const QualityLaunchpadId As Integer = 2
+    Private Const SpecificationLaunchpadId As Integer = 3
+    Private Const QualityTaskLaunchpadId As Integer = 4
+
     Private mLogger As ILog = LogManager.GetLogger(GetType(TaskKeys))
     Private mReport As Report.Report = Nothing
     Private mPreference As UserPreferences = Nothing
