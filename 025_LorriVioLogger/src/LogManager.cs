@@ -18,13 +18,13 @@ namespace LorriVio.Logger
         public static ILog GetLogger(Type aType)
         {
             Configure();
-            return new Log(log4net.LogManager.GetLogger(typeof(LogManager).Assembly, aType));
+            return new Log4NetLog(log4net.LogManager.GetLogger(typeof(LogManager).Assembly, aType));
         }
 
         public static ILog GetLogger(string aName)
         {
             Configure();
-            return new Log(log4net.LogManager.GetLogger(typeof(LogManager).Assembly, aName));
+            return new Log4NetLog(log4net.LogManager.GetLogger(typeof(LogManager).Assembly, aName));
         }
 
         /// <summary>

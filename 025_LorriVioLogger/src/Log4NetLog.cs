@@ -5,11 +5,11 @@ namespace LorriVio.Logger
     /// <summary>
     /// ILog written through a log4net logger of the same name.
     /// </summary>
-    internal class Log : ILog
+    internal class Log4NetLog : ILog
     {
         private readonly log4net.ILog mLogger;
 
-        internal Log(log4net.ILog aLogger)
+        internal Log4NetLog(log4net.ILog aLogger)
         {
             mLogger = aLogger;
         }
