@@ -91,6 +91,19 @@ Partial Public Class RndvScAu
     ''' </summary>
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
+
+    ''' <summary>
+    ''' Public name of the language delegate, set by callers that create a new attribute value.
+    ''' </summary>
+    <IgnoreSerialization>
+    Public Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
+        Get
+            Return UpdateLanguageInstanceDelegate
+        End Get
+        Set(value As Common.Interfaces.AddLanguageInstance)
+            UpdateLanguageInstanceDelegate = value
+        End Set
+    End Property
     Friend ReadOnly Property LanguageView As ICollection(Of Common.Interfaces.ILanguageEntity) Implements Common.Interfaces.IHasLanguageEntity.LanguageView
         Get
             ' ToList returns a new list. Adding to it does not attach anything; use

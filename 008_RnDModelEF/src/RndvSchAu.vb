@@ -90,6 +90,19 @@ Public Class RndvSchAu
 	#End Region
 
 	#Region "Common.Interfaces.IHasLanguageEntity Implementation"
+	''' <summary>
+	''' Public name of the language delegate, set by callers that create a new attribute value.
+	''' </summary>
+	<RnD.Model.EF.Attributes.IgnoreSerialization()>
+	Public Property AddLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance
+		Get
+			Return _AddLanguageInstanceDelegate
+		End Get
+		Set(value As Common.Interfaces.AddLanguageInstance)
+			_AddLanguageInstanceDelegate = value
+		End Set
+	End Property
+
 	<RnD.Model.EF.Attributes.IgnoreSerialization()>
 	Private Property UpdateLanguageInstanceDelegate As Common.Interfaces.AddLanguageInstance Implements Common.Interfaces.IHasLanguageEntity.UpdateLanguageInstanceDelegate
 		Get

@@ -130,6 +130,7 @@ Namespace Common
     ''' level up through BaseType, so a class derived directly from a mapped type (such as an EF
     ''' dynamic proxy) still resolves. Deeper derivations are not searched and throw.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function GetConfigurationObject(Of T As IStatusChangingConfigurationEntity)(ByVal aContext As RnDConnection, ByVal aType As Type, ByVal ParamArray aIDs() As Object) As T
       If (EntityFactoryExtensions.sDbSetByNumericIDMap.ContainsKey(aType)) Then
         ' DirectCast passes Nothing through when FindFast finds nothing. It throws
@@ -146,6 +147,7 @@ Namespace Common
     ''' aType is a simple type name, not a full name. Returns Nothing when no row has that ID. An
     ''' unknown name throws BusinessException.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function GetWorkspaceAssignableItem(Of T As IAssignableToWorkspace)(ByVal aContext As RnDConnection, ByVal aType As String, ByVal aUniqueId As Decimal) As T
       If (EntityFactoryExtensions.sWorkspaceAssignableDbSetByUniqueIdMap.ContainsKey(aType)) Then
         Return DirectCast(EntityFactoryExtensions.sWorkspaceAssignableDbSetByUniqueIdMap(aType).Invoke(aContext, aUniqueId), T)

@@ -51,7 +51,7 @@ Namespace History
                 Dim lFrame = Me.Session.Context.RndvFr.FirstOrDefault(Function(x) x.FR = lFrId)
 
                 If (lFrame IsNot Nothing) Then
-                    Return lFrame.SHORT_DESCRIPTION
+                    Return lFrame.SHORT_DESC
                 End If
             End If
 

@@ -385,7 +385,7 @@ Namespace InfoProfile
 
           If lOldInfoField.DSP_TP = DisplayType.SpreadSheet Then
             ' SingleOrDefault throws if the spacer has more than one spreadsheet row.
-            InfoFieldSpreadSheet.Remove(lOldInfoField.RndvIpIeSpreadSheet.SingleOrDefault)
+            InfoFieldSpreadSheet.Remove(lOldInfoField.SpreadSheet.SingleOrDefault)
           End If
 
           'Delete Linked Infofield

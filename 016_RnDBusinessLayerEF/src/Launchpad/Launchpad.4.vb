@@ -67,7 +67,7 @@ Partial Public Class Launchpad
             Else
                 ' Filters on columns the task version does not define keep the value they were
                 ' given.
-                Dim taskKey = taskKeys.FirstOrDefault(Function(x) x.FIELD = filter.ColumnID)
+                Dim taskKey = taskKeys.FirstOrDefault(Function(x) x.COL_ID = filter.ColumnID)
                 If taskKey IsNot Nothing Then
                     filterItem.VALUE = GetFilterValue(filter, taskKey)
                 Else

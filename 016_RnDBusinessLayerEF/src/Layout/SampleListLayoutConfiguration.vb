@@ -121,13 +121,13 @@ Namespace Layout
                 If mPropertyMetadata Is Nothing Then
                     mPropertyMetadata = New List(Of BusinessLayer.Interfaces.Model.PropertyMetadataDTO)
                     With mPropertyMetadata
-                        .Add(GetPropertyMetadata(Function() LayoutSource.ShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.CodeMask, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         .Add(GetPropertyMetadata(Function() LayoutSource.Description, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         ' Dates in this fixed set are declared as LayoutColumnType.StandardProperty like every
                         ' other fixed field, and all of them are IncludedInLayout.Mandatory.
                         .Add(GetPropertyMetadata(Function() LayoutSource.CreationDate, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
-                        .Add(GetPropertyMetadata(Function() LayoutSource.SampleTypeVersion, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.TemplateShortDescription, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
+                        .Add(GetPropertyMetadata(Function() LayoutSource.TemplateVersion, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         REM Shelf life (value and unit)
                         .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeValue, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))
                         .Add(GetPropertyMetadata(Function() LayoutSource.ShelfLifeUnit, LayoutColumnType.StandardProperty, LayoutColumnId.ScTp, Nothing, Nothing, IncludedInLayout.Mandatory, DisplayType.Undefined))

@@ -246,7 +246,7 @@ Namespace MethodDefinition
                 ' A spreadsheet cell's sheet and a document cell's document links are removed
                 ' together with the cell.
                 If lRndvMtCell.CELL_TP = CellType.SpreadSheet Then
-                    Me.MethodCellSpreadSheet.Remove(lRndvMtCell.RndvMtCellSpreadSheet.SingleOrDefault)
+                    Me.MethodCellSpreadSheet.Remove(lRndvMtCell.SpreadSheet.SingleOrDefault)
                 End If
 
                 If lRndvMtCell.CELL_TP = CellType.Document Then

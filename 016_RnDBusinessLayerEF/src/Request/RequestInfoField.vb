@@ -568,7 +568,7 @@ Public Class RequestInfoField
                 ' Clearing the ID lets AddOrUpdate create a new spreadsheet for the copy. Dropping
                 ' the navigation keeps the source's spreadsheet row out of the add.
                 lSpreadSheet.ID = Nothing
-                lSampleInfoField.RndvRqIiSpreadSheet = Nothing
+                lSampleInfoField.SpreadSheet = Nothing
             ElseIf lSampleInfoField.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lSampleInfoFieldDcList As List(Of RndvRqIiDc) =
                         Session.Context.RndvRqIiDc.Where(Function(x) x.RQ = aSourceRequestId AndAlso x.IC = aInfoCard AndAlso

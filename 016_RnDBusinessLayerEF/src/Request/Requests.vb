@@ -122,7 +122,7 @@ Namespace Request
             ' assignableRtIds is a deferred Select over the page already read. Inside the Contains
             ' below it becomes an IN list, so one query loads every template row whose RT occurs
             ' on the page, in all versions, instead of one query per row.
-            Dim assignableRtIds = lRqHdrs.value.Select(Function(x) x.RequestTemplate)
+            Dim assignableRtIds = lRqHdrs.value.Select(Function(x) x.TemplateId)
             Dim lLorequestTemplate = Session.Context.RndvRt.Where(Function(x) assignableRtIds.Contains(x.RT)).ToList()
 
             For Each rq As RequestFullDTO In lRqHdrs.value

@@ -335,7 +335,7 @@ Namespace Sample
                     SpreadSheet.ID = Nothing
                     ' This detaches the source spreadsheet so the copied row does not reference
                     ' it.
-                    lInfoField.RndvScIiSpreadSheet = Nothing
+                    lInfoField.SpreadSheet = Nothing
                 ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim lInfoFieldDocuments = Me.Session.Context.RndvScIiDc.Where(Function(x) x.SC = aSourceSampleId AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = lInfoField.II AndAlso x.IINODE = lInfoField.IINODE).ToList()
                     Dim lInfoCardShortDescription = Me.Session.Context.RndvScIc.FindFast(Of RndvScIc)(Me.Session.Context, aSourceSampleId, aInfoCard, aInfoCardNode).IC_SHORT_DESC

@@ -106,7 +106,7 @@ Partial Public Class SampleMethodCellOutputPropagation
             If lMethodOutputCell.RndvScMeCell Is Nothing Then
                 ' Before mapping, the navigation is filled from tracked method cells matched on
                 ' all seven keys; SingleOrDefault throws if more than one tracked row matches.
-                lMethodOutputCell.RndvScMeCell = Session.Context.RndvScMeCell.Local.Where(Function(methodCell) methodCell.SampleId = aMethodCell.SampleId AndAlso methodCell.ParameterGroup = aMethodCell.ParameterGroup AndAlso methodCell.ParameterGroupNode = aMethodCell.ParameterGroupNode AndAlso methodCell.Parameter = aMethodCell.Parameter AndAlso methodCell.ParameterNode = aMethodCell.ParameterNode AndAlso methodCell.Method = aMethodCell.Method AndAlso methodCell.MethodNode = aMethodCell.MethodNode).SingleOrDefault
+                lMethodOutputCell.RndvScMeCell = Session.Context.RndvScMeCell.Local.Where(Function(methodCell) methodCell.SC = aMethodCell.SampleId AndAlso methodCell.PG = aMethodCell.ParameterGroup AndAlso methodCell.PGNODE = aMethodCell.ParameterGroupNode AndAlso methodCell.PA = aMethodCell.Parameter AndAlso methodCell.PANODE = aMethodCell.ParameterNode AndAlso methodCell.ME = aMethodCell.Method AndAlso methodCell.MENODE = aMethodCell.MethodNode).SingleOrDefault
             End If
             Common.CustomMapper.Map(lMethodOutputCell, lResult)
             lMethodCellOutputStub = lResult

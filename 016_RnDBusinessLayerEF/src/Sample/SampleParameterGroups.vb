@@ -56,9 +56,9 @@ Namespace Sample
             ' yet loaded keep their old node number. The match uses the group's current
             ' ParameterGroupNode, so rows are found only while the group still holds the node
             ' value they carry.
-            Dim lAttributes = Session.Context.RndvScPgAu.Local.Where(Function(pgAu) pgAu.SampleId.Equals(lSampleProfile.SampleId) AndAlso
-                                          pgAu.ParameterGroup.Equals(lSampleProfile.ParameterGroup) AndAlso
-                                          pgAu.ParameterGroupNode.Equals(lSampleProfile.ParameterGroupNode)).ToList
+            Dim lAttributes = Session.Context.RndvScPgAu.Local.Where(Function(pgAu) pgAu.SC.Equals(lSampleProfile.SC) AndAlso
+                                          pgAu.PG.Equals(lSampleProfile.PG) AndAlso
+                                          pgAu.PGNODE.Equals(lSampleProfile.PGNODE)).ToList
             For Each lAttribute In lAttributes
                lAttribute.PGNODE = lNewNodeNr
             Next

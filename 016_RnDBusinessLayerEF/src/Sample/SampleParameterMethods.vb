@@ -585,7 +585,7 @@ Namespace Sample
             Dim lMethod = FindMethod(aStubToSave.SampleId, aStubToSave.ParameterGroup, aStubToSave.ParameterGroupNode, aStubToSave.Parameter, aStubToSave.ParameterNode, aStubToSave.Method, aStubToSave.NodeNumber)
             Dim lDefinition = Session.Context.RndvMt.FindFast(Session.Context, aStubToSave.MethodDefinition, aStubToSave.MethodDefinitionVersion)
             Dim lParameter = Session.Context.RndvScPa.FindFast(Session.Context, aStubToSave.SampleId, aStubToSave.ParameterGroup, aStubToSave.ParameterGroupNode, aStubToSave.Parameter, aStubToSave.ParameterNode)
-            Dim lLink = If(lParameter Is Nothing, Nothing, Session.Context.RndvPrMt.FirstOrDefault(Function(x) x.PR = lParameter.PR AndAlso x.VERSION = lParameter.PR_VERSION AndAlso x.MT = aStubToSave.MethodDefinition AndAlso x.SEQ = aStubToSave.Sequence))
+            Dim lLink = If(lParameter Is Nothing, Nothing, Session.Context.RndvPrMt.FirstOrDefault(Function(x) x.PR = lParameter.PA AndAlso x.VERSION = lParameter.PR_VERSION AndAlso x.MT = aStubToSave.MethodDefinition AndAlso x.SEQ = aStubToSave.Sequence))
             aResult.Attributes = Attributes.PopulateAttributesFor(lMethod, lDefinition, lLink)
         End Sub
 

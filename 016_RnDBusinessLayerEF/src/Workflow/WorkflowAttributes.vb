@@ -161,7 +161,7 @@ Namespace Workflow
       Dim newAttribute As New RndvWfAu() With {
          .WF = aOperationalObject.WF,
          .WHAT = What.CREATED.GetDescription(),
-         .AddLanguageInstanceDelegate = AddressOf LanguageCreator.UpdateLanguageInstance
+         .UpdateLanguageInstanceDelegate = AddressOf LanguageCreator.UpdateLanguageInstance
          }
       ' The attribute definition is looked up by both ID and version. Its VALUE_LIST_TP is then
       ' used for the value list translations.

@@ -260,7 +260,7 @@ Namespace Workflow
 			Dim lWorkflow = Session.Context.RndvWf.FindFast(Session.Context, aInfoCardToAdd.ParentId)
 			If lWorkflow Is Nothing Then Return New List(Of Decimal)
 			Dim lWorkflowTp = lWorkflow.RndvWfTp
-			Dim lWorkflowInfoProfiles = Session.Context.RndvWfTpIp.Where(Function(x) x.WF_TP = lWorkflowTp.WF_TP AndAlso x.WF_TP_VERSION = lWorkflowTp.WF_TP_VERSION)
+			Dim lWorkflowInfoProfiles = Session.Context.RndvWfTpIp.Where(Function(x) x.WF_TP = lWorkflowTp.WF_TP AndAlso x.VERSION = lWorkflowTp.WF_TP_VERSION)
 			Dim lFrQueryResult = lWorkflowInfoProfiles.Where(Function(x) x.IP = aInfoCardToAdd.ID).OrderByDescending(Function(x) x.SEQ).FirstOrDefault()
 			If lFrQueryResult IsNot Nothing Then
 				Dim lNextInfoCard = lWorkflowInfoProfiles.Where(Function(x) x.SEQ > lFrQueryResult.SEQ).OrderBy(Function(x) x.SEQ).ToList()

@@ -560,7 +560,7 @@ Namespace Workflow
                     ' Clearing the spreadsheet ID and its navigation makes AddOrUpdate store a new
                     ' spreadsheet for the copy instead of sharing the source's.
                     lSpreadSheetInfoField.ID = Nothing
-                    lInfoField.RndvWfIiSpreadSheet = Nothing
+                    lInfoField.SpreadSheet = Nothing
                 ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     ' Source documents are read before the copy is added, then attached to the
                     ' copy as new assignments.

@@ -82,10 +82,10 @@ Friend Class WorkflowTemplateInfoProfileAttributes
         ' the same unit of work also count toward the next number. The database query below adds
         ' the saved rows. A row in both lists appears twice, which leaves the maximum unchanged.
         lVwWf_tp_Ip_Au = Me.Session.Context.RndvWfTpIpAu.Local.Where(Function(aX) aX.WF_TP = aParentInstance.WF_TP AndAlso
-                                                                         aX.WF_TP_VERSION = aParentInstance.WF_TP_VERSION AndAlso
+                                                                         aX.WF_TP_VERSION = aParentInstance.VERSION AndAlso
                                                                          aX.IP = aParentInstance.IP).ToList
         lVwWf_tp_Ip_Au.AddRange((From aX In Me.Session.Context.RndvWfTpIpAu Where aX.WF_TP = aParentInstance.WF_TP AndAlso
-                                                                     aX.WF_TP_VERSION = aParentInstance.WF_TP_VERSION AndAlso
+                                                                     aX.WF_TP_VERSION = aParentInstance.VERSION AndAlso
                                                                      aX.IP = aParentInstance.IP).ToList)
 
         If Not lVwWf_tp_Ip_Au.Any Then

@@ -140,7 +140,7 @@ Namespace WorkflowTemplate
 
     Private Function GetInfoProfileCount(aParentId As Decimal?, aParentVersion As Decimal?) As Integer
       ' aParentId and aParentVersion must have values; .Value throws on Nothing.
-      Return Session.Context.RndvWfTpIp.Where(Function(x) x.WF_TP = aParentId.Value AndAlso x.WF_TP_VERSION = aParentVersion.Value).Count()
+      Return Session.Context.RndvWfTpIp.Where(Function(x) x.WF_TP = aParentId.Value AndAlso x.VERSION = aParentVersion.Value).Count()
     End Function
 
     Friend Sub InsertInfoProfiles(aInfoProfiles As List(Of WorkflowTemplateInfoProfileFullDTO), aParentVersion As Decimal?)
@@ -148,7 +148,7 @@ Namespace WorkflowTemplate
         Dim lDbEntry = New Global.RnD.Model.EF.RndvWfTpIp()
         CustomMapper.Map(lProfile, lDbEntry)
         ' The parent version always overrides whatever version the mapped DTO carried.
-        lDbEntry.WF_TP_VERSION = aParentVersion.Value
+        lDbEntry.VERSION = aParentVersion.Value
         lDbEntry.WHAT = What.RNDVWFTPIP_INSERTED.ToString()
 
         Dim lShortDescriptions = New Dictionary(Of String, Object)
@@ -243,7 +243,7 @@ Namespace WorkflowTemplate
       Dim lRndvWfTp = Session.Context.RndvWfTp.FindFast(Session.Context, aParentId, aParentVersion)
       Dim lNewDbEntry = New Global.RnD.Model.EF.RndvWfTpIp() With {
           .WF_TP = aParentId.Value,
-          .WF_TP_VERSION = aParentVersion.Value,
+          .VERSION = aParentVersion.Value,
           .IP = aNewInfoProfile.IP.Value,
           .FREQ_TP = aNewInfoProfile.FrequencyType,
           .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit Is Nothing, String.Empty, aNewInfoProfile.FrequencyUnit),
@@ -330,7 +330,7 @@ Namespace WorkflowTemplate
                 .LAST_SCHED = aItemFromDb.LAST_SCHED,
                 .LAST_VAL = aItemFromDb.LAST_VAL,
                 .WF_TP = aItemFromDb.WF_TP,
-                .WF_TP_VERSION = aItemFromDb.WF_TP_VERSION}
+                .VERSION = aItemFromDb.VERSION}
           aItemFromDb.WHAT = What.RNDVWFTPIP_UPDATED.ToString()
           Session.Context.RndvWfTpIp.RemoveFast(Session.Context, aItemFromDb)
 
@@ -362,10 +362,10 @@ Namespace WorkflowTemplate
     Private Function GetSequenceNumber(aParentId As Decimal?, aParentVersion As Decimal?) As Decimal
       Dim lMaxSeq As Decimal
       Dim lInfoProfilesFromDB As List(Of Global.RnD.Model.EF.RndvWfTpIp) = Session.Context.RndvWfTpIp.Local.Where(Function(aX) aX.WF_TP = aParentId.Value AndAlso
-                                                                                                                    aX.WF_TP_VERSION = aParentVersion.Value).ToList()
+                                                                                                                    aX.VERSION = aParentVersion.Value).ToList()
       lInfoProfilesFromDB.AddRange(Session.Context.RndvWfTpIp.Where(
                                  Function(aX) aX.WF_TP = aParentId.Value AndAlso
-                                              aX.WF_TP_VERSION = aParentVersion.Value).ToList())
+                                              aX.VERSION = aParentVersion.Value).ToList())
       If Not lInfoProfilesFromDB.Any Then
         lMaxSeq = 1
       Else

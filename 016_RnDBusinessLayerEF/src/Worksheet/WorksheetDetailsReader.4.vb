@@ -176,7 +176,7 @@ Partial Friend Class WorksheetDetailsReader
                 Dim lSampleId = lStatusItem.Keys.SampleId
                 ' One sample can occupy several rows. Each matching row receives the same
                 ' properties.
-                For Each lStatusSample In aAssignedSamples.Where(Function(x) x.SCNR = lSampleId)
+                For Each lStatusSample In aAssignedSamples.Where(Function(x) x.SC = lSampleId)
                     Dim lWorksheetDetailsRow = GetRow(lStatusSample.ROWNR, aWorksheetDetailsRows)
 
                     If lWorksheetDetailsRow.SampleProperties Is Nothing Then

@@ -31,7 +31,7 @@ Namespace Worksheet
                         ' A sample can sit on several rows, so every row holding it gets the
                         ' values.
                         For Each rowNr In From item In aAssignedSamples
-                                          Where item.SMP_NR = lSampleId
+                                          Where item.SC = lSampleId
                                           Select nr = item.ROWNR
                             Dim tempRow = GetRow(rowNr, aWorksheetDetailsRows)
                             If tempRow.SampleProperties Is Nothing Then
@@ -64,7 +64,7 @@ Namespace Worksheet
                 For Each lRow In propertyValues
                     Dim lSampleId As Decimal = lRow.Keys.SampleId
                     For Each rowNr In From item In aAssignedSamples
-                                      Where item.SMP_NR = lSampleId
+                                      Where item.SC = lSampleId
                                       Select nr = item.ROWNR
                         Dim tempRow = GetRow(rowNr, aWorksheetDetailsRows)
                         ' This replaces the row's attributes, so a later entry for the same sample
@@ -85,7 +85,7 @@ Namespace Worksheet
                 For Each lRow In propertyValues
                     Dim lSampleId As Decimal = lRow.Keys.SampleId
                     For Each rowNr In From item In aAssignedSamples
-                                      Where item.SMP_NR = lSampleId
+                                      Where item.SC = lSampleId
                                       Select nr = item.ROWNR
                         Dim tempRow = GetRow(rowNr, aWorksheetDetailsRows)
                         tempRow.SampleInfoFields.Add(lRow)
