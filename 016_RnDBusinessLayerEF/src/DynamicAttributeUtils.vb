@@ -160,7 +160,7 @@ Public Class DynamicAttributeUtils
         ' Nothing when neither lookup matches.
         Dim ipieps = aSpecSets.Where(Function(x) x.PR = aParamId AndAlso x.PR_SEQ = aParamSeq).FirstOrDefault
         If (ipieps Is Nothing) Then
-            ipieps = aSpecSets.Where(Function(x) x.PR = aParamId AndAlso x.FREQ_TP = FrequencyType.Single).FirstOrDefault
+            ipieps = aSpecSets.Where(Function(x) x.PR = aParamId AndAlso x.FREQ_TP = FrequencyType.Once).FirstOrDefault
         End If
         Return ipieps
     End Function
@@ -174,7 +174,7 @@ Public Class DynamicAttributeUtils
 
         ' Returns every single-frequency set, not just the first. The fallback in
         ' GetIpIePsOrGetManualAsDefault uses the same frequency test.
-        Return aSpecSets.Where(Function(x) x.FREQ_TP = FrequencyType.Single).ToList
+        Return aSpecSets.Where(Function(x) x.FREQ_TP = FrequencyType.Once).ToList
     End Function
 
     ''' <summary>

@@ -45,7 +45,7 @@ Namespace AssignmentFrequency
         Friend Function GetAssignmentResult(ByVal aEntity As IHasAssignmentFrequency, ByVal aParentObjectType As ObjectType, ByVal aReferenceDate As DateTimeOffset?, ByVal aContextResolver As Func(Of IStandardCustomizationObject), ByVal aFilterFrequency As Boolean) As Boolean
             ' This check runs before the filter flag, so an unset frequency type throws even when
             ' filtering is off.
-            If aEntity.FREQ_TP = FrequencyType.Empty Then
+            If aEntity.FREQ_TP = FrequencyType.Undefined Then
                 Throw New BusinessException(String.Format(GetTranslatedException("FrequencyTypeNotSet"), aEntity.ToString()))
             End If
             'If the process does not require to resolve frequency filter we generally return true to avoid any filtering
@@ -55,13 +55,13 @@ Namespace AssignmentFrequency
             Else
                 If aEntity.FREQ_TP = FrequencyType.ALWAYS Then
                     Return True
-                ElseIf aEntity.FREQ_TP = FrequencyType.OneTime Then
+                ElseIf aEntity.FREQ_TP = FrequencyType.Once Then
                     Return False
-                ElseIf aEntity.FREQ_TP = FrequencyType.NONE Then
+                ElseIf aEntity.FREQ_TP = FrequencyType.Manual Then
                     Return False
-                ElseIf aEntity.FREQ_TP = FrequencyType.ASSIGNMENT_FREQUENCY_WITH_CONTEXT Then
+                ElseIf aEntity.FREQ_TP = FrequencyType.Custom Then
                     Return GetCustomAssignmentFrequencyResult(aEntity, aContextResolver)
-                ElseIf aEntity.FREQ_TP = FrequencyType.User_Specified_Unit OrElse aEntity.FREQ_TP = FrequencyType.CyclicCalendar Then
+                ElseIf aEntity.FREQ_TP = FrequencyType.TimeBased OrElse aEntity.FREQ_TP = FrequencyType.CountBased Then
                     Return EvaluateAssignmentFrequencyInternal(aEntity, aParentObjectType, aReferenceDate)
                 Else
                     Return False

@@ -35,7 +35,7 @@ Namespace AssignmentFrequency
             Log.InfoFormat("Evaluating the assignment frequency for object type: {0} , with Username: {1}.", aMainObjectType, aMainObjectId)
 
             ' An unset frequency type is treated as assign once.
-            Dim lFrequencyType = If(aEntity.FREQ_TP = FrequencyType.NA, FrequencyType.AssignOnce, aEntity.FREQ_TP)
+            Dim lFrequencyType = If(aEntity.FREQ_TP = FrequencyType.Undefined, FrequencyType.Once, aEntity.FREQ_TP)
 
             ' Earliest allowed date; a missing or earlier last-scheduled date and a missing
             ' reference date both fall back to it.
@@ -47,13 +47,13 @@ Namespace AssignmentFrequency
 
             Dim lReturn As New EvaluateFrequencyResults
 
-            If lFrequencyType = FrequencyType.AssignOnce OrElse lFrequencyType = FrequencyType.AssignWhenAvailable Then
+            If lFrequencyType = FrequencyType.Once OrElse lFrequencyType = FrequencyType.Always Then
                 Log.Info("Assign once")
                 If Not lInvertFrequency Then lReturn.LastScheduled = DateTimeOffset.UtcNow
-            ElseIf lFrequencyType = FrequencyType.NeverAssign OrElse lFrequencyType = FrequencyType.ResultsBasedAssign AndAlso aEntity.FREQ_VAL <= 0 Then
+            ElseIf lFrequencyType = FrequencyType.Manual OrElse lFrequencyType = FrequencyType.CountBased AndAlso aEntity.FREQ_VAL <= 0 Then
                 Log.Info("Never assign")
                 If lInvertFrequency Then lReturn.LastScheduled = DateTimeOffset.UtcNow
-            ElseIf lFrequencyType = FrequencyType.TimeBasedAssign Then
+            ElseIf lFrequencyType = FrequencyType.TimeBased Then
                 Log.Info("Time based assign.")
                 If String.IsNullOrEmpty(aEntity.FREQ_UNIT) Then
                     Throw New BusinessException(String.Format("Frequency unit property for entity '{0}' cannot be empty!", aEntity.ToString()))
@@ -63,7 +63,7 @@ Namespace AssignmentFrequency
                 lReturn.LastScheduled = lResults.ScheduledDate
                 lReturn.EvaluationResult = lResults.ShouldAssign
 
-            ElseIf lFrequencyType = FrequencyType.ResultsBasedAssign Then
+            ElseIf lFrequencyType = FrequencyType.CountBased Then
                 Log.Info("Count based assign.")
                 ' Count-based evaluation only runs for these units; any other unit leaves the
                 ' result False and LastScheduled Nothing.

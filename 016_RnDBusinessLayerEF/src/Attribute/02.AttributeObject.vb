@@ -275,7 +275,7 @@ Namespace Attribute
               Return False
             Case Global.RnD.Common.Enums.ThreeState.Yes
               Return True
-            Case Global.RnD.Common.Enums.ThreeState.Inherited
+            Case Global.RnD.Common.Enums.ThreeState.NotSpecified
               If aEntityFlag = Global.RnD.Common.Enums.ThreeState.Yes Then
                 Return True
               Else

@@ -100,21 +100,21 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
         ' Optional takes every link attribute and then every object attribute. Mandatory restricts
         ' both levels to mandatory ones. Inherit takes the mandatory link attributes and then
         ' applies the configuration item's own INHERIT_AU rule. Any other value throws.
-        If aConfigurationalLinkObject.INHERIT_AU = ThreeState.Optional Then
+        If aConfigurationalLinkObject.INHERIT_AU = ThreeState.Yes Then
             'get attributes defined for configurational link, then all attributes not shown (satisfying "mandatory" criterium)
             Dim linkAttributes = GetLinkLevelAttributes(aConfigurationalLinkObject)
             AppendAttributes(result, linkAttributes)
 
             Dim objectAttributes = GetObjectLevelAttributes(aConfigurationalObject)
             AppendAttributes(result, objectAttributes)
-        ElseIf aConfigurationalLinkObject.INHERIT_AU = ThreeState.Mandatory Then
+        ElseIf aConfigurationalLinkObject.INHERIT_AU = ThreeState.No Then
             'get attributes defined for configurational link, then all mandatory attributes not already shown
             Dim linkAttributes = GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject)
             AppendAttributes(result, linkAttributes)
 
             Dim objectAttributes = GetMandatoryObjectLevelAttributes(aConfigurationalObject)
             AppendAttributes(result, objectAttributes)
-        ElseIf aConfigurationalLinkObject.INHERIT_AU = ThreeState.Inherit Then
+        ElseIf aConfigurationalLinkObject.INHERIT_AU = ThreeState.NotSpecified Then
             'get attributes defined for configurational link, then all mandatory attrubutes not already shown
             Dim linkAttributes = GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject)
             AppendAttributes(result, linkAttributes)
@@ -135,11 +135,11 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
         Dim result As New List(Of AttributeToBeAssigned)
 
         ' On the configuration item itself, Inherit is treated the same as Mandatory.
-        If aConfigurationalObject.INHERIT_AU = ThreeState.Optional Then
+        If aConfigurationalObject.INHERIT_AU = ThreeState.Yes Then
             Dim linkAttributes = GetObjectLevelAttributes(aConfigurationalObject)
             result.AddRange(linkAttributes)
-        ElseIf aConfigurationalObject.INHERIT_AU = ThreeState.Mandatory OrElse
-               aConfigurationalObject.INHERIT_AU = ThreeState.Inherit Then
+        ElseIf aConfigurationalObject.INHERIT_AU = ThreeState.No OrElse
+               aConfigurationalObject.INHERIT_AU = ThreeState.NotSpecified Then
             Dim mandatoryAttributes = GetMandatoryObjectLevelAttributes(aConfigurationalObject)
             result.AddRange(mandatoryAttributes)
 

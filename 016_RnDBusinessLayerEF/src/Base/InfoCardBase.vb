@@ -737,7 +737,7 @@ Namespace Base
 				lInfoCardStub.LastCount = 0
 				lInfoCardStub.LastScheduled = Nothing
 				lInfoCardStub.LastValue = ""
-				lInfoCardStub.FrequencyType = FrequencyType.Never
+				lInfoCardStub.FrequencyType = FrequencyType.Manual
 				lInfoCardStub.FrequencyUnit = ""
 				lInfoCardStub.FrequencyValue = 0
 				lInfoCardStub.InvertFrequency = NullableBool.False
@@ -782,7 +782,7 @@ Namespace Base
 				.Description = lIp.DESCRIPTION,
 				.WinSizeX = lIp.WINSIZE_X,
 				.WinSizeY = lIp.WINSIZE_Y,
-				.IsProtected = If(aInfoCard.IsProtected = ThreeState.Inherited, lIp.IS_PROTECTED, If(aInfoCard.IsProtected = ThreeState.NotSet, ThreeState.Yes, aInfoCard.IsProtected)),
+				.IsProtected = If(aInfoCard.IsProtected = ThreeState.NotSpecified, lIp.IS_PROTECTED, If(aInfoCard.IsProtected = ThreeState.NotSet, ThreeState.Yes, aInfoCard.IsProtected)),
 				.IsHidden = If(aInfoCard.IsHidden = ThreeState.No, aInfoCard.IsHidden, lIp.HIDDEN),
 				.InfoCardClass = lIp.IP_CLASS,
 				.Lifecycle = lIp.SC_LC,

@@ -184,15 +184,15 @@ Public MustInherit Class InfoFieldBase
 
 
 		' NoEdit means the card keeps the definition's setting. Any other state overrides it.
-		If aIpIe.IS_PROTECTED <> ThreeState.NoEdit Then
+		If aIpIe.IS_PROTECTED <> ThreeState.NotSpecified Then
 			lInfoField.IS_PROTECTED = aIpIe.IS_PROTECTED
 		End If
 
-		If aIpIe.MANDATORY <> ThreeState.NoEdit Then
+		If aIpIe.MANDATORY <> ThreeState.NotSpecified Then
 			lInfoField.MANDATORY = aIpIe.MANDATORY
 		End If
 
-		If aIpIe.HIDDEN <> ThreeState.NoEdit Then
+		If aIpIe.HIDDEN <> ThreeState.NotSpecified Then
 			lInfoField.HIDDEN = aIpIe.HIDDEN
 		End If
 
@@ -204,11 +204,11 @@ Public MustInherit Class InfoFieldBase
 		' float. When the card leaves the value at NoEdit or empty, the value is forced to "0" and
 		' the definition's own default value is not kept.
 		If (lInfoField.DSP_TP = DisplayType.Checkbox) OrElse (lInfoField.DSP_TP = DisplayType.RadioButton) Then
-			If Not aIpIe.IEVALUE = ThreeState.NoEdit.GetDescription And Not aIpIe.IEVALUE = Nothing Then
+			If Not aIpIe.IEVALUE = ThreeState.NotSpecified.GetDescription And Not aIpIe.IEVALUE = Nothing Then
 				lInfoField.DEF_VAL_TP = aIpIe.DEF_VAL_TP
 				lInfoField.DEF_AU_LEVEL = aIpIe.DEF_AU_LEVEL
-				lInfoField.IEVALUE = If(aIpIe.IEVALUE = ThreeState.Checked.GetDescription, "1", "0")
-				lInfoField.IEVALUEF = If(aIpIe.IEVALUE = ThreeState.Checked.GetDescription, 1, 0)
+				lInfoField.IEVALUE = If(aIpIe.IEVALUE = ThreeState.Yes.GetDescription, "1", "0")
+				lInfoField.IEVALUEF = If(aIpIe.IEVALUE = ThreeState.Yes.GetDescription, 1, 0)
 			Else
 				lInfoField.IEVALUE = "0"
 				lInfoField.IEVALUEF = 0

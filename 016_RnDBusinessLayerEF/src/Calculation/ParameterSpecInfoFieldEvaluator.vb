@@ -39,7 +39,7 @@ Namespace Calculation
                 ' The query is lazy and can match several entries that share a ShortDescription.
                 ' Every match gets the calculated property.
                 Return From x As ParameterPPSGFullDTO In specSet
-                       Where x.ShortDescription = lValue AndAlso x.FrequencyType = FrequencyType.IdNumber
+                       Where x.ShortDescription = lValue AndAlso x.FrequencyType = FrequencyType.Once
             End Function
 
             Overrides Function VisitVariable(context As CalculationParser.VariableContext) As IEnumerable(Of ParameterPPSGFullDTO)
@@ -55,7 +55,7 @@ Namespace Calculation
                 ' Sequence 3.0.
                 Dim lSeq = Decimal.Parse(context.arrayindex().INT.GetText)
                 Return From x As ParameterPPSGFullDTO In specSet
-                       Where x.Sequence = lSeq AndAlso x.FrequencyType = FrequencyType.Sequence
+                       Where x.Sequence = lSeq AndAlso x.FrequencyType = FrequencyType.Always
             End Function
         End Class
 
@@ -226,7 +226,7 @@ Namespace Calculation
         Public Overridable Function GetStringProperty(ByVal aProperty As String) As IVariableEvaluator Implements IVariableEvaluator.GetStringProperty
             ' Reads the grid directly rather than the cached SpecSet, so ParameterSpecSetGrid must
             ' not be Nothing here.
-            Dim lSpec = InfoField.ParameterSpecSetGrid.SpecSet.FirstOrDefault(Function(x) x.ShortDescription = aProperty AndAlso x.FrequencyType = FrequencyType.IdNumber)
+            Dim lSpec = InfoField.ParameterSpecSetGrid.SpecSet.FirstOrDefault(Function(x) x.ShortDescription = aProperty AndAlso x.FrequencyType = FrequencyType.Once)
             If lSpec IsNot Nothing Then
                 If Specs.ContainsKey(lSpec.Sequence) Then
                     Return Specs(lSpec.Sequence)
@@ -246,7 +246,7 @@ Namespace Calculation
             If Specs.ContainsKey(aIndex) Then
                 Return Specs(aIndex)
             Else
-                Dim lSpec = InfoField.ParameterSpecSetGrid.SpecSet.FirstOrDefault(Function(x) x.Sequence = aIndex AndAlso x.FrequencyType = FrequencyType.Sequence)
+                Dim lSpec = InfoField.ParameterSpecSetGrid.SpecSet.FirstOrDefault(Function(x) x.Sequence = aIndex AndAlso x.FrequencyType = FrequencyType.Always)
                 If lSpec IsNot Nothing Then
                     Dim specEval = New ParameterSpecEvaluator(lSpec, mValueFormater, mCellValueTypeGetter)
                     Specs.Add(lSpec.Sequence, specEval)

@@ -303,7 +303,7 @@ Partial Public Class ChartType
       End If
       CustomMapper.Map(aNewChartType, lExistedCy)
       ' Inherit is stored as Boolean_True; other values are stored unchanged.
-      lExistedCy.INHERIT_AU = If(aNewChartType.InheritAttribute = ThreeState.Inherit, ThreeState.Yes, aNewChartType.InheritAttribute)
+      lExistedCy.INHERIT_AU = If(aNewChartType.InheritAttribute = ThreeState.NotSpecified, ThreeState.Yes, aNewChartType.InheritAttribute)
       lExistedCy.WHAT = CType(What.Edit, What).ToString()
     End If
 
@@ -338,7 +338,7 @@ Partial Public Class ChartType
 
     lNewChartTypeEntity.LC_VERSION = lActiveVersionLC
     lNewChartTypeEntity.CH_LC_VERSION = lActiveVersionChartTypeLC
-    lNewChartTypeEntity.INHERIT_AU = If(aNewChartTypeDto.InheritAttribute = ThreeState.Inherit, ThreeState.Yes, aNewChartTypeDto.InheritAttribute)
+    lNewChartTypeEntity.INHERIT_AU = If(aNewChartTypeDto.InheritAttribute = ThreeState.NotSpecified, ThreeState.Yes, aNewChartTypeDto.InheritAttribute)
 
     ' Only a new version records its base version in the audit description.
     If aBaseEntityVersion.HasValue Then

@@ -219,8 +219,8 @@ Namespace InfoProfile
             lIp.VERSION = 1
             ' SC_LC stays Nothing when no default object of that type exists.
             lIp.SC_LC = If(defaultLifeCycle Is Nothing, Nothing, defaultLifeCycle.DEF_LC)
-            lIp.INHERIT_AU = ThreeState.checked
-            lIp.IS_PROTECTED = ThreeState.checked
+            lIp.INHERIT_AU = ThreeState.Yes
+            lIp.IS_PROTECTED = ThreeState.Yes
 
             CustomMapper.Map(lIp, fld)
 
@@ -423,8 +423,8 @@ Namespace InfoProfile
                 CustomMapper.Map(temp, lRndvIp)
                 ' A value of 0 means not set and falls back to checked, matching the insert
                 ' defaults.
-                lRndvIp.INHERIT_AU = If(aInfoProfile.InheritAttribute = 0, ThreeState.checked, aInfoProfile.InheritAttribute)
-                lRndvIp.IS_PROTECTED = If(aInfoProfile.IsProtected = 0, ThreeState.checked, aInfoProfile.IsProtected)
+                lRndvIp.INHERIT_AU = If(aInfoProfile.InheritAttribute = 0, ThreeState.Yes, aInfoProfile.InheritAttribute)
+                lRndvIp.IS_PROTECTED = If(aInfoProfile.IsProtected = 0, ThreeState.Yes, aInfoProfile.IsProtected)
 
                 lRndvIp.WHAT = What.InfoProfileUpdated.ToString()
             End If
@@ -464,9 +464,9 @@ Namespace InfoProfile
             an_iprecord.ACTIVE = flags.ACTIVE
             an_iprecord.SS = 1000003D
             ' ThreeState.Undefined is treated as unset and defaults to checked, as HIDDEN is below.
-            an_iprecord.IS_PROTECTED = If(an_iprecord.IS_PROTECTED = ThreeState.Undefined, ThreeState.checked,
+            an_iprecord.IS_PROTECTED = If(an_iprecord.IS_PROTECTED = ThreeState.Undefined, ThreeState.Yes,
                                           an_iprecord.IS_PROTECTED)
-            an_iprecord.HIDDEN = If(an_iprecord.HIDDEN = ThreeState.Undefined, ThreeState.checked, an_iprecord.HIDDEN)
+            an_iprecord.HIDDEN = If(an_iprecord.HIDDEN = ThreeState.Undefined, ThreeState.Yes, an_iprecord.HIDDEN)
             an_iprecord.IS_TEMPLATE = an_iprecord.IS_TEMPLATE
             an_iprecord.SC_LC = If(an_iprecord.SC_LC Is Nothing, 1000006, an_iprecord.SC_LC)
 
@@ -479,7 +479,7 @@ Namespace InfoProfile
             an_iprecord.SC_LC_VERSION = cur_sc_obj_lc_version
 
             an_iprecord.IS_TEMPLATE = an_iprecord.IS_TEMPLATE
-            an_iprecord.INHERIT_AU = If(aNewInfoProfileDto.InheritAttribute = 0, ThreeState.checked, aNewInfoProfileDto.InheritAttribute)
+            an_iprecord.INHERIT_AU = If(aNewInfoProfileDto.InheritAttribute = 0, ThreeState.Yes, aNewInfoProfileDto.InheritAttribute)
 
             ' Only the new-version path passes a base version. The audit description is set here,
             ' before WHAT is assigned below.

@@ -675,7 +675,7 @@ Namespace InfoProfile
       ' dropped.
       If aParameterSpecSetGrid IsNot Nothing AndAlso aParameterSpecSetGrid.SpecSet IsNot Nothing AndAlso aFormulas IsNot Nothing Then
         'Get parameter gridSet
-        Dim lParameters As List(Of String) = aParameterSpecSetGrid.SpecSet.Where(Function(x As RnD.BusinessLayer.Interfaces.Model.ParameterPPSGFullDTO) Not x.IsNewEntity).Select(Function(x) If(x.FrequencyType = FrequencyType.SEQUENCE, String.Format("{0}[{1}].", aInfoProfileInfoField.Identifier, x.Sequence), String.Format("{0}['{1}'].", aInfoProfileInfoField.Identifier, x.ShortDescription))).Distinct.ToList
+        Dim lParameters As List(Of String) = aParameterSpecSetGrid.SpecSet.Where(Function(x As RnD.BusinessLayer.Interfaces.Model.ParameterPPSGFullDTO) Not x.IsNewEntity).Select(Function(x) If(x.FrequencyType = FrequencyType.Always, String.Format("{0}[{1}].", aInfoProfileInfoField.Identifier, x.Sequence), String.Format("{0}['{1}'].", aInfoProfileInfoField.Identifier, x.ShortDescription))).Distinct.ToList
         'Select only formulas with parameters used in Parameterspecsetgrid
         aFormulas = aFormulas.Where(Function(formula) lParameters.Any(Function(x) Not String.IsNullOrEmpty(formula.Identifier) AndAlso formula.Identifier.StartsWith(x))).ToList
       End If

@@ -73,9 +73,9 @@ Namespace Launchpad
 
                 ' Personal widgets are dropped before matching. A personal widget already on a
                 ' global launchpad is therefore removed by the second loop.
-                If (aNewLaunchpad.Type = LaunchpadType.Global AndAlso aNewLaunchpad.Widgets.Any(Function(x) x.IsPersonal = ThreeState.NO_OPTION)) Then
+                If (aNewLaunchpad.Type = LaunchpadType.Global AndAlso aNewLaunchpad.Widgets.Any(Function(x) x.IsPersonal = ThreeState.Yes)) Then
                     'Don't allow Personalization on Global Launchpads
-                    aNewLaunchpad.Widgets = aNewLaunchpad.Widgets.Where(Function(x) Not x.IsPersonal = ThreeState.NO_OPTION).ToList()
+                    aNewLaunchpad.Widgets = aNewLaunchpad.Widgets.Where(Function(x) Not x.IsPersonal = ThreeState.Yes).ToList()
                 End If
 
                 For Each newWidget In aNewLaunchpad.Widgets
@@ -111,9 +111,9 @@ Namespace Launchpad
             aLaunchpad.ID = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvLp)
             aLaunchpad.Type = LaunchpadType.Global
 
-            If (aLaunchpad.Widgets.Any(Function(x) x.IsPersonal = ThreeState.NO_OPTION)) Then
+            If (aLaunchpad.Widgets.Any(Function(x) x.IsPersonal = ThreeState.Yes)) Then
                 'Don't allow Personalization on Global Launchpads
-                aLaunchpad.Widgets = aLaunchpad.Widgets.Where(Function(x) Not x.IsPersonal = ThreeState.NO_OPTION).ToList()
+                aLaunchpad.Widgets = aLaunchpad.Widgets.Where(Function(x) Not x.IsPersonal = ThreeState.Yes).ToList()
             End If
 
             Dim newLpModel = New Global.RnD.Model.EF.RndvLp()

@@ -237,8 +237,8 @@ Namespace ParameterDefinition
             .MT = aMethodDefinition.MT.Value,
             .MT_VERSION = aMethodDefinition.MT_Version,
             .FORMAT = aMethodDefinition.Format,
-            .FREQ_TP = If(aMethodDefinition.FrequencyType = FrequencyType.Undefined, FrequencyType.Time, aMethodDefinition.FrequencyType),'IDW-1608
-            .INHERIT_AU = If(aMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.InheritFromParent, aMethodDefinition.InheritAttributes),'IDW-1608
+            .FREQ_TP = If(aMethodDefinition.FrequencyType = FrequencyType.Undefined, FrequencyType.Always, aMethodDefinition.FrequencyType),'IDW-1608
+            .INHERIT_AU = If(aMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.NotSpecified, aMethodDefinition.InheritAttributes),'IDW-1608
             .FREQ_UNIT = aMethodDefinition.FrequencyUnit,
             .FREQ_VAL = aMethodDefinition.FrequencyValue,
             .IGNORE_OTHER = aMethodDefinition.IgnoreOther,
@@ -260,7 +260,7 @@ Namespace ParameterDefinition
                 AddDescriptionToAudit(lRndvPrMt)
                 ' A stop-counter frequency always stores the unit "sc" and overrides the unit
                 ' supplied.
-                .FREQ_UNIT = If(.FREQ_TP = FrequencyType.ViaStopCounter, "sc", .FREQ_UNIT)'IDW-1608
+                .FREQ_UNIT = If(.FREQ_TP = FrequencyType.CountBased, "sc", .FREQ_UNIT)'IDW-1608
             End With
 
             Session.Context.RndvPrMt.AddFast(Session.Context, lRndvPrMt)
@@ -316,7 +316,7 @@ Namespace ParameterDefinition
                                                     .ALLOW_ADD = aItemFromDb.ALLOW_ADD,
                                                     .FORMAT = aItemFromDb.FORMAT,
                                                     .FREQ_TP = aItemFromDb.FREQ_TP,
-                                                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.ViaStopCounter, "sc", aItemFromDb.FREQ_UNIT),
+                                                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT),
                                                     .FREQ_VAL = aItemFromDb.FREQ_VAL,
                                                     .IGNORE_OTHER = aItemFromDb.IGNORE_OTHER,
                                                     .INHERIT_AU = aItemFromDb.INHERIT_AU,
@@ -340,13 +340,13 @@ Namespace ParameterDefinition
                     CustomMapper.Map(lObjDiff, lPrMt)
                     ' The stop-counter unit rule uses the stored frequency type, not one that may
                     ' have changed in the difference object.
-                    lPrMt.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.ViaStopCounter, "sc", aItemFromDb.FREQ_UNIT)
+                    lPrMt.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
                     lPrMt.WHAT = What.InsDel.ToString()
 
                     Session.Context.RndvPrMt.AddFast(Session.Context, lPrMt)
                 Else
                     CustomMapper.Map(lObjDiff, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.ViaStopCounter, "sc", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
                 End If
             End If
 

@@ -256,7 +256,7 @@ Public Class ParameterProfileParameterDefinitions
         ' IS_PP "0" and measurement count 1.
         lNewParameterDefinition.INHERIT_AU = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.No, aNewParameterDefinition.InheritAttributes)
         lNewParameterDefinition.INVERT_FREQ = If(lNewParameterDefinition.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lNewParameterDefinition.INVERT_FREQ)
-        lNewParameterDefinition.FREQ_TP = If(lNewParameterDefinition.FREQ_TP = FrequencyType.NotSet, FrequencyType.M, lNewParameterDefinition.FREQ_TP)
+        lNewParameterDefinition.FREQ_TP = If(lNewParameterDefinition.FREQ_TP = FrequencyType.Undefined, FrequencyType.Always, lNewParameterDefinition.FREQ_TP)
         lNewParameterDefinition.IS_PP = If(Not String.IsNullOrEmpty(lNewParameterDefinition.IS_PP), lNewParameterDefinition.IS_PP, "0")
         lNewParameterDefinition.PR_VERSION = aNewParameterDefinition.PR_Version
         lNewParameterDefinition.CONTEXT = aParameterProfile.Context
@@ -268,7 +268,7 @@ Public Class ParameterProfileParameterDefinitions
         lNewParameterDefinition.NR_MEASUR = If(lNewParameterDefinition.NR_MEASUR = 0, 1, lNewParameterDefinition.NR_MEASUR)
         lNewParameterDefinition.WHAT = What.PARAMETER_DEFINITION_ADD.GetDescription()
         ' For frequency type Q the frequency unit is always "sc".
-        lNewParameterDefinition.FREQ_UNIT = If(lNewParameterDefinition.FREQ_TP = FrequencyType.Q, "sc", lNewParameterDefinition.FREQ_UNIT)
+        lNewParameterDefinition.FREQ_UNIT = If(lNewParameterDefinition.FREQ_TP = FrequencyType.CountBased, "sc", lNewParameterDefinition.FREQ_UNIT)
 
         ' The audit description is set before the row is added to the context.
         AddDescriptionToAudit(lNewParameterDefinition)
@@ -344,7 +344,7 @@ Public Class ParameterProfileParameterDefinitions
                     .DELAY_UNIT = aItemFromDb.DELAY_UNIT,
                     .FORMAT = aItemFromDb.FORMAT,
                     .FREQ_TP = aItemFromDb.FREQ_TP,
-                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.Q, "sc", aItemFromDb.FREQ_UNIT),
+                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT),
                     .FREQ_VAL = aItemFromDb.FREQ_VAL,
                     .INHERIT_AU = aItemFromDb.INHERIT_AU,
                     .INVERT_FREQ = aItemFromDb.INVERT_FREQ,
@@ -373,14 +373,14 @@ Public Class ParameterProfileParameterDefinitions
                 Session.Context.RndvPpPr.RemoveFast(Session.Context, aItemFromDb)
 
                 CustomMapper.Map(objUpdated, oldParameterDefinitionToInsert)
-                oldParameterDefinitionToInsert.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.Q, "sc", aItemFromDb.FREQ_UNIT)
+                oldParameterDefinitionToInsert.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
                 'object was copied can be ditinct objects 'problem for audit insert
                 oldParameterDefinitionToInsert.WHAT = What.PARAMETER_DEFINITION_CHANGE.ToString()
                 Session.Context.RndvPpPr.AddFast(Session.Context, oldParameterDefinitionToInsert)
 
             Else
                 CustomMapper.Map(objUpdated, aItemFromDb)
-                aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.Q, "sc", aItemFromDb.FREQ_UNIT)
+                aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
             End If
 
         End If

@@ -390,7 +390,7 @@ Public Class ParameterProfiles
         lNewRndPpForCreation.LC_VERSION = lLVersion
         lNewRndPpForCreation.SC_LC_VERSION = lScLcVersion
 
-        lNewRndPpForCreation.INHERIT_AU = If(aNewParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.Parent, aNewParameterProfileDto.InheritAttribute)
+        lNewRndPpForCreation.INHERIT_AU = If(aNewParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.NotSpecified, aNewParameterProfileDto.InheritAttribute)
         lNewRndPpForCreation.NEVER_CREATE_METHODS = NullableBool.False
 
         ' Set WHAT and HistoricalDate in case of insert new version because of updated translations
@@ -508,7 +508,7 @@ Public Class ParameterProfiles
             ' Set not nullable properties
             lExistingRndPp.CONFIRM_ASSIGN = If(aParameterProfileDto.ConfirmAssignment = NullableBool.Undefined, NullableBool.False, aParameterProfileDto.ConfirmAssignment)
             lExistingRndPp.ALLOW_ANY_PR = If(aParameterProfileDto.AllowAnyParameter = NullableBool.Undefined, NullableBool.False, aParameterProfileDto.AllowAnyParameter)
-            lExistingRndPp.INHERIT_AU = If(aParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.Parent, aParameterProfileDto.InheritAttribute)
+            lExistingRndPp.INHERIT_AU = If(aParameterProfileDto.InheritAttribute = ThreeState.NotSet, ThreeState.NotSpecified, aParameterProfileDto.InheritAttribute)
 
             ' Update record only
             lExistingRndPp.WHAT = What.UpdateRecord.GetDescription

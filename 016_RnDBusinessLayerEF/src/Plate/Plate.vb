@@ -1056,7 +1056,7 @@ Namespace Plate
                 ' Plate-frequency profiles are always offered. Sample-frequency profiles are
                 ' offered only while the plate has no card for that profile, and a profile listed
                 ' more than once is offered once.
-                If lIp.FREQ_TP = FrequencyType.Plate Or (lIp.FREQ_TP = FrequencyType.Sample And Not AlreadyExist(aID, lIp.IP)) Then
+                If lIp.FREQ_TP = FrequencyType.Manual Or (lIp.FREQ_TP = FrequencyType.Once And Not AlreadyExist(aID, lIp.IP)) Then
                     If Not lInfoProfiles.Where(Function(x) x.ID.Value = lIp.IP).Any() Then
                         Dim lInfoProfile As RndvIp
                         lInfoProfile = (New NavigableRndvPltIp(Session, lIp, True)).RndvIp

@@ -439,7 +439,7 @@ Namespace Plate
 
             Dim lPossibleInfoProfiles As List(Of RndvPltIp) = (From lIp As RndvPltIp In Session.Context.RndvPltIp
                                                                Where lIp.PT = aWt.Value AndAlso lIp.VERSION = aWtVersion.Value AndAlso
-                                                                       (lIp.FREQ_TP = FrequencyType.Overridable OrElse
+                                                                       (lIp.FREQ_TP = FrequencyType.Manual OrElse
                                                                          lIp.FREQ_TP = FrequencyType.Once)).ToList()
 
 

@@ -241,7 +241,7 @@ Namespace PlateType
             }
             ' A ChangeDate frequency needs a last scheduled date. When none is given, the current
             ' time in the client time zone is used.
-            If (lNewIp.FREQ_TP = FrequencyType.ChangeDate) Then
+            If (lNewIp.FREQ_TP = FrequencyType.TimeBased) Then
                 lNewIp.LAST_SCHED = If(lNewIp.LAST_SCHED Is Nothing, TimeZone.ClientTimeZoneNow(), lNewIp.LAST_SCHED)
             End If
             'If IP and PLT_IP ImageLink are equal, then remove Image Link at PLT_IP level.
@@ -262,7 +262,7 @@ Namespace PlateType
 
             ' For FromRequestQuantity the unit is forced, whatever the caller sent. This runs
             ' after the audit description has been set.
-            lNewIp.FREQ_UNIT = If(lNewIp.FREQ_TP = FrequencyType.FromRequestQuantity, "rq", lNewIp.FREQ_UNIT)
+            lNewIp.FREQ_UNIT = If(lNewIp.FREQ_TP = FrequencyType.CountBased, "rq", lNewIp.FREQ_UNIT)
             Session.Context.RndvPltIp.AddFast(Session.Context, lNewIp)
             If aNewInfoProfile.Attributes IsNot Nothing AndAlso aNewInfoProfile.Attributes.Any Then
                 Dim lAttributes = aNewInfoProfile.Attributes.ToList
@@ -327,10 +327,10 @@ Namespace PlateType
                     aItemFromDb.WHAT = What.RndvPltIp_UPD.ToString
                     Session.Context.RndvPltIp.RemoveFast(Session.Context, aItemFromDb)
                     CustomMapper.Map(lNewInfoProfile, lNewInfoProfileToAdd)
-                    If (lNewInfoProfileToAdd.FREQ_TP = FrequencyType.ChangeDate) Then
+                    If (lNewInfoProfileToAdd.FREQ_TP = FrequencyType.TimeBased) Then
                         lNewInfoProfileToAdd.LAST_SCHED = If(lNewInfoProfileToAdd.LAST_SCHED Is Nothing, TimeZone.ClientTimeZoneNow(), lNewInfoProfileToAdd.LAST_SCHED)
                     End If
-                    lNewInfoProfileToAdd.FREQ_UNIT = If(lNewInfoProfileToAdd.FREQ_TP = FrequencyType.FromRequestQuantity, "pl", lNewInfoProfileToAdd.FREQ_UNIT)
+                    lNewInfoProfileToAdd.FREQ_UNIT = If(lNewInfoProfileToAdd.FREQ_TP = FrequencyType.CountBased, "pl", lNewInfoProfileToAdd.FREQ_UNIT)
                     lNewInfoProfileToAdd.WHAT = What.RndvPltIp_UPD.ToString
                     'Search Ip Description
                     ldicNewValues.Clear()
@@ -339,7 +339,7 @@ Namespace PlateType
                     Session.Context.RndvPltIp.AddFast(Session.Context, lNewInfoProfileToAdd)
                 Else
                     CustomMapper.Map(lNewInfoProfile, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.FromRequestQuantity, "pl", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "pl", aItemFromDb.FREQ_UNIT)
                 End If 'If lNewInfoProfile.Sequence.Value <> aItemFromDb.SEQ Then
             End If 'If lCompObj.Differences.Any Then
 

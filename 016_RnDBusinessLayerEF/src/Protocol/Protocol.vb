@@ -452,7 +452,7 @@ Namespace Protocol
 
             ' Whenever FREQ_TP is NotScheduled, FREQ_UNIT is overwritten with "st", whatever the
             ' DTO carried.
-            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.NotScheduled, "st", lProtocolDef.FREQ_UNIT)
+            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.CountBased, "st", lProtocolDef.FREQ_UNIT)
 
             lProtocolDef.WHAT = What.ModifyObject.ToString()
 
@@ -481,7 +481,7 @@ Namespace Protocol
             lProtocolDef.SD_LC = If(lProtocolDef.SD_LC, 1000006D)
             lProtocolDef.SD_LC_VERSION = If(lProtocolDef.SD_LC_VERSION, 1D)
             ' On insert a NotScheduled frequency type forces FREQ_UNIT to "sd".
-            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.NotScheduled, "sd", lProtocolDef.FREQ_UNIT)
+            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.CountBased, "sd", lProtocolDef.FREQ_UNIT)
 
             lProtocolDef.WHAT = What.InsertObject.ToString()
 

@@ -209,7 +209,7 @@ Namespace Protocol
 
             'RQO-1551 When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
 
-            If lItemToAdd.FREQ_TP = FrequencyType.ParallelTo Then
+            If lItemToAdd.FREQ_TP = FrequencyType.TimeBased Then
                 ' A stored LAST_SCHED is kept; only a missing one is filled with the client time
                 ' zone's current time.
                 lItemToAdd.LAST_SCHED = If(lItemToAdd.LAST_SCHED.HasValue, lItemToAdd.LAST_SCHED,
@@ -286,7 +286,7 @@ Namespace Protocol
                     Map(lItemWithOnlyUpdatedParameters, oldItem)
                     ' The re-created row has to meet the same Parallel To rule as a newly added
                     ' one.
-                    If oldItem.FREQ_TP = FrequencyType.ParallelTo Then
+                    If oldItem.FREQ_TP = FrequencyType.TimeBased Then
                         oldItem.LAST_SCHED = If(oldItem.LAST_SCHED.HasValue, oldItem.LAST_SCHED, TimeZone.ClientTimeZoneNow)
                     End If
                     oldItem.WHAT = What.Update.ToString
@@ -294,7 +294,7 @@ Namespace Protocol
                 Else
                     'RQO-1551 When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
                     Map(lItemWithOnlyUpdatedParameters, aItemFromDb)
-                    If aItemFromDb.FREQ_TP = FrequencyType.ParallelTo Then
+                    If aItemFromDb.FREQ_TP = FrequencyType.TimeBased Then
                         aItemFromDb.LAST_SCHED = If(aItemFromDb.LAST_SCHED.HasValue, aItemFromDb.LAST_SCHED,
                                                     TimeZone.ClientTimeZoneNow)
                     End If

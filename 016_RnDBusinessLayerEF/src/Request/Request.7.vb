@@ -56,8 +56,8 @@ Namespace Request
                 ' VB Or and And do not short-circuit, so AlreadyExist runs for every config.
                 ' One-time profiles are always offered, and periodic ones only when the request
                 ' has none yet. Only the first config per IP is kept.
-                If (lConfig.FREQ_TP = FrequencyType.One_Time Or
-                    (lConfig.FREQ_TP = FrequencyType.Periodic And Not AlreadyExist(aRequestId, lConfig.IP))) AndAlso
+                If (lConfig.FREQ_TP = FrequencyType.Manual Or
+                    (lConfig.FREQ_TP = FrequencyType.Once And Not AlreadyExist(aRequestId, lConfig.IP))) AndAlso
                     Not result.Where(Function(x) x.ID = lConfig.IP).Any() Then
 
                     ' Configs whose info profile resolves to Nothing are skipped rather than

@@ -160,7 +160,7 @@ Namespace Request
 			' Keeps only link attributes whose definition has INHERIT_AU set to Mandatory; a link
 			' attribute without a definition is excluded.
 			Dim lResult As List(Of AttributeToBeAssigned) = (From lRndvRtRtAu In New Navigable.NavigableRndvRtRt(Session, aConfigurationalLinkObject, False).RndvRtRtAu
-																 Where If(New Navigable.NavigableRndvRtRtAu(Session, lRndvRtRtAu, False).RndvAu?.INHERIT_AU = ThreeState.Mandatory, False)
+																 Where If(New Navigable.NavigableRndvRtRtAu(Session, lRndvRtRtAu, False).RndvAu?.INHERIT_AU = ThreeState.No, False)
 																 Select New AttributeToBeAssigned(lRndvRtRtAu, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)
 																 ).ToList
 			NormalizeAttributeVersions(lResult)
@@ -171,7 +171,7 @@ Namespace Request
 		Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RequestTemplateRecord) As List(Of AttributeToBeAssigned)
 			' Same Mandatory filter as the link level, applied to the template's own attributes.
 			Dim lResult As List(Of AttributeToBeAssigned) = (From lRndvRtAu In aConfigurationalObject.RndvRtAu
-																 Where If(New Navigable.NavigableRndvRtAu(Session, lRndvRtAu, False).RndvAu?.INHERIT_AU = ThreeState.Mandatory, False)
+																 Where If(New Navigable.NavigableRndvRtAu(Session, lRndvRtAu, False).RndvAu?.INHERIT_AU = ThreeState.No, False)
 																 Select New AttributeToBeAssigned(lRndvRtAu, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)
 																 ).ToList
 			NormalizeAttributeVersions(lResult)

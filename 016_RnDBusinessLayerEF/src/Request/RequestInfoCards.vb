@@ -203,7 +203,7 @@ Namespace Request
                                      aParentId As Decimal) As List(Of InfoFieldDTO) Implements IRequestInfoCards.UpdateInfoFields
       Dim lInfoCard As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
       ' Protected cards reject field changes before anything is read or written.
-      If lInfoCard.IS_PROTECTED = ThreeState.Custom Then
+      If lInfoCard.IS_PROTECTED = ThreeState.Yes Then
         Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoCardProtected"))
       End If
 
@@ -399,7 +399,7 @@ Namespace Request
                       x.VERSION = aRequestTemplateVersion AndAlso
                       x.IP = lInfoProfile.IP)
         '' check if this info card can be added once per request
-        If lRndvRtIp IsNot Nothing AndAlso lRndvRtIp.FREQ_TP = FrequencyType.OncePerRequest AndAlso
+        If lRndvRtIp IsNot Nothing AndAlso lRndvRtIp.FREQ_TP = FrequencyType.Once AndAlso
            AlreadyAssignedInfoProfile(aRequestId, lInfoProfile.IP) Then
           aErrors.Add(String.Format(GetTranslatedException("InfoCardCanNotBeAssignedTwice"), lInfoProfile.SHORT_DESC))
           Continue For
@@ -847,8 +847,8 @@ Namespace Request
       ' manual adding. An empty list of profiles to add returns True.
       Dim lAvailableInfoProfile = (From x In Session.Context.RndvRtIp
                                    Where x.RT = aRt.Value AndAlso x.VERSION = aRtVersion.Value AndAlso (
-                                         x.FREQ_TP = FrequencyType.MoreThanOncePerRequest OrElse
-                                         x.FREQ_TP = FrequencyType.OncePerRequest)).ToList()
+                                         x.FREQ_TP = FrequencyType.Manual OrElse
+                                         x.FREQ_TP = FrequencyType.Once)).ToList()
 
       For Each lInfoProfile In aInfoProfilesToAdd
         If Not lAvailableInfoProfile.Where(Function(x) x.IP = lInfoProfile.ID).Any() Then

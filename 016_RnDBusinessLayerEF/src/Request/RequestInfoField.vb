@@ -184,11 +184,11 @@ Public Class RequestInfoField
         ' UseAsDefined on the profile defers to the definition; any other profile value overrides
         ' it. For example, a profile HIDDEN of UseAsDefined with a definition HIDDEN of True gives
         ' True.
-        lNewRequestInfoField.IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.UseAsDefined,
+        lNewRequestInfoField.IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.NotSpecified,
                                                aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
-        lNewRequestInfoField.MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.UseAsDefined,
+        lNewRequestInfoField.MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.NotSpecified,
                                             aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
-        lNewRequestInfoField.HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.UseAsDefined,
+        lNewRequestInfoField.HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.NotSpecified,
                                          aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
         lNewRequestInfoField.COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED
         ' An empty profile title, or a length or row count with no value, falls back to the

@@ -195,7 +195,7 @@ Namespace Request
                             lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                    aParameterGroup.ParameterGroupNode,
                                                                                    lRndvPpAu))
-                        ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Einstellung Then
+                        ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.NotSpecified Then
                             If aParameterProfile.INHERIT_AU = ThreeState.Yes Then
                                 lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode,
                                                                                        aParameterGroup.ParameterGroup,
@@ -227,7 +227,7 @@ Namespace Request
                         lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                aParameterGroup.ParameterGroupNode,
                                                                                lRndvRtPpAu))
-                    ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.Einstellung Then
+                    ElseIf lNavRndvRtPp.INHERIT_AU = ThreeState.NotSpecified Then
                         If aParameterProfile.INHERIT_AU = ThreeState.Yes Then
                             lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
                                                                                    aParameterGroup.ParameterGroupNode,

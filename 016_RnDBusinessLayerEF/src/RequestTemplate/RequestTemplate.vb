@@ -78,14 +78,14 @@ Namespace RequestTemplate
         <Title>
         Friend Function GetActiveRequestTypes() As IQueryable(Of RequestTemplateFullDTO) Implements IRequestTemplate.GetActiveRequestTypes
             Return Session.Context.RndvRt.
-                Where(Function(x) x.ACTIVE = ThreeState.Active).
+                Where(Function(x) x.ACTIVE = ThreeState.Yes).
                 OrderBy(Function(x) x.SHORT_DESC).
                 Select(CustomMapper.RndvRt_FullDto)
         End Function
 
         <Title>
         Public Function GetActiveRequestIdByItsShortDescription(aShortDesc As String) As Decimal? Implements IRequestTemplate.GetActiveRequestIdByItsShortDescription
-            Dim lActiveObject = Session.Context.RndvRt.FirstOrDefault(Function(x) x.ACTIVE = ThreeState.Active AndAlso
+            Dim lActiveObject = Session.Context.RndvRt.FirstOrDefault(Function(x) x.ACTIVE = ThreeState.Yes AndAlso
                                                                         x.SHORT_DESC.Equals(aShortDesc))
             If lActiveObject Is Nothing Then
                 Throw New BusinessException(String.Format(GetTranslatedException("RequestTemplateNotFoundOrHasNoActiveVersion"), aShortDesc))
@@ -194,7 +194,7 @@ Namespace RequestTemplate
         Friend Function GetEditableVersion(aId As Decimal?) As RequestTemplateFullDTO Implements IRequestTemplate.GetEditableVersion
             ' Returns Nothing when no version is both editable and waiting to be activated.
             ' SingleOrDefault throws if more than one version is.
-            Dim lRt As RequestTemplateRecord = Session.Context.RndvRt.SingleOrDefault(Function(x) x.RT = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = RnD.Common.Enums.ThreeState.ToBeActivated)
+            Dim lRt As RequestTemplateRecord = Session.Context.RndvRt.SingleOrDefault(Function(x) x.RT = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = RnD.Common.Enums.ThreeState.NotSpecified)
             If lRt IsNot Nothing Then
                 Dim lRtDto As New RequestTemplateFullDTO
                 CustomMapper.Map(lRt, lRtDto)
@@ -284,7 +284,7 @@ Namespace RequestTemplate
 
             Return Session.Context.RndvRt.
                 Where(Function(x) x.RT_CL = "TR" AndAlso
-                                   x.ACTIVE = RnD.Common.Enums.ThreeState.Active AndAlso
+                                   x.ACTIVE = RnD.Common.Enums.ThreeState.Yes AndAlso
                                    (x.DESCRIPTION.ToLower.Contains(mFilter) Or x.SHORT_DESC.ToLower.Contains(mFilter))).
                 Select(CustomMapper.RndvRt_Dto)
 
@@ -312,13 +312,13 @@ Namespace RequestTemplate
                                                   Where lFlags.SS = lDefaultSubstitutionSyntax.SS_TO
                                                   Select lFlags).FirstOrDefault()
             Dim lDefaultLifeCycleVersion As RndvLc = (From lLifeCycle In Session.Context.RndvLc
-                                                      Where lLifeCycle.LC = lDefinition.DEF_LC And lLifeCycle.ACTIVE = RnD.Common.Enums.ThreeState.Active
+                                                      Where lLifeCycle.LC = lDefinition.DEF_LC And lLifeCycle.ACTIVE = RnD.Common.Enums.ThreeState.Yes
                                                       Select lLifeCycle).FirstOrDefault()
 
             lRequestTemplate.RT = SequenceGenerator.GetSequence(Of RequestTemplateRecord)()
             lRequestTemplate.ACTIVE = lDefaultDynamicFlags.ACTIVE
             lRequestTemplate.ALLOW_MODIFY = lDefaultDynamicFlags.ALLOW_MODIFY
-            lRequestTemplate.ALLOW_ANY_ST = RnD.Common.Enums.ThreeState.Active.GetDescription()
+            lRequestTemplate.ALLOW_ANY_ST = RnD.Common.Enums.ThreeState.Yes.GetDescription()
             ' The request life cycle comes from the life-cycle object definition and is Nothing
             ' when that definition is missing.
             lRequestTemplate.RQ_LC = lDefaultLifeCycleDefinition?.DEF_LC
@@ -328,7 +328,7 @@ Namespace RequestTemplate
             lRequestTemplate.LOG_HS = lDefinition.LOG_HS
             lRequestTemplate.SS = lDefaultSubstitutionSyntax.SS_TO
             lRequestTemplate.VERSION = 1
-            lRequestTemplate.INHERIT_AU = RnD.Common.Enums.ThreeState.Active
+            lRequestTemplate.INHERIT_AU = RnD.Common.Enums.ThreeState.Yes
             lRequestTemplate.HAS_FORMULAWORKBENCH = RnD.Common.Enums.NullableBool.True
 
             CustomMapper.Map(lRequestTemplate, mFrom)
@@ -621,11 +621,11 @@ Namespace RequestTemplate
             ' NotSet INHERIT_AU and INVERT_FREQ become Active. ADD_STPP and ALLOW_ANY_ST keep only
             ' Active or ToBeActivated and otherwise fall back to Active. A Requests frequency
             ' always gets unit "rq".
-            lRequestTemplate.INHERIT_AU = If(lRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Active, lRequestTemplate.INHERIT_AU)
+            lRequestTemplate.INHERIT_AU = If(lRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Yes, lRequestTemplate.INHERIT_AU)
             lRequestTemplate.INVERT_FREQ = If(lRequestTemplate.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lRequestTemplate.INVERT_FREQ)
-            lRequestTemplate.ADD_STPP = If(aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.Active OrElse aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.ToBeActivated, aRequestTemplateDto.AddSampleTypeParameterProfile, ThreeState.Active)
-            lRequestTemplate.ALLOW_ANY_ST = If(aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.Active.GetDescription()) OrElse aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.ToBeActivated.GetDescription()), aRequestTemplateDto.AllowAnySampleType, ThreeState.Active.GetDescription())
-            lRequestTemplate.FREQ_UNIT = If(lRequestTemplate.FREQ_TP = FrequencyType.Requests, "rq", lRequestTemplate.FREQ_UNIT)
+            lRequestTemplate.ADD_STPP = If(aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.Yes OrElse aRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.NotSpecified, aRequestTemplateDto.AddSampleTypeParameterProfile, ThreeState.Yes)
+            lRequestTemplate.ALLOW_ANY_ST = If(aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.Yes.GetDescription()) OrElse aRequestTemplateDto.AllowAnySampleType.Equals(ThreeState.NotSpecified.GetDescription()), aRequestTemplateDto.AllowAnySampleType, ThreeState.Yes.GetDescription())
+            lRequestTemplate.FREQ_UNIT = If(lRequestTemplate.FREQ_TP = FrequencyType.CountBased, "rq", lRequestTemplate.FREQ_UNIT)
             lRequestTemplate.WHAT = What.LastScheduledUpdated.ToString()
 
             Session.Context.Entry(lRequestTemplate).CurrentValues.SetValues(lRequestTemplate)
@@ -654,7 +654,7 @@ Namespace RequestTemplate
 
             lNewRequestTemplate.ALLOW_MODIFY = lStatus.ALLOW_MODIFY
             lNewRequestTemplate.ACTIVE = lStatus.ACTIVE
-            lNewRequestTemplate.INHERIT_AU = If(lNewRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Active, lNewRequestTemplate.INHERIT_AU)
+            lNewRequestTemplate.INHERIT_AU = If(lNewRequestTemplate.INHERIT_AU = ThreeState.NotSet, ThreeState.Yes, lNewRequestTemplate.INHERIT_AU)
             lNewRequestTemplate.INVERT_FREQ = If(lNewRequestTemplate.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lNewRequestTemplate.INVERT_FREQ)
             lNewRequestTemplate.SS = 1000003D
             ' Unset life cycles fall back to 1000006, and both life cycles are then pinned to
@@ -667,8 +667,8 @@ Namespace RequestTemplate
             lNewRequestTemplate.LC_VERSION = lLifeCycleVersion
             lNewRequestTemplate.RQ_LC_VERSION = lRequestLifeCycleVersion
 
-            lNewRequestTemplate.ADD_STPP = If(aNewRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.Active OrElse aNewRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.ToBeActivated, aNewRequestTemplateDto.AddSampleTypeParameterProfile, ThreeState.Active)
-            lNewRequestTemplate.FREQ_UNIT = If(lNewRequestTemplate.FREQ_TP = FrequencyType.Requests, "rq", lNewRequestTemplate.FREQ_UNIT)
+            lNewRequestTemplate.ADD_STPP = If(aNewRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.Yes OrElse aNewRequestTemplateDto.AddSampleTypeParameterProfile = ThreeState.NotSpecified, aNewRequestTemplateDto.AddSampleTypeParameterProfile, ThreeState.Yes)
+            lNewRequestTemplate.FREQ_UNIT = If(lNewRequestTemplate.FREQ_TP = FrequencyType.CountBased, "rq", lNewRequestTemplate.FREQ_UNIT)
 
             ' A base version is recorded in the audit description only when one is passed, as
             ' CreateNewVersion does.

@@ -238,7 +238,7 @@ Public Class RequestTemplateInfoProfiles
           .POSITION = aNewInfoProfile.Position}
     ' An event-based row with no last-scheduled time starts from the current time in the client's
     ' time zone.
-    If fItemFromDb.FREQ_TP = FrequencyType.EventBased Then
+    If fItemFromDb.FREQ_TP = FrequencyType.TimeBased Then
       fItemFromDb.LAST_SCHED = If(fItemFromDb.LAST_SCHED, TimeZone.ClientTimeZoneNow)
     End If
 
@@ -323,7 +323,7 @@ Public Class RequestTemplateInfoProfiles
         Session.Context.RndvRtIp.RemoveFast(Session.Context, aItemFromDb)
 
         CustomMapper.Map(fInfoProfile, fNewInfoProfile)
-        If fNewInfoProfile.FREQ_TP = FrequencyType.EventBased Then
+        If fNewInfoProfile.FREQ_TP = FrequencyType.TimeBased Then
           fNewInfoProfile.LAST_SCHED = If(fNewInfoProfile.LAST_SCHED, TimeZone.ClientTimeZoneNow)
         End If
 

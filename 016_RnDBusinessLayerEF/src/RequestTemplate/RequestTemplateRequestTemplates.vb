@@ -328,7 +328,7 @@ Namespace RequestTemplate
                 ' An InheritAttributes value of 0 is replaced by ThreeState.Additional, the same
                 ' kind of default used on insert.
                 lObjectToUpdate.InheritAttributes = If(aNewRequestTemplate.InheritAttributes = 0,
-                                                       ThreeState.Additional,
+                                                       ThreeState.Yes,
                                                        aNewRequestTemplate.InheritAttributes)
 
                 If lObjectToUpdate.Sequence.Value <> lItemFromDatabase.SEQ Then

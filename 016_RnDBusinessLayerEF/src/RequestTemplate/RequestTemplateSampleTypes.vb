@@ -170,7 +170,7 @@ Namespace RequestTemplate
 
                 ' The ByRequest frequency type always stores the unit "rq", whatever unit was
                 ' mapped. AddSampleType and UpdateSampleType apply the same rule.
-                lNewSampleType.FREQ_UNIT = If(lNewSampleType.FREQ_TP = FrequencyType.ByRequest, "rq", lNewSampleType.FREQ_UNIT)
+                lNewSampleType.FREQ_UNIT = If(lNewSampleType.FREQ_TP = FrequencyType.CountBased, "rq", lNewSampleType.FREQ_UNIT)
 
                 ' The row takes the parent's version, not the DTO's. aParentVersion must have a
                 ' value.
@@ -277,13 +277,13 @@ Namespace RequestTemplate
                     .DELAY = 0,
                     .FREQ_UNIT = If(aNewSampleType.FrequencyUnit IsNot Nothing, aNewSampleType.FrequencyUnit, lUvrt.FREQ_UNIT),
                     .FREQ_VAL = aNewSampleType.FrequencyValue,
-                    .INHERIT_AU = If(aNewSampleType.InheritAttributes = Nothing, ThreeState.Inherit, aNewSampleType.InheritAttributes),
+                    .INHERIT_AU = If(aNewSampleType.InheritAttributes = Nothing, ThreeState.NotSpecified, aNewSampleType.InheritAttributes),
                     .INVERT_FREQ = If(lUvrt.INVERT_FREQ = NullableBool.Undefined, NullableBool.False, lUvrt.INVERT_FREQ),
                     .LAST_CNT = aNewSampleType.LastCount,
                     .LAST_SCHED = aNewSampleType.LastScheduled,
                     .LAST_VAL = aNewSampleType.LastValue,
                     .NR_PLANNED_SC = If(aNewSampleType.NumberOfPlannedSamples IsNot Nothing, aNewSampleType.NumberOfPlannedSamples, 1),
-                    .FREQ_TP = If(aNewSampleType.FrequencyType = 0, FrequencyType.ByTime, aNewSampleType.FrequencyType),
+                    .FREQ_TP = If(aNewSampleType.FrequencyType = 0, FrequencyType.Always, aNewSampleType.FrequencyType),
                     .RT = aParentId.Value,
                     .VERSION = aParentVersion.Value,
                     .ST = aNewSampleType.ST.Value,
@@ -292,7 +292,7 @@ Namespace RequestTemplate
                     .POSITION = aNewSampleType.Position
                 }
 
-            lNewSampleType.FREQ_UNIT = If(lNewSampleType.FREQ_TP = FrequencyType.ByRequest, "rq", lNewSampleType.FREQ_UNIT)
+            lNewSampleType.FREQ_UNIT = If(lNewSampleType.FREQ_TP = FrequencyType.CountBased, "rq", lNewSampleType.FREQ_UNIT)
 
             ' The audit description is set before the row is added to the context.
             lNewSampleType.WHAT = What.STInsertion.ToString
@@ -345,7 +345,7 @@ Namespace RequestTemplate
 
                 lResult.SetObjectDifferenceOnly(lNewItem)
 
-                lNewItem.InheritAttributes = If(aNewSampleType.InheritAttributes = Nothing, ThreeState.Inherit, aNewSampleType.InheritAttributes)
+                lNewItem.InheritAttributes = If(aNewSampleType.InheritAttributes = Nothing, ThreeState.NotSpecified, aNewSampleType.InheritAttributes)
 
                 ' Sequence is part of the key FindFast uses, so a changed sequence cannot be
                 ' edited in place. The stored row is copied, removed, and re-added under the new
@@ -359,13 +359,13 @@ Namespace RequestTemplate
                     Session.Context.RndvRtSt.RemoveFast(Session.Context, aItemFromDb)
                     CustomMapper.Map(lNewItem, lRequestTemplateSampleType)
 
-                    lRequestTemplateSampleType.FREQ_UNIT = If(lRequestTemplateSampleType.FREQ_TP = FrequencyType.ByRequest, "rq", lRequestTemplateSampleType.FREQ_UNIT)
+                    lRequestTemplateSampleType.FREQ_UNIT = If(lRequestTemplateSampleType.FREQ_TP = FrequencyType.CountBased, "rq", lRequestTemplateSampleType.FREQ_UNIT)
                     Session.Context.RndvRtSt.AddFast(Session.Context, lRequestTemplateSampleType)
 
                 Else
                     CustomMapper.Map(lNewItem, aItemFromDb)
 
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.ByRequest, "rq", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", aItemFromDb.FREQ_UNIT)
                 End If
             End If
 

@@ -260,7 +260,7 @@ Namespace Sample
             Else
                 Return (From lIc In aSample.InfoCards
                         From lIi In lIc.InfoFields
-                        Where lIi.IsMandatory = ThreeState.Enabled).Any
+                        Where lIi.IsMandatory = ThreeState.Yes).Any
             End If
         End Function
 

@@ -34,7 +34,7 @@ Partial Public Class Sample
         For Each lConfiguredInfoProfile In lConfiguredInfoProfiles
             ' Once-per-batch profiles are always offered. Once-per-sample profiles are offered
             ' only while the sample has none of them, and other frequency types are never offered.
-            If lConfiguredInfoProfile.FREQ_TP = FrequencyType.ONCE_PER_BATCH Or (lConfiguredInfoProfile.FREQ_TP = FrequencyType.ONCE_PER_SAMPLE And Not (AlreadyExist(aSampleId, lConfiguredInfoProfile.IP))) Then
+            If lConfiguredInfoProfile.FREQ_TP = FrequencyType.Manual Or (lConfiguredInfoProfile.FREQ_TP = FrequencyType.Once And Not (AlreadyExist(aSampleId, lConfiguredInfoProfile.IP))) Then
                 ' The same profile and version can be configured more than once, so it is listed
                 ' only once.
                 If lInfoProfilesHeaders.Where(Function(lInfoProfileHeader) lInfoProfileHeader.ID = lConfiguredInfoProfile.IP AndAlso lInfoProfileHeader.ObjectVersion = lConfiguredInfoProfile.VERSION)?.Any Then Continue For

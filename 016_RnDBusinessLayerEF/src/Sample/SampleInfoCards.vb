@@ -677,7 +677,7 @@ Namespace Sample
             Dim lSampleTypeInfoProfiles = (From lIp In Session.Context.RndvStIp
                                          Where lIp.ST = aSt.Value AndAlso
                                                 lIp.VERSION = aStVersion.Value AndAlso
-                                                 (lIp.FREQ_TP = FrequencyType.Optional OrElse lIp.FREQ_TP = FrequencyType.One_time)).ToList()
+                                                 (lIp.FREQ_TP = FrequencyType.Manual OrElse lIp.FREQ_TP = FrequencyType.Once)).ToList()
 
             For Each lInfoprofile In aInfoProfilesToAdd
                 Dim lFoundMatch = lSampleTypeInfoProfiles.Any(Function(x) x.IP = lInfoprofile.ID)
@@ -701,7 +701,7 @@ Namespace Sample
 
                 'check if info card can be assigned multiple times
                 If lIpAssignedInDefinition IsNot Nothing AndAlso
-                   lIpAssignedInDefinition.FREQ_TP = FrequencyType.One_time AndAlso
+                   lIpAssignedInDefinition.FREQ_TP = FrequencyType.Once AndAlso
                     AlreadyAssignedInfoProfile(aSampleId, lDbInfoProfile.IP) Then
                     aErrors.Add(String.Format(GetTranslatedException("InfoCardCanNotBeAssignedTwice"), lDbInfoProfile.SHORT_DESC))
                 Else

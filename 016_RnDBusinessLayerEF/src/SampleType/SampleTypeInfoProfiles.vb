@@ -270,13 +270,13 @@ Namespace SampleType
             lDtoRndvStIp.IP_VERSION = aInfoProfile.IP_Version
             ' Undefined enum values get fixed defaults. Frequency type defaults to Days, invert
             ' frequency to NotSet, and inherit/protected to Disabled.
-            lDtoRndvStIp.FREQ_TP = If(aInfoProfile.FrequencyType = FrequencyType.Undefined, FrequencyType.Days, aInfoProfile.FrequencyType)
+            lDtoRndvStIp.FREQ_TP = If(aInfoProfile.FrequencyType = FrequencyType.Undefined, FrequencyType.Always, aInfoProfile.FrequencyType)
             ' SampleCount frequencies always store the unit "sc", whatever unit was supplied.
-            lDtoRndvStIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.SampleCount, "sc", aInfoProfile.FrequencyUnit)
+            lDtoRndvStIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.CountBased, "sc", aInfoProfile.FrequencyUnit)
             lDtoRndvStIp.FREQ_VAL = aInfoProfile.FrequencyValue
             lDtoRndvStIp.INVERT_FREQ = If(aInfoProfile.InvertFrequency = NullableBool.Undefined, NullableBool.Undefined, aInfoProfile.InvertFrequency)
-            lDtoRndvStIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Disabled, aInfoProfile.InheritAttributes)
-            lDtoRndvStIp.IS_PROTECTED = If(aInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.Disabled, aInfoProfile.IsProtected)
+            lDtoRndvStIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aInfoProfile.InheritAttributes)
+            lDtoRndvStIp.IS_PROTECTED = If(aInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.No, aInfoProfile.IsProtected)
             lDtoRndvStIp.LAST_CNT = aInfoProfile.LastCount
             lDtoRndvStIp.LAST_SCHED = aInfoProfile.LastScheduled
             lDtoRndvStIp.LAST_VAL = aInfoProfile.LastValue
@@ -366,8 +366,8 @@ Namespace SampleType
                 CustomMapper.Map(aItemFromDb, lCloneDto)
                 lComparisonResult2.SetObjectDifferenceOnly(lCloneDto)
 
-                lCloneDto.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Disabled, aNewInfoProfile.InheritAttributes)
-                lCloneDto.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.Disabled, aNewInfoProfile.IsProtected)
+                lCloneDto.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.InheritAttributes)
+                lCloneDto.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.IsProtected)
 
                 ' The sequence is part of the row key, so a changed sequence cannot be edited in
                 ' place. The stored row is removed and a new row is added under the new sequence.
@@ -395,7 +395,7 @@ Namespace SampleType
                     Session.Context.RndvStIp.RemoveFast(Session.Context, aItemFromDb)
 
                     CustomMapper.Map(lCloneDto, lHist)
-                    lHist.FREQ_UNIT = If(lHist.FREQ_TP = FrequencyType.SampleCount, "sc", lHist.FREQ_UNIT)
+                    lHist.FREQ_UNIT = If(lHist.FREQ_TP = FrequencyType.CountBased, "sc", lHist.FREQ_UNIT)
 
                     lHist.WHAT = What.Update.ToString
 
@@ -406,7 +406,7 @@ Namespace SampleType
                     Session.Context.RndvStIp.AddFast(Session.Context, lHist)
                 Else
                     CustomMapper.Map(lCloneDto, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.SampleCount, "sc", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
                 End If
 
             End If

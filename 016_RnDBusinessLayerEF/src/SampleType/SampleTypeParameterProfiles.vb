@@ -434,7 +434,7 @@ Namespace SampleType
 
                 ' An undefined inheritance setting is stored as Inherit. AddParameterProfile
                 ' applies the same rule.
-                lOldItemFromDb.InheritAttributes = If(aNewParameterProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Inherit, aNewParameterProfile.InheritAttributes)
+                lOldItemFromDb.InheritAttributes = If(aNewParameterProfile.InheritAttributes = ThreeState.Undefined, ThreeState.NotSpecified, aNewParameterProfile.InheritAttributes)
 
                 ' Sequence is part of the key FindFast uses, so a changed sequence is not updated
                 ' in place. The row is removed and a copy is added with the updated values.
@@ -442,7 +442,7 @@ Namespace SampleType
                     'add new
                     Dim lNewPpParam = New RndvStPp With {
                     .FREQ_TP = aItemFromDb.FREQ_TP,
-                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.Span, "sc", aItemFromDb.FREQ_UNIT),
+                    .FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT),
                     .FREQ_VAL = aItemFromDb.FREQ_VAL,
                     .INHERIT_AU = aItemFromDb.INHERIT_AU,
                     .INVERT_FREQ = aItemFromDb.INVERT_FREQ,
@@ -467,13 +467,13 @@ Namespace SampleType
                     CustomMapper.Map(lOldItemFromDb, lNewPpParam)
                     ' A Span frequency always stores "sc" as its unit, whatever unit was given.
                     ' The same rule is applied wherever a row is written.
-                    lNewPpParam.FREQ_UNIT = If(lNewPpParam.FREQ_TP = FrequencyType.Span, "sc", lNewPpParam.FREQ_UNIT)
+                    lNewPpParam.FREQ_UNIT = If(lNewPpParam.FREQ_TP = FrequencyType.CountBased, "sc", lNewPpParam.FREQ_UNIT)
 
                     AddContextDescription(lNewPpParam, aNewParameterProfile, AuditActions.Update)
                     Session.Context.RndvStPp.AddFast(Session.Context, lNewPpParam)
                 Else
                     CustomMapper.Map(lOldItemFromDb, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.Span, "sc", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
                 End If
             End If
 
@@ -504,14 +504,14 @@ Namespace SampleType
                                              .FREQ_UNIT = aNewParameterProfile.FrequencyUnit,
                                              .FREQ_VAL = aNewParameterProfile.FrequencyValue,
                                              .INVERT_FREQ = If(lUvst.INVERT_FREQ <> NullableBool.Undefined, lUvst.INVERT_FREQ, NullableBool.False),
-                                             .INHERIT_AU = If(aNewParameterProfile.InheritAttributes = ThreeState.Undefined, ThreeState.Inherit, aNewParameterProfile.InheritAttributes),
+                                             .INHERIT_AU = If(aNewParameterProfile.InheritAttributes = ThreeState.Undefined, ThreeState.NotSpecified, aNewParameterProfile.InheritAttributes),
                                              .FREQ_TP = If(aNewParameterProfile.FrequencyType = 0, lUvst.FREQ_TP, aNewParameterProfile.FrequencyType),
                                              .LAST_SCHED = aNewParameterProfile.LastScheduled,
                                              .LAST_CNT = aNewParameterProfile.LastCount,
                                              .LAST_VAL = aNewParameterProfile.LastValue,
                                              .POSITION = aNewParameterProfile.Position}
 
-            lNewPpParam.FREQ_UNIT = If(lNewPpParam.FREQ_TP = FrequencyType.Span, "sc", lNewPpParam.FREQ_UNIT)
+            lNewPpParam.FREQ_UNIT = If(lNewPpParam.FREQ_TP = FrequencyType.CountBased, "sc", lNewPpParam.FREQ_UNIT)
             AddContextDescription(lNewPpParam, aNewParameterProfile, AuditActions.Create)
             Session.Context.RndvStPp.AddFast(Session.Context, lNewPpParam)
 

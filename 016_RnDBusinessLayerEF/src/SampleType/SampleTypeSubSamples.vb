@@ -196,7 +196,7 @@ Namespace SampleType
             .DELAY = aNewSampleType.Delay,
             .DELAY_UNIT = aNewSampleType.DelayUnit,
             .FREQ_TP = If(aNewSampleType.FrequencyType = 0, 1, aNewSampleType.FrequencyType),
-            .FREQ_UNIT = If(aNewSampleType.FrequencyType = Enums.FrequencyType.StartNextSubSample, "sc", aNewSampleType.FrequencyUnit),
+            .FREQ_UNIT = If(aNewSampleType.FrequencyType = Enums.FrequencyType.CountBased, "sc", aNewSampleType.FrequencyUnit),
             .FREQ_VAL = aNewSampleType.FrequencyValue,
             .INHERIT_AU = If(aNewSampleType.InheritAttributes = 0, 3, aNewSampleType.InheritAttributes),
             .INVERT_FREQ = If(aNewSampleType.InvertFrequency = 0, 2, aNewSampleType.InvertFrequency),
@@ -263,13 +263,13 @@ Namespace SampleType
           Me.Session.Context.RndvStSt.RemoveFast(Me.Session.Context, aItemFromDb)
 
           CustomMapper.Map(lDifferenceAfterSaving, lNewItem)
-          lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = Enums.FrequencyType.StartNextSubSample, "sc", lNewItem.FREQ_UNIT)
+          lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = Enums.FrequencyType.CountBased, "sc", lNewItem.FREQ_UNIT)
 
           Me.Session.Context.RndvStSt.AddFast(Me.Session.Context, lNewItem)
         Else
           'update the original one
           CustomMapper.Map(lDifferenceAfterSaving, aItemFromDb)
-          aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = Enums.FrequencyType.StartNextSubSample, "sc", aItemFromDb.FREQ_UNIT)
+          aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = Enums.FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
         End If
       End If
       aItemFromDb.WHAT = Enums.What.UpdateSampleTemplateParameter.ToString

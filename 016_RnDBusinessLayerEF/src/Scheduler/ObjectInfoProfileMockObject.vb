@@ -9,7 +9,7 @@ Namespace Scheduler
     ''' <summary>
     ''' Defaults to Continuous, so an unset instance reports a continuous frequency.
     ''' </summary>
-    Public Property FREQ_TP As FrequencyType = FrequencyType.Continuous Implements IHasAssignmentFrequency.FREQ_TP
+    Public Property FREQ_TP As FrequencyType = FrequencyType.Always Implements IHasAssignmentFrequency.FREQ_TP
     Public Property FREQ_VAL As Decimal Implements IHasAssignmentFrequency.FREQ_VAL
     Public Property FREQ_UNIT As String Implements IHasAssignmentFrequency.FREQ_UNIT
     Public Property INVERT_FREQ As NullableBool Implements IHasAssignmentFrequency.INVERT_FREQ

@@ -433,8 +433,8 @@ Namespace Scheduler
             For Each lCard In aResult.InfoCards
                 lCard.AccessRight = Global.RnD.Common.Enums.AccessRight.Write
                 lCard.AllowModify = AllowModify.Yes
-                lCard.IsProtected = ThreeState.Off
-                lCard.IsHidden = ThreeState.Off
+                lCard.IsProtected = ThreeState.No
+                lCard.IsHidden = ThreeState.No
 
                 For Each lField In lCard.InfoFields
                     lField.AccessRight = Global.RnD.Common.Enums.AccessRight.Write

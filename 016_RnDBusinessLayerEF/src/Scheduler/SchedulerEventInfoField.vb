@@ -196,9 +196,9 @@ Namespace Scheduler
                 ' Profile settings override the definition unless they are Not_Set_Use_Default.
                 ' For example, a profile value of Not_Set_Use_Default takes the definition's
                 ' IS_PROTECTED.
-                .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = RnD.Common.Enums.ThreeState.Not_Set_Use_Default, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
-                .MANDATORY = If(aInfoProfileInfoField.MANDATORY = RnD.Common.Enums.ThreeState.Not_Set_Use_Default, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
-                .HIDDEN = If(aInfoProfileInfoField.HIDDEN = RnD.Common.Enums.ThreeState.Not_Set_Use_Default, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
+                .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = RnD.Common.Enums.ThreeState.NotSpecified, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
+                .MANDATORY = If(aInfoProfileInfoField.MANDATORY = RnD.Common.Enums.ThreeState.NotSpecified, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
+                .HIDDEN = If(aInfoProfileInfoField.HIDDEN = RnD.Common.Enums.ThreeState.NotSpecified, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
                 .DSP_TITLE = If(String.IsNullOrEmpty(aInfoProfileInfoField.DSP_TITLE), aInfoFieldDefinition.DSP_TITLE, aInfoProfileInfoField.DSP_TITLE)
                 .COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED
                 .DSP_LEN = Convert.ToDecimal(aInfoProfileInfoField.DSP_LEN, CultureInfo.InvariantCulture)

@@ -271,7 +271,7 @@ Public Class TestPlan
             ' Only config children are forced to Connected. Every other item keeps the
             ' AssignmentState the custom function gave it.
             If itpi.IsConfigChild Then
-                itpi.AssignmentState = ThreeState.Connected
+                itpi.AssignmentState = ThreeState.Yes
             End If
 
         Next
@@ -319,10 +319,10 @@ Public Class TestPlan
         ' Items the custom function returned as NotConnected keep that state. Only the remaining
         ' config children are forced to Connected. Unlike the parameter definition loop, this one
         ' skips NotConnected items.
-        For Each s In methodDefinitions.Where(Function(x) x.AssignmentState <> ThreeState.NotConnected)
+        For Each s In methodDefinitions.Where(Function(x) x.AssignmentState <> ThreeState.No)
 
             If s.IsConfigChild Then
-                s.AssignmentState = ThreeState.Connected
+                s.AssignmentState = ThreeState.Yes
             End If
 
         Next

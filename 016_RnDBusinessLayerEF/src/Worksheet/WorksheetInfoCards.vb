@@ -362,7 +362,7 @@ Namespace Worksheet
         ''' </summary>
         Private Function areConfigured(ByVal aWt As Decimal?, aWtVersion As Decimal?, ByVal aInfoProfilesToAdd As List(Of GenericDTOKeys)) As Boolean
             If aWt Is Nothing OrElse aWtVersion Is Nothing Then Return False
-            Dim lConfiguredInfoProfiles = Session.Context.RndvWtIp.Where(Function(x) x.WT = aWt.Value AndAlso x.VERSION = aWtVersion.Value AndAlso (x.FREQ_TP = FrequencyType.Multiple OrElse x.FREQ_TP = FrequencyType.Once)).ToList()
+            Dim lConfiguredInfoProfiles = Session.Context.RndvWtIp.Where(Function(x) x.WT = aWt.Value AndAlso x.VERSION = aWtVersion.Value AndAlso (x.FREQ_TP = FrequencyType.Manual OrElse x.FREQ_TP = FrequencyType.Once)).ToList()
             For Each lInfoProfile In aInfoProfilesToAdd
                 'Check if the infoProfile is configured
                 If Not lConfiguredInfoProfiles.Where(Function(x) x.IP = lInfoProfile.ID).Any() Then Return False

@@ -307,7 +307,7 @@ Namespace WorksheetType
             }
             ' Scheduler-driven rows need a last-scheduled time, and without one they start from
             ' the client's current time.
-            If lNewItem.FREQ_TP = FrequencyType.WorkScheduler Then
+            If lNewItem.FREQ_TP = FrequencyType.TimeBased Then
                 ''apply time-zone conversion
                 lNewItem.LAST_SCHED = If(lNewItem.LAST_SCHED.HasValue, lNewItem.LAST_SCHED, TimeZone.ClientTimeZoneNow())
             End If
@@ -324,7 +324,7 @@ Namespace WorksheetType
 
             ' Rows of the by-request frequency type always get the fixed unit "rq", whatever unit
             ' was sent.
-            lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = FrequencyType.WorkByRequest, "rq", lNewItem.FREQ_UNIT)
+            lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = FrequencyType.CountBased, "rq", lNewItem.FREQ_UNIT)
             Session.Context.RndvWtIp.AddFast(Session.Context, lNewItem)
             ' Attributes are given this worksheet type version as their parent and saved against
             ' the relation, which is looked up again by key after the add.
@@ -386,11 +386,11 @@ Namespace WorksheetType
                     Session.Context.RndvWtIp.RemoveFast(Session.Context, aItemFromDb)
 
                     CustomMapper.Map(lNewItem, lAddedItem)
-                    If lAddedItem.FREQ_TP = FrequencyType.WorkScheduler Then
+                    If lAddedItem.FREQ_TP = FrequencyType.TimeBased Then
                         ''apply time-zone conversion
                         lAddedItem.LAST_SCHED = If(lAddedItem.LAST_SCHED.HasValue, lAddedItem.LAST_SCHED, TimeZone.ClientTimeZoneNow())
                     End If
-                    lAddedItem.FREQ_UNIT = If(lAddedItem.FREQ_TP = FrequencyType.WorkByRequest, "ws", lAddedItem.FREQ_UNIT)
+                    lAddedItem.FREQ_UNIT = If(lAddedItem.FREQ_TP = FrequencyType.CountBased, "ws", lAddedItem.FREQ_UNIT)
                     lAddedItem.WHAT = What.HDR_UPD.ToString
                     lAuditDescription.Clear()
                     lAuditDescription.Add("IP_SHORT_DESC", aNewInfoProfile.ShortDescription)
@@ -399,7 +399,7 @@ Namespace WorksheetType
                     Session.Context.RndvWtIp.AddFast(Session.Context, lAddedItem)
                 Else
                     CustomMapper.Map(lNewItem, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.WorkByRequest, "ws", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "ws", aItemFromDb.FREQ_UNIT)
                 End If
             End If
             ' Attributes are compared against the row found under the new key, which is the
