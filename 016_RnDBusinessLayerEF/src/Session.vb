@@ -154,6 +154,11 @@ Partial Public Class Session
     ''' </summary>
     ''' <remarks></remarks>
     Private mUserProfiles As New List(Of Decimal)
+
+    ''' <summary>
+    ''' The user of the session, made on first read of User.
+    ''' </summary>
+    Private mUser As IUser
     ''' <summary>
     ''' Represents the current task being executed
     ''' </summary>

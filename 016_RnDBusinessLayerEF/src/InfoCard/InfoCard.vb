@@ -78,7 +78,7 @@ Namespace InfoCard
             Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of InfoCardFullDTO)(FillRelatedInfoFieldsInternal(aInfoFieldId, aInfoFieldNodeNumber, aInfoCardId, aInfoCardNodeNumber, aRootDTO))
         End Function
 
-        Public Function FillRelatedInfoFieldsInternalOnButtonClick(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, ByVal aSelectedItems As String) As IButtonResult Implements IInfoCards.FillRelatedInfoFieldsInternalOnButtonClick
+        Public Function FillRelatedInfoFieldsInternalOnButtonClick(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards, ByVal aSelectedItems As String) As IButtonResult
             ' A null aInfoCardId or aInfoCardNodeNumber throws InvalidOperationException from
             ' .Value.
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
@@ -163,7 +163,7 @@ Namespace InfoCard
             Return lResult
         End Function
 
-        Public Function FillRelatedInfoFieldsInternal(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsInternal
+        Public Function FillRelatedInfoFieldsInternal(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
@@ -226,7 +226,7 @@ Namespace InfoCard
 
         End Function
 
-        Public Function FillRelatedInfoFieldsOnComponentListEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aComponentListAction As ComponentListAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnComponentListEdit
+        Public Function FillRelatedInfoFieldsOnComponentListEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aComponentListAction As ComponentListAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
@@ -356,7 +356,7 @@ Namespace InfoCard
 
         End Function
 
-        Public Function FillRelatedInfoFieldsOnBomEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aBomAction As BomAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnBomEdit
+        Public Function FillRelatedInfoFieldsOnBomEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aBomAction As BomAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
@@ -485,7 +485,7 @@ Namespace InfoCard
         ''' <param name="aBomAction"> Bom Action. </param>
         ''' <param name="aRootDTO">           the Root DTO. </param>
         ''' <returns> Core Infocard. </returns>
-        Public Function CalculateQuantityValuesOnBomEdit(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, ByVal aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aBomAction As BomAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As (IInfoCard, QuantityCalculationValidationResult) Implements IInfoCards.CalculateQuantityValuesOnBomEdit
+        Public Function CalculateQuantityValuesOnBomEdit(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldNodeNumber As Decimal, ByVal aInfoCardId As Decimal?, ByVal aInfoCardNodeNumber As Decimal?, ByVal aBomAction As BomAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As (IInfoCard, QuantityCalculationValidationResult)
             ' ErrorCode -1 is what the caller gets when no calculation error is caught. Each
             ' caught error replaces the whole result, so only the last error of the request is
             ' reported.
@@ -685,7 +685,7 @@ Namespace InfoCard
         ''' <param name="aPPSGAction">        The action performed. </param>
         ''' <param name="aRootDTO">           the Root DTO. </param>
         ''' <returns> Returns a core Infocard.</returns>
-        Public Function FillRelatedInfoFieldsOnPPSGEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aPPSGAction As PPSGAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard Implements IInfoCards.FillRelatedInfoFieldsOnPPSGEdit
+        Public Function FillRelatedInfoFieldsOnPPSGEdit(aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aPPSGAction As PPSGAction, ByVal aRootDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As IInfoCard
             Dim lInfoCardDTO = aRootDTO.InfoCards.FirstOrDefault(Function(x As InfoCardFullDTO) x.ID.Value = aInfoCardId.Value AndAlso x.InfoCardNodeNumber.Value = aInfoCardNodeNumber.Value)
             Dim lInfoFieldDTO As InfoFieldFullDTO = lInfoCardDTO.InfoFields.First(Function(x As InfoFieldFullDTO) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lDvi = Session.Context.RndvIe.FindFast(Session.Context, lInfoFieldDTO.ID, lInfoFieldDTO.ObjectVersion)
