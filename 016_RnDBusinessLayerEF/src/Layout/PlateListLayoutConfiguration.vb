@@ -1,0 +1,89 @@
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Model.EF
+
+Namespace Layout
+
+    ''' <summary>
+    ''' Layout of the plate list: the standard columns of PlateHeaderDTO, in its declaration order.
+    ''' </summary>
+    Public Class PlateListLayoutConfiguration
+        Inherits GenericLayoutConfiguration(Of Global.RnD.BusinessLayer.Interfaces.Model.PlateHeaderDTO)
+
+        Public Sub New(ByVal aSession As ISession(Of RnDConnection))
+            MyBase.New(aSession)
+        End Sub
+
+        Public Overrides ReadOnly Property LayoutType As Global.RnD.Common.Enums.LayoutType
+            Get
+                Return Global.RnD.Common.Enums.LayoutType.PlateList
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Editable As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property HasDefaultSort As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property PropertyMetadata As List(Of PropertyMetadataDTO)
+            Get
+                If mPropertyMetadata Is Nothing Then
+                    mPropertyMetadata = New List(Of PropertyMetadataDTO) From {
+                        GetPropertyMetadata(Function() LayoutSource.CodeMask),
+                        GetPropertyMetadata(Function() LayoutSource.ShortDescription),
+                        GetPropertyMetadata(Function() LayoutSource.Description),
+                        GetPropertyMetadata(Function() LayoutSource.CreationDate),
+                        GetPropertyMetadata(Function() LayoutSource.TemplateShortDescription),
+                        GetPropertyMetadata(Function() LayoutSource.TemplateVersion),
+                        GetPropertyMetadata(Function() LayoutSource.StatusStyle1),
+                        GetPropertyMetadata(Function() LayoutSource.PlateHeaderCF),
+                        GetPropertyMetadata(Function() LayoutSource.CreatedBy),
+                        GetPropertyMetadata(Function() LayoutSource.ExecutionStartDate),
+                        GetPropertyMetadata(Function() LayoutSource.ExecutionEndDate),
+                        GetPropertyMetadata(Function() LayoutSource.DueDate),
+                        GetPropertyMetadata(Function() LayoutSource.Priority),
+                        GetPropertyMetadata(Function() LayoutSource.Date1),
+                        GetPropertyMetadata(Function() LayoutSource.Date2),
+                        GetPropertyMetadata(Function() LayoutSource.Date3),
+                        GetPropertyMetadata(Function() LayoutSource.Date4),
+                        GetPropertyMetadata(Function() LayoutSource.Date5),
+                        GetPropertyMetadata(Function() LayoutSource.Responsible),
+                        GetPropertyMetadata(Function() LayoutSource.CreatedByUsername),
+                        GetPropertyMetadata(Function() LayoutSource.SampleCounter),
+                        GetPropertyMetadata(Function() LayoutSource.MinRows),
+                        GetPropertyMetadata(Function() LayoutSource.MaxRows),
+                        GetPropertyMetadata(Function() LayoutSource.MaxColumns),
+                        GetPropertyMetadata(Function() LayoutSource.FreeSlots),
+                        GetPropertyMetadata(Function() LayoutSource.ValidationCF),
+                        GetPropertyMetadata(Function() LayoutSource.LastComment),
+                        GetPropertyMetadata(Function() LayoutSource.Comment),
+                        GetPropertyMetadata(Function() LayoutSource.WellAssignmentLayoutVersion),
+                        GetPropertyMetadata(Function() LayoutSource.WellDataEntryLayoutVersion),
+                        GetPropertyMetadata(Function() LayoutSource.WellValidationLayoutVersion),
+                        GetPropertyMetadata(Function() LayoutSource.WellAssignmentLayoutShortDesc),
+                        GetPropertyMetadata(Function() LayoutSource.WellDataEntryLayoutShortDesc),
+                        GetPropertyMetadata(Function() LayoutSource.WellValidationLayoutShortDesc),
+                        GetPropertyMetadata(Function() LayoutSource.ModifyReason),
+                        GetPropertyMetadata(Function() LayoutSource.HasAtLeastOneFixedPosElement),
+                        GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription),
+                        GetPropertyMetadata(Function() LayoutSource.LifecycleVersion),
+                        GetPropertyMetadata(Function() LayoutSource.PlateHeadersCustomFunction),
+                        GetPropertyMetadata(Function() LayoutSource.LifeCycle),
+                        GetPropertyMetadata(Function() LayoutSource.Status),
+                        GetPropertyMetadata(Function() LayoutSource.StatusDescription),
+                        GetPropertyMetadata(Function() LayoutSource.HasDocumentsInInfofield)
+                    }
+                End If
+                Return mPropertyMetadata
+            End Get
+        End Property
+
+    End Class
+End Namespace

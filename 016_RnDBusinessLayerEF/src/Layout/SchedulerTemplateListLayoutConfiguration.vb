@@ -1,0 +1,60 @@
+Imports RnD.BusinessLayer.EF.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Model.EF
+
+Namespace Layout
+
+    ''' <summary>
+    ''' Layout of the scheduler template list: the standard columns of SchedulerTemplateHeaderDTO, in its declaration order.
+    ''' </summary>
+    Public Class SchedulerTemplateListLayoutConfiguration
+        Inherits GenericLayoutConfiguration(Of Global.RnD.BusinessLayer.Interfaces.Model.SchedulerTemplateHeaderDTO)
+
+        Public Sub New(ByVal aSession As ISession(Of RnDConnection))
+            MyBase.New(aSession)
+        End Sub
+
+        Public Overrides ReadOnly Property LayoutType As Global.RnD.Common.Enums.LayoutType
+            Get
+                Return Global.RnD.Common.Enums.LayoutType.SchedulerTemplateList
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property Editable As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property HasDefaultSort As Boolean
+            Get
+                Return True
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property PropertyMetadata As List(Of PropertyMetadataDTO)
+            Get
+                If mPropertyMetadata Is Nothing Then
+                    mPropertyMetadata = New List(Of PropertyMetadataDTO) From {
+                        GetPropertyMetadata(Function() LayoutSource.EffectiveFrom),
+                        GetPropertyMetadata(Function() LayoutSource.EffectiveTill),
+                        GetPropertyMetadata(Function() LayoutSource.SchedulerTask),
+                        GetPropertyMetadata(Function() LayoutSource.Description),
+                        GetPropertyMetadata(Function() LayoutSource.LastCount),
+                        GetPropertyMetadata(Function() LayoutSource.ShortDescription),
+                        GetPropertyMetadata(Function() LayoutSource.LifecycleVersion),
+                        GetPropertyMetadata(Function() LayoutSource.LifeCycleDescription),
+                        GetPropertyMetadata(Function() LayoutSource.SchedulerLifeCycleVersion),
+                        GetPropertyMetadata(Function() LayoutSource.StatusStyle1),
+                        GetPropertyMetadata(Function() LayoutSource.LifeCycle),
+                        GetPropertyMetadata(Function() LayoutSource.Status),
+                        GetPropertyMetadata(Function() LayoutSource.StatusDescription),
+                        GetPropertyMetadata(Function() LayoutSource.CONTEXT)
+                    }
+                End If
+                Return mPropertyMetadata
+            End Get
+        End Property
+
+    End Class
+End Namespace
