@@ -621,19 +621,19 @@ Namespace Request
         Private Function InitRequestInfoDetails(aInitializer As Stubs.InitializerStub, aModifyFlag As ModifyFlag) As ICollection(Of Stubs.InfoCardStub)
             Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
             Dim lTemplateProfiles = Session.Context.RndvRtIp.Where(Function(x) x.RT = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
-            Dim lStubs As New List(Of KeyValuePair(Of Stubs.InfoCardStub, IEntity))
+            Dim lStubs As New List(Of KeyValuePair(Of Stubs.InfoCardStub, Global.RnD.Common.IEntity))
             For Each lTemplateProfile In lTemplateProfiles
-                Dim lIp = lTemplateProfile.IP, lIpVersion = lTemplateProfile.IP_VERSION
+                Dim lIp = lTemplateProfile.IP, lIpVersion = If(lTemplateProfile.IP_VERSION, -1D)
                 ' A link to no fixed version (or a negative one) follows the profile's active version.
                 Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
                                   Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
                 If lProfile Is Nothing Then Continue For
                 Dim lStub = GetInfoProfileStubs(aInitializer.RequestId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
-                lStub.InfoProfileVersion = If(lIpVersion, -1D)
+                lStub.InfoProfileVersion = lIpVersion
                 lStub.Sequence = lStubs.Count
                 lStub.ParentTemplate = lTemplate
                 lStub.ParentTemplateVersion = lTemplateVersion
-                lStubs.Add(New KeyValuePair(Of Stubs.InfoCardStub, IEntity)(lStub, lTemplateProfile))
+                lStubs.Add(New KeyValuePair(Of Stubs.InfoCardStub, Global.RnD.Common.IEntity)(lStub, lTemplateProfile))
             Next
             Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.InfoCard, aInitializer.RequestId.Value, aModifyFlag).ToList()
         End Function

@@ -151,7 +151,7 @@ Namespace Sample
             ' Searches only the cells tracked in the context's Local view, which includes the
             ' cells CreateInternal just added. The lookup uses the active method definition's
             ' version, not aIntervention.MethodDefinitionVersion.
-            Dim calibrationMethodCell = Session.Context.RndvScMe.Local.FirstOrDefault(Function(cell) cell.SC = rndvSC.SC AndAlso cell.ME = aIntervention.MethodDefinition AndAlso cell.MT_VERSION = methodDefinition.VERSION)
+            Dim calibrationMethodCell = Session.Context.RndvScMe.Local.FirstOrDefault(Function(cell) cell.SC = rndvSC.SC AndAlso cell.ME = aIntervention.MethodDefinition AndAlso cell.MT_VERSION = methodDefinition)
 
             ' The sample type must contain the intervention's method definition. Otherwise the
             ' sample is rejected, and the error names the sample type's short description.

@@ -137,8 +137,8 @@ Partial Public Class Sample
         Dim lSampletypesCollection = (From lSt In (From lSampleType In SampleTypes.GetSampleHeaders(lCurrentSampleInfo.ST, lCurrentSampleInfo.ST_VERSION) Distinct
                                                    Where lSampleType.Active = 1 AndAlso (Not lCurrentSampleInfo.CONTEXT.HasValue OrElse lSampleType.SampleTypeContext = lCurrentSampleInfo.CONTEXT)
                                                    Select lSampleType.ID, lSampleType.ObjectVersion, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence).ToList
-                                      Let lCount = lExistingSamples.Count(Function(lExisting) Nullable.Equals(lExisting.Template, lSt.ID) AndAlso Nullable.Equals(lExisting.TemplateVersion, lSt.Version))
-                                      Select New AssignableSampleTypeDTO With {.ID = lSt.ID.Value, .Version = lSt.Version.Value, .Description = lSt.Description, .PlannedSamples = lSt.PlannedSamples,
+                                      Let lCount = lExistingSamples.AsEnumerable().Count(Function(lExisting) Nullable.Equals(lExisting.Template, lSt.ID) AndAlso Nullable.Equals(lExisting.TemplateVersion, lSt.ObjectVersion))
+                                      Select New AssignableSampleTypeDTO With {.ID = lSt.ID.Value, .Version = lSt.ObjectVersion.Value, .Description = lSt.Description, .PlannedSamples = lSt.PlannedSamples,
                                                                                .ExistingSamples = lCount, .ShortDescription = lSt.ShortDescription, .Sequence = lSt.Sequence}).OrderBy(Function(x) x.Sequence).ToList.AsQueryable
 
         Return lSampletypesCollection

@@ -32,7 +32,7 @@ Namespace Sample
 #Region "Private Variables"
 
         Private mSampleInfoCardAccessRights As SampleInfoCardAccessRights
-        Private mTimeZone As TimeZone
+        Private mTimeZone As Timezone.TimeZone
         Private mSampleInfoCardAttributes As SampleInfoCardAttributes
         Private _mHistory As History.History
         Private mSampleInfoField As SampleInfoField
@@ -59,10 +59,10 @@ Namespace Sample
             End Get
         End Property
 
-        Private ReadOnly Property TimeZone() As TimeZone
+        Private ReadOnly Property TimeZone() As Timezone.TimeZone
             Get
                 If mTimeZone Is Nothing Then
-                    mTimeZone = New TimeZone(Session)
+                    mTimeZone = New Timezone.TimeZone(Session)
                 End If
                 Return mTimeZone
             End Get
@@ -137,13 +137,13 @@ Namespace Sample
             Dim lTypeProfiles = Session.Context.RndvStIp.Where(Function(x) x.ST = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
             Dim lStubs As New List(Of KeyValuePair(Of InfoCardStub, IEntity))
             For Each lTypeProfile In lTypeProfiles
-                Dim lIp = lTypeProfile.IP, lIpVersion = lTypeProfile.IP_VERSION
+                Dim lIp = lTypeProfile.IP, lIpVersion = If(lTypeProfile.IP_VERSION, -1D)
                 ' A link to no fixed version (or a negative one) follows the profile's active version.
                 Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
                                   Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
                 If lProfile Is Nothing Then Continue For
                 Dim lStub = GetInfoProfileStubs(aInitializer.SampleId, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
-                lStub.InfoProfileVersion = If(lIpVersion, -1D)
+                lStub.InfoProfileVersion = lIpVersion
                 lStub.Sequence = lStubs.Count
                 lStub.ParentTemplate = lTemplate
                 lStub.ParentTemplateVersion = lTemplateVersion

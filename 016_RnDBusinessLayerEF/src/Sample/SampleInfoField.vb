@@ -77,12 +77,12 @@ Namespace Sample
                                                                                                 .OrderBy(Function(ii) ii.InfoFieldNodeNumber).ToList()
             Me.SampleInfoCards.PopulateAdditionalInfofieldProperties(lInfoFields)
             Me.SampleInfoCards.ParentType = HasInfoCardsAndAttributesImplementations.Sample
-            For Each infoField In lInfoFields
+            For Each infoField As InfoFieldFullDTO In lInfoFields
                 ' Spreadsheet fields load their spreadsheet with one lookup per field. All other
                 ' fields get an empty value list, which FillValueList fills only when
                 ' aFetchValueList is True.
                 If infoField.DisplayType = DisplayType.SpreadSheet Then
-                    Dim selectedInfoFieldSpreadSheet = Me.Session.Context.RndvScIi.FindFast(Of RndvScIi)(Me.Session.Context, infoField.ParentId, infoField.InfoCard, infoField.InfoCardNodeNumber, infoField.ID, infoField.InfoFieldNodeNumber)
+                    Dim selectedInfoFieldSpreadSheet = Me.Session.Context.RndvScIi.FindFast(Me.Session.Context, infoField.ParentId, infoField.InfoCard, infoField.InfoCardNodeNumber, infoField.ID, infoField.InfoFieldNodeNumber)
                     infoField.SpreadSheet = SpreadSheetInfoField.GetSpreadSheet(selectedInfoFieldSpreadSheet)
                 Else
                     infoField.ValueList = New ValueList(Of ValueListBaseDTO)
@@ -96,7 +96,7 @@ Namespace Sample
         Public Sub UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO) Implements ISampleInfoField.UpdateInfoFieldDocuments
             ' The field must exist. Its card's short description is passed with the document
             ' events.
-            Dim lInfoFieldEntity = Me.Session.Context.RndvScIi.FindFast(Of RndvScIi)(Me.Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.ID, aNewInfoFieldDto.InfoFieldNodeNumber)
+            Dim lInfoFieldEntity = Me.Session.Context.RndvScIi.FindFast(Me.Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.ID, aNewInfoFieldDto.InfoFieldNodeNumber)
             Dim AdditionalIdentifierValues = New Dictionary(Of String, Object) From {
                     {"IC_SHORT_DESC", lInfoFieldEntity.RndvScIc.IC_SHORT_DESC}}
 
@@ -200,7 +200,7 @@ Namespace Sample
             Return lInfoFieldFullDTO
         End Function
         Friend Overrides Function UpdateInfoField(aInfoFieldStub As InfoFieldStub, aComparisonResult As ComparisonResult) As InfoFieldDTO
-            Dim lInfoFieldEntity = Me.Session.Context.RndvScIi.FindFast(Of RndvScIi)(Me.Session.Context, aInfoFieldStub.ParentId, aInfoFieldStub.InfoCard, aInfoFieldStub.InfoCardNodeNumber, aInfoFieldStub.Id, aInfoFieldStub.InfoFieldNodeNumber)
+            Dim lInfoFieldEntity = Me.Session.Context.RndvScIi.FindFast(Me.Session.Context, aInfoFieldStub.ParentId, aInfoFieldStub.InfoCard, aInfoFieldStub.InfoCardNodeNumber, aInfoFieldStub.Id, aInfoFieldStub.InfoFieldNodeNumber)
 
             ' An ArgumentException is thrown when no stored field matches the stub's keys.
             If lInfoFieldEntity Is Nothing Then
@@ -245,7 +245,7 @@ Namespace Sample
         End Function
         Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
             Dim defaultValue As String = String.Empty
-            Dim parentEntity = Me.Session.Context.RndvSc.FindFast(Of SampleSequenceRecord)(Me.Session.Context, aParentId)
+            Dim parentEntity = Me.Session.Context.RndvSc.FindFast(Me.Session.Context, aParentId)
             Dim defaultValueDefined As Decimal
             ' IEVALUE holds a number, a property name or an expression, depending on DEF_VAL_TP.
             ' When it does not parse as a decimal in the current culture, defaultValueDefined
@@ -283,7 +283,7 @@ Namespace Sample
                     ElseIf aInfoFieldDefinition.DEF_AU_LEVEL = "pt" Then
                         ' This goes through the parent sample's SD record and uses its PT and
                         ' PT_VERSION.
-                        Dim parentSubType = Me.Session.Context.RndvSd.FindFast(Of RndvSd)(Me.Session.Context, parentEntity.SD)
+                        Dim parentSubType = Me.Session.Context.RndvSd.FindFast(Me.Session.Context, parentEntity.SD)
                         Dim listOfADs = Me.Session.Context.RndvPtAu.Where(Function(lUvptau) lUvptau.PT = parentSubType.PT AndAlso
                                                                                                 lUvptau.VERSION = parentSubType.PT_VERSION AndAlso
                                                                                                 lUvptau.AU = defaultValueDefined) _
@@ -338,7 +338,7 @@ Namespace Sample
                     lInfoField.SpreadSheet = Nothing
                 ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim lInfoFieldDocuments = Me.Session.Context.RndvScIiDc.Where(Function(x) x.SC = aSourceSampleId AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = lInfoField.II AndAlso x.IINODE = lInfoField.IINODE).ToList()
-                    Dim lInfoCardShortDescription = Me.Session.Context.RndvScIc.FindFast(Of RndvScIc)(Me.Session.Context, aSourceSampleId, aInfoCard, aInfoCardNode).IC_SHORT_DESC
+                    Dim lInfoCardShortDescription = Me.Session.Context.RndvScIc.FindFast(Me.Session.Context, aSourceSampleId, aInfoCard, aInfoCardNode).IC_SHORT_DESC
                     lAssignedDocuments = AssignedDocument.GetDocumentsFromConfigObject(lInfoFieldDocuments)
                     AdditionalIdentifierValues = New Dictionary(Of String, Object) From {
                         {"IC_SHORT_DESC", lInfoCardShortDescription}}
@@ -377,7 +377,7 @@ Namespace Sample
         ''' depending on aHeadersOnly, and documents that cannot be found are skipped.
         ''' </summary>
         Friend Overrides Sub AttachDocuments(ByRef lInfoFieldDto As InfoFieldDTO, Optional aHeadersOnly As Boolean = False)
-            Dim lInfoField = Me.Session.Context.RndvScIi.FindFast(Of RndvScIi)(Me.Session.Context, lInfoFieldDto.ParentId, lInfoFieldDto.InfoCard, lInfoFieldDto.InfoCardNodeNumber, lInfoFieldDto.ID, lInfoFieldDto.InfoFieldNodeNumber)
+            Dim lInfoField = Me.Session.Context.RndvScIi.FindFast(Me.Session.Context, lInfoFieldDto.ParentId, lInfoFieldDto.InfoCard, lInfoFieldDto.InfoCardNodeNumber, lInfoFieldDto.ID, lInfoFieldDto.InfoFieldNodeNumber)
             Dim lDocuments As New List(Of DocumentDTO)
             Dim lDocumentHeaders As New List(Of DocumentHeaderDTO)
             If lInfoField IsNot Nothing AndAlso lInfoField.RndvScIiDc IsNot Nothing Then

@@ -152,7 +152,7 @@ Partial Public Class SampleParameters
     ''' Lists only the saved parameters of the sample. Each parameter is given its specifications,
     ''' its attributes flag and ReanalysisAllowed, so lookups run for every parameter.
     ''' </summary>
-    Public Function GetAll(ByVal aSampleCode As Decimal?) As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.ParameterFullDTO) _
+    Public Overloads Function GetAll(ByVal aSampleCode As Decimal?) As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.ParameterFullDTO) _
         Implements RnD.BusinessLayer.Interfaces.Sample.ISampleParameters.GetAll
 
         Dim lQuerySample = Me.Session.Context.RndvScPa.Where(Function(lUvscpa) lUvscpa.SC = aSampleCode.Value)
