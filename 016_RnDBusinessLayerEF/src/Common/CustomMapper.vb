@@ -252,6 +252,12 @@ Namespace Common
                 .AccessRight = aEntity.AR}
         Public Shared ReadOnly RndvCy_FullDtoCompiled As Func(Of efm.RndvCy, bli.Model.ChartTypeFullDTO) = RndvCy_FullDto.Compile()
 
+        Public Shared ReadOnly RndvCyStyle_Dto As Expression(Of Func(Of efm.RndvCyStyle, bli.Model.StyleDto)) =
+            Function(aEntity) New bli.Model.StyleDto With {
+                .PropertyName = aEntity.PROP_NAME,
+                .PropertyValue = aEntity.PROP_VALUE,
+                .Sequence = aEntity.SEQ}
+
         Public Shared ReadOnly RndvCy_Dto As Expression(Of Func(Of efm.RndvCy, bli.Model.ChartTypeHeaderDTO)) =
             Function(aEntity) New bli.Model.ChartTypeHeaderDTO With {
                 .ID = aEntity.CY,
@@ -392,6 +398,17 @@ Namespace Common
                 .AllowModify = aEntity.ALLOW_MODIFY,
                 .Active = aEntity.ACTIVE,
                 .Status = aEntity.SS}
+
+        Public Shared ReadOnly RndvFa_Dto As Expression(Of Func(Of efm.RndvFa, bli.Model.FunctionalAccessRightDTO)) =
+            Function(aEntity) New bli.Model.FunctionalAccessRightDTO With {
+                .Application = aEntity.APPLIC,
+                .Description = aEntity.DESCRIPTION,
+                .Feature = aEntity.FEATURE,
+                .FeatureDescription = aEntity.FEATURE_DESCRIPTION,
+                .Topic = aEntity.TOPIC,
+                .TopicDescription = aEntity.TOPIC_DESCRIPTION,
+                .FunctionalAccess = aEntity.FA}
+        Public Shared ReadOnly RndvFa_DtoCompiled As Func(Of efm.RndvFa, bli.Model.FunctionalAccessRightDTO) = RndvFa_Dto.Compile()
 
         Public Shared ReadOnly RndvFlTp_Dto As Expression(Of Func(Of efm.RndvFlTp, bli.Model.FileTypeDTO)) =
             Function(aEntity) New bli.Model.FileTypeDTO With {
@@ -1211,6 +1228,13 @@ Namespace Common
                 .ObjectVersion = aEntity.AU_VERSION,
                 .Value = aEntity.VALUE}
         Public Shared ReadOnly RndvPlIcAu_DtoCompiled As Func(Of efm.RndvPlIcAu, bli.Model.AttributeDTO) = RndvPlIcAu_Dto.Compile()
+
+        Private Shared ReadOnly RndvPlAu_Dto As Expression(Of Func(Of efm.RndvPlAu, bli.Model.AttributeDTO)) =
+            Function(aEntity) New bli.Model.AttributeDTO With {
+                .ID = aEntity.AU,
+                .ObjectVersion = aEntity.AU_VERSION,
+                .Value = aEntity.VALUE}
+        Public Shared ReadOnly RndvPlAu_DtoCompiled As Func(Of efm.RndvPlAu, bli.Model.AttributeDTO) = RndvPlAu_Dto.Compile()
 
         Public Shared ReadOnly RndvPlIc_Dto As Expression(Of Func(Of efm.RndvPlIc, bli.Model.InfoCardFullDTO)) =
             Function(aEntity) New bli.Model.InfoCardFullDTO With {
@@ -2068,6 +2092,31 @@ Namespace Common
                 .AccessRight = aEntity.AR}
         Public Shared ReadOnly RndvSt_FullDtoCompiled As Func(Of efm.RndvSt, bli.Model.SampleTypeFullDTO) = RndvSt_FullDto.Compile()
 
+        Private Shared ReadOnly RndvStSt_FullDto As Expression(Of Func(Of efm.RndvStSt, bli.SampleTypeSampleTypeFullDTO)) =
+            Function(aEntity) New bli.SampleTypeSampleTypeFullDTO With {
+                .ST = aEntity.ST,
+                .Version = aEntity.VERSION,
+                .ST_Child = aEntity.ST_CHILD,
+                .ST_Child_Version = aEntity.ST_CHILD_VERSION,
+                .Sequence = aEntity.SEQ,
+                .Position = aEntity.POSITION,
+                .Delay = aEntity.DELAY,
+                .DelayUnit = aEntity.DELAY_UNIT,
+                .FrequencyType = aEntity.FREQ_TP,
+                .FrequencyValue = aEntity.FREQ_VAL,
+                .FrequencyUnit = aEntity.FREQ_UNIT,
+                .InvertFrequency = aEntity.INVERT_FREQ,
+                .LastScheduled = aEntity.LAST_SCHED,
+                .LastCount = aEntity.LAST_CNT,
+                .LastValue = aEntity.LAST_VAL}
+        Public Shared ReadOnly RndvStSt_FullDtoCompiled As Func(Of efm.RndvStSt, bli.SampleTypeSampleTypeFullDTO) = RndvStSt_FullDto.Compile()
+
+        Public Shared ReadOnly RndvStyleDef_Dto As Expression(Of Func(Of efm.RndvStyleDef, bli.Model.StyleDto)) =
+            Function(aEntity) New bli.Model.StyleDto With {
+                .PropertyName = aEntity.PROP_NAME,
+                .PropertyValue = aEntity.PROP_VALUE,
+                .Sequence = aEntity.SEQ}
+
         Private Shared ReadOnly RndvStPpAu_Dto As Expression(Of Func(Of efm.RndvStPpAu, bli.Model.AttributeDTO)) =
             Function(aEntity) New bli.Model.AttributeDTO With {
                 .ID = aEntity.AU,
@@ -2215,6 +2264,13 @@ Namespace Common
                 .ValueListType = aEntity.VALUE_LIST_TP,
                 .Sequence = aEntity.SEQ,
                 .OrderNumber = aEntity.ORDER_NR}
+
+        Public Shared ReadOnly RndvUpFa_Dto As Expression(Of Func(Of efm.RndvUpFa, bli.Model.FunctionalAccessRightDTO)) =
+            Function(aEntity) New bli.Model.FunctionalAccessRightDTO With {
+                .Application = aEntity.APPLIC,
+                .Feature = aEntity.FEATURE,
+                .Topic = aEntity.TOPIC,
+                .FunctionalAccess = aEntity.FA}
 
         Public Shared ReadOnly RndvUp_Dto As Expression(Of Func(Of efm.RndvUp, bli.Model.UserProfileHeaderDTO)) =
             Function(aEntity) New bli.Model.UserProfileHeaderDTO With {
