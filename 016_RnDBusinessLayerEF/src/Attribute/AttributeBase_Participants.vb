@@ -80,7 +80,7 @@ Namespace Attribute
                 lCurrentAttribute.ValueList = New BusinessLayer.Interfaces.Model.ValueList(Of BusinessLayer.Interfaces.Model.ValueListBaseDTO)
                 ' Only SqlView lists keep a SQL statement; every other list type has SqlValue
                 ' reset to Nothing.
-                lCurrentAttribute.SqlValue = If(lCurrentAttribute.ValueListType = RnD.Common.Enums.ValueListType.SqlView, AttributeValueList.GetSqlStatement(lFromDb), Nothing)
+                lCurrentAttribute.SqlValue = If(lCurrentAttribute.ValueListType = RnD.Common.Enums.ValueListType.Sql, AttributeValueList.GetSqlStatement(lFromDb), Nothing)
                 lCurrentAttribute.AllowsNewValues = lFromDb.NEW_VAL_ALLOWED
                 ' With no stored value the list is not searched and nothing is selected.
                 lCurrentAttribute.ValueList.SelectedValue = If(lCurrentAttribute.Value Is Nothing, Nothing, GetSelectedValue(lCurrentAttribute, lValueList))

@@ -196,7 +196,7 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
         Dim format As Utilities.Format = GetFormatOf(aEntityWithAu)
         ' AndAlso binds tighter than OrElse, so the Lookup format qualifies for any list type.
         ' FixedLengthText qualifies only for expandable or selectable lists.
-        If (aListType = ValueListType.enumExpandable OrElse aListType = ValueListType.enumSelectable) AndAlso format = Utilities.Format.FixedLengthText OrElse format = Utilities.Format.Lookup Then
+        If (aListType = ValueListType.ExistingValues OrElse aListType = ValueListType.List) AndAlso format = Utilities.Format.FixedLengthText OrElse format = Utilities.Format.Lookup Then
             ' For language 1, the value list entry is matched by value and its SEQ is used to find
             ' the translation. For other languages, the translation row is matched by its own
             ' VALUE.
@@ -232,7 +232,7 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
                 list.SelectedValue = value
                 list.IsMultiLang = True
                 ' The list type is always passed as enumSelectable here, whatever aListType was.
-                svc.UpdateLocalizableValues(aEntityWithAu, auDb, list, ValueListType.enumSelectable, False)
+                svc.UpdateLocalizableValues(aEntityWithAu, auDb, list, ValueListType.List, False)
             End If
         End If
     End Sub

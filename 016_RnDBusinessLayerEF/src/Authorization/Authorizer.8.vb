@@ -192,7 +192,7 @@ Namespace Authorization
         ' This check runs after the authorization is computed, so a rejected version throws even
         ' for an authorized request. A version of -1 is rejected as in transition.
         If aInfoCard.InfoProfileVersion = -1 Then
-          Throw New BusinessException(BusinessError.InfoProfileVersionIsInTransition)
+          Throw New BusinessException(BusinessError.IpVersion)
         End If
 
         ' Defaults for the InfoCard object type overwrite the caller's active, modify, history and
@@ -350,7 +350,7 @@ Namespace Authorization
 
         ' A version of -1 throws here even when the worksheet allows modification.
         If aInfoCard.InfoProfileVersion = -1 Then
-          Throw New BusinessException(BusinessError.InfoProfileVersionIsInTransition)
+          Throw New BusinessException(BusinessError.IpVersion)
         End If
 
         ' These defaults come from CompleteInfoCard, not the InfoCard type the request path uses.

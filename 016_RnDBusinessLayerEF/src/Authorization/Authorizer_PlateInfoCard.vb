@@ -151,7 +151,7 @@ Partial Public Class Authorizer
             ' This check runs after the result is worked out, but the exception stops the defaults
             ' from being applied. Nothing is cached on this path.
             If aInfoCard.InfoProfileVersion = -1 Then
-                Throw New BusinessException(BusinessError.INFOPROFILE_VERSION_ERROR)
+                Throw New BusinessException(BusinessError.IpVersion)
             End If
 
             ' Set default values 

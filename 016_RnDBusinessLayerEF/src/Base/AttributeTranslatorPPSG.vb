@@ -260,8 +260,8 @@ Partial Public Class AttributeTranslatorPPSG
 
         ' AndAlso binds tighter than OrElse, so a Lookup format enables selection whatever the
         ' list type, while fixed-length text needs an Injected or Global list.
-        If (aAttributeFullDto.ValueListType = ValueListType.Injected _
-            OrElse aAttributeFullDto.ValueListType = ValueListType.Global) _
+        If (aAttributeFullDto.ValueListType = ValueListType.List _
+            OrElse aAttributeFullDto.ValueListType = ValueListType.ExistingValues) _
             AndAlso lFormat = Format.FixedLengthText OrElse lFormat = Format.Lookup Then
             Return True
         Else

@@ -830,13 +830,13 @@ Namespace Base
 		''' </summary>
 		Private Shared Sub ValidateInfoCardValues(aInfoCardStub As InfoCardStub)
 			If aInfoCardStub.IsProtected = ThreeState.NotSet Then
-				Throw New BusinessException(BusinessError.InfoCardProtectedNotSet)
+				Throw New BusinessException(BusinessError.Protected)
 			End If
 			If aInfoCardStub.IsHidden = ThreeState.NotSet Then
-				Throw New BusinessException(BusinessError.InfoCardHiddenNotSet)
+				Throw New BusinessException(BusinessError.Hidden)
 			End If
 			If aInfoCardStub.IsManuallyAdded = NullableBool.Undefined Then
-				Throw New BusinessException(BusinessError.InfoCardManuallyAddedNotSet)
+				Throw New BusinessException(BusinessError.ManuallyAdded)
 			End If
 		End Sub
 

@@ -426,7 +426,7 @@ Namespace Base
                     tResult.CommentRequired = If(Session.Licenses.RnDSuiteGMP, tResult.CommentRequired, NullableBool.Undefined)
                     tResult.ValueList = AttributeValueList.FillValueList(tAu, tResult.ValueListType, Nothing, tAu.FORMAT)
                     ' SqlValue is filled only for SQL-statement value lists.
-                    tResult.SqlValue = If(tResult.ValueListType = ValueListType.SqlStatement, AttributeValueList.GetSqlStatement(tAu), Nothing)
+                    tResult.SqlValue = If(tResult.ValueListType = ValueListType.Sql, AttributeValueList.GetSqlStatement(tAu), Nothing)
 
                     ' Sequence must be set before the next call, which finds the cell by LY_SEQ
                     ' equal to this Sequence.

@@ -52,7 +52,7 @@ Namespace Common
                 ' A current version of 0 means the life cycle has no version, which is raised as
                 ' an error instead of being stored.
                 If lLifeCycleVersion = 0 Then
-                    Throw New BusinessException(BusinessError.LifeCycleNotExisting)
+                    Throw New BusinessException(BusinessError.NoLC)
                 Else
                     LifeCycleVersion = lLifeCycleVersion
                 End If

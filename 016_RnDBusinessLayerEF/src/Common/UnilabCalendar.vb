@@ -305,7 +305,7 @@ Namespace Common
 
             If (aInput Is Nothing) Then
                 Log.Error($"The date {aReferenceDate.ToShortDateString} was not found in RndvWeekNr. Please check configuration!")
-                Throw New BusinessException(BusinessError.NO_CONTENT)
+                Throw New BusinessException(BusinessError.NoRecords)
             End If
 
         End Sub

@@ -133,7 +133,7 @@ Partial Public Class Context
         lList.Add(" ")
 
         ' Embedded Valuelist
-        If aValueListType = ValueListType.Embedded Then
+        If aValueListType = ValueListType.List Then
 
             lList.AddRange(Session.Context.RndvAuList.Where(Function(lAuLiSt) lAuLiSt.AU = aAttributeId AndAlso lAuLiSt.VERSION = aVersion).Select(Function(lAuLiSt) lAuLiSt.VALUE).ToList())
             ' SQL Valuelist

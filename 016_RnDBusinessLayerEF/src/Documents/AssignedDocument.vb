@@ -164,14 +164,14 @@ Public Class AssignedDocument(Of TChildDc As {Class, IDocumentEntity, New}, TPar
     ' one entry is written, and none if both lists are empty. aHistoryWhats must contain the key
     ' used here.
     If (Not String.IsNullOrEmpty(removedDocuments)) AndAlso (Not String.IsNullOrEmpty(addedDocuments)) Then
-      Me.SetHistoryDescription(aParentInstance, addedDocuments, removedDocuments, aHistoryWhats(DocumentsWhatType.AddedAndRemovedDocuments), aWhatParameters)
+      Me.SetHistoryDescription(aParentInstance, addedDocuments, removedDocuments, aHistoryWhats(DocumentsWhatType.DocumentsUpdated), aWhatParameters)
     Else
       If (Not String.IsNullOrEmpty(removedDocuments)) Then
-        Me.SetHistoryDescription(aParentInstance, removedDocuments, Nothing, aHistoryWhats(DocumentsWhatType.RemovedDocuments), aWhatParameters)
+        Me.SetHistoryDescription(aParentInstance, removedDocuments, Nothing, aHistoryWhats(DocumentsWhatType.DocumentsRemoved), aWhatParameters)
       End If
 
       If (Not String.IsNullOrEmpty(addedDocuments)) Then
-        Me.SetHistoryDescription(aParentInstance, addedDocuments, Nothing, aHistoryWhats(DocumentsWhatType.AddedDocuments), aWhatParameters)
+        Me.SetHistoryDescription(aParentInstance, addedDocuments, Nothing, aHistoryWhats(DocumentsWhatType.DocumentsAdded), aWhatParameters)
       End If
     End If
 

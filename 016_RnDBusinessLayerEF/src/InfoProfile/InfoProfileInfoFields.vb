@@ -284,10 +284,10 @@ Namespace InfoProfile
       ' Without old headers every new header counts as added.
       Dim lOldDocumentHeaders As List(Of DocumentHeaderDTO) = If(aOldInfoFieldDto IsNot Nothing AndAlso aOldInfoFieldDto.DocumentHeaders IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO))
       Dim lCultureDependentAttributes As Dictionary(Of String, Object) = New Dictionary(Of String, Object) From {{"IE_SHORT_DESC", aNewInfoFieldDto.ShortDescription}}
-      Dim lWhat = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.Documents, What.Add}, {DocumentsWhatType.EquipmentDataSheets, What.AddEDSC}, {DocumentsWhatType.SimilarEDSC, What.AddSIMILAR_EDSC}}
+      Dim lWhat = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.Add}, {DocumentsWhatType.DocumentsUpdated, What.AddEDSC}, {DocumentsWhatType.DocumentsRemoved, What.AddSIMILAR_EDSC}}
       ' For a row added in this context, the Documents entry uses What.Remove in place of
       ' What.Add.
-      If Session.Context.Entry(lDatabaseInfoFieldDefinition).State = EntityState.Added Then lWhat(DocumentsWhatType.Documents) = What.Remove
+      If Session.Context.Entry(lDatabaseInfoFieldDefinition).State = EntityState.Added Then lWhat(DocumentsWhatType.DocumentsAdded) = What.Remove
       AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, lOldDocumentHeaders, lDatabaseInfoFieldDefinition, lWhat, lCultureDependentAttributes)
 
     End Sub

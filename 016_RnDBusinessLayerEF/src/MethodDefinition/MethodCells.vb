@@ -68,7 +68,7 @@ Namespace MethodDefinition
                     lMethodDefinitionMethodCell.SpreadSheet = Me.MethodCellSpreadSheet.GetSpreadSheet(lItem)
                 End If
 
-                If lMethodDefinitionMethodCell.CellType = CellType.Document Then
+                If lMethodDefinitionMethodCell.CellType = CellType.LinkedDoc Then
                     ' A cell with no stored layout shows the default list-view layout. That
                     ' default is not written back here.
                     lMethodDefinitionMethodCell.LayoutId = If(lItem.LY IsNot Nothing, lItem.LY, GetDefaultLayoutIdForDocumentListViewMtCell)
@@ -170,15 +170,15 @@ Namespace MethodDefinition
             ' Audit code for each document change kind, passed through to the assigned-document
             ' update.
             Dim lWhats As New Dictionary(Of DocumentsWhatType, What)() From {
-                                       {DocumentsWhatType.Document, What.MethodCellDocument},
-                                       {DocumentsWhatType.DocumentVersion, What.MethodCellDocumentVersion},
-                                       {DocumentsWhatType.DocumentFile, What.MethodCellDocumentFile}
+                                       {DocumentsWhatType.DocumentsAdded, What.MethodCellDocument},
+                                       {DocumentsWhatType.DocumentsUpdated, What.MethodCellDocumentVersion},
+                                       {DocumentsWhatType.DocumentsRemoved, What.MethodCellDocumentFile}
                                    }
 
             ' For a cell added in this same context, the Document audit code is swapped. The
             ' version and file codes stay as set above.
             If Me.Session.Context.Entry(lItemFromDatabase).State = EntityState.Added Then
-                lWhats(DocumentsWhatType.Document) = What.StabilityStudySubstanceDocument
+                lWhats(DocumentsWhatType.DocumentsAdded) = What.StabilityStudySubstanceDocument
             End If
 
             AssignedDocument.UpdateAssignedDocuments(aNewMethodCellDto.DocumentHeaders, lOldDocumentHeaders, lItemFromDatabase, lWhats, Nothing)
@@ -249,7 +249,7 @@ Namespace MethodDefinition
                     Me.MethodCellSpreadSheet.Remove(lRndvMtCell.SpreadSheet.SingleOrDefault)
                 End If
 
-                If lRndvMtCell.CELL_TP = CellType.Document Then
+                If lRndvMtCell.CELL_TP = CellType.LinkedDoc Then
                     If lRndvMtCell.RndvMtCellDc IsNot Nothing Then
                         Session.Context.RndvMtCellDc.RemoveRange(lRndvMtCell.RndvMtCellDc)
                     End If
@@ -320,7 +320,7 @@ Namespace MethodDefinition
                 Me.MethodCellSpreadSheet.AddOrUpdate(aNewMethodDefinitionMethodCell, CDec(aNewMethodDefinitionMethodCell.Method), CDec(aNewMethodDefinitionMethodCell.Version))
             End If
 
-            If aNewMethodDefinitionMethodCell.CellType = CellType.Document Then
+            If aNewMethodDefinitionMethodCell.CellType = CellType.LinkedDoc Then
                 Me.UpdateMethodCellDocuments(aNewMethodDefinitionMethodCell, aOldMethodDefinitionMethodCell)
             End If
 
@@ -354,7 +354,7 @@ Namespace MethodDefinition
                 CustomMapper.Map(lTemporaryMethodDefinitionMethodCell, aItemFromDb)
 
                 ' A Nothing LayoutId keeps the stored layout rather than clearing it.
-                If lTemporaryMethodDefinitionMethodCell.CellType = CellType.Document Then
+                If lTemporaryMethodDefinitionMethodCell.CellType = CellType.LinkedDoc Then
                     If aNewMethodDefinitionMethodCell.LayoutId IsNot Nothing Then
                         aItemFromDb.LY = aNewMethodDefinitionMethodCell.LayoutId
                     End If
@@ -397,7 +397,7 @@ Namespace MethodDefinition
 
             ' Filtered text boxes always get the fixed-length format, overriding whatever format
             ' was mapped from the DTO.
-            If lItemToAdd.CELL_TP = CellType.FilteredTextBox OrElse lItemToAdd.CELL_TP = CellType.ReadonlyFilteredTextBox Then
+            If lItemToAdd.CELL_TP = CellType.EditMask OrElse lItemToAdd.CELL_TP = CellType.ReadonlyFilteredTextBox Then
                 lItemToAdd.FORMAT = Format.NonLocalizableFixedLengthText.GetDescription
             End If
 

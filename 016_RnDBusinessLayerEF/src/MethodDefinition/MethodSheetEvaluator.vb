@@ -115,7 +115,7 @@ Namespace MethodDefinition
 
             For Each lMethodCell As MethodCellHeaderDTO In aMethodFullDto.MethodCells
                 Select Case lMethodCell.CellType
-                    Case CellType.CALCULATED
+                    Case CellType.CalculatedField
                         ' When one cell id is given, every other calculated cell keeps its stored
                         ' value as a plain variable and only the target is recalculated. A cell
                         ' with no id compares as Nothing and counts as not the target.

@@ -589,7 +589,7 @@ Namespace Plate
                         aWell.WellLayoutFields = New List(Of WellLayoutField)
                     End If
 
-                    If Not String.IsNullOrEmpty(cell.VALUE_S) AndAlso (cell.CELL_TP = CellType.Date Or cell.CELL_TP = CellType.DateTime) Then
+                    If Not String.IsNullOrEmpty(cell.VALUE_S) AndAlso (cell.CELL_TP = CellType.DateControl Or cell.CELL_TP = CellType.DateTimeControl) Then
                         Dim Culture = New Globalization.CultureInfo(Session.UserApplicationCulture)
                         ' Convert.ToDateTime parses the stored text with the current thread
                         ' culture and throws FormatException on unparseable text. The result is

@@ -577,7 +577,7 @@ Namespace Plate
             ' user error.
             If lEntity Is Nothing Then
                 'This should not occur Attributes added but not Saved. This should be handled on update instead of add.
-                Throw New BusinessException(BusinessError.Technical)
+                Throw New BusinessException(BusinessError.GenFail)
             End If
 
             With aStubToUpdate

@@ -188,9 +188,9 @@ Namespace Plate
                     }
 
                 Dim lWhatTypesAndWhatValues = New Dictionary(Of DocumentsWhatType, What)() From {
-                       {DocumentsWhatType.Url, What.EventLCURLAttached},
-                       {DocumentsWhatType.[Lost], What.EventIIDocumentLost},
-                       {DocumentsWhatType.Attachment, What.EventIIDocumentAttached}
+                       {DocumentsWhatType.DocumentsUpdated, What.EventLCURLAttached},
+                       {DocumentsWhatType.DocumentsRemoved, What.EventIIDocumentLost},
+                       {DocumentsWhatType.DocumentsAdded, What.EventIIDocumentAttached}
                     }
 
                 ' An empty old list makes every configured document count as newly attached.
@@ -287,7 +287,7 @@ Namespace Plate
                     End If
                 Case Else
                     ' A default value type not listed here stops creation.
-                    Throw New BusinessException(BusinessError.DefaultValueType)
+                    Throw New BusinessException(BusinessError.DefValueTp)
             End Select
 
             ' Every default, including the empty string, is formatted for the field's data type
@@ -370,9 +370,9 @@ Namespace Plate
                     }
 
             Dim lWhatTypesAndWhatValues = New Dictionary(Of DocumentsWhatType, What)() From {
-                       {DocumentsWhatType.Url, What.EventIIURLAttached},
-                       {DocumentsWhatType.[Lost], What.EventIIDocumentLost},
-                       {DocumentsWhatType.Attachment, What.EventIIDocumentAttached}
+                       {DocumentsWhatType.DocumentsUpdated, What.EventIIURLAttached},
+                       {DocumentsWhatType.DocumentsRemoved, What.EventIIDocumentLost},
+                       {DocumentsWhatType.DocumentsAdded, What.EventIIDocumentAttached}
                     }
             AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lPlateInfoField, lWhatTypesAndWhatValues, lParametersValues)
         End Sub

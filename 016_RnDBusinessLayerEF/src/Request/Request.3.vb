@@ -200,7 +200,7 @@ Namespace Request
             If lRequest Is Nothing Then Throw New BusinessException(String.Format(Constants.CustomConstants.Culture,
                                                                                 "Request {0} does not exist!",
                                                                                 aRequest),
-                                                                    BusinessError.NotExistingRequest)
+                                                                    BusinessError.RqDoesNotExist)
 
             ' The request must have both RT and RT_VERSION set, or .Value throws.
             Dim lRequestTemplateInfo As New RequestTemplate.RequestTemplateInformation(Session, lRequest.RT.Value, lRequest.RT_VERSION.Value)

@@ -31,7 +31,7 @@ Partial Friend Class Request
         Dim lRequestDTO As RequestHeaderDTO = GetHeader(aRequest)
 
         If lRequestDTO Is Nothing Then
-            Throw New BusinessException(String.Format(CustomConstants.Culture, "Request {0} does not exist!", aRequest), BusinessError.RequestInfoNotExists)
+            Throw New BusinessException(String.Format(CustomConstants.Culture, "Request {0} does not exist!", aRequest), BusinessError.RqDoesNotExist)
         End If
 
         Dim lMaxSeq As Decimal = 0

@@ -117,7 +117,7 @@ Namespace Request
         Dim rndvRq As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
 
         If rndvRq Is Nothing Then
-          Throw New BusinessException(BusinessError.EntityNotFoundException)
+          Throw New BusinessException(BusinessError.NotFound)
         End If
 
         With rndvRq
@@ -160,7 +160,7 @@ Namespace Request
         Dim rndvRq As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
 
         If rndvRq Is Nothing Then
-          Throw New BusinessException(BusinessError.EntityNotFoundException)
+          Throw New BusinessException(BusinessError.NotFound)
         End If
 
         For Each lHistoryObject In historyEntities

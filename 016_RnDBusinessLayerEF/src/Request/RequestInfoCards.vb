@@ -644,7 +644,7 @@ Namespace Request
       ' Only description, title, window size, flags, class, history flag and image are updated.
       ' Keys, lifecycle and status stay as stored.
       If lRndvRqIc Is Nothing Then
-        Throw New Global.RnD.Common.Exceptions.BusinessException(Global.RnD.Common.Exceptions.BusinessError.OBJECT_NOT_FOUND)
+        Throw New Global.RnD.Common.Exceptions.BusinessException(Global.RnD.Common.Exceptions.BusinessError.NotFound)
       End If
 
       lRndvRqIc.DESCRIPTION = aStubToUpdate.Description

@@ -259,9 +259,9 @@ Public Class RequestInfoField
                 Dim lReplacer As Dictionary(Of DocumentsWhatType, What) =
                     New Dictionary(Of DocumentsWhatType, What)() From
                     {
-                        {DocumentsWhatType.Assigned, What.AssignedDocumentToInfoField},
-                        {DocumentsWhatType.Attached, What.AttachedDocumentToInfoField},
-                        {DocumentsWhatType.Deleted, What.DeletedDocumentFromInfoField}
+                        {DocumentsWhatType.DocumentsAdded, What.AssignedDocumentToInfoField},
+                        {DocumentsWhatType.DocumentsUpdated, What.AttachedDocumentToInfoField},
+                        {DocumentsWhatType.DocumentsRemoved, What.DeletedDocumentFromInfoField}
                     }
 
                 ' The old list is empty, so every document configured on the profile counts as
@@ -315,9 +315,9 @@ Public Class RequestInfoField
         Dim lReplacer As Dictionary(Of DocumentsWhatType, What) =
             New Dictionary(Of DocumentsWhatType, What)() From
             {
-                {DocumentsWhatType.Assigned, What.AssignedDocumentToInfoFieldForReq},
-                {DocumentsWhatType.Attached, What.AttachedDocumentToInfoField},
-                {DocumentsWhatType.Deleted, What.DeletedDocumentFromInfoField}
+                {DocumentsWhatType.DocumentsAdded, What.AssignedDocumentToInfoFieldForReq},
+                {DocumentsWhatType.DocumentsUpdated, What.AttachedDocumentToInfoField},
+                {DocumentsWhatType.DocumentsRemoved, What.DeletedDocumentFromInfoField}
             }
 
         AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders,
@@ -609,9 +609,9 @@ Public Class RequestInfoField
                 Dim lReplacer As Dictionary(Of DocumentsWhatType, What) =
                     New Dictionary(Of DocumentsWhatType, What)() From
                     {
-                        {DocumentsWhatType.Assigned, What.AssignedDocumentToInfoField},
-                        {DocumentsWhatType.Attached, What.AttachedDocumentToInfoField},
-                        {DocumentsWhatType.Deleted, What.DeletedDocumentFromInfoField}
+                        {DocumentsWhatType.DocumentsAdded, What.AssignedDocumentToInfoField},
+                        {DocumentsWhatType.DocumentsUpdated, What.AttachedDocumentToInfoField},
+                        {DocumentsWhatType.DocumentsRemoved, What.DeletedDocumentFromInfoField}
                     }
 
                 ' The old list is empty, so every document linked on the source field is treated

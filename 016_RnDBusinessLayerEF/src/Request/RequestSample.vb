@@ -121,7 +121,7 @@ Namespace Request
             Dim lSample = Session.Context.RndvSc.FindFast(Session.Context, aSampleCode)
 
             If lSample Is Nothing Then
-                Throw New BusinessException(BusinessError.PARENT_REQUEST_NOT_FOUND)
+                Throw New BusinessException(BusinessError.NoParentObject)
             End If
 
         End Sub

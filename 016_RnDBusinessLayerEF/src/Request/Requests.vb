@@ -425,7 +425,7 @@ Namespace Request
                                                                 Expression.Condition(
                                                                     Expression.Equal(Expression.Convert(Expression.Property(au, GetType(RndvRqAu).GetMethod("get_RndvAu")), GetType(Object)),
                                                                                      Expression.Constant(Nothing, GetType(Object))),
-                                                                    Expression.Constant(ValueListType.NotSet, GetType(ValueListType)),
+                                                                    Expression.Constant(ValueListType.Undefined, GetType(ValueListType)),
                                                                     Expression.Property(Expression.Property(au, GetType(RndvRqAu).GetMethod("get_RndvAu")), GetType(RndvAu).GetMethod("get_VALUE_LIST_TP")))),
                                                 Expression.Bind(GetType(AttributeDTO).GetMethod("set_RunMode"),
                                                                 Expression.Condition(

@@ -65,8 +65,8 @@ Namespace Sample
             For Each mMethodCell In SpreadSheetMethodCellOutputs
                 Select Case mMethodCell.SaveType
                     ' A zero SaveMethod or SaveParameter means no target was chosen.
-                    Case SaveType.FormulaSolver : If mMethodCell.SaveMethod = 0 Then Return False 'Should reference a Formula method
-                    Case SaveType.VariableMethod : If mMethodCell.SaveParameter = 0 Then Return False 'Should be linked to a variable
+                    Case SaveType.SaveMethodResult : If mMethodCell.SaveMethod = 0 Then Return False 'Should reference a Formula method
+                    Case SaveType.SaveParameterResult : If mMethodCell.SaveParameter = 0 Then Return False 'Should be linked to a variable
                     ' Any other save type fails the check, so a new SaveType needs its own case
                     ' here.
                     Case Else

@@ -71,7 +71,7 @@ Partial Public Class Sample
     Public Function AssignSamples(aSampleId As Decimal, aSampleTypes As IEnumerable(Of AssignedSampleTypeDTO)) As List(Of SampleFullDTO) Implements ISample.AssignSamples
         Dim lParentSample = Me.Session.Context.RndvSc.FindFast(Me.Session.Context, aSampleId)
         If lParentSample Is Nothing Then
-            Throw New BusinessException(String.Format(Constants.CustomConstants.Culture, "Sample {0} does not exist!", aSampleId), BusinessError.NotValid)
+            Throw New BusinessException(String.Format(Constants.CustomConstants.Culture, "Sample {0} does not exist!", aSampleId), BusinessError.NoObject)
         End If
         SampleSubSampleHandler = New SampleSubSampleHandler(Session, lParentSample)
 

@@ -156,7 +156,7 @@ Namespace Sample
             Dim lDbIc = Session.Context.RndvScIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
 
             ' A card that cannot be found is reported as not authorized rather than as missing.
-            If lDbIc Is Nothing Then Throw New BusinessException(BusinessError.InfoCardNotAuthorized)
+            If lDbIc Is Nothing Then Throw New BusinessException(BusinessError.NotAuthorised)
 
             lDbIc.DESCRIPTION = aStubToUpdate.Description
             lDbIc.IC_SHORT_DESC = aStubToUpdate.ShortDescription

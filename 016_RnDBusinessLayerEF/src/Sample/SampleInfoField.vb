@@ -100,7 +100,7 @@ Namespace Sample
             Dim AdditionalIdentifierValues = New Dictionary(Of String, Object) From {
                     {"IC_SHORT_DESC", lInfoFieldEntity.RndvScIc.IC_SHORT_DESC}}
 
-            Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.SampleAdd, What.SampleInfoCardDocumentCreated}, {DocumentsWhatType.SampleUpdate, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.SampleDeleted, What.SampleInfoCardDocumentDeleted}}
+            Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.SampleInfoCardDocumentCreated}, {DocumentsWhatType.DocumentsUpdated, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.DocumentsRemoved, What.SampleInfoCardDocumentDeleted}}
             ' The new document headers are compared against the old ones to decide what is added,
             ' updated or deleted.
             AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoFieldEntity, whats, AdditionalIdentifierValues)
@@ -185,7 +185,7 @@ Namespace Sample
             If lInfoFieldEntity.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lAssignedDocuments = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim AdditionalIdentifierValues = New Dictionary(Of String, Object) From {{"IC_SHORT_DESC", aInfoCardStub.ShortDescription}}
-                Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.SampleAdd, What.InfoCardDocumentCreated}, {DocumentsWhatType.SampleUpdate, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.SampleDeleted, What.SampleInfoCardDocumentDeleted}}
+                Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.InfoCardDocumentCreated}, {DocumentsWhatType.DocumentsUpdated, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.DocumentsRemoved, What.SampleInfoCardDocumentDeleted}}
                 ' With an empty old list, every configured document is treated as newly added.
                 AssignedDocument.UpdateAssignedDocuments(lAssignedDocuments, New List(Of DocumentHeaderDTO), lInfoFieldEntity, whats, AdditionalIdentifierValues)
             End If
@@ -363,7 +363,7 @@ Namespace Sample
                     SpreadSheetInfoField.AddOrUpdate(SpreadSheet, infoFieldNewDTO)
                     infoFieldNewDTO.SpreadSheet = SpreadSheet
                 ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
-                    Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.SampleAdd, What.InfoCardDocumentCreated}, {DocumentsWhatType.SampleUpdate, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.SampleDeleted, What.SampleInfoCardDocumentDeleted}}
+                    Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.InfoCardDocumentCreated}, {DocumentsWhatType.DocumentsUpdated, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.DocumentsRemoved, What.SampleInfoCardDocumentDeleted}}
                     ' With an empty old list, all of the source field's documents are attached to
                     ' the copy as new.
                     AssignedDocument.UpdateAssignedDocuments(lAssignedDocuments, New List(Of DocumentHeaderDTO), lInfoField, whats, AdditionalIdentifierValues)

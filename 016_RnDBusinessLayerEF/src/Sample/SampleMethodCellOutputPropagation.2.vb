@@ -139,7 +139,7 @@ Namespace Sample
                 Dim lMtCellDef = GetMethodCellDefinition(aMethodCell)
                 ' Spreadsheets whose definition saves nothing add no outputs to the completeness
                 ' check.
-                If lMtCellDef.SAVE_TP <> SaveType.None Then
+                If lMtCellDef.SAVE_TP <> SaveType.Undefined Then
                     lResult.AddRange(GetSpreadSheetCellOutputStubs(aMethodCell, lMtCellDef))
                 End If
             Next

@@ -66,14 +66,14 @@ Partial Public Class SampleMethodCellOutputPropagation
         Dim lMethodCellDefinition = GetMethodCellDefinition(aMethodCell)
         ' SaveType.None means the cell has nothing to propagate; a missing definition does not end
         ' the method here.
-        If lMethodCellDefinition IsNot Nothing AndAlso lMethodCellDefinition.SAVE_TP = RnD.Common.Enums.SaveType.None Then
+        If lMethodCellDefinition IsNot Nothing AndAlso lMethodCellDefinition.SAVE_TP = RnD.Common.Enums.SaveType.Undefined Then
             ' Restore the setting before the early return so the session is not left with checks
             ' disabled.
             Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
             Return
         End If
 
-        If aMethodCell.CellType = RnD.Common.Enums.CellType.SpreadSheetCell Then
+        If aMethodCell.CellType = RnD.Common.Enums.CellType.SpreadSheet Then
             EnsureSpreadSheetLoaded(aMethodCell)
             For Each lOutputCell In GetSpreadSheetCellOutputStubs(aMethodCell, lMethodCellDefinition)
                 If OutputCellHasValue(lOutputCell) Then
@@ -119,9 +119,9 @@ Partial Public Class SampleMethodCellOutputPropagation
         ' Only Result and PA save types have spreadsheet output builders; any other type raises a
         ' BusinessException.
         Select Case aMethodCellDefinition.SAVE_TP
-            Case RnD.Common.Enums.SaveType.Result
+            Case RnD.Common.Enums.SaveType.SaveMethodResult
                 lSpreadSheetOutputs = New MethodOutputStubs(aMethodCell, aMethodCellDefinition, Session)
-            Case RnD.Common.Enums.SaveType.PA
+            Case RnD.Common.Enums.SaveType.SaveParameterResult
                 lSpreadSheetOutputs = New ParameterOutputStubs(aMethodCell, aMethodCellDefinition, Session)
             Case Else
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("MethodTypeNotSupported"), _

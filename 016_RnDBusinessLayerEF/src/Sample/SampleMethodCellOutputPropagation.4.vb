@@ -48,22 +48,22 @@ Namespace Sample
       End If
       Dim vlHandler = New ValueListPropagationHandler(Session)
       Select Case lMethodCellOutputStub.SaveType
-        Case SaveType.SampleEquipment
+        Case SaveType.Equipment
           ' Without the equipment licence nothing is saved, but value lists are still propagated
           ' below.
           If Session.Licenses.RnDSuiteEqMgt Then EquipmentOutputPropagation(aMethodCell, lMethodCellOutputStub)
 
-        Case SaveType.SampleParameter
+        Case SaveType.SaveParameterResult
           ParameterOutputPropagation(aMethodCell, lMethodCellOutputStub, vlHandler)
 
 
-        Case SaveType.MethodResult
+        Case SaveType.SaveMethodResult
           MethodResultOutputPropagation(aMethodCell, lMethodCellOutputStub, vlHandler)
 
-        Case SaveType.SampleMethodProperty
+        Case SaveType.SaveMethodProperty
           MethodPropertyOutputPropagation(aMethodCell, lMethodCellOutputStub)
 
-        Case SaveType.None
+        Case SaveType.Undefined
           ' Only None throws. Any other unlisted save type saves nothing and still reaches the
           ' value list step.
           Throw New BusinessException(String.Format(GetTranslatedException("MethodTypeNotSupported"), lMethodCellOutputStub.SaveType, aMethodCell.CellShortDescription))

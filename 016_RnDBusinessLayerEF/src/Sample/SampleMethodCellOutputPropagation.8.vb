@@ -9,7 +9,7 @@ Namespace Sample
 
         Private Sub GetParameterNode(aMethodCellOutput As MethodCellOutputStub, aNumberOfValues As Decimal)
             'set if the variation only changed the node and the output is a parameter
-            If aMethodCellOutput.SaveType <> SaveType.Attribute AndAlso aMethodCellOutput.SaveType <> SaveType.None Then
+            If aMethodCellOutput.SaveType <> SaveType.Attribute AndAlso aMethodCellOutput.SaveType <> SaveType.Undefined Then
                 ' When group, group node and parameter are all unchanged, only the node varied, so
                 ' the current node is kept.
                 If aMethodCellOutput.SaveParameterGroup = aMethodCellOutput.ParameterGroup AndAlso

@@ -115,7 +115,7 @@ Namespace Sample
         ''' because Nullable.Value throws on an empty one.
         ''' </summary>
         Friend Sub InsertMethodCellOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell)
-            If Not aMethodCellDefinition.SAVE_TP = SaveType.None AndAlso
+            If Not aMethodCellDefinition.SAVE_TP = SaveType.Undefined AndAlso
                 Not aMethodCellDefinition.CELL_TP = CellType.SpreadSheet Then
                 Dim lMethodCellStub = New MethodCellOutputStub(aMethodCellStub)
                 CustomMapper.Map(aMethodCellDefinition, lMethodCellStub)
@@ -129,7 +129,7 @@ Namespace Sample
         ''' new cells are inserted, existing ones updated in place, stale ones removed.
         ''' </summary>
         Friend Sub UpdateSpreadSheetOutputs(aMethodCellStub As MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell)
-            If Not aMethodCellDefinition.SAVE_TP = SaveType.None And
+            If Not aMethodCellDefinition.SAVE_TP = SaveType.Undefined And
                 aMethodCellDefinition.CELL_TP = CellType.SpreadSheet Then
                 ' This must run before the query, which reads SpreadSheet.ID and would fail on a
                 ' stub whose spreadsheet was never loaded.

@@ -235,7 +235,7 @@ Namespace Sample
                     lResult = CType(Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aMethod), IMethod)
                     ' Dropped and List cells get their value lists loaded from the database before
                     ' the custom function runs. Cells not found in the context keep no list.
-                    Dim methodCells = lResult.MethodCells.Where(Function(x) x.CellType = CellType.Dropped OrElse x.CellType = CellType.List).ToList()
+                    Dim methodCells = lResult.MethodCells.Where(Function(x) x.CellType = CellType.DropDownList OrElse x.CellType = CellType.ListBox).ToList()
                     For Each methodCell As IMethodCell In methodCells
                         Dim cell = Session.Context.RndvMtCell.FindFast(Session.Context, aMethod.ID, aMethod.Version, methodCell.Cell)
                         If cell IsNot Nothing Then

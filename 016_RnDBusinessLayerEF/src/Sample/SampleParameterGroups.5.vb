@@ -164,19 +164,19 @@ Partial Public Class SampleParameterGroups
     ''' </summary>
     Private Shared Sub ValidateParameterGroupValues(aParameterGroup As ParameterGroupStub)
         If aParameterGroup.ManuallyEntered = NullableBool.False Then
-            Throw New BusinessException(BusinessError.CantAddManuallyEnteredPGWithoutValues)
+            Throw New BusinessException(BusinessError.ManuallyEntered)
         End If
         If aParameterGroup.ConfirmAssign = NullableBool.False Then
-            Throw New BusinessException(BusinessError.CantAddPGWithoutAssignConfirmation)
+            Throw New BusinessException(BusinessError.PgConfirmAssign)
         End If
         If aParameterGroup.AllowAnyParameter = NullableBool.False Then
-            Throw New BusinessException(BusinessError.CantAddPGWithoutAnyPRAllowed)
+            Throw New BusinessException(BusinessError.AllowAnyPr)
         End If
         If aParameterGroup.NeverCreateMethods = NullableBool.False Then
-            Throw New BusinessException(BusinessError.CantAddPGWithoutAnyMethodsAllowed)
+            Throw New BusinessException(BusinessError.AllowAnyMt)
         End If
         If aParameterGroup.ManuallyAdded = NullableBool.False Then
-            Throw New BusinessException(BusinessError.ParameterGroupMustBeMannualyAdded)
+            Throw New BusinessException(BusinessError.ManuallyAdded)
         End If
     End Sub
 

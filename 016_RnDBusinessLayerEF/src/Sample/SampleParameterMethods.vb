@@ -406,7 +406,7 @@ Namespace Sample
         ''' </summary>
         Friend Sub SaveMethodResult(aMethodStub As MethodStub)
             If aMethodStub.ManuallyEntered = NullableBool.True Then
-                Throw New BusinessException(BusinessError.CannotSaveManuallyEnteredParameterResult)
+                Throw New BusinessException(BusinessError.ManuallyEntered)
             End If
             If aMethodStub.ExecutionEndDate IsNot Nothing Then
                 Dim lMethod = CustomMapper.Map(aMethodStub, New MethodFullDTO)

@@ -32,7 +32,7 @@ Partial Public Class SampleParameters
     Public Sub SaveParameterResult(aParameterToSave As ParameterStub)
         ' Manually entered results are rejected before any change is made.
         If aParameterToSave.ManuallyEntered = NullableBool.True Then
-            Throw New BusinessException(BusinessError.CannotSaveManuallyEnteredParameterResult)
+            Throw New BusinessException(BusinessError.ManuallyEntered)
         End If
 
         ' The end date is read before it is overwritten with the current time.

@@ -41,7 +41,7 @@ Namespace Sample
             ' Nothing has been changed before this point, so a missing row leaves the record
             ' untouched.
             If lParameterToUpdate Is Nothing Then
-                Throw New BusinessException(BusinessError.UnspecifiedError)
+                Throw New BusinessException(BusinessError.GenFail)
             End If
 
             'format the value: round to the number of decimals 

@@ -125,13 +125,13 @@ Namespace Sample
                 Throw New BusinessException(BusinessError.LabwareTrkIdEmpty)
             End If
             If aParameterStub.CalculationMethod = 0 Then
-                Throw New BusinessException(BusinessError.CalculationMethodEmpty)
+                Throw New BusinessException(BusinessError.CalcMethod)
             End If
             If aParameterStub.ManuallyEntered = NullableBool.Undefined Then
-                Throw New BusinessException(BusinessError.ParameterMustBeManuallyEntered)
+                Throw New BusinessException(BusinessError.ManuallyEntered)
             End If
             If aParameterStub.AllowAnyMethod = NullableBool.Undefined Then
-                Throw New BusinessException(BusinessError.AllowAnyMethodMustBeY)
+                Throw New BusinessException(BusinessError.AllowAnyMe)
             End If
         End Sub
 
@@ -146,7 +146,7 @@ Namespace Sample
                 aParameterStub.ModifyFlag = ModifyFlag.CancelTransfer OrElse
                 aParameterStub.ModifyFlag = ModifyFlag.IsNew Then
                 If Not aParameterStub.ParameterVersion.HasValue Then
-                    Throw New BusinessException(BusinessError.ParameterVersionEmpty)
+                    Throw New BusinessException(BusinessError.PrVersion)
                 End If
             End If
         End Sub

@@ -483,7 +483,7 @@ Namespace Sample
                                             .IsSingleValued = If(lAu.RndvAu Is Nothing, NullableBool.True, lAu.RndvAu.SINGLE_VALUED),
                                             .AllowsNewValues = If(lAu.RndvAu Is Nothing, NullableBool.Undefined, lAu.RndvAu.NEW_VAL_ALLOWED),
                                             .IsStoredInDb = If(lAu.RndvAu Is Nothing, "0", lAu.RndvAu.STORE_DB),
-                                            .ValueListType = If(lAu.RndvAu Is Nothing, ValueListType.Empty, lAu.RndvAu.VALUE_LIST_TP),
+                                            .ValueListType = If(lAu.RndvAu Is Nothing, ValueListType.Undefined, lAu.RndvAu.VALUE_LIST_TP),
                                             .RunMode = If(lAu.RndvAu Is Nothing, "H", lAu.RndvAu.RUN_MODE),
                                             .Service = If(lAu.RndvAu Is Nothing, Nothing, lAu.RndvAu.SERVICE),
                                             .CfValue = If(lAu.RndvAu Is Nothing, Nothing, lAu.RndvAu.CF_VALUE),

@@ -65,7 +65,7 @@ Namespace SampleType
             Dim mRndvSt As SampleTypeRecord = Session.Context.RndvSt.FindFast(Session.Context, aSampleTemplate, aSampleTemplateVersion)
 
             'InconsistencyException if the currently selected sample type doesn't exist anymore in the database
-            If mRndvSt Is Nothing Then Throw New BusinessException(BusinessError.CurrentElementDoesNotExist)
+            If mRndvSt Is Nothing Then Throw New BusinessException(BusinessError.NoObject)
 
             Dim mRndvStDTO As New List(Of SampleTypeHeaderDTO)
             'loop through the children not the template children to ensure to remove the deleted child (if any)
@@ -104,7 +104,7 @@ Namespace SampleType
         Public Function GetHeaders(aRequestTemplate As Decimal?, aRequestTemplateVersion As Decimal?) As IQueryable(Of SampleTypeHeaderDTO) Implements ISampleTypes.GetHeaders
             Dim mRndvRT As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplate, aRequestTemplateVersion)
 
-            If mRndvRT Is Nothing Then Throw New BusinessException(BusinessError.CurrentElementDoesNotExist)
+            If mRndvRT Is Nothing Then Throw New BusinessException(BusinessError.NoObject)
 
             Dim mRndvStDTO As New List(Of SampleTypeHeaderDTO)
 

@@ -121,9 +121,9 @@ Namespace Scheduler
             }
             Dim lWhatConverter As New Dictionary(Of DocumentsWhatType, What)() From
                 {
-                    {DocumentsWhatType.IpIeDc, What.InfoProfileIiDcConfig},
-                    {DocumentsWhatType.IiDc, What.InfoFieldDocumentsConfig},
-                    {DocumentsWhatType.IcIiDc, What.InfoFieldDcConfig}
+                    {DocumentsWhatType.DocumentsAdded, What.InfoProfileIiDcConfig},
+                    {DocumentsWhatType.DocumentsUpdated, What.InfoFieldDocumentsConfig},
+                    {DocumentsWhatType.DocumentsRemoved, What.InfoFieldDcConfig}
                 }
             AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoField, lWhatConverter, lAdditionalConfigObjectDescKeyValues)
         End Sub
@@ -240,9 +240,9 @@ Namespace Scheduler
                 }
                 Dim lWhatConverter As New Dictionary(Of DocumentsWhatType, What)() From
                 {
-                    {DocumentsWhatType.IpIeDc, What.CardClassInfoFieldDcConfig},
-                    {DocumentsWhatType.IiDc, What.InfoFieldDocumentsConfig},
-                    {DocumentsWhatType.IcIiDc, What.InfoFieldDcConfig}
+                    {DocumentsWhatType.DocumentsAdded, What.CardClassInfoFieldDcConfig},
+                    {DocumentsWhatType.DocumentsUpdated, What.InfoFieldDocumentsConfig},
+                    {DocumentsWhatType.DocumentsRemoved, What.InfoFieldDcConfig}
                 }
                 ' The old list is empty, so every document configured on the profile field is
                 ' assigned to the new field.
@@ -331,7 +331,7 @@ Namespace Scheduler
 
                 Case Else
                     ' Any default type not listed stops field creation with a business error.
-                    Throw New BusinessException(BusinessError.DefaultValueTypeIsNotSupported)
+                    Throw New BusinessException(BusinessError.DefValueTp)
             End Select
             Return FormatInfoFieldValue(aInfoFieldDefinition.DATA_TP, aInfoFieldDefinition.FORMAT, lAppliedDefaultValue)
         End Function

@@ -45,7 +45,7 @@ Partial Public Class TaskKey
 
     Public Function GetValueList(aTaskType As String, aTaskID As String, aTaskVersion As Decimal?, aColumnType As String, aColumnId As String, aSequence As Decimal, aValueListType As ValueListType, aFilter As String, aSkip As Integer, aTake As Integer) As RnD.BusinessLayer.Interfaces.Model.TaskKeyValueListDTO Implements RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskKey.GetValueList
         Dim lValueListProvider As IValueListProvider
-        If aValueListType = ValueListType.Esql Then
+        If aValueListType = ValueListType.SqlWithSubstitution Then
             lValueListProvider = New ESQLValueListProvider(Session, aColumnType, aColumnId)
         ElseIf aValueListType = ValueListType.Sql Then
             lValueListProvider = New SqlQueryValueListProvider(Session.Context, aTaskType, aTaskID, aTaskVersion.Value, aColumnType, aColumnId, aSequence)

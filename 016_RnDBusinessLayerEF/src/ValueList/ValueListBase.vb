@@ -178,7 +178,7 @@ Namespace ValueList
                             ' list is multi-language. Other cases make no change.
                             If aValueListType = ValueListType.Sql Then
                                 UpdateSqlValueList(aEntity, aValueList, aEntity.VALUE)
-                            ElseIf aParentEntity IsNot Nothing AndAlso aValueListType = ValueListType.Fixed AndAlso
+                            ElseIf aParentEntity IsNot Nothing AndAlso aValueListType = ValueListType.List AndAlso
                                 aValueList.IsMultiLang Then
 
                                 UpdateFixedValueList(aEntity, aParentEntity, aValueList, aAllLang)
@@ -242,7 +242,7 @@ Namespace ValueList
                 Return GetLookUpValues(aFormat.Substring(1))
             Else
 
-                If aValueListType = ValueListType.Fixed Then
+                If aValueListType = ValueListType.List Then
                     lResult = GetFixedValueList(aParentInstance, aIncludeFixedValueListTranslations, aForceRefresh)
                 ElseIf aValueListType = ValueListType.Sql Then
                     Dim lSqlStatement As String = GetSqlStatement(aParentInstance)
@@ -311,7 +311,7 @@ Namespace ValueList
 
 
             Select Case aLookUpType
-                Case ValueListType.Fixed
+                Case ValueListType.List
                     Dim lValueList As New ValueList(Of ValueListBaseDTO)
                     lValueList.IsMultiLang = True
 
@@ -431,7 +431,7 @@ Namespace ValueList
                              ByVal aLookUpType As ValueListType, ByVal aParentInstance As TParentEntity)
 
             Select Case aLookUpType
-                Case ValueListType.Fixed
+                Case ValueListType.List
                     Dim item As New TListEntity
                     ' When called from Save, aNewValue arrives with LocalizedValues cleared, so
                     ' only the list entry itself is mapped. Keys are then taken from the parent.
@@ -484,12 +484,12 @@ Namespace ValueList
             ' is not used.
             If aOldValue IsNot Nothing Then
                 lItemFromDb = aOldValue
-            ElseIf aLookUpType = ValueListType.Fixed Then
+            ElseIf aLookUpType = ValueListType.List Then
                 Common.CustomMapper.Map(DirectCast(aItemFromDb, TListEntity), lItemFromDb, Nothing)
             End If
 
             Select Case aLookUpType
-                Case ValueListType.Fixed
+                Case ValueListType.List
 
                     ' No differences means nothing is written, not even an audit entry.
                     Dim lResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewValue, lItemFromDb)
@@ -688,7 +688,7 @@ Namespace ValueList
         ''' only their language rows are deleted.
         ''' </summary>
         Private Sub RemoveValueListTranslations(aParentInstance As TParentEntity, aLookUpType As ValueListType)
-            If aLookUpType = ValueListType.Fixed Then
+            If aLookUpType = ValueListType.List Then
                 Dim lListOfEntitiesToRemove As List(Of TListEntity) = ListDbSet.Where(GetFixedValueListExpression(aParentInstance)).ToList()
                 For Each lItemTodelete In lListOfEntitiesToRemove
                     RemoveTranslations(lItemTodelete)

@@ -80,7 +80,7 @@ Namespace Workflow
 		Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO
 			Dim lIc = Session.Context.RndvWfIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID,
 				aStubToUpdate.NodeNumber)
-			If lIc Is Nothing Then Throw New BusinessException(BusinessError.EntityCannotBeNothing)
+			If lIc Is Nothing Then Throw New BusinessException(BusinessError.NoObject)
 			lIc.DESCRIPTION = aStubToUpdate.Description
 			lIc.DSP_TITLE = aStubToUpdate.DisplayTitle
 			lIc.WINSIZE_X = aStubToUpdate.WinSizeX

@@ -131,9 +131,9 @@ Namespace Workflow
             Dim lParameters As New Dictionary(Of String, Object)
             lParameters.Add("IC_SHORT_DESC", lInfoField.RndvWfIc.IC_SHORT_DESC)
             Dim lEventMessages As New Dictionary(Of DocumentsWhatType, RnD.Common.Enums.What)
-            lEventMessages.Add(DocumentsWhatType.CREATE, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD)
-            lEventMessages.Add(DocumentsWhatType.UPDATE_DESCRIPTION, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
-            lEventMessages.Add(DocumentsWhatType.DELETE, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
+            lEventMessages.Add(DocumentsWhatType.DocumentsAdded, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD)
+            lEventMessages.Add(DocumentsWhatType.DocumentsUpdated, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
+            lEventMessages.Add(DocumentsWhatType.DocumentsRemoved, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
             ' Old and new header lists are compared, and each created, relabelled or removed
             ' document is logged with the matching event.
             AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoField, lEventMessages, lParameters)
@@ -330,9 +330,9 @@ Namespace Workflow
 
                     lParameters.Add("IC_SHORT_DESC", aInfoCardStub.ShortDescription)
                     Dim lEventMessages As New Dictionary(Of DocumentsWhatType, RnD.Common.Enums.What)
-                    lEventMessages.Add(DocumentsWhatType.CREATE, RnD.Common.Enums.What.DOCUMENT_CREATED_FOR_INFOFIELD)
-                    lEventMessages.Add(DocumentsWhatType.UPDATE_DESCRIPTION, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
-                    lEventMessages.Add(DocumentsWhatType.DELETE, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsAdded, RnD.Common.Enums.What.DOCUMENT_CREATED_FOR_INFOFIELD)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsUpdated, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsRemoved, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
                     ' The profile's documents are compared against an empty old list, so every one
                     ' is handled as a creation and logged with DOCUMENT_CREATED_FOR_INFOFIELD.
                     AssignedDocument.UpdateAssignedDocuments(lDocumentsAssignedInProfile, New List(Of DocumentHeaderDTO), lInfoField, lEventMessages, lParameters)
@@ -585,9 +585,9 @@ Namespace Workflow
                     lInfoFieldDTO.SpreadSheet = lSpreadSheetInfoField
                 ElseIf lInfoField.DSP_TP = DisplayType.LinkedDocument Then
                     Dim lEventMessages As New Dictionary(Of DocumentsWhatType, RnD.Common.Enums.What)
-                    lEventMessages.Add(DocumentsWhatType.CREATE, RnD.Common.Enums.What.DOCUMENT_CREATED_FOR_INFOFIELD)
-                    lEventMessages.Add(DocumentsWhatType.UPDATE_DESCRIPTION, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
-                    lEventMessages.Add(DocumentsWhatType.DELETE, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsAdded, RnD.Common.Enums.What.DOCUMENT_CREATED_FOR_INFOFIELD)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsUpdated, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_UPDATED)
+                    lEventMessages.Add(DocumentsWhatType.DocumentsRemoved, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
                     AssignedDocument.UpdateAssignedDocuments(lDocumentHeadersInfoField, New List(Of DocumentHeaderDTO), lInfoField, lEventMessages, lParameters)
                 End If
                 lResult.Add(lInfoFieldDTO)

@@ -659,7 +659,7 @@ Namespace Worksheet
                                 Dim lIsEditable As Boolean
                                 ' Button, Label and ListCount cells are never editable.
                                 ' lObjectEditable is already False for calculated cells.
-                                lIsEditable = lObjectEditable AndAlso lCellType <> CellType.Button AndAlso lCellType <> CellType.Label AndAlso lCellType <> CellType.ListCount
+                                lIsEditable = lObjectEditable AndAlso lCellType <> CellType.Button AndAlso lCellType <> CellType.FixedTextBox AndAlso lCellType <> CellType.ListCount
 
                                 ' A hidden column overrides every editability rule. The cell still
                                 ' carries its ids, value and format.
@@ -1204,14 +1204,14 @@ Namespace Worksheet
 
             If GetObjectEditableValue(lMethodProperty.Items) Then
                 ' Calculated cells are never editable, whatever the method status.
-                Return (Not GetCellType(aMethodCellProperties) = CellType.Calculated)
+                Return (Not GetCellType(aMethodCellProperties) = CellType.CalculatedField)
             End If
 
             Return False
         End Function
 
         Private Function IsMethodCellACalculatedField(aMethodCellProperties As MethodCellProperties) As Boolean
-            Return GetCellType(aMethodCellProperties) = CellType.Calculated
+            Return GetCellType(aMethodCellProperties) = CellType.CalculatedField
         End Function
 
         ''' <summary>

@@ -501,7 +501,7 @@ Namespace Worksheet
         Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO
             Dim lEntity = Session.Context.RndvWsIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
 
-            If lEntity Is Nothing Then Throw New BusinessException(BusinessError.InfoCardNotFound)
+            If lEntity Is Nothing Then Throw New BusinessException(BusinessError.NotFound)
 
             lEntity.DESCRIPTION = aStubToUpdate.Description
             lEntity.DSP_TITLE = aStubToUpdate.DisplayTitle

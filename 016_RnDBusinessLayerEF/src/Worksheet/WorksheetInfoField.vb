@@ -181,9 +181,9 @@ Namespace Worksheet
             If lNewObject.DSP_TP = DisplayType.LinkedDocument Then
                 Dim lDocumentDTOs As List(Of DocumentHeaderDTO) = AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                 Dim lCustomColumns = New Dictionary(Of String, Object)() From {{"IC_SHORT_DESC", aInfoCardStub.ShortDescription}}
-                Dim lDocumentWhatTypes = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.GenerateDocument, What.WRKSH_REP},
-                                                                                          {DocumentsWhatType.WebLink, What.WRKSH_WL_UPD},
-                                                                                          {DocumentsWhatType.Attachment, What.WRKSH_ATTCH_UPD}}
+                Dim lDocumentWhatTypes = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.WRKSH_REP},
+                                                                                          {DocumentsWhatType.DocumentsUpdated, What.WRKSH_WL_UPD},
+                                                                                          {DocumentsWhatType.DocumentsRemoved, What.WRKSH_ATTCH_UPD}}
                 ' The old list is empty, so every configured document is treated as newly
                 ' assigned. On creation a generated document is logged as WRKSH_REP, while
                 ' UpdateInfoFieldDocuments uses WRKSH_REP_UPD.
@@ -308,7 +308,7 @@ Namespace Worksheet
                 Case Else
                     ' An unrecognised default value type is a business error rather than an empty
                     ' default.
-                    Throw New BusinessException(BusinessError.BUSINESS_INFO_CARD_IF_DEFAULT_VALUE_CANNOT_BE_DETERMIMED)
+                    Throw New BusinessException(BusinessError.NoDefValue)
             End Select
 
             ' Every branch's result passes through the data type and format before it is returned.
@@ -398,9 +398,9 @@ Namespace Worksheet
         Public Sub UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO)
             Dim lInfoField As RndvWsIi = Session.Context.RndvWsIi.FindFast(Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.ID, aNewInfoFieldDto.InfoFieldNodeNumber)
             Dim lCustomColumns = New Dictionary(Of String, Object)() From {{"IC_SHORT_DESC", lInfoField.RndvWsIc.IC_SHORT_DESC}}
-            Dim lDocumentWhatTypes = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.GenerateDocument, What.WRKSH_REP_UPD},
-                                                                                      {DocumentsWhatType.WebLink, What.WRKSH_WL_UPD},
-                                                                                      {DocumentsWhatType.Attachment, What.WRKSH_ATTCH_UPD}}
+            Dim lDocumentWhatTypes = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.WRKSH_REP_UPD},
+                                                                                      {DocumentsWhatType.DocumentsUpdated, What.WRKSH_WL_UPD},
+                                                                                      {DocumentsWhatType.DocumentsRemoved, What.WRKSH_ATTCH_UPD}}
 
             ' Document headers are compared new against old to decide what is assigned, updated or
             ' removed. The info card's short description is passed as an extra column.

@@ -127,6 +127,80 @@ namespace RnD.Common.Enums
         /// A document list view
         /// </summary>
         [Description("V")]
-        DocumentListView = 19
+        DocumentListView = 19,
+
+        // Cell and well kinds the business layer (016) names that have no stored code here.
+        /// <summary>
+        /// Analytical Blank
+        /// </summary>
+        Analytical_Blank,
+        /// <summary>
+        /// Analytical Defined
+        /// </summary>
+        Analytical_Defined,
+        /// <summary>
+        /// Anchor Control
+        /// </summary>
+        Anchor_Control,
+        /// <summary>
+        /// Center Blank
+        /// </summary>
+        Center_Blank,
+        /// <summary>
+        /// Center Control
+        /// </summary>
+        Center_Control,
+        /// <summary>
+        /// Edge Control
+        /// </summary>
+        Edge_Control,
+        /// <summary>
+        /// Enzyme Blank
+        /// </summary>
+        Enzyme_Blank,
+        /// <summary>
+        /// Equipment
+        /// </summary>
+        Equipment,
+        /// <summary>
+        /// Group
+        /// </summary>
+        Group,
+        /// <summary>
+        /// Image
+        /// </summary>
+        Image,
+        /// <summary>
+        /// Info Field
+        /// </summary>
+        InfoField,
+        /// <summary>
+        /// List Count
+        /// </summary>
+        ListCount,
+        /// <summary>
+        /// Matrix
+        /// </summary>
+        Matrix,
+        /// <summary>
+        /// No Well
+        /// </summary>
+        No_Well,
+        /// <summary>
+        /// Readonly Filtered Text Box
+        /// </summary>
+        ReadonlyFilteredTextBox,
+        /// <summary>
+        /// Report
+        /// </summary>
+        Report,
+        /// <summary>
+        /// Single Cell
+        /// </summary>
+        SingleCell,
+        /// <summary>
+        /// Web Link
+        /// </summary>
+        WebLink
     }
 }

@@ -38,6 +38,56 @@ namespace RnD.Common.Enums
         Equipment,
 
         [Description("me")]
-        SaveMethodProperty
+        SaveMethodProperty,
+
+        // Save kinds the business layer (016) names that have no stored code here.
+        /// <summary>
+        /// Attribute
+        /// </summary>
+        Attribute,
+        /// <summary>
+        /// Delete
+        /// </summary>
+        Delete,
+        /// <summary>
+        /// Delete All
+        /// </summary>
+        DeleteAll,
+        /// <summary>
+        /// Improved
+        /// </summary>
+        Improved,
+        /// <summary>
+        /// Restore Cell Dependency
+        /// </summary>
+        RestoreCellDependency,
+        /// <summary>
+        /// Restore Cell Dependency Within Multi Parameter
+        /// </summary>
+        RestoreCellDependencyWithinMultiParameter,
+        /// <summary>
+        /// Restore Cell Dependency Within Parameter Group
+        /// </summary>
+        RestoreCellDependencyWithinParameterGroup,
+        /// <summary>
+        /// Restore Cell Sample Multiparameter
+        /// </summary>
+        RestoreCellSampleMultiparameter,
+        /// <summary>
+        /// Restore Cell Type
+        /// </summary>
+        RestoreCellType,
+        /// <summary>
+        /// Restore Cell Type Within Param Group
+        /// </summary>
+        RestoreCellTypeWithinParamGroup,
+        /// <summary>
+        /// Restore Multiparameter Sample Cell
+        /// </summary>
+        RestoreMultiparameterSampleCell,
+        /// <summary>
+        /// Wysiwyg
+        /// </summary>
+        WYSIWYG
     }
 }

@@ -26,6 +26,36 @@ namespace RnD.Common.Enums
 		None,
 
 		[Description("S")]
-		SqlWithSubstitution
+		SqlWithSubstitution,
+
+		// Value list kinds the business layer (016) names that have no stored code here.
+		/// <summary>
+		/// Multi
+		/// </summary>
+		Multi,
+		/// <summary>
+		/// Multicolumn
+		/// </summary>
+		Multicolumn,
+		/// <summary>
+		/// Percent
+		/// </summary>
+		Percent,
+		/// <summary>
+		/// Single
+		/// </summary>
+		Single,
+		/// <summary>
+		/// Sum
+		/// </summary>
+		Sum,
+		/// <summary>
+		/// Table
+		/// </summary>
+		Table,
+		/// <summary>
+		/// Task Filter
+		/// </summary>
+		TaskFilter
 	}
 }

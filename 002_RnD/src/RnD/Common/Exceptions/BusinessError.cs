@@ -376,5 +376,47 @@ namespace RnD.Common.Exceptions
         /// The database lacks a row the event manager (011) needs, such as a lifecycle status.
         /// </summary>
         DatabaseError = 1010,
+
+        // Errors the business layer (016) raises that the database API has no number for.
+        /// <summary>
+        /// Cannot Create Info Card Without Information Profile Values
+        /// </summary>
+        CANNOT_CREATE_INFO_CARD_WITHOUT_INFORMATION_PROFILE_VALUES,
+        /// <summary>
+        /// Entry Never Selected
+        /// </summary>
+        EntryNeverSelected,
+        /// <summary>
+        /// Format Not Supported
+        /// </summary>
+        FormatNotSupported,
+        /// <summary>
+        /// Generic Formatting Error
+        /// </summary>
+        GenericFormattingError,
+        /// <summary>
+        /// Invalid Data
+        /// </summary>
+        InvalidData,
+        /// <summary>
+        /// Invalid Number
+        /// </summary>
+        InvalidNumber,
+        /// <summary>
+        /// Invalid Value
+        /// </summary>
+        InvalidValue,
+        /// <summary>
+        /// Labware Trk Id Empty
+        /// </summary>
+        LabwareTrkIdEmpty,
+        /// <summary>
+        /// Object Concurrency Conflict
+        /// </summary>
+        ObjectConcurrencyConflict,
+        /// <summary>
+        /// Refresh
+        /// </summary>
+        Refresh
     }
 }
