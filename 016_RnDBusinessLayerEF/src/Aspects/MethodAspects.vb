@@ -118,11 +118,29 @@ Public Class IntentionallyExposedAttribute
     Inherits System.Attribute
 End Class
 
+''' <summary>Marks the method that saves the changes between a new and an old list of items.</summary>
+<Serializable>
+Public Class UpdateAttribute
+    Inherits OnMethodBoundaryAspect
+End Class
+
+''' <summary>Marks the method that inserts a list of new items.</summary>
+<Serializable>
+Public Class InsertAttribute
+    Inherits OnMethodBoundaryAspect
+End Class
+
 Namespace Aspects
 
     ''' <summary>Writes calls of the marked method to the log.</summary>
     <Serializable>
     Public Class WriteLog
+        Inherits OnMethodBoundaryAspect
+    End Class
+
+    ''' <summary>Traces the calls of the marked class's business methods.</summary>
+    <Serializable>
+    Public Class BusinessLayerTracingAspect
         Inherits OnMethodBoundaryAspect
     End Class
 

@@ -56,6 +56,11 @@ Namespace Task
         Private mMultiLanguage As EF.MultiLanguage.MultiLanguage
         Private mMultiColumnValueList As EF.MultiColumn.MultiColumnValueList
         Private mTaskKey As TaskKey
+        ''' <summary>
+        ''' The default-value custom function ({CF:...}) that gives the current user; a CREATED_BY key
+        ''' with it is filled with the user's contact.
+        ''' </summary>
+        Private Const CurrentUserNameCustomFunction As String = "CurrentUserName.vb"
 #End Region
 
 
@@ -292,7 +297,7 @@ Namespace Task
 
             For Each lSubstitution As SubstitutionExpression In lSubstitutions
 
-                Dim lTemplateInfo As TaskPropertyTemplateInfo
+                Dim lTemplateInfo As TaskSubstitutionSyntaxTemplateInfo
                 Dim lMatchingTaskKeys As List(Of TaskKeyDTO)
 
                 Dim lPropertyEvaluator = New TaskPropertyEvaluator
