@@ -253,7 +253,7 @@ Public MustInherit Class InfoFieldBase
 			' An empty format falls back to fixed-length text. The first character picks the kind
 			' of format, and the full string is passed on to the formatter.
 			Dim lFormat = If(String.IsNullOrEmpty(aFormat), Format.FixedLengthText.GetDescription(), aFormat)
-			Dim formatObj = ConvertFormat(lFormat.Substring(0, 1))
+			Dim formatObj = ConversionFunctions.ConvertFormat(lFormat.Substring(0, 1))
 
 			If formatObj = Format.FixedLengthText Then
 				lValueStr = ValueFormatter.FormatResult(Nothing, aValue, lFormat).StringValue

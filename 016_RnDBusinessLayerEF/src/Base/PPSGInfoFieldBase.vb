@@ -25,6 +25,51 @@ Namespace Base
 
 #End Region
 
+#Region "Members of the info field type"
+
+        ''' <summary>
+        ''' The column type of a cell holding an attribute is AU_PREFIX followed by the attribute id;
+        ''' of a cell holding a dynamic attribute, DA_PREFIX, the attribute id, "_" and its order number.
+        ''' </summary>
+        Protected Const AU_PREFIX As String = "AU_"
+        Protected Const DA_PREFIX As String = "DA_"
+
+        ''' <summary>
+        ''' The layout columns of the grid of one info field of an entity.
+        ''' </summary>
+        Public MustOverride Function GetPpsgLayoutFields(aEntityId As Decimal, aEntityVersion As Decimal?, aIcNode As Decimal, aIiNode As Decimal) As List(Of PPSGLayoutColumnDTO)
+
+        Protected MustOverride Function AddPpsgLayout(aInfoField As TIi) As TIiLy
+
+        Friend MustOverride Function GetAttributesFromLayoutFields(aInfoField As TIi, aLayoutFields As List(Of PPSGLayoutColumnDTO)) As List(Of TIiAu)
+
+        Protected MustOverride Sub AddAttributes(aAttributeList As List(Of TIiAu))
+
+        ''' <summary>
+        ''' Creates the grid rows from the parameter specifications the info profile links to the field.
+        ''' </summary>
+        Protected MustOverride Sub CreateSpecSetBasedOnLink(aInfoField As TIi, aSpecSets As IQueryable(Of RndvIpIePs), aLayoutFields As List(Of PPSGLayoutColumnDTO), aPpPrs As List(Of RndvPpPr))
+
+        ''' <summary>
+        ''' Creates the grid rows from the specifications of the info field definition.
+        ''' </summary>
+        Protected MustOverride Sub CreateSpecBasedOnInfoFieldDefinition(aSpecs As List(Of ParameterPPSGFullDTO), aLayoutFields As List(Of PPSGLayoutColumnDTO), aInfoField As TIi, aParamSequence As Integer)
+
+        Protected MustOverride Sub VerifyAndUpdateSequences(aParent As InfoFieldDTO, aItems As List(Of ParameterPPSGFullDTO))
+
+        Public MustOverride Function DeletePpsgRows(specList As List(Of ParameterPPSGFullDTO), aParent As InfoFieldDTO, aHistorySetter As IHistorySetter) As Boolean
+
+        Protected MustOverride Function CreateOrUpdatePpsgRow(aPpsgRowStub As TIiPpsgRowStub, aPpsgRowAttributes As List(Of PPSGAttributeStub), aLayoutFields As List(Of PPSGLayoutColumnDTO), aRowHistorySetter As IHistorySetter) As CreateOrUpdateRowResult(Of TIiPpsgRow)
+
+        Protected MustOverride Function AddOrUpdatePpsgRow(aNewSpec As ParameterPPSGFullDTO, aParent As InfoFieldDTO, aLayoutColumns As List(Of PPSGLayoutColumnDTO), aRowHistorySetter As IHistorySetter, Optional aLayoutDetails As List(Of LayoutDetailDTO) = Nothing) As Boolean
+
+        ''' <summary>
+        ''' The values that describe a grid row in the history.
+        ''' </summary>
+        Protected MustOverride Function GetWhatAdditionalProperties(aRq As Decimal, aIc As Decimal, aIcNode As Decimal, aIiNode As Decimal, aPrSequence As Decimal, Optional aVersion As Decimal? = Nothing, Optional aLySequence As Decimal? = Nothing) As Dictionary(Of String, Object)
+
+#End Region
+
 #Region "Properties"
 
         ' ReSharper disable once InconsistentNaming
@@ -468,7 +513,7 @@ Namespace Base
 
             ' Only the first character of FORMAT selects the format kind.
             Dim tFirstCharOfFormat As String = aPpsgAttributeStub.FORMAT.Substring(0, 1)
-            Dim tFormat As Format = ConvertFormat(tFirstCharOfFormat)
+            Dim tFormat As Format = ConversionFunctions.ConvertFormat(tFirstCharOfFormat)
 
             If tFormat <> Format.Integer Then
                 Return False
@@ -486,7 +531,7 @@ Namespace Base
             End If
 
             Dim tFirstCharOfFormat As String = aPpsgAttributeStub.FORMAT.Substring(0, 1)
-            Dim tFormat As Format = ConvertFormat(tFirstCharOfFormat)
+            Dim tFormat As Format = ConversionFunctions.ConvertFormat(tFirstCharOfFormat)
 
             If tFormat <> Format.Significance Then
                 Return False

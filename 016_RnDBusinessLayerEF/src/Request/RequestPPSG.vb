@@ -581,7 +581,7 @@ Namespace Request
 			Return lHasChanged
 		End Function
 
-		Private Sub AddPpsgLayout(aPpsgLayout As RndvRqIiLy, aRq As Decimal)
+		Private Overloads Sub AddPpsgLayout(aPpsgLayout As RndvRqIiLy, aRq As Decimal)
 			Dim lRqPpsgLayout = New RndvRqIiLy() With
 					{
 					.RQ = aRq,
