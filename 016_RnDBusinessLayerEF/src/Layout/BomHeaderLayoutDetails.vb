@@ -36,7 +36,7 @@ Namespace Layout
             ' Sequences are settled before the comparison, so any change made here is part of what
             ' gets compared and saved.
             SequenceCalculator.VerifyAndUpdateSequences(aNewBomHeaderLayoutDetails.AsEnumerable(), True)
-            Dim lComparer = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lComparer = CompareObjectsUtils.GetObjectComparer()
             Dim lComparison As ComparisonResult = lComparer.Compare(aNewBomHeaderLayoutDetails, aOldBomHeaderLayoutDetails)
             ' Nothing is written when the new and old lists compare equal.
             If lComparison.Differences.Any() Then
@@ -55,7 +55,7 @@ Namespace Layout
                 ' from the caller's old list, so after this loop that list holds only the rows the
                 ' user deleted.
                 Dim lOldBomHeaderLayoutDetail = aOldBomHeaderLayoutDetails.
-                    Where(Function(lyBomHeaderDetail) lyBomHeaderDetail.Layout = lNewBomHeaderLayoutDetail.Layout AndAlso lyBomHeaderDetail.LayoutVersion = lNewBomHeaderLayoutDetail.LayoutVersion AndAlso lyBomHeaderDetail.Sequence = lNewBomHeaderLayoutDetail.Sequence).FirstOrDefault()
+                    Where(Function(lyBomHeaderDetail) lyBomHeaderDetail.Layout = lNewBomHeaderLayoutDetail.Layout AndAlso lyBomHeaderDetail.LayoutVersion = lNewBomHeaderLayoutDetail.LayoutVersion AndAlso (lyBomHeaderDetail.Sequence = lNewBomHeaderLayoutDetail.Sequence).GetValueOrDefault()).FirstOrDefault()
 
                 ' The database row is looked up under the parent id and version, not under the
                 ' DTO's Layout and LayoutVersion.

@@ -20,7 +20,7 @@ Namespace Layout
         Public Function GetEditableVersion(aId As Decimal?) As BusinessLayer.Interfaces.Model.LayoutHeaderDTO Implements BusinessLayer.Interfaces.Layout.ILayout.GetEditableVersion
             Dim ret As BusinessLayer.Interfaces.Model.LayoutHeaderDTO = Nothing
             ' aId must have a value, and more than one active, modifiable row for it throws.
-            Dim lLayout = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = Active.Yes)
+            Dim lLayout = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = NullableBool.Yes)
             If lLayout IsNot Nothing Then
                 ret = New BusinessLayer.Interfaces.Model.LayoutHeaderDTO()
                 Common.CustomMapper.Map(lLayout, ret)
@@ -103,7 +103,7 @@ Namespace Layout
 
             ' Single throws if this state row is missing or duplicated.
             Dim layoutStateDefaultState = Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003D).[Select](Function(lSs) lSs).Single()
-            Dim lObject = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = Objects.Layout).Select(Function(lDef) lDef).FirstOrDefault
+            Dim lObject = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.Layout).Select(Function(lDef) lDef).FirstOrDefault
 
             lNewLayout.LOG_HS = lObject.LOG_HS
 

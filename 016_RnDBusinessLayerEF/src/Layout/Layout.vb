@@ -69,7 +69,7 @@ Namespace Layout
       lRndvLy.LOG_HS = lObjectDef.LOG_HS
       lRndvLy.SS = lTransition.SS_TO
 
-      lRndvLy.Map(lLayout)
+      Common.CustomMapper.Map(lRndvLy, lLayout)
 
       lLayout.LifeCycleDescription = lCycle.NAME
 

@@ -28,7 +28,7 @@ Namespace Layout
         Public Sub Update(newPreferences As List(Of LayoutPreferenceDTO), oldPreferences As List(Of LayoutPreferenceDTO), aParentID As Decimal?, aParentVersion As Decimal?) Implements ILayoutPreferences.Update
             ' If the whole edited list equals the stored one, nothing is written and no audit is
             ' recorded.
-            If CompareObjectsUtils.GetObjectComparer(Nothing).Compare(newPreferences, oldPreferences).Differences.Any() Then
+            If CompareObjectsUtils.GetObjectComparer().Compare(newPreferences, oldPreferences).Differences.Any() Then
                 Me.Save(newPreferences, oldPreferences, aParentID, aParentVersion)
             End If
         End Sub
@@ -78,7 +78,7 @@ Namespace Layout
 
         Private Sub UpdateLayoutPreference(aNewLayoutPreference As LayoutPreferenceDTO, aOldLayoutPreference As LayoutPreferenceDTO, aItemFromDb As RndvLyPref)
             ' An unchanged preference leaves its row and audit untouched.
-            If CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewLayoutPreference, aOldLayoutPreference).Differences.Any Then
+            If CompareObjectsUtils.GetObjectComparer().Compare(aNewLayoutPreference, aOldLayoutPreference).Differences.Any Then
                 CustomMapper.Map(aNewLayoutPreference, aItemFromDb)
 
                 aItemFromDb.WHAT = What.LY_PREF_UPD.ToString()

@@ -23,6 +23,18 @@ Namespace MethodDefinition
             MyBase.New(aSession)
         End Sub
 
+        ''' <summary>
+        ''' The cells of the active method definitions, once per cell name and type, one column each
+        ''' in the layouts that show method cells.
+        ''' </summary>
+        Friend Function GetHeadersForLayout() As IQueryable(Of MethodCellHeaderDTO) Implements IMethodDefinitions.GetHeadersForLayout
+            Dim lActiveMethods = Session.Context.RndvMt.Where(Function(x) x.ACTIVE = 1)
+            Dim lCells = (From lCell In Session.Context.RndvMtCell
+                          Join lMethod In lActiveMethods On lCell.MT Equals lMethod.MT And lCell.VERSION Equals lMethod.VERSION
+                          Select lCell.CELL_SHORT_DESC, lCell.CELL_TP).Distinct().ToList()
+            Return lCells.Select(Function(x) New MethodCellHeaderDTO With {.Cell = x.CELL_SHORT_DESC, .CellType = x.CELL_TP}).AsQueryable()
+        End Function
+
         Friend Function GetAllHeaders(aOqo As ODataQueryOptions(Of MethodDefinitionFullDTO)) As IQueryable(Of MethodDefinitionFullDTO) Implements IMethodDefinitions.GetAllHeaders
 
             Dim result = Session.Context.RndvMt.Select(Common.CustomMapper.RndvMt_FullDto)
