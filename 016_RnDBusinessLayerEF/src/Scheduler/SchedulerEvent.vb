@@ -556,7 +556,7 @@ Namespace Scheduler
                                         Optional aSkipException As Boolean = False) As SchedulerEventFullDTO
 
             Dim lDefinition As Global.RnD.Model.EF.RndvObjects = Me.Session.Context.RndvObjects.
-                FirstOrDefault(Function(x) x.OBJECT = CType(Objects.ScheduleEvent, Short))
+                FirstOrDefault(Function(x) x.OBJECT = CType(ObjectType.SchedulerEvent, Short))
 
             Dim lEventTemplate As Global.RnD.Model.EF.RndvEt = Me.Session.Context.RndvEt.
                 FirstOrDefault(Function(x) x.ET = aNewEvent.EventTemplate AndAlso

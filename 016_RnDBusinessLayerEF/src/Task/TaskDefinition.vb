@@ -21,7 +21,7 @@ Partial Public Class TaskDefinition : Inherits BusinessObject
         Dim lDTO As New TaskDefinitionHeaderDTO
         Dim lDBO As New RndvTk
         'assign auto values
-        Dim lTKDef As RnD.Model.EF.RndvObjects = (From item In Session.Context.RndvObjects.Select(Function(lDef) lDef) Where item.OBJECT = ObjectEnum.TASK_MANAGEMENT).First()
+        Dim lTKDef As RnD.Model.EF.RndvObjects = (From item In Session.Context.RndvObjects.Select(Function(lDef) lDef) Where item.OBJECT = ObjectType.Task).First()
 
         ' The new definition starts in the status reached from TASK_DEFINITION_CREATED in the
         ' default lifecycle; First throws when no such transition exists.
