@@ -9,4 +9,8 @@ Public Enum ValueTypes
     SingleSelectValue
     MultiSelectValue
     DecimalValue
+    ''' <summary>
+    ''' Two Valued Numeric
+    ''' </summary>
+    TwoValuedNumeric
 End Enum

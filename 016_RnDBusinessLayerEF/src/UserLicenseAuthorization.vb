@@ -105,11 +105,11 @@ Public Class UserLicenseAuthorization
     ''' </summary>
     Private Function GetConcurrentAndNamedUsersForFeature(aApplication As APPLIC) As ConcurrentAndNamedUsers
         Select Case (aApplication)
-            Case APPLIC.QualityMgt
+            Case APPLIC.Quality
                 Return New ConcurrentAndNamedUsers With {.ConcurrentUsers = Session.Licenses.QualityMgtConcurrentClient, .NamedUsers = Session.Licenses.QualityMgtNamedUser}
-            Case APPLIC.SpecificationMgt
+            Case APPLIC.Specification
                 Return New ConcurrentAndNamedUsers With {.ConcurrentUsers = Session.Licenses.SpecificationMgtConcurrentClient, .NamedUsers = Session.Licenses.SpecificationMgtNamedUser}
-            Case APPLIC.FormulaMgt
+            Case APPLIC.Formulation
                 Return New ConcurrentAndNamedUsers With {.ConcurrentUsers = Session.Licenses.FormulaMgtConcurrentClient, .NamedUsers = Session.Licenses.FormulaMgtNamedUser}
         End Select
 
@@ -119,9 +119,9 @@ Public Class UserLicenseAuthorization
     Private Function UserLicenseNeeded(aApplication As APPLIC) As Boolean
         ' No licence is needed when licence management is off or for event-manager sessions.
         If Session.IsLicenseManagementEnabled AndAlso Session.IsEventManagerSession = False Then
-            If (aApplication = APPLIC.QualityMgt) OrElse
-               (aApplication = APPLIC.SpecificationMgt) OrElse
-               (aApplication = APPLIC.FormulaMgt) Then
+            If (aApplication = APPLIC.Quality) OrElse
+               (aApplication = APPLIC.Specification) OrElse
+               (aApplication = APPLIC.Formulation) Then
 
                 Return True
             End If
@@ -133,7 +133,7 @@ Public Class UserLicenseAuthorization
         If UserLicenseNeeded(aApplication) Then
             ' These features skip licensing even inside a licensed module.
             If aFeature = FEATURE.SpecificationWatchInCalculationsModification _
-            OrElse aFeature = FEATURE.UserManagement Then
+            OrElse aFeature = FEATURE.UsMgt Then
                 Return False
             End If
             Return True

@@ -390,7 +390,7 @@ Namespace Attribute
       ' the audit description, and the WHAT branch below then sets WHAT itself.
       If aBaseEntityVersion.HasValue Then
         Dim lAdditionalProps = New Dictionary(Of String, Object)
-        lAdditionalProps.Add(Global.RnD.Common.Enums.WhatDescriptionProperties.ObjectVersion.GetDescription(), aBaseEntityVersion)
+        lAdditionalProps.Add(Global.RnD.Common.Enums.WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion)
         lAttributeEf.SetAuditWhatDescription(Global.RnD.Common.Enums.What.CREATENEWATTRIBUTEVERSION.GetDescription(), Session, Nothing, lAdditionalProps)
       End If
 

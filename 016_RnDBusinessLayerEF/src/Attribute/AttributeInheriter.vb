@@ -57,7 +57,7 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
                 If aContext.Any(Function(x) If(x.Key.HasValue, x.Key.Value = attribute.Id, False)) Then
                     ' SingleOrDefault throws if the context holds more than one AttributeValue key
                     ' for the same attribute Id. A null Key compares as 0 here.
-                    Dim contextKey As ContextKeyDTO = aContext.SingleOrDefault(Function(x) If(If(x.Key, 0) = attribute.Id AndAlso x.KeyType = ContextKeyType.AttributeValue, True, False))
+                    Dim contextKey As ContextKeyDTO = aContext.SingleOrDefault(Function(x) If(If(x.Key, 0) = attribute.Id AndAlso x.KeyType = ContextKeyType.Attribute, True, False))
                     If contextKey IsNot Nothing AndAlso Not String.IsNullOrEmpty(contextKey.Value) AndAlso
                         String.Compare(attribute.Value, contextKey.Value) = 0 Then
                         attributesToBeAssigned.Add(attribute)

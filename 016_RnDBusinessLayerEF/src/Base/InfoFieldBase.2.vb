@@ -217,7 +217,7 @@ Public MustInherit Class InfoFieldBase
 			' Default type, authorization level and value are replaced together. So a card that
 			' sets only a default type also replaces the definition value with its own, possibly
 			' empty, value.
-			If (aIpIe.DEF_VAL_TP <> DefaultValueType.NoDefaultValue) Or (Not String.IsNullOrEmpty(aIpIe.IEVALUE)) Then
+			If (aIpIe.DEF_VAL_TP <> DefaultValueType.Undefined) Or (Not String.IsNullOrEmpty(aIpIe.IEVALUE)) Then
 				lInfoField.DEF_VAL_TP = aIpIe.DEF_VAL_TP
 				lInfoField.DEF_AU_LEVEL = aIpIe.DEF_AU_LEVEL
 				lInfoField.IEVALUE = aIpIe.IEVALUE
@@ -248,7 +248,7 @@ Public MustInherit Class InfoFieldBase
 	''' <remarks></remarks>
 	Protected Function FormatInfoFieldValue(ByVal aDataType As DataType, ByVal aFormat As String, ByVal aValue As String) As String
 		Dim lValueStr As String
-		If aDataType = DataType.CharacterString Then
+		If aDataType = DataType.AnyCharacter Then
 
 			' An empty format falls back to fixed-length text. The first character picks the kind
 			' of format, and the full string is passed on to the formatter.
@@ -268,10 +268,10 @@ Public MustInherit Class InfoFieldBase
 			End If
 
 
-		ElseIf ((aDataType = DataType.Lookup) OrElse (aDataType = DataType.LookupSecurityCheck)) Then
+		ElseIf ((aDataType = DataType.R) OrElse (aDataType = DataType.U)) Then
 			lValueStr = aValue
 
-		ElseIf ((aDataType = DataType.Float) OrElse (aDataType = DataType.IntegerData)) Then
+		ElseIf ((aDataType = DataType.FloatType) OrElse (aDataType = DataType.IntegerType)) Then
 			Dim lValue As Decimal
 			' TryParse here uses the current culture, unlike the invariant parse above. A value
 			' that fails to parse yields an empty string plus a trace warning instead of an

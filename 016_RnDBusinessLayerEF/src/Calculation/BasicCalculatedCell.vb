@@ -70,8 +70,8 @@ Namespace Calculation
       Me.Failed = False
       Select Case CellValueType
       Case CellValueType.Numeric
-        If aResult.ValueType = ValueTypes.Numeric Or aResult.ValueType = ValueTypes.Money Then
-          If aResult.ValueType = ValueTypes.Numeric Then
+        If aResult.ValueType = ValueTypes.NumericValue Or aResult.ValueType = ValueTypes.DecimalValue Then
+          If aResult.ValueType = ValueTypes.NumericValue Then
             ' Numeric values pass through Double and so keep only Double precision. A value
             ' outside the Decimal range throws OverflowException.
             Me.NumericResult = CDec(Convert.ToDouble(aResult.GetValue(), CultureInfo.InvariantCulture))

@@ -91,7 +91,7 @@ Namespace Calculation
                 Case CellValueType.Numeric
                     ' A numeric field accepts only scalar or unit results. Other value types fail
                     ' the field.
-                    If aResult.ValueType = ValueTypes.Scalar OrElse aResult.ValueType = ValueTypes.Unit Then
+                    If aResult.ValueType = ValueTypes.NumericValue OrElse aResult.ValueType = ValueTypes.DecimalValue Then
                         Dim lDoubleValue = Convert.ToDouble(aResult.GetValue(), Globalization.CultureInfo.InvariantCulture)
                         ' CDec throws OverflowException for NaN, infinity or values beyond the
                         ' Decimal range.

@@ -98,16 +98,16 @@ Namespace Calculation
                 lRawValue = New Decimal?(CType(cetValue, Decimal))
             End If
 
-            If aResult.ValueType = ValueTypes.Double Or aResult.ValueType = ValueTypes.Integer Then
+            If aResult.ValueType = ValueTypes.DecimalValue Or aResult.ValueType = ValueTypes.NumericValue Then
                 Dim lNumericValue As Decimal?
-                If aResult.ValueType = ValueTypes.Double Then
+                If aResult.ValueType = ValueTypes.DecimalValue Then
                     Dim doubleValue = Convert.ToDouble(aResult.GetValue, System.Globalization.CultureInfo.InvariantCulture)
                     lNumericValue = New Decimal?(CType(doubleValue, Decimal))
                 Else
                     lNumericValue = Convert.ToDecimal(aResult.GetValue, System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 HandleFormatResult(mValueFormatter.OnExpressionEvaluationFinished(Me, lNumericValue, lStringValue, lRawValue))
-            ElseIf aResult.ValueType = ValueTypes.Bool Then
+            ElseIf aResult.ValueType = ValueTypes.BooleanValue Then
                 ' True is passed on as 1 and False as 0.
                 Dim lBoolValue As Boolean = aResult.GetValue
                 HandleFormatResult(mValueFormatter.OnExpressionEvaluationFinished(

@@ -343,7 +343,7 @@ Partial Public Class ChartType
     ' Only a new version records its base version in the audit description.
     If aBaseEntityVersion.HasValue Then
       Dim lAdditionalProperties = New Dictionary(Of String, Object)()
-      lAdditionalProperties.Add(CType(WhatDescriptionProperties.BaseDefinitionVersion, WhatDescriptionProperties).GetDescription(), aBaseEntityVersion)
+      lAdditionalProperties.Add(CType(WhatDescriptionProperties.BaseEntityVersion, WhatDescriptionProperties).GetDescription(), aBaseEntityVersion)
       lNewChartTypeEntity.SetAuditWhatDescription(CType(What.NewVersion, What).GetDescription(), Session, , lAdditionalProperties)
     End If
 

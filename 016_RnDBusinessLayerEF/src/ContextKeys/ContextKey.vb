@@ -106,13 +106,13 @@ Namespace ContextKeys
 
             Dim lResult = New List(Of ContextKeyDTO)()
             Dim lStContext = Session.Context.RndvContextDetails.Where(Function(x) x.CONTEXT = aContext.Value).ToList()
-            For Each lEntry In lStContext.[Where](Function(x) x.KEY_TP <> ContextKeyType.Constant)
+            For Each lEntry In lStContext.[Where](Function(x) x.KEY_TP <> ContextKeyType.SampleType)
                 Dim lDtoData = GetContextDetail(lEntry)
                 ' Matches on key id, with a missing id on either side counted as 0. AU keys take a
                 ' field ending in "Au", and every other key type a field ending in "Lo". Without a
                 ' non-null filter value, the value stored on the sample type or request template
                 ' is used.
-                Dim lFilterData = aSource.FirstOrDefault(Function(x) If(x.TaskKeyObjectId, 0) = If(lEntry.KEY_ID, 0) AndAlso If(lEntry.KEY_TP = ContextKeyType.AU, x.Field.EndsWith("Au"), x.Field.EndsWith("Lo")))
+                Dim lFilterData = aSource.FirstOrDefault(Function(x) If(x.TaskKeyObjectId, 0) = If(lEntry.KEY_ID, 0) AndAlso If(lEntry.KEY_TP = ContextKeyType.Attribute, x.Field.EndsWith("Au"), x.Field.EndsWith("Lo")))
                 If lFilterData IsNot Nothing AndAlso lFilterData.Value IsNot Nothing Then
                     lDtoData.Value = lFilterData.Value
                 Else
@@ -125,7 +125,7 @@ Namespace ContextKeys
             ' Only the first Constant detail is listed. It shows the sample type's short
             ' description, or else the "SHORT_DESC@RndvSt" filter value (empty string when that
             ' filter is absent).
-            Dim lStDetail = lStContext.FirstOrDefault(Function(x) x.KEY_TP = ContextKeyType.Constant)
+            Dim lStDetail = lStContext.FirstOrDefault(Function(x) x.KEY_TP = ContextKeyType.SampleType)
             If lStDetail IsNot Nothing Then
                 Dim lFilter = aSource.FirstOrDefault(Function(x) x.Field = "SHORT_DESC@RndvSt")
                 Dim lRef = String.Empty
@@ -156,7 +156,7 @@ Namespace ContextKeys
 
             Dim lResult = New List(Of ContextKeyDTO)()
             Dim lStContext = Session.Context.RndvContextDetails.Where(Function(x) x.CONTEXT = aContext.Value).ToList()
-            For Each lEntry In lStContext.[Where](Function(x) x.KEY_TP <> ContextKeyType.Constant)
+            For Each lEntry In lStContext.[Where](Function(x) x.KEY_TP <> ContextKeyType.SampleType)
                 Dim lDtoData = GetContextDetail(lEntry)
                 ' Values are looked up by the detail's DESCRIPTION. A missing entry leaves Value
                 ' at its default, and aSource must not be Nothing.
@@ -167,7 +167,7 @@ Namespace ContextKeys
                 lResult.Add(lDtoData)
             Next
 
-            Dim lContext = lStContext.FirstOrDefault(Function(x) x.KEY_TP = ContextKeyType.Constant)
+            Dim lContext = lStContext.FirstOrDefault(Function(x) x.KEY_TP = ContextKeyType.SampleType)
             If lContext IsNot Nothing Then
                 Dim lShortDesc As String = Nothing
 
@@ -191,19 +191,19 @@ Namespace ContextKeys
                 Dim lContext = Session.Context.RndvContext.FindFast(Session.Context, aRndvSc.CONTEXT.Value)
                 For Each lCon In lContext.RndvContextDetails.OrderBy(Function(x) x.SEQ)
                     Dim lCdto = GetContextDetail(lCon)
-                    If lCon.KEY_TP = ContextKeyType.AU AndAlso lCon.KEY_ID.HasValue Then
+                    If lCon.KEY_TP = ContextKeyType.Attribute AndAlso lCon.KEY_ID.HasValue Then
                         ' With several values for one AU, the lowest AUSEQ wins.
                         Dim lAu = aRndvSc.RndvScAu.OrderBy(Function(x) x.AUSEQ).FirstOrDefault(Function(x) x.AU = lCon.KEY_ID.Value)
                         If lAu IsNot Nothing Then
                             lCdto.Value = lAu.VALUE
                         End If
-                    ElseIf lCon.KEY_TP = ContextKeyType.Lo AndAlso lCon.KEY_ID.HasValue Then
+                    ElseIf lCon.KEY_TP = ContextKeyType.Location AndAlso lCon.KEY_ID.HasValue Then
                         Dim lLo = aRndvSc.RndvScLo.FirstOrDefault(Function(x) x.LO_TYPE = lCon.KEY_ID.Value)
                         ' Shows the linked Lo's short description, and only when an LO is set.
                         If lLo IsNot Nothing AndAlso lLo.LO.HasValue Then
                             lCdto.Value = lLo.RndvLo.SHORT_DESC.ToString()
                         End If
-                    ElseIf lCon.KEY_TP = ContextKeyType.Constant Then
+                    ElseIf lCon.KEY_TP = ContextKeyType.SampleType Then
                         lCdto.Value = aRndvSc.ST_SHORT_DESC
                     End If
 
@@ -220,7 +220,7 @@ Namespace ContextKeys
                 Dim lContext = Session.Context.RndvContext.FindFast(Session.Context, aRndvRq.CONTEXT.Value)
                 For Each lCon In lContext.RndvContextDetails.OrderBy(Function(x) x.SEQ)
                     Dim lCdto = GetContextDetail(lCon)
-                    If lCon.KEY_TP = ContextKeyType.AU AndAlso lCon.KEY_ID.HasValue Then
+                    If lCon.KEY_TP = ContextKeyType.Attribute AndAlso lCon.KEY_ID.HasValue Then
                         ' SingleOrDefault throws if the request has more than one row for the same
                         ' key. For Lo keys the LO value itself is shown as text, and Constant keys
                         ' get no value here.
@@ -228,7 +228,7 @@ Namespace ContextKeys
                         If lAu IsNot Nothing Then
                             lCdto.Value = lAu.VALUE
                         End If
-                    ElseIf lCon.KEY_TP = ContextKeyType.Lo AndAlso lCon.KEY_ID.HasValue Then
+                    ElseIf lCon.KEY_TP = ContextKeyType.Location AndAlso lCon.KEY_ID.HasValue Then
                         Dim lLo = aRndvRq.RndvRt.RndvRtLo.SingleOrDefault(Function(x) x.LO_TYPE = lCon.KEY_ID.Value)
                         If lLo IsNot Nothing Then
                             lCdto.Value = lLo.LO.ToString()
@@ -431,7 +431,7 @@ Namespace ContextKeys
             ' The sample type is used when given, otherwise the request template. A value is
             ' returned only when exactly one row matches the key; no row or duplicates give
             ' Nothing. KEY_ID must be set for AU and Lo keys.
-            If lContextDetail.KEY_TP = ContextKeyType.AU Then
+            If lContextDetail.KEY_TP = ContextKeyType.Attribute Then
                 If aRndvSt IsNot Nothing Then
                     Dim lAu = Session.Context.RndvStAu.Where(Function(x) x.ST = aRndvSt.ST AndAlso x.VERSION = aRndvSt.VERSION).ToList()
                     If lAu.Where(Function(x) x.AU = lContextDetail.KEY_ID.Value).Count() = 1 Then
@@ -443,7 +443,7 @@ Namespace ContextKeys
                         Return lAu.Single(Function(x) x.AU = lContextDetail.KEY_ID.Value).VALUE
                     End If
                 End If
-            ElseIf lContextDetail.KEY_TP = ContextKeyType.Lo Then
+            ElseIf lContextDetail.KEY_TP = ContextKeyType.Location Then
                 If aRndvSt IsNot Nothing Then
                     Dim lLo = Session.Context.RndvStLo.Where(Function(x) x.ST = aRndvSt.ST AndAlso x.VERSION = aRndvSt.VERSION).ToList()
                     If lLo.Where(Function(x) x.LO_TYPE = lContextDetail.KEY_ID.Value).Count() = 1 Then

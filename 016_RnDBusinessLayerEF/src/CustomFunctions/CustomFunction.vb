@@ -109,9 +109,9 @@ Namespace CustomFunctions
             Dim lObjectType As CustomFunctionType
 
             If aObjectType = "MethodCell" Then
-                lObjectType = CustomFunctionType.MethodCell
+                lObjectType = CustomFunctionType.CalculationFunction
             ElseIf aObjectType = "InfoField" Then
-                lObjectType = CustomFunctionType.InfoField
+                lObjectType = CustomFunctionType.InfoFieldCalculationFunction
             Else
                 ' Names other than the two mapped above go through Enum.TryParse, which is
                 ' case-sensitive here. Unparseable input raises a BusinessException.

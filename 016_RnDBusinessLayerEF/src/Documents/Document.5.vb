@@ -94,7 +94,7 @@ Partial Public Class Document
    End If
    Dim additionalData As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
    ' The audit entry keeps the source version so the copy can be traced back.
-   additionalData.Add(WhatDescriptionProperties.SourceVersion.GetDescription, aBaseEntityVersion)
+   additionalData.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
    lConvertedEntity.SetAuditWhatDescription(What.CopyDocument.GetDescription(), Session, Nothing, additionalData)
 
    lConvertedEntity.WHAT = What.CopyDocument.GetDescription()

@@ -336,7 +336,7 @@ Namespace EventTemplate
 			' Only CreateNewVersion passes a base version, which the audit description records.
 			If aBaseEntityVersion.HasValue Then
 				Dim lDescriptionProperties As New Dictionary(Of String, Object)
-				lDescriptionProperties.Add(WhatDescriptionProperties.BaseVersion.GetDescription, aBaseEntityVersion)
+				lDescriptionProperties.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
 				lNewRndvEt.SetAuditWhatDescription(What.CreatedNewVersion.GetDescription, Session, Nothing, lDescriptionProperties)
 			End If
 

@@ -485,7 +485,7 @@ Namespace InfoProfile
             ' before WHAT is assigned below.
             If aBaseEntityVersion.HasValue Then
                 Dim customDescriptionProps As New Dictionary(Of String, Object)
-                customDescriptionProps.Add(WhatDescriptionProperties.PreviousVersion.GetDescription, aBaseEntityVersion)
+                customDescriptionProps.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
                 an_iprecord.SetAuditWhatDescription(What.InfoProfileVersionCreated.GetDescription, Session,
                                                     Nothing, customDescriptionProps)
             End If

@@ -503,7 +503,7 @@ Namespace InfoProfile
                     .DSP_ROWS = aInfoFieldDefinition.DisplayRows,
                     .DSP_TITLE = If(aInfoFieldDefinition.DisplayTitle = lInfoField.DSP_TITLE, Nothing, aInfoFieldDefinition.DisplayTitle),
                     .DSP_TP = aInfoFieldDefinition.DisplayType,
-                    .DEF_VAL_TP = DefaultValueType.Normal_Default_Value,
+                    .DEF_VAL_TP = DefaultValueType.Undefined,
                     .IEVALUE = If(aInfoFieldDefinition.IE_Value = lInfoField.IEVALUE, Nothing, TryChangeIeValueThreeState(aInfoFieldDefinition).IE_Value),
                     .POS_X = aInfoFieldDefinition.PositionX,
                     .POS_Y = aInfoFieldDefinition.PositionY,

@@ -100,38 +100,38 @@ Namespace Launchpad
 		Private Function GetAvailableLicenses() As List(Of LicenseType)
 			Dim availableLicenses = New List(Of LicenseType)
 			If Me.Session.Licenses.RnDSuiteFoundation Then
-				availableLicenses.Add(LicenseType.RnDSuiteFoundation)
+				availableLicenses.Add(LicenseType.None)
 				If Me.Session.Licenses.RnDSuiteQualityManagement Then
-					availableLicenses.Add(LicenseType.RnDSuiteQualityManagement)
+					availableLicenses.Add(LicenseType.QualityMgmt)
 				End If
 				If Me.Session.Licenses.RnDSuiteSpecificationManagement Then
-					availableLicenses.Add(LicenseType.RnDSuiteSpecificationManagement)
+					availableLicenses.Add(LicenseType.SpecificationMgmt)
 				End If
 				If Me.Session.Licenses.RnDSuiteScc Then
-					availableLicenses.Add(LicenseType.RnDSuiteSample)
+					availableLicenses.Add(LicenseType.Scc)
 				End If
 				If Me.Session.Licenses.RnDSuiteEqMgt Then
-					availableLicenses.Add(LicenseType.RnDSuiteEqMgt)
+					availableLicenses.Add(LicenseType.EquipmentMgmt)
 				End If
 				If Me.Session.Licenses.RnDSuiteCharts Then
-					availableLicenses.Add(LicenseType.RnDSuiteCharts)
+					availableLicenses.Add(LicenseType.Charts)
 				End If
 				If Me.Session.Licenses.RnDSuiteReporting Then
-					availableLicenses.Add(LicenseType.RnDSuiteReporting)
+					availableLicenses.Add(LicenseType.Reporting)
 				End If
 				If Me.Session.Licenses.RnDSuiteQualityManagement OrElse Me.Session.Licenses.RnDSuiteQualityTask Then
-					availableLicenses.Add(LicenseType.RnDSuiteTask)
+					availableLicenses.Add(LicenseType.QualityOrQualityTask)
 				End If
 				If Me.Session.Licenses.RnDSuiteQualityManagement OrElse Me.Session.Licenses.RnDSuiteSpecificationManagement Then
-					availableLicenses.Add(LicenseType.RnDSuiteTrackChanges)
+					availableLicenses.Add(LicenseType.QualityOrSpec)
 				End If
 				If Me.Session.Licenses.RnDSuiteQualityManagement OrElse Me.Session.Licenses.RnDSuiteSpecificationManagement OrElse Me.Session.Licenses.RnDSuiteEqMgt Then
-					availableLicenses.Add(LicenseType.RnDSuiteAudit)
+					availableLicenses.Add(LicenseType.QualityOrSpecOrEquipment)
 				End If
 				Return availableLicenses
 			ElseIf Me.Session.Licenses.RnDSuiteQualityTask Then
-				availableLicenses.Add(LicenseType.RnDSuiteFoundation)
-				availableLicenses.Add(LicenseType.RnDSuiteTask)
+				availableLicenses.Add(LicenseType.None)
+				availableLicenses.Add(LicenseType.QualityOrQualityTask)
 				Return availableLicenses
 			End If
 

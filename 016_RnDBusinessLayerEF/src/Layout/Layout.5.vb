@@ -110,7 +110,7 @@ Namespace Layout
             If aOldLayout Is Nothing Then
                 lNewLayout.WHAT = What.Insert.ToString
                 If aBaseEntityVersion.HasValue Then
-                    Dim dictionary As New Dictionary(Of String, Object) From {{WhatDescriptionProperties.versionnumber.GetDescription, aBaseEntityVersion}}
+                    Dim dictionary As New Dictionary(Of String, Object) From {{WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion}}
                     lNewLayout.SetAuditWhatDescription(What.InsertByCopy.GetDescription, Session, Nothing, dictionary)
                 End If
             Else

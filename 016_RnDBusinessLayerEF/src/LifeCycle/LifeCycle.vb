@@ -104,7 +104,7 @@ Namespace LifeCycle
 			If aBaseEntityVersion IsNot Nothing Then
 				newLifecycle.SetAuditWhatDescription(What.NewVersion.GetDescription, Session, Nothing,
 													 New Dictionary(Of String, Object) From {
-													   {WhatDescriptionProperties.VERSION.GetDescription(), aBaseEntityVersion}
+													   {WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion}
 													 })
 			End If
 

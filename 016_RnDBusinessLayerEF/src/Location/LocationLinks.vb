@@ -244,7 +244,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
             For Each aLocationType As LocationTypeDTO In aLocationsToAssign
                 If aContext.Any(Function(x) x.Key.HasValue AndAlso x.Key.Value = aLocationType.ID.Value) Then
                     ' Throws unless exactly one key of KeyType LocationType carries this ID.
-                    Dim singleContextKey As ContextKeyDTO = aContext.Single(Function(x) If(x.Key, Decimal.Zero) = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.LocationType)
+                    Dim singleContextKey As ContextKeyDTO = aContext.Single(Function(x) If(x.Key, Decimal.Zero) = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location)
                     Dim lLocationName As String = ""
                     ' An empty Value is looked up as ID 0. A non-numeric Value makes CDec throw.
                     ' Two locations with the same ID make SingleOrDefault throw.

@@ -153,7 +153,7 @@ Namespace MeasurementRanges
       ElseIf aMeasurementRanges.HDtrm IsNot Nothing AndAlso Convert.ToDouble(aValue.Value) > aMeasurementRanges.HDtrm.Value Then
         Return MeasurementLimit.HighDeterminationLimit
       Else
-        Return MeasurementLimit.WithinLimit
+        Return MeasurementLimit.ReliableResult
       End If
 
     End Function
@@ -181,19 +181,19 @@ Namespace MeasurementRanges
       Select Case aMeasurementLimit
         Case MeasurementLimit.LowDetectionLimit
           lValue.Value = aValue
-          lValue.Prefix = ValidationType.LessThanOrEqualValidation
+          lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDetectionLimit
         Case MeasurementLimit.LowDeterminationLimit
           lValue.Value = aValue
-          lValue.Prefix = ValidationType.LessThanOrEqualValidation
+          lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDeterminationLimit
         Case MeasurementLimit.HighDeterminationLimit
           lValue.Value = aValue
-          lValue.Prefix = ValidationType.GreaterThanOrEqualValidation
+          lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDeterminationLimit
         Case MeasurementLimit.HighDetectionLimit
           lValue.Value = aValue
-          lValue.Prefix = ValidationType.GreaterThanOrEqualValidation
+          lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDetectionLimit
         Case Else
           Throw New BusinessException(GetTranslatedException("LimitNotValid"))
@@ -246,7 +246,7 @@ Namespace MeasurementRanges
         Case MeasurementLimit.HighDetectionLimit
           Return lHandleMeasurementRanges.GetValueOnHighDetectionLimit(aValue.Value, lMeasurementRanges, lMethodCell)
         ' In-range values bypass the custom function and are returned unchanged.
-        Case MeasurementLimit.WithinLimit
+        Case MeasurementLimit.ReliableResult
           Return aValue.Value
         Case Else
           Throw New BusinessException(GetTranslatedException("LimitNotValid"))
@@ -340,21 +340,21 @@ Namespace MeasurementRanges
       Select Case aMeasurementLimit
         Case MeasurementLimit.LowDetectionLimit
           lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtct.Value), String.Empty, aMethodCellFormat).StringValue()
-          lValue.Prefix = ValidationType.LessThanOrEqualValidation
+          lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDetectionLimit
         Case MeasurementLimit.LowDeterminationLimit
           lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtrm.Value), String.Empty, aMethodCellFormat).StringValue()
-          lValue.Prefix = ValidationType.LessThanOrEqualValidation
+          lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDeterminationLimit
         Case MeasurementLimit.HighDeterminationLimit
           lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtrm.Value), String.Empty, aMethodCellFormat).StringValue()
-          lValue.Prefix = ValidationType.GreaterThanOrEqualValidation
+          lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDeterminationLimit
         Case MeasurementLimit.HighDetectionLimit
           lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtct.Value), String.Empty, aMethodCellFormat).StringValue()
-          lValue.Prefix = ValidationType.GreaterThanOrEqualValidation
+          lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDetectionLimit
-        Case MeasurementLimit.WithinLimit
+        Case MeasurementLimit.ReliableResult
           Return ValueFormatter.FormatResult(aValue.Value, String.Empty, aMethodCellFormat).StringValue()
         Case Else
           Throw New BusinessException(GetTranslatedException("LimitNotValid"))
@@ -367,8 +367,8 @@ Namespace MeasurementRanges
     Private Function GetValidationTypes() As List(Of String)
 
       Return New List(Of String) From {
-        ValidationType.LessThanOrEqualValidation.GetDescription,
-        ValidationType.GreaterThanOrEqualValidation.GetDescription}
+        ValidationType.Less.GetDescription,
+        ValidationType.Greater.GetDescription}
 
     End Function
 

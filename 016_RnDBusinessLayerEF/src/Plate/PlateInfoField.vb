@@ -256,9 +256,9 @@ Namespace Plate
             End If
 
             Select Case aInfoFieldDefinition.DEF_VAL_TP
-                Case DefaultValueType.PropertyName
+                Case DefaultValueType.Standard
                     lDefaultValueString = lPlate.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
-                Case DefaultValueType.ValueListItem
+                Case DefaultValueType.Attribute
                     ' Object level reads the attribute from the plate's template at the plate's
                     ' template version. Plate level reads the plate's own attribute. Both take the
                     ' lowest AUSEQ.
@@ -275,12 +275,12 @@ Namespace Plate
 
                         lDefaultValueString = If(String.IsNullOrEmpty(lDefaultPlateValue), String.Empty, lDefaultPlateValue)
                     End If
-                Case DefaultValueType.Terminal
+                Case DefaultValueType.Fixed
                     ' Date defaults are evaluated as expressions, and DateTime defaults with an
                     ' expression are rejected. Any other type uses the text as it stands.
-                    If aInfoFieldDefinition.DATA_TP = DataType.Date AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         lDefaultValueString = OracleDateExpressionEvaluator.Evaluate(aInfoFieldDefinition.IEVALUE)
-                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.DateTime AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TimeType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         Throw New NotSupportedException()
                     Else
                         lDefaultValueString = aInfoFieldDefinition.IEVALUE

@@ -758,7 +758,7 @@ Namespace PlateType
 
       If aBaseEntityVersion.HasValue Then
         Dim lAttrValued As New Dictionary(Of String, Object) From {
-            {WhatDescriptionProperties.base_entity_version.GetDescription, aBaseEntityVersion}
+            {WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion}
             }
         newPlateType.SetAuditWhatDescription(What.NewVersion.GetDescription, Session, Nothing, lAttrValued)
       End If

@@ -489,7 +489,7 @@ Namespace Protocol
             ' version is recorded as its ObjectVersion entry.
             If aBaseEntityVersion.HasValue Then
                 Dim lProtocolDefExtra = New Dictionary(Of String, Object)
-                lProtocolDefExtra.Add(WhatDescriptionProperties.ObjectVersion.GetDescription(), aBaseEntityVersion)
+                lProtocolDefExtra.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion)
                 lProtocolDef.SetAuditWhatDescription(What.InsertNewObjectVersion.GetDescription(), Session, Nothing, lProtocolDefExtra)
             End If
 

@@ -484,11 +484,11 @@ Public Class RequestInfoField
 
             Select Case aInfoFieldDefinition.DEF_VAL_TP
 
-                Case DefaultValueType.AttributeOfAParentCard
+                Case DefaultValueType.Standard
                     lDefaultValue =
                         lRequest.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
 
-                Case DefaultValueType.AttributeOfInfoCardOrRequestTemplate
+                Case DefaultValueType.Attribute
                     ' Here IEVALUE holds the attribute id. Decimal.Parse uses the current culture
                     ' and throws if the text is not numeric.
                     Dim lLookUpDefaultValue As Decimal = Decimal.Parse(aInfoFieldDefinition.IEVALUE)
@@ -514,14 +514,14 @@ Public Class RequestInfoField
                             lDefaultValue = lRqAttribute.VALUE
 
                     End Select
-                Case DefaultValueType.FixedValue
+                Case DefaultValueType.Fixed
                     ' Lookup and multi-lookup definitions with a non-empty IEVALUE get an empty
                     ' default; every other fixed value passes through, except documents, which are
                     ' resolved, and objects, which throw.
-                    If (Not (aInfoFieldDefinition.DATA_TP = DataType.LookUp OrElse
-                         aInfoFieldDefinition.DATA_TP = DataType.MultiLookUp) OrElse
+                    If (Not (aInfoFieldDefinition.DATA_TP = DataType.R OrElse
+                         aInfoFieldDefinition.DATA_TP = DataType.U) OrElse
                          String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE)) Then
-                        If aInfoFieldDefinition.DATA_TP = DataType.Document Then
+                        If aInfoFieldDefinition.DATA_TP = DataType.DocumentBlobType Then
                             lDefaultValue = Documents.GetDocumentDefaultValue(aInfoFieldDefinition)
                         ElseIf aInfoFieldDefinition.DATA_TP = DataType.Object Then
                             Throw New NotSupportedException()

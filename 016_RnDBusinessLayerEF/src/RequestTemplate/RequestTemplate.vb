@@ -674,7 +674,7 @@ Namespace RequestTemplate
             ' CreateNewVersion does.
             If aBaseEntityVersion.HasValue Then
                 Dim lWhatProperties As New Dictionary(Of String, Object)
-                lWhatProperties.Add(WhatDescriptionProperties.BaseVersion.GetDescription(), aBaseEntityVersion)
+                lWhatProperties.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion)
                 ExtensionMethods.ExtensionMethods.SetAuditWhatDescription(lNewRequestTemplate, What.NewVersionCreated.GetDescription(), Session, Nothing, lWhatProperties)
             End If
 

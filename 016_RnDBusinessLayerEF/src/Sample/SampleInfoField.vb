@@ -254,11 +254,11 @@ Namespace Sample
                 Decimal.TryParse(aInfoFieldDefinition.IEVALUE, defaultValueDefined)
             End If
             Select Case aInfoFieldDefinition.DEF_VAL_TP
-                Case DefaultValueType.Reference
+                Case DefaultValueType.Standard
                     ' IEVALUE names a property of the parent sample record, whose value becomes
                     ' the default.
                     defaultValue = parentEntity.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE)
-                Case DefaultValueType.AdditionalInfo
+                Case DefaultValueType.Attribute
                     ' Each level takes the first value ordered by AUSEQ. When no row or only an
                     ' empty value is found, the default is an empty string.
                     If aInfoFieldDefinition.DEF_AU_LEVEL = ObjectType.Sample.GetDescription Then
@@ -300,12 +300,12 @@ Namespace Sample
                         Dim tmp = listOfADs.FirstOrDefault
                         defaultValue = If(String.IsNullOrEmpty(tmp), String.Empty, tmp)
                     End If
-                Case DefaultValueType.SysDate
+                Case DefaultValueType.Fixed
                     ' For date fields, IEVALUE is evaluated as an Oracle-style date expression.
                     ' For other types, apart from Uzivatel, it is used literally.
-                    If aInfoFieldDefinition.DATA_TP = DataType.Datum AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         defaultValue = OracleDateExpressionEvaluator.Evaluate(aInfoFieldDefinition.IEVALUE)
-                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.Uzivatel AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TimeType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         Throw New NotSupportedException()
                     Else
                         defaultValue = aInfoFieldDefinition.IEVALUE

@@ -155,7 +155,7 @@ Namespace Sample
           Dim limit = lMeasurementRangesBL.DetectMeasurementLimit(CDec(aMethodCell.ValueF), lMrList)
           ' An out-of-range result whose unit or format differs is stored as the limit string, not
           ' the converted value.
-          If (limit <> MeasurementLimit.Normal) AndAlso (lParameter.Unit <> aMethodCell.Unit Or lParameter.Format <> aMethodCell.Format) Then
+          If (limit <> MeasurementLimit.ReliableResult) AndAlso (lParameter.Unit <> aMethodCell.Unit Or lParameter.Format <> aMethodCell.Format) Then
             Dim lvl = lMeasurementRangesBL.GetMeasurementLimit(CDec(aMethodCell.ValueF), lMrList)
             Dim lvlFormattedValue = TransformResult(lvl, lvl.ToString, lMethodCellOutputStub.Unit, lMethodCellOutputStub.Format, existingEntity.UNIT, existingEntity.FORMAT)
             Dim lvlStr = ValueFormatter.FormatResult(Nothing, lvlFormattedValue.StringValue, lParameter.Format).StringValue

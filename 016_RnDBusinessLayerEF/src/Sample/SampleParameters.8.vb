@@ -296,14 +296,14 @@ Namespace Sample
             ' missing bound or a missing value never fails. Bounds are inclusive: with low 1 and
             ' high 5, a value of 5 is InsideSpec and 5.1 is AboveSpec.
             If lValue > aHigh AndAlso aHigh IsNot Nothing Then
-                Return ValidationType.AboveSpec
+                Return ValidationType.Greater
             End If
 
             If lValue < aLow AndAlso aLow IsNot Nothing Then
-                Return ValidationType.BelowSpec
+                Return ValidationType.Less
             End If
 
-            Return ValidationType.InsideSpec
+            Return ValidationType.Undefined
         End Function
     End Class
 End Namespace

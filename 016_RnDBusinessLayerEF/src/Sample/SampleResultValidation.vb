@@ -90,12 +90,12 @@ Partial Public Class SampleResultValidation
         ' Only material and equipment entries are checked. Any such entry with a key but no value
         ' makes the context incomplete. An empty list counts as complete.
         For Each lSampleContext In lSampleContexts
-            If lSampleContext.KeyType = ContextKeyType.Materials Then
+            If lSampleContext.KeyType = ContextKeyType.Attribute Then
                 If lSampleContext.Key.HasValue AndAlso lSampleContext.Value Is Nothing Then
                     Return False
                 End If
             End If
-            If lSampleContext.KeyType = ContextKeyType.Equipments Then
+            If lSampleContext.KeyType = ContextKeyType.Location Then
                 If lSampleContext.Key.HasValue AndAlso lSampleContext.Value Is Nothing Then
                     Return False
                 End If
@@ -155,13 +155,13 @@ Partial Public Class SampleResultValidation
     Private Function GetSamples(aSampleId As Decimal, aAttributeValue As String) As List(Of SampleFullDTO)
         Dim lResultValidationDataPopulationFunction As ICustomResultValidationDataPopulation =
                 CustomFunctionResolver.GetCustomFunction(Of ICustomResultValidationDataPopulation)(
-                CustomFunctionType.CustomResultValidationDataPopulation.ToString())
+                CustomFunctionType.ResultValidationDataPopulation.ToString())
         ' Grid building cannot proceed without the data population function, so its absence raises
         ' an error.
         If lResultValidationDataPopulationFunction Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionShortDescNotFound"),
                                                        GetType(ICustomResultValidationDataPopulation).Name,
-                                                       CustomFunctionType.CustomResultValidationDataPopulation))
+                                                       CustomFunctionType.ResultValidationDataPopulation))
         End If
 
         ' Header and data requests each call this, so the custom function runs once per request.
@@ -360,7 +360,7 @@ Partial Public Class SampleResultValidation
             lDataRow.Cells.Add($"Cell{i}",
                                New ResultValidationGridDTO.ResultValidationCellDto() With
                                {
-                                   .Status = RnDSuiteGridCellStatus.None
+                                   .Status = RnDSuiteGridCellStatus.NotAvailable
                                })
         Next
 
@@ -444,7 +444,7 @@ Partial Public Class SampleResultValidation
         lCell.LastComment = aParameter.LastComment
         lCell.Style = aParameter.StatusStyle1
         ' Unchanged marks a cell filled from data, unlike None for cells never set.
-        lCell.Status = RnDSuiteGridCellStatus.Unchanged
+        lCell.Status = RnDSuiteGridCellStatus.Editable
         lCell.Value = aParameter.ValueS
         lCell.NumericValue = aParameter.ValueF
         lCell.Unit = aParameter.Unit

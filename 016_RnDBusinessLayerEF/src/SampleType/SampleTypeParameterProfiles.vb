@@ -378,7 +378,7 @@ Namespace SampleType
                 If Not lOldFromDabase.lItemFromDatabase Is Nothing Then
                     ' The audit code and description are set before the row is removed, so the
                     ' removal is recorded with them.
-                    AddContextDescription(lOldFromDabase.lItemFromDatabase, lOldSampleTypePpParam, AuditActions.Delete)
+                    AddContextDescription(lOldFromDabase.lItemFromDatabase, lOldSampleTypePpParam, AuditActions.Remove)
                     Session.Context.RndvStPp.Remove(lOldFromDabase.lItemFromDatabase)
 
                     If Not lOldFromDabase.lAttributes Is Nothing AndAlso lOldFromDabase.lAttributes.Any Then
@@ -512,7 +512,7 @@ Namespace SampleType
                                              .POSITION = aNewParameterProfile.Position}
 
             lNewPpParam.FREQ_UNIT = If(lNewPpParam.FREQ_TP = FrequencyType.CountBased, "sc", lNewPpParam.FREQ_UNIT)
-            AddContextDescription(lNewPpParam, aNewParameterProfile, AuditActions.Create)
+            AddContextDescription(lNewPpParam, aNewParameterProfile, AuditActions.Add)
             Session.Context.RndvStPp.AddFast(Session.Context, lNewPpParam)
 
             If Not aNewParameterProfile.Attributes Is Nothing AndAlso aNewParameterProfile.Attributes.Any Then
@@ -541,21 +541,21 @@ Namespace SampleType
             ' Otherwise the context variants are used, and the context description is added to the
             ' audit fields.
             If aRndvStPp Is Nothing OrElse aRndvStPp.CONTEXT = 0 Then
-                If aType = AuditActions.Create Then
+                If aType = AuditActions.Add Then
                     aRndvStPp.WHAT = What.ParameterProfileInserted.ToString
                 ElseIf aType = AuditActions.Update Then
                     aRndvStPp.WHAT = What.ParameterProfileSeqChanged.ToString
-                ElseIf aType = AuditActions.Delete Then
+                ElseIf aType = AuditActions.Remove Then
                     aRndvStPp.WHAT = What.ParameterProfileRemoved.ToString
                 End If
             Else
                 lAdditionalWhatDescFields.Add("CONTEXT_SHORT_DESC", aSampleTypeParameterProfileDTO.ContextDescription)
 
-                If aType = AuditActions.Create Then
+                If aType = AuditActions.Add Then
                     aRndvStPp.WHAT = What.ParameterProfileContextInserted.ToString
                 ElseIf aType = AuditActions.Update Then
                     aRndvStPp.WHAT = What.ParameterProfileContextSeqChanged.ToString
-                ElseIf aType = AuditActions.Delete Then
+                ElseIf aType = AuditActions.Remove Then
                     aRndvStPp.WHAT = What.ParameterProfileContextRemoved.ToString
                 End If
             End If

@@ -310,16 +310,16 @@ Namespace Scheduler
                 Decimal.TryParse(aInfoFieldDefinition.IEVALUE, ldlTmpConstNr)
             End If
             Select Case aInfoFieldDefinition.DEF_VAL_TP
-                Case DefaultValueType.Use_Properties_value_of_object
+                Case DefaultValueType.Standard
                     ' The default is read from the event's property named by IEVALUE.
                     lAppliedDefaultValue = lCurrentEvent.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
 
-                Case DefaultValueType.Use_Constant_value
+                Case DefaultValueType.Fixed
                     ' Date constants are evaluated as expressions. Datetime constants with a value
                     ' throw NotSupportedException. Every other data type uses IEVALUE unchanged.
-                    If aInfoFieldDefinition.DATA_TP = DataType.Date_Value AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         lAppliedDefaultValue = OracleDateExpressionEvaluator.Evaluate(aInfoFieldDefinition.IEVALUE)
-                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.Datetime_Value AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TimeType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         Throw New NotSupportedException()
                     Else
                         lAppliedDefaultValue = aInfoFieldDefinition.IEVALUE
@@ -327,7 +327,7 @@ Namespace Scheduler
 
                 ' No default leaves the empty string, which is still passed through the formatter
                 ' below.
-                Case DefaultValueType.No_default_value
+                Case DefaultValueType.Undefined
 
                 Case Else
                     ' Any default type not listed stops field creation with a business error.

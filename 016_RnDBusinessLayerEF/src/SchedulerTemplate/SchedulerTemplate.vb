@@ -275,7 +275,7 @@ Namespace SchedulerTemplate
             lNewRecord.SCH_TK = aNewSchedulerTemplateDto.SchedulerTask
             If aBaseEntityVersion.HasValue Then
                 Dim additionalWhatDescriptionProperties As New Dictionary(Of String, Object)
-                additionalWhatDescriptionProperties.Add(WhatDescriptionProperties.leVersion.GetDescription, aBaseEntityVersion)
+                additionalWhatDescriptionProperties.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
                 lNewRecord.SetAuditWhatDescription(What.leVersion601.GetDescription, Session, Nothing, additionalWhatDescriptionProperties)
             End If
 

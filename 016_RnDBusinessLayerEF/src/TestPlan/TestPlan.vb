@@ -68,7 +68,7 @@ Public Class TestPlan
 
         ' The custom function is looked up by the enum's description on every call. A missing
         ' configuration throws outside the Try, so it is not logged as an invocation failure.
-        Dim cfname As String = CustomFunctionType.ITestPlanAssignment.GetDescription()
+        Dim cfname As String = CustomFunctionType.TestPlanAssignment.GetDescription()
         Dim cf = CustomFunctionResolver.GetCustomFunction(Of ITestPlanAssignment)(cfname)
 
         If cf Is Nothing Then
@@ -109,7 +109,7 @@ Public Class TestPlan
     ''' <returns>List of assignable parameter profiles</returns>
     Public Function GetAssignableParameterProfiles(type As ObjectType, args As String) As List(Of ITestPlanItem) Implements ITestPlan.GetAssignableParameterProfiles
 
-        Dim cfname As String = CustomFunctionType.ITestPlanAssignment.GetDescription()
+        Dim cfname As String = CustomFunctionType.TestPlanAssignment.GetDescription()
         Dim cf = CustomFunctionResolver.GetCustomFunction(Of ITestPlanAssignment)(cfname)
 
         If cf Is Nothing Then
@@ -142,7 +142,7 @@ Public Class TestPlan
     ''' <returns>List of child parameter definitions</returns>
     Public Function GetChildParameterDefinitions(parentItem As ITestPlanItem, type As ObjectType, args As String) As List(Of ITestPlanItem) Implements ITestPlan.GetChildParameterDefinitions
 
-        Dim cfname As String = CustomFunctionType.ITestPlanAssignment.GetDescription()
+        Dim cfname As String = CustomFunctionType.TestPlanAssignment.GetDescription()
         Dim cf = CustomFunctionResolver.GetCustomFunction(Of ITestPlanAssignment)(cfname)
 
         If cf Is Nothing Then
@@ -176,7 +176,7 @@ Public Class TestPlan
     ''' <returns>List of child method definitions</returns>
     Public Function GetChildMethodDefinitions(parentItem As ITestPlanItem, type As ObjectType, args As String) As List(Of ITestPlanItem) Implements ITestPlan.GetChildMethodDefinitions
 
-        Dim cfname As String = CustomFunctionType.ITestPlanAssignment.GetDescription()
+        Dim cfname As String = CustomFunctionType.TestPlanAssignment.GetDescription()
         Dim cf = CustomFunctionResolver.GetCustomFunction(Of ITestPlanAssignment)(cfname)
 
         If cf Is Nothing Then
@@ -330,7 +330,7 @@ Public Class TestPlan
         'Add method definition elements to the 'assignedItems'
         assignedItems.AddRange(methodDefinitions)
 
-        Dim cfname As String = CustomFunctionType.ITestPlanAssignment.GetDescription()
+        Dim cfname As String = CustomFunctionType.TestPlanAssignment.GetDescription()
         Dim cf = CustomFunctionResolver.GetCustomFunction(Of ITestPlanAssignment)(cfname)
 
         If cf Is Nothing Then

@@ -234,7 +234,7 @@ Namespace UserManagement
     Private ReadOnly Property SpecMgtFAR As BusinessLayer.Interfaces.Model.FunctionalAccessRightDTO
       Get
         If mSpecMgtFAR Is Nothing Then
-          mSpecMgtFAR = New BusinessLayer.Interfaces.Model.FunctionalAccessRightDTO With {.Application = RnD.Common.Enums.FunctionalAccessRights.APPLIC.SPECMGT.ToString, .Feature = RnD.Common.Enums.FunctionalAccessRights.FEATURE.SPECMGT.ToString}
+          mSpecMgtFAR = New BusinessLayer.Interfaces.Model.FunctionalAccessRightDTO With {.Application = RnD.Common.Enums.FunctionalAccessRights.APPLIC.Specification.ToString, .Feature = RnD.Common.Enums.FunctionalAccessRights.FEATURE.SPECMGT.ToString}
         End If
         Return mSpecMgtFAR
       End Get

@@ -81,10 +81,10 @@ Namespace UserManagement
                         Dim lDbEntity = Session.Context.RndvUpFa.FindFast(Session.Context, aParentInstance.ID, aParentInstance.Version, lNewFar.Application, lNewFar.Feature, lNewFar.Topic)
 
                         Dim lAddInf As New Dictionary(Of String, Object)
-                        lAddInf.Add(WhatDescriptionProperties.UserProfileDescription.GetDescription(), aParentInstance.Description)
-                        lAddInf.Add(WhatDescriptionProperties.FeatureDescription.GetDescription(), lNewFar.FeatureDescription)
-                        lAddInf.Add(WhatDescriptionProperties.TopicDescription.GetDescription(), lNewFar.TopicDescription)
-                        lAddInf.Add(WhatDescriptionProperties.Application.GetDescription(), lNewFar.Application)
+                        lAddInf.Add(WhatDescriptionProperties.UpDescription.GetDescription(), aParentInstance.Description)
+                        lAddInf.Add(WhatDescriptionProperties.FarFeature.GetDescription(), lNewFar.FeatureDescription)
+                        lAddInf.Add(WhatDescriptionProperties.FarTopic.GetDescription(), lNewFar.TopicDescription)
+                        lAddInf.Add(WhatDescriptionProperties.FarApplication.GetDescription(), lNewFar.Application)
 
                         ' With no stored row an override row is added; a stored row is audited as
                         ' a modification and then removed.

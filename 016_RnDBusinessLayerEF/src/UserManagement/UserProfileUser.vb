@@ -26,7 +26,7 @@ Namespace UserManagement
             Get
                 If mSpecMgtFAR Is Nothing Then
                     mSpecMgtFAR = New FunctionalAccessRightDTO()
-                    mSpecMgtFAR.Application = FunctionalAccessRights.APPLIC.BelmeBex.ToString()
+                    mSpecMgtFAR.Application = FunctionalAccessRights.APPLIC.Specification.ToString()
                 End If
                 Return mSpecMgtFAR
             End Get

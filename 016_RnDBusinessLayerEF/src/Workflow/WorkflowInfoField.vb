@@ -464,9 +464,9 @@ Namespace Workflow
             Select Case aInfoFieldDefinition.DEF_VAL_TP
                 ' IEVALUE names a property of the workflow, and that property's value becomes the
                 ' default.
-                Case DefaultValueType.INFO_CARD_PROPERTY
+                Case DefaultValueType.Standard
                     lDefaultValue = lParentTemplate.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
-                Case DefaultValueType.USER_ENTERED
+                Case DefaultValueType.Attribute
                     ' Area-level defaults come from the rows of the template version, and
                     ' workflow-level ones from the workflow's own rows. In both, the lowest AUSEQ
                     ' wins and a missing value becomes an empty string. Any other DEF_AU_LEVEL
@@ -486,12 +486,12 @@ Namespace Workflow
                                                 Select lUvspau.VALUE).FirstOrDefault
                         lDefaultValue = If(String.IsNullOrEmpty(lDefaultValueUvf), String.Empty, lDefaultValueUvf)
                     End If
-                Case DefaultValueType.TEXT
+                Case DefaultValueType.Fixed
                     ' A date default is an expression evaluated at creation time rather than a
                     ' stored literal.
-                    If aInfoFieldDefinition.DATA_TP = DataType.DATE AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         lDefaultValue = OracleDateExpressionEvaluator.Evaluate(aInfoFieldDefinition.IEVALUE)
-                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TIMESPAN AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TimeType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         Throw New NotSupportedException
                     Else
                         lDefaultValue = aInfoFieldDefinition.IEVALUE

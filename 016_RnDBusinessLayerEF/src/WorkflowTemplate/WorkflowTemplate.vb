@@ -453,7 +453,7 @@ Namespace WorkflowTemplate
             If aBaseEntityVersion.HasValue Then
                 'Version changes are handled internally 
                 Dim lAuditDescriptionProperties As New Dictionary(Of String, Object)
-                lAuditDescriptionProperties.Add(EnumExtensions.GetDescription(WhatDescriptionProperties.NewVersion), aBaseEntityVersion)
+                lAuditDescriptionProperties.Add(EnumExtensions.GetDescription(WhatDescriptionProperties.BaseEntityVersion), aBaseEntityVersion)
 
                 lRndvWfTp.SetAuditWhatDescription(EnumExtensions.GetDescription(What.WftVersionChanged), Session, Nothing, lAuditDescriptionProperties)
             End If

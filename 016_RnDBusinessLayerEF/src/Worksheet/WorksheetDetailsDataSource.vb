@@ -287,7 +287,7 @@ Namespace Worksheet
             Dim lCells = New Dictionary(Of String, WorksheetDetailsDataDTO.CellDto)()
             For lCnt As Integer = 0 To mColumnDefinitions.Count - 1
                 ' The key format must match the one built in GetGridCell.
-                lCells.Add(String.Format("Cell{0}", lCnt), New WorksheetDetailsDataDTO.CellDto With {.Status = RnDSuiteGridCellStatus.Empty})
+                lCells.Add(String.Format("Cell{0}", lCnt), New WorksheetDetailsDataDTO.CellDto With {.Status = RnDSuiteGridCellStatus.NotAvailable})
             Next
 
             ' RowOrderNumber starts equal to RowSeqNumber, and FixedPosition stays No until row
@@ -553,7 +553,7 @@ Namespace Worksheet
                 For Each lCurrentField In lInfoField.Items
                     Dim lInfoFieldId As Decimal
                     lShouldApplyFormat = True
-                    lStatus = RnDSuiteGridCellStatus.EditableDisabled
+                    lStatus = RnDSuiteGridCellStatus.ReadOnly
                     Dim lLColumnDefinitionPartial As ColumnDefinitionPartial = GetColumnDefinitionPartial(lCurrentField.Key, ObjectType.SampleInfoField)
 
                     If lLColumnDefinitionPartial IsNot Nothing Then
@@ -664,7 +664,7 @@ Namespace Worksheet
                                 ' A hidden column overrides every editability rule. The cell still
                                 ' carries its ids, value and format.
                                 If lLColumnDefinitionPartial.Hidden Then
-                                    PrepareGridCellWithIds(lMethodCellPropertySet, lValue, aRowDto, lLColumnDefinitionPartial.Index, RnDSuiteGridCellStatus.HiddenColumn, lExtendedProperties)
+                                    PrepareGridCellWithIds(lMethodCellPropertySet, lValue, aRowDto, lLColumnDefinitionPartial.Index, RnDSuiteGridCellStatus.Hidden, lExtendedProperties)
                                 Else
                                     If lIsEditable Then
                                         Dim lGridStatus As RnDSuiteGridCellStatus
@@ -675,9 +675,9 @@ Namespace Worksheet
                                         ' Hidden. A hidden cell that is not editable at all shows
                                         ' as EditableDisabled, not Hidden.
                                         If lIsProtected = ThreeState.Yes Then
-                                            lGridStatus = RnDSuiteGridCellStatus.EditableEmbedded
+                                            lGridStatus = RnDSuiteGridCellStatus.Editable
                                         ElseIf Not lLColumnDefinitionPartial.Editable Then
-                                            lGridStatus = RnDSuiteGridCellStatus.EditableDisabled
+                                            lGridStatus = RnDSuiteGridCellStatus.ReadOnly
                                         ElseIf lIsHidden = ThreeState.Yes Then
                                             lGridStatus = RnDSuiteGridCellStatus.Hidden
                                         Else
@@ -686,7 +686,7 @@ Namespace Worksheet
 
                                         PrepareEditableGridCellOfMethodCell(lMethodCellPropertySet, lMethodCellProperty.Key, lValue, aRowDto, lLColumnDefinitionPartial.Index, lGridStatus, lExtendedProperties)
                                     Else
-                                        PrepareGridCellWithIds(lMethodCellPropertySet, lValue, aRowDto, lLColumnDefinitionPartial.Index, RnDSuiteGridCellStatus.EditableDisabled, lExtendedProperties)
+                                        PrepareGridCellWithIds(lMethodCellPropertySet, lValue, aRowDto, lLColumnDefinitionPartial.Index, RnDSuiteGridCellStatus.ReadOnly, lExtendedProperties)
                                     End If
 
                                 End If
@@ -706,7 +706,7 @@ Namespace Worksheet
                                             Optional aExtendedProperties As Dictionary(Of String, Object) = Nothing,
                                             Optional aShouldApplyFormat As Boolean = True)
 
-            FillInCellValues(aRowDto, aGridCellIndex, aIds, RnDSuiteGridCellStatus.EditableDisabled, aObjectType, aStyle, aValue, "", aExtendedProperties, aShouldApplyFormat)
+            FillInCellValues(aRowDto, aGridCellIndex, aIds, RnDSuiteGridCellStatus.ReadOnly, aObjectType, aStyle, aValue, "", aExtendedProperties, aShouldApplyFormat)
         End Sub
 
         Private Function GetAlwaysUsedPropertiesOfMethodCell(aMethodCellProperties As MethodCellProperties) _
@@ -943,7 +943,7 @@ Namespace Worksheet
             aGridCell.Id = Nothing
             aGridCell.Value = Nothing
             aGridCell.Format = Nothing
-            aGridCell.Status = RnDSuiteGridCellStatus.Empty
+            aGridCell.Status = RnDSuiteGridCellStatus.NotAvailable
             aGridCell.Style = Nothing
         End Sub
 

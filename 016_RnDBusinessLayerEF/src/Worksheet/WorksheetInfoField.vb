@@ -267,11 +267,11 @@ Namespace Worksheet
 
             ' Default List Value
             Select Case aInfoFieldDefinition.DEF_VAL_TP
-                Case DefaultValueType.INF_FIELD 'Display information from an other field
+                Case DefaultValueType.Standard 'Display information from an other field
                     ' For INF_FIELD, IEVALUE holds a property name on the parent worksheet, not a
                     ' value.
                     lDefaultValue = lParentObject.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
-                Case DefaultValueType.AUTOMATISM
+                Case DefaultValueType.Attribute
                     Dim lValue As String
                     If aInfoFieldDefinition.DEF_AU_LEVEL = ObjectType.WorksheetType.GetDescription() Then
                         ' At worksheet type level the value comes from the worksheet's type and
@@ -295,11 +295,11 @@ Namespace Worksheet
                         lDefaultValue = If(String.IsNullOrEmpty(lValue), String.Empty, lValue)
                     End If
 
-                Case DefaultValueType.TEXT
-                    If aInfoFieldDefinition.DATA_TP = DataType.DATE_TIME AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                Case DefaultValueType.Fixed
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         'Convert dates default values
                         lDefaultValue = OracleDateExpressionEvaluator.Evaluate(aInfoFieldDefinition.IEVALUE)
-                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.LIST AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
+                    ElseIf aInfoFieldDefinition.DATA_TP = DataType.TimeType AndAlso Not String.IsNullOrEmpty(aInfoFieldDefinition.IEVALUE) Then
                         ' A list default given as text is refused here.
                         Throw New NotSupportedException
                     Else

@@ -487,7 +487,7 @@ Public Class Workspaces
         ' The audit text needs the item itself. When the item no longer resolves, the content row
         ' is still removed, but without an audit description.
         If lWorkspaceEntity IsNot Nothing Then
-            AddAuditDescription(lWorkspaceEntity, lWorkspaceContent, AuditActions.Removed)
+            AddAuditDescription(lWorkspaceEntity, lWorkspaceContent, AuditActions.Remove)
         End If
 
         Session.Context.RndvWpContent.RemoveFast(Session.Context, lWorkspaceContent)
@@ -550,7 +550,7 @@ Public Class Workspaces
 
         ' The audit description is filled in before the row is added, so the row is added with its
         ' WHAT set.
-        AddAuditDescription(aEntity, lWorkspaceContent, AuditActions.Added)
+        AddAuditDescription(aEntity, lWorkspaceContent, AuditActions.Add)
 
         Session.Context.RndvWpContent.AddFast(Session.Context, lWorkspaceContent)
         InsertEvent(aRndvWp, EventType.WorkspaceContentChanged,
@@ -683,9 +683,9 @@ Public Class Workspaces
         Else
             aAdditionalWhatProperties.Add("CONTEXT_SHORT_DESC", lRndvPp.RndvContext.DESCRIPTION)
 
-            If aType = AuditActions.Added Then
+            If aType = AuditActions.Add Then
                 aContent.WHAT = What.ObjectWorkSpaceAType.ToString
-            ElseIf aType = AuditActions.Removed Then
+            ElseIf aType = AuditActions.Remove Then
                 aContent.WHAT = What.ObjectWorkSpaceRType.ToString
             End If
         End If
@@ -710,9 +710,9 @@ Public Class Workspaces
     ''' Only Added and Removed set WHAT. Any other action leaves the current value.
     ''' </summary>
     Private Sub AddGenericWhat(aType As AuditActions, aContent As RndvWpContent)
-        If aType = AuditActions.Added Then
+        If aType = AuditActions.Add Then
             aContent.WHAT = What.ObjectWorkSpaceAdd.ToString
-        ElseIf aType = AuditActions.Removed Then
+        ElseIf aType = AuditActions.Remove Then
             aContent.WHAT = What.ObjectWorkSpaceRem.ToString
         End If
     End Sub
@@ -1210,7 +1210,7 @@ Public Class Workspaces
 #Region "Custom filtering functionality for workspaces"
 
     Public Function GetAvailableWorkspaceDropdownElements() As List(Of WorkspaceDropdownObjectDTO) Implements IWorkspaces.GetAvailableWorkspaceDropdownElements
-        Dim lCustomTypeName As String = CustomFunctionType.FILTERING_WORKSPACES.GetDescription()
+        Dim lCustomTypeName As String = CustomFunctionType.WorkspacesForFiltering.GetDescription()
 
         ' The result depends entirely on the custom filtering function configured under this type
         ' name.

@@ -142,7 +142,7 @@ Namespace PivotTable.Helpers
         Dim lCell = aRow.Cells(String.Format("Cell{0}", aIndex))
         lCell.Style = aParameter.StatusStyle1
         ' A cell is editable only when modification is allowed and no execution end date is set.
-        lCell.Status = If(aParameter.AllowModify = AllowModify.Yes AndAlso Not aParameter.ExecutionEndDate.HasValue, RnDSuiteGridCellStatus.Editable, RnDSuiteGridCellStatus.NotEditable)
+        lCell.Status = If(aParameter.AllowModify = AllowModify.Yes AndAlso Not aParameter.ExecutionEndDate.HasValue, RnDSuiteGridCellStatus.Editable, RnDSuiteGridCellStatus.ReadOnly)
         lCell.ParameterGroupNode = aParameter.ParameterGroupNode
         lCell.ParameterNode = aParameter.ParameterNode
         lCell.SampleId = aSample.ID
@@ -206,7 +206,7 @@ Namespace PivotTable.Helpers
         ' SetData always finds its cell key.
         For Each lSample In PivotTableDto.Samples
           lNewRow.Cells.Add(String.Format("Cell{0}", lCellIndex), New PivotTableDataDTO.CellDto With {
-            .Status = RnDSuiteGridCellStatus.Empty})
+            .Status = RnDSuiteGridCellStatus.NotAvailable})
           lCellIndex += 1
         Next
         mRowIndex += 1

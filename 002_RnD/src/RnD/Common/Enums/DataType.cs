@@ -66,6 +66,12 @@ namespace RnD.Common.Enums
         /// U based report doc
         /// </summary>
         [Description("U")]
-        U = 11
+        U = 11,
+
+        // A data type the business layer (016) names that has no stored code here.
+        /// <summary>
+        /// Object
+        /// </summary>
+        Object
     }
 }

@@ -71,7 +71,53 @@ namespace RnD.Common.Enums
             Workflow,
             Workspace,
             ICID_REGULATION,
-            PROJECTSPREADSHEET
+            PROJECTSPREADSHEET,
+
+            // Rights the business layer (016) checks, under the codes it names.
+            /// <summary>
+            /// Admin Area Auth Compsmgt REP Evis Auth Comp
+            /// </summary>
+            ADMIN_AREA_AUTH_COMPSMGT_REP_EVIS_AUTH_COMP,
+            /// <summary>
+            /// Dialogs
+            /// </summary>
+            Dialogs,
+            /// <summary>
+            /// Edit
+            /// </summary>
+            Edit,
+            /// <summary>
+            /// Fear Create
+            /// </summary>
+            FEAR_CREATE,
+            /// <summary>
+            /// Fear Update
+            /// </summary>
+            FEAR_UPDATE,
+            /// <summary>
+            /// Life Cycles
+            /// </summary>
+            LIFE_CYCLES,
+            /// <summary>
+            /// REQ Type
+            /// </summary>
+            REQ_TYPE,
+            /// <summary>
+            /// Specification Watch In Calculations Modification
+            /// </summary>
+            SpecificationWatchInCalculationsModification,
+            /// <summary>
+            /// Status
+            /// </summary>
+            STATUS,
+            /// <summary>
+            /// TAB Statuses
+            /// </summary>
+            TAB_STATUSES,
+            /// <summary>
+            /// Task Management
+            /// </summary>
+            TaskManagement
         }
 
 
@@ -101,7 +147,49 @@ namespace RnD.Common.Enums
             RecipeDevelopment,
             SampleDevelopment,
             ICID_REGULATORY,
-            PROJECTSPREADSHEET
+            PROJECTSPREADSHEET,
+
+            // Rights the business layer (016) checks, under the codes it names.
+            /// <summary>
+            /// Admin Area Auth Compsmgt REP
+            /// </summary>
+            ADMIN_AREA_AUTH_COMPSMGT_REP,
+            /// <summary>
+            /// Archive
+            /// </summary>
+            ARCHIVE,
+            /// <summary>
+            /// Checklist
+            /// </summary>
+            CHECKLIST,
+            /// <summary>
+            /// Configuration
+            /// </summary>
+            Configuration,
+            /// <summary>
+            /// Feappl Task Manager
+            /// </summary>
+            FEAPPL_TASK_MANAGER,
+            /// <summary>
+            /// Generic Task
+            /// </summary>
+            GENERIC_TASK,
+            /// <summary>
+            /// GUI
+            /// </summary>
+            GUI,
+            /// <summary>
+            /// Life Cycle
+            /// </summary>
+            LIFE_CYCLE,
+            /// <summary>
+            /// Rnddatatool
+            /// </summary>
+            RNDDATATOOL,
+            /// <summary>
+            /// Suite
+            /// </summary>
+            Suite
         }
 
 
@@ -321,7 +409,49 @@ namespace RnD.Common.Enums
             WorkspaceRW,
             ICID_REGULATORY_REGULATIONS,
             ICID_REGULATORY_SYNONYMS,
-            PROJECTSPREADSHEET
+            PROJECTSPREADSHEET,
+
+            // Rights the business layer (016) checks, under the codes it names.
+            /// <summary>
+            /// Admin Area Auth Compsmgt REP Auth Comp
+            /// </summary>
+            ADMIN_AREA_AUTH_COMPSMGT_REP_AUTH_COMP,
+            /// <summary>
+            /// Edit Allowed
+            /// </summary>
+            EDIT_ALLOWED,
+            /// <summary>
+            /// Lifecycle
+            /// </summary>
+            LIFECYCLE,
+            /// <summary>
+            /// Mt
+            /// </summary>
+            Mt,
+            /// <summary>
+            /// REQ Type
+            /// </summary>
+            REQ_TYPE,
+            /// <summary>
+            /// Taskmgmt Quality Tab
+            /// </summary>
+            Taskmgmt_QualityTab,
+            /// <summary>
+            /// Test Plan
+            /// </summary>
+            TestPlan,
+            /// <summary>
+            /// Topic Document
+            /// </summary>
+            TOPIC_DOCUMENT,
+            /// <summary>
+            /// Topic Personal
+            /// </summary>
+            TOPIC_PERSONAL,
+            /// <summary>
+            /// Topic Task
+            /// </summary>
+            TOPIC_TASK
         }
 
         /// <summary>The project spreadsheet and regulatory rights, as the integration web service (013) names them.</summary>
