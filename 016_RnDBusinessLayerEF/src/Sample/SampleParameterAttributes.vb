@@ -229,7 +229,7 @@ Namespace Sample
                                               .PGNODE = aOperationalObject.PGNODE,
                                               .PA = aOperationalObject.PA,
                                               .PANODE = aOperationalObject.PANODE,
-                                              .WHAT = GetDescription(What.ParameterAttributeAdded),
+                                              .WHAT = EnumExtensions.GetDescription(What.ParameterAttributeAdded),
                                               .AddLanguageInstanceDelegate = AddressOf LanguageCreator.UpdateLanguageInstance}
 
       ' The attribute id and version must exist, because its value-list type is read directly from
@@ -255,7 +255,7 @@ Namespace Sample
       ' Audit text recorded for an updated sample parameter attribute. The entity argument is not
       ' used.
       Return New AttributeAuditDetails With {
-                                              .What = GetDescription(What.SampleParameterAttributeUpdated)
+                                              .What = EnumExtensions.GetDescription(What.SampleParameterAttributeUpdated)
                                             }
 
     End Function
@@ -263,7 +263,7 @@ Namespace Sample
     Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
 
       Return New AttributeAuditDetails With {
-                                              .What = GetDescription(What.SampleParameterAttributeAdded)
+                                              .What = EnumExtensions.GetDescription(What.SampleParameterAttributeAdded)
                                             }
 
     End Function
@@ -271,7 +271,7 @@ Namespace Sample
     Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
 
       Return New AttributeAuditDetails With {
-                                              .What = GetDescription(What.SampleParameterAttributeRemoved)
+                                              .What = EnumExtensions.GetDescription(What.SampleParameterAttributeRemoved)
                                             }
 
     End Function

@@ -138,8 +138,8 @@ Public Class SampleParameterDocuments
             End If
             'I blocchi seguenti sono necessari per evitare che uscisse a video il messaggio di "failure" 
             'nella funzione SaveChanges poiché Alldata cercava di cancellare righe che non esistevano più
-            lScPa.WHAT = GetDescription(What.ScpaDcRemoved)
-            lScPaDc.WHAT = GetDescription(What.ScpaDcRemoved)
+            lScPa.WHAT = EnumExtensions.GetDescription(What.ScpaDcRemoved)
+            lScPaDc.WHAT = EnumExtensions.GetDescription(What.ScpaDcRemoved)
         Else
             Throw New BusinessException(String.Format(GetTranslatedException("AuthorizationFailed"), lAuthParameter.AuthorizationResultMessage))
         End If
@@ -203,7 +203,7 @@ Public Class SampleParameterDocuments
     End Function
 
     Private Sub AddDocument(aRndvDc As RndvDc)
-        aRndvDc.WHAT = GetDescription(What.Dc)
+        aRndvDc.WHAT = EnumExtensions.GetDescription(What.Dc)
         InsertEvent(aRndvDc, EventType.InsertDocumentHeader, New CustomKeyValuePair(Of String, Object)("ID", aRndvDc.DC), New CustomKeyValuePair(Of String, Object)("VERSION", aRndvDc.VERSION))
         Session.Context.RndvDc.AddFast(Session.Context, aRndvDc)
     End Sub
@@ -215,13 +215,13 @@ Public Class SampleParameterDocuments
 
         If lScPa Is Nothing Then Throw New BusinessException(GetTranslatedException("ParameterNotFound"))
 
-        aRndvScPaDc.WHAT = GetDescription(What.ScpaDc)
+        aRndvScPaDc.WHAT = EnumExtensions.GetDescription(What.ScpaDc)
 
         If String.Compare(lExtension, mDocumenTypeResults) = 0 Then
 
             If lScPa.EXEC_START_DATE Is Nothing Then
                 lScPa.EXEC_START_DATE = TimeZone.ClientTimeZoneNow()
-                lScPa.WHAT = GetDescription(What.EXEC_START_DATE)
+                lScPa.WHAT = EnumExtensions.GetDescription(What.EXEC_START_DATE)
             End If
 
         End If
