@@ -10,6 +10,9 @@ Imports RnD.Common
 
 Partial Public Class ApplicationLanguage : Inherits RnD.BusinessLayer.EF.Base.BusinessObject : Implements IApplicationLanguage
 
+    ''' <summary>The user preference that holds the application language.</summary>
+    Private Const PreferenceName As String = "ApplicationLanguage"
+
     ''' <summary>The session user's record; GetUser fills it.</summary>
     Private mUser As RndvUs
 

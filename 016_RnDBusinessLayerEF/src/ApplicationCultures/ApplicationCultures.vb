@@ -11,6 +11,9 @@ Namespace ApplicationCultures
 
         Implements IApplicationCultures
 
+        ''' <summary>The user preference that holds the culture (the one Session.UserApplicationCulture reads).</summary>
+        Private Const PreferenceName As String = "ApplicationCulture"
+
 #Region " Constructor "
 
         Friend Sub New(aSession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
@@ -26,7 +29,7 @@ Namespace ApplicationCultures
         ''' <summary>
         ''' Reads the preferences already loaded on the session user, not RndvUsPref.
         ''' </summary>
-        Public Function GetHeader() As String
+        Public Function GetHeader() As String Implements IApplicationCultures.GetHeader
 
             Return Session.User.Preferences.GetValue(PreferenceName)
 

@@ -16,6 +16,9 @@ Namespace DataLanguages
 
 #Region "Properties"
 
+        ''' <summary>The user preference that holds the data language's id.</summary>
+        Private Const PreferenceName As String = "DataLanguage"
+
         Private Property RnDConnection As RnDConnection
 
 #End Region
