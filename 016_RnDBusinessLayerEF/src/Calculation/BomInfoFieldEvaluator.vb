@@ -210,13 +210,13 @@ Public Class BomInfoFieldEvaluator
                                 ' here.
                                 Dim vBomItemEvaluator As BomGridRowEvaluator = BomItemEvaluators(index)
                                 Dim vIdentifier = Id & "[" & index.ToString() & "]." & vColumnIdentifier
-                                Dim vCalculatedCell = vBomItemEvaluator.AddCalculatedProperty(aPropName:=vColumnIdentifier, aIdentifier:=vIdentifier, aFormula:=calculationFormulaDTO.CalculationFormula, aBomItemId:=Id, aInfoField:=InfoField)
+                                Dim vCalculatedCell = vBomItemEvaluator.AddCalculatedProperty(column:=vColumnIdentifier, cellId:=vIdentifier, calculationFormula:=calculationFormulaDTO.CalculationFormula, aBomIfId:=Id, aInfoField:=InfoField)
                                 vCalculatedCells.Add(vCalculatedCell)
                             Catch ex As DuplicateCellEvaluatorException
                                 Log.Warn(ex.Message)
                             End Try
                         Next
-                    Catch ex As SyntaxError.SyntaxErrorException
+                    Catch ex As SyntaxErrorException
                         Log.Warn(ex.ToString())
                     End Try
 
@@ -245,11 +245,11 @@ Public Class BomInfoFieldEvaluator
 
             Dim vIdentifier = Id & "[" & vRowIndex & "]." & vColumnIdentifier
 
-            Dim vCalculatedCell = vBomItemEvaluator.AddCalculatedProperty(aPropName:=vColumnIdentifier, aIdentifier:=vIdentifier, aFormula:=calculationFormulaDTO.CalculationFormula, aBomItemId:=Id, aInfoField:=InfoField)
+            Dim vCalculatedCell = vBomItemEvaluator.AddCalculatedProperty(column:=vColumnIdentifier, cellId:=vIdentifier, calculationFormula:=calculationFormulaDTO.CalculationFormula, aBomIfId:=Id, aInfoField:=InfoField)
 
             Return vCalculatedCell
 
-        Catch ex As Exception When TypeOf ex Is SyntaxError.SyntaxErrorException OrElse TypeOf ex Is DuplicateCellEvaluatorException
+        Catch ex As Exception When TypeOf ex Is SyntaxErrorException OrElse TypeOf ex Is DuplicateCellEvaluatorException
             Log.Warn(ex.ToString())
         End Try
 

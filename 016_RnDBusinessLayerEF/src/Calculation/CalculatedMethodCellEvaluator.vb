@@ -17,6 +17,8 @@ Namespace Calculation
         ''' </summary>
         Private mValueFormatter As IOnExpressionEvaluationFinishedHandler
 
+        Private _MeasurementRanges As RnD.BusinessLayer.EF.MeasurementRanges.MeasurementRanges
+
         Private ReadOnly Property MeasurementRanges As RnD.BusinessLayer.EF.MeasurementRanges.MeasurementRanges
             Get
                 Return _MeasurementRanges

@@ -19,4 +19,12 @@ Namespace Calculation
         End Sub
     End Class
 
+    ''' <summary>
+    ''' Keys of the BusinessExceptions resource for the errors of custom function calls.
+    ''' </summary>
+    Public Enum CustomExceptionTranslationKey
+        NoCustomFunction
+        CustomFunctionInvocationFailed
+    End Enum
+
 End Namespace

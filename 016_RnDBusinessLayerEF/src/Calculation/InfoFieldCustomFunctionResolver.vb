@@ -22,7 +22,7 @@ Namespace Calculation
         Inherits BusinessObject
         Implements IInfoFieldCustomFunctionResolver
 
-        Private Shared ReadOnly Log As RnD.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(InfoFieldCustomFunctionResolver))
+        Private Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(InfoFieldCustomFunctionResolver))
 
         Private ReadOnly mInfoCardParent As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards
         Private ReadOnly mInfoCardDTO As InfoCardFullDTO
@@ -37,7 +37,7 @@ Namespace Calculation
                     Dim lParentCustomizationObject As ICustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(mInfoCardParent)
                     mInfoCardCustomizationObject = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInfoCardInstance(mInfoCardDTO, lParentCustomizationObject)
                     DirectCast(mInfoCardCustomizationObject, ISynchronizable).DataLayerSyncronizationEnabled = False
-                    For Each infoField In mInfoCardCustomizationObject.InfoFields
+                    For Each infoField As RnD.Model.IInfoField In mInfoCardCustomizationObject.InfoFields
                         DirectCast(infoField, ISynchronizable).DataLayerSyncronizationEnabled = False
                     Next
                 End If

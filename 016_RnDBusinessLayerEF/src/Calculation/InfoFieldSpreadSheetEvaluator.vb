@@ -6,6 +6,11 @@ Namespace Calculation
 Partial Public Class InfoFieldSpreadSheetEvaluator : Inherits SpreadSheetEvaluator
 
     ''' <summary>
+    ''' The spreadsheet info field that is evaluated.
+    ''' </summary>
+    Private ReadOnly InfoField As InfoFieldFullDTO
+
+    ''' <summary>
     ''' Id is the field's Identifier, and the spreadsheet is the one already stored on the field;
     ''' nothing is loaded.
     ''' </summary>

@@ -6,6 +6,13 @@ Namespace Calculation
 Partial Public Class MethodCellSpreadSheetEvaluator : Inherits SpreadSheetEvaluator
 
     ''' <summary>
+    ''' The method cell whose spreadsheet is evaluated.
+    ''' </summary>
+    Public Property MethodCell As MethodCellHeaderDTO
+
+    Private mSpreadSheetLoader As ISpreadSheetLoader
+
+    ''' <summary>
     ''' Leaves MethodCell and the loader unset, so Id and GetSpreadSheet need them assigned before
     ''' use.
     ''' </summary>

@@ -3,6 +3,11 @@ Partial Public Class SpreadsheetCellGetter
     Inherits SpreadSheetEvaluator
 
     ''' <summary>
+    ''' The method cell whose spreadsheet is read.
+    ''' </summary>
+    Private ReadOnly MethodCell As Stubs.MethodCellStub
+
+    ''' <summary>
     ''' Id and the spreadsheet both come from this method cell, so it must be set before either is
     ''' read.
     ''' </summary>
