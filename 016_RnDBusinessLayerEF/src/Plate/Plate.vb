@@ -354,7 +354,7 @@ Namespace Plate
                     If Not aPlateType.PL_LC Is Nothing Then
                         .LC = aPlateType.PL_LC
                         .LC_VERSION =
-                            VersionValidator.GetActiveVersion(Of RndvLc)(If(aPlateType.PL_LC, aPlate.LC.Value))
+                            VersionValidator.GetActiveVersion(Of RndvLc)(If(aPlateType.PL_LC, aPlate.LC.Value), -1D)
                     End If
                 End With
             End If
@@ -968,9 +968,9 @@ Namespace Plate
             Dim lVersionValidator = New ObjectVersionValidator(Session)
             ' Each layout is read in its active version. A layout that is not found yields an
             ' empty description rather than an error.
-            Dim lWellAssignmentVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellAssignmentLayoutId)
-            Dim lWellDataEntryVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellDataEntryLayoutId)
-            Dim lWellValidationVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellValidationLayoutId)
+            Dim lWellAssignmentVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellAssignmentLayoutId, -1D)
+            Dim lWellDataEntryVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellDataEntryLayoutId, -1D)
+            Dim lWellValidationVersion As Decimal = lVersionValidator.GetActiveVersion(Of RndvLy)(aResult.WellValidationLayoutId, -1D)
 
             ' Get layout descriptions
             Dim lWellAssignmentLayout = Session.Context.RndvLy _

@@ -47,7 +47,7 @@ Namespace Worksheet
                         For Each lDefinition In outputDefinitions.Where(Function(x) String.IsNullOrEmpty(x.TitlePropertySelector) = False)
                             ' The match includes Reanalysis, so each column takes only the
                             ' properties of its own reanalysis.
-                            Dim lProperty = lReanalyzedProperties.FirstOrDefault(Function(x) x.SampleId = lDefinition.SampleBasedMethodId AndAlso x.ParameterGroupId = lDefinition.ParameterGroupId AndAlso x.ParameterGroupNode = lDefinition.ParameterGroupNode AndAlso x.ParameterId = lDefinition.ParameterId AndAlso x.ParameterNode = lDefinition.ParameterNode AndAlso x.MethodId = lDefinition.MethodId AndAlso x.MethodNode = lDefinition.MethodNode AndAlso x.Reanalysis = lDefinition.Reanalysis)
+                            Dim lProperty = lReanalyzedProperties.FirstOrDefault(Function(x) x.Keys.SampleId = lDefinition.SampleBasedMethodId AndAlso x.Keys.ParameterGroupId = lDefinition.ParameterGroupId AndAlso x.Keys.ParameterGroupNode = lDefinition.ParameterGroupNode AndAlso x.Keys.ParameterId = lDefinition.ParameterId AndAlso x.Keys.ParameterNode = lDefinition.ParameterNode AndAlso x.Keys.MethodId = lDefinition.MethodId AndAlso x.Keys.MethodNode = lDefinition.MethodNode AndAlso x.Keys.Reanalysis = lDefinition.Reanalysis)
                             If lProperty IsNot Nothing Then
                                 If lProperty.Items.ContainsKey(lDefinition.TitlePropertySelector) Then
                                     lDefinition.Title = lProperty.Items.Item(lDefinition.TitlePropertySelector).ToString()
@@ -61,7 +61,7 @@ Namespace Worksheet
                     Else
                         Dim lProperties As System.Collections.Generic.List(Of MethodProperties) = MethodPropertyReader.ReadProperties(lMethodsKeys, lTitlePropertySelectors)
                         For Each lDefinition In outputDefinitions.Where(Function(x) String.IsNullOrEmpty(x.TitlePropertySelector) = False)
-                            Dim lProperty = lProperties.FirstOrDefault(Function(x) x.SampleId = lDefinition.SampleBasedMethodId AndAlso x.ParameterGroupId = lDefinition.ParameterGroupId AndAlso x.ParameterGroupNode = lDefinition.ParameterGroupNode AndAlso x.ParameterId = lDefinition.ParameterId AndAlso x.ParameterNode = lDefinition.ParameterNode AndAlso x.MethodId = lDefinition.MethodId AndAlso x.MethodNode = lDefinition.MethodNode)
+                            Dim lProperty = lProperties.FirstOrDefault(Function(x) x.Keys.SampleId = lDefinition.SampleBasedMethodId AndAlso x.Keys.ParameterGroupId = lDefinition.ParameterGroupId AndAlso x.Keys.ParameterGroupNode = lDefinition.ParameterGroupNode AndAlso x.Keys.ParameterId = lDefinition.ParameterId AndAlso x.Keys.ParameterNode = lDefinition.ParameterNode AndAlso x.Keys.MethodId = lDefinition.MethodId AndAlso x.Keys.MethodNode = lDefinition.MethodNode)
                             If lProperty IsNot Nothing Then
                                 If lProperty.Items.ContainsKey(lDefinition.TitlePropertySelector) Then
                                     lDefinition.Title = lProperty.Items.Item(lDefinition.TitlePropertySelector).ToString()
