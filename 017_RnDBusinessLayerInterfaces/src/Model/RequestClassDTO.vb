@@ -29,6 +29,19 @@ Public Class RequestClassDTO
 
 	Public Property LocalizableProperties As List(Of CustomKeyValuePair(Of String, String)) Implements IConfigurationalDTOWithTranslations.LocalizableProperties
 
+	''' <summary>
+	''' Two request classes are the same class when their RequestType codes are equal (two Nothing
+	''' references are equal, Nothing and an instance are not).
+	''' </summary>
+	Public Shared Operator =(aLeft As RequestClassDTO, aRight As RequestClassDTO) As Boolean
+		If aLeft Is Nothing OrElse aRight Is Nothing Then Return aLeft Is aRight
+		Return String.Equals(aLeft.RequestType, aRight.RequestType)
+	End Operator
+
+	Public Shared Operator <>(aLeft As RequestClassDTO, aRight As RequestClassDTO) As Boolean
+		Return Not aLeft = aRight
+	End Operator
+
 End Class
 
 End Namespace
