@@ -241,9 +241,9 @@ Public Class RndvLc
     Public Property LAST_COMMENT As String Implements RndCommon.Interfaces.IEntityWithLastComment.LAST_COMMENT
     Public Property LC_CLASS As String
     ''' <summary>
-    ''' Private, so the lifecycle reference is reachable only through IEntityWithLifecycle.LC.
+    ''' The lifecycle this lifecycle itself follows; also IEntityWithLifecycle.LC.
     ''' </summary>
-    Private Property LC_LC As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.LC
+    Public Property LC_LC As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.LC
     Public Property LC_VERSION As Decimal? Implements RndCommon.Interfaces.IEntityWithLifecycle.LC_VERSION
     Public Property LC_DESC As String
     Public Property LC_LC_DESC As String

@@ -101,7 +101,7 @@ Public Class RndvRqIiPpsgCell
         End Set
     End Property
     <IgnoreSerialization> _
-    Private Property AddLanguageInstanceDelegate As RnD.Common.Interfaces.AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+    Public Property AddLanguageInstanceDelegate As RnD.Common.Interfaces.AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
     Friend ReadOnly Property LanguageView As ICollection(Of RnD.Common.Interfaces.ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
