@@ -73,7 +73,7 @@ Public MustInherit Class DocumentBase
 
         Dim lDocType As DocumentTypeDTO
 
-        lDocType = Document.GetDocumentTypeByDescription(DocumentType.CompetenceMatrix.GetDescription)
+        lDocType = Document.GetDocumentTypeByDescription(DocumentType.Competence.GetDescription)
 
         If lDocType Is Nothing Then
             Throw New InconsistencyException(String.Format(GetTranslatedException("CompetenceDocTypeNotFound")))

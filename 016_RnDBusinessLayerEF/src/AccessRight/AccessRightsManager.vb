@@ -46,7 +46,7 @@ Namespace AccessRight
         Public Sub InitializeAccessRights(ByVal aEntities As List(Of IEntityWithAccessRights))
             'Step 1: insert the access right entities into the database with the help of an inner session. The work is done in a different session, not to confuse/mix/pollute the objects stored in the external session
             Dim lSpatialIndexSession As Interfaces.ISession(Of RnDConnection) =
-                    Factory.SessionFactoryLocator.Factory.Create(Me.Session.ConnectionName, DatabaseAccessMode.Modify,
+                    Factory.SessionFactoryLocator.Factory.Create(Me.Session.ConnectionName, DatabaseAccessMode.ReadWrite,
                                                                  Me.Session.TimeZoneId, Transactions.TransactionScopeOption.Suppress,
                                                                  False, Nothing, Guid.Empty,
                                                                  Me.Session, False)

@@ -158,7 +158,7 @@ Namespace AssignmentFrequency
 
                 If lTotalDays >= Convert.ToDouble(aFrequencyValue) Xor aInvertFrequency Then lReturn.ShouldAssign = True
 
-            ElseIf aFrequencyUnit.Equals(FrequencyUnit.BusinessDays.GetDescription()) Then
+            ElseIf aFrequencyUnit.Equals(FrequencyUnit.Weeks.GetDescription()) Then
 
                 Dim lWeek As Decimal = -1
                 Dim lCount As Integer = 0
@@ -201,7 +201,7 @@ Namespace AssignmentFrequency
                     lReturn.ScheduledDate = aLastScheduled
                 End If
 
-            ElseIf aFrequencyUnit.Equals(FrequencyUnit.MonthsFromImport.GetDescription()) Then
+            ElseIf aFrequencyUnit.Equals(FrequencyUnit.FixedMonths.GetDescription()) Then
 
                 Dim lDate = CType(aLastScheduled.Date, DateTimeOffset)
                 If aReferenceDate.Date.MonthsBetween(lDate.Date) >= Convert.ToDouble(aFrequencyValue) Xor aInvertFrequency Then
@@ -230,7 +230,7 @@ Namespace AssignmentFrequency
                     lReturn.ScheduledDate = aLastScheduled
                 End If
 
-            ElseIf aFrequencyUnit.Equals(FrequencyUnit.UKLegalTenYears.GetDescription()) Then
+            ElseIf aFrequencyUnit.Equals(FrequencyUnit.FixedYears.GetDescription()) Then
 
                 Dim lDate = CType(aLastScheduled.Date, DateTimeOffset)
                 ' Whole years only: 23 months floors to 1.

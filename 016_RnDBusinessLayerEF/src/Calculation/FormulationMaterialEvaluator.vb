@@ -98,9 +98,9 @@ Namespace Calculation
                     Return New FormulationCalculatedParametersEvaluator(mMaterialDTO, AllCalculatedCellsInFormulation, False)
 
                 Case NameOf(FormulationMaterialDTO.Attributes)
-                    Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.Formulation)
+                    Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.Specification)
                 Case CalcConsts.FormulationMaterial.BoMAttributes
-                    Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.BoM)
+                    Return New FormulationAttributesEvaluator(mMaterialDTO, FormulationAttributeType.BillOfMaterial)
                 Case NameOf(FormulationMaterialDTO.Prices)
                     ' With no BOM header, location -1 is passed to the price lookup.
                     Dim lLocation As Decimal = If(mFormulationBomHeader Is Nothing, -1, mFormulationBomHeader.Location)

@@ -11,5 +11,9 @@ End Interface
 Public Enum CellValueType
     Numeric
     Text
+    ''' <summary>
+    ''' Undefined
+    ''' </summary>
+    Undefined
 End Enum
 End Namespace

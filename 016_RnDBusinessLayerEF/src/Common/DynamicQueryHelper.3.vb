@@ -186,8 +186,8 @@ Namespace Common
                                                            ComputedAlias, lSort.PropertyName, lSort.ColumnType, EntityName, lCompProp, lCurrId)
                 ' Descending keys emit the bare expression. Ascending keys are wrapped in a CASE
                 ' so that null is replaced by lZZ and sorts after real values.
-                If lSort.Direction = SortDirection.DESC Then
-                    lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.DESC, "DESC,", ","))
+                If lSort.Direction = SortDirection.Descending Then
+                    lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                 Else
                     lOrderBy.sb.Append(" (CASE WHEN ")
                     lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lZZ)
@@ -221,8 +221,8 @@ Namespace Common
                             SecondLevelComputedAlias, lSort.PropertyName, lSort.ColumnType, lJoinToEntityId, ComputedAlias,
                             EntityOfProperty, lCompProp, EntityName, lJoinToEntity, lCurrId)
 
-                        If lSort.Direction = SortDirection.DESC Then
-                            lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.DESC, "DESC,", ","))
+                        If lSort.Direction = SortDirection.Descending Then
+                            lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                         Else
                             lOrderBy.sb.Append(" (CASE WHEN ")
                             lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lZZ)
@@ -296,10 +296,10 @@ Namespace Common
             ' the naming above.
             If lOrderByChildProp.Contains(".") Then
                 aOrderByBuilder.AppendFormat("{0}.{1} {2},", lAlias, lOrderByChildPropArray(1),
-                                                 If(aSort.Direction = SortDirection.DESC, "DESC", String.Empty))
+                                                 If(aSort.Direction = SortDirection.Descending, "DESC", String.Empty))
             Else
                 aOrderByBuilder.AppendFormat("{0}.{1} {2},", lAlias, lOrderByChildProp,
-                                                 If(aSort.Direction = SortDirection.DESC, "DESC", String.Empty))
+                                                 If(aSort.Direction = SortDirection.Descending, "DESC", String.Empty))
             End If
         End Sub
 

@@ -324,7 +324,7 @@ Namespace Common
 
         Private Function GetLocalSession() As ISession(Of RnDConnection)
 
-            Return SessionFactoryLocator.Factory.Create(Me.Session.ConnectionName, DatabaseAccessMode.ApplicationMode, Me.Session.TimeZoneId, Transactions.TransactionScopeOption.Suppress, True, Nothing, Nothing, Me.Session, False)
+            Return SessionFactoryLocator.Factory.Create(Me.Session.ConnectionName, DatabaseAccessMode.ReadWrite, Me.Session.TimeZoneId, Transactions.TransactionScopeOption.Suppress, True, Nothing, Nothing, Me.Session, False)
 
         End Function
 

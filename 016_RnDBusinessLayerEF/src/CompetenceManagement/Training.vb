@@ -313,7 +313,7 @@ Namespace CompetenceManagement
 								   aDueDate As Decimal?)
 
 
-			Dim lTrainingRequest = New Request.Request(Session).CreateRequest(aTrainingTemplateId, -1D, RqCreateSc.Normal, Nothing, Nothing, Nothing, "")
+			Dim lTrainingRequest = New Request.Request(Session).CreateRequest(aTrainingTemplateId, -1D, RqCreateSc.NormalCreation, Nothing, Nothing, Nothing, "")
 			Dim lTraineeInfoField = lTrainingRequest.InfoCards.SelectMany(Function(lIc) lIc.InfoFields, Function(lIc, lIf) New With {lIc, lIf}).
 									Where(Function(a) (a.lIc.ID = aTrainingInfoProfileId) AndAlso
 									(a.lIf.ID = aTraineeInfoFieldId)).Select(Function(a) a.lIf).First

@@ -39,7 +39,7 @@ Public Class EquipmentDetailedProperties
         For Each lEqDetails In lEqProperties
             Dim lProperty As New EquipmentProperty() With {.EQ = lEqDetails.EQ, .Version = lEqDetails.VERSION, _
               .PropertyName = lEqDetails.PROPERTY, .CharNumValue = lEqDetails.CHAR_NUM_VALUE, _
-              .DateValue = lEqDetails.DATE_VALUE, .PropertyType = If(lEqDetails.CHAR_NUM_VALUE IsNot Nothing, EquipmentPropertyType.Text, EquipmentPropertyType.Date)}
+              .DateValue = lEqDetails.DATE_VALUE, .PropertyType = If(lEqDetails.CHAR_NUM_VALUE IsNot Nothing, EquipmentPropertyType.Value, EquipmentPropertyType.DateTime)}
             lEqPropertyList.Add(lProperty)
         Next
 

@@ -761,7 +761,7 @@ Partial Public Class EquipmentInterventions
         If aInterventionDto.SampleType IsNot Nothing AndAlso InterventionSampleExecuted(aInterventionDto) Then
 
             'Creating sample for intervention
-            Dim lSample = Sample.CreateInterventionSample(aInterventionDto, ScCreatePg.NoScmmAssigned, lEquipment, Nothing)
+            Dim lSample = Sample.CreateInterventionSample(aInterventionDto, ScCreatePg.ManualAssignment, lEquipment, Nothing)
 
             'Update parent info of sample in intervention: Parameter Group, Parameter, Method.
             Dim lMethodMeSample As RndvScMe = Session.Context.RndvScMe.Local.First(Function(aMethod) aMethod.SC = lSample.ID.Value AndAlso aMethod.CALIBRATION = NullableBool.True)

@@ -100,7 +100,7 @@ Namespace ExportObject
                         Dim propVal as string = prop.Value.ToString()
                         ' NotSet is never written; it goes out as NotAvailable.
                         If TypeOf prop.Value Is NullableBool andalso CInt(prop.Value) = CInt(NullableBool.Undefined)
-                            propVal = NullableBool.NotAvailable.ToString()
+                            propVal = NullableBool.Undefined.ToString()
                         End If
                         ' Other values use ToString, so numbers and dates follow the current
                         ' culture's format.

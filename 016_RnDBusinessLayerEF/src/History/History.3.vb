@@ -134,8 +134,8 @@ Namespace History
 
             Dim lPrimaryKeys As New List(Of PrimaryKey)
 
-            lPrimaryKeys.Add(New PrimaryKey() With {.Name = HistoryKeys.EvSeq.GetDescription(), .Value = lHistoryDto.EvSeq})
-            lPrimaryKeys.Add(New PrimaryKey() With {.Name = HistoryKeys.TrSeq.GetDescription(), .Value = lHistoryDto.TrSeq})
+            lPrimaryKeys.Add(New PrimaryKey() With {.Name = HistoryKeys.EventSequence.GetDescription(), .Value = lHistoryDto.EvSeq})
+            lPrimaryKeys.Add(New PrimaryKey() With {.Name = HistoryKeys.TransactionSequence.GetDescription(), .Value = lHistoryDto.TrSeq})
 
             Dim lQuery = GetSelectQuery(lPrimaryKeys, lEntityType.Name)
 

@@ -263,7 +263,7 @@ Namespace InfoCard
                 ' An action type not listed here runs no custom code, and the method returns
                 ' Nothing.
                 Select Case aComponentListAction.Type
-                    Case ComponentListActionType.Edit
+                    Case ComponentListActionType.CellEdit
                         ' Only the first modified component is used for an edit.
                         Dim lModifiedComponent = aComponentListAction.ModifiedComponents.First()
                         Dim lComponent = lInfoField.ComponentList.Components.First(Function(x) x.Identifier.Equals(lModifiedComponent.Identifier))
@@ -278,7 +278,7 @@ Namespace InfoCard
                             lInfoCard = lCustomFunction.OnComponentEdited(lComponent, lModifiedComponent.Property, lInfoField, lInfoCardInstance)
                         End If
 
-                    Case ComponentListActionType.Add
+                    Case ComponentListActionType.AddComponent
                         ' Identifiers are de-duplicated. Only components already present in the
                         ' card's list are passed on, and identifiers with no match are skipped.
                         Dim lModifiedComponentIDs = aComponentListAction.ModifiedComponents.Select(Function(x) x.Identifier.Value).Distinct()
@@ -287,7 +287,7 @@ Namespace InfoCard
                             lInfoCard = lCustomFunction.OnComponentsAdded(lAddedComponents, lInfoField, lInfoCardInstance)
                         End Using
 
-                    Case ComponentListActionType.Remove
+                    Case ComponentListActionType.RemoveComponent
                         Dim lModifiedComponent = aComponentListAction.ModifiedComponents.First()
                         ' A removed component is no longer in the list, so it is rebuilt from the
                         ' serialized FullObject sent with the action.
@@ -296,7 +296,7 @@ Namespace InfoCard
                             lInfoCard = lCustomFunction.OnComponentRemoved(lRemovedComponent, lInfoField, lInfoCardInstance)
                         End Using
 
-                    Case ComponentListActionType.ChangeOrder
+                    Case ComponentListActionType.ComponentOrderChange
                         Dim lComponent = aComponentListAction.ModifiedComponents.First()
                         Dim lMovedComponent As ISpecificationComponent = Nothing
                         ' This index is zero-based: a component found in third place gives 2. If
@@ -393,7 +393,7 @@ Namespace InfoCard
                 ' A BOM action type not listed here runs no custom code, and the method returns
                 ' Nothing.
                 Select Case aBomAction.Type
-                    Case BomActionType.EditBomHeader
+                    Case BomActionType.BomHeaderCellEdit
                         Dim lModifiedBomHeader = aBomAction.ModifiedBomHeader
                         Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
                         Using New CustomCodeStopwatchScope(Session, lCustomFunction)
@@ -419,7 +419,7 @@ Namespace InfoCard
                             lInfoCard = lCustomFunction.OnBomItemsAdded(lAddedBomItems, lInfoField, lInfoCardInstance)
                         End Using
 
-                    Case BomActionType.EditBomItem
+                    Case BomActionType.BomItemCellEdit
                         Dim lModifiedBomItem = aBomAction.ModifiedBomItems.First()
                         Dim lBomItem = lInfoField.BillOfMaterial.BomItems.First(Function(x) x.BomItemId.Value = lModifiedBomItem.Identifier.Value)
                         ' With an attribute ID the attribute overload is called; otherwise the
@@ -434,7 +434,7 @@ Namespace InfoCard
                                 lInfoCard = lCustomFunction.OnBomItemEdited(lBomItem, lModifiedBomItem.Property, lInfoField, lInfoCardInstance)
                             End Using
                         End If
-                    Case BomActionType.MoveBomItem
+                    Case BomActionType.BomItemOrderChange
                         Dim lModifiedBomItem = aBomAction.ModifiedBomItems.First()
                         Dim lMovedBomItem As ISpecificationBomItem = Nothing
                         ' BOM positions count in steps of ten: the first item gives 10, the second
@@ -720,7 +720,7 @@ Namespace InfoCard
             Dim lInfoCard As IInfoCard = Nothing
             Try
                 Select Case aPPSGAction.Type
-                    Case PPSGActionType.Edit
+                    Case PPSGActionType.ItemCellEdit
                         Dim lModifiedPPSG = aPPSGAction.ModifiedPPSGs.First()
                         ' Parameter specifications are identified by their Sequence, not by an ID.
                         Dim lParameterSpecification = lInfoField.PPSG.ParameterSpecifications.First(Function(x) x.Sequence.Equals(lModifiedPPSG.Identifier))
@@ -733,7 +733,7 @@ Namespace InfoCard
                             lInfoCard = lCustomFunction.OnPPSGItemEdited(lParameterSpecification, lModifiedPPSG.Property, lInfoField, lInfoCardInstance)
                         End If
 
-                    Case PPSGActionType.Add
+                    Case PPSGActionType.AddItem
                         Dim lModifiedPPSGs = aPPSGAction.ModifiedPPSGs.Select(Function(x) x.Identifier.Value).Distinct()
                         ' Added parameters are matched on Sequence after duplicate identifiers are
                         ' collapsed. Sequences with no match are skipped.
@@ -741,7 +741,7 @@ Namespace InfoCard
                         Using New CustomCodeStopwatchScope(Session, lCustomFunction)
                             lInfoCard = lCustomFunction.OnPPSGItemsAdded(lAddedPPSGs, lInfoField, lInfoCardInstance)
                         End Using
-                    Case PPSGActionType.Remove
+                    Case PPSGActionType.RemoveItem
                         Dim lModifiedPPSG = aPPSGAction.ModifiedPPSGs.First()
                         ' A removed parameter is rebuilt from its serialized FullObject because it
                         ' is no longer in the list.
@@ -749,7 +749,7 @@ Namespace InfoCard
                         Using New CustomCodeStopwatchScope(Session, lCustomFunction)
                             lInfoCard = lCustomFunction.OnPPSGItemRemoved(lRemovedPPSG, lInfoField, lInfoCardInstance)
                         End Using
-                    Case PPSGActionType.ChangeOrder
+                    Case PPSGActionType.ItemOrderChange
                         Dim lModifiedPPSG = aPPSGAction.ModifiedPPSGs.First()
                         Dim lMovedPPSG As IParameterSpecification = Nothing
                         ' Parameter positions are one-based: a parameter found in third place

@@ -244,7 +244,7 @@ Partial Public Class InfoFieldPostChangeActions
                 Case DisplayType.BillOfMaterial
                     ' DeleteBomItem actions apply an item cell edit. None means a header-only
                     ' edit. Any other BOM action type writes nothing and records no old value.
-                    If postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.DeleteBomItem Then
+                    If postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.BomItemCellEdit Then
                         Dim bomItemAction As BomItemChangeDTO = postAction.BomAction.ModifiedBomItems.First()
 
                         Dim bomItem As BillOfMaterialItemFullDTO = lInfoField.BillOfMaterial.BomItems.Where(Function(x) x.ItemNumber = bomItemAction.Identifier.Value).First()
@@ -259,7 +259,7 @@ Partial Public Class InfoFieldPostChangeActions
                         CellOldValues.Add(postAction.Id, cellValue.ValueF)
                         CellOldStringValues.Add(postAction.Id, cellValue.ValueS)
                         cellValue.SetValue(bomItemAction.DecimalValue, bomItemAction.StringValue)
-                    ElseIf postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.None Then
+                    ElseIf postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.BomHeaderCellEdit Then
                         'This is only a bomheaderUpdate
                         Dim changesToApply As BomHeaderChangeDTO = postAction.BomAction.ModifiedBomHeader
 

@@ -297,9 +297,9 @@ Namespace InfoFieldDefinition
             ' unlisted type get NoValueList.
             Select Case aType
                 Case DisplayType.ListBox
-                    lNewInfoField.LookUpPtr = LookUpPtrIE.ListOfValues
+                    lNewInfoField.LookUpPtr = LookUpPtrIE.List
                 Case DisplayType.Hyperlink, DisplayType.EditField
-                    lNewInfoField.LookUpPtr = LookUpPtrIE.ListOfValues
+                    lNewInfoField.LookUpPtr = LookUpPtrIE.List
                     lNewInfoField.DisplayRows = 32
                 Case DisplayType.RichTextBox
                     lNewInfoField.LookUpPtr = LookUpPtrIE.Sql
@@ -348,9 +348,9 @@ Namespace InfoFieldDefinition
                     lNewInfoField.DisplayRows = 24
                 Case DisplayType.BillOfMaterial
                     lNewInfoField.Format = "F.6"
-                    lNewInfoField.LookUpPtr = LookUpPtrIE.NoValueList
+                    lNewInfoField.LookUpPtr = LookUpPtrIE.Undefined
                 Case Else
-                    lNewInfoField.LookUpPtr = LookUpPtrIE.NoValueList
+                    lNewInfoField.LookUpPtr = LookUpPtrIE.Undefined
             End Select
 
             'Fill access rights.

@@ -99,7 +99,7 @@ Partial Public Class Launchpad
     Friend Sub DeleteWidget(widget As WidgetDTO) Implements RnD.BusinessLayer.Interfaces.Launchpad.ILaunchpad.DeleteWidget
         ' Only task-shortcut widgets are removed; other types are left untouched. Child rows are
         ' removed before the widget itself.
-        If widget.Type = WidgetType.TasksShortcutWidget Then
+        If widget.Type = WidgetType.Shortcut Then
             Dim wdgTkSC As System.Linq.IQueryable(Of RndvWdgTkShortcut) = Me.Session.Context.RndvWdgTkShortcut.Where(Function(x) x.WDG = widget.ID)
             If wdgTkSC IsNot Nothing Then
                 Me.Session.Context.RndvWdgTkShortcut.RemoveRange(wdgTkSC)
@@ -129,7 +129,7 @@ Partial Public Class Launchpad
         Else
             ' An existing widget of these types is not modified; a copy with a fresh ID is added
             ' instead. Other existing types are left as they are.
-            If efWidget.TYPE.In(WidgetType.News, WidgetType.Shortcuts, WidgetType.WidgetList) Then
+            If efWidget.TYPE.In(WidgetType.Label, WidgetType.Shortcut, WidgetType.Link) Then
                 Dim efWidgetToUpdate As New RndvWdg()
                 widget.ID = SequenceGenerator.GetSequence(Of RndvWdg)()
                 WidgetAssembler.Map(widget, efWidgetToUpdate)

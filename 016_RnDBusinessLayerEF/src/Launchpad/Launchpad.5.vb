@@ -35,7 +35,7 @@ Namespace Launchpad
 			For Each lpWdg In launchpadWidgets
 				' Only NonObjectRelated, Report and Shortcut widgets are deleted along with the
 				' launchpad. Other widget types remain and lose only their link to this launchpad.
-				If lpWdg.RndvWdg IsNot Nothing AndAlso lpWdg.RndvWdg.TYPE.In({WidgetType.NonObjectRelated, WidgetType.Report, WidgetType.Shortcut}) Then
+				If lpWdg.RndvWdg IsNot Nothing AndAlso lpWdg.RndvWdg.TYPE.In({WidgetType.Basic, WidgetType.ReportViewer, WidgetType.Shortcut}) Then
 					Dim widget = Me.Session.Context.RndvWdg.FindFast(Me.Session.Context, lpWdg.RndvWdg.WDG)
 					Me.Session.Context.RndvWdg.RemoveFast(Me.Session.Context, widget)
 				End If

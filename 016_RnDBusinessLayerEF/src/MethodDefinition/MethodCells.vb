@@ -53,7 +53,7 @@ Namespace MethodDefinition
 
                 ' Value-list cells get their entries. Every other lookup kind gets the SQL
                 ' statement instead.
-                If lMethodDefinitionMethodCell.LookUpPtr = LookUpPtrMTCELL.UseValueList Then
+                If lMethodDefinitionMethodCell.LookUpPtr = LookUpPtrMTCELL.List Then
                     lMethodDefinitionMethodCell.ValueList = Me.ValueList.FillValueList(lItem, Me.ValueList.GetValueListType(lMethodDefinitionMethodCell.LookUpPtr), Nothing, lMethodDefinitionMethodCell.Format, True, False)
                 Else
                     lMethodDefinitionMethodCell.SqlValue = ValueList.GetSqlStatement(lItem)
@@ -267,7 +267,7 @@ Namespace MethodDefinition
                 ' Value list and SQL rows are deleted through stub entities keyed by the removed
                 ' cell and taken from the old DTO. Rows not present in the old DTO's ValueList are
                 ' not touched here.
-                If lMethodCell.LookUpPtr = LookUpPtrMTCELL.UseValueList Then
+                If lMethodCell.LookUpPtr = LookUpPtrMTCELL.List Then
                     If lMethodCell.ValueList IsNot Nothing Then
                         For Each lValueListBaseDTO As ValueListBaseDTO In lMethodCell.ValueList
                             Dim lRndvMtCellList As New RndvMtCellList()
@@ -287,7 +287,7 @@ Namespace MethodDefinition
                 Else
                     ' Only CheckfromSQL cells have an SQL row to delete. Other lookup kinds delete
                     ' nothing here.
-                    If lMethodCell.LookUpPtr = LookUpPtrMTCELL.CheckfromSQL Then
+                    If lMethodCell.LookUpPtr = LookUpPtrMTCELL.Sql Then
                         Dim lRndvMtCellSql As New RndvMtCellSql()
                         lRndvMtCellSql.MT = lItemToRemove.MT
                         lRndvMtCellSql.VERSION = lItemToRemove.VERSION

@@ -302,7 +302,7 @@ Namespace ParameterDefinition
                 CustomMapper.Map(lOriginalParameterDefinition, lNewPr)
 
                 'Map every property which is not read only
-                lNewPr.ALLOW_ANY_MT = If(aNewParameterDefinition.AllowAnyMethod = 0, NullableBool.Neither, aNewParameterDefinition.AllowAnyMethod)
+                lNewPr.ALLOW_ANY_MT = If(aNewParameterDefinition.AllowAnyMethod = 0, NullableBool.Undefined, aNewParameterDefinition.AllowAnyMethod)
                 lNewPr.INHERIT_AU = If(aNewParameterDefinition.InheritAttribute = 0, ThreeState.Yes, aNewParameterDefinition.InheritAttribute)
                 lNewPr.WHAT = What.MODIFICATION.ToString
 
@@ -343,9 +343,9 @@ Namespace ParameterDefinition
             lNewRndvPr.SS = 1000003
             ' A zero or missing value means unset, and the defaults apply only then.
             lNewRndvPr.ALARM_ORDER = If(lNewRndvPr.ALARM_ORDER, "abc")
-            lNewRndvPr.ALLOW_ANY_MT = If(aNewParameterDefinitionDto.AllowAnyMethod = 0, NullableBool.Neither, aNewParameterDefinitionDto.AllowAnyMethod)
+            lNewRndvPr.ALLOW_ANY_MT = If(aNewParameterDefinitionDto.AllowAnyMethod = 0, NullableBool.Undefined, aNewParameterDefinitionDto.AllowAnyMethod)
             lNewRndvPr.CALC_METHOD = If(lNewRndvPr.CALC_METHOD = 0, CalculationMethod.Evaluate, lNewRndvPr.CALC_METHOD)
-            lNewRndvPr.CONFIRM_UID = If(lNewRndvPr.CONFIRM_UID = 0, NullableBool.Neither, lNewRndvPr.CONFIRM_UID)
+            lNewRndvPr.CONFIRM_UID = If(lNewRndvPr.CONFIRM_UID = 0, NullableBool.Undefined, lNewRndvPr.CONFIRM_UID)
             lNewRndvPr.SC_LC = If(lNewRndvPr.SC_LC.HasValue, lNewRndvPr.SC_LC, 1000006)
 
             ' The lifecycle and sample lifecycle versions are always reset to the currently active

@@ -444,7 +444,7 @@ Namespace Plate
         ''' <param name="aSampleTypeVersion">Sample Type Version.</param>
         Private Function CreateSample(aSampleType As Decimal?, aSampleTypeVersion As Decimal?) As SampleFullDTO
 
-            Dim result As SampleFullDTO = Sample.Create(aSampleType, aSampleTypeVersion, ScCreatePg.No, Nothing)
+            Dim result As SampleFullDTO = Sample.Create(aSampleType, aSampleTypeVersion, ScCreatePg.ManualAssignment, Nothing)
 
             If Not result.ID.HasValue Then
                 Throw New BusinessException(String.Format(GetTranslatedException("InvalidSampleTypeID"), result.ID))

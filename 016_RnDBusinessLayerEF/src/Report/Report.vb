@@ -80,11 +80,11 @@ Public Class Report
         For Each lArg In lCommandArguments
             ' Arguments of any other value type add nothing to the command.
             Select Case lArg.VALUE_TP
-                Case ArgumentValueType.haVariable
+                Case ArgumentValueType.StaticType
                     lSb.Append(CreateParameter(lArg.ARGUMENT, lArg.VALUE))
-                Case ArgumentValueType.__DYNAMIC__
+                Case ArgumentValueType.Dynamic
                     lSb.Append(GetHandledDynamicParameter(lArg.ARGUMENT, lArg.VALUE))
-                Case ArgumentValueType.__CUSTOM_FUNCTION__
+                Case ArgumentValueType.FunctionBased
                     Dim lValue As String = GetCustomFunctionReturnValue(lArg.CF)
                     ' An empty or failed custom function result omits the argument entirely, not
                     ' just its value.

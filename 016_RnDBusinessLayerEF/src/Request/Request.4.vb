@@ -59,7 +59,7 @@ Partial Friend Class Request
                 lChildInitializerStub.TemplateVersion = lRTData.VERSION
                 lChildInitializerStub.ShortDescription = aChildRequestShortDescription
                 Dim lExtendedParameters As New List(Of ExtendedParameter)
-                Dim lRequestDTOItem As RequestFullDTO = CreateRequestInternal(lChildInitializerStub, lExtendedParameters, RqCreateSc.Unknown, lContextKeys, Nothing, lRequestDTO)
+                Dim lRequestDTOItem As RequestFullDTO = CreateRequestInternal(lChildInitializerStub, lExtendedParameters, RqCreateSc.Undefined, lContextKeys, Nothing, lRequestDTO)
                 ' When creation returns Nothing, no link is stored and the sequence is not
                 ' advanced, so SEQ values stay gapless.
                 If Not lRequestDTOItem Is Nothing Then

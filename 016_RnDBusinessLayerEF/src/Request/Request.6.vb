@@ -78,7 +78,7 @@ Namespace Request
                     ' child requests, so they carry the flag as well.
                     _ebl.Add(New ExtendedParameter With {.ParameterType = "PlanRequest", .ParameterValue = "True"})
 
-                    Dim _rCreated = CreateRequestInternal(_rq, _ebl, RqCreateSc.Unspecified, aContext)
+                    Dim _rCreated = CreateRequestInternal(_rq, _ebl, RqCreateSc.Undefined, aContext)
 
                     If _rCreated IsNot Nothing Then
 
@@ -253,7 +253,7 @@ Namespace Request
                 _request = aRequestFullDTO
             Else
                 ' The preference is always Unspecified on this path.
-                _request = CreateRequestInternal(_requestGenerator, _extendedBLs, RqCreateSc.Unspecified, _contextList)
+                _request = CreateRequestInternal(_requestGenerator, _extendedBLs, RqCreateSc.Undefined, _contextList)
             End If
 
             If _template.ChildRequestTemplates.Any Then

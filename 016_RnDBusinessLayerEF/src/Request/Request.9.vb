@@ -217,7 +217,7 @@ Namespace Request
           If parameterGroup.Delay Is Nothing Then
             parameterGroup.Delay = 0D
           End If
-          If parameterGroup.DelayUnit = DelayUnit.DefaultUnspecified Then
+          If parameterGroup.DelayUnit = DelayUnit.Undefined Then
             parameterGroup.DelayUnit = DelayUnit.Day
           End If
           parameterGroup.ManuallyAdded = NullableBool.True

@@ -102,7 +102,7 @@ Namespace Sample
             ' AndAlso binds tighter than OrElse, so Basic always creates parameter groups, while
             ' Default creates them only when no info field is mandatory. Any other preference
             ' leaves the list empty.
-            If lSampleCreationUserPreference = ScCreatePg.Basic OrElse lSampleCreationUserPreference = ScCreatePg.Default AndAlso Not HasMandatoryInfoFields(lResult) Then
+            If lSampleCreationUserPreference = ScCreatePg.OnSampleCreation OrElse lSampleCreationUserPreference = ScCreatePg.WhenInfoAvailable AndAlso Not HasMandatoryInfoFields(lResult) Then
 
                 If aParameterGroups Is Nothing Then
                     ParameterGroups.SetContextResolver(lAfCustomContext.ContextResolver)
@@ -307,7 +307,7 @@ Namespace Sample
             Select Case aSampleCreationUserPreference
                 ' The Default preference always gets class "1". Other preferences take the
                 ' template's class.
-                Case ScCreatePg.Default
+                Case ScCreatePg.WhenInfoAvailable
                     lResult.SC_CLASS = "1"
                 Case Else
                     If aSampleType IsNot Nothing Then

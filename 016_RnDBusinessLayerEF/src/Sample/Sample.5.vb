@@ -65,7 +65,7 @@ Namespace Sample
 
             Dim extendedParameters As New List(Of ExtendedParameter)
 
-            Return CreateInternal(initializer, extendedParameters, contextKeyList, ScCreatePg.DEFAULT, Nothing, Nothing, Nothing)
+            Return CreateInternal(initializer, extendedParameters, contextKeyList, ScCreatePg.WhenInfoAvailable, Nothing, Nothing, Nothing)
         End Function
 
         ''' <summary>
@@ -192,7 +192,7 @@ Namespace Sample
             ' The link cell is keyed by the parent template's RT and VERSION plus the sample type
             ' and its Sequence within the template.
             Dim requestTemplateLinkCell = Session.Context.RndvRtSt.FindFast(Session.Context, aParentRequestTemplate.RT, aParentRequestTemplate.VERSION, aSampleType.SampleType, aSampleType.Sequence)
-            Dim sample = CreateInternal(initializer, extendedParameters, aContext, ScCreatePg.DEFAULT, aInfoCards, aParameterGroups, requestTemplateLinkCell)
+            Dim sample = CreateInternal(initializer, extendedParameters, aContext, ScCreatePg.WhenInfoAvailable, aInfoCards, aParameterGroups, requestTemplateLinkCell)
             Return sample
         End Function
 

@@ -57,7 +57,7 @@ Namespace Sample
                     Dim lRecord As AttributeDTO = CustomMapper.RndvScIcAu_DtoCompiled.Invoke(lItem)
                     ' Without the GMP license, CommentRequired is always reported as Default,
                     ' whatever is stored.
-                    lRecord.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lRecord.CommentRequired, NullableBool.[Default])
+                    lRecord.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lRecord.CommentRequired, NullableBool.Undefined)
                     lRecord.Format = lItem.RndvAu.FORMAT
                     lRecord = FormatAttributeValueIfPossible(lRecord)
                     result.Add(lRecord)

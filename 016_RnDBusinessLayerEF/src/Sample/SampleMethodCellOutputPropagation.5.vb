@@ -217,7 +217,7 @@ Namespace Sample
 			Select Case tSaveId
 				Case SaveId.Unit
 					aMethodStub.Unit = aStringValue
-				Case SaveId.Start
+				Case SaveId.ExecutionStartDate
 					Dim tExecutionStartDateValue As DateTimeOffset
 					' Text that does not parse leaves the existing property value unchanged.
 					' Return only ends this one update.
@@ -225,7 +225,7 @@ Namespace Sample
 						Return
 					End If
 					aMethodStub.ExecutionStartDate = tExecutionStartDateValue
-				Case SaveId.[End]
+				Case SaveId.ExecutionEndDate
 					Dim tExecutionEndDateValue As DateTimeOffset
 					If Not DateTimeOffset.TryParse(aStringValue, tExecutionEndDateValue) Then
 						Return
@@ -237,9 +237,9 @@ Namespace Sample
 						Return
 					End If
 					aMethodStub.Executor = tExecutor
-				Case SaveId.Cost
+				Case SaveId.RealCost
 					aMethodStub.RealCost = aStringValue
-				Case SaveId.Time
+				Case SaveId.RealTime
 					aMethodStub.RealTime = aStringValue
 				Case SaveId.Accuracy
 					aMethodStub.Accuracy = aFloatValue
@@ -265,7 +265,7 @@ Namespace Sample
 					aMethodStub.Format = aStringValue
 				Case SaveId.MethodClass
 					aMethodStub.MethodClass = aStringValue
-				Case SaveId.MethodVersion
+				Case SaveId.MethodDefinitionVersion
 					Dim tMethodDefinitionVersion As Decimal
 					If Not Decimal.TryParse(aStringValue, tMethodDefinitionVersion) Then
 						Return
@@ -277,7 +277,7 @@ Namespace Sample
 						Return
 					End If
 					aMethodStub.PlannedEquipment = tPlannedEquipment
-				Case SaveId.PlannedEquipmentProfileVersion
+				Case SaveId.PlannedEquipmentVersion
 					Dim tPlannedEquipmentDefinitionVersion As Decimal
 					If Not Decimal.TryParse(aStringValue, tPlannedEquipmentDefinitionVersion) Then
 						Return

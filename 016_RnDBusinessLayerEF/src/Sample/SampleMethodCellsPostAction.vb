@@ -66,7 +66,7 @@ Namespace Sample
             Dim selectedCell = aMethod.MethodCells.Single(Function(x) x.CellId = aSelectedCellId)
 
             'Reset to default value in case compilation is disabled
-            If (aActions And PostActionType.Compile) = PostActionType.Compile Then
+            If (aActions And PostActionType.Calculation) = PostActionType.Calculation Then
 
                 lCalculationResultDTO.WasPerformed = True
 
@@ -101,7 +101,7 @@ Namespace Sample
                 }
             End If
 
-            If (aActions And PostActionType.Validate) = PostActionType.Validate Then
+            If (aActions And PostActionType.Validation) = PostActionType.Validation Then
                 ' Clone the MethodDto from Front end Because it validation alter the object MethodDto 
                 Dim MethodDtoClone = Newtonsoft.Json.JsonConvert.DeserializeObject(Of MethodFullDTO)(Newtonsoft.Json.JsonConvert.SerializeObject(aMethod))
                 ' Validation gets the clone, so aMethod stays unchanged for the formatting and
@@ -145,7 +145,7 @@ Namespace Sample
             ' Only a button cell with PostActionMethod requested takes the button path. Every
             ' other case, including a request without PostActionMethod, falls to
             ' ExecutePostAction, which runs whenever the cell names a post-action function.
-            If (aActions And PostActionType.PostActionMethod) = PostActionType.PostActionMethod AndAlso selectedCell.CellType = CellType.Button Then
+            If (aActions And PostActionType.PostAction) = PostActionType.PostAction AndAlso selectedCell.CellType = CellType.Button Then
                 buttonResult = ExecuteButtonAction(aMethod, selectedCell)
 
                 If buttonResult IsNot Nothing Then

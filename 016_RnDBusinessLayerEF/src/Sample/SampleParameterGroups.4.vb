@@ -62,9 +62,9 @@ Partial Class SampleParameterGroups
                 Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileContextNotFound"), aRndvSt.CONTEXT))
             End If
 
-            If context.FILTER_TYPE = FilterType.FilterOutEntriesByContextKey.GetDescription Then
+            If context.FILTER_TYPE = FilterType.Standard.GetDescription Then
                 Return ContextKeys.ApplyContextKeyFilters(aRndvStPps, aRndvSt, aContext)
-            ElseIf context.FILTER_TYPE = FilterType.SelectParameterGroupsByCustomCode.GetDescription Then
+            ElseIf context.FILTER_TYPE = FilterType.Custom.GetDescription Then
                 Dim contextKeyFilterFunction = CustomFunctionResolver.GetCustomFunction(Of CustomFunctionTypes.IContextKeyFilterFunction)(context.CF)
                 If contextKeyFilterFunction Is Nothing Then
                     Throw New BusinessException(GetTranslatedException("CustomContentKeyFunctionNotFound"))

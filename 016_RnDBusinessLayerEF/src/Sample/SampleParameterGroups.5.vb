@@ -113,7 +113,7 @@ Partial Public Class SampleParameterGroups
         aParameterGroupStub.Reanalysis = 0
         aParameterGroupStub.ParameterGroupNode = 0
         ' A delay unit of None defaults to Day; any other unit is kept.
-        aParameterGroupStub.DelayUnit = If(aParameterGroupStub.DelayUnit = DelayUnit.None, DelayUnit.Day, aParameterGroupStub.DelayUnit)
+        aParameterGroupStub.DelayUnit = If(aParameterGroupStub.DelayUnit = DelayUnit.Undefined, DelayUnit.Day, aParameterGroupStub.DelayUnit)
         aParameterGroupStub.ReferenceDate = TimeZone.ClientTimeZoneNow
         aParameterGroupStub.ParameterGroupClass = String.Empty
         aParameterGroupStub.AssignDate = TimeZone.ClientTimeZoneNow

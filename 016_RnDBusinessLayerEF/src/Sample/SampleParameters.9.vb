@@ -201,7 +201,7 @@ Namespace Sample
             lParameterStub.Parameter = lMixedParameterDTO.ParameterDefinition
             lParameterStub.ParameterVersion = lMixedParameterDTO.ParameterDefinitionVersion
             lParameterStub.Delay = 0
-            lParameterStub.DelayUnit = DelayUnit.NotAvailable
+            lParameterStub.DelayUnit = DelayUnit.Undefined
             lParameterStub.ParameterClass = String.Empty
             lParameterStub.LifeCycle = Nothing
             lParameterStub.LifeCycleVersion = Nothing

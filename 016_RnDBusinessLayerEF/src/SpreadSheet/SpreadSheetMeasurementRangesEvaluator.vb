@@ -39,7 +39,7 @@ Namespace SpreadSheet
 			mTargetColumn = If(String.IsNullOrWhiteSpace(lMeasurementRanges.Target), 0, ColumnLetterToColumnIndex(lMeasurementRanges.Target))
 			If lMeasurementRanges.DilutionType.HasValue Then
 				Select Case CInt(lMeasurementRanges.DilutionType)
-					Case CInt(SpreadSheetDilutionType.ColumnOnly)
+					Case CInt(SpreadSheetDilutionType.Column)
 						mDilutionColumn = ColumnLetterToColumnIndex(lMeasurementRanges.Dilution)
 					Case Else
 						Dim lMatch As Match = mDilutionRegEx.Match(lMeasurementRanges.Dilution)

@@ -43,6 +43,16 @@ namespace RnD.Common.Enums
         /// None
         /// </summary>
         [Description("N")]
-        N = 6
+        N = 6,
+
+        // Calculation methods the business layer (016) names that have no stored code here.
+        /// <summary>
+        /// Evaluate
+        /// </summary>
+        Evaluate,
+        /// <summary>
+        /// Sum
+        /// </summary>
+        Sum
     }
 }

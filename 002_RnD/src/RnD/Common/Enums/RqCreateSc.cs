@@ -16,5 +16,11 @@ namespace RnD.Common.Enums
         OnRequestCreation = 1,
         WhenInfoAvailable = 2,
         ManualAssignment = 3,
+
+        // A creation preference the business layer (016) names that has no stored number here.
+        /// <summary>
+        /// Project Source Code
+        /// </summary>
+        ProjectSourceCode
     }
 }

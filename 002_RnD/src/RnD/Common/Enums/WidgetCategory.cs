@@ -43,6 +43,11 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The widget is used for SCC
         /// </summary>
-        SCC
+        SCC,
+
+        /// <summary>
+        /// Shortcut Widget
+        /// </summary>
+        ShortcutWidget
     }
 }
