@@ -58,4 +58,26 @@ Public Class Values(Of TPpsgIiCell As Global.RnD.Common.Interfaces.IPPSGCellEnti
 End Class
 
 Public NotInheritable Class PPSGPropertyValue
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' The value a grid row stub holds in the column aFieldName (its property of that name, case
+    ''' ignored): a number goes to ValueF, text to ValueS; a column the row has no property for
+    ''' gives an empty value.
+    ''' </summary>
+    Public Shared Function GetPropertyValue(Of TPpsgIiCell As Global.RnD.Common.Interfaces.IPPSGCellEntity)(aFieldName As String, aRow As Object) As Values(Of TPpsgIiCell)
+        Dim lProperty = If(aRow Is Nothing OrElse String.IsNullOrEmpty(aFieldName), Nothing,
+                           aRow.GetType().GetProperty(aFieldName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase))
+        If lProperty Is Nothing Then Return New Values(Of TPpsgIiCell)()
+        Dim lValue = lProperty.GetValue(aRow)
+        If lValue Is Nothing Then Return New Values(Of TPpsgIiCell)()
+        Dim lType = If(Nullable.GetUnderlyingType(lProperty.PropertyType), lProperty.PropertyType)
+        If lType Is GetType(Double) OrElse lType Is GetType(Decimal) OrElse lType Is GetType(Single) OrElse lType Is GetType(Integer) OrElse lType Is GetType(Long) Then
+            Return New Values(Of TPpsgIiCell)(Nothing, Convert.ToDouble(lValue, Globalization.CultureInfo.InvariantCulture))
+        End If
+        Return New Values(Of TPpsgIiCell)(Convert.ToString(lValue, Globalization.CultureInfo.InvariantCulture), Nothing)
+    End Function
+
 End Class
