@@ -30,6 +30,7 @@ Namespace PivotTable
             End Get
         End Property
 
+        Private mLayout As Layout.Layout
         Private ReadOnly Property Layout As Layout.Layout
             Get
                 If mLayout Is Nothing Then mLayout = New Layout.Layout(Session)

@@ -314,7 +314,7 @@ Namespace Plate
                 Throw New BusinessException(String.Format(GetTranslatedException("NoActivePlateWellLayoutFoundWithID"), (lWellLayoutId)))
             End If
 
-            Dim lLayoutDetailList = lLayoutBL.GetLayoutDetails(lWellLayoutId.Value, lWellLayoutHeader.ObjectVersion)
+            Dim lLayoutDetailList = lLayoutBL.GetLayoutDetails(lWellLayoutId.Value, lWellLayoutHeader.ObjectVersion.Value)
             lPlateWellColumnDefinitions.PlateWellColumnDefinitions = New List(Of PlateDetailsColumnDefinition)()
             For Each lLayoutDetail In lLayoutDetailList
                 lPlateWellColumnDefinitions.PlateWellColumnDefinitions.Add(GetColumnDefinitionsForLayoutDetail(lLayoutDetail))

@@ -53,7 +53,7 @@ Namespace Sample
             ' With no layout fields the result is empty. Only saved rows are read here, unlike
             ' GetAll.
             If aLayoutFields IsNot Nothing Then
-                Dim layoutAttributes As List(Of Decimal) = Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields).AttributeIds
+                Dim layoutAttributes As List(Of Decimal) = Global.RnD.BusinessLayer.EF.Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields).AttributeIds
                 For Each atId As Decimal In layoutAttributes
                     ' Output is grouped by the order of attribute IDs from the layout, then by
                     ' AUSEQ within each ID.

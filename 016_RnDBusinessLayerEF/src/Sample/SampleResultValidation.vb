@@ -190,7 +190,7 @@ Partial Public Class SampleResultValidation
                                                                             lTaskTypeDescription,
                                                                             aPreference)
         ' The result is a query, so each Count or ElementAt on it can evaluate it again.
-        Return lLayout.GetLayoutDetails(lLayoutHeader.ID, aLayoutType)
+        Return lLayout.GetLayoutDetails(lLayoutHeader.ID.Value, aLayoutType)
     End Function
 
     Private Function GetGridHeader(aSamples As List(Of SampleFullDTO), aSkip As Integer,

@@ -218,7 +218,7 @@ Public Partial Class Workflow
         End If
 
         ' Map additional fields
-        Dim helperResult = Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields)
+        Dim helperResult = Global.RnD.BusinessLayer.EF.Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields)
         MapAttributesFromLayout(helperResult.AttributeIds, lRequestMapping)
         MapInfoFieldsFromLayout(helperResult.InfoFieldIds, lRequestMapping)
 
