@@ -50,7 +50,7 @@ Namespace Attribute
         ''' <summary>
         ''' The new row takes the parent's keys and, without a Sequence, the next AUSEQ.
         ''' </summary>
-        Private Function AddAttribute(ByVal aNewAttributeDTO As BusinessLayer.Interfaces.Model.AttributeDTO, ByVal aOperationalEntity As TEntity) As Boolean
+        Protected Function AddAttribute(ByVal aNewAttributeDTO As BusinessLayer.Interfaces.Model.AttributeDTO, ByVal aOperationalEntity As TEntity) As Boolean
             Dim lAttributeEntity As New TAttributeEntityType
             CustomMapper.Map(aNewAttributeDTO, lAttributeEntity)
             MapEntityKeys(lAttributeEntity, aOperationalEntity)

@@ -88,7 +88,7 @@ Namespace Pricebook
             RemoveAttribute(aAttributeDTO)
         End Sub
 
-        Public Sub UpdateAttribute(ByVal aAttributeDTO As AttributeDTO) Implements IPriceAttributeBase.UpdateAttribute
+        Public Sub UpdateAttribute(ByVal aAttributeDTO As AttributeDTO) Implements IPriceAttributes.UpdateAttribute
             ' A price attribute is found by price, attribute ID and sequence, and only its value
             ' is changed.
             Dim lAttribute = Me.Session.Context.RndvPcAu.FindFast(Me.Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ID, aAttributeDTO.Sequence)

@@ -87,7 +87,7 @@ Namespace Pricebook
         ''' Gets prices headers by the given filter criteria
         ''' </summary>
         ''' <param name="aTaskFilters">Collection of task filters</param>
-        Public Function GetHeaders(ByVal aTaskFilters As List(Of TaskFilterDTO)) As IQueryable(Of PriceHeaderDTO)
+        Public Function GetHeaders(ByVal aTaskFilters As List(Of TaskFilterDTO)) As IQueryable(Of PriceHeaderDTO) Implements IPrices.GetHeaders
             ' Returns the projected query without executing it. Unlike GetHeadersForOpenWizard, it
             ' has no paging, no count and no per-row enrichment.
             Return DynamicQueryHelper.GetHeaders(Of RndvPc, PriceHeaderDTO)(aTaskFilters, ModelAssemblers.PriceAssembler.RndvPc_HeaderDto)
@@ -272,7 +272,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
             If aStandardOnly Then
                 ' The filter is applied after projection, so Behaviour is compared on the DTO
                 ' produced by RndvPcTypes_TypeDto.
-                lReturn = lReturn.Where(Function(x) x.Behaviour = PriceTypeBehaviour.Standard)
+                lReturn = lReturn.Where(Function(x) x.Behaviour = PriceBehaviour.Standard)
             End If
             ' Count and list run as two separate queries over the same filtered source.
             Return New ODataWrapper(Of PriceTypeDTO)() With {.count = lReturn.Count(), _
