@@ -29,7 +29,7 @@ Namespace Scheduler
         Public Function GetTestPlan(aEventId As Decimal) As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.SchedulerEventTestPlanDTO)
             Dim result = (From x In Me.Session.Context.RndvSchEvTestPlan Where x.EV = aEventId).Select(RnD.BusinessLayer.EF.ModelAssemblers.SchedulerAssembler.SchedulerEventTestPlan).ToList
 
-            For Each testPlan In result
+            For Each testPlan As RnD.BusinessLayer.Interfaces.Model.SchedulerEventTestPlanDTO In result
                 Dim testPlanTextInfo As IHasDescriptions = Nothing
 
                 Select Case testPlan.ObjectType
