@@ -7814,6 +7814,47 @@ Namespace Common
             Return aTarget
         End Function
 
+        Public Shared Function Map(aSource As bli.Model.SampleTypeFullDTO, aTarget As efm.RndvSt) As efm.RndvSt
+            If aTarget Is Nothing Then aTarget = New efm.RndvSt()
+            aTarget.ST = aSource.ID.GetValueOrDefault()
+            aTarget.VERSION = aSource.ObjectVersion.GetValueOrDefault()
+            aTarget.EFFECTIVE_FROM = aSource.EffectiveFrom
+            aTarget.EFFECTIVE_TILL = aSource.EffectiveTill
+            aTarget.DESCRIPTION = aSource.Description
+            aTarget.IS_TEMPLATE = aSource.IsTemplate
+            aTarget.CONFIRM_USERID = aSource.ConfirmUserId
+            aTarget.SHELF_LIFE_VAL = aSource.ShelfLifeValue
+            aTarget.SHELF_LIFE_UNIT = aSource.ShelfLifeUnit
+            aTarget.FREQ_TP = aSource.FrequencyType
+            aTarget.FREQ_VAL = aSource.FrequencyValue
+            aTarget.FREQ_UNIT = aSource.FrequencyUnit
+            aTarget.INVERT_FREQ = aSource.InvertFrequency
+            aTarget.LAST_SCHED = aSource.LastScheduled
+            aTarget.LAST_CNT = aSource.LastCount
+            aTarget.LAST_VAL = aSource.LastValue
+            aTarget.PRIORITY = aSource.Priority
+            aTarget.LABEL_FORMAT = aSource.LabelFormat
+            aTarget.DESCR_DOC = aSource.DescriptionDocument
+            aTarget.DESCR_DOC_VERSION = aSource.DescriptionDocumentVersion
+            aTarget.ALLOW_ANY_PP = aSource.AllowAnyParameterProfile
+            aTarget.ALLOW_ANY_IP = aSource.AllowAnyInfoProfile
+            aTarget.SC_LC = aSource.SampleLifeCycleID
+            aTarget.SC_LC_VERSION = aSource.SampleLifeCycleVersion
+            aTarget.INHERIT_AU = aSource.InheritAttribute
+            aTarget.INHERIT_GK = aSource.InheritGroupKey
+            aTarget.ST_CLASS = aSource.SampleTypeClass
+            aTarget.LOG_HS = aSource.LogHistory
+            aTarget.LC_VERSION = aSource.LifecycleVersion
+            aTarget.SHORT_DESC = aSource.ShortDescription
+            aTarget.LC = aSource.LifeCycle
+            aTarget.SS = aSource.Status
+            aTarget.ACTIVE = aSource.Active
+            aTarget.ALLOW_MODIFY = aSource.AllowModify
+            aTarget.UNIQUE_ID = aSource.UNIQUE_ID
+            aTarget.AR = aSource.AccessRight
+            Return aTarget
+        End Function
+
         Public Shared Function Map(aSource As bli.Model.SampleTypeInfoProfileFullDTO, aTarget As efm.RndvStIp) As efm.RndvStIp
             If aTarget Is Nothing Then aTarget = New efm.RndvStIp()
             aTarget.ST = aSource.ST.GetValueOrDefault()

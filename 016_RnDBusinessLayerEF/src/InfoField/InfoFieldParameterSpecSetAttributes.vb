@@ -196,7 +196,7 @@ Namespace InfoField
             End If
 
             Dim lAttribute = Session.Context.RndvAu.FindFast(Session.Context, aAu, lVersion)
-            lAttribute.Map(lAttr)
+            CustomMapper.Map(lAttribute, lAttr)
 
             ' Without the GMP licence a comment is never required, whatever the attribute says.
             lAttr.CommentRequired = If(Session.Licenses.RnDSuiteGMP, lAttr.CommentRequired, NullableBool.False)

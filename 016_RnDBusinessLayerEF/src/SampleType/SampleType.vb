@@ -82,7 +82,7 @@ Namespace SampleType
             Dim lResult As SampleTypeHeaderDTO
             If lSampleType IsNot Nothing Then
                 Dim lHeader = New SampleTypeHeaderDTO()
-                lSampleType.Map(lHeader)
+                CustomMapper.Map(lSampleType, lHeader)
                 lResult = lHeader
             Else
                 lResult = Nothing
@@ -111,7 +111,7 @@ Namespace SampleType
             Dim lResult As SampleTypeHeaderDTO
             If lSampleType IsNot Nothing Then
                 Dim lHeader = New SampleTypeHeaderDTO()
-                lSampleType.Map(lHeader)
+                CustomMapper.Map(lSampleType, lHeader)
                 lResult = lHeader
             Else
                 lResult = Nothing
@@ -197,7 +197,7 @@ Namespace SampleType
             Dim lResult As SampleTypeFullDTO
             If lSampleType IsNot Nothing Then
                 Dim lFull = New SampleTypeFullDTO()
-                lSampleType.Map(lFull)
+                CustomMapper.Map(lSampleType, lFull)
                 lResult = lFull
             Else
                 lResult = Nothing
@@ -404,7 +404,7 @@ Namespace SampleType
             lDefaultSampleTypeDTO.ST = SequenceGenerator.GetSequence(Of SampleTypeRecord)()
             lDefaultSampleTypeDTO.VERSION = 1
 
-            lDefaultSampleTypeDTO.Map(lDefaultSampleTypeFullDTO)
+            CustomMapper.Map(lDefaultSampleTypeDTO, lDefaultSampleTypeFullDTO)
 
             Dim lAccessRightsManager = New AccessRightsManager(Session)
             lDefaultSampleTypeFullDTO.LifeCycleDescription = lDefaultLifeCycleDTO.NAME
@@ -446,7 +446,7 @@ Namespace SampleType
                     InsertSampleType(aNewSampleType, , aOldSampleType)
                 End If
             Else
-                aNewSampleType.Map(lSampleType)
+                CustomMapper.Map(aNewSampleType, lSampleType)
 
                 ' A NotDefined value is never stored: ALLOW_ANY_PP falls back to False and
                 ' INHERIT_AU to Yes.
@@ -465,7 +465,7 @@ Namespace SampleType
             Dim lNewSampleType As New SampleTypeRecord
             Dim lOldSampleType As New SampleTypeRecord
 
-            aNewSampleTypeDto.Map(lNewSampleType)
+            CustomMapper.Map(aNewSampleTypeDto, lNewSampleType)
 
             ' Short descriptions must be unique across sample types, ignoring case. Rows with the
             ' same ST are excluded, so every version of one sample type may share a description.
@@ -514,7 +514,7 @@ Namespace SampleType
                 lNewSampleType.WHAT = What.ObjectCreated.ToString()
             Else
                 lNewSampleType.WHAT = What.ObjectUpdated.ToString()
-                aOldSampleTypeDto.Map(lOldSampleType)
+                CustomMapper.Map(aOldSampleTypeDto, lOldSampleType)
                 lNewSampleType.SetAuditWhatDescription(lNewSampleType.WHAT, Session, lOldSampleType, Nothing)
             End If
 
