@@ -295,6 +295,10 @@ Namespace Common
 
 #End Region
         Public Class PropertyNamesForFiltering
+            ''' <summary>
+            ''' The task key column type (child entity) these names belong to.
+            ''' </summary>
+            Public Property ColumnType As String
             Public Property EntityTypeNames As List(Of String)
             Public Property EntityIdName As String
             Public Property EntityValueMainName As String

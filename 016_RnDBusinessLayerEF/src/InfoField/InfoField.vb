@@ -19,6 +19,8 @@ Namespace InfoField
 		Inherits RnD.BusinessLayer.EF.Base.BusinessObject
 		Implements RnD.BusinessLayer.Interfaces.InfoField.IInfoField
 
+		Private Shared ReadOnly Log As LorriVio.Logger.ILog
+
 		''' <summary>
 		''' One logger, named after this type, is shared by all instances.
 		''' </summary>
@@ -37,7 +39,7 @@ Namespace InfoField
 			Return Me.ValidateInfoField(aInfoFieldId, aInfoFieldNodeNumber, aInfoCardId, aInfoCardNodeNumber, aTargetCf, lParentDTO)
 		End Function
 
-		Public Function ValidateInfoField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aTargetCf As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As InfoFieldValidationResult
+		Public Function ValidateInfoField(aInfoFieldId As Decimal?, aInfoFieldNodeNumber As Decimal?, aInfoCardId As Decimal?, aInfoCardNodeNumber As Decimal?, aTargetCf As String, aParentDTO As RnD.BusinessLayer.Interfaces.Model.Interfaces.IHasInfoCards) As InfoFieldValidationResult Implements RnD.BusinessLayer.Interfaces.InfoField.IInfoField.ValidateInfoField
 
 			Dim lInfoCardDto As InfoCardFullDTO = GetInfoCard(aInfoCardId, aInfoCardNodeNumber, aParentDTO)
 			Dim lInstance As CustomFunctionTypes.IInfoFieldValidationFunction(Of IInfoCard) = CustomFunctionResolver.GetCustomFunction(Of IInfoFieldValidationFunction(Of IInfoCard))(aTargetCf)

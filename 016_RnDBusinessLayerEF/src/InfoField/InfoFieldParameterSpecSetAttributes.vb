@@ -15,6 +15,8 @@ Namespace InfoField
             MyBase.New(aSession)
         End Sub
 
+        Private mAttributeValueList As Attribute.AttributeValueList
+
         Private ReadOnly Property AttributeValueList As Attribute.AttributeValueList
             Get
                 ' Created on first use and reused for the life of this instance.

@@ -31,7 +31,7 @@ Namespace InfoFieldDefinition
         Private _mDefinitionAttributes As InfoFieldDefinitionAttributes
         Private _mDefinitionValueList As InfoFieldDefinitionValueList
         Private _InfoFieldLayouts As InfoFieldLayouts
-        Private _mBelmebex As RnD.BusinessLayer.Interfaces.IBelmebex
+        Private _mBelmebex As RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory
 
 #End Region
 

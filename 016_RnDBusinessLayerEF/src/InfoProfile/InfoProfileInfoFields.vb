@@ -39,7 +39,7 @@ Namespace InfoProfile
     Dim mDynamicQuery As DynamicQueryHelper
     Dim mInfoProfileInfoFieldAttributes As InfoProfileInfoFieldAttributes
     Dim mDefinitionValueList As InfoFieldDefinitionValueList
-    Dim mBelmebex As IBelmebex
+    Dim mBelmebex As RnD.BusinessLayer.Interfaces.Belmebex.IBelmebexBusinessObjectFactory
     Dim mInfoFieldInfoProfileFormulas As InfoProfileInfoFieldFormulas
     Dim mInfoFieldSpreadSheet As InfoFieldSpreadSheet
     Dim mDocument As Document
