@@ -24,6 +24,7 @@ Namespace Sample
         Private mTimeZone As Timezone.TimeZone
         Private mOutputPropagation As SampleMethodCellOutputPropagation
         Private mSpreadSheetMethodCell As SampleSpreadSheetMethodCell
+        Private mValueList As MethodDefinition.MethodCellValueList
 
         Friend Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
@@ -50,6 +51,13 @@ Namespace Sample
             Get
                 If mSpreadSheetMethodCell Is Nothing Then mSpreadSheetMethodCell = New SampleSpreadSheetMethodCell(Session)
                 Return mSpreadSheetMethodCell
+            End Get
+        End Property
+
+        Private ReadOnly Property ValueList As MethodDefinition.MethodCellValueList
+            Get
+                If mValueList Is Nothing Then mValueList = New MethodDefinition.MethodCellValueList(Session)
+                Return mValueList
             End Get
         End Property
 
@@ -84,13 +92,13 @@ Namespace Sample
         End Function
 
         ''' <summary>
-        ''' The value list of a cell of the method definition, in its sequence.
+        ''' The value list of a cell of the method definition (RndvMtCell of method aMethodId at version
+        ''' aCellVersion), filled as the definition's cells are: its fixed list or its lookup.
         ''' </summary>
         Public Function GetValueListForMethodCell(aMethodId As Decimal?, aCellId As Decimal?, aCellVersion As Decimal?) As ValueList(Of ValueListBaseDTO) Implements ISampleMethodCells.GetValueListForMethodCell
-            Dim lItems = Session.Context.RndvMtCellList.Where(Function(x) x.MT = aMethodId.Value AndAlso x.VERSION = aCellVersion.Value AndAlso x.CELL = aCellId.Value).
-                OrderBy(Function(x) x.SEQ).ToList().
-                Select(Function(x) New ValueListBaseDTO With {.Sequence = x.SEQ, .Value_F = x.VALUE_F, .Value_S = x.VALUE_S})
-            Return New ValueList(Of ValueListBaseDTO)(lItems)
+            Dim lCell = Session.Context.RndvMtCell.FindFast(Session.Context, aMethodId, aCellVersion, aCellId)
+            If lCell Is Nothing Then Return New ValueList(Of ValueListBaseDTO)
+            Return ValueList.FillValueList(lCell, ValueList.GetValueListType(lCell.LOOK_UP_PTR_MTCELL), Nothing, lCell.FORMAT, True, False)
         End Function
 
 #End Region
