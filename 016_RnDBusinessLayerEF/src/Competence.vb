@@ -55,8 +55,8 @@ Partial Public Class Competence
         Dim xCompRec As New RndvCm
 
         'Set the competence life-cycle description from the default life cycle
-        Dim xDef = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectTypes.O_N_SKILL).Select(Function(lDef) lDef).FirstOrDefault
-        Dim xLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = xDef.DEF_LC And lLifeCycle.ACTIVE = ActiveValue.Active).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
+        Dim xDef = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.Competence).Select(Function(lDef) lDef).FirstOrDefault
+        Dim xLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = xDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
 
         ' A sequence value is taken when the empty DTO is built, even if it is never saved.
         xCompRec.CM = SequenceGenerator.GetSequence(Of RndvCm)()
@@ -174,7 +174,7 @@ Partial Public Class Competence
     ''' </summary>
     ''' <returns></returns>
     Public Function GetActiveCompetences() As IQueryable(Of CompetenceHeaderDTO) Implements ICompetence.GetActiveCompetences
-        Return Session.Context.RndvCm.Select(CustomMapper.RndvCm_Dto).OrderBy(Function(i) i.ShortDescription).Where(Function(x) x.Active = ActiveValue.Active)
+        Return Session.Context.RndvCm.Select(CustomMapper.RndvCm_Dto).OrderBy(Function(i) i.ShortDescription).Where(Function(x) x.Active = NullableBool.True)
     End Function
 
     ''' <summary>
@@ -193,7 +193,7 @@ Partial Public Class Competence
 
         ' The ordering comes before Skip and Take so pages follow a fixed order. For example, skip
         ' 20, take 10 gives rows 21 to 30 by short name.
-        Return Session.Context.RndvCm.Where(Function(x) x.ACTIVE = ActiveValue.Active).OrderBy(Function(i) i.SHORT_DESC).Select(Function(cm) cm).Select(CustomMapper.RndvCm_Dto).Where(Function(x) x.ShortDescription.ToLower.Contains(xFilterText) OrElse x.Description.ToLower.Contains(xFilterText)).Skip(aSkip).Take(aTake)
+        Return Session.Context.RndvCm.Where(Function(x) x.ACTIVE = NullableBool.True).OrderBy(Function(i) i.SHORT_DESC).Select(Function(cm) cm).Select(CustomMapper.RndvCm_Dto).Where(Function(x) x.ShortDescription.ToLower.Contains(xFilterText) OrElse x.Description.ToLower.Contains(xFilterText)).Skip(aSkip).Take(aTake)
     End Function
 
 
@@ -249,8 +249,8 @@ Partial Public Class Competence
         Dim xCompRec As New RndvCm
 
         'get the current versions of the competence life cycle and competence flag SS (used to keep history track)
-        Dim xDef = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectTypes.O_N_SKILL).First
-        Dim xLifecycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = xDef.DEF_LC And lLifeCycle.ACTIVE = ActiveValue.Active).FirstOrDefault
+        Dim xDef = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.Competence).First
+        Dim xLifecycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = xDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).FirstOrDefault
         ' First throws if this flags row is absent, which stops the insert.
         Dim xCompFlags = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = 1000006D).First
 

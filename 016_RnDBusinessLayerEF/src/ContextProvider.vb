@@ -15,6 +15,6 @@ Public Class ContextProvider
   ''' so each enumeration runs it again against mContexts.
   ''' </summary>
   Public Function GetActiveContexts() As IEnumerable(Of ContextForTaskPreferenceDTO) Implements IContextProvider.GetActiveContexts
-    Return mContexts.Where(Function(context) context.ACTIVE = RecordActiveState.Active).Select(Function(context) New ContextForTaskPreferenceDTO With {.ID = context.CONTEXT, .Description = context.DESCRIPTION})
+    Return mContexts.Where(Function(context) context.ACTIVE = NullableBool.True).Select(Function(context) New ContextForTaskPreferenceDTO With {.ID = context.CONTEXT, .Description = context.DESCRIPTION})
   End Function
 End Class

@@ -13,6 +13,32 @@ Namespace CalculationStrategy
 Partial Public MustInherit Class BaseQuantityCalculationStrategy : Inherits BusinessObject
     Implements IBoMExplosionQuantityCalculationStrategy
 
+    ''' <summary>
+    ''' What an item of a BOM explosion is, as the explosion hands it to ExecuteExplosionItemActions.
+    ''' </summary>
+    Public Enum ExplosionItemType
+        ''' <summary>
+        ''' The specification the explosion starts from.
+        ''' </summary>
+        Self
+        ''' <summary>
+        ''' A bill of material.
+        ''' </summary>
+        Bom
+        ''' <summary>
+        ''' An item with a BOM header at its own location, exploded further.
+        ''' </summary>
+        Mix
+        ''' <summary>
+        ''' An item with no BOM header at its location.
+        ''' </summary>
+        RawMaterial
+        ''' <summary>
+        ''' A specification item.
+        ''' </summary>
+        Specification
+    End Enum
+
     Private Property mConverter As Common.UnitConverter
 
     Public Sub New(aSession As Interfaces.ISession(Of RnDConnection), Optional aQuantityFormat As String = "F.3")

@@ -10,6 +10,20 @@ Namespace CalculationStrategy
     Partial Public Class PreorderQuantityCalculationStrategy
         Inherits BaseQuantityCalculationStrategy
 
+        ''' <summary>
+        ''' What ExecuteExplosionItemActions tells the explosion to do next.
+        ''' </summary>
+        Public Enum ItemActionResult
+            ''' <summary>
+            ''' Go on as usual.
+            ''' </summary>
+            None
+            ''' <summary>
+            ''' Stop here: the item's children are not recalculated.
+            ''' </summary>
+            StopCalculation
+        End Enum
+
         Protected Const mStandardContribution As Decimal = 100
 
         Public Sub New(ByVal aSession As ISession(Of RnDConnection), Optional ByVal aQuantityFormat As String = "F.3")

@@ -144,10 +144,10 @@ Namespace Common
         ' is queried only when none of them is active, so a local active entity hides any active
         ' row that exists only in the database.
         Dim resultList As List(Of TEntity) = mEntitySet.Local.AsQueryable.Where(aFilterExpression). _
-                                                          Where(Function(x) x.ACTIVE = CJEActive.Active).ToList
+                                                          Where(Function(x) x.ACTIVE = NullableBool.True).ToList
 
         If resultList.Count = 0 Then
-          resultList = mEntitySet.Where(aFilterExpression).Where(Function(x) x.ACTIVE = CJEActive.Active).ToList
+          resultList = mEntitySet.Where(aFilterExpression).Where(Function(x) x.ACTIVE = NullableBool.True).ToList
         End If
 
         ' More than one active match breaks the one-active-version rule and always raises.
@@ -173,7 +173,7 @@ Namespace Common
         ' editing and inactive. Returns Nothing if no version qualifies.
         Return mEntitySet.Where(aFilterExpression).
                     OrderByDescending(Function(x) x.VERSION).
-                    FirstOrDefault(Function(x) x.ALLOW_MODIFY = UserCanEditItem.No AndAlso x.ACTIVE = CJEActive.Inactive)
+                    FirstOrDefault(Function(x) x.ALLOW_MODIFY = AllowModify.No AndAlso x.ACTIVE = NullableBool.False)
       End Function
 
       Private Function GetVersion(aFilteredEntity As TEntity) As Decimal

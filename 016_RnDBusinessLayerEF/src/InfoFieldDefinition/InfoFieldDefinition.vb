@@ -145,7 +145,7 @@ Namespace InfoFieldDefinition
                 Dim lRndvIeSqlInstance = New RndvIeSql With {.IE = lInfoField.ID.Value,
                                               .VERSION = lInfoField.Version.Value,
                                               .SQLTEXT = lInfoField.SqlValue}
-                lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
+                lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
                 Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
             End If
 
@@ -622,7 +622,7 @@ Namespace InfoFieldDefinition
                 ' row is mapped.
                 If aComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals(lSqlProperty)) Then
                     Dim lRndvIeSqlInstance As New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
-                    lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                     'The Lookup type is changed to sql automatically when the InfoField sql value is set
                     aInfoField.LookUpPtr = LookUpPtrIE.Sql
@@ -636,7 +636,7 @@ Namespace InfoFieldDefinition
                      .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                      }
 
-                    lReference.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldReferencedObject, What).ToString
+                    lReference.WHAT = CType(What.AddInfofieldReferencedObject, What).ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lReference, aInfoField)
                     Session.Context.RndvIeReference.AddFast(Session.Context, lReference)
@@ -664,11 +664,11 @@ Namespace InfoFieldDefinition
                 Dim lRndvIeSqlInstance = Session.Context.RndvIeSql.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
                 If lRndvIeSqlInstance IsNot Nothing Then
                     lRndvIeSqlInstance.SQLTEXT = aInfoField.SqlValue
-                    lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
                     Session.Context.Entry(lRndvIeSqlInstance).CurrentValues.SetValues(lRndvIeSqlInstance)
                 Else
                     lRndvIeSqlInstance = New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
-                    lRndvIeSqlInstance.WHAT = CType(FieldLevelSecurityWhatOptions.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                 End If
             End If
@@ -683,7 +683,7 @@ Namespace InfoFieldDefinition
                 If lRndvIeReferenceInstance IsNot Nothing Then
                     lRndvIeReferenceInstance.REFERENCE = aInfoField.ReferencedObject
                     lRndvIeReferenceInstance.OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
-                    lRndvIeReferenceInstance.WHAT = CType(FieldLevelSecurityWhatOptions.ModifyInfofieldReferencedObject, What).ToString
+                    lRndvIeReferenceInstance.WHAT = CType(What.ModifyInfofieldReferencedObject, What).ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lRndvIeReferenceInstance, aInfoField)
                     Session.Context.Entry(lRndvIeReferenceInstance).CurrentValues.SetValues(lRndvIeReferenceInstance)
@@ -695,7 +695,7 @@ Namespace InfoFieldDefinition
                         .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                         }
 
-                    lReference.WHAT = CType(FieldLevelSecurityWhatOptions.ModifyInfofieldReferencedObject, What).ToString
+                    lReference.WHAT = CType(What.ModifyInfofieldReferencedObject, What).ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lReference, aInfoField)
                     Session.Context.RndvIeReference.AddFast(Session.Context, lReference)
@@ -727,7 +727,7 @@ Namespace InfoFieldDefinition
             lRndvIeInstance.MANDATORY = If(aInfoField.IsMandatory = ThreeState.Yes OrElse aInfoField.IsMandatory = ThreeState.No, aInfoField.IsMandatory, ThreeState.No)
             ' Empty inherit-attribute is stored as No. Any other value is kept.
             lRndvIeInstance.INHERIT_AU = If(aInfoField.InheritAttribute = ThreeState.Undefined, ThreeState.No, aInfoField.InheritAttribute)
-            lRndvIeInstance.WHAT = CType(FieldLevelSecurityWhatOptions.ModifyInfofield, What).ToString
+            lRndvIeInstance.WHAT = CType(What.ModifyInfofield, What).ToString
             Session.Context.Entry(lRndvIeInstance).CurrentValues.SetValues(lRndvIeInstance)
         End Sub
         ''' <summary>

@@ -108,7 +108,7 @@ Namespace ParameterDefinition
         ''' LifeCycleStatus modify mode. Only the header is mapped; child lists stay unset.
         ''' </summary>
         Friend Function GetEditableVersion(aId As Decimal?) As ParameterDefinitionFullDTO Implements IParameterDefinition.GetEditableVersion
-            Dim lEditable As [RnD].[Model].EF.RndvPr = Session.Context.RndvPr.SingleOrDefault(Function(x) x.PR = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = ActiveState.Inactive)
+            Dim lEditable As [RnD].[Model].EF.RndvPr = Session.Context.RndvPr.SingleOrDefault(Function(x) x.PR = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = NullableBool.False)
 
             If lEditable IsNot Nothing Then
                 Dim lNewParameterDefinition As New ParameterDefinitionFullDTO()
@@ -142,10 +142,10 @@ Namespace ParameterDefinition
                 ' matches only that exact version, and only while it is active. Inactive
                 ' assignments are left out silently.
                 If lAssignedMt.MT_VERSION = Decimal.MinusOne Then
-                    lActualRndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = lAssignedMt.MT AndAlso x.ACTIVE = ActiveState.Active)
+                    lActualRndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = lAssignedMt.MT AndAlso x.ACTIVE = NullableBool.True)
 
                 Else
-                    lActualRndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = lAssignedMt.MT AndAlso x.VERSION = lAssignedMt.MT_VERSION.Value AndAlso x.ACTIVE = ActiveState.Active)
+                    lActualRndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = lAssignedMt.MT AndAlso x.VERSION = lAssignedMt.MT_VERSION.Value AndAlso x.ACTIVE = NullableBool.True)
                 End If
 
                 If lActualRndvMt IsNot Nothing Then
@@ -231,7 +231,7 @@ Namespace ParameterDefinition
             ' lifecycle. Without them a NullReferenceException is thrown.
             Dim lFirstLifeCycleStateTransition As RndvLcTr = (From lSs In Session.Context.RndvLcTr Where lSs.LC = lDefault.DEF_LC AndAlso lSs.SS_FROM = 1000002 Select lSs).FirstOrDefault()
             Dim lFirstFlag As RndvSs = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lFirstLifeCycleStateTransition.SS_TO Select lFlags).FirstOrDefault()
-            Dim lDefaultLifeCycleData As RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefault.DEF_LC And lLifeCycle.ACTIVE = ActiveState.Active Select lLifeCycle).FirstOrDefault()
+            Dim lDefaultLifeCycleData As RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefault.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True Select lLifeCycle).FirstOrDefault()
 
             lNewRndvPr.PR = SequenceGenerator.GetSequence(Of RndvPr)()
 

@@ -5030,6 +5030,23 @@ namespace RnD.Common.Enums {
         /// <summary>
         /// Update Pp Pr Au
         /// </summary>
-        UpdatePpPrAu
+        UpdatePpPrAu,
+
+        /// <summary>
+        /// Add Infofield Referenced Object
+        /// </summary>
+        AddInfofieldReferencedObject,
+        /// <summary>
+        /// Add Infofield Sql
+        /// </summary>
+        AddInfofieldSql,
+        /// <summary>
+        /// Modify Infofield
+        /// </summary>
+        ModifyInfofield,
+        /// <summary>
+        /// Modify Infofield Referenced Object
+        /// </summary>
+        ModifyInfofieldReferencedObject
     }
 }
