@@ -100,7 +100,11 @@ namespace RnD.Common.Enums
         spectabAssiStates = 82,
         DisplayOnlyCurrentRnDSampleAnalysis = 83,
         ShowFullWellPosition = 84,
-        DefaultAttributes = 85,
+        /// <summary>
+        /// The attribute layout a parameter's attributes default to: the same value as All, which
+        /// ISampleParameterAttributes.HasLayoutBasedAttributes takes by default.
+        /// </summary>
+        DefaultAttributes = All,
         QuickCreateAttributes = 86,
         Attributes = 87,
         Parameters = 88,
