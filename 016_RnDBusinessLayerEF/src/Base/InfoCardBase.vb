@@ -846,8 +846,8 @@ Namespace Base
 		''' </summary>
 		Private Shared Sub CheckInfoProfileVersion(aInfoCardStub As InfoCardStub)
 			If aInfoCardStub.ModifyFlag = ModifyFlag.Create OrElse
-			   aInfoCardStub.ModifyFlag = ModifyFlag.CreateAndInsert OrElse
-			   aInfoCardStub.ModifyFlag = ModifyFlag.CreateWithNodes OrElse
+			   aInfoCardStub.ModifyFlag = ModifyFlag.InsertAndCreateAttributes OrElse
+			   aInfoCardStub.ModifyFlag = ModifyFlag.InsertNodesAndCreateAttributes OrElse
 			   aInfoCardStub.ModifyFlag = ModifyFlag.InsertWithNodes OrElse
 			   aInfoCardStub.ModifyFlag = ModifyFlag.Insert Then
 				If Not aInfoCardStub.InfoProfileVersion.HasValue Then

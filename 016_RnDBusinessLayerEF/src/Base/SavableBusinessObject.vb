@@ -193,7 +193,7 @@ Namespace Base
 
                 ' SaveWithDetail only loads an existing entity, so ValidateValues does not run for
                 ' it.
-                If lStub.ModifyFlag <> ModifyFlag.SaveWithDetail Then
+                If lStub.ModifyFlag <> ModifyFlag.Assignment Then
                     ' call the spetialized validation
                     'this is the place to validate and throw Exceptions
                     ValidateValues(lStub)
@@ -207,10 +207,10 @@ Namespace Base
                     Case ModifyFlag.Update
                         lResultEntity = UpdateEntity(lStub)
                         lResults.Add(lResultEntity)
-                    Case ModifyFlag.MakeMeLookLikeAnother, ModifyFlag.Add
+                    Case ModifyFlag.Create, ModifyFlag.InsertWithNodes
                         lResultEntity = AddEntity(lStub)
                         lResults.Add(lResultEntity)
-                    Case ModifyFlag.MakeMeLookLikeAnotherWithChild, ModifyFlag.AddWithChild, ModifyFlag.AddWithEntities
+                    Case ModifyFlag.InsertNodesAndCreateAttributes, ModifyFlag.Insert, ModifyFlag.InsertAndCreateAttributes
                         lResultEntity = AddEntity(lStub)
 
                         ' When AddEntity returns Nothing, attributes and children are skipped, but
@@ -219,13 +219,13 @@ Namespace Base
                             InitAndSaveAttributes(lStub, lResultEntity)
 
                             ' create the child details.
-                            If lStub.ModifyFlag = ModifyFlag.AddWithChild Then
+                            If lStub.ModifyFlag = ModifyFlag.Insert Then
                                 CreateChildDetails(lStub, lResultEntity)
                             End If
                         End If
                         lResults.Add(lResultEntity)
                     'RND-32356 - Include the Detail for Save with Detail - START
-                    Case ModifyFlag.SaveWithDetail
+                    Case ModifyFlag.Assignment
                         lResultEntity = GetEntity(lStub)
 
                         ' Children are created only when the existing entity was found. A missing
@@ -408,7 +408,7 @@ Namespace Base
         Private Shared Function CheckModifyFlagForUpdateNumbers(aModifyFlag As ModifyFlag) As Boolean
             ' Only these flags count as new for numbering. MakeMeLookLikeAnother and
             ' AddWithEntities keep their numbers.
-            Return aModifyFlag = ModifyFlag.Add OrElse aModifyFlag = ModifyFlag.MakeMeLookLikeAnotherWithChild OrElse aModifyFlag = ModifyFlag.AddWithChild
+            Return aModifyFlag = ModifyFlag.InsertWithNodes OrElse aModifyFlag = ModifyFlag.InsertNodesAndCreateAttributes OrElse aModifyFlag = ModifyFlag.Insert
         End Function
 
         ''' <summary>

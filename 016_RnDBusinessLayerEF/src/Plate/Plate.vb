@@ -245,7 +245,7 @@ Namespace Plate
                 lCfa.SetMapper(Sub(src, dst) DeepCopy.Copy(src, dst)).SetContextSourceObject(result)
                 InfoCards.SetContextResolver(lCfa.ContextResolver)
 
-                lCreatedInfoCardStubs = InfoCards.InitializeDetails(aParams, ModifyFlag.ModifyAll, Nothing)
+                lCreatedInfoCardStubs = InfoCards.InitializeDetails(aParams, ModifyFlag.Insert, Nothing)
                 lCfa.Dispose()
             Else
                 lCreatedInfoCardStubs = aInfoCards

@@ -106,10 +106,9 @@ Namespace Request
             lInfocardContext.SetMapper(Sub(aSource, aTarget) DeepCopy.Copy(aSource, aTarget))
             SampleInfoCards.SetContextResolver(lInfocardContext.ContextResolver)
             ParameterGroups.SetContextResolver(lInfocardContext.ContextResolver)
-            ' All Xor Delete toggles the Delete bit off, so details are initialized with every
-            ' modification right except deletion.
+            ' The details of the new sample are initialized to be inserted with their children.
             Dim infoCards As ICollection(Of InfoCardStub) = SampleInfoCards.InitializeDetails(lInitializer,
-                                                                                              ModifyFlag.All Xor ModifyFlag.Delete,
+                                                                                              ModifyFlag.Insert,
                                                                                               Nothing)
             ' This runs after info cards are initialized, which take Nothing as context, and
             ' before parameter groups, which receive aContext with the updated SampleType value.
@@ -120,7 +119,7 @@ Namespace Request
 
             ' Compute child' parameters
             Dim lParameterGroups As ICollection(Of ParameterGroupStub) = ParameterGroups.InitializeDetails(lInitializer,
-                                                                                                           ModifyFlag.All Xor ModifyFlag.Delete,
+                                                                                                           ModifyFlag.Insert,
                                                                                                            aContext)
             ' Disposed only after both InitializeDetails calls, since both use its resolver.
             lInfocardContext.Dispose()
@@ -215,12 +214,12 @@ Namespace Request
             SampleInfoCards.SetContextResolver(lInfocardContext.ContextResolver)
             ParameterGroups.SetContextResolver(lInfocardContext.ContextResolver)
             Dim infoCards As ICollection(Of InfoCardStub) = SampleInfoCards.InitializeDetails(lInitializer,
-                                                                                              ModifyFlag.All Xor ModifyFlag.Delete,
+                                                                                              ModifyFlag.Insert,
                                                                                               Nothing)
 
             ' Compute child' parameters
             Dim lParameterGroups As ICollection(Of ParameterGroupStub) = ParameterGroups.InitializeDetails(lInitializer,
-                                                                                                           ModifyFlag.All Xor ModifyFlag.Delete,
+                                                                                                           ModifyFlag.Insert,
                                                                                                            aContext)
 
             Dim additionalParameterGroups As ICollection(Of ParameterGroupStub) = InitializeAdditionalParameterGroups(lSampleId, lSampleTypeInfo, aParameterProfiles)
@@ -301,7 +300,7 @@ Namespace Request
             ' InfoCards uses the resolver through CreateDetails, so the context is disposed only
             ' after that call.
             InfoCards.SetContextResolver(lInfocardContext.ContextResolver)
-            Dim lInfoCards As ICollection(Of InfoCardStub) = InfoCards.InitializeDetails(aParams, ModifyFlag.All Xor ModifyFlag.Delete, Nothing)
+            Dim lInfoCards As ICollection(Of InfoCardStub) = InfoCards.InitializeDetails(aParams, ModifyFlag.Insert, Nothing)
             lResult.InfoCards = InfoCards.CreateDetails(lInfoCards).AsQueryable
             lInfocardContext.Dispose()
             Dim lPrimaryKeyList As New List(Of PrimaryKey)

@@ -221,11 +221,11 @@ Namespace Request
             parameterGroup.DelayUnit = DelayUnit.Day
           End If
           parameterGroup.ManuallyAdded = NullableBool.True
-          parameterGroup.ModifyFlag = ModifyFlag.Renew
+          parameterGroup.ModifyFlag = ModifyFlag.Insert
           ' This must run before InitializeDetails so the resolver set above resolves against this
           ' group.
           parameterGroupContext.SetContextSourceObject(parameterGroup)
-          parameterGroup.Parameters = sampleParameters.InitializeDetails(parameterGroup, ModifyFlag.Renew)
+          parameterGroup.Parameters = sampleParameters.InitializeDetails(parameterGroup, ModifyFlag.Insert)
           result.Add(parameterGroup)
         End If
       Next

@@ -92,7 +92,7 @@ Namespace Sample
 
             If aInfoCards Is Nothing Then
                 InfoCards.SetContextResolver(lAfCustomContext.ContextResolver)
-                lInfoCardStubs = InfoCards.InitializeDetails(aParams, -1 * ModifyFlag.DESC)
+                lInfoCardStubs = InfoCards.InitializeDetails(aParams, ModifyFlag.Insert)
             Else
                 lInfoCardStubs = aInfoCards
             End If
@@ -106,7 +106,7 @@ Namespace Sample
 
                 If aParameterGroups Is Nothing Then
                     ParameterGroups.SetContextResolver(lAfCustomContext.ContextResolver)
-                    lParameterGroupStubs = ParameterGroups.InitializeDetails(aParams, -1 * ModifyFlag.DESC, aContext)
+                    lParameterGroupStubs = ParameterGroups.InitializeDetails(aParams, ModifyFlag.Insert, aContext)
                 Else
                     lParameterGroupStubs = aParameterGroups
                 End If
@@ -231,8 +231,8 @@ Namespace Sample
             lAfCustomContext.SetMapper(AddressOf Map)
             InfoCards.SetContextResolver(lAfCustomContext.ContextResolver)
             ParameterGroups.SetContextResolver(lAfCustomContext.ContextResolver)
-            Dim lInfoCards = InfoCards.InitializeDetails(lChildSampleParameters, -1 * ModifyFlag.DESC)
-            Dim lParameterGroups = ParameterGroups.InitializeDetails(lChildSampleParameters, -1 * ModifyFlag.DESC, aContext)
+            Dim lInfoCards = InfoCards.InitializeDetails(lChildSampleParameters, ModifyFlag.Insert)
+            Dim lParameterGroups = ParameterGroups.InitializeDetails(lChildSampleParameters, ModifyFlag.Insert, aContext)
             lAfCustomContext.Dispose()
 
             lExecutionIdentity = WindowsIdentity.GetCurrent(True)?.AccessToken  'clone the access token of the user in order to use it in the thread

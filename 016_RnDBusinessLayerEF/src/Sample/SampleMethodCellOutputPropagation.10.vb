@@ -51,7 +51,7 @@ Partial Public Class SampleMethodCellOutputPropagation
                         aMethodCellOutput.SaveParameter,
                         lRndvScPa.PR_VERSION.Value,
                         New Decimal?(1D),
-                        ModifyFlag.OutputPropagation,
+                        ModifyFlag.Insert,
                         lRndvScPa.PA_SHORT_DESC,
                         aMethodCellOutput)
 
@@ -76,7 +76,7 @@ Partial Public Class SampleMethodCellOutputPropagation
             lMthdStub.ValueF = If(lResult.DecimalValue Is Nothing, CType(Nothing, Double?), CDbl(lResult.DecimalValue.Value))
             lMthdStub.ValueS = lResult.StringValue
 
-            lMthdStub.ModifyFlag = ModifyFlag.OutputPropagationMethodCreation
+            lMthdStub.ModifyFlag = ModifyFlag.Insert
             'atrastais mērijuma datums, vai tekošais datums
 
             lMthdStub.Sequence = If(lMthdStub.Sequence, TryGetMethodSeqFromLink(aMethodCellOutput, lRndvScPa.PR_VERSION.Value))

@@ -37,8 +37,8 @@ Namespace Sample
             lContextResolver.SetMapper(AddressOf CustomMapper.Map).SetContextSourceObject(lSampleEfEo)
 
             SetContextResolver(lContextResolver.ContextResolver)
-            ' Bitwise Not passes every flag except CannotEdit and CannotRemove.
-            Dim lDetails = InitializeDetails(lTemplateStub, Not (ModifyFlag.CannotEdit Or ModifyFlag.CannotRemove), lContextDetails)
+            ' The template's groups are initialized to be inserted with their children.
+            Dim lDetails = InitializeDetails(lTemplateStub, ModifyFlag.Insert, lContextDetails)
             ' The resolver is disposed once the details are initialized. CreateDetails does not
             ' use it.
             lContextResolver.Dispose()

@@ -109,7 +109,7 @@ Namespace Sample
                     If (CompareObjectsUtils.GetObjectComparer(GetType(ParameterGroupFullDTO)).Compare(aNewParameterGroups, aOldParameterGroups)).Differences.Any Then
                         Dim lParameterGroupStub As New ParameterGroupStub
                         CustomMapper.Map(aNewParameterGroups(i), lParameterGroupStub)
-                        lParameterGroupStub.ModifyFlag = ModifyFlag.All
+                        lParameterGroupStub.ModifyFlag = ModifyFlag.Update
                         pgStubs.Add(lParameterGroupStub)
                     End If
                     Dim newPgDTO = aNewParameterGroups(i)

@@ -132,9 +132,8 @@ Partial Public Class SampleParameterGroups
         Dim lParameterGroupStub As New ParameterGroupStub()
         CustomMapper.Map(lExistingSampleInfoCard, lParameterGroupStub)
 
-        ' Marks every field as modifiable except CanBeSet, Culture and LifeCycleVersion. This is
-        ' done by subtracting those flags from All.
-        lParameterGroupStub.ModifyFlag = ModifyFlag.All - ModifyFlag.CanBeSet - ModifyFlag.Culture - ModifyFlag.LifeCycleVersion
+        ' The stub of the existing group is saved as an update.
+        lParameterGroupStub.ModifyFlag = ModifyFlag.Update
 
         If aAssignableParameterProfileDTO.Parameters IsNot Nothing AndAlso aAssignableParameterProfileDTO.Parameters.Any Then
             For Each lParameter As MixedParameterDTO In aAssignableParameterProfileDTO.Parameters
@@ -151,7 +150,7 @@ Partial Public Class SampleParameterGroups
     Private Shared Sub CheckParameterGroupVersion(aParameterGroup As ParameterGroupStub)
         ' A parameter profile version is required only for flags other than update, lifecycle
         ' transit, the two deletes and AddSampleSet. A missing version throws.
-        If aParameterGroup.ModifyFlag <> ModifyFlag.Update AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.LifeCycleTransit AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.DeleteParameterGroup AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.DeleteParameterGroupNode AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.AddSampleSet Then
+        If aParameterGroup.ModifyFlag <> ModifyFlag.Update AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.None AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.Delete AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.Delete AndAlso aParameterGroup.ModifyFlag <> ModifyFlag.Assignment Then
             Dim lVersion As Decimal? = aParameterGroup.ParameterProfileVersion
             If Not lVersion.HasValue Then
                 Throw New BusinessException(String.Format(CustomConstants.Culture, "Version of the parameter profile with the Username ""{0}"" is not valid!", aParameterGroup.ParameterGroup))

@@ -107,8 +107,8 @@ Namespace Sample
                 ' against this stub's context.
                 SampleParameters.SetContextResolver(lCustomAssignmentFrequencyContext.ContextResolver)
 
-                lParameterGroupStub.ModifyFlag = ModifyFlag.NoModify
-                Dim lParameters = SampleParameters.InitParameterGroupDetails(lParameterGroupStub, ModifyFlag.NoModify)
+                lParameterGroupStub.ModifyFlag = ModifyFlag.None
+                Dim lParameters = SampleParameters.InitParameterGroupDetails(lParameterGroupStub, ModifyFlag.None)
                 lParameterGroupStub.Parameters = lParameters
 
                 ' Position is taken from the DTO after the details are initialised.
@@ -214,7 +214,7 @@ Namespace Sample
             ' This reads .Value of ST and ST_VERSION, so the sequence record must carry both.
             lParameterGroupStub.Template = New Nullable(Of Decimal)(aUvsc.ST.Value)
             lParameterGroupStub.TemplateVersion = New Nullable(Of Decimal)(aUvsc.ST_VERSION.Value)
-            lParameterGroupStub.ModifyFlag = ModifyFlag.NoModify
+            lParameterGroupStub.ModifyFlag = ModifyFlag.None
             lParameterGroupStub.ParameterProfileVersion = aAssignableParameterProfileDTO.ParameterProfileVersion
 
             Log.InfoFormat("Setting parameters.")
@@ -235,7 +235,7 @@ Namespace Sample
             lDefaultParameterGroupStub.SampleId = aUvsc.SC
             lDefaultParameterGroupStub.Template = New Nullable(Of Decimal)(aUvsc.ST.Value)
             lDefaultParameterGroupStub.TemplateVersion = New Nullable(Of Decimal)(aUvsc.ST_VERSION.Value)
-            lDefaultParameterGroupStub.ModifyFlag = ModifyFlag.NoModify
+            lDefaultParameterGroupStub.ModifyFlag = ModifyFlag.None
             ' The mapper runs first, so the explicit assignments below override anything it set
             ' from the DTO.
             CustomMapper.Map(aAssignableParameterProfileDTO, lDefaultParameterGroupStub)

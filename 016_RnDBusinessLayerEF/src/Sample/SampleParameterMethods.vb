@@ -336,7 +336,7 @@ Namespace Sample
             End If
             Dim lMethods As New List(Of MethodStub)
             For Each lMixedMethod In aMixedParameter.Methods.OrderBy(Function(x) x.Position)
-                Dim lStub = CreateMethodStub(aParameterStub, aParameterStub.Parameter, aParameterStub.ParameterNode, Nothing, lMixedMethod.MethodDefinition, lMixedMethod.MethodDefinitionVersion, ModifyFlag.AddWithChild)
+                Dim lStub = CreateMethodStub(aParameterStub, aParameterStub.Parameter, aParameterStub.ParameterNode, Nothing, lMixedMethod.MethodDefinition, lMixedMethod.MethodDefinitionVersion, ModifyFlag.Insert)
                 CustomMapper.Map(lMixedMethod, lStub)
                 lStub.ManuallyAdded = NullableBool.True
                 lMethods.Add(lStub)
@@ -366,7 +366,7 @@ Namespace Sample
                 lStub.Reanalysis = 0
                 lStub.AssignDate = TimeZone.ClientTimeZoneNow
                 lStub.AssignedBy = Session.User.UserId
-                lStub.ModifyFlag = ModifyFlag.AddWithChild
+                lStub.ModifyFlag = ModifyFlag.Insert
                 lStubs.Add(lStub)
             Next
             Return CreateDetails(lStubs)
@@ -384,7 +384,7 @@ Namespace Sample
                     Continue For
                 End If
                 Dim lStub = CustomMapper.Map(lNew, New MethodStub)
-                lStub.ModifyFlag = If(lOld Is Nothing, ModifyFlag.AddWithChild, ModifyFlag.Update)
+                lStub.ModifyFlag = If(lOld Is Nothing, ModifyFlag.Insert, ModifyFlag.Update)
                 lStubs.Add(lStub)
             Next
             Dim lResult = Save(lStubs)

@@ -76,11 +76,11 @@ Partial Public Class SampleParameters
     End Function
 
     Protected Overrides Sub PreProcess(aStubToProcess As ParameterStub)
-        If aStubToProcess.ModifyFlag = ModifyFlag.Assign OrElse
-                aStubToProcess.ModifyFlag = ModifyFlag.Migrate OrElse
-                aStubToProcess.ModifyFlag = ModifyFlag.ResetAssign OrElse
-                aStubToProcess.ModifyFlag = ModifyFlag.ChangeDefinition OrElse
-                aStubToProcess.ModifyFlag = ModifyFlag.Refresh Then
+        If aStubToProcess.ModifyFlag = ModifyFlag.Insert OrElse
+                aStubToProcess.ModifyFlag = ModifyFlag.Assignment OrElse
+                aStubToProcess.ModifyFlag = ModifyFlag.Assignment OrElse
+                aStubToProcess.ModifyFlag = ModifyFlag.Assignment OrElse
+                aStubToProcess.ModifyFlag = ModifyFlag.Assignment Then
             ' Specs are rebuilt only for these flags; any other flag keeps the specifications the
             ' parameter already has.
             InitParameterSpecs(aStubToProcess)
@@ -94,7 +94,7 @@ Partial Public Class SampleParameters
     End Sub
 
     Protected Overrides Sub PostProcess(aStubToSave As ParameterStub, aResult As ParameterFullDTO)
-        If aStubToSave.ModifyFlag.Equals(ModifyFlag.Assign) AndAlso
+        If aStubToSave.ModifyFlag.Equals(ModifyFlag.Insert) AndAlso
                 aStubToSave.MinimumNumberOfResults = NUMBER_MINUS_ONE Then
             'force load all methods that are going to be assigned
             Dim lAssignedMethods = Session.Context.RndvScPa.Local
@@ -156,7 +156,7 @@ Partial Public Class SampleParameters
                             lNewParameter = GetParameterStubWithAssignmentFrequency(Session.Context.RndvScPg.FindFast(Session.Context, {lReturnStub.SampleId, lReturnStub.ParameterGroup, lReturnStub.ParameterGroupNode}), lNewParameterFromDefinitionParamProf)
                         End If
                         'load the newly assigned parameter definition found in rndv_pr
-                        lNewParameter.ModifyFlag = ModifyFlag.Assign
+                        lNewParameter.ModifyFlag = ModifyFlag.Insert
                         Dim lDefinitionParameter = Session.Context.RndvPr.FindFast(Session.Context, {lNewParameterFromDefinitionParamProf.ParameterDefinition, lNewParameterFromDefinitionParamProf.ParameterDefinitionVersion})
                         If lDefinitionParameter Is Nothing Then
                             ' The log keeps the definition ID, while the thrown message shows the
@@ -192,7 +192,7 @@ Partial Public Class SampleParameters
                     lNewParameter.ConfirmUid = lOldFullScPa.CONFIRM_UID
                     ' AssignExisting reuses the existing sample parameter, so its method settings
                     ' and confirm user are copied over.
-                    lNewParameter.ModifyFlag = ModifyFlag.AssignExisting
+                    lNewParameter.ModifyFlag = ModifyFlag.Update
                     lNewParameter.Parameter = lNewParameterFromDefinitionParamProf.Parameter.Value
                     lNewParameter.ParameterNode = lNewParameterFromDefinitionParamProf.ParameterNode.Value
                 End If

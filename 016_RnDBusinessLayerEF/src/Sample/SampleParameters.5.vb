@@ -74,7 +74,7 @@ Namespace Sample
                         Dim aModifiedParameter As ParameterHeaderDTO = GetModifiedParameter(aNewParameter, aComparisonResult)
                         Dim aParameterStub = New ParameterStub()
                         CustomMapper.Map(aModifiedParameter, aParameterStub)
-                        aParameterStub.ModifyFlag = ModifyFlag.All
+                        aParameterStub.ModifyFlag = ModifyFlag.Update
                         aParameterStubs.Add(aParameterStub)
                     End If
                 End If

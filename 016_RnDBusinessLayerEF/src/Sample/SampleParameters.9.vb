@@ -33,7 +33,7 @@ Namespace Sample
             ' that call resolves assignment frequency through this context, whose source object is
             ' the stub set just above.
             Methods.SetContextResolver(lContext.ContextResolver)
-            Dim lMethods = Me.Methods.InitParameterDetails(lParameterStub, ModifyFlag.IsNew)
+            Dim lMethods = Me.Methods.InitParameterDetails(lParameterStub, ModifyFlag.Insert)
             lParameterStub.Position = aMixedParameterDTO.Position
             ' This replaces any methods list that GetParameterStubFromParameterDefinition attached
             ' from confirmed DTO methods.
@@ -80,7 +80,7 @@ Namespace Sample
             End If
             lParameterStub.Template = aUvscpg.RndvSc.ST
             lParameterStub.TemplateVersion = aUvscpg.RndvSc.ST_VERSION
-            lParameterStub.ModifyFlag = ModifyFlag.IsNew
+            lParameterStub.ModifyFlag = ModifyFlag.Insert
             lParameterStub.ParameterDefinitionVersion = aMixedParameterDTO.ParameterDefinitionVersion
             ' Methods are attached here only when assignment is confirmed and at least one method
             ' is given; otherwise the stub keeps whatever InitParameter produced and its position
@@ -106,7 +106,7 @@ Namespace Sample
                     ' any field both of them map.
                     CustomMapper.Map(method, lParameterMethod)
                     lParameterMethod.NodeNumber = 0
-                    lParameterMethod.ModifyFlag = ModifyFlag.IsNew
+                    lParameterMethod.ModifyFlag = ModifyFlag.Insert
                     lParameterMethod.ManuallyAdded = NullableBool.True
                     lMethodList.Add(lParameterMethod)
                 Next
@@ -140,11 +140,11 @@ Namespace Sample
         ''' without a version.
         ''' </summary>
         Private Shared Sub CheckParameterVersion(ByVal aParameterStub As ParameterStub)
-            If aParameterStub.ModifyFlag = ModifyFlag.UpdateOnly OrElse
-                aParameterStub.ModifyFlag = ModifyFlag.CancelUpdate OrElse
-                aParameterStub.ModifyFlag = ModifyFlag.Transfered OrElse
-                aParameterStub.ModifyFlag = ModifyFlag.CancelTransfer OrElse
-                aParameterStub.ModifyFlag = ModifyFlag.IsNew Then
+            If aParameterStub.ModifyFlag = ModifyFlag.Create OrElse
+                aParameterStub.ModifyFlag = ModifyFlag.InsertWithNodes OrElse
+                aParameterStub.ModifyFlag = ModifyFlag.InsertNodesAndCreateAttributes OrElse
+                aParameterStub.ModifyFlag = ModifyFlag.InsertAndCreateAttributes OrElse
+                aParameterStub.ModifyFlag = ModifyFlag.Insert Then
                 If Not aParameterStub.ParameterVersion.HasValue Then
                     Throw New BusinessException(BusinessError.PrVersion)
                 End If
@@ -213,7 +213,7 @@ Namespace Sample
             lParameterStub.ConfirmUid = NullableBool.False
             lParameterStub.AllowAnyMethod = NullableBool.True
             lParameterStub.ManuallyAdded = NullableBool.True
-            lParameterStub.ModifyFlag = ModifyFlag.IsNew
+            lParameterStub.ModifyFlag = ModifyFlag.Insert
         End Sub
 
 #End Region

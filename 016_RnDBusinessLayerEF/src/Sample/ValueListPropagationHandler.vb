@@ -71,7 +71,7 @@ Namespace Sample
         Friend Sub Handler(aIds() As Object, ByVal aFlag As ModifyFlag, aType As Type)
             ' Deletions are queued for any type; propagation requests only when aType matches the
             ' type given to Init.
-            If aFlag = ModifyFlag.Deleted OrElse (aFlag = ModifyFlag.PROPAGATION AndAlso mEntityType = aType) Then
+            If aFlag = ModifyFlag.Delete OrElse (aFlag = ModifyFlag.Update AndAlso mEntityType = aType) Then
                 mIds.Add(aIds)
             End If
         End Sub

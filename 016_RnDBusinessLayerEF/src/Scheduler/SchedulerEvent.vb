@@ -653,7 +653,7 @@ Namespace Scheduler
             ' When no cards are passed in, they are initialised from the event template.
             If aInfoCards Is Nothing Then
                 lCards = EventInfoCards.
-                            InitializeDetails(aParams, Not (ModifyFlag.None + ModifyFlag.InfoCards), Nothing)
+                            InitializeDetails(aParams, ModifyFlag.Insert, Nothing)
             Else
                 lCards = aInfoCards
             End If

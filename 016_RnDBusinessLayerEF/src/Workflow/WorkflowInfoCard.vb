@@ -406,9 +406,8 @@ Namespace Workflow
 
 		Private Function GetWorkflowInfoCardStubs(aParams As InitializerStub, lRndvWfTpIps As List(Of RndvWfTpIp),
 				aFilterFrequency As Boolean) As List(Of InfoCardStub)
-			' Not on a flag enum flips every bit, so this equals Not (InfoProfile Or Frequency):
-			' every flag except those two.
-			Return InitWorkflowInfoDetails(aParams, (Not ModifyFlag.InfoProfile) And (Not ModifyFlag.Frequency), lRndvWfTpIps,
+			' The cards are initialized to be inserted with their fields.
+			Return InitWorkflowInfoDetails(aParams, ModifyFlag.Insert, lRndvWfTpIps,
 				aFilterFrequency)
 		End Function
 
