@@ -78,7 +78,7 @@ Namespace Layout
       Get
         If mPropertyMetadata Is Nothing Then
           mPropertyMetadata = New List(Of PropertyMetadataDTO) From {
-             GetPropertyMetadata(Function() LayoutSource.Version),
+             GetPropertyMetadata(Function() LayoutSource.ObjectVersion),
              GetPropertyMetadata(Function() LayoutSource.ShortDescription),
              GetPropertyMetadata(Function() LayoutSource.Description),
              GetPropertyMetadata(Function() LayoutSource.Quantity),
