@@ -39,7 +39,7 @@ Partial Public Class StatusModifier
     ''' Keeps only the transitions the current user passes the permission pre-check for. The version
     ''' defaults to 1.
     ''' </summary>
-    Public Function GetTransitionsAvailableForTheCurrentUser(ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr) Implements IStatusModifier.GetTransitionsAvailableForTheCurrentUser
+    Public Function GetTransitionsAvailableForTheCurrentUser(ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr)
         Return (From x In GetTransitions(aLifecycle, aVersion) Where PreCheckTrPermissionForCurrentUser(x)). _
         Select(Function(x) x.RndvLcTr). _
         AsQueryable()
@@ -48,7 +48,7 @@ Partial Public Class StatusModifier
     ''' <summary>
     ''' Same filter as above, limited to transitions that start at aSsFrom.
     ''' </summary>
-    Public Function GetTransitionsForStatusAvailableForTheCurrentUser(ByVal aSsFrom As Decimal?, ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr) Implements IStatusModifier.GetTransitionsForStatusAvailableForTheCurrentUser
+    Public Function GetTransitionsForStatusAvailableForTheCurrentUser(ByVal aSsFrom As Decimal?, ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr)
         Return (From x In GetTransitionsForStatus(aSsFrom, aLifecycle, aVersion) Where PreCheckTrPermissionForCurrentUser(x)). _
         Select(Function(x) x.RndvLcTr). _
         AsQueryable()
@@ -58,7 +58,7 @@ Partial Public Class StatusModifier
     ''' Moves the object to the cancel status and saves it at once. Execution dates that are already
     ''' set are kept.
     ''' </summary>
-    Public Sub Cancel(ByVal aObject As IDTOWithLifecycle, ByVal aStartDate As DateTimeOffset?, ByVal aEndDate As DateTimeOffset?) Implements IStatusModifier.Cancel
+    Public Sub Cancel(ByVal aObject As IDTOWithLifecycle, ByVal aStartDate As DateTimeOffset?, ByVal aEndDate As DateTimeOffset?)
         Dim lObject = aObject.GetEntity(Of IStatusChangingEntity)(Me.Session)
 
         ' If this status is not defined, cancelling is refused with NoCancelStatusDefined instead

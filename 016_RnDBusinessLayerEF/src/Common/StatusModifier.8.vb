@@ -46,7 +46,7 @@ Namespace Common
 
         End Property
 
-        Private Class Transition
+        Friend Class Transition
             ''' <summary>
             ''' Might be Nothing
             ''' </summary>

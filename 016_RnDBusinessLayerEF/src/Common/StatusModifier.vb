@@ -63,6 +63,8 @@ Partial Public Class StatusModifier
 
     Protected mTimeZone As Timezone.TimeZone
 
+    Private mLifecycle As LifeCycle.LifeCycle
+
     Public Shared UserSpecifier As Decimal = 1
     Public Shared UserProfileSpecifier As Decimal = 2
 
@@ -183,7 +185,7 @@ Partial Public Class StatusModifier
     ''' This does not save changes and skips the electronic signature. A Nothing aNextStatus throws
     ''' on Value.
     ''' </summary>
-    Public Sub ModifyStatusWithOnlyManualTransitions(aData As IStatusChangingEntity, aNextStatus As Decimal?) Implements IStatusModifier.ModifyStatusWithOnlyManualTransitions
+    Public Sub ModifyStatusWithOnlyManualTransitions(aData As IStatusChangingEntity, aNextStatus As Decimal?)
         ModifyStatus(aNextStatus.Value, aData, False, True, True, Nothing, Nothing, Nothing)
     End Sub
 
@@ -212,7 +214,7 @@ Partial Public Class StatusModifier
         DeactivateConfigurationObject(aConfigurationEntity, True, Nothing, Nothing)
     End Sub
 
-    Public Function CanUserDoTransition(aUser As RndvUs, aTargetStatusId As Decimal?, aEntity As IStatusChangingEntity, aManualTransition As Boolean) As Boolean Implements IStatusModifier.CanUserDoTransition
+    Public Function CanUserDoTransition(aUser As RndvUs, aTargetStatusId As Decimal?, aEntity As IStatusChangingEntity, aManualTransition As Boolean) As Boolean
         Dim lTransitions As List(Of Transition) = GetTransitions(aTargetStatusId.Value, aEntity, aManualTransition, True)
         ' Transitions are looked up before the access check. A failed access check returns False
         ' whatever transitions exist.
@@ -223,7 +225,7 @@ Partial Public Class StatusModifier
         End If
     End Function
 
-    Public Function CanUserDoTransition(aUser As IUser, aTargetStatusId As Decimal?, aDTOWithLifeCycle As IDTOWithLifecycle, aOnlyManualTransitions As Boolean, ByRef aTrNo As Decimal) As Boolean Implements IStatusModifier.CanUserDoTransition
+    Public Function CanUserDoTransition(aUser As IUser, aTargetStatusId As Decimal?, aDTOWithLifeCycle As IDTOWithLifecycle, aOnlyManualTransitions As Boolean, ByRef aTrNo As Decimal) As Boolean
         Dim LEntity As IStatusChangingEntity = aDTOWithLifeCycle.GetEntity(Of IStatusChangingEntity)(Session)
 
         ' On an access failure aTrNo is left as the caller passed it. It is set only after
