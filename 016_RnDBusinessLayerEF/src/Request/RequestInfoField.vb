@@ -558,7 +558,7 @@ Public Class RequestInfoField
                  Select lSampleInfoField).ToList()
 
         For Each lSampleInfoField As RndvRqIi In lSampleInfoFields
-            Dim lSpreadSheet As SpreadSheet.SpreadSheetDTO = Nothing
+            Dim lSpreadSheet As Global.RnD.BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO = Nothing
             Dim lAssignedDcToCardDefs As List(Of DocumentHeaderDTO) = Nothing
             Dim lParameters As Dictionary(Of String, Object) = Nothing
             ' The spreadsheet and document links are read here, before RQ is set to the
@@ -685,7 +685,7 @@ Public Class RequestInfoField
     ''' <param name="aInfoField"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Protected Overrides Function GetSpreadSheet(ByVal aInfoField As RndvRqIi) As SpreadSheet.SpreadSheetDTO
+    Protected Overrides Function GetSpreadSheet(ByVal aInfoField As RndvRqIi) As Global.RnD.BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO
         Return SpreadSheetInfoField.GetSpreadSheet(aInfoField)
     End Function
 

@@ -145,7 +145,7 @@ Namespace Sample
 
     End Function
 
-    Friend Function HasLayoutBasedAttributes(aDto As BusinessLayer.Interfaces.Model.ParameterFullDTO, Optional aPreference As Preferences = Preferences.DefaultAttributes) As Boolean Implements ISampleParameterAttributes.HasLayoutBasedAttributes
+    Friend Function HasLayoutBasedAttributes(aDto As BusinessLayer.Interfaces.Model.ParameterFullDTO, Optional aPreference As Preferences = Preferences.All) As Boolean Implements ISampleParameterAttributes.HasLayoutBasedAttributes
 
       Dim preferenceAttributeIds = GetLayoutBasedAttributeIds(aPreference)
       ' All five key fields of the DTO must have values, because each one is read through .Value.
