@@ -197,7 +197,7 @@ Namespace Authorization
 
         ' Defaults for the InfoCard object type overwrite the caller's active, modify, history and
         ' status values. Lifecycle and info profile version stay as passed in.
-        Dim lObjectDefaultValues As New ObjectDefaultValues(Me.Session, Enums.ObjectType.InfoCard)
+        Dim lObjectDefaultValues As New ObjectDefaultValues(Me.Session, ObjectType.InfoCard)
         aInfoCard.IsActive = lObjectDefaultValues.Active
         aInfoCard.AllowModify = lObjectDefaultValues.AllowModify
         aInfoCard.LogHistory = lObjectDefaultValues.LogHistory
@@ -354,7 +354,7 @@ Namespace Authorization
         End If
 
         ' These defaults come from CompleteInfoCard, not the InfoCard type the request path uses.
-        Dim lObjectDefaultValues As New ObjectDefaultValues(Me.Session, Enums.ObjectType.CompleteInfoCard)
+        Dim lObjectDefaultValues As New ObjectDefaultValues(Me.Session, ObjectType.WorksheetInfoCard)
         aInfoCard.IsActive = lObjectDefaultValues.Active
         aInfoCard.AllowModify = lObjectDefaultValues.AllowModify
         aInfoCard.LogHistory = lObjectDefaultValues.LogHistory

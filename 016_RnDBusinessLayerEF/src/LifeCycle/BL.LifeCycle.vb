@@ -122,7 +122,7 @@ Namespace LifeCycle
             Dim lRtc As New RndvLc
 
 
-            Dim lDefRq = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = RnD.Common.Enums.RnDObjectsEnum.[Object].Request Select lDef).FirstOrDefault
+            Dim lDefRq = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = RnD.Common.Enums.ObjectType.Request Select lDef).FirstOrDefault
             ' The start status is the target of the first transition leaving status 1000002D in
             ' the default request lifecycle. That status also supplies ACTIVE and ALLOW_MODIFY
             ' below.
