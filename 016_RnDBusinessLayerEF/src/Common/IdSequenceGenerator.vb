@@ -40,5 +40,18 @@ Namespace Common
             Return GetSequence(GetType(TEntity).Name)
         End Function
 
+        ''' <summary>
+        ''' Reserves aNumberOfSequences consecutive values of an entity's sequence in one call and
+        ''' returns the first, outside any transaction of the session like GetSequence.
+        ''' </summary>
+        Friend Function GetSequenceRange(Of TEntity)(aNumberOfSequences As Decimal) As Decimal
+            Using lScope As TransactionScope = TransactionUtils.CreateTransactionScope(TransactionScopeOption.Suppress)
+                Using lContext As New RnDConnection(Session.ConnectionName, NullableBool.True, Nothing, Nothing)
+                    lContext.RndprGetSeqNextValueRange(GetType(TEntity).Name, aNumberOfSequences, mOp)
+                End Using
+            End Using
+            Return Decimal.Parse(mOp.Value.ToString)
+        End Function
+
     End Class
 End Namespace
