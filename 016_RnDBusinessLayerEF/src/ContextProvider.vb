@@ -11,7 +11,7 @@ Public Class ContextProvider
   End Sub
 
   ''' <summary>
-  ''' Only contexts whose ACTIVE equals RecordActiveState.Active are returned. The query is lazy,
+  ''' Only contexts whose ACTIVE equals NullableBool.True are returned. The query is lazy,
   ''' so each enumeration runs it again against mContexts.
   ''' </summary>
   Public Function GetActiveContexts() As IEnumerable(Of ContextForTaskPreferenceDTO) Implements IContextProvider.GetActiveContexts

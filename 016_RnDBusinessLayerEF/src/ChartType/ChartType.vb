@@ -147,7 +147,7 @@ Partial Public Class ChartType
 #Region "GetEditableVersion"
   Friend Function GetEditableVersion(aId As Decimal?) As ChartTypeFullDTO Implements IChartType.GetEditableVersion
     ' SingleOrDefault throws if more than one inactive modifiable version exists for this ID.
-    Dim lEntity As RndvCy = Session.Context.RndvCy.SingleOrDefault(Function(x) x.CY = aId.Value AndAlso x.ALLOW_MODIFY = RnD.Common.Enums.AllowModify.Yes AndAlso x.ACTIVE = Active.Inactive)
+    Dim lEntity As RndvCy = Session.Context.RndvCy.SingleOrDefault(Function(x) x.CY = aId.Value AndAlso x.ALLOW_MODIFY = RnD.Common.Enums.AllowModify.Yes AndAlso x.ACTIVE = NullableBool.False)
     Dim lResultDto As ChartTypeFullDTO = Nothing
     If lEntity IsNot Nothing Then
       lResultDto = New ChartTypeFullDTO
@@ -230,7 +230,7 @@ Partial Public Class ChartType
 
     Dim lDefaultState As RndvSs = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lDefaultLifeCycleTransition.SS_TO).Select(Function(lFlags) lFlags).FirstOrDefault()
 
-    Dim lDefaultChartTypeLifeCycle As RndvLc = Session.Context.RndvLc.Where(Function(lLifeCycle) If(lLifeCycle.LC = lDefaultBaseObject.DEF_LC And lLifeCycle.ACTIVE = Active.Active, False)).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
+    Dim lDefaultChartTypeLifeCycle As RndvLc = Session.Context.RndvLc.Where(Function(lLifeCycle) If(lLifeCycle.LC = lDefaultBaseObject.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True, False)).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
     lNewChartTypeEntity.ACTIVE = lDefaultState.ACTIVE
     lNewChartTypeEntity.AR = RnD.Common.Enums.AccessRight.Write

@@ -20,27 +20,27 @@ Namespace UserManagement
         ''' These page-creation settings go through GetValue, so a missing "us" preference raises a
         ''' business error.
         ''' </summary>
-        Public ReadOnly Property ScCreatePg As ScCreatePg
+        Public ReadOnly Property ScCreatePg As ScCreatePg Implements IUserPreferences.ScCreatePg
             <AllowedPermissions("UNAUTHORIZED")> Get
                 Return EnumConverter.ConvertScCreatePg(GetValue("scCreatePg"))
             End Get
 
         End Property
 
-        Public ReadOnly Property SdCreateScPg As SdCreateScPg
+        Public ReadOnly Property SdCreateScPg As SdCreateScPg Implements IUserPreferences.SdCreateScPg
             <AllowedPermissions("UNAUTHORIZED")> Get
                 Return EnumConverter.ConvertSdCreateScPg(GetValue("sdCreateScPg"))
             End Get
         End Property
 
-        Public ReadOnly Property RqCreateSc As RqCreateSc
+        Public ReadOnly Property RqCreateSc As RqCreateSc Implements IUserPreferences.RqCreateSc
             <AllowedPermissions("UNAUTHORIZED")> Get
                 Return EnumConverter.ConvertRqCreateSc(GetValue("rqCreateSc"))
             End Get
 
         End Property
 
-        Public ReadOnly Property WsCreateSc As WsCreateSc
+        Public ReadOnly Property WsCreateSc As WsCreateSc Implements IUserPreferences.WsCreateSc
             <AllowedPermissions("UNAUTHORIZED")> Get
                 Return EnumConverter.ConvertWsCreateSc(GetValue("wsCreateSc"))
             End Get
