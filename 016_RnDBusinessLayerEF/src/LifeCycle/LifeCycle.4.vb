@@ -69,7 +69,7 @@ Partial Public Class LifeCycle
     End Sub
 
     ''' <summary>The transitions of the life cycle version, as StatusTransitions reads them.</summary>
-    Private Function GetStatusTransitions(ByVal aLifeCycleId As Decimal, ByVal aLifeCycleVersion As Decimal) As IQueryable(Of StatusTransitionDTO)
+    Friend Function GetStatusTransitions(ByVal aLifeCycleId As Decimal, ByVal aLifeCycleVersion As Decimal) As IQueryable(Of StatusTransitionDTO)
         Return StatusTransitions.GetHeaders(aLifeCycleId, aLifeCycleVersion)
     End Function
 

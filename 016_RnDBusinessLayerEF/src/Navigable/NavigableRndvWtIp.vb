@@ -4,7 +4,7 @@ Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Navigable
 ''' <summary>
-''' Follows a RndvWtIp link of a worksheet type to its RndvIp, at the version the link leads to.
+''' Follows a RndvWtIp link of a worksheet type to its RndvIp, at the version the link leads to, and to the link's attributes.
 ''' </summary>
 Partial Friend Class NavigableRndvWtIp
     Inherits NavigableBase(Of RndvWtIp)
@@ -24,5 +24,12 @@ Partial Friend Class NavigableRndvWtIp
         End Get
     End Property
     Private mMaster As RndvIp
+
+    Public ReadOnly Property RndvWtIpAu As IEnumerable(Of RndvWtIpAu)
+        Get
+            Dim lLink = mNavigableEntity
+            Return Session.Context.RndvWtIpAu.Where(Function(x) x.WT = lLink.WT AndAlso x.VERSION = lLink.VERSION AndAlso x.IP = lLink.IP).ToList()
+        End Get
+    End Property
 End Class
 End Namespace
