@@ -27,7 +27,7 @@ Public Class RequestTemplateInfoProfiles
 
 #Region "Variables"
 
-  Private mTimeZone As TimeZone
+  Private mTimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
 
   Private mRequestTemplateInfoProfileAttributes As RequestTemplateInfoProfileAttributes
 
@@ -52,7 +52,7 @@ Public Class RequestTemplateInfoProfiles
     Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
     Dim infoProfiles As New List(Of RequestTemplateInfoProfileFullDTO)
 
-    For Each context In fRequestTemplate.RndvRtIp
+    For Each context As RnD.Model.EF.RndvRtIp In fRequestTemplate.RndvRtIp
 
       Dim infoProfile As New RequestTemplateInfoProfileFullDTO
 
@@ -102,7 +102,7 @@ Public Class RequestTemplateInfoProfiles
     Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequestTemplateVersion)
     Dim infoProfiles As New List(Of RequestTemplateInfoProfileHeaderDTO)
 
-    For Each context In fRequestTemplate.RndvRtIp
+    For Each context As RnD.Model.EF.RndvRtIp In fRequestTemplate.RndvRtIp
 
       Dim infoProfile As New RequestTemplateInfoProfileHeaderDTO
 
@@ -366,7 +366,7 @@ Public Class RequestTemplateInfoProfiles
     Dim fRequestTemplate As RequestTemplateRecord = GetRequestTemplate(aRequestTemplateId, aRequesTemplatetVersion)
     Dim infoProfiles As New List(Of InfoProfileFullDTO)
 
-    For Each context In fRequestTemplate.RndvRtIp
+    For Each context As RnD.Model.EF.RndvRtIp In fRequestTemplate.RndvRtIp
 
       Dim fsourceInfoProfile As RnD.Model.EF.RndvIp = New RnD.BusinessLayer.EF.Navigable.NavigableRndvRtIp(Session, context, True).RndvIp
       If fsourceInfoProfile Is Nothing Then
@@ -416,10 +416,10 @@ Public Class RequestTemplateInfoProfiles
   ''' <summary>
   ''' Created on first use and kept for this instance, sharing its session.
   ''' </summary>
-  Private ReadOnly Property TimeZone As TimeZone
+  Private ReadOnly Property TimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
     Get
       If mTimeZone Is Nothing Then
-        mTimeZone = New TimeZone(Session)
+        mTimeZone = New RnD.BusinessLayer.EF.Timezone.TimeZone(Session)
       End If
 
       Return mTimeZone

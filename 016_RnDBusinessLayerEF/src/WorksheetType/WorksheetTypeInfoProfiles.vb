@@ -32,7 +32,7 @@ Namespace WorksheetType
         ''' attribute change goes through this object's session.
         ''' </summary>
         Private mWorksheetTypeInfoProfileAttributes As WorksheetTypeInfoProfileAttributes
-        Private mTimeZone As TimeZone
+        Private mTimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
 
         Friend Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
@@ -475,10 +475,10 @@ Namespace WorksheetType
             End Get
         End Property
 
-        Private ReadOnly Property TimeZone As TimeZone
+        Private ReadOnly Property TimeZone As RnD.BusinessLayer.EF.Timezone.TimeZone
             Get
                 If mTimeZone Is Nothing Then
-                    mTimeZone = New TimeZone(Session)
+                    mTimeZone = New RnD.BusinessLayer.EF.Timezone.TimeZone(Session)
                 End If
                 Return mTimeZone
             End Get
