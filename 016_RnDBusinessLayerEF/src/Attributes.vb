@@ -23,7 +23,7 @@ Partial Public Class Attributes : Inherits SessionObject : Implements IAttribute
         End Get
     End Property
 
-    Public Function GetHeaders(ByVal aOqo As ODataQueryOptions(Of AttributeDTO)) As IQueryable(Of AttributeDTO)
+    Public Function GetHeaders(ByVal aOqo As ODataQueryOptions(Of AttributeDTO)) As IQueryable(Of AttributeDTO) Implements IAttributes.GetHeaders
         ' first get the model with all of the table enums tranformed to their string values
         Dim lAttributes = Session.Context.RndvAu.Select(CustomMapper.RndvAu_Dto)
         ' Without query options the full mapped set is returned unfiltered.

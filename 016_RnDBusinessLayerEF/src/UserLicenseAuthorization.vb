@@ -19,7 +19,7 @@ Public Class UserLicenseAuthorization
     ''' When True, the module is always reported as "QualityTask" and the licence is always treated
     ''' as concurrent.
     ''' </summary>
-    Public Property InSwac As Boolean = False
+    Public Property InSwac As Boolean = False Implements IUserLicenseAuthorization.InSwac
 
     Public Sub New(aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)

@@ -176,7 +176,7 @@ Namespace Attribute
                                     FirstOrDefault
     End Function
 
-    Function GetActiveHeader(aShortDesc As String) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO
+    Function GetActiveHeader(aShortDesc As String) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements RnD.BusinessLayer.Interfaces.IAttribute.GetActiveHeader
       ' FirstOrDefault yields 0 when nothing matches, so this relies on 0 never being a stored AU.
       Dim lAU = Session.Context.RndvAu.Where(Function(x) x.SHORT_DESC.Equals(aShortDesc)).Select(Function(x) x.AU).FirstOrDefault
       If lAU = 0 Then Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("AttributeNotFound"))

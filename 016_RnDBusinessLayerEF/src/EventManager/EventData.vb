@@ -62,7 +62,7 @@ Public Class EventData
     Public Property EventType As EventType Implements IEventData.EventType
     Public Property CreatedOn As DateTimeOffset? Implements IEventData.CreatedOn
     Public Property ExecuteAt As DateTime?
-    Public ReadOnly Property ObjectIdsArray As Object()
+    Public ReadOnly Property ObjectIdsArray As Object() Implements IEventData.ObjectIdsArray
         Get
             ' Values come out in the same order as ObjectIds, with keys dropped. Callers that
             ' match them positionally depend on that order.
@@ -70,7 +70,7 @@ Public Class EventData
         End Get
     End Property
 
-    Public Sub SetObjectIds(aIds As Dictionary(Of String, Object))
+    Public Sub SetObjectIds(aIds As Dictionary(Of String, Object)) Implements IEventData.SetObjectIds
         ' This replaces the existing keys rather than merging with them.
         ObjectIds.Clear()
         For Each vPair As KeyValuePair(Of String, Object) In aIds

@@ -93,7 +93,7 @@ Namespace LifeCycle
     ''' Stays a database query so that OData options applied to it run in SQL. Active and
     ''' AllowModify are fixed values here, with no rights check.
     ''' </summary>
-    Public Function GetHeaders() As IQueryable(Of StatusDTO)
+    Public Function GetHeaders() As IQueryable(Of StatusDTO) Implements IStatuses.GetHeaders
       Return (From ss In Session.Context.RndvSs
               Order By ss.DESCRIPTION
               Select New StatusDTO With

@@ -76,7 +76,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
             End If
         Next
     End Function
-    Public Function GetRequestTemplateLocations(aRequestTemplateId As Decimal, aVersion As Decimal) As List(Of LocationTypeDTO)
+    Public Function GetRequestTemplateLocations(aRequestTemplateId As Decimal, aVersion As Decimal) As List(Of LocationTypeDTO) Implements ILocationLinks.GetRequestTemplateLocations
         GetRequestTemplateLocations = New List(Of LocationTypeDTO)
 
         Dim dbPPs As List(Of RndvRtLo) = (From rtlo In Session.Context.RndvRtLo _
@@ -103,7 +103,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
     ''' <summary>
     ''' One DTO per location type, in whatever order the context returns them.
     ''' </summary>
-    Public Function GetLocationTypesForTaskKeys() As List(Of LocationTypeForTaskKeysDTO)
+    Public Function GetLocationTypesForTaskKeys() As List(Of LocationTypeForTaskKeysDTO) Implements ILocationLinks.GetLocationTypesForTaskKeys
         GetLocationTypesForTaskKeys = New List(Of LocationTypeForTaskKeysDTO)
 
         For Each locationType As RndvLoType In Session.Context.RndvLoType
@@ -142,7 +142,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
             End If
         Next
     End Function
-    Public Function GetRequestLocations(aRequestId As Decimal?) As List(Of LocationTypeDTO)
+    Public Function GetRequestLocations(aRequestId As Decimal?) As List(Of LocationTypeDTO) Implements ILocationLinks.GetRequestLocations
         GetRequestLocations = New List(Of LocationTypeDTO)
 
         Dim dbLocations As List(Of RndvRqLo) = (From rqlo In Session.Context.RndvRqLo _

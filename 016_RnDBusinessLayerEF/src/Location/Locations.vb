@@ -27,13 +27,13 @@ Namespace Location
     End Function
 
     <Log>
-    Public Function GetActiveHeaders() As IQueryable(Of LocationHeaderDTO)
+    Public Function GetActiveHeaders() As IQueryable(Of LocationHeaderDTO) Implements ILocations.GetActiveHeaders
       ' Only IsActive = 1 counts as active; any other value is left out.
       Return GetHeaders().Where(Function(x) x.Active = 1)
     End Function
 
     <Log>
-    Public Function GetLocations(aLocationType As Decimal) As IEnumerable(Of LocationHeaderDTO)
+    Public Function GetLocations(aLocationType As Decimal) As IEnumerable(Of LocationHeaderDTO) Implements ILocations.GetLocations
       Dim ltLocations = Session.Context.RndvLo.Where(Function(x) x.LO_TYPE = aLocationType)
       ' ToList runs the query here, so the caller gets a fixed list, and a type with no locations
       ' yields an empty list.

@@ -179,7 +179,7 @@ Namespace MethodDefinition
         ''' Otherwise false
         ''' </returns>
         ''' <param name="aMethodDefinition">Method Definition which will be checked for method cells</param>
-        Public Function HasMethodCells(aMethodDefinition As MethodDefinitionFullDTO, aCellIdentifiers As List(Of String)) As Boolean
+        Public Function HasMethodCells(aMethodDefinition As MethodDefinitionFullDTO, aCellIdentifiers As List(Of String)) As Boolean Implements IMethodDefinition.HasMethodCells
             Dim lResult As Boolean = False
             Dim lAttributeCellPrefix As String
             Dim lAttributeCellCode As String

@@ -57,7 +57,7 @@ Namespace RequestTemplate
         End Function
 
         <Title>
-        Public Function GetHeader(ByVal aRequestTemplate As Decimal?, ByVal aRequestTemplateVersion As Decimal?) As RequestTemplateHeaderDTO
+        Public Function GetHeader(ByVal aRequestTemplate As Decimal?, ByVal aRequestTemplateVersion As Decimal?) As RequestTemplateHeaderDTO Implements IRequestTemplate.GetHeader
             ' A version of -1 asks for the active version. A Nothing version compares as Nothing,
             ' which If treats as False, so the lookup is skipped. When no active version is found,
             ' -1 is kept and used in the query as is.
@@ -512,7 +512,7 @@ Namespace RequestTemplate
         End Function
 
         <Title>
-        Public Sub UpdateRequestClassHierarchy(aNewRequestClassHierarchy As RequestClassHierarchyDTO, aOldRequestClassHierarchy As RequestClassHierarchyDTO)
+        Public Sub UpdateRequestClassHierarchy(aNewRequestClassHierarchy As RequestClassHierarchyDTO, aOldRequestClassHierarchy As RequestClassHierarchyDTO) Implements IRequestTemplate.UpdateRequestClassHierarchy
             Dim lComparison As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(RequestClassDTO))
             Dim lResult As ComparisonResult = lComparison.Compare(aNewRequestClassHierarchy.RequestClasses, aOldRequestClassHierarchy.RequestClasses)
 

@@ -24,7 +24,7 @@ Namespace UserManagement
         ''' </summary>
         Private mFAR As New Dictionary(Of String, Boolean)
 
-        Public Function GetFAR(ByVal application As String, ByVal feature As String) As Dictionary(Of String, Boolean)
+        Public Function GetFAR(ByVal application As String, ByVal feature As String) As Dictionary(Of String, Boolean) Implements IUserFAR.GetFAR
             For Each userFARItem In (From t In Session.Context.RndvMyFaList Where t.APPLIC = application AndAlso
                                          t.FEATURE = feature)
                 ' Any FA value other than Yes is recorded as no access.

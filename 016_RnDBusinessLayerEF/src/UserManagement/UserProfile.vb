@@ -158,7 +158,7 @@ Namespace UserManagement
 
 #End Region
 
-    Public Function GetFilteredUsers(aFilter As String, aSkip As Integer, aTake As Integer) As IQueryable(Of BusinessLayer.Interfaces.Model.UserProfileHeaderDTO)
+    Public Function GetFilteredUsers(aFilter As String, aSkip As Integer, aTake As Integer) As IQueryable(Of BusinessLayer.Interfaces.Model.UserProfileHeaderDTO) Implements IUserProfile.GetFilteredUsers
       ' A null or empty filter becomes "", which every description contains, so all active
       ' profiles match. The comparison ignores case.
       Dim lFilter As String = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()

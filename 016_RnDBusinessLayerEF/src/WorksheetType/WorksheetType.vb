@@ -201,7 +201,7 @@ Namespace WorksheetType
             End If
         End Function
 
-        Public Function HasInfoProfileAssigned(aInfoProfileId As Decimal?) As Boolean
+        Public Function HasInfoProfileAssigned(aInfoProfileId As Decimal?) As Boolean Implements IWorksheetType.HasInfoProfileAssigned
             ' This checks every version of every worksheet type. A Nothing ID throws on .Value.
             Return Session.Context.RndvWtIp.Any(Function(x) x.IP = aInfoProfileId.Value)
         End Function
