@@ -71,7 +71,7 @@ Partial Public Class Competence
     ''' </summary>
     ''' <param name="aCompetenceId"></param>
     ''' <returns></returns>
-    Public Function GetHeader(aCompetenceId As Decimal?) As CompetenceHeaderDTO Implements ICompetence.GetHeader
+    Public Function GetHeader(aCompetenceId As Decimal?) As CompetenceHeaderDTO
 
         ' Returns Nothing when no row matches. More than one match throws.
         Return Session.Context.RndvCm.Where(Function(lCm) lCm.CM = aCompetenceId).Select(CustomMapper.RndvCm_Dto).SingleOrDefault

@@ -51,7 +51,7 @@ Public NotInheritable Class SystemConfiguration
         End Get
     End Property
 
-    Public ReadOnly Property CascadeReadOnly As Boolean Implements ISystemConfiguration.CascadeReadOnly
+    Public ReadOnly Property CascadeReadOnly As Boolean
         Get
             ' "YES" and "NO" are compared case-sensitively. Any other text goes through VB's
             ' Boolean conversion, which accepts True/False or a number and throws
@@ -65,24 +65,24 @@ Public NotInheritable Class SystemConfiguration
             End If
         End Get
     End Property
-    Public ReadOnly Property LowDetectionLimit As String Implements ISystemConfiguration.LowDetectionLimit
+    Public ReadOnly Property LowDetectionLimit As String
         Get
             Return GetSetting(SystemSettings.LowDetectionLimit)
         End Get
     End Property
 
-    Public ReadOnly Property LowDeterminationLimit As String Implements ISystemConfiguration.LowDeterminationLimit
+    Public ReadOnly Property LowDeterminationLimit As String
         Get
             Return GetSetting(SystemSettings.LowDeterminationLimit)
         End Get
     End Property
 
-    Public ReadOnly Property HighDeterminationLimit As String Implements ISystemConfiguration.HighDeterminationLimit
+    Public ReadOnly Property HighDeterminationLimit As String
         Get
             Return GetSetting(SystemSettings.HighDeterminationLimit)
         End Get
     End Property
-    Public ReadOnly Property HighDetectionLimit As String Implements ISystemConfiguration.HighDetectionLimit
+    Public ReadOnly Property HighDetectionLimit As String
         Get
             Return GetSetting(SystemSettings.HighDetectionLimit)
         End Get

@@ -46,8 +46,7 @@ Public Class EquipmentDetailedProperties
         Return lEqPropertyList
     End Function
 
-    Public Sub Update(aNewProperties As List(Of EquipmentProperty), aOldProperties As List(Of EquipmentProperty)) _
-        Implements IEquipmentDetailedProperties.Update
+    Public Sub Update(aNewProperties As List(Of EquipmentProperty), aOldProperties As List(Of EquipmentProperty))
 
         Dim lCompare As CompareLogic = CompareObjectsUtils.GetObjectComparer()
         ' Names A, B, A give two entries for A and are refused. This check runs before the

@@ -816,7 +816,7 @@ Partial Public Class EquipmentInterventions
     ''' Old interventions are matched on EquipmentId, InterventionId and Version. The loop stops at
     ''' the first translation difference; an empty list returns False.
     ''' </summary>
-    Public Function IsTranslationChanged(aNewInterventions As List(Of InterventionDTO), aOldInterventions As List(Of InterventionDTO)) As Boolean Implements IEquipmentInterventions.IsTranslationChanged
+    Public Function IsTranslationChanged(aNewInterventions As List(Of InterventionDTO), aOldInterventions As List(Of InterventionDTO)) As Boolean
         Dim lComparison As Boolean
 
         Dim lComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(InterventionDTO))

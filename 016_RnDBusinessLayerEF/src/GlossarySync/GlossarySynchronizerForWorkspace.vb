@@ -104,7 +104,7 @@ Namespace GlossarySync
         ''' <summary>
         ''' Throws for an unmapped type or a key not present in mUniqueIdToShortDescMapper.
         ''' </summary>
-        Public Function ConvertToWorkspaceDTO(aSyncDTO As SyncObjectDTO) As SyncObjectFromWorkspaceDTO Implements IGlossarySynchronizerForWorkspace.ConvertToWorkspaceDTO
+        Public Function ConvertToWorkspaceDTO(aSyncDTO As SyncObjectDTO) As SyncObjectFromWorkspaceDTO
             Return New SyncObjectFromWorkspaceDTO With {
                     .Type = mTypeMapper.First(Function(x) x.Value = aSyncDTO.Type).Key,
                     .UniqueId = mUniqueIdToShortDescMapper(CreateKey(aSyncDTO))}

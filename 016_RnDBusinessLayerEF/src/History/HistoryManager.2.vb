@@ -167,7 +167,7 @@ Namespace History
             Return GetHistoryList(list)
         End Function
 
-        Public Function GetHistoryCount(aEntity As IAuditable) As Integer Implements IHistory.GetHistoryCount
+        Public Function GetHistoryCount(aEntity As IAuditable) As Integer
             Dim entityType = aEntity.GetType.GetCustomAttributes().OfType(Of HistoryTableAttribute).Single().TableType
             Dim primaryKeys = aEntity.GetPrimaryKey()
             ' With no paging, every history row of the record is loaded into memory just to be
@@ -270,7 +270,7 @@ Namespace History
             Return resultList
         End Function
 
-        Public Sub AddHistoryToEntity(aEntity As IEntity, aWhatString As String, aWhatDescription As String, aWhyString As String) Implements IHistory.AddHistoryToEntity
+        Public Sub AddHistoryToEntity(aEntity As IEntity, aWhatString As String, aWhatDescription As String, aWhyString As String)
             Dim manager = New HistoryManager(Session)
             Dim auditEntity As IStandardAuditEntity = HistoryManager.GetHistoryInstance(aEntity)
             ' aEntity must implement IAuditable, otherwise DirectCast throws.

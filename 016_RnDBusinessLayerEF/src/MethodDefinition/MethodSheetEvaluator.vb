@@ -99,7 +99,7 @@ Namespace MethodDefinition
         Private Class EmptySpreadSheetLoader
             Implements ISpreadSheetLoader
 
-            Public Function Load(aMethodCell As MethodCellHeaderDTO) As SpreadSheet.SpreadSheetDTO Implements ISpreadSheetLoader.Load
+            Public Function Load(aMethodCell As MethodCellHeaderDTO) As BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO Implements ISpreadSheetLoader.Load
                 Throw New Exception("Spreasheet should be loaded already")
             End Function
         End Class
@@ -153,7 +153,7 @@ Namespace MethodDefinition
         ''' onto the entity cells. Unchanged values, judged up to rounding, are skipped.
         ''' </summary>
         Public Sub TryEvaluateMethodSheet(aChangedMethod As RndvScMe,
-                       Optional aSpreadSheets As Dictionary(Of Decimal?, SpreadSheet.SpreadSheetDTO) = Nothing,
+                       Optional aSpreadSheets As Dictionary(Of Decimal?, BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO) = Nothing,
                        Optional aWorksheetOverride As Boolean? = Nothing)
             Dim lChangedMethod As New MethodFullDTO
             CustomMapper.Map(aChangedMethod, lChangedMethod)

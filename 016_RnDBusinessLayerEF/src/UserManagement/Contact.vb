@@ -297,7 +297,7 @@ Namespace UserManagement
             UpdateContact(lContactFullDTO, lRndvContact)
         End Sub
 
-        Public Sub InsertContact(aNewContact As ContactFullDTO) Implements IContact.InsertContact
+        Public Sub InsertContact(aNewContact As ContactFullDTO)
             ' A zero ID means no sequence value was assigned, so the insert is refused.
             If aNewContact.ID = Decimal.Zero Then
                 Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("InvalidContactID"))

@@ -81,7 +81,7 @@ Namespace UserManagement
 			Return lUsersDb
 		End Function
 
-		Friend Sub UpdateCompetencesOfUser(aNewCompetences As List(Of CompetenceHeaderDTO), aOldCompetences As List(Of CompetenceHeaderDTO), aParentId As Decimal?) Implements IUserCompetences.UpdateCompetencesOfUser
+		Friend Sub UpdateCompetencesOfUser(aNewCompetences As List(Of CompetenceHeaderDTO), aOldCompetences As List(Of CompetenceHeaderDTO), aParentId As Decimal?)
 
 			Dim Result As Boolean
 			Dim lAuthorizationService As IAuthorized
@@ -144,7 +144,7 @@ Namespace UserManagement
 		''' 5. At least one competence's required rating is not rated by the given user of at least one its certifiation levels,
 		'''    which are all acceptable.
 		''' </remarks>
-		Friend Function GetCompetenceCertification(aUserId As Decimal?, aCompetenceId As Decimal) As NullableBool Implements IUserCompetences.GetCompetenceCertification
+		Friend Function GetCompetenceCertification(aUserId As Decimal?, aCompetenceId As Decimal) As NullableBool
 
 			Dim lCm = (From lItem In Session.Context.RndvCmRt
 					   Where lItem.CM = aCompetenceId).Select(Function(lItem) lItem.RT).ToList

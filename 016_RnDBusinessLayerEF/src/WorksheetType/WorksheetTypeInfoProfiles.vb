@@ -160,7 +160,7 @@ Namespace WorksheetType
         Friend Sub Update(
                          aNewInfoProfiles As List(Of WorksheetTypeInfoProfileFullDTO),
                          aOldInfoProfiles As List(Of WorksheetTypeInfoProfileFullDTO),
-                         aParentId As Decimal?, aParentVersion As Decimal?) Implements IWorksheetTypeInfoProfiles.Update
+                         aParentId As Decimal?, aParentVersion As Decimal?)
             ' Sequences and positions must be assigned before the comparison, so new entries get
             ' keys and reordering counts as a difference. Save looks rows up by IP and Sequence.
             SequenceCalculator.AssignSequenceToNewItems(aNewInfoProfiles.AsEnumerable())
