@@ -42,6 +42,18 @@ Namespace MeasurementRanges
 
     End Sub
 
+#Region "Audit"
+
+    ''' <summary>The WHAT codes each kind of measurement range writes for a changed, new or removed row.</summary>
+    Protected MustOverride Function GetUpdatedState() As String
+    Protected MustOverride Function GetAddedState() As String
+    Protected MustOverride Function GetDeletedState() As String
+
+    ''' <summary>Prepares the row so its audit description can name the range's component.</summary>
+    Protected MustOverride Sub SetWatDescription(aEntity As IAuditable, aMeasurementRangesDTO As ComponentDTO)
+
+#End Region
+
 #Region "Get"
 
 
