@@ -20,12 +20,12 @@ Namespace MeasurementRanges
   ''' Syncs the measurement ranges of one parent entity. Each range row is keyed by the parent's
   ''' primary ids followed by the component id.
   ''' </summary>
-  Public MustInherit Class MeasurementRangesBase(Of TMeasurementRangesEntityType As {Class, IAuditable, New},
+  Public MustInherit Class MeasurementRangesBase(Of TMeasurementRangesEntityType As {Class, IAuditable, IEntity, New},
                                                      TEntity As IEntity)
 
     Inherits BusinessObject
 
-    Private MeasurementRangesDBSet As IDbSet(Of TMeasurementRangesEntityType)
+    Private MeasurementRangesDBSet As DbSet(Of TMeasurementRangesEntityType)
 
     Friend Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnDConnection))
       MyBase.New(aSession)
