@@ -339,23 +339,23 @@ Namespace MeasurementRanges
 
       Select Case aMeasurementLimit
         Case MeasurementLimit.LowDetectionLimit
-          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtct.Value), String.Empty, aMethodCellFormat).StringValue()
+          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtct.Value), String.Empty, aMethodCellFormat).StringValue
           lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDetectionLimit
         Case MeasurementLimit.LowDeterminationLimit
-          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtrm.Value), String.Empty, aMethodCellFormat).StringValue()
+          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.LDtrm.Value), String.Empty, aMethodCellFormat).StringValue
           lValue.Prefix = ValidationType.Less
           lValue.Suffix = SystemConfiguration.LowDeterminationLimit
         Case MeasurementLimit.HighDeterminationLimit
-          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtrm.Value), String.Empty, aMethodCellFormat).StringValue()
+          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtrm.Value), String.Empty, aMethodCellFormat).StringValue
           lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDeterminationLimit
         Case MeasurementLimit.HighDetectionLimit
-          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtct.Value), String.Empty, aMethodCellFormat).StringValue()
+          lValue.Value = ValueFormatter.FormatResult(New Decimal(aMeasurementRanges.HDtct.Value), String.Empty, aMethodCellFormat).StringValue
           lValue.Prefix = ValidationType.Greater
           lValue.Suffix = SystemConfiguration.HighDetectionLimit
         Case MeasurementLimit.ReliableResult
-          Return ValueFormatter.FormatResult(aValue.Value, String.Empty, aMethodCellFormat).StringValue()
+          Return ValueFormatter.FormatResult(aValue.Value, String.Empty, aMethodCellFormat).StringValue
         Case Else
           Throw New BusinessException(GetTranslatedException("LimitNotValid"))
       End Select

@@ -48,7 +48,7 @@ Namespace SpreadSheet
 
         Private Function EvaluateMeasurementRanges(ByVal aData As SpreadSheetMeasurementRangesDTO) As SpreadSheetMeasurementRangesDTO
             Dim lMethodCell As MethodCellHeaderDTO = aData.Context
-            Dim lResult As New Dictionary(Of Integer, FormattedValueDTO)
+            Dim lResult As New Dictionary(Of Integer, RnD.Common.Model.FormattedValueDTO)
             Dim lReturn As New SpreadSheetMeasurementRangesDTO With {.Result = lResult}
 
             For Each lData In aData.Data
