@@ -68,6 +68,18 @@ Public Class SchedulerTemplateEventTemplates
         Return lSchedulerTemplateEventTemplates.OrderBy(Function(aX) aX.ShortDescription).AsQueryable
     End Function
 
+    ''' <summary>
+    ''' The event templates the scheduler template version links, each at the version its link
+    ''' leads to; links whose event template cannot be found are left out.
+    ''' </summary>
+    Friend Function GetHeaders(ByVal aId As Decimal?, ByVal aVersion As Decimal?) As List(Of RnD.BusinessLayer.Interfaces.Model.EventTemplateFullDTO) Implements ISchedulerTemplateEventTemplate.GetHeaders
+        Dim lMap = RnD.BusinessLayer.EF.Common.CustomMapper.RndvEt_FullDto.Compile()
+        Return GetSchedulerTemplate(aId, aVersion).RndvSchtEt.
+            Select(Function(x) New RnD.BusinessLayer.EF.Navigable.NavigableRndvSchtEt(Session, x, True).RndvET).
+            Where(Function(x) x IsNot Nothing).
+            Select(lMap).ToList()
+    End Function
+
     Friend Sub Update(ByVal aNewEventTemplates As List(Of SchedulerTemplateEventTemplateFullDTO), ByVal aOldEventTemplates As List(Of SchedulerTemplateEventTemplateFullDTO), ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
         ' Identical lists cause no database change and no audit entry.
         If Utilities.CompareObjectsUtils.GetObjectComparer.Compare(aNewEventTemplates, aOldEventTemplates).Differences.Any Then
@@ -96,7 +108,7 @@ Public Class SchedulerTemplateEventTemplates
             ' The database row is looked up by the parent id and version passed in, not by the
             ' DTO's SCHT and Version. Whether that row exists, not whether an old item matched,
             ' decides add versus update.
-            Dim lItemFromDb As RndvSchtEt = Session.Context.RndvSchtEt.FindFast(aParentId, aParentVersion, CType(lNewEventTemplate.ET, Decimal?))
+            Dim lItemFromDb As RndvSchtEt = Session.Context.RndvSchtEt.FindFast(Session.Context, aParentId, aParentVersion, CType(lNewEventTemplate.ET, Decimal?))
             If lOldEventTemplate IsNot Nothing Then
                 aOldEventTemplates.Remove(lOldEventTemplate)
             End If
@@ -105,7 +117,7 @@ Public Class SchedulerTemplateEventTemplates
         Next
 
         ' Old items with no matching database row are skipped without error.
-        For Each lItemFromDatabase In aOldEventTemplates.Select(Function(lOldEventTemplate) New With {.lItemFromDatabase = Session.Context.RndvSchtEt.FindFast(aParentId, aParentVersion, CType(lOldEventTemplate.ET, Decimal?))})
+        For Each lItemFromDatabase In aOldEventTemplates.Select(Function(lOldEventTemplate) New With {.lItemFromDatabase = Session.Context.RndvSchtEt.FindFast(Session.Context, aParentId, aParentVersion, CType(lOldEventTemplate.ET, Decimal?))})
             If lItemFromDatabase.lItemFromDatabase IsNot Nothing Then
                 ' WHAT and the audit description are set on the row before it is removed, so the
                 ' deletion is recorded as DeleteRelation.
@@ -147,7 +159,7 @@ Public Class SchedulerTemplateEventTemplates
     End Sub
 
     Private Sub AddEventTemplate(ByVal aNewEventTemplate As SchedulerTemplateEventTemplateFullDTO, ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
-        Dim hRndvSchtEt As RndvScht = Session.Context.RndvScht.FindFast(aParentId, aParentVersion)
+        Dim hRndvSchtEt As RndvScht = Session.Context.RndvScht.FindFast(Session.Context, aParentId, aParentVersion)
         ' aParentId, aParentVersion and ET must have values; .Value throws if any is Nothing.
         Dim lItemFromDb = New RndvSchtEt With {
              .SCHT = aParentId.Value, .VERSION = aParentVersion.Value,
@@ -159,7 +171,7 @@ Public Class SchedulerTemplateEventTemplates
          }
 
         lItemFromDb.SetAuditWhatDescription(lItemFromDb.WHAT, Me.Session, Nothing, lAuditRiskyMeasures)
-        Session.Context.RndvSchtEt.AddFast(lItemFromDb)
+        Session.Context.RndvSchtEt.AddFast(Session.Context, lItemFromDb)
 
     End Sub
 
@@ -198,7 +210,7 @@ Public Class SchedulerTemplateEventTemplates
     End Sub
 
     Private Function GetSchedulerTemplate(ByVal aSchedulerTemplateId As Decimal?, ByVal aSchedulerTypeVersion As Decimal?) As RnD.Model.EF.RndvScht
-        Dim lSchedulerTemplate As RndvScht = Session.Context.RndvScht.FindFast(aSchedulerTemplateId, aSchedulerTypeVersion)
+        Dim lSchedulerTemplate As RndvScht = Session.Context.RndvScht.FindFast(Session.Context, aSchedulerTemplateId, aSchedulerTypeVersion)
         If lSchedulerTemplate Is Nothing Then
             ' A missing template throws rather than yielding an empty list.
             Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("SchedulerTemplateNotFound"))
