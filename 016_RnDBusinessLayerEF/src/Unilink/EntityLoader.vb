@@ -178,7 +178,7 @@ Namespace Unilink
 
 #Region "InfoCards"
 
-		Public Function LoadInfoCardOfSample(aPropertyFilters As Dictionary(Of String, String), aSampleId As Decimal) As InfoCardFullDTO Implements RnD.BusinessLayer.Interfaces.IBusinessObjectLoader.LoadInfoCardOfSample
+		Public Function LoadInfoCardOfSample(aPropertyFilters As Dictionary(Of String, String), aSampleId As Decimal) As InfoCardFullDTO Implements IEntityLoader.LoadInfoCardOfSample
 
 			CheckFilterPresence(aPropertyFilters, Nothing)
 
@@ -196,7 +196,7 @@ Namespace Unilink
 
 		End Function
 
-		Public Function LoadInfoCardOfRequest(aPropertyFilters As Dictionary(Of String, String), aRequestId As Decimal) As InfoCardFullDTO Implements RnD.BusinessLayer.Interfaces.IBusinessObjectLoader.LoadInfoCardOfRequest
+		Public Function LoadInfoCardOfRequest(aPropertyFilters As Dictionary(Of String, String), aRequestId As Decimal) As InfoCardFullDTO Implements IEntityLoader.LoadInfoCardOfRequest
 
 			CheckFilterPresence(aPropertyFilters, Nothing)
 
@@ -218,7 +218,7 @@ Namespace Unilink
 
 #Region "InfoFields"
 
-		Public Function LoadInfoFieldOfSample(aPropertyFilters As Dictionary(Of String, String), aSampleId As Decimal, aInfoCardId As Decimal?, aInfoCardNode As Decimal?) As InfoFieldFullDTO Implements RnD.BusinessLayer.Interfaces.IBusinessObjectLoader.LoadInfoFieldOfSample
+		Public Function LoadInfoFieldOfSample(aPropertyFilters As Dictionary(Of String, String), aSampleId As Decimal, aInfoCardId As Decimal?, aInfoCardNode As Decimal?) As InfoFieldFullDTO Implements IEntityLoader.LoadInfoFieldOfSample
 
 			CheckFilterPresence(aPropertyFilters, Nothing)
 
@@ -238,7 +238,7 @@ Namespace Unilink
 
 		End Function
 
-		Public Function LoadInfoFieldOfRequest(aPropertyFilters As Dictionary(Of String, String), aRequestId As Decimal, aInfoCardId As Decimal?, aInfoCardNode As Decimal?) As InfoFieldFullDTO Implements RnD.BusinessLayer.Interfaces.IBusinessObjectLoader.LoadInfoFieldOfRequest
+		Public Function LoadInfoFieldOfRequest(aPropertyFilters As Dictionary(Of String, String), aRequestId As Decimal, aInfoCardId As Decimal?, aInfoCardNode As Decimal?) As InfoFieldFullDTO Implements IEntityLoader.LoadInfoFieldOfRequest
 
 			CheckFilterPresence(aPropertyFilters, Nothing)
 
