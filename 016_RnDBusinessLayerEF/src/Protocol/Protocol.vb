@@ -214,12 +214,12 @@ Namespace Protocol
             ' The new protocol's status is the target of the transition leaving status 1000002 in
             ' the default lifecycle of the protocol object type. ACTIVE and ALLOW_MODIFY are
             ' copied from that target status.
-            Dim lDbProtocolDef As RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = OBJECT_TYPE.Protocol).Select(Function(lDef) lDef).FirstOrDefault()
+            Dim lDbProtocolDef As RndvObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.Protocol).Select(Function(lDef) lDef).FirstOrDefault()
 
             Dim lProtocolSS As RndvLcTr = Session.Context.RndvLcTr.Where(Function(lSs) ((lSs.LC = lDbProtocolDef.DEF_LC) AndAlso (lSs.SS_FROM = 1000002D))).Select(Function(lSs) lSs).FirstOrDefault()
             Dim lDbProtocolStatusses As RndvSs = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lProtocolSS.SS_TO).Select(Function(lFlags) lFlags).FirstOrDefault()
             ' LC_VERSION comes from the active row of the default lifecycle.
-            Dim lProtocolLc As RndvLc = Session.Context.RndvLc.Where(Function(lLifeCycle) ((lLifeCycle.LC = lDbProtocolDef.DEF_LC) And (lLifeCycle.ACTIVE = ACTIVE_TYPE.YES))).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
+            Dim lProtocolLc As RndvLc = Session.Context.RndvLc.Where(Function(lLifeCycle) ((lLifeCycle.LC = lDbProtocolDef.DEF_LC) And (lLifeCycle.ACTIVE = NullableBool.Yes))).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
 
             ' An ID is drawn from the sequence, but this method only builds the DTO and adds
@@ -356,7 +356,7 @@ Namespace Protocol
             ' SingleOrDefault throws if more than one row of this PT matches, so at most one
             ' modifiable row with ACTIVE 2 may exist per PT. aId must not be Nothing.
             Dim lProtocolInEdit = Session.Context.RndvPt.SingleOrDefault(Function(x) x.PT = aId.Value _
-                                                                         AndAlso (x.ALLOW_MODIFY = ALLOW_MODIFY.YES) AndAlso x.ACTIVE = 2)
+                                                                         AndAlso (x.ALLOW_MODIFY = AllowModify.Yes) AndAlso x.ACTIVE = 2)
 
             Dim lProtocolInEditDTO As ProtocolFullDTO = Nothing
             If Not lProtocolInEdit Is Nothing Then

@@ -101,12 +101,12 @@ Namespace UserManagement
         Friend Function CreateNewContact() As ContactFullDTO Implements IContact.CreateNewContact
             ' First throws if no Contact object definition exists; the definition supplies the
             ' default life cycle and history flag.
-            Dim lObjectDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = WhiteObjects.Contact).First
+            Dim lObjectDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = ObjectType.Contact).First
             ' First throws if the default life cycle has no active row; its version is stamped on
             ' the new contact.
             Dim lActiveLifeCycle = (From lLifeCycle In Session.Context.RndvLc
                          Where (lLifeCycle.LC = lObjectDef.DEF_LC) And
-                               lLifeCycle.ACTIVE = DBBoolean.True).First
+                               lLifeCycle.ACTIVE = NullableBool.True).First
             ' New contacts start in the Active status, taking its active and allow-modify flags.
             Dim lStatus = (From lFlags In Session.Context.RndvSs
                            Where lFlags.SS = RnD.Common.Enums.ContactStatus.Active).First
@@ -114,7 +114,7 @@ Namespace UserManagement
             Dim lContact As New ContactFullDTO
             ' The ID is taken from the sequence up front so the image and attributes can be keyed
             ' to it before the row exists; InsertContact rejects a zero ID.
-            lContact.ID = RnD.Common.SequenceGenerator.GetSequence(Of RndvContact)()
+            lContact.ID = SequenceGenerator.GetSequence(Of RndvContact)()
             lContact.Active = lStatus.ACTIVE
             lContact.StatusAllowModify = lStatus.ALLOW_MODIFY
             lContact.Status = lStatus.SS
