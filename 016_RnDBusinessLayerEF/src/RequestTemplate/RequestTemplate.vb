@@ -577,7 +577,7 @@ Namespace RequestTemplate
         <Title>
         Private Sub TryPopulateAttributes(aRequestTemplate As RequestTemplateFullDTO)
             If aRequestTemplate IsNot Nothing Then
-                For Each infoProfile In aRequestTemplate.InfoProfiles
+                For Each infoProfile As RequestTemplateInfoProfileFullDTO In aRequestTemplate.InfoProfiles
                     If infoProfile.Attributes IsNot Nothing AndAlso Not infoProfile.Attributes.Any Then
                         infoProfile.Attributes = RequestTemplateInfoProfileAttributes.GetHeaders(infoProfile.RT, infoProfile.Version, infoProfile.IP, infoProfile.IP_Version, infoProfile.Sequence)
                     End If
@@ -745,6 +745,7 @@ Namespace RequestTemplate
         ''' <summary>
         ''' Helpers are created on first use, share this object's session and are reused afterwards.
         ''' </summary>
+        Private mRequestTemplateAssignedLayouts As IFormulationTypeAssignedLayouts
         Private ReadOnly Property AssignedLayouts As IFormulationTypeAssignedLayouts
             Get
                 If mRequestTemplateAssignedLayouts Is Nothing Then mRequestTemplateAssignedLayouts = New FWB.Factory.FWBIoCContainer(Session).Instance.FormulationTypeAssignedLayouts
@@ -800,6 +801,7 @@ Namespace RequestTemplate
             End Get
         End Property
 
+        Private mRequestTemplateAccessRights As RequestTemplateAccessRights
         Private ReadOnly Property AccessRights As RequestTemplateAccessRights
             Get
                 If mRequestTemplateAccessRights Is Nothing Then mRequestTemplateAccessRights = New RequestTemplateAccessRights(Session)

@@ -278,7 +278,7 @@ Namespace RequestTemplate
 
             ' Attributes take the parent id and version passed in, overriding whatever the DTO
             ' carried.
-            For Each attribute In lAttributes
+            For Each attribute As AttributeDTO In lAttributes
                 attribute.ParentId = aParentId
                 attribute.ParentVersion = aParentVersion
             Next
