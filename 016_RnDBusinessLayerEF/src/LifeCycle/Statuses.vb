@@ -71,7 +71,7 @@ Namespace LifeCycle
     ''' Ids with no matching status are skipped. Duplicate ids yield duplicate entries. The result
     ''' is an in-memory list, so further query operators on it run in memory, not in the database.
     ''' </summary>
-    Public Function GetStatuses(aStatusIds As IEnumerable(Of Decimal)) As IQueryable(Of StatusDTO) Implements StatusTypes.IStatusType.GetStatuses
+    Public Function GetStatuses(aStatusIds As IEnumerable(Of Decimal)) As IQueryable(Of StatusDTO)
       Dim lReturnValue As New List(Of StatusDTO)()
 
       For Each lStatus As RndvSs In aStatusIds.Select(Function(aStatusId) Session.Context.RndvSs.FindFast(Session.Context, aStatusId))
@@ -120,7 +120,7 @@ Namespace LifeCycle
                   })
     End Function
 
-    Public Function GetAll(aDataQueryOptions As ODataQueryOptions(Of StatusDTO)) As IQueryable(Of StatusDTO) Implements StatusTypes.IStatusType.GetAll
+    Public Function GetAll(aDataQueryOptions As ODataQueryOptions(Of StatusDTO)) As IQueryable(Of StatusDTO) Implements IStatuses.GetAll
       ' ApplyTo returns an untyped IQueryable. The cast holds only while the applied options keep
       ' StatusDTO as the element type.
       Return DirectCast(aDataQueryOptions.ApplyTo(GetHeaders()).AsNoTracking().AsQueryable(), IQueryable(Of StatusDTO))
