@@ -177,7 +177,7 @@ Public MustInherit Class InfoFieldBase
 
 		' The cache is keyed by the card entry, not by the version, so the first version loaded
 		' for an entry is reused for the rest of the session cache's life.
-		Dim lInfoField As RndvIe = DirectCast(Session, IBusinessLayerSession).Cache.InfoFieldCache.GetOrAdd(aIpIe, Function(x) Session.Context.RndvIe.FindAsNoTracking(Of RndvIe)(Session, aIpIe.IE, aVersion)).CreateCopy(Session)
+		Dim lInfoField As RndvIe = DirectCast(Session, IBusinessLayerSession).Cache.InfoFieldCache.GetOrAdd(aIpIe, Function(x) Session.Context.RndvIe.FindAsNoTracking(Session, aIpIe.IE, aVersion)).CreateCopy(Session)
 		If lInfoField Is Nothing Then
 			Throw New BusinessException(String.Format(CustomConstants.Culture, "The InfoField with the Username: ""{0}"" and Version: ""{1}"" was not found", aIpIe.IE, aIpIe.VERSION), BusinessError.NotFound)
 		End If

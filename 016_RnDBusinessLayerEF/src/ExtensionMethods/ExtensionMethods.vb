@@ -85,6 +85,23 @@ Public Module ExtensionMethods
     End Sub
 
     ''' <summary>
+    ''' The entity with the given key values (in key order) read from the database without being
+    ''' tracked by the context; Nothing when no row matches.
+    ''' </summary>
+    <Extension()>
+    Public Function FindAsNoTracking(Of T As Class)(aDbSet As DbSet(Of T), aSession As ISession(Of RnDConnection), ParamArray aKeyValues() As Object) As T
+        Dim lKeys = Global.RnD.Model.EF.MetaData.EntityMetaData.GetMetadata(GetType(T)).Keys
+        Dim lEntity As ParameterExpression = Expression.Parameter(GetType(T), "x")
+        Dim lCondition As Expression = Nothing
+        For lIndex As Integer = 0 To lKeys.Count - 1
+            Dim lProperty As MemberExpression = Expression.Property(lEntity, lKeys(lIndex).PropertyName)
+            Dim lEquals As Expression = Expression.Equal(lProperty, Expression.Convert(Expression.Constant(aKeyValues(lIndex)), lProperty.Type))
+            lCondition = If(lCondition Is Nothing, lEquals, Expression.AndAlso(lCondition, lEquals))
+        Next
+        Return aDbSet.AsNoTracking().FirstOrDefault(Expression.Lambda(Of Func(Of T, Boolean))(lCondition, lEntity))
+    End Function
+
+    ''' <summary>
     '''     retrieve db entity for given dto, throw if entity can't be found
     ''' </summary>
     <Extension()>
@@ -216,6 +233,7 @@ Public Module ExtensionMethods
     ''' </summary>
     ''' <param name="aEntity">The entity to be copied</param>
     ''' <returns>The copied entity</returns>
+    <Extension()>
     Friend Function CreateCopy(Of T)(ByVal aEntity As T, ByVal aSession As ISession(Of RnDConnection)) As T
         'copy without the navigation properties
         Dim lastingNavProps As IEnumerable(Of String) = DirectCast(aSession, IBusinessLayerSession).Cache.GetNavigationProperties(aEntity)
