@@ -32,6 +32,12 @@ Namespace AccessRight
         Private Shared ReadOnly Log As LorriVio.Logger.ILog =
                 LorriVio.Logger.LogManager.GetLogger(GetType(AccessRightsManager))
 
+        ' The user profile, user and access right columns every access-right entity has, read and
+        ' written by name through the entity's metadata.
+        Private Const mUPPropertyName As String = "UP"
+        Private Const mUSPropertyName As String = "US"
+        Private Const mARPropertyName As String = "AR"
+
 #Region "Initilialization according to parent object"
 
         ''' <summary>

@@ -1,6 +1,5 @@
 Imports System.Linq
 Imports RnD.BusinessLayer.EF.Interfaces
-Imports RnD.Common.Enums
 Imports RnD.Model.EF
 Imports RnD.SubstitutionSyntax
 

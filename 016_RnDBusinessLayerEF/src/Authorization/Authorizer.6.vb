@@ -155,8 +155,8 @@ Namespace Authorization
                 aStudy.LifeCycleVersion = lUtsd.LC_VERSION
                 aStudy.LogHistory = lUtsd.LOG_HS
                 aStudy.Status = lUtsd.SS
-                aStudy.Protocol = lUtsd.PT.ToNotNullable()
-                aStudy.ProtocolVersion = lUtsd.PT_VERSION.ToNotNullable()
+                aStudy.Protocol = DecimalConverter.ToNotNullable(lUtsd.PT)
+                aStudy.ProtocolVersion = DecimalConverter.ToNotNullable(lUtsd.PT_VERSION)
 
             Else
                 Dim lDefaultValues As New ObjectDefaultValues(Me.Session, ObjectType.Study)

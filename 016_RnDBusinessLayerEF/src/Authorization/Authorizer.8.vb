@@ -210,7 +210,7 @@ Namespace Authorization
     ''' <summary>
     ''' Worksheet counterpart of GetRequestInfoCardAuthorization. It follows the same rules, but
     ''' uses the worksheet's authorization and mWorksheetAllowModify, a separate cache, and the
-    ''' CompleteInfoCard defaults.
+    ''' WorksheetInfoCard defaults.
     ''' </summary>
     <Aspects.LoggerAspect.LogMethod>
     Friend Function GetWorksheetInfoCardAuthorization(ByVal aInfoCard As InfoCardStub, Optional ByVal aGetFromParent As Boolean = False) As ObjectAuthorization
@@ -353,7 +353,7 @@ Namespace Authorization
           Throw New BusinessException(BusinessError.IpVersion)
         End If
 
-        ' These defaults come from CompleteInfoCard, not the InfoCard type the request path uses.
+        ' These defaults come from WorksheetInfoCard, not the InfoCard type the request path uses.
         Dim lObjectDefaultValues As New ObjectDefaultValues(Me.Session, ObjectType.WorksheetInfoCard)
         aInfoCard.IsActive = lObjectDefaultValues.Active
         aInfoCard.AllowModify = lObjectDefaultValues.AllowModify
