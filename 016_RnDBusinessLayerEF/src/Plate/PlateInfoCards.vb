@@ -287,7 +287,7 @@ Namespace Plate
         ''' Each removed field is recorded as a delete event that carries its definition version.
         ''' </summary>
         Private Sub DeleteInfoFields(lInfoFieldsToDelete As IEnumerable(Of RndvPlIi))
-            For Each infoField In lInfoFieldsToDelete
+            For Each infoField As RndvPlIi In lInfoFieldsToDelete
                 InsertEvent(infoField, EventType.DeletePlateInfoFields,
                                 New CustomKeyValuePair(Of String, Object) With {
                                                 .Key = "IE_VERSION",
@@ -568,6 +568,31 @@ Namespace Plate
 
         Friend Overrides Function InitializeDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag, Optional aContext As List(Of ContextKeyDTO) = Nothing) As ICollection(Of InfoCardStub)
             Return InitPlateInfoDetails(aInitializer, aModifyFlag)
+        End Function
+
+        ''' <summary>
+        ''' The info cards of a new plate: one per info profile of its type (RndvPltIp of
+        ''' aInitializer.Template at TemplateVersion, in their sequence), each taken when the link's
+        ''' assignment frequency says it is due at the reference date.
+        ''' </summary>
+        Private Function InitPlateInfoDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag) As ICollection(Of InfoCardStub)
+            Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
+            Dim lTypeProfiles = Session.Context.RndvPltIp.Where(Function(x) x.PT = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
+            Dim lStubs As New List(Of KeyValuePair(Of InfoCardStub, IEntity))
+            For Each lTypeProfile In lTypeProfiles
+                Dim lIp = lTypeProfile.IP, lIpVersion = lTypeProfile.IP_VERSION
+                ' A link to no fixed version (a negative one) follows the profile's active version.
+                Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
+                                  Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
+                If lProfile Is Nothing Then Continue For
+                Dim lStub = GetInfoProfileStubs(aInitializer.PlateId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
+                lStub.InfoProfileVersion = lIpVersion
+                lStub.Sequence = lStubs.Count
+                lStub.ParentTemplate = lTemplate
+                lStub.ParentTemplateVersion = lTemplateVersion
+                lStubs.Add(New KeyValuePair(Of InfoCardStub, IEntity)(lStub, lTypeProfile))
+            Next
+            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.Plate, aInitializer.PlateId.Value, aModifyFlag).ToList()
         End Function
 
         Protected Overrides Function UpdateEntity(aStubToUpdate As Stubs.InfoCardStub) As InfoCardFullDTO

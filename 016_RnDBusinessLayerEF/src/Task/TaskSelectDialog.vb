@@ -72,7 +72,7 @@ Namespace Task
                 Session.SaveChangesDisabled = True
                 currentInfoCard.DataLayerSyncronizationEnabled = False
 
-                For Each infofield In currentInfoCard.InfoFields.Cast(Of IHasChangeTracking)()
+                For Each infofield As IHasChangeTracking In currentInfoCard.InfoFields.Cast(Of IHasChangeTracking)()
                     infofield.DataLayerSyncronizationEnabled = False
                 Next
 
@@ -90,7 +90,7 @@ Namespace Task
                 Finally
                     ' Runs even when the custom function throws, so the card, its fields and the
                     ' session are always switched back.
-                    For Each infofield In currentInfoCard.InfoFields.Cast(Of IHasChangeTracking)()
+                    For Each infofield As IHasChangeTracking In currentInfoCard.InfoFields.Cast(Of IHasChangeTracking)()
                         infofield.DataLayerSyncronizationEnabled = True
                     Next
                     currentInfoCard.DataLayerSyncronizationEnabled = True

@@ -38,7 +38,7 @@ Namespace Workflow
       ' is not fully sorted by AUSEQ.
       workflowSpecificAttributes.AddRange(DeletedAttributes)
 
-      For Each attribute In workflowSpecificAttributes
+      For Each attribute As RndvWfAu In workflowSpecificAttributes
         'Filter II level attributes
         If attribute.RndvAu IsNot Nothing Then
           Dim attributeDTO = AttributeAssembler.RndvWfAu_DtoCompiled(attribute)

@@ -412,6 +412,19 @@ Namespace Workflow
 		End Function
 
 		''' <summary>
+		''' The info cards of a workflow from the given template entries, or, without them, from the
+		''' info profiles of its template (RndvWfTpIp of aInitializer.Template at TemplateVersion, in
+		''' their sequence); with aFilterFrequency only those whose frequency is due.
+		''' </summary>
+		Private Function InitWorkflowInfoDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag, aRndvWfTpIps As List(Of RndvWfTpIp),
+				aFilterFrequency As Boolean) As List(Of InfoCardStub)
+			Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
+			Dim lProfiles = If(aRndvWfTpIps, Session.Context.RndvWfTpIp.Where(Function(x) x.WF_TP = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList())
+			Return InitInfoDetails(GetInfoCardStubs(aInitializer, lProfiles), aFilterFrequency, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()),
+				ObjectType.Workflow, aInitializer.WorkflowId.Value, aModifyFlag).ToList()
+		End Function
+
+		''' <summary>
 		''' One stub per template entry, carrying its frequency and last-run state. The
 		''' initializer's Template and TemplateVersion must have values.
 		''' </summary>

@@ -487,7 +487,7 @@ Namespace WorkflowTemplate
         ''' </summary>
         Private Sub ResetAFCounters(aWorkflowTemplate As WorkflowTemplateFullDTO)
             If aWorkflowTemplate.InfoProfiles IsNot Nothing Then
-                For Each infoProfile In aWorkflowTemplate.InfoProfiles
+                For Each infoProfile As WorkflowTemplateInfoProfileFullDTO In aWorkflowTemplate.InfoProfiles
                     infoProfile.LastCount = 0
                     infoProfile.LastScheduled = Nothing
                     infoProfile.LastValue = Nothing

@@ -35,7 +35,7 @@ Namespace Worksheet
 
             ' Assignments whose attribute definition did not resolve are left out of the result,
             ' so the list can be shorter than the stored rows.
-            For Each attribute In attributes
+            For Each attribute As RndvWsAu In attributes
                 If attribute.RndvAu IsNot Nothing Then
                     Dim dto = CustomMapper.RndvWsAu_DtoCompiled.Invoke(attribute)
                     ' Without a GMP licence, a comment is never required.

@@ -497,6 +497,31 @@ Namespace Worksheet
             Return InitWorksheetInfoDetails(aInitializer, aModifyFlag)
         End Function
 
+        ''' <summary>
+        ''' The info cards of a new worksheet: one per info profile of its type (RndvWtIp of
+        ''' aInitializer.Template at TemplateVersion, in their sequence), each taken when the link's
+        ''' assignment frequency says it is due at the reference date.
+        ''' </summary>
+        Private Function InitWorksheetInfoDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag) As ICollection(Of InfoCardStub)
+            Dim lTemplate = aInitializer.Template.Value, lTemplateVersion = aInitializer.TemplateVersion.Value
+            Dim lTypeProfiles = Session.Context.RndvWtIp.Where(Function(x) x.WT = lTemplate AndAlso x.VERSION = lTemplateVersion).OrderBy(Function(x) x.SEQ).ToList()
+            Dim lStubs As New List(Of KeyValuePair(Of InfoCardStub, IEntity))
+            For Each lTypeProfile In lTypeProfiles
+                Dim lIp = lTypeProfile.IP, lIpVersion = lTypeProfile.IP_VERSION
+                ' A link to no fixed version (a negative one) follows the profile's active version.
+                Dim lProfile = If(Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lIp AndAlso x.VERSION = lIpVersion),
+                                  Session.Context.RndvIp.Where(Function(x) x.IP = lIp).OrderByDescending(Function(x) x.VERSION).FirstOrDefault())
+                If lProfile Is Nothing Then Continue For
+                Dim lStub = GetInfoProfileStubs(aInitializer.WorksheetId.Value, Nothing, aInitializer.ShortDescription, aInitializer.Context, New List(Of RndvIp) From {lProfile}).Single().Key
+                lStub.InfoProfileVersion = lIpVersion
+                lStub.Sequence = lStubs.Count
+                lStub.ParentTemplate = lTemplate
+                lStub.ParentTemplateVersion = lTemplateVersion
+                lStubs.Add(New KeyValuePair(Of InfoCardStub, IEntity)(lStub, lTypeProfile))
+            Next
+            Return InitInfoDetails(lStubs, True, If(aInitializer.ReferenceDate, TimeZone.ClientTimeZoneNow()), ObjectType.Worksheet, aInitializer.WorksheetId.Value, aModifyFlag).ToList()
+        End Function
+
 
         Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO
             Dim lEntity = Session.Context.RndvWsIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
