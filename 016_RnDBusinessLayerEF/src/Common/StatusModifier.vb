@@ -219,7 +219,7 @@ Partial Public Class StatusModifier
         ' Transitions are looked up before the access check. A failed access check returns False
         ' whatever transitions exist.
         If ValidateAccessRight(aEntity, False) Then
-            Return lTransitions.Any(Function(x) x.RndvLcTr.CanExecute(aUser))
+            Return lTransitions.Any(Function(x) ValidateTransitionFA(x, aEntity, aUser, False))
         Else
             Return False
         End If
@@ -240,7 +240,7 @@ Partial Public Class StatusModifier
 
         ' Among the transitions the user may execute, the lowest TR_NO is chosen, so the result is
         ' the same when several transitions match. When none match, aTrNo becomes -1.
-        Dim lTransition = lTransitions.Where(Function(x) x.RndvLcTr.CanExecute(lActiveUser)).OrderBy(Function(x) x.RndvLcTr.TR_NO).FirstOrDefault()
+        Dim lTransition = lTransitions.Where(Function(x) ValidateTransitionFA(x, LEntity, lActiveUser, False)).OrderBy(Function(x) x.RndvLcTr.TR_NO).FirstOrDefault()
         If lTransition IsNot Nothing Then
             aTrNo = lTransition.RndvLcTr.TR_NO
             Return True
