@@ -172,7 +172,7 @@ Namespace Request
                 ' leave no tracked cells in it. Only tracked cells are counted. For example, with
                 ' 3 tracked cells in the row, removing 3 drops the row, but removing 2 removes
                 ' only those cells.
-                If aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvRqIiSpreadSheetCell.Local.Count(Function(x)
+                If aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvRqIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x)
                                                                                                               Return x.SS_ID = aWsRow.SS_ID AndAlso
                                                                                                               x.WS_ID = aWsRow.WS_ID AndAlso
                                                                                                               x.ROW_ID = aWsRow.ID

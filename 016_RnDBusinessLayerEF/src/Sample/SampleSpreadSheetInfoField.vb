@@ -109,7 +109,7 @@ Namespace Sample
 			' The whole row goes only when deletion is asked, HEIGHT is unset and the row has no
 			' more tracked cells than those being removed. With 3 tracked cells, removing 3 drops
 			' the row; removing 2 drops only those cells.
-			If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvScIiSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
+			If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvScIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
 				RemoveWorkSheetRow(aWsRow)
 			Else
 				For Each lWsCell In aWsCells

@@ -266,7 +266,7 @@ Namespace Sample
                 ' Delete the whole row only when it has no explicit height and the cells being
                 ' removed are at least as many as this row's cells tracked in the context. The
                 ' count uses Local only, so cells that were never loaded are not counted.
-                If aShouldDeleteRow AndAlso .HEIGHT.HasValue = False AndAlso Session.Context.RndvScMeCellSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
+                If aShouldDeleteRow AndAlso .HEIGHT.HasValue = False AndAlso Session.Context.RndvScMeCellSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
                                                                                                                                                  x.WS_ID = aWsRow.WS_ID AndAlso
                                                                                                                                                  x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
                     ' Delete Row, since all cells will be deleted
