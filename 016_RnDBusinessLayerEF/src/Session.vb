@@ -195,7 +195,6 @@ Partial Public Class Session
     ''' Contact data of the logged in user
     ''' </summary>
     Private mUserContact As ContactHeaderDTO
-    Private mUser As UserManagement.User
 
 #End Region
 #Region "DB Connection creation"
