@@ -7,6 +7,9 @@ Imports RnD.BusinessLayer.Interfaces.Model
 
 Public Class TaskDefinitionDetails : Inherits Base.BusinessObject
 
+    ''' <summary>Set by the constructor; audit text problems are logged here.</summary>
+    Private Log As LorriVio.Logger.ILog
+
 #Region "Constructors"
     Friend Sub New(ByVal aSession As Interfaces.ISession(Of RnDConnection))
         MyBase.New(aSession)
