@@ -262,7 +262,7 @@ Namespace UserManagement
           ' The original exception is only logged. Callers receive a translated BusinessException
           ' without it.
           Log.Error(lMessage, ex)
-          Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException(NameOf(Exceptionz.CustomFunctionFailed)))
+          Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException(NameOf(ErrorMessages.CustomFunctionFailed)))
         End Try
         ' Select is deferred, so GetInstance runs each time the result is enumerated.
         lReturnValue = lInitialUserProfiles.Select(Function(x) Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of BusinessLayer.Interfaces.Model.UserProfileHeaderDTO)(x))
@@ -274,12 +274,12 @@ Namespace UserManagement
 
     Private Sub InsertUserProfile(aNewUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO, Optional aWhat As String = "", Optional aOldUserProfile As BusinessLayer.Interfaces.Model.UserProfileFullDTO = Nothing)
       ' Callers must assign an ID first. SubmitUserProfile does this for unsaved profiles.
-      If aNewUserProfile.ID = 0 Then Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException(NameOf(Exceptionz.InvalidUserProfileID)))
+      If aNewUserProfile.ID = 0 Then Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException(NameOf(ErrorMessages.InvalidUserProfileID)))
       Dim lPreviousVersion As New Global.RnD.Model.EF.RndvUp
       Dim lNewVersion As New Global.RnD.Model.EF.RndvUp
       CustomMapper.Map(CType(aNewUserProfile, BusinessLayer.Interfaces.Model.UserProfileHeaderDTO), lNewVersion)
       ' LC_VERSION always takes the currently active life cycle version, whatever the DTO carried.
-      Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewVersion.LC)
+      Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lNewVersion.LC, -1D)
       lNewVersion.LC_VERSION = lActiveLcVersion
       If aOldUserProfile Is Nothing Then
         ' aWhat is only used for the audit description. WHAT itself is fixed by whether an old

@@ -48,4 +48,16 @@ Friend Class ErrorMessages
             Return ResourceManager.GetString("SampleWithIdNotFound", resourceCulture)
         End Get
     End Property
+
+    Friend Shared ReadOnly Property CustomFunctionFailed() As String
+        Get
+            Return ResourceManager.GetString("CustomFunctionFailed", resourceCulture)
+        End Get
+    End Property
+
+    Friend Shared ReadOnly Property InvalidUserProfileID() As String
+        Get
+            Return ResourceManager.GetString("InvalidUserProfileID", resourceCulture)
+        End Get
+    End Property
 End Class
