@@ -18,7 +18,7 @@ Partial Public Class EventTemplates
 #Region "Constructor"
 
     <IntentionallyExposedAttribute()>
-    Friend Sub New(ByVal aSession As ISession(Of model.EF.RnDConnection))
+    Friend Sub New(ByVal aSession As ISession(Of Global.RnD.Model.EF.RnDConnection))
         MyBase.New(aSession)
     End Sub
 

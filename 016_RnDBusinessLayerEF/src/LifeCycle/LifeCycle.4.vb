@@ -55,7 +55,7 @@ Partial Public Class LifeCycle
         Else
             ' WHAT is marked updated only when the comparer finds a difference. Actions are synced
             ' either way.
-            If CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewEntity, item).Differences.Any Then
+            If CompareObjectsUtils.GetObjectComparer().Compare(aNewEntity, item).Differences.Any Then
                 CustomMapper.Map(aLifeCycleStatusTransition, item)
                 item.WHAT = What.TransitionUpdated.GetDescription()
             End If

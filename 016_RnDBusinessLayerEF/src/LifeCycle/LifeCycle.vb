@@ -22,7 +22,7 @@ Namespace LifeCycle
 		''' Returns Nothing unless the row allows editing and is active.
 		''' </summary>
 		Friend Function GetEditableVersion(aId As Decimal?) As LifeCycleFullDTO Implements ILifeCycle.GetEditableVersion
-			Dim editableLifeCycle = Session.Context.RndvLc.SingleOrDefault(Function(x) x.LC = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = ActiveType.ACTIVE)
+			Dim editableLifeCycle = Session.Context.RndvLc.SingleOrDefault(Function(x) x.LC = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = NullableBool.True)
 
 			If editableLifeCycle Is Nothing Then
 				Return Nothing

@@ -53,7 +53,7 @@ Namespace LifeCycle
                                 .InitialStatus = 1000002}).OrderBy(Function(x) x.Description).AsQueryable
             End If
             ' An unknown type gives an empty result rather than an error.
-            Return New List(Of LifeCycleDTO).AsQueryable
+            Return (New List(Of LifeCycleDTO)).AsQueryable
         End Function
 
         ''' <summary>

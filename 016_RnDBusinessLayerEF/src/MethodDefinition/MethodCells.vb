@@ -103,7 +103,7 @@ Namespace MethodDefinition
             ' difference and is saved.
             Common.SequenceCalculator.VerifyAndUpdateSequences(aNewMethodCells.ToEnumerable, True)
 
-            Dim lComparisonResult = Utilities.CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewMethodCells, aOldMethodCells)
+            Dim lComparisonResult = Utilities.CompareObjectsUtils.GetObjectComparer().Compare(aNewMethodCells, aOldMethodCells)
             ' With no differences nothing is written, not even translations or documents.
             If lComparisonResult.Differences.Any Then
                 Me.Save(aNewMethodCells, aOldMethodCells, aParentId, aParentVersion)

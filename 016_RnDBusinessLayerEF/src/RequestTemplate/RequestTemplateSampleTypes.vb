@@ -263,7 +263,7 @@ Namespace RequestTemplate
         End Sub
 
         Private Sub AddSampleType(aNewSampleType As RequestTemplateSampleTypeFullDTO, aParentId As Decimal?, aParentVersion As Decimal?)
-            ThrowForNothing(aParentId, aParentVersion, "AddSampleType")
+            TypeHelpers.ThrowForNothing(aParentId, aParentVersion, "AddSampleType")
 
             ' The template row must exist, because its frequency unit and inversion are read
             ' below.

@@ -143,7 +143,7 @@ Namespace ValueList
 
             ' Sql lists are saved even when both DTO lists match, because the statement text
             ' arrives only in aSqlValue and is compared inside UpdateValue.
-            If CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewValues, aOldValues).Differences.Any OrElse
+            If CompareObjectsUtils.GetObjectComparer().Compare(aNewValues, aOldValues).Differences.Any OrElse
                 aLookUpType = ValueListType.Sql Then
                 Save(aNewValues, aOldValues, aSqlValue, aLookUpType, aParentInstance)
             End If
@@ -492,7 +492,7 @@ Namespace ValueList
                 Case ValueListType.List
 
                     ' No differences means nothing is written, not even an audit entry.
-                    Dim lResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewValue, lItemFromDb)
+                    Dim lResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer().Compare(aNewValue, lItemFromDb)
 
                     If Not lResult.Differences.Any Then
                         Return
