@@ -102,8 +102,8 @@ Namespace Documents
             Dim F As Decimal = aId
             ' SingleOrDefault throws if more than one active editable version exists, and returns
             ' Nothing if none does.
-            Dim Doc = Session.Context.RndvDc.SingleOrDefault(Function(x) x.DC = F AndAlso x.ALLOW_MODIFY = DocumentState.EditableVersion _
-                                                            AndAlso x.ACTIVE = BaseDCState.Active)
+            Dim Doc = Session.Context.RndvDc.SingleOrDefault(Function(x) x.DC = F AndAlso x.ALLOW_MODIFY = AllowModify.Yes _
+                                                            AndAlso x.ACTIVE = NullableBool.True)
             If Doc IsNot Nothing Then
                 Dim Res As New DocumentDTO
                 CustomMapper.Map(Doc, Res)

@@ -191,7 +191,7 @@ Namespace Protocol
                         .IP = aNewInfoProfile.InfoProfile.Value,
                         .IP_VERSION = aNewInfoProfile.InfoProfileVersion,
                         .FREQ_TP =
-                            If(aNewInfoProfile.FrequencyType = NullableFrequencyType.NotSpecified,
+                            If(aNewInfoProfile.FrequencyType = FrequencyType.Undefined,
                                lProtocol.FREQ_TP, aNewInfoProfile.FrequencyType),
                         .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit,
                                         lProtocol.FREQ_UNIT),
