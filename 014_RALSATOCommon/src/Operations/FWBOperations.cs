@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Linq;
 using System.Reflection;
 using RnD.Common;
 using RnD.Common.Enums;
@@ -12,6 +11,8 @@ using RALSATO.Common.Models;
 
 namespace RALSATO.Common.Operations
 {
+    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
+    using System.Linq;
     /// <summary>
     /// Request-level formula workbench operations. Each public method loads the request twice,
     /// edits one copy and hands both copies to UpdateRequest, which persists the changes between

@@ -129,7 +129,7 @@ namespace RALSATO.Common.Operations
                 // definition is kept.
                 if (!string.IsNullOrEmpty(argument.UNIT))
                 {
-                    VerifyUnitArgument(uow, infofield.ID.Value, infofield.Version.Value, argument.PR, argument.UNIT);
+                    VerifyUnitArgument(uow, infofield.ID.Value, infofield.ObjectVersion.Value, argument.PR, argument.UNIT);
                 }
 
                 ParameterPPSGFullDTO dto = GetParameterSpecSetFromArgument(uow, SP, SP_VERSION, ICNODE, infofield.InfoFieldNodeNumber.Value, argument);
@@ -207,7 +207,7 @@ namespace RALSATO.Common.Operations
                     UpdatePropertyArgument unitChange = item.Changes.FirstOrDefault(x => x.PropertyName == Utils.GetPropertyName<SpecSetProperties, string>(y => y.UNIT));
                     if (unitChange != null)
                     {
-                        VerifyUnitArgument(uow, infoField.ID.Value, infoField.Version.Value, parameter.ParameterDefinition.Value, unitChange.NewPropertyValue);
+                        VerifyUnitArgument(uow, infoField.ID.Value, infoField.ObjectVersion.Value, parameter.ParameterDefinition.Value, unitChange.NewPropertyValue);
                     }
 
                     //Update properties

@@ -10,10 +10,11 @@ using RnD.BusinessLayer.Interfaces.Belmebex.Model;
 using RnD.BusinessLayer.Interfaces.Model;
 using System;
 using System.Collections.Generic;
-using System.Linq;
 
 namespace RALSATO.Common.Operations
 {
+    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
+    using System.Linq;
     /// <summary>
     /// Material operations on top of the customization and Belmebex services: creation, ERP
     /// import, and maintenance of attributes and plant links. Lookup failures give false rather
@@ -92,7 +93,7 @@ namespace RALSATO.Common.Operations
             material.BaseUom = baseUnit ?? string.Empty;
             // IsActive falls back to TRUE when ACTIVE is null, so a request that omits the flag
             // always creates an active material.
-            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.TRUE : NullableBool.FALSE) : NullableBool.TRUE;
+            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.True : NullableBool.False) : NullableBool.True;
 
             bof.Belmebex.Material.UpdateMaterial(material, originalMaterial);
 
@@ -121,7 +122,7 @@ namespace RALSATO.Common.Operations
             // Unlike the other fields, IsActive does not keep the stored value when ACTIVE is
             // null; it resets to TRUE, so an update that omits the flag reactivates an inactive
             // material.
-            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.TRUE : NullableBool.FALSE) : NullableBool.TRUE;
+            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.True : NullableBool.False) : NullableBool.True;
 
             bof.Belmebex.Material.UpdateMaterial(material, originalMaterial);
 
@@ -328,12 +329,12 @@ namespace RALSATO.Common.Operations
             materialPlant.LogHistory = locationHeaderDTO.LogHistory;
             materialPlant.UNIQUE_ID = locationHeaderDTO.UNIQUE_ID;
             materialPlant.ObjectType = locationHeaderDTO.ObjectType;
-            materialPlant.LifeCycleVersion = locationHeaderDTO.LifeCycleVersion;
+            materialPlant.LifecycleVersion = locationHeaderDTO.LifecycleVersion;
             materialPlant.LifeCycleDescription = locationHeaderDTO.LifeCycleDescription;
             materialPlant.StatusStyle1 = locationHeaderDTO.StatusStyle1;
-            materialPlant.LifeCycleID = locationHeaderDTO.LifeCycleID;
+            materialPlant.LifeCycle = locationHeaderDTO.LifeCycle;
             materialPlant.Status = locationHeaderDTO.Status;
-            materialPlant.IsActive = locationHeaderDTO.IsActive;
+            materialPlant.Active = locationHeaderDTO.Active;
             materialPlant.AllowModify = locationHeaderDTO.AllowModify;
             materialPlant.StatusDescription = locationHeaderDTO.StatusDescription;
 

@@ -5,10 +5,11 @@ using RnD.Common;
 using RnD.Common.Enums;
 using System;
 using System.Collections.Generic;
-using System.Linq;
 
 namespace RALSATO.Common.Operations
 {
+    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
+    using System.Linq;
     public class RndvPcOperations : EntityOperations
     {
         #region Insert
@@ -28,8 +29,8 @@ namespace RALSATO.Common.Operations
             var contextDetails = bof.Context.GetContextDetails(newPrice.Context.Value, true).ToList();
             var contextKeys = new List<string>()
             {
-                newPrice.ContextKey1, newPrice.ContextKey2, newPrice.ContextKey3, newPrice.ContextKey4,
-                newPrice.ContextKey5
+                newPrice.CONTEXT_KEY1, newPrice.CONTEXT_KEY2, newPrice.CONTEXT_KEY3, newPrice.CONTEXT_KEY4,
+                newPrice.CONTEXT_KEY5
             };
 
             if (!IsSupportedObjectType(arguments.OBJECT_TYPE))
@@ -96,7 +97,7 @@ namespace RALSATO.Common.Operations
 
             // Prices that are not modifiable only accept a new EffectiveTill, and only when
             // IsEffectiveTillEditable. Other fields are silently ignored rather than rejected.
-            if (newPrice.AllowModify == AllowModify.Allowed)
+            if (newPrice.AllowModify == AllowModify.Yes)
             {
                 // Null arguments keep the stored value, so a field cannot be cleared through this
                 // call.
@@ -125,7 +126,7 @@ namespace RALSATO.Common.Operations
         public NewAttributeResult AddAttribute(IEventAwareObjectFactory uow, decimal pc, NewAttribute newAttribute)
         {
             var allowModify = uow.Price.GetFull(pc, false).AllowModify;
-            if (allowModify != AllowModify.Allowed)
+            if (allowModify != AllowModify.Yes)
             {
                 throw new Exception("This object can not be modified!");
             }
@@ -148,7 +149,7 @@ namespace RALSATO.Common.Operations
         public bool UpdateAttribute(IEventAwareObjectFactory uow, decimal pc, AttributeValue attribute)
         {
             var allowModify = uow.Price.GetFull(pc, false).AllowModify;
-            if (allowModify != AllowModify.Allowed)
+            if (allowModify != AllowModify.Yes)
             {
                 throw new Exception("This object can not be modified!");
             }
@@ -173,7 +174,7 @@ namespace RALSATO.Common.Operations
         public bool RemoveAttribute(IEventAwareObjectFactory uow, decimal pc, AttributeToRemove attribute)
         {
             var allowModify = uow.Price.GetFull(pc, false).AllowModify;
-            if (allowModify != AllowModify.Allowed)
+            if (allowModify != AllowModify.Yes)
             {
                 throw new Exception("This object can not be modified!");
             }
@@ -305,11 +306,11 @@ namespace RALSATO.Common.Operations
             // discount.
             destination.IsDiscountRelative = source.DISCOUNT_RELATIVE != null && source.DISCOUNT_RELATIVE == defaultPriceType;
             destination.Context = source.CONTEXT;
-            destination.ContextKey1 = source.CONTEXT_KEY1;
-            destination.ContextKey2 = source.CONTEXT_KEY2;
-            destination.ContextKey3 = source.CONTEXT_KEY3;
-            destination.ContextKey4 = source.CONTEXT_KEY4;
-            destination.ContextKey5 = source.CONTEXT_KEY5;
+            destination.CONTEXT_KEY1 = source.CONTEXT_KEY1;
+            destination.CONTEXT_KEY2 = source.CONTEXT_KEY2;
+            destination.CONTEXT_KEY3 = source.CONTEXT_KEY3;
+            destination.CONTEXT_KEY4 = source.CONTEXT_KEY4;
+            destination.CONTEXT_KEY5 = source.CONTEXT_KEY5;
             destination.Discount = source.DISCOUNT;
 
         }
@@ -326,11 +327,11 @@ namespace RALSATO.Common.Operations
             copy.Discount = priceFullDTO.Discount;
             copy.IsDiscountRelative = priceFullDTO.IsDiscountRelative;
             copy.Context = priceFullDTO.Context;
-            copy.ContextKey1 = priceFullDTO.ContextKey1;
-            copy.ContextKey2 = priceFullDTO.ContextKey2;
-            copy.ContextKey3 = priceFullDTO.ContextKey3;
-            copy.ContextKey4 = priceFullDTO.ContextKey4;
-            copy.ContextKey5 = priceFullDTO.ContextKey5;
+            copy.CONTEXT_KEY1 = priceFullDTO.CONTEXT_KEY1;
+            copy.CONTEXT_KEY2 = priceFullDTO.CONTEXT_KEY2;
+            copy.CONTEXT_KEY3 = priceFullDTO.CONTEXT_KEY3;
+            copy.CONTEXT_KEY4 = priceFullDTO.CONTEXT_KEY4;
+            copy.CONTEXT_KEY5 = priceFullDTO.CONTEXT_KEY5;
 
             // Details and attributes are left empty in the snapshot, so every tier added
             // afterwards counts as new.

@@ -263,7 +263,7 @@ namespace RALSATO.Common.Operations
                 var component = uow.Belmebex.Component.GetFull(item.CP, item.CP_VERSION);
 
                 // Only an explicit Yes counts as active; No and unknown both throw.
-                if (component.IsActive != NullableBool.Yes)
+                if (component.Active != NullableBool.Yes)
                 {
                     throw new Exception($"Component {component.ShortDescription} can't be added because it is not active.");
                 }
@@ -284,7 +284,7 @@ namespace RALSATO.Common.Operations
 
                 component.Format = item.FORMAT;
                 component.ID = item.CP;
-                component.Version = item.CP_VERSION;
+                component.ObjectVersion = item.CP_VERSION;
                 component.Quantity = item.QUANTITY;
                 component.ParentIdentifier = item.PARENT_IDENTIFIER;
                 // A missing flag becomes No rather than unknown.

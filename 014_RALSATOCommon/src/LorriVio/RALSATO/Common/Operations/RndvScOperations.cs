@@ -58,7 +58,7 @@ namespace LorriVio.RALSATO.Common.Operations
             var sampleResponse = new SampleResponse()
             {
                 SC = sample.ID.Value,
-                SC_VALUE = sample.ShortDescription
+                SC_VALUE = sample.CodeMask
             };
 
             return sampleResponse;
