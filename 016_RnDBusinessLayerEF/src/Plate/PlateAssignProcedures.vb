@@ -8,6 +8,8 @@ Partial Public Class PlateAssignProcedures
     Inherits RnD.BusinessLayer.EF.Base.BusinessObject
     Implements RnD.BusinessLayer.Interfaces.Plate.IPlateAssignProcedure
 
+    Private Shared Log As LorriVio.Logger.ILog
+
     Shared Sub New()
         ' The shared constructor runs once per type. Log output from this class is filed under the
         ' Plate type's logger rather than under PlateAssignProcedures.
@@ -426,7 +428,7 @@ Partial Public Class PlateAssignProcedures
     Private Function GetPlateTypeIds(ByVal aPlateTypeIds As List(Of RnD.CustomFunctionTypes.PlatesAndPlateTypes.PlateType)) As System.Collections.Generic.List(Of RnD.BusinessLayer.Interfaces.Model.PlateTypeForAssignmentDTO)
         Dim lPlateTypes As New List(Of RnD.BusinessLayer.Interfaces.Model.PlateTypeForAssignmentDTO)
         For Each lPlateTypeId As RnD.CustomFunctionTypes.PlatesAndPlateTypes.PlateType In aPlateTypeIds
-            Dim lPlateType As RnD.Model.EF.RndvPlt = Plate.GetPlateType(lPlateTypeId.PlateType, lPlateTypeId.PlateTypeVersion)
+            Dim lPlateType As RnD.Model.EF.RndvPlt = Plate.GetPlateType(lPlateTypeId.PlateTypeId, lPlateTypeId.PlateTypeVersion)
             Dim lPlatesForAssignment As List(Of RnD.BusinessLayer.Interfaces.Model.PlateForSampleAssignmentDTO) = GetPlateIds(lPlateTypeId.PlateIds)
             Dim lPlateTypeDTO As New RnD.BusinessLayer.Interfaces.Model.PlateTypeForAssignmentDTO
             RnD.BusinessLayer.EF.Common.CustomMapper.Map(lPlateType, lPlateTypeDTO)
@@ -443,7 +445,7 @@ Partial Public Class PlateAssignProcedures
     Private Function GetRequestTypeIds(ByVal lRequestTypes As List(Of RnD.CustomFunctionTypes.RequestsAndRequestTypes.RequestType)) As List(Of RnD.BusinessLayer.Interfaces.Model.RequestTypeForPlateDTO)
         Dim lResult As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestTypeForPlateDTO)
         For Each lRequestsAndRequestType As RnD.CustomFunctionTypes.RequestsAndRequestTypes.RequestType In lRequestTypes
-            Dim lRequestType As RequestTemplateRecord = GetRequestType(lRequestsAndRequestType.RequestType, lRequestsAndRequestType.RequestTypeVersion)
+            Dim lRequestType As RequestTemplateRecord = GetRequestType(lRequestsAndRequestType.RequestTypeId, lRequestsAndRequestType.RequestTypeVersion)
             Dim lRequestIds As List(Of Decimal) = lRequestsAndRequestType.RequestIds
             Dim lRequests As New List(Of RnD.BusinessLayer.Interfaces.Model.RequestForPlateAssignmentDTO)
             For Each lRequestId As Decimal In lRequestIds

@@ -32,7 +32,7 @@ Namespace Task
 		''' lists.
 		''' </summary>
 		Public Sub Update(newReports As List(Of TaskReportDTO), oldReports As List(Of TaskReportDTO), aParentID As Decimal?, aParentVersion As Decimal?) Implements ITaskReports.Update
-			If GetObjectComparer().Compare(newReports, oldReports).Differences.Any Then
+			If CompareObjectsUtils.GetObjectComparer().Compare(newReports, oldReports).Differences.Any Then
 				Save(newReports, oldReports, aParentID, aParentVersion)
 			End If
 		End Sub
@@ -105,7 +105,7 @@ Namespace Task
 		End Sub
 
 		Private Sub UpdateTaskReports(aNewTaskReport As TaskReportDTO, aOldTaskReport As TaskReportDTO, aItemFromDb As RndvTkRp)
-			Dim differences As List(Of Difference) = GetObjectComparer(GetType(TaskKeyDTO)).Compare(aNewTaskReport, aOldTaskReport).Differences
+			Dim differences As List(Of Difference) = CompareObjectsUtils.GetObjectComparer(GetType(TaskKeyDTO)).Compare(aNewTaskReport, aOldTaskReport).Differences
 			If differences.Any Then
 				CustomMapper.Map(aNewTaskReport, aItemFromDb)
 			End If
