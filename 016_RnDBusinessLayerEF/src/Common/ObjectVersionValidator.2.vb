@@ -200,6 +200,81 @@ Namespace Common
         '###
       End Function
 
+      ''' <summary>
+      ''' The kind's own criteria decide what a missing id matches.
+      ''' </summary>
+      Private Function GetIdBasedSearchCriteria(aId As Decimal?) As Expression(Of Func(Of TEntity, Boolean))
+        Return GenerateIdBasedSearchCriteria(aId)
+      End Function
+
+      Private Function GetIdBasedSearchCriteria(aId As Decimal) As Expression(Of Func(Of TEntity, Boolean))
+        If DecimalBasedIdIsSupported Then
+          Return GenerateIdBasedSearchCriteria(aId)
+        End If
+        Dim errorMessage As String = $"Entities of type {GetType(TEntity)} do not support decimal based search."
+        Log.Error(errorMessage)
+        Throw New BusinessException(errorMessage)
+      End Function
+
+      ''' <summary>
+      ''' The version after the highest stored one; 1 for an object that has none yet.
+      ''' </summary>
+      Public Function GetNextPossibleVersion(aId As Decimal) As Decimal Implements IVersionValidator.GetNextPossibleVersion
+        Return GetNextVersion(GetIdBasedSearchCriteria(aId))
+      End Function
+
+      Public Function GetNextPossibleVersionForParameterProfile(aId As Decimal, aContext As Decimal, aKey1 As String, aKey2 As String, aKey3 As String, aKey4 As String, aKey5 As String) As Decimal Implements IVersionValidator.GetNextPossibleVersionForParameterProfile
+        Return GetNextVersion(GetIdBasedSearchCriteria(aId, aContext, aKey1, aKey2, aKey3, aKey4, aKey5))
+      End Function
+
+      Private Function GetNextVersion(aFilterExpression As Expression(Of Func(Of TEntity, Boolean))) As Decimal
+        Dim lHighest As TEntity = GetFilteredEntitiesWithHighestVersion(aFilterExpression)
+        Return If(lHighest Is Nothing, 1D, GetVersion(lHighest) + 1D)
+      End Function
+
+      Public Function GetActiveVersion(aId As Decimal, aPreferredVersion As Decimal, Optional aValidationBehavior As VersionValidatorBehavior = VersionValidatorBehavior.RaiseErrorIfNoActiveItemFound,
+                                       Optional aGetDefaultValue As Boolean = False, Optional aIncludeEditingVersion As Boolean = True) As ObjectVersion Implements IVersionValidator.GetActiveVersion
+        Return GetActiveVersion(GetIdBasedSearchCriteria(aId), aId, Nothing, aPreferredVersion, aValidationBehavior, aGetDefaultValue, aIncludeEditingVersion)
+      End Function
+
+      Public Function GetActiveVersion(aId As Decimal?, aPreferredVersion As Decimal, Optional aValidationBehavior As VersionValidatorBehavior = VersionValidatorBehavior.RaiseErrorIfNoActiveItemFound) As ObjectVersion Implements IVersionValidator.GetActiveVersion
+        Return GetActiveVersion(GetIdBasedSearchCriteria(aId), aId, Nothing, aPreferredVersion, aValidationBehavior, False, True)
+      End Function
+
+      Public Function GetActiveVersion(aId As Decimal, aPreferredVersion As Decimal, aPreferredId As Decimal, aContextKey1 As String, aContextKey2 As String, aContextKey3 As String, aContextKey4 As String, aContextKey5 As String,
+                                       Optional aValidationBehavior As VersionValidatorBehavior = VersionValidatorBehavior.RaiseErrorIfNoActiveItemFound) As ObjectVersion Implements IVersionValidator.GetActiveVersion
+        Return GetActiveVersion(GetIdBasedSearchCriteria(aId, aPreferredId, aContextKey1, aContextKey2, aContextKey3, aContextKey4, aContextKey5), aId, aPreferredId, aPreferredVersion, aValidationBehavior, False, True)
+      End Function
+
+      Public Function GetActiveVersion(aId As Decimal, aPreferredVersion As Decimal, aPreferredId As Decimal, Optional aValidationBehavior As VersionValidatorBehavior = VersionValidatorBehavior.RaiseErrorIfNoActiveItemFound) As ObjectVersion Implements IVersionValidator.GetActiveVersion
+        Return GetActiveVersion(GetIdBasedSearchCriteria(aId, aPreferredId), aId, aPreferredId, aPreferredVersion, aValidationBehavior, False, True)
+      End Function
+
+      ''' <summary>
+      ''' The active version, when no version is preferred (-1) or the preferred one is the active
+      ''' one. Otherwise, when asked for a default, the highest (or highest not being edited)
+      ''' version as inactive; else the no-active-item handling for the preferred version.
+      ''' </summary>
+      Private Function GetActiveVersion(aFilterExpression As Expression(Of Func(Of TEntity, Boolean)), aId As Decimal?, aContextId As Decimal?, aPreferredVersion As Decimal,
+                                        aValidationBehavior As VersionValidatorBehavior, aGetDefaultValue As Boolean, aIncludeEditingVersion As Boolean) As ObjectVersion
+        Dim lActive As TEntity = GetFilteredEntityWithActiveVersion(aFilterExpression)
+        If lActive IsNot Nothing AndAlso (aPreferredVersion < 0 OrElse GetVersion(lActive) = aPreferredVersion) Then
+          Return New ObjectVersion() With {.Version = GetVersion(lActive), .IsActive = True, .Context = If(aContextId, 0D)}
+        End If
+
+        If aGetDefaultValue Then
+          Dim lDefault As TEntity = If(aIncludeEditingVersion, GetFilteredEntitiesWithHighestVersion(aFilterExpression), GetFilteredEntitiesWithHighestNotEditingVersion(aFilterExpression))
+          If lDefault IsNot Nothing Then
+            Return New ObjectVersion() With {.Version = GetVersion(lDefault), .IsActive = False, .Context = If(aContextId, 0D)}
+          End If
+        End If
+
+        If aContextId.HasValue AndAlso aId.HasValue Then
+          Return HandleNoActiveItemCase(aValidationBehavior, aId.Value, aPreferredVersion, aContextId.Value)
+        End If
+        Return HandleNoActiveItemCase(aValidationBehavior, aId, aPreferredVersion)
+      End Function
+
       Private Function GetIdBasedSearchCriteria(aId As Decimal, aContextId As Decimal) As Expression(Of Func(Of TEntity, Boolean))
         Dim errorMessage As String
         '1. Check if current object type supports context based search

@@ -202,15 +202,22 @@ Namespace Common
 
 			''' <summary>
 			''' Criteria are built as expression trees rather than delegates so Entity Framework can
-			''' translate them into the database query.
+			''' translate them into the database query. Kinds that support only decimal ids override
+			''' the decimal overload alone; the others then refuse the search.
 			''' </summary>
-			Protected MustOverride Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal, ByVal aContextId As Decimal,
+			Protected Overridable Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal, ByVal aContextId As Decimal,
 																		  ByVal aContextKey1 As String, ByVal aContextKey2 As String,
 																		  ByVal aContextKey3 As String, ByVal aContextKey4 As String,
 																		  ByVal aContextKey5 As String) As Expression(Of Func(Of TEntity, Boolean))
+				Throw New NotSupportedException($"Entities of type {GetType(TEntity).Name} do not support context key based search.")
+			End Function
 			Protected MustOverride Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal) As Expression(Of Func(Of TEntity, Boolean))
-			Protected MustOverride Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal?) As Expression(Of Func(Of TEntity, Boolean))
-			Protected MustOverride Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal, ByVal aContextId As Decimal) As Expression(Of Func(Of TEntity, Boolean))
+			Protected Overridable Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal?) As Expression(Of Func(Of TEntity, Boolean))
+				Throw New NotSupportedException($"Entities of type {GetType(TEntity).Name} do not support a missing id.")
+			End Function
+			Protected Overridable Function GenerateIdBasedSearchCriteria(ByVal aId As Decimal, ByVal aContextId As Decimal) As Expression(Of Func(Of TEntity, Boolean))
+				Throw New NotSupportedException($"Entities of type {GetType(TEntity).Name} do not support context based search.")
+			End Function
 
 #End Region
 
