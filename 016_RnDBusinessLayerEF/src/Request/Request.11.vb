@@ -49,7 +49,7 @@ Namespace Request
             lResult.AccessRights = AccessRights.GetDefaultAccessRights().ToList()
             lResult.Attributes = Attributes.InheritAttributes(lRequest.RQ, lTemplate, aLink, aContext)
             lResult.LocationTypes = Locations.AddRequestLocations(lRequest.RQ, lTemplate, aContext)
-            lResult.InfoCards = InfoCards.CreateDetails(InfoCards.InitializeDetails(aParams, -1 * ModifyFlag.DESC, aContext)).AsQueryable
+            lResult.InfoCards = InfoCards.CreateDetails(InfoCards.InitializeDetails(aParams, ModifyFlag.Insert, aContext)).AsQueryable
             Return lResult
         End Function
 

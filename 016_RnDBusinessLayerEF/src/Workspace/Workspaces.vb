@@ -455,7 +455,7 @@ Public Class Workspaces
         StatusModifier.ModifyStatusWithAllTransitions(lSSFinal, lEntities)
     End Sub
 
-    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntity As IAssignableToWorkspace) Implements IWorkspaces.RemoveFromWorkspace
+    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntity As IAssignableToWorkspace)
         If aEntity Is Nothing Then
             Throw New BusinessException(GetTranslatedException("NotNull"))
         End If
@@ -468,7 +468,7 @@ Public Class Workspaces
         RemoveFromWorkspace(aRndvWp, lEntityObjectType, aEntity.ToString(), aEntity.UNIQUE_ID)
     End Sub
 
-    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntityObjectType As String, aEntityDetails As String, aEntityUniqueId As Decimal) Implements IWorkspaces.RemoveFromWorkspace
+    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntityObjectType As String, aEntityDetails As String, aEntityUniqueId As Decimal)
         ' Items can be removed only from an active workspace on which the user has Modify access.
         If aRndvWp.ACTIVE = NullableBool.False OrElse aRndvWp.AR <> Global.RnD.Common.Enums.AccessRight.Write Then
             Throw New BusinessException(String.Format(GetTranslatedException("ReadOnlyWorkspace"), aRndvWp.SHORT_DESC))
@@ -497,7 +497,7 @@ Public Class Workspaces
                     New CustomKeyValuePair(Of String, Object)("UNIQUE_ID", aEntityUniqueId))
     End Sub
 
-    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntity As WorkspaceObjectDTO) Implements IWorkspaces.RemoveFromWorkspace
+    Public Sub RemoveFromWorkspace(aRndvWp As RndvWp, aEntity As WorkspaceObjectDTO)
         If aEntity Is Nothing Then
             Throw New BusinessException(GetTranslatedException("NotNull"))
         End If
@@ -537,7 +537,7 @@ Public Class Workspaces
         Return lResult
     End Function
 
-    Public Sub AssignToWorkspace(aRndvWp As RndvWp, aEntity As IAssignableToWorkspace) Implements IWorkspaces.AssignToWorkspace
+    Public Sub AssignToWorkspace(aRndvWp As RndvWp, aEntity As IAssignableToWorkspace)
         ValidateInput(aRndvWp, aEntity)
 
         Dim lWorkspaceContent As New RndvWpContent With
