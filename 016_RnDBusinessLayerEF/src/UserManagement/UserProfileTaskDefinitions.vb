@@ -16,7 +16,7 @@ Friend Class UserProfileTaskDefinitions
   Friend Function GetHeaders(ByVal aUserProfile As Decimal, ByVal aUserProfileVersion As Decimal) As IEnumerable(Of TaskDefinitionHeaderDTO)
     ' Only active tasks with no US value are listed.
     Dim lTasks = Session.Context.RndvTk.
-      Where(Function(x) x.ACTIVE = RnD.Model.EF.RnD_enum_TaskActive.ACTIVE_YES AndAlso x.US Is Nothing).
+      Where(Function(x) x.ACTIVE = NullableBool.True AndAlso x.US Is Nothing).
       Select(RnD.BusinessLayer.EF.Common.CustomMapper.RndvTk_HeaderDto).
       OrderBy(Function(x) x.TaskType).
       ToList()
@@ -28,7 +28,7 @@ Friend Class UserProfileTaskDefinitions
       ' A matched override is dropped so later lookups scan fewer records.
       lUpTasks.Remove(lUpTask)
       ' With no override, the task's own active state applies.
-      lTask.OverridenIsEnabled = If(lUpTask Is Nothing, lTask.IsActive, lUpTask.IS_ENABLED)
+      lTask.OverridenIsEnabled = If(lUpTask Is Nothing, lTask.Active, lUpTask.IS_ENABLED)
     Next
 
     Return lTasks.AsEnumerable()
