@@ -151,5 +151,33 @@ Partial Public Class Document
 
 #End Region
 
+    ''' <summary>
+    ''' The mapping is passed ByRef and replaced with one that also fills Attributes with the
+    ''' document's values of the layout's attributes, ordered by value; an empty id list leaves it
+    ''' untouched (as the sample and request lists map theirs).
+    ''' </summary>
+    Private Sub MapAttributesFromLayout(ByVal aAttributeIds As ICollection(Of Decimal), ByRef aDocumentMapping As Expression(Of Func(Of RndvDc, DocumentDTO)))
+        Dim lAttributeIds = aAttributeIds
+        If lAttributeIds.Count > 0 Then
+            Dim lAttributeMapping As Expression(Of Func(Of RndvDc, DocumentDTO)) =
+                Function(aSource As RndvDc) New DocumentDTO() With {
+                    .Attributes = (CType(aSource.RndvDcAu, IEnumerable(Of RndvDcAu))).
+                                Where(Function(lAu) lAttributeIds.Contains(lAu.AU)).
+                                OrderBy(Function(lAu) lAu.VALUE).Select(
+                                Function(lAu As RndvDcAu) New AttributeDTO() With {
+                                    .ParentId = aSource.DC,
+                                    .ParentVersion = aSource.VERSION,
+                                    .ID = lAu.AU,
+                                    .ObjectVersion = lAu.AU_VERSION,
+                                    .Value = lAu.VALUE,
+                                    .Format = If(lAu.RndvAu Is Nothing, Nothing, lAu.RndvAu.FORMAT),
+                                    .Description = If(lAu.RndvAu Is Nothing, String.Empty, lAu.RndvAu.DESCRIPTION),
+                                    .Sequence = lAu.AUSEQ
+                                    })
+                }
+            aDocumentMapping = RnD.BusinessLayer.EF.ExtensionMethods.ExtensionMethods.CombineExpressions(aDocumentMapping, lAttributeMapping)
+        End If
+    End Sub
+
 End Class
 End Namespace
