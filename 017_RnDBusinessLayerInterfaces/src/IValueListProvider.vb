@@ -1,6 +1,7 @@
 Public Interface IValueListProvider
     ''' <summary>
-    ''' Items are untyped Object, so callers have to cast each value themselves.
+    ''' The value list of a task key. Its Values are untyped Object, so callers have to cast each
+    ''' value themselves.
     ''' </summary>
-    Function GetValueList() As List(Of Object)
+    Function GetValueList() As Model.TaskKeyValueListDTO
 End Interface

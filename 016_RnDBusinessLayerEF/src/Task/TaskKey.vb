@@ -79,6 +79,7 @@ Partial Public Class TaskKey
     End Function
 
     Private Class ESQLValueListProvider
+        Implements IValueListProvider
 
         Private mSession As Interfaces.ISession(Of RnDConnection)
         Private mContext As RnDConnection
@@ -91,7 +92,7 @@ Partial Public Class TaskKey
             mContext = aSession.Context
             mColumnType = aColumnType
 
-            Dim lEntityMetaData = GetEntityMetaData(aColumnType)
+            Dim lEntityMetaData = Common.ReflectionHelper.GetEntityMetaData(aColumnType)
             If Not lEntityMetaData Is Nothing AndAlso GetType(IHasAttributeEntity(Of RndvAu)).IsAssignableFrom(lEntityMetaData.Type) Then
                 Dim lColumnId As String() = aColumnID.Split(New Char() {"."c})
                 If lColumnId.Length > 1 Then
@@ -103,9 +104,9 @@ Partial Public Class TaskKey
 
         End Sub
 
-        Public Function GetValueList() As RnD.BusinessLayer.Interfaces.Model.TaskKeyValueListDTO
+        Public Function GetValueList() As RnD.BusinessLayer.Interfaces.Model.TaskKeyValueListDTO Implements IValueListProvider.GetValueList
             Dim lQuery As String
-            Dim lEntityMetaData = GetEntityMetaData(mColumnType)
+            Dim lEntityMetaData = Common.ReflectionHelper.GetEntityMetaData(mColumnType)
             If lEntityMetaData Is Nothing Then
                 Log.ErrorFormat("Bad configuration of Task Key. ColumnType '{0}' is not a valid entity.", mColumnType)
                 Return Nothing
@@ -222,6 +223,7 @@ Partial Public Class TaskKey
 
     'Bug#1139
     Private Class SqlQueryValueListProvider
+        Implements IValueListProvider
         Private mContext As RnDConnection
         Private mTaskType As String
         Private mTaskID As String
@@ -244,7 +246,7 @@ Partial Public Class TaskKey
             mContext = aContext
         End Sub
 
-        Public Overridable Function GetValueList() As TaskKeyValueListDTO
+        Public Overridable Function GetValueList() As TaskKeyValueListDTO Implements IValueListProvider.GetValueList
             Dim lValueListDTO As New TaskKeyValueListDTO
             Dim lTaskID As Decimal = Decimal.Parse(mTaskID)
             Dim lSQLLines As List(Of String) = (From tksql In mContext.RndvTkDetailsSql _
