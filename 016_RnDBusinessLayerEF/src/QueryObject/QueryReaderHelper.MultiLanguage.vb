@@ -17,9 +17,9 @@ Namespace QueryObject
         ''' Row 0 holds language ids, row 1 each id's reader ordinal; both rows stay Nothing until
         ''' InitMetadata sees more than one column.
         ''' </summary>
-        Friend Property Columns() As Integer()() = New Integer(1)() {}
+        Friend Property Columns() As Integer()() = New Integer(1)() {} Implements IQueryMethod.Columns
 
-        Friend Property IsMultiColumn As Boolean = False
+        Friend Property IsMultiColumn As Boolean = False Implements IQueryMethod.IsMultiColumn
 
         Friend Function GetLanguageId(ByVal aLangIdx As Integer) As Integer Implements IQueryMethod.GetLanguageId
             Return Columns(0)(aLangIdx)
@@ -29,10 +29,10 @@ Namespace QueryObject
             Return Columns(1)(aLangIdx)
         End Function
 
-        Friend Property CurrentRow As Integer = 0
+        Friend Property CurrentRow As Integer = 0 Implements IQueryMethod.CurrentRow
 
 
-        Friend ReadOnly Property CurrentLanguage() As Integer
+        Friend ReadOnly Property CurrentLanguage() As Integer Implements IQueryMethod.CurrentLanguage
             Get
                 Return 0
             End Get
@@ -42,12 +42,12 @@ Namespace QueryObject
         ''' This is a column position, yet InitMetadata also compares language ids against this same
         ''' value 1.
         ''' </summary>
-        Friend ReadOnly Property DefaultLanguage() As Integer
+        Friend ReadOnly Property DefaultLanguage() As Integer Implements IQueryMethod.DefaultLanguage
             Get
                 Return 1
             End Get
         End Property
 
-        Friend Property QueryHasRequiredLang As Integer = -1
+        Friend Property QueryHasRequiredLang As Integer = -1 Implements IQueryMethod.QueryHasRequiredLang
     End Class
 End Namespace

@@ -38,7 +38,7 @@ Namespace QueryObject
             _sqlCommand = aSqlCommand
         End Sub
 
-        Friend Property GoOn As Boolean = True
+        Friend Property GoOn As Boolean = True Implements IQueryMethod.GoOn
 
         Friend Sub Dispose() Implements IDisposable.Dispose
             _session = Nothing
@@ -119,7 +119,7 @@ Namespace QueryObject
 
         Private _hasDefaultLang As Boolean
 
-        Public Function CanGetDefaultValue() As Boolean
+        Public Function CanGetDefaultValue() As Boolean Implements IQueryMethod.CanGetDefaultValue
             ' Throws NullReferenceException while Columns or its first row is Nothing.
             Return Columns(0)(CurrentLanguage) <> DefaultLanguage AndAlso _hasDefaultLang
         End Function
