@@ -283,6 +283,20 @@ Namespace MultiColumn
             End Sub
 
             ''' <summary>
+            ''' Pages the rows that passed the filter: the first _skip are dropped (Nothing), the next
+            ''' _take are kept, and reading stops (GoOn) once they are.
+            ''' </summary>
+            Private Function Count(Of T As Class)(ByVal aRow As T) As T
+                If _skip > 0 Then
+                    _skip -= 1
+                    Return Nothing
+                End If
+                _take -= 1
+                _queryReader.GoOn = (_take > 0)
+                Return aRow
+            End Function
+
+            ''' <summary>
             ''' Event handler for reading data from the data reader.
             ''' </summary>
             ''' <param name="aDataReader">The data reader.</param>
@@ -400,6 +414,15 @@ Namespace MultiColumn
         End Function
 
         ''' <summary>
+        ''' The SQL statement stored for a value list owner (its SQL row's SQLTEXT); Nothing when
+        ''' the owner has no SQL row.
+        ''' </summary>
+        Friend Function GetSqlStatement(Of TSqlEntity As Global.RnD.Common.Interfaces.IEntityWithSQLValue, TParentEntity As Global.RnD.Common.Interfaces.IHasSqlEntity(Of TSqlEntity))(ByVal aParentInstance As TParentEntity) As String
+            Dim lSqlEntity As TSqlEntity = aParentInstance.SqlNavigationProperty
+            Return If(lSqlEntity Is Nothing, Nothing, lSqlEntity.SQLTEXT)
+        End Function
+
+        ''' <summary>
         ''' Gets the SQL statement based on the given post data.
         ''' </summary>
         ''' <param name="aPostData">The helper class containing post data.</param>
@@ -470,7 +493,7 @@ Namespace MultiColumn
         ''' </summary>
         ''' <param name="aPostData">The helper class containing post data.</param>
         ''' <returns>The metadata for the filtered value list.</returns>
-        Public Function GetFilteredValueListMetadata(ByVal aPostData As MultiColumnHelperDTO) As MultiColumnValueListDTO
+        Public Function GetFilteredValueListMetadata(ByVal aPostData As MultiColumnHelperDTO) As MultiColumnValueListDTO Implements IMultiColumnValueList.GetFilteredValueListMetadata
             Return GetFilteredValueListMetadata(GetSqlStatement(aPostData))
         End Function
 
@@ -479,7 +502,7 @@ Namespace MultiColumn
         ''' </summary>
         ''' <param name="aSql">The SQL statement.</param>
         ''' <returns>The metadata for the filtered value list.</returns>
-        Public Function GetFilteredValueListMetadata(ByVal aSql As String) As MultiColumnValueListDTO
+        Public Function GetFilteredValueListMetadata(ByVal aSql As String) As MultiColumnValueListDTO Implements IMultiColumnValueList.GetFilteredValueListMetadata
             If aSql = String.Empty Then
                 Return GetEmptyResult()
             End If
