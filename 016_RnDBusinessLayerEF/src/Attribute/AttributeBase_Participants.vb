@@ -93,7 +93,7 @@ Namespace Attribute
         Friend Function GetAssociatedAttributeEntity(ByVal lAttribute As RndvAu, ByVal lAssociation As IAttributeEntity) As BusinessLayer.Interfaces.Model.AttributeDTO
             Dim lAociationAttributeDTO As New BusinessLayer.Interfaces.Model.AttributeDTO
             If lAttribute Is Nothing Then
-                CustomMapper.Map(lAssociation, lAociationAttributeDTO, Nothing)
+                CustomMapper.Map(lAssociation, lAociationAttributeDTO)
                 ' With no definition passed in, the highest VERSION of the association's AU is
                 ' used. If none exists, an InconsistencyException is thrown.
                 Dim lAttribute2 As RndvAu = Session.Context.RndvAu.Where(Function(x) x.AU = lAssociation.AU).OrderByDescending(Function(y) y.VERSION).FirstOrDefault
@@ -221,7 +221,7 @@ Namespace Attribute
             ' The DTO is mapped only to obtain the primary key values used by Find, which returns
             ' the tracked entity.
             Dim lAttributeEntity As New TAttributeEntityType
-            CustomMapper.Map(aAttributeDto, lAttributeEntity, Nothing)
+            CustomMapper.Map(aAttributeDto, lAttributeEntity)
 
             ' Retrieve the item from DB in order to be attached to the context in suitable state for delete
             lAttributeEntity = AttributeDbSet.Find(lAttributeEntity.GetPrimaryIds())

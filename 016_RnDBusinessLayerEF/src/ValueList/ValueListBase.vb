@@ -435,7 +435,7 @@ Namespace ValueList
                     Dim item As New TListEntity
                     ' When called from Save, aNewValue arrives with LocalizedValues cleared, so
                     ' only the list entry itself is mapped. Keys are then taken from the parent.
-                    Common.CustomMapper.Map(aNewValue, item, Nothing)
+                    Common.CustomMapper.Map(aNewValue, item)
                     MapEntityKeys(item, aParentInstance)
                     item.WHAT = What.ValueListInsert.GetDescription()
                     Dim lAuditParams As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
@@ -485,7 +485,7 @@ Namespace ValueList
             If aOldValue IsNot Nothing Then
                 lItemFromDb = aOldValue
             ElseIf aLookUpType = ValueListType.List Then
-                Common.CustomMapper.Map(DirectCast(aItemFromDb, TListEntity), lItemFromDb, Nothing)
+                Common.CustomMapper.Map(DirectCast(aItemFromDb, TListEntity), lItemFromDb)
             End If
 
             Select Case aLookUpType
@@ -502,7 +502,7 @@ Namespace ValueList
                     ' SetObjectDifferenceOnly with the comparison result. Its sequence then
                     ' decides between replacing and editing the row.
                     Dim lCompareRes As New ValueListBaseDTO
-                    Common.CustomMapper.Map(DirectCast(aItemFromDb, TListEntity), lCompareRes, Nothing)
+                    Common.CustomMapper.Map(DirectCast(aItemFromDb, TListEntity), lCompareRes)
                     lResult.SetObjectDifferenceOnly(lCompareRes)
 
                     ' A changed sequence is not edited in place. The stored row is deleted with an
@@ -520,7 +520,7 @@ Namespace ValueList
 
                     Else
                         Dim lItem As TListEntity = CType(aItemFromDb, TListEntity)
-                        Common.CustomMapper.Map(lCompareRes, lItem, Nothing)
+                        Common.CustomMapper.Map(lCompareRes, lItem)
                         MapEntityKeys(lItem, aParentInstance)
                         lItem.WHAT = What.ValueListUpdate.GetDescription
                         Dim lAuditParams As New Dictionary(Of String, Object)
@@ -854,7 +854,7 @@ Namespace ValueList
 
             For Each lItemFromDatabase In lValueListFromDb
                 Dim lTmpItem = New ValueListBaseDTO
-                Common.CustomMapper.Map(lItemFromDatabase, lTmpItem, Nothing)
+                Common.CustomMapper.Map(lItemFromDatabase, lTmpItem)
 
                 If aIncludeTranslations Then
                     lTmpItem.LocalizedValues = GetFilteredFixedValueListTranslations(
