@@ -77,6 +77,35 @@ Namespace InfoFieldDefinition
         End Function
 #End Region
 
+#Region "GetFull"
+        ''' <summary>
+        ''' The info field definition with its value list (or SQL statement), attributes and access
+        ''' rights, and the grid of a parameter profile grid field or the component list of a
+        ''' component list field. Nothing when the version does not exist.
+        ''' </summary>
+        Friend Function GetFull(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As InterfacesModel.InfoFieldFullDTO Implements IInfoFieldDefinition.GetFull
+            Dim lResult = (From lUvie In Session.Context.RndvIe
+                           Where lUvie.IE = aInfoFieldId AndAlso lUvie.VERSION = aInfoFieldVersion).Select(CustomMapper.RndvIe_FullDto).FirstOrDefault
+            If lResult Is Nothing Then
+                Return Nothing
+            End If
+
+            Dim lHeader = GetHeaders(aInfoFieldId, aInfoFieldVersion)
+            lResult.ValueList = lHeader.ValueList
+            lResult.SqlValue = lHeader.SqlValue
+            lResult.ReferencedObjectType = lHeader.ReferencedObjectType
+            lResult.Attributes = DefinitionAttributes.GetHeaders(aInfoFieldId, aInfoFieldVersion)
+            lResult.AccessRights = DefinitionAccessRights.GetHeaders(aInfoFieldId, aInfoFieldVersion)
+
+            If lResult.DisplayType = DisplayType.ParameterProfileGrid Then
+                lResult.ParameterSpecSetGrid = ParameterSpecificationSet.GetHeader(aInfoFieldId, aInfoFieldVersion)
+            ElseIf lResult.DisplayType = DisplayType.ComponentList Then
+                lResult.ComponentList = ComponentList.GetHeader(aInfoFieldId, aInfoFieldVersion)
+            End If
+            Return lResult
+        End Function
+#End Region
+
 #Region "GetHeader"
         ''' <summary>
         ''' Gets the infofield Definition header
@@ -257,7 +286,7 @@ Namespace InfoFieldDefinition
         ''' Creates default info field values.
         ''' </summary>
         ''' <returns>An infofield.</returns>
-        Friend Function CreateInfoField(Optional aType As DisplayType = DisplayType.CheckBox) As InterfacesModel.InfoFieldFullDTO Implements IInfoFieldDefinition.CreateInfoField
+        Friend Function CreateInfoField(Optional aType As DisplayType = DisplayType.EditField) As InterfacesModel.InfoFieldFullDTO Implements IInfoFieldDefinition.CreateInfoField
             Dim lNewInfoField As New InterfacesModel.InfoFieldFullDTO
             'Create a new MaintenableObject + INFOFIELD DEFINITION instance.
             Dim lRndvIeInstance As New RndvIe
