@@ -165,7 +165,7 @@ Public Class RndvEqTp
     End Property
 
 #Region "CUSTOM PROPERTIES"
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
 
 #End Region

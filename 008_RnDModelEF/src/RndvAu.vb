@@ -626,7 +626,7 @@ Imports RnD.Model.EF.Enums
            End Set
        End Property
 
-       Public Property UNIQUE_ID As Decimal
+       Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
        Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
            Get

@@ -160,7 +160,7 @@ Public Class RndvComp
 			TRANSFERRED_STR = value.GetDescription
 		End Set
 	End Property
-	Public Property UNIQUE_ID As Decimal
+	Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
 	<Obsolete> Public Property LOG_HS_STR As String
 	Public Property LOG_HS As NullableBool

@@ -690,7 +690,7 @@ Partial Public Class RndvCy
     End Set
   End Property
 
-  Public Property UNIQUE_ID As Decimal
+  Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
   Private _TRANSFERRED_STR As String
   <Obsolete()> Public Property TRANSFERRED_STR As String
     Get

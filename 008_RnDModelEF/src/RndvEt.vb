@@ -422,7 +422,7 @@ Public Class RndvEt
     ''' Gets or sets the numeric key of entity, which is unique across all versions.
     ''' </summary>
     <EntityKey(2)>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     ''' <summary>
     ''' This string is the stored form of TRANSFERRED.

@@ -346,7 +346,7 @@ Public Class RndvFr
 
     Public Property LAST_COMMENT As String Implements IEntityWithLastComment.LAST_COMMENT
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Public Property IMG_LINK As String
 

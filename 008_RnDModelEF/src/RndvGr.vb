@@ -249,7 +249,7 @@ Public Class RndvGr : Inherits BaseEntity
     End Property
 
     ' FK for LogByte streaming functionality
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _LOG_HS_STR As String
 

@@ -635,7 +635,7 @@ Public Class RndvIe
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _COMMENT_REQUIRED_STR As String
     <Obsolete>

@@ -461,7 +461,7 @@ Partial Public Class RndvIp
       End Set
   End Property
 
-  Public Property UNIQUE_ID As Decimal
+  Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
   Private _DSP_TITLE_COMPUTED As String
   <Obsolete()>

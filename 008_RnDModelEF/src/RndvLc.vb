@@ -312,7 +312,7 @@ Public Class RndvLc
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     Private _TRANSFERRED_STR As String
     <Obsolete>
     Public Property TRANSFERRED_STR As String

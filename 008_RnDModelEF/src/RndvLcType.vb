@@ -45,7 +45,7 @@ Public Class RndvLcType
             TRANSFERRED_STR = value.GetDescription()
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     Public Overridable Property RndvLcLcType As ICollection(Of RndvLcLcType)
 
     Public Overrides Function ToString() As String

@@ -281,7 +281,7 @@ Public Class RndvLo
         End Set
     End Property
 
-    Public Property UNIQUE_ID() As Decimal
+    Public Property UNIQUE_ID() As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     ''' <summary>
     ''' Migrated from RnD vba rndvLcLoAccess to maintain consistency.

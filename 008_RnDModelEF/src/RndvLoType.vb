@@ -161,7 +161,7 @@ Public Class RndvLoType
     End Set
   End Property
 
-  Public Overloads Property UNIQUE_ID() As Decimal
+  Public Overloads Property UNIQUE_ID() As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
   Public Overloads Property GUID As String Implements IEntityWithoutShortDescription.GUID
 
   ''' <summary>

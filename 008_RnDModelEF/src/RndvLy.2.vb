@@ -353,7 +353,7 @@ Public Class RndvLy
     ''' Unique element identifier.
     ''' </summary>
     ''' <remarks>DB Implementation: TIMESTAMP</remarks>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     ''' <summary>
     ''' String storing evaluated lifecycle states path.

@@ -329,7 +329,7 @@ Public Property [ID] As Decimal Implements IConfEntityWithNumericId.ID
             Return EdmFunctions.ConvertNullableBool(TRANSFERRED_STR)
         End Get
     End Property
-    Public Property [UNIQUE_ID] As Decimal
+    Public Property [UNIQUE_ID] As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private mLifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) = Nothing
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Nullable(Of Decimal)) Implements IEntityWithLifecycle.LifeCycleEvaluationPath

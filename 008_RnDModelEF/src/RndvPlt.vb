@@ -309,7 +309,7 @@ Partial Public Class RndvPlt
   End Set
  End Property
 
- Public Property UNIQUE_ID As Decimal
+ Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
  <Obsolete()>
  Public Property ALLOW_ANY_IP_STR As String

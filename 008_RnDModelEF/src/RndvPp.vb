@@ -464,7 +464,7 @@ Partial Public Class RndvPp
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     'IEntityWithLifecycle
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing

@@ -873,7 +873,7 @@ Public Class RndvPr
     ''' <remarks>Audit Parameter
     ''' </remarks>
     <IgnoreSerialization>
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
 #End Region
 

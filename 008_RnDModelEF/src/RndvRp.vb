@@ -130,7 +130,7 @@ Public Class RndvRp
             AR_STR = EnumExtensions.GetDescription(value)
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     ''' <summary>
     ''' Created on first read, so callers always get a list and never Nothing. The list is kept
     ''' only in memory and is visible only within the assembly.

@@ -215,7 +215,7 @@ Public Class RndvRq
 	End Property
 
 	<EntityKey(1)>
-	Public Property UNIQUE_ID As Decimal
+	Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 		Get
 			Return _RQ
 		End Get

@@ -606,7 +606,7 @@ Public Class RndvRqIc
     End Property
 
 
-    Public Property UNIQUE_ID As decimal
+    Public Property UNIQUE_ID As decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Public Property IMG_LINK As String
 

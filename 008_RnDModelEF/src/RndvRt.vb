@@ -451,7 +451,7 @@ Partial Public Class RndvRt
         End Set
     End Property
 
-    Public Property UNIQUE_ID() As Decimal
+    Public Property UNIQUE_ID() As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     Private mLifeCycleEvaluationPath As List(Of Decimal?) = Nothing
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifeCycleEvaluationPath
         Get

@@ -160,7 +160,7 @@ Partial Public Class RndvRtCl
             LOG_HS_STR = value.GetDescription
         End Set
     End Property
-    Public Property UNIQUE_ID As [Decimal]
+    Public Property UNIQUE_ID As [Decimal] Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
 
     Private Property mWHAT As String

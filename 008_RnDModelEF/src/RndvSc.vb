@@ -171,7 +171,7 @@ Partial Public Class RndvSc
    ''' The key is kept in the _SC field even though the property is named UNIQUE_ID.
    ''' </summary>
    <EntityKey(1)>
-   Public Property UNIQUE_ID() As Decimal
+   Public Property UNIQUE_ID() As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
       Get
          Return _SC
       End Get

@@ -562,7 +562,7 @@ Public Class RndvScIc
             AR_STR = value.GetDescription
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     Public Property IMG_LINK As String
     Private _DSP_TITLE_COMPUTED As String
     ''' <summary>

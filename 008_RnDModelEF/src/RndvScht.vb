@@ -318,7 +318,7 @@ Partial Public Class RndvScht
     Public Overloads Property SCH_LC As Decimal?
     Public Overloads Property SCH_LC_VERSION As Decimal?
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _TRANSFERRED_STR As String
     <Obsolete>

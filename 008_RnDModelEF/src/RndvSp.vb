@@ -254,7 +254,7 @@ Public Class RndvSp
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _AR_STR As String
     <Obsolete>

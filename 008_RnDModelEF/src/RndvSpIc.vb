@@ -590,7 +590,7 @@ Public Class RndvSpIc
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     <Obsolete>
     Public Property LAST_COMMENT_MAIN As String

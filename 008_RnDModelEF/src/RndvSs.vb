@@ -271,7 +271,7 @@ Public Class RndvSs
         End Set
     End Property
 
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _LOG_HS_STR As String
     <Obsolete>

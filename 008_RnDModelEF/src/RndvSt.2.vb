@@ -430,7 +430,7 @@ Partial Public Class RndvSt
             TRANSFERRED_STR = value.GetDescription
         End Set
     End Property
-    Property UNIQUE_ID As Decimal
+    Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     <IgnoreSerialization>
     Friend ReadOnly Property LifeCycleEvaluationPath As List(Of Decimal?) Implements IEntityWithLifecycle.LifecycleEvaluationPath
         Get

@@ -219,7 +219,7 @@ Public Class RndvSyn
     End Property
 
     Public Overridable Property RndvSynLang As ICollection(Of RndvSynLang)
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
 
     Private _LOG_HS_STR As String
     <Obsolete>

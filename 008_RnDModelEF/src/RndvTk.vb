@@ -231,7 +231,7 @@ Public Partial Class RndvTk
             TRANSFERRED_STR = EnumExtensions.GetDescription(value)
         End Set
     End Property
-    Public Property UNIQUE_ID As Decimal
+    Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
     Public Property SQLTEXT As String
     Public Property US As Nullable(Of Decimal)
 

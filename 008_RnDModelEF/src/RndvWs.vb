@@ -196,7 +196,7 @@ Public Class RndvWs
         ''' The key value is held in _WS.
         ''' </summary>
         <EntityKey(1)>
-        Public Property UNIQUE_ID As Decimal
+        Public Property UNIQUE_ID As Decimal Implements Global.RnD.Common.Interfaces.IEntityWithUniqueId.UNIQUE_ID
             Get
                 Return _WS
             End Get

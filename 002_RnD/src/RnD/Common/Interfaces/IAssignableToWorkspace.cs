@@ -2,9 +2,9 @@ namespace RnD.Common.Interfaces
 {
     /// <summary>
     /// Entity that can be assigned to a workspace; the workspace lists and searches it by its
-    /// descriptions.
+    /// descriptions and keeps it by its UNIQUE_ID.
     /// </summary>
-    public interface IAssignableToWorkspace : IHasDescriptions
+    public interface IAssignableToWorkspace : IHasDescriptions, IEntityWithUniqueId
     {
     }
 }
