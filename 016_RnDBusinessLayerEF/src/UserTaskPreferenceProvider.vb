@@ -1,5 +1,4 @@
 Imports System.Data.Entity
-Imports System.Linq
 Imports PostSharp.Patterns.Diagnostics
 Imports RnD.BusinessLayer.Interfaces
 Imports RnD.Common.Enums

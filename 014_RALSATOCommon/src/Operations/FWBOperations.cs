@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Reflection;
 using RnD.Common;
-using RnD.Common.Enums;
+using System.Linq;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Belmebex.Model;
 using RnD.BusinessLayer.Interfaces.Model;
@@ -11,8 +11,8 @@ using RALSATO.Common.Models;
 
 namespace RALSATO.Common.Operations
 {
-    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
-    using System.Linq;
+    // RnD.Common.Enums inside the namespace: its EnumExtensions operators, which rewrite enum comparisons, are preferred to System.Linq's.
+    using RnD.Common.Enums;
     /// <summary>
     /// Request-level formula workbench operations. Each public method loads the request twice,
     /// edits one copy and hands both copies to UpdateRequest, which persists the changes between

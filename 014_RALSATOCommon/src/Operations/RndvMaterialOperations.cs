@@ -1,6 +1,6 @@
 using RALSATO.Common.Models;
 using RnD.Common;
-using RnD.Common.Enums;
+using System.Linq;
 using RnD.Common.Interfaces;
 using RnD.Common.Utilities;
 using RnD.Model;
@@ -13,8 +13,8 @@ using System.Collections.Generic;
 
 namespace RALSATO.Common.Operations
 {
-    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
-    using System.Linq;
+    // RnD.Common.Enums inside the namespace: its EnumExtensions operators, which rewrite enum comparisons, are preferred to System.Linq's.
+    using RnD.Common.Enums;
     /// <summary>
     /// Material operations on top of the customization and Belmebex services: creation, ERP
     /// import, and maintenance of attributes and plant links. Lookup failures give false rather

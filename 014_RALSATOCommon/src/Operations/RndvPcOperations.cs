@@ -2,14 +2,14 @@ using RALSATO.Common.Models;
 using RnD.BusinessLayer.Interfaces.Factory;
 using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Common;
-using RnD.Common.Enums;
+using System.Linq;
 using System;
 using System.Collections.Generic;
 
 namespace RALSATO.Common.Operations
 {
-    // System.Linq inside the namespace: its Queryable operators are preferred to RnD.Common.Enums.EnumExtensions' rewriting ones.
-    using System.Linq;
+    // RnD.Common.Enums inside the namespace: its EnumExtensions operators, which rewrite enum comparisons, are preferred to System.Linq's.
+    using RnD.Common.Enums;
     public class RndvPcOperations : EntityOperations
     {
         #region Insert

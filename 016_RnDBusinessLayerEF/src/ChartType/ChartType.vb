@@ -21,7 +21,6 @@ Imports RnD.Model.EF.ExtensionMethods
 Imports System.Collections.Generic
 Imports System.ComponentModel
 Imports System.Data.Entity
-Imports System.Linq
 Imports System.Runtime.CompilerServices
 
 Namespace ChartType

@@ -12,7 +12,6 @@ Imports RnD.BusinessLayer.EF.Base
 Imports RnD.Common.Enums
 Imports System.Data.Entity
 Imports System.Data.Objects
-Imports System.Linq
 Imports System.Reflection.MethodBase
 Imports RnD.Model.EF
 Imports RnD.Model.EF.ExtensionMethods

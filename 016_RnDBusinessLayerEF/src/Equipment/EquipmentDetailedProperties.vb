@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports System.Linq
 Imports KellermanSoftware.CompareNetObjects
 Imports LorriVio.Logger
 Imports RnD.BusinessLayer.EF.Base

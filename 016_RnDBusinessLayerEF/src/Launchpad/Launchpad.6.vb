@@ -20,7 +20,6 @@ Imports RnD.Common.Settings
 Imports RnD.Common.Logging
 Imports RnD.Common.Validator
 Imports RnD.Model.EF.ExtensionMethods
-Imports System.Linq
 Imports RnD.BusinessLayer.Interfaces.Model.Metadata
 Imports RnD.BusinessLayer.EF.Task
 Imports System.Resources

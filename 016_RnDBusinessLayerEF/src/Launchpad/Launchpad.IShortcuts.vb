@@ -1,6 +1,5 @@
 Imports System.Collections.Generic
 Imports System.Data.Entity
-Imports System.Linq
 Imports System.Text.RegularExpressions
 Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.EF.ModelAssemblers.Launchpad

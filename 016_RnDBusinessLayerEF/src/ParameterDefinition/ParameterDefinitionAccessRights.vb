@@ -1,5 +1,4 @@
 Imports RnD.Model.EF
-Imports System.Linq
 Imports RnD.Common
 Imports RnD.Common.Enums
 Imports RnD.BusinessLayer.Interfaces.Model

@@ -2,7 +2,6 @@ Imports RnD.Common.Enums
 Imports RnD.Model.EF
 Imports RnD.BusinessLayer.Interfaces
 Imports RnD.BusinessLayer.Interfaces.Model
-Imports System.Linq
 Imports RnD.BusinessLayer.EF.Interfaces
 
 Namespace ParameterDefinition

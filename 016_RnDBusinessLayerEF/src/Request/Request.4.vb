@@ -13,7 +13,6 @@ Imports RnD.BusinessLayer.EF.Stubs
 Imports System.Data.Entity
 Imports RnD.Model.EF.ExtensionMethods
 Imports System.Linq.Expressions
-Imports System.Linq
 Imports RnD.Customizations.Logger
 Imports AutoMapper
 

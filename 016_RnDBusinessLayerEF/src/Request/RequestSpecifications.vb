@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports System.Linq
 Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.EF.Common
 Imports RnD.BusinessLayer.EF.Factory

@@ -20,7 +20,6 @@ Imports System.Data.Entity
 Imports System.Data.SqlClient
 Imports System.Threading.Tasks
 Imports System.Web.UI.WebControls
-Imports System.Linq
 Imports System.Security.Principal
 Imports System.Runtime.InteropServices
 Imports Antlr4.Runtime.Tree.Xpath

@@ -4,7 +4,6 @@ Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.Interfaces.Sample
 Imports RnD.BusinessLayer.EF.Stubs
 Imports System.Data.Entity
-Imports System.Linq
 Imports LorriVio.Logger
 Imports RnD.Security
 Imports RnD.Security.Permissions

@@ -3,7 +3,6 @@ Imports RnD.BusinessLayer.EF.Stubs
 Imports RnD.Common.Enums
 Imports RnD.Model.EF
 Imports System.Data.Entity
-Imports System.Linq
 Imports PostSharp.Extensibility
 Imports PostSharp.Reflection
 Imports PostSharp.Aspects

@@ -1,7 +1,6 @@
 Imports System.Collections.Concurrent
 Imports System.Collections.Generic
 Imports System.Data.Entity
-Imports System.Linq
 Imports System.Linq.Expressions
 Imports System.Web.Http.OData
 Imports System.Web.Http.OData.Query

@@ -1,6 +1,5 @@
 Imports System
 Imports System.Collections.Generic
-Imports System.Linq
 Imports RnD.BusinessLayer.EF.Attribute
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.EF.Navigable

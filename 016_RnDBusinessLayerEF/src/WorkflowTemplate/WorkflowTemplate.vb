@@ -1,4 +1,3 @@
-Imports System.Linq
 Imports AutoMapper
 Imports KellermanSoftware.CompareNetObjects
 Imports Microsoft.VisualBasic.CompilerServices
