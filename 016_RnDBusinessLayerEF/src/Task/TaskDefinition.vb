@@ -45,7 +45,7 @@ Partial Public Class TaskDefinition : Inherits BusinessObject
     End Function
 
     Public Function CreateNewVersion(aId As Decimal?, aVersion As Decimal?) As TaskDefinitionFullDTO Implements ITaskDefinition.CreateNewVersion
-        Dim lTaskDefinition = GetFull(aId, aVersion)
+        Dim lTaskDefinition = GetFull(aId.Value, aVersion.Value)
 
         If IsNothing(lTaskDefinition) Then Throw New Exception(String.Format(GetTranslatedException("GetTaskDefinitionFailed")))
 
