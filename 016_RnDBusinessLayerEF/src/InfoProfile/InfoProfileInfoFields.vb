@@ -230,6 +230,39 @@ Namespace InfoProfile
       Next
     End Sub
 
+    ''' <summary>
+    ''' The info fields of an info profile version, each with its definition's title, display type
+    ''' and default value, as GetHeaderRelations gives them.
+    ''' </summary>
+    Friend Function GetFullRelations(ByVal aId As Decimal?, ByVal aVersion As Decimal?) As IEnumerable(Of InfoProfileInfoFieldDefinitionFullDTO)
+      Dim lInfoProfile = GetInfoProfile(aId, aVersion)
+      Dim lResult = New List(Of InfoProfileInfoFieldDefinitionFullDTO)
+      For Each lItem In lInfoProfile.RndvIpIe
+        Dim lDtoInfoFieldDefinition = New InfoProfileInfoFieldDefinitionFullDTO
+        CustomMapper.Map(lItem, lDtoInfoFieldDefinition)
+        Dim lInfoField = New Navigable.NavigableRndvIpIe(Session, lItem, True).RndvIe
+        If lInfoField Is Nothing Then
+          Throw New RnD.BusinessLayer.EF.Exceptions.InconsistencyException(String.Format(GetTranslatedException("ParameterDefinitionNotFound")))
+        End If
+        lDtoInfoFieldDefinition.DisplayTitle = lInfoField.DSP_TITLE
+        lDtoInfoFieldDefinition.DisplayType = lInfoField.DSP_TP
+        lDtoInfoFieldDefinition.IE_Value = lInfoField.IEVALUE
+        lResult.Add(lDtoInfoFieldDefinition)
+      Next
+      Return lResult
+    End Function
+
+    ''' <summary>
+    ''' Every info field version (inactive ones included), for the task keys, as the attributes'
+    ''' task keys are listed.
+    ''' </summary>
+    Friend Function GetHeadersForTaskKeys() As IQueryable(Of InfoFieldForTaskKeysDTO) Implements IInfoProfileInfoFields.GetHeadersForTaskKeys
+      Return (From ie In Session.Context.RndvIe
+              Order By ie.SHORT_DESC
+              Select New InfoFieldForTaskKeysDTO With {.ID = ie.IE.ToString, .Version = ie.VERSION, .ShortDescription = ie.SHORT_DESC,
+                  .LookUpPtr = ie.LOOK_UP_PTR_IE, .DisplayType = ie.DSP_TP})
+    End Function
+
     Friend Function GetHeaderRelations(ByVal aId As Decimal,
                                           ByVal aVersion As Decimal) As IQueryable(Of InfoProfileInfoFieldDefinitionHeaderDTO)
       Dim lInfoProfile = GetInfoProfile(aId, aVersion)
