@@ -60,7 +60,7 @@ Namespace Location
             ' FirstOrDefault gives Nothing and the dereferences below throw
             ' NullReferenceException.
             Dim DefaultObject = (From lDef In Me.Session.Context.RndvObjects
-                                 Where lDef.OBJECT = AppliedToObj.Location
+                                 Where lDef.OBJECT = ObjectType.Location
                                  Select lDef).FirstOrDefault
             Dim LifeCycleTransition = (From lSs In Me.Session.Context.RndvLcTr
                                        Where lSs.LC = DefaultObject.DEF_LC AndAlso lSs.SS_FROM = 1000006D
@@ -292,7 +292,7 @@ Namespace Location
 
             ' LC_VERSION is always the currently active version of the life cycle, whatever the
             ' DTO carried.
-            Dim lcversion = VersionValidator.GetActiveVersion(Of RndvLc)(Entity2.LC)
+            Dim lcversion = VersionValidator.GetActiveVersion(Of RndvLc)(Entity2.LC, -1D)
 
             Entity2.LC_VERSION = lcversion
             Entity2.LAST_MODIFIED = System.DateTime.UtcNow

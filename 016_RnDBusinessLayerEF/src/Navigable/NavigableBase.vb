@@ -30,6 +30,17 @@ Namespace Navigable
             Return VersionValidator.GetActiveVersion(Of TEntity)(aId, aVersion)
         End Function
 
+        ''' <summary>
+        ''' Like GetVersion, but without raising: 0 when the object has no version the link can
+        ''' lead to.
+        ''' </summary>
+        Protected Function TryGetVersion(Of TEntity As {Class, Global.RnD.Common.Interfaces.IConfigurationalEntityWithVersioning})(ByVal aId As Decimal, ByVal aVersion As Decimal) As Decimal
+            Dim lVersion = If(mIncludeInactiveVersions,
+                              VersionValidator.TryGetActiveOrDefaultVersion(Of TEntity)(aId, aVersion),
+                              VersionValidator.TryGetActiveVersion(Of TEntity)(aId, aVersion))
+            Return If(lVersion Is Nothing, 0D, lVersion.Version)
+        End Function
+
     End Class
 
 End Namespace

@@ -77,7 +77,7 @@ Namespace Protocol
                           aParentId As Decimal?,
                           aParentVersion As Decimal?)
             ' Nothing is saved when the comparer finds no difference between the two lists.
-            If GetObjectComparer().Compare(aNewConditionSets, aOldConditionSets).Differences.Any Then
+            If CompareObjectsUtils.GetObjectComparer().Compare(aNewConditionSets, aOldConditionSets).Differences.Any Then
                 Save(aNewConditionSets, aOldConditionSets, aParentId, aParentVersion)
             End If
         End Sub
@@ -176,7 +176,7 @@ Namespace Protocol
                                        aOldConditionSet As ProtocolConditionSetDTO,
                                        aItemFromDb As RndvPtCs)
 
-            Dim lComparison As CompareLogic = GetObjectComparer(GetType(ProtocolConditionSetDTO))
+            Dim lComparison As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ProtocolConditionSetDTO))
             Dim lOldConditionSetDto As New ProtocolConditionSetDTO
 
             ' With no old entry to compare against, the stored row serves as the previous state.
