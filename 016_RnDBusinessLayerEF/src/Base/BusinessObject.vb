@@ -37,6 +37,18 @@ Namespace Base
             Return Not Utilities.CompareObjectsUtils.GetObjectComparer().Compare(aNewValue.ToList(), aOldValue.ToList()).AreEqual
         End Function
 
+        ''' <summary>
+        ''' The same for the DTOs' List properties, which an Option Strict On caller cannot pass by
+        ''' reference as IEnumerable.
+        ''' </summary>
+        Protected Function CheckAndSetNestedProperty(Of T)(ByRef aNewValue As List(Of T), ByRef aOldValue As List(Of T)) As Boolean
+            Dim lNewValue As IEnumerable(Of T) = aNewValue, lOldValue As IEnumerable(Of T) = aOldValue
+            Dim lResult = CheckAndSetNestedProperty(lNewValue, lOldValue)
+            If aNewValue Is Nothing Then aNewValue = DirectCast(lNewValue, List(Of T))
+            If aOldValue Is Nothing Then aOldValue = DirectCast(lOldValue, List(Of T))
+            Return lResult
+        End Function
+
 #End Region
 
 #Region "Property fields"
