@@ -343,6 +343,10 @@ Namespace ExtensionMethods
             ''' </summary>
             Public Property PropertyName As String
             Public Property AdditionalPropertyName As String
+            ''' <summary>
+            ''' The entity type of the additional property, the fourth item of an entity mapping.
+            ''' </summary>
+            Public Property AdditionalType As String
             Public Property ColumnType As String
             Public Property Direction As SortDirection
             ''' <summary>
