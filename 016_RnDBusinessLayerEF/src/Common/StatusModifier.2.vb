@@ -299,11 +299,11 @@ Partial Public Class StatusModifier
 
     Private Function ValidateAccessRight(ByVal aEntityWAr As IEntity, Optional ByVal aThrowForInvalid As Boolean = False) As Boolean
         Dim lEntityWAr As IEntityWithAccessRights = TryCast(aEntityWAr, IEntityWithAccessRights)
-        ' Entities without access rights, or with AccessRight.None, always pass. Profiles are
-        ' compared by reference, so they must be the same instances held in Session.UserProfiles.
+        ' Entities without access rights, or with AccessRight.Undefined, always pass. The rights'
+        ' user profiles are compared by id with the session's Session.UserProfiles.
         If lEntityWAr IsNot Nothing AndAlso lEntityWAr.AccessRight <> Global.RnD.Common.Enums.AccessRight.Undefined Then
             'Lets check if the user has the necessary permissions
-            If lEntityWAr.AccessRights.Any(Function(x) Session.UserProfiles.Any(Function(y) y Is x.UserProfile)) Then
+            If lEntityWAr.AccessRights.Any(Function(x) Session.UserProfiles.Any(Function(y) y = x.UP)) Then
                 Return True
             Else
                 If aThrowForInvalid Then
