@@ -61,7 +61,7 @@ Namespace PlateType
 
 #Region "Get Active Plate Type"
         Function GetActivePlateType() As IQueryable(Of PlateTypeHeaderDTO) Implements IPlateTypes.GetActivePlateType
-            Return Session.Context.RndvPlt.Where(Function(x) x.ACTIVE = EnumExtensions.RnD_TRUE) _
+            Return Session.Context.RndvPlt.Where(Function(x) x.ACTIVE = NullableBool.True) _
                             .OrderBy(Function(x) x.DESCRIPTION) _
                             .Select(CustomMapper.RndvPlt_HeaderDto)
         End Function
@@ -99,8 +99,8 @@ Namespace PlateType
                         ' Entities already tracked by this context are checked first, so the
                         ' database is queried only when that attribute is not loaded yet.
                         ' SingleOrDefault throws if more than one active row shares the AU.
-                        Dim lAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lPltAu.AU AndAlso x.ACTIVE = EnumExtensions.RnD_TRUE)
-                        If lAu Is Nothing Then lAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lPltAu.AU AndAlso x.ACTIVE = EnumExtensions.RnD_TRUE)
+                        Dim lAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lPltAu.AU AndAlso x.ACTIVE = NullableBool.True)
+                        If lAu Is Nothing Then lAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lPltAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         ' If no active version exists, the link is set to Nothing.
                         lPltAu.RndvAu = lAu
                     End If
