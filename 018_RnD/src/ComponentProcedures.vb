@@ -31,7 +31,7 @@ Class ComponentProcedures
 			' argument.
 			Dim lAttributeList = lComponentFullDto.Attributes.Select(Function(lAttribute) New Attribute(Of EF.RndvAu)(lAttribute, API, Nothing)).Cast(Of Model.IAttribute).ToList
 			Dim Item = New Model.Belmebex.Component(lComponentFullDto.Identifier, lComponentFullDto.ID, lComponentFullDto.ShortDescription, lComponentFullDto.Description _
-			, lComponentFullDto.ObjectVersion, lComponentFullDto.Status, lComponentFullDto.Quantity, lComponentFullDto.OrderNumber, lComponentFullDto.ParentIdentifier, lAttributeList)
+			, lComponentFullDto.ObjectVersion, lComponentFullDto.Status, lComponentFullDto.Quantity, lComponentFullDto.Sequence, lComponentFullDto.ParentIdentifier, lAttributeList)
 			lComponent.Add(Item)
 		Next
 		Return lComponent

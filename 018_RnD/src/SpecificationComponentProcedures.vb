@@ -50,7 +50,7 @@ Friend Class SpecificationComponentProcedures
 	Function GetComponentToAdd(aComponentId As Decimal) As Model.ISpecificationComponent Implements ISpecificationComponentProcedures.GetComponentToAdd
 		' Only active components count. An unknown or inactive ID returns Nothing.
 		Dim lComponentDto As ComponentHeaderDTO = BusinessObjectFactory.Belmebex.Component.GetHeaders.ToList _
-		.FirstOrDefault(Function(x) x.ID.Equals(aComponentId) AndAlso x.IsActive = NullableBool.True)
+		.FirstOrDefault(Function(x) x.ID.Equals(aComponentId) AndAlso x.Active = NullableBool.True)
 		If lComponentDto Is Nothing Then
 			Return Nothing
 		End If
@@ -58,7 +58,7 @@ Friend Class SpecificationComponentProcedures
 		' Adds the component at the version its header lists. First throws if
 		' GetComponentsToAdd returns an empty list.
 		Return New Belmebex.SpecificationComponent(BusinessObjectFactory.Belmebex.InfoFieldComponentList.GetComponentsToAdd( _
-							New List(Of GenericDTOKeys) From {New GenericDTOKeys With {.ID = aComponentId, .Version = lComponentDto.ObjectVersion.Value}}, Nothing, ObjectType.BulkComponent).First, API)
+							New List(Of GenericDTOKeys) From {New GenericDTOKeys With {.ID = aComponentId, .Version = lComponentDto.ObjectVersion.Value}}, Nothing, ObjectType.Specification).First, API)
 	End Function
 
 	Function GetComponentToAdd(aShortDescription As String) As Model.ISpecificationComponent Implements ISpecificationComponentProcedures.GetComponentToAdd

@@ -139,6 +139,9 @@ Namespace Model
         Public Property BomItems As List(Of BillOfMaterialItemFullDTO)
         Public Property BomHeaderLayout As List(Of BomHeaderLayoutDetailDTO)
         Public Property GridLayout As List(Of LayoutDetailDTO)
+        ''' <summary>Item numbers of the BOM items added and removed since the list was loaded (018's SpecificationBillOfMaterial records them in its change set under these names).</summary>
+        Public Property AddedBomItems As List(Of Decimal)
+        Public Property RemovedBomItems As List(Of Decimal)
     End Class
 
 End Namespace

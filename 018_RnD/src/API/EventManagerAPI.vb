@@ -40,7 +40,9 @@ Namespace API
             ' The object is mapped to its own DTO by the first interface it matches, so a type
             ' that implements two of these takes the earlier branch. Each GetInstance call casts
             ' to the wrapper for that DTO type and throws InvalidCastException on a mismatch.
-            Dim lDTOWithLifeCycle As IDTOWithLifecycle = Nothing
+            ' Status stands on IDTOWithLifecycle; StatusDescription, AllowModify and Active stand on
+            ' each of these DTO classes only, so the variable is late-bound.
+            Dim lDTOWithLifeCycle As Object = Nothing
             If TypeOf aCustomizationObject Is IInfoField Then
                 Dim lInfoField As IInfoField = DirectCast(aCustomizationObject, IInfoField)
                 ' BusinessLayerAPI here is the lazy property of this class, not the class name.

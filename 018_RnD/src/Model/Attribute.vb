@@ -104,7 +104,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property AttributeVersion As Decimal? Implements IAttribute.AttributeVersion
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 

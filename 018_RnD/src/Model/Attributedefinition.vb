@@ -46,7 +46,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property AttributeVersion As Decimal? Implements IAttributeDefinition.AttributeVersion
             Get
-                Return InternalDTO.Version
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 

@@ -107,7 +107,7 @@ Namespace Model
 
         Public ReadOnly Property LifeCycle As Decimal? Implements IInfoField.LifeCycle
             Get
-                Return InternalDTO.LifeCycleID
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 

@@ -70,7 +70,7 @@ Friend Class InfoFieldDefinition
 
     Public ReadOnly Property LifeCycle As Decimal? Implements IInfoFieldDefinition.LifeCycle
         Get
-            Return InternalDTO.LifeCycleID
+            Return InternalDTO.LifeCycle
         End Get
     End Property
 

@@ -85,7 +85,9 @@ Namespace Model
                         InternalDTO.InfoCards = lToAdd
                         InitialInternalDTO.InfoCards = Me.GetDeepCopy(lToAdd)
                     End If
-                    mInfoCards = Rnd.Utilities.WrapperConverter.GetInfoCards(InternalDTO.InfoCards, Me.API, Me)
+                    ' A scheduler event's cards have no card-attribute table of their own: their
+                    ' attributes are typed as the attribute definitions (RndvAu).
+                    mInfoCards = Rnd.Utilities.WrapperConverter.GetInfoCards(Of Model.EF.RndvSchEvIc, Model.EF.RndvAu, Model.EF.RndvSchEvIi)(InternalDTO.InfoCards, Me.API, Me)
                 End If
 
                 Return mInfoCards

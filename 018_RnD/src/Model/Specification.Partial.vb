@@ -307,7 +307,7 @@ Namespace Model
         ''' <summary>
         '''     Specification ID
         ''' </summary>
-        Public ReadOnly Property ID As Decimal? Implements ISpecification.ID, IHasUniqueID.ID
+        Public ReadOnly Property ID As Decimal? Implements ISpecification.ID
             Get
                 Return InternalDTO.ID
             End Get
@@ -437,7 +437,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property SpTypeShortDsecription As String Implements Global.RnD.Model.ISpecification.SpTypeShortDsecription
             Get
-                Return InternalDTO.SpTypeShortDescription
+                Return InternalDTO.TemplateShortDescription
             End Get
         End Property
 

@@ -103,7 +103,7 @@ Namespace Model
             Get
                 ' Builds new wrappers on every read, so two reads do not return the same
                 ' collection instance.
-                Return WrapperConverter.GetAttributes(Me.InternalDTO.Attributes, Me.API, Me)
+                Return WrapperConverter.GetAttributes(Of Model.EF.RndvWpAu)(Me.InternalDTO.Attributes, Me.API, Me)
             End Get
         End Property
 

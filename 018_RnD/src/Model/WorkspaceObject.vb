@@ -70,7 +70,7 @@ Namespace Model
         ''' </summary>
         Public ReadOnly Property UniqueId As Decimal Implements IWorkspaceObject.UniqueId
             Get
-                Return Me.InternalDTO.UniqueObjectId
+                Return Me.InternalDTO.UNIQUE_ID
             End Get
         End Property
 

@@ -223,7 +223,7 @@ Namespace API.Procedures
                 Dim lApiComponentList = New Model.Belmebex.ComponentList()
                 lApiComponentList.Components = lComponentFactory.ComponentMapper(lComponents)
                 lApiComponentList.InfofieldId = lInfoField.ID
-                lApiComponentList.InfofieldVersion = lInfoField.Version
+                lApiComponentList.InfofieldVersion = lInfoField.ObjectVersion
                 lApiComponentLists.Add(lApiComponentList)
             Next
 
@@ -284,7 +284,7 @@ Namespace API.Procedures
                         ' GetComponentFullDto must return the component's version, otherwise
                         ' .Attributes is read on Nothing and throws NullReferenceException.
                         For Each lComponent As RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO In lComponentList.Components
-                            lComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.Shortdescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes.ToList()
+                            lComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.Shortdescription).FirstOrDefault(Function(x) x.ObjectVersion = lComponent.ObjectVersion).Attributes.ToList()
                         Next
 
                         Dim lSpecificationComponentList As New Model.Belmebex.SpecificationComponentList(lComponentList, aComponentListInfoField, API)
@@ -293,7 +293,7 @@ Namespace API.Procedures
                         ' CustomFunctionType.SpecificationComponentLabelGeneration, so the label
                         ' content comes from whichever implementation the resolver returns for
                         ' that name.
-                        Dim lComponentLabelFactory As ICustomComponentLabelGenerator = lCustomFunctions.GetCustomFunction(Of ICustomComponentLabelGenerator)(Common.Enums.CustomFunctionType.SpecificationComponentLabelGeneration.ToString())
+                        Dim lComponentLabelFactory As ICustomComponentLabelGenerator = lCustomFunctions.GetCustomFunction(Of ICustomComponentLabelGenerator)(Common.Enums.CustomFunctionType.CustomComponentLabelGenerator.ToString())
                         Dim lLabel As Model.Belmebex.IComponentLabel = lComponentLabelFactory.GenerateLabel(lSpecificationComponentList, RnD.Utilities.WrapperConverter.GetComponentLabelOptions(lOptionsForBl, API), RnD.Utilities.WrapperConverter.GetCrossContaminants(lCrossContaminants, API))
 
                         ' Each result carries the mapped tokens, the plain text, the HTML and the
@@ -428,7 +428,7 @@ Namespace API.Procedures
             Dim lInfoProfileKeysList As New List(Of KeyValuePair(Of Decimal, Decimal))
 
             BusinessObjectFactory.Belmebex.Specification.GetConfiguredInfoProfiles(aSpecificationId, aSpecificationVersion).
-                ForEach(Sub(x) lInfoProfileKeysList.Add(New KeyValuePair(Of Decimal, Decimal)(x.ID.Value, x.Version.Value)))
+                ForEach(Sub(x) lInfoProfileKeysList.Add(New KeyValuePair(Of Decimal, Decimal)(x.ID.Value, x.ObjectVersion.Value)))
 
             Return lInfoProfileKeysList
         End Function
@@ -647,18 +647,18 @@ Namespace API.Procedures
                     aNewComponentListFullDto.Components.Add(lNewDtoComponent)
                     lNewDtoComponent.Quantity = lComponent.Quantity
                     lNewDtoComponent.StringQuantity = lComponent.Quantity.ToString()
-                    lNewDtoComponent.OrderNumber = lComponent.OrderNumber
+                    lNewDtoComponent.Sequence = lComponent.OrderNumber
                     lNewDtoComponent.ParentIdentifier = lComponent.ParentComponentId
 
                     ' Stored attributes for the component's version must be loaded before the loop
                     ' below overlays the submitted values. Attributes that were not submitted keep
                     ' their stored values. If the version is missing, .Attributes is read on
                     ' Nothing and throws NullReferenceException.
-                    lNewDtoComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.ShortDescription).FirstOrDefault(Function(x) x.Version = lComponent.Version).Attributes
+                    lNewDtoComponent.Attributes = BusinessObjectFactory.Belmebex.Component.GetComponentFullDto(lComponent.ShortDescription).FirstOrDefault(Function(x) x.ObjectVersion = lComponent.Version).Attributes
 
                     For Each lApiAttribute As RnD.Model.IAttribute In lComponent.Attributes
 
-                        Dim lAttributeFromDto = lNewDtoComponent.Attributes.Where(Function(lAttributeFromList) lAttributeFromList.ID = lApiAttribute.ID And lAttributeFromList.Version = lApiAttribute.AttributeVersion).Select(Of BusinessLayer.Interfaces.Model.AttributeDTO)(Function(lAttributeFromList) lAttributeFromList).FirstOrDefault()
+                        Dim lAttributeFromDto = lNewDtoComponent.Attributes.Where(Function(lAttributeFromList) lAttributeFromList.ID = lApiAttribute.ID And lAttributeFromList.ObjectVersion = lApiAttribute.AttributeVersion).Select(Of BusinessLayer.Interfaces.Model.AttributeDTO)(Function(lAttributeFromList) lAttributeFromList).FirstOrDefault()
 
                         ' Submitted attributes with no matching ID and AttributeVersion are
                         ' ignored.

@@ -136,7 +136,7 @@ Namespace API.Procedures
       Dim lInternalDTO = aWorkspace.GetInitialInternalDTO(Of BusinessLayer.Interfaces.Model.WorkspaceFullDTO)
       Dim lDTOToUpdate = aWorkspace.GetInternalDTO(Of BusinessLayer.Interfaces.Model.WorkspaceFullDTO)
 
-      lWorkspaceLayer.UpdateWorkspace(lDTOToUpdate, lInternalDTO)
+      lWorkspaceLayer.UpdateWorkspaces(lDTOToUpdate, lInternalDTO)
     End Sub
 
     Public Sub AssignAttribute(aWorkspace As IWorkspace, aAttribute As IAttribute) Implements IWorkspaceProcedures.AssignAttribute

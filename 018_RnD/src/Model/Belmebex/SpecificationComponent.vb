@@ -214,7 +214,7 @@ Public Class SpecificationComponent
 
     Public ReadOnly Property OrderNumber As Decimal? Implements ISpecificationComponent.OrderNumber
         Get
-            Return Me.InternalDTO.OrderNumber
+            Return Me.InternalDTO.Sequence
         End Get
     End Property
 

@@ -113,7 +113,7 @@ Public Class SpecificationComponentList
 
         ' The component is appended at the end, so Count before Add is its zero-based position.
         ' For example, a list of three gives 3.
-        componentDTO.OrderNumber = InternalDTO.Components.Count
+        componentDTO.Sequence = InternalDTO.Components.Count
         componentDTO.Format = Me.InternalDTO.Format
 
         InternalDTO.Components.Add(componentDTO)
@@ -167,7 +167,7 @@ Public Class SpecificationComponentList
         ' Inserting shifts every later entry, so each OrderNumber is reset to its zero-based
         ' index.
         For Each comp In InternalDTO.Components
-            comp.OrderNumber = Convert.ToDecimal(InternalDTO.Components.IndexOf(comp), System.Globalization.CultureInfo.InvariantCulture)
+            comp.Sequence = Convert.ToDecimal(InternalDTO.Components.IndexOf(comp), System.Globalization.CultureInfo.InvariantCulture)
         Next
 
         ValueChanged(mComponentsPropertyName, InternalDTO.Components)
@@ -199,7 +199,7 @@ Public Class SpecificationComponentList
 
         ' The rest are renumbered so OrderNumber stays equal to position, with no gaps.
         For Each comp In InternalDTO.Components
-            comp.OrderNumber = Convert.ToDecimal(InternalDTO.Components.IndexOf(comp), System.Globalization.CultureInfo.InvariantCulture)
+            comp.Sequence = Convert.ToDecimal(InternalDTO.Components.IndexOf(comp), System.Globalization.CultureInfo.InvariantCulture)
         Next
         ValueChanged(mComponentsPropertyName, InternalDTO.Components)
         NotifyPropertyChanged()

@@ -29,6 +29,12 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Rolledup Components calculations.
         /// </summary>
-        RolledupComponents = 4
+        RolledupComponents = 4,
+
+        /// <summary>
+        /// Everything: the material calculations and all that follows from them
+        /// (the same value as Material).
+        /// </summary>
+        All = Material
     }
 }

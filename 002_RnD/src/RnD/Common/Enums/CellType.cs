@@ -163,6 +163,14 @@ namespace RnD.Common.Enums
         /// </summary>
         Equipment,
         /// <summary>
+        /// Grid cell taking input (018's method cells record their values under their own keys)
+        /// </summary>
+        GridCellInput,
+        /// <summary>
+        /// Grid cell showing a value
+        /// </summary>
+        GridCellView,
+        /// <summary>
         /// Group
         /// </summary>
         Group,
