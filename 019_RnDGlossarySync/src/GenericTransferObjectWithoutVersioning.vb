@@ -12,7 +12,7 @@ Imports RnD.Glossary.Sync.Exceptions
 ''' </summary>
 Public MustInherit Class GenericTransferObjectWithoutVersioning(Of T As {Class, IEntityWithLifecycle, IDeactivatableEntity, IHasSequence, ITransferableEntityWithoutVersioning}, THistory As {New, Class, RnD.Common.IEntity, IStandardAuditEntity})
 
-    Inherits Glossary.Sync.TransferObjects.GenericTransferObject(Of T)
+    Inherits TransferObjects.GenericTransferObject(Of T)
 
 #Region "MustOverride Methods"
 

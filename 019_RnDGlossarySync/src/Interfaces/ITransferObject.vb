@@ -50,5 +50,17 @@ Public Interface ITransferObject
     ''' </summary>
     Function GetAssociatedTransferObjects() As List(Of ITransferObject)
 
+    ''' <summary>
+    ''' Takes over the target object of an equal transfer object that has already been transferred.
+    ''' </summary>
+    Sub SetNewTargetObjectToTransfer(ByVal aTransferObject As Object)
+
+    ''' <summary>
+    ''' Writes the association rows (attributes, info profiles, ...) once the associated objects are transferred.
+    ''' </summary>
+    Sub TransferAssociations()
+
+    Sub TransferRelatedData()
+
 End Interface
 End Namespace

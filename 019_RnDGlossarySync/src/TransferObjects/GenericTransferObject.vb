@@ -191,6 +191,16 @@ Namespace TransferObjects
         End Function
 
         Protected MustOverride Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
+
+        Protected Overridable Sub SetNewTargetObjectToTransfer(ByVal aTransferObject As Object) Implements ITransferObject.SetNewTargetObjectToTransfer
+            NewTargetObjectToTransfer = DirectCast(aTransferObject, GenericTransferObject(Of T)).NewTargetObjectToTransfer
+        End Sub
+
+        Protected Overridable Sub TransferAssociations() Implements ITransferObject.TransferAssociations
+        End Sub
+
+        Protected Overridable Sub TransferRelatedData() Implements ITransferObject.TransferRelatedData
+        End Sub
 #End Region
 
 #Region "Transfer language entities"

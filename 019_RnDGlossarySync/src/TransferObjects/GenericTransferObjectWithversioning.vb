@@ -38,6 +38,22 @@ Partial Public MustInherit Class GenericTransferObjectWithversioning(Of T As {Cl
     Protected Property TargetContextId As Decimal
 #End Region
 
+#Region "MustOverride Methods"
+    Protected MustOverride ReadOnly Property TargetObjectHistoryRepository As Model.Repo.Interfaces.IRepository(Of THistory)
+    Protected MustOverride Sub SetSpecificHistoryEntityProperties(ByVal aTargetEntity As T, ByVal aTargetHistoryEntity As THistory)
+#End Region
+
+#Region "Virtual Methods"
+    ''' <summary>
+    ''' Maps the lifecycles of the object's other kinds (a request type's request lifecycle, ...) to the target's.
+    ''' </summary>
+    Protected Overridable Sub ResolveOperationalLifecycle(ByRef aObjectFromSourceDB As T)
+    End Sub
+
+    Protected Overridable Sub GetAccessRights(ByVal aSourceEntity As T)
+    End Sub
+#End Region
+
 #Region "Construction"
     Public Sub New(ByVal aSourceSyncObjectDTO As SyncObjectDTO, ByVal aSourceUoW As Model.Repo.Interfaces.IUnitOfWork, ByVal aTargetUoW As Model.Repo.Interfaces.IUnitOfWork, ByVal aSyncCommon As ISyncCommon, ByVal aStatusModifierApi As IStatusModifierApi, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
         MyBase.New(aSourceSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
