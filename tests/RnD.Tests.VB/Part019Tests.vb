@@ -32,6 +32,12 @@ Public Class Part019Tests
         Public Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
             Return New List(Of ITransferObject)
         End Function
+        Public Sub SetNewTargetObjectToTransfer(aTransferObject As Object) Implements ITransferObject.SetNewTargetObjectToTransfer
+        End Sub
+        Public Sub TransferAssociations() Implements ITransferObject.TransferAssociations
+        End Sub
+        Public Sub TransferRelatedData() Implements ITransferObject.TransferRelatedData
+        End Sub
     End Class
 
     Private Shared Function ParameterProfile(aContextKey1 As String) As SyncObjectDTO
