@@ -26,6 +26,10 @@ Namespace BarcodeScanner
 
         Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(BarcodeScanner))
 
+        ' the system setting that holds the scanner's preamble, and the customer scan function's name
+        Private Const BarcodeSettingName As String = "BARCODE_PREAMBLE"
+        Private Const barcodeScannerCustomFunction As String = "BarcodeScanner.vb"
+
         Private mPlate As Plate.Plate
         Private ReadOnly Property Plate As Plate.Plate
             Get

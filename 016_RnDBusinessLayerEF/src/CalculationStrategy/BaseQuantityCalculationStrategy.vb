@@ -40,6 +40,7 @@ Partial Public MustInherit Class BaseQuantityCalculationStrategy : Inherits Busi
     End Enum
 
     Private Property mConverter As Common.UnitConverter
+    Private mFormat As String
 
     Public Sub New(aSession As Interfaces.ISession(Of RnDConnection), Optional aQuantityFormat As String = "F.3")
         MyBase.New(aSession)
@@ -185,6 +186,15 @@ Partial Public MustInherit Class BaseQuantityCalculationStrategy : Inherits Busi
     Friend Function HasManualConversionRule(aBomExplosionItem As BillOfMaterialExplosionItemDTO) As Boolean
         Return aBomExplosionItem.ConversionFactor.HasValue AndAlso Not String.IsNullOrEmpty(aBomExplosionItem.ToUnit)
     End Function
+
+    ''' <summary>
+    ''' The item names a unit to convert to that the unit tables reach from its own unit (no manual factor needed).
+    ''' </summary>
+    Friend Function HasAutomaticConversionRule(aBomExplosionItem As BillOfMaterialExplosionItemDTO) As Boolean
+        Return Not String.IsNullOrEmpty(aBomExplosionItem.ToUnit) AndAlso Not String.IsNullOrEmpty(aBomExplosionItem.Unit) AndAlso UnitConverter.CanConvert(aBomExplosionItem.Unit, aBomExplosionItem.ToUnit)
+    End Function
+
+    Public MustOverride Sub CalculateQuantities(aRootExplosionItem As BillOfMaterialExplosionItemDTO, aBaseQuantity As QuantityDTO) Implements IBoMExplosionQuantityCalculationStrategy.CalculateQuantities
 End Class
 
 End Namespace

@@ -25,6 +25,10 @@ Namespace CalculationStrategy
         End Enum
 
         Protected Const mStandardContribution As Decimal = 100
+        Protected Const MINUS_ONE As Decimal = -1D
+        Protected Const DECIMAL_ZERO As Decimal = 0D
+
+        Private mTotalQuantity As QuantityDTO
 
         Public Sub New(ByVal aSession As ISession(Of RnDConnection), Optional ByVal aQuantityFormat As String = "F.3")
             MyBase.New(aSession, aQuantityFormat)

@@ -44,6 +44,7 @@ Partial Public Class ChartType
     End Get
   End Property
 
+  Private mChartTypeAccessRights As ChartTypeAccessRights
   Private ReadOnly Property AccessRights() As ChartTypeAccessRights
     Get
       If mChartTypeAccessRights Is Nothing Then

@@ -32,6 +32,7 @@ Namespace Comment
 
         Private ReadOnly mSession As ISession(Of RnDConnection)
         Private mHistoryManager As HistoryManager
+        Private ReadOnly mEntityAccessor As EntityAccessor
 
 #Region "IComment implementation"
 
@@ -90,7 +91,7 @@ Namespace Comment
         ''' <param name="ssfrom">ssfrom id from which transition happens</param>
         ''' <param name="lc">lifecycle id</param>
         ''' <returns>true when comment is required otherwise false if not or can't find in the LC_TR table (transition not found)</returns>
-        Public Function IsCommentRequiredForReanalysis(ssfrom As Decimal?, lc As Decimal?) As Boolean
+        Public Function IsCommentRequiredForReanalysis(ssfrom As Decimal?, lc As Decimal?) As Boolean Implements IComment.IsCommentRequiredForReanalysis
             ' Only transitions whose SS_TO equals the lifecycle's SS_AFTER_REANALYSIS for the same
             ' LC and VERSION are considered.
             Dim aLcTrs = From lctr In mSession.Context.RndvLcTr
@@ -189,7 +190,7 @@ Namespace Comment
             End If
         End Sub
 
-        Public Sub AddHistoryComment(aDto As IDTOWithLifecycle, aComment As String) Implements IComment.AddHistoryComment
+        Public Sub AddHistoryComment(aDto As IDTOWithLifecycle, aComment As String)
             Dim lEntity = aDto.GetEntity(Of IEntity)(mSession)
             ' Forced, so a history row is always written.
             AddHistoryComment(lEntity, aComment, True)
@@ -224,7 +225,7 @@ Namespace Comment
         ''' Add a comment to history table. In regular case LAST_COMMENT field is also populated in entity.
         ''' </summary>
         ''' <param name="aForce">When false LAST_COMMENT is considered</param>
-        Public Sub AddHistoryComment(aEntity As IEntity, aComment As String, Optional aForce As Boolean = False)
+        Public Sub AddHistoryComment(aEntity As IEntity, aComment As String, Optional aForce As Boolean = False) Implements IComment.AddHistoryComment
             Dim lEntityWithComment = TryCast(aEntity, IEntityWithLastComment)
             Dim lEntityAuditable = DirectCast(aEntity, IAuditable)
             ' A differing comment on an entity that has LAST_COMMENT, when not forced, only

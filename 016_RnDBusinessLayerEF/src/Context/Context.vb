@@ -155,6 +155,7 @@ Partial Public Class Context
 
     End Function
 
+    Private mSqlQueryMethods As SqlQueryMethods
     Private ReadOnly Property SqlQueryMethods As SqlQueryMethods
         Get
             ' Created on first use, then reused for the rest of this object's life.

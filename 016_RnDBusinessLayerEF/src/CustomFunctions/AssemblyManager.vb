@@ -299,7 +299,11 @@ Namespace CustomFunctions
         Private mCurrentFolder As String = String.Empty
         Private mHistoricFolder As String = String.Empty
         Private mDynamicFolder As String = String.Empty
-        Private Shared DynamicAssemblies As ConcurrentDictionary(Of String, AssemblyWrapper)
+        Friend Shared DynamicAssemblies As ConcurrentDictionary(Of String, AssemblyWrapper)
+        ''' <summary>
+        ''' The system setting (RndvSystem) that holds the folder of the customer libraries.
+        ''' </summary>
+        Friend Const mDatabaseDynamicLibrarySettingName As String = "DYNAMIC_LIBRARY_FOLDER"
 
     End Class
 End Namespace

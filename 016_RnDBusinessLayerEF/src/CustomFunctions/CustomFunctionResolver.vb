@@ -128,7 +128,7 @@ Namespace CustomFunctions
             End If
         End Function
 
-        Friend ReadOnly Property ExportedTypes As IEnumerable(Of Type)
+        Friend ReadOnly Property ExportedTypes As IEnumerable(Of Type) Implements ICustomFunctionResolver.ExportedTypes
             Get
                 ' The scan runs once per resolver, and later calls return the same list.
                 If mResult Is Nothing Then
@@ -161,6 +161,46 @@ Namespace CustomFunctions
             If mAssemblyManager IsNot Nothing Then
                 mAssemblyManager.Dispose()
             End If
+        End Sub
+
+        ''' <summary>
+        ''' The custom function of that short description (or id, "!&lt;id;version&gt;"), Nothing when none of type TFunctionType is known.
+        ''' </summary>
+        Public Function GetCustomFunction(Of TFunctionType As IBaseCustomFunction)(aCustomFunctionShortDescription As String) As TFunctionType Implements ICustomFunctionResolver.GetCustomFunction
+            Return GetCustomFunctionInternal(Of TFunctionType)(aCustomFunctionShortDescription)
+        End Function
+
+        ''' <summary>
+        ''' One instance of every exported custom function class of type TFunctionType.
+        ''' </summary>
+        Public Function GetCustomFunctions(Of TFunctionType As IBaseCustomFunction)() As List(Of TFunctionType) Implements ICustomFunctionResolver.GetCustomFunctions
+            Return ExportedTypes.Where(Function(x) GetType(TFunctionType).IsAssignableFrom(x) AndAlso Not x.IsAbstract) _
+                                .Select(Function(x) GetCustomFunctionInstance(Of TFunctionType)(x)).ToList
+        End Function
+
+        Public Function NormalizeCustomFunctionShortDescription(Of TFunctionType As IBaseCustomFunction)(aShortDescription As String) As String Implements ICustomFunctionResolver.NormalizeCustomFunctionShortDescription
+            Return NormalizeShortDescriptionInternal(Of TFunctionType)(aShortDescription)
+        End Function
+
+        ''' <summary>
+        ''' Fills the caches from the exported classes of type TFunctionType: short description to class, and
+        ''' (id, version) to short description for the functions registered by id.
+        ''' </summary>
+        Private Sub TryPopulateCache(Of TFunctionType As IBaseCustomFunction)()
+            For Each lType In ExportedTypes.Where(Function(x) GetType(TFunctionType).IsAssignableFrom(x))
+                For Each lAttribute In GetClassCustomFunctionAttributes(lType)
+                    If String.IsNullOrWhiteSpace(lAttribute.CustomFunctionShortDescription) Then Continue For
+                    If Not mCustomFunctionTypesCache.ContainsKey(lAttribute.CustomFunctionShortDescription) Then
+                        mCustomFunctionTypesCache.Add(lAttribute.CustomFunctionShortDescription, lType)
+                    End If
+                    If lAttribute.CustomFunctionId.HasValue Then
+                        Dim lIdentifier As New CustomFunctionIdentifier With {.CustomFunctionId = lAttribute.CustomFunctionId, .CustomFunctionVersion = If(lAttribute.CustomFunctionVersion, 1D)}
+                        If Not mCustomFunctionIdsCache.ContainsKey(lIdentifier) Then
+                            mCustomFunctionIdsCache.Add(lIdentifier, lAttribute.CustomFunctionShortDescription)
+                        End If
+                    End If
+                Next
+            Next
         End Sub
 
         Private Class CustomFunctionIdentifier

@@ -24,6 +24,7 @@ Partial Public Class Document
 
 #Region "Properties"
 
+    Private mDocumentAccessRights As DocumentAccessRights
     ''' <summary>
     ''' Each helper below is built from Session on first read and then cached in its field. A
     ''' document that never touches rights, attributes, time zones, queries or history never creates

@@ -590,6 +590,7 @@ Partial Public Class Equipment
 
 #Region "Managers"
 
+    Private mEquipmentAccessRights As EquipmentAccessRights
     ''' <summary>
     ''' Each manager is created on first access, shares this object's session, and is reused for the
     ''' lifetime of this instance.

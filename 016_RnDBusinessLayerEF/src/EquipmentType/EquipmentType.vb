@@ -22,6 +22,7 @@ Partial Public Class EquipmentType
 
 #Region " Properties "
 
+  Private mEquipmentTypeEquipments As EquipmentTypeEquipments
   ''' <summary>
   ''' Created on first use with the same session, so link changes share this object's context.
   ''' </summary>

@@ -8,6 +8,9 @@ Imports RnD.Common.Utilities
 Namespace SolverService
     Friend Class AssemblyManager
         Inherits Base.SessionObject
+        ' the customer library folder's setting, and the solver's folder under it
+        Private Const mDatabaseDynamicLibrarySettingName As String = CustomFunctions.AssemblyManager.mDatabaseDynamicLibrarySettingName
+        Private Const mSolverFolderPath As String = "Solver"
         Public Sub New(aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
         End Sub

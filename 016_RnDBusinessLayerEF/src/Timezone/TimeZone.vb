@@ -10,6 +10,9 @@ Namespace Timezone
         Inherits Base.BusinessObject
         Implements ITimeZone
 
+        Private mClientTimeZone As TimeZoneInfo
+        Private mCurrentTimeZoneId As TimeZoneId
+
         Private ReadOnly Property ClientTimeZone As TimeZoneInfo
             Get
                 ' Resolve again when the session's zone id has changed since the last lookup, so a
@@ -50,7 +53,7 @@ Namespace Timezone
             Return TryGetWindowsTimeZone(windowsTimeZoneId)
         End Function
 
-        Public ReadOnly Property TimeZoneInfo() As TimeZoneInfo
+        Public ReadOnly Property TimeZoneInfo() As TimeZoneInfo Implements ITimeZone.TimeZoneInfo
             Get
                 Return ClientTimeZone
             End Get
@@ -59,7 +62,7 @@ Namespace Timezone
         ''' <summary>
         ''' Only TimeZoneException counts as invalid; any other exception still reaches the caller.
         ''' </summary>
-        Public Function IsTimeZoneIdValid(ByVal aTimeZoneId As TimeZoneId) As Boolean
+        Public Function IsTimeZoneIdValid(ByVal aTimeZoneId As TimeZoneId) As Boolean Implements ITimeZone.IsTimeZoneIdValid
             Try
                 GetTimeZoneFromId(aTimeZoneId)
             Catch e As TimeZoneException

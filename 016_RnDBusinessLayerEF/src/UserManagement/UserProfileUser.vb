@@ -12,6 +12,7 @@ Namespace UserManagement
     Partial Friend Class UserProfileUser
         Inherits BusinessObject
 
+        Private mUserProfileFunctionalAccessRights As UserProfileFunctionalAccessRights
         Private ReadOnly Property UserProfileFunctionalAccessRights As UserProfileFunctionalAccessRights
             Get
                 If mUserProfileFunctionalAccessRights Is Nothing Then
