@@ -100,7 +100,7 @@ Public Class FrTransferObject
     aTargetHistoryEntity.FR = aTargetEntity.FR
     aTargetHistoryEntity.FR_VERSION = aTargetEntity.FR_VERSION
     aTargetHistoryEntity.CONTEXT = TargetContextId
-    aTargetHistoryEntity.WHAT = What.SynchronizedFrame.GetDescription()
+    aTargetHistoryEntity.WHAT = What.FrameTransferred.GetDescription()
   End Sub
 
   Protected Overrides Sub GetAccessRights(aSourceEntity As RndvFr)

@@ -57,7 +57,7 @@ Public MustInherit Class GenericTransferObjectWithoutVersioning(Of T As {Class, 
         Dim lastModifiedSyncResult = DateTimeOffset.Compare(Me.ObjectFromSourceDB.LAST_MODIFIED.Value,
                                                             Me.ObjectFromTargetDB.LAST_MODIFIED.Value)
         Return Me.ObjectFromSourceDB.SHORT_DESC = Me.ObjectFromTargetDB.SHORT_DESC AndAlso
-                Me.ObjectFromTargetDB.TRANSFERRED = NullableBool.Y AndAlso
+                Me.ObjectFromTargetDB.TRANSFERRED = NullableBool.Yes AndAlso
                lastModifiedSyncResult <> 0
     End Function
 
@@ -71,7 +71,7 @@ Public MustInherit Class GenericTransferObjectWithoutVersioning(Of T As {Class, 
 
             ' Set after the shallow copy, so the source's TRANSFERRED value never reaches the
             ' target. CheckTransferability later rejects targets without Y.
-            NewTargetObjectToTransfer.TRANSFERRED = NullableBool.Y
+            NewTargetObjectToTransfer.TRANSFERRED = NullableBool.Yes
             Logger.Instance.Info($"{Me.SourceSyncObjectDTO.GetIdentityInformation} does not exist in the target database, it is going to be created.")
 
             ' When ObjectFromTargetLocal is set, the copy takes its key instead of a sequence
@@ -97,7 +97,7 @@ Public MustInherit Class GenericTransferObjectWithoutVersioning(Of T As {Class, 
             NewTargetObjectToTransfer = ObjectFromTargetDB
 
             UpdateTargetObject()
-            NewTargetObjectToTransfer.TRANSFERRED = NullableBool.Y
+            NewTargetObjectToTransfer.TRANSFERRED = NullableBool.Yes
             Logger.Instance.Info($"{Me.SourceSyncObjectDTO.GetIdentityInformation} exists in the target database, it is going to be updated.")
             TargetObjectRepository.Update(NewTargetObjectToTransfer)
             AfterObjectIsUpdated(NewTargetObjectToTransfer)
@@ -141,13 +141,13 @@ Public MustInherit Class GenericTransferObjectWithoutVersioning(Of T As {Class, 
             Throw New SynchronizationException("{0} not found.", Me.SourceSyncObjectDTO.GetIdentityInformation())
         End If
 
-        If Not (ObjectFromSourceDB.ACTIVE = NullableBool.Y) Then
+        If Not (ObjectFromSourceDB.ACTIVE = NullableBool.Yes) Then
             Logger.Instance.ErrorFormat("{0} is not transferable because source object is not active.", Me.SourceSyncObjectDTO.GetIdentityInformation())
             Throw New SynchronizationException("{0} is not transferable because source object is not active.", Me.SourceSyncObjectDTO.GetIdentityInformation())
         End If
 
         If ObjectFromTargetDB IsNot Nothing Then
-            If Not (ObjectFromTargetDB.TRANSFERRED = NullableBool.Y) Then
+            If Not (ObjectFromTargetDB.TRANSFERRED = NullableBool.Yes) Then
                 Logger.Instance.ErrorFormat("{0} is not transferable because target object is not a transferred object.", Me.SourceSyncObjectDTO.GetIdentityInformation())
                 Throw New SynchronizationException("{0} is not transferable because target object is not a transferred object.", Me.SourceSyncObjectDTO.GetIdentityInformation())
             End If

@@ -32,7 +32,7 @@ Public Class PrTransferObject
                    ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
         ' Builds the sync descriptor from the entity, typed as a parameter, so the entity's short
         ' description and version identify it.
-        MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Parameter, .Version = aEntity.VERSION},
+        MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.ParameterDefinition, .Version = aEntity.VERSION},
                    aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
     End Sub
 
@@ -132,7 +132,7 @@ Public Class PrTransferObject
     Protected Overrides Sub SetSpecificHistoryEntityProperties(ByVal aTargetEntity As RndvPr, ByVal aTargetHistoryEntity As RndvPrHs)
         aTargetHistoryEntity.PR = aTargetEntity.PR
         aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-        aTargetHistoryEntity.WHAT = What.PrCreated.GetDescription()
+        aTargetHistoryEntity.WHAT = What.ParameterDefinitionTransferred.GetDescription()
     End Sub
 
     ''' <summary>

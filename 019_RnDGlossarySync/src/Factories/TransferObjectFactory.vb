@@ -16,74 +16,74 @@ Namespace Factories
             ' Only Type decides the copier. Every other field of the DTO just passes through to
             ' the constructor.
             Select Case (aSyncObjectDTO.Type)
-                Case Common.Enums.ObjectType.Au
+                Case RnD.Common.Enums.ObjectType.Attribute
                     Return New AuTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Ie
+                Case RnD.Common.Enums.ObjectType.InfoFieldDefinition
                     Return New IeTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Mt
+                Case RnD.Common.Enums.ObjectType.MethodDefinition
                     Return New MtTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Ip
+                Case RnD.Common.Enums.ObjectType.InfoProfile
                     Return New IpTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Pr
+                Case RnD.Common.Enums.ObjectType.ParameterDefinition
                     Return New PrTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Pp
+                Case RnD.Common.Enums.ObjectType.ParameterProfile
                     Return New PpTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.St
+                Case RnD.Common.Enums.ObjectType.SampleType
                     Return New StTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Rt
+                Case RnD.Common.Enums.ObjectType.RequestTemplate
                     Return New RtTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Ly
+                Case RnD.Common.Enums.ObjectType.Layout
                     Return New LyTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Wt
+                Case RnD.Common.Enums.ObjectType.WorksheetType
                     Return New WtTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Tk 'Termkategori
+                Case RnD.Common.Enums.ObjectType.Task 'Termkategori
                     Return New TkTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Cp
+                Case RnD.Common.Enums.ObjectType.Component
                     ' Cp is built without aStatusModifierApi. The same holds for LoTyp, Lo, Ss,
                     ' Al, Fn, Gr, Reg, Syn, LcoTyp and OTyp, so the status API is ignored for
                     ' those types.
                     Return New CpTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Cy
+                Case RnD.Common.Enums.ObjectType.ChartType
                     Return New CyTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.LoTyp
+                Case RnD.Common.Enums.ObjectType.LocationType
                     Return New LoTypeTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Lo
+                Case RnD.Common.Enums.ObjectType.Location
                     Return New LoTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Ss
+                Case RnD.Common.Enums.ObjectType.Status
                     Return New SsTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Al
+                Case RnD.Common.Enums.ObjectType.Allergen
                     Return New AlTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Fn
+                Case RnD.Common.Enums.ObjectType.ComponentFunction
                     Return New FnTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Gr
+                Case RnD.Common.Enums.ObjectType.ComponentGroup
                     Return New GrTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Reg
+                Case RnD.Common.Enums.ObjectType.Regulation
                     Return New RegTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Syn
+                Case RnD.Common.Enums.ObjectType.Synonym
                     Return New SynTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Comp
+                Case RnD.Common.Enums.ObjectType.SpecificationComponent
                     Return New CompTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Et
+                Case RnD.Common.Enums.ObjectType.EventTemplate
                     Return New EtTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Scht
+                Case RnD.Common.Enums.ObjectType.SchedulerTemplate
                     Return New SchtTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.LcoTyp
+                Case RnD.Common.Enums.ObjectType.LifeCycleType
                     ' LcoTyp is handled by LcTypeTransferObject. Lc has its own LcTransferObject
                     ' further down, so the two must not be swapped.
                     Return New LcTypeTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.OTyp
+                Case RnD.Common.Enums.ObjectType.SpecificationType
                     ' OTyp is handled by StypeTransferObject, so a search by class name alone will
                     ' not find the type it serves.
                     Return New StypeTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Fr
+                Case RnD.Common.Enums.ObjectType.Frame
                     Return New FrTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.EqTp
+                Case RnD.Common.Enums.ObjectType.EquipmentType
                     Return New EqTpTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Eq
+                Case RnD.Common.Enums.ObjectType.Equipment
                     Return New EqTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Cm
+                Case RnD.Common.Enums.ObjectType.Competence
                     Return New CmTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
-                Case Common.Enums.ObjectType.Lc
+                Case RnD.Common.Enums.ObjectType.LifeCycle
                     Return New LcTransferObject(aSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
                 Case Else
                     ' Types without a case here yield Nothing, so callers must check the result

@@ -163,7 +163,7 @@ Namespace TransferObjects
         ''' </summary>
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvAl, aTargetHistoryEntity As RndvAlHs)
             aTargetHistoryEntity.AL = aTargetEntity.AL
-            aTargetHistoryEntity.WHAT = What.ALLERGEN.GetDescription()
+            aTargetHistoryEntity.WHAT = What.AllergenTransferred.GetDescription()
         End Sub
 
 

@@ -30,7 +30,7 @@ Namespace TransferObjects
             ' AttributeDefinition.
             MyBase.New(New SyncObjectDTO With {
                                .ShortDescription = aEntity.SHORT_DESC,
-                               .Type = ObjectType.AttributeDefinition,
+                               .Type = ObjectType.Attribute,
                                .Version = aEntity.VERSION
                        }, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
             GetAssociationsInvoked = False
@@ -107,7 +107,7 @@ Namespace TransferObjects
         Protected Overrides Sub SetSpecificHistoryEntityProperties(ByVal aTargetEntity As RndvAu, aTargetHistoryEntity As RndvAuHs)
             aTargetHistoryEntity.AU = aTargetEntity.AU
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-            aTargetHistoryEntity.WHAT = What.AttributeDefinitionVersionCreated.GetDescription()
+            aTargetHistoryEntity.WHAT = What.AuTransferred.GetDescription()
         End Sub
 
         Protected Overrides Function GetAssociatedTransferObjects() As List(Of ITransferObject)

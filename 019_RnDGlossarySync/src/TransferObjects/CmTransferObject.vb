@@ -26,7 +26,7 @@ Namespace TransferObjects
         End Sub
 
         Public Sub New(aEntity As RndvCm, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
-            MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Context}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Competence}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         End Sub
 
         Public Sub New()
@@ -132,7 +132,7 @@ Namespace TransferObjects
 
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvCm, aTargetHistoryEntity As RndvCmHs)
             aTargetHistoryEntity.CM = aTargetEntity.CM
-            aTargetHistoryEntity.WHAT = What.CMChanged.GetDescription
+            aTargetHistoryEntity.WHAT = What.CompetenceUpdated.GetDescription
         End Sub
 
         Protected Overrides Sub AfterObjectIsCreated(aDestinationObject As RndvCm)

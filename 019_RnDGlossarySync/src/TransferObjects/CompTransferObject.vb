@@ -58,7 +58,7 @@ Namespace TransferObjects
         Public Sub New(aEntity As RndvComp, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' Builds the sync descriptor from the entity's short description and version, typed as
             ' a component.
-            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Component, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.SpecificationComponent, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
         End Sub
 
         ''' <summary>
@@ -123,7 +123,7 @@ Namespace TransferObjects
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
             ' The WHAT text is the enum's description, so changing that description changes what
             ' is written to history.
-            aTargetHistoryEntity.WHAT = RnD.Common.Enums.What.SpecificationComponentHasBeenCreated.GetDescription()
+            aTargetHistoryEntity.WHAT = RnD.Common.Enums.What.ComponentTransferred.GetDescription()
         End Sub
 
         ''' <summary>

@@ -30,7 +30,7 @@ Namespace TransferObjects
                        ByVal aStatusModifierApi As IStatusModifierApi,
                        ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' The identity DTO carries only the short description and the OT_TYPE object type.
-            MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.OT_TYPE}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.EquipmentType}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
             Me.StatusModifierApi = aStatusModifierApi
         End Sub
 

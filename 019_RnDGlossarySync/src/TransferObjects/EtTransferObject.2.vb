@@ -104,7 +104,7 @@ Namespace TransferObjects
 
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
             ' Every history entry written here is recorded as an APPEND.
-            aTargetHistoryEntity.WHAT = What.APPEND.GetDescription()
+            aTargetHistoryEntity.WHAT = What.EventTemplateTransferred.GetDescription()
 
         End Sub
 

@@ -18,7 +18,7 @@ Partial Public Class FnTransferObject
 	End Sub
 
 	Sub New(aEntity As RndvFn, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aLanguageEntityTransferer As ILanguageEntityTransferer)
-		MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.COMPONENTFUNCTION}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+		MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.ComponentFunction}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
 		GetAssociationsInvoked = False
 	End Sub
 
@@ -109,7 +109,7 @@ Partial Public Class FnTransferObject
 	Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvFn, aTargetHistoryEntity As RndvFnHs)
 		aTargetHistoryEntity.FN = aTargetEntity.FN
 		' The history entry stores the description text of SYNCHRONIZED, not the enum value.
-		aTargetHistoryEntity.WHAT = CType(What.SYNCHRONIZED, What).GetDescription()
+		aTargetHistoryEntity.WHAT = CType(What.ComponentFunctionTransferred, What).GetDescription()
 	End Sub
 
 	Protected Overrides Sub AfterObjectIsCreated(aDestinationObject As RndvFn)

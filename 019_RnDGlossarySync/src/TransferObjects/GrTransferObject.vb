@@ -119,7 +119,7 @@ Public Class GrTransferObject
     Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvGr, aTargetHistoryEntity As RndvGrHs)
         aTargetHistoryEntity.GR = aTargetEntity.GR
         ' Tags the history row as a component group entry.
-        aTargetHistoryEntity.WHAT = What.Pv_ComponentGroup.GetDescription()
+        aTargetHistoryEntity.WHAT = What.ComponentGroupTransferred.GetDescription()
     End Sub
 
     Protected Overrides Sub AfterObjectIsCreated(aDestinationObject As RndvGr)

@@ -33,7 +33,7 @@ Public Class IeTransferObject
     ''' </summary>
     Public Sub New(aEntity As RndvIe, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
         MyBase.New(
-            New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Ie, .Version = aEntity.VERSION},
+            New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.InfoFieldDefinition, .Version = aEntity.VERSION},
             aSourceUoW,
             aTargetUoW,
             aSyncCommon,
@@ -153,7 +153,7 @@ Public Class IeTransferObject
     Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvIe, aTargetHistoryEntity As RndvIeHs)
         aTargetHistoryEntity.IE = aTargetEntity.IE
         aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-        aTargetHistoryEntity.WHAT = What.OperationalInfoFieldDefinitionHistory.GetDescription()
+        aTargetHistoryEntity.WHAT = What.IeTransferred.GetDescription()
     End Sub
 
     ''' <summary>

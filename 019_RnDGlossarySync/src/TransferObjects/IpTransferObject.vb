@@ -145,12 +145,12 @@ Namespace TransferObjects
 
         ''' <summary>
         ''' The history row is keyed by the target profile's IP and VERSION, and WHAT holds the
-        ''' description of What.InfoProfileCreation.
+        ''' description of What.IpTransferred.
         ''' </summary>
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvIp, aTargetHistoryEntity As RndvIpHs)
             aTargetHistoryEntity.IP = aTargetEntity.IP
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-            aTargetHistoryEntity.WHAT = What.InfoProfileCreation.GetDescription
+            aTargetHistoryEntity.WHAT = What.IpTransferred.GetDescription
         End Sub
 
         ''' <summary>

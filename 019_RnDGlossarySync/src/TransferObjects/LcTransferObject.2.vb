@@ -37,7 +37,7 @@ Namespace TransferObjects
         Public Sub New(ByVal aEntity As RndvLc, ByVal aSourceUoW As IUnitOfWork, ByVal aTargetUoW As IUnitOfWork, ByVal aSyncCommon As ISyncCommon, ByVal aStatusModifierApi As IStatusModifierApi, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' The DTO is built from the entity: NAME becomes the short description, the type is
             ' LC, and the entity's version is used.
-            MyBase.New(New BusinessLayer.Interfaces.Model.SyncObjectDTO() With {.ShortDescription = aEntity.NAME, .Type = ObjectType.LC, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
+            MyBase.New(New BusinessLayer.Interfaces.Model.SyncObjectDTO() With {.ShortDescription = aEntity.NAME, .Type = ObjectType.LifeCycle, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
             ' initializing additional fields
             Me.GetAssociationsInvoked = False
             Me.AssociatedStatuses = New List(Of SsTransferObject)()

@@ -30,7 +30,7 @@ Public Class LcTypeTransferObject
             aTargetUoW As IUnitOfWork,
             aSyncCommon As ISyncCommon,
             aLanguageEntityTransferer As ILanguageEntityTransferer)
-        MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.LCTYPE_VALUE, .Type = ObjectType.LifeCycleTypes}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+        MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.LCTYPE_VALUE, .Type = ObjectType.LifeCycleType}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
     End Sub
 
     Sub New()
@@ -61,8 +61,8 @@ Public Class LcTypeTransferObject
             If rColbTypeClassFromTargetDB IsNot Nothing Then
                 ' Any TRANSFERRED value other than fTrue rejects the whole lifecycle type,
                 ' including an unset value.
-                If rColbTypeClassFromTargetDB.TRANSFERRED <> NullableBool.fTrue Then
-                    Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = rColbTypeClassFromSourceDB.RT_CL, .Type = ObjectType.Pv_RequestTypeClass}
+                If rColbTypeClassFromTargetDB.TRANSFERRED <> NullableBool.True Then
+                    Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = rColbTypeClassFromSourceDB.RT_CL, .Type = ObjectType.RequestTemplateClass}
                     Logger.Instance.ErrorFormat("{0} is not transferable because target object is not a transferred object.",
                                                 rSyncObjectDTO.GetIdentityInformation())
                     Throw New SynchronizationException("{0} is not transferable because target object is not a transferred object.",
@@ -138,7 +138,7 @@ Public Class LcTypeTransferObject
                     ' Any difference counts, in either direction. Source 10:00 against target
                     ' 09:00 compares to 1, and the reverse to -1; both are modified. A target that
                     ' is not transferred yields False here instead of an error.
-                    Return (rColbTypeClassFromTargetDB.TRANSFERRED = NullableBool.fTrue AndAlso
+                    Return (rColbTypeClassFromTargetDB.TRANSFERRED = NullableBool.True AndAlso
                             rLastModifiedCompareResult <> 0)
                 End If
             End If
@@ -192,7 +192,7 @@ Public Class LcTypeTransferObject
         rRtClToCreate.LAST_MODIFIED = aRtClFromSource.LAST_MODIFIED
         ' Marked as transferred so that later runs pass CheckTransferability and may update this
         ' row.
-        rRtClToCreate.TRANSFERRED = NullableBool.fTrue
+        rRtClToCreate.TRANSFERRED = NullableBool.True
 
         ' The row is registered before its translations are copied, so they are attached to the
         ' new target object.
@@ -217,13 +217,13 @@ Public Class LcTypeTransferObject
             ' CASE: transferred | not modified -> do not update
             ' CASE: transferred |     modified -> do update
             ' CASE: not transferred            -> Error
-            If aRtClFromTarget.TRANSFERRED = NullableBool.fTrue Then
+            If aRtClFromTarget.TRANSFERRED = NullableBool.True Then
                 ' Equal timestamps skip the update, even when the descriptions differ.
                 If Not (rLastModifiedCompareResult = 0) Then
 
                     aRtClFromTarget.DESCRIPTION = aRtClFromSource.DESCRIPTION
                     aRtClFromTarget.LAST_MODIFIED = aRtClFromSource.LAST_MODIFIED
-                    aRtClFromTarget.TRANSFERRED = NullableBool.fTrue
+                    aRtClFromTarget.TRANSFERRED = NullableBool.True
 
                     TargetUnitOfWork.RequestTypeClass.Update(aRtClFromTarget)
 
@@ -233,7 +233,7 @@ Public Class LcTypeTransferObject
             Else
                 ' A request class that was created directly in the target database is never
                 ' overwritten. The transfer stops with an error.
-                Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = aRtClFromTarget.RT_CL, .Type = ObjectType.Pv_RequestTypeClass}
+                Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = aRtClFromTarget.RT_CL, .Type = ObjectType.RequestTemplateClass}
                 Logger.Instance.ErrorFormat("{0} is not transferable because target object is not a transferred object.",
                                             rSyncObjectDTO.GetIdentityInformation())
                 Throw New SynchronizationException("{0} is not transferable because target object is not a transferred object.",

@@ -53,7 +53,7 @@ Partial Public Class LoTransferObject
     Sub New(aEntity As RndvLo, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aLanguageEntityTransferer As ILanguageEntityTransferer)
         ' For implicit transfers, the sync DTO is built from the entity's short description with
         ' type ELOC.
-        MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.ELOC}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+        MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Location}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         ReferencedData = New List(Of ITransferObject)
         AssociatedAllergens = New List(Of ITransferObject)
         GetAssociationsInvoked = False

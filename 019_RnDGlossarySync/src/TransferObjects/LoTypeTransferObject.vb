@@ -19,7 +19,7 @@ Namespace TransferObjects
         Public Sub New(aEntity As RndvLoType, ByVal aSourceUoW As IUnitOfWork, ByVal aTargetUoW As IUnitOfWork, ByVal aSyncCommon As ISyncCommon, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' The sync identity is the GUID in upper case, so the same record is found whatever
             ' case its GUID is stored in.
-            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.GUID.ToUpper(), .Type = ObjectType.LoT}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.GUID.ToUpper(), .Type = ObjectType.LocationType}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         End Sub
         Public Sub New()
             MyBase.New()
@@ -49,7 +49,7 @@ Namespace TransferObjects
             ' The key comes from the target entity, so the history row follows whatever ID the
             ' target record was given.
             aTargetHistoryEntity.LO_TYPE = aTargetEntity.LO_TYPE
-            aTargetHistoryEntity.WHAT = What.LoT.GetDescription
+            aTargetHistoryEntity.WHAT = What.LocationTypeTransferred.GetDescription
         End Sub
         Protected Overrides Sub SetNewTargetObjectToTransfer(aTransferObject As Object)
             ' The argument must be a LoTypeTransferObject; any other type makes DirectCast throw

@@ -97,8 +97,8 @@ Namespace TransferObjects
 		Protected Overrides Sub SetSpecificHistoryEntityProperties(ByVal aTargetEntity As RndvLy, ByVal aTargetHistoryEntity As RndvLyHs)
 			aTargetHistoryEntity.LY = aTargetEntity.LY
 			aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-			' The history row stores the description of What.Layout, not the enum value.
-			aTargetHistoryEntity.WHAT = EnumExtensions.GetDescription(What.Layout)
+			' The history row stores the description of What.LayoutTransferred, not the enum value.
+			aTargetHistoryEntity.WHAT = EnumExtensions.GetDescription(What.LayoutTransferred)
 		End Sub
 
 #End Region

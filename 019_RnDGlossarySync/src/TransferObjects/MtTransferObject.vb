@@ -53,7 +53,7 @@ Namespace TransferObjects
         ''' version, with type Method.
         ''' </summary>
         Public Sub New(aEntity As RndvMt, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
-            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Method, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.MethodDefinition, .Version = aEntity.VERSION}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
             mSpreadSheetTransferer = New SpreadSheetTransferer(aSourceUoW, aTargetUoW)
         End Sub
 
@@ -130,7 +130,7 @@ Namespace TransferObjects
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvMt, aTargetHistoryEntity As RndvMtHs)
             aTargetHistoryEntity.MT = aTargetEntity.MT
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-            aTargetHistoryEntity.WHAT = What.CREATE_METHOD.GetDescription()
+            aTargetHistoryEntity.WHAT = What.MethodDefinitionTransferred.GetDescription()
         End Sub
 
         Protected Overrides ReadOnly Property TargetObjectHistoryRepository As IRepository(Of RndvMtHs)

@@ -17,7 +17,7 @@ Namespace TransferObjects
         End Sub
         Public Sub New(aEntity As RndvReg, ByVal aSourceUoW As IUnitOfWork, ByVal aTargetUoW As IUnitOfWork, ByVal aSyncCommon As ISyncCommon, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' The sync identity is SHORT_DESC exactly as stored, with no case change.
-            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.RegPrj}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Regulation}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         End Sub
         Public Sub New()
             MyBase.New()
@@ -35,7 +35,7 @@ Namespace TransferObjects
             ' The key comes from the target entity, so the history row follows whatever ID the
             ' target record was given.
             aTargetHistoryEntity.REG = aTargetEntity.REG
-            aTargetHistoryEntity.WHAT = What.RegFund.GetDescription
+            aTargetHistoryEntity.WHAT = What.RegulationTransferred.GetDescription
         End Sub
         Protected Overrides Sub SetNewTargetObjectToTransfer(aTransferObject As Object)
             ' The argument must be a RegTransferObject, otherwise DirectCast throws.

@@ -66,7 +66,7 @@ Namespace TransferObjects
             MyBase.New(New SyncObjectDTO() With
                        {
                            .ShortDescription = aEntity.SHORT_DESC,
-                           .Type = ObjectType.RequestType,
+                           .Type = ObjectType.RequestTemplate,
                            .Version = aEntity.VERSION
                        }, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
         End Sub
@@ -851,7 +851,7 @@ Namespace TransferObjects
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvRt, aTargetHistoryEntity As RndvRtHs)
             aTargetHistoryEntity.RT = aTargetEntity.RT
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-            aTargetHistoryEntity.WHAT = GetDescription(What.RequestTypeAdded)
+            aTargetHistoryEntity.WHAT = GetDescription(What.RequestTypeTransferred)
         End Sub
 
         Private Function GetShallowCopyRndvRtIp(aRndvRtIp As RndvRtIp) As RndvRtIp
@@ -1050,7 +1050,7 @@ Namespace TransferObjects
                     Dim lSyncObjectDTO As New SyncObjectDTO With
                         {
                             .ShortDescription = aRtClFromTarget.RT_CL,
-                            .Type = ObjectType.RequestTypeClass
+                            .Type = ObjectType.RequestTemplateClass
                             }
                     Logger.Instance.ErrorFormat("{0} is not transferable because target object is not a transferred object.", lSyncObjectDTO.GetIdentityInformation)
                     Throw New SynchronizationException("{0} is not transferable because target object is not a transferred object.", lSyncObjectDTO.GetIdentityInformation)

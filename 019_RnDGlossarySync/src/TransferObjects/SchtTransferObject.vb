@@ -45,7 +45,7 @@ Public Class SchtTransferObject
 	Public Sub New(aEntity As RndvScht, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
 		MyBase.New(New BusinessLayer.Interfaces.Model.SyncObjectDTO() With {
 			.ShortDescription = aEntity.SHORT_DESC,
-			.Type = ObjectType.Schedule,
+			.Type = ObjectType.SchedulerTemplate,
 			.Version = aEntity.VERSION
 			}, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)
 	End Sub
@@ -109,7 +109,7 @@ Public Class SchtTransferObject
 		'Sync SchedulerTemplateHs
 		aTargetHistoryEntity.SCHT = aTargetEntity.SCHT
 		aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-		aTargetHistoryEntity.WHAT = What.CreateSchedulerTemplate.GetDescription
+		aTargetHistoryEntity.WHAT = What.SchedulerTemplateTransferred.GetDescription
 	End Sub
 
 	Protected Overrides Function GetAssociatedTransferObjects() As List(Of ITransferObject)

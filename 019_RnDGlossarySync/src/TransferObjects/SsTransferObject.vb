@@ -18,7 +18,7 @@ Namespace TransferObjects
         End Sub
         Public Sub New(aEntity As RndvSs, ByVal aSourceUoW As IUnitOfWork, ByVal aTargetUoW As IUnitOfWork, ByVal aSyncCommon As ISyncCommon, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             ' The sync identity is SS_DESC.
-            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SS_DESC, .Type = ObjectType.Stat}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SS_DESC, .Type = ObjectType.Status}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         End Sub
         Public Sub New()
             MyBase.New()
@@ -69,7 +69,7 @@ Namespace TransferObjects
         End Sub
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvSs, aTargetHistoryEntity As RndvSsHs)
             aTargetHistoryEntity.SS = aTargetEntity.SS
-            aTargetHistoryEntity.WHAT = What.Stt.GetDescription
+            aTargetHistoryEntity.WHAT = What.StatusTransferred.GetDescription
         End Sub
         Protected Overrides Sub SetNewTargetObjectToTransfer(aTransferObject As Object)
             ' The argument must be a SsTransferObject, otherwise DirectCast throws.

@@ -22,7 +22,7 @@ Partial Public Class StypeTransferObject
     ''' typed as ObjectType.Stype.
     ''' </summary>
     Public Sub New(aEntity As RndvStype, aSourceUoW As RnD.Model.Repo.Interfaces.IUnitOfWork, aTargetUoW As RnD.Model.Repo.Interfaces.IUnitOfWork, aSyncCommon As ISyncCommon, aLanguageEntityTransferer As ILanguageEntityTransferer)
-        MyBase.New(New BusinessLayer.Interfaces.Model.SyncObjectDTO() With {.ShortDescription = aEntity.STYPE_VALUE, .Type = ObjectType.Stype}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+        MyBase.New(New BusinessLayer.Interfaces.Model.SyncObjectDTO() With {.ShortDescription = aEntity.STYPE_VALUE, .Type = ObjectType.SpecificationType}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
         Me.ReferencedData = New List(Of ITransferObject)
     End Sub
     ''' <summary>
@@ -148,7 +148,7 @@ Partial Public Class StypeTransferObject
     ''' </summary>
     Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvStype, aTargetHistoryEntity As RndvStypeHs)
         aTargetHistoryEntity.STYPE = aTargetEntity.STYPE
-        aTargetHistoryEntity.WHAT = RnD.Common.Enums.What.SpecificationTypeInfo.GetDescription()
+        aTargetHistoryEntity.WHAT = RnD.Common.Enums.What.SpecificationTypeTransferred.GetDescription()
     End Sub
 
     Private Sub TransferStypeApprovalAssociations()

@@ -32,7 +32,7 @@ Namespace TransferObjects
         Public Sub New(ByVal aEntity As RndvSyn, ByVal aSourceUoW As IUnitOfWork, ByVal aTargetUoW As IUnitOfWork,
                        ByVal aSyncCommon As ISyncCommon, ByVal aLanguageEntityTransferer As ILanguageEntityTransferer)
             MyBase.New(
-                       New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.SYN}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+                       New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Synonym}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
 
             ReferencedData = New List(Of ITransferObject)
             AssociatedRegulations = New List(Of ITransferObject)

@@ -43,7 +43,7 @@ Public Class TkTransferObject
                    aLanguageEntityTransferer As ILanguageEntityTransferer)
 
         ' This DTO has no Version, unlike the DTOs built for linked items below.
-        MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Tk, .TaskType = aEntity.TK_TP},
+        MyBase.New(New SyncObjectDTO() With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Task, .TaskType = aEntity.TK_TP},
                    aSourceUoW,
                    aTargetUoW,
                    aSyncCommon,
@@ -113,7 +113,7 @@ Public Class TkTransferObject
         aTargetHistoryEntity.TK = aTargetEntity.TK
         aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
         ' Each history row records the task key, version and the TaskHs action.
-        aTargetHistoryEntity.WHAT = What.TaskHs.GetDescription()
+        aTargetHistoryEntity.WHAT = What.TaskDefinitionTransferred.GetDescription()
     End Sub
 
     ''' <summary>
@@ -398,7 +398,7 @@ Public Class TkTransferObject
             Dim aRndvAu As RndvAu = SourceUnitOfWork.AttributeDefinitionRepository.Read().FirstOrDefault(Function(x) auId = x.AU AndAlso x.ACTIVE = Status.Active)
 
             If aRndvAu IsNot Nothing Then
-                AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvAu.SHORT_DESC, .Version = aRndvAu.VERSION, .Type = ObjectType.Au},
+                AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvAu.SHORT_DESC, .Version = aRndvAu.VERSION, .Type = ObjectType.Attribute},
                                                               SourceUnitOfWork,
                                                               TargetUnitOfWork,
                                                               SyncCommon,
@@ -419,7 +419,7 @@ Public Class TkTransferObject
         For Each ieId As Decimal In infoFields
             Dim rndvIe As RndvIe = SourceUnitOfWork.InfoFieldDefinitionRepository.Read().FirstOrDefault(Function(x) ieId = x.IE AndAlso x.ACTIVE = Status.Active)
             If rndvIe IsNot Nothing Then
-                AssociatedInfoFields.Add(New IeTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvIe.SHORT_DESC, .Version = rndvIe.VERSION, .Type = ObjectType.Ie},
+                AssociatedInfoFields.Add(New IeTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvIe.SHORT_DESC, .Version = rndvIe.VERSION, .Type = ObjectType.InfoFieldDefinition},
                                                               SourceUnitOfWork,
                                                               TargetUnitOfWork,
                                                               SyncCommon,
@@ -443,7 +443,7 @@ Public Class TkTransferObject
         For Each lyId As Decimal In layouts
             Dim aRndvLy As RndvLy = SourceUnitOfWork.LayoutRepository.Read().FirstOrDefault(Function(x) x.LY = lyId AndAlso x.ACTIVE = Status.Active)
             If aRndvLy IsNot Nothing Then
-                AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Ly, .LayoutType = aRndvLy.LY_TP},
+                AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Layout, .LayoutType = aRndvLy.LY_TP},
                                                               SourceUnitOfWork,
                                                               TargetUnitOfWork,
                                                               SyncCommon,
@@ -465,7 +465,7 @@ Public Class TkTransferObject
         For Each tId As Decimal In taskDefinitions
             Dim aRndvLy As RndvTk = SourceUnitOfWork.TaskRepository.Read().FirstOrDefault(Function(x) x.TK = tId AndAlso x.ACTIVE = Status.Active)
             If aRndvLy IsNot Nothing Then
-                AssociatedTaskDefinitions.Add(New TkTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Tk, .TaskType = aRndvLy.TK_TP},
+                AssociatedTaskDefinitions.Add(New TkTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Task, .TaskType = aRndvLy.TK_TP},
                                                                    SourceUnitOfWork,
                                                                    TargetUnitOfWork,
                                                                    SyncCommon,

@@ -52,7 +52,7 @@ Namespace TransferObjects
             ' Wt, so the base class can locate the same worksheet type.
             MyBase.New(New SyncObjectDTO() With {
                        .ShortDescription = aEntity.SHORT_DESC,
-                       .Type = ObjectType.Wt,
+                       .Type = ObjectType.WorksheetType,
                        .Version = aEntity.VERSION
                        }, aSourceUoW, aTargetUoW, aSyncCommon, aWtatusModifierApi, aLanguageEntityTransferer)
         End Sub
