@@ -38,7 +38,7 @@ Public Class Synchronizer
         Get
             ' Created on first use and reused for the lifetime of the instance.
             If mEventManagerClient Is Nothing Then
-                mEventManagerClient = mUnitOfWorkFactory.GetEventManagerClient(EventManagerType.Synchronization)
+                mEventManagerClient = mUnitOfWorkFactory.GetEventManagerClient(EventManagerType.Synchronous)
             End If
             Return mEventManagerClient
         End Get
@@ -136,7 +136,7 @@ Public Class Synchronizer
                                     ' quotient is a Double and Math.Round rounds halves to
                                     ' even: object 1 of 8 gives 12.5, reported as 12, and 3 of
                                     ' 4 gives 75.
-                                    aFeedbackProvider.SendProgress(Math.Round(mProcessedObjects / aSyncObjectDTOs.Count * 100), syncObjectDTO, SynchronizationProgressStatus.Progress, Nothing, mSourceConnectionStringName, mSourceUserName, mBrowserGuid)
+                                    aFeedbackProvider.SendProgress(Math.Round(mProcessedObjects / aSyncObjectDTOs.Count * 100), syncObjectDTO, SynchronizationProgressStatus.Success, Nothing, mSourceConnectionStringName, mSourceUserName, mBrowserGuid)
                                 End If
 
                                 targetUnitOfWork.SaveChanges("GSM saves changes in target database.")
@@ -154,7 +154,7 @@ Public Class Synchronizer
                                 ' for the failed object.
                                 Logger.Instance.Error(ex.Message, ex)
                                 If aFeedbackProvider IsNot Nothing Then
-                                    aFeedbackProvider.SendProgress(Math.Round(mProcessedObjects / aSyncObjectDTOs.Count * 100), syncObjectDTO, SynchronizationProgressStatus.Completed_With_Errors, ex.Message, mSourceConnectionStringName, mSourceUserName, mBrowserGuid)
+                                    aFeedbackProvider.SendProgress(Math.Round(mProcessedObjects / aSyncObjectDTOs.Count * 100), syncObjectDTO, SynchronizationProgressStatus.Fail, ex.Message, mSourceConnectionStringName, mSourceUserName, mBrowserGuid)
                                 End If
                             End Try
                         Else

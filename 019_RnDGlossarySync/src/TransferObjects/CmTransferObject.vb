@@ -94,7 +94,7 @@ Namespace TransferObjects
 
                 Dim additionalParameters As CustomKeyValuePair(Of String, Object)() = {New CustomKeyValuePair(Of String, Object)("CompetenceId", NewTargetObjectToTransfer.CM)}
 
-                TargetUnitOfWork.InsertEventInNewTransaction(NewTargetObjectToTransfer, EventType.CompetenceChange, additionalParameters)
+                TargetUnitOfWork.InsertEventInNewTransaction(NewTargetObjectToTransfer, EventType.CompetenceUpdated, additionalParameters)
             End If
 
         End Sub
