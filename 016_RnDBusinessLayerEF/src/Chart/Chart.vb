@@ -98,6 +98,10 @@ Public Class Chart
         lCh.WHAT = CType(What.ChartCreated, What).ToString()
         Session.Context.RndvCh.AddFast(Session.Context, lCh)
 
+        ' A new chart gets the initial access rights configured for charts.
+        Dim lInitialAccessRights As List(Of AccessRightDTO) = New AccessRight.AccessRightsManager(Session).GetInitialAccessRights(ObjectType.Chart)
+        AccessRights.Update(lInitialAccessRights, New List(Of AccessRightDTO), lCh.CH)
+
         InsertEvent(New List(Of PrimaryKey) From {New PrimaryKey() With {.Name = "CH", .Value = lCh.CH}}, ObjectType.Chart, lCh.CH, EventType.ChartCreated)
 
         ' A customer's SQC value initializer (custom function type ChartSqcValueInitializer), when
@@ -109,7 +113,7 @@ Public Class Chart
 
         Dim lResult As ChartFullDTO = CustomMapper.RndvCh_FullDto.Compile()(lCh)
         lResult.ObjectType = lCh.OBJECT
-        lResult.AccessRights = New List(Of AccessRightDTO)
+        lResult.AccessRights = lInitialAccessRights
         lResult.Attributes = New List(Of AttributeDTO)
         Return lResult
     End Function
@@ -125,9 +129,10 @@ Public Class Chart
     End Function
 
     ''' <summary>
-    ''' Writes the changed chart record. A chart whose status does not allow modification is
-    ''' refused (ReadOnlyItem), as for chart types. Only the editable descriptive fields are taken
-    ''' from the DTO; keys, chart type, context, status and SQC values stay as stored.
+    ''' Writes the changed chart record and its access rights. A chart whose status does not allow
+    ''' modification is refused (ReadOnlyItem), as for chart types. Only the editable descriptive
+    ''' fields are taken from the DTO; keys, chart type, context, status and SQC values stay as
+    ''' stored.
     ''' </summary>
     <ChartLicense>
     Public Sub UpdateChart(ByVal lNewChart As ChartFullDTO, ByVal lOldChart As ChartFullDTO) Implements IChart.UpdateChart
@@ -138,6 +143,8 @@ Public Class Chart
         If lCh.ALLOW_MODIFY <> RnD.Common.Enums.AllowModify.Yes Then
             Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
         End If
+
+        AccessRights.Update(If(lNewChart.AccessRights, New List(Of AccessRightDTO)), If(lOldChart.AccessRights, New List(Of AccessRightDTO)), lCh.CH)
 
         Dim lCompareLogic As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ChartFullDTO))
         If Not lCompareLogic.Compare(lNewChart, lOldChart).Differences.Any() Then Exit Sub
@@ -344,8 +351,29 @@ Public Class Chart
         Dim lResult As ChartFullDTO = CustomMapper.RndvCh_FullDto.Compile()(aCh)
         lResult.ObjectType = aCh.OBJECT
         lResult.AccessRights = AccessRights.GetHeaders(aCh.CH)
-        lResult.Attributes = New List(Of AttributeDTO)
+        lResult.Attributes = GetAttributes(aCh.CH)
         Return lResult
+    End Function
+
+    ''' <summary>
+    ''' The chart's attribute values (RndvChAu), each described by its attribute definition (RndvAu
+    ''' of the stored version), ordered by sequence; as AttributeBase.GetAssociatedAttributeEntity
+    ''' builds them for the other objects.
+    ''' </summary>
+    Private Function GetAttributes(ByVal aChartId As Decimal) As List(Of AttributeDTO)
+        Dim lResult As New List(Of AttributeDTO)
+        For Each lChAu In Session.Context.RndvChAu.Where(Function(x) x.CH = aChartId).ToList()
+            Dim lAu As Decimal = lChAu.AU
+            Dim lAuVersion As Decimal = lChAu.AU_VERSION
+            Dim lDefinition As RndvAu = Session.Context.RndvAu.FirstOrDefault(Function(x) x.AU = lAu AndAlso x.VERSION = lAuVersion)
+            Dim lDto As New AttributeDTO
+            If lDefinition IsNot Nothing Then CustomMapper.Map(lDefinition, lDto)
+            lDto.ParentId = aChartId
+            lDto.Sequence = lChAu.AUSEQ
+            lDto.Value = lChAu.VALUE
+            lResult.Add(lDto)
+        Next
+        Return lResult.OrderBy(Function(x) x.Sequence).ToList()
     End Function
 
     Private Function GetByShortDescription(ByVal aChartShortDescription As String) As RndvCh

@@ -4,6 +4,7 @@ Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Attributes.Licenses
 Imports RnD.Common.Enums
 Imports RnD.Model.EF
+Imports RnD.Model.EF.ExtensionMethods
 Imports System.Data.Entity
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.EF.AccessRight
@@ -34,6 +35,17 @@ Public Class ChartAccessRights
         Dim lChartAccessRights = (From lAr In Session.Context.RndvChAc Where lAr.CH = aChartId Select lAr).ToList()
         Return MapEntitites(lChartAccessRights)
     End Function
+
+    ''' <summary>
+    ''' Writes the differences between the old and the new access rights of the chart, as
+    ''' ChartTypeAccessRights.Update does for chart types.
+    ''' </summary>
+    <ChartLicense>
+    Friend Sub Update(ByVal aNewAccessRights As List(Of AccessRightDTO), ByVal aOldAccessRights As List(Of AccessRightDTO), ByVal aChartId As Decimal)
+        Dim lChart As RndvCh = Session.Context.RndvCh.FindFast(Session.Context, aChartId)
+        If lChart Is Nothing Then Throw New RnD.Common.Exceptions.BusinessException(String.Format("Chart with ID: '{0}' was not found!", aChartId))
+        SetAccessRights(aNewAccessRights, aOldAccessRights, lChart)
+    End Sub
 
 End Class
 End Namespace
