@@ -1,0 +1,69 @@
+Imports System.Linq.Expressions
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.Common.Enums
+Imports RnD.Model.EF
+
+Namespace ModelAssemblers
+
+    ''' <summary>
+    ''' Converts the attribute values of a specification's info card (RndvSpIcAu) to attribute DTOs and back, with the definition's descriptions and flags taken from the linked RndvAu.
+    ''' </summary>
+    Public Class SpecificationInfoCardAttributeAssembler
+
+        ''' <summary>
+        ''' When the attribute definition is not loaded its fields get the defaults: not protected,
+        ''' single valued, no new values, no value list, comment requirement unset.
+        ''' </summary>
+        Friend Shared ReadOnly RndvSpIcAu_Dto As Expression(Of Func(Of RndvSpIcAu, AttributeDTO)) =
+            Function(aSource As RndvSpIcAu) New AttributeDTO With {
+                .ParentId = aSource.SP,
+                .ParentVersion = aSource.SP_VERSION,
+                .SecondaryParentId = aSource.IC,
+                .ParentNode = aSource.ICNODE,
+                .ID = aSource.AU,
+                .ObjectVersion = aSource.AU_VERSION,
+                .Sequence = aSource.AUSEQ,
+                .Value = aSource.VALUE,
+                .ShortDescription = If(aSource.RndvAu Is Nothing, Nothing, aSource.RndvAu.SHORT_DESC),
+                .Description = If(aSource.RndvAu Is Nothing, Nothing, aSource.RndvAu.DESCRIPTION),
+                .Format = If(aSource.RndvAu Is Nothing, Nothing, aSource.RndvAu.FORMAT),
+                .IsProtected = If(aSource.RndvAu Is Nothing, ThreeState.No, aSource.RndvAu.IS_PROTECTED),
+                .IsSingleValued = If(aSource.RndvAu Is Nothing, NullableBool.True, aSource.RndvAu.SINGLE_VALUED),
+                .AllowsNewValues = If(aSource.RndvAu Is Nothing, NullableBool.False, aSource.RndvAu.NEW_VAL_ALLOWED),
+                .ValueListType = If(aSource.RndvAu Is Nothing, ValueListType.None, aSource.RndvAu.VALUE_LIST_TP),
+                .CommentRequired = If(aSource.RndvAu Is Nothing, NullableBool.Undefined, aSource.RndvAu.COMMENT_REQUIRED)
+            }
+
+        Private Shared _RndvSpIcAu_DtoCompiled As Func(Of RndvSpIcAu, AttributeDTO)
+        ''' <summary>
+        ''' Compiled on first use and cached.
+        ''' </summary>
+        Friend Shared ReadOnly Property RndvSpIcAu_DtoCompiled As Func(Of RndvSpIcAu, AttributeDTO)
+            Get
+                If _RndvSpIcAu_DtoCompiled Is Nothing Then _RndvSpIcAu_DtoCompiled = RndvSpIcAu_Dto.Compile()
+                Return _RndvSpIcAu_DtoCompiled
+            End Get
+        End Property
+
+        Friend Function Map(ByVal aSource As RndvSpIcAu) As AttributeDTO
+            Return RndvSpIcAu_DtoCompiled(aSource)
+        End Function
+
+        ''' <summary>
+        ''' A new record holding the attribute's key, sequence and value (the reverse of Map).
+        ''' </summary>
+        Friend Function Map(ByVal aSource As AttributeDTO) As RndvSpIcAu
+            Return New RndvSpIcAu With {
+                .SP = aSource.ParentId.GetValueOrDefault(),
+                .SP_VERSION = aSource.ParentVersion.GetValueOrDefault(),
+                .IC = aSource.SecondaryParentId.GetValueOrDefault(),
+                .ICNODE = aSource.ParentNode,
+                .AU = aSource.ID.GetValueOrDefault(),
+                .AU_VERSION = aSource.ObjectVersion.GetValueOrDefault(),
+                .AUSEQ = aSource.Sequence.GetValueOrDefault(),
+                .VALUE = aSource.Value
+            }
+        End Function
+
+    End Class
+End Namespace
