@@ -254,7 +254,7 @@ Namespace Formulation
 
       ' If several children are flagged as make-up, only the first one is adjusted.
       For Each lChild In aParentMaterial.Children
-        If lChild.IsMakeUp = RnD.Common.Enums.NullableBool.Ja Then
+        If lChild.IsMakeUp = RnD.Common.Enums.NullableBool.True Then
           Return lChild
         End If
       Next

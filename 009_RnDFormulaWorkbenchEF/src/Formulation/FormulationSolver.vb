@@ -154,7 +154,7 @@ Namespace Formulation
 				Throw New BusinessException(GetTranslatedException("MissingSolverDlls"))
 			End Try
 
-			If SolverResult.Status = LorriVioSolverStatus.Error Then Throw New BusinessException(String.Format(GetTranslatedException("SolverOptimizationFailed"), SolverResult.Exception.Message))
+			If SolverResult.Status = LorriVioSolverStatus.Failed Then Throw New BusinessException(String.Format(GetTranslatedException("SolverOptimizationFailed"), SolverResult.Exception.Message))
 
 			Dim OptimizationResult As New FormulationOptimizationResultDTO With {
 				.Status = SolverResult.Status,
@@ -163,7 +163,7 @@ Namespace Formulation
 			' Final quantities are written back only on success. The tree still holds whatever
 			' values the solver last evaluated either way, but the request is returned only on
 			' success.
-			If SolverResult.Status = LorriVioSolverStatus.Success Then
+			If SolverResult.Status = LorriVioSolverStatus.Succeeded Then
 				SetQuantityValues(FormulationMaterial, QuantityData.MaterialToVariableDictionary, SolverResult.Result)
 				OptimizationResult.Request = aRequest
 			End If

@@ -78,7 +78,7 @@ Public Class Allergen
 
             MultiLanguage.UpdateTranslations(aNewAllergen)
 
-            lAl.TRANSFERRED = NullableBool.Istrue
+            lAl.TRANSFERRED = NullableBool.True
             lAl.LAST_MODIFIED = DateTime.UtcNow
 
           Else
@@ -116,7 +116,7 @@ Public Class Allergen
 
       MultiLanguage.UpdateTranslations(aNewAllergen)
 
-      lAllergenDB.TRANSFERRED = NullableBool.Istrue
+      lAllergenDB.TRANSFERRED = NullableBool.True
       lAllergenDB.LAST_MODIFIED = DateTime.UtcNow
 
     End If
@@ -240,7 +240,7 @@ Public Class Allergen
 
     CustomMapper.Map(lAllergen1, aAllergen)
 
-    aAllergen.TRANSFERRED = NullableBool.Istrue
+    aAllergen.TRANSFERRED = NullableBool.True
     aAllergen.LAST_MODIFIED = DateTime.UtcNow
     ' The record is marked as an update for auditing.
     aAllergen.WHAT = What.Update.ToString()
@@ -301,7 +301,7 @@ Public Class Allergen
 
     lToBeInserted.LAST_MODIFIED = DateTime.UtcNow
     ' This overrides any LOG_HS value mapped from the DTO.
-    lToBeInserted.LOG_HS = NullableBool.Isfalse
+    lToBeInserted.LOG_HS = NullableBool.False
 
     Session.Context.RndvAl.AddFast(Session.Context, lToBeInserted)
 

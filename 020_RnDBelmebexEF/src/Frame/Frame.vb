@@ -424,7 +424,7 @@ Namespace Frame
 
                 FrameAssembler.MapDto(aNewFrame, lFrame)
                 ' An undefined inherit setting is stored as Yes.
-                lFrame.INHERIT_AU = If(aNewFrame.InheritAttribute = ThreeState.Undefinded, ThreeState.Yes, aNewFrame.InheritAttribute)
+                lFrame.INHERIT_AU = If(aNewFrame.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aNewFrame.InheritAttribute)
 
                 ' "frmh" marks an ordinary header edit. "hdup" marks that the context differs from
                 ' the old DTO.
@@ -526,7 +526,7 @@ Namespace Frame
 
             lNewFrameRecord.SS = 1000003D
             ' An undefined inherit setting is stored as Yes.
-            lNewFrameRecord.INHERIT_AU = If(Not lNewFrameDto.InheritAttribute = ThreeState.Undefinded, lNewFrameDto.InheritAttribute, ThreeState.Yes)
+            lNewFrameRecord.INHERIT_AU = If(Not lNewFrameDto.InheritAttribute = ThreeState.Undefined, lNewFrameDto.InheritAttribute, ThreeState.Yes)
 
             ' Audit code chosen by call shape. A base version gives "verf" plus the base version.
             ' No old DTO gives "nwfr". An old DTO in another context gives "hdup", and one in the

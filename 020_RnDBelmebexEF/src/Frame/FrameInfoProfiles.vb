@@ -218,9 +218,9 @@ Public Class FrameInfoProfiles
         lFrIp.FREQ_TP = If(aInfoProfile.FrequencyType = FrequencyType.None, FrequencyType.SpecificRate, aInfoProfile.FrequencyType)
         lFrIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.SpecificTime, "sp", aInfoProfile.FrequencyUnit)
         lFrIp.FREQ_VAL = aInfoProfile.FrequencyValue
-        ' ThreeState.None is stored as No, here and in UpdateInfoProfile.
-        lFrIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.None, ThreeState.No, aInfoProfile.InheritAttributes)
-        lFrIp.IS_PROTECTED = If(aInfoProfile.IsProtected = ThreeState.None, ThreeState.No, aInfoProfile.IsProtected)
+        ' ThreeState.Undefined is stored as No, here and in UpdateInfoProfile.
+        lFrIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aInfoProfile.InheritAttributes)
+        lFrIp.IS_PROTECTED = If(aInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.No, aInfoProfile.IsProtected)
         lFrIp.LAST_CNT = aInfoProfile.LastCount
         lFrIp.LAST_SCHED = aInfoProfile.LastScheduled
         lFrIp.LAST_VAL = aInfoProfile.LastValue
@@ -279,8 +279,8 @@ Public Class FrameInfoProfiles
             ' columns keep what the database holds.
             lComparisonResult.SetObjectDifferenceOnly(lNewInfoProfileDb)
 
-            lNewInfoProfileDb.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.None, ThreeState.No, aNewInfoProfile.InheritAttributes)
-            lNewInfoProfileDb.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.None, ThreeState.No, aNewInfoProfile.IsProtected)
+            lNewInfoProfileDb.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.InheritAttributes)
+            lNewInfoProfileDb.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.IsProtected)
             ' Sequence is one of the keys FindFast looks rows up by, so a changed sequence is
             ' saved by removing the stored row and adding a copy, not by editing it in place. The
             ' copy takes the stored values, and the mapping at the next step then overlays the

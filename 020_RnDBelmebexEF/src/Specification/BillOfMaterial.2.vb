@@ -103,7 +103,7 @@ Namespace Specification
                 lBomItem.BulkMaterial = False
             End If
             lBomItem.AlternativePriority = 1
-            lBomItem.MakeUp = NullableBool.Not_Set
+            lBomItem.MakeUp = NullableBool.Undefined
             lBomItem.FixedQuantity = False
             lBomItem.Notes = ""
             lBomItem.Yield = 100

@@ -69,7 +69,7 @@ Public Class BillOfMaterialExplosion
             ' SP_Version is empty.
             Dim lSp = Session.Context.RndvSp.Single(Function(s) s.SP = aBillOfMaterialKey.SP.Value AndAlso s.SP_VERSION = aBillOfMaterialKey.SP_Version.Value)
             'if bom is in production get bom with FR specified in SP Attribute
-            If lSp.ACTIVE = Common.Enums.NullableBool._1 Then
+            If lSp.ACTIVE = Common.Enums.NullableBool.True Then
                 aBillOfMaterialKey.IsDevelopment = "0"
             Else 'otherwise get bom with effective from specified in SP attribute
                 aBillOfMaterialKey.IsDevelopment = "1"

@@ -56,13 +56,13 @@ Partial Public Class Specification
         ' before to. If no status is active, actStatus stays Nothing.
         For Each lcTr In lcTrs
             If lcTr.StatusFromDef IsNot Nothing Then
-                If lcTr.StatusFromDef.ACTIVE = NullableBool._1 Then
+                If lcTr.StatusFromDef.ACTIVE = NullableBool.True Then
                     actStatus = lcTr.StatusFromDef.SS
                     Exit For
                 End If
             End If
             If lcTr.StatusToDef IsNot Nothing Then
-                If lcTr.StatusToDef.ACTIVE = NullableBool._1 Then
+                If lcTr.StatusToDef.ACTIVE = NullableBool.True Then
                     actStatus = lcTr.StatusToDef.SS
                     Exit For
                 End If

@@ -121,7 +121,7 @@ Namespace Specification
             VerifyInputParameters(aTargetSpec, aTargetFrame)
 
             'Update Attributes (of the current Specification)
-            If aTargetFrame.INHERIT_AU = ThreeState.True Then
+            If aTargetFrame.INHERIT_AU = ThreeState.Yes Then
                 ' This runs only when the frame's INHERIT_AU is True. Otherwise the spec
                 ' attributes are left untouched.
                 UpdateAttributesOnSpecCheckingTheValues(aTargetSpec, aTargetFrame)
@@ -478,8 +478,8 @@ Namespace Specification
                 ' unprotected field already had a value. So the frame's value stays only on an
                 ' unprotected field that was empty, or on a protected field that received a
                 ' non-empty value.
-                If (lRndvSpIi.IS_PROTECTED = ThreeState.True AndAlso String.IsNullOrEmpty(lRndvSpIi.IIVALUE)) OrElse
-                   (lRndvSpIi.IS_PROTECTED = ThreeState.False AndAlso String.IsNullOrEmpty(lOldValue) = False) Then
+                If (lRndvSpIi.IS_PROTECTED = ThreeState.Yes AndAlso String.IsNullOrEmpty(lRndvSpIi.IIVALUE)) OrElse
+                   (lRndvSpIi.IS_PROTECTED = ThreeState.No AndAlso String.IsNullOrEmpty(lOldValue) = False) Then
                     lRndvSpIi.IIVALUE = lOldValue
                     lRndvSpIi.IIVALUEF = lOldFValue
                 End If

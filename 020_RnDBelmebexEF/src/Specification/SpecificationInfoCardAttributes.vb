@@ -56,7 +56,7 @@ Namespace Specification
           Dim l_AttributeDTO As _Interfaces.Model.AttributeDTO = CustomMapper.RndvSpIcAu_DtoCompiled.Invoke(l_ModelEF) 'Map the ModelEF object to a _Interfaces.Model.AttributeDTO
           ' Without the GMP licence, CommentRequired is always reported as NotApplicable, whatever
           ' is stored.
-          l_AttributeDTO.CommentRequired = If(Me.Session.Licenses.RnDSuiteGMP, l_AttributeDTO.CommentRequired, NullableBool.NotApplicable)
+          l_AttributeDTO.CommentRequired = If(Me.Session.Licenses.RnDSuiteGMP, l_AttributeDTO.CommentRequired, NullableBool.Undefined)
           ' Format comes from the attribute definition, not the link row, and must be set before
           ' formatting the value.
           l_AttributeDTO.Format = l_ModelEF.RndvAu.FORMAT

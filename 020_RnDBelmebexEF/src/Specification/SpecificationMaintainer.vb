@@ -43,7 +43,7 @@ Namespace Specification
             Dim lItemsToChangeStatus As New List(Of IStatusChangingEntity)
             ' The list is built once here, so saving changes inside the loop does not alter which
             ' specifications are processed.
-            Dim lReadySpecifications = Session.Context.RndvSp.Where(Function(x) Not x.EFFECTIVE_TILL.HasValue AndAlso x.EFFECTIVE_FROM.HasValue AndAlso x.EFFECTIVE_FROM.Value <= lEndOfTheDay AndAlso x.ACTIVE <> NullableBool.Y).ToList()
+            Dim lReadySpecifications = Session.Context.RndvSp.Where(Function(x) Not x.EFFECTIVE_TILL.HasValue AndAlso x.EFFECTIVE_FROM.HasValue AndAlso x.EFFECTIVE_FROM.Value <= lEndOfTheDay AndAlso x.ACTIVE <> NullableBool.True).ToList()
             For Each lSpec In lReadySpecifications
                 ' LC and LC_VERSION must have values, because Value throws on an empty Nullable.
                 Dim lLifeCycleInfo = GetLifeCycleInformation(lSpec.LC.Value, lSpec.LC_VERSION.Value)
@@ -77,11 +77,11 @@ Namespace Specification
                     Try
                         ' Steps one transition at a time from the approved status. It stops once
                         ' the status it moves from is active, or when no transition is left.
-                        While lNextStatus IsNot Nothing AndAlso Not lNextStatus.StatusFromDef.ACTIVE = NullableBool.Y
+                        While lNextStatus IsNot Nothing AndAlso Not lNextStatus.StatusFromDef.ACTIVE = NullableBool.True
                             lItemsToChangeStatus.Add(lSpec)
                             ' The date is set before the status change so that it is saved with
                             ' that change.
-                            If lNextStatus.StatusToDef.ACTIVE = NullableBool.Y Then
+                            If lNextStatus.StatusToDef.ACTIVE = NullableBool.True Then
                                 lSpec.EFFECTIVE_FROM = aReferenceDate
                             End If
                             StatusModifierProperty.ModifyStatusWithAllAllTransitions(lNextStatus.SS_TO, lItemsToChangeStatus, My.Resources.HistoryStrings.ResourceManager.GetString(What.AllAllSSChanged.GetDescription()))
@@ -138,8 +138,8 @@ Namespace Specification
             Dim lAvailableStatuses = GetStatusesFromTheTransitions(lTransitions)
             ' If no status is flagged approved, this is 0. The same applies to the rejected status
             ' below.
-            Dim lApprovedStatus As Decimal = lAvailableStatuses.Where(Function(x) x.APPROVED = NullableBool.Y).Select(Function(x) x.SS).FirstOrDefault()
-            Dim lRejectedStatus As Decimal = lAvailableStatuses.Where(Function(x) x.REJECTED = NullableBool.Y).Select(Function(x) x.SS).FirstOrDefault()
+            Dim lApprovedStatus As Decimal = lAvailableStatuses.Where(Function(x) x.APPROVED = NullableBool.True).Select(Function(x) x.SS).FirstOrDefault()
+            Dim lRejectedStatus As Decimal = lAvailableStatuses.Where(Function(x) x.REJECTED = NullableBool.True).Select(Function(x) x.SS).FirstOrDefault()
 
             Dim lStatusesBeforeApproved = New List(Of Decimal?)
             StatusModifierProperty.GetPreviousStatuses(lApprovedStatus, lTransitions.ToList(), lStatusesBeforeApproved)
