@@ -116,7 +116,7 @@ Partial Public Class ExtendedAPI
             ' and the context is silently skipped.
             Dim lDbRqIi = (From lDbRqIi1 In DatabaseContext.RndvRqIi.Local
                            Where lDbRqIi1.RQ = aRequest.ID.Value AndAlso
-                                 lDbRqIi1.IE = Me.GetIE(aIeShortDesc).ID.Value).OrderBy(Function(lRqIi) lRqIi.IINODE).FirstOrDefault()
+                                 lDbRqIi1.II = Me.GetIE(aIeShortDesc).ID.Value).OrderBy(Function(lRqIi) lRqIi.IINODE).FirstOrDefault()
             If lDbRqIi IsNot Nothing Then
                 Log.InfoFormat("updating ii {0} of rq {1} via data layer", aIeShortDesc, aRequest.ShortDescription)
                 lDbRqIi.IIVALUE = aValue
@@ -141,7 +141,7 @@ Partial Public Class ExtendedAPI
         Else
             Dim lDbScIi = (From lDbScIi1 In DatabaseContext.RndvScIi.Local
                            Where lDbScIi1.SC = aSample.ID.Value AndAlso
-                                 lDbScIi1.IE = Me.GetIE(aIeShortDesc).ID.Value).OrderBy(Function(lScIi) lScIi.IINODE).FirstOrDefault()
+                                 lDbScIi1.II = Me.GetIE(aIeShortDesc).ID.Value).OrderBy(Function(lScIi) lScIi.IINODE).FirstOrDefault()
             If lDbScIi IsNot Nothing Then
                 Log.InfoFormat("updating ii {0} of sc {1} via data layer", aIeShortDesc, aSample.ShortDescription)
                 lDbScIi.IIVALUE = aValue

@@ -1354,6 +1354,13 @@ namespace RnD.Common.Enums {
         /// </summary>
         MethodCreated,
         /// <summary>
+        /// Method attribute created by a custom function, request and sample attribute imported or
+        /// exported: the WHAT codes that 006's ExtendedAPI writes
+        /// </summary>
+        RNDMethodCreate,
+        RqAuImportExport,
+        ScAuImportExport,
+        /// <summary>
         /// Method Definition Attribute Added
         /// </summary>
         MethodDefAttributeAdded,
