@@ -32,6 +32,11 @@ Public Class Chart
     ''' </summary>
     Private Const PROTOTYPE_STATUS As Decimal = 1000002D
 
+    ''' <summary>
+    ''' CustomMapper.RndvCh_FullDto compiled once, for charts already in memory.
+    ''' </summary>
+    Private Shared ReadOnly ToDto As Func(Of RndvCh, ChartFullDTO) = CustomMapper.RndvCh_FullDto.Compile()
+
     Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)
     End Sub
@@ -87,13 +92,13 @@ Public Class Chart
         lCh.VALID_SQC_RULE6 = lCy.VALID_SQC_RULE6
         lCh.VALID_SQC_RULE7 = lCy.VALID_SQC_RULE7
         lCh.CH_CLASS = lCy.CY_CLASS
-        lCh.CREATION_DATE = DateTimeOffset.Now
+        lCh.CREATION_DATE = TimeZone.ClientTimeZoneNow()
         lCh.AR = RnD.Common.Enums.AccessRight.Write
         SetInitialStatus(lCh, lCy)
 
         ' The short description is the generated unique code (the chart type's CH_UC mask, else the
         ' default mask).
-        Dim lCodeContext As ChartFullDTO = CustomMapper.RndvCh_FullDto.Compile()(lCh)
+        Dim lCodeContext As ChartFullDTO = ToDto(lCh)
         lCh.SHORT_DESC = CodeGenerator.Generate(lCodeContext, lCy)
         lCh.WHAT = CType(What.ChartCreated, What).ToString()
         Session.Context.RndvCh.AddFast(Session.Context, lCh)
@@ -111,7 +116,7 @@ Public Class Chart
             lInitializer.InitializeSqcValuesForChart(lCh.CH)
         End If
 
-        Dim lResult As ChartFullDTO = CustomMapper.RndvCh_FullDto.Compile()(lCh)
+        Dim lResult As ChartFullDTO = ToDto(lCh)
         lResult.ObjectType = lCh.OBJECT
         lResult.AccessRights = lInitialAccessRights
         lResult.Attributes = New List(Of AttributeDTO)
@@ -348,7 +353,7 @@ Public Class Chart
 #Region "Private members"
 
     Private Function ToFullDto(ByVal aCh As RndvCh) As ChartFullDTO
-        Dim lResult As ChartFullDTO = CustomMapper.RndvCh_FullDto.Compile()(aCh)
+        Dim lResult As ChartFullDTO = ToDto(aCh)
         lResult.ObjectType = aCh.OBJECT
         lResult.AccessRights = AccessRights.GetHeaders(aCh.CH)
         lResult.Attributes = GetAttributes(aCh.CH)
@@ -513,6 +518,16 @@ Public Class Chart
                 mAccessRights = New ChartAccessRights(Session)
             End If
             Return mAccessRights
+        End Get
+    End Property
+
+    Private mTimeZone As Timezone.TimeZone
+    Private ReadOnly Property TimeZone As Timezone.TimeZone
+        Get
+            If mTimeZone Is Nothing Then
+                mTimeZone = New Timezone.TimeZone(Session)
+            End If
+            Return mTimeZone
         End Get
     End Property
 
