@@ -119,11 +119,8 @@ Partial Public Class Document
     Where lDocTr.DC = aRndvDc.DC AndAlso lDocTr.VERSION = aOldVersion
     Select lDocTr).ToList.Select(Function(x) New RndvDcLang With {.DC = aRndvDc.DC,
                          .VERSION = aRndvDc.VERSION,
-                         .DESC_LANG = x.DESC_LANG,
-                         .ITEMVER_LANG = x.ITEMVER_LANG,
-                         .SHORT_DESCRIPTION_LANG = x.SHORT_DESCRIPTION_LANG,
-                         .USER_CREATED = x.USER_CREATED,
-                         .TIMESTAMP = x.TIMESTAMP
+                         .LANG_ID = x.LANG_ID,
+                         .DESCRIPTION = x.DESCRIPTION
                         })
   Session.Context.RndvDcLang.AddRange(lTranslations)
  End Sub

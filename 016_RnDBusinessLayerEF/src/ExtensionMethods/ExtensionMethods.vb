@@ -108,7 +108,7 @@ Public Module ExtensionMethods
     Public Function GetEntity(Of T As {Class, IEntity})(ByVal aDTO As IBaseDTO, ByVal aSession As ISession(Of RnDConnection)) As T
         Dim lEntity = GetEntityFromContext(Of T)(aDTO, aSession)
 
-        TypeHelpers.ThrowForNothing(lEntity, "{0} was not found ", EntityHelpers.GetIdString(lEntity))
+        TypeHelpers.ThrowForNothing(lEntity, "{0} was not found ", New Object() {EntityHelpers.GetIdString(lEntity)})
 
         Return TryCast(lEntity, T)
     End Function

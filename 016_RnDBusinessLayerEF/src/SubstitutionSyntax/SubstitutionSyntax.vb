@@ -24,11 +24,11 @@ Namespace SubstitutionSyntax
       Return Substitutions.SubstituteWithoutContext(aTemplate, aSubstitutionValues)
     End Function
 
-    Public Function GetSubstitutions(aTemplate As String) As List(Of SubstitutionExpression) Implements ISubstitutionSyntax.GetSubstitutions
+    Public Function GetSubstitutions(aTemplate As String) As List(Of SubstitutionExpression)
       Return Substitutions.GetSubstitutions(aTemplate)
     End Function
 
-    Public Function GetTaskKeySubstitutions(aTemplate As String) As List(Of SubstitutionExpression) Implements ISubstitutionSyntax.GetTaskKeySubstitutions
+    Public Function GetTaskKeySubstitutions(aTemplate As String) As List(Of SubstitutionExpression)
       Dim all = Substitutions.GetSubstitutions(aTemplate)
 
       ' Only templates starting with this prefix count as task-key references, and the match is
@@ -51,7 +51,7 @@ Namespace SubstitutionSyntax
       Return lResult
     End Function
 
-    Public Function GetSubstitutionsWithValues(aTemplate As String, aContext As ISubstitutionEvaluationContext) As List(Of SubstitutionExpression) Implements ISubstitutionSyntax.GetSubstitutionsWithValues
+    Public Function GetSubstitutionsWithValues(aTemplate As String, aContext As ISubstitutionEvaluationContext) As List(Of SubstitutionExpression)
       ' Templates are rewritten into their full placeholder form first, so passing one alone to
       ' Substitute evaluates just that placeholder.
       Dim lResult = GetSubstitutionsWithTemplate(aTemplate)

@@ -55,7 +55,7 @@ Partial Public Class TaskKey
         Return ApplyFilter(lValueListProvider, aFilter, aSkip, aTake)
     End Function
 
-    Public Function GetSubstitutions(aSql As String, aTaskKeyContext As List(Of TaskKeyContextDTO)) As List(Of RnD.SubstitutionSyntax.SubstitutionEvaluators.SubstitutionExpression) Implements RnD.BusinessLayer.Interfaces.TaskDefinition.ITaskKey.GetSubstitutions
+    Public Function GetSubstitutions(aSql As String, aTaskKeyContext As List(Of TaskKeyContextDTO)) As List(Of RnD.SubstitutionSyntax.SubstitutionEvaluators.SubstitutionExpression)
         Dim lResult As New List(Of RnD.SubstitutionSyntax.SubstitutionEvaluators.SubstitutionExpression)
         Dim lSubstitutionSyntax As New SubstitutionSyntax.SubstitutionSyntax(Session)
         Dim lTask As New TaskDefinitionFullDTO
@@ -71,7 +71,7 @@ Partial Public Class TaskKey
             Next
             lTask.TaskKeys = lTaskKeys
             Dim lEvaluationContext As New RnD.SubstitutionSyntax.SubstitutionEvaluationContext(Session.CustomizationObjectFactory)
-            lEvaluationContext.Task = lTask
+            lEvaluationContext.TaskDefinition = lTask
             lEvaluationContext.Add(New RnD.Common.SubstitutionSyntax.Conversion.Conversion())
             lResult = lSubstitutionSyntax.GetSubstitutionsWithValues(aSql, lEvaluationContext)
         End If

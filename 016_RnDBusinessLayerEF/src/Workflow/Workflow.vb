@@ -487,7 +487,7 @@ Public Partial Class Workflow
                          .CfValue = If(au.RndvAu Is Nothing, Nothing, au.RndvAu.CF_VALUE),
                          .Sequence = au.AUSEQ,
                          .ShortDescription = au.RndvAu.SHORT_DESC})}
-            requestMapping = requestMapping.CombineExpressions(attributesMapping)
+            requestMapping = RnD.BusinessLayer.EF.ExtensionMethods.ExtensionMethods.CombineExpressions(requestMapping, attributesMapping)
         End If
     End Sub
 
@@ -522,7 +522,7 @@ Public Partial Class Workflow
                          .ValidationCF = ie.RndvIe.VALID_CF,
                          .SqlValue = ie.RndvIe.RndvIeSql.SQLTEXT})}
 
-            requestMapping = requestMapping.CombineExpressions(infoFieldsMapping)
+            requestMapping = RnD.BusinessLayer.EF.ExtensionMethods.ExtensionMethods.CombineExpressions(requestMapping, infoFieldsMapping)
         End If
     End Sub
 
