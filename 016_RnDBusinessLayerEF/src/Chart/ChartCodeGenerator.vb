@@ -19,6 +19,13 @@ Public Class ChartCodeGenerator
         MyBase.New(aSession)
     End Sub
 
+    ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+    Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+        Get
+            Return RnD.Common.Enums.ObjectType.Chart
+        End Get
+    End Property
+
 
     ''' <summary>
     ''' Generate a unique code

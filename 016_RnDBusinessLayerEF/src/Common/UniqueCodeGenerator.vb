@@ -20,19 +20,153 @@ Namespace Common
         ''' Matches only the innermost bracket pair with no nested brackets. Group 1 is the token
         ''' text without the brackets.
         ''' </summary>
-        Const PATTERN As String = "\[([^][]*)\]"
+        Protected Const PATTERN As String = "\[([^][]*)\]"
         ''' <summary>
         ''' Also used to pad the week number to two digits.
         ''' </summary>
-        Const SUBSAMPLE_PATTERN As String = "00"
+        Protected Const SUBSAMPLE_PATTERN As String = "00"
         Private Shared ReadOnly Log As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(UniqueCodeGenerator))
 
         Friend Sub New(ByVal aSession As ISession(Of RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
         End Sub
 
-        Private mPatternForCodeMask As String = "000"
+        Protected mPatternForCodeMask As String = "000"
         Private mUnilabCalendar As UnilabCalendar = Nothing
+
+        Private mDefaultCodeMask As String = Nothing
+
+        ''' <summary>
+        ''' The object type whose default unique code mask UNIQUE_CODE_MASK reads; a generator of another
+        ''' object type names its own. The base generator's codes are request codes ("rq", as in Generate).
+        ''' </summary>
+        Protected Overridable ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+            Get
+                Return RnD.Common.Enums.ObjectType.Request
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The structure (UC_STRUCTURE) of the unique code mask configured as the default mask for
+        ''' DefaultMaskFor: the active RndvUc whose DEF_MASK_FOR is that object type's code. Read once per
+        ''' generator.
+        ''' </summary>
+        Protected ReadOnly Property UNIQUE_CODE_MASK_STRUCTURE As String
+            Get
+                If mDefaultCodeMask Is Nothing Then
+                    mDefaultCodeMask = GetDefaultCodeMask(RnD.Common.Enums.EnumExtensions.GetDescription(DefaultMaskFor))
+                End If
+                Return mDefaultCodeMask
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The default code mask of this generator's object type (the same mask as
+        ''' UNIQUE_CODE_MASK_STRUCTURE).
+        ''' </summary>
+        Protected ReadOnly Property UNIQUE_CODE_MASK As String
+            Get
+                Return UNIQUE_CODE_MASK_STRUCTURE
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Throws a BusinessException when no unique code mask, or more than one, is the active default
+        ''' mask for aObjectType (the MultDefMaskFor... and NoDfltMaskFor... business errors); of one mask,
+        ''' the highest active version is read.
+        ''' </summary>
+        Private Function GetDefaultCodeMask(aObjectType As String) As String
+            ' ACTIVE is read from its stored code, so it is compared once the rows are loaded.
+            Dim lMasks = Session.Context.RndvUc.Where(Function(x) x.DEF_MASK_FOR = aObjectType).ToList().
+                    Where(Function(x) x.ACTIVE = RnD.Common.Enums.NullableBool.True).ToList()
+            If Not lMasks.Any Then
+                Throw New BusinessException(String.Format(CustomConstants.Culture, "No default unique code mask is defined for '{0}'.", aObjectType), RnD.Common.Exceptions.BusinessError.NotFound)
+            End If
+            If lMasks.Select(Function(x) x.UC).Distinct().Count() > 1 Then
+                Throw New BusinessException(String.Format(CustomConstants.Culture, "More than one default unique code mask is defined for '{0}'.", aObjectType))
+            End If
+            Return lMasks.OrderByDescending(Function(x) x.VERSION).First().UC_STRUCTURE
+        End Function
+
+        ''' <summary>
+        ''' The code the code mask custom function aCustomFunction (the xx_UC setting of the object's
+        ''' type, a BaseCodeMask or else an obsolete BaseCustomCodeMask) generates for aContext, in
+        ''' aCodeMask. False, with aCodeMask left as it was, when no such function is found or it gives
+        ''' no code. A code is logged to the code mask history when the function asks for it.
+        ''' </summary>
+        Protected Function TryGetCodeMask(Of TContext As Global.RnD.Model.ICustomizationObject)(aCustomFunction As String, aContext As RnD.Common.Interfaces.IBaseDTO, ByRef aCodeMask As String, Optional aReferenceDate As DateTimeOffset? = Nothing) As Boolean
+            Dim lDetails = TryGet_BaseCodeMask(Of TContext)(aCustomFunction, aContext, aReferenceDate)
+            If Not lDetails.codeMaskSucceded Then
+                lDetails = TryGet_BaseCustomCodeMask(Of TContext)(aCustomFunction, aContext, aReferenceDate)
+            End If
+            Return TakeCodeMask(lDetails, aContext, aCodeMask)
+        End Function
+
+        ''' <summary>
+        ''' As TryGetCodeMask, for an element (aChildContext) of a parent object (aParentContext): only a
+        ''' BaseCodeMask takes both.
+        ''' </summary>
+        Protected Function TryGetCodeMask(Of TParent As Global.RnD.Model.ICustomizationObject, TChild As Global.RnD.Model.ICustomizationObject)(aCustomFunction As String, aParentContext As RnD.Common.Interfaces.IBaseDTO, aChildContext As RnD.Common.Interfaces.IBaseDTO, ByRef aCodeMask As String, Optional aReferenceDate As DateTimeOffset? = Nothing) As Boolean
+            Dim lFunction = Session.CustomFunctionResolver.GetCustomFunction(Of Global.RnD.Model.BaseCodeMask)(aCustomFunction)
+            If lFunction Is Nothing Then Return False
+            Dim lCode = lFunction.GetCodeMask(GetCustomizationObject(Of TParent)(aParentContext), GetCustomizationObject(Of TChild)(aChildContext), aReferenceDate)
+            Return TakeCodeMask(NewCodeMaskDetails(CodeMaskType.BaseCodeMask, lCode, lFunction.LogHistory), aParentContext, aCodeMask)
+        End Function
+
+        ''' <summary>
+        ''' The code a BaseCodeMask custom function generates for a sample child element of a parent
+        ''' object (its GetCodeMaskForSampleChild).
+        ''' </summary>
+        Protected Function TryGetCodeMask_child(Of TParent As Global.RnD.Model.ICustomizationObject, TChild As Global.RnD.Model.ICustomizationObject)(aCustomFunction As String, aParentContext As RnD.Common.Interfaces.IBaseDTO, aChildContext As RnD.Common.Interfaces.IBaseDTO, Optional aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
+            Dim lFunction = Session.CustomFunctionResolver.GetCustomFunction(Of Global.RnD.Model.BaseCodeMask)(aCustomFunction)
+            If lFunction Is Nothing Then Return NewCodeMaskDetails(CodeMaskType.ChildBaseCodeMask, Nothing, False)
+            Dim lCode = lFunction.GetCodeMaskForSampleChild(GetCustomizationObject(Of TParent)(aParentContext), GetCustomizationObject(Of TChild)(aChildContext), aReferenceDate)
+            Return NewCodeMaskDetails(CodeMaskType.ChildBaseCodeMask, lCode, lFunction.LogHistory)
+        End Function
+
+        ''' <summary>
+        ''' The code a BaseCodeMask custom function generates for aContext.
+        ''' </summary>
+        Protected Function TryGet_BaseCodeMask(Of TContext As Global.RnD.Model.ICustomizationObject)(aCustomFunction As String, aContext As RnD.Common.Interfaces.IBaseDTO, Optional aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
+            Dim lFunction = Session.CustomFunctionResolver.GetCustomFunction(Of Global.RnD.Model.BaseCodeMask)(aCustomFunction)
+            If lFunction Is Nothing Then Return NewCodeMaskDetails(CodeMaskType.BaseCodeMask, Nothing, False)
+            Dim lCode = lFunction.GetCodeMask(GetCustomizationObject(Of TContext)(aContext), Nothing, aReferenceDate)
+            Return NewCodeMaskDetails(CodeMaskType.BaseCodeMask, lCode, lFunction.LogHistory)
+        End Function
+
+        ''' <summary>
+        ''' The code an obsolete BaseCustomCodeMask custom function generates for aContext; such a
+        ''' function takes no reference date.
+        ''' </summary>
+        Protected Function TryGet_BaseCustomCodeMask(Of TContext As Global.RnD.Model.ICustomizationObject)(aCustomFunction As String, aContext As RnD.Common.Interfaces.IBaseDTO, Optional aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
+#Disable Warning BC40000 ' the obsolete base is still what older customer functions derive from
+            Dim lFunction = Session.CustomFunctionResolver.GetCustomFunction(Of Global.RnD.Model.BaseCustomCodeMask)(aCustomFunction)
+#Enable Warning BC40000
+            If lFunction Is Nothing Then Return NewCodeMaskDetails(CodeMaskType.BaseCustomCodeMask, Nothing, False)
+            Dim lCode = lFunction.GetCodeMask(GetCustomizationObject(Of TContext)(aContext))
+            Return NewCodeMaskDetails(CodeMaskType.BaseCustomCodeMask, lCode, lFunction.LogHistory)
+        End Function
+
+        Private Function GetCustomizationObject(Of TContext As Global.RnD.Model.ICustomizationObject)(aContext As RnD.Common.Interfaces.IBaseDTO) As TContext
+            If aContext Is Nothing Then Return Nothing
+            Return CType(Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aContext), TContext)
+        End Function
+
+        ''' <summary>
+        ''' A code mask custom function succeeds when it gives a code.
+        ''' </summary>
+        Private Shared Function NewCodeMaskDetails(aType As CodeMaskType, aCode As String, aLogHistory As Boolean) As CodeMaskDetails
+            Return New CodeMaskDetails With {.codeMaskType = aType, .codeMask = aCode, .logHistory = aLogHistory, .codeMaskSucceded = Not String.IsNullOrEmpty(aCode)}
+        End Function
+
+        Private Function TakeCodeMask(aDetails As CodeMaskDetails, aContext As RnD.Common.Interfaces.IBaseDTO, ByRef aCodeMask As String) As Boolean
+            If Not aDetails.codeMaskSucceded Then Return False
+            aCodeMask = aDetails.codeMask
+            If aDetails.logHistory AndAlso TypeOf aContext Is RnD.Common.Interfaces.ISupportsCodeMask Then
+                LogCodeMaskHistory(CType(aContext, RnD.Common.Interfaces.ISupportsCodeMask), aCodeMask)
+            End If
+            Return True
+        End Function
 
         Protected Function Generate(ByVal aUniqueCodeMask As String) As String
             ' No object id is passed here either, so this overload works only for masks without

@@ -9,6 +9,13 @@ Public Class DocumentCodeGenerator
     MyBase.New(aSession)
   End Sub
 
+  ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+  Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+      Get
+          Return RnD.Common.Enums.ObjectType.Document
+      End Get
+  End Property
+
   Public Overloads Function Generate(aContext As DocumentDTO,
                                      aRndvDcTp As RndvDcTp,
                                      Optional aReferenceDate As DateTimeOffset? = Nothing) As String
@@ -18,13 +25,13 @@ Public Class DocumentCodeGenerator
     If TryGetCodeMask(Of Global.RnD.Model.IDocument)(aRndvDcTp.DC_UC, aContext, lCodeMask) Then
       Return lCodeMask
     Else
-      Return MyBase.Generate(aContext, Common.UniqueCodeGenerator.UNIQUE_CODE_MASK, aReferenceDate)
+      Return MyBase.Generate(aContext, UNIQUE_CODE_MASK, aReferenceDate)
     End If
   End Function
 
   Public Overloads Function Generate(Optional aReferenceDate As DateTimeOffset? = Nothing) As String
     ' Request codes always use the default pattern with the fixed "rq" prefix.
-    Return Generate(Common.UniqueCodeGenerator.UNIQUE_CODE_MASK, aReferenceDate, Nothing, "rq")
+    Return Generate(UNIQUE_CODE_MASK, aReferenceDate, Nothing, "rq")
   End Function
 
 End Class

@@ -16,6 +16,13 @@ Namespace Plate
             MyBase.New(aSession)
         End Sub
 
+        ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+        Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+            Get
+                Return RnD.Common.Enums.ObjectType.Plate
+            End Get
+        End Property
+
         Public Overloads Function Generate(aContext As PlateFullDTO, aRndvPlt As RndvPlt, aReferenceDate As DateTimeOffset?) As String
             Dim mask As String = Nothing
 

@@ -13,6 +13,13 @@ Public Class RequestTemplateCodeGenerator
         MyBase.New(aSession)
     End Sub
 
+    ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+    Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+        Get
+            Return RnD.Common.Enums.ObjectType.RequestTemplate
+        End Get
+    End Property
+
     ''' <summary>
     ''' With no reference date, Nothing is passed on to the two-argument overload.
     ''' </summary>

@@ -12,6 +12,13 @@ Namespace Sample
             MyBase.New(aSession)
         End Sub
 
+        ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+        Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+            Get
+                Return RnD.Common.Enums.ObjectType.Sample
+            End Get
+        End Property
+
         ''' <summary>
         ''' Code mask based on compound. Currently not used, therefore in cater for 
         ''' potential future change the base code mask is first tried and if that fails

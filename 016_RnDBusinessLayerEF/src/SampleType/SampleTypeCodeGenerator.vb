@@ -9,6 +9,13 @@ Namespace SampleType
             MyBase.New(aSession)
         End Sub
 
+        ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+        Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+            Get
+                Return RnD.Common.Enums.ObjectType.SampleType
+            End Get
+        End Property
+
         ''' <summary>
         ''' Codes follow this class's UNIQUE_CODE_MASK, and the reference date is passed on
         ''' unchanged even when omitted.

@@ -17,6 +17,13 @@ Namespace Workflow
             MyBase.New(aSession)
         End Sub
 
+        ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+        Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+            Get
+                Return RnD.Common.Enums.ObjectType.Workflow
+            End Get
+        End Property
+
         ''' <summary>
         ''' Workflow codes always use the predefined mask, so callers cannot supply their own. The
         ''' mask is logged before generating.

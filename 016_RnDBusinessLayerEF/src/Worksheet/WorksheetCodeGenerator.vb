@@ -15,8 +15,15 @@ Public Class WorksheetCodeGenerator
     MyBase.New(aSession)
   End Sub
 
+  ''' <summary>The object type whose default unique code mask UNIQUE_CODE_MASK reads.</summary>
+  Protected Overrides ReadOnly Property DefaultMaskFor As RnD.Common.Enums.ObjectType
+      Get
+          Return RnD.Common.Enums.ObjectType.Worksheet
+      End Get
+  End Property
 
-  Public Function Generate(ByVal aContext As WorksheetFullDTO, aRndvWt As RndvWt, ByVal aReferenceDate As DateTimeOffset?) As String
+
+  Public Overloads Function Generate(ByVal aContext As WorksheetFullDTO, aRndvWt As RndvWt, ByVal aReferenceDate As DateTimeOffset?) As String
     Dim msk As String = Nothing
     ' If the worksheet type's mask succeeds, msk already holds the finished code and is returned
     ' unchanged.
