@@ -139,7 +139,7 @@ Partial Public Class FormulationMaterials
         For Each lChild In aMaterial.Children
             lChild.Level = aMaterial.Level + 1
             lChild.Parent = aMaterial.MaterialUniqueID
-            lChild.ParentObject = aMaterial
+            lChild.Parent = aMaterial
             UpdateChildLevels(lChild)
         Next
     End Sub

@@ -87,7 +87,7 @@ Namespace Formulation
                 aMaterialToAdd.Parent = aParentMaterial.MaterialUniqueID
 
                 ' Set reference to the parent material
-                aMaterialToAdd.ParentObject = aParentMaterial
+                aMaterialToAdd.Parent = aParentMaterial
 
                 ' Apply the same request reference to new material
                 aMaterialToAdd.Request = aParentMaterial.Request

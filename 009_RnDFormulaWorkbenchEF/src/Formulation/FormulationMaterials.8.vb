@@ -86,7 +86,7 @@ Partial Public Class FormulationMaterials
             SetSpecificationStatus(aParentMaterial)
         End If
         For Each childMaterial In aParentMaterial.Children
-            childMaterial.ParentObject = aParentMaterial
+            childMaterial.Parent = aParentMaterial
             BuildMaterialHierarchy(childMaterial, aMaterials, aSetStatus)
         Next
         QuantityCalculator.ResumeCalculations()
@@ -219,7 +219,7 @@ Partial Public Class FormulationMaterials
                     aNewMaterial.Quantity = 0
                 End If
             End If
-            aNewMaterial.ParentObject = aParentMaterial
+            aNewMaterial.Parent = aParentMaterial
             ' Counts only children with a nonzero ID. For example, 3 saved children give order 40.
             aNewMaterial.Order = aParentMaterial.Children.Where(Function(x) x.MaterialUniqueID <> 0).Count * 10 + 10
             SetLevelForMaterialHierarchy(aNewMaterial, aParentMaterial.Level + 1)

@@ -26,7 +26,7 @@ Partial Public Class FormulationMaterials
         Dim lMaterialId As Decimal = aToRemove.First()
         Dim lMaterialIndex = aParentMaterial.Children.FindIndex(Function(material) material.MaterialUniqueID = lMaterialId)
 
-        aLevelMaterial.ParentObject = aParentMaterial
+        aLevelMaterial.Parent = aParentMaterial
         aLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
         SetLevelForMaterialHierarchy(aLevelMaterial, aParentMaterial.Level + 1)
         aLevelMaterial.Request = aParentMaterial.Request
@@ -53,7 +53,7 @@ Partial Public Class FormulationMaterials
         ' An empty description falls back to the material value.
         lLevelMaterial.Description = If(String.IsNullOrEmpty(aBomHeader.Description), aBomHeader.MaterialValue, aBomHeader.Description)
         lLevelMaterial.Unit = aBomHeader.Unit
-        lLevelMaterial.ParentObject = aParentMaterial
+        lLevelMaterial.Parent = aParentMaterial
         lLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
         ' The quantity is taken from the selected children before AttachMaterialsToLevelMaterial
         ' moves them under the new level.
@@ -72,7 +72,7 @@ Partial Public Class FormulationMaterials
     End Function
 
     Private Sub AttachMaterialsToLevelMaterial(aLevelMaterial As FormulationMaterialDTO, aParentMaterial As FormulationMaterialDTO, aSelectedMaterials As List(Of Decimal))
-        aLevelMaterial.ParentObject = aParentMaterial
+        aLevelMaterial.Parent = aParentMaterial
         aLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
         aLevelMaterial.Level = aParentMaterial.Level + 1
         aLevelMaterial.Request = aParentMaterial.Request
@@ -103,7 +103,7 @@ Partial Public Class FormulationMaterials
         lOrder = 0
         For Each lChildMaterial In aLevelMaterial.Children
             lOrder += 10
-            lChildMaterial.ParentObject = aLevelMaterial
+            lChildMaterial.Parent = aLevelMaterial
             lChildMaterial.Parent = aLevelMaterial.MaterialUniqueID
             lChildMaterial.Order = lOrder
             ' The moved children drop one level deeper, and so do all of their descendants.

@@ -130,16 +130,16 @@ Namespace Formulation
       ' A root material (Parent = 0) has no siblings to balance, so a change to it triggers
       ' nothing here.
       If aResultMat.Parent = 0 Then Return
-      If aResultMat.ParentObject Is Nothing Then Return
+      If aResultMat.Parent Is Nothing Then Return
 
       ' This must run before the flag is set, because AdjustMakeUpMaterial returns immediately
       ' while a calculation is in process.
-      Call AdjustMakeUpMaterial(aResultMat.ParentObject)
+      Call AdjustMakeUpMaterial(aResultMat.Parent)
 
       CalculationInProcess = True
-      CalculateMaterialRolledUpQuantities(aResultMat.ParentObject, False)
-      CalculateRelativeQuantities(aResultMat.ParentObject, False)
-      CalculateReScaledQuantities(aResultMat.ParentObject)
+      CalculateMaterialRolledUpQuantities(aResultMat.Parent, False)
+      CalculateRelativeQuantities(aResultMat.Parent, False)
+      CalculateReScaledQuantities(aResultMat.Parent)
       CalculationInProcess = False
     End Sub
 
@@ -238,9 +238,9 @@ Namespace Formulation
 
       Dim lRes As FormulationMaterialDTO
       ' A material whose Parent is 0, or whose ParentObject is not loaded, is treated as the root.
-      If aResultMat.Parent <> 0 AndAlso aResultMat.ParentObject IsNot Nothing Then
+      If aResultMat.Parent <> 0 AndAlso aResultMat.Parent IsNot Nothing Then
         ' root material gesucht.. weiterlaufen
-        lRes = GetRootMaterial(aResultMat.ParentObject)
+        lRes = GetRootMaterial(aResultMat.Parent)
       Else
         lRes = aResultMat
       End If

@@ -60,6 +60,10 @@ Namespace Belmebex.Model
         ''' has been assigned.
         ''' </summary>
         Public Property Sequence As Decimal? Implements IDTOWithSequence.Sequence
+        ''' <summary>
+        ''' The component's place in its list (ORDER_NUMBER); Nothing sorts first.
+        ''' </summary>
+        Public Property OrderNumber As Decimal?
 
         Public Property LifecycleVersion As Decimal? Implements IDTOWithLifecycle.LifecycleVersion
 

@@ -20,6 +20,10 @@ Namespace FWB.Model
         Public Property ParentIdentifier As Decimal?
         Public Property Sequence As Decimal? Implements IDTOWithSequence.Sequence
         ''' <summary>
+        ''' The component's place in its list (ORDER_NUMBER); Nothing sorts first.
+        ''' </summary>
+        Public Property OrderNumber As Decimal?
+        ''' <summary>
         ''' Set by the initializer, so JSON without a Format keeps "F.3" rather than Nothing.
         ''' </summary>
         Public Property Format As String = "F.3"
