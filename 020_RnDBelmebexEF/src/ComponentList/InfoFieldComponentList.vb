@@ -120,7 +120,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
                                      ByVal aOldComponentList As ComponentListFullDTO) As Boolean Implements IInfoFieldComponentList.UpdateComponents
 
         Dim vComponentList As ComponentListFullDTO
-        Dim vSpecificationInfoField As Model.EF.SpecificationInfoItemRecord
+        Dim vSpecificationInfoField As Model.EF.RndvSpIi
         Dim vSpecificationInfoFieldComponent As Model.EF.RndvSpIiComp
         Dim vCompareLogic As CompareLogic
         Dim lResult As ComparisonResult

@@ -117,7 +117,7 @@ Public Class SpecificationComponentAttributes
         ' title.
         If lComponent IsNot Nothing Then
 
-            Dim compSub As Model.EF.SpecificationInfoItemRecord =
+            Dim compSub As Model.EF.RndvSpIi =
                 Session.Context.RndvSpIi.FindFast(lComponent.SP, lComponent.SP_VERSION, lComponent.IC, lComponent.ICNODE, lComponent.IINODE)
 
             lReturn.Add("COMP_SHORT_DESC", lComponent.SHORT_DESC)

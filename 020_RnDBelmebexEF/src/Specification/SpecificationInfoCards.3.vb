@@ -71,7 +71,7 @@ Partial Public Class SpecificationInfoCards
     Public Function UpdateInfoFields(aInfoFields As List(Of InfoFieldDTO), aInfoCardId As Decimal, aInfoCardNode As Decimal, aParentId As Decimal, Optional aParentVersion As Decimal = Nothing) As List(Of InfoFieldDTO) Implements ISpecificationInfoCards.UpdateInfoFields
         Dim lInfoCard As SpecificationInfoCardRecord = Me.Session.Context.RndvSpIc.FindFast(aParentId, aParentVersion, aInfoCardId, aInfoCardNode)
         ' A protected card is rejected before any field is created, changed or deleted.
-        If lInfoCard.IS_PROTECTED = RnD.Common.Enums.ThreeState.[True] Then
+        If lInfoCard.IS_PROTECTED = RnD.Common.Enums.ThreeState.Yes Then
             Throw New BusinessException(GetTranslatedException("InfoCardProtected"))
         End If
 

@@ -33,7 +33,7 @@ Namespace Specification
         Private Sub MergeSimpleInfoFieldValues(lSource As SpecificationInfoItemRecord, lTarget As SpecificationInfoItemRecord, lTargetDto As InfoFieldFullDTO)
             ' A protected field is skipped only when it already holds a value. A protected field
             ' with an empty value is still overwritten.
-            If ((lTarget.IS_PROTECTED = ThreeState.[True]) AndAlso Not String.IsNullOrEmpty(lTarget.IIVALUE)) Then
+            If ((lTarget.IS_PROTECTED = ThreeState.Yes) AndAlso Not String.IsNullOrEmpty(lTarget.IIVALUE)) Then
                 Return
             End If
             Dim targetType As Type = lTarget.[GetType]()
@@ -52,7 +52,7 @@ Namespace Specification
 
         Private Sub MergeInfoCardStandardProperties(lSource As SpecificationInfoCardRecord, lTarget As SpecificationInfoCardRecord, lTargetDto As InfoCardFullDTO)
             ' A protected card is never changed, whatever its values.
-            If lTarget.IS_PROTECTED = ThreeState.[True] Then
+            If lTarget.IS_PROTECTED = ThreeState.Yes Then
                 Return
             End If
             Dim targetType As Type = lTarget.[GetType]()

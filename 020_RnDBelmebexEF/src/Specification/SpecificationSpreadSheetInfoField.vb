@@ -9,7 +9,7 @@ Namespace Specification
     ''' validations.
     ''' </summary>
     Public Class SpecificationSpreadSheetInfoField
-        Inherits RnD.BusinessLayer.EF.SpreadSheet.OperationalSpreadSheetBase(Of Model.EF.SpecificationInfoItemRecord, Model.EF.RndvSpIiSpreadSheet, Model.EF.RndvSpIiSpreadSheetCell)
+        Inherits RnD.BusinessLayer.EF.SpreadSheet.OperationalSpreadSheetBase(Of Model.EF.RndvSpIi, Model.EF.RndvSpIiSpreadSheet, Model.EF.RndvSpIiSpreadSheetCell)
         Implements BusinessLayer.Interfaces.Belmebex.Specifications.ISpecificationSpreadSheetInfoField
 
         Private mInfoFieldSpreadSheet As BusinessLayer.EF.SpreadSheet.InfoFieldSpreadSheet
@@ -47,7 +47,7 @@ Namespace Specification
                                                                                                                      x.IC = aCell.IC AndAlso
                                                                                                                      x.IINODE = aCell.IINODE AndAlso
                                                                                                                      x.ID = aCell.SS_ID)
-            Dim lIi As Model.EF.SpecificationInfoItemRecord = Nothing
+            Dim lIi As Model.EF.RndvSpIi = Nothing
             If lParent IsNot Nothing Then
                 lIi = Session.Context.RndvSpIi.FirstOrDefault(Function(x) x.SP = lParent.SP AndAlso
                                                                   x.SP_VERSION = lParent.SP_VERSION AndAlso
@@ -78,7 +78,7 @@ Namespace Specification
         End Function
 
         Friend Overloads Sub Create(ByVal aSpreadSheet As BusinessLayer.Interfaces.Model.SpreadSheet.SpreadSheetDTO,
-                                    ByVal aParent As Model.EF.SpecificationInfoItemRecord)
+                                    ByVal aParent As Model.EF.RndvSpIi)
             If aSpreadSheet Is Nothing Then Exit Sub
             ' Clearing the ID makes the base treat the sheet as new. This changes the caller's
             ' DTO.
