@@ -80,7 +80,7 @@ Namespace EventTemplate
 
             ' The audit label is fixed and ignores aEntityObject. Every attribute update on an
             ' event template is recorded under the same label.
-            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateProperties)}
+            Return New AttributeAuditDetails() With {.What = What.EventTemplateProperties.GetDescription()}
 
         End Function
 
@@ -94,7 +94,7 @@ Namespace EventTemplate
         ''' <param name="aEntityObject"></param>
         Protected Friend Overrides Function GetAddedState(ByVal aEntityObject As Object) As AttributeAuditDetails
 
-            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateAttributeAdded)}
+            Return New AttributeAuditDetails() With {.What = What.EventTemplateAttributeAdded.GetDescription()}
 
         End Function
 
@@ -108,7 +108,7 @@ Namespace EventTemplate
         ''' <param name="aEntityObject"></param>
         Protected Friend Overrides Function GetDeletedState(ByVal aEntityObject As Object) As AttributeAuditDetails
 
-            Return New AttributeAuditDetails() With {.What = GetDescription(What.EventTemplateAttributeDeleted)}
+            Return New AttributeAuditDetails() With {.What = What.EventTemplateAttributeDeleted.GetDescription()}
 
         End Function
 

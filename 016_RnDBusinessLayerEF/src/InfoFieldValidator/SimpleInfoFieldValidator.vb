@@ -13,6 +13,8 @@ Namespace InfoFieldValidator
         Inherits InfoFieldValidatorBase
         Implements IInfoFieldValidator
 
+        Private mOldValue As String
+
         Public Sub New(aInfoField As InfoFieldFullDTO, aParent As IHasInfoCards, aInfoFieldBusinessObj As InfoField.InfoField)
             MyBase.New(aInfoField, aParent, aInfoFieldBusinessObj)
         End Sub

@@ -148,6 +148,9 @@ Namespace SendEmail
           End If
       End Sub
 
+      Private Const MailPriorityHigh As String = "high"
+      Private Const MailPriorityLow As String = "low"
+
       Private Function GetMailPriority(aPriorityConfig As String) As MailPriority
         ' Only lowercase constants can match here; unknown values give Normal, and Nothing throws.
         aPriorityConfig = aPriorityConfig.ToLower()
