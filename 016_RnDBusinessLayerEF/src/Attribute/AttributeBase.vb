@@ -81,5 +81,38 @@ Namespace Attribute
             aAttributeEntity.SetAuditWhatDescription(aAttributeEntity.WHAT, Session, Nothing, lValues)
         End Sub
 
+        ''' <summary>
+        ''' Throws when an attribute whose definition requires a comment gets a value other than the non-blank one
+        ''' stored, without a comment (as the info fields' CheckCommentRequired). T is the attribute rows' entity;
+        ''' a row is read, untracked, by its key: the parent id, then the helper's PathIds.
+        ''' </summary>
+        Friend Sub CheckCommentRequired(Of T As {Class, IAttributeEntity})(aAttributes As List(Of AttributeHelper), aParentId As Decimal?)
+            If aAttributes Is Nothing OrElse Not aAttributes.Any OrElse Not aParentId.HasValue Then Return
+            For Each lAttribute In aAttributes.Where(Function(x) String.IsNullOrWhiteSpace(x.Comment))
+                Dim lDefinition = Session.Context.RndvAu.FindFast(Session.Context, lAttribute.AttributeId, lAttribute.AttributeVersion)
+                If lDefinition Is Nothing OrElse lDefinition.COMMENT_REQUIRED <> Global.RnD.Common.Enums.NullableBool.True Then Continue For
+                Dim lKeys As New List(Of Object) From {aParentId.Value}
+                lKeys.AddRange(lAttribute.PathIds.Cast(Of Object))
+                Dim lStored = Session.Context.Set(Of T)().FindAsNoTracking(Session, lKeys.ToArray)
+                If lStored IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(lStored.VALUE) AndAlso lStored.VALUE <> lAttribute.Value Then
+                    Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("AttributeComment"), lDefinition.SHORT_DESC))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Copies the attribute rows aPredicate selects to the parent aDestinationId (same attributes, sequences
+        ''' and values) as new rows of the context, and gives them as DTOs.
+        ''' </summary>
+        Friend Function CopyAttributes(Of T As {Class, IAttributeEntity})(aDbSet As DbSet(Of T), aPredicate As Linq.Expressions.Expression(Of Func(Of T, Boolean)), aDestinationId As Decimal) As List(Of BusinessLayer.Interfaces.Model.AttributeDTO)
+            Dim lResult As New List(Of BusinessLayer.Interfaces.Model.AttributeDTO)
+            For Each lAttribute In aDbSet.AsNoTracking.Where(aPredicate).ToList
+                lAttribute.ROOT_PARENT_ID = aDestinationId
+                aDbSet.AddFast(Session.Context, lAttribute)
+                lResult.Add(GetAssociatedAttributeEntity(Session.Context.RndvAu.FindFast(Session.Context, lAttribute.AU, lAttribute.AU_VERSION), lAttribute))
+            Next
+            Return lResult
+        End Function
+
     End Class
 End Namespace
