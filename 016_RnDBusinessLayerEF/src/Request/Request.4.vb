@@ -167,7 +167,7 @@ Partial Friend Class Request
                     .Value = lAu.Value,
                     .PathIds = New Decimal() {lAu.ID.Value, If(lAu.Sequence.HasValue, lAu.Sequence.Value, 0D), lAu.ObjectVersion.Value}
                     }).ToList()
-            Attributes.CheckCommentRequired(Of Model.EF.RndvRqAu)(lAttributeHelpers, aRequestId)
+            Attributes.CheckCommentRequired(Of RndvRqAu)(lAttributeHelpers, aRequestId)
         End If
 
         If Not aRequest.Samples Is Nothing Then
