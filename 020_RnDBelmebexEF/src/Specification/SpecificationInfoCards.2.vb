@@ -44,7 +44,7 @@ Namespace Specification
                 ' The base ParentType and ParentObject are set again for each card, so
                 ' FillValueList sees that card's own parent specification.
                 MyBase.ParentType = HasInfoCardsAndAttributesImplementations.SPECIFICATION
-                MyBase.ParentObject = GetSpecificationInfoCardParentObject(lInfoCard.ParentID, lInfoCard.ParentVersion)
+                MyBase.ParentObject = GetSpecificationInfoCardParentObject(lInfoCard.ParentID, lInfoCard.Version)
                 MyBase.FillValueList(lInfoCard.InfoFields)
             Next
             ' The list is already loaded, so further LINQ on the result runs in memory and does
@@ -124,7 +124,7 @@ Namespace Specification
             End If
 
             For lIndex As Integer = 0 To lNewInfoCardsDTOsCount - 1
-                Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, aNewInfoCardDTOs(lIndex).ParentID, aNewInfoCardDTOs(lIndex).ParentVersion, aNewInfoCardDTOs(lIndex).ID, aNewInfoCardDTOs(lIndex).InfoCardNodeNumber)
+                Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, aNewInfoCardDTOs(lIndex).ParentID, aNewInfoCardDTOs(lIndex).Version, aNewInfoCardDTOs(lIndex).ID, aNewInfoCardDTOs(lIndex).InfoCardNodeNumber)
 
                 ' New and old cards are paired by index, so the old list must hold at least as
                 ' many entries as the new one, in the same order. A Nothing list on either side

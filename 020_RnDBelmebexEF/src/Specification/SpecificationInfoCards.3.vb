@@ -150,8 +150,8 @@ Partial Public Class SpecificationInfoCards
                                                                                x.InfoCardNodeNumber = lComparedInfoCard.InfoCardNodeNumber).FirstOrDefault
             If lMatched IsNot Nothing Then
                 lMatchedInfoCards.Add(New SpecificationInfoCardCompare() With {
-                                      .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.ParentVersion),
-                                      .OriginalInfoCard = New SpecificationInfoCardKeys(lMatched.ID, lMatched.InfoCardNodeNumber, lMatched.ParentID, lMatched.ParentVersion),
+                                      .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.Version),
+                                      .OriginalInfoCard = New SpecificationInfoCardKeys(lMatched.ID, lMatched.InfoCardNodeNumber, lMatched.ParentID, lMatched.Version),
                                       .Difference = False
                                   })
                 aOriginalInfoCards.Remove(lMatched)
@@ -161,8 +161,8 @@ Partial Public Class SpecificationInfoCards
                 ' by ID and matching falls through to TAG.
                 If lMatchingInfoProfiles IsNot Nothing AndAlso lMatchingInfoProfiles.Count = 1 Then
                     lMatchedInfoCards.Add(New SpecificationInfoCardCompare() With {
-                                      .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.ParentVersion),
-                                      .OriginalInfoCard = New SpecificationInfoCardKeys(lMatchingInfoProfiles.First.ID, lMatchingInfoProfiles.First.InfoCardNodeNumber, lMatchingInfoProfiles.First.ParentID, lMatchingInfoProfiles.First.ParentVersion),
+                                      .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.Version),
+                                      .OriginalInfoCard = New SpecificationInfoCardKeys(lMatchingInfoProfiles.First.ID, lMatchingInfoProfiles.First.InfoCardNodeNumber, lMatchingInfoProfiles.First.ParentID, lMatchingInfoProfiles.First.Version),
                                       .Difference = False
                                       })
                     aOriginalInfoCards.Remove(lMatchingInfoProfiles.First)
@@ -170,7 +170,7 @@ Partial Public Class SpecificationInfoCards
                     Dim lMatchOnTag = aOriginalInfoCards.Where(Function(x) x.TAG = lComparedInfoCard.TAG).FirstOrDefault
                     If lMatchOnTag IsNot Nothing Then
                         lMatchedInfoCards.Add(New SpecificationInfoCardCompare() With {
-                                   .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.ParentVersion),
+                                   .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.Version),
                                    .OriginalInfoCard = New SpecificationInfoCardKeys(lMatchOnTag.ID, lMatchOnTag.InfoCardNodeNumber, lMatchOnTag.ParentID, lMatchOnTag.ParentVersion),
                                    .Difference = False
                                    })

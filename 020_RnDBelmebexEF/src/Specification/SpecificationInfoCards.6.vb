@@ -26,7 +26,7 @@ Namespace Specification
             Dim lExistingAttributes = aSourceRndvSpIc.RndvSpIcAus.ToList
             Dim lNewEntities = (From x In Session.Context.ChangeTracker.Entries(Of RndvSpIcAu)
                                 Where x.Entity.SP = aTargetInfoCardDto.ParentID AndAlso
-                                      x.Entity.SP_VERSION = aTargetInfoCardDto.ParentVersion AndAlso
+                                      x.Entity.SP_VERSION = aTargetInfoCardDto.Version AndAlso
                                       x.Entity.IC = aTargetInfoCardDto.ID AndAlso
                                       x.Entity.ICNODE = aTargetInfoCardDto.InfoCardNodeNumber
                                 Select x.Entity).ToList
@@ -57,7 +57,7 @@ Namespace Specification
                 Else
                     Dim lExistingDTO As AttributeDTO = AttributeAssembler.Map(lExisting)
                     lExistingDTO.ParentId = aTargetInfoCardDto.ParentID
-                    lExistingDTO.ParentVersion = aTargetInfoCardDto.ParentVersion
+                    lExistingDTO.ParentVersion = aTargetInfoCardDto.Version
                     lExistingDTO.SecondaryParentId = aTargetInfoCardDto.ID
                     ' Throws if the target card has no node number.
                     lExistingDTO.ParentNode = aTargetInfoCardDto.InfoCardNodeNumber.Value
@@ -82,7 +82,7 @@ Namespace Specification
         Private Sub MergeSpecificationInfoCardAccessRights(ByVal aOldSpecInfoCard As SpecificationInfoCardRecord, ByVal aNewSpecInfoCard As InfoCardFullDTO)
 
             ' Both CType conversions throw if the DTO's ID or node number is Nothing.
-            Dim lNewSpecInfoCard = Session.Context.RndvSpIc.FindFast(Session.Context, aNewSpecInfoCard.ParentID, aNewSpecInfoCard.ParentVersion, _
+            Dim lNewSpecInfoCard = Session.Context.RndvSpIc.FindFast(Session.Context, aNewSpecInfoCard.ParentID, aNewSpecInfoCard.Version, _
                                                                                       CType(aNewSpecInfoCard.ID, Decimal), CType(aNewSpecInfoCard.InfoCardNodeNumber, Decimal))
             Dim lEventParam As CustomKeyValuePair(Of String, Object)() = {New CustomKeyValuePair(Of String, Object)("SourceSpecId", aOldSpecInfoCard.SP), _
                                                                           New CustomKeyValuePair(Of String, Object)("SourceSpecVersion", aOldSpecInfoCard.SP_VERSION), _
