@@ -24,7 +24,7 @@ Namespace ContextKeys
 		''' Copies only the five keys. CONTEXT is set by each public overload before it calls this
 		''' one.
 		''' </summary>
-		Private Shared Sub MapTypes(ByRef aSource As IHasContextKeys, aDestination As IHasContextKeys)
+		Private Shared Sub MapTypes(aSource As IHasContextKeys, aDestination As IHasContextKeys)
 			aDestination.CONTEXT_KEY1 = aSource.CONTEXT_KEY1
 			aDestination.CONTEXT_KEY2 = aSource.CONTEXT_KEY2
 			aDestination.CONTEXT_KEY3 = aSource.CONTEXT_KEY3

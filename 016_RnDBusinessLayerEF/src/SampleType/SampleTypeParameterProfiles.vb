@@ -28,7 +28,7 @@ Namespace SampleType
 
 #Region " Members "
 
-        Private Shared ReadOnly mLogger As LorriVio.Logger.LogManager = LorriVio.Logger.LogManager.GetLogger(GetType(SampleTypeParameterProfiles))
+        Private Shared ReadOnly mLogger As LorriVio.Logger.ILog = LorriVio.Logger.LogManager.GetLogger(GetType(SampleTypeParameterProfiles))
         Private mSampleTypeParameterProfileAttributes As SampleTypeParameterProfileAttributes
         Private mContextKey As ContextKeys.ContextKey
 
