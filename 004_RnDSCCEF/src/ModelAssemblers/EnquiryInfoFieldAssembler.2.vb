@@ -37,7 +37,7 @@ Public Class EnquiryInfoFieldAssembler
         aDTO.InfoFieldClass = aRndvEnIi.II_CLASS
         aDTO.LogHistory = aRndvEnIi.LOG_HS
         aDTO.Active = aRndvEnIi.ACTIVE
-        aDTO.LifeCycleID = aRndvEnIi.LC
+        aDTO.LifeCycle = aRndvEnIi.LC
         aDTO.LifeCycleVersion = aRndvEnIi.LC_VERSION
         aDTO.Status = aRndvEnIi.SS
         aDTO.CommentRequired = aRndvEnIi.COMMENT_REQUIRED
@@ -122,7 +122,7 @@ Public Class EnquiryInfoFieldAssembler
         aDestination.DSP_ROWS = aSource.DisplayRows
         aDestination.II_CLASS = aSource.InfoFieldClass
         aDestination.ACTIVE = aSource.Active
-        aDestination.LC = aSource.LifeCycleID
+        aDestination.LC = aSource.LifeCycle
         aDestination.LC_VERSION = aSource.LifeCycleVersion
         aDestination.SS = aSource.Status
         aDestination.IDENTIFIER = aSource.Identifier

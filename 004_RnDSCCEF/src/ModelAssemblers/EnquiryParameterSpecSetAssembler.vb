@@ -44,7 +44,7 @@ Namespace ModelAssemblers
       lDest.SecondaryParentId = aSource.IC
       lDest.SecondaryParentSequence = aSource.IINODE
       lDest.ParameterNode = aSource.PR_SEQ
-      lDest.Version = aSource.AU_VERSION
+      lDest.ObjectVersion = aSource.AU_VERSION
       lDest.Value = aSource.VALUE
       lDest.Sequence = aSource.AUSEQ
 

@@ -260,7 +260,7 @@ Namespace Formulation
                 .MaterialUniqueID = aMat.MaterialUniqueID
                 ' ID and Version must have values; reading Value on an empty Nullable throws.
                 .AttributeId = aAttributeFromSpec.ID.Value
-                .AttributeVersion = aAttributeFromSpec.Version.Value
+                .AttributeVersion = aAttributeFromSpec.ObjectVersion.Value
                 ' The new sequence is the highest sequence already in the list plus one, or 1 for
                 ' an empty list. Example: 1, 2, 5 gives 6. The attribute must be added to
                 ' aMaterial.Attributes before the next one is built, or two attributes get the

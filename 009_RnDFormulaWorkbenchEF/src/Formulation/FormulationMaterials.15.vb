@@ -53,7 +53,7 @@ Namespace Formulation
         .MaterialUniqueID = aMat.MaterialUniqueID
         ' Throws if the definition has no ID or Version.
         .AttributeId = aAttributeDefinition.ID.Value
-        .AttributeVersion = aAttributeDefinition.Version.Value
+        .AttributeVersion = aAttributeDefinition.ObjectVersion.Value
         ' Next sequence is the highest existing one plus 1, so gaps are never reused: sequences 1,
         ' 2, 5 give 6. A material with no attributes starts at 1.
         .AttributeSequence = If(aMat.Attributes.Count <> 0, aMat.Attributes.Max(Function(x) x.AttributeSequence) + 1D, 1D)

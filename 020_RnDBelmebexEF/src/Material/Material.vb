@@ -620,7 +620,7 @@ Public Class Material
                     .Attributes = aSource.RndvMaterialAu.Where(Function(au) attributeIds.Contains(au.AU)).OrderBy(Function(au) au.VALUE).Select(Function(au) New AttributeDTO With {
                         .ParentId = aSource.MA,
                         .ID = au.AU,
-                        .Version = au.AU_VERSION,
+                        .ObjectVersion = au.AU_VERSION,
                         .Value = au.VALUE,
                         .Description = If(au.RndvAu Is Nothing, Nothing, au.RndvAu.DESCRIPTION),
                         .IsProtected = If(au.RndvAu Is Nothing, ThreeState.No, au.RndvAu.IS_PROTECTED),

@@ -90,7 +90,7 @@ Public Class SpecificationInfoCardAssembler
                     .ParentId = aSpIc.IC,
                     .ParentNode = aSpIc.ICNODE,
                     .ID = lAu.AU,
-                    .Version = lAu.AU_VERSION,
+                    .ObjectVersion = lAu.AU_VERSION,
                     .Sequence = lAu.AUSEQ,
                     .Value = lAu.VALUE,
                     .Description = If(lAu.RndvAu Is Nothing, "", lAu.RndvAu.DESCRIPTION),

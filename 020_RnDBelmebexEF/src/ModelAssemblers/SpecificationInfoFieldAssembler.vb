@@ -38,7 +38,7 @@ Namespace ModelAssemblers
             lDto.InfoFieldClass = aRndvSpIi.II_CLASS
             lDto.LogHistory = aRndvSpIi.LOG_HS
             lDto.Active = aRndvSpIi.ACTIVE
-            lDto.LifeCycleID = aRndvSpIi.LC
+            lDto.LifeCycle = aRndvSpIi.LC
             lDto.LifeCycleVersion = aRndvSpIi.LC_VERSION
             lDto.Status = aRndvSpIi.SS
             lDto.CommentRequired = aRndvSpIi.COMMENT_REQUIRED
@@ -142,7 +142,7 @@ Namespace ModelAssemblers
             aDestination.DSP_ROWS = aSource.DisplayRows
             aDestination.II_CLASS = aSource.InfoFieldClass
             aDestination.ACTIVE = aSource.Active
-            aDestination.LC = aSource.LifeCycleID
+            aDestination.LC = aSource.LifeCycle
             aDestination.LC_VERSION = aSource.LifeCycleVersion
             aDestination.SS = aSource.Status
             aDestination.IDENTIFIER = aSource.Identifier

@@ -95,7 +95,7 @@ Namespace Specification
             ' spec attribute itself is changed, so the caller's list sees the merged value.
             For Each specAttribute In aSpecAttributes
                 ' Based on over spec values
-                Dim bomItemAttribute = aBomItemAttributes.FirstOrDefault(Function(x) x.ID.Value = specAttribute.ID.Value AndAlso x.Version.Value = specAttribute.Version.Value)
+                Dim bomItemAttribute = aBomItemAttributes.FirstOrDefault(Function(x) x.ID.Value = specAttribute.ID.Value AndAlso x.ObjectVersion.Value = specAttribute.ObjectVersion.Value)
                 If bomItemAttribute IsNot Nothing Then
                     If Not String.IsNullOrEmpty(bomItemAttribute.Value) Then
                         ' Use smartpart attribute.

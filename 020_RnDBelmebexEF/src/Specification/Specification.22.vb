@@ -198,7 +198,7 @@ Partial Public Class Specification
         Dim addedAttribute As New AttributeDTO() With
             {
               .ID = sourceAttribute.AU,
-              .Version = sourceAttribute.AU_VERSION
+              .ObjectVersion = sourceAttribute.AU_VERSION
             }
 
         addedAttributes.Add(addedAttribute)
