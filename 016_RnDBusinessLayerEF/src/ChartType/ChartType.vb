@@ -325,7 +325,7 @@ Partial Public Class ChartType
     End Using
     ' Every inserted row starts in status 1000003 and takes its modify and active flags, whatever
     ' the DTO carried. Single throws if that status row is absent.
-    Dim lSs As RndvSs = Session.Context.RndvSs.Where((Function(lState) lState.SS = 1000003D)).Select(Function(lState) lState).Single()
+    Dim lSs As RndvSs = Session.Context.RndvSs.Where(Function(lState) lState.SS = 1000003D).Select(Function(lState) lState).Single()
 
 
     lNewChartTypeEntity.ALLOW_MODIFY = lSs.ALLOW_MODIFY

@@ -103,7 +103,7 @@ Namespace EquipmentType
             End If
             ' The comparison runs after the sequence step, so sequence changes made there count as
             ' differences and trigger a save.
-            If CompareObjectsUtils.GetObjectComparer(Nothing).Compare(aNewEquipments, aOldEquipments).Differences.Any() Then
+            If CompareObjectsUtils.GetObjectComparer().Compare(aNewEquipments, aOldEquipments).Differences.Any() Then
                 Save(aNewEquipments, aOldEquipments)
                 Return True
             Else

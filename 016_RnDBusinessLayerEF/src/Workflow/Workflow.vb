@@ -27,7 +27,7 @@ Public Partial Class Workflow
 #Region "Properties"
 #Region "Assemblers"
     Private mAssembler As ModelAssemblers.WorkflowAssembler
-    Public ReadOnly Property Assembler As ModelAssemblers.WorkflowAssembler Implements IWorkflow.Assembler
+    Public ReadOnly Property Assembler As ModelAssemblers.WorkflowAssembler
         Get
             If mAssembler Is Nothing Then
                 mAssembler = New ModelAssemblers.WorkflowAssembler()
@@ -37,8 +37,7 @@ Public Partial Class Workflow
     End Property
 
     Private _mWorkflowInfoFieldAssembler As ModelAssemblers.WorkflowInfoFieldAssembler
-    Public ReadOnly Property WorkflowInfoFieldAssembler As ModelAssemblers.WorkflowInfoFieldAssembler _
-        Implements IWorkflow.WorkflowInfoFieldAssembler
+    Public ReadOnly Property WorkflowInfoFieldAssembler As ModelAssemblers.WorkflowInfoFieldAssembler
         Get
             If _mWorkflowInfoFieldAssembler Is Nothing Then
                 _mWorkflowInfoFieldAssembler = New ModelAssemblers.WorkflowInfoFieldAssembler()
