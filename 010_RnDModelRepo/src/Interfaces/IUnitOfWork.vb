@@ -303,6 +303,12 @@ Namespace Interfaces
         Function GetSequence(Of T As IHasSequence)() As Decimal
 
         ''' <summary>
+        ''' The repository of any entity type, for callers that hold the type only as a type parameter
+        ''' (the glossary synchronisation's transfer objects).
+        ''' </summary>
+        Function GetRepository(Of T As {Class, IEntity})() As IRepository(Of T)
+
+        ''' <summary>
         ''' There is no parameterless overload here, so every save made through this interface has
         ''' to supply a reason string.
         ''' </summary>

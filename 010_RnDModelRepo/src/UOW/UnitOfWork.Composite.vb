@@ -2370,6 +2370,10 @@ Namespace UOW
 
 #Region "METHODS"
 
+    Public Function GetRepository(Of T As {Class, IEntity})() As IRepository(Of T) Implements IUnitOfWork.GetRepository
+      Return New Repositories.GenericRepository(Of T)(mContext)
+    End Function
+
     ''' <summary>
     ''' Returns the next value of the sequence keyed by the entity type T. The database call is made
     ''' at once, not deferred to SaveChanges.

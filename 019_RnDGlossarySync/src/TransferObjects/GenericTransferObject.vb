@@ -18,7 +18,7 @@ Namespace TransferObjects
     ''' Base for copying one record of type T from a source to a target database. Each side's record
     ''' is found through a query built once and a result loaded once.
     ''' </summary>
-    Public MustInherit Class GenericTransferObject(Of T As IEntity)
+    Public MustInherit Class GenericTransferObject(Of T As {Class, IEntity})
         Implements ITransferObject
 
         ''' <summary>
@@ -135,14 +135,36 @@ Namespace TransferObjects
             End Get
         End Property
 
-        Protected MustOverride Function GetLocalQueryableTargetObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
-        Protected MustOverride Function GetQueryableSourceObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
+        Protected Overridable Function GetLocalQueryableTargetObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
+            Return WhereSyncObject(aUnitOfWork.GetRepository(Of T)().ReadLocal())
+        End Function
+
+        Protected Overridable Function GetQueryableSourceObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
+            Return WhereSyncObject(aUnitOfWork.GetRepository(Of T)().Read())
+        End Function
         ''' <summary>
         ''' Used by Transfer only when no target record exists. SetPropertiesOnCopiedTargetObject
         ''' runs on the copy before Create.
         ''' </summary>
         Protected MustOverride Function GetSourceObjectShallowCopy() As T
-        Protected MustOverride Function GetQueryableTargetObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
+        Protected Overridable Function GetQueryableTargetObject(ByVal aUnitOfWork As IUnitOfWork) As IQueryable(Of T)
+            Return WhereSyncObject(aUnitOfWork.GetRepository(Of T)().Read())
+        End Function
+
+        ''' <summary>
+        ''' The rows that stand for the synchronised object: its short description and, where the entity
+        ''' is versioned, its version. Built by column name, as T names no interface the query could use.
+        ''' </summary>
+        Private Function WhereSyncObject(ByVal aRows As IQueryable(Of T)) As IQueryable(Of T)
+            Dim lRow = Expressions.Expression.Parameter(GetType(T), "x")
+            Dim lCondition As Expressions.Expression = Expressions.Expression.Equal(Expressions.Expression.Property(lRow, "SHORT_DESC"),
+                                                                                  Expressions.Expression.Constant(SourceSyncObjectDTO.ShortDescription, GetType(String)))
+            If GetType(T).GetProperty("VERSION") IsNot Nothing Then
+                lCondition = Expressions.Expression.AndAlso(lCondition, Expressions.Expression.Equal(Expressions.Expression.Property(lRow, "VERSION"),
+                                                                                                   Expressions.Expression.Constant(SourceSyncObjectDTO.Version, GetType(Decimal))))
+            End If
+            Return aRows.Where(Expressions.Expression.Lambda(Of Func(Of T, Boolean))(lCondition, lRow))
+        End Function
 
 
 
