@@ -21,14 +21,14 @@ Namespace ModelAssemblers
         ''' </summary>
         Public Shared RndvComp_HeaderDto As Expression(Of Func(Of RndvComp, ComponentHeaderDTO)) =
             Function(aSource) New ComponentHeaderDTO With {.ID = aSource.CP,
-                                                           .Version = aSource.VERSION,
+                                                           .ObjectVersion = aSource.VERSION,
                                                            .Description = aSource.DESCRIPTION,
                                                            .ShortDescription = aSource.SHORT_DESC,
-                                                           .LifeCycleID = aSource.LC,
+                                                           .LifeCycle = aSource.LC,
                                                            .LifeCycleVersion = aSource.LC_VERSION,
                                                            .Status = aSource.SS,
                                                            .StatusStyle1 = If(aSource.RndvSs Is Nothing, Nothing, aSource.RndvSs.SS_STYLE1),
-                                                           .IsActive = aSource.ACTIVE,
+                                                           .Active = aSource.ACTIVE,
                                                            .AllowModify = aSource.ALLOW_MODIFY,
                                                            .StatusDescription = If(aSource.RndvSs Is Nothing, Nothing, aSource.RndvSs.DESCRIPTION),
                                                            .LifeCycleDescription = If(aSource.RndvLc Is Nothing, Nothing, aSource.RndvLc.DESCRIPTION),

@@ -79,7 +79,7 @@ Public Class SpecificationInfoCardAssembler
             .StatusDescription = If(aSpIc.RndvSs Is Nothing, Nothing, aSpIc.RndvSs.DESCRIPTION),
             .UNIQUE_ID = aSpIc.UNIQUE_ID,
             .StatusStyle1 = If(aSpIc.RndvSs Is Nothing, Nothing, aSpIc.RndvSs.SS_STYLE1),
-            .LifeCycleID = aSpIc.LC,
+            .LifeCycle = aSpIc.LC,
             .LifeCycleVersion = aSpIc.LC_VERSION,
             .IpEffectiveDateTime = If(aSpIc.RndvIp Is Nothing, CType(Nothing, DateTimeOffset?), aSpIc.RndvIp.EFFECTIVE_FROM),
             .Attributes = aSpIc.RndvSpIcAus _

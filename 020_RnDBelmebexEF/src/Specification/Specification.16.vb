@@ -39,7 +39,7 @@ Namespace Specification
                 .ContextKey5 = aObject.CONTEXT_KEY5,
                 .FrameShortDescription = aObject.FrameNumber,
                 .Description = aObject.MaterialDescription,
-                .LifeCycleID = aObject.LifeCycle
+                .LifeCycle = aObject.LifeCycle
             })
             ' SpecificationType must have a value or .Value throws.
             lSpecificationHeaderDTO.SP_Type = aObject.SpecificationType.Value
