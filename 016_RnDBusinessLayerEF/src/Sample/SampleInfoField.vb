@@ -169,7 +169,7 @@ Namespace Sample
             If Not aInfoFieldDefinition.LC.HasValue OrElse Not aInfoFieldDefinition.LC_VERSION.HasValue Then Throw New BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
             ' The active version is looked up once per life cycle and then served from the session
             ' cache.
-            Dim lcVersion = Me.Session.Cache.LifeCycleVersionCache.GetOrAdd(lInfoFieldEntity.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(lInfoFieldEntity.LC.Value))
+            Dim lcVersion = Me.Session.Cache.LifeCycleVersionCache.GetOrAdd(lInfoFieldEntity.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(lInfoFieldEntity.LC.Value, -1D))
             lInfoFieldEntity.LC_VERSION = lcVersion
             lInfoFieldEntity.WHAT = What.SampleInfoFieldCreated.GetDescription
             lInfoFieldEntity.OverridableParentView = aInfoProfileInfoField
@@ -347,7 +347,7 @@ Namespace Sample
                 lInfoField.SS = 1000000D
                 ' The life cycle version is set to the currently active one, not carried over from
                 ' the source.
-                lInfoField.LC_VERSION = Me.Session.Cache.LifeCycleVersionCache.GetOrAdd(lInfoField.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(lInfoField.LC.Value))
+                lInfoField.LC_VERSION = Me.Session.Cache.LifeCycleVersionCache.GetOrAdd(lInfoField.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(lInfoField.LC.Value, -1D))
                 lInfoField.WHAT = What.SampleInfoFieldCreated.GetDescription
                 Me.Session.Context.RndvScIi.AddFast(Me.Session.Context, lInfoField)
 

@@ -439,7 +439,7 @@ Namespace Workflow
 
             ' The active version is resolved once per SC_LC and kept in the session cache. SC_LC
             ' must have a value here, or .Value throws.
-            Dim lLifeCycleVersion As Decimal = Session.Cache.LifeCycleVersionCache.GetOrAdd(aInfoFieldDefinition.SC_LC.Value, Function() VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(aInfoFieldDefinition.SC_LC, -1D))
+            Dim lLifeCycleVersion As Decimal = Session.Cache.LifeCycleVersionCache.GetOrAdd(aInfoFieldDefinition.SC_LC.Value, Function() VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(aInfoFieldDefinition.SC_LC, -1D))
             aInfoField.LC_VERSION = lLifeCycleVersion
 
             Return aInfoField
