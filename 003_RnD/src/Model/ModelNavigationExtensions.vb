@@ -13,6 +13,14 @@ Namespace Model
             Return aParent.InfoCards.FirstOrDefault(Function(x) Nullable.Equals(x.ID, aInfoCardId) AndAlso Nullable.Equals(x.NodeNumber, aNodeNumber))
         End Function
 
+        ''' <summary>
+        ''' An enquiry holds its info cards like any IHasInfoCards parent.
+        ''' </summary>
+        <Extension>
+        Public Function GetInfoCard(aEnquiry As IEnquiry, aInfoCardId As Decimal?, aNodeNumber As Decimal?) As IInfoCard
+            Return aEnquiry.InfoCards.FirstOrDefault(Function(x) Nullable.Equals(x.ID, aInfoCardId) AndAlso Nullable.Equals(x.NodeNumber, aNodeNumber))
+        End Function
+
         <Extension>
         Public Function GetInfoField(aInfoCard As IInfoCard, aInfoFieldId As Decimal?, aNodeNumber As Decimal?) As IInfoField
             Return aInfoCard.InfoFields.FirstOrDefault(Function(x) Nullable.Equals(x.ID, aInfoFieldId) AndAlso Nullable.Equals(x.InfoFieldNodeNumber, aNodeNumber))

@@ -66,6 +66,12 @@ Public Class TransactionAttribute
     Public ReadOnly Property ScopeOption As TransactionScopeOption
 End Class
 
+''' <summary>Runs the marked method in a transaction scope of its own.</summary>
+<Serializable>
+Public Class ExplicitTransactionScope
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Monitors the task the marked method's calls run in.</summary>
 <Serializable>
 Public Class TaskMonitor

@@ -219,6 +219,55 @@ Namespace Comment
             Return lResultDto
         End Function
 
+        ''' <summary>
+        ''' A new, unsaved comment of the group aKey, numbered after the group's highest sequence.
+        ''' </summary>
+        Public Function Create(key As String) As BusinessLayer.Interfaces.Model.CommentDTO Implements IComment.Create
+            Return New BusinessLayer.Interfaces.Model.CommentDTO With {.CommentGroup = key, .Sequence = GetNextSequence(key)}
+        End Function
+
+        ''' <summary>
+        ''' Adds the comment; one without a sequence is numbered after the group's highest.
+        ''' </summary>
+        Public Sub Create(fullRequest As BusinessLayer.Interfaces.Model.CommentDTO) Implements IComment.Create
+            Dim lComment As New RndvComment With {
+                .COMMENT_GROUP = fullRequest.CommentGroup,
+                .SEQ = If(fullRequest.Sequence, GetNextSequence(fullRequest.CommentGroup)),
+                .STD_COMMENT = fullRequest.Comment}
+            mSession.Context.RndvComment.Add(lComment)
+        End Sub
+
+        ''' <summary>
+        ''' Changes the text of the comment with the DTO's group and sequence.
+        ''' </summary>
+        Public Sub Update(fullRequest As BusinessLayer.Interfaces.Model.CommentDTO) Implements IComment.Update
+            GetComment(fullRequest.CommentGroup, fullRequest.Sequence).STD_COMMENT = fullRequest.Comment
+        End Sub
+
+        ''' <summary>
+        ''' Removes the comment whose primary key (COMMENT_GROUP, SEQ) aKey holds, serialized as
+        ''' ObjectIdsSerializer writes it.
+        ''' </summary>
+        Public Sub Delete(key As String) Implements IComment.Delete
+            Dim lKeys = ObjectIdsSerializer.Deserialize(key)
+            Dim lGroup = CStr(lKeys.Single(Function(x) x.Name = NameOf(RndvComment.COMMENT_GROUP)).Value)
+            Dim lSequence = Convert.ToDecimal(lKeys.Single(Function(x) x.Name = NameOf(RndvComment.SEQ)).Value, CultureInfo.InvariantCulture)
+            mSession.Context.RndvComment.Remove(GetComment(lGroup, lSequence))
+        End Sub
+
+        Private Function GetNextSequence(aGroup As String) As Decimal
+            Dim lMax = mSession.Context.RndvComment.Where(Function(x) x.COMMENT_GROUP = aGroup).Select(Function(x) CType(x.SEQ, Decimal?)).Max()
+            Return If(lMax, 0D) + 1D
+        End Function
+
+        Private Function GetComment(aGroup As String, aSequence As Decimal?) As RndvComment
+            Dim lComment = mSession.Context.RndvComment.SingleOrDefault(Function(x) x.COMMENT_GROUP = aGroup AndAlso x.SEQ = aSequence)
+            If lComment Is Nothing Then
+                Throw New BusinessException($"The comment {aGroup};{aSequence} does not exist.")
+            End If
+            Return lComment
+        End Function
+
 #End Region
 
         ''' <summary>

@@ -143,7 +143,7 @@ Namespace CustomFunctions
                         ' example, id 12 and version 3 give "<12;3>".
                         Dim lCustomFunctionInfo = New CustomFunctionDTO() With {.ShortDescription = If(String.IsNullOrEmpty(listAttr.CustomFunctionShortDescription), $"<{listAttr.CustomFunctionId};{listAttr.CustomFunctionVersion}>", listAttr.CustomFunctionShortDescription),
                                                                                 .CustomFunctionType = aCustomFunctionType,
-                                                                                .ImplementedInterfaces = From x In lSearchedType.GetInterfaces Select x.Name,
+                                                                                .ImplementedInterfaces = (From x In lSearchedType.GetInterfaces Select x.Name),
                                                                                 .CustomFunctionArguments = lArgumentsAttribute?.Arguments}
                         lFiltered.Add(lCustomFunctionInfo)
 

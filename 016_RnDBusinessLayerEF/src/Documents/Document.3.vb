@@ -105,27 +105,27 @@ Partial Public Class Document
             Case "Specification"
                 ' Only Specification also filters on version; the other object types match by id
                 ' alone and ignore the version argument.
-                Session.Context.RndvSpIi.Where(Function(x) x.SP = id AndAlso x.SP_VERSION = version AndAlso x.DSP_TP = InfoFieldMaster.DocumentID AndAlso x.RndvSpIiDc.Any).Select(Function(x) x.RndvSpIiDc).ToList.ForEach(Sub(x)
+                Session.Context.RndvSpIi.Where(Function(x) x.SP = id AndAlso x.SP_VERSION = version AndAlso x.DSP_TP = DisplayType.LinkedDocument AndAlso x.RndvSpIiDc.Any).Select(Function(x) x.RndvSpIiDc).ToList.ForEach(Sub(x)
                                                                                                                                                                                                                                For Each d In x
-                                                                                                                                                                                                                                   lKeysOfDocuments.Add(New GenericDTOKeys(d.DC, d.DC_VERSION))
+                                                                                                                                                                                                                                   lKeysOfDocuments.Add(New GenericDTOKeys With {.ID = d.DC, .Version = d.DC_VERSION})
                                                                                                                                                                                                                                Next
                                                                                                                                                                                                                            End Sub)
             Case "Sample"
-                Session.Context.RndvScIi.Where(Function(x) x.SC = id AndAlso x.DSP_TP = InfoFieldMaster.DocumentID AndAlso x.RndvScIiDc.Any).Select(Function(x) x.RndvScIiDc).ToList.ForEach(Sub(x)
+                Session.Context.RndvScIi.Where(Function(x) x.SC = id AndAlso x.DSP_TP = DisplayType.LinkedDocument AndAlso x.RndvScIiDc.Any).Select(Function(x) x.RndvScIiDc).ToList.ForEach(Sub(x)
                                                                                                                                                                                                       For Each d In x
-                                                                                                                                                                                                          lKeysOfDocuments.Add(New GenericDTOKeys(d.DC, d.DC_VERSION))
+                                                                                                                                                                                                          lKeysOfDocuments.Add(New GenericDTOKeys With {.ID = d.DC, .Version = d.DC_VERSION})
                                                                                                                                                                                                       Next
                                                                                                                                                                                                   End Sub)
             Case "Request"
-                Session.Context.RndvRqIi.Where(Function(x) x.RQ = id AndAlso x.DSP_TP = InfoFieldMaster.DocumentID AndAlso x.RndvRqIiDc.Any).Select(Function(x) x.RndvRqIiDc).ToList.ForEach(Sub(x)
+                Session.Context.RndvRqIi.Where(Function(x) x.RQ = id AndAlso x.DSP_TP = DisplayType.LinkedDocument AndAlso x.RndvRqIiDc.Any).Select(Function(x) x.RndvRqIiDc).ToList.ForEach(Sub(x)
                                                                                                                                                                                                      For Each d In x
-                                                                                                                                                                                                         lKeysOfDocuments.Add(New GenericDTOKeys(d.DC, d.DC_VERSION))
+                                                                                                                                                                                                         lKeysOfDocuments.Add(New GenericDTOKeys With {.ID = d.DC, .Version = d.DC_VERSION})
                                                                                                                                                                                                      Next
                                                                                                                                                                                                  End Sub)
             Case "Worksheet"
-                Session.Context.RndvWsIi.Where(Function(x) x.WS = id AndAlso x.DSP_TP = InfoFieldMaster.DocumentID AndAlso x.RndvWsIiDc.Any).Select(Function(x) x.RndvWsIiDc).ToList.ForEach(Sub(x)
+                Session.Context.RndvWsIi.Where(Function(x) x.WS = id AndAlso x.DSP_TP = DisplayType.LinkedDocument AndAlso x.RndvWsIiDc.Any).Select(Function(x) x.RndvWsIiDc).ToList.ForEach(Sub(x)
                                                                                                                                                                                                      For Each d In x
-                                                                                                                                                                                                         lKeysOfDocuments.Add(New GenericDTOKeys(d.DC, d.DC_VERSION))
+                                                                                                                                                                                                         lKeysOfDocuments.Add(New GenericDTOKeys With {.ID = d.DC, .Version = d.DC_VERSION})
                                                                                                                                                                                                      Next
                                                                                                                                                                                                  End Sub)
             ' Any object type other than the four names above is rejected.
@@ -138,6 +138,17 @@ Partial Public Class Document
         lKeysOfDocuments.ForEach(Sub(k)
                                      lResult.Add(CType(GetDocument(k, False), DocumentDTO))
                                  End Sub)
+        Return lResult
+    End Function
+
+    ''' <summary>
+    ''' One stored document version as a DTO; its file content is left out unless aWithData is set.
+    ''' </summary>
+    Private Function GetDocument(aKeys As GenericDTOKeys, aWithData As Boolean) As DocumentDTO
+        Dim lResult = GetAssignedDocument(aKeys.ID, aKeys.Version)
+        If lResult IsNot Nothing AndAlso Not aWithData Then
+            lResult.Data = Nothing
+        End If
         Return lResult
     End Function
 

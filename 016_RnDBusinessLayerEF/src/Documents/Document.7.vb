@@ -78,6 +78,26 @@ Partial Public Class Document
         Return GetPhantomDocumentFromCandidates(GetPhantomDocumentCandidates(aDocumentId))
     End Function
 
+    ''' <summary>
+    ''' Every stored version of the document, oldest first, each flagged Historic as its status is.
+    ''' </summary>
+    Private Function GetPhantomDocumentCandidates(ByVal aDocumentId As Decimal) As List(Of AssignedDocumentDTO)
+        Dim lVersions = Session.Context.RndvDc.Where(Function(x) x.DC = aDocumentId).OrderBy(Function(x) x.VERSION).ToList()
+        Dim lStatusIds = lVersions.Where(Function(x) x.SS.HasValue).Select(Function(x) x.SS.Value).Distinct().ToList()
+        Dim lStatuses = Session.Context.RndvSs.Where(Function(x) lStatusIds.Contains(x.SS)).ToDictionary(Function(x) x.SS)
+        Dim lCandidates As New List(Of AssignedDocumentDTO)
+        For Each lVersion In lVersions
+            Dim lCandidate As New AssignedDocumentDTO
+            Common.CustomMapper.Map(lVersion, lCandidate)
+            Dim lStatus As RndvSs = Nothing
+            If lVersion.SS.HasValue AndAlso lStatuses.TryGetValue(lVersion.SS.Value, lStatus) Then
+                lCandidate.Historic = lStatus.HISTORIC
+            End If
+            lCandidates.Add(lCandidate)
+        Next
+        Return lCandidates
+    End Function
+
 
 #End Region
 

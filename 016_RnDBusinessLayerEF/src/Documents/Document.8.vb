@@ -13,7 +13,7 @@ Namespace Documents
         ''' gets assigned document if exist for item or phantom doc from candidates
         ''' </summary>
         ''' <remarks>if user does not have read access to assigned doc, inactive doc, it returns first active doc available OR phantom doc</remarks>
-        <Log(LogAttribute.DEBUG)>
+        <Log()>
         Private Shared Function GetPhantomDocumentFromCandidates(aDocCandidates As List(Of AssignedDocumentDTO)) As AssignedDocumentDTO
             ' Only the first active candidate in list order is taken, and its version is not
             ' compared. An empty list falls through every step and returns Nothing.

@@ -4,7 +4,7 @@ Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Navigable
 ''' <summary>
-''' Follows a RndvRtIp link of a request template to its RndvIp, at the version the link leads to.
+''' Follows a RndvRtIp link of a request template to its RndvIp (at the version the link leads to) and to the link's attributes.
 ''' </summary>
 Partial Friend Class NavigableRndvRtIp
     Inherits NavigableBase(Of RndvRtIp)
@@ -24,5 +24,12 @@ Partial Friend Class NavigableRndvRtIp
         End Get
     End Property
     Private mMaster As RndvIp
+
+    Public ReadOnly Property RndvRtIpAu As IEnumerable(Of RndvRtIpAu)
+        Get
+            Dim lLink = mNavigableEntity
+            Return Session.Context.RndvRtIpAu.Where(Function(x) x.RT = lLink.RT AndAlso x.VERSION = lLink.VERSION AndAlso x.IP = lLink.IP AndAlso x.SEQ = lLink.SEQ).ToList()
+        End Get
+    End Property
 End Class
 End Namespace

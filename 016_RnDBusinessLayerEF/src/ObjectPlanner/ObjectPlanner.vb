@@ -25,5 +25,14 @@ Namespace ObjectPlanner
         End Sub
 
 #End Region
+
+        ''' <summary>
+        ''' Stamps the time the planned object (a request or sample template) was last scheduled.
+        ''' The callers hand in the record's own access right, so the stamp does not depend on the
+        ''' user's rights.
+        ''' </summary>
+        Friend Sub UpdateLastScheduled(Of TObject, TDto)(aEntity As Global.RnD.Common.Interfaces.IPlannableEntity, aLastScheduled As DateTimeOffset?, aAccessRight As Global.RnD.Common.Enums.AccessRight)
+            aEntity.LAST_SCHED = aLastScheduled
+        End Sub
     End Class
 End Namespace

@@ -241,7 +241,7 @@ Namespace Request
                                                      ' new Request on a session from
                                                      ' CreateNewOrUseExistingForTask and aSessions, never
                                                      ' on this instance's Session.
-                                                     Dim lSampleDto = Sessions.CreateNewOrUseExistingForTask(Session.CurrentUser, aSessions).InvokeMethodInSession(Function(lSession) New Request(lSession).CreateSample(aRequestTemplate, aRequestId, lSampleTypeInfo, lReferenceDate,
+                                                     Dim lSampleDto = Sessions.CreateNewOrUseExistingForTask(Session, aSessions).InvokeMethodInSession(Function(lSession) New Request(lSession).CreateSample(aRequestTemplate, aRequestId, lSampleTypeInfo, lReferenceDate,
                                                                                                   aParameterProfiles, aSequenceNumber, aContext,
                                                                                                   lChildSampleShortDescription))
                                                      ' Undo restores the pool thread's identity before

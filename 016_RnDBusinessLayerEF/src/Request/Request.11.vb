@@ -67,7 +67,7 @@ Namespace Request
             ' template version are copied; if there are none, nothing is added.
             For Each lRqpp In (From lRtpp In Session.Context.RndvRtPp
                                Where (lRtpp.RT = aRequestTemplate) AndAlso (lRtpp.VERSION = aRequestTemplateVersion)).ToList().Select(
-                               Function(lRtpp) New RndvRqPp With {.RT = aRequestTemplate, .RT_VERSION = aRequestTemplateVersion, .RQ = aRequestId, .MANDATORY = lRtpp.MANDATORY, .ACTIVE = lRtpp.ACTIVE, .PARAMETER_CLASS = lRtpp.PARAMETER_CLASS, .PAR = lRtpp.PAR, .PAR_VERSION = lRtpp.PAR_VERSION, .DESCRIPTION = lRtpp.DESCRIPTION, .PARAMETER_PP = lRtpp.PARAMETER_PP, .PARTICIPATE_ALWAYS = lRtpp.PARTICIPATE_ALWAYS, .IS_REQUEST_FORM_VISIBLE = lRtpp.IS_REQUEST_FORM_VISIBLE, .IS_REQUEST_FORM_ENABLED = lRtpp.IS_REQUEST_FORM_ENABLED, .PP_VOB = lRtpp.PP_VOB, .PP_VOR = lRtpp.PP_VOR, .VALUE_ITEMS = lRtpp.VALUE_ITEMS, .IS_REQUEST_DETAILS_RESTRICTED = lRtpp.IS_REQUEST_DETAILS_RESTRICTED, .SHOW_RESULT_IN_REQUEST_DETAILS = lRtpp.SHOW_RESULT_IN_REQUEST_DETAILS _
+                               Function(lRtpp) New RndvRqPp With {.RQ = aRequestId, .PP = lRtpp.PP, .PP_VERSION = lRtpp.PP_VERSION, .CONTEXT = lRtpp.CONTEXT, .CONTEXT_KEY1 = lRtpp.CONTEXT_KEY1, .CONTEXT_KEY2 = lRtpp.CONTEXT_KEY2, .CONTEXT_KEY3 = lRtpp.CONTEXT_KEY3, .CONTEXT_KEY4 = lRtpp.CONTEXT_KEY4, .CONTEXT_KEY5 = lRtpp.CONTEXT_KEY5, .SEQ = lRtpp.SEQ, .DELAY = lRtpp.DELAY, .DELAY_UNIT = lRtpp.DELAY_UNIT, .FREQ_TP = lRtpp.FREQ_TP, .FREQ_VAL = lRtpp.FREQ_VAL, .FREQ_UNIT = lRtpp.FREQ_UNIT, .INVERT_FREQ = lRtpp.INVERT_FREQ, .INHERIT_AU = lRtpp.INHERIT_AU _
                                })
                 Session.Context.RndvRqPp.AddFast(Session.Context, lRqpp)
 

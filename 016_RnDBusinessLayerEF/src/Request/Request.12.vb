@@ -278,5 +278,12 @@ Namespace Request
       End Get
     End Property
 
+    ''' <summary>
+    ''' The active version of the lifecycle.
+    ''' </summary>
+    Private Function GetLifeCycleVersion(aLifeCycle As Decimal?) As Decimal
+      Return VersionValidator.GetActiveVersion(Of RndvLc)(aLifeCycle.Value, -1D)
+    End Function
+
   End Class
 End Namespace

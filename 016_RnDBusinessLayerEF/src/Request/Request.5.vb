@@ -29,7 +29,7 @@ Partial Friend Class Request
     Inherits BusinessObject
     Implements RnD.BusinessLayer.Interfaces.Request.IRequest
 
-    Public Function GetAssignedPlates(ByVal aRequestId As Decimal) As IEnumerable(Of PlateFullDTO) Implements IRequest.GetAssignedPlates
+    Public Function GetAssignedPlates(ByVal aRequestId As Decimal) As IEnumerable(Of PlateFullDTO) Implements RnD.BusinessLayer.Interfaces.Request.IRequest.GetAssignedPlates
 
         ' Link rows without a plate are filtered out, so only existing plates get mapped.
         Return Session.Context.RndvRqPl _

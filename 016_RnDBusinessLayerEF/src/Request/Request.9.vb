@@ -41,7 +41,7 @@ Namespace Request
 
       Dim result = (From lRt In childRequestTemplates
                     Let lChildRequest = NavigateRndvRtChild(lRt)
-                    Where lRt.RT_TYPE = aRequestType
+                    Where lChildRequest.RT_CL = aRequestType
                     Let lCount = Aggregate lExisting In existingRequests
                                  Where lExisting.Template = lChildRequest.RT AndAlso lExisting.TemplateVersion = lChildRequest.VERSION
                                  Into Count()

@@ -101,10 +101,10 @@ Namespace Request
       PopulateInfoCardIcons(lList)
       For Each lInfoCard In lList
         lInfoCard.IsCreatedAfterFixRendering = IsObjectCreatedAfterFixRendering(lInfoCard.IpEffectiveDateTime)
-        ' This runs one query per card. Only fields whose MANDATORY equals IsMandatory.Custom
+        ' This runs one query per card. Only fields whose MANDATORY equals ThreeState.Yes
         ' count.
         lInfoCard.HasMandatoryInfoFields = Session.Context.RndvRqIi.Where(
-          Function(lIi) lIi.MANDATORY = CInt(IsMandatory.Custom) AndAlso
+          Function(lIi) lIi.MANDATORY = ThreeState.Yes AndAlso
                         lIi.RQ = lInfoCard.ParentID AndAlso
                         lIi.IC = lInfoCard.ID AndAlso
                         lIi.ICNODE = lInfoCard.InfoCardNodeNumber).Any()

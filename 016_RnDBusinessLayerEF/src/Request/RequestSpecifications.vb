@@ -133,7 +133,7 @@ Public Class RequestSpecifications
     End Property
 
 #Region " Public methods "
-    <LimitationSpecs(LimitsKeys.Specifications)>
+    <SpecificationManagementLicense>
     Public Function AssignSpecification(aId As Decimal, aObjects As List(Of GenericDTOKeys)) As AssignObjectToRequestResponseDTO Implements IRequestSpecifications.AssignSpecification
 
         Dim response As New AssignObjectToRequestResponseDTO

@@ -109,7 +109,7 @@ Namespace UserManagement
                                lLifeCycle.ACTIVE = NullableBool.True).First
             ' New contacts start in the Active status, taking its active and allow-modify flags.
             Dim lStatus = (From lFlags In Session.Context.RndvSs
-                           Where lFlags.SS = RnD.Common.Enums.ContactStatus.Active).First
+                           Where lFlags.SS = RnD.Common.Constant.DBConstants.INITIAL_USER_MANAGEMENT_STATUS).First
 
             Dim lContact As New ContactFullDTO
             ' The ID is taken from the sequence up front so the image and attributes can be keyed

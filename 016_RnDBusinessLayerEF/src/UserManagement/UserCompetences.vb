@@ -84,7 +84,7 @@ Namespace UserManagement
 		Friend Sub UpdateCompetencesOfUser(aNewCompetences As List(Of CompetenceHeaderDTO), aOldCompetences As List(Of CompetenceHeaderDTO), aParentId As Decimal?)
 
 			Dim Result As Boolean
-			Dim lAuthorizationService As IAuthorized
+			Dim lAuthorizationService As Authorize.IAuthorization
 
 			lAuthorizationService = New Authorization.Authorized(Session)
 
