@@ -1,4 +1,6 @@
 Imports RnD.Model
+Imports RnD.Common.Enums
+Imports System.Data.Entity
 Imports RnD.Model.EF
 Imports RnD.Model.EF.ExtensionMethods
 
@@ -12,6 +14,7 @@ Partial Public Class SpecificationApprover
 
     Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection), aEntity As Global.RnD.Model.EF.RndvSp)
         MyBase.New(aSession, aEntity)
+        mCustomFunctionIdentifier = "CustomSpecificationApprovers"
     End Sub
 
     Public Overrides Sub FillApprovers(aSsFrom As Decimal, aSsTo As Decimal)
@@ -90,6 +93,78 @@ Partial Public Class SpecificationApprover
             lSpAggr.EFFECTIVE_FROM = TimeZone.ClientTimeZoneNow()
         End If
 
+    End Sub
+    ''' <summary>
+    ''' The approval rows of the specification version in its current status, those added in
+    ''' this unit included.
+    ''' </summary>
+    Private Function GetEntityApprovals() As List(Of RndvSpApproval)
+        Dim lSP = mEntity.SP
+        Dim lSP_VERSION = mEntity.SP_VERSION
+        Session.Context.RndvSpApproval.Where(Function(x) x.SP = lSP AndAlso x.SP_VERSION = lSP_VERSION).Load()
+        Return Session.Context.RndvSpApproval.Local.Where(AddressOf MatchesEntity).ToList()
+    End Function
+
+    Public Overrides Function IsPendingApproval() As Boolean
+        If Not mEntity.SS.HasValue Then Return False
+        Return GetEntityApprovals().Any(AddressOf IsSpecificationUnapproved)
+    End Function
+
+    ''' <summary>
+    ''' The user's row of the current status gets PASSED and the approval date. False when the
+    ''' user is no approver of this status.
+    ''' </summary>
+    Public Overrides Function SetPassedProperty(aUser As RndvUs, aPassed As Boolean, Optional aUserName As String = Nothing) As Boolean
+        If aUser Is Nothing OrElse Not mEntity.SS.HasValue Then Return False
+        Dim lApproval = GetEntityApprovals().FirstOrDefault(Function(x) x.US = aUser.US)
+        If lApproval Is Nothing Then Return False
+        lApproval.PASSED = If(aPassed, NullableBool.True, NullableBool.False)
+        lApproval.APPROVAL_DATE = TimeZone.ClientTimeZoneNow()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Every must-approve user has passed, and each approver profile of the status has as many
+    ''' passes as it asks (COUNT_UP, at most its member count; every member when empty).
+    ''' </summary>
+    Public Overrides Function HasEverybodyApproved() As Boolean
+        If Not mEntity.SS.HasValue Then Return False
+        Dim lApprovals = GetEntityApprovals()
+        If lApprovals.Any(Function(x) MustApproveForEntity(x) AndAlso x.PASSED <> NullableBool.True) Then Return False
+
+        Dim lSP = mEntity.SP
+        Dim lSP_VERSION = mEntity.SP_VERSION
+        Dim lSS = mEntity.SS.Value
+        Dim lProfiles = Session.Context.RndvSpSsApproval.Where(Function(x) x.SP = lSP AndAlso x.SP_VERSION = lSP_VERSION AndAlso x.SS = lSS AndAlso x.APPROVER_UP IsNot Nothing).ToList()
+        For Each lProfile In lProfiles
+            Dim lUp = lProfile.APPROVER_UP.Value
+            Dim lMembers = Session.Context.RndvUpUs.Where(Function(x) x.UP = lUp).Select(Function(x) x.US).Distinct().ToList()
+            Dim lRequired = If(lProfile.COUNT_UP.HasValue, Math.Min(lProfile.COUNT_UP.Value, lMembers.Count), lMembers.Count)
+            Dim lPassed = lApprovals.Where(Function(x) x.PASSED = NullableBool.True AndAlso lMembers.Contains(x.US)).Count()
+            If lPassed < lRequired Then Return False
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Ends the approval of the current status: on rejection the rows not yet passed are marked
+    ''' not passed, else they are removed. Passed rows stay.
+    ''' </summary>
+    Public Overrides Sub ClearApproval(Optional aIsRejected As Boolean = False)
+        If Not mEntity.SS.HasValue Then Return
+        For Each lApproval In GetEntityApprovals().Where(AddressOf IsSpecificationUnapproved).ToList()
+            If aIsRejected Then
+                lApproval.PASSED = NullableBool.False
+                lApproval.APPROVAL_DATE = TimeZone.ClientTimeZoneNow()
+            Else
+                Session.Context.RndvSpApproval.RemoveFast(Session.Context, lApproval)
+            End If
+        Next
+    End Sub
+
+    Public Overrides Sub Dispose()
+        MyBase.Dispose()
+        mTimeZone = Nothing
     End Sub
 End Class
 End Namespace
