@@ -1,10 +1,12 @@
 Imports LorriVio.Logger
 Imports RnD.BusinessLayer.EF.Base
+Imports RnD.BusinessLayer.EF.Common
 Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.Interfaces.GlossarySync
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.EF.Factory
 Imports RnD.Common.Enums
+Imports RnD.Common.Interfaces
 Imports LorriVio.Aspects.Attributes
 Imports RnD.Model.EF
 
@@ -108,6 +110,54 @@ Namespace GlossarySync
             Return New SyncObjectFromWorkspaceDTO With {
                     .Type = mTypeMapper.First(Function(x) x.Value = aSyncDTO.Type).Key,
                     .UniqueId = mUniqueIdToShortDescMapper(CreateKey(aSyncDTO))}
+        End Function
+
+        ''' <summary>
+        ''' The synchronisation objects of the workspace items: each item (type name and UNIQUE_ID)
+        ''' is read and described by short description, version, task or layout type and context;
+        ''' its UNIQUE_ID is kept under the object's key for the responses. Items of a type not in
+        ''' mTypeMapper, items not found and items without versioning are left out (logged).
+        ''' </summary>
+        Private Function GetSyncObjectDTOList(aSyncObjectDTOFromWorkspace As List(Of SyncObjectFromWorkspaceDTO)) As List(Of SyncObjectDTO)
+            Dim lSyncObjects As New List(Of SyncObjectDTO)
+            If aSyncObjectDTOFromWorkspace Is Nothing Then Return lSyncObjects
+
+            For Each lItem In aSyncObjectDTOFromWorkspace
+                If Not mTypeMapper.ContainsKey(lItem.Type) Then
+                    Log.WarnFormat("Type {0} of the item with Unique ID {1} is not synchronised.", lItem.Type, lItem.UniqueId)
+                    Continue For
+                End If
+                Dim lEntity = TryCast(Session.Context.GetWorkspaceAssignableItem(Of IAssignableToWorkspace)(lItem.Type, lItem.UniqueId), ITransferableEntityWithVersioning)
+                If lEntity Is Nothing Then
+                    Log.ErrorFormat("Item of type {0} with Unique ID {1} not found.", lItem.Type, lItem.UniqueId)
+                    Continue For
+                End If
+
+                Dim lSyncObjectDTO As New SyncObjectDTO With {
+                    .ShortDescription = lEntity.SHORT_DESC,
+                    .Version = lEntity.VERSION,
+                    .Type = mTypeMapper(lItem.Type)
+                }
+                If TypeOf lEntity Is RndvTk Then
+                    lSyncObjectDTO.TaskType = CType(lEntity, RndvTk).TK_TP
+                ElseIf TypeOf lEntity Is RndvLy Then
+                    lSyncObjectDTO.LayoutType = CType(lEntity, RndvLy).LY_TP
+                End If
+                If TypeOf lEntity Is IConfigurationalEntityWithContext Then
+                    Dim lContext = CType(lEntity, IConfigurationalEntityWithContext)
+                    lSyncObjectDTO.Context = lContext.CONTEXT
+                    lSyncObjectDTO.ContextKey1 = lContext.CONTEXT_KEY1
+                    lSyncObjectDTO.ContextKey2 = lContext.CONTEXT_KEY2
+                    lSyncObjectDTO.ContextKey3 = lContext.CONTEXT_KEY3
+                    lSyncObjectDTO.ContextKey4 = lContext.CONTEXT_KEY4
+                    lSyncObjectDTO.ContextKey5 = lContext.CONTEXT_KEY5
+                End If
+
+                mUniqueIdToShortDescMapper(CreateKey(lSyncObjectDTO)) = lItem.UniqueId
+                lSyncObjects.Add(lSyncObjectDTO)
+            Next
+
+            Return lSyncObjects
         End Function
 
         ''' <summary>
