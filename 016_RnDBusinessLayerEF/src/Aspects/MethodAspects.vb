@@ -36,6 +36,12 @@ Public Class AuthorizationHook
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>Checks that a status change whose transition requires a comment has one (the marked method makes the check itself).</summary>
+<Serializable>
+Public Class ValidateStatusTransitionCommentRequired
+    Inherits OnMethodBoundaryAspect
+End Class
+
 ''' <summary>Titles the log entries of the marked method's calls.</summary>
 <Serializable>
 Public Class TitleAttribute

@@ -40,7 +40,7 @@ Partial Public Class StatusModifier
     ''' defaults to 1.
     ''' </summary>
     Public Function GetTransitionsAvailableForTheCurrentUser(ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr)
-        Return (From x In GetTransitions(aLifecycle, aVersion) Where PreCheckTrPermissionForCurrentUser(x)). _
+        Return (From x In GetTransitions(aLifecycle, aVersion) Where IsTransitionPermitted(x)). _
         Select(Function(x) x.RndvLcTr). _
         AsQueryable()
     End Function
@@ -49,7 +49,7 @@ Partial Public Class StatusModifier
     ''' Same filter as above, limited to transitions that start at aSsFrom.
     ''' </summary>
     Public Function GetTransitionsForStatusAvailableForTheCurrentUser(ByVal aSsFrom As Decimal?, ByVal aLifecycle As Decimal?, Optional ByVal aVersion As Decimal = 1) As IQueryable(Of RndvLcTr)
-        Return (From x In GetTransitionsForStatus(aSsFrom, aLifecycle, aVersion) Where PreCheckTrPermissionForCurrentUser(x)). _
+        Return (From x In GetTransitionsForStatus(aSsFrom, aLifecycle, aVersion) Where IsTransitionPermitted(x)). _
         Select(Function(x) x.RndvLcTr). _
         AsQueryable()
     End Function

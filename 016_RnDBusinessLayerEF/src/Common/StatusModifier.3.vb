@@ -43,7 +43,7 @@ Partial Public Class StatusModifier
                 Into FARs = Group), "TR",
             Function(entity, template) Function(x) x.LcTr.LC = entity.LC AndAlso x.LcTr.SS_FROM = entity.SS,
             Function(i) New Transition() With {.FunctionalAccessRights = i.FARs, .RndvLcTr = i.LcTr}) _
-            .Where(Function(i) i.RndvLcTr.SS_TO = aTargetedStatus AndAlso (Not aOnlyManualTransitions OrElse i.RndvLcTr.RUN_TRIG = RnDLcTrManual)).ToList()
+            .Where(Function(i) i.RndvLcTr.SS_TO = aTargetedStatus AndAlso (Not aOnlyManualTransitions OrElse i.RndvLcTr.TR_ONLYMANUAL = NullableBool.True)).ToList()
         ' With no transition, the caller either gets a BusinessException or, when
         ' aExceptionToBeThrown is False, an empty list after an info log.
         If retVal.Count = 0 Then

@@ -3,6 +3,7 @@ Imports RnD.BusinessLayer.Interfaces.Common
 Imports RnD.Common.Enums
 Imports RnD.Common.Exceptions
 Imports RnD.Common.Interfaces
+Imports System.Linq.Expressions
 
 Namespace Common
 
@@ -68,6 +69,38 @@ Namespace Common
       End If
 
       Return correctTransitions
+    End Function
+
+    ''' <summary>
+    ''' The transitions leaving the entity's status in its lifecycle version. TQuery is the row of
+    ''' the query handed to GetLcTrWithFars (its LcTr member is the transition); aTemplate only
+    ''' names that type.
+    ''' </summary>
+    Private Shared Function GetLcTrWithFarsAll_ConcreteWhere(Of TQuery)(ByVal aEntity As IEntityWithLifecycle, ByVal aTemplate As TQuery) As Expression(Of Func(Of TQuery, Boolean))
+      Return GetLcTrWithFarsWhere(Of TQuery)(aEntity, False)
+    End Function
+
+    ''' <summary>
+    ''' As GetLcTrWithFarsAll_ConcreteWhere, manual transitions (TR_ONLYMANUAL) only.
+    ''' </summary>
+    Private Shared Function GetLcTrWithFarsManual_ConcreteWhere(Of TQuery)(ByVal aEntity As IEntityWithLifecycle, ByVal aTemplate As TQuery) As Expression(Of Func(Of TQuery, Boolean))
+      Return GetLcTrWithFarsWhere(Of TQuery)(aEntity, True)
+    End Function
+
+    Private Shared Function GetLcTrWithFarsWhere(Of TQuery)(ByVal aEntity As IEntityWithLifecycle, ByVal aOnlyManual As Boolean) As Expression(Of Func(Of TQuery, Boolean))
+      Dim lRow = Expression.Parameter(GetType(TQuery), "x")
+      Dim lLcTr = Expression.Property(lRow, "LcTr")
+      Dim lCondition As Expression = Expression.AndAlso(
+        Expression.Equal(Expression.Property(lLcTr, "LC"), Expression.Constant(aEntity.LC.Value)),
+        Expression.Equal(Expression.Property(lLcTr, "SS_FROM"), Expression.Constant(aEntity.SS.Value)))
+      If aEntity.LC_VERSION.HasValue Then
+        lCondition = Expression.AndAlso(lCondition, Expression.Equal(Expression.Property(lLcTr, "VERSION"), Expression.Constant(aEntity.LC_VERSION.Value)))
+      End If
+      ' TR_ONLYMANUAL is read from its stored text, which the query can use.
+      If aOnlyManual Then
+        lCondition = Expression.AndAlso(lCondition, Expression.Equal(Expression.Property(lLcTr, "TR_ONLYMANUAL_STR"), Expression.Constant(NullableBool.True.GetDescription(), GetType(String))))
+      End If
+      Return Expression.Lambda(Of Func(Of TQuery, Boolean))(lCondition, lRow)
     End Function
 
   End Class

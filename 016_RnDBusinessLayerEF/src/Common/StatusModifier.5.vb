@@ -21,7 +21,7 @@ Namespace Common
             Return DirectCast(Session, IBusinessLayerSession).Cache.GetLcTrWithFars(Nothing, (From LcTr In Session.Context.RndvLcTr
                     Group Join LcFa In Session.Context.RndvLcFa
                         On New With {LcTr.LC, LcTr.VERSION, LcTr.SS_FROM, LcTr.SS_TO, LcTr.TR_NO} Equals New With {LcFa.LC, LcFa.VERSION, LcFa.SS_FROM, LcFa.SS_TO, LcFa.TR_NO}
-                                Into FARs = Group), aLifecycle.Value & "LC" & aVersion, Function(aEntity, x) x.LcTr.IsFromLifeCycle(aLifecycle), Function(x) New Transition With {.FunctionalAccessRights = x.FARs, .RndvLcTr = x.LcTr})
+                                Into FARs = Group), aLifecycle.Value & "LC" & aVersion, Function(aEntity, template) Function(x) x.LcTr.LC = aLifecycle.Value AndAlso x.LcTr.VERSION = aVersion, Function(x) New Transition With {.FunctionalAccessRights = x.FARs, .RndvLcTr = x.LcTr})
         End Function
 
         Private Function GetTransitionsForStatus(aSsFrom As Decimal?, aLifecycle As Decimal?, aVersion As Decimal) As List(Of Transition)
@@ -30,7 +30,7 @@ Namespace Common
             Return DirectCast(Session, IBusinessLayerSession).Cache.GetLcTrWithFars(Nothing, (From LcTr In Session.Context.RndvLcTr
                     Group Join LcFa In Session.Context.RndvLcFa
                         On New With {LcTr.LC, LcTr.VERSION, LcTr.SS_FROM, LcTr.SS_TO, LcTr.TR_NO} Equals New With {LcFa.LC, LcFa.VERSION, LcFa.SS_FROM, LcFa.SS_TO, LcFa.TR_NO}
-                                Into FARs = Group), aLifecycle.Value & "S" & aVersion & "S" & aSsFrom.Value, Function(aEntity, x) x.LcTr.IsFromStatus(aSsFrom, aLifecycle), Function(x) New Transition With {.FunctionalAccessRights = x.FARs, .RndvLcTr = x.LcTr})
+                                Into FARs = Group), aLifecycle.Value & "S" & aVersion & "S" & aSsFrom.Value, Function(aEntity, template) Function(x) x.LcTr.LC = aLifecycle.Value AndAlso x.LcTr.VERSION = aVersion AndAlso x.LcTr.SS_FROM = aSsFrom.Value, Function(x) New Transition With {.FunctionalAccessRights = x.FARs, .RndvLcTr = x.LcTr})
         End Function
 
         Private Function VerifyElectronicSignature(aTransitions As IEnumerable(Of Transition), aCredentials As UserCredentialsDTO, aEntity As IAuditable, aWhy As String) As RndvUs

@@ -80,7 +80,7 @@ Partial Public Class StatusModifier
     Public Sub ModifyStatusWithOnlyManualTransitions(aData As StatusChangeHelperDTO) Implements IStatusModifier.ModifyStatusWithOnlyManualTransitions
         ' The query is deferred, so each entity is resolved only when the loop reaches it, after
         ' earlier entities have already had their status changed.
-        Dim lStatusChangingEntityList As IEnumerable(Of IStatusChangingEntity) = (From lObject In aData.Objects Select Me.GetStatusChangingEntity(lObject))
+        Dim lStatusChangingEntityList As IEnumerable(Of IStatusChangingEntity) = (From lObject In aData.Objects Select Me.ResolveEntityFromDto(lObject))
 
         For Each lStatusChangingEntity As IStatusChangingEntity In lStatusChangingEntityList
             ' A pending approval on an RndvSp record is cleared with False before the manual
@@ -108,7 +108,7 @@ Partial Public Class StatusModifier
 
     Public Sub ModifyStatusWithApproveRejectTransitions(aData As StatusChangeHelperDTO) Implements IStatusModifier.ModifyStatusWithApproveRejectTransitions
         ' get status changing entities list
-        Dim lStatusChangingEntityList As IEnumerable(Of IStatusChangingEntity) = (From lObject In aData.Objects Select Me.GetStatusChangingEntity(lObject))
+        Dim lStatusChangingEntityList As IEnumerable(Of IStatusChangingEntity) = (From lObject In aData.Objects Select Me.ResolveEntityFromDto(lObject))
 
         For Each lStatusChangingEntity As IStatusChangingEntity In lStatusChangingEntityList
             ' Entities without an approver are skipped entirely, so this flow never changes their

@@ -19,6 +19,30 @@ Namespace LifeCycle
 
 #Region "Methods to retrieve data"
 
+        ''' <summary>
+        ''' The status a configuration object moves to when a newer version replaces it: the target
+        ''' of a manual transition (TR_ONLYMANUAL) from its status in its lifecycle version that
+        ''' leads to a status that is not active, a historic one first, then by transition number.
+        ''' Nothing when there is none.
+        ''' </summary>
+        Friend Function GetDeactivatingStatusForConfigurationObject(aObject As Global.RnD.Common.Interfaces.IStatusChangingConfigurationEntity) As Decimal?
+            If Not (aObject.LC.HasValue AndAlso aObject.LC_VERSION.HasValue AndAlso aObject.SS.HasValue) Then
+                Return Nothing
+            End If
+            Dim lLc = aObject.LC.Value
+            Dim lVersion = aObject.LC_VERSION.Value
+            Dim lSs = aObject.SS.Value
+            Dim lTargets = (From lTr In Session.Context.RndvLcTr
+                            Where lTr.LC = lLc AndAlso lTr.VERSION = lVersion AndAlso lTr.SS_FROM = lSs
+                            Select lTr).ToList().
+                            Where(Function(x) x.TR_ONLYMANUAL = NullableBool.True).
+                            Select(Function(x) New With {x.TR_NO, x.SS_TO, .Status = Session.Context.RndvSs.FindFast(Session.Context, x.SS_TO)}).
+                            Where(Function(x) x.Status IsNot Nothing AndAlso x.Status.ACTIVE <> NullableBool.True).
+                            OrderByDescending(Function(x) x.Status.HISTORIC = NullableBool.True).
+                            ThenBy(Function(x) x.TR_NO)
+            Return lTargets.Select(Function(x) CType(x.SS_TO, Decimal?)).FirstOrDefault()
+        End Function
+
         Friend Function GetLifeCycleStatuses(aLifeCycleId As Decimal, aLifeCycleVersion As Decimal, aStatusIds As IEnumerable(Of Decimal)) As IQueryable(Of LifeCycleStatusDTO)
             Dim lItems As New List(Of LifeCycleStatusDTO)
             ' IDs with no matching status are skipped, so the result can be shorter than the

@@ -2,9 +2,9 @@ namespace RnD.Common.Interfaces
 {
     /// <summary>
     /// Entity whose status (SS) moves along its lifecycle (LC, LC_VERSION) through status
-    /// transitions.
+    /// transitions. Each change is audited (WHAT).
     /// </summary>
-    public interface IStatusChangingEntity : IEntityWithLifecycle
+    public interface IStatusChangingEntity : IEntityWithLifecycle, History.IAuditable
     {
     }
 
