@@ -142,6 +142,19 @@ Public Class InsertAttribute
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>The kinds of referenced objects a version's in-use verification looks at.</summary>
+Public Enum ReferencedVerificationType
+    Infofields
+End Enum
+
+''' <summary>Verifies whether the version the marked method starts from is in use by referenced objects of the given kind.</summary>
+<Serializable>
+Public Class SupportVersioningInUseVerification
+    Inherits OnMethodBoundaryAspect
+
+    Public Property aReferencedType As ReferencedVerificationType
+End Class
+
 Namespace Aspects
 
     ''' <summary>Writes calls of the marked method to the log.</summary>

@@ -86,7 +86,7 @@ Namespace History
                     ' query.
                     lHistoryDetailsDto.Sanitize = Not ((From lRqIiHsDt In Session.Context.RndvRqIiHsDetails.Where(Function(lRqIiHsDt) lRqIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lRqIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lRqIi In Session.Context.RndvRqIi On lRqIiHsDt.IINODE Equals lRqIi.IINODE And lRqIiHsDt.ICNODE Equals lRqIi.ICNODE And lRqIiHsDt.RQ Equals lRqIi.RQ
-                                                        Where lRqIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lRqIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvScIiHsDetails)) Then
@@ -95,7 +95,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lScIiHsDt In Session.Context.RndvScIiHsDetails.Where(Function(lScIiHsDt) lScIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lScIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lScIi In Session.Context.RndvScIi On lScIiHsDt.IINODE Equals lScIi.IINODE And lScIiHsDt.ICNODE Equals lScIi.ICNODE And lScIiHsDt.SC Equals lScIi.SC
-                                                        Where lScIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lScIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvPlIiHsDetails)) Then
@@ -104,7 +104,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lPlIiHsDt In Session.Context.RndvPlIiHsDetails.Where(Function(lPlIiHsDt) lPlIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lPlIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lPlIi In Session.Context.RndvPlIi On lPlIiHsDt.IINODE Equals lPlIi.IINODE And lPlIiHsDt.ICNODE Equals lPlIi.ICNODE And lPlIiHsDt.PL Equals lPlIi.PL
-                                                        Where lPlIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lPlIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvWfIiHsDetails)) Then
@@ -113,7 +113,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lWfIiHsDt In Session.Context.RndvWfIiHsDetails.Where(Function(lWfIiHsDt) lWfIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lWfIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lWfIi In Session.Context.RndvWfIi On lWfIiHsDt.IINODE Equals lWfIi.IINODE And lWfIiHsDt.ICNODE Equals lWfIi.ICNODE And lWfIiHsDt.WF Equals lWfIi.WF
-                                                        Where lWfIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lWfIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvWsIiHsDetails)) Then
@@ -122,7 +122,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lWsIiHsDt In Session.Context.RndvWsIiHsDetails.Where(Function(lWsIiHsDt) lWsIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lWsIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lWsIi In Session.Context.RndvWsIi On lWsIiHsDt.IINODE Equals lWsIi.IINODE And lWsIiHsDt.ICNODE Equals lWsIi.ICNODE And lWsIiHsDt.WS Equals lWsIi.WS
-                                                        Where lWsIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lWsIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvSpIiHsDetails)) Then
@@ -131,7 +131,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lSpIiHsDt In Session.Context.RndvSpIiHsDetails.Where(Function(lSpIiHsDt) lSpIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lSpIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lSpIi In Session.Context.RndvSpIi On lSpIiHsDt.IINODE Equals lSpIi.IINODE And lSpIiHsDt.ICNODE Equals lSpIi.ICNODE And lSpIiHsDt.SP Equals lSpIi.SP
-                                                        Where lSpIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lSpIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvSchEvIiHsDetails)) Then
@@ -140,7 +140,7 @@ Namespace History
                 If lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE_MAIN") OrElse lHistoryDetailsDto.PropertyKeyName.Equals("IIVALUE") Then
                     lHistoryDetailsDto.Sanitize = Not ((From lSchEvIiHsDt In Session.Context.RndvSchEvIiHsDetails.Where(Function(lSchEvIiHsDt) lSchEvIiHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lSchEvIiHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lSchEvIi In Session.Context.RndvSchEvIi On lSchEvIiHsDt.IINODE Equals lSchEvIi.IINODE And lSchEvIiHsDt.ICNODE Equals lSchEvIi.ICNODE And lSchEvIiHsDt.EV Equals lSchEvIi.EV
-                                                        Where lSchEvIi.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lSchEvIi.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvScMeCellHsDetails)) Then
@@ -151,7 +151,7 @@ Namespace History
                     ' PANODE or CELL does not count and the value stays masked.
                     lHistoryDetailsDto.Sanitize = Not ((From lScMeCellHsDt In Session.Context.RndvScMeCellHsDetails.Where(Function(lScMeCellHsDt) lScMeCellHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lScMeCellHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lScMeCell In Session.Context.RndvScMeCell On lScMeCellHsDt.MENODE Equals lScMeCell.MENODE And lScMeCellHsDt.SC Equals lScMeCell.SC And lScMeCellHsDt.PGNODE Equals lScMeCell.PGNODE And lScMeCellHsDt.PANODE Equals lScMeCell.PANODE And lScMeCellHsDt.CELL Equals lScMeCell.CELL
-                                                        Where lScMeCell.CELL_TP = EnumCellTp.rndvtp_Value).Any())
+                                                        Where lScMeCell.CELL_TP = CellType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvMtCellHsDetails)) Then
@@ -161,7 +161,7 @@ Namespace History
                     ' the history row can lift the mask.
                     lHistoryDetailsDto.Sanitize = Not ((From lMtCellHsDt In Session.Context.RndvMtCellHsDetails.Where(Function(lMtCellHsDt) lMtCellHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lMtCellHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lMtCell In Session.Context.RndvMtCell On lMtCellHsDt.MT Equals lMtCell.MT And lMtCellHsDt.CELL Equals lMtCell.CELL And lMtCellHsDt.VERSION Equals lMtCell.VERSION
-                                                        Where lMtCell.CELL_TP = EnumCellTp.rndvtp_Value).Any())
+                                                        Where lMtCell.CELL_TP = CellType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvIpIeHsDetails)) Then
@@ -171,7 +171,7 @@ Namespace History
                     ' directly entered.
                     lHistoryDetailsDto.Sanitize = Not ((From lIpIeHsDt In Session.Context.RndvIpIeHsDetails.Where(Function(lIpIeHsDt) lIpIeHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lIpIeHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lIpIe In Session.Context.RndvIpIe On lIpIeHsDt.IP Equals lIpIe.IP And lIpIeHsDt.IE Equals lIpIe.IE And lIpIeHsDt.VERSION Equals lIpIe.VERSION
-                                                        Where lIpIe.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lIpIe.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             ElseIf ReferenceEquals(aTableType, GetType(RndvIeHsDetails)) Then
@@ -181,7 +181,7 @@ Namespace History
                     ' version lifts the mask.
                     lHistoryDetailsDto.Sanitize = Not ((From lIeHsDt In Session.Context.RndvIeHsDetails.Where(Function(lIeHsDt) lIeHsDt.TR_SEQ = lHistoryDetailsDto.TrSeq And lIeHsDt.EV_SEQ = lHistoryDetailsDto.EvSeq)
                                                         Join lIe In Session.Context.RndvIe On lIeHsDt.IE Equals lIe.IE And lIeHsDt.VERSION Equals lIe.VERSION
-                                                        Where lIe.DSP_TP = EnumDspTp.rndvdotsentered).Any())
+                                                        Where lIe.DSP_TP = DisplayType.RichTextBox).Any())
                 End If
 
             End If

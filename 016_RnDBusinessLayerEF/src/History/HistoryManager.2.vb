@@ -154,6 +154,43 @@ Namespace History
             Return result
         End Function
 
+        ''' <summary>
+        ''' Builds the key of the audited entity of aObjectType (the model's entity carrying that
+        ''' ObjectType and a history table): key parts named VERSION or ending in _VERSION take
+        ''' aObjectVersion, text parts take aContextKeys in order, the others aObjectId in order.
+        ''' The history is read by these keys only, so the record itself is not loaded and the
+        ''' history of a deleted object can still be shown.
+        ''' </summary>
+        Private Function GetAuditableEntity(aObjectId As List(Of Decimal), aObjectVersion As Decimal, aObjectType As ObjectType, aContextKeys As List(Of String)) As IAuditable
+            Dim lEntityType = (From lType In GetType(RnDConnection).Assembly.GetTypes()
+                               Let lObjectType = lType.GetCustomAttributes(GetType(ObjectTypeAttribute), False).OfType(Of ObjectTypeAttribute).FirstOrDefault()
+                               Where lObjectType IsNot Nothing AndAlso lObjectType.ObjectType = aObjectType AndAlso
+                                     GetType(IAuditable).IsAssignableFrom(lType) AndAlso lType.GetCustomAttributes(GetType(HistoryTableAttribute), False).Any()
+                               Order By lObjectType.Id
+                               Select lType).FirstOrDefault()
+            If lEntityType Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("EntityHasNoObjectType"))
+            End If
+
+            Dim lEntity = DirectCast(Activator.CreateInstance(lEntityType), IAuditable)
+            Dim lIdIndex As Integer = 0
+            Dim lContextKeyIndex As Integer = 0
+            For Each lKey In Global.RnD.Model.EF.MetaData.EntityMetaData.GetMetadata(lEntityType).Keys
+                If lKey.PropertyName = "VERSION" OrElse lKey.PropertyName.EndsWith("_VERSION") Then
+                    lKey.SetValue(lEntity, aObjectVersion)
+                ElseIf lKey.Type Is GetType(String) Then
+                    If aContextKeys IsNot Nothing AndAlso lContextKeyIndex < aContextKeys.Count Then
+                        lKey.SetValue(lEntity, aContextKeys(lContextKeyIndex))
+                    End If
+                    lContextKeyIndex += 1
+                ElseIf lIdIndex < aObjectId.Count Then
+                    lKey.SetValue(lEntity, aObjectId(lIdIndex))
+                    lIdIndex += 1
+                End If
+            Next
+            Return lEntity
+        End Function
+
         Public Function GetRequestClassHistory(Optional aSkip As Int32 = -1, Optional aTake As Int32 = -1) As IEnumerable(Of HistoryDTO) Implements IHistory.GetRequestClassHistory
             Dim list As IEnumerable(Of Object)
             ' A take of -1 means no paging. In that case aSkip is ignored and the rows come back

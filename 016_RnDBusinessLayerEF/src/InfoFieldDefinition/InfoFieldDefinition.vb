@@ -160,11 +160,11 @@ Namespace InfoFieldDefinition
             lInfoField.EffectiveTill = Nothing
             ' The source version is kept to label the audit entry as created from a base version,
             ' and to find the document list view layout of the source.
-            Dim lOldVersion = lInfoField.Version
-            lInfoField.Version = VersionValidator.GetNextPossibleVersion(Of RndvIe)(aInfoFieldId.Value)
+            Dim lOldVersion = lInfoField.ObjectVersion
+            lInfoField.ObjectVersion = VersionValidator.GetNextPossibleVersion(Of RndvIe)(aInfoFieldId.Value)
 
             'throw an error when the maximum version is exceeded
-            If lInfoField.Version < 2 Then
+            If lInfoField.ObjectVersion < 2 Then
                 Throw New Exception(String.Format(GetTranslatedException("GetMaxVersionInfoField")))
             End If
             'insert this value in the table.
@@ -172,30 +172,30 @@ Namespace InfoFieldDefinition
 
             If Not String.IsNullOrEmpty(lInfoField.SqlValue) Then
                 Dim lRndvIeSqlInstance = New RndvIeSql With {.IE = lInfoField.ID.Value,
-                                              .VERSION = lInfoField.Version.Value,
+                                              .VERSION = lInfoField.ObjectVersion.Value,
                                               .SQLTEXT = lInfoField.SqlValue}
                 lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
                 Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
             End If
 
             'update the access rights
-            DefinitionAccessRights.Update(lInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO), lInfoField.ID, lInfoField.Version)
+            DefinitionAccessRights.Update(lInfoField.AccessRights, New List(Of InterfacesModel.AccessRightDTO), lInfoField.ID, lInfoField.ObjectVersion)
             'update the attributes
-            Dim lNewRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.Version)
+            Dim lNewRndvIeInstance = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             DefinitionAttributes.Update(lInfoField.Attributes.ToList, New List(Of InterfacesModel.AttributeDTO), lNewRndvIeInstance)
             'update the value list
             DefinitionValueList.Update(If(lInfoField.ValueList IsNot Nothing, lInfoField.ValueList.ToList, New InterfacesModel.ValueList(Of InterfacesModel.ValueListBaseDTO)), New InterfacesModel.ValueList(Of InterfacesModel.ValueListBaseDTO), lInfoField.SqlValue, lNewRndvIeInstance, DefinitionValueList.GetValueListType(lInfoField.LookUpPtr), False)
             If lInfoField.DisplayType = DisplayType.ParameterProfileGrid Then
                 ' The copied grid still points at the source version and must be re-parented
                 ' before it is saved.
-                lInfoField.ParameterSpecSetGrid.ParentVersion = lInfoField.Version.Value
-                ParameterSpecificationSet.UpdateDefinition(lInfoField.ID.Value, lInfoField.Version.Value, lInfoField.ParameterSpecSetGrid, Nothing)
+                lInfoField.ParameterSpecSetGrid.ParentVersion = lInfoField.ObjectVersion.Value
+                ParameterSpecificationSet.UpdateDefinition(lInfoField.ID.Value, lInfoField.ObjectVersion.Value, lInfoField.ParameterSpecSetGrid, Nothing)
             End If
             If lInfoField.DisplayType = DisplayType.ComponentList Then
                 InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), New List(Of InterfacesModel.InfoFieldLayoutDTO) From {
                     New InterfacesModel.InfoFieldLayoutDTO With {
                         .InfoField = lInfoField.ID.Value,
-                        .InfoFieldVersion = lInfoField.Version.Value,
+                        .InfoFieldVersion = lInfoField.ObjectVersion.Value,
                         .Layout = lInfoField.ComponentList.Layout,
                         .LayoutVersion = -1,
                         .IsDefault = False}})
@@ -207,7 +207,7 @@ Namespace InfoFieldDefinition
                 If lLayouts IsNot Nothing AndAlso lLayouts.Any Then
                     ' Each association keeps its infofield id, layout and default flag. Only the
                     ' infofield version is moved to the new version.
-                    InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), lLayouts.Select(Function(iely) New InterfacesModel.InfoFieldLayoutDTO With {.InfoField = iely.InfoField, .InfoFieldVersion = lInfoField.Version.Value, .Layout = iely.Layout, .LayoutVersion = iely.LayoutVersion, .IsDefault = iely.IsDefault}).ToList)
+                    InfoFieldLayouts.UpdateLayoutAssociations(New List(Of InterfacesModel.InfoFieldLayoutDTO), lLayouts.Select(Function(iely) New InterfacesModel.InfoFieldLayoutDTO With {.InfoField = iely.InfoField, .InfoFieldVersion = lInfoField.ObjectVersion.Value, .Layout = iely.Layout, .LayoutVersion = iely.LayoutVersion, .IsDefault = iely.IsDefault}).ToList)
                 End If
             End If
             If lInfoField.DisplayType = DisplayType.DocumentListView Then
@@ -222,7 +222,7 @@ Namespace InfoFieldDefinition
             If lInfoField.ReferencedObject IsNot Nothing AndAlso Not String.IsNullOrEmpty(lInfoField.ReferencedObjectType.ToString) Then
                 Dim lReference As New RndvIeReference With {
                     .IE = lInfoField.ID.Value,
-                    .VERSION = lInfoField.Version.Value,
+                    .VERSION = lInfoField.ObjectVersion.Value,
                     .REFERENCE = lInfoField.ReferencedObject,
                     .OBJECT_TYPE = lInfoField.ReferencedObjectType.ToString
                     }
@@ -232,8 +232,8 @@ Namespace InfoFieldDefinition
             ' version. For example, copying version 2 when the next free version is 5 gives 5 - 2
             ' = 3, so the translations of version 2 are copied to version 5. Copying version 4
             ' into version 5 gives a difference of 1, and nothing is copied here.
-            If lInfoField.Version - aInfoFieldVersion > 1 Then
-                AddTranslationsToStandardProperties(aInfoFieldId, aInfoFieldVersion, lInfoField.Version)
+            If lInfoField.ObjectVersion - aInfoFieldVersion > 1 Then
+                AddTranslationsToStandardProperties(aInfoFieldId, aInfoFieldVersion, lInfoField.ObjectVersion)
             End If
             Return lInfoField
         End Function

@@ -26,7 +26,7 @@ Namespace Integration
         ''' Method adds the integration response to the list of integration messages
         ''' </summary>
         ''' <param name="aIntegResponseObject">Integration response object containing all necessary message information</param>
-        Public Sub ResponseList(ByVal aIntegResponseObject As RnD.Common.Model.IntegrationResponseObject)
+        Public Sub ResponseList(ByVal aIntegResponseObject As RnD.Common.Model.IntegrationResponseObject) Implements RnD.BusinessLayer.Interfaces.Integration.IIntegration.ResponseList
             Session.IntegrationResponses.Add(aIntegResponseObject)
         End Sub
 
@@ -34,7 +34,7 @@ Namespace Integration
         ''' This method invokes the custom function.
         ''' </summary>
         ''' <param name="aIntegrationObject">The integration object.</param>
-        Public Sub InvokeCustomFunction(ByVal aIntegrationObject As RnD.Common.Model.IntegrationObject)
+        Public Sub InvokeCustomFunction(ByVal aIntegrationObject As RnD.Common.Model.IntegrationObject) Implements RnD.BusinessLayer.Interfaces.Integration.IIntegration.InvokeCustomFunction
             Session.CustomFunctionResolver.GetCustomFunction(Of RnD.CustomFunctionTypes.IIntegrationFunction)(aIntegrationObject.CustomFunctionName).Execute(aIntegrationObject)
         End Sub
 

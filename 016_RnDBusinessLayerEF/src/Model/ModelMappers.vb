@@ -78,7 +78,7 @@ Namespace Model
                 ForMember(Function(aDst) aDst.ParameterGroup, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.PG)).
                 ForMember(Function(aDst) aDst.ParameterGroupNode, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.PGNODE)).
                 ForMember(Function(aDst) aDst.ID, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.AU)).
-                ForMember(Function(aDst) aDst.Version, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.AU_VERSION)).
+                ForMember(Function(aDst) aDst.ObjectVersion, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.AU_VERSION)).
                 ForMember(Function(aDst) aDst.Value, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.VALUE)).
                 ForMember(Function(aDst) aDst.Sequence, Sub(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.AUSEQ))
         End Sub

@@ -194,7 +194,7 @@ Namespace PivotTable
                 If lSortByVlaue = False Then
                     ' With no layout ordering, samples fall back to sample type and then creation
                     ' date, so paging stays stable.
-                    Return lSortedSamples.OrderBy(Function(x) x.SampleTypeID).ThenBy(Function(x) x.CreationDate).Skip(aSkip).Take(aTake).ToList()
+                    Return lSortedSamples.OrderBy(Function(x) x.TemplateId).ThenBy(Function(x) x.CreationDate).Skip(aSkip).Take(aTake).ToList()
                 End If
 
                 ' Skip and Take come after sorting, so each page is a slice of the fully sorted

@@ -7,6 +7,6 @@ Namespace ConditionSetCondition
         ''' <summary>
         ''' Uses new and old lists as in the attribute update. aParentId is nullable.
         ''' </summary>
-        Sub Update(aNewConditionSetConditions As List(Of ConditionSetConditionDTO), aOldConditionSetConditions As List(Of ConditionSetConditionDTO), aParentId As Decimal?)
+        Sub Update(aNewConditionSetConditions As List(Of ConditionSetConditionDTO), aOldConditionSetConditions As List(Of ConditionSetConditionDTO), Optional aParentId As Decimal? = Nothing)
     End Interface
 End Namespace
