@@ -37,7 +37,7 @@ Partial Public NotInheritable Class ThreadSafeCache
         Friend Function LoadRules() As List(Of RndvEvRules)
             ' Rules without a CONDITION or AF are always left out, and a rule with no OBJECT_TP
             ' applies to every object type.
-            Return (Connection.RndvEvRules.Where((Function(x) (x.CONDITION IsNot Nothing) AndAlso (x.AF IsNot Nothing) AndAlso ((x.OBJECT_TP Is Nothing) OrElse (x.OBJECT_TP.Equals(ObjectType))))).ToList())
+            Return (Connection.RndvEvRules.Where(Function(x) (x.CONDITION IsNot Nothing) AndAlso (x.AF IsNot Nothing) AndAlso ((x.OBJECT_TP Is Nothing) OrElse (x.OBJECT_TP.Equals(ObjectType)))).ToList())
         End Function
     End Class
     Friend NotInheritable Class LifecycleMatcher
@@ -87,6 +87,153 @@ Partial Public NotInheritable Class ThreadSafeCache
     End Class
     Friend NotInheritable Class DecimalCaptureThirteen
         Public Amount As Decimal
+    End Class
+    ''' <summary>
+    ''' Looks up the cached versions of one object (GetOrAddVersions).
+    ''' </summary>
+    Private NotInheritable Class VersionCollectionQuery
+        Public Identifier As VersionCollectionIdentifier
+        Public Versions As IQueryable(Of CommonVersionColumns)
+        Friend Function IsSameCollectionKey(x As KeyValuePair(Of VersionCollectionIdentifier, List(Of CommonVersionColumns))) As Boolean
+            Return x.Key.ObjectType = Identifier.ObjectType AndAlso x.Key.ObjectId = Identifier.ObjectId
+        End Function
+        Friend Function IsSameCollectionEntry(x As KeyValuePair(Of VersionCollectionIdentifier, List(Of CommonVersionColumns))) As Boolean
+            Return IsSameCollectionKey(x)
+        End Function
+        Friend Function LoadVersionColumns(aKey As VersionCollectionIdentifier) As List(Of CommonVersionColumns)
+            Return Versions.ToList()
+        End Function
+    End Class
+    Private NotInheritable Class LayoutLookupContext
+        Public ShortDescription As String
+        Public Context2 As RnDConnection
+        ''' <summary>
+        ''' The details of the active layout with this short description.
+        ''' </summary>
+        Friend Function LoadDetailsByShortDesc(aShortDescription As String) As List(Of RndvLyDetails)
+            Return Context2.RndvLy.Where(Function(x) x.SHORT_DESC = aShortDescription AndAlso x.ACTIVE = NullableBool.Yes).SelectMany(Function(x) x.RndvLyDetails).ToList()
+        End Function
+    End Class
+    Private NotInheritable Class NavigationPropertyLookupContext
+        Public Target As Object
+        ''' <summary>
+        ''' Navigation properties are the overridable ones (EF proxies override them).
+        ''' </summary>
+        Friend Function GetVirtualPropertyNamesFor(aTypeName As String) As IEnumerable(Of String)
+            Return Target.GetType().GetProperties().Where(Function(p) p.GetGetMethod() IsNot Nothing AndAlso p.GetGetMethod().IsVirtual AndAlso Not p.GetGetMethod().IsFinal).Select(Function(p) p.Name).ToList()
+        End Function
+    End Class
+    Private NotInheritable Class ObjectLookup
+        Public ObjectType As Global.RnD.Common.Enums.ObjectType
+        Public Connection As RnDConnection
+        Friend Function FindObject(aObjectType As Global.RnD.Common.Enums.ObjectType) As RndvObjects
+            Return ThreadSafeCache.FindObject(Connection, aObjectType)
+        End Function
+    End Class
+    Private NotInheritable Class InfoFieldLookup
+        Public InfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldDTO
+        Public Connection As RnDConnection
+        Friend Function GetInfoFieldEntity(aInfoField As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldDTO) As RndvIe
+            Return ThreadSafeCache.GetInfoFieldEntity(Connection, aInfoField)
+        End Function
+    End Class
+    Private NotInheritable Class LuLookupContext
+        Public LuName As String
+        Public LuStringValue As String
+        Public Connection As RnDConnection
+        Friend Function GetLuNumValue(aKey As LuIdentifier) As Double?
+            Return ThreadSafeCache.GetLuNumValue(Connection, aKey.FormatValue, aKey.TextValue)
+        End Function
+    End Class
+    Private NotInheritable Class LcVersionLookup
+        Public LcValue As Decimal?
+        Public Connection As RnDConnection
+        Friend Function GetLcVersion(aLcValue As Decimal?) As Decimal
+            Return ThreadSafeCache.GetLcVersion(Connection, aLcValue)
+        End Function
+    End Class
+    Private NotInheritable Class ParameterKeyMatcher
+        Public Parameter As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub
+        Public Connection As RnDConnection
+        Friend Function MatchesParameterKey(x As KeyValuePair(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterStub, List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterProfileParameterDefinitionAttributeStub))) As Boolean
+            Return ThreadSafeCache.MatchesParameterKey(x, Parameter)
+        End Function
+        Friend Function MatchesParameterKeyChecked(x As KeyValuePair(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterStub, List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterProfileParameterDefinitionAttributeStub))) As Boolean
+            Return ThreadSafeCache.MatchesParameterKeyChecked(x, Parameter)
+        End Function
+        ''' <summary>
+        ''' The attributes of the parameter definition in the parameter's profile (group), profile
+        ''' version and context keys. Unused context keys are stored as a single space.
+        ''' </summary>
+        Friend Function GetParameterAttributes(aParameter As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub) As List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterProfileParameterDefinitionAttributeStub)
+            Dim lKey1 = If(String.IsNullOrEmpty(aParameter.ContextKey1), " ", aParameter.ContextKey1)
+            Dim lKey2 = If(String.IsNullOrEmpty(aParameter.ContextKey2), " ", aParameter.ContextKey2)
+            Dim lKey3 = If(String.IsNullOrEmpty(aParameter.ContextKey3), " ", aParameter.ContextKey3)
+            Dim lKey4 = If(String.IsNullOrEmpty(aParameter.ContextKey4), " ", aParameter.ContextKey4)
+            Dim lKey5 = If(String.IsNullOrEmpty(aParameter.ContextKey5), " ", aParameter.ContextKey5)
+            Dim lPp = aParameter.ParameterGroup.Value
+            Dim lPpVersion = aParameter.ParameterProfileVersion.Value
+            Dim lPr = aParameter.ParameterDefinition.Value
+            Dim lPrVersion = aParameter.ParameterDefinitionVersion.Value
+            Dim lContext = aParameter.Context
+            Return Connection.RndvPpPrAu.AsNoTracking().Where(Function(x) x.PP = lPp AndAlso x.VERSION = lPpVersion AndAlso x.CONTEXT = lContext AndAlso
+                                                                  x.CONTEXT_KEY1 = lKey1 AndAlso x.CONTEXT_KEY2 = lKey2 AndAlso x.CONTEXT_KEY3 = lKey3 AndAlso x.CONTEXT_KEY4 = lKey4 AndAlso x.CONTEXT_KEY5 = lKey5 AndAlso
+                                                                  x.PR = lPr AndAlso x.PR_VERSION = lPrVersion).ToList().
+                Select(Function(x) New Global.RnD.BusinessLayer.EF.Stubs.ParameterProfileParameterDefinitionAttributeStub With {
+                    .PR = x.PR, .PR_VERSION = x.PR_VERSION, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .AUSEQ = x.AUSEQ,
+                    .PPPR_PR = x.PR, .PPPR_PR_VERSION = x.PR_VERSION, .RndvPR_VERSION = x.PR_VERSION, .RndvAU_VERSION = x.AU_VERSION, .VALUE = x.VALUE}).ToList()
+        End Function
+    End Class
+    Private NotInheritable Class AttributeKeyMatcher
+        Public Parameter As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub
+        Public Connection As RnDConnection
+        Friend Function MatchesAttributeKey(x As KeyValuePair(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterStub, List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterAttributesStub))) As Boolean
+            Return ThreadSafeCache.MatchesAttributeKey(x, Parameter)
+        End Function
+        Friend Function MatchesAttributeKeyChecked(x As KeyValuePair(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterStub, List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterAttributesStub))) As Boolean
+            Return ThreadSafeCache.MatchesAttributeKeyChecked(x, Parameter)
+        End Function
+        ''' <summary>
+        ''' The attributes of the parameter's definition and definition version.
+        ''' </summary>
+        Friend Function GetAttributes(aParameter As Global.RnD.BusinessLayer.EF.Stubs.ParameterStub) As List(Of Global.RnD.BusinessLayer.EF.Stubs.ParameterAttributesStub)
+            Dim lPr = aParameter.ParameterDefinition.Value
+            Dim lPrVersion = aParameter.ParameterDefinitionVersion.Value
+            Return Connection.RndvPrAu.AsNoTracking().Where(Function(x) x.PR = lPr AndAlso x.VERSION = lPrVersion).ToList().
+                Select(Function(x) New Global.RnD.BusinessLayer.EF.Stubs.ParameterAttributesStub With {
+                    .Attribute = x.AU, .AttributeVersion = x.AU_VERSION, .AttributeSequence = x.AUSEQ, .Value = x.VALUE,
+                    .ParameterDefinition = x.PR, .ParameterDefinitionVersion = x.VERSION, .PRVersion = x.VERSION, .AUVersion = x.AU_VERSION}).ToList()
+        End Function
+    End Class
+    Private NotInheritable Class EquipmentFullDtoLookupContext
+        Public EquipmentId As Decimal
+        Public EquipmentVersion As Decimal
+        Public Factory As Global.RnD.BusinessLayer.EF.Factory.BusinessObjectFactory
+        Friend Function MapEquipmentFromKey(aKey As ConfigurationalObjectIdentifier) As Global.RnD.BusinessLayer.Interfaces.Model.EquipmentFullDTO
+            Return LoadEquipmentFull(Factory, EquipmentId, EquipmentVersion)
+        End Function
+    End Class
+    Private NotInheritable Class EquipmentUsedLookupContext
+        Public ScMeEntity As RndvScMe
+        ''' <summary>
+        ''' The same method of the same sample: sample, parameter group, parameter and method with
+        ''' their nodes.
+        ''' </summary>
+        Friend Function MatchesKey(x As RndvScMe) As Boolean
+            Return x.SC = ScMeEntity.SC AndAlso x.PG = ScMeEntity.PG AndAlso x.PGNODE = ScMeEntity.PGNODE AndAlso
+                   x.PA = ScMeEntity.PA AndAlso x.PANODE = ScMeEntity.PANODE AndAlso x.[ME] = ScMeEntity.[ME] AndAlso x.MENODE = ScMeEntity.MENODE
+        End Function
+    End Class
+    Private NotInheritable Class SampleFullDtoLookupContext
+        Public _sampleId As Decimal
+        Public _factory As Global.RnD.BusinessLayer.EF.Factory.BusinessObjectFactory
+        Public _cachedSample As Global.RnD.BusinessLayer.Interfaces.Model.SampleFullDTO
+        ''' <summary>
+        ''' A sample handed in by the caller is stored as it is; otherwise the factory loads it.
+        ''' </summary>
+        Friend Function LoadSampleFor(aSampleId As Decimal) As Global.RnD.BusinessLayer.Interfaces.Model.SampleFullDTO
+            Return If(_cachedSample, _factory.Sample.GetFull(_sampleId))
+        End Function
     End Class
 End Class
 

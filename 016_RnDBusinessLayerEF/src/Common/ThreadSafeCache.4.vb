@@ -212,7 +212,7 @@ Namespace Common
 
       ' All query kinds share mLcTrFaCache, so the key alone decides which cached list comes back.
       ' The first aQuery, aWhere and aSelect for a key are the only ones ever run for it.
-      lRes = mLcTrFaCache.GetOrAdd(lKey, Function(key) LoadLcTrFarQuery(Of TQuery, Object)(aEntity, aQuery, aWhere, aSelect))
+      lRes = mLcTrFaCache.GetOrAdd(lKey, Function(key) LoadLcTrFarQuery(Of TQuery, TResult)(aEntity, aQuery, aWhere, aSelect))
 
       Return lRes
     End Function
@@ -230,6 +230,73 @@ Namespace Common
 
       Return lRes
     End Function
+
+#Region "Loaders"
+
+    ' Each loader asks the factory once; the GetOrAdd methods above store what it returns.
+
+    Private Function LoadMethodDefinitionDTO(aMt As Decimal, aVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As MethodDefinitionFullDTO
+      Return aBusinessObjectFactory.MethodDefinition.GetFull(aMt, aVersion)
+    End Function
+
+    Private Function LoadParameterDefinition(aPr As Decimal, aVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As ParameterDefinitionFullDTO
+      Return aBusinessObjectFactory.ParameterDefinition.GetFull(aPr, aVersion)
+    End Function
+
+    Private Function LoadParameterProfile(aPp As Decimal, aVersion As Decimal, aContext As Decimal, aKey1 As String, aKey2 As String, aKey3 As String, aKey4 As String, aKey5 As String, aBusinessObjectFactory As BusinessObjectFactory) As ParameterProfileFullDTO
+      Return aBusinessObjectFactory.ParameterProfile.GetFull(aPp, aVersion, aContext, aKey1, aKey2, aKey3, aKey4, aKey5)
+    End Function
+
+    Private Function LoadWorksheetTypeDTO(aWorksheetTypeId As Decimal, aWorksheetTypeVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As WorksheetTypeHeaderDTO
+      Return aBusinessObjectFactory.WorksheetType.GetHeader(aWorksheetTypeId, aWorksheetTypeVersion)
+    End Function
+
+    Private Function LoadPlateTypeDTO(aPlateTypeId As Decimal, aPlateTypeVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As PlateTypeHeaderDTO
+      Return aBusinessObjectFactory.PlateType.GetHeader(aPlateTypeId, aPlateTypeVersion)
+    End Function
+
+    Private Function LoadAttributeDTO(aAttributeId As Decimal, aAttributeVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As AttributeDTO
+      Return aBusinessObjectFactory.Attribute.GetFull(aAttributeId, aAttributeVersion)
+    End Function
+
+    Private Function LoadChartTypeDTO(aChartTypeId As Decimal, aChartTypeVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As ChartTypeFullDTO
+      Return aBusinessObjectFactory.ChartType.GetFull(aChartTypeId, aChartTypeVersion)
+    End Function
+
+    Private Function LoadSchedulerEventDTO(aEventId As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As SchedulerEventFullDTO
+      Return aBusinessObjectFactory.SchedulerEvent.GetEventLazy(aEventId)
+    End Function
+
+    Private Function LoadSchedulerDTO(aSchedulerId As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As SchedulerFullDTO
+      Return aBusinessObjectFactory.Scheduler.GetSchedulerLazy(aSchedulerId)
+    End Function
+
+    Private Function LoadEventTemplateDTO(aEventTemplateId As Decimal, aEventTemplateVersion As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As EventTemplateFullDTO
+      Return aBusinessObjectFactory.EventTemplate.GetFull(aEventTemplateId, aEventTemplateVersion)
+    End Function
+
+    Private Function LoadUserFullDTO(aUserId As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As UserFullDTO
+      Return aBusinessObjectFactory.User.GetFull(aUserId)
+    End Function
+
+    Private Function LoadContactFullDTO(aContactId As Decimal, aBusinessObjectFactory As BusinessObjectFactory) As ContactFullDTO
+      Return aBusinessObjectFactory.Contact.GetFull(aContactId)
+    End Function
+
+    ''' <summary>
+    ''' Runs aQuery filtered by aWhere(aEntity) and projected by aSelect, through FilteredProjection.
+    ''' </summary>
+    Private Function LoadLcTrFarQuery(Of TQuery, TResult)(aEntity As IEntityWithLifecycle, aQuery As IQueryable(Of TQuery), aWhere As Func(Of IEntityWithLifecycle, TQuery, Expression(Of Func(Of TQuery, Boolean))), aSelect As Expression(Of Func(Of TQuery, TResult))) As IEnumerable(Of Object)
+      Dim lProjection As New FilteredProjection(Of TResult, TQuery) With {.Source = aQuery, .Predicate = aWhere, .Lifecycle = aEntity, .Selector = aSelect}
+      Return lProjection.Project(Nothing)
+    End Function
+
+    Private Function LoadEvRules(aObjType As String, aContext As RnDConnection) As List(Of RndvEvRules)
+      Dim lLookup As New EvRulesLookup With {.Connection = aContext, .ObjectType = aObjType}
+      Return lLookup.LoadRules()
+    End Function
+
+#End Region
 
   End Class
 

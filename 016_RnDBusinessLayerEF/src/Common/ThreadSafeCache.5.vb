@@ -13,19 +13,19 @@ Namespace Common
             If mAttributeQueryCachedFuncs.Count = 0 Then
                 ' The query is deferred. It runs against the database only when the result is
                 ' enumerated, filtered by the instance id.
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) aContext.RndvRqAus.Where(Function(x) x.RQ_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) aContext.RndvRqIcAus.Where(Function(x) x.RQ_IC_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) aContext.RndvWsAus.Where(Function(x) x.WS_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) aContext.RndvWsIcAus.Where(Function(x) x.WS_IC_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) aContext.RndvPlAus.Where(Function(x) x.PL_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) aContext.RndvPlIcAus.Where(Function(x) x.PL_IC_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScAu).Name, Function(aContext, aID) aContext.RndvScAus.Where(Function(x) x.SC_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, Function(aContext, aID) aContext.RndvScPgAus.Where(Function(x) x.SCPG_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, Function(aContext, aID) aContext.RndvScPaAus.Where(Function(x) x.SCPA_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, Function(aContext, aID) aContext.RndvScMeAus.Where(Function(x) x.SCME_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, Function(aContext, aID) aContext.RndvScIcAus.Where(Function(x) x.SC_IC_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWpAu).Name, Function(aContext, aID) aContext.RndvWpAus.Where(Function(x) x.WP_INSTANCE_ID = aID))
-                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPcAu).Name, Function(aContext, aID) aContext.RndvPcAus.Where(Function(x) x.PC_INSTANCE_ID = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) aContext.RndvRqAu.Where(Function(x) x.RQ = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) aContext.RndvRqIcAu.Where(Function(x) x.RQ = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) aContext.RndvWsAu.Where(Function(x) x.WS = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) aContext.RndvWsIcAu.Where(Function(x) x.WS = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) aContext.RndvPlAu.Where(Function(x) x.PL = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) aContext.RndvPlIcAu.Where(Function(x) x.PL = aID))
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScAu).Name, AddressOf LoadScAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, AddressOf LoadScPgAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, AddressOf LoadScPaAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, AddressOf LoadScMeAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, AddressOf LoadScIcAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWpAu).Name, AddressOf LoadWpAuAttributes)
+                mAttributeQueryCachedFuncs.TryAdd(GetType(RndvPcAu).Name, AddressOf LoadPcAuAttributes)
             End If
 
             ' aType must be the simple Type.Name of one of the types above. Any other name throws
@@ -37,20 +37,20 @@ Namespace Common
             If mAttributeSearchCachedFuncs.Count = 0 Then
                 ' The cast succeeds only if the sequence's runtime element type is the named
                 ' record type. aID must hold two values for every type except RndvScMeAu.
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvRqAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvRqIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWsAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWsIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPlAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPlIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScPgAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScPaAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) FindRequestAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) FindRequestIcAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) FindWorkspaceAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWsIcAu).Name, Function(aContext, aID) FindWorkspaceIcAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlAu).Name, Function(aContext, aID) FindPlanAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPlIcAu).Name, Function(aContext, aID) FindPlanIcAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScAu).Name, Function(aContext, aID) FindScenarioAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPgAu).Name, Function(aContext, aID) FindScenarioPageAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScPaAu).Name, Function(aContext, aID) FindScenarioPartAuthorisation(aContext, aID))
                 ' This type is searched by three ids, so aID needs three entries here.
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScMeAu)).AsQueryable.FindEntity(aID(0), aID(1), aID(2)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvScIcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWpAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvWpAu)).AsQueryable.FindEntity(aID(0), aID(1)))
-                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPcAu).Name, Function(aContext, aID) DirectCast(aContext, IEnumerable(Of RndvPcAu)).AsQueryable.FindEntity(aID(0), aID(1)))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScMeAu).Name, Function(aContext, aID) FindScenarioMeasureAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvScIcAu).Name, Function(aContext, aID) FindScenarioIcAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvWpAu).Name, Function(aContext, aID) FindWorkPackageAuthorisation(aContext, aID))
+                mAttributeSearchCachedFuncs.TryAdd(GetType(RndvPcAu).Name, Function(aContext, aID) FindPackageCellAuthorisation(aContext, aID))
             End If
 
             Return mAttributeSearchCachedFuncs(aType)
