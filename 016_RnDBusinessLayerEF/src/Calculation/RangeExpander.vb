@@ -90,7 +90,7 @@ Namespace Calculation
                 Dim lBaseObj = VariableResolver.GetBaseObject(context)
                 ' Only scalar base objects are expanded. The DirectCast then requires
                 ' IHasRangedProperties.
-                If Not lBaseObj.ObjectType = ValueTypes.NumericValue Then
+                If Not lBaseObj.GetValue().ValueType = ValueTypes.NumericValue Then
                     Return
                 End If
 

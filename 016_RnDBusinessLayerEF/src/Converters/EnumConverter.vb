@@ -22,6 +22,10 @@ Namespace Converters
             Return GetConverter(aConvertToType).Invoke(Nothing, {aTextualValue})
         End Function
 
+        Public Function ConvertStringTo(Of T)(aTextualValue As String) As T Implements IEnumConverter.ConvertStringTo
+            Return CType(ConvertStringTo(GetType(T), aTextualValue), T)
+        End Function
+
 		Private Function GetConverter(aType As Type) As System.Reflection.MethodInfo
 			' The cache key is the assembly-qualified name. Do not share an instance across
 			' threads: two first calls for one type would both Add, and the second would throw.

@@ -50,7 +50,7 @@ Public Class Style
     ''' Same fallback as GetChartTypeStyleDto but returns only the value. Returns Nothing when
     ''' neither an override nor a default exists.
     ''' </summary>
-    Public Function GetChartTypeStylePropertyValue(aChartType As Decimal, aChartTypeVersion As Decimal, aVisualStyle As String, aPropertyName As String) As String
+    Public Function GetChartTypeStylePropertyValue(aChartType As Decimal, aChartTypeVersion As Decimal, aVisualStyle As String, aPropertyName As String) As String Implements IStyle.GetChartTypeStylePropertyValue
         Dim pValue As String = Nothing
         Dim pStyleDef = Me.Session.Context.RndvCyStyle.FindFast(Me.Session.Context, aVisualStyle, aChartType, aChartTypeVersion, aPropertyName)
         If pStyleDef IsNot Nothing Then

@@ -33,5 +33,9 @@ Namespace Context
         Function GetContextDetails(aSource As Dictionary(Of String, String), aContext As Decimal?, Optional aRndvSt As RndvSt = Nothing) As List(Of ContextKeyDTO)
         Function GetContextDetails(aRndvSc As RndvSc) As List(Of ContextKeyDTO)
         Function GetContextDetails(aRndvRq As RndvRq) As List(Of ContextKeyDTO)
+        ''' <summary>
+        ''' Raises a BusinessException naming the context's mandatory keys that aDto leaves empty.
+        ''' </summary>
+        Function MandatoryContextKeyCheck(aContext As Decimal?, aDto As IHasContextKeys) As List(Of String)
     End Interface
 End Namespace

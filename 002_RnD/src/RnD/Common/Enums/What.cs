@@ -3590,6 +3590,10 @@ namespace RnD.Common.Enums {
         /// </summary>
         DEL,
         /// <summary>
+        /// IN: a row inserted (016 TaskDefinitionDetails writes it beside DEL and UPD)
+        /// </summary>
+        IN,
+        /// <summary>
         /// Delete 001
         /// </summary>
         DELETE_001,

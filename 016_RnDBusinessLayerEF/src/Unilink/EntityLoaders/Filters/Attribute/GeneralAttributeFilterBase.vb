@@ -65,6 +65,32 @@ Namespace Unilink.EntityLoaders.Filters.Attribute
 			End Get
 		End Property
 
+		''' <summary>
+		''' The filter name is the attribute's short description and the value its value: the main
+		''' entity must have a link row to such an attribute with that value. Each filter is its own
+		''' EXISTS condition, so several attribute filters may name different attributes.
+		''' </summary>
+		Public Function Apply(aEntityLoader As EntityLoaderBase(Of T), aFilterName As String, aFilterValue As String) As Boolean Implements IFilter(Of T).Apply
+			Const lLinkAlias As String = "attrLink"
+			Dim lAttributeAlias As String = EntityLoaderConstants.AttributeEntityAlias
+			Dim lShortDescriptionParameter As String = $"p{aEntityLoader.ObjectParameters.Count}"
+			aEntityLoader.ObjectParameters.Add(New Global.System.Data.Entity.Core.Objects.ObjectParameter(lShortDescriptionParameter, aFilterName))
+			Dim lValueCondition As String
+			If String.IsNullOrEmpty(aFilterValue) Then
+				lValueCondition = $"{lLinkAlias}.{AttributeLinkValueColumnName} IS NULL"
+			Else
+				Dim lValueParameter As String = $"p{aEntityLoader.ObjectParameters.Count}"
+				aEntityLoader.ObjectParameters.Add(New Global.System.Data.Entity.Core.Objects.ObjectParameter(lValueParameter, aFilterValue))
+				lValueCondition = $"{lLinkAlias}.{AttributeLinkValueColumnName} = @{lValueParameter}"
+			End If
+			aEntityLoader.AppendWhereClause($"EXISTS(SELECT VALUE 1 FROM {AttributeLinkEntity} AS {lLinkAlias} INNER JOIN {AttributeEntity} AS {lAttributeAlias}" &
+											$" ON {lLinkAlias}.{AttributeLinkEntityAttributeEntityIdJoinColumn} = {lAttributeAlias}.{AttributeEntityAttributeLinkEntityIdJoinColumn}" &
+											$" AND {lLinkAlias}.{AttributeLinkEntityAttributeEntityVersionJoinColumn} = {lAttributeAlias}.{AttributeEntityAttributeLinkEntityVersionJoinColumn}" &
+											$" WHERE {lLinkAlias}.{AttributeLinkEntityMainEntityJoinColumn} = {EntityLoaderConstants.MainEntitySetAlias}.{MainEntityJoinColumn}" &
+											$" AND {lAttributeAlias}.{AttributeEntityShortDescriptionColumn} = @{lShortDescriptionParameter} AND {lValueCondition})")
+			Return True
+		End Function
+
 	End Class
 
 	''' <summary>

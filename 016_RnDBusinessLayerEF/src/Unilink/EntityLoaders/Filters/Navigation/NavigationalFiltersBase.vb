@@ -19,6 +19,19 @@ Namespace Unilink.EntityLoaders.Filters.Navigation
 		''' </summary>
 		Protected MustOverride ReadOnly Property JoinConditions As List(Of EntityLoaderBase(Of TEntity).JoinCondition)
 		Protected MustOverride ReadOnly Property FilterDefinitions As Dictionary(Of String, System.Action(Of EntityLoaderBase(Of TEntity), String, String))
+
+		''' <summary>
+		''' Joins the navigational entity set (once per query) and filters on its column through the
+		''' filter's definition; a name without a definition is left to the next handler.
+		''' </summary>
+		Public Function Apply(aEntityLoader As EntityLoaderBase(Of TEntity), aFilterName As String, aFilterValue As String) As Boolean Implements IFilter(Of TEntity).Apply
+			If Not FilterDefinitions.ContainsKey(aFilterName) Then
+				Return False
+			End If
+			Dim lEntityAlias As String = aEntityLoader.EnsureEntitySet(sNavigationalEntity, JoinConditions)
+			FilterDefinitions(aFilterName).Invoke(aEntityLoader, lEntityAlias, aFilterValue)
+			Return True
+		End Function
 	End Class
 
 	Friend Class ParameterGroupContextNavigationalFilter

@@ -8,6 +8,17 @@ Namespace Unilink.EntityLoaders.Filters.Property
 
 		Protected MustOverride ReadOnly Property FilterExpressions As Dictionary(Of String, Action(Of IEntityLoaderWithLoaders, String))
 
+		''' <summary>
+		''' Handles a filter whose name has an expression here; any other name is left to the next handler.
+		''' </summary>
+		Public Function Apply(aEntityLoader As EntityLoaderBase(Of T), aFilterName As String, aFilterValue As String) As Boolean Implements IFilter(Of T).Apply
+			If Not FilterExpressions.ContainsKey(aFilterName) Then
+				Return False
+			End If
+			FilterExpressions(aFilterName).Invoke(aEntityLoader, aFilterValue)
+			Return True
+		End Function
+
 	End Class
 
 	Friend Class InfoCardOfSamplePropertyFilter
