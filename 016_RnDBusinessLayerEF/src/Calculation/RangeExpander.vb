@@ -88,9 +88,9 @@ Namespace Calculation
 
             Public Overrides Sub EnterVariable(<NotNull> context As CalculationParser.VariableContext)
                 Dim lBaseObj = VariableResolver.GetBaseObject(context)
-                ' Only scalar base objects are expanded. The DirectCast then requires
-                ' IHasRangedProperties.
-                If Not lBaseObj.GetValue().ValueType = ValueTypes.NumericValue Then
+                ' Only base objects with ranged properties (a BOM info field's columns) are
+                ' expanded; their GetValue has no terminal value, so the kind is told by type.
+                If Not TypeOf lBaseObj Is IHasRangedProperties Then
                     Return
                 End If
 

@@ -12,7 +12,7 @@ Namespace Common
             ' the first entry for each name and ignores the second.
             If mAttributeQueryCachedFuncs.Count = 0 Then
                 ' The query is deferred. It runs against the database only when the result is
-                ' enumerated, filtered by the instance id.
+                ' enumerated, filtered by the parent object's id.
                 mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) aContext.RndvRqAu.Where(Function(x) x.RQ = aID))
                 mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqIcAu).Name, Function(aContext, aID) aContext.RndvRqIcAu.Where(Function(x) x.RQ = aID))
                 mAttributeQueryCachedFuncs.TryAdd(GetType(RndvWsAu).Name, Function(aContext, aID) aContext.RndvWsAu.Where(Function(x) x.WS = aID))
