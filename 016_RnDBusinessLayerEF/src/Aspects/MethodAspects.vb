@@ -30,6 +30,31 @@ Public Class TimeAttribute
     Inherits OnMethodBoundaryAspect
 End Class
 
+''' <summary>Traces calls of the marked method.</summary>
+<Serializable>
+Public Class TraceAttribute
+    Inherits OnMethodBoundaryAspect
+End Class
+
+''' <summary>The business processes a marked method belongs to.</summary>
+Public Enum ProcessType
+    PT_809
+End Enum
+
+''' <summary>Marks the method as a step of the given business process, with the flag its callers give.</summary>
+<Serializable>
+Public Class ProcessAttribute
+    Inherits OnMethodBoundaryAspect
+
+    Public Sub New(aProcessType As ProcessType, aFlag As Boolean)
+        ProcessType = aProcessType
+        Flag = aFlag
+    End Sub
+
+    Public ReadOnly Property ProcessType As ProcessType
+    Public ReadOnly Property Flag As Boolean
+End Class
+
 ''' <summary>Hooks the authorization the marked method computes.</summary>
 <Serializable>
 Public Class AuthorizationHook

@@ -4,7 +4,7 @@ Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Navigable
 ''' <summary>
-''' Follows a RndvRtSt link of a request template to its sample type (RndvSt), at the version the link leads to.
+''' Follows a RndvRtSt link of a request template to its sample type (RndvSt), at the version the link leads to, and to the link's attributes.
 ''' </summary>
 Partial Friend Class NavigableRndvRtSt
     Inherits NavigableBase(Of RndvRtSt)
@@ -24,5 +24,12 @@ Partial Friend Class NavigableRndvRtSt
         End Get
     End Property
     Private mMaster As SampleTypeRecord
+
+    Public ReadOnly Property RndvRtStAu As IEnumerable(Of RndvRtStAu)
+        Get
+            Dim lLink = mNavigableEntity
+            Return Session.Context.RndvRtStAu.Where(Function(x) x.RT = lLink.RT AndAlso x.VERSION = lLink.VERSION AndAlso x.ST = lLink.ST AndAlso x.SEQ = lLink.SEQ).ToList()
+        End Get
+    End Property
 End Class
 End Namespace

@@ -220,7 +220,7 @@ Namespace ParameterProfile
             Dim lDefaultLifeCycle As RnD.Model.EF.RndvObjects = Session.Context.RndvObjects.Where(Function(lObject) CType(lObject.OBJECT, Integer) = 10).FirstOrDefault
             ' The starting status is the target of the Prototype transition in the default life
             ' cycle. That status supplies ACTIVE and ALLOW_MODIFY below.
-            Dim lDefaultStatus As RnD.Model.EF.RndvLcTr = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lDEFLIFECYCLE.DEF_LC AndAlso lSs.SS_FROM = DbEnums.SystemStatus.Prototype).Select(Function(lSs) lSs).FirstOrDefault
+            Dim lDefaultStatus As RnD.Model.EF.RndvLcTr = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lDEFLIFECYCLE.DEF_LC AndAlso lSs.SS_FROM = SystemStatus.Prototype).Select(Function(lSs) lSs).FirstOrDefault
             Dim lFlags As RnD.Model.EF.RndvSs = Session.Context.RndvSs.Where(Function(lStatus) lStatus.SS = lDefaultStatus.SS_TO).Select(Function(lStatus) lStatus).FirstOrDefault
             Dim lLifeCycle As RnD.Model.EF.RndvLc = Session.Context.RndvLc.Where(Function(lLc) lLc.LC = lDEFLIFECYCLE.DEF_LC _
                                                                                 And lLc.ACTIVE = 1).Select(Function(lLc) lLc).FirstOrDefault

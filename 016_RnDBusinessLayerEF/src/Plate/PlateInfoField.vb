@@ -60,7 +60,7 @@ Namespace Plate
         End Property
 
         Private mDocument As Documents.Document
-        Public ReadOnly Property Document() As Documents.Document Implements IPlateInfoField.Document
+        Public ReadOnly Property Document() As Documents.Document
             Get
                 If mDocument Is Nothing Then
                     mDocument = New Documents.Document(Session)
@@ -70,7 +70,7 @@ Namespace Plate
         End Property
 
         Private mAssignedDocument As Documents.AssignedDocument(Of RndvPlIiDc, RndvPlIi)
-        Public ReadOnly Property AssignedDocument() As AssignedDocument(Of RndvPlIiDc, RndvPlIi) Implements IPlateInfoField.AssignedDocument
+        Public ReadOnly Property AssignedDocument() As AssignedDocument(Of RndvPlIiDc, RndvPlIi)
             Get
                 If mAssignedDocument Is Nothing Then
                     mAssignedDocument = New Documents.AssignedDocument(Of RndvPlIiDc, RndvPlIi)(Session)

@@ -24,7 +24,7 @@ Namespace Sample
         ''' </summary>
         ''' <param name="aId">ID of the Sample</param>
         ''' <param name="aObjects">The list of objects to be assigned to the Sample</param>
-        <Core.Attributes.Process(Enums.ProcessType.PT_809, False)>
+        <Process(ProcessType.PT_809, False)>
         Public Function AssignObjectToSample(ByVal aId As Decimal, ByVal aObjects As List(Of GenericDTOKeys)) As AssignObjectToSampleResponseDTO Implements ISample.AssignObjectToSample
             ' Child links and errors are built by AssignSampleToSample; this method only adds
             ' history and an event, and only when something was assigned.

@@ -77,7 +77,7 @@ Namespace Sample
             ' LC must have a value. Each life cycle's initial version is looked up once and then
             ' served from the cache.
             aCurrentSample.LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(aCurrentSample.LC.Value, Function(aLifeCycleId)
-                                                                                                                   Return Session.Cache.LifeCycleVersionCache.GetDefaultLifeCycleInitialVersion(aLifeCycleId)
+                                                                                                                   Return VersionValidator.GetActiveVersion(Of RndvLc)(aLifeCycleId, -1D)
                                                                                                                End Function)
             aCurrentSample.EXEC_END_DATE = Nothing
             aCurrentSample.EXEC_START_DATE = Nothing

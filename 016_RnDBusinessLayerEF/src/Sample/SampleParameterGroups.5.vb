@@ -61,7 +61,7 @@ Partial Public Class SampleParameterGroups
                 .SS = 1000000D
                 ' The lifecycle version is looked up once per LC and then reused from the session
                 ' cache for later groups with the same LC.
-                .LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(.LC, Function() Session.Context.GetLifecycleVersion(.LC))
+                .LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(.LC, Function(aLifeCycleId) VersionValidator.GetActiveVersion(Of RndvLc)(aLifeCycleId, -1D))
             End With
 
             Session.Context.RndvScPg.AddFast(Session.Context, lSampleInfoCard)

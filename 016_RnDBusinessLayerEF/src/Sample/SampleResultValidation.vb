@@ -427,7 +427,7 @@ Partial Public Class SampleResultValidation
                         aParameter As ParameterFullDTO, aIndex As Integer)
         ' The cell must already exist. An index beyond the cells created by GetNewDataRow throws.
         Dim lCell = aRow.Cells($"Cell{aIndex}")
-        lCell.ID = aSample.ID
+        lCell.SampleId = aSample.ID
         lCell.ParameterGroupNode = aParameter.ParameterGroupNode
         lCell.ParameterGroup = aParameter.ParameterGroup
         lCell.ParameterNode = aParameter.ParameterNode
@@ -436,7 +436,7 @@ Partial Public Class SampleResultValidation
         lCell.LifeCycle = aParameter.LifeCycle
         lCell.LifeCycleVersion = aParameter.LifeCycleVersion
         lCell.LifeCycleDescription = aParameter.LifeCycleDescription
-        lCell.IDTOWithLifecycle_Status = aParameter.Status
+        lCell.Status = aParameter.Status
         lCell.StatusDescription = aParameter.StatusDescription
         lCell.Active = aParameter.Active
         lCell.AllowModify = aParameter.AllowModify

@@ -153,7 +153,7 @@ Namespace SampleType
             SequenceCalculator.AssignSequenceToNewItems(aNewInfoProfiles.ToEnumerable())
             SequenceCalculator.AssignPositionToNewItems(aNewInfoProfiles.ToEnumerable())
             SequenceCalculator.VerifyAndUpdatePositions(aNewInfoProfiles.ToEnumerable(), True)
-            Dim lComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lComparisonResult As ComparisonResult = lComparer.Compare(aNewInfoProfiles, aOldInfoProfiles)
             ' Nothing is written unless the new list differs from the old one.
             If lComparisonResult.Differences.Any() Then Save(aNewInfoProfiles, aOldInfoProfiles, aParentId, aParentVersion)

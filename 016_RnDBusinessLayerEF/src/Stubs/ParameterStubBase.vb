@@ -105,6 +105,19 @@ Namespace Stubs
         Public Property Sequence As Decimal?
         Public Property TypeName As String
 
+        ''' <summary>
+        ''' Formats ValueF and ValueS with Format (rounding to its decimals): a valid result replaces
+        ''' both, an invalid one leaves them as they are.
+        ''' </summary>
+        Friend Sub FormatValues(aValueFormatter As Global.RnD.BusinessLayer.Interfaces.Common.IValueFormatter)
+            Dim lValue As Decimal? = Nothing
+            If ValueF.HasValue Then lValue = Convert.ToDecimal(ValueF.Value)
+            Dim lFormatted = aValueFormatter.FormatResult(lValue, ValueS, Format)
+            If lFormatted.IsValid Then
+                If lFormatted.DecimalValue.HasValue Then ValueF = Convert.ToDouble(lFormatted.DecimalValue.Value)
+                ValueS = lFormatted.StringValue
+            End If
+        End Sub
 
     End Class
 

@@ -365,7 +365,7 @@ Public Partial Class Workflow
             lWf.InfoCards = New List(Of InfoCardFullDTO)
             lWf.AccessRights = New List(Of AccessRightDTO)
             lWf.StatusTransitions =
-                LifeCycle.GetStatusTransitionHeaders(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value).ToList
+                LifeCycle.GetStatusTransitions(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value).ToList
             lWf.Statuses =
                 LifeCycle.GetLifeCycleStatuses(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value,
                                                GetStatusIds(lWf.LifeCycle.Value, lWf.LifeCycleVersion.Value,

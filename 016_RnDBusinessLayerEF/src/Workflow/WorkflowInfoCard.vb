@@ -429,7 +429,7 @@ Namespace Workflow
 		''' initializer's Template and TemplateVersion must have values.
 		''' </summary>
 		Public Function GetInfoCardStubs(aInitializer As InitializerStub, lWorkflowInfoProfiles As List(Of RndvWfTpIp)) _
-			As List(Of KeyValuePair(Of InfoCardStub, IEntity)) Implements IWorkflowInfoCards.GetInfoCardStubs
+			As List(Of KeyValuePair(Of InfoCardStub, IEntity))
 			Dim lNewWFIc As List(Of KeyValuePair(Of InfoCardStub, IEntity)) = New List(Of KeyValuePair(Of InfoCardStub, IEntity))
 			For Each lRndvWfTpIp As RndvWfTpIp In lWorkflowInfoProfiles
 				Dim lStub As InfoCardStub = New InfoCardStub()

@@ -394,7 +394,7 @@ Namespace Workflow
         ''' <param name="aInfoFieldDefinitionVersion">Info Field version define on the LAY Info Field</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function DetermineInfoFieldEntity(aInfoField As Global.RnD.Model.EF.RndvWfIi, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aInfoPofileInfoField As Global.RnD.Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal) As Global.RnD.Model.EF.RndvWfIi Implements IWorkflowInfoField.DetermineInfoFieldEntity
+        Public Function DetermineInfoFieldEntity(aInfoField As Global.RnD.Model.EF.RndvWfIi, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As Global.RnD.Model.EF.RndvIe, aInfoPofileInfoField As Global.RnD.Model.EF.RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal) As Global.RnD.Model.EF.RndvWfIi
 
             aInfoField.IINODE = aInfoFieldNodeNumber
             aInfoField.II_SHORT_DESC = aInfoFieldDefinition.SHORT_DESC
