@@ -171,7 +171,7 @@ Partial Public Class SampleParameters
                         If lNewParameter.LifeCycle IsNot Nothing Then
                             ' The life cycle version is cached per life cycle, so
                             ' LoadLifeCycleVersion runs once for each life cycle.
-                            lNewParameter.LifeCycleVersion = Session.Cache.LifeCycleVersionCache.GetOrAdd(lNewParameter.LifeCycle.Value, AddressOf Session.LoadLifeCycleVersion)
+                            lNewParameter.LifeCycleVersion = Session.Cache.LifeCycleVersionCache.GetOrAdd(lNewParameter.LifeCycle.Value, Function(aLifeCycleId) VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(aLifeCycleId, -1D))
                         End If
                     End If
                     ' Applies to slash and regular definitions alike.

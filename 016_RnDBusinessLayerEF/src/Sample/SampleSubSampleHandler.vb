@@ -154,10 +154,10 @@ Namespace Sample
             aInitializer.ReferenceDate = aReferenceDate
             aInitializer.Template = aChildSampleTypeInformation.SampleType
             aInitializer.TemplateVersion = aChildSampleTypeInformation.SampleTypeVersion
-            Return Sessions.CreateNewOrUseExistingForTask(Session.CurrentUser, aSessions).InvokeMethodInSession(
+            Return Sessions.CreateNewOrUseExistingForTask(Session, aSessions).InvokeMethodInSession(
                 Function(lSession)
                     Dim lSample As New Sample(lSession) With {.SampleSubSampleHandler = Me}
-                    Dim lSubSampleDto = lSample.CreateInternal(aInitializer, New List(Of ExtendedParameter), Nothing, Nothing, aInfoCards, aParameterGroups)
+                    Dim lSubSampleDto = lSample.CreateInternal(aInitializer, New List(Of Common.ExtendedParameter), Nothing, Nothing, aInfoCards, aParameterGroups)
                     Dim lSubSample = lSession.Context.RndvSc.Local.First(Function(x) x.SC = aInitializer.SampleId)
                     Return New SubSampleCreationResult(lSubSampleDto, aParentSample, lSubSample)
                 End Function)
@@ -220,12 +220,12 @@ Namespace Sample
 
                     Try
                         For Each lDependencySession In lSessions
-                            lDependencySession.EventTree.Insert(lDependencySession)
+                            Session.EventTree.Insert(lDependencySession, lDependencySession.EventTree)
                             ' The head session's cache is merged into each dependent session.
                             ' ToDictionary throws if the same key is present in both caches.
                             lDependencySession.Authorizer.SampleAuthorizationCache = Session.Authorizer.SampleAuthorizationCache.Concat(lDependencySession.Authorizer.SampleAuthorizationCache).ToDictionary(Function(x) x.Key, Function(x) x.Value)
 
-                            lDependencySession.SaveChanges("CreateSampleSubSamples", aRunAfterSave:=False)
+                            lDependencySession.SaveChanges("CreateSampleSubSamples", False)
                             lDependencySession.CleanUp(False)
                         Next
                     Catch lException As Exception

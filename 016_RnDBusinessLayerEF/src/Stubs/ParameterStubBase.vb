@@ -8,6 +8,7 @@ Namespace Stubs
     Public Class ParameterStubBase
         Implements ISavableStub
         Implements IInitializer
+        Implements Global.RnD.Common.Interfaces.IHasValues
 
 
         Public Property ErrorContainer As Global.RnD.Common.Exceptions.ErrorContainer Implements ISavableStub.ErrorContainer
@@ -80,9 +81,9 @@ Namespace Stubs
         Public Property ContextKey4 As String
         Public Property ContextKey5 As String
         Public Property Description As String Implements IInitializer.Description
-        Public Property ValueS As String
-        Public Property Unit As String
-        Public Property ValueF As Double?
+        Public Property ValueS As String Implements Global.RnD.Common.Interfaces.IHasValues.ValueS
+        Public Property Unit As String Implements Global.RnD.Common.Interfaces.IHasValues.Unit
+        Public Property ValueF As Double? Implements Global.RnD.Common.Interfaces.IHasValues.ValueF
         Public Property ManuallyEntered As Global.RnD.Common.Enums.NullableBool
         Public Property ManuallyAdded As Global.RnD.Common.Enums.NullableBool
         Public Property ExecutionStartDate As DateTimeOffset?
@@ -91,7 +92,7 @@ Namespace Stubs
         Public Property PlannedExecutor As Decimal?
         Public Property AssignDate As DateTimeOffset?
         Public Property AssignedBy As Decimal?
-        Public Property Format As String
+        Public Property Format As String Implements Global.RnD.Common.Interfaces.IHasValues.Format
         Public Property Delay As Decimal?
         Public Property DelayUnit As Global.RnD.Common.Enums.DelayUnit
         Public Property LogHistory As Global.RnD.Common.Enums.NullableBool
@@ -103,21 +104,8 @@ Namespace Stubs
         Public Property Status As Decimal?
         Public Property Position As Integer
         Public Property Sequence As Decimal?
-        Public Property TypeName As String
+        Public Property TypeName As String Implements Global.RnD.Common.Interfaces.IHasValues.TypeName
 
-        ''' <summary>
-        ''' Formats ValueF and ValueS with Format (rounding to its decimals): a valid result replaces
-        ''' both, an invalid one leaves them as they are.
-        ''' </summary>
-        Friend Sub FormatValues(aValueFormatter As Global.RnD.BusinessLayer.Interfaces.Common.IValueFormatter)
-            Dim lValue As Decimal? = Nothing
-            If ValueF.HasValue Then lValue = Convert.ToDecimal(ValueF.Value)
-            Dim lFormatted = aValueFormatter.FormatResult(lValue, ValueS, Format)
-            If lFormatted.IsValid Then
-                If lFormatted.DecimalValue.HasValue Then ValueF = Convert.ToDouble(lFormatted.DecimalValue.Value)
-                ValueS = lFormatted.StringValue
-            End If
-        End Sub
 
     End Class
 

@@ -63,6 +63,12 @@ Namespace Worksheet
         ''' </summary>
 		Friend Class WorksheetDetailsRow
 			Public Property RowNr As Decimal
+			''' <summary>
+			''' The keys of the sample and the method on the row (its RNDV_WS_SC and RNDV_WS_SC_ME rows).
+			''' </summary>
+			Public Property SampleId As Decimal?
+			Public Property ParameterId As Decimal?
+			Public Property MethodId As Decimal?
 			Public Property SampleProperties As SampleProperties
 			Public Property SampleAttributes As SampleAttrs
 			Public Property SampleInfoFields As List(Of SampleInfoFields)

@@ -39,6 +39,17 @@ Namespace Worksheet
                                 x.ROWNR <= wsScRowNumberLimit
                             Select x).ToList
 
+                ' Each row carries the keys of its sample and of its method.
+                For Each lWsSc In rtrndvWsScs
+                    GetRow(lWsSc.ROWNR, worksheetDetailsData.Rows).SampleId = lWsSc.SC
+                Next
+                For Each lWsScMe In rtrndvWsScMes
+                    Dim lRow = GetRow(lWsScMe.ROWNR, worksheetDetailsData.Rows)
+                    lRow.SampleId = lWsScMe.SC
+                    lRow.ParameterId = lWsScMe.PA
+                    lRow.MethodId = lWsScMe.ME
+                Next
+
                 ' A sample can sit on more than one row. Distinct keeps one key per sample for the
                 ' lookups that follow.
                 Dim sampleIds As IEnumerable(Of Decimal?) = (From x In rtrndvWsScs
@@ -105,6 +116,93 @@ Namespace Worksheet
             End If
 
             Return worksheetDetailsData
+        End Function
+
+        ''' <summary>
+        ''' Fills the method cells that the worksheet-cell columns name (by cell short description)
+        ''' into the rows of the page's methods: each cell's own properties, its method's automatic
+        ''' recalculation flag and definition version, its input, and the value list of its
+        ''' configuration. A re-analysed method shows the values of its re-analysis. The output flag
+        ''' is raised when one of the cells is a calculated field.
+        ''' </summary>
+        Private Sub FillMethodCellValues(ByVal aWorksheetDetailsRows As List(Of WorksheetDetailsData.WorksheetDetailsRow),
+                                         ByVal aAssignedMethods As List(Of RndvWsScMe),
+                                         ByVal aWorksheetId As Decimal,
+                                         ByVal aSkipRows As Integer,
+                                         ByVal aLastRow As Integer,
+                                         ByVal aMethodCellColumns As List(Of WorksheetDetailsColumnDefinition),
+                                         ByRef aHasCalculatedMethodCells As Boolean)
+            If Not aMethodCellColumns.Any() OrElse Not aAssignedMethods.Any() Then
+                Return
+            End If
+
+            Dim lCellDescriptions As List(Of String) = aMethodCellColumns.Select(Function(x) x.ObjectDefinitionTextId).Distinct().ToList()
+            Dim lValueProperties As New List(Of String) From {mCellValueStringProperty, mCellValueDoubleProperty, mCellValueRawProperty}
+            Dim lCellProperties As List(Of String) = aMethodCellColumns.Select(Function(x) x.PropertyName).
+                Concat({mCellShortDescriptionProperty, mCellTypeProperty, mCellIsProtectedProperty, mCellHiddenProperty, mCellFormatProperty,
+                        mCellCommentRequired, mCellRadioButtonGroupName, mMethodCellUsedEquipmentId, mMethodCellUsedEquipmentVersion}).
+                Concat(lValueProperties).Distinct().ToList()
+            Dim lMethodProperties As New List(Of String) From {mMethodAutoRecalcProperty, mMethodDefinitionVersionProperty}
+
+            ' The methods of the page whose row shows a re-analysis.
+            Dim lReanalyzedMethods As List(Of RndvWsScMe) = (From wsscme In Session.Context.RndvWsScMe
+                                                              Join rscme In Session.Context.RndvRScMe
+                                                              On New With {wsscme.SC, wsscme.PG, wsscme.PGNODE, wsscme.PA, wsscme.PANODE, wsscme.ME, wsscme.MENODE, wsscme.REANALYSIS} Equals New With {rscme.SC, rscme.PG, rscme.PGNODE, rscme.PA, rscme.PANODE, rscme.ME, rscme.MENODE, rscme.REANALYSIS}
+                                                              Where wsscme.WS = aWorksheetId AndAlso wsscme.ROWNR > aSkipRows AndAlso wsscme.ROWNR <= aLastRow
+                                                              Select wsscme).ToList()
+            Dim lCurrentMethods As List(Of RndvWsScMe) = aAssignedMethods.Where(Function(x) Not lReanalyzedMethods.Any(Function(y) y.ROWNR = x.ROWNR AndAlso IsSameMethod(y, x.SC, x.PG, x.PGNODE, x.PA, x.PANODE, x.ME, x.MENODE) AndAlso y.REANALYSIS = x.REANALYSIS)).ToList()
+
+            Dim lCells As New List(Of MethodCellProperties)
+            If lCurrentMethods.Any() Then
+                ' The reader leaves the cell out of the key filter, so each method's key reads all
+                ' its cells; those the columns name are kept.
+                Dim lMethodKeys = lCurrentMethods.Select(Function(x) New MethodCellKeys With {.SampleId = x.SC, .ParameterGroupId = x.PG, .ParameterGroupNode = x.PGNODE, .ParameterId = x.PA, .ParameterNode = x.PANODE, .MethodId = x.ME, .MethodNode = x.MENODE}).ToList()
+                lCells.AddRange(MethodCellPropertyReader.ReadProperties(lCellDescriptions, lMethodKeys,
+                                                                        New Dictionary(Of String, List(Of String)) From {
+                                                                            {"", lCellProperties.Concat({mCellReanalysisProperty}).ToList()},
+                                                                            {mMethodEntitySetName, lMethodProperties},
+                                                                            {mMethodCellInputEntitySetName, mMethodCellInputProperties}}))
+            End If
+
+            If lReanalyzedMethods.Any() Then
+                ' A re-analysis holds the cell values; the rest comes from the method's cells.
+                Dim lReanalyzedCellKeys As New List(Of ReanalyzedMethodCellKeys)
+                For Each lMethod In lReanalyzedMethods
+                    Dim lKey = lMethod
+                    lReanalyzedCellKeys.AddRange(Session.Context.RndvRScMeCell.Where(Function(x) x.SC = lKey.SC AndAlso x.PG = lKey.PG AndAlso x.PGNODE = lKey.PGNODE AndAlso x.PA = lKey.PA AndAlso x.PANODE = lKey.PANODE AndAlso x.ME = lKey.ME AndAlso x.MENODE = lKey.MENODE AndAlso x.REANALYSIS = lKey.REANALYSIS).
+                                                 Select(Function(x) New ReanalyzedMethodCellKeys With {.SampleId = x.SC, .ParameterGroupId = x.PG, .ParameterGroupNode = x.PGNODE, .ParameterId = x.PA, .ParameterNode = x.PANODE, .MethodId = x.ME, .MethodNode = x.MENODE, .CellId = x.CELL, .Reanalysis = x.REANALYSIS}).ToList())
+                Next
+                If lReanalyzedCellKeys.Any() Then
+                    Dim lReanalyzedCells = ReanalyzedMethodCellPropertyReader.ReadProperties(lReanalyzedCellKeys,
+                                                                                             New Dictionary(Of String, List(Of String)) From {
+                                                                                                 {"", lValueProperties},
+                                                                                                 {mCellEntitySetName, lCellProperties.Except(lValueProperties).ToList()},
+                                                                                                 {mMethodEntitySetName, lMethodProperties}})
+                    For Each lReanalyzedCell In lReanalyzedCells.Where(Function(x) lCellDescriptions.Contains(Convert.ToString(x.Items(mCellShortDescriptionProperty))))
+                        lReanalyzedCell.Items(mCellReanalysisProperty) = lReanalyzedCell.Keys.Reanalysis
+                        lCells.Add(New MethodCellProperties With {.Items = lReanalyzedCell.Items, .Keys = lReanalyzedCell.Keys})
+                    Next
+                End If
+            End If
+
+            FillInValuesFromConfigurational(lCells)
+
+            For Each lCell In lCells
+                If Global.RnD.Model.EF.Enums.EdmFunctions.ConvertCellType(Convert.ToString(lCell.Items(mCellTypeProperty))) = CellType.CalculatedField Then
+                    aHasCalculatedMethodCells = True
+                End If
+                Dim lKeys = lCell.Keys
+                ' A method assigned to several rows shows its cells on each of them.
+                For Each lAssignedMethod In aAssignedMethods.Where(Function(x) IsSameMethod(x, lKeys.SampleId, lKeys.ParameterGroupId, lKeys.ParameterGroupNode, lKeys.ParameterId, lKeys.ParameterNode, lKeys.MethodId, lKeys.MethodNode))
+                    GetRow(lAssignedMethod.ROWNR, aWorksheetDetailsRows).MethodCellProperties.Add(lCell)
+                Next
+            Next
+        End Sub
+
+        Private Shared Function IsSameMethod(aMethod As RndvWsScMe, aSampleId As Decimal, aParameterGroupId As Decimal, aParameterGroupNode As Decimal,
+                                             aParameterId As Decimal, aParameterNode As Decimal, aMethodId As Decimal, aMethodNode As Decimal) As Boolean
+            Return aMethod.SC = aSampleId AndAlso aMethod.PG = aParameterGroupId AndAlso aMethod.PGNODE = aParameterGroupNode AndAlso
+                   aMethod.PA = aParameterId AndAlso aMethod.PANODE = aParameterNode AndAlso aMethod.ME = aMethodId AndAlso aMethod.MENODE = aMethodNode
         End Function
 
     End Class
