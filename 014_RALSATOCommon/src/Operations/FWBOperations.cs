@@ -257,7 +257,7 @@ namespace RALSATO.Common.Operations
                     {
                         //create material
                         RnD.BusinessLayer.Interfaces.FWB.Model.FormulationMaterialDTO newMaterial =
-                            uow.FWB.FormulationMaterials.CreateMaterial(request.ID.Value, fullSpec.ID.Value, fullSpec.Version.Value);
+                            uow.FWB.FormulationMaterials.CreateMaterial(request.ID.Value, fullSpec.ID.Value, fullSpec.Version.Value, null);
 
                         // A material created without a unit defaults to grams.
                         newMaterial.Unit = string.IsNullOrEmpty(newMaterial.Unit) ? "g" : newMaterial.Unit;
@@ -429,7 +429,7 @@ namespace RALSATO.Common.Operations
                     throw new Exception($"Material with unique id {item.UNIQUE_ID} can't be removed, because it does not exist.");
                 }
 
-                uow.FWB.FormulationMaterials.RemoveMaterial(request, mat.ParentObject, mat);
+                uow.FWB.FormulationMaterials.RemoveMaterial(request, mat.Parent, mat);
             }
 
             return material;
@@ -648,7 +648,7 @@ namespace RALSATO.Common.Operations
             FormulationMaterial.Quantity = 100.0;
             FormulationMaterial.Unit = "g";
             FormulationMaterial.Order = 0;
-            FormulationMaterial.Parent = 0;
+            FormulationMaterial.ParentUniqueId = 0;
             FormulationMaterial.Level = 0;
             
             return FormulationMaterial;

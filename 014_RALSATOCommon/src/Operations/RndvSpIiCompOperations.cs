@@ -5,6 +5,7 @@ using RnD.BusinessLayer.Interfaces.Model;
 using RnD.Common;
 using RnD.Common.Enums;
 using RnD.Model.BaseTypes;
+using RnD.Model.EF;
 using System;
 using System.Collections.Generic;
 using System.Linq;

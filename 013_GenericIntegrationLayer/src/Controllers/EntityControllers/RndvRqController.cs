@@ -24,6 +24,8 @@ using RnD.BusinessLayer.Interfaces.Model;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// OData controller for development requests; every action opens one business object factory,
     /// checks access rights and licence through it, and only then works on data. Changes reach the

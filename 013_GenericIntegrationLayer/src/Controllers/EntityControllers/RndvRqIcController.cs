@@ -28,6 +28,8 @@ using Newtonsoft.Json;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {    
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// OData controller for info card rows of a request, keyed by RQ, IC and ICNODE. Every action
     /// runs the functional access right and licence check before any lookup or change, and saves

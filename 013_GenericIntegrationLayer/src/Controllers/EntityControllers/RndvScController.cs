@@ -22,6 +22,8 @@ using System.Collections.Generic;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
 	/// <summary>
 	/// Controller for Table for Samples controller for OData endpoint access.
 	/// </summary>

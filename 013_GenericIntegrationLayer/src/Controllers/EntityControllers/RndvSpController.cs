@@ -16,6 +16,8 @@ using RnD.Common.Enums;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// OData controller exposing actions on specifications; every action runs the access-right and
     /// licence check inside the business object factory scope before any change is made.
@@ -147,14 +149,14 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                     return Unauthorized(db_error);
 
                 var rndvSpOpertaions = new RndvSpOperations();
-                RnD.Model.ISpecification spec = rndvSpOpertaions.GetSpecification(boSyncronizer: boFactory, SP: SP, VERSION: sp_version);
+                RnD.Model.ISpecification spec = rndvSpOpertaions.GetSpecification(boFactory, SP, sp_version);
 
                 // Lookup happens after the access check, so an unauthorised caller gets
                 // Unauthorized even for a specification that does not exist.
                 if (spec == null)
                     return NotFound("Specification can not be found.");
 
-                rndvSpOpertaions.Update(boSyncronizer: boFactory, entity: spec, arguments: arguments);
+                rndvSpOpertaions.Update(boFactory, spec, arguments);
 
                 boFactory.SaveChanges();
             }
@@ -175,7 +177,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                     return Unauthorized(db_error);
 
                 var rndvSpOpertaions = new RndvSpOperations();
-                attribute = rndvSpOpertaions.AddAttributeToSpecification(boSyncronizer: boFactory, SP: SP, SP_VERSION: SP_VERSION, attribute: newAttribute);
+                attribute = rndvSpOpertaions.AddAttributeToSpecification(boFactory, SP, SP_VERSION, newAttribute);
                 boFactory.SaveChanges();
             }
 

@@ -19,6 +19,8 @@ using RALSATO.Common.Operations;
 
 namespace GenericIntegrationLayer.Controllers.EntityControllers
 {
+    // Queryable, not RnD.Common.Enums' EnumExtensions of the same signatures.
+    using System.Linq;
     /// <summary>
     /// <see cref="RALSATO.Helpers.FARAuthorizer.RndvSpOpenFARAuthorizer"/>
     /// </summary>
@@ -73,7 +75,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 updater.Update(db, spIc, arguments);
                 // Changes exist only in the factory until this call, so returning earlier discards
                 // them.
-                db.SaveChanges(saveWithoutThrowingErrorIfThereAreNoValidationErrors: true);
+                db.SaveChanges();
             }
 
             return Ok("Update succeeded");
@@ -156,7 +158,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 // card itself.
                 result = updater.AddAttributeToSpecificationInfoCard(db, SP, SP_VERSION, IC, ICNODE, newAttribute);
 
-                db.SaveChanges(saveWithoutThrowingErrorIfThereAreNoValidationErrors: true);
+                db.SaveChanges();
             }
 
             return Ok(result);
@@ -180,7 +182,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!res)
                     return BadRequest("The attribute was not found!");
 
-                db.SaveChanges(saveWithoutThrowingErrorIfThereAreNoValidationErrors: true);
+                db.SaveChanges();
             }
 
             return Ok("Attribute removed successfully");
@@ -204,7 +206,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!res)
                     return BadRequest("The attribute was not found!");
 
-                db.SaveChanges(saveWithoutThrowingErrorIfThereAreNoValidationErrors: true);
+                db.SaveChanges();
             }
 
             return Ok("Update succeeded");

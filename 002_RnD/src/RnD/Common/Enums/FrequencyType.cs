@@ -39,5 +39,9 @@ namespace RnD.Common.Enums
         CountBased = 5,
         [Description("C")]
         Custom = 6,
+        /// <summary>
+        /// A spec set added by hand to a specification's parameter grid (the only kind 014's grid operations remove).
+        /// </summary>
+        Static = 7,
     }
 }

@@ -102,6 +102,10 @@ namespace RnD.Common.Enums
         ParameterGroupInfoFieldValue,
         SampleWellInfoFieldValue,
         WorkOrderInfoFieldValue,
-        LmsAnnotation
+        LmsAnnotation,
+        /// <summary>
+        /// An attribute column whose values can be added and updated in the grid.
+        /// </summary>
+        AttributeAddUpdate
     }
 }

@@ -153,6 +153,11 @@ namespace RnD.Common.Enums
         /// Specification: the same value as SpecificationList.
         /// </summary>
         [Description("speclist")]
-        Specification = SpecificationList
+        Specification = SpecificationList,
+        /// <summary>
+        /// FormulationGridLayout: the same value as FormulationList (the layout of a request's formulation grid).
+        /// </summary>
+        [Description("fmlist")]
+        FormulationGridLayout = FormulationList
     }
 }

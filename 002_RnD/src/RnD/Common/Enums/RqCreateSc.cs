@@ -21,6 +21,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Project Source Code
         /// </summary>
-        ProjectSourceCode
+        ProjectSourceCode,
+        /// <summary>
+        /// The creation preference the integration layer (014) passes when it creates a request; no rule of the business layer tests for it.
+        /// </summary>
+        RaiseError
     }
 }

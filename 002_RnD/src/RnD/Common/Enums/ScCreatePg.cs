@@ -16,5 +16,9 @@ namespace RnD.Common.Enums
         OnSampleCreation = 1,
         WhenInfoAvailable = 2,
         ManualAssignment = 3,
+        /// <summary>
+        /// The creation preference the integration layer (014) passes when it creates a sample; no rule of the business layer tests for it.
+        /// </summary>
+        RaiseError = 4,
     }
 }

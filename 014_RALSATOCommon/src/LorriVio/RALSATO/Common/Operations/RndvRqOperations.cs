@@ -140,7 +140,7 @@ namespace LorriVio.RALSATO.Common.Operations
         }
 
         /// <summary>
-        /// Only documents, integrated software and specifications can be assigned. Any other type
+        /// Only documents, integrated software, requests, samples and specifications can be assigned. Any other type
         /// throws. The version defaults to 0 when none is given.
         /// </summary>
         public AssignObjectsResultDTO AssignObjectToRequest(IEventAwareObjectFactory bof, decimal rq,
@@ -159,6 +159,8 @@ namespace LorriVio.RALSATO.Common.Operations
             {
                 case ObjectType.Document:
                 case ObjectType.IntegratedSoftware:
+                case ObjectType.Request:
+                case ObjectType.Sample:
                 case ObjectType.Specification:
                     var result = bof.Request.AssignObjectToRequest(rq, objType, genericDtoKeys);
                     return result;
@@ -187,7 +189,7 @@ namespace LorriVio.RALSATO.Common.Operations
         }
 
         /// <summary>
-        /// Documents and software are removed by ID, and the version is ignored for them.
+        /// Documents, software, requests and samples are removed by ID, and the version is ignored for them.
         /// Specifications also need the version. Any other type throws.
         /// </summary>
         public void UnassignObjectFromRequest(IEventAwareObjectFactory bof, decimal rq, ObjectType objType,
@@ -197,6 +199,8 @@ namespace LorriVio.RALSATO.Common.Operations
             {
                 case ObjectType.Document:
                 case ObjectType.IntegratedSoftware:
+                case ObjectType.Request:
+                case ObjectType.Sample:
                     bof.Request.RemoveAssignedObject(rq, objType, objIdToUnassign, string.Empty);
                     break;
                 case ObjectType.Specification:
