@@ -346,7 +346,7 @@ namespace RALSATO.Common.Operations
 
             // Uses the first formulation grid layout, or null if the request has none.
             RnD.BusinessLayer.Interfaces.FWB.Model.FormulationLayoutDTO layoutDTO = request.FormulaWorkbench.FormulationGridLayouts
-                .FirstOrDefault(x => x.LayoutType == LayoutType.FormulationGridLayout);
+                .FirstOrDefault(x => x.LayoutType == LayoutType.FormulationList);
 
             uow.FWB.FormulationMaterials.AddMaterial(request, layoutDTO, parent, newMaterial, -1, true);
 

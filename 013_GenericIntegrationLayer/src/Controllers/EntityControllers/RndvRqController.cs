@@ -164,7 +164,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 
                 // Recipes are assigned under the request-assign route name; the object type passed
                 // decides what is attached.
-                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.RECIPE, argument.ID.Value);
+                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.Request, argument.ID.Value);
 
                 // Assignment reports problems in the result instead of throwing; on errors nothing
                 // is saved.
@@ -202,7 +202,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 
                 // Same flow as AssignRequest but for a sample; errors here are joined with "."
                 // rather than ". ".
-                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.SAMPLE, argument.ID.Value);
+                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.Sample, argument.ID.Value);
                 if (result.HasErrors)
                 {
                     return BadRequest(String.Join(".", result.Errors));
@@ -237,7 +237,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 
                 // Specifications are keyed by id and version, so both values must be present or
                 // .Value throws.
-                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.MAINSPEC, argument.ID.Value, argument.VERSION.Value);
+                AssignObjectsResultDTO result = new RndvRqOperations().AssignObjectToRequest(ibof, RQ, ObjectType.Specification, argument.ID.Value, argument.VERSION.Value);
                 if (result.HasErrors)
                 {
                     return BadRequest(String.Join(".", result.Errors));
@@ -306,7 +306,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                     return Unauthorized(farCheckMessage);
 
                 // Unassignment returns no result, so only an exception can stop the save.
-                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.RECIPE, argument.ID.Value);
+                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.Request, argument.ID.Value);
 
                 ibof.SaveChanges();
             }
@@ -335,7 +335,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!String.IsNullOrEmpty(farCheckMessage))
                     return Unauthorized(farCheckMessage);
 
-                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.SAMPLE, argument.ID.Value);
+                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.Sample, argument.ID.Value);
 
                 ibof.SaveChanges();
             }
@@ -365,7 +365,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                     return Unauthorized(farCheckMessage);
 
                 // The version must match the one used when the specification was assigned.
-                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.MAINSPEC, argument.ID.Value, argument.VERSION.Value);
+                new RndvRqOperations().UnassignObjectFromRequest(ibof, RQ, ObjectType.Specification, argument.ID.Value, argument.VERSION.Value);
 
                 ibof.SaveChanges();
             }

@@ -153,11 +153,6 @@ namespace RnD.Common.Enums
         /// Specification: the same value as SpecificationList.
         /// </summary>
         [Description("speclist")]
-        Specification = SpecificationList,
-        /// <summary>
-        /// FormulationGridLayout: the same value as FormulationList (the layout of a request's formulation grid).
-        /// </summary>
-        [Description("fmlist")]
-        FormulationGridLayout = FormulationList
+        Specification = SpecificationList
     }
 }

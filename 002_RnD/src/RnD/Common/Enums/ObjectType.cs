@@ -439,21 +439,6 @@ namespace RnD.Common.Enums
         [Description("bomitem")]
         BomItemProperty = BillOfMaterialItem,
         /// <summary>
-        /// RECIPE: the same value as Request (013 assigns a request to a request under this name).
-        /// </summary>
-        [Description("rq")]
-        RECIPE = Request,
-        /// <summary>
-        /// SAMPLE: the same value as Sample.
-        /// </summary>
-        [Description("sc")]
-        SAMPLE = Sample,
-        /// <summary>
-        /// MAINSPEC: the same value as Specification.
-        /// </summary>
-        [Description("sp")]
-        MAINSPEC = Specification,
-        /// <summary>
         /// The object a layout or filter itself belongs to; not stored.
         /// </summary>
         Self = Requirements + 1,
