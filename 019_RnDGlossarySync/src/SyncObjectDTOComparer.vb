@@ -11,10 +11,10 @@ Public Class SyncObjectDTOComparer
     Private mComparerValues As New Dictionary(Of ObjectType, Short) From
             {{ObjectType.Country, 1}, {ObjectType.Regulation, 2}, {ObjectType.Synonym, 3},
             {ObjectType.CustomerDefinedLink, 4},
-            {ObjectType.Component, 5}, {ObjectType.PpParameterProfile, 6}, {ObjectType.MaterialSpec, 7},
+            {ObjectType.Component, 5}, {ObjectType.ParameterProfile, 6}, {ObjectType.MaterialSpec, 7},
             {ObjectType.MaterialSpecSubstance, 8},
             {ObjectType.SpecVersion, 9},
-            {ObjectType.DnTaskTemplate, 10}, {ObjectType.DnLayout, 11},
+            {ObjectType.DnTaskTemplate, 10}, {ObjectType.Layout, 11},
             {ObjectType.DnProject, 12},
             {ObjectType.DnMilestone, 13},
             {ObjectType.DnkdWorkflow, 14}, {ObjectType.DnWorkflowTaskNode, 15},

@@ -125,7 +125,7 @@ Public Class Synchronizer
 
                             Try
 
-                                TransferObject(transferObject)
+                                Me.TransferObject(transferObject)
 
                                 ' Progress is sent before SaveChanges, so a failing save
                                 ' produces a Progress message and then a Completed_With_Errors

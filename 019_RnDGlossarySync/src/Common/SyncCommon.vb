@@ -817,7 +817,7 @@ Namespace Common
     ''' </summary>
     Public Sub GetEffectiveConnectionStrings(aSourceDisplayedConnectionName As String, aTargetDisplayedConnectionName As String, ByRef aSourceEffectiveConnectionName As String, ByRef aTargetEffectiveCOnnectionName As String) Implements ISyncCommon.GetEffectiveConnectionStrings
       'Get connection strings configuration
-      Dim lConnectionStrings = Configuration.RnDSuiteConfiguration.ReadConfiguration()
+      Dim lConnectionStrings = RnD.Common.Configuration.RnDSuiteConfiguration.ReadConfiguration()
       ' Nothing here means the sync section is absent from the configuration, and no connection
       ' can be resolved.
       If (lConnectionStrings Is Nothing) Then
@@ -826,7 +826,7 @@ Namespace Common
       End If
 
       'First check if the displayed connection name exists
-      Dim lSourceConnection As Configuration.Sections.GlossarySync.ConnectionElement = Nothing
+      Dim lSourceConnection As RnD.Common.Configuration.Sections.GlossarySync.ConnectionElement = Nothing
       If (lConnectionStrings.GlossarySync.Connections(aSourceDisplayedConnectionName) Is Nothing) Then
         Logger.Instance.ErrorFormat("The given source connection ""{0}"" is not defined in the configuration.", aSourceDisplayedConnectionName)
         Throw New Exceptions.SynchronizationException("The given source connection ""{0}"" is not defined in the configuration.", aSourceDisplayedConnectionName)
@@ -835,7 +835,7 @@ Namespace Common
       End If
 
       'Second, check also if the target connection is defined for the displayed name.
-      Dim lTargetConnection As Configuration.Sections.GlossarySync.TargetConnectionElement = Nothing
+      Dim lTargetConnection As RnD.Common.Configuration.Sections.GlossarySync.TargetConnectionElement = Nothing
       ' lSourceConnection is never Nothing here, because the branch above throws when the source
       ' is undefined.
       If (lSourceConnection.TargetConnections(aTargetDisplayedConnectionName) Is Nothing) Then

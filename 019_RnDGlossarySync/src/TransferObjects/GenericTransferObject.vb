@@ -212,7 +212,12 @@ Namespace TransferObjects
             Return Nothing
         End Function
 
-        Protected MustOverride Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
+        ''' <summary>
+        ''' An object with no associations (a component, a specification type) hands on the empty list.
+        ''' </summary>
+        Protected Overridable Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
+            Return AssociatedTransferObjects
+        End Function
 
         Protected Overridable Sub SetNewTargetObjectToTransfer(ByVal aTransferObject As Object) Implements ITransferObject.SetNewTargetObjectToTransfer
             NewTargetObjectToTransfer = DirectCast(aTransferObject, GenericTransferObject(Of T)).NewTargetObjectToTransfer

@@ -71,8 +71,8 @@ Public Class IeTransferObject
         ' set's enumeration order.
         Dim AssociatedLayout = AssociatedLayouts.FirstOrDefault()
         If AssociatedLayout Is Nothing Then
-            Logger.Instance.[Error](String.Format("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.Ly.ToString(), ObjectFromSourceDB.IE.ToString(), ObjectFromSourceDB.VERSION.ToString(".")))
-            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.Ly.ToString(), ObjectFromSourceDB.IE.ToString(), ObjectFromSourceDB.VERSION.ToString("."))
+            Logger.Instance.[Error](String.Format("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.Layout.ToString(), ObjectFromSourceDB.IE.ToString(), ObjectFromSourceDB.VERSION.ToString(".")))
+            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.Layout.ToString(), ObjectFromSourceDB.IE.ToString(), ObjectFromSourceDB.VERSION.ToString("."))
         End If
         Return DirectCast(AssociatedLayout, LyTransferObject)
     End Function

@@ -616,8 +616,8 @@ Namespace TransferObjects
                                                                                                                                 x.Item1.IE_SEQ = aIpIePsSource.IE_SEQ AndAlso
                                                                                                                                 x.Item1.PR_SEQ = aIpIePsSource.PR_SEQ)
             If aNewPstod Is Nothing Then
-                Logger.Instance.Error($"Association of type ""{ObjectType.RndvPr.ToString()}"" with id ""{aIpIePsSource.PR.ToString()}"" and version ""{aIpIePsSource.PR_VERSION.ToString(".")}"" not found")
-                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.RndvPr.ToString(), aIpIePsSource.PR.ToString(), aIpIePsSource.PR_VERSION.ToString("."))
+                Logger.Instance.Error($"Association of type ""{ObjectType.ParameterDefinition.ToString()}"" with id ""{aIpIePsSource.PR.ToString()}"" and version ""{aIpIePsSource.PR_VERSION.ToString(".")}"" not found")
+                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.ParameterDefinition.ToString(), aIpIePsSource.PR.ToString(), aIpIePsSource.PR_VERSION.ToString("."))
             End If
             Return aNewPstod.Item2
         End Function
@@ -635,8 +635,8 @@ Namespace TransferObjects
                                                                                                                                 x.Item1.PR_VERSION = aIpIePsDaSource.PR_VERSION AndAlso
                                                                                                                                 x.Item1.PR_SEQ = aIpIePsDaSource.PR_SEQ)
             If aNewPstod Is Nothing Then
-                Logger.Instance.Error($"Association of type ""{ObjectType.RndvPr.ToString()}"" with id ""{aIpIePsDaSource.PR.ToString()}"" and version ""{aIpIePsDaSource.PR_VERSION.ToString(".")}"" not found")
-                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.RndvPr.ToString(), aIpIePsDaSource.PR.ToString(), aIpIePsDaSource.PR_VERSION.ToString("."))
+                Logger.Instance.Error($"Association of type ""{ObjectType.ParameterDefinition.ToString()}"" with id ""{aIpIePsDaSource.PR.ToString()}"" and version ""{aIpIePsDaSource.PR_VERSION.ToString(".")}"" not found")
+                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.ParameterDefinition.ToString(), aIpIePsDaSource.PR.ToString(), aIpIePsDaSource.PR_VERSION.ToString("."))
             End If
             Return aNewPstod.Item2
         End Function
@@ -652,8 +652,8 @@ Namespace TransferObjects
                                                                                                                                 x.Item1.AU_VERSION = aIpIePsAuSource.AU_VERSION AndAlso
                                                                                                                                 x.Item1.AUSEQ = aIpIePsAuSource.AUSEQ)
             If aIpIePsAu Is Nothing Then
-                Logger.Instance.Error($"Association of type ""{ObjectType.RndvAu.ToString()}"" with id ""{aIpIePsAuSource.AU.ToString()}"" and version ""{aIpIePsAuSource.AU_VERSION.ToString(".")}"" not found")
-                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.RndvAu.ToString(), aIpIePsAuSource.AU.ToString(), aIpIePsAuSource.AU_VERSION.ToString("."))
+                Logger.Instance.Error($"Association of type ""{ObjectType.Attribute.ToString()}"" with id ""{aIpIePsAuSource.AU.ToString()}"" and version ""{aIpIePsAuSource.AU_VERSION.ToString(".")}"" not found")
+                Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.Attribute.ToString(), aIpIePsAuSource.AU.ToString(), aIpIePsAuSource.AU_VERSION.ToString("."))
             End If
 
             Return aIpIePsAu.Item2

@@ -242,12 +242,12 @@ Namespace TransferObjects
                     ' check if association for SS exist in newly transferred STATUSES and if it exists, then use it, otherwise abort operation and throw exception
                     Dim lSsTrFrom As SsTransferObject = Me.AssociatedStatuses.FirstOrDefault(Function(x As SsTransferObject) (x.ObjectFromSourceDB.SS = lLcTr.SS_FROM))
                     If lSsTrFrom Is Nothing Then
-                        Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.SS.ToString(), lLcTr.SS_FROM.ToString())
+                        Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Status.ToString(), lLcTr.SS_FROM.ToString())
                     End If
                     ' check if association for SS exist in newly transferred STATUSES and if it exists, then use it, otherwise abort operation and throw exception
                     Dim lSsTrTo As SsTransferObject = Me.AssociatedStatuses.FirstOrDefault(Function(x As SsTransferObject) (x.ObjectFromSourceDB.SS = lLcTr.SS_TO))
                     If lSsTrTo Is Nothing Then
-                        Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.SS.ToString(), lLcTr.SS_TO.ToString())
+                        Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Status.ToString(), lLcTr.SS_TO.ToString())
                     End If
                     ' The transition row is written first. Its action and function rows carry the
                     ' same LC, VERSION, SS_FROM, SS_TO and TR_NO key, and they reuse these target

@@ -179,7 +179,7 @@ Namespace TransferObjects
 				Dim split = rndvLyDetail.COL_TP.Split(CChar(EnumExtensions.GetDescription(DisplayFormat.StringifiedEnum)))
 				If split.Count = 2 Then
 					Dim returnValue = -1D
-					If split(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.AttributeDefinition)) AndAlso Decimal.TryParse(split(1), returnValue) Then
+					If split(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.Attribute)) AndAlso Decimal.TryParse(split(1), returnValue) Then
 						Dim attributeDefinition = SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, returnValue, -1D)
 						colList.Add(attributeDefinition)
 					End If
@@ -421,11 +421,11 @@ Namespace TransferObjects
 						Dim newReferenceId As Decimal = -1
 						' The method prefix is taken from LayoutColumnId, while the other two
 						' prefixes come from LayoutColumnType.
-						If splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnId.MethodDefinition)) Then
+						If splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnId.MeTp)) Then
 							newReferenceId = GetReferencedMethodDefinitionIdFromTarget(referenceId)
-						ElseIf splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.AttributeDefinition)) Then
+						ElseIf splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.Attribute)) Then
 							newReferenceId = GetReferencedAttributeDefinitionIdFromTarget(referenceId)
-						ElseIf splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.InfoFieldDefinition)) Then
+						ElseIf splitColumnIdentifier(0).Equals(EnumExtensions.GetDescription(LayoutColumnType.InfoField)) Then
 							newReferenceId = GetReferencedInfoFieldDefinitionIdFromTarget(referenceId)
 						End If
 

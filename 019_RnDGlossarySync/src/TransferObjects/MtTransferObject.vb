@@ -39,9 +39,9 @@ Namespace TransferObjects
         ''' strings in step. Both names are passed to LanguageCreator when cell list items are
         ''' copied.
         ''' </summary>
-        Protected Shared Property GeneralMainValuePropertyName As String = GetPropertyName(Of IHasLocalizableValue, String)(Function(y) y.VALUE)
+        Protected Shared Property GeneralMainValuePropertyName As String = Utils.GetPropertyName(Of IHasLocalizableValue, String)(Function(y) y.VALUE)
 
-        Protected Shared Property LookUpMainValuePropertyName As String = GetPropertyName(Of RndvLu, String)(Function(y) y.STRING_VAL)
+        Protected Shared Property LookUpMainValuePropertyName As String = Utils.GetPropertyName(Of RndvLu, String)(Function(y) y.STRING_VAL)
 
         Public Sub New(aSourceSyncObjectDTO As SyncObjectDTO, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
             MyBase.New(aSourceSyncObjectDTO, aSourceUoW, aTargetUoW, aSyncCommon, aStatusModifierApi, aLanguageEntityTransferer)

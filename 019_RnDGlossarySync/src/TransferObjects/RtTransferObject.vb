@@ -753,7 +753,7 @@ Namespace TransferObjects
                         Logger.Instance.ErrorFormat("Context with description ""{0}"" of {1} was not found in target database.", lSourceContextCollection.First.DESCRIPTION, SourceSyncObjectDTO.GetIdentityInformation)
                         Throw New SynchronizationException("Context with description ""{0}"" of {1} was not found in target database.", lSourceContextCollection.First.DESCRIPTION, SourceSyncObjectDTO.GetIdentityInformation)
                     Else
-                        TargetPpContextId = lTargetContextCollection.First.CONTEXT
+                        TargetContextId = lTargetContextCollection.First.CONTEXT
                     End If
                 Else
                     Logger.Instance.ErrorFormat("Context with id ""{0}"" of {1} was not found in source database.", ObjectFromSourceDB.CONTEXT, SourceSyncObjectDTO.GetIdentityInformation)
@@ -827,7 +827,7 @@ Namespace TransferObjects
         Protected Overrides Sub SetSpecificEntityProperties(aTargetEntity As RndvRt, aID As Decimal)
             aTargetEntity.RT = aID
             ' With no source context, TargetPpContextId keeps whatever value it already had.
-            aTargetEntity.CONTEXT = TargetPpContextId
+            aTargetEntity.CONTEXT = TargetContextId
 
             'Clear last transfer data
             SetRtAssignmentFrequencyProperties(aTargetEntity)
@@ -839,7 +839,7 @@ Namespace TransferObjects
         ''' </summary>
         Protected Overrides Sub SetSpecificEntityProperties(aTargetEntity As RndvRt, aSourceEntity As RndvRt)
             aTargetEntity.RT = aSourceEntity.RT
-            aTargetEntity.CONTEXT = TargetPpContextId
+            aTargetEntity.CONTEXT = TargetContextId
 
             'Clear last transfer data
             SetRtAssignmentFrequencyProperties(aTargetEntity)
@@ -851,7 +851,7 @@ Namespace TransferObjects
         Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvRt, aTargetHistoryEntity As RndvRtHs)
             aTargetHistoryEntity.RT = aTargetEntity.RT
             aTargetHistoryEntity.VERSION = aTargetEntity.VERSION
-            aTargetHistoryEntity.WHAT = GetDescription(What.RequestTypeTransferred)
+            aTargetHistoryEntity.WHAT = What.RequestTypeTransferred.GetDescription()
         End Sub
 
         Private Function GetShallowCopyRndvRtIp(aRndvRtIp As RndvRtIp) As RndvRtIp

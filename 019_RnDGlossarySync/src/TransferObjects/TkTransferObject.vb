@@ -405,7 +405,7 @@ Public Class TkTransferObject
                                                               StatusModifierApi,
                                                               Me.LanguageEntityTransferer))
             Else
-                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Au.ToString(), auId.ToString())
+                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Attribute.ToString(), auId.ToString())
             End If
         Next
 
@@ -426,7 +426,7 @@ Public Class TkTransferObject
                                                               StatusModifierApi,
                                                               Me.LanguageEntityTransferer))
             Else
-                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Ie.ToString(), ieId.ToString())
+                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.InfoFieldDefinition.ToString(), ieId.ToString())
             End If
         Next
     End Sub
@@ -450,7 +450,7 @@ Public Class TkTransferObject
                                                               StatusModifierApi,
                                                               Me.LanguageEntityTransferer))
             Else
-                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Ly.ToString(), lyId.ToString())
+                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Layout.ToString(), lyId.ToString())
             End If
         Next
     End Sub
@@ -472,7 +472,7 @@ Public Class TkTransferObject
                                                                    StatusModifierApi,
                                                                    Me.LanguageEntityTransferer))
             Else
-                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Tk.ToString(), tId.ToString())
+                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Task.ToString(), tId.ToString())
             End If
         Next
     End Sub

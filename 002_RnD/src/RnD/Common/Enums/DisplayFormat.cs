@@ -41,6 +41,13 @@ namespace RnD.Common.Enums
         /// Integer format
         /// </summary>
         [Description("I")]
-        IntegerFormat = 6
+        IntegerFormat = 6,
+        /// <summary>
+        /// The separator of a layout column's type and the id it names ("AU_VTP@12"), as 017's
+        /// PPSGLayoutColumnDTO reads it; declared after DefaultTextFormat so that code reads back
+        /// as DefaultTextFormat.
+        /// </summary>
+        [Description("@")]
+        StringifiedEnum = 7
     }
 }

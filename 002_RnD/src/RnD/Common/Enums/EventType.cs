@@ -905,6 +905,16 @@ namespace RnD.Common.Enums
         /// Update User Task
         /// </summary>
         [Description("UpdateUserTask")]
-        UpdateUserTask = 332
+        UpdateUserTask = 332,
+        /// <summary>
+        /// Glossary synchronisation (019): a versioned object was transferred into this database.
+        /// </summary>
+        [Description("OBJECT_TRANSFER_COMPLETED")]
+        OBJECT_TRANSFER_COMPLETED = 333,
+        /// <summary>
+        /// Glossary synchronisation (019): an unversioned object was transferred into this database.
+        /// </summary>
+        [Description("LoadedFromEF")]
+        LoadedFromEF = 334
     }
 }

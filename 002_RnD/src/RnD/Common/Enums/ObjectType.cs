@@ -663,7 +663,41 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Integrated software assigned to a request (014's request operations).
         /// </summary>
-        IntegratedSoftware
+        IntegratedSoftware,
+
+        // Associations glossary synchronisation (019) names in its messages; not stored.
+        /// <summary>
+        /// A spreadsheet definition (method cell or info field spreadsheet)
+        /// </summary>
+        SpreadSheet,
+        /// <summary>
+        /// The spreadsheet of an info field in an info profile
+        /// </summary>
+        RndvIpIeTable,
+
+        // The object types 019's SyncObjectDTOComparer ranks that this product stores under no code.
+        Country,
+        CustomerDefinedLink,
+        MaterialSpec,
+        MaterialSpecSubstance,
+        SpecVersion,
+        DnTaskTemplate,
+        DnProject,
+        DnMilestone,
+        DnkdWorkflow,
+        DnWorkflowTaskNode,
+        Formula,
+        DnReportTemplate,
+        DnTaskReport,
+        Resource,
+        DocumentTemplate,
+        DocumentInstance,
+        Portfolio,
+        RefDoc,
+        ReferenceSpec,
+        ExtensionDn,
+        ExtensionLn,
+        UsersGroup
     }
 
 }
