@@ -275,7 +275,7 @@ Namespace TransferObjects
                 ' The document must already exist in the target with the same DC_VALUE and be
                 ' marked transferred. Otherwise no link is created.
                 lDcToCopy = TargetUnitOfWork.DocumentsRepository.Read().
-                FirstOrDefault(Function(x) x.DC_VALUE = lDcFromSource.DC_VALUE AndAlso x.TRANSFERRED = TransferredState.Yes)
+                FirstOrDefault(Function(x) x.DC_VALUE = lDcFromSource.DC_VALUE AndAlso x.TRANSFERRED = NullableBool.Yes)
 
                 If lDcToCopy Is Nothing = False Then
 

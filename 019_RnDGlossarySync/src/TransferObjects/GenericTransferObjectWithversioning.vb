@@ -116,6 +116,36 @@ Partial Public MustInherit Class GenericTransferObjectWithversioning(Of T As {Cl
     End Function
 
     ''' <summary>
+    ''' The version an association row names on the target: -1 (the active version) and no version
+    ''' stay as they are, any other becomes the version of the associated object as written there.
+    ''' </summary>
+    Protected Shared Function AssociatedVersion(ByVal aSourceVersion As Decimal?, ByVal aTargetVersion As Decimal) As Decimal?
+        Return If(aSourceVersion.HasValue AndAlso aSourceVersion.Value <> -1, aTargetVersion, aSourceVersion)
+    End Function
+
+    ''' <summary>
+    ''' ContextExistsInTargetDb's rule for the entities whose CONTEXT is no IEntityWithContext (sample
+    ''' types, parameter profiles): a source context above 0 is found in the target by its DESCRIPTION and
+    ''' its id kept in TargetContextId; a context missing on either side throws.
+    ''' </summary>
+    Protected Sub ResolveTargetContext(ByVal aSourceContext As Decimal?)
+        If Not aSourceContext.HasValue OrElse aSourceContext.Value <= 0 Then Return
+        Dim lContextId As Decimal = aSourceContext.Value
+        Dim lSourceContext = SourceUnitOfWork.Context.Read().FirstOrDefault(Function(x) x.CONTEXT = lContextId)
+        If lSourceContext Is Nothing Then
+            Common.Logger.Instance.ErrorFormat("Context with id ""{0}"" of {1} was not found in source database.", lContextId, SourceSyncObjectDTO.GetIdentityInformation)
+            Throw New SynchronizationException("Context with id ""{0}"" of {1} was not found in source database.", lContextId.ToString(), SourceSyncObjectDTO.GetIdentityInformation)
+        End If
+        Dim lDescription As String = lSourceContext.DESCRIPTION
+        Dim lTargetContext = TargetUnitOfWork.Context.Read().FirstOrDefault(Function(x) x.DESCRIPTION.Equals(lDescription))
+        If lTargetContext Is Nothing Then
+            Common.Logger.Instance.ErrorFormat("Context with description ""{0}"" of {1} was not found in target database.", lDescription, SourceSyncObjectDTO.GetIdentityInformation)
+            Throw New SynchronizationException("Context with description ""{0}"" of {1} was not found in target database.", lDescription, SourceSyncObjectDTO.GetIdentityInformation)
+        End If
+        TargetContextId = lTargetContext.CONTEXT
+    End Sub
+
+    ''' <summary>
     ''' Creates new object in target database.
     ''' </summary>
     Public Overrides Sub Transfer(aSyncExecutor As RndvUs, ByVal aSourceDBName As String, ByVal aTargetDBName As String)

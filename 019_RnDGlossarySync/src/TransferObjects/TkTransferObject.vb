@@ -395,7 +395,7 @@ Public Class TkTransferObject
         For Each auId As Decimal In attributes
             ' Only the active version of an attribute is linked. Its VERSION goes into the DTO, so
             ' the target receives that version and not the one the column was built against.
-            Dim aRndvAu As RndvAu = SourceUnitOfWork.AttributeDefinitionRepository.Read().FirstOrDefault(Function(x) auId = x.AU AndAlso x.ACTIVE = Status.Active)
+            Dim aRndvAu As RndvAu = SourceUnitOfWork.AttributeDefinitionRepository.Read().FirstOrDefault(Function(x) auId = x.AU AndAlso x.ACTIVE = NullableBool.True)
 
             If aRndvAu IsNot Nothing Then
                 AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvAu.SHORT_DESC, .Version = aRndvAu.VERSION, .Type = ObjectType.Attribute},
@@ -417,7 +417,7 @@ Public Class TkTransferObject
                                                                   Where tkDetail.COL_TP.EndsWith("Ii")
                                                                   Select tkDetail.COL_ID)
         For Each ieId As Decimal In infoFields
-            Dim rndvIe As RndvIe = SourceUnitOfWork.InfoFieldDefinitionRepository.Read().FirstOrDefault(Function(x) ieId = x.IE AndAlso x.ACTIVE = Status.Active)
+            Dim rndvIe As RndvIe = SourceUnitOfWork.InfoFieldDefinitionRepository.Read().FirstOrDefault(Function(x) ieId = x.IE AndAlso x.ACTIVE = NullableBool.True)
             If rndvIe IsNot Nothing Then
                 AssociatedInfoFields.Add(New IeTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvIe.SHORT_DESC, .Version = rndvIe.VERSION, .Type = ObjectType.InfoFieldDefinition},
                                                               SourceUnitOfWork,
@@ -441,7 +441,7 @@ Public Class TkTransferObject
                       lRndvTkPref.PREF_NAME.EndsWith("Ly")
                  Select lRndvTkPref.PREF_VALUE).ToList())
         For Each lyId As Decimal In layouts
-            Dim aRndvLy As RndvLy = SourceUnitOfWork.LayoutRepository.Read().FirstOrDefault(Function(x) x.LY = lyId AndAlso x.ACTIVE = Status.Active)
+            Dim aRndvLy As RndvLy = SourceUnitOfWork.LayoutRepository.Read().FirstOrDefault(Function(x) x.LY = lyId AndAlso x.ACTIVE = NullableBool.True)
             If aRndvLy IsNot Nothing Then
                 AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Layout, .LayoutType = aRndvLy.LY_TP},
                                                               SourceUnitOfWork,
@@ -463,7 +463,7 @@ Public Class TkTransferObject
                       lRndvTkPref.PREF_NAME.EndsWith("Tk")
                  Select lRndvTkPref.PREF_VALUE).ToList())
         For Each tId As Decimal In taskDefinitions
-            Dim aRndvLy As RndvTk = SourceUnitOfWork.TaskRepository.Read().FirstOrDefault(Function(x) x.TK = tId AndAlso x.ACTIVE = Status.Active)
+            Dim aRndvLy As RndvTk = SourceUnitOfWork.TaskRepository.Read().FirstOrDefault(Function(x) x.TK = tId AndAlso x.ACTIVE = NullableBool.True)
             If aRndvLy IsNot Nothing Then
                 AssociatedTaskDefinitions.Add(New TkTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Task, .TaskType = aRndvLy.TK_TP},
                                                                    SourceUnitOfWork,
