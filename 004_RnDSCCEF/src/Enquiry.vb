@@ -360,7 +360,7 @@ Public Class Enquiry
     ''' When aScannedElements is Nothing, lScanningExpression stays Nothing and the count has no
     ''' scan filter.
     ''' </summary>
-    Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aScannedElements() As Decimal) As Integer
+    Public Function GetCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aScannedElements() As Decimal) As Integer Implements IEnquiry.GetCount
         Dim lScanningExpression As Expression(Of Func(Of RndvEn, Boolean))
         Dim lSingleElement = New DynamicQueryHelper.FindSingleElementById(Of RndvEn, Decimal)(AddressOf FindSingleElementByIdImplementation)
         If (aScannedElements IsNot Nothing) Then
@@ -480,7 +480,7 @@ Public Class Enquiry
         Return Me.EnquiryInfoCards.CreateInfoCards(aInfoProfiles, lParams)
     End Function
 
-    Public Sub DeleteInfoCard(aInfoCard As InfoCardHeaderDTO)
+    Public Sub DeleteInfoCard(aInfoCard As InfoCardHeaderDTO) Implements IEnquiry.DeleteInfoCard
         Me.EnquiryInfoCards.DeleteInfoCard(aInfoCard)
     End Sub
 

@@ -37,7 +37,7 @@ Public Class EnquiryAccessRights
         Return MapEntitites(lList)
     End Function
 
-    Public Sub UpdateAccessRights(ByVal aNewEnquiry As EnquiryFullDTO, ByVal aOldEnquiry As EnquiryFullDTO) Implements IAccessRights(Of EnquiryFullDTO).Update
+    Public Sub UpdateAccessRights(ByVal aNewEnquiry As EnquiryFullDTO, ByVal aOldEnquiry As EnquiryFullDTO) Implements IEnquiryAccessRights.UpdateAccessRights
         'If the dto property is a nested list of dtos then:
         If CheckAndSetNestedProperty(aNewEnquiry.AccessRights, aOldEnquiry.AccessRights) Then
             'in this case the business object is a child of another business object

@@ -28,7 +28,7 @@ Public Class EnquiryAttributes : Inherits AttributeInheriter(Of RndvEnAu, RndvEn
     MyBase.New(aSession)
   End Sub
 
-  Public Function GetHeaders(ByVal aEnquiryId As Decimal?) As IQueryable(Of AttributeDTO)
+  Public Function GetHeaders(ByVal aEnquiryId As Decimal?) As IQueryable(Of AttributeDTO) Implements IEnquiryAttributes.GetHeaders
     Dim lFoundAttributes As New List(Of AttributeDTO)
     ' This query only reads saved rows. Rows added in this session but not yet saved are picked
     ' up from the change tracker on the next line.

@@ -197,7 +197,7 @@ Public Class EnquiryInfoCards
     End Function
 
 
-    Public Function GetLazy(ByVal aEnquiryId As System.Nullable(Of Decimal)) As IQueryable(Of InfoCardFullDTO)
+    Public Function GetLazy(ByVal aEnquiryId As System.Nullable(Of Decimal)) As IQueryable(Of InfoCardFullDTO) Implements IEnquiryInfoCards.GetLazy
         Dim lDTOInfoCards As New List(Of InfoCardFullDTO)
 
         ' Headers only: every card gets an empty field list and IsCreatedAfterFixRendering
@@ -216,7 +216,7 @@ Public Class EnquiryInfoCards
         Return lDTOInfoCards.AsQueryable
     End Function
 
-    Public Function GetAll(ByVal aEnquiryId As System.Nullable(Of Decimal)) As IQueryable(Of InfoCardFullDTO)
+    Public Function GetAll(ByVal aEnquiryId As System.Nullable(Of Decimal)) As IQueryable(Of InfoCardFullDTO) Implements IEnquiryInfoCards.GetAll
         Dim lDTOInfoCards As New List(Of InfoCardFullDTO)
 
         For Each lInfoCard As Model.EF.RndvEnIc In Me.Session.Context.RndvEnIc.Where(Function(enic) enic.EN = aEnquiryId).Distinct().ToList()
@@ -428,7 +428,7 @@ Public Class EnquiryInfoCards
     ''' <summary>
     ''' Lazily created once per instance and reused for the lifetime of this object.
     ''' </summary>
-    Public ReadOnly Property InfoCardAssembler As EnquiryInfoCardAssembler Implements IEnquiryInfoCards.InfoCardAssembler
+    Public ReadOnly Property InfoCardAssembler As EnquiryInfoCardAssembler
         Get
             If _mInfoCardAssembler Is Nothing Then _mInfoCardAssembler = New EnquiryInfoCardAssembler
             Return _mInfoCardAssembler
@@ -453,7 +453,7 @@ Public Class EnquiryInfoCards
     ''' Enquiry and EnquiryInfoField each create and keep their own EnquiryInfoField instance.
     ''' InfoFields uses the private one.
     ''' </summary>
-    Public ReadOnly Property Enquiry As EnquiryInfoField Implements IEnquiryInfoCards.Enquiry
+    Public ReadOnly Property Enquiry As EnquiryInfoField
         Get
             If _mEnquiryInfoFields Is Nothing Then _mEnquiryInfoFields = New EnquiryInfoField(Session)
             Return _mEnquiryInfoFields
@@ -467,7 +467,7 @@ Public Class EnquiryInfoCards
         End Get
     End Property
 
-    Public ReadOnly Property History As History Implements IEnquiryInfoCards.History
+    Public ReadOnly Property History As History
         Get
             If _mHistory Is Nothing Then _mHistory = New History(Session)
             Return _mHistory

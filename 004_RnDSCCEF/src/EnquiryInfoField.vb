@@ -30,7 +30,7 @@ Public Class EnquiryInfoField
 #Region " Private Properties "
 
   Private _mInfoFieldFormulas As EnquiryInfoFieldFormulas = Nothing
-  Private _mParameterSpecSetAssembler As ParameterSpecSetAssembler = Nothing
+  Private _mParameterSpecSetAssembler As Belmebex.EF.ModelAssemblers.ParameterSpecSetAssembler = Nothing
   Private _mEnquiryInfoFieldAssembler As EnquiryInfoFieldAssembler
   Private _mEnquiryInfoCards As IEnquiryInfoCards = Nothing
   Private _mEnquiryParameterSpecSet As EnquiryParameterSpecSet = Nothing
@@ -55,7 +55,7 @@ Public Class EnquiryInfoField
     End Get
   End Property
 
-  Public ReadOnly Property InfoFieldFormulas() As EnquiryInfoFieldFormulas Implements IEnquiryInfoField.InfoFieldFormulas
+  Public ReadOnly Property InfoFieldFormulas() As EnquiryInfoFieldFormulas
     Get
       If (_mInfoFieldFormulas Is Nothing) Then
         _mInfoFieldFormulas = New EnquiryInfoFieldFormulas(Session)
@@ -73,7 +73,7 @@ Public Class EnquiryInfoField
     End Get
   End Property
 
-  Public ReadOnly Property EnquiryParameterSpecSet As EnquiryParameterSpecSet Implements IEnquiryInfoField.EnquiryParameterSpecSet
+  Public ReadOnly Property EnquiryParameterSpecSet As EnquiryParameterSpecSet
     Get
       If (_mEnquiryParameterSpecSet Is Nothing) Then
         _mEnquiryParameterSpecSet = New EnquiryParameterSpecSet(Session)
@@ -82,10 +82,10 @@ Public Class EnquiryInfoField
     End Get
   End Property
 
-  Private ReadOnly Property ParameterSpecSetAssembler As ParameterSpecSetAssembler
+  Private ReadOnly Property ParameterSpecSetAssembler As Belmebex.EF.ModelAssemblers.ParameterSpecSetAssembler
     Get
       If (_mParameterSpecSetAssembler Is Nothing) Then
-        _mParameterSpecSetAssembler = New ParameterSpecSetAssembler()
+        _mParameterSpecSetAssembler = New Belmebex.EF.ModelAssemblers.ParameterSpecSetAssembler()
       End If
       Return _mParameterSpecSetAssembler
     End Get

@@ -270,6 +270,8 @@ Public Class RndvEnIiCompAu
     Implements IHasLocalizableValue
     Implements IAttributeEntity
     Implements IHasAuditableEntity
+    Implements IAuditable
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Public Sub New()
         Me.RndvEnIiCompAuLang = New HashSet(Of RndvEnIiCompAuLang)
@@ -327,6 +329,11 @@ Public Class RndvEnIiCompAu
     <EntityKey(1)>
     Public Property ROOT_PARENT_ID As Decimal Implements IAttributeEntity.ROOT_PARENT_ID
 
+    ''' <summary>
+    ''' The enquiry component the attribute belongs to (RndvEnIiComp.UNIQUE_ID), as its history details record it.
+    ''' </summary>
+    Public Property UNIQUE_ID As Decimal
+
     Public Property AU As Decimal Implements IAttributeEntityBase.AU
     Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     Public Property AUSEQ As Decimal Implements IAttributeEntityWithoutRootId.AUSEQ
@@ -355,7 +362,7 @@ Public Class RndvEnIiCompAu
     End Property
 
     Private Property mWHAT As String
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -372,17 +379,17 @@ Public Class RndvEnIiCompAu
     ''' Descriptions of specific activities
     ''' </summary>
     ''' <returns></returns>
-    Public Property WHAT_DESCRIPTION() As String
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
 
 
-    Public Property TR_SEQ() As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
     ''' <summary>
     ''' Enable or Disable history triggering for this table
     ''' </summary>
     ''' <returns></returns>
-    Public Property EnableHistory As Boolean = True
+    Public Property EnableHistory As Boolean = True Implements IAuditable.EnableHistory
     ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me
@@ -391,7 +398,7 @@ Public Class RndvEnIiCompAu
     ' This is needed by the EF context
     Public Overridable Property RndvEnIiComp As RndvEnIiComp
     ' This is needed by the EF context
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     ' This is needed by the EF context
     Public Overridable Property RndvEnIiCompAuLang As ICollection(Of RndvEnIiCompAuLang)
 

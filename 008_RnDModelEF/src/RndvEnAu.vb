@@ -16,6 +16,7 @@ Partial Public Class RndvEnAu
     Implements IEntity
     Implements IAuditable
     Implements IHasAuditableEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Private Property VALUE_COMPUTED_TEMP As String
 
@@ -183,7 +184,7 @@ Partial Public Class RndvEnAu
 
         Public Overridable Property RndvEnAuLang As ICollection(Of RndvEnAuLang)
 
-        Public Overridable Property RndvAu As RndvAu
+        Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
 
     Public Overrides Function ToString() As String

@@ -14,6 +14,7 @@ Imports RnD.Model.EF.Attributes
 Partial Public Class RndvEnIiPsAu
     Inherits BaseEntity
     Implements IHasAuditableEntity
+    Implements IAuditable, IHasAttributeEntity(Of RndvAu)
     Implements IEventRules, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
 
 
@@ -259,7 +260,7 @@ Partial Public Class RndvEnIiPsAu
     Private Property mWHAT As String
 
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -271,10 +272,10 @@ Partial Public Class RndvEnIiPsAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION As String
+    Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION
 
     Private _TR_SEQ As Decimal
-    Public Property TR_SEQ() As Decimal
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
         Get
             Return _TR_SEQ
         End Get
@@ -285,7 +286,7 @@ Partial Public Class RndvEnIiPsAu
 
 
     Private _EV_SEQ As Decimal
-    Public Property EV_SEQ() As Decimal
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
         Get
             Return _EV_SEQ
         End Get
@@ -295,7 +296,7 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
 
-    Public Property EnableHistory As Boolean
+    Public Property EnableHistory As Boolean Implements IAuditable.EnableHistory
 #Enable Warning BC42030
 
 
@@ -306,7 +307,7 @@ Partial Public Class RndvEnIiPsAu
     End Property
 
     Public Overridable Property RndvEnIiPs As RndvEnIiPs
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvEnIiPsAuLang As ICollection(Of RndvEnIiPsAuLang)
 
