@@ -58,7 +58,7 @@ Public Class EnquiryInfoCards
         Dim lInfoCard As Model.EF.RndvEnIc = Me.Session.Context.RndvEnIc.FindFast(Me.Session.Context,
                                                                 aInfoCardStub.ParentId,
                                                                 aInfoCardStub.ID,
-                                                                aInfoCardStub.InfoCardNode)
+                                                                aInfoCardStub.NodeNumber)
 
         ' A card that cannot be found stops the delete with a translated business error before
         ' any event is written.
@@ -81,7 +81,7 @@ Public Class EnquiryInfoCards
 
         lEnquiryInfoCard.EN = aStubToAdd.ParentId
         lEnquiryInfoCard.IC = aStubToAdd.ID
-        lEnquiryInfoCard.ICNODE = aStubToAdd.InfoCardNode
+        lEnquiryInfoCard.ICNODE = aStubToAdd.NodeNumber
         lEnquiryInfoCard.IP_VERSION = aStubToAdd.InfoProfileVersion
         lEnquiryInfoCard.DESCRIPTION = aStubToAdd.Description
         lEnquiryInfoCard.IC_SHORT_DESC = aStubToAdd.ShortDescription
@@ -169,10 +169,10 @@ Public Class EnquiryInfoCards
         For Each lStub As Stubs.InfoCardStub In aStubs
             ' Node 0 means the card has no node number yet, so a fresh entity stands in for
             ' it.
-            If lStub.InfoCardNode = 0 Then
+            If lStub.NodeNumber = 0 Then
                 lRVal.Add(New StubEntityPair(Of IHasNodeNumber) With {.Stub = lStub, .Entity = New Model.EF.RndvWsIc()})
             Else
-                Dim lIc As Model.EF.RndvWsIc = Me.Session.Context.RndvWsIc.Find(lStub.ParentId, lStub.ID, lStub.InfoCardNode)
+                Dim lIc As Model.EF.RndvWsIc = Me.Session.Context.RndvWsIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
 
                 ' Nonzero nodes count as new only while the context tracks them as Added.
                 ' Entities that are already saved, or not found, are left out.
@@ -317,7 +317,7 @@ Public Class EnquiryInfoCards
         Dim lInfoCardStub As New Stubs.InfoCardStub
         lInfoCardStub.ParentId = aParentId
         lInfoCardStub.ID = aInfoCardId
-        lInfoCardStub.InfoCardNode = aInfoCardNode
+        lInfoCardStub.NodeNumber = aInfoCardNode
 
         lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
 

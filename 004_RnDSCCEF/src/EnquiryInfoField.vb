@@ -183,7 +183,7 @@ Public Class EnquiryInfoField
       .IE_VERSION = aInfoFieldDefinitionVersion
       .EN = aInfoCardStub.ParentId
       .IC = aInfoCardStub.ID
-      .ICNODE = aInfoCardStub.InfoCardNode
+      .ICNODE = aInfoCardStub.NodeNumber
       .POS_X = aInfoProfileInfoField.POS_X
       .POS_Y = aInfoProfileInfoField.POS_Y
       ' Allow-modify and active are always left to the field definition on creation.

@@ -298,7 +298,7 @@ Namespace Specification
             Dim lInfoCards = SpecificationInfoCards.InitSpecificationInfoDetails(aParams, ModifyFlag.All And Not (ModifyFlag.InfoFields Or ModifyFlag.Layout), lLFrIpList, False)
             Dim lSortedInfoCards As List(Of InfoCardStub) =
                 (From x In lInfoCards
-                 Order By x.InfoCardNode
+                 Order By x.NodeNumber
                  Select x).ToList()
 
             For Each lKvp As KeyValuePair(Of SpecificationInfoCardRecord, RndvFrIp) In aIcList
@@ -312,7 +312,7 @@ Namespace Specification
                 Dim lICStub As InfoCardStub = lSortedInfoCards.FirstOrDefault(Function(x) (x.Id = lRndvIp.IP))
                 ' The stub takes the existing card's node, so the mapping updates that card rather
                 ' than a new node.
-                lICStub.InfoCardNode = lRndvIc.ICNODE
+                lICStub.NodeNumber = lRndvIc.ICNODE
 
 
                 lSortedInfoCards.Remove(lICStub)

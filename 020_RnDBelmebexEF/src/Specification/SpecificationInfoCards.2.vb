@@ -89,7 +89,7 @@ Namespace Specification
         Protected Overrides Function InitAndSaveInfoCardAttributes(aInfoCardStub As BusinessLayer.EF.Stubs.InfoCardStub) As IEnumerable(Of AttributeDTO)
             ' The specification card record must exist. Find returns Nothing otherwise, and
             ' reading lSpecInfoCard.IC then fails.
-            Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.Find(aInfoCardStub.ParentId, aInfoCardStub.ParentVersion, aInfoCardStub.ID, aInfoCardStub.InfoCardNode)
+            Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.Find(aInfoCardStub.ParentId, aInfoCardStub.ParentVersion, aInfoCardStub.ID, aInfoCardStub.NodeNumber)
             Dim lInfoCard As RndvIp = Session.Context.RndvIp.Find(lSpecInfoCard.IC, lSpecInfoCard.IP_VERSION)
             Dim lFrameInfoCard As RndvFrIp = Nothing
             ' The frame card is looked up only when a sequence is given. Without one, Nothing is
@@ -154,7 +154,7 @@ Namespace Specification
         Protected Overrides Sub DeleteInfoCard(aInfoCardStub As BusinessLayer.EF.Stubs.InfoCardStub)
             Dim lParentId As Decimal = aInfoCardStub.ParentId
             Dim lParentVersion As Decimal = aInfoCardStub.ParentVersion
-            Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, lParentId, lParentVersion, aInfoCardStub.ID, aInfoCardStub.InfoCardNode)
+            Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, lParentId, lParentVersion, aInfoCardStub.ID, aInfoCardStub.NodeNumber)
             ' A missing record aborts the delete before any event is written.
             If lSpecInfoCard Is Nothing Then Throw New BusinessException(Me.GetTranslatedException("NoInfoCard"))
             MyBase.InsertEvent(lSpecInfoCard, EventType.SpecificationInfoCardDeleted, New CustomKeyValuePair(Of String, Object)() {

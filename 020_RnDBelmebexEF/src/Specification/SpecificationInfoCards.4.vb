@@ -116,7 +116,7 @@ Namespace Specification
             lInfoCardStub.ParentId = aParentId
             lInfoCardStub.ParentVersion = aParentVersion
             lInfoCardStub.ID = aInfoCardId
-            lInfoCardStub.InfoCardNode = aInfoCardNode
+            lInfoCardStub.NodeNumber = aInfoCardNode
             lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
 
             Dim lRndvIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)

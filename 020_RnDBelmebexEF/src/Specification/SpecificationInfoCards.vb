@@ -124,7 +124,7 @@ Partial Public Class SpecificationInfoCards
         Dim logList = New List(Of StubEntityPair(Of IHasNodeNumber))()
 
         For Each stub As InfoCardStub In aStubs
-            If stub.InfoCardNode = 0 Then
+            If stub.NodeNumber = 0 Then
                 logList.Add(New StubEntityPair(Of IHasNodeNumber)() With {
                             .Stub = stub,
                             .Entity = CType(New RndvWsIc(), IHasNodeNumber)
@@ -132,7 +132,7 @@ Partial Public Class SpecificationInfoCards
             Else
                 ' The key order is ParentId, ID, InfoCardNode, matching the key of RndvWsIc.
                 Dim entity = Session.Context.RndvWsIc. _
-                        Find(stub.ParentId, stub.ID, stub.InfoCardNode)
+                        Find(stub.ParentId, stub.ID, stub.NodeNumber)
                 If entity IsNot Nothing AndAlso Session.Context.Entry(entity).State = EntityState.Added Then
                     logList.Add(New StubEntityPair(Of IHasNodeNumber)() With {
                         .Stub = stub,
@@ -162,7 +162,7 @@ Partial Public Class SpecificationInfoCards
     Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO
         ' Only the descriptive and display fields are overwritten. The key columns and IP_VERSION
         ' stay as stored.
-        Dim lEntity = Session.Context.RndvSpIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ParentVersion, aStubToUpdate.ID, aStubToUpdate.InfoCardNode)
+        Dim lEntity = Session.Context.RndvSpIc.FindFast(Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ParentVersion, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
 
         If lEntity Is Nothing Then
             Throw New BusinessException(BusinessError.ObjectNotFoundEventLogging)
@@ -205,7 +205,7 @@ Partial Public Class SpecificationInfoCards
         lEntity.SP_VERSION = aStubToAdd.ParentVersion
         lEntity.SP_VALUE = aStubToAdd.ParentShortDescription
         lEntity.IC = aStubToAdd.ID
-        lEntity.ICNODE = aStubToAdd.InfoCardNode
+        lEntity.ICNODE = aStubToAdd.NodeNumber
         lEntity.IP_VERSION = aStubToAdd.InfoProfileVersion
         lEntity.DESCRIPTION = aStubToAdd.Description
         lEntity.IC_SHORT_DESC = aStubToAdd.ShortDescription

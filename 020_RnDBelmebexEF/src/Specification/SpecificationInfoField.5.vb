@@ -41,7 +41,7 @@ Partial Public Class SpecificationInfoField
             aInfoField.SP = aInfoCardStub.ParentId
             aInfoField.SP_VERSION = aInfoCardStub.ParentVersion
             aInfoField.IC = aInfoCardStub.ID
-            aInfoField.ICNODE = aInfoCardStub.InfoCardNode
+            aInfoField.ICNODE = aInfoCardStub.NodeNumber
             aInfoField.POS_X = aInfoPofileInfoField.POS_X
             aInfoField.POS_Y = aInfoPofileInfoField.POS_Y
             ' Done instead of InfoFieldAssambler.Map(.)
