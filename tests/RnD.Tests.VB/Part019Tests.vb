@@ -1,5 +1,6 @@
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Enums
+Imports RnD.Glossary.Sync
 Imports RnD.Glossary.Sync.Comparers
 Imports RnD.Glossary.Sync.Interfaces
 Imports RnD.Model.EF
@@ -63,6 +64,17 @@ Public Class Part019Tests
         Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), ParameterProfile("LAB2")))
         Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), lOtherVersion))
         Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), lOtherLayoutType))
+    End Sub
+
+    <Fact>
+    Public Sub ObjectsAreTransferredInTheRankOfTheirTypes()
+        Dim lObjects As New List(Of SyncObjectDTO) From {
+            New SyncObjectDTO With {.Type = ObjectType.Task}, New SyncObjectDTO With {.Type = ObjectType.ParameterProfile},
+            New SyncObjectDTO With {.Type = ObjectType.Regulation}}
+
+        lObjects.Sort(New SyncObjectDTOComparer)
+
+        Assert.Equal(New ObjectType() {ObjectType.Regulation, ObjectType.ParameterProfile, ObjectType.Task}, lObjects.Select(Function(x) x.Type).ToArray())
     End Sub
 
     <Fact>
