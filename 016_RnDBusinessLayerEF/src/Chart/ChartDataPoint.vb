@@ -94,6 +94,65 @@ Public Class ChartDataPoint
         Return lNewDto
     End Function
 
+    ''' <summary>
+    ''' Writes the values of a datapoint (chart, datapoint sequence and measurement sequence of the
+    ''' new DTO) onto the stored one; its keys and sample parameter stay. Nothing is written when
+    ''' the new DTO does not differ from the old one.
+    ''' </summary>
+    <ChartLicense>
+    Public Sub UpdateChartDataPoint(ByVal aNewChartDataPointParameter As ChartDataPointParameterDTO, ByVal aOldChartDataPointParameter As ChartDataPointParameterDTO) Implements IChartDataPoint.UpdateChartDataPoint
+        Dim lChDpPa = Session.Context.RndvChDpPa.FindFast(Session.Context, aNewChartDataPointParameter.Chart, aNewChartDataPointParameter.DatapointSequence, aNewChartDataPointParameter.MeasurementSequence)
+        If lChDpPa Is Nothing Then
+            Throw New BusinessException(String.Format("Datapoint '{1}' (measurement '{2}') of chart '{0}' was not found!", aNewChartDataPointParameter.Chart, aNewChartDataPointParameter.DatapointSequence, aNewChartDataPointParameter.MeasurementSequence))
+        End If
+
+        Dim lCompareLogic = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(ChartDataPointParameterDTO))
+        If aOldChartDataPointParameter IsNot Nothing AndAlso Not lCompareLogic.Compare(aNewChartDataPointParameter, aOldChartDataPointParameter).Differences.Any() Then Exit Sub
+
+        With aNewChartDataPointParameter
+            lChDpPa.X_VALUE_F = .XValueF
+            lChDpPa.X_VALUE_S = .XValueS
+            lChDpPa.X_VALUE_D = .XValueD
+            lChDpPa.DATAPOINT_VALUE_F = .DataPointValueF
+            lChDpPa.DATAPOINT_VALUE_S = .DataPointValueS
+            lChDpPa.DATAPOINT_LABEL = .DataPointLabel
+            lChDpPa.DATAPOINT_MARKER = .DataPointMarker
+            lChDpPa.DATAPOINT_COLOUR = .DataPointColor
+            lChDpPa.Z_VALUE_F = .ZValueF
+            lChDpPa.Z_VALUE_S = .ZValueS
+            lChDpPa.DATAPOINT_RANGE = .DataPointRange
+            lChDpPa.SQC_AVG = .SqcAverage
+            lChDpPa.SQC_AVG_RANGE = .SqcAverageRange
+            lChDpPa.SQC_STD_DEV = .SqcStandardDeviation
+            lChDpPa.SQC_STD_DEV_RANGE = .SqcStandardDeviationRange
+            lChDpPa.SPEC1 = .Spec1
+            lChDpPa.SPEC2 = .Spec2
+            lChDpPa.SPEC3 = .Spec3
+            lChDpPa.SPEC4 = .Spec4
+            lChDpPa.SPEC5 = .Spec5
+            lChDpPa.SPEC6 = .Spec6
+            lChDpPa.SPEC7 = .Spec7
+            lChDpPa.SPEC8 = .Spec8
+            lChDpPa.SPEC9 = .Spec9
+            lChDpPa.SPEC10 = .Spec10
+            lChDpPa.SPEC11 = .Spec11
+            lChDpPa.SPEC12 = .Spec12
+            lChDpPa.SPEC13 = .Spec13
+            lChDpPa.SPEC14 = .Spec14
+            lChDpPa.SPEC15 = .Spec15
+            lChDpPa.RULE1_VIOLATED = .Rule1Violated
+            lChDpPa.RULE2_VIOLATED = .Rule2Violated
+            lChDpPa.RULE3_VIOLATED = .Rule3Violated
+            lChDpPa.RULE4_VIOLATED = .Rule4Violated
+            lChDpPa.RULE5_VIOLATED = .Rule5Violated
+            lChDpPa.RULE6_VIOLATED = .Rule6Violated
+            lChDpPa.RULE7_VIOLATED = .Rule7Violated
+            lChDpPa.ACTIVE = .Active
+            lChDpPa.SQC_MIN = .SqcMin
+            lChDpPa.SQC_MAX = .SqcMax
+        End With
+    End Sub
+
 
     ''' <summary>
     ''' create DP object in database on the correct level

@@ -80,7 +80,7 @@ Namespace InfoFieldValidator
                                 Nothing, _
                                 lAttribute.ID, _
                                 mInfoFieldDTO.ValidationCF, _
-                                mParentEntity, , , lAttribute.Value)
+                                mParentEntity, Nothing, Nothing, lAttribute.Value, Nothing)
 
                 If Not lAttributeValidation.Valid Then
                     Return New BomItemAttributeValidationResult(lAttributeValidation, aBomItem, lAttribute)
@@ -109,7 +109,7 @@ Namespace InfoFieldValidator
                             Nothing, _
                             mInfoFieldDTO.ValidationCF, _
                             mParentEntity, _
-                            lBomItemPropertyValue.DecimalValue, , lBomItemPropertyValue.StringValue)
+                            lBomItemPropertyValue.DecimalValue, Nothing, lBomItemPropertyValue.StringValue, Nothing)
 
                 If Not lBomItemValidation.Valid Then
                     Return New BomItemPropertyValidationResult(lBomItemValidation, aBomItem, lProperty.Name, lBomItemPropertyValue)
@@ -147,7 +147,7 @@ Namespace InfoFieldValidator
                     aProperty.Name, _
                     mInfoFieldDTO.ValidationCF, _
                     mParentEntity, _
-                    lBomPropertyValue.DecimalValue, , lBomPropertyValue.StringValue), aProperty.Name, lBomPropertyValue)
+                    lBomPropertyValue.DecimalValue, Nothing, lBomPropertyValue.StringValue, Nothing), aProperty.Name, lBomPropertyValue)
 
         End Function
 

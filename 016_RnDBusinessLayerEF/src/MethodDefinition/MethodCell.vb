@@ -26,7 +26,7 @@ Namespace MethodDefinition
 
             ' The validation function is returned in normalized short-description form, not as
             ' stored.
-            lHeader.ValidationFunction = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(lHeader.ValidationFunction)
+            lHeader.ValidationFunction = Session.CustomFunctionResolver.NormalizeCustomFunctionShortDescription(Of Global.RnD.CustomFunctionTypes.IValidationFunction(Of Global.RnD.Model.IMethodCell))(lHeader.ValidationFunction)
 
             Return lHeader
         End Function

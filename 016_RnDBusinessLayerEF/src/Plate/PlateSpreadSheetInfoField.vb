@@ -177,7 +177,7 @@ Namespace Plate
             ' Drops the whole row only when asked to, when the row has no explicit height, and
             ' when the tracked cells of this row number no more than the cells being removed.
             ' Otherwise just the given cells go, each after its validation.
-            If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Me.Session.Context.RndvPlIiSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
+            If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Me.Session.Context.RndvPlIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
                 MyBase.RemoveWorkSheetRow(aWsRow)
             Else
                 For Each lCellPair In aWsCells

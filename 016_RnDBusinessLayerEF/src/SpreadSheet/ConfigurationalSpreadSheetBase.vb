@@ -109,10 +109,10 @@ Namespace SpreadSheet
         Friend Overrides Sub RemoveWorkSheetRow(ByVal aWsRow As RndvSpreadSheetCoRow)
             ' Uses the same local-first lookup as RemoveWorkSheetEntity, with ROW_ID added to the
             ' filter.
-            Dim lList As List(Of RndvSpreadSheetCoCellValidation) = (From x In Session.Context.RndvSpreadSheetCoCellValidation.Local Where x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
+            Dim lList As List(Of RndvSpreadSheetCoCellValidation) = (From x In Session.Context.RndvSpreadSheetCoCellValidation.Local Where x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
             Dim lCount As Integer = lList.Count()
             If lCount.Equals(0) Then
-                lList = (From x In Session.Context.RndvSpreadSheetCoCellValidation Where x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
+                lList = (From x In Session.Context.RndvSpreadSheetCoCellValidation Where x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
             End If
             RemoveCellValidations(lList)
             Session.Context.RndvSpreadSheetCoRow.RemoveFast(Session.Context, aWsRow)

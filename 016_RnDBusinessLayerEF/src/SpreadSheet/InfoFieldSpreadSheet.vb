@@ -125,7 +125,7 @@ Public Class InfoFieldSpreadSheet
         ' are tracked locally than are being removed; otherwise just the listed cells and their
         ' validations go.
         If aShouldDeleteRow AndAlso
-          (aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvIpIeSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count) Then
+          (aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvIpIeSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count) Then
 
             RemoveWorkSheetRow(aWsRow)
 

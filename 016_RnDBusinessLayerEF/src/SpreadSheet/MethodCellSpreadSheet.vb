@@ -177,7 +177,7 @@ Namespace SpreadSheet
           ' A row is deleted whole only when it has no HEIGHT and the tracked cells of that row
           ' are no more than those being removed. Otherwise only the listed cells go, and the row
           ' stays.
-          If Me.Session.Context.RndvMtCellSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
+          If Me.Session.Context.RndvMtCellSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
                                                                           x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
             MyBase.RemoveWorkSheetRow(aWsRow)
             Return

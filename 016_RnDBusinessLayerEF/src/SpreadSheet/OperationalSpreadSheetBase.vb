@@ -161,11 +161,11 @@ Namespace SpreadSheet
 
     Friend Overrides Sub RemoveWorkSheetRow(aWsRow As RnDVSpreadSheetOpRow)
       ' Get validations before(!) removing worksheet row
-      Dim vExistingValidations As List(Of RnDVSpreadSheetOpCellValidation) = Session.Context.RndvSpreadSheetOpCellValidation.Local.Where(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
+      Dim vExistingValidations As List(Of RnDVSpreadSheetOpCellValidation) = Session.Context.RndvSpreadSheetOpCellValidation.Local.Where(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
       Dim vExistLocalVal As Integer = vExistingValidations.Count
 
       If (vExistLocalVal.Equals(0)) Then
-        vExistingValidations = Session.Context.RndvSpreadSheetOpCellValidation.Where(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
+        vExistingValidations = Session.Context.RndvSpreadSheetOpCellValidation.Where(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID).ToList()
       End If
 
       RemoveCellValidations(vExistingValidations)

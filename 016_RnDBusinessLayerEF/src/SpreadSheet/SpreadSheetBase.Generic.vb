@@ -74,6 +74,36 @@ Namespace SpreadSheet
 
         End Sub
 
+        ''' <summary>
+        ''' Removes a spreadsheet link together with the spreadsheet it points to: every worksheet
+        ''' with its columns, rows, cells and validations, and the names. A link of Nothing does
+        ''' nothing.
+        ''' </summary>
+        Friend Sub Remove(aParentLink As TSsLink)
+            If aParentLink Is Nothing Then Return
+
+            Dim vSsEntity As TSpreadSheet = aParentLink.RndvSpreadSheet
+            If vSsEntity Is Nothing Then vSsEntity = GetSpreadSheetEntity(aParentLink.ID)
+            Session.Context.Set(System.Data.Entity.Core.Objects.ObjectContext.GetObjectType(aParentLink.GetType())).Remove(aParentLink)
+            If vSsEntity Is Nothing Then Return
+
+            For Each vWs As TSsWs In GetFullWorkSheets(vSsEntity.ID)
+                For Each vRow As TWsRow In vWs.RndvSpreadSheetRow.ToList()
+                    Dim vCells = GetSpreadSheetCells(vRow).Select(Function(c) New SheetCellValidationPair(Of TWsCell, TWsCellValidation) With {.Cell = c, .CellId = c.ID}).ToList()
+                    RemoveWorkSheetRowOrCells(vRow, vCells, False)
+                    RemoveWorkSheetRow(vRow)
+                Next
+                For Each vCol As TWsCol In vWs.RndvSpreadSheetCol.ToList()
+                    RemoveWorkSheetColumn(vCol)
+                Next
+                RemoveWorkSheetEntity(vWs)
+            Next
+            For Each vName As TSpreadSheetName In vSsEntity.RndvSpreadSheetName.ToList()
+                RemoveName(vName)
+            Next
+            Session.Context.Set(System.Data.Entity.Core.Objects.ObjectContext.GetObjectType(vSsEntity.GetType())).Remove(vSsEntity)
+        End Sub
+
         Friend Function GetSpreadSheet(aParent As TParent) As SpreadSheetDTO
             ' SingleOrDefault throws if the parent has more than one spreadsheet link. With no
             ' link the result is Nothing.
@@ -117,12 +147,43 @@ Namespace SpreadSheet
             Return vSheet
         End Function
 
+        Protected Function GetSpreadSheetRowDTO(aRow As TWsRow, ByRef aHasDependentFormulas As Boolean) As SheetRowDTO
+            Dim vRow = SpreadSheetMapper.Map(aRow)
+            ' The row's validations are read once and matched to its cells by ID.
+            Dim vValidations = GetValidationEntities(aRow.SS_ID, aRow.WS_ID, aRow.ID)
+            For Each vCell As TWsCell In GetSpreadSheetCells(aRow)
+                vRow.Cells.Add(GetSpreadSheetCellDTO(vCell, vValidations, aHasDependentFormulas))
+            Next
+            Return vRow
+        End Function
+
         Private Function MapSheetCellProperties(aCell As TWsCell, aDestCell As TWsCell) As TWsCell
             aDestCell = SpreadSheetMapper.MapProperties(aCell, aDestCell)
             ' Mapping into an existing cell also records cell history.
             SetCellHistory(aDestCell)
             Return aDestCell
         End Function
+
+        ''' <summary>
+        ''' Marks a cell about to be added for the history as SpreadSheetCellAdded; the description
+        ''' names the field or cell that holds the spreadsheet (GetCellName).
+        ''' </summary>
+        Protected Function AddHistory(aCell As TWsCell) As TWsCell
+            SetHistory(aCell, Global.RnD.Common.Enums.What.SpreadSheetCellAdded)
+            Return aCell
+        End Function
+
+        ''' <summary>
+        ''' Marks a stored cell whose content was written for the history as SpreadSheetCellUpdated.
+        ''' </summary>
+        Private Sub SetCellHistory(aCell As TWsCell)
+            SetHistory(aCell, Global.RnD.Common.Enums.What.SpreadSheetCellUpdated)
+        End Sub
+
+        Private Sub SetHistory(aCell As TWsCell, aWhat As Global.RnD.Common.Enums.What)
+            aCell.WHAT = aWhat.ToString()
+            aCell.WHAT_DESCRIPTION = My.Resources.HistoryStrings.ResourceManager.GetString(aWhat.ToString()).Replace("%CELL_NAME%", GetCellName(aCell))
+        End Sub
 
         Protected Overridable Function GetSpreadSheetCellDTO(aSsCell As TWsCell, aValidations As IReadOnlyList(Of TWsCellValidation), ByRef aHasDependentFormulas As Boolean) As SheetCellDTO
             Dim vCell = SpreadSheetMapper.Map(aSsCell)
@@ -144,6 +205,60 @@ Namespace SpreadSheet
 #Region "Private methods"
 
 #Region "AddSpreadSheet"
+        ''' <summary>
+        ''' Stores a spreadsheet that is not stored yet, with its sheets and names, under the owner's
+        ''' link. A spreadsheet without an ID takes the next value of its entity's sequence, and the
+        ''' link, sheets, columns, rows, cells and names carry that ID.
+        ''' </summary>
+        Private Sub AddSpreadSheet(aSpreadSheet As SpreadSheetDTO, aParentLink As TSsLink)
+            If Not aSpreadSheet.ID.HasValue Then
+                aSpreadSheet.ID = SequenceGenerator.GetSequence(Of TSpreadSheet)()
+            End If
+            aParentLink.ID = aSpreadSheet.ID.Value
+
+            Dim vSsEntity As TSpreadSheet = SpreadSheetMapper.Map(Of TSpreadSheet)(aSpreadSheet)
+            If aSpreadSheet.Custom IsNot Nothing Then
+                UpdateCustomContent(vSsEntity, aSpreadSheet.Custom)
+            End If
+            AddSpreadSheet(vSsEntity)
+            ' The link goes in before the cells, so GetCellName finds it for their history.
+            AddSpreadSheetLinkUnique(aParentLink)
+
+            If aSpreadSheet.Sheets IsNot Nothing Then
+                For Each vWs As WorkSheetDTO In aSpreadSheet.Sheets
+                    AddWorkSheetDto(vWs, aParentLink)
+                Next
+            End If
+            If aSpreadSheet.Names IsNot Nothing Then
+                AddSpreadSheetNames(aSpreadSheet.Names, aParentLink)
+            End If
+        End Sub
+
+        Private Sub AddNameDto(aName As SpreadsheetNameDTO, aParentLink As TSsLink)
+            aName.SpreadSheetID = aParentLink.ID
+            AddName(SpreadSheetMapper.Map(Of TSpreadSheetName)(aName))
+        End Sub
+
+        ''' <summary>
+        ''' A new worksheet of the spreadsheet of aParentLink; its columns and rows (with their cells)
+        ''' are attached to it and stored with it.
+        ''' </summary>
+        Private Sub AddWorkSheetDto(aWs As WorkSheetDTO, aParentLink As TSsLink)
+            aWs.SpreadSheetID = aParentLink.ID
+            Dim vNewWs As TSsWs = SpreadSheetMapper.Map(Of TSsWs)(aWs)
+            If aWs.Columns IsNot Nothing Then
+                For Each vCol As SheetColumnDTO In aWs.Columns
+                    AddWorkSheetColDto(vCol, aWs, vNewWs)
+                Next
+            End If
+            If aWs.Rows IsNot Nothing Then
+                For Each vRow As SheetRowDTO In aWs.Rows
+                    AddWorkSheetRowDto(vRow, aWs, aParentLink, vNewWs)
+                Next
+            End If
+            AddWorkSheet(vNewWs)
+        End Sub
+
         Private Sub AddSpreadSheetNames(aNames As ICollection(Of SpreadsheetNameDTO), aParentLink As TSsLink)
             For Each n In aNames
                 AddNameDto(n, aParentLink)
@@ -209,12 +324,120 @@ Namespace SpreadSheet
 
 #Region "UpdateSpreadSheet"
 
+        ''' <summary>
+        ''' Writes the DTO onto the stored spreadsheet: its own columns, names and worksheets
+        ''' (aWs, or the stored ones when Nothing). Stored worksheets the DTO no longer holds are
+        ''' removed.
+        ''' </summary>
+        Private Sub UpdateSpreadSheet(aSpreadSheet As SpreadSheetDTO, aSsEntity As TSpreadSheet, aParentLink As TSsLink, aWs As List(Of TSsWs))
+            SpreadSheetMapper.Map(Of TSpreadSheet)(aSpreadSheet, aSsEntity)
+            UpdateCustomContent(aSsEntity, aSpreadSheet.Custom)
+
+            If aSpreadSheet.Names IsNot Nothing Then
+                UpdateNames(aSpreadSheet.Names, aSsEntity, aParentLink)
+            End If
+
+            If aSpreadSheet.Sheets IsNot Nothing Then
+                Dim vWorkSheets As List(Of TSsWs) = If(aWs, GetFullWorkSheets(aSsEntity.ID)).ToList()
+                For Each vWs As WorkSheetDTO In aSpreadSheet.Sheets
+                    vWs.SpreadSheetID = aSsEntity.ID
+                Next
+                UpdateWorkSheets(vWorkSheets, aSpreadSheet.Sheets, aSpreadSheet.Custom.Changes, aParentLink)
+                ' What is left was matched by no DTO sheet.
+                For Each vWs As TSsWs In vWorkSheets
+                    RemoveWorkSheetEntity(vWs)
+                Next
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Names are matched by name: a matched one takes the DTO's value, a new one is added and a
+        ''' stored one the DTO no longer holds is removed.
+        ''' </summary>
+        Private Sub UpdateNames(aNames As List(Of SpreadsheetNameDTO), aSsEntity As TSpreadSheet, aParentLink As TSsLink)
+            Dim vNames As List(Of TSpreadSheetName) = aSsEntity.RndvSpreadSheetName.ToList()
+            For Each vName As SpreadsheetNameDTO In aNames
+                Dim vExisting As TSpreadSheetName = vNames.FirstOrDefault(Function(n) n.Name = vName.Name)
+                If vExisting Is Nothing Then
+                    AddNameDto(vName, aParentLink)
+                Else
+                    vNames.Remove(vExisting)
+                    vExisting.Value = vName.Value
+                End If
+            Next
+            For Each vName As TSpreadSheetName In vNames
+                RemoveName(vName)
+            Next
+        End Sub
+
+        Private Sub UpdateWorkSheetLayout(aWs As WorkSheetDTO, aSsWs As TSsWs)
+            SpreadSheetMapper.Map(Of TSsWs)(aWs, aSsWs)
+        End Sub
+
+        ''' <summary>
+        ''' A row is matched by index. A new row is added with its cells; a matched one is taken out of
+        ''' aRows and, unless change tracking leaves it out, takes the DTO's height and cells. Stored
+        ''' cells the DTO row no longer holds (or holds empty) are removed, and the row with them when
+        ''' none is left.
+        ''' </summary>
+        Private Sub UpdateWorkSheetRow(aWs As WorkSheetDTO, aRow As SheetRowDTO, aRows As List(Of TWsRow), aChanges As SpreadSheetChangeTracker, aParentLink As TSsLink)
+            aRow.SpreadSheetID = aWs.SpreadSheetID
+            aRow.WorkSheetID = aWs.ID
+            Dim vExistingRow As TWsRow = aRows.SingleOrDefault(Function(r) r.ID = aRow.ID)
+            If vExistingRow Is Nothing Then
+                AddWorkSheetRowDto(aRow, aWs, aParentLink)
+                Return
+            End If
+            ' Taken out before the tracking check, so a row left out is not deleted as unmatched.
+            aRows.Remove(vExistingRow)
+
+            Dim vChange As List(Of Decimal) = Nothing
+            Dim vAlteredColumnStart As Decimal? = Nothing
+            If aChanges IsNot Nothing Then
+                vAlteredColumnStart = aChanges.AlteredColumnStart
+                If aChanges.Rows IsNot Nothing Then aChanges.Rows.TryGetValue(aRow.ID, vChange)
+            End If
+            ' Under tracking, a row is written only when it is listed in the changes, at or past
+            ' AlteredRowStart, or has cells at or past AlteredColumnStart.
+            If mUpdateBasedOnChangeTracking AndAlso vChange Is Nothing AndAlso Not vAlteredColumnStart.HasValue AndAlso
+                (aChanges Is Nothing OrElse Not aChanges.AlteredRowStart.HasValue OrElse aRow.ID < aChanges.AlteredRowStart.Value) Then
+                Return
+            End If
+            ' A row past AlteredRowStart is written whole.
+            If aChanges IsNot Nothing AndAlso aChanges.AlteredRowStart.HasValue AndAlso aRow.ID >= aChanges.AlteredRowStart.Value Then
+                vAlteredColumnStart = Decimal.Zero
+            End If
+
+            SpreadSheetMapper.Map(Of TWsRow)(aRow, vExistingRow)
+
+            Dim vValidations = GetValidationEntities(vExistingRow.SS_ID, vExistingRow.WS_ID, vExistingRow.ID)
+            Dim vRowCells = GetSpreadSheetCells(vExistingRow).Select(Function(c) New SheetCellValidationPair(Of TWsCell, TWsCellValidation) With {
+                                                                        .Cell = c,
+                                                                        .CellId = c.ID,
+                                                                        .Validation = vValidations.FirstOrDefault(Function(v) v.ID = c.ID)}).ToList()
+            If aRow.Cells IsNot Nothing Then
+                For Each vCell As SheetCellDTO In aRow.Cells
+                    UpdateWorkSheetCell(aRow, vCell, vRowCells, vAlteredColumnStart, vChange, aParentLink)
+                Next
+            End If
+
+            ' Under tracking only the cells the changes name are removed.
+            If mUpdateBasedOnChangeTracking Then
+                vRowCells = vRowCells.Where(Function(p) (vAlteredColumnStart.HasValue AndAlso p.CellId >= vAlteredColumnStart.Value) OrElse
+                                                        (vChange IsNot Nothing AndAlso vChange.Contains(p.CellId))).ToList()
+            End If
+            If vRowCells.Count > 0 Then
+                Dim vRowEmpty As Boolean = aRow.Cells Is Nothing OrElse aRow.Cells.All(Function(c) IsEmpty(c))
+                RemoveWorkSheetRowOrCells(vExistingRow, vRowCells, vRowEmpty)
+            End If
+        End Sub
+
 
         Private Sub UpdateWorkSheets(aSsWs As List(Of TSsWs), aSsWsDto As List(Of WorkSheetDTO), aChanges As Dictionary(Of String, SpreadSheetChangeTracker), aParentLink As TSsLink)
             For Each vDtoWs In aSsWsDto
                 ' Matched by ID, and also by name when the DTO carries a non-blank name.
                 ' SingleOrDefault throws if two entities qualify.
-                Dim vExistingWs As TSsWs = aSsWs.SingleOrDefault(Function(ws) ws.ID = vDtoWs.ID AndAlso (String.IsNullOrEmpty(vDtoWs.Name?.Trim) OrElse vDtoWs.Name = ws.RndvSpreadSheetName?.Name))
+                Dim vExistingWs As TSsWs = aSsWs.SingleOrDefault(Function(ws) ws.ID = vDtoWs.ID AndAlso (String.IsNullOrEmpty(vDtoWs.Name?.Trim) OrElse vDtoWs.Name = ws.NAME))
                 If vExistingWs Is Nothing Then
                     AddWorkSheetDto(vDtoWs, aParentLink)
                 Else
@@ -313,6 +536,79 @@ Namespace SpreadSheet
 
             End If
         End Sub
+#End Region
+
+#Region "MergeSpreadSheet"
+
+        ''' <summary>
+        ''' Copies one worksheet of a source spreadsheet into the spreadsheet of aDestination (its
+        ''' worksheet of the same ID, aDestWs, or a new one when Nothing). Columns, rows, cells and
+        ''' validations are paired by ID: a missing one is added, a paired one takes the source's
+        ''' layout and content, and what only the destination holds stays. The Local flags choose
+        ''' tracked entities instead of stored ones on each side.
+        ''' </summary>
+        Protected Sub MergeWorkSheet(aDestination As TSsLink, aSourceWs As TSsWs, aDestWs As TSsWs, aSourceLocal As Boolean, aDestLocal As Boolean)
+            Dim vNewWs As Boolean = aDestWs Is Nothing
+            aDestWs = SpreadSheetMapper.Map(Of TSsWs)(aSourceWs, aDestWs)
+            If vNewWs Then
+                aDestWs.SS_ID = aDestination.ID
+                AddWorkSheet(aDestWs)
+            End If
+
+            Dim vDestColumns As List(Of TWsCol) = If(vNewWs, New List(Of TWsCol), GetColumns(aDestination.ID, aDestLocal).Where(Function(c) c.WS_ID = aDestWs.ID).ToList())
+            For Each vCol As TWsCol In GetColumns(aSourceWs.SS_ID, aSourceLocal).Where(Function(c) c.WS_ID = aSourceWs.ID)
+                Dim vDestCol As TWsCol = vDestColumns.FirstOrDefault(Function(c) c.ID = vCol.ID)
+                If vDestCol Is Nothing Then
+                    vDestCol = SpreadSheetMapper.Map(Of TWsCol)(vCol)
+                    vDestCol.SS_ID = aDestination.ID
+                    AddWorkSheetColumn(vDestCol)
+                Else
+                    SpreadSheetMapper.Map(Of TWsCol)(vCol, vDestCol)
+                End If
+            Next
+
+            Dim vDestRows As List(Of TWsRow) = If(vNewWs, New List(Of TWsRow), GetRows(aDestination.ID, aDestLocal).Where(Function(r) r.WS_ID = aDestWs.ID).ToList())
+            Dim vSourceCells As List(Of TWsCell) = GetCells(aSourceWs.SS_ID, aSourceLocal).Where(Function(c) c.WS_ID = aSourceWs.ID).ToList()
+            Dim vDestCells As List(Of TWsCell) = If(vNewWs, New List(Of TWsCell), GetCells(aDestination.ID, aDestLocal).Where(Function(c) c.WS_ID = aDestWs.ID).ToList())
+            For Each vRow As TWsRow In GetRows(aSourceWs.SS_ID, aSourceLocal).Where(Function(r) r.WS_ID = aSourceWs.ID)
+                Dim vDestRow As TWsRow = vDestRows.FirstOrDefault(Function(r) r.ID = vRow.ID)
+                Dim vNewRow As Boolean = vDestRow Is Nothing
+                If vNewRow Then
+                    vDestRow = SpreadSheetMapper.Map(Of TWsRow)(vRow)
+                    vDestRow.SS_ID = aDestination.ID
+                    AddWorkSheetRow(vDestRow)
+                Else
+                    SpreadSheetMapper.Map(Of TWsRow)(vRow, vDestRow)
+                End If
+
+                For Each vCell As TWsCell In vSourceCells.Where(Function(c) c.ROW_ID = vRow.ID)
+                    Dim vDestCell As TWsCell = vDestCells.FirstOrDefault(Function(c) c.ROW_ID = vRow.ID AndAlso c.ID = vCell.ID)
+                    If vDestCell Is Nothing Then
+                        vDestCell = SpreadSheetMapper.MapProperties(Of TWsCell)(vCell)
+                        vDestCell.SS_ID = aDestination.ID
+                        vDestCell.WS_ID = aDestWs.ID
+                        vDestCell.ROW_ID = vRow.ID
+                        SetParentLinkKeys(vDestCell, aDestination)
+                        AddWorkSheetCell(vDestCell, vDestRow, True)
+                    Else
+                        MapSheetCellProperties(vCell, vDestCell)
+                    End If
+                Next
+
+                Dim vDestValidations As List(Of TWsCellValidation) = If(vNewRow, New List(Of TWsCellValidation), GetValidationEntities(aDestination.ID, aDestWs.ID, vRow.ID))
+                For Each vValidation As TWsCellValidation In GetValidationEntities(aSourceWs.SS_ID, aSourceWs.ID, vRow.ID)
+                    Dim vValidationDto = SpreadSheetMapper.Map(vValidation)
+                    vValidationDto.SpreadSheetID = aDestination.ID
+                    Dim vDestValidation As TWsCellValidation = vDestValidations.FirstOrDefault(Function(v) v.ID = vValidation.ID)
+                    If vDestValidation Is Nothing Then
+                        AddCellValidation(SpreadSheetMapper.Map(Of TWsCellValidation)(vValidationDto))
+                    Else
+                        SpreadSheetMapper.Map(Of TWsCellValidation)(vValidationDto, vDestValidation)
+                    End If
+                Next
+            Next
+        End Sub
+
 #End Region
 
 #Region "SetSpreadSheetCells"

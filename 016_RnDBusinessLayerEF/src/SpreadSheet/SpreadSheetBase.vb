@@ -108,6 +108,12 @@ Partial Public Class SpreadSheetBase
 #Region "*** Members ***"
 #Region "Static"
     ''' <summary>
+    ''' The highest row number a cell name may carry; the spreadsheet evaluator accepts rows up to
+    ''' the same bound.
+    ''' </summary>
+    Protected Friend Const MAX_ROWS As Integer = 2000
+
+    ''' <summary>
     ''' Column letters are capped at the length of the letter for index 49 and row digits at the
     ''' digit count of MAX_ROWS. A four-digit MAX_ROWS, for example, allows one to four digits.
     ''' </summary>

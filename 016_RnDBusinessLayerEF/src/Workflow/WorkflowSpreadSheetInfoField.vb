@@ -190,7 +190,7 @@ Namespace Workflow
             ' the tracked cells of that row number no more than the cells being removed. Otherwise
             ' only the given cells go, so a row with a height or with remaining cells stays.
             If aShouldDeleteRow AndAlso Not lWsRow.HEIGHT.HasValue AndAlso
-             Session.Context.RndvWfIiSpreadSheetCell.Local.Count(Function(x) x.SS_ID = lWsRow.SS_ID AndAlso
+             Session.Context.RndvWfIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = lWsRow.SS_ID AndAlso
                                                                                 x.WS_ID = lWsRow.WS_ID AndAlso
                                                                                 x.ROW_ID = lWsRow.ID) <= aWsCells.Count Then
                 MyBase.RemoveWorkSheetRow(lWsRow)

@@ -145,7 +145,7 @@ Namespace Worksheet
             ' The whole row is dropped only when deletion is requested, the row has no custom
             ' height, and no more of its cells are tracked locally than are being removed.
             ' Otherwise each cell is removed on its own, with its validation first.
-            If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvWsIiSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
+            If aShouldDeleteRow AndAlso aWsRow.HEIGHT Is Nothing AndAlso Session.Context.RndvWsIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
                 x.WS_ID = aWsRow.WS_ID AndAlso x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
                 RemoveWorkSheetRow(aWsRow)
             Else
