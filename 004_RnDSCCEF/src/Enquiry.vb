@@ -147,7 +147,7 @@ Public Class Enquiry
         lNewEnquiry = GetEnquiryRecord(aParams, aFrame)
         lNewEnquiry.SP = aCreationObject.SpecificationID
         lNewEnquiry.SP_VERSION = aCreationObject.SpecificationVersion
-        InsertEvent(lNewEnquiry, EventType.CreateEnquiry)
+        InsertEvent(lNewEnquiry, EventType.EnquiryCreated)
 
         lNewEnquiry.WHAT = Common.Enums.What.Enquiry.GetDescription
         lNewEnquiry.SUPPLIER_ID = aCreationObject.CompanyID
@@ -162,7 +162,7 @@ Public Class Enquiry
         lNewDto = Me.Assembler.Map(lEnquiryHeaderDto)
         ' The caller that creates the enquiry is given Modify rights on the returned DTO, and the
         ' access rights list starts from the defaults.
-        lNewDto.AccessRight = AccessRight.Modify
+        lNewDto.AccessRight = AccessRight.Write
         lNewDto.AccessRights = Me.AccessRights.GetDefaultAccessRights().ToList()
 
         lNewDto = Me.CreateAdditionalObjects(lNewEnquiry, lNewDto, aSpecification, aCreationObject.ContextKeys, aParams, aInfoCards)
@@ -452,7 +452,7 @@ Public Class Enquiry
         Dim lNeededFrIps As List(Of RndvFrIp) = Me.Session.Context.RndvFrIp.Where(Function(x) x.FR = lEnquiry.FR AndAlso x.FR_VERSION = lEnquiry.FR_VERSION).ToList()
         Dim lResult As New List(Of InfoProfileHeaderDTO)
         For Each lFrIp As RndvFrIp In lNeededFrIps
-            If lFrIp.FREQ_TP <> FrequencyType.Mandatory Then
+            If lFrIp.FREQ_TP <> FrequencyType.Always Then
                 Continue For
             End If
 

@@ -121,7 +121,7 @@ Public Class EnquiryAttributes : Inherits AttributeInheriter(Of RndvEnAu, RndvEn
 
     ' Mandatory attributes are the frame attributes whose definition has INHERIT_AU set to No.
     Dim x = (From att In aConfigurationalObject.RndvFrAu Where New NavigableRndvFrAu(Me.Session, att, False).RndvAu.INHERIT_AU = ThreeState.No)
-    Dim lFoundObjectLevel As List(Of AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned) = (From attr As RndvFrAu In x Select New AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned(attr, AttributeType.ObjectLevel)).ToList()
+    Dim lFoundObjectLevel As List(Of AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned) = (From attr As RndvFrAu In x Select New AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned(attr, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList()
     MyBase.NormalizeAttributeVersions(lFoundObjectLevel)
     Return lFoundObjectLevel
 
@@ -132,7 +132,7 @@ Public Class EnquiryAttributes : Inherits AttributeInheriter(Of RndvEnAu, RndvEn
       Return Nothing
     End If
 
-    Dim lFoundObjectLevel As List(Of AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned) = (From attr As RndvFrAu In aConfigurationalObject.RndvFrAu Select New AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned(attr, AttributeType.ObjectLevel)).ToList()
+    Dim lFoundObjectLevel As List(Of AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned) = (From attr As RndvFrAu In aConfigurationalObject.RndvFrAu Select New AttributeInheriter(Of RndvEnAu, RndvEn, RndvFr, RndvFr).AttributeToBeAssigned(attr, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList()
     MyBase.NormalizeAttributeVersions(lFoundObjectLevel)
     Return lFoundObjectLevel
   End Function

@@ -65,7 +65,7 @@ Public Class EnquiryInfoCards
         If IsNothing(lInfoCard) Then Throw New Common.Exceptions.BusinessException(GetTranslatedException("NoInfoCard"))
         ' This method only records the InfoCardDeleted event; nothing here removes the entity
         ' from the context.
-        InsertEvent(lInfoCard, Global.RnD.Common.Enums.EventType.InfoCardDeleted)
+        InsertEvent(lInfoCard, Global.RnD.Common.Enums.EventType.DeleteInfoCard)
     End Sub
 
     Protected Overrides Sub UpdateRelatedEntities(ByVal aStub As IHasNodeNumber, ByVal lNewNodeNr As Decimal)
@@ -75,6 +75,26 @@ Public Class EnquiryInfoCards
     Protected Overrides Sub TrySetSpreadSheet(ByVal aInfoField As InfoFieldDTO)
         'Intentionally do not implement
     End Sub
+
+    ''' <summary>
+    ''' Overwrites the descriptive and display fields of the stored card (EN, IC, ICNODE); the key
+    ''' columns and IP_VERSION stay as stored.
+    ''' </summary>
+    Protected Overrides Function UpdateEntity(ByVal aStubToUpdate As Stubs.InfoCardStub) As InfoCardFullDTO
+        Dim lEnquiryInfoCard As Model.EF.RndvEnIc = Me.Session.Context.RndvEnIc.FindFast(Me.Session.Context, aStubToUpdate.ParentId, aStubToUpdate.ID, aStubToUpdate.NodeNumber)
+        If lEnquiryInfoCard Is Nothing Then Throw New Common.Exceptions.BusinessException(GetTranslatedException("NoInfoCard"))
+
+        lEnquiryInfoCard.DESCRIPTION = aStubToUpdate.Description
+        lEnquiryInfoCard.WINSIZE_X = aStubToUpdate.WinSizeX
+        lEnquiryInfoCard.WINSIZE_Y = aStubToUpdate.WinSizeY
+        lEnquiryInfoCard.IS_PROTECTED = aStubToUpdate.IsProtected
+        lEnquiryInfoCard.HIDDEN = aStubToUpdate.IsHidden
+        lEnquiryInfoCard.LOG_HS = aStubToUpdate.LogHistory
+        lEnquiryInfoCard.IMG_LINK = aStubToUpdate.ImageLink
+        Me.InsertEvent(lEnquiryInfoCard, Common.Enums.EventType.InfoCardUpdated)
+
+        Return InfoCardAssembler.MapToFull(lEnquiryInfoCard)
+    End Function
 
     Protected Overrides Function AddEntity(ByVal aStubToAdd As Stubs.InfoCardStub) As InfoCardFullDTO
         Dim lEnquiryInfoCard As New Model.EF.RndvEnIc
@@ -101,14 +121,14 @@ Public Class EnquiryInfoCards
         ' The card is added to the context before the event, so the event refers to a tracked
         ' entity.
         Session.Context.RndvEnIc.Add(lEnquiryInfoCard)
-        Me.InsertEvent(lEnquiryInfoCard, Common.Enums.EventType.InfoCardCreated)
+        Me.InsertEvent(lEnquiryInfoCard, Common.Enums.EventType.EnquiryInfoCardCreated)
 
         Dim rVal As InfoCardFullDTO = New InfoCardFullDTO()
         rVal = InfoCardAssembler.MapToFull(lEnquiryInfoCard)
 
         ' A newly created card is returned with full access and the default rights, without
         ' reading stored rights.
-        rVal.AccessRight = Common.Enums.AccessRight.GrantAccess
+        rVal.AccessRight = Common.Enums.AccessRight.FullAccess
         rVal.AccessRights = AccessRights.GetDefaultAccessRights
 
         Return rVal
@@ -306,7 +326,7 @@ Public Class EnquiryInfoCards
         ' Each field gets its own InfoFieldDeleted event; nothing here removes the entities
         ' from the context.
         For Each lInfoFieldToDelete As Model.EF.RndvEnIi In lInfoFieldsToDelete
-            Me.InsertEvent(lInfoFieldToDelete, Global.RnD.Common.Enums.EventType.InfoFieldDeleted)
+            Me.InsertEvent(lInfoFieldToDelete, Global.RnD.Common.Enums.EventType.DeleteInfoField)
         Next
     End Sub
 
@@ -412,7 +432,7 @@ Public Class EnquiryInfoCards
     ''' Check if the ip's are configured in the fixrendering compared with the desired ip's
     ''' </summary>
     Private Function areConfigured(aFr As Decimal, aFrVersion As Decimal, aInfoProfilesToAdd As List(Of GenericDTOKeys)) As Boolean
-        Dim lFrPjIps As List(Of Model.EF.RndvFrIp) = Session.Context.RndvFrIp.Where(Function(x) x.FR = aFr AndAlso x.FR_VERSION = aFrVersion AndAlso x.FREQ_TP = Common.Enums.FrequencyType.OnDemand).ToList()
+        Dim lFrPjIps As List(Of Model.EF.RndvFrIp) = Session.Context.RndvFrIp.Where(Function(x) x.FR = aFr AndAlso x.FR_VERSION = aFrVersion AndAlso x.FREQ_TP = Common.Enums.FrequencyType.Manual).ToList()
 
         ' An empty request list passes, because All is true on no elements. Matching is by IP
         ' only, so profile versions are not compared.

@@ -125,7 +125,7 @@ Public Class EnquiryInfoField
 
       ' Only parameter grid fields get grid data, layout details, spec set and calculation
       ' formulas. Every other display type keeps just the assembler's mapping.
-      If lInfoFieldDTO.DisplayType = DisplayType.ParameterSpecSetGrid Then
+      If lInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
         lInfoFieldDTO.ParameterSpecSetGrid = ParameterSpecSetAssembler.Map(lEnquiryInfoField)
 
 
@@ -187,14 +187,14 @@ Public Class EnquiryInfoField
       .POS_X = aInfoProfileInfoField.POS_X
       .POS_Y = aInfoProfileInfoField.POS_Y
       ' Allow-modify and active are always left to the field definition on creation.
-      .ALLOW_MODIFY = AllowModify.UseInfoFieldDefinition
-      .ACTIVE = NullableBool.UseInfoFieldDefinition
+      .ALLOW_MODIFY = AllowModify.Inherit
+      .ACTIVE = NullableBool.Undefined
       ' A profile value of UseDefinition defers to the definition. Any other value overrides it.
       ' The same rule applies to mandatory and hidden, and an empty profile title falls back to
       ' the definition's title.
-      .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.UseDefinition, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
-      .MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.UseDefinition, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
-      .HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.UseDefinition, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
+      .IS_PROTECTED = If(aInfoProfileInfoField.IS_PROTECTED = ThreeState.NotSpecified, aInfoFieldDefinition.IS_PROTECTED, aInfoProfileInfoField.IS_PROTECTED)
+      .MANDATORY = If(aInfoProfileInfoField.MANDATORY = ThreeState.NotSpecified, aInfoFieldDefinition.MANDATORY, aInfoProfileInfoField.MANDATORY)
+      .HIDDEN = If(aInfoProfileInfoField.HIDDEN = ThreeState.NotSpecified, aInfoFieldDefinition.HIDDEN, aInfoProfileInfoField.HIDDEN)
       .DSP_TITLE = If(String.IsNullOrEmpty(aInfoProfileInfoField.DSP_TITLE), aInfoFieldDefinition.DSP_TITLE, aInfoProfileInfoField.DSP_TITLE)
       .COMMENT_REQUIRED = aInfoFieldDefinition.COMMENT_REQUIRED
       .DSP_LEN = aInfoProfileInfoField.DSP_LEN
@@ -209,7 +209,7 @@ Public Class EnquiryInfoField
       End If
       ' The active version is cached per lifecycle id, so fields that share a lifecycle reuse the
       ' same lookup.
-      Dim lLcVersion = Session.Cache.LifeCycleVersionCache.GetOrAdd(aInfoFieldDefinition.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(aInfoFieldDefinition.LC.Value))
+      Dim lLcVersion = Session.Cache.LifeCycleVersionCache.GetOrAdd(aInfoFieldDefinition.LC.Value, Function() VersionValidator.GetActiveVersion(Of RndvLc)(aInfoFieldDefinition.LC.Value, -1D))
       .LC_VERSION = lLcVersion
     End With
 
@@ -229,14 +229,14 @@ Public Class EnquiryInfoField
     ' one, the field starts empty.
     If (Not lDefaultSpecSetValue Is Nothing) Then
       Select Case (lNewInfoField.DSP_TP)
-        Case DisplayType.ParameterSpecSetGrid
+        Case DisplayType.ParameterProfileGrid
           EnquiryParameterSpecSet.CreateInfoFieldParameterSpecSet(aInfoProfileInfoField, lNewInfoField, lDefaultSpecSetValue)
         Case DisplayType.ComponentList
           EnquiryInfoFieldComponentList.CreateComponentList(lDefaultSpecSetValue, lNewInfoField)
       End Select
     End If
 
-    InsertEvent(lNewInfoField, EventType.AddInfoField, New CustomKeyValuePair(Of String, Object)() _
+    InsertEvent(lNewInfoField, EventType.InfoFieldCreated, New CustomKeyValuePair(Of String, Object)() _
     {New CustomKeyValuePair(Of String, Object)("IE_VERSION", lNewInfoField.IE_VERSION)})
 
     Dim lNewInfoFieldDTO = New InfoFieldFullDTO
@@ -262,7 +262,7 @@ Public Class EnquiryInfoField
 
     'update info field    
     EnquiryInfoFieldAssembler.Map(aInfoFieldStub, lEnquiryInfoField)
-    InsertEvent(lEnquiryInfoField, EventType.UpdateInfoField)
+    InsertEvent(lEnquiryInfoField, EventType.InfoFieldUpdated)
     CustomMapper.Map(aInfoFieldStub, lNewInfoField)
 
     Return lNewInfoField
@@ -272,6 +272,40 @@ Public Class EnquiryInfoField
   ''' The layout is the first one linked to the field's definition, or the default value when the
   ''' definition has none.
   ''' </summary>
+  ''' <summary>
+  ''' A changed value needs a comment when the stored field requires one and already held a
+  ''' non-blank value; the first field without one is reported.
+  ''' </summary>
+  Friend Overrides Sub CheckCommentRequired(aInfoFields As List(Of InfoFieldFullDTO), aParentId As Decimal?)
+    Dim lStoredInfoFields = Me.Session.Context.RndvEnIi.Where(Function(x) x.EN = aParentId.Value).AsNoTracking.ToList
+    For Each lInfoField In aInfoFields.Where(Function(x) String.IsNullOrWhiteSpace(x.Comment))
+      Dim lStored = lStoredInfoFields.SingleOrDefault(Function(x) x.IC = lInfoField.InfoCard.Value AndAlso x.ICNODE = lInfoField.InfoCardNodeNumber.Value AndAlso
+                                                          x.II = lInfoField.ID.Value AndAlso x.IINODE = lInfoField.InfoFieldNodeNumber.Value)
+      If lStored IsNot Nothing AndAlso lStored.COMMENT_REQUIRED = NullableBool.True AndAlso Not String.IsNullOrWhiteSpace(lStored.IIVALUE) AndAlso
+         lStored.IIVALUE <> lInfoField.InfoFieldValue Then
+        Throw New BusinessException(String.Format(GetTranslatedException("InfoFieldComment"), lInfoField.ShortDescription))
+      End If
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' The value the parent template (the specification version the enquiry is made from) holds for
+  ''' this info field; empty when it holds none.
+  ''' </summary>
+  Protected Overrides Function GetInfoFieldDefaultValue(aInfoFieldDefinition As RndvIe, aParentId As Decimal, aParentTemplateId As Decimal, aParentTemplateVersion As Decimal) As String
+    Dim lTemplateInfoField As RndvSpIi = Session.Context.RndvSpIi.FirstOrDefault(Function(x) x.SP = aParentTemplateId AndAlso x.SP_VERSION = aParentTemplateVersion AndAlso x.II = aInfoFieldDefinition.IE)
+    Return If(lTemplateInfoField?.IIVALUE, String.Empty)
+  End Function
+
+  ''' <summary>
+  ''' An enquiry's info fields hold no documents (the model has no document link for RndvEnIi), so
+  ''' both lists are empty.
+  ''' </summary>
+  Friend Overrides Sub AttachDocuments(ByRef lInfoFieldDto As InfoFieldDTO, Optional aHeadersOnly As Boolean = False)
+    lInfoFieldDto.Documents = New List(Of DocumentDTO)
+    lInfoFieldDto.DocumentHeaders = New List(Of DocumentHeaderDTO)
+  End Sub
+
   Private Sub GetComponentListInformation(ByRef aEnquiryInfoFieldDTO As InfoFieldFullDTO, ByVal aEnquiryInfoCard As RndvEnIc, ByVal aEnquiryInfoField As RndvEnIi)
     aEnquiryInfoFieldDTO.ComponentList = New ComponentListFullDTO()
     Dim lComponentListDTO As ComponentListFullDTO = aEnquiryInfoFieldDTO.ComponentList

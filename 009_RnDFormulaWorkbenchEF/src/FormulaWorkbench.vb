@@ -100,7 +100,7 @@ Public Class FormulaWorkbench
             ' Calculations run before the saves below, so whatever they change in aNewRequest
             ' is what gets persisted.
             If aRecalculate Then
-                FormulationMaterials.TriggerCalculations(aNewRequest, CalculationsFor.None, True, Nothing)
+                FormulationMaterials.TriggerCalculations(aNewRequest, CalculationsFor.All, True, Nothing)
             End If
             FormulationBomHeader.SaveOrUpdate(lNewFormulaWorkbench.FormulationBomHeader)
 
@@ -119,7 +119,7 @@ Public Class FormulaWorkbench
 
     Public Sub UpdateCalculations(aRequest As RequestFullDTO) Implements IFormulaWorkbench.UpdateCalculations
         If aRequest.FormulaWorkbench IsNot Nothing Then
-            FormulationMaterials.TriggerCalculations(aRequest, CalculationsFor.None, True, Nothing)
+            FormulationMaterials.TriggerCalculations(aRequest, CalculationsFor.All, True, Nothing)
             ' ID must have a value, because .Value is read here.
             FormulationMaterials.UpdateCalculatedParameters(aRequest.ID.Value, aRequest.FormulaWorkbench.FormulationMaterial)
         End If
@@ -318,7 +318,7 @@ Public Class FormulaWorkbench
         lRequest.InfoCards = Nothing
         ' Calculations run before resequencing and saving, so the stored tree holds both the
         ' computed values and the new order. No old tree is passed to UpdateMaterials.
-        FormulationMaterials.TriggerCalculations(lRequest, CalculationsFor.None, True, Nothing)
+        FormulationMaterials.TriggerCalculations(lRequest, CalculationsFor.All, True, Nothing)
         FormulationMaterials.ResequenceOrder(lRequest.FormulaWorkbench.FormulationMaterial)
         FormulationMaterials.UpdateMaterials(aRequestId, lRoot, Nothing)
     End Sub

@@ -37,7 +37,7 @@ Public Class FormulationAssignedLayouts
 
     Public Sub New(ByVal aSession As ISession(Of RnDConnection))
         MyBase.New(aSession)
-        ObjectTypeAbbreviation = ObjectType.FormulationLayout.GetDescription
+        ObjectTypeAbbreviation = ObjectType.FormulationLayoutDetail.GetDescription
     End Sub
 
 #End Region
@@ -317,7 +317,7 @@ Public Class FormulationAssignedLayouts
                     If (lOldGridLayoutDetailByColumnType IsNot Nothing AndAlso lNewGridLayoutDetailByColumnType IsNot Nothing) Then
                         AddOrUpdateLayoutDetail(lLayoutDetail, lOldGridLayoutDetail, lItemFromDb, aParentId, WhatOperation.MoveAndUpdate)
                     ElseIf (lOldGridLayoutDetailByColumnType IsNot Nothing AndAlso lNewGridLayoutDetailByColumnType Is Nothing) Then
-                        AddOrUpdateLayoutDetail(lLayoutDetail, lOldGridLayoutDetail, lItemFromDb, aParentId, WhatOperation.Move)
+                        AddOrUpdateLayoutDetail(lLayoutDetail, lOldGridLayoutDetail, lItemFromDb, aParentId, WhatOperation.Moved)
                     ElseIf (lOldGridLayoutDetailByColumnType Is Nothing AndAlso lNewGridLayoutDetailByColumnType IsNot Nothing) Then
                         AddOrUpdateLayoutDetail(lLayoutDetail, lOldGridLayoutDetail, lItemFromDb, aParentId, WhatOperation.Add)
                     ElseIf lOldGridLayoutDetailByColumnType Is Nothing AndAlso lNewGridLayoutDetailByColumnType Is Nothing Then

@@ -212,13 +212,13 @@ Public Class FormulationCompare
         For Each lLayoutAttr In lActiveLayout.FormulationGridLayoutDetails
             Dim lColumnType() As String = lLayoutAttr.ColumnType.Split("@")
             Dim lColumnttype = lColumnType(0)
-            Dim lComparisonType As ComparisonType = ComparisonType.None
+            Dim lComparisonType As ComparisonType = ComparisonType.Undefined
             Dim lKey As String = lColumnType(1)
             Dim lDisplayTitle = lLayoutAttr.DisplayTitle
 
             Select Case lColumnttype
                 Case EnumExtensions.GetDescription(LayoutColumnType.Material)
-                    lComparisonType = ComparisonType.MaterialProperty
+                    lComparisonType = ComparisonType.Material
 
                 Case EnumExtensions.GetDescription(LayoutColumnType.CalculatedParameterMinDefValue)
                     ' Both calculated-parameter column types report CompositionMinDef and are
@@ -248,17 +248,17 @@ Public Class FormulationCompare
                     lComparisonType = ComparisonType.ComponentAttributeValue
                     lKey = "Value_" & lKey
 
-                Case EnumExtensions.GetDescription(LayoutColumnType.MaterialPrice)
-                    lComparisonType = ComparisonType.MaterialPrice
+                Case EnumExtensions.GetDescription(LayoutColumnType.FormulationPrice)
+                    lComparisonType = ComparisonType.Price
                     lKey = "Price_" & lKey
 
-                Case EnumExtensions.GetDescription(LayoutColumnType.ContributedMaterialPrice)
-                    lComparisonType = ComparisonType.ContributedMaterialPrice
+                Case EnumExtensions.GetDescription(LayoutColumnType.FormulationContributedPrice)
+                    lComparisonType = ComparisonType.ContributedPrice
                     lKey = "ContributedPrice_" & lKey
 
             End Select
 
-            If Not lComparisonType = ComparisonType.None Then
+            If Not lComparisonType = ComparisonType.Undefined Then
                 lResultedList.Add(New FormulationCompareDTO With {.DisplayTitle = lDisplayTitle, .ValueField = lKey, .ComparisonType = lComparisonType, .Format = lLayoutAttr.DisplayFormat})
             End If
         Next
@@ -401,7 +401,7 @@ Public Class FormulationCompare
                     lFavoriteGridCell.Value = CallByName(lParameter, lPropType, vbGet)
                 End If
 
-            Case EnumExtensions.GetDescription(LayoutColumnType.MaterialPrice), EnumExtensions.GetDescription(LayoutColumnType.ContributedMaterialPrice)
+            Case EnumExtensions.GetDescription(LayoutColumnType.FormulationPrice), EnumExtensions.GetDescription(LayoutColumnType.FormulationContributedPrice)
                 Dim lPropType = CustomMapperForProperties.ConvertMaterialPriceProperty(aFavoriteItem.KEY, New RndvFmMatPrice)
                 ' Takes the first price record of the material in this formulation. Price and
                 ' contributed price use the same record and differ only in the property read.
@@ -597,9 +597,9 @@ Public Class FormulationCompare
     End Function
 
     Private Sub PopulateComponentCompareData(ByRef aInnerData As MaterialComponentCompareDTO, ByVal aMaterialValue As String, ByVal aLevel As Decimal, ByVal aValueType As ComparisonType, ByVal aFormulations As List(Of Decimal?))
-        If aValueType = ComparisonType.RolledUpComposition Then
+        If aValueType = ComparisonType.RolledupComponent Then
             PopulateRolledupComponentData(aInnerData, aMaterialValue, aLevel, aFormulations)
-        ElseIf aValueType = ComparisonType.ComponentComposition Then
+        ElseIf aValueType = ComparisonType.Component Then
             PopulateComponentData(aInnerData, aMaterialValue, aLevel, aFormulations)
         End If
     End Sub
@@ -796,7 +796,7 @@ Public Class FormulationCompare
             If Not lHeader.StatusStyle1 Is Nothing Then
                 lStyle = lHeader.StatusStyle1
             End If
-            aInnerData.Cells.Add(New FormulationCompareGridHeaderCellDTO() With {.Editable = False, .DataObject = String.Format("Cells.Cell{0}", idx, lHeader.ID), .Style = lHeader.StatusStyle1, .CellRows = New Collections.Generic.List(Of String) From {String.Format("[{0}]", lHeader.ShortDescription), lHeader.Description}, .ComparisonType = ComparisonType.None})
+            aInnerData.Cells.Add(New FormulationCompareGridHeaderCellDTO() With {.Editable = False, .DataObject = String.Format("Cells.Cell{0}", idx, lHeader.ID), .Style = lHeader.StatusStyle1, .CellRows = New Collections.Generic.List(Of String) From {String.Format("[{0}]", lHeader.ShortDescription), lHeader.Description}, .ComparisonType = ComparisonType.Undefined})
 
             idx += 1
         Next

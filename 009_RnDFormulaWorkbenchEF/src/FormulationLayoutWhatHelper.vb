@@ -24,7 +24,7 @@ Public Class FormulationLayoutWhatHelper
     Public Property FormulationParameterColumnTypes As List(Of String) = New List(Of String)({LayoutColumnType.ParameterName.GetDescription, LayoutColumnType.ParameterMu.GetDescription})
     Public Property FormulationAttributeColumnTypes As List(Of String) = New List(Of String)({LayoutColumnType.Attribute.GetDescription, LayoutColumnType.AttributeMu.GetDescription})
     Public Property FormulationPriceColumnTypes As List(Of String) = New List(Of String)({LayoutColumnType.PriceColumn.GetDescription, LayoutColumnType.PriceMu.GetDescription})
-    Public Property FormulationCalculatedParameterColumnTypes As List(Of String) = New List(Of String)({LayoutColumnType.CalculatedParameter.GetDescription, LayoutColumnType.CalculatedParameterMu.GetDescription})
+    Public Property FormulationCalculatedParameterColumnTypes As List(Of String) = New List(Of String)({LayoutColumnType.CalculatedParameterQuantity.GetDescription, LayoutColumnType.CalculatedParameterMu.GetDescription})
 
 #End Region
 
@@ -55,7 +55,7 @@ Public Class FormulationLayoutWhatHelper
             Exit Sub
         End If
 
-        If aOperation = WhatOperation.Move Then
+        If aOperation = WhatOperation.Moved Then
             aFormulationLayoutDetailFromDb.WHAT = What.MovedFormulationLayoutDetail.GetDescription
             Exit Sub
         End If
@@ -66,7 +66,7 @@ Public Class FormulationLayoutWhatHelper
 
         ' Constant columns have no case here, so they keep the generic descriptions set above.
         Select Case _ObjectType
-            Case ObjectType.RndPriceHeader
+            Case ObjectType.Price
                 _AddWhat = What.AddedFormulationLayoutDetailPrice
                 _DeleteWhat = What.DeletedFormulationLayoutDetailPrice
                 _UpdateWhat = What.UpdatedFormulationLayoutDetailPrice
@@ -74,11 +74,11 @@ Public Class FormulationLayoutWhatHelper
                 _AddWhat = What.AddedFormulationLayoutDetailAttr
                 _DeleteWhat = What.DeletedFormulationLayoutDetailAttr
                 _UpdateWhat = What.UpdatedFormulationLayoutDetailAttr
-            Case ObjectType.FormulationLayout
+            Case ObjectType.FormulationLayoutDetail
                 _AddWhat = What.AddedFormulationLayoutDetailParam
                 _DeleteWhat = What.DeletedFormulationLayoutDetailParam
                 _UpdateWhat = What.UpdatedFormulationLayoutDetailParam
-            Case ObjectType.CalculatedParameter
+            Case ObjectType.FormulationCalculatedParameter
                 _AddWhat = What.AddedFormulationLayoutDetailCalParam
                 _DeleteWhat = What.DeletedFormulationLayoutDetailCalParam
                 _UpdateWhat = What.UpdatedFormulationLayoutDetailCalParam
@@ -114,13 +114,13 @@ Public Class FormulationLayoutWhatHelper
             ' Every branch assigns a value, Constant included, so SetWhatDescription always takes
             ' its combined path from here.
             If NeedsDeleteWhatForSpecificObject(aAdditionalLayoutDetail) Then
-                If _AdditionalObjectType = RnD.Common.Enums.ObjectType.RndPriceHeader Then
+                If _AdditionalObjectType = RnD.Common.Enums.ObjectType.Price Then
                     _AdditionalWhatOperationType = RnD.Common.Enums.What.DeletedFormulationLayoutDetailPrice.GetDescription
                 ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.Attribute Then
                     _AdditionalWhatOperationType = RnD.Common.Enums.What.DeletedFormulationLayoutDetailAttr.GetDescription
-                ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.FormulationLayout Then
+                ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.FormulationLayoutDetail Then
                     _AdditionalWhatOperationType = RnD.Common.Enums.What.DeletedFormulationLayoutDetailParam.GetDescription
-                ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.CalculatedParameter Then
+                ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.FormulationCalculatedParameter Then
                     _AdditionalWhatOperationType = RnD.Common.Enums.What.DeletedFormulationLayoutDetailCalParam.GetDescription
                 ElseIf _AdditionalObjectType = RnD.Common.Enums.ObjectType.Constant Then
                     _AdditionalWhatOperationType = RnD.Common.Enums.What.DeletedFormulationLayoutDetail.GetDescription
@@ -201,13 +201,13 @@ Public Class FormulationLayoutWhatHelper
         ' anything unmatched counts as Constant.
         Select Case True
             Case FormulationParameterColumnTypes.Contains(_splittedColumnType)
-                _ObjectType = RnD.Common.Enums.ObjectType.FormulationLayout
+                _ObjectType = RnD.Common.Enums.ObjectType.FormulationLayoutDetail
             Case FormulationPriceColumnTypes.Contains(_splittedColumnType)
-                _ObjectType = RnD.Common.Enums.ObjectType.RndPriceHeader
+                _ObjectType = RnD.Common.Enums.ObjectType.Price
             Case FormulationAttributeColumnTypes.Contains(_splittedColumnType)
                 _ObjectType = RnD.Common.Enums.ObjectType.Attribute
             Case FormulationCalculatedParameterColumnTypes.Contains(_splittedColumnType)
-                _ObjectType = RnD.Common.Enums.ObjectType.CalculatedParameter
+                _ObjectType = RnD.Common.Enums.ObjectType.FormulationCalculatedParameter
             Case Else
                 _ObjectType = RnD.Common.Enums.ObjectType.Constant
         End Select
@@ -230,7 +230,7 @@ Public Class FormulationLayoutWhatHelper
             Case FormulationAttributeColumnTypes.Contains(_splittedColumnType)
                 _ColumnTypes = New List(Of String)({LayoutColumnType.Attribute.GetDescription, LayoutColumnType.AttributeMu.GetDescription})
             Case FormulationCalculatedParameterColumnTypes.Contains(_splittedColumnType)
-                _ColumnTypes = New List(Of String)({LayoutColumnType.CalculatedParameter.GetDescription, LayoutColumnType.CalculatedParameterMu.GetDescription})
+                _ColumnTypes = New List(Of String)({LayoutColumnType.CalculatedParameterQuantity.GetDescription, LayoutColumnType.CalculatedParameterMu.GetDescription})
             Case Else
                 _ColumnTypes = Nothing
         End Select
@@ -240,7 +240,7 @@ Public Class FormulationLayoutWhatHelper
     Private Sub PopulateAdditionalProperties(ByVal aLayoutDetail As FormulationLayoutDetailDTO, aSuffixForProperties As String, ByRef aAdditionalProperties As Dictionary(Of String, Object))
         Dim _ObjectType As ObjectType = GetObjectType(aLayoutDetail)
         Select Case True
-            Case _ObjectType = ObjectType.FormulationLayout
+            Case _ObjectType = ObjectType.FormulationLayoutDetail
                 ' The id is the text after the first "@" in ColumnID; CDec throws if it is not a
                 ' number.
                 Dim _ParameterId As Decimal = CDec(aLayoutDetail.ColumnID.Substring(aLayoutDetail.ColumnID.IndexOf("@") + 1))
@@ -257,7 +257,7 @@ Public Class FormulationLayoutWhatHelper
                 If _ParameterFromDB IsNot Nothing Then
                     aAdditionalProperties.Add("ATTR_SHORT_DESC" + aSuffixForProperties, _ParameterFromDB.SHORT_DESC)
                 End If
-            Case _ObjectType = ObjectType.RndPriceHeader
+            Case _ObjectType = ObjectType.Price
                 ' A price ColumnType has the form "<kind>@<price type>___<plant>", both numeric;
                 ' for "...@3___7" the price type is 3 and the plant 7. A plant not found is shown
                 ' as "-", and a price type not found adds neither key.
@@ -281,7 +281,7 @@ Public Class FormulationLayoutWhatHelper
                     aAdditionalProperties.Add("PRICE_TYPE" + aSuffixForProperties, _PriceTypeFromDB.DESCRIPTION)
                     aAdditionalProperties.Add("PRICE_PLANT" + aSuffixForProperties, _PriceTypeDescription)
                 End If
-            Case _ObjectType = ObjectType.CalculatedParameter
+            Case _ObjectType = ObjectType.FormulationCalculatedParameter
                 aAdditionalProperties.Add("DISP_TITLE" + aSuffixForProperties, aLayoutDetail.DisplayTitle)
 
             Case _ObjectType = ObjectType.Constant

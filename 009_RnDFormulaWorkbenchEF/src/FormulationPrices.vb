@@ -30,7 +30,7 @@ Partial Public Class FormulationPrices
 
     Private Const cPlant As String = "Plant"
 
-    Protected Overrides Property ObjectTypeAbbreviation As String = EnumExtensions.GetDescription(ObjectType.Formulation_Prices)
+    Protected Overrides Property ObjectTypeAbbreviation As String = EnumExtensions.GetDescription(ObjectType.FormulationPrice)
 
     Public Shadows ReadOnly Property PlantLoType As Decimal
         Get

@@ -157,8 +157,8 @@ Public Class FormulationTypeAssignedLayouts
     ' Each of the three slots starts empty with LY left at its default. Callers always get all
     ' three, even when none is assigned.
     Dim lAssignedLayouts As New AssignedFormulationTypeLayouts With {
-      .NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = LayoutType.COMPNODE},
-      .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = LayoutType.COMP},
+      .NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = LayoutType.FormulationNode},
+      .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = LayoutType.ComponentListComponents},
       .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = LayoutType.PARTICIPANTS}
      }
     If lLayoutsQuery IsNot Nothing Then
@@ -168,9 +168,9 @@ Public Class FormulationTypeAssignedLayouts
         Select Case l.LayoutType
           Case LayoutType.PARTICIPANTS
             lAssignedLayouts.GridFormultaionLayout = l
-          Case LayoutType.COMP
+          Case LayoutType.ComponentListComponents
             lAssignedLayouts.ComponentFormulationLayout = l
-          Case LayoutType.COMPNODE
+          Case LayoutType.FormulationNode
             lAssignedLayouts.NodeFormulationLayout = l
         End Select
       Next

@@ -56,7 +56,7 @@ Namespace ModelAssemblers
       lDest.IsSingleValued = If(aSource.RndvAu Is Nothing, NullableBool.Yes, aSource.RndvAu.SINGLE_VALUED)
       lDest.AllowsNewValues = If(aSource.RndvAu Is Nothing, NullableBool.No, aSource.RndvAu.NEW_VAL_ALLOWED)
       lDest.IsStoredInDb = If(aSource.RndvAu Is Nothing, "0", aSource.RndvAu.STORE_DB)
-      lDest.ValueListType = If(aSource.RndvAu Is Nothing, ValueListType.Both, aSource.RndvAu.VALUE_LIST_TP)
+      lDest.ValueListType = If(aSource.RndvAu Is Nothing, ValueListType.None, aSource.RndvAu.VALUE_LIST_TP)
       lDest.RunMode = If(aSource.RndvAu Is Nothing, "H", aSource.RndvAu.RUN_MODE)
       lDest.Service = If(aSource.RndvAu Is Nothing, Nothing, aSource.RndvAu.SERVICE)
       lDest.CfValue = If(aSource.RndvAu Is Nothing, Nothing, aSource.RndvAu.CF_VALUE)

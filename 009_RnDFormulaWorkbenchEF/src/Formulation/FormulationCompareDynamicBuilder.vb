@@ -61,7 +61,7 @@ Namespace Formulation
             New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.SubrecipeAttribute), "VALUE", "Value", GetType(RnD.Model.EF.RndvFmMatAu).Name),
             New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.Component), "QUANTITY", "Quantity", GetType(RnD.Model.EF.RndvFmComp).Name),
             New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.RolledupComponent), "ROLLEDUP_QUANTITY", "RolledupQuantity", GetType(RnD.Model.EF.RndvFmRolledupComp).Name),
-            New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.MaterialPrice), "PRICE", "Price", GetType(RnD.Model.EF.RndvFmMatPrice).Name),
+            New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.Price), "PRICE", "Price", GetType(RnD.Model.EF.RndvFmMatPrice).Name),
             New Tuple(Of String, String, String, String)(EnumExtensions.GetDescription(ComparisonType.ContributedPrice), "CONTRIBUTED_PRICE", "ContributedPrice", GetType(RnD.Model.EF.RndvFmMatPrice).Name)
         }
 
@@ -211,7 +211,7 @@ Namespace Formulation
                     Dim lCompleteQuery As String = lSelect.Append(lFrom).Append(lCPSJoining).Append(lWhere).ToString
                     lResultQueryable = Session.Context.AsObjectContext.CreateQuery(Of DbDataRecord)(lCompleteQuery)
                     MapResult(lResults, lEntityMapping.Item2, lResultQueryable)
-                Case ComparisonType.MaterialPrice, ComparisonType.ContributedPrice
+                Case ComparisonType.Price, ComparisonType.ContributedPrice
                     Dim lPriceJoining As New StringBuilder
                     lPriceJoining.AppendFormat("LEFT JOIN RnDConnection.RndvFmMatPrice AS s ON (s.RQ = r.RQ AND s.MAT_UNIQUE_ID = r.UNIQUE_ID) ")
                     BuildSelectClause(lSelect, lEntityMapping.Item2, "s")

@@ -20,7 +20,7 @@ Namespace Formulation
         Public Sub New(ByVal aSession As ISession(Of RnDConnection))
             MyBase.New(aSession)
 
-            ObjectTypeAbbreviation = ObjectType.FormulationMaterialAttribute.GetDescription()
+            ObjectTypeAbbreviation = ObjectType.FormulationAttribute.GetDescription()
         End Sub
 
 #End Region

@@ -41,7 +41,7 @@ Namespace Formulation
 
         Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection))
             MyBase.New(aSession)
-            ObjectTypeAbbreviation = ObjectType.FormulationCalculation.GetDescription()
+            ObjectTypeAbbreviation = ObjectType.FormulationCalculatedParameter.GetDescription()
             _mUnitPropertyHandler = Nothing
         End Sub
 

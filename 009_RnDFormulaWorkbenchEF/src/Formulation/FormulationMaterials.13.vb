@@ -81,7 +81,7 @@ Namespace Formulation
             If aFormulationLayout IsNot Nothing AndAlso aFormulationLayout.FormulationGridLayoutDetails IsNot Nothing Then
                 For Each lDetail In aFormulationLayout.FormulationGridLayoutDetails
 
-                    If lDetail.ColumnType.Contains($"{LayoutColumnType.Price.GetDescription}@") OrElse lDetail.ColumnType.Contains($"{LayoutColumnType.PriceUnit.GetDescription}@") Then
+                    If lDetail.ColumnType.Contains($"{LayoutColumnType.FormulationPrice.GetDescription}@") OrElse lDetail.ColumnType.Contains($"{LayoutColumnType.PriceUnit.GetDescription}@") Then
                         ' The part after the first "@" holds the price type, then the location,
                         ' then an optional dynamic flag, split by mSplitElement. Fewer than two
                         ' parts makes the index below throw.
@@ -166,7 +166,7 @@ Namespace Formulation
             If aLayout IsNot Nothing AndAlso aLayout.FormulationGridLayoutDetails IsNot Nothing Then
                 For Each lDetail In aLayout.FormulationGridLayoutDetails
 
-                    If lDetail.ColumnType.Contains($"{LayoutColumnType.CalculatedParameter.GetDescription}@") OrElse lDetail.ColumnType.Contains($"{LayoutColumnType.CalculatedParameterRange.GetDescription}@") Then
+                    If lDetail.ColumnType.Contains($"{LayoutColumnType.CalculatedParameterQuantity.GetDescription}@") OrElse lDetail.ColumnType.Contains($"{LayoutColumnType.CalculatedParameterRange.GetDescription}@") Then
 
                         ' The ID after "@" must parse as a decimal. Without an "@", IndexOf gives
                         ' -1, so the whole ColumnID is parsed.
@@ -266,12 +266,12 @@ Namespace Formulation
                     ' Only the first matching branch runs. Columns that match neither attribute
                     ' type are skipped.
                     Select Case True
-                        Case lDetail.ColumnType.Contains(LayoutColumnType.MaterialHeaderAttributes.GetDescription)
+                        Case lDetail.ColumnType.Contains(LayoutColumnType.MaterialAttribute.GetDescription)
                             ' Without an "@", the whole ColumnID is parsed as the attribute ID.
                             Dim lAttributeId = lDetail.ColumnID.Substring(lDetail.ColumnID.IndexOf("@") + 1)
                             lAttributesToLoad.MaterialAttributes.Add(Convert.ToDecimal(lAttributeId, Globalization.CultureInfo.InvariantCulture))
 
-                        Case lDetail.ColumnType.Contains(LayoutColumnType.BoMHeaderAttributes.GetDescription)
+                        Case lDetail.ColumnType.Contains(LayoutColumnType.FormulationBoMAttribute.GetDescription)
                             Dim lAttributeId = lDetail.ColumnID.Substring(lDetail.ColumnID.IndexOf("@") + 1)
                             lAttributesToLoad.BoMAttributes.Add(Convert.ToDecimal(lAttributeId, Globalization.CultureInfo.InvariantCulture))
                     End Select

@@ -134,10 +134,10 @@ Namespace Formulation
                 ' instead.
                 If ext IsNot Nothing AndAlso Not String.IsNullOrEmpty(ext.Value) Then
                     'Add attribute if not exists
-                    InitAttribute(aMaterial, ext, nAttribute, defi, FormulationAttributeType.materialSpecAttr)
+                    InitAttribute(aMaterial, ext, nAttribute, defi, FormulationAttributeType.Specification)
                 Else
                     'Add attribute by default
-                    InitAttributeToDefault(aMaterial, defi, nAttribute, FormulationAttributeType.materialSpecAttr, syncAttribute)
+                    InitAttributeToDefault(aMaterial, defi, nAttribute, FormulationAttributeType.Specification, syncAttribute)
                 End If
 
                 ' For formats starting with "c" in any case, a missing original value is set to
@@ -188,10 +188,10 @@ Namespace Formulation
 
                 If ext IsNot Nothing AndAlso Not String.IsNullOrEmpty(ext.VALUE) Then
                     'Add attribute if not exists
-                    InitAttribute(aMaterial, ext, nAttribute, defi, FormulationAttributeType.materialBillOfMaterialsAttr)
+                    InitAttribute(aMaterial, ext, nAttribute, defi, FormulationAttributeType.BillOfMaterial)
                 Else
                     'Add attribute by default
-                    InitAttributeToDefault(aMaterial, defi, nAttribute, FormulationAttributeType.materialBillOfMaterialsAttr, syncAttribute)
+                    InitAttributeToDefault(aMaterial, defi, nAttribute, FormulationAttributeType.BillOfMaterial, syncAttribute)
                 End If
 
                 aMaterial.Attributes.Add(nAttribute)

@@ -129,13 +129,13 @@ Namespace Formulation
         ''' treats None as a full recalculation. RolledupComponents is never returned here.
         ''' </summary>
         Public Function DecodeColumnIdentifier(aColumnIdentifier As String) As CalculationsFor Implements IFormulationMaterials.DecodeColumnIdentifier
-            If String.IsNullOrEmpty(aColumnIdentifier) OrElse String.IsNullOrWhiteSpace(aColumnIdentifier) Then Return CalculationsFor.None
+            If String.IsNullOrEmpty(aColumnIdentifier) OrElse String.IsNullOrWhiteSpace(aColumnIdentifier) Then Return CalculationsFor.All
             Select Case True
-                Case aColumnIdentifier.StartsWith("Material") : Return CalculationsFor.None
+                Case aColumnIdentifier.StartsWith("Material") : Return CalculationsFor.All
                 Case aColumnIdentifier.StartsWith("CalculatedParameter") : Return CalculationsFor.CalculatedParameters
                 Case aColumnIdentifier.StartsWith("Parameter") : Return CalculationsFor.Parameters
                 Case aColumnIdentifier.StartsWith("Price") : Return CalculationsFor.Prices
-                Case Else : Return CalculationsFor.None
+                Case Else : Return CalculationsFor.All
             End Select
         End Function
 
@@ -148,7 +148,7 @@ Namespace Formulation
         End Sub
 
         <BaseLicense()>
-        Public Function TriggerCalculations(aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = CalculationsFor.None, Optional aIncludeCalculatedParameters As Boolean = True, Optional aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO Implements ICalculations.TriggerCalculations
+        Public Function TriggerCalculations(aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = CalculationsFor.All, Optional aIncludeCalculatedParameters As Boolean = True, Optional aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO Implements ICalculations.TriggerCalculations
             Dim lResults As New FwbCalculationsResultsDTO
             Dim lMaterial As FormulationMaterialDTO = aRequest.FormulaWorkbench?.FormulationMaterial
             SetQuantityCalculatorRecursively(lMaterial)
@@ -159,7 +159,7 @@ Namespace Formulation
             ' lRolledupProcessingHelper before the rolled-up list is built, and that same helper
             ' list is later read to collect the results.
             Select Case aDoCalculationsFor
-                Case CalculationsFor.None
+                Case CalculationsFor.All
                     QuantityCalculator.CalculateAllMaterialQuantities(lMaterial)
                     CalculationsHelper.GenerateRolledUpComponentsListIdentifiers(lMaterial, lRolledupProcessingHelper, True)
                     QuantityCalculator.BuildRolledupFormulationComponentList(lMaterial)
@@ -184,7 +184,7 @@ Namespace Formulation
             ' Calculated parameters are refreshed after a partial run when asked for. None and
             ' CalculatedParameters are excluded because those branches have already computed them
             ' above, so this avoids running them twice.
-            If aIncludeCalculatedParameters AndAlso aDoCalculationsFor <> CalculationsFor.None AndAlso aDoCalculationsFor <> CalculationsFor.CalculatedParameters Then
+            If aIncludeCalculatedParameters AndAlso aDoCalculationsFor <> CalculationsFor.All AndAlso aDoCalculationsFor <> CalculationsFor.CalculatedParameters Then
                 ComputeCalculatedParameters(aRequest)
                 lResults.CalculatedParametersResults = CalculationsHelper.GetResultsForCalculatedParameters(lMaterial, aSkipResultsForMaterials)
             End If

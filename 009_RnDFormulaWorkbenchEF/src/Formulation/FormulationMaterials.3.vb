@@ -124,9 +124,9 @@ Namespace Formulation
             ' Only an exact match counts as current. Any other stored version, even a lower one
             ' than the material holds, reports CanRefresh.
             If lLastSpVersion = aSpecificationVersion Then
-                Return MaterialRefreshPossibility.UpToDate
+                Return MaterialRefreshPossibility.IsSameNotUpdatable
             Else
-                Return MaterialRefreshPossibility.CanRefresh
+                Return MaterialRefreshPossibility.IsUpdatable
             End If
         End Function
 
@@ -137,7 +137,7 @@ Namespace Formulation
             ' specification has no rows.
             Dim lLastVersion = Session.Context.RndvSp.Where(Function(lSp) lSp.SP = aSpecification).OrderByDescending(Function(x) x.SP_VERSION).First().SP_VERSION
             Dim lFormulationListLayout As FormulationLayoutDTO = aRequest.FormulaWorkbench.FormulationGridLayouts.FirstOrDefault(
-                                                                    Function(x) x.LayoutType = LayoutType.FormulationListLayout)
+                                                                    Function(x) x.LayoutType = LayoutType.FormulationList)
 
             ' Throws before any part of the formulation is changed.
             If lFormulationListLayout Is Nothing Then Throw New Exception("No grid layout found for Material Refresh.")

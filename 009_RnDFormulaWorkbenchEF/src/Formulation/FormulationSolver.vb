@@ -82,7 +82,7 @@ Namespace Formulation
 		''' </summary>
 		Public Function LoadDefaulSolverSettings(aRequest As RequestFullDTO) As RequestFullDTO _
 			Implements IFormulationSolver.LoadDefaulSolverSettings
-			Dim FunctionName As String = CustomFunctionType.FWB_LoadDefaultSolverSettings.GetDescription
+			Dim FunctionName As String = CustomFunctionType.FwbLoadDefaultSolverSettingsHandler.GetDescription
 			Dim LoadDefaultSolverSettingsCustomFunction As IFwbLoadDefaultSolverSettingsHandler = Session.CustomFunctionResolver.GetCustomFunction(Of IFwbLoadDefaultSolverSettingsHandler)(FunctionName)
 			If LoadDefaultSolverSettingsCustomFunction Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("NoSolverCustomFunction"), FunctionName))
 

@@ -70,7 +70,7 @@ Public Class Allergen
 
         ' A non-modifiable record accepts translation changes only. Other field changes are never
         ' saved, and if the translations are unchanged the whole call fails as read-only.
-        If lAl.ALLOW_MODIFY <> AllowModify.Modifiable Then
+        If lAl.ALLOW_MODIFY <> AllowModify.Yes Then
 
           Dim lTranslationResult As ComparisonResult = lComparisonConfig.Compare(aNewAllergen.Translations, aOldAllergen.Translations)
 

@@ -476,7 +476,7 @@ Namespace Component
             ' stays ComponentCreated because aOldComponentDTO is Nothing on that path.
             If aBaseEntityVersion IsNot Nothing Then
                 Dim lContext As New Dictionary(Of String, Object) From {
-                    {WhatDescriptionProperties.VersionCopiedFrom.GetDescription(), aBaseEntityVersion}
+                    {WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion}
                 }
                 lNewComponent.SetAuditWhatDescription(What.ComponentCreatedVersionCopied.GetDescription(), Session, Nothing, lContext)
             End If

@@ -283,7 +283,7 @@ Namespace Frame
 
             'set default values from DefaultFLAGS and DefaultLFLC tables
             lNewFrameRecord.ACTIVE = lDefaultFlagObj.ACTIVE
-            lNewFrameRecord.AR = RnD.Common.Enums.AccessRight.Edit
+            lNewFrameRecord.AR = RnD.Common.Enums.AccessRight.Write
             lNewFrameRecord.ALLOW_MODIFY = lDefaultFlagObj.ALLOW_MODIFY
             lNewFrameRecord.LC = lDefaultBaseObj.DEF_LC
             lNewFrameRecord.LC_VERSION = lDefaultLifeCycleObj.VERSION
@@ -534,7 +534,7 @@ Namespace Frame
             If aBaseEntityVersion.HasValue Then
                 'new version from db, will create relation
                 Dim lDic As New Dictionary(Of String, Object)
-                lDic.Add(WhatDescriptionProperties.BaseVersion.GetDescription(), aBaseEntityVersion)
+                lDic.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion)
                 lNewFrameRecord.SetAuditWhatDescription(What.verf.GetDescription(), Session, Nothing, lDic)
 
             ElseIf aOldFrameDto Is Nothing Then

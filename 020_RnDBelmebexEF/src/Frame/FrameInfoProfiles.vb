@@ -215,8 +215,8 @@ Public Class FrameInfoProfiles
         lFrIp.IP = aInfoProfile.IP.Value
         lFrIp.IP_VERSION = aInfoProfile.IP_Version.Value
         ' FrequencyType.None is stored as SpecificRate. SpecificTime forces the unit "sp".
-        lFrIp.FREQ_TP = If(aInfoProfile.FrequencyType = FrequencyType.None, FrequencyType.SpecificRate, aInfoProfile.FrequencyType)
-        lFrIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.SpecificTime, "sp", aInfoProfile.FrequencyUnit)
+        lFrIp.FREQ_TP = If(aInfoProfile.FrequencyType = FrequencyType.Undefined, FrequencyType.CountBased, aInfoProfile.FrequencyType)
+        lFrIp.FREQ_UNIT = If(aInfoProfile.FrequencyType = FrequencyType.TimeBased, "sp", aInfoProfile.FrequencyUnit)
         lFrIp.FREQ_VAL = aInfoProfile.FrequencyValue
         ' ThreeState.Undefined is stored as No, here and in UpdateInfoProfile.
         lFrIp.INHERIT_AU = If(aInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aInfoProfile.InheritAttributes)
@@ -306,13 +306,13 @@ Public Class FrameInfoProfiles
                 InfoProfileAssembler.Map(lNewInfoProfileDb, lnewFrIp)
                 ' A SpecificTime frequency always stores the unit "sp", whatever the mapped value
                 ' was.
-                lnewFrIp.FREQ_UNIT = If(lnewFrIp.FREQ_TP = FrequencyType.SpecificTime, "sp", lnewFrIp.FREQ_UNIT)
+                lnewFrIp.FREQ_UNIT = If(lnewFrIp.FREQ_TP = FrequencyType.TimeBased, "sp", lnewFrIp.FREQ_UNIT)
                 lnewFrIp.WHAT = What.EditedSProperty.ToString()
 
                 Session.Context.RndvFrIp.AddFast(Session.Context, lnewFrIp)
             Else
                 InfoProfileAssembler.Map(lNewInfoProfileDb, aItemFromDb)
-                aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.SpecificTime, "sp", aItemFromDb.FREQ_UNIT)
+                aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.TimeBased, "sp", aItemFromDb.FREQ_UNIT)
             End If
 
 

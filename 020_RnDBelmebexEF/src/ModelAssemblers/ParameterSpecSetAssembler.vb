@@ -26,7 +26,7 @@ Public Class ParameterSpecSetAssembler
         Return New Global.RnD.BusinessLayer.Interfaces.Model.PPSGGridSpecificationDTO() With {
             .Parent = aRndvIePp.IE,
             .ParentVersion = aRndvIePp.IE_VERSION,
-            .ParentType = Enums.ObjectType.RndvIe,
+            .ParentType = Enums.ObjectType.InfoFieldDefinition,
             .ParameterProfile = aRndvIePp.PP,
             .ParameterProfileVersion = aRndvIePp.PP_VERSION,
             .Layout = aRndvIePp.LY.Value,
@@ -48,7 +48,7 @@ Public Class ParameterSpecSetAssembler
             .InfoFieldNodeNumber = aRndvSpIi.IINODE,
             .Layout = CType(aRndvSpIi.RndvIe.RndvIePp.LY, Decimal),
             .LayoutVersion = CType(aRndvSpIi.RndvIe.RndvIePp.LY_VERSION, Decimal),
-            .ParentType = Enums.ObjectType.RndvIe
+            .ParentType = Enums.ObjectType.InfoFieldDefinition
         }
     End Function
 
@@ -199,9 +199,9 @@ Public Class ParameterSpecSetAssembler
             .PR_VERSION = aSpecSet.ParameterDefinitionVersion.Value,
             .PR_SEQ = aSpecSet.Sequence,
             .SHORT_DESC = aSpecSet.ShortDescription,
-            .FREQ_TP = If(aSpecSet.FrequencyType = Enums.FrequencyType.Measurement Or aSpecSet.FrequencyType = Enums.FrequencyType.Calculated _
+            .FREQ_TP = If(aSpecSet.FrequencyType = Enums.FrequencyType.Measurement Or aSpecSet.FrequencyType = Enums.FrequencyType.Custom _
                 , aSpecSet.FrequencyType _
-                , Enums.FrequencyType.NA),
+                , Enums.FrequencyType.Undefined),
             .UNIT = aSpecSet.Unit,
             .LOW_LIMIT = aSpecSet.LowLimit,
             .HIGH_LIMIT = aSpecSet.HighLimit,
@@ -264,9 +264,9 @@ Public Class ParameterSpecSetAssembler
         aRndvIpIePs.SHORT_DESC = aSpecSet.ShortDescription
         ' Same reduction as for new rows: anything other than Measurement or Calculated is stored
         ' as NA.
-        aRndvIpIePs.FREQ_TP = If(aSpecSet.FrequencyType = Enums.FrequencyType.Measurement Or aSpecSet.FrequencyType = Enums.FrequencyType.Calculated _
+        aRndvIpIePs.FREQ_TP = If(aSpecSet.FrequencyType = Enums.FrequencyType.Measurement Or aSpecSet.FrequencyType = Enums.FrequencyType.Custom _
             , aSpecSet.FrequencyType _
-            , Enums.FrequencyType.NA)
+            , Enums.FrequencyType.Undefined)
         aRndvIpIePs.UNIT = aSpecSet.Unit
         aRndvIpIePs.LOW_LIMIT = aSpecSet.LowLimit
         aRndvIpIePs.HIGH_LIMIT = aSpecSet.HighLimit

@@ -72,7 +72,7 @@ Public Class SpecificationInfoCardAssembler
             .AccessRight = aSpIc.AR,
             .IsHidden = aSpIc.HIDDEN,
             .IsProtected = aSpIc.IS_PROTECTED,
-            .IsManuallyAdded = If(aSpIc.FREQ_TP = FrequencyType.Manually_Added, NullableBool.True, NullableBool.False),
+            .IsManuallyAdded = If(aSpIc.FREQ_TP = FrequencyType.Manual, NullableBool.True, NullableBool.False),
             .LogHistory = aSpIc.LOG_HS,
             .LifeCycleDescription = If(aSpIc.RndvLc Is Nothing, Nothing, aSpIc.RndvLc.DESCRIPTION),
             .Status = aSpIc.SS,
@@ -123,7 +123,7 @@ Public Class SpecificationInfoCardAssembler
         aDestination.FREQ_TP = aSource.FrequencyType
         ' Tests the frequency type just copied from the source, so a card switched to manually
         ' added keeps its stored display title.
-        If aDestination.FREQ_TP <> FrequencyType.Manually_Added Then
+        If aDestination.FREQ_TP <> FrequencyType.Manual Then
             aDestination.DSP_TITLE = aSource.DisplayTitle
         End If
     End Sub

@@ -28,7 +28,7 @@ Namespace Specification
                 ' falls through to the catch.
                 Try
                     ' Item layouts and header layouts are read from different preference names.
-                    Dim lLayoutHeader = Me.Layout.GetLayoutDefinitionFromPreference("us", If(aLayoutType = LayoutType.Item, "bomitemlistLy", "bomheaderLy"))
+                    Dim lLayoutHeader = Me.Layout.GetLayoutDefinitionFromPreference("us", If(aLayoutType = LayoutType.BomItemList, "bomitemlistLy", "bomheaderLy"))
                     lRndvLy = (From x In Me.Session.Context.RndvLy
                             Where x.LY = lLayoutHeader.ID.Value AndAlso x.ACTIVE = 1).FirstOrDefault
                 Catch ex As Exception

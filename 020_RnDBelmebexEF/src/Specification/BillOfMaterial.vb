@@ -124,7 +124,7 @@ Namespace Specification
             If lPlantEntity Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("PlantNotExists")))
 
             Dim lInfoItem = Me.Session.Context.RndvSpIi.FindFast(Me.Session.Context, aSpecId, aVersion, aInfoCardId, aInfoCardNodeNumber, aInfoFieldNodeNumber)
-            Dim lDefaultLayout = GetDefaultLayoutOfInfoFieldDefinition(lInfoItem.RndvIe, LayoutType.Grid)
+            Dim lDefaultLayout = GetDefaultLayoutOfInfoFieldDefinition(lInfoItem.RndvIe, LayoutType.BomItemList)
 
             Dim lMaterialEntity As RndvMaterial = GetMaterialOfSpecification(lSpecificationEntity)
 

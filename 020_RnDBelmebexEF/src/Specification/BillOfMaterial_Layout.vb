@@ -85,7 +85,7 @@ Namespace Specification
             Dim vInfoFieldVersion As Decimal = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
             Dim vInfoField As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, vInfoFieldVersion)
 
-            Dim vDefaultLayout As RndvLy = GetDefaultLayoutOfInfoFieldDefinition(vInfoField, Common.Enums.LayoutType.BomItem)
+            Dim vDefaultLayout As RndvLy = GetDefaultLayoutOfInfoFieldDefinition(vInfoField, Common.Enums.LayoutType.BomItemList)
             ' With no default layout the function ends without a Return, so callers receive
             ' Nothing.
             If vDefaultLayout IsNot Nothing Then

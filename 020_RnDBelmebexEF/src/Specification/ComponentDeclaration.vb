@@ -292,7 +292,7 @@ Namespace Specification
         End Sub
 
         Private Function DeclareCrossContaminants(ByVal aSP As Decimal, ByVal aSpVersion As Decimal, ByVal aConfiguration As ComponentDeclarationConfiguration, ByVal aCrossContaminants As List(Of CrossContaminantParameterDTO)) As Boolean
-            Dim lMayContainSpecSets = aConfiguration.GetInfoFieldsWithAttributes(aSP, aSpVersion, DisplayType.MayContainSpecSet).Where(Function(x) x.Attributes.Any(Function(y) y.Description = ComponentDeclarationAttribute.Role.GetDescription() AndAlso y.Value = ComponentDeclarationRole.ComponentCrossContaminantType.GetDescription())).ToList()
+            Dim lMayContainSpecSets = aConfiguration.GetInfoFieldsWithAttributes(aSP, aSpVersion, DisplayType.ParameterProfileGrid).Where(Function(x) x.Attributes.Any(Function(y) y.Description = ComponentDeclarationAttribute.Role.GetDescription() AndAlso y.Value = ComponentDeclarationRole.ComponentCrossContaminantType.GetDescription())).ToList()
             For Each lMayContainSpecSet In lMayContainSpecSets
                 Dim lAuName = lMayContainSpecSet.Attributes.FirstOrDefault(Function(x) x.Description = ComponentDeclarationAttribute.AuName.GetDescription() AndAlso Not String.IsNullOrEmpty(x.Value))
                 If lAuName Is Nothing Then
@@ -407,7 +407,7 @@ Namespace Specification
             Dim lReconstituedQuantity As Decimal = aContext.SelectedComponent.Quantity.GetValueOrDefault() * aContext.SelectedComponent.ReconstitutionFactor.GetValueOrDefault()
             Dim lReconstituedReconstitutionComponentQuantity As Decimal = lReconstituedQuantity - aContext.SelectedComponent.Quantity.GetValueOrDefault()
 
-            lResult.Type = ReconstitutionType.Allowed
+            lResult.Type = ReconstitutionType.CanReconstitute
             lResult.SourceComponent.ShortDescription = aContext.SelectedComponent.SourceComponentShortDescription
             lResult.SourceComponent.ReconstitutedQuantity = lReconstituedQuantity
             lResult.ReconstitutionComponent.ShortDescription = aContext.SelectedComponent.ReconstitutionComponentShortDescription
@@ -418,14 +418,14 @@ Namespace Specification
             ' A listed reconstitution component with quantity 0 counts as not present.
             If lReconstitutionComponent Is Nothing OrElse lReconstitutionComponent.Quantity.GetValueOrDefault() = 0 Then
                 'Not listed
-                lResult.Type = ReconstitutionType.NotPresent
+                lResult.Type = ReconstitutionType.NoReconstitutionComponentPresent
                 Return lResult
             End If
 
             ' An available quantity equal to the needed quantity is enough. QuantityAvailable is
             ' filled only when it is not enough.
             If lReconstituedReconstitutionComponentQuantity > lReconstitutionComponent.Quantity.GetValueOrDefault() Then
-                lResult.Type = ReconstitutionType.NotEnoughQuantity
+                lResult.Type = ReconstitutionType.NotEnoughReconstitutionComponent
                 lResult.ReconstitutionComponent.QuantityAvailable = lReconstitutionComponent.Quantity.GetValueOrDefault()
             End If
 
@@ -498,27 +498,27 @@ Namespace Specification
             ' factor 4 and 50 available: the source gains 40, the reconstitution component drops
             ' to 20 and selected goes to 0, so 60 stays 60.
             Select Case lResultValidation.Type
-                Case ReconstitutionType.Allowed
+                Case ReconstitutionType.CanReconstitute
                     lSourceComponentNode.Data.Quantity = lSourceComponentNode.Data.Quantity.GetValueOrDefault() + lResultValidation.SourceComponent.ReconstitutedQuantity.GetValueOrDefault()
                     lReconstitutionComponent.Data.Quantity = lReconstitutionComponent.Data.Quantity.GetValueOrDefault() - lResultValidation.ReconstitutionComponent.QuantityNeeded.GetValueOrDefault()
                     lSelectedComponentNode.Data.Quantity = 0
                 ' Only the AddFields option may proceed. The source gains the full reconstituted
                 ' quantity and nothing is deducted, so the total grows by the quantity needed.
-                Case ReconstitutionType.NotPresent
-                    If aContext.Option <> ReconstitutionOption.AddFields Then Throw New BusinessException(String.Format(GetTranslatedException("NotPresentToReconstitute"), aContext.SelectedComponent.ReconstitutionComponentShortDescription))
+                Case ReconstitutionType.NoReconstitutionComponentPresent
+                    If aContext.Option <> ReconstitutionOption.Add Then Throw New BusinessException(String.Format(GetTranslatedException("NotPresentToReconstitute"), aContext.SelectedComponent.ReconstitutionComponentShortDescription))
                     lSourceComponentNode.Data.Quantity = lSourceComponentNode.Data.Quantity.GetValueOrDefault() + lResultValidation.SourceComponent.ReconstitutedQuantity.GetValueOrDefault()
                     lSelectedComponentNode.Data.Quantity = 0
-                Case ReconstitutionType.NotEnoughQuantity
+                Case ReconstitutionType.NotEnoughReconstitutionComponent
                     Select Case aContext.Option
-                        Case ReconstitutionOption.DoNothing
+                        Case ReconstitutionOption.Undefined
                             Throw New BusinessException(String.Format(GetTranslatedException("NotEnoughIsPresentToReconstitute"), aContext.SelectedComponent.ReconstitutionComponentShortDescription))
                         ' The reconstitution component is used up completely, while the source
                         ' still gains the full reconstituted quantity.
-                        Case ReconstitutionOption.AddFields
+                        Case ReconstitutionOption.Add
                             lSourceComponentNode.Data.Quantity = lSourceComponentNode.Data.Quantity.GetValueOrDefault() + lResultValidation.SourceComponent.ReconstitutedQuantity.GetValueOrDefault()
                             lReconstitutionComponent.Data.Quantity = 0
                             lSelectedComponentNode.Data.Quantity = 0
-                        Case ReconstitutionOption.Substitute
+                        Case ReconstitutionOption.UseAvailable
                             ' Sum of source, selected and reconstitution quantities before the
                             ' change. Subtracting the new source quantity from it keeps the total
                             ' constant. In the example with a source of 0: 0 + 10 + 15 = 25, so

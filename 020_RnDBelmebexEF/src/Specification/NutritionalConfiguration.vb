@@ -54,7 +54,7 @@ Namespace Specification
 
         Public Function GetNutritionalParameterProfileGrid(aSP As Decimal, aVersion As Decimal) As NutritionalGridConfigurationDTO Implements INutritionalConfiguration.GetNutritionalParameterProfileGrid
             'Check all INFOFIELD Grids for the Spec. which has a Nutritional column identified by "Role"=="Nutritional"
-            Dim specSetGridIis = GetInfoFieldsWithAttributes(aSP, aVersion, DisplayType.Grid)
+            Dim specSetGridIis = GetInfoFieldsWithAttributes(aSP, aVersion, DisplayType.ParameterProfileGrid)
 
             ' Once a plug-in is loaded, its answer is final. A Nothing result does not fall back
             ' to the attribute markers.

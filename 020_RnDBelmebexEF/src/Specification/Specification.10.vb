@@ -100,7 +100,7 @@ Partial Public Class Specification
             Me.HistoryObject.AddHistoryToEntity(lSpecification, lWhat.GetDescription, String.Format(lWhatDesc, String.Join(", ", lAssignObjectToSpecificationResponseDTO.AssignedItems)), lWhat.ToString)
 
             ' The event carries the specification id under the key "SP".
-            MyBase.InsertEvent(lSpecification, EventType.SpecificationAssignChild, New CustomKeyValuePair(Of String, Object)("SP", aId))
+            MyBase.InsertEvent(lSpecification, EventType.SpecificationAssignedToSpecification, New CustomKeyValuePair(Of String, Object)("SP", aId))
         End If
 
         Return lAssignObjectToSpecificationResponseDTO

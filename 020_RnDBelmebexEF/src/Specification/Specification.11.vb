@@ -57,7 +57,7 @@ Namespace Specification
                 ' description as its first argument.
                 HistoryObject.AddHistoryToEntity(parentSp, historyWhat.GetDescription(), String.Format(message, childDescription), historyWhat.ToString())
                 ' The event carries only the child id, not the removed child version.
-                InsertEvent(parentSp, EventType.RemoveSpecification, New CustomKeyValuePair(Of String, Object)("SP", childIdToRemove))
+                InsertEvent(parentSp, EventType.SpecificationRemovedFromSpecification, New CustomKeyValuePair(Of String, Object)("SP", childIdToRemove))
             End If
         End Sub
 
@@ -85,7 +85,7 @@ Namespace Specification
                 Dim sp As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, specification.ID, specification.Version)
                 ' The flag is set before the event is built from this entity.
                 sp.ALLOW_MODIFY = AllowModify.Frame
-                Session.EventTree.InsertEventInNewTransaction(Session, EventFactory.Create(sp, EventType.UpdateFrame, String.Empty))
+                Session.EventTree.InsertEventInNewTransaction(Session, EventFactory.Create(sp, EventType.SpecificationFrameRefresh, String.Empty))
             Next
         End Sub
 
@@ -112,7 +112,7 @@ Namespace Specification
                 ' Specs that are not allowed a new version are reported by description instead of
                 ' failing the whole batch.
                 If service.IsCreateNewVersionAllowed(sp.SP) Then
-                    Session.EventTree.InsertEventInNewTransaction(Session, EventFactory.Create(sp, EventType.CreateNewVersion, String.Empty))
+                    Session.EventTree.InsertEventInNewTransaction(Session, EventFactory.Create(sp, EventType.SpecificationCreateNewVersion, String.Empty))
                 Else
                     failedSpec.Add(sp.DESCRIPTION)
                 End If

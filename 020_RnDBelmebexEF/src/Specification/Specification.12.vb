@@ -42,7 +42,7 @@ Partial Public Class Specification
     Friend Function DeleteSpecification(aSpId As Decimal, aSpVersion As Decimal) As DeleteSpecificationResult
         Dim lSpec = Session.Context.RndvSp.FindFast(Session.Context, {aSpId, aSpVersion})
 
-        If lSpec.ALLOW_MODIFY = AllowModify.YesAllowModify Then
+        If lSpec.ALLOW_MODIFY = AllowModify.Yes Then
             Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("SpecNotEditable"))
         End If
 
@@ -52,8 +52,8 @@ Partial Public Class Specification
             ' change. The event is recorded only when no reference blocked the delete.
             lSpec.SS = 1000007D
             lSpec.ACTIVE = NullableBool.No
-            lSpec.ALLOW_MODIFY = AllowModify.YesAllowModify
-            InsertEvent(lSpec, EventType.SpecificationDeleted)
+            lSpec.ALLOW_MODIFY = AllowModify.Yes
+            InsertEvent(lSpec, EventType.DeleteSpecification)
         End If
         Return lDeleteSpecificationResult
     End Function

@@ -64,7 +64,7 @@ Partial Public Class Specification
         lSpec.DESCRIPTION = If(lDesc IsNot Nothing AndAlso lDesc <> String.Empty, lDesc, aMaterial.DESCRIPTION)
 
         ' The creation event records the frame version alongside the specification.
-        MyBase.InsertEvent(lSpec, EventType.Create, {New CustomKeyValuePair(Of String, Object)("FR_VERSION", lSpec.FR_VERSION)})
+        MyBase.InsertEvent(lSpec, EventType.SpecificationCreated, {New CustomKeyValuePair(Of String, Object)("FR_VERSION", lSpec.FR_VERSION)})
         lSpec.WHAT = What.SpecificationCreated.GetDescription()
         MyBase.Session.Context.RndvSp.AddFast(MyBase.Session.Context, lSpec)
 
@@ -90,7 +90,7 @@ Partial Public Class Specification
 
         lRes.Material = MaterialAssembler.Map(aMaterial)
 
-        lRes.AccessRight = AccessRight.Full
+        lRes.AccessRight = AccessRight.FullAccess
         lRes.AccessRights = AccessRights.GetDefaultAccessRights().ToList()
 
         lRes = CreateSpecificationDetails(lSpec, lRes, aMaterial, aCreationObject.ContextKeys, aParams, aInfoCards)

@@ -155,7 +155,7 @@ Namespace Specification
 
             ' cycle start time and cycle end time - change event 29
             If aOldSpecification.EffectiveFrom <> aNewSpecification.EffectiveFrom Then
-                InsertEvent(updatedRecord, EventType.SpecificationAttributeChanged)
+                InsertEvent(updatedRecord, EventType.SpecificationAttributeUpdated)
             End If
 
             If aOldSpecification.SP_Type <> aNewSpecification.SP_Type Then
@@ -206,7 +206,7 @@ Namespace Specification
             Dim keyValues() As CustomKeyValuePair(Of String, Object) = {New CustomKeyValuePair(Of String, Object)("SourceSpecId", aOldSpecification.ID), New CustomKeyValuePair(Of String, Object)("SourceSpecVersion", aOldSpecification.Version)}
             ' The source id and version are logged with the clone event so the new revision can be
             ' traced to its source.
-            InsertEvent(assignedRecord, EventType.SpecificationCloned, keyValues)
+            InsertEvent(assignedRecord, EventType.SpecificationCopied, keyValues)
 
         End Sub
 

@@ -254,7 +254,7 @@ Namespace Specification
         Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvFr) As List(Of AttributeToBeAssigned)
 
             Dim lAllInheritableAttributes = (From frAu In aConfigurationalObject.RndvFrAu
-                                             Where New NavigableRndvFrAu(Session, frAu, False).RndvAu.INHERIT_AU = ThreeState.Mandatory
+                                             Where New NavigableRndvFrAu(Session, frAu, False).RndvAu.INHERIT_AU = ThreeState.No
                                              Select New AttributeToBeAssigned(frAu, 1)).ToList
 
             NormalizeAttributeVersions(lAllInheritableAttributes)

@@ -131,7 +131,7 @@ Namespace Specification
             ' without affecting the other lists.
             Dim lFlatSpecInfoProfiles = GetFrameInfoProfilesWithFrequency(aTargetFrame, FrequencyType.Single)
             Dim lMultipleInfoProfiles = GetFrameInfoProfilesWithFrequency(aTargetFrame, FrequencyType.Multiple)
-            Dim lOldSpecInfoProfiles = GetFrameInfoProfilesWithFrequency(aTargetFrame, FrequencyType.Calculated)
+            Dim lOldSpecInfoProfiles = GetFrameInfoProfilesWithFrequency(aTargetFrame, FrequencyType.Custom)
             ' The cards are processed in ICNODE order, so when several cards share an IC, the
             ' lowest node claims a Single or Calculated profile first.
             Dim lIcs = (From x In Session.Context.RndvSpIc
@@ -203,7 +203,7 @@ Namespace Specification
             'Update the WHAT attribute - 'ChangeHistoryXX'
             aTargetSpec.WHAT = What.ChangeHistory.ToString()
             ' This records the frame change as a SpecificationFrameChanged event on the spec.
-            InsertEvent(aTargetSpec, EventType.SpecificationFrameChanged)
+            InsertEvent(aTargetSpec, EventType.SpecificationFrameChange)
         End Sub
         ''' <summary>
         ''' Update only the attributes of a specification based on a frame by comparing the attribute values 
@@ -266,7 +266,7 @@ Namespace Specification
         Private Sub VerifyInputParameters(ByVal aTargetSpec As RndvSp, ByVal aTargetFrame As RndvFr)
             ' The spec must not be Nothing here, because it is read before the frame is checked.
             ' Any failure throws before anything has been changed.
-            If (aTargetSpec.ALLOW_MODIFY = AllowModify.NotEditable) Then
+            If (aTargetSpec.ALLOW_MODIFY = AllowModify.No) Then
                 Throw New BusinessException(GetTranslatedException("SpecNotEditable"))
             End If
             If aTargetFrame Is Nothing Then
@@ -485,11 +485,11 @@ Namespace Specification
                 End If
 
                 ' The type-specific refresh runs after the value rule, using the updated DSP_TP.
-                If (lRndvSpIi.DSP_TP = DisplayType.Ppsg) Then
+                If (lRndvSpIi.DSP_TP = DisplayType.ParameterProfileGrid) Then
                     UpdatePPSG(lRndvSpIc, lIcStub, lRndvSpIi, lRndvFrieFrameInfoField)
-                ElseIf (lRndvSpIi.DSP_TP = DisplayType.Component) Then
+                ElseIf (lRndvSpIi.DSP_TP = DisplayType.ComponentList) Then
                     UpdateCompontent(lRndvSpIi)
-                ElseIf (lRndvSpIi.DSP_TP = DisplayType.Bom) Then
+                ElseIf (lRndvSpIi.DSP_TP = DisplayType.BillOfMaterial) Then
                     UpdateBillOfMaterial(lRndvSpIi)
                 End If
             Next

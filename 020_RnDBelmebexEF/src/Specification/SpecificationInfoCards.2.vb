@@ -157,7 +157,7 @@ Namespace Specification
             Dim lSpecInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, lParentId, lParentVersion, aInfoCardStub.ID, aInfoCardStub.NodeNumber)
             ' A missing record aborts the delete before any event is written.
             If lSpecInfoCard Is Nothing Then Throw New BusinessException(Me.GetTranslatedException("NoInfoCard"))
-            MyBase.InsertEvent(lSpecInfoCard, EventType.SpecificationInfoCardDeleted, New CustomKeyValuePair(Of String, Object)() {
+            MyBase.InsertEvent(lSpecInfoCard, EventType.DeleteInfoCard, New CustomKeyValuePair(Of String, Object)() {
                                    New CustomKeyValuePair(Of String, Object)("SP", lSpecInfoCard.SP),
                                    New CustomKeyValuePair(Of String, Object)("SP_VERSION", lSpecInfoCard.SP_VERSION),
                                    New CustomKeyValuePair(Of String, Object)("IC", lSpecInfoCard.IC),
@@ -178,7 +178,7 @@ Namespace Specification
                     lEventDetails.Add(New CustomKeyValuePair(Of String, Object)(lIcNodePrefix & lIndex.ToString(), lInfoCard.ICNODE))
                     lIndex += 1
                 Next
-                MyBase.InsertEvent(aSpec, EventType.SpecificationInfoCardsDeleted, lEventDetails.ToArray())
+                MyBase.InsertEvent(aSpec, EventType.DeleteInfoCards, lEventDetails.ToArray())
             End If
         End Sub
 

@@ -63,7 +63,7 @@ Partial Public Class SpecificationInfoCards
 
         Dim lInfoCardStubs As List(Of KeyValuePair(Of InfoCardStub, IEntity)) = GetInfoProfileStubs(aInitializer.SpecificationId.Value, aInitializer.SpecificationVersion, aInitializer.ShortDescription, aInitializer.Context, lFilteredInfoProfiles)
 
-        Dim lCreatedStubs As IEnumerable(Of InfoCardStub) = InitInfoDetails(lInfoCardStubs, True, lModifyDate, ObjectType.InfoCardSP, aInitializer.SpecificationId.Value, aModifyFlag)
+        Dim lCreatedStubs As IEnumerable(Of InfoCardStub) = InitInfoDetails(lInfoCardStubs, True, lModifyDate, ObjectType.SpecificationInfoCard, aInitializer.SpecificationId.Value, aModifyFlag)
 
         Return lCreatedStubs.ToList
     End Function
@@ -106,9 +106,9 @@ Partial Public Class SpecificationInfoCards
         Next
 
         '    UPDATE VALUE
-        Me.InsertEvent(lInfoCard, EventType.InfoCardPropertyChanged)
+        Me.InsertEvent(lInfoCard, EventType.InfoCardUpdated)
         If lEventCreated Then
-            Me.InsertEvent(lInfoCard, EventType.InfoCardFieldChanged)
+            Me.InsertEvent(lInfoCard, EventType.IC_II_UPDATED)
         End If
 
         '    DELETE INFO FIELDS

@@ -105,7 +105,7 @@ Namespace Specification
                 ' CANCEL_FROM_SPEC event is logged per field with its IE_VERSION. An empty input
                 ' does nothing.
                 lInfoFieldToDelete.SS = 1000007D
-                InsertEvent(lInfoFieldToDelete, EventType.CANCEL_FROM_SPEC, New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoFieldToDelete.IE_VERSION})
+                InsertEvent(lInfoFieldToDelete, EventType.DeleteInfoField, New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoFieldToDelete.IE_VERSION})
             Next
         End Sub
 
@@ -191,7 +191,7 @@ Namespace Specification
             Dim lNewInfoProfileList As New List(Of RndvIp)
             For Each lRndvIP In aInfoProfiles
                 Dim lFrIp As RndvFrIp = Session.Context.RndvFrIp.FirstOrDefault(Function(x) x.FR = aFrameId AndAlso x.FR_VERSION = aFrameVersion AndAlso x.IP = lRndvIP.IP)
-                If lFrIp IsNot Nothing AndAlso lFrIp.FREQ_TP = FrequencyType.OneTime AndAlso AlreadyAssignedInfoProfile(aSpecId, aSpecVersion, lRndvIP.IP) Then
+                If lFrIp IsNot Nothing AndAlso lFrIp.FREQ_TP = FrequencyType.Once AndAlso AlreadyAssignedInfoProfile(aSpecId, aSpecVersion, lRndvIP.IP) Then
                     aErrors.Add(String.Format(GetTranslatedException("InfoCardCanNotBeAssignedTwice"), lRndvIP.SHORT_DESC))
                 Else
                     lNewInfoProfileList.Add(lRndvIP)

@@ -125,7 +125,7 @@ Namespace Specification
                     Case DisplayType.SpreadSheet
                         MergeSpreadSheetData(aSourceInfoCardEntity.SP, aSourceInfoCardEntity.SP_VERSION, lSourceInfoField, lInfoFieldEntity,
                                              aTargetSpecificationProvider, lInfoFieldDTO)
-                    Case DisplayType.ShowBom
+                    Case DisplayType.BillOfMaterial
                         Dim lSpecInfo = aTargetSpecificationProvider.GetSpecificationDTO()
                         Dim lAttachedLOs = aTargetSpecificationProvider.GetMaterialLocations()
                         ' LO of the source BOM header for this field, or the default value when
@@ -146,7 +146,7 @@ Namespace Specification
                             aTargetSpecificationProvider.SpecificationValue, lInfoFieldDTO)
 
                         End If
-                    Case DisplayType.ShowPPSG
+                    Case DisplayType.ParameterProfileGrid
                         ' The layout is read from the target field, while parameters come from
                         ' both sides.
                         Dim lPpsgLayoutColumns = PPSG.GetPpsgLayoutFields(aTargetSpecificationProvider.SpecificationId,
@@ -154,7 +154,7 @@ Namespace Specification
                         Dim lSourceParams = GetSourceParameters(aSourceInfoCardEntity.SP, aSourceInfoCardEntity.SP_VERSION, lSourceInfoField)
                         Dim lTargetParams = GetTargetParameters(aTargetSpecificationProvider, lInfoFieldEntity)
                         MergePpsgInfoFieldData(lSourceParams, lTargetParams, lInfoFieldEntity, lTargetInfoCardEntity, lPpsgLayoutColumns)
-                    Case DisplayType.ShowPIS
+                    Case DisplayType.ComponentList
                         MergeComponentListInfoFieldData(aSourceInfoCardEntity.SP, aSourceInfoCardEntity.SP_VERSION, lSourceInfoField, lInfoFieldEntity, lInfoFieldDTO)
                     Case Else
                         MergeSimpleInfoFieldValues(lSourceInfoField, lInfoFieldEntity, lInfoFieldDTO)

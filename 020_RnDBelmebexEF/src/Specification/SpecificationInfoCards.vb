@@ -181,14 +181,14 @@ Partial Public Class SpecificationInfoCards
         lEntity.IMG_LINK = aStubToUpdate.ImageLink
 
         ' ALLOW_MODIFY and WHAT are reset on every update, whatever they held before.
-        lEntity.ALLOW_MODIFY = AllowModify.ModifyAll
+        lEntity.ALLOW_MODIFY = AllowModify.Yes
         lEntity.WHAT = What.ObjectCoordinatorLink.GetDescription
 
         Dim lResult = InfoCardAssembler.MapToFull(lEntity)
 
         ' Access rights are read from storage for the record's own key, not from the stub.
         lResult.AccessRights = AccessRights.GetHeaders(lEntity.SP, lEntity.SP_VERSION, lEntity.IC, lEntity.ICNODE)
-        InsertEvent(lEntity, EventType.SpicEntityUpdate, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
+        InsertEvent(lEntity, EventType.InfoCardUpdated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
 
 		Return lResult
     End Function
@@ -215,7 +215,7 @@ Partial Public Class SpecificationInfoCards
         lEntity.HIDDEN = aStubToAdd.IsHidden
         lEntity.LOG_HS = aStubToAdd.LogHistory
         lEntity.SS = CType(1000000, Decimal)
-        lEntity.ALLOW_MODIFY = AllowModify.ModifyAll
+        lEntity.ALLOW_MODIFY = AllowModify.Yes
         lEntity.ACTIVE = NullableBool.Undefined
         lEntity.LC = aStubToAdd.Lifecycle
         lEntity.LC_VERSION = aStubToAdd.LifeCycleVersion
@@ -227,14 +227,14 @@ Partial Public Class SpecificationInfoCards
         Session.Context.RndvSpIc.Add(lEntity)
         ' The insert event is raised after Add so it refers to the tracked entity, and it carries
         ' IP_VERSION as an extra key.
-        InsertEvent(lEntity, EventType.SpicEntityInsert, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
+        InsertEvent(lEntity, EventType.SpecificationInfoCardCreated, New CustomKeyValuePair(Of String, Object)("IP_VERSION", lEntity.IP_VERSION))
 
         Dim lResult = New InfoCardFullDTO
         lResult = InfoCardAssembler.MapToFull(lEntity)
 
         ' A newly added card has no stored rights yet, so it gets full modify access and the
         ' default rights.
-        lResult.AccessRight = AccessRight.CanModify
+        lResult.AccessRight = AccessRight.Write
         lResult.AccessRights = AccessRights.GetDefaultAccessRights
 
 		Return lResult

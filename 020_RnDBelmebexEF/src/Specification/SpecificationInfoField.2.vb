@@ -46,7 +46,7 @@ Partial Public Class SpecificationInfoField
         ' with LY_TP 1. Only a layout found on the info field definition is written back to
         ' aBomInformation.
         If defaultBomGridLy = 0 OrElse defaultBomGridLyVersion = 0 Then
-            Dim defaultBomGridLayout = BoM.GetDefaultLayoutOfInfoFieldDefinition(aSpecInfoField.RndvIe, RnD.Common.Enums.LayoutType.ItemsGrid)
+            Dim defaultBomGridLayout = BoM.GetDefaultLayoutOfInfoFieldDefinition(aSpecInfoField.RndvIe, RnD.Common.Enums.LayoutType.BomItemList)
             If defaultBomGridLayout Is Nothing Then ' Layout was not found from RndvIe
                 Try
                     Dim lyData = Layout.GetLayoutDefinitionFromPreference("us", "bomitemlistLy")

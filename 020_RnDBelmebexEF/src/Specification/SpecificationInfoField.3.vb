@@ -45,13 +45,13 @@ Namespace Specification
 
             ' Reads all BOM-component items of every card of the version, ordered by card node.
             ' ToList runs the query at once, so the checks below do not query again.
-            Dim infoFieldsCheck = Session.Context.RndvSpIc.Where(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion).SelectMany(Function(lSpIc) lSpIc.RndvSpIis, Function(lSpIc, lSpIi) New With {.lSpIc = lSpIc, .lSpIi = lSpIi}).Where(Function(lSpIi_) lSpIi_.lSpIi.DSP_TP = DisplayType.BOM_COMPONENT).OrderBy(Function(lSpIc) lSpIc.lSpIc.ICNODE).Select(Function(lSpIi) New With {Key .InfoField = lSpIi.lSpIi, Key .InfoCard = lSpIi.lSpIc}).ToList()
+            Dim infoFieldsCheck = Session.Context.RndvSpIc.Where(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion).SelectMany(Function(lSpIc) lSpIc.RndvSpIis, Function(lSpIc, lSpIi) New With {.lSpIc = lSpIc, .lSpIi = lSpIi}).Where(Function(lSpIi_) lSpIi_.lSpIi.DSP_TP = DisplayType.ComponentList).OrderBy(Function(lSpIc) lSpIc.lSpIc.ICNODE).Select(Function(lSpIi) New With {Key .InfoField = lSpIi.lSpIi, Key .InfoCard = lSpIi.lSpIc}).ToList()
 
             If infoFieldsCheck Is Nothing OrElse Not infoFieldsCheck.Any Then
                 ' Falls back to cards tracked by the context only when the database gives no
                 ' component, so unsaved changes still yield components. An item must match its
                 ' card's IC and ICNODE.
-                infoFieldsCheck = Session.Context.ChangeTracker.Entries(Of SpecificationInfoCardRecord).Where(Function(lSpIc) lSpIc.Entity.SP = aSpecId AndAlso lSpIc.Entity.SP_VERSION = aVersion).[Select](Function(x) x.Entity).SelectMany(Function(lSpIc) lSpIc.RndvSpIis, Function(lSpIc, lSpIi) New With {.lSpIc = lSpIc, .lSpIi = lSpIi}).Where(Function(lSpIi_) lSpIi_.lSpIi.DSP_TP = DisplayType.BOM_COMPONENT AndAlso lSpIi_.lSpIc.IC = lSpIi_.lSpIi.IC AndAlso lSpIi_.lSpIc.ICNODE = lSpIi_.lSpIi.ICNODE).OrderBy(Function(lSpIc) lSpIc.lSpIc.ICNODE).Select(Function(lSpIi) New With {Key .InfoField = lSpIi.lSpIi, Key .InfoCard = lSpIi.lSpIc}).ToList()
+                infoFieldsCheck = Session.Context.ChangeTracker.Entries(Of SpecificationInfoCardRecord).Where(Function(lSpIc) lSpIc.Entity.SP = aSpecId AndAlso lSpIc.Entity.SP_VERSION = aVersion).[Select](Function(x) x.Entity).SelectMany(Function(lSpIc) lSpIc.RndvSpIis, Function(lSpIc, lSpIi) New With {.lSpIc = lSpIc, .lSpIi = lSpIi}).Where(Function(lSpIi_) lSpIi_.lSpIi.DSP_TP = DisplayType.ComponentList AndAlso lSpIi_.lSpIc.IC = lSpIi_.lSpIi.IC AndAlso lSpIi_.lSpIc.ICNODE = lSpIi_.lSpIi.ICNODE).OrderBy(Function(lSpIc) lSpIc.lSpIc.ICNODE).Select(Function(lSpIi) New With {Key .InfoField = lSpIi.lSpIi, Key .InfoCard = lSpIi.lSpIc}).ToList()
             End If
 
             ' Only the BillOfMaterial part of each mapped field is returned, in card node order.

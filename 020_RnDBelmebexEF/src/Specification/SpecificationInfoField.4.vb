@@ -83,7 +83,7 @@ Namespace Specification
                 lIsAnyPropertyChanged = If(lIsAnyPropertyChanged = True, True, lBomPropertiesChanged)
             End If
 
-            If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterSpecSet Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
                 Dim lParameterSpecSetPropertiesChanged As Boolean = Me.SpecificationParameterSpecSet.Update(aNewInfoFieldDTO.ParameterSpecSetGrid, aOldInfoFieldDTO.ParameterSpecSetGrid, aNewInfoFieldDTO)
                 ' Or evaluates both sides, but the set update has already run above either way.
                 lIsAnyPropertyChanged = lIsAnyPropertyChanged Or lParameterSpecSetPropertiesChanged
@@ -96,7 +96,7 @@ Namespace Specification
                 ' check once another change has already been found.
                 lIsAnyPropertyChanged = lIsAnyPropertyChanged OrElse Me.CheckIfSpreadsheetWasUpdated(aNewInfoFieldDTO)
 
-            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.Document Then
+            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.DocumentListView Then
                 Dim lDocumentsPropertiesChanged As Boolean = Me.UpdateInfoFieldDocuments(aNewInfoFieldDTO, aOldInfoFieldDTO)
                 lIsAnyPropertyChanged = If(lIsAnyPropertyChanged = True, True, lDocumentsPropertiesChanged)
             End If
@@ -105,7 +105,7 @@ Namespace Specification
                 ' The parent id, version, card and node values must all be set here, or Value
                 ' throws.
                 Dim lEntity = Me.Session.Context.RndvSpIi.FindFast(Me.Session.Context, aNewInfoFieldDTO.ParentId.Value, aNewInfoFieldDTO.ParentVersion.Value, aNewInfoFieldDTO.InfoCard.Value, aNewInfoFieldDTO.InfoCardNodeNumber.Value, aNewInfoFieldDTO.InfoFieldNodeNumber.Value)
-                Me.InsertEvent(lEntity, EventType.Edit_info_field)
+                Me.InsertEvent(lEntity, EventType.SpecificationInfoFieldUpdated)
             End If
         End Sub
 
@@ -176,7 +176,7 @@ Namespace Specification
             lInfoField.OverridableParentView = aInfoProfileInfoField
 
             Select Case lInfoField.DSP_TP
-                Case DisplayType.ParameterSpecSet
+                Case DisplayType.ParameterProfileGrid
                     Me.SpecificationParameterSpecSet.CreateInfoFieldParameterSpecSet(aInfoProfileInfoField, lInfoField)
                 Case DisplayType.SpreadSheet
                     Dim lConfigurableSpreadSheet = SpreadSheetInfoField.GetConfigurationalInfoFieldObject(aInfoProfileInfoField)
@@ -184,7 +184,7 @@ Namespace Specification
                     ' card's spreadsheet.
                     SpreadSheetInfoField.Create(If(lConfigurableSpreadSheet Is Nothing, aInfoCardStub.SpreadSheet, lConfigurableSpreadSheet), lInfoField)
 
-                Case DisplayType.Document
+                Case DisplayType.DocumentListView
                     Dim lAssignedDocuments = Me.AssignedDocument.GetDocumentsFromConfigObject(aInfoProfileInfoField.RndvIpIeDc)
                     ' Supplies the info card short description under the key IC_SHORT_DESC.
                     Dim lConstants = New Dictionary(Of String, Object)() From {
@@ -201,7 +201,7 @@ Namespace Specification
             End Select
 
             ' Formulas are created only for BOM and parameter spec set fields.
-            If lInfoField.DSP_TP = DisplayType.BOM Or lInfoField.DSP_TP = DisplayType.ParameterSpecSet Then
+            If lInfoField.DSP_TP = DisplayType.BillOfMaterial Or lInfoField.DSP_TP = DisplayType.ParameterProfileGrid Then
                 Me.InfoFieldFormulas.CreateInfoFieldFormulas(aInfoProfileInfoField, lInfoField)
             End If
 
@@ -220,12 +220,12 @@ Namespace Specification
 
             ' Layout and width are set only for BOM fields, after the record has been added to the
             ' context.
-            If lInfoField.DSP_TP = DisplayType.BOM Then
+            If lInfoField.DSP_TP = DisplayType.BillOfMaterial Then
                 SetBomInfoFieldLayoutAndWidth(lInfoField)
             End If
 
             ' The add event records the definition version the field was created from.
-            InsertEvent(lInfoField, EventType.Add_info_field, {New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION}})
+            InsertEvent(lInfoField, EventType.SpecificationInfoFieldCreated, {New CustomKeyValuePair(Of String, Object) With {.Key = "IE_VERSION", .Value = lInfoField.IE_VERSION}})
             Return lInfoField
         End Function
 

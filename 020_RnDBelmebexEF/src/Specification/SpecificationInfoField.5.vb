@@ -45,12 +45,12 @@ Partial Public Class SpecificationInfoField
             aInfoField.POS_X = aInfoPofileInfoField.POS_X
             aInfoField.POS_Y = aInfoPofileInfoField.POS_Y
             ' Done instead of InfoFieldAssambler.Map(.)
-            If aIsNewEntity Then aInfoField.ALLOW_MODIFY = AllowModify.InheritFromTemplate
+            If aIsNewEntity Then aInfoField.ALLOW_MODIFY = AllowModify.Inherit
             aInfoField.ACTIVE = NullableBool.Yes
             ' The profile entry overrides the definition unless it is ParentValue.
-            aInfoField.IS_PROTECTED = If(aInfoPofileInfoField.IS_PROTECTED = ThreeState.ParentValue, .IS_PROTECTED, aInfoPofileInfoField.IS_PROTECTED)
-            aInfoField.MANDATORY = If(aInfoPofileInfoField.MANDATORY = ThreeState.ParentValue, .MANDATORY, aInfoPofileInfoField.MANDATORY)
-            aInfoField.HIDDEN = If(aInfoPofileInfoField.HIDDEN = ThreeState.ParentValue, .HIDDEN, aInfoPofileInfoField.HIDDEN)
+            aInfoField.IS_PROTECTED = If(aInfoPofileInfoField.IS_PROTECTED = ThreeState.NotSpecified, .IS_PROTECTED, aInfoPofileInfoField.IS_PROTECTED)
+            aInfoField.MANDATORY = If(aInfoPofileInfoField.MANDATORY = ThreeState.NotSpecified, .MANDATORY, aInfoPofileInfoField.MANDATORY)
+            aInfoField.HIDDEN = If(aInfoPofileInfoField.HIDDEN = ThreeState.NotSpecified, .HIDDEN, aInfoPofileInfoField.HIDDEN)
             ' A title edited on the operational side is kept for existing records. New records
             ' always get the profile's title, or the definition's title when the profile's is
             ' empty.
@@ -122,10 +122,10 @@ Partial Public Class SpecificationInfoField
                 Decimal.TryParse(aInfoFieldDefinition.IEVALUE, lInfoFieldDefinitionIdentityUser)
             End If
             Select Case aInfoFieldDefinition.DEF_VAL_TP
-                Case DefaultValueType.DataDictionary
+                Case DefaultValueType.Standard
                     ' For data dictionary defaults, IEVALUE names a property of the specification.
                     lDefaultValue = lRndvSp.GetValueByPropertyName(aInfoFieldDefinition.IEVALUE, False)
-                Case DefaultValueType.UserAttributes
+                Case DefaultValueType.Attribute
                     ' Folder attributes are read for the specification's folder and folder
                     ' version. When several rows match, the lowest AUSEQ wins. Any other
                     ' DEF_AU_LEVEL leaves the default empty.
@@ -148,10 +148,10 @@ Partial Public Class SpecificationInfoField
                                              ).FirstOrDefault()
                         lDefaultValue = If(String.IsNullOrEmpty(lRndvSpAuValue), String.Empty, lRndvSpAuValue)
                     End If
-                Case DefaultValueType.Literal
+                Case DefaultValueType.Fixed
                     ' The profile's literal takes precedence over the definition's literal.
                     Dim lValueToBeConverted = If(String.IsNullOrEmpty(aInfoPofileInfoField.IEVALUE), aInfoFieldDefinition.IEVALUE, aInfoPofileInfoField.IEVALUE)
-                    If aInfoFieldDefinition.DATA_TP = DataType.Date AndAlso Not String.IsNullOrEmpty(lValueToBeConverted) Then
+                    If aInfoFieldDefinition.DATA_TP = DataType.DateType AndAlso Not String.IsNullOrEmpty(lValueToBeConverted) Then
                         ' Date literals are stored as expressions and are evaluated into a value
                         ' here.
                         lDefaultValue = OracleDateExpressionEvaluator.Evaluate(lValueToBeConverted)
@@ -197,7 +197,7 @@ Partial Public Class SpecificationInfoField
         lDbInfoField.WHY = lComment
         ' The audit action depends on the display type: InfoDocA records a link change, all others
         ' a result change.
-        lDbInfoField.WHAT = If(lDbInfoField.DSP_TP = DisplayType.InfoDocA, What.ModifyWorkableLinkResults.GetDescription(), What.ModifyWorkableResults.GetDescription())
+        lDbInfoField.WHAT = If(lDbInfoField.DSP_TP = DisplayType.LinkedDocument, What.ModifyWorkableLinkResults.GetDescription(), What.ModifyWorkableResults.GetDescription())
 
         aInfoFieldStub.Map(lInfoField)
         InfoCardValueList.UpdateLocalizableValues(lDbInfoField, lDbInfoField.RndvIe, lValueList, InfoCardValueList.GetValueListType(lLookUpPtrIe), False)

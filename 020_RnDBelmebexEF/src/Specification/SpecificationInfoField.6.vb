@@ -56,7 +56,7 @@ Namespace Specification
             Dim vBillOfMaterial = GetBillOfMaterial(aSpecInfoCard.SP, aSpecInfoCard.SP_VERSION, aSpecInfoCard.IC, aSpecInfoCard.ICNODE, aSpecInfoField.II, aSpecInfoField.IINODE, aFetchValueList)
             ' VB reads the second "=" as a comparison. EnableEditing is True only when
             ' ComputedAllowModify equals iAllowModify.
-            vBillOfMaterial.EnableEditing = aSpecInfoFieldDTO.ComputedAllowModify = AllowModify.iAllowModify
+            vBillOfMaterial.EnableEditing = aSpecInfoFieldDTO.ComputedAllowModify = AllowModify.Yes
             ' GridHeight is DisplayRows minus 190. For example, 500 display rows give a grid
             ' height of 310.
             vBillOfMaterial.GridHeight = aSpecInfoFieldDTO.DisplayRows - 190

@@ -59,7 +59,7 @@ Namespace Specification
             ' With no BoM header layout on the field, the default SpecificationBomHeader layout of
             ' its info field definition is used.
             If lHeaderLayout Is Nothing Then
-                lHeaderLayout = BoM.GetDefaultLayoutOfInfoFieldDefinition(aSpecInfoField.RndvIe, LayoutType.SpecificationBomHeader)
+                lHeaderLayout = BoM.GetDefaultLayoutOfInfoFieldDefinition(aSpecInfoField.RndvIe, LayoutType.BomHeader)
             End If
 
             GetBomHeaderLayout = lHeaderLayout
@@ -136,9 +136,9 @@ Namespace Specification
             Select Case aMatchingInfoFieldPair.Value.DisplayType
                 Case DisplayType.BillOfMaterial
                     lComparisonResult = lCompareLogic.Compare(aMatchingInfoFieldPair.Key.BillOfMaterial, aMatchingInfoFieldPair.Value.BillOfMaterial)
-                Case DisplayType.ParameterSpecSetGrid
+                Case DisplayType.ParameterProfileGrid
                     lComparisonResult = lCompareLogic.Compare(aMatchingInfoFieldPair.Key.ParameterSpecSetGrid, aMatchingInfoFieldPair.Value.ParameterSpecSetGrid)
-                Case DisplayType.ExcelBased
+                Case DisplayType.SpreadSheet
                     lComparisonResult = lCompareLogic.Compare(aMatchingInfoFieldPair.Key.SpreadSheet, aMatchingInfoFieldPair.Value.SpreadSheet)
                 Case DisplayType.ComponentList
                     If aMatchingInfoFieldPair.Key.ComponentList.Components.Count <> aMatchingInfoFieldPair.Value.ComponentList.Components.Count Then
@@ -193,9 +193,9 @@ Namespace Specification
             Select Case aOriginalInfoField.DisplayType
                 Case DisplayType.BillOfMaterial
                     lComparisonResult = lCompareLogic.Compare(aOriginalInfoField.BillOfMaterial, aComparedInfoField.BillOfMaterial)
-                Case DisplayType.ParameterSpecSetGrid
+                Case DisplayType.ParameterProfileGrid
                     lComparisonResult = lCompareLogic.Compare(aOriginalInfoField.ParameterSpecSetGrid, aComparedInfoField.ParameterSpecSetGrid)
-                Case DisplayType.ExcelBased
+                Case DisplayType.SpreadSheet
                     lComparisonResult = lCompareLogic.Compare(aOriginalInfoField.SpreadSheet, aComparedInfoField.SpreadSheet)
                 Case DisplayType.ComponentList
                     ' A difference in component count counts as a difference at once, without

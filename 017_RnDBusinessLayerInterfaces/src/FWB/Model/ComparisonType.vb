@@ -36,5 +36,24 @@ Namespace FWB.Model
         Price
         <Description("ContributedPrice")>
         ContributedPrice
+        ''' <summary>
+        ''' Comparison rows of the formulation compare (009) that no member above names.
+        ''' </summary>
+        <Description("ComponentQuantity")>
+        ComponentQuantity
+        <Description("ComponentAttributeValue")>
+        ComponentAttributeValue
+        <Description("CompositionMinDef")>
+        CompositionMinDef
+        <Description("Value")>
+        Value
+        <Description("GaugerType")>
+        GaugerType
+        <Description("ProcessStep")>
+        ProcessStep
+        <Description("CalculatedProcessStep")>
+        CalculatedProcessStep
+        <Description("SubrecipeAttribute")>
+        SubrecipeAttribute
     End Enum
 End Namespace

@@ -128,7 +128,7 @@ Public Class ComponentQuantityCalculationStrategy
         ' Finish and Intermediate apply the same test: only the Self item, and only if its spec
         ' version is relevant to regulatory roll-up. AndAlso keeps ComponentSpVersion.Value from
         ' being read for other item types.
-        If mConfiguration.ComponentLevel = ComponentLevel.Finish Then
+        If mConfiguration.ComponentLevel = ComponentLevel.Finished Then
             'Only if on header level the spec is in the product specifications
             Return (aItemType = ExplosionItemType.Self AndAlso
                 (mConfiguration.IsRelevantToRegulatoryRollUp(aBomExplosionItem.ComponentSp, aBomExplosionItem.ComponentSpVersion.Value)))

@@ -64,6 +64,15 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Taken over from the parent object.
         /// </summary>
-        Inherit = 7
+        Inherit = 7,
+        /// <summary>
+        /// Specification and enquiry states (020, 009, 004) that no other member names.
+        /// </summary>
+        CurrentVersion = 8,
+        FullSpecType = 9,
+        Frame = 10,
+        Indirect = 11,
+        ModifyFrame = 12,
+        ModifySpecification = 13
     }
 }

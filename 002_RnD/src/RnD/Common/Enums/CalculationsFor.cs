@@ -30,6 +30,7 @@ namespace RnD.Common.Enums
         /// Rolledup Components calculations.
         /// </summary>
         RolledupComponents = 4,
+        Independent = 5,
 
         /// <summary>
         /// Everything: the material calculations and all that follows from them

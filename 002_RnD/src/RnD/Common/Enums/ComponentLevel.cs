@@ -12,6 +12,14 @@ namespace RnD.Common.Enums
         /// <summary>
         /// FG, IGW, FIB
         /// </summary>
-        Intermediate
+        Intermediate,
+        /// <summary>
+        /// Levels of a component declaration or group calculation (020).
+        /// </summary>
+        AllLevels,
+        FirstLevelOnly,
+        Finished,
+        Ingredient,
+        Tmc
     }
 }

@@ -72,6 +72,7 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Object
         /// </summary>
-        Object
+        Object,
+        DateTime
     }
 }

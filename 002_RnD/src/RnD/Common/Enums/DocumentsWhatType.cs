@@ -16,6 +16,15 @@ namespace RnD.Common.Enums
         /// <summary>
         /// Documents are updated
         /// </summary>
-        DocumentsUpdated
+        DocumentsUpdated,
+        /// <summary>
+        /// Kinds of documents of a specification info field (020).
+        /// </summary>
+        ATTACHEDDOCUMENT,
+        ESNOUTPUTDOCUMENTS,
+        SIMPLEDOCUMENTS,
+        Components,
+        SpreadSheets,
+        Boms
     }
 }

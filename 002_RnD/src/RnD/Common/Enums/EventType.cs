@@ -915,6 +915,13 @@ namespace RnD.Common.Enums
         /// Glossary synchronisation (019): an unversioned object was transferred into this database.
         /// </summary>
         [Description("LoadedFromEF")]
-        LoadedFromEF = 334
+        LoadedFromEF = 334,
+        /// <summary>
+        /// Formulation builder (009), specification info cards, life cycle and material import (020): codes as the names.
+        /// </summary>
+        [Description("LoadFwbAddedToBuilder")] LoadFwbAddedToBuilder = 335,
+        [Description("CopyAccessRights")] CopyAccessRights = 336,
+        [Description("BeforeLifeCycleChange")] BeforeLifeCycleChange = 337,
+        [Description("MATERIAL_REIMPORTED")] MATERIAL_REIMPORTED = 338
     }
 }

@@ -16,5 +16,7 @@ namespace RnD.Common.Enums
 
         [Description("BoMAttributes")]
         BillOfMaterial = 1,
+        Attribute = 2,
+        SubRecipeAttribute = 3
     }
 }

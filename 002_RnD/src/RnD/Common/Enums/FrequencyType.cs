@@ -40,6 +40,19 @@ namespace RnD.Common.Enums
         [Description("C")]
         Custom = 6,
         /// <summary>
+        /// Frequencies of specification info profiles and parameter spec sets (020); no caller shows their letter codes, so the codes are the names.
+        /// </summary>
+        [Description("Measurement")] Measurement = 7,
+        [Description("INFOFIELD_LEVEL")] INFOFIELD_LEVEL = 8,
+        [Description("Continuous")] Continuous = 9,
+        [Description("Batch")] Batch = 10,
+        [Description("Single")] Single = 11,
+        [Description("Multiple")] Multiple = 12,
+        [Description("SPECIFICATION")] SPECIFICATION = 13,
+        [Description("MATERIAL_SPECIFICATION")] MATERIAL_SPECIFICATION = 14,
+        [Description("Latest")] Latest = 15,
+        [Description("FreeValue")] FreeValue = 16,
+        /// <summary>
         /// A spec set added by hand to a specification's parameter grid (the only kind 014's grid operations remove).
         /// </summary>
         Static = 7,

@@ -106,6 +106,29 @@ namespace RnD.Common.Enums
         /// <summary>
         /// An attribute column whose values can be added and updated in the grid.
         /// </summary>
-        AttributeAddUpdate
+        AttributeAddUpdate,
+        /// <summary>
+        /// Formulation workbench (009) and frame (020) column types; no caller shows their view-type codes, so the codes are the names.
+        /// </summary>
+        [Description("ParameterName")] ParameterName,
+        [Description("ParameterMu")] ParameterMu,
+        [Description("AttributeMu")] AttributeMu,
+        [Description("PriceColumn")] PriceColumn,
+        [Description("PriceMu")] PriceMu,
+        [Description("CalculatedParameterMu")] CalculatedParameterMu,
+        [Description("CalculatedParameterMinDefValue")] CalculatedParameterMinDefValue,
+        [Description("CalculatedParameterMaxDefValue")] CalculatedParameterMaxDefValue,
+        [Description("CalculatedParameterRange")] CalculatedParameterRange,
+        [Description("ComponentQuantity")] ComponentQuantity,
+        [Description("ComponentAttribute")] ComponentAttribute,
+        [Description("TrueRescaledQuantity")] TrueRescaledQuantity,
+        [Description("RescaledRelativeQuantity")] RescaledRelativeQuantity,
+        [Description("ComponentContributedQuantity")] ComponentContributedQuantity,
+        [Description("FormulationInitialParameter")] FormulationInitialParameter,
+        [Description("InputContentParameter")] InputContentParameter,
+        [Description("PriceUnit")] PriceUnit,
+        [Description("DbColumn")] DbColumn,
+        [Description("LayoutColumn")] LayoutColumn,
+        [Description("Response")] Response
     }
 }

@@ -145,6 +145,20 @@ namespace RnD.Common.Enums
         PLT_BOARD_PL,
         ConfirmationLayoutDetail,
         /// <summary>
+        /// Formulation workbench layouts (009); no caller shows their stored names.
+        /// </summary>
+        Material,
+        Formulation,
+        Deployment,
+        PARTICIPANTS,
+        FormulationDietaryLaws,
+        FormulationInput,
+        FormulationOutput,
+        FormulationCalculations,
+        DefaultComponent,
+        GridLayout,
+        ComponentCompositionGrid,
+        /// <summary>
         /// Component: the same value as ComponentListComponents.
         /// </summary>
         [Description("component")]

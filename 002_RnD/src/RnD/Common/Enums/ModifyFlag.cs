@@ -19,6 +19,18 @@ namespace RnD.Common.Enums
         InsertNodesAndCreateAttributes = -6,
         InsertAndCreateAttributes = -7,
         Assignment = -8,
-        None = -9
+        None = -9,
+        /// <summary>
+        /// Parts of a specification or enquiry info card to initialize (020, 004), combined as bit flags.
+        /// </summary>
+        IpName = 1,
+        IpDescription = 2,
+        InfoFields = 4,
+        Layout = 8,
+        ModifyAvp = 16,
+        ModifyInfoCards = 32,
+        ModifyInfoFields = 64,
+        ModifyAttachment = 128,
+        All = 255
     }
 }

@@ -697,7 +697,13 @@ namespace RnD.Common.Enums
         ReferenceSpec,
         ExtensionDn,
         ExtensionLn,
-        UsersGroup
+        UsersGroup,
+        Constant,
+        FormulationBuilder,
+        TS,
+        TSD,
+        FolderUserAttribute,
+        SpecificationUserAttribute
     }
 
 }

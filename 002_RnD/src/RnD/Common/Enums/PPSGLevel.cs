@@ -9,7 +9,12 @@ namespace RnD.Common.Enums
         /// RawMaterial is zero, so an unset level reads as raw material.
         /// </summary>
         RawMaterial,
-        Intermediate
+        Intermediate,
+        /// <summary>
+        /// Levels of a nutritional calculation (020).
+        /// </summary>
+        IncludeChildrenOfSelectedSpecificationOnly,
+        IncludeFirstLevelOnly
     }
 
 }

@@ -5179,6 +5179,7 @@ namespace RnD.Common.Enums {
         hdup,
         nwfr,
         nwvr,
-        verf
+        verf,
+        TR_FUNCTION
     }
 }

@@ -17,6 +17,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// When you move entity from one position to another and the old parent is deleted this will be set as what for this entity
         /// </summary>
-        AddAndRemoved
+        AddAndRemoved,
+        MoveAndUpdate,
+        Copy,
+        ChangeSequence,
+        None
     }
 }

@@ -417,6 +417,13 @@ namespace RnD.Common.Exceptions
         /// <summary>
         /// Refresh
         /// </summary>
-        Refresh
+        Refresh,
+        /// <summary>
+        /// Specification info card and info field errors (020).
+        /// </summary>
+        ErrorInvalidProtected,
+        ErrorInvalidHiddenProperty,
+        ObjectNotFoundEventLogging,
+        InfoFieldDefaultValueTypeNotSpecified
     }
 }
