@@ -344,6 +344,32 @@ Namespace Sample
             aParameterStub.Methods = lMethods
         End Sub
 
+        ''' <summary>
+        ''' A method of a test plan (a method definition of a parameter definition, 011's
+        ''' AssignObjectEventHandler) as a new stub under the sample's parameter: the item's nodes, else
+        ''' those of the parameter stub of aParameters it belongs to, else the parameter last added. Added
+        ''' by hand when the item is, unless its parameter's state comes from the project.
+        ''' </summary>
+        Public Function MapTestPlanItemToStub(aRndvSc As SampleSequenceRecord, aTestPlanItem As ITestPlanItem, aParameterState As ThreeState, aUserId As Decimal?, aParameters As List(Of ParameterStub)) As MethodStub
+            Dim lPp = aTestPlanItem.ParameterProfileId.Value, lPr = aTestPlanItem.ParameterDefinitionId.Value
+            Dim lParameterStub = aParameters?.LastOrDefault(Function(x) x.Parameter = lPr)
+            Dim lGroupNode = If(aTestPlanItem.ParameterGroupNode, lParameterStub?.ParameterGroupNode)
+            Dim lNode = If(aTestPlanItem.ParameterNode, lParameterStub?.ParameterNode)
+            Dim lMatches As Func(Of RndvScPa, Boolean) = Function(x) x.SC = aRndvSc.SC AndAlso x.PG = lPp AndAlso x.PA = lPr AndAlso
+                (Not lGroupNode.HasValue OrElse x.PGNODE = lGroupNode.Value) AndAlso (Not lNode.HasValue OrElse x.PANODE = lNode.Value)
+            Dim lParameter = Session.Context.RndvScPa.Local.Where(lMatches).Concat(Session.Context.RndvScPa.Where(Function(x) x.SC = aRndvSc.SC AndAlso x.PG = lPp AndAlso x.PA = lPr).AsEnumerable().Where(lMatches)).
+                OrderByDescending(Function(x) x.PGNODE).ThenByDescending(Function(x) x.PANODE).FirstOrDefault()
+            If lParameter Is Nothing Then Throw New BusinessException(GetTranslatedException("ParameterNotFound"))
+            Dim lLink = Session.Context.RndvPrMt.Where(Function(x) x.PR = lPr AndAlso x.VERSION = lParameter.PR_VERSION AndAlso x.MT = aTestPlanItem.MethodDefinitionId.Value AndAlso
+                                                          x.SEQ = If(aTestPlanItem.MethodDefinitionSeq, x.SEQ)).FirstOrDefault()
+            Dim lStub = CreateMethodStub(New ParameterStubBase With {.SampleId = aRndvSc.SC, .ParameterGroup = lParameter.PG, .ParameterGroupNode = lParameter.PGNODE},
+                                         lParameter.PA, lParameter.PANODE, lLink, aTestPlanItem.MethodDefinitionId.Value, aTestPlanItem.Version, ModifyFlag.Insert)
+            lStub.AssignedBy = If(aUserId.HasValue, aUserId, lStub.AssignedBy)
+            lStub.ManuallyAdded = If(aParameterState <> ThreeState.FromProject AndAlso aTestPlanItem.AssignmentState = ThreeState.Yes, NullableBool.True, NullableBool.False)
+            lStub.ParentModifyable = lParameter.ALLOW_MODIFY = AllowModify.Yes AndAlso New SampleParameters(Session).IsParentModifiable(lParameter)
+            Return lStub
+        End Function
+
         Public Sub CreateMethodDetails(aMethodFullDTO As MethodFullDTO) Implements ISampleParameterMethods.CreateMethodDetails
             MethodCells.CreateMethodCells(aMethodFullDTO)
         End Sub

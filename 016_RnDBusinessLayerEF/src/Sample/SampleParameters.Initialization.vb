@@ -86,6 +86,36 @@ Namespace Sample
         End Function
 
         ''' <summary>
+        ''' A parameter of a test plan (a parameter definition of a profile, 011's AssignObjectEventHandler)
+        ''' as a new stub under the sample's group of that profile: the item's group node, else the group
+        ''' of the profile and context last added. Added by hand when the item is, unless its profile
+        ''' comes from the project.
+        ''' </summary>
+        Public Function MapTestPlanItemToStub(aRndvSc As SampleSequenceRecord, aTestPlanItem As Global.RnD.Common.Interfaces.ITestPlanItem, aProfileState As ThreeState, aUserId As Decimal?) As ParameterStub
+            Dim lPp = aTestPlanItem.ParameterProfileId.Value, lContext = If(aTestPlanItem.Context, 0D)
+            Dim lGroups As Func(Of RndvScPg, Boolean) = Function(x) x.SC = aRndvSc.SC AndAlso x.PG = lPp AndAlso If(aTestPlanItem.ParameterGroupNode.HasValue, x.PGNODE = aTestPlanItem.ParameterGroupNode.Value,
+                If(x.CONTEXT, 0D) = lContext AndAlso x.CONTEXT_KEY1 = aTestPlanItem.ContextKey1 AndAlso x.CONTEXT_KEY2 = aTestPlanItem.ContextKey2 AndAlso x.CONTEXT_KEY3 = aTestPlanItem.ContextKey3 AndAlso
+                x.CONTEXT_KEY4 = aTestPlanItem.ContextKey4 AndAlso x.CONTEXT_KEY5 = aTestPlanItem.ContextKey5)
+            Dim lGroup = Session.Context.RndvScPg.Local.Where(lGroups).Concat(Session.Context.RndvScPg.Where(Function(x) x.SC = aRndvSc.SC AndAlso x.PG = lPp).AsEnumerable().Where(lGroups)).
+                OrderByDescending(Function(x) x.PGNODE).FirstOrDefault()
+            If lGroup Is Nothing Then
+                Throw New BusinessException(String.Format(GetTranslatedException("ParameterGroupNotFound"), lPp))
+            End If
+            Dim lGroupStub As New ParameterStubBase With {
+                .SampleId = aRndvSc.SC, .ParameterGroup = lGroup.PG, .ParameterGroupNode = lGroup.PGNODE, .ParameterProfileVersion = lGroup.PP_VERSION,
+                .Context = lGroup.CONTEXT, .ContextKey1 = lGroup.CONTEXT_KEY1, .ContextKey2 = lGroup.CONTEXT_KEY2, .ContextKey3 = lGroup.CONTEXT_KEY3,
+                .ContextKey4 = lGroup.CONTEXT_KEY4, .ContextKey5 = lGroup.CONTEXT_KEY5, .ReferenceDate = aRndvSc.SAMPLING_DATE,
+                .Template = aRndvSc.ST, .TemplateVersion = aRndvSc.ST_VERSION}
+            Dim lStub = InitParameter(lGroupStub, aTestPlanItem.ParameterDefinitionId, aTestPlanItem.Version, aTestPlanItem.ParameterDefinitionSeq).Single()
+            lStub.ModifyFlag = ModifyFlag.Insert
+            lStub.Position = CInt(If(aTestPlanItem.ParameterDefinitionPosition, 0D))
+            lStub.AssignedBy = If(aUserId.HasValue, aUserId, lStub.AssignedBy)
+            lStub.ManuallyAdded = If(aProfileState <> ThreeState.FromProject AndAlso aTestPlanItem.AssignmentState = ThreeState.Yes, NullableBool.True, NullableBool.False)
+            lStub.ParentModifyable = IsParentModifiable(New RndvScPa With {.SC = lGroup.SC, .PG = lGroup.PG, .PGNODE = lGroup.PGNODE})
+            Return lStub
+        End Function
+
+        ''' <summary>
         ''' Stores a new parameter of the sample (its node number is set by the save) and logs it.
         ''' </summary>
         Private Function AddParameter(aParameter As ParameterStub, aEvent As EventType) As ParameterFullDTO
