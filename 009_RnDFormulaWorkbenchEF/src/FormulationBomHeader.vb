@@ -12,7 +12,7 @@ Public Class FormulationBomHeader : Inherits BusinessObject : Implements IFormul
         MyBase.New(aSession)
     End Sub
 
-	Public Function GetFormulationBomHeaderEntity(aRequest As Decimal) As RndvFmBomHeader
+	Public Function GetFormulationBomHeaderEntity(aRequest As Decimal) As RndvFmBomHeader Implements IFormulationBomHeader.GetFormulationBomHeaderEntity
         ' Find checks entities already tracked by this context before querying, so a header added
         ' by Save and not yet committed is found here too.
         Return Session.Context.RndvFmBomHeader.Find(aRequest)
@@ -44,7 +44,7 @@ Public Class FormulationBomHeader : Inherits BusinessObject : Implements IFormul
         End If
     End Sub
 
-    Function CopyBomHeader(aSourceRequestId As Decimal, aDestinationRequestId As Decimal) As FormulationBomHeaderDTO
+    Function CopyBomHeader(aSourceRequestId As Decimal, aDestinationRequestId As Decimal) As FormulationBomHeaderDTO Implements IFormulationBomHeader.CopyBomHeader
         Dim sourceBomHeaderDTO = GetFormulationBomHeader(aSourceRequestId)
         Dim copiedHeader As FormulationBomHeaderDTO = Nothing
 

@@ -32,7 +32,7 @@ Partial Public Class FormulationPrices
 
     Protected Overrides Property ObjectTypeAbbreviation As String = EnumExtensions.GetDescription(ObjectType.FormulationPrice)
 
-    Public Shadows ReadOnly Property PlantLoType As Decimal
+    Public Shadows ReadOnly Property PlantLoType As Decimal Implements IFormulationPrices.PlantLoType
         Get
             If mPlantLoType = -1 Then mPlantLoType = Session.Context.RndvLoType.Where(Function(lLoType) lLoType.DESCRIPTION = cPlant).Select(Function(lLoType) lLoType.LO_TYPE).FirstOrDefault()
             Return mPlantLoType
@@ -58,7 +58,7 @@ Partial Public Class FormulationPrices
     ''' <param name="aMaterial"></param>
     ''' <param name="aSelectedItemsList"></param>
     ''' <returns></returns>
-    Public Function LoadPricesForSpecs(aMaterial As MaterialWithChildsDTO, aSelectedItemsList As List(Of PriceHeaderDTO)) As List(Of List(Of FormulationPriceDTO))
+    Public Function LoadPricesForSpecs(aMaterial As MaterialWithChildsDTO, aSelectedItemsList As List(Of PriceHeaderDTO)) As List(Of List(Of FormulationPriceDTO)) Implements IFormulationPrices.LoadPricesForSpecs
         ' The result holds one list per selected header, in the same order as
         ' aSelectedItemsList.
         Dim lFinalObject As New List(Of List(Of FormulationPriceDTO))
@@ -423,7 +423,7 @@ Partial Public Class FormulationPrices
     ''' <param name="aPricesFromDb">If passed value is null, then an empty list is returned.</param>
     ''' <returns></returns>
     Public Function MapMaterialPrices(aMaterialDTO As FormulationMaterialDTO,
-                                  aPricesFromDb As List(Of RndvFmMatPrice)) As List(Of FormulationPriceDTO)
+                                  aPricesFromDb As List(Of RndvFmMatPrice)) As List(Of FormulationPriceDTO) Implements IFormulationPrices.MapMaterialPrices
 
         Dim lFinalList As New List(Of FormulationPriceDTO)
 
@@ -477,7 +477,7 @@ Partial Public Class FormulationPrices
         Return lFinalList
     End Function
 
-    Public Function DoComputations(aMaterialuniqueId As Decimal, aColumnIdentifier As String, aRq As RequestFullDTO) As List(Of FormulationPriceCalculationResultDTO)
+    Public Function DoComputations(aMaterialuniqueId As Decimal, aColumnIdentifier As String, aRq As RequestFullDTO) As List(Of FormulationPriceCalculationResultDTO) Implements IFormulationPrices.DoComputations
         Dim lResultList As New List(Of FormulationPriceCalculationResultDTO)
 
         If aColumnIdentifier.StartsWith("Prices") Then

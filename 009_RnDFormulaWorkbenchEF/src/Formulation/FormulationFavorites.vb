@@ -69,7 +69,7 @@ Namespace Formulation
         ''' RT and RT_VERSION are read with Value, so a request without either throws. Existing
         ''' favourites are neither checked nor removed, so each call adds the template set again.
         ''' </summary>
-        Public Sub CopyDefaultFavoritesToFormulationFavorites(aRequestId As Decimal)
+        Public Sub CopyDefaultFavoritesToFormulationFavorites(aRequestId As Decimal) Implements IFormulationFavorites.CopyDefaultFavoritesToFormulationFavorites
             Dim lParentRequest = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
             Dim lRT = lParentRequest.RT
             Dim lRTVersion = lParentRequest.RT_VERSION

@@ -70,7 +70,7 @@ Partial Public Class FormulationMaterials
 
 #Region "Gets"
 
-    Public Sub LoadAllDataPartial(aRequestId As Decimal, aMaterials As List(Of FormulationMaterialDTO), aFormulationBomHeader As FormulationBomHeaderDTO, Optional aCurrentLayout As FormulationLayoutDTO = Nothing)
+    Public Sub LoadAllDataPartial(aRequestId As Decimal, aMaterials As List(Of FormulationMaterialDTO), aFormulationBomHeader As FormulationBomHeaderDTO, Optional aCurrentLayout As FormulationLayoutDTO = Nothing) Implements IFormulationMaterials.LoadAllDataPartial
         Dim lCurrentLayout As FormulationLayoutDTO = aCurrentLayout
 
         If lCurrentLayout Is Nothing Then

@@ -148,7 +148,7 @@ Namespace Formulation
         End Sub
 
         <BaseLicense()>
-        Public Function TriggerCalculations(aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = CalculationsFor.All, Optional aIncludeCalculatedParameters As Boolean = True, Optional aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO Implements ICalculations.TriggerCalculations
+        Public Function TriggerCalculations(aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = CalculationsFor.All, Optional aIncludeCalculatedParameters As Boolean = True, Optional aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO Implements IFormulationMaterials.TriggerCalculations
             Dim lResults As New FwbCalculationsResultsDTO
             Dim lMaterial As FormulationMaterialDTO = aRequest.FormulaWorkbench?.FormulationMaterial
             SetQuantityCalculatorRecursively(lMaterial)
@@ -192,7 +192,7 @@ Namespace Formulation
             Return lResults
         End Function
 
-        Public Function ComputeCalculatedParameters(aRequest As RequestFullDTO) As List(Of FwbCalculationResultDTO)
+        Public Function ComputeCalculatedParameters(aRequest As RequestFullDTO) As List(Of FwbCalculationResultDTO) Implements IFormulationMaterials.ComputeCalculatedParameters
             Dim lFormulationMaterial = aRequest?.FormulaWorkbench?.FormulationMaterial
             ' Returns Nothing when the request or its formulation material is missing, or while
             ' calculations are switched off through DisableCalculations.

@@ -171,7 +171,7 @@ Namespace Formulation
         ''' Removes the material's dependent rows from the context, and they are deleted when the
         ''' context is saved.
         ''' </summary>
-        Public Sub RemoveAllChildEntities(aMaterial As RndvFmMat)
+        Public Sub RemoveAllChildEntities(aMaterial As RndvFmMat) Implements IFormulationMaterials.RemoveAllChildEntities
             Session.Context.RndvFmMatAu.RemoveRange(aMaterial.RndvFmMatAu)
             Session.Context.RndvFmMatPrice.RemoveRange(aMaterial.RndvFmMatPrice)
             Session.Context.RndvFmRolledupComp.RemoveRange(aMaterial.RndvFmRolledupComp)

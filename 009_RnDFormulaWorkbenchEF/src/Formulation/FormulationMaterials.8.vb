@@ -25,7 +25,7 @@ Partial Public Class FormulationMaterials
     ''' prices into aMaterialToSynchronize wherever a node shares its MaterialValue. When several
     ''' nodes match, the last one visited wins.
     ''' </summary>
-    Public Sub SynchronizeMaterialDefinitions(aReferenceMaterial As FormulationMaterialDTO, aMaterialToSynchronize As FormulationMaterialDTO, aFormulationBomHeader As FormulationBomHeaderDTO)
+    Public Sub SynchronizeMaterialDefinitions(aReferenceMaterial As FormulationMaterialDTO, aMaterialToSynchronize As FormulationMaterialDTO, aFormulationBomHeader As FormulationBomHeaderDTO) Implements IFormulationMaterials.SynchronizeMaterialDefinitions
         ' The UniqueID check stops a material from copying from itself when it is also part of the
         ' reference tree.
         If aReferenceMaterial.MaterialValue = aMaterialToSynchronize.MaterialValue AndAlso aReferenceMaterial.MaterialUniqueID <> aMaterialToSynchronize.MaterialUniqueID Then
@@ -131,7 +131,7 @@ Partial Public Class FormulationMaterials
             }
     End Function
 
-    Public Sub ResequenceOrder(aMaterial As FormulationMaterialDTO)
+    Public Sub ResequenceOrder(aMaterial As FormulationMaterialDTO) Implements IFormulationMaterials.ResequenceOrder
         ' Only a top-level material is forced to order 0. Nested roots keep their order.
         If aMaterial.Parent = 0 Then
             aMaterial.Order = 0
