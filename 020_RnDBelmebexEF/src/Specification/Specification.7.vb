@@ -86,7 +86,7 @@ Partial Public Class Specification
     End Sub
 #End Region
 
-    Public Function GetSpecificationTypes() As List(Of SpecificationTypeDTO) Implements ISpecificationReadOnly.GetSpecificationTypes
+    Public Function GetSpecificationTypes() As List(Of SpecificationTypeDTO) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecificationTypes
         Dim lResult = New List(Of SpecificationTypeDTO)
         ' Only active types are returned, ordered by STYPE_VALUE.
         For Each lStype In Session.Context.RndvStype.Where(Function(x) x.ACTIVE = 1).OrderBy(Function(x) x.STYPE_VALUE).ToList
@@ -103,7 +103,7 @@ Partial Public Class Specification
         Return lSpecifications
     End Function
 
-    Public Function GetSpecificationsFiltered(aODataQueryOptions As ODataQueryOptions(Of SpecificationDescribedKeysDTO)) As ODataResult(Of SpecificationDescribedKeysDTO) Implements ISpecificationReadOnly.GetSpecificationsFiltered
+    Public Function GetSpecificationsFiltered(aODataQueryOptions As ODataQueryOptions(Of SpecificationDescribedKeysDTO)) As ODataResult(Of SpecificationDescribedKeysDTO) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecificationsFiltered
         Dim lQueryParams = GetProcedureArguments(aODataQueryOptions)
         Dim lDBResult = Session.Context.RndprGetSpecificationsWithVersionFiltered(lQueryParams.Filter, True, lQueryParams.SearchInStatusDescription, lQueryParams.DbPref, lQueryParams.Top, lQueryParams.Skip).ToList()
         Dim lFullResult = lDBResult.Select(Function(x) New SpecificationDescribedKeysDTO With {.ID = x.SP, .Version = x.SP_VERSION, .SpecificationValue = x.SP_VALUE, .Description = x.DESCRIPTION_MAIN, .SpecificationStatus = x.SS_DESC, .SpecificationStatusColor = x.SS_COLOR}).ToList()
@@ -114,7 +114,7 @@ Partial Public Class Specification
         Return New ODataResult(Of SpecificationDescribedKeysDTO) With {.Count = lCount, .Results = lFullResult}
     End Function
 
-    Public Function GetSpecificationsWithVersionFiltered(aODataQueryOptions As ODataQueryOptions(Of SpecificationDescribedKeysDTO)) As ODataResult(Of SpecificationDescribedKeysDTO) Implements ISpecificationReadOnly.GetSpecificationsWithVersionFiltered
+    Public Function GetSpecificationsWithVersionFiltered(aODataQueryOptions As ODataQueryOptions(Of SpecificationDescribedKeysDTO)) As ODataResult(Of SpecificationDescribedKeysDTO) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecificationsWithVersionFiltered
         Dim lQueryParams = GetProcedureArguments(aODataQueryOptions)
         Dim lDBResult = Session.Context.RndprGetSpecificationsWithVersionFiltered(lQueryParams.Filter, False, lQueryParams.SearchInStatusDescription, lQueryParams.DbPref, lQueryParams.Top, lQueryParams.Skip).ToList()
         Dim lFullResult = lDBResult.Select(Function(x) New SpecificationDescribedKeysDTO With {.ID = x.SP, .Version = x.SP_VERSION, .SpecificationValue = x.SP_VALUE, .Description = x.DESCRIPTION_MAIN, .MaterialBaseUnit = x.BASE_UOM, .SpecificationStatus = x.SS_DESC, .SpecificationStatusColor = x.SS_COLOR}).ToList

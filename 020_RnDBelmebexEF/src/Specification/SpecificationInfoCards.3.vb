@@ -98,7 +98,7 @@ Partial Public Class SpecificationInfoCards
                 ' been flagged.
                 lEventCreated = Me.UpdateInfoField(lInfoField, aParentId, aParentVersion, aInfoCardId, aInfoCardNode, lInfoField.InfoFieldNodeNumber.Value) OrElse lEventCreated
 
-                Dim lInfoFieldForUpdate As SpecificationInfoItemRecord = lExistingInfoFields.Where(Function(x) x.IINODE = lInfoField.InfoFieldNodeNumber AndAlso x.II = lInfoField.ID AndAlso x.IIVRSN = lInfoField.VersionNumber).FirstOrDefault
+                Dim lInfoFieldForUpdate As SpecificationInfoItemRecord = lExistingInfoFields.Where(Function(x) x.IINODE = lInfoField.InfoFieldNodeNumber AndAlso x.II = lInfoField.ID AndAlso x.IE_VERSION = lInfoField.ObjectVersion).FirstOrDefault
                 If lInfoFieldForUpdate IsNot Nothing Then
                     lInfoFieldStubsForUpdate.Add(lInfoFieldForUpdate)
                 End If

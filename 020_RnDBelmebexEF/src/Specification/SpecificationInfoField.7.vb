@@ -97,7 +97,7 @@ Namespace Specification
 
                 Dim foundField = aOriginalInfoFields.Where(Function(f) f.ParentVersion = lCompareInfoField.ParentVersion).FirstOrDefault
                 If foundField Is Nothing Then
-                    Dim matchedByCaption = aOriginalInfoFields.Where(Function(f) f.Caption = lCompareInfoField.Caption).ToList
+                    Dim matchedByCaption = aOriginalInfoFields.Where(Function(f) f.DisplayTitle = lCompareInfoField.DisplayTitle).ToList
                     If matchedByCaption IsNot Nothing Then
                         If matchedByCaption.Count = 1 Then
                             lMatchingFields.Add(New KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)(matchedByCaption.First, lCompareInfoField))
@@ -107,7 +107,7 @@ Namespace Specification
 
                         ' Reached when several originals share the caption. The node number picks
                         ' one of them.
-                        Dim matchedByNodeNumberCaption = aOriginalInfoFields.Where(Function(f) f.InfoFieldNodeNumber = lCompareInfoField.InfoFieldNodeNumber AndAlso f.Caption = lCompareInfoField.Caption).FirstOrDefault
+                        Dim matchedByNodeNumberCaption = aOriginalInfoFields.Where(Function(f) f.InfoFieldNodeNumber = lCompareInfoField.InfoFieldNodeNumber AndAlso f.DisplayTitle = lCompareInfoField.DisplayTitle).FirstOrDefault
                         If matchedByNodeNumberCaption IsNot Nothing Then
                             lMatchingFields.Add(New KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)(matchedByNodeNumberCaption, lCompareInfoField))
                             aOriginalInfoFields.Remove(matchedByNodeNumberCaption)
