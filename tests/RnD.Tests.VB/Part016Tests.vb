@@ -3,6 +3,7 @@ Imports RnD.BusinessLayer.EF.Licensing
 Imports RnD.Common.Exceptions
 Imports Xunit
 
+<Collection("LicenseServer")>
 Public Class Part016Tests
 
     ''' <summary>
