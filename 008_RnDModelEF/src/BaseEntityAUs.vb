@@ -25,6 +25,7 @@ Public Class RndvBomItemAu
     Implements IHasParentLanguageEntity
     Implements IEntity, IAuditable
     Implements IHasAuditableEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Private _SP As Decimal
     Public Property SP As Decimal
@@ -221,7 +222,7 @@ Public Class RndvBomItemAu
     End Property
 
     Public Overridable Property RndvBomItem As RndvBomItem
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvBomItemAuLang As ICollection(Of RndvBomItemAuLang)
 
     Public Overrides Function ToString() As String

@@ -20,6 +20,7 @@ Partial Public Class RndvMaterialAu
                IAttributeEntity,
                IHasOverridableLanguageEntity,
                IHasParentLanguageEntity, IEntity, IAuditable, IHasAuditableEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
 #Region "Constructors"
 
@@ -200,7 +201,7 @@ Partial Public Class RndvMaterialAu
 
 #Region "Relations"
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvMaterial As RndvMaterial
     Public Overridable Property RndvMaterialAuLang As ICollection(Of RndvMaterialAuLang)

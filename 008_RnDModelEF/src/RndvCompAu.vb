@@ -7,6 +7,7 @@ Imports RnD.Common.History
 Partial Public Class RndvCompAu
     Inherits BaseEntity
     Implements Common.Interfaces.IFilterableEntity, Common.Interfaces.IHasLocalizableValue, Common.Interfaces.IAttributeEntity, IAuditable, Common.Interfaces.IHasAuditableEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Sub New()
         ' Copies whatever VALUE_COMPUTED holds at construction; later assignments go through its
@@ -154,7 +155,7 @@ Partial Public Class RndvCompAu
     End Property
 
 	Public Overridable Property RndvComp As RndvComp
-	Public Overridable Property RndvAu As RndvAu
+	Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 	Public Overridable Property RndvCompAuLang As ICollection(Of RndvCompAuLang)
  
     Public Overrides Function ToString() As String

@@ -13,6 +13,7 @@ Partial Public Class RndvFrIpAu
     Implements RnD.Common.IEntity
     Implements RnD.Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Public Sub New()
         ' Seeds the snapshot from the computed value. The VALUE_COMPUTED setter keeps the two
@@ -163,7 +164,7 @@ Partial Public Class RndvFrIpAu
 
     Public Overridable Property RndvFrIp As RndvFrIp
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     ''' <summary>
     ''' Kan være fler språk for 1 entitet

@@ -12,7 +12,7 @@ Imports EntityKey = RnD.Model.EF.Attributes.EntityKey
 <Attributes.ObjectType(ObjectType.SpecificationAttribute, 63)>
 <HistoryDetails(GetType(RndvSpAuHsDetails))>
 <HistoryTable(GetType(RndvSpHs))>
-Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IFilterableEntity, IUiSynchronizable, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity, IAuditable, IHasAuditableEntity
+Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IFilterableEntity, IUiSynchronizable, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity, IAuditable, IHasAuditableEntity, IHasAttributeEntity(Of RndvAu)
 
     Public Sub New()
         ' Seeds the cache so VALUE has a starting value in delegate mode before any set.
@@ -205,7 +205,7 @@ Partial Public Class RndvSpAu : Inherits BaseEntity : Implements IEventRules, IF
 
     Public Overridable Property RndvSp As RndvSp
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvSpAuLang As ICollection(Of RndvSpAuLang)
 

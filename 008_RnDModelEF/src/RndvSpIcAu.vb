@@ -11,6 +11,7 @@ Partial Public Class RndvSpIcAu
     Implements IEventRules, IHasLocalizableValue, IAttributeEntity, _
                IEntity, IAuditable, IHasAuditableEntity,
                IHasOverridableLanguageEntity, IHasParentLanguageEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Sub New()
         ' Starts the cache equal to VALUE_COMPUTED. The setter below keeps them in step
@@ -200,7 +201,7 @@ Partial Public Class RndvSpIcAu
 
 #Region "Navigation properties"
 
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
 
     Public Overridable Property RndvSpIcAuLang As ICollection(Of RndvSpIcAuLang)
 

@@ -9,6 +9,7 @@ Imports RnD.Model.EF.Attributes
 Partial Public Class RndvSpIiCompAu
     Inherits BaseEntity
     Implements IEventRules, IFilterableEntity, IComplexAuditableEntity, IHasLocalizableValue, IAttributeEntity, IHasOverridableLanguageEntity, IHasParentLanguageEntity
+    Implements IHasAttributeEntity(Of RndvAu)
 
     Implements IHasAuditableEntity
 
@@ -148,7 +149,7 @@ Partial Public Class RndvSpIiCompAu
         End Get
     End Property
     Public Overridable Property RndvSpIiComp As RndvSpIiComp
-    Public Overridable Property RndvAu As RndvAu
+    Public Overridable Property RndvAu As RndvAu Implements IHasAttributeEntity(Of RndvAu).RndvAu
     Public Overridable Property RndvSpIiCompAuLang As ICollection(Of RndvSpIiCompAuLang)
     <Obsolete>
     Public Overrides Function ToString() As String

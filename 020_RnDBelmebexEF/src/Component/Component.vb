@@ -505,7 +505,7 @@ Namespace Component
         End Sub
 
         Private Sub UpdateAllergens(aNewAllergens As List(Of AllergenDTO), aOldAllergens As List(Of AllergenDTO), aParentId As Decimal?, aParentVersion As Decimal?)
-            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lResult As ComparisonResult = lObjComparer.Compare(aNewAllergens, aOldAllergens)
             If lResult.Differences.Any Then
                 Save(aNewAllergens, aOldAllergens, aParentId, aParentVersion)
@@ -565,7 +565,7 @@ Namespace Component
 
         Private Sub UpdateSynonyms(aNewSynonyms As List(Of SynonymFullDTO), aOldSynonyms As List(Of SynonymFullDTO), aParentId As Decimal?, aParentVersion As Decimal?)
 
-            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lResult As ComparisonResult = lObjComparer.Compare(aNewSynonyms, aOldSynonyms)
             If lResult.Differences.Any Then
                 Save(aNewSynonyms, aOldSynonyms, aParentId, aParentVersion)
@@ -615,7 +615,7 @@ Namespace Component
 
         Private Sub UpdateGroups(aNewGroups As List(Of ComponentGroupDTO), aOldGroups As List(Of ComponentGroupDTO), aParentId As Decimal?, aParentVersion As Decimal?)
 
-            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lResult As ComparisonResult = lObjComparer.Compare(aNewGroups, aOldGroups)
             If lResult.Differences.Any Then
                 Save(aNewGroups, aOldGroups, aParentId, aParentVersion)
@@ -666,7 +666,7 @@ Namespace Component
 
         Private Sub UpdateFunctions(aNewFunctions As List(Of ComponentFunctionDTO), aOldFunctions As List(Of ComponentFunctionDTO), aParentId As Decimal?, aParentVersion As Decimal?)
 
-            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lResult As ComparisonResult = lObjComparer.Compare(aNewFunctions, aOldFunctions)
             If lResult.Differences.Any Then
                 Save(aNewFunctions, aOldFunctions, aParentId, aParentVersion)

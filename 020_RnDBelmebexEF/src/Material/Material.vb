@@ -9,7 +9,6 @@ Imports System.Linq.Expressions
 Imports RnD.BusinessLayer.EF
 Imports RnD.BusinessLayer.EF.Base
 Imports RnD.BusinessLayer.Interfaces.Belmebex.Model
-Imports System.Linq
 Imports KellermanSoftware.CompareNetObjects
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.EF.Unit

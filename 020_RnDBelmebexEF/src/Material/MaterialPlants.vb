@@ -84,7 +84,7 @@ Namespace Material
         End Sub
 
         Friend Sub Update(ByVal aNewPlants As List(Of LocationHeaderDTO), ByVal aOldPlants As List(Of LocationHeaderDTO), ByVal aMaterial As MaterialDTO, Optional aParentObject As IEntity = Nothing) Implements IMaterialPlants.Update
-            Dim lComparer = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lComparer = CompareObjectsUtils.GetObjectComparer()
             ' Save runs only when the lists differ, so an unchanged list writes no audit or
             ' history entries.
             Dim lResult = lComparer.Compare(aNewPlants, aOldPlants)

@@ -128,7 +128,7 @@ Namespace Specification
         ''' <remarks></remarks>
         Private Function UpdateBillOfMaterialItems(aNewBomItems As List(Of BillOfMaterialItemFullDTO),
                                                    aOldBomItems As List(Of BillOfMaterialItemFullDTO)) As Boolean
-            Dim lCompareLogic As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lCompareLogic As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim ret = lCompareLogic.Compare(aNewBomItems, aOldBomItems)
             Dim lWasUpdated As Boolean
 

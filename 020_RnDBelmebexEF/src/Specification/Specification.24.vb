@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports System.Linq
 Imports RnD.BusinessLayer.Interfaces.Belmebex.Specifications
 Imports RnD.BusinessLayer.EF.Specification
 Imports RnD.BusinessLayer.EF.SecurityGroup

@@ -1,5 +1,4 @@
 Option Strict Off
-Imports System.Linq
 Imports RnD.BoDL
 Imports RnD.Common.Enums
 Imports RnD.Common.Exceptions

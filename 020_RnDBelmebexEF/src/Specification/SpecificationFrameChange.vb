@@ -1,7 +1,6 @@
 Imports RnD.BusinessLayer.EF
 Imports RnD.Model.EF
 Imports RnD.Common.Utilities
-Imports System.Linq
 Imports RnD.Common.Enums
 Imports System.ComponentModel
 Imports RnD.Common

@@ -3,7 +3,6 @@
 Imports System
 Imports System.Collections.Generic
 Imports System.ComponentModel.DataAnnotations
-Imports System.Linq
 Imports RnD.Common.Exceptions
 Imports RnD.Common.Extensions
 Imports RnD.BusinessLayer.EF.Base
