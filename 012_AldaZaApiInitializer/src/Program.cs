@@ -26,7 +26,7 @@ namespace AldaZa.ApiInitializer
             // it the kernel cannot read the XML configuration loaded next.
             var kernel = new StandardKernel(new NinjectSettings { LoadExtensions = false }, new Ninject.Extensions.Xml.XmlExtensionModule());
 
-            kernel.Load(AppDomain.CurrentDomain.BaseDirectory + "BusinessLayerIoCSupport/serviceLocatorConfiguration.xml");
+            kernel.Load(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BusinessLayerIoCSupport", "serviceLocatorConfiguration.xml"));
 
             // Ninject matches each ConstructorArgument by parameter name, so these names must
             // match the constructor exactly or resolution fails.
