@@ -14,6 +14,13 @@ namespace System.Messaging
 {
     public enum MessageQueueTransactionType { None = 0, Automatic = 1, Single = 3 }
 
+    // The code calls none of these: Mono's System.ServiceModel (MsmqIntegration) names them in its fields, and a
+    // web application's bin (013) gives it this stand-in, where WCF's client configuration reads every type.
+    public enum AcknowledgeTypes { }
+    public enum Acknowledgment { }
+    public enum MessageType { }
+    public enum MessagePriority { }
+
     public class MessageQueue
     {
         private readonly string mName;

@@ -23,6 +23,10 @@ namespace RALSATO.Helpers.Custom
     /// </summary>
     public class OpcenterBatchHandler : DefaultODataBatchHandler
     {
+        // Mono loses HttpContext.Current after an await and no setting brings it back: the batch's
+        // context flows with its calls and is put back where the batch and its requests read it.
+        private static readonly AsyncLocal<HttpContext> sBatchContext = new AsyncLocal<HttpContext>();
+
         public OpcenterBatchHandler(HttpServer httpServer) : base(httpServer)
         {
         }
@@ -42,6 +46,7 @@ namespace RALSATO.Helpers.Custom
             // may read either one.
             HttpContext.Current.User = principal;
             Thread.CurrentPrincipal = principal;
+            sBatchContext.Value = HttpContext.Current;
 
             return base.ProcessBatchAsync(request, cancellationToken);
         }
@@ -115,6 +120,7 @@ namespace RALSATO.Helpers.Custom
         {
             // The continuation may resume on another thread, so the principal is copied back from
             // the HTTP context.
+            HttpContext.Current = sBatchContext.Value;
             Thread.CurrentPrincipal = HttpContext.Current.User;
             if (requests == null)
             {
@@ -126,6 +132,7 @@ namespace RALSATO.Helpers.Custom
             {
                 foreach (var request in requests)
                 {
+                    HttpContext.Current = sBatchContext.Value;
                     if (request is OperationRequestItem)
                     {
                         var operationRequest = ((OperationRequestItem)request);

@@ -224,7 +224,7 @@ namespace RnD.Security.Helpers
 
         public static string GetBasicAuthParameter(HttpRequestMessage request)
         {
-            string authorization = request.Headers.GetValues("Authorization").FirstOrDefault();
+            string authorization = request.Headers.Contains("Authorization") ? request.Headers.GetValues("Authorization").FirstOrDefault() : null;
             if (authorization == null)
             {
                 return null;
