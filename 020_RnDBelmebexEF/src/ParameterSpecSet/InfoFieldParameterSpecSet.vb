@@ -52,8 +52,8 @@ Namespace ParameterSpecSet
         Private mAttributes As InfoFieldParameterSpecSetAttributes = Nothing
         Private mStandaloneAttributes As RnD.BusinessLayer.EF.Attributes = Nothing
         Private mLayout As RnD.BusinessLayer.EF.Layout.Layout
-        Private mDynamicAttributes As RnD.BusinessLayer.EF.DynamicAttributes = Nothing
-        Private _mUnitPropertyHandler As Unit.UnitPropertyHandler = Nothing
+        Private mDynamicAttributes As RnD.BusinessLayer.EF.Layout.DynamicAttributes = Nothing
+        Private _mUnitPropertyHandler As BusinessLayer.EF.Unit.UnitPropertyHandler = Nothing
 
 #End Region
 
@@ -64,10 +64,10 @@ Namespace ParameterSpecSet
         ''' Created on first use and bound to the session given at construction. The lazy properties
         ''' below follow the same rule.
         ''' </summary>
-        Private ReadOnly Property UnitPropertyHandler As Unit.UnitPropertyHandler
+        Private ReadOnly Property UnitPropertyHandler As BusinessLayer.EF.Unit.UnitPropertyHandler
             Get
                 If _mUnitPropertyHandler Is Nothing Then
-                    _mUnitPropertyHandler = New Unit.UnitPropertyHandler(MyBase.Session)
+                    _mUnitPropertyHandler = New BusinessLayer.EF.Unit.UnitPropertyHandler(MyBase.Session)
                 End If
                 Return _mUnitPropertyHandler
             End Get
@@ -110,10 +110,10 @@ Namespace ParameterSpecSet
             End Get
         End Property
 
-        Private ReadOnly Property DynamicAttributes As RnD.BusinessLayer.EF.DynamicAttributes
+        Private ReadOnly Property DynamicAttributes As RnD.BusinessLayer.EF.Layout.DynamicAttributes
             Get
                 If mDynamicAttributes Is Nothing Then
-                    mDynamicAttributes = New RnD.BusinessLayer.EF.DynamicAttributes(MyBase.Session)
+                    mDynamicAttributes = New RnD.BusinessLayer.EF.Layout.DynamicAttributes(MyBase.Session)
                 End If
                 Return mDynamicAttributes
             End Get

@@ -31,8 +31,8 @@ Namespace Specification
         Private mBomAssembler As RnD.Belmebex.EF.ModelAssemblers.BillOfMaterialAssembler = Nothing
         Private mSpecificationAttributes As SpecificationAttributes = Nothing
         Private mMaterialPlants As MaterialPlants
-        Private mLayout As Layout.Layout
-        Private _mUnitPropertyHandler As Unit.UnitPropertyHandler = Nothing
+        Private mLayout As BusinessLayer.EF.Layout.Layout
+        Private _mUnitPropertyHandler As BusinessLayer.EF.Unit.UnitPropertyHandler = Nothing
 
 #End Region
 
@@ -85,10 +85,10 @@ Namespace Specification
             End Get
         End Property
 
-        Private ReadOnly Property Layout() As Layout.Layout
+        Private ReadOnly Property Layout() As BusinessLayer.EF.Layout.Layout
             Get
                 If mLayout Is Nothing Then
-                    mLayout = New Layout.Layout(Me.Session)
+                    mLayout = New BusinessLayer.EF.Layout.Layout(Me.Session)
                 End If
                 Return mLayout
             End Get
@@ -163,7 +163,7 @@ Namespace Specification
             Return lHeader
         End Function
 
-        Public Function GetEmptyBomItems(ByVal aBomHeader As BillOfMaterialHeaderKeyDTO, aSpecsToGet As List(Of SpecificationKeysDTO)) As List(Of EmptyBomItemResultDTO) Implements IBillOfMaterial.GetEmptyBomItems
+        Public Function GetEmptyBomItems(ByVal aBomHeader As BillOfMaterialHeaderKeyDTO, aSpecsToGet As List(Of BusinessLayer.Interfaces.Belmebex.Model.SpecificationKeysDTO)) As List(Of EmptyBomItemResultDTO) Implements IBillOfMaterial.GetEmptyBomItems
             Dim lEmptyItems As New List(Of EmptyBomItemResultDTO)
             Dim lParentSpecEntity = Me.Session.Context.RndvSp.FindFast(Me.Session.Context, aBomHeader.SP, aBomHeader.SP_Version)
             ' The preference is read once and applied to every component in the request.

@@ -61,7 +61,7 @@ Partial Public Class SpecificationInfoCards
             History.AddHistoryToEntity(lSp, What.InfoCardManuallyAdded.GetDescription(), $"Info Card from Info Profile '{lInformationProfile.SHORT_DESC}' with version {lInformationProfile.VERSION} added manually on ", "InfoCard manually added.")
         Next
 
-        Dim lInfoCardStubs As List(Of KeyValuePair(Of InfoCardStub, IEntity)) = GetInfoProfileStubs(aInitializer.SpecificationId.Value, aInitializer.SpecificationVersion, aInitializer.ShortDescription, aInitializer.Context, lFilteredInfoProfiles)
+        Dim lInfoCardStubs As List(Of KeyValuePair(Of InfoCardStub, RnD.Common.IEntity)) = GetInfoProfileStubs(aInitializer.SpecificationId.Value, aInitializer.SpecificationVersion, aInitializer.ShortDescription, aInitializer.Context, lFilteredInfoProfiles)
 
         Dim lCreatedStubs As IEnumerable(Of InfoCardStub) = InitInfoDetails(lInfoCardStubs, True, lModifyDate, ObjectType.SpecificationInfoCard, aInitializer.SpecificationId.Value, aModifyFlag)
 

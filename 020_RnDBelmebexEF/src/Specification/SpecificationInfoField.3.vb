@@ -19,7 +19,7 @@ Namespace Specification
         ''' Returns every field of the one info card at this node of the given specification
         ''' version; fetching value lists is on unless turned off.
         ''' </summary>
-        Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements IInfoField.GetLazy
+        Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements ISpecificationInfoField.GetLazy
             Dim specContext As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FirstOrDefault(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
             ' The parent type and parent object are set from the found card before any field is
             ' read.
@@ -33,7 +33,7 @@ Namespace Specification
         ''' Returns a single field, chosen by its id, from the info card at this node of the given
         ''' specification version.
         ''' </summary>
-        Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, aInfoFieldId As Decimal) As InfoFieldFullDTO Implements IInfoField.GetLazy
+        Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, aInfoFieldId As Decimal) As InfoFieldFullDTO Implements ISpecificationInfoField.GetLazy
             Dim specContext As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FirstOrDefault(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
             SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.PL_SP_SPECIFICATION
             SpecificationInfoCard.ParentObject = SpecificationInfoCard.GetSpecificationInfoCardParentObject(specContext.SP, specContext.SP_VERSION)

@@ -17,7 +17,7 @@ Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Specification
     Partial Public Class SpecificationInfoField
-        Inherits InfoFieldBase(Of SpecificationInfoCardRecord, SpecificationInfoItemRecord, SpecificationInfoItemLayoutRecord)
+        Inherits BusinessLayer.EF.Base.InfoFieldBase(Of SpecificationInfoCardRecord, SpecificationInfoItemRecord, SpecificationInfoItemLayoutRecord)
         Implements ISpecificationInfoField, IComparable
 
 #Region "External functionality"

@@ -28,6 +28,22 @@ Namespace Specification
         Inherits PPSGInfoFieldBase(Of SpecificationInfoItemRecord, SpecificationInfoItemLayoutRecord, RndvSpIiPpsgAu, RndvSpIiPpsgRow, SpPpsgRowStub)
         Implements ISpecificationPPSG
 
+        Private mParameterSpecSetAssembler As ParameterSpecSetAssembler
+
+        Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection))
+            MyBase.New(aSession)
+        End Sub
+
+        ''' <summary>
+        ''' Created on first use and reused for the life of this instance.
+        ''' </summary>
+        Private ReadOnly Property ParameterSpecSetAssembler As ParameterSpecSetAssembler
+            Get
+                If mParameterSpecSetAssembler Is Nothing Then mParameterSpecSetAssembler = New ParameterSpecSetAssembler()
+                Return mParameterSpecSetAssembler
+            End Get
+        End Property
+
 #Region "Methods"
 
         ''' <summary>
