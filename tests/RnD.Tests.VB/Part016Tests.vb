@@ -1,24 +1,163 @@
+Imports System.Configuration
 Imports System.ServiceModel
+Imports Moq
+Imports RnD.BusinessLayer.EF
+Imports RnD.BusinessLayer.EF.Factory
+Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.EF.Licensing
+Imports RnD.BusinessLayer.EF.MethodDefinition
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces.UserManagement
+Imports RnD.Common
+Imports RnD.Common.Enums
+Imports RnD.Common.Enums.FunctionalAccessRights
 Imports RnD.Common.Exceptions
+Imports RnD.Model.EF
+Imports RnD.SubstitutionSyntax
+Imports Siemens.OpcenterLorriVioLibrary.ConfigSection.UniconnectParsers
 Imports Xunit
 
 <Collection("LicenseServer")>
 Public Class Part016Tests
 
     ''' <summary>
-    ''' The licence check a session makes first: the licence server (here the refusing stand-in,
-    ''' hosted in the test at the address App.config's client endpoint names) grants no server
-    ''' licence, so the grant fails with the business error.
+    ''' The refusing licence stand-in, hosted in the test at the address App.config's client endpoint names.
+    ''' </summary>
+    Private Shared Function HostLicenseServer() As ServiceHost
+        Dim lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
+        lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
+        lHost.Open()
+        Return lHost
+    End Function
+
+    ''' <summary>
+    ''' The licence check a session makes first: the licence server grants no server licence, so
+    ''' the grant fails with the business error.
     ''' </summary>
     <Fact>
     Public Sub TryGrant_WhenTheLicenseServerGrantsNothing_IsRefused()
-        Using lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
-            lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
-            lHost.Open()
+        Using HostLicenseServer()
             Dim lError = Assert.Throws(Of BusinessException)(Sub() LicenseManager.TryGrant("TestDb", "WSDualHttpBinding_IServerLicenseChecker"))
             Assert.Equal("No server license is available!", lError.Message)
         End Using
+    End Sub
+
+    ''' <summary>J16: a session made as the programs make it (connection string from App.config) asks for the server licence first and is refused.</summary>
+    <Fact>
+    Public Sub ASessionFromTheConfiguredConnection_IsRefusedItsServerLicence()
+        Using HostLicenseServer()
+            Dim lError = Assert.Throws(Of BusinessException)(Function() New SessionFactory().Create("OpcenterLorriVio", DatabaseAccessMode.InMove))
+            Assert.Equal("No server license is available!", lError.Message)
+        End Using
+    End Sub
+
+    Private Shared Function Cell(aId As Decimal, aName As String, aValue As Double?, Optional aFormula As String = Nothing) As MethodCellHeaderDTO
+        Return New MethodCellHeaderDTO With {.CellId = aId, .Cell = aName, .ValueF = aValue, .CalculationFormula = aFormula,
+            .CellType = If(aFormula Is Nothing, CellType.SingleLineEditBox, CellType.CalculatedField)}
+    End Function
+
+    ''' <summary>J13: a sample method's calculated cell, evaluated through the business layer's method sheet and 007's evaluator.</summary>
+    <Fact>
+    Public Sub MethodSheetEvaluation_CalculatesTheCellFromTheOtherCells()
+        Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
+            Cell(1, "Mass", 2.5), Cell(2, "Volume", Nothing, "Mass * 4 + Round(0.26, 1)")}}
+        Dim lResult = New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 2)
+        Assert.Equal("Volume", lResult.Cell)
+        Assert.Equal(10.3D, lResult.ValueF)
+    End Sub
+
+    <Fact>
+    Public Sub MethodSheetEvaluation_KeepsTheStoredValuesOfTheOtherCalculatedCells()
+        Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
+            Cell(1, "Mass", 2.5), Cell(2, "Volume", 5, "Mass * 4"), Cell(3, "Density", Nothing, "Mass / Volume")}}
+        Assert.Equal(0.5D, New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 3).ValueF)
+    End Sub
+
+    <Fact>
+    Public Sub MethodSheetEvaluation_GivesNothingForACellThatDoesNotResolve()
+        Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
+            Cell(1, "Mass", Nothing), Cell(2, "Volume", 5, "Mass * 4")}}
+        Assert.Null(New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 2))
+    End Sub
+
+    Private Shared Function TaskKey(aType As String, aId As String, aValue As String, Optional aShortDescription As String = "") As TaskKeyDTO
+        Return New TaskKeyDTO With {.ColumnType = aType, .ColumnID = aId, .ColumnValue = aValue, .ShortDescription = aShortDescription}
+    End Function
+
+    ''' <summary>
+    ''' J14: the values of a task's SQL substitutions, with the context the business layer builds
+    ''' for them (TaskKey.GetSubstitutions): the task's keys and the conversion functions.
+    ''' </summary>
+    <Fact>
+    Public Sub SubstitutionsOfATaskSql_TakeTheTaskKeysAndFunctions()
+        Dim lContext As New SubstitutionEvaluationContext(Nothing) With {.TaskDefinition = New TaskDefinitionFullDTO With {.TaskKeys = New List(Of TaskKeyDTO) From {
+            TaskKey("RndvSt", "ST", "42"), TaskKey("RndvStAu", "21", "Can 5l", "Packaging")}}}
+        lContext.Add(New RnD.Common.SubstitutionSyntax.Conversion.Conversion())
+        Dim lValues = New RnD.BusinessLayer.EF.SubstitutionSyntax.SubstitutionSyntax(Nothing).GetSubstitutionsWithValues(
+            "where ST = {Task.TaskKeys[""RndvSt""][""ST""]} and AU = '{Task.TaskKeys[""RndvStAu""][""Packaging""]}' and X = {VB:Conversion.ToDecimal(""1.5"")}", lContext)
+        Assert.Equal({"42", "Can 5l", "1.5"}, lValues.Select(Function(x) x.Value).ToArray())
+    End Sub
+
+    ''' <summary>A linked attribute key is matched by its short description, the attribute table's own key by its column; the index picks among matches.</summary>
+    <Fact>
+    Public Sub TaskKeysMatchOnShortDescriptionOrColumnAndIndex()
+        Dim lContext As New SubstitutionEvaluationContext(Nothing) With {.TaskDefinition = New TaskDefinitionFullDTO With {.TaskKeys = New List(Of TaskKeyDTO) From {
+            TaskKey("RndvStAu", "21", "a", "Packaging"), TaskKey("RndvAu", "AU", "b", "Packaging"), TaskKey("RndvAu", "AU", "c")}}}
+        Assert.Equal("|b|c|", New Substitutions().Substitute(
+            "{Task.TaskKeys[""RndvStAu""][""21""]}|{Task.TaskKeys[""RndvAu""][""AU""]}|{Task.TaskKeys[""RndvAu""][""AU""][1]}|{Task.TaskKeys[""RndvAu""][""AU""][2]}", lContext))
+    End Sub
+
+    ''' <summary>A customer library's section holding 001's element (see README).</summary>
+    Public Class UniconnectSection
+        Inherits ConfigurationSection
+        <ConfigurationProperty("uniconnectParsers")>
+        Public ReadOnly Property UniconnectParsers As UniconnectParsersElement
+            Get
+                Return CType(Me("uniconnectParsers"), UniconnectParsersElement)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' J15: 001's element and 011's section read from the configuration file. Mono leaves a
+    ''' missing required attribute unset (where .NET refuses the section), so the element gives no value.
+    ''' </summary>
+    <Fact>
+    Public Sub ConfigurationSectionsAreReadFromTheConfigFile()
+        Dim lParsers = CType(ConfigurationManager.GetSection("uniconnect"), UniconnectSection).UniconnectParsers
+        Assert.True(lParsers.SaveUnilinkFiles)
+        Assert.Equal("/var/unilink/", lParsers.UnilinkFileLocation)
+        Assert.Equal("TestEventManager", RnD.EventManager.Configuration.EventManagerConfiguration.Instance.EventManagerName)
+        Assert.False(RnD.EventManager.Configuration.EventManagerConfiguration.Instance.IsHistoryEnabled)
+
+        Dim lWithout = CType(ConfigurationManager.GetSection("uniconnectWithoutSave"), UniconnectSection).UniconnectParsers
+        Assert.True(lWithout.ElementInformation.Properties("saveUnilinkFiles").IsRequired)
+        Assert.Null(lWithout.SaveUnilinkFiles)
+    End Sub
+
+    ''' <summary>A session with licence management on, for a database the server granted nothing.</summary>
+    Private Shared Function UserLicenseAuthorizationOfAnUngrantedDatabase() As UserLicenseAuthorization
+        Dim lSession As New Mock(Of ISession(Of RnDConnection))
+        lSession.SetupGet(Function(s) s.IsLicenseManagementEnabled).Returns(True)
+        lSession.SetupGet(Function(s) s.ConnectionIdentifier).Returns("NotGrantedDb")
+        lSession.SetupGet(Function(s) s.Licenses).Returns(New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.QualityMgtConcurrentClient = 5})
+        lSession.SetupGet(Function(s) s.User).Returns(New Mock(Of IUser)().Object)
+        Return New UserLicenseAuthorization(lSession.Object)
+    End Function
+
+    ''' <summary>J16: a user licence for a licensed module is refused without a server licence for the session's database.</summary>
+    <Fact>
+    Public Sub UserLicence_ForALicensedModuleWithoutAServerLicence_IsRefused()
+        Assert.False(UserLicenseAuthorizationOfAnUngrantedDatabase().TryGrantUserLicense(APPLIC.Quality))
+    End Sub
+
+    <Fact>
+    Public Sub UserLicence_IsNeededOnlyForQualitySpecificationAndFormulationAndNotForExemptFeatures()
+        Dim lAuthorization = UserLicenseAuthorizationOfAnUngrantedDatabase()
+        Assert.True(lAuthorization.TryGrantUserLicense(APPLIC.General))
+        Assert.True(lAuthorization.TryGrantUserLicense(APPLIC.Specification, FEATURE.SpecificationWatchInCalculationsModification))
+        Assert.True(lAuthorization.TryGrantUserLicense(APPLIC.Quality, FEATURE.UsMgt))
+        Assert.False(lAuthorization.TryGrantUserLicense(APPLIC.Quality, FEATURE.FmMgt))
     End Sub
 
 End Class

@@ -39,8 +39,8 @@ Namespace SubstitutionSyntax
     Private Function GetSubstitutionsWithTemplate(aTemplate As String) As List(Of SubstitutionExpression)
       Dim lResult = Substitutions.GetSubstitutions(aTemplate)
       For Each item In lResult
-        ' An undefined type gets no prefix, which gives the bare placeholder form.
-        If item.Type = SubstitutionType.Undefined Then
+        ' An undefined or property type gets no prefix (properties are the unprefixed form), which gives the bare placeholder form.
+        If item.Type = SubstitutionType.Undefined OrElse item.Type = SubstitutionType.Property Then
           ' Doubled braces print as literal braces, so a Template of "Name" becomes "{Name}", and
           ' one with a defined Type becomes "{<type name>:Name}".
           item.Template = String.Format("{{{0}}}", item.Template)

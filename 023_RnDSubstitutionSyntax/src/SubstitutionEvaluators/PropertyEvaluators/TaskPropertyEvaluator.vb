@@ -13,7 +13,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
 
         Private mTaskPropertyMap As Dictionary(Of String, Func(Of TaskDefinitionFullDTO, String, ISubstitutionContextFactory, Object))
 
-        Public ReadOnly SingleKeyIdentifiers() As ObjectType
+        Public ReadOnly SingleKeyIdentifiers() As ObjectType = {ObjectType.Attribute, ObjectType.InfoFieldDefinition, ObjectType.LocationType}
 
         Public Overrides Function EvaluateObject(ByVal aContext As Object, ByVal aPropertyName As String, ByVal aTemplate As String, ByVal aSubsContextFactory As ISubstitutionContextFactory) As Object
             Return GetPropertyValue(Of TaskDefinitionFullDTO)(aContext, aPropertyName, TaskPropertyMap, aTemplate, aSubsContextFactory)
