@@ -62,7 +62,7 @@ Namespace UOW
     ''' aIsGsmSession are passed through unchanged; when omitted they are Nothing and False.
     ''' </summary>
     Public Sub New(aConnectionString As String, aTimeZone As TimeZone.TimeZoneId, Optional aSourceConnection As String = Nothing, Optional aIsGsmSession As Boolean = False)
-      mSession = New Session(aConnectionString, DatabaseAccessMode.User, aTimeZone, aSourceConnection:=aSourceConnection, aIsGsmSession:=aIsGsmSession)
+      mSession = New Session(aConnectionString, DatabaseAccessMode.User, aTimeZone, aSourceConnectionName:=aSourceConnection, aIsGsmSession:=aIsGsmSession)
       ' Read once here. Every repository below is built on this field, and nothing in this class
       ' assigns it again, so they all share the session's context.
       mContext = mSession.Context
