@@ -9,6 +9,7 @@ Imports RnD.BusinessLayer.EF.MethodDefinition
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.UserManagement
 Imports RnD.Common
+Imports RnD.Common.Model
 Imports RnD.Common.Enums
 Imports RnD.Common.Enums.FunctionalAccessRights
 Imports RnD.Common.Exceptions
@@ -133,6 +134,35 @@ Public Class Part016Tests
         Dim lWithout = CType(ConfigurationManager.GetSection("uniconnectWithoutSave"), UniconnectSection).UniconnectParsers
         Assert.True(lWithout.ElementInformation.Properties("saveUnilinkFiles").IsRequired)
         Assert.Null(lWithout.SaveUnilinkFiles)
+    End Sub
+
+    ''' <summary>
+    ''' The EXFN section as the business layer uses it: the command of the response's type names the
+    ''' instance (the configured host when the response names none), the token is asked of the
+    ''' configured authorization server first; a type with no command is not sent.
+    ''' </summary>
+    <Fact>
+    Public Sub EXFNResponse_IsPostedWithItsTokenToTheCommandOfItsType()
+        Dim lReceived As New List(Of String)
+        Using lListener As New Net.HttpListener()
+            lListener.Prefixes.Add("http://localhost:18744/")
+            lListener.Start()
+            Dim lServer = Threading.Tasks.Task.Run(Sub()
+                                       For Each lAnswer In {"{""access_token"":""T1""}", ""}
+                                           Dim lContext = lListener.GetContext()
+                                           Using lReader As New IO.StreamReader(lContext.Request.InputStream)
+                                               lReceived.Add(lContext.Request.Url.AbsolutePath & " " & lReader.ReadToEnd())
+                                           End Using
+                                           Dim lBytes = Text.Encoding.UTF8.GetBytes(lAnswer)
+                                           lContext.Response.OutputStream.Write(lBytes, 0, lBytes.Length)
+                                           lContext.Response.Close()
+                                       Next
+                                   End Sub)
+            Assert.True(RnD.BusinessLayer.EF.Integration.Integration.SendEXFNResponse(New IntegrationResponseObject("{""a"":1}", Nothing, Guid.NewGuid()) With {.ResponseType = "Sample"}))
+            lServer.Wait()
+        End Using
+        Assert.Equal({"/token grant_type=client_credentials", "/exfn {""a"":1}"}, lReceived)
+        Assert.False(RnD.BusinessLayer.EF.Integration.Integration.SendEXFNResponse(New IntegrationResponseObject("{}", Nothing, Guid.NewGuid()) With {.ResponseType = "Other"}))
     End Sub
 
     ''' <summary>A session with licence management on, for a database the server granted nothing.</summary>
