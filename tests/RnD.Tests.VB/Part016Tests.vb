@@ -166,13 +166,19 @@ Public Class Part016Tests
     End Sub
 
     ''' <summary>A session with licence management on, for a database the server granted nothing.</summary>
-    Private Shared Function UserLicenseAuthorizationOfAnUngrantedDatabase() As UserLicenseAuthorization
+    Private Shared Function UserLicenseAuthorizationOf(aLicenses As RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses, Optional aNamedUser As NullableBool = NullableBool.Null) As UserLicenseAuthorization
+        Dim lUser As New Mock(Of IUser)
+        lUser.Setup(Function(u) u.GetHeader(It.IsAny(Of Decimal))).Returns(New UserFullDTO With {.NamedUser = aNamedUser})
         Dim lSession As New Mock(Of ISession(Of RnDConnection))
         lSession.SetupGet(Function(s) s.IsLicenseManagementEnabled).Returns(True)
         lSession.SetupGet(Function(s) s.ConnectionIdentifier).Returns("NotGrantedDb")
-        lSession.SetupGet(Function(s) s.Licenses).Returns(New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.QualityMgtConcurrentClient = 5})
-        lSession.SetupGet(Function(s) s.User).Returns(New Mock(Of IUser)().Object)
+        lSession.SetupGet(Function(s) s.Licenses).Returns(aLicenses)
+        lSession.SetupGet(Function(s) s.User).Returns(lUser.Object)
         Return New UserLicenseAuthorization(lSession.Object)
+    End Function
+
+    Private Shared Function UserLicenseAuthorizationOfAnUngrantedDatabase() As UserLicenseAuthorization
+        Return UserLicenseAuthorizationOf(New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.QualityMgtConcurrentClient = 5})
     End Function
 
     ''' <summary>J16: a user licence for a licensed module is refused without a server licence for the session's database.</summary>
@@ -188,6 +194,16 @@ Public Class Part016Tests
         Assert.True(lAuthorization.TryGrantUserLicense(APPLIC.Specification, FEATURE.SpecificationWatchInCalculationsModification))
         Assert.True(lAuthorization.TryGrantUserLicense(APPLIC.Quality, FEATURE.UsMgt))
         Assert.False(lAuthorization.TryGrantUserLicense(APPLIC.Quality, FEATURE.FmMgt))
+    End Sub
+
+    ''' <summary>A pool with the only seats decides named or concurrent; with both, the user's NamedUser flag (messages untranslated: no resources).</summary>
+    <Fact>
+    Public Sub UserLicenceMessage_NamesTheLicenceTypeThePoolsOrTheUserRequire()
+        Assert.Equal("UnauthorizedNoConcurrentLicense", UserLicenseAuthorizationOfAnUngrantedDatabase().GetUserLicenseMessage(APPLIC.Quality))
+        Assert.Equal("UnauthorizedNoUserLicense", UserLicenseAuthorizationOf(New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.SpecificationMgtNamedUser = 5}).GetUserLicenseMessage(APPLIC.Specification))
+        Dim lBothPools As New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.FormulaMgtConcurrentClient = 5, .FormulaMgtNamedUser = 5}
+        Assert.Equal("UnauthorizedNoUserLicense", UserLicenseAuthorizationOf(lBothPools, NullableBool.True).GetUserLicenseMessage(APPLIC.Formulation))
+        Assert.Equal("UnauthorizedNoConcurrentLicense", UserLicenseAuthorizationOf(lBothPools).GetUserLicenseMessage(APPLIC.Formulation))
     End Sub
 
 End Class
