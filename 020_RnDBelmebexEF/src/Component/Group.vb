@@ -111,7 +111,7 @@ Namespace Component
         ''' <summary>
         ''' Returns Nothing when no group has this ID.
         ''' </summary>
-        Public Function GetFull(ByVal id As Decimal) As ComponentGroupDTO
+        Public Function GetFull(ByVal id As Decimal) As ComponentGroupDTO Implements IGroup.GetFull
 
             Dim lGroup = Session.Context.RndvGr.FindFast(Session.Context, id)
             If lGroup IsNot Nothing Then

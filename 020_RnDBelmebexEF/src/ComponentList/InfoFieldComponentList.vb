@@ -42,7 +42,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
     ''' Returns a component list carrying only the layout, its version and its details, taken from
     ''' the info field's layout link.
     ''' </summary>
-    Public Function GetHeader(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As ComponentListFullDTO
+    Public Function GetHeader(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As ComponentListFullDTO Implements IInfoFieldComponentList.GetHeader
         Dim vInfoFieldLayoutDTO As ComponentListFullDTO
         Dim componentList As New ComponentListFullDTO
         Dim infoFieldLy As Model.EF.RndvIeLy = Session.Context.RndvIeLy.SingleOrDefault(Function(lIeLy) lIeLy.IE = aInfoFieldId AndAlso lIeLy.VERSION = aInfoFieldVersion)
@@ -59,7 +59,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
         Return vInfoFieldLayoutDTO
     End Function
 
-    Public Function GetLayoutDetailsOfComponentInfoField(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO)
+    Public Function GetLayoutDetailsOfComponentInfoField(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO) Implements IInfoFieldComponentList.GetLayoutDetailsOfComponentInfoField
         ' The requested version is resolved by GetCorrectVersion before the info field is looked
         ' up.
         Dim lIeVersion As Decimal = GetCorrectVersion(Of Model.EF.RndvIe)(aInfoFieldId, aInfoFieldVersion)
@@ -87,7 +87,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
     ''' Keys whose component is not found are skipped. Identifiers are generated afterwards, so one
     ''' is requested for each component actually returned.
     ''' </summary>
-    Function GetComponentsToAdd(ByVal aKeys As List(Of GenericDTOKeys), ByVal aParentComponentId As System.Nullable(Of Decimal), ByVal aParentObjectType As ObjectType) As List(Of ComponentFullDTO)
+    Function GetComponentsToAdd(ByVal aKeys As List(Of GenericDTOKeys), ByVal aParentComponentId As System.Nullable(Of Decimal), ByVal aParentObjectType As ObjectType) As List(Of ComponentFullDTO) Implements IInfoFieldComponentList.GetComponentsToAdd
 
         Dim vComponents As List(Of ComponentFullDTO)
         Dim vComponentsToAdd As New List(Of ComponentFullDTO)
@@ -299,7 +299,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
                                aInfoCard As Decimal,
                                aInfoCardNode As Decimal,
                                aInfoField As Decimal,
-                               aInfoFieldNode As Decimal) As Boolean
+                               aInfoFieldNode As Decimal) As Boolean Implements IInfoFieldComponentList.IsComponentListInfoField
 
         ' True only when the info field exists on that specification version and node and its
         ' display type is a component list.

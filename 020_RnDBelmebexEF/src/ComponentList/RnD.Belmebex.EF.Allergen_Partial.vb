@@ -25,7 +25,7 @@ Namespace ComponentList
         ''' Returns an empty list when the component has no extra allergens. Links for which GetFull
         ''' gives Nothing are left out, so the result can be shorter than the stored rows.
         ''' </summary>
-        Public Function GetAdditionalAllergens(aCompUniqueId As Decimal) As List(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO)
+        Public Function GetAdditionalAllergens(aCompUniqueId As Decimal) As List(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO) Implements BusinessLayer.Interfaces.Belmebex.ComponentList.IComponentAllergens.GetAdditionalAllergens
             Dim lReturn As New List(Of BusinessLayer.Interfaces.Belmebex.Model.AllergenDTO)
             Dim lAllergenEntities = Session.Context.RndvSpIiCompAl.Where(Function(x) x.UNIQUE_ID = aCompUniqueId).ToList
             For Each lAllergenEntity In lAllergenEntities

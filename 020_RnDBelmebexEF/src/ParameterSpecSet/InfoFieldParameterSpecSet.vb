@@ -288,7 +288,7 @@ Namespace ParameterSpecSet
 
 #End Region
         Public Overrides Function GetParametersForSpecsGridOpSide(ByVal aInfoCardId As Decimal, aIcNode As Decimal,
-                                                          ByVal aInfoFieldId As Decimal, ByVal aIiNode As Decimal, ByVal aEntityId As Decimal, Optional ByVal aEntityVersion As Decimal? = Nothing) As System.Linq.IQueryable(Of ParameterPPSGFullDTO)
+                                                          ByVal aInfoFieldId As Decimal, ByVal aIiNode As Decimal, ByVal aEntityId As Decimal, Optional ByVal aEntityVersion As Decimal? = Nothing) As System.Linq.IQueryable(Of ParameterPPSGFullDTO) Implements ISpecificationInfoFieldParameterSpecSet.GetParametersForSpecsGridOpSide
             ' aEntityVersion is optional in the signature but required here: .Value throws
             ' InvalidOperationException when it is Nothing.
             Dim lIeVersion = GetInfoField(aIcNode, aIiNode, aEntityId, aEntityVersion.Value)

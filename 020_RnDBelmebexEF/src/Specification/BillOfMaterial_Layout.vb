@@ -47,7 +47,7 @@ Namespace Specification
         End Function
 
         <Intercept(GetType(ManufacturingLogger))>
-        Public Function GetLayoutsOfBomHeaderItems(aBomHeader As BillOfMaterialHeaderKeyDTO) As List(Of LayoutHeaderDTO)
+        Public Function GetLayoutsOfBomHeaderItems(aBomHeader As BillOfMaterialHeaderKeyDTO) As List(Of LayoutHeaderDTO) Implements IBillOfMaterial.GetLayoutsOfBomHeaderItems
             Dim vInfoField As SpecificationInfoItemRecord = Session.Context.RndvSpIi.FindFast(Session.Context, aBomHeader.SP, aBomHeader.SP_Version, aBomHeader.InfoCard, aBomHeader.InfoCardNodeNumber, aBomHeader.InfoFieldNodeNumber)
             Dim vResult As New List(Of LayoutHeaderDTO)
 
@@ -81,7 +81,7 @@ Namespace Specification
         ''' Get layout detail of BomHeaderItem from the current default layout
         ''' </summary>
         <Intercept(GetType(ManufacturingLogger))>
-        Public Function GetBomItemLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO)
+        Public Function GetBomItemLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO) Implements IBillOfMaterial.GetBomItemLayoutDetailsOfDefaultLayout
             Dim vInfoFieldVersion As Decimal = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
             Dim vInfoField As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, vInfoFieldVersion)
 
@@ -98,7 +98,7 @@ Namespace Specification
         ''' Get layout detail of BomHeader from the current default layout
         ''' </summary>
         <Intercept(GetType(ManufacturingLogger))>
-        Public Function GetBomHeaderLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of BomHeaderLayoutDetailDTO)
+        Public Function GetBomHeaderLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of BomHeaderLayoutDetailDTO) Implements IBillOfMaterial.GetBomHeaderLayoutDetailsOfDefaultLayout
             Dim vInfoFieldVersion As Decimal = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
             Dim vInfoField As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, vInfoFieldVersion)
 

@@ -80,7 +80,7 @@ Public Class ComponentDeclarationConfiguration
     ''' <param name="aSP">Specification Id.</param>
     ''' <param name="aVersion">Specification version.</param>
     ''' <returns>If is relevant for regulatory roll up. </returns>
-    Public Overloads Function IsRelevantToRegulatoryRollUp(ByVal aSP As Decimal, ByVal aVersion As Decimal) As Boolean
+    Public Overloads Function IsRelevantToRegulatoryRollUp(ByVal aSP As Decimal, ByVal aVersion As Decimal) As Boolean Implements IComponentDeclarationConfiguration.IsRelevantToRegulatoryRollUp
         ' This overload only passes the same specification id and version on to the base check.
         Return MyBase.IsRelevantToRegulatoryRollUp(aSP, aVersion)
     End Function

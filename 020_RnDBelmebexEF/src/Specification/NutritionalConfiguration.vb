@@ -73,7 +73,7 @@ Namespace Specification
             End If
         End Function
 
-        Public Shadows Function IsRelevantToRegulatoryRollUp(aSP As Decimal, aVersion As Decimal) As Boolean
+        Public Shadows Function IsRelevantToRegulatoryRollUp(aSP As Decimal, aVersion As Decimal) As Boolean Implements INutritionalConfiguration.IsRelevantToRegulatoryRollUp
             Return MyBase.IsRelevantToRegulatoryRollUp(aSP, aVersion)
         End Function
 

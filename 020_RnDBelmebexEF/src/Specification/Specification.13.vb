@@ -17,7 +17,7 @@ Namespace Specification
 
 #Region "Lifespan"
 
-        Public Function GetApprovalStatuses(ByVal aSpecId As Decimal, ByVal aSpecVersion As Decimal) As List(Of BaseStatusDTO)
+        Public Function GetApprovalStatuses(ByVal aSpecId As Decimal, ByVal aSpecVersion As Decimal) As List(Of BaseStatusDTO) Implements ISpecification.GetApprovalStatuses
             ' The statuses returned are the from-states of lifecycle transitions that require
             ' sign-off. Several such transitions can leave the same status, so Distinct keeps one
             ' entry each.
@@ -71,7 +71,7 @@ Namespace Specification
             Return CreateInternal(lInitializer, aCreationObject, Nothing)
         End Function
 
-        Public Function GetUniqueId(aSpecificationId As Decimal, aSpecificationVersion As Decimal) As Decimal
+        Public Function GetUniqueId(aSpecificationId As Decimal, aSpecificationVersion As Decimal) As Decimal Implements ISpecification.GetUniqueId
             Dim lSpecification = Session.Context.RndvSp.FirstOrDefault(Function(x) x.SP = aSpecificationId AndAlso x.SP_VERSION = aSpecificationVersion)
 
 

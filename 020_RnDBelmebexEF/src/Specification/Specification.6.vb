@@ -17,7 +17,7 @@ Partial Public Class Specification
     Implements ISpecification
 
 
-    Public Function GetAttributeValuesFromBoM(aExplosionItem As BillOfMaterialExplosionItemDTO, ByVal aListOfAttributes As List(Of Decimal)) As List(Of RndvBomItemAu)
+    Public Function GetAttributeValuesFromBoM(aExplosionItem As BillOfMaterialExplosionItemDTO, ByVal aListOfAttributes As List(Of Decimal)) As List(Of RndvBomItemAu) Implements ISpecification.GetAttributeValuesFromBoM
 
         ' The getter is bound to this session and explosion item.
         Dim lBomAttributeGetter = New BillOfMaterialAttributesGetter(Session, aExplosionItem)

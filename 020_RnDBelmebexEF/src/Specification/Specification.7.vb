@@ -72,7 +72,7 @@ Partial Public Class Specification
     End Sub
 
     <TrackBusinessObjectChangesUpdate()>
-    Public Sub UpdateStandardProperties(aNewSpecification As SpecificationFullDTO, aOldSpecification As SpecificationFullDTO)
+    Public Sub UpdateStandardProperties(aNewSpecification As SpecificationFullDTO, aOldSpecification As SpecificationFullDTO) Implements ISpecification.UpdateStandardProperties
         Validate(aNewSpecification, aOldSpecification)
 
 

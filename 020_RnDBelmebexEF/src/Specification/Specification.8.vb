@@ -92,7 +92,7 @@ Partial Public Class Specification
 #End Region
 
 #Region "GetSpecFromBomItem"
-    Public Function GetSpecFromBomItem(aId As Decimal) As SpecificationHeaderDTO
+    Public Function GetSpecFromBomItem(aId As Decimal) As SpecificationHeaderDTO Implements ISpecification.GetSpecFromBomItem
 
         ' An active version wins over any newer inactive one.
         Dim iSpecEntity As RndvSp = Session.Context.RndvSp.Where(Function(s) s.SP.Equals(aId) AndAlso s.ACTIVE = 1).FirstOrDefault()

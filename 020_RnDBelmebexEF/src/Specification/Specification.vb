@@ -369,7 +369,7 @@ Namespace Specification
             End Get
         End Property
 
-        Public Function GetHeader(ByVal aSpecId As Decimal, ByVal aVersion As Decimal) As SpecificationHeaderDTO
+        Public Function GetHeader(ByVal aSpecId As Decimal, ByVal aVersion As Decimal) As SpecificationHeaderDTO Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetHeader
             ' The record is looked up by both id and version before being passed on to build the
             ' header.
             Dim lSpecification As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aSpecId, aVersion)
@@ -379,7 +379,7 @@ Namespace Specification
 
         ''' <summary>Gets the PED from an specification</summary>
         ''' <returns>The date if found or an exception</returns>
-        Public Function GetSpecificationPED(aSpecId As Decimal, ByVal aVersion As Decimal) As DateTimeOffset
+        Public Function GetSpecificationPED(aSpecId As Decimal, ByVal aVersion As Decimal) As DateTimeOffset Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecificationPED
             ' FirstOrDefault on the nullable column gives Nothing both when no row matches and
             ' when the row has no EFFECTIVE_FROM. Both cases throw below.
             Dim lPed As DateTimeOffset? = Session.Context.RndvSp _
@@ -397,7 +397,7 @@ Namespace Specification
         ''' <summary>Gets the full Primary Key for a given spec id lice as 'GPP1960' or as 'GPP1960 v1.1'</summary>
         ''' <param name="aVersion">Optionally a version number  </param>
         ''' <returns>The spec key(Spec ID+ VERSION) if found or nothing</returns>
-        Public Function GetSpecification(aSpecValue As String, Optional aVersion As Decimal? = Nothing) As SpecificationKeysDTO
+        Public Function GetSpecification(aSpecValue As String, Optional aVersion As Decimal? = Nothing) As SpecificationKeysDTO Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecification
             ' A null or empty code returns Nothing without querying the database.
             If String.IsNullOrEmpty(aSpecValue) Then
                 Return Nothing

@@ -112,7 +112,7 @@ Namespace Specification
         Public Shadows Sub UpdateInfoCards(aNewInfoCardDTOs As System.Collections.Generic.List(Of InfoCardFullDTO),
                                            aOldInfoCardDTOs As System.Collections.Generic.List(Of InfoCardFullDTO),
                                            aParentId As System.Nullable(Of Decimal),
-                                           aParent As IHasInfoCards)
+                                           aParent As IHasInfoCards) Implements ISpecificationInfoCards.UpdateInfoCards
 
             Dim lNewInfoCardsDTOsCount As Integer = aNewInfoCardDTOs.Count
             If Not aParentId.HasValue Then

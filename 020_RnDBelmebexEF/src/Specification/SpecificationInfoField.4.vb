@@ -51,7 +51,7 @@ Namespace Specification
         ''' Finds the card by its full key, then the field by id and node within that card; returns
         ''' Nothing when either is missing.
         ''' </summary>
-        Public Function GetComponentListInfoField(aSpecId As Decimal, aVersion As Decimal, aInfoFieldId As Decimal, aInfoFieldNode As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal) As InfoFieldFullDTO
+        Public Function GetComponentListInfoField(aSpecId As Decimal, aVersion As Decimal, aInfoFieldId As Decimal, aInfoFieldNode As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal) As InfoFieldFullDTO Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecificationInfoField.GetComponentListInfoField
             Dim lInfoCard As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, aSpecId, aVersion, aInfoCardId, aInfoCardNode)
             If lInfoCard Is Nothing Then Return Nothing
             Dim lInfoField As SpecificationInfoItemRecord = lInfoCard.RndvSpIis.FirstOrDefault(Function(lField) lField.IINODE = aInfoFieldNode AndAlso lField.II = aInfoFieldId)
@@ -71,7 +71,7 @@ Namespace Specification
         ''' Compares the new field with the old one, saves what differs and writes one edit event
         ''' when anything changed.
         ''' </summary>
-        Friend Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO)
+        Friend Overrides Sub Update(aNewInfoFieldDTO As InfoFieldDTO, aOldInfoFieldDTO As InfoFieldDTO) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecificationInfoField.Update
             Dim lIsAnyPropertyChanged = False
             ' Standard properties are checked first. The bill of material and display-type updates
             ' below still run whatever this returns.
@@ -109,7 +109,7 @@ Namespace Specification
             End If
         End Sub
 
-        Public Sub UpdateInfoFields(aNewInfoFields As IEnumerable(Of InfoFieldDTO), aOldInfoFields As IEnumerable(Of InfoFieldDTO))
+        Public Sub UpdateInfoFields(aNewInfoFields As IEnumerable(Of InfoFieldDTO), aOldInfoFields As IEnumerable(Of InfoFieldDTO)) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecificationInfoField.UpdateInfoFields
             If aNewInfoFields IsNot Nothing AndAlso aOldInfoFields IsNot Nothing Then
                 ' Fields are paired by position, so both lists must be in the same order. Old
                 ' entries beyond the new list's count are ignored, and a shorter old list yields

@@ -101,7 +101,7 @@ Namespace Specification
 #End Region
 
 #Region "Internal functionality"
-        Public Function GetBillOfMaterial(ByVal aSp As Decimal, ByVal aSpVersion As Decimal, ByVal aIc As Decimal, ByVal aIcNode As Decimal, ByVal aIi As Decimal, ByVal aIiNode As Decimal, Optional ByVal aFetchValueList As Boolean = True) As BillOfMaterialFullDTO
+        Public Function GetBillOfMaterial(ByVal aSp As Decimal, ByVal aSpVersion As Decimal, ByVal aIc As Decimal, ByVal aIcNode As Decimal, ByVal aIi As Decimal, ByVal aIiNode As Decimal, Optional ByVal aFetchValueList As Boolean = True) As BillOfMaterialFullDTO Implements ISpecificationInfoField.GetBillOfMaterial
             Dim vBillOfMaterialHeader = BoM.GetBomHeader(aSp, aSpVersion, aIc, aIcNode, aIi, aIiNode)
             Dim vBomItemDtoList = BoM.GetBomItemsOfBomHeader(vBillOfMaterialHeader, aFetchValueList)
 

@@ -25,7 +25,7 @@ Namespace Specification
         ''' the info field stored for the new DTO's parent, version, info card and node numbers.
         ''' Returns the result of AssignedDocument.UpdateAssignedDocuments.
         ''' </summary>
-        Public Function UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO) As Boolean
+        Public Function UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO) As Boolean Implements ISpecificationInfoField.UpdateInfoFieldDocuments
             Dim lSpecInfoField = Session.Context.RndvSpIi.FindFast(Session.Context, aNewInfoFieldDto.ParentId, aNewInfoFieldDto.ParentVersion, aNewInfoFieldDto.InfoCard, aNewInfoFieldDto.InfoCardNodeNumber, aNewInfoFieldDto.InfoFieldNodeNumber)
             ' Tells the assigned-document update which What value to use for each document kind.
             ' Only component lists, spreadsheets and BoMs are mapped.
@@ -126,7 +126,7 @@ Namespace Specification
         ''' differ it sets Difference and returns an empty list, because no per-component comparison
         ''' is done. The DisplayType of the compared field chooses what gets compared.
         ''' </summary>
-        Friend Function CompareInfoFieldPair(ByRef aInfoFieldsCompareResult As SpecificationInfoFieldCompare, aMatchingInfoFieldPair As KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)) As List(Of Difference)
+        Friend Function CompareInfoFieldPair(ByRef aInfoFieldsCompareResult As SpecificationInfoFieldCompare, aMatchingInfoFieldPair As KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)) As List(Of Difference) Implements IComparable.CompareInfoFieldPair
             Dim lDifferences As New List(Of Difference)
             ' Properties marked IgnoreCompare are left out of every comparison below.
             Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO))

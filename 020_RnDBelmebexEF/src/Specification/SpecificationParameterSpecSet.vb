@@ -65,13 +65,13 @@ namespace Specification
 			PPSG.Create(aInfoPofileInfoField, aInfoField)
 		End Sub
 
-		Public Overridable Function GetAll(ByVal aParameterSpecSetKeys As PPSGGridFullDTO, Optional ByVal aSpecificaton As Decimal? = Nothing, Optional ByVal aSpecificationVersion As Decimal? = Nothing) As IQueryable(Of ParameterPPSGFullDTO)
+		Public Overridable Function GetAll(ByVal aParameterSpecSetKeys As PPSGGridFullDTO, Optional ByVal aSpecificaton As Decimal? = Nothing, Optional ByVal aSpecificationVersion As Decimal? = Nothing) As IQueryable(Of ParameterPPSGFullDTO) Implements ISpecificationParameterSpecSet.GetAll
 			' Parameters are returned ordered by Sequence, whatever order PPSG.GetAll yields them
 			' in.
 			Return PPSG.GetAll(aParameterSpecSetKeys, aSpecificaton, aSpecificationVersion, True).OrderBy(Function(x) x.Sequence).AsQueryable
 		End Function
 
-		Public Function Update(ByVal aNewParameterSpecSetGrid As PPSGGridFullDTO, ByVal aOldParameterSpecSetGrid As PPSGGridFullDTO, ByVal aParent As InfoFieldDTO) As Boolean
+		Public Function Update(ByVal aNewParameterSpecSetGrid As PPSGGridFullDTO, ByVal aOldParameterSpecSetGrid As PPSGGridFullDTO, ByVal aParent As InfoFieldDTO) As Boolean Implements ISpecificationParameterSpecSet.Update
 			' Both the new and the old grid are passed on, and the result comes straight from
 			' PPSG.Update.
 			Return PPSG.Update(aNewParameterSpecSetGrid, aOldParameterSpecSetGrid, aParent)
