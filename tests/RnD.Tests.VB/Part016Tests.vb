@@ -7,6 +7,7 @@ Imports RnD.BusinessLayer.EF.Interfaces
 Imports RnD.BusinessLayer.EF.Licensing
 Imports RnD.BusinessLayer.EF.MethodDefinition
 Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
 Imports RnD.BusinessLayer.Interfaces.UserManagement
 Imports RnD.Common
 Imports RnD.Common.Model
@@ -79,6 +80,17 @@ Public Class Part016Tests
         Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
             Cell(1, "Mass", Nothing), Cell(2, "Volume", 5, "Mass * 4")}}
         Assert.Null(New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 2))
+    End Sub
+
+    ''' <summary>A formula reads a spreadsheet cell of the method by its address (B2: second row, second column, of the first sheet).</summary>
+    <Fact>
+    Public Sub MethodSheetEvaluation_ReadsTheMethodsSpreadsheetCells()
+        Dim lSheet As New MethodCellHeaderDTO With {.CellId = 3, .Cell = "Sheet", .CellType = CellType.SpreadSheet, .SpreadSheet = New SpreadSheetDTO With {
+            .Sheets = New List(Of WorkSheetDTO) From {New WorkSheetDTO With {.Rows = New List(Of SheetRowDTO) From {
+                New SheetRowDTO With {.ID = 1, .Cells = New List(Of SheetCellDTO) From {New SheetCellDTO With {.ID = 1, .Value = "4"}}}}}}}}
+        Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
+            Cell(1, "Mass", 2.5), Cell(2, "Volume", Nothing, "Mass * Sheet['B2']"), lSheet}}
+        Assert.Equal(10D, New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 2).ValueF)
     End Sub
 
     Private Shared Function TaskKey(aType As String, aId As String, aValue As String, Optional aShortDescription As String = "") As TaskKeyDTO
