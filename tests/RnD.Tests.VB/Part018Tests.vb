@@ -1,9 +1,31 @@
+Imports System.ServiceModel
 Imports System.Text
+Imports RnD.BusinessLayer.EF.Factory
+Imports RnD.Common.Enums
+Imports RnD.Common.Exceptions
 Imports RnD.Model
 Imports RnD.Model.Belmebex
 Imports Xunit
 
+<Xunit.Collection("LicenseServer")>
 Public Class Part018Tests
+
+    ''' <summary>
+    ''' J12: a custom action asked of the scripting API over a program's connection (as 012 builds it):
+    ''' the API's session asks the licence server first, before the custom-function folder (the
+    ''' database's DYNAMIC_LIBRARY_FOLDER setting) is read, and is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub ACustomActionAskedOfTheScriptingApi_MeetsTheLicenceRefusalAtTheSession()
+        Using lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
+            lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
+            lHost.Open()
+            Dim lError = Assert.Throws(Of BusinessException)(
+                Function() New RnD.API.AdvancedAPI(New BusinessObjectFactory("OpcenterLorriVio", DatabaseAccessMode.InMove, Nothing)).
+                    GetFunction(Of ICustomAction(Of ICustomContext))("fenverexUpdatePasportNumber2"))
+            Assert.Equal("No server license is available!", lError.Message)
+        End Using
+    End Sub
 
     <Fact>
     Public Sub BracketFormatterWrapsGroupContentsInParentheses()

@@ -206,9 +206,9 @@ Namespace CustomFunctions
             If String.IsNullOrEmpty(mDynamicFolder) Then mDynamicFolder = GetDynamicLibraryFolder()
 
             Dim dir = New DirectoryInfo(mDynamicFolder)
-            mApprovedFolder = String.Concat(dir.FullName, "\Approved")
-            mCurrentFolder = String.Concat(dir.FullName, "\Current")
-            mHistoricFolder = String.Concat(dir.FullName, "\Historic")
+            mApprovedFolder = IO.Path.Combine(dir.FullName, "Approved")
+            mCurrentFolder = IO.Path.Combine(dir.FullName, "Current")
+            mHistoricFolder = IO.Path.Combine(dir.FullName, "Historic")
 
             If Not Directory.Exists(mApprovedFolder) Then
                 Directory.CreateDirectory(mApprovedFolder)

@@ -44,12 +44,12 @@ Public Class AssemblyWrapper
         ' The Substring keeps the leading "\", so aToPath must not end with one ("D:\lib" +
         ' "\Fn.dll"). The stored path changes even if the move fails, because failures are only
         ' logged.
-        Dim target = String.Concat(aToPath, mDllPath.Substring(mDllPath.LastIndexOf("\"c)))
+        Dim target = String.Concat(aToPath, mDllPath.Substring(mDllPath.LastIndexOf(IO.Path.DirectorySeparatorChar)))
         TryMoveFile(mDllPath, target)
         mDllPath = target
 
         If Not String.IsNullOrWhiteSpace(mPdbPath) Then
-            target = String.Concat(aToPath, mPdbPath.Substring(mPdbPath.LastIndexOf("\"c)))
+            target = String.Concat(aToPath, mPdbPath.Substring(mPdbPath.LastIndexOf(IO.Path.DirectorySeparatorChar)))
             TryMoveFile(mPdbPath, target)
             mPdbPath = target
         End If
@@ -69,7 +69,7 @@ Public Class AssemblyWrapper
     End Sub
 
     Private Sub UpdateFileName()
-        mFileName = mDllPath.Substring(mDllPath.LastIndexOf("\"c) + 1)
+        mFileName = mDllPath.Substring(mDllPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         ' Removes the last four characters and assumes a ".dll" extension.
         mFileName = mFileName.Remove(mFileName.Length - 4)
     End Sub
@@ -94,12 +94,12 @@ Public Class AssemblyWrapper
     Private Function RenameFileWithDate(aFilePath As String) As String
         Dim target = aFilePath
         If Not String.IsNullOrWhiteSpace(target) Then
-            Dim fileName = target.Substring(target.LastIndexOf("\"c) + 1)
+            Dim fileName = target.Substring(target.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
             ' The check keeps repeated calls from adding the stamp twice.
             If (Not fileName.Contains(mFileDateS)) Then
                 ' For example, "C:\f\Fn.dll" with stamp S becomes "C:\f\Fn-S.dll". This assumes a
                 ' four-character extension.
-                target = String.Format("{0}\{1}-{2}{3}", target.Remove(target.LastIndexOf("\"c)), fileName.Remove(fileName.Length - 4), mFileDateS, fileName.Substring(fileName.Length - 4))
+                target = String.Format("{0}{4}{1}-{2}{3}", target.Remove(target.LastIndexOf(IO.Path.DirectorySeparatorChar)), fileName.Remove(fileName.Length - 4), mFileDateS, fileName.Substring(fileName.Length - 4), IO.Path.DirectorySeparatorChar)
                 TryMoveFile(aFilePath, target)
             End If
         End If
