@@ -12,6 +12,7 @@ Imports RnD.Common.MetaData
 Partial Public Class RndvFmLyDetails
     Inherits BaseEntity
     Implements IHasAuditableEntity
+    Implements RnD.Common.History.IAuditable
 
 
     Implements IEventRules
@@ -483,7 +484,7 @@ Partial Public Class RndvFmLyDetails
     ''' Once WHAT holds the SQL_Update description, later assignments are dropped. Setting
     ''' SQL_Update and then any other value leaves SQL_Update in place.
     ''' </summary>
-    Public Property WHAT() As String
+    Public Property WHAT() As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -494,13 +495,13 @@ Partial Public Class RndvFmLyDetails
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String
+    Public Property WHAT_DESCRIPTION() As String Implements RnD.Common.History.IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ() As Decimal
+    Public Property TR_SEQ() As Decimal Implements RnD.Common.History.IAuditable.TR_SEQ
 
-    Public Property EV_SEQ() As Decimal
+    Public Property EV_SEQ() As Decimal Implements RnD.Common.History.IAuditable.EV_SEQ
 
-    Public Property EnableHistory() As Boolean
+    Public Property EnableHistory() As Boolean Implements RnD.Common.History.IAuditable.EnableHistory
     ''' <summary>
     ''' The entity is its own auditable object; no separate wrapper is created.
     ''' </summary>

@@ -10,6 +10,7 @@ Imports RnD.Model.EF.Enums
 Partial Public Class RndvFmMatAu
     Inherits BaseEntity
     Implements IHasAuditableEntity
+    Implements IAuditable
 
     Implements IEventRules
 
@@ -90,7 +91,7 @@ Partial Public Class RndvFmMatAu
     ''' <summary>
     ''' Once WHAT holds the SQL_Update description, later assignments are ignored.
     ''' </summary>
-    Public Property WHAT() As String
+    Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
@@ -101,13 +102,13 @@ Partial Public Class RndvFmMatAu
         End Set
     End Property
 
-    Public Property WHAT_DESCRIPTION() As String
+    Public Property WHAT_DESCRIPTION() As String Implements IAuditable.WHAT_DESCRIPTION
 
-    Public Property TR_SEQ() As Decimal
+    Public Property TR_SEQ() As Decimal Implements IAuditable.TR_SEQ
 
-    Public Property EV_SEQ() As Decimal
+    Public Property EV_SEQ() As Decimal Implements IAuditable.EV_SEQ
 
-    Public Property EnableHistory() As Boolean
+    Public Property EnableHistory() As Boolean Implements IAuditable.EnableHistory
     Public ReadOnly Property AuditableEntity As IAuditable Implements IHasAuditableEntity.AuditableEntity
         Get
             Return Me

@@ -87,10 +87,10 @@ Public Class FormulationTypeFavorites
       ' Each matched old entry is taken out of the list. The entries left after this loop are
       ' the favorites dropped by the caller. The list is a copy made in UpdateFavorites, so the
       ' caller's collection is untouched.
-      Dim lOldFormulationFav As FormulationFavoriteDTO = aOldFormulationFavorites.Where(Function(lFavorite As FormulationFavoriteDTO) lFavorite.UniqueID = lNewFormulationFav.UniqueID).FirstOrDefault()
+      Dim lOldFormulationFav As FormulationFavoriteDTO = aOldFormulationFavorites.Where(Function(lFavorite As FormulationFavoriteDTO) lFavorite.ID = lNewFormulationFav.ID).FirstOrDefault()
       ' The invariant culture keeps the conversion independent of the server's regional
       ' settings.
-      Dim lFavFromDb = dbObjects.FirstOrDefault(Function(aFav As RndvFtFavorite) aFav.UNIQUE_ID = Convert.ToDecimal(lNewFormulationFav.UniqueID, CultureInfo.InvariantCulture))
+      Dim lFavFromDb = dbObjects.FirstOrDefault(Function(aFav As RndvFtFavorite) aFav.UNIQUE_ID = Convert.ToDecimal(lNewFormulationFav.ID, CultureInfo.InvariantCulture))
       If lOldFormulationFav IsNot Nothing Then
         aOldFormulationFavorites.Remove(lOldFormulationFav)
       End If
@@ -104,7 +104,7 @@ Public Class FormulationTypeFavorites
 
     ' Dropped favorites are deleted only if their row still exists; missing rows are skipped.
     For Each lNotExistintFav In aOldFormulationFavorites
-      Dim lFavFromDb = dbObjects.FirstOrDefault(Function(aFav As RndvFtFavorite) aFav.UNIQUE_ID = Convert.ToDecimal(lNotExistintFav.UniqueID, CultureInfo.InvariantCulture))
+      Dim lFavFromDb = dbObjects.FirstOrDefault(Function(aFav As RndvFtFavorite) aFav.UNIQUE_ID = Convert.ToDecimal(lNotExistintFav.ID, CultureInfo.InvariantCulture))
       If lFavFromDb IsNot Nothing Then
         Me.Session.Context.RndvFtFavorite.Remove(lFavFromDb)
       End If

@@ -98,10 +98,10 @@ Namespace Formulation
                 ' With duplicate UniqueIDs only the first old match is consumed, and an unmatched
                 ' duplicate stays behind as removed.
                 Dim lOldItem As FormulationFavoriteDTO =
-                        aOldFormulationFavorites.Where(Function(lFavorite) lFavorite.UniqueID = lNewItem.UniqueID).FirstOrDefault()
+                        aOldFormulationFavorites.Where(Function(lFavorite) lFavorite.ID = lNewItem.ID).FirstOrDefault()
 
 
-                Dim lItemFromDb As RndvFmFavorite = lFormulationFavoritesFromDb.FirstOrDefault(Function(aFav) aFav.UNIQUE_ID = lNewItem.UniqueID.Value)
+                Dim lItemFromDb As RndvFmFavorite = lFormulationFavoritesFromDb.FirstOrDefault(Function(aFav) aFav.UNIQUE_ID = lNewItem.ID.Value)
 
                 If lOldItem IsNot Nothing Then
                     aOldFormulationFavorites.Remove(lOldItem)
@@ -116,7 +116,7 @@ Namespace Formulation
             Next
 
             For Each lOldItem In aOldFormulationFavorites
-                Dim lItemFromDB As RndvFmFavorite = lFormulationFavoritesFromDb.FirstOrDefault(Function(aFav) aFav.UNIQUE_ID = lOldItem.UniqueID.Value)
+                Dim lItemFromDB As RndvFmFavorite = lFormulationFavoritesFromDb.FirstOrDefault(Function(aFav) aFav.UNIQUE_ID = lOldItem.ID.Value)
                 If lItemFromDB IsNot Nothing Then
                     Session.Context.RndvFmFavorite.Remove(lItemFromDB)
                 End If

@@ -152,9 +152,9 @@ Partial Public Class FormulationMaterials
       Next
 
       'delete materials removed from formulation tree
-      Dim lMaterialsToDelete = (From lDbMat In lDbMaterials Where lDbMat.WHAT Is Nothing OrElse Not lDbMat.WHAT.Equals(GetDescription(What.MaterialAddedWithBomImport))).ToList
+      Dim lMaterialsToDelete = (From lDbMat In lDbMaterials Where lDbMat.WHAT Is Nothing OrElse Not lDbMat.WHAT.Equals(What.MaterialAddedWithBomImport.GetDescription())).ToList
       For Each lMat In lMaterialsToDelete
-        lMat.WHAT = GetDescription(What.MaterialAddedWithBomImport)
+        lMat.WHAT = What.MaterialAddedWithBomImport.GetDescription()
       Next
 
       For Each lDbMat In lDbMaterials

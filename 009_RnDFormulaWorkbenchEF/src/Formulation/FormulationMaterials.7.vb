@@ -335,7 +335,7 @@ Namespace Formulation
         <RequiredAccessRight(FWBApplicationDefinitions.Instance.FWB_FORMULATION_MATERIALS, RnDAccessType.Modify)>
         Public Sub UpdateMaterials(aRequestId As Decimal, aNewRootMaterial As FormulationMaterialDTO, aOldRootMaterial As FormulationMaterialDTO) Implements IFormulationMaterials.UpdateMaterials
             ' Compare materials
-            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer(Nothing)
+            Dim lObjComparer As CompareLogic = CompareObjectsUtils.GetObjectComparer()
             Dim lResult As ComparisonResult = lObjComparer.Compare(aNewRootMaterial, aOldRootMaterial)
             If lResult.Differences.Any() Then
                 ' Initialize list of modified arguments

@@ -60,7 +60,7 @@ Namespace Formulation
             MyBase.New(aSession)
             ' The abbreviation comes from the description of the FWB_MATERIAL enum value and
             ' identifies this object type to the base class.
-            Me.ObjectTypeAbbreviation = GetDescription(RnD.Common.Enums.ObjectType.FmMaterial)
+            Me.ObjectTypeAbbreviation = RnD.Common.Enums.ObjectType.FmMaterial.GetDescription()
         End Sub
 
         'Protected Methods

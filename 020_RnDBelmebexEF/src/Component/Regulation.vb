@@ -147,7 +147,7 @@ Namespace Component
 
 			' Only the fields found different are applied onto the stored values, so fields the
 			' caller left untouched keep their database state.
-			ExtensionMethods.SetObjectDifferenceOnly(aComparisonResult, lRegulation)
+			BusinessLayer.EF.ExtensionMethods.ExtensionMethods.SetObjectDifferenceOnly(aComparisonResult, lRegulation)
 			CustomMapper.Map(lRegulation, aRegulation)
 
 			aRegulation.LAST_MODIFIED = Date.UtcNow
@@ -176,7 +176,7 @@ Namespace Component
 				Dim lOldRegulationDb = New RnD.Model.EF.RndvReg()
 				CustomMapper.Map(aOldRegulation, lOldRegulationDb)
 				lRegulationDb.WHAT = Common.Enums.What.Copy.ToString()
-				ExtensionMethods.SetAuditWhatDescription(lRegulationDb, lRegulationDb.WHAT, Session, lOldRegulationDb, Nothing)
+				BusinessLayer.EF.ExtensionMethods.ExtensionMethods.SetAuditWhatDescription(lRegulationDb, lRegulationDb.WHAT, Session, lOldRegulationDb, Nothing)
 			End If
 
 			' Short descriptions must be unique regardless of case, not counting the record

@@ -179,15 +179,15 @@ Public Class MaterialAttributes
 
     Protected Overrides Function GetUpdatedState(aEntityObject As Object) As AttributeAuditDetails
         ' The audit text depends only on the kind of change, and aEntityObject is not read.
-        Return New AttributeAuditDetails With {.What = GetDescription(What.MatAttUpd)}
+        Return New AttributeAuditDetails With {.What = What.MatAttUpd.GetDescription()}
     End Function
 
     Protected Overrides Function GetAddedState(aEntityObject As Object) As AttributeAuditDetails
-        Return New AttributeAuditDetails With {.What = GetDescription(What.MatAttAdd)}
+        Return New AttributeAuditDetails With {.What = What.MatAttAdd.GetDescription()}
     End Function
 
     Protected Overrides Function GetDeletedState(aEntityObject As Object) As AttributeAuditDetails
-        Return New AttributeAuditDetails With {.What = GetDescription(What.MatAttDel)}
+        Return New AttributeAuditDetails With {.What = What.MatAttDel.GetDescription()}
     End Function
 
     Protected Overrides Function GetSequenceNumber(
