@@ -39,7 +39,7 @@ Public Class Allergen
     ' Skip and Take run after the filter, so paging counts only matching active rows. For example,
     ' aSkip 20 and aTake 10 return matches 21 to 30 in description order.
     Dim retval = (From lAl In Session.Context.RndvAl
-                  Where lAl.ACTIVE = BooleanEnum.Istrue
+                  Where lAl.ACTIVE = NullableBool.True
                   Order By lAl.DESCRIPTION
                   Select lAl).Select(CustomMapper.RndvAl_Dto).Where(Function(x) x.ShortDescription.ToLower().Contains(boundFilter) OrElse x.Description.ToLower().Contains(boundFilter)).Skip(aSkip).Take(aTake)
     Return retval
@@ -138,7 +138,7 @@ Public Class Allergen
     lDef = (From lDef2 In Session.Context.RndvObjects Where lDef2.OBJECT = EntityTypes.Allergen Select lDef2).FirstOrDefault()
     lSs = (From lSs2 In Session.Context.RndvLcTr Where lSs2.LC = lDef.DEF_LC AndAlso lSs2.SS_FROM = 1000006 Select lSs2).FirstOrDefault()
     lFlags = (From lFlags2 In Session.Context.RndvSs Where lFlags2.SS = lSs.SS_FROM Select lFlags2).FirstOrDefault()
-    lLifeCycle = (From lLifeCycle2 In Session.Context.RndvLc Where lLifeCycle2.LC = lDef.DEF_LC And lLifeCycle2.ACTIVE = BooleanEnum.Istrue Select lLifeCycle2).FirstOrDefault()
+    lLifeCycle = (From lLifeCycle2 In Session.Context.RndvLc Where lLifeCycle2.LC = lDef.DEF_LC And lLifeCycle2.ACTIVE = NullableBool.True Select lLifeCycle2).FirstOrDefault()
 
 
     lToBeInserted.AL = 0

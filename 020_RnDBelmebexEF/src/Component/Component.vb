@@ -177,7 +177,7 @@ Namespace Component
                 ' SingleOrDefault throws if more than one row has the same CP and VERSION. No row
                 ' means the old component was never stored, and the modify check is skipped.
                 Dim lRndvComp = Session.Context.RndvComp.Where(Function(lComp) lComp.CP = lOldComponent.ID _
-                                                                     AndAlso lComp.VERSION = lOldComponent.Version).SingleOrDefault()
+                                                                     AndAlso lComp.VERSION = lOldComponent.ObjectVersion).SingleOrDefault()
 
                 'Check allow modify
                 If Not lRndvComp Is Nothing AndAlso lRndvComp.ALLOW_MODIFY <> AllowModify.Yes Then
@@ -226,7 +226,7 @@ Namespace Component
             Dim lSSFlags = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lLcTr.SS_TO) _
                 .Select(Function(lFlags) lFlags).FirstOrDefault()
 
-            Dim lLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle1) lLifeCycle1.LC = lDef.DEF_LC And lLifeCycle1.ACTIVE = Active.Yes) _
+            Dim lLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle1) lLifeCycle1.LC = lDef.DEF_LC And lLifeCycle1.ACTIVE = NullableBool.Yes) _
                 .Select(Function(lLifeCycle2) lLifeCycle2).FirstOrDefault()
 
             ' CP 0 and VERSION 1 mark the result as unsaved; UpdateComponent relies on this exact
@@ -302,7 +302,7 @@ Namespace Component
 
         Public Function GetActive(ByVal id As Decimal) As ComponentFullDTO Implements IComponent.GetActive
             ' If several rows are active for this CP, whichever comes first is used.
-            Dim lActiveComponent As Model.EF.RndvComp = Session.Context.RndvComp.FirstOrDefault(Function(x) x.CP = id AndAlso x.ACTIVE = Active.Yes)
+            Dim lActiveComponent As Model.EF.RndvComp = Session.Context.RndvComp.FirstOrDefault(Function(x) x.CP = id AndAlso x.ACTIVE = NullableBool.Yes)
 
             Return If(lActiveComponent IsNot Nothing, GetFull(id, lActiveComponent.VERSION), Nothing)
 
@@ -466,7 +466,7 @@ Namespace Component
             Dim lComponentSS = Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003).Select(Function(lSs) lSs).Single()
             lNewComponent.ALLOW_MODIFY = lComponentSS.ALLOW_MODIFY
             lNewComponent.ACTIVE = lComponentSS.ACTIVE
-            lNewComponent.LOG_HS = Logical.Yes
+            lNewComponent.LOG_HS = NullableBool.Yes
             ' Components without a lifecycle get 1000002.
             lNewComponent.LC = If(lNewComponent.LC, 1000002D)
             Dim lNewLcVersion = VersionValidator.GetActiveVersion(Of Model.EF.RndvLc)(lNewComponent.LC, -1)

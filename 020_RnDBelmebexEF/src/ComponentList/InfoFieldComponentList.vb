@@ -62,7 +62,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
     Public Function GetLayoutDetailsOfComponentInfoField(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO) Implements IInfoFieldComponentList.GetLayoutDetailsOfComponentInfoField
         ' The requested version is resolved by GetCorrectVersion before the info field is looked
         ' up.
-        Dim lIeVersion As Decimal = GetCorrectVersion(Of Model.EF.RndvIe)(aInfoFieldId, aInfoFieldVersion)
+        Dim lIeVersion As Decimal = VersionValidator.GetActiveVersion(Of Model.EF.RndvIe)(aInfoFieldId, aInfoFieldVersion)
 
         Dim lIe As Model.EF.RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, lIeVersion)
 
@@ -309,7 +309,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
                                               x.ICNODE = aInfoCardNode AndAlso
                                               x.II = aInfoField AndAlso
                                               x.IINODE = aInfoFieldNode AndAlso
-                                              x.DSP_TP = ESpecInfoFieldGroupType.IsComponentList)
+                                              x.DSP_TP = DisplayType.ComponentList)
 
     End Function
 

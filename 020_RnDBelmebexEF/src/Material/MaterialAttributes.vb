@@ -30,7 +30,7 @@ Public Class MaterialAttributes
 
     Public Function AssignAttribute(ByVal aAttributeDTO As AttributeDTO) As AttributeDTO Implements IMaterialAttributes.AssignAttribute
         ' An unknown material is reported as a BusinessException before anything is added.
-        Dim lMaterial = Session.Context.RndvMaterial.FindFast(Of RndvMaterial)(Session.Context, aAttributeDTO.ParentId)
+        Dim lMaterial = Session.Context.RndvMaterial.FindFast(Session.Context, aAttributeDTO.ParentId)
         If lMaterial Is Nothing Then
             Throw New BusinessException(GetTranslatedException("MaterialNotFound"))
         End If
@@ -47,7 +47,7 @@ Public Class MaterialAttributes
     Public Sub UpdateAttribute(ByVal aAttributeDTO As AttributeDTO) Implements IMaterialAttributes.UpdateAttribute
         ' The row is found by material, attribute and sequence. Only VALUE is copied, and other
         ' fields of the DTO are ignored.
-        Dim lMaterialAttribute = Session.Context.RndvMaterialAu.FindFast(Of RndvMaterialAu)(Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ID, aAttributeDTO.Sequence)
+        Dim lMaterialAttribute = Session.Context.RndvMaterialAu.FindFast(Session.Context, aAttributeDTO.ParentId, aAttributeDTO.ID, aAttributeDTO.Sequence)
         If lMaterialAttribute Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("AttributeNotFound"), aAttributeDTO.ShortDescription))
         End If
@@ -105,7 +105,7 @@ Public Class MaterialAttributes
             If aNewMaterial.Attributes Is Nothing AndAlso aOldMaterial.Attributes Is Nothing Then
                 Return
             End If
-            Dim lMaterial = Session.Context.RndvMaterial.FindFast(Of RndvMaterial)(Session.Context, aNewMaterial.ID)
+            Dim lMaterial = Session.Context.RndvMaterial.FindFast(Session.Context, aNewMaterial.ID)
             Dim lNewAttributes As List(Of AttributeDTO) = aNewMaterial.Attributes.ToList
             Dim lOldAttributes As List(Of AttributeDTO) = aOldMaterial.Attributes.ToList
             MyBase.Update(lNewAttributes, lOldAttributes, lMaterial)
@@ -163,7 +163,7 @@ Public Class MaterialAttributes
 
         ' The attribute is attached before MapTo and the translation step, which reads its
         ' VALUE_LIST_TP.
-        Dim lRndvAu = Session.Context.RndvAu.FindFast(Of RndvAu)(Session.Context, aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version)
+        Dim lRndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version)
         lNewMaterialAttributeAu.RndvAu = lRndvAu
         aAttributeToBeAssigned.MapTo(lNewMaterialAttributeAu)
         MyBase.TrySetValueListTranslations(lNewMaterialAttributeAu.AU, lNewMaterialAttributeAu.AU_VERSION, lNewMaterialAttributeAu.VALUE, lRndvAu.VALUE_LIST_TP, lNewMaterialAttributeAu)

@@ -331,7 +331,7 @@ Namespace ParameterSpecSet
             Return Session.Context.RndvSpIi.Any(Function(x) x.SP = aSp AndAlso
                                                      x.SP_VERSION = aVersion AndAlso
                                                      x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = aInfoField AndAlso x.IINODE = aInfoFieldNode AndAlso
-                                                     x.DSP_TP = DspType.FullSpecificationGrid)
+                                                     x.DSP_TP = DisplayType.ParameterProfileGrid)
         End Function
 
         Protected Overrides Function GetInfoField(aIcNode As Decimal, aIiNode As Decimal, aEntityId As Decimal, Optional aEntityVersion As Decimal? = Nothing) As SpecificationInfoItemRecord

@@ -82,7 +82,7 @@ Namespace Specification
         ''' </summary>
         <Intercept(GetType(ManufacturingLogger))>
         Public Function GetBomItemLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of LayoutDetailDTO) Implements IBillOfMaterial.GetBomItemLayoutDetailsOfDefaultLayout
-            Dim vInfoFieldVersion As Decimal = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
+            Dim vInfoFieldVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
             Dim vInfoField As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, vInfoFieldVersion)
 
             Dim vDefaultLayout As RndvLy = GetDefaultLayoutOfInfoFieldDefinition(vInfoField, Common.Enums.LayoutType.BomItemList)
@@ -99,7 +99,7 @@ Namespace Specification
         ''' </summary>
         <Intercept(GetType(ManufacturingLogger))>
         Public Function GetBomHeaderLayoutDetailsOfDefaultLayout(ByVal aInfoFieldId As Decimal, ByVal aInfoFieldVersion As Decimal) As List(Of BomHeaderLayoutDetailDTO) Implements IBillOfMaterial.GetBomHeaderLayoutDetailsOfDefaultLayout
-            Dim vInfoFieldVersion As Decimal = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
+            Dim vInfoFieldVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
             Dim vInfoField As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldId, vInfoFieldVersion)
 
             Dim vDefaultLayout As RndvLy = GetDefaultLayoutOfInfoFieldDefinition(vInfoField, Common.Enums.LayoutType.BomHeader)

@@ -31,7 +31,7 @@ Partial Public Class Specification
         ' Ordering by CP before Skip and Take keeps the pages stable between calls.
         Dim query = Session.Context.RndvComp.OrderBy(Function(x) x.CP).Select(CustomMapper.RndvComp_HeaderDto)
 
-        Dim lResult = query.Where(Function(x) x.IsActive = ActiveType.YesActive AndAlso (x.ShortDescription.ToLower.Contains(lFilter) OrElse x.Description.ToLower.Contains(lFilter))).Skip(aSkip).Take(aTake).ToList()
+        Dim lResult = query.Where(Function(x) x.Active = NullableBool.Yes AndAlso (x.ShortDescription.ToLower.Contains(lFilter) OrElse x.Description.ToLower.Contains(lFilter))).Skip(aSkip).Take(aTake).ToList()
 
         ' The total counts every distinct CP in RndvComp. It ignores the text filter and the
         ' active flag, so it can differ from the number of matching rows.

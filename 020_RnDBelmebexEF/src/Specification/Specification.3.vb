@@ -85,7 +85,7 @@ Partial Public Class Specification
             End If
 
             If aIsEfectiveFromNeeded Then
-                spec.PreActiveStatus = IsPreActiveStatus(spec.LifeCycleID, spec.LifeCycleVersion, spec.Status)
+                spec.PreActiveStatus = IsPreActiveStatus(spec.LifeCycle, spec.LifeCycleVersion, spec.Status)
 
                 If spec.PreActiveStatus Then
                     ' Effective date limits are only set for specs in a pre-active status.
