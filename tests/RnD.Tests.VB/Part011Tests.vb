@@ -1,11 +1,15 @@
+Imports System.IO
 Imports System.ServiceModel
 Imports log4net.Appender
+Imports RnD.Common.Exceptions
 Imports RnD.Common.TimeZone
 Imports RnD.EventManager
 Imports Xunit
 
 <Collection("LicenseServer")>
 Public Class Part011Tests
+
+    Private Const Refusal As String = "No server license is available!"
 
     ''' <summary>
     ''' J8: EventManagerService.ProcessEvents opens a backend session for the transaction; the
@@ -14,16 +18,56 @@ Public Class Part011Tests
     ''' </summary>
     <Fact>
     Public Sub ProcessEvents_LogsTheLicenceRefusalAndReturns()
-        Dim lLog As New MemoryAppender()
-        LorriVio.Logger.LogManager.GetLogger(GetType(Part011Tests))
-        log4net.Config.BasicConfigurator.Configure(log4net.LogManager.GetRepository(GetType(LorriVio.Logger.LogManager).Assembly), lLog)
-        Using lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
-            lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
-            lHost.Open()
+        Dim lLog = CaptureLog()
+        Using OpenLicenseServer()
             Call New EventManagerService().ProcessEvents(1D, "OpcenterLorriVio", New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana))
         End Using
         Dim lError = lLog.GetEvents().Single(Function(x) x.LoggerName = GetType(EventManagerService).FullName)
-        Assert.Equal("No server license is available!", lError.ExceptionObject.Message)
+        Assert.Equal(Refusal, lError.ExceptionObject.Message)
     End Sub
+
+    ''' <summary>
+    ''' J9: a timed event's time-out opens a backend session for its database; the refusal is
+    ''' logged and rethrown, so that the fault reaches the caller.
+    ''' </summary>
+    <Fact>
+    Public Sub EventTimedOut_RethrowsTheLicenceRefusal()
+        Using OpenLicenseServer()
+            Dim lError = Assert.Throws(Of BusinessException)(Sub() Call New TimedEventManager().EventTimedOut(7D, "OpcenterLorriVio", "UTC"))
+            Assert.Equal(Refusal, lError.Message)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' J10: a transaction put on the queue is read by the consumer, processed up to the refusal,
+    ''' tried MaxRetryCycles times (App.config: 2) and moved to the queue's poison subqueue.
+    ''' </summary>
+    <Fact>
+    Public Sub AQueuedTransactionThatKeepsFailingIsMovedToThePoisonSubqueue()
+        Dim lSpool = Path.Combine(Path.GetTempPath(), "Part011Tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(lSpool, "rnd_events"))
+        Environment.SetEnvironmentVariable("MSMQ_SPOOL", lSpool)
+        Dim lLog = CaptureLog()
+        Using OpenLicenseServer()
+            Call New AsyncEventManagerService().ProcessEvents(2D, "OpcenterLorriVio", New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana))
+        End Using
+        Assert.Equal(2, lLog.GetEvents().Count(Function(x) x.LoggerName = GetType(AsyncEventManagerService).FullName AndAlso x.ExceptionObject?.Message = Refusal))
+        Assert.Empty(Directory.GetFiles(Path.Combine(lSpool, "rnd_events")))
+        Assert.Single(Directory.GetFiles(Path.Combine(lSpool, "rnd_events", "poison")))
+    End Sub
+
+    Private Shared Function CaptureLog() As MemoryAppender
+        Dim lLog As New MemoryAppender()
+        LorriVio.Logger.LogManager.GetLogger(GetType(Part011Tests))
+        log4net.Config.BasicConfigurator.Configure(log4net.LogManager.GetRepository(GetType(LorriVio.Logger.LogManager).Assembly), lLog)
+        Return lLog
+    End Function
+
+    Private Shared Function OpenLicenseServer() As ServiceHost
+        Dim lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
+        lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
+        lHost.Open()
+        Return lHost
+    End Function
 
 End Class
