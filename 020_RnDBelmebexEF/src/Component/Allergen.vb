@@ -135,7 +135,7 @@ Public Class Allergen
 
     ' Defaults come from the allergen object definition and its default lifecycle. AL = 0 makes
     ' UpdateAllergen treat the result as new.
-    lDef = (From lDef2 In Session.Context.RndvObjects Where lDef2.OBJECT = EntityTypes.Allergen Select lDef2).FirstOrDefault()
+    lDef = (From lDef2 In Session.Context.RndvObjects Where lDef2.OBJECT = ObjectType.Allergen Select lDef2).FirstOrDefault()
     lSs = (From lSs2 In Session.Context.RndvLcTr Where lSs2.LC = lDef.DEF_LC AndAlso lSs2.SS_FROM = 1000006 Select lSs2).FirstOrDefault()
     lFlags = (From lFlags2 In Session.Context.RndvSs Where lFlags2.SS = lSs.SS_FROM Select lFlags2).FirstOrDefault()
     lLifeCycle = (From lLifeCycle2 In Session.Context.RndvLc Where lLifeCycle2.LC = lDef.DEF_LC And lLifeCycle2.ACTIVE = NullableBool.True Select lLifeCycle2).FirstOrDefault()
@@ -262,7 +262,7 @@ Public Class Allergen
 
     CustomMapper.Map(aNewAllergen, lToBeInserted)
 
-    lDef = (From lDef2 In Session.Context.RndvObjects Where lDef2.OBJECT = EntityTypes.Allergen Select lDef2).FirstOrDefault()
+    lDef = (From lDef2 In Session.Context.RndvObjects Where lDef2.OBJECT = ObjectType.Allergen Select lDef2).FirstOrDefault()
     lSs = (From lSs2 In Session.Context.RndvLcTr Where lSs2.LC = lDef.DEF_LC AndAlso lSs2.SS_FROM = 1000006 Select lSs2).FirstOrDefault()
     lFlags = (From lFlags2 In Session.Context.RndvSs Where lFlags2.SS = lSs.SS_FROM Select lFlags2).FirstOrDefault()
 

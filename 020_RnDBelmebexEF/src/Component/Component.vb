@@ -217,7 +217,7 @@ Namespace Component
 
             ' These lookups expect the configuration rows for components to exist; if one is
             ' missing, the dereferences below throw a NullReferenceException.
-            Dim lDef = Session.Context.RndvObjects.Where(Function(lDef1) lDef1.OBJECT = CType(RnDDictionaryTables.RNDV_COMP, Integer)) _
+            Dim lDef = Session.Context.RndvObjects.Where(Function(lDef1) lDef1.OBJECT = CType(ObjectType.Component, Integer)) _
                 .Select(Function(lDef2) lDef2).FirstOrDefault()
 
             Dim lLcTr = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lDef.DEF_LC AndAlso lSs.SS_FROM = 1000002) _

@@ -87,7 +87,7 @@ Public Class [Function]
     Public Function CreateFunction() As ComponentFunctionDTO Implements IFunction.CreateFunction
         ' Requires a default-object row for TR_FUNCTION, a transition of its lifecycle out of
         ' DocumentPrepare, and an active lifecycle. Otherwise the member accesses below fail.
-        Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) CInt(lDef.OBJECT) = What.TR_FUNCTION).Select(Function(lDef) lDef).FirstOrDefault
+        Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.ComponentFunction).Select(Function(lDef) lDef).FirstOrDefault
         Dim InitialTransition = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = DefaultObjects.DEF_LC AndAlso lSs.SS_FROM = CmpStatus.DocumentPrepare).Select(Function(lSs) lSs).FirstOrDefault
         Dim lSt = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = InitialTransition.SS_FROM).Select(Function(lFlags) lFlags).FirstOrDefault
         Dim lLifeCycleItem = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = DefaultObjects.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
@@ -177,7 +177,7 @@ Public Class [Function]
 
         ' Status flags come from the lifecycle's initial status and override whatever the DTO
         ' carried.
-        Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) CInt(lDef.OBJECT) = What.TR_FUNCTION).Select(Function(lDef) lDef).FirstOrDefault
+        Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.ComponentFunction).Select(Function(lDef) lDef).FirstOrDefault
         Dim InitialTransition = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = DefaultObjects.DEF_LC AndAlso lSs.SS_FROM = CmpStatus.DocumentPrepare).Select(Function(lSs) lSs).FirstOrDefault
         Dim lSt = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = InitialTransition.SS_FROM).Select(Function(lFlags) lFlags).FirstOrDefault
         FunctionRecord.ALLOW_MODIFY = lSt.ALLOW_MODIFY

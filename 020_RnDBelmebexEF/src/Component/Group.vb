@@ -85,7 +85,7 @@ Namespace Component
 
         Public Function CreateGroup() As ComponentGroupDTO Implements IGroup.CreateGroup
 
-            Dim lTempDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = CType(RndvObject.RndvGr, Integer) Select lDef).FirstOrDefault 'Default LC 
+            Dim lTempDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = CType(ObjectType.ComponentGroup, Integer) Select lDef).FirstOrDefault 'Default LC 
             ' The initial status comes from the default lifecycle's transition with SS_FROM
             ' 1000006. Each lookup here assumes a matching row, and an empty result fails at the
             ' next member access.
@@ -166,7 +166,7 @@ Namespace Component
 
             Dim lNewGroup = New RndvGr()
             CustomMapper.Map(aNewGroup, lNewGroup)
-            Dim lTempDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = CType(RndvObject.RndvGr, Integer) Select lDef).FirstOrDefault 'Default LC 
+            Dim lTempDef = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = CType(ObjectType.ComponentGroup, Integer) Select lDef).FirstOrDefault 'Default LC 
             Dim lDefLc = (From lSs In Session.Context.RndvLcTr Where lSs.LC = lTempDef.DEF_LC AndAlso lSs.SS_FROM = 1000006D).FirstOrDefault
             Dim lRndvSs = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lDefLc.SS_FROM).FirstOrDefault
             lNewGroup.ALLOW_MODIFY = lRndvSs.ALLOW_MODIFY

@@ -5179,7 +5179,6 @@ namespace RnD.Common.Enums {
         hdup,
         nwfr,
         nwvr,
-        verf,
-        TR_FUNCTION
+        verf
     }
 }
