@@ -5,6 +5,8 @@ using Xunit;
 
 namespace RnD.Tests.CSharp
 {
+    // One licence stand-in at App.config's address at a time.
+    [Collection("licence stand-in")]
     public class Part012Tests
     {
         /// <summary>

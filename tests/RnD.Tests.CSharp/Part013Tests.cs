@@ -1,10 +1,14 @@
 using System;
+using System.Configuration;
+using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
 using System.Net.Http.Headers;
 using System.Text;
 using System.Reflection;
+using System.ServiceModel;
+using System.Web;
 using System.Web.Http;
 using System.Web.Http.Controllers;
 using System.Web.Http.Filters;
@@ -17,6 +21,7 @@ using Xunit;
 
 namespace RnD.Tests.CSharp
 {
+    [Collection("licence stand-in")]
     public class Part013Tests
     {
         /// <summary>Runs the exception filter and returns the status and the OData error it answers with.</summary>
@@ -104,6 +109,96 @@ namespace RnD.Tests.CSharp
                 Assert.Contains("<Function Name=\"GetDefaultSystemFormat\"", lXml);
                 Assert.Contains("\"url\":\"RndvSc\"", lClient.GetAsync("http://localhost/odata/").Result.Content.ReadAsStringAsync().Result);
             }
+        }
+    
+        /// <summary>
+        /// Calls the service in process as the integration user, with the refusing licence stand-in at App.config's
+        /// endpoint and a request's HttpContext (the controllers keep their factory in it, as under the web server).
+        /// </summary>
+        private static void CallAsIntegrationUser(Action<HttpClient> aCalls)
+        {
+            using (var lLicenseServer = new ServiceHost(typeof(LicenseServerStandIn.RefusingLicenseServer), new Uri("http://localhost:18734/LicenseServer")))
+            {
+                lLicenseServer.AddServiceEndpoint(typeof(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), new BasicHttpBinding(), string.Empty);
+                lLicenseServer.Open();
+                var lConfig = new HttpConfiguration();
+                GenericIntegrationLayer.WebApiConfig.Register(lConfig);
+                lConfig.IncludeErrorDetailPolicy = IncludeErrorDetailPolicy.Always; // as to a local caller of the host
+                // Mono's HttpRuntime puts web.config's configuration system in place of App.config's: put it back.
+                var lConfigSystem = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.Static | BindingFlags.NonPublic);
+                var lAppConfig = lConfigSystem.GetValue(null);
+                HttpContext.Current = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(TextWriter.Null));
+                lConfigSystem.SetValue(null, lAppConfig);
+                using (var lClient = new HttpClient(new HttpServer(lConfig)))
+                {
+                    lClient.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.ASCII.GetBytes("ralsato:secret")));
+                    aCalls(lClient);
+                }
+                HttpContext.Current = null;
+            }
+        }
+
+        private static void AssertRefused(HttpResponseMessage aResponse, HttpStatusCode aStatus = HttpStatusCode.InternalServerError)
+        {
+            Assert.Equal(aStatus, aResponse.StatusCode);
+            Assert.Contains("No server license is available!", aResponse.Content.ReadAsStringAsync().Result);
+        }
+
+        private static HttpContent Json(string aJson)
+        {
+            return new StringContent(aJson, Encoding.UTF8, "application/json");
+        }
+
+        private static HttpContent Batch(string aBody)
+        {
+            var lContent = new StringContent(aBody);
+            lContent.Headers.ContentType = MediaTypeHeaderValue.Parse("multipart/mixed; boundary=batch_1");
+            return lContent;
+        }
+
+        [Fact]
+        public void EntitySetQuery_ReachesTheLicenceRefusal()
+        {
+            CallAsIntegrationUser(c => AssertRefused(c.GetAsync("http://localhost/odata/RndvSt?$filter=ST gt 1&$select=ST&$top=2").Result));
+        }
+
+        [Fact]
+        public void ActionsAndFunctions_ReachTheLicenceRefusal()
+        {
+            CallAsIntegrationUser(c =>
+            {
+                AssertRefused(c.GetAsync("http://localhost/odata/GetDefaultSystemFormat").Result);
+                AssertRefused(c.GetAsync("http://localhost/odata/RndvSp(1,1)/GetNextAvailableStatuses").Result);
+                AssertRefused(c.PostAsync("http://localhost/odata/RndvScPg(1,1,1)/ChangeStatus", Json("{\"StatusTo\":2,\"Comment\":\"c\"}")).Result);
+                var lDocuments = new MultipartFormDataContent { { new StringContent("hello"), "file", "doc.txt" } };
+                AssertRefused(c.PostAsync("http://localhost/odata/RndvScIi(1,1,1,1,1)/UploadNewDocuments", lDocuments).Result, HttpStatusCode.BadRequest);
+            });
+        }
+
+        [Fact]
+        public void BatchWithAChangeSet_IsAuthenticatedOnceAndReachesTheLicenceRefusal()
+        {
+            var lBatch = string.Join("\r\n", "--batch_1", "Content-Type: multipart/mixed; boundary=changeset_1", "",
+                "--changeset_1", "Content-Type: application/http", "Content-Transfer-Encoding: binary", "Content-ID: 1", "",
+                "POST http://localhost/odata/RndvScPg(1,1,1)/ChangeStatus HTTP/1.1", "Content-Type: application/json", "",
+                "{\"StatusTo\":2}", "--changeset_1--", "--batch_1--", "");
+            CallAsIntegrationUser(c =>
+            {
+                AssertRefused(c.PostAsync("http://localhost/odata/$batch", Batch(lBatch)).Result);
+                c.DefaultRequestHeaders.Authorization = null;
+                Assert.Equal(HttpStatusCode.Unauthorized, c.PostAsync("http://localhost/odata/$batch", Batch(lBatch)).Result.StatusCode);
+            });
+        }
+
+        [Fact]
+        public void ExportForms_ReachTheLicenceRefusal()
+        {
+            CallAsIntegrationUser(c =>
+            {
+                AssertRefused(c.GetAsync("http://localhost/api/Export/SampleToXml?scid=1").Result);
+                AssertRefused(c.GetAsync("http://localhost/api/Export/SpecificationToXml?spid=1&spversion=1").Result);
+                AssertRefused(c.GetAsync("http://localhost/api/Export/RequestToXml?rqid=1").Result);
+            });
         }
     }
 }
