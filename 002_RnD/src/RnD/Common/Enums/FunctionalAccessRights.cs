@@ -117,7 +117,12 @@ namespace RnD.Common.Enums
             /// <summary>
             /// Task Management
             /// </summary>
-            TaskManagement
+            TaskManagement,
+            // Rights the specifications (020) check, under the codes they name.
+            /// <summary>
+            /// Specification functional access
+            /// </summary>
+            spFunctionalAccess
         }
 
 
@@ -189,7 +194,11 @@ namespace RnD.Common.Enums
             /// <summary>
             /// Suite
             /// </summary>
-            Suite
+            Suite,
+            /// <summary>
+            /// Specifications (020's specification administration rights)
+            /// </summary>
+            Specifications
         }
 
 
@@ -451,7 +460,15 @@ namespace RnD.Common.Enums
             /// <summary>
             /// Topic Task
             /// </summary>
-            TOPIC_TASK
+            TOPIC_TASK,
+            /// <summary>
+            /// Change a specification's life cycle
+            /// </summary>
+            cmChangeLifeCycle,
+            /// <summary>
+            /// Change a specification's type
+            /// </summary>
+            spEnableChangeSpecType
         }
 
         /// <summary>The project spreadsheet and regulatory rights, as the integration web service (013) names them.</summary>
