@@ -22,6 +22,16 @@ Namespace CalculationStrategy
             ''' Stop here: the item's children are not recalculated.
             ''' </summary>
             StopCalculation
+            ''' <summary>
+            ''' The explosion goes on into the item's children (None under 020's names).
+            ''' </summary>
+            SubDeep = None
+            ContinueExplosion = None
+            ''' <summary>
+            ''' The item's children are not walked (StopCalculation under 020's names).
+            ''' </summary>
+            [Continue] = StopCalculation
+            StopExplosion = StopCalculation
         End Enum
 
         Protected Const mStandardContribution As Decimal = 100
