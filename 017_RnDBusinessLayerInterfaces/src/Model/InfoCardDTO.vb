@@ -88,6 +88,10 @@ Namespace Model
         <MaxLength(80)>
         Public Property DisplayTitle As String
 
+        ''' <summary>
+        ''' The tag 020's info card comparison matches cards on when their info profiles differ.
+        ''' </summary>
+        Public Property TAG As String
         Public Property ShortDescription As String
 
         ''' <summary>

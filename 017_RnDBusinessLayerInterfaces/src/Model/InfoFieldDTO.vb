@@ -179,6 +179,13 @@ Namespace Model
 
         Public Property Identifier As String
         ''' <summary>
+        ''' Layout keys that 020's info card comparison matches info fields on.
+        ''' </summary>
+        Public Property BlockIdentifier As String
+        Public Property ListOfValues As String
+        Public Property Context As String
+        Public Property IdentifierClassification As String
+        ''' <summary>
         ''' This is always ObjectType.InfoField, so versioning treats every instance as an info
         ''' field.
         ''' </summary>

@@ -28,6 +28,12 @@ Namespace Belmebex.BillOfMaterial
     Function IsBomInfofield(aSp As Decimal, aVersion As Decimal, aInfoCard As Decimal, aInfoCardNode As Decimal, aInfoField As Decimal, aInfoFieldNode As Decimal) As Boolean
     Function GetBomHeader(aSpecId As Decimal, aSpecVersion As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, aInfoFieldId As Decimal, aInfoFieldNode As Decimal) As BillOfMaterialFullDTO
     
+    Function IsUnitAllowedForMaterial(aMaterialId As Decimal, aMaterialSource As String, aLocation As Decimal?, aMaterialUoM As String) As Boolean
+    Sub UpdateBomHeaderLayoutToCurrentVerion(aSourceInfoField As Global.RnD.Model.EF.RndvSpIi, aTargetInfoField As Global.RnD.Model.EF.RndvSpIi)
+    Sub SetAuditMessage(aEntity As Global.RnD.Model.EF.RndvBomHeader, aAuditMessage As String)
+    Sub SetItemAuditMessage(aEntity As Global.RnD.Model.EF.RndvBomItem, aAuditMessage As String)
+    Function GetAuditParameters(aSp As Decimal, aSpVersion As Decimal, aIcNode As Decimal, aIiNode As Decimal, aLocationId As Decimal, aBomUsage As Decimal) As Dictionary(Of String, Object)
+
 End Interface
 
     Public Interface IBillOfMaterialExplosion

@@ -449,6 +449,11 @@ Public Interface ISpecification
     ''' </summary>
     Sub EvaluateInfoFieldCalculations(aSpecId As Decimal, aSpecVersion As Decimal, Optional aIgnoreInvalidatedValues As Boolean = False)
 
+    Function CheckSpecificationDependencies(aRndvSp As Global.RnD.Model.EF.RndvSp) As DeleteSpecificationResult
+    Sub ValidatePEDLimits(aSpec As SpecificationFullDTO, aRndvSp As Global.RnD.Model.EF.RndvSp)
+    Function GetAttributeValueFromSpec(aSP As Decimal?, aSP_Version As Decimal?, aListOfAttributes As List(Of Decimal)) As List(Of AttributeDTO)
+    Function GetLatestAttributeValues(aListOfAttributes As List(Of Decimal)) As List(Of AttributeDTO)
+
 End Interface
 
 End Namespace

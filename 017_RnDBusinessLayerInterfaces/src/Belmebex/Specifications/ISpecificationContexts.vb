@@ -11,5 +11,7 @@ Namespace Belmebex.Specifications
         ''' <returns></returns>
         Function GetAll(ByVal SpecId As Decimal, ByVal aSpecContext As Decimal) As IQueryable(Of SpecificationContextDTO)
 
+        Function AddContext(aSpecificationContext As SpecificationContextDTO) As SpecificationContextDTO
+
     End Interface
 End Namespace

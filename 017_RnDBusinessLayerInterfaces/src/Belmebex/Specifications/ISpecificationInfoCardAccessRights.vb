@@ -19,6 +19,8 @@ Public Interface ISpecificationInfoCardAccessRights
     ''' <returns></returns>
     Function GetHeaders(ByVal aSpecificationId As Nullable(Of Decimal), ByVal aSpecificationVersion As Nullable(Of Decimal), ByVal aInfoCardId As Nullable(Of Decimal), ByVal aInfoCardNode As Nullable(Of Decimal)) As IEnumerable(Of AccessRightDTO)
 
+    Sub Update(aNewAccessRightDtos As List(Of AccessRightDTO), aOldAccessRightDtos As List(Of AccessRightDTO), aParentEntity As Global.RnD.Model.EF.RndvSpIc)
+
 End Interface
 
 End Namespace

@@ -53,6 +53,9 @@ Public Interface ISpecificationInfoCards
     ''' <param name="aParentVersion"></param>
     Function UpdateInfoFields(aInfoFields As List(Of InfoFieldDTO), aInfoCardId As Decimal, aInfoCardNode As Decimal, aParentId As Decimal, Optional aParentVersion As Decimal = 0) As List(Of InfoFieldDTO)
 
+    Function CreateMatchingInfoCards(aOriginalInfoCards As List(Of InfoCardFullDTO), aComparedInfoCards As List(Of InfoCardFullDTO)) As List(Of SpecificationInfoCardCompare)
+    Function CompareInfoCardPair(aInfoCardsToCompare As SpecificationInfoCardCompare) As Boolean
+
 End Interface
 
 End Namespace

@@ -59,6 +59,10 @@ Public Interface ISpecificationInfoField
     ''' Takes the same new and old pair as Update, but returns a Boolean.
     ''' </summary>
     Function UpdateInfoFieldDocuments(aNewInfoFieldDto As InfoFieldDTO, aOldInfoFieldDto As InfoFieldDTO) As Boolean
+    Function GetBomInfoFields(aSpecId As Decimal, aVersion As Decimal) As IQueryable(Of BillOfMaterialFullDTO)
+    Function GetOverruledInfoFieldDefinition(aIpIe As Global.RnD.Model.EF.RndvIpIe, aVersion As Decimal) As Global.RnD.Model.EF.RndvIe
+    Function CreateMatchingInfoFields(aOriginalInfoFields As List(Of InfoFieldFullDTO), aComparedInfoFields As List(Of InfoFieldFullDTO)) As List(Of KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO))
+
 End Interface
 
 End Namespace
