@@ -292,9 +292,9 @@ Namespace Specification
         End Sub
 
         Private Function DeclareCrossContaminants(ByVal aSP As Decimal, ByVal aSpVersion As Decimal, ByVal aConfiguration As ComponentDeclarationConfiguration, ByVal aCrossContaminants As List(Of CrossContaminantParameterDTO)) As Boolean
-            Dim lMayContainSpecSets = aConfiguration.GetInfoFieldsWithAttributes(aSP, aSpVersion, DisplayType.ParameterProfileGrid).Where(Function(x) x.Attributes.Any(Function(y) y.Description = ComponentDeclarationAttribute.Role.GetDescription() AndAlso y.Value = ComponentDeclarationRole.ComponentCrossContaminantType.GetDescription())).ToList()
+            Dim lMayContainSpecSets = aConfiguration.GetInfoFieldsWithAttributes(aSP, aSpVersion, DisplayType.ParameterProfileGrid).Where(Function(x) x.Attributes.Any(Function(y) y.Description = ComponentDeclarationAttribute.ComponentDeclarationRole.GetDescription() AndAlso y.Value = ComponentDeclarationRole.CrossContaminationData.GetDescription())).ToList()
             For Each lMayContainSpecSet In lMayContainSpecSets
-                Dim lAuName = lMayContainSpecSet.Attributes.FirstOrDefault(Function(x) x.Description = ComponentDeclarationAttribute.AuName.GetDescription() AndAlso Not String.IsNullOrEmpty(x.Value))
+                Dim lAuName = lMayContainSpecSet.Attributes.FirstOrDefault(Function(x) x.Description = ComponentDeclarationAttribute.MayContainColumn.GetDescription() AndAlso Not String.IsNullOrEmpty(x.Value))
                 If lAuName Is Nothing Then
                     Continue For
                 End If

@@ -83,11 +83,11 @@ Namespace Specification
                 If lPPGridII.Attributes IsNot Nothing Then
                     ' The first grid in list order with the Nutritional role and a parsable value
                     ' column wins.
-                    Dim lRoleCalculation = lPPGridII.Attributes.Where(Function(x) x.ShortDescription = NutritionalCalculationAttribute.Role.GetDescription AndAlso
-                                                                                  Not String.IsNullOrEmpty(x.Value) AndAlso x.Value = NutritionalCalculationRole.Nutritional.GetDescription).FirstOrDefault
+                    Dim lRoleCalculation = lPPGridII.Attributes.Where(Function(x) x.ShortDescription = NutritionalCalculationAttribute.Configuration.GetDescription AndAlso
+                                                                                  Not String.IsNullOrEmpty(x.Value) AndAlso x.Value = NutritionalCalculationRole.NutritionalData.GetDescription).FirstOrDefault
                     If lRoleCalculation IsNot Nothing Then
                         'Check if Grid has also a Nutritional Column (Attribute1)
-                        Dim lValueTarget = lPPGridII.Attributes.Where(Function(x) x.ShortDescription = NutritionalCalculationAttribute.ValueColumn.GetDescription AndAlso
+                        Dim lValueTarget = lPPGridII.Attributes.Where(Function(x) x.ShortDescription = NutritionalCalculationAttribute.NutritionalValue.GetDescription AndAlso
                                                                                  Not String.IsNullOrEmpty(x.Value)).FirstOrDefault
                         Dim lValueColumn As NutritionalDataValueColumn
                         ' A grid with the role but no parsable value column is skipped, and the

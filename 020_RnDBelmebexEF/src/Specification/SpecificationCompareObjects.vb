@@ -15,7 +15,6 @@ Imports RnD.Belmebex.EF.Material
 Imports System.Data.Entity
 Imports Aspect = PostSharp.Aspects
 Imports Patterns = PostSharp.Patterns
-Imports LightAspects = RnD.Common.Logging
 
 Namespace Specification
 Partial Public Class Specification
@@ -47,7 +46,7 @@ Partial Public Class Specification
         ' object, never Nothing, and a blank one means no difference.
         If lComparedSpecPlants.Count = 0 And lOriginalSpecPlants.Count = 0 Then Return lReturn
 
-        Dim lCompObjects As CompareLogic = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.LocationHeaderDTO))
+        Dim lCompObjects As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.LocationHeaderDTO))
         Dim lResult As ComparisonResult = lCompObjects.Compare(lOriginalSpecPlants, lComparedSpecPlants)
 
         If lResult.Differences.Any() Then
@@ -70,7 +69,7 @@ Partial Public Class Specification
         ' When neither version has attributes, a blank Difference means no difference.
         If lComparedSpecAttributes.Count = 0 And lOriginalSpecAttributes.Count = 0 Then Return lReturn
 
-        Dim lCompObjects As CompareLogic = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.AttributeDTO))
+        Dim lCompObjects As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.AttributeDTO))
         ' Members marked with IgnoreCompareAttribute are left out of the attribute comparison, so
         ' changes to them are never reported.
         lCompObjects.Config.AttributesToIgnore.Add(GetType(IgnoreCompareAttribute))
@@ -95,7 +94,7 @@ Partial Public Class Specification
         ' When neither version has access rights, a blank Difference means no difference.
         If lComparedSpecAccessRights.Count = 0 And lOriginalSpecAccessRights.Count = 0 Then Return lReturn
 
-        Dim lCompObjects As CompareLogic = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.AccessRightDTO))
+        Dim lCompObjects As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(Interfaces.Model.AccessRightDTO))
         Dim lResult As ComparisonResult = lCompObjects.Compare(lOriginalSpecAccessRights, lComparedSpecAccessRights)
 
         If lResult.Differences.Any() Then

@@ -123,7 +123,7 @@ Partial Public Class SpecificationInfoCards
         Return aInfoFields
     End Function
 
-    Public Function CreateAdditionalInfoCards(aParams As InitializerStub, lRndvFrIps As List(Of RndvFrIp), aFilterFrequency As Boolean) As List(Of InfoCardFullDTO) Implements ISpecificationInfoCards.CreateAdditionalInfoCards
+    Public Function CreateAdditionalInfoCards(aParams As InitializerStub, lRndvFrIps As List(Of RndvFrIp), aFilterFrequency As Boolean) As List(Of InfoCardFullDTO)
         Dim lInfoCardStubs As List(Of InfoCardStub) = GetSpecificationInfoCardStubs(aParams, lRndvFrIps, aFilterFrequency)
 
         Dim lCreatedInfoCards As List(Of InfoCardFullDTO) = Me.CreateDetails(lInfoCardStubs).ToList

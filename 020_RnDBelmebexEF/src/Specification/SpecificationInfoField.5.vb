@@ -32,7 +32,7 @@ Partial Public Class SpecificationInfoField
     ''' Fills the given record from the definition and the profile entry and returns the same
     ''' instance. A profile value of ThreeState.ParentValue means the definition's value is used.
     ''' </summary>
-    Public Function DetermineInfoFieldEntity(aInfoField As SpecificationInfoItemRecord, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As RndvIe, aInfoPofileInfoField As RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal, Optional aIsNewEntity As Boolean = True) As SpecificationInfoItemRecord Implements ISpecificationInfoField.DetermineInfoFieldEntity
+    Public Function DetermineInfoFieldEntity(aInfoField As SpecificationInfoItemRecord, aInfoCardStub As InfoCardStub, aInfoFieldDefinition As RndvIe, aInfoPofileInfoField As RndvIpIe, aInfoFieldNodeNumber As Decimal, aInfoFieldDefinitionVersion As Decimal, Optional aIsNewEntity As Boolean = True) As SpecificationInfoItemRecord
         With aInfoFieldDefinition
             aInfoField.IINODE = aInfoFieldNodeNumber
             aInfoField.II_SHORT_DESC = .SHORT_DESC

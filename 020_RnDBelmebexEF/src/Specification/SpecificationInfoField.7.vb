@@ -126,7 +126,7 @@ Namespace Specification
         ''' differ it sets Difference and returns an empty list, because no per-component comparison
         ''' is done. The DisplayType of the compared field chooses what gets compared.
         ''' </summary>
-        Friend Function CompareInfoFieldPair(ByRef aInfoFieldsCompareResult As SpecificationInfoFieldCompare, aMatchingInfoFieldPair As KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)) As List(Of Difference) Implements IComparable.CompareInfoFieldPair
+        Friend Function CompareInfoFieldPair(ByRef aInfoFieldsCompareResult As SpecificationInfoFieldCompare, aMatchingInfoFieldPair As KeyValuePair(Of InfoFieldFullDTO, InfoFieldFullDTO)) As List(Of Difference) Implements RnD.BusinessLayer.Interfaces.Common.IComparable.CompareInfoFieldPair
             Dim lDifferences As New List(Of Difference)
             ' Properties marked IgnoreCompare are left out of every comparison below.
             Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO))
@@ -185,7 +185,7 @@ Namespace Specification
         ''' Returns True when the two fields differ. The original field's DisplayType chooses what
         ''' gets compared.
         ''' </summary>
-        Public Function CompareInfoFieldsLazy(aOriginalInfoField As InfoFieldDTO, aComparedInfoField As InfoFieldDTO) As Boolean Implements ISpecificationInfoField.CompareInfoFieldsLazy
+        Public Function CompareInfoFieldsLazy(aOriginalInfoField As InfoFieldDTO, aComparedInfoField As InfoFieldDTO) As Boolean Implements RnD.BusinessLayer.Interfaces.Common.IComparable.CompareInfoFieldsLazy
             Dim lCompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO))
             lCompareLogic.Config.AttributesToIgnore.Add(GetType(Common.Attributes.IgnoreCompareAttribute))
             Dim lComparisonResult As ComparisonResult

@@ -71,7 +71,7 @@ Namespace Specification
         End Function
 
         <Log>
-        Public Function CreatePpsgRow(aSourceRow As RndvSpIiPpsgRow, aTargetParent As SpecificationInfoItemRecord, aParameterVersion As Nullable(Of Decimal), aRowHistorySetter As IHistorySetter) As RndvSpIiPpsgRow Implements ISpecificationPPSG.CreatePpsgRow
+        Public Function CreatePpsgRow(aSourceRow As RndvSpIiPpsgRow, aTargetParent As SpecificationInfoItemRecord, aParameterVersion As Nullable(Of Decimal), aRowHistorySetter As IHistorySetter) As RndvSpIiPpsgRow
             Dim lNewPpsgRowStub As SpPpsgRowStub = ParameterSpecSetAssembler.MapToStub(aSourceRow)
             ' The stub starts as a copy of the source row and is re-keyed here, so the new row
             ' belongs to the target info item.
@@ -106,7 +106,7 @@ Namespace Specification
             For Each lTargetCell In aTargetCells
                 ' Cells are paired by COL_KY. If several source cells share a key, only the first
                 ' one is used.
-                Dim lTargetFound As RndvSpIiPpsgCell = aSourceCells.FirstOrDefault(Function(x) x.COL_KY = lTargetCell.COL_KY)
+                Dim lTargetFound As RndvSpIiPpsgCell = aSourceCells.FirstOrDefault(Function(x) x.COL_TP = lTargetCell.COL_TP)
                 If lTargetFound Is Nothing = False Then
                     lTargetCell.VALUE = lTargetFound.VALUE
                     ' VALUE is always copied. VALUE_S, and for attribute cells the main value in
@@ -132,16 +132,16 @@ Namespace Specification
                 ' dynamic attribute cells, and by COL_KY for all other cells.
                 If IsAttributeField(lSourceCempCell) Then
                     Dim lAttributeId As Decimal = GetAttributeIdFromAttributeCell(lSourceCempCell)
-                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsAttribute AndAlso x.INFO_FIELD = lAttributeId)
+                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsAttributeField AndAlso x.GetAttributeIdFromLayout = lAttributeId)
                 ElseIf IsDynamicAttributeField(lSourceCempCell) Then
                     Dim lOrdNo As Decimal = GetDynamicAttributeOrderNumber(lSourceCempCell)
-                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsDynamicAttribute AndAlso x.ORDNO = lOrdNo)
+                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsDynamicAttributeField AndAlso x.GetDynamicAttributeOrderNumber = lOrdNo)
                     lDynAttOrdNos = GetPossibleAttributesForThisParam(lDynAttOrdNos, aTargetRow, aTargetInfoFieldEntity, aTargetInfoCardEntity, lLayoutField)
                     ' A dynamic attribute cell is only cloned when its attribute id is in the list
                     ' allowed for this parameter.
                     lIsCloneablePPSGCell = lDynAttOrdNos.Contains(GetDynamicAttributeId(lSourceCempCell))
                 Else
-                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsAttribute = False AndAlso x.IsDynamicAttribute = False AndAlso x.INFO_FIELD = lSourceCempCell.COL_KY)
+                    lLayoutField = aLayoutFields.FirstOrDefault(Function(x) x.IsAttributeField = False AndAlso x.IsDynamicAttributeField = False AndAlso x.COL_TP = lSourceCempCell.COL_TP)
                 End If
                 ' Source cells with no matching layout column are skipped and produce no new cell.
                 If lIsCloneablePPSGCell AndAlso lLayoutField Is Nothing = False Then

@@ -253,7 +253,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
 
     <Log>
     Private Sub ComputeGroupQuantities(ByVal aComponent As ComponentList.ComponentTreeNode)
-      For Each component In aComponent.Childs
+      For Each component As ComponentList.ComponentTreeNode In aComponent.Childs
         ComputeGroupQuantities(component)
       Next
 
