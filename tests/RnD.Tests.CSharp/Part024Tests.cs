@@ -18,10 +18,7 @@ namespace RnD.Tests.CSharp
             var lLog = new MemoryAppender();
             LorriVio.Logger.LogManager.GetLogger(typeof(Part024Tests));
             log4net.Config.BasicConfigurator.Configure(log4net.LogManager.GetRepository(typeof(LorriVio.Logger.LogManager).Assembly), lLog);
-            var lContext = new Mock<ICustomContext>();
-            lContext.SetupGet(x => x.Entity).Returns(aEntity);
-            lContext.SetupGet(x => x.Event).Returns(new Mock<IEventData>().Object);
-            Action().Execute(lContext.Object);
+            Action().Execute(new CustomContext(aEntity, new Mock<IEventData>().Object));
             return lLog.GetEvents().Where(x => x.LoggerName == typeof(FenverexUpdatePasportNumber2).FullName).ToArray();
         }
 
@@ -30,6 +27,13 @@ namespace RnD.Tests.CSharp
         {
             Assert.Equal("0007", Action().getFormedNumber("7"));
             Assert.Equal("2345", Action().getFormedNumber("12345"));
+        }
+
+        [Fact]
+        public void TheActionNeedsTheAdvancedApi()
+        {
+            var lError = Assert.Throws<RnD.Common.Exceptions.BusinessException>(() => new FenverexUpdatePasportNumber2(new API.API(null)));
+            Assert.Equal("Instance passed is not advanced API!", lError.Message);
         }
 
         [Fact]

@@ -7,7 +7,7 @@ Imports Xunit
 Public Class Part016CustomFunctionTests
 
     ''' <summary>
-    ''' J12: a customer library put in the Approved folder is date-stamped, moved to Current and loaded
+    ''' J12: a customer library and its pdb put in the Approved folder are date-stamped, moved to Current and loaded
     ''' from its bytes, as the assembly manager does; the loaded library exports 024's custom action
     ''' under its CustomFunction attribute.
     ''' </summary>
@@ -19,14 +19,16 @@ Public Class Part016CustomFunctionTests
         Directory.CreateDirectory(lApproved)
         Directory.CreateDirectory(lCurrent)
         Try
-            File.Copy(GetType(Actions.FenverexUpdatePasportNumber2).Assembly.Location, Path.Combine(lApproved, "Actions.dll"))
-            Dim lLibrary As New AssemblyWrapper(Path.Combine(lApproved, "Actions.dll"), Nothing, LorriVio.Logger.LogManager.GetLogger(GetType(Part016CustomFunctionTests)))
+            Dim lBuilt = GetType(Actions.FenverexUpdatePasportNumber2).Assembly.Location
+            File.Copy(lBuilt, Path.Combine(lApproved, "Actions.dll"))
+            File.Copy(Path.ChangeExtension(lBuilt, "pdb"), Path.Combine(lApproved, "Actions.pdb"))
+            Dim lLibrary As New AssemblyWrapper(Path.Combine(lApproved, "Actions.dll"), Path.Combine(lApproved, "Actions.pdb"), LorriVio.Logger.LogManager.GetLogger(GetType(Part016CustomFunctionTests)))
             lLibrary.SetDateInFileName()
             lLibrary.MoveFile(lCurrent)
             lLibrary.Load()
 
             Assert.Empty(Directory.GetFiles(lApproved))
-            Assert.Equal(lLibrary.FileName & ".dll", Path.GetFileName(Directory.GetFiles(lCurrent).Single()))
+            Assert.Equal({lLibrary.FileName & ".dll", lLibrary.FileName & ".pdb"}, Directory.GetFiles(lCurrent).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
             Assert.StartsWith("Actions-", lLibrary.FileName)
             Dim lAttribute = lLibrary.Assembly.ExportedTypes.SelectMany(Function(x) x.GetCustomAttributes(GetType(CustomFunctionAttribute), False).OfType(Of CustomFunctionAttribute)).Single()
             Assert.Equal("fenverexUpdatePasportNumber2", lAttribute.CustomFunctionShortDescription)
