@@ -53,5 +53,14 @@ Namespace Common
             Return Decimal.Parse(mOp.Value.ToString)
         End Function
 
+        ''' <summary>
+        ''' aNumberOfSequences consecutive values of an entity's sequence, reserved in one call (GetSequenceRange).
+        ''' </summary>
+        Friend Function GetSequenceList(Of TEntity)(aNumberOfSequences As Integer) As List(Of Decimal)
+            If aNumberOfSequences <= 0 Then Return New List(Of Decimal)
+            Dim lFirst As Decimal = GetSequenceRange(Of TEntity)(aNumberOfSequences)
+            Return Enumerable.Range(0, aNumberOfSequences).Select(Function(aOffset) lFirst + aOffset).ToList()
+        End Function
+
     End Class
 End Namespace

@@ -154,7 +154,7 @@ Namespace Material
             Next
         End Sub
 
-        Public Function CanBeRemoved(ByVal aPlant As LocationHeaderDTO, ByVal aMaterial As MaterialDTO) As Boolean Implements IMaterialPlants.CanBeRemoved
+        Public Function CanBeRemoved(ByVal aPlant As LocationHeaderDTO, ByVal aMaterial As MaterialDTO) As Boolean
             ' Collects every specification of the material. A plant counts as used if any of them
             ' has a BOM header at that plant or appears as a BOM component there.
             Dim lSpIds = Session.Context.RndvSpContext.Where(Function(x) x.MA = aMaterial.ID.Value).Select(Function(x) x.SP).ToList()
@@ -171,7 +171,7 @@ Namespace Material
             Return True
         End Function
 
-        Public Sub InsertHistory(ByVal aParentObject As IEntity, ByVal aPlantShortDesc As String, ByVal aWhat As What) Implements IMaterialPlants.InsertHistory
+        Public Sub InsertHistory(ByVal aParentObject As IEntity, ByVal aPlantShortDesc As String, ByVal aWhat As What)
             ' Without a parent entity no history is written.
             If aParentObject IsNot Nothing Then
                 Dim lBody = HistoryManagerObject.GetWhatDescription(aParentObject, aWhat.ToString(), Nothing, Nothing)

@@ -20,7 +20,7 @@ Public Class SpecificationInfoCardAssembler
         ' because a plain Nothing would infer DateTimeOffset and yield its default value.
         Return New InfoCardHeaderDTO With {
                 .ParentID = aSpIc.SP,
-                .ParentValue = aSpIc.SP_VALUE,
+                .SpecificationValue = aSpIc.SP_VALUE,
                 .Version = aSpIc.SP_VERSION,
                 .ID = aSpIc.IC,
                 .ShortDescription = aSpIc.IC_SHORT_DESC,
@@ -55,7 +55,7 @@ Public Class SpecificationInfoCardAssembler
         ' requirement NULL.
         Return New InfoCardFullDTO With {
             .ParentID = aSpIc.SP,
-            .ParentValue = aSpIc.SP_VALUE,
+            .SpecificationValue = aSpIc.SP_VALUE,
             .Version = aSpIc.SP_VERSION,
             .ID = aSpIc.IC,
             .ShortDescription = aSpIc.IC_SHORT_DESC,

@@ -46,7 +46,7 @@ Namespace Specification
                                        }
             ' requestMapping is ByRef, so the caller's mapping is replaced by the combined
             ' expression.
-            requestMapping = ExtensionMethods.CombineExpressions(requestMapping, nextMapping)
+            requestMapping = BusinessLayer.EF.ExtensionMethods.ExtensionMethods.CombineExpressions(requestMapping, nextMapping)
         End Sub
 
 #End Region
