@@ -1153,13 +1153,14 @@ Partial Public Class Session
                    Optional aUseDataLanguagePref As NullableBool = NullableBool.Undefined, Optional ByVal aDataLanguage As String = Nothing,
                    Optional ByVal aUserAppLanguagePref As String = Nothing, Optional ByVal aSourceConnectionName As String = Nothing,
                    Optional aIsGsmSession As Boolean = False)
-        ' For a target connection of a glossary-sync source, the licence service comes from
+        ' For a target connection of a glossary-sync source (both named by their effective
+        ' connection-string names, as the synchroniser opens them), the licence service comes from
         ' that target's LicenseServerName. An empty attribute selects
         ' "GsmServerLicenseChecker". This must happen before Init, which calls TryGetLicense.
         If aSourceConnectionName IsNot Nothing Then
-            Dim gsmConnections As TargetConnectionsCollection = RnDSuiteConfiguration.ReadConfiguration.GlossarySync.Connections.Item(aSourceConnectionName).TargetConnections
+            Dim gsmConnections As TargetConnectionsCollection = RnDSuiteConfiguration.ReadConfiguration.GlossarySync.Connections.Cast(Of ConnectionElement).First(Function(x) x.Effective = aSourceConnectionName).TargetConnections
             For Each connectionElement As TargetConnectionElement In gsmConnections
-                If connectionElement.Displayed = aConnectionName Then
+                If connectionElement.Effective = aConnectionName Then
                     'Default license service name is "WSDualHttpBinding_IServerLicenseChecker". LicenseServerName attribute is specified only for GSM.db connections.
                     mLicenseServiceName = If(connectionElement.LicenseServerName <> String.Empty, connectionElement.LicenseServerName, "GsmServerLicenseChecker")
                 End If

@@ -1,12 +1,35 @@
+Imports System.ServiceModel
+Imports RnD.BusinessLayer.EF.Factory
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Enums
+Imports RnD.Common.Exceptions
+Imports RnD.Common.TimeZone
 Imports RnD.Glossary.Sync
 Imports RnD.Glossary.Sync.Comparers
 Imports RnD.Glossary.Sync.Interfaces
 Imports RnD.Model.EF
 Imports Xunit
 
+<Collection("LicenseServer")>
 Public Class Part019Tests
+
+    ''' <summary>
+    ''' J11: the business layer's ObjectFactory resolves the synchroniser through the Ninject bindings; the check and
+    ''' the online run between App.config's two glossarySync connections open the target database, whose session the
+    ''' licence server (the refusing stand-in, at App.config's address) refuses.
+    ''' </summary>
+    <Fact>
+    Public Sub GlossarySynchronisation_BetweenTheConfiguredConnections_IsRefusedItsLicence()
+        Dim lObjects As New List(Of SyncObjectDTO) From {ParameterProfile("LAB1")}
+        Dim lTimeZone As New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana)
+        Using lHost As New ServiceHost(GetType(LicenseServerStandIn.RefusingLicenseServer), New Uri("http://localhost:18733/LicenseServer"))
+            lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
+            lHost.Open()
+            Dim lSynchronizer = New ObjectFactory().GlossarySynchronizer
+            Assert.Equal("No server license is available!", Assert.Throws(Of BusinessException)(Function() lSynchronizer.CheckSynchronisationStatus(lObjects, "Lab", "Plant", "admin", lTimeZone)).Message)
+            Assert.Equal("No server license is available!", Assert.Throws(Of BusinessException)(Sub() lSynchronizer.SynchronizeOnline(lObjects, "Lab", "Plant", "admin", lTimeZone)).Message)
+        End Using
+    End Sub
 
     Private Class TransferObject
         Implements ITransferObject
