@@ -167,9 +167,10 @@ namespace RnD.Tests.CSharp
         {
             CallAsIntegrationUser(c =>
             {
-                AssertRefused(c.GetAsync("http://localhost/odata/GetDefaultSystemFormat").Result);
+                AssertRefused(c.PostAsync("http://localhost/odata/CreateSampleBySampleTypeId", Json("{\"ID\":1}")).Result);
+                AssertRefused(c.PostAsync("http://localhost/odata/RndvSc(1)/ChangeStatus", Json("{\"StatusTo\":2,\"Comment\":\"c\"}")).Result);
                 AssertRefused(c.GetAsync("http://localhost/odata/RndvSp(1,1)/GetNextAvailableStatuses").Result);
-                AssertRefused(c.PostAsync("http://localhost/odata/RndvScPg(1,1,1)/ChangeStatus", Json("{\"StatusTo\":2,\"Comment\":\"c\"}")).Result);
+                AssertRefused(c.GetAsync("http://localhost/odata/GetDefaultSystemFormat").Result);
                 var lDocuments = new MultipartFormDataContent { { new StringContent("hello"), "file", "doc.txt" } };
                 AssertRefused(c.PostAsync("http://localhost/odata/RndvScIi(1,1,1,1,1)/UploadNewDocuments", lDocuments).Result, HttpStatusCode.BadRequest);
             });
