@@ -155,7 +155,7 @@ Namespace Specification
                 Else
                     ValidateBomItemProperties(lNewBomItem)
                     Dim lOldBomItem = aOldBomItems.FirstOrDefault(Function(x)
-                                                                      Return x.BomItemId = lNewBomItem.BomItemId
+                                                                      Return x.ItemNumber = lNewBomItem.ItemNumber
                                                                   End Function)
                     If lOldBomItem IsNot Nothing Then
                         ' Removing the matched item from the caller's collection is what makes the

@@ -89,7 +89,7 @@ Partial Public Class Specification
             aFilterExpression = Nothing
             aWorkspaceId = Nothing
             For Each id As Decimal In workspaceIds
-                Dim lTask As New TaskFilterDTO() With {.TaskId = 0, .ColumnID = Utils.GetPropertyName(Of RndvSp, Decimal)(Function(x) x.UNIQUE_ID),
+                Dim lTask As New TaskFilterDTO() With {.TaskId = 0, .ColumnID = Common.Utils.GetPropertyName(Of RndvSp, Decimal)(Function(x) x.UNIQUE_ID),
                     .ColumnType = GetType(RndvSp).Name, .Operator = "=", .Logic = "OR", .Value = id.ToString(), .Field = Nothing, .ValueType = Nothing}
                 aTaskFilters.Add(lTask)
             Next

@@ -108,7 +108,7 @@ Partial Public Class Specification
         ' Only source statuses of transitions in this lifecycle version that need sign-off are
         ' collected, so approvals for other statuses are never copied. A null LC or LC_VERSION
         ' throws here.
-        Dim lSs = MyBase.Session.Context.RndvLcTr.Where(Function(lLcTr) lLcTr.LC = aSpec.LC.Value AndAlso lLcTr.VERSION = aSpec.LC_VERSION.Value AndAlso lLcTr.SIGNOFF_REQUIRED = ApprovalScheme.NeedsApproval).
+        Dim lSs = MyBase.Session.Context.RndvLcTr.Where(Function(lLcTr) lLcTr.LC = aSpec.LC.Value AndAlso lLcTr.VERSION = aSpec.LC_VERSION.Value AndAlso lLcTr.SIGNOFF_REQUIRED = NullableBool.Yes).
             Select(Function(lLcTr) lLcTr.SS_FROM).Distinct().ToList()
         Dim lSpecStypeApproval = MyBase.Session.Context.RndvStypeApproval.Where(Function(stype) stype.STYPE = aSpec.STYPE AndAlso lSs.Contains(stype.SS)).ToList()
         Dim lSaveNecessary As Boolean = False

@@ -164,7 +164,7 @@ Partial Public Class Specification
 
         For Each obj As SpecValues In aListOfMaterials
             Dim ppsGs = GetParameterValueFromPs(obj.Specification, obj.SpecificationVersion, aListOfParams)
-            For Each ppsG In ppsGs
+            For Each ppsG As ParameterPPSGSpecificationDTO In ppsGs
                 listOfParamValues.Add(ppsG)
             Next
         Next
@@ -210,7 +210,7 @@ Partial Public Class Specification
                 For Each pr As Decimal In aListOfAttributes
                     'check this key in list
                     Dim attr As AttributeDTO =
-                            itemAttrs.FirstOrDefault(Function(x) x.ATTR = pr)
+                            itemAttrs.FirstOrDefault(Function(x) x.ID = pr)
                     If attr IsNot Nothing Then
                         'key in list
                         listOfAttributes.Add(attr)
@@ -221,7 +221,7 @@ Partial Public Class Specification
                             'key not in list;
                             'so we have to find the attribute in gloabal attribute list
                             Dim attrLast As AttributeDTO =
-                                    aListOfLatestAttributes.FirstOrDefault(Function(x) x.ATTR = pr)
+                                    aListOfLatestAttributes.FirstOrDefault(Function(x) x.ID = pr)
                             If attrLast IsNot Nothing Then
                                 ' Copied because the same latest value serves every specification.
                                 ' Setting ParentId on the shared object would reassign it for all

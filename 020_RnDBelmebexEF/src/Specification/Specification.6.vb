@@ -33,7 +33,7 @@ Partial Public Class Specification
         Dim result = Attributes.GetHeaders(aSP, aSP_Version) _
             .ToList() _
             .Where(Function(uvAu)
-                       Return aListOfAttributes.Contains(uvAu.AU_KEY)
+                       Return aListOfAttributes.Contains(uvAu.ID)
                    End Function) _
             .ToList()
 

@@ -144,7 +144,7 @@ Namespace Specification
 
         Friend Function CopyAttributeValue(aSpecification As RndvSp, aAttributes As List(Of AttributeDTO), aSpecAttributes As List(Of RndvSpAu)) As List(Of AttributeDTO)
 
-            For Each attribute In aAttributes
+            For Each attribute As AttributeDTO In aAttributes
                 If attribute Is Nothing Then Continue For
 
                 ' The source row must match both the attribute id and its version.
@@ -174,7 +174,7 @@ Namespace Specification
 
                     ' Only rows already loaded into the context are removed. A row that is not in
                     ' Local leaves the DTO list shortened but no entity is removed.
-                    Dim lSpecAttribute = Session.Context.RndvSpAu.Local.FirstOrDefault(Function(spau) spau.SP = aSpecification.ID.Value AndAlso spau.SP_VERSION = aSpecification.Version.Value AndAlso spau.AU = specAttribute.ID.Value AndAlso spau.AU_VERSION = specAttribute.Version.Value)
+                    Dim lSpecAttribute = Session.Context.RndvSpAu.Local.FirstOrDefault(Function(spau) spau.SP = aSpecification.ID.Value AndAlso spau.SP_VERSION = aSpecification.Version.Value AndAlso spau.AU = specAttribute.ID.Value AndAlso spau.AU_VERSION = specAttribute.ObjectVersion.Value)
                     If lSpecAttribute IsNot Nothing Then Session.Context.RndvSpAu.RemoveFast(Session.Context, lSpecAttribute)
                 End If
             Next

@@ -171,7 +171,7 @@ Partial Public Class SpecificationInfoCards
                     If lMatchOnTag IsNot Nothing Then
                         lMatchedInfoCards.Add(New SpecificationInfoCardCompare() With {
                                    .ComparedInfoCard = New SpecificationInfoCardKeys(lComparedInfoCard.ID, lComparedInfoCard.InfoCardNodeNumber, lComparedInfoCard.ParentID, lComparedInfoCard.Version),
-                                   .OriginalInfoCard = New SpecificationInfoCardKeys(lMatchOnTag.ID, lMatchOnTag.InfoCardNodeNumber, lMatchOnTag.ParentID, lMatchOnTag.ParentVersion),
+                                   .OriginalInfoCard = New SpecificationInfoCardKeys(lMatchOnTag.ID, lMatchOnTag.InfoCardNodeNumber, lMatchOnTag.ParentID, lMatchOnTag.Version),
                                    .Difference = False
                                    })
                         aOriginalInfoCards.Remove(lMatchOnTag)

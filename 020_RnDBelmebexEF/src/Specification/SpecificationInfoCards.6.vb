@@ -50,7 +50,7 @@ Namespace Specification
                     lNew.VALUE = lExisting.VALUE
                     lNewEntities.Remove(lNew)
 
-                    Dim lAttribute = lAttributes.FirstOrDefault(Function(x) x.AttributeDefinitionId = lNew.AU)
+                    Dim lAttribute = lAttributes.FirstOrDefault(Function(x) x.ID = lNew.AU)
                     ' The DTO list is a copy, so its matching attribute is updated too, keeping
                     ' the returned list in step with the entity.
                     If Not lAttribute Is Nothing Then lAttribute.Value = lExisting.VALUE
@@ -119,7 +119,7 @@ Namespace Specification
                 lExistingFields.Remove(lInfoFieldEntity)
 
                 ' May be Nothing; it is passed on as such to the merge helpers.
-                Dim lInfoFieldDTO = aTargetInfoCardDto.InfoFields.FirstOrDefault(Function(x) x.IINODE = lInfoFieldEntity.IINODE)
+                Dim lInfoFieldDTO = aTargetInfoCardDto.InfoFields.FirstOrDefault(Function(x) x.InfoFieldNodeNumber = lInfoFieldEntity.IINODE)
 
                 Select Case lSourceInfoField.DSP_TP
                     Case DisplayType.SpreadSheet

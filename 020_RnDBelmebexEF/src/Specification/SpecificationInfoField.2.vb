@@ -51,7 +51,7 @@ Partial Public Class SpecificationInfoField
                 Try
                     Dim lyData = Layout.GetLayoutDefinitionFromPreference("us", "bomitemlistLy")
                     defaultBomGridLy = lyData.ID
-                    defaultBomGridLyVersion = lyData.Version
+                    defaultBomGridLyVersion = lyData.LayoutVersion
                 Catch ex As Exception
                     Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = 1 AndAlso x.ACTIVE = 1)
                     If activeLayout IsNot Nothing Then

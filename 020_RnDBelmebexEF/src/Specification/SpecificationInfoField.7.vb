@@ -49,7 +49,7 @@ Namespace Specification
             ' stay Nothing rather than being formatted.
             aHeader.StringConversionFactor = If(aHeader.ConversionFactor.HasValue, ValueFormatter.FormatResult(aHeader.ConversionFactor, Nothing, aFormat).StringValue, Nothing)
             aHeader.StringConversionQuantity = If(aHeader.ConversionQuantity.HasValue, ValueFormatter.FormatResult(aHeader.ConversionQuantity, Nothing, aFormat).StringValue, Nothing)
-            aHeader.BomItems.ForEach(Sub(aBomItem) aBomItem.StringBaseQuantity = ValueFormatter.FormatResult(aBomItem.BaseQuantity, Nothing, aFormat).StringValue)
+            aHeader.BomItems.ForEach(Sub(aBomItem) aBomItem.StringQuantity = ValueFormatter.FormatResult(aBomItem.Quantity, Nothing, aFormat).StringValue)
         End Sub
 
         <Memoize>
