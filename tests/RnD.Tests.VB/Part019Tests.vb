@@ -1,4 +1,5 @@
 Imports System.ServiceModel
+Imports Moq
 Imports RnD.BusinessLayer.EF.Factory
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Enums
@@ -6,8 +7,10 @@ Imports RnD.Common.Exceptions
 Imports RnD.Common.TimeZone
 Imports RnD.Glossary.Sync
 Imports RnD.Glossary.Sync.Comparers
+Imports RnD.Glossary.Sync.Exceptions
 Imports RnD.Glossary.Sync.Interfaces
 Imports RnD.Model.EF
+Imports RnD.Model.Repo.Interfaces
 Imports Xunit
 
 <Collection("LicenseServer")>
@@ -34,15 +37,22 @@ Public Class Part019Tests
     Private Class TransferObject
         Implements ITransferObject
 
-        Public Sub New(aSourceSyncObjectDTO As SyncObjectDTO)
+        Private ReadOnly mMustBeTransferred As Boolean, mRefusal As String, mReferenced As List(Of ITransferObject)
+
+        Public Sub New(aSourceSyncObjectDTO As SyncObjectDTO, Optional aMustBeTransferred As Boolean = True, Optional aRefusal As String = Nothing, Optional aReferenced As ITransferObject = Nothing)
             SourceSyncObjectDTO = aSourceSyncObjectDTO
+            mMustBeTransferred = aMustBeTransferred
+            mRefusal = aRefusal
+            mReferenced = New List(Of ITransferObject)
+            If aReferenced IsNot Nothing Then mReferenced.Add(aReferenced)
         End Sub
 
         Public ReadOnly Property SourceSyncObjectDTO As SyncObjectDTO Implements ITransferObject.SourceSyncObjectDTO
         Public Function CheckIfMustBeTransfered() As Boolean Implements ITransferObject.CheckIfMustBeTransfered
-            Return True
+            Return mMustBeTransferred
         End Function
         Public Sub CheckTransferability() Implements ITransferObject.CheckTransferability
+            If mRefusal IsNot Nothing Then Throw New SynchronizationException(mRefusal)
         End Sub
         Public Sub OperationalLifecycleExists() Implements ITransferObject.OperationalLifecycleExists
         End Sub
@@ -51,7 +61,7 @@ Public Class Part019Tests
         Public Sub DeactivateOldObjectInTargetDatabase() Implements ITransferObject.DeactivateOldObjectInTargetDatabase
         End Sub
         Public Function GetReferencedData() As List(Of ITransferObject) Implements ITransferObject.GetReferencedData
-            Return New List(Of ITransferObject)
+            Return mReferenced
         End Function
         Public Function GetAssociatedTransferObjects() As List(Of ITransferObject) Implements ITransferObject.GetAssociatedTransferObjects
             Return New List(Of ITransferObject)
@@ -67,6 +77,68 @@ Public Class Part019Tests
     Private Shared Function ParameterProfile(aContextKey1 As String) As SyncObjectDTO
         Return New SyncObjectDTO With {.Type = ObjectType.ParameterProfile, .ShortDescription = "pH profile", .Version = 2D, .Context = 1D, .ContextKey1 = aContextKey1}
     End Function
+
+    ''' <summary>The transfer objects of the source database, by their profiles' first context key.</summary>
+    Private Class TransferObjectFactory
+        Implements ITransferObjectFactory
+
+        Public ReadOnly Objects As New Dictionary(Of String, ITransferObject)
+
+        Public Function GetObject(aSyncObjectDTO As SyncObjectDTO, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer) As ITransferObject Implements ITransferObjectFactory.GetObject
+            Return If(Objects.ContainsKey(aSyncObjectDTO.ContextKey1), Objects(aSyncObjectDTO.ContextKey1), Nothing)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A synchroniser between App.config's "Lab" and "Plant" (019's own SyncCommon), over databases of the given
+    ''' versions that hold the active user "admin".
+    ''' </summary>
+    Private Shared Function Synchronizer(aObjects As TransferObjectFactory, aSourceVersion As String, aTargetVersion As String) As Synchronizer
+        Dim lUnitsOfWork As New Mock(Of IUnitOfWorkFactory)
+        For Each lDatabase In {New With {.Name = "LabDb", .Version = aSourceVersion}, New With {.Name = "PlantDb", .Version = aTargetVersion}}
+            Dim lUnitOfWork As New Mock(Of IUnitOfWork)
+            lUnitOfWork.Setup(Function(x) x.UserRepository.Read()).Returns({New RndvUs With {.USERNAME = "Admin", .ACTIVE = NullableBool.True}}.AsQueryable())
+            lUnitOfWork.Setup(Function(x) x.SystemRepository.Read()).Returns({New RndvSystem With {.SETTING_NAME = "DATABASE_VERSION", .SETTING_VALUE = lDatabase.Version}}.AsQueryable())
+            lUnitsOfWork.Setup(Function(x) x.GetUnitOfWork(lDatabase.Name, It.IsAny(Of TimeZoneId)(), It.IsAny(Of String)(), It.IsAny(Of Boolean)())).Returns(lUnitOfWork.Object)
+        Next
+        Return New Synchronizer("Lab", "Plant", "admin", New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana), aObjects, lUnitsOfWork.Object)
+    End Function
+
+    <Fact>
+    Public Sub TheCheckTellsForEachObjectWhetherItCanBeTransferred()
+        Dim lObjects As New TransferObjectFactory
+        lObjects.Objects("NEW") = New TransferObject(ParameterProfile("NEW"))
+        lObjects.Objects("NO_LC") = New TransferObject(ParameterProfile("NO_LC"), aRefusal:="No operational lifecycle in the target.")
+        lObjects.Objects("SAME") = New TransferObject(ParameterProfile("SAME"), False, aReferenced:=New TransferObject(ParameterProfile("REFERENCED")))
+
+        Dim lResponses = Synchronizer(lObjects, "7.2", "7.2").CheckIfSynchronisationIsNeeded(
+            {"NEW", "NO_LC", "SAME", "MISSING"}.Select(Function(x) ParameterProfile(x)).ToList()).ToDictionary(Function(x) x.ContextKey1)
+
+        Assert.Equal(SynchronisationStatus.Transferable, lResponses("NEW").Status)
+        Assert.Equal(SynchronisationStatus.No_Transferability, lResponses("NO_LC").Status)
+        Assert.Equal("No operational lifecycle in the target.", lResponses("NO_LC").Message)
+        Assert.Equal(SynchronisationStatus.Transferable, lResponses("SAME").Status)
+        Assert.Equal(SynchronisationStatus.No_Transferability, lResponses("MISSING").Status)
+    End Sub
+
+    <Fact>
+    Public Sub DatabasesOfAnotherVersionAreNotCheckedAtAll()
+        Dim lObjects As New TransferObjectFactory
+        lObjects.Objects("NEW") = New TransferObject(ParameterProfile("NEW"))
+
+        Assert.Throws(Of SynchronizationException)(Function() Synchronizer(lObjects, "7.2", "7.1").CheckIfSynchronisationIsNeeded(New List(Of SyncObjectDTO) From {ParameterProfile("NEW")}))
+    End Sub
+
+    <Fact>
+    Public Sub APairOfConnectionsTheConfigurationDoesNotHoldIsRefusedBeforeAnySession()
+        Dim lSynchronizer = New ObjectFactory().GlossarySynchronizer
+        Dim lTimeZone As New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana)
+
+        Assert.Equal("The given source connection ""Plant"" is not defined in the configuration.", Assert.Throws(Of SynchronizationException)(
+            Function() lSynchronizer.CheckSynchronisationStatus(New List(Of SyncObjectDTO), "Plant", "Lab", "admin", lTimeZone)).Message)
+        Assert.Equal("There is no target connection ""LabDb"" defined for source connection Lab in the configuration.", Assert.Throws(Of SynchronizationException)(
+            Function() lSynchronizer.CheckSynchronisationStatus(New List(Of SyncObjectDTO), "Lab", "LabDb", "admin", lTimeZone)).Message)
+    End Sub
 
     <Fact>
     Public Sub AnObjectAlreadyTransferredIsFoundAgainByItsSourceDescription()
