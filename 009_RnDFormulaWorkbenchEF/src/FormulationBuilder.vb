@@ -379,7 +379,7 @@ Public Class FormulationBuilder
 	''' Attributes and prices are loaded first and then copied onto the cells. MapPrices only
 	''' reaches cells that already exist at this point.
 	''' </summary>
-	Public Sub LoadAllData(aRows As List(Of FormulationBuilderRowDTO)) Implements IFormulationBuilder.LoadAllData
+	Public Sub LoadAllData(aRows As List(Of FormulationBuilderRowDTO))
 		LoadAttributes(aRows)
 		LoadPrices(aRows)
 		MapPrices(aRows)
@@ -389,7 +389,7 @@ Public Class FormulationBuilder
 	''' Only the first price is used. A missing or zero price leaves the cell prices as they
 	''' were.
 	''' </summary>
-	Public Sub MapPrices(aRows As List(Of FormulationBuilderRowDTO)) Implements IFormulationBuilder.MapPrices
+	Public Sub MapPrices(aRows As List(Of FormulationBuilderRowDTO))
 		For Each lRow In aRows
 			If lRow.Prices.Count > 0 Then
 				Dim lPrice = lRow.Prices.First()
@@ -503,7 +503,7 @@ Public Class FormulationBuilder
 																End Function)
 		Next
 
-		Task.WaitAll(lSaveTasks)
+		System.Threading.Tasks.Task.WaitAll(lSaveTasks)
 
 		' SaveFormulaWorkbench catches its own exceptions and returns Ok = False. A failed
 		' column therefore shows up here rather than in Task.WaitAll. If any column fails,
@@ -1160,7 +1160,7 @@ Public Class FormulationBuilder
 							})
 			End If
 
-			For Each z In y.RndvFmMatAu
+			For Each z As RndvFmMatAu In y.RndvFmMatAu
 				fmp.Attributes.Add(New FormulationAttributeDTO() With {
 											.Request = z.RQ,
 											.MaterialUniqueID = z.MAT,

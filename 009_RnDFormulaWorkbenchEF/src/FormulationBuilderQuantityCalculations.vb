@@ -61,7 +61,7 @@ Public Class FormulationBuilderQuantityCalculations
 		Return lResult
 	End Function
 
-       Public Sub CalculatePrices(aMaterials As List(Of FormulationBuilderRowDTO), aIndex As Integer, Optional aFormulations As List(Of FormulationBuilderColumnDTO) = Nothing) Implements IFormulationBuilderQuantityCalculations.CalculatePrices
+       Public Sub CalculatePrices(aMaterials As List(Of FormulationBuilderRowDTO), aIndex As Integer, Optional aFormulations As List(Of FormulationBuilderColumnDTO) = Nothing)
            If aMaterials.Count = 0 Then
                Exit Sub
            End If
@@ -78,14 +78,14 @@ Public Class FormulationBuilderQuantityCalculations
 		CalculatePrices(lFormulation, Nothing)
        End Sub
 
-       Public Sub CalculatePrices(aBuilder As FormulationBuilderDTO) Implements IFormulationBuilderQuantityCalculations.CalculatePrices
+       Public Sub CalculatePrices(aBuilder As FormulationBuilderDTO)
            For i = 0 To aBuilder.Formulations.Count - 1
                CalculatePrices(aBuilder.Materials, i, aBuilder.Formulations)
            Next
        End Sub
 
        Public Sub OnMaterialAdd(aMaterials As List(Of FormulationBuilderRowDTO), aAddedMaterial As Decimal, aFormulations As List(Of FormulationBuilderColumnDTO),
-                                Optional aOnlyLast As Boolean = False) Implements IFormulationBuilderQuantityCalculations.OnMaterialAdd
+                                Optional aOnlyLast As Boolean = False)
            If aMaterials.Count = 0 Then
                Exit Sub
            End If
@@ -110,8 +110,7 @@ Public Class FormulationBuilderQuantityCalculations
            Next
        End Sub
 
-       Public Function OnMaterialTriggerCalculations(aCalculationParameters As FormulationBuilderTriggerCalculationsParameters) As FormulationBuilderResultDTO _
-           Implements IFormulationBuilderQuantityCalculations.OnMaterialTriggerCalculations
+       Public Function OnMaterialTriggerCalculations(aCalculationParameters As FormulationBuilderTriggerCalculationsParameters) As FormulationBuilderResultDTO
            Dim lReturn = New FormulationBuilderResultDTO()
 
            Dim lHierarchy = CreateCellsListAndBuildHierarchy(Nothing, aCalculationParameters.Cells)
@@ -153,7 +152,7 @@ Public Class FormulationBuilderQuantityCalculations
        End Function
 
        Public Function OnMaterialRemoveSingle(aCells As List(Of FormulationBuilderQuantitiesAndIdentifiers), aOldValue As Double, aRemovedMaterial As CalculationsData) _
-           As FormulationBuilderResultDTO Implements IFormulationBuilderQuantityCalculations.OnMaterialRemoveSingle
+           As FormulationBuilderResultDTO
 
            Dim lReturn = New FormulationBuilderResultDTO()
 
@@ -186,7 +185,7 @@ Public Class FormulationBuilderQuantityCalculations
        End Function
 
        Public Function OnMaterialRemove(aMaterials As List(Of FormulationBuilderRowDTO), aFormulations As List(Of FormulationBuilderColumnDTO), aRemovedValues As List(Of Double),
-                                        aRemovedMaterial As FormulationBuilderRowDTO) As FormulationBuilderResultForAllDTO Implements IFormulationBuilderQuantityCalculations.OnMaterialRemove
+                                        aRemovedMaterial As FormulationBuilderRowDTO) As FormulationBuilderResultForAllDTO
            Dim lReturn = New FormulationBuilderResultForAllDTO()
 
            For lCurrentFormulationIndex = 0 To aFormulations.Count - 1
@@ -222,7 +221,7 @@ Public Class FormulationBuilderQuantityCalculations
 		Return lReturn
 	End Function
 
-	Public Function OnMaterialMove(aMaterials As List(Of FormulationBuilderRowDTO), aFormulations As List(Of FormulationBuilderColumnDTO)) As FormulationBuilderResultForAllDTO Implements IFormulationBuilderQuantityCalculations.OnMaterialMove
+	Public Function OnMaterialMove(aMaterials As List(Of FormulationBuilderRowDTO), aFormulations As List(Of FormulationBuilderColumnDTO)) As FormulationBuilderResultForAllDTO
 		Dim lReturn = New FormulationBuilderResultForAllDTO()
 
 		For lCurrentFormulationIndex = 0 To aFormulations.Count - 1

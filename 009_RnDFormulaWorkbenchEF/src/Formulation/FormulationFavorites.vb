@@ -24,7 +24,7 @@ Namespace Formulation
 
         Public Sub New(aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection))
             MyBase.New(aSession)
-            ObjectTypeAbbreviation = ObjectType.FormulationFavorites.GetDescription
+            ObjectTypeAbbreviation = ObjectType.FormulationFavorite.GetDescription
         End Sub
 
         Public Function GetFormulationFavorites(aRequestId As Decimal) As IEnumerable(Of FormulationFavoriteDTO) Implements IFormulationFavorites.GetFormulationFavorites

@@ -2779,8 +2779,12 @@ Namespace Common
                 .Sequence = aEntity.SEQ}
         Public Shared ReadOnly RndvLyDetailsCPs_FullDtoCompiled As Func(Of efm.RndvLyDetailsCPs, bli.FWB.Model.FormulationLayoutDetailFormulaDTO) = RndvLyDetailsCPs_FullDto.Compile()
 
-        Public Shared ReadOnly RndvFbSheet_Dto As Expression(Of Func(Of efm.RndvFbSheet, bli.FWB.Model.FormulationBuilderData)) =
-            Function(aEntity) New bli.FWB.Model.FormulationBuilderData()
+        Public Shared ReadOnly RndvFbSheet_Dto As Expression(Of Func(Of efm.RndvFbSheet, bli.FWB.Model.FormulationBuilderDTO)) =
+            Function(aEntity) New bli.FWB.Model.FormulationBuilderDTO With {
+                .Id = aEntity.SH,
+                .ShortDescription = aEntity.SHORT_DESC,
+                .Description = aEntity.DESCRIPTION,
+                .CreatedOn = aEntity.CREATED_ON}
 
         Public Shared ReadOnly RndvAl_Dto As Expression(Of Func(Of efm.RndvAl, bli.Belmebex.Model.AllergenDTO)) =
             Function(aEntity) New bli.Belmebex.Model.AllergenDTO With {
