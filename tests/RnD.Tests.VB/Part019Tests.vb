@@ -1,6 +1,7 @@
 Imports System.ServiceModel
 Imports Moq
 Imports RnD.BusinessLayer.EF.Factory
+Imports RnD.BusinessLayer.Interfaces.GlossarySync
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.Common.Enums
 Imports RnD.Common.Exceptions
@@ -91,14 +92,17 @@ Public Class Part019Tests
 
     ''' <summary>
     ''' A synchroniser between App.config's "Lab" and "Plant" (019's own SyncCommon), over databases of the given
-    ''' versions that hold the active user "admin".
+    ''' versions that hold the active user "admin"; a transaction saved in the target is number 42.
     ''' </summary>
-    Private Shared Function Synchronizer(aObjects As TransferObjectFactory, aSourceVersion As String, aTargetVersion As String) As Synchronizer
+    Private Shared Function Synchronizer(aObjects As TransferObjectFactory, aSourceVersion As String, aTargetVersion As String, Optional aEvents As IEventManagerClient = Nothing) As Synchronizer
         Dim lUnitsOfWork As New Mock(Of IUnitOfWorkFactory)
+        lUnitsOfWork.Setup(Function(x) x.GetEventManagerClient(It.IsAny(Of EventManagerType)())).Returns(aEvents)
         For Each lDatabase In {New With {.Name = "LabDb", .Version = aSourceVersion}, New With {.Name = "PlantDb", .Version = aTargetVersion}}
             Dim lUnitOfWork As New Mock(Of IUnitOfWork)
             lUnitOfWork.Setup(Function(x) x.UserRepository.Read()).Returns({New RndvUs With {.USERNAME = "Admin", .ACTIVE = NullableBool.True}}.AsQueryable())
             lUnitOfWork.Setup(Function(x) x.SystemRepository.Read()).Returns({New RndvSystem With {.SETTING_NAME = "DATABASE_VERSION", .SETTING_VALUE = lDatabase.Version}}.AsQueryable())
+            lUnitOfWork.Setup(Function(x) x.TransactionId).Returns(42L)
+            lUnitOfWork.Setup(Function(x) x.Session.UnderlyingTransactionIds).Returns(New List(Of Long))
             lUnitsOfWork.Setup(Function(x) x.GetUnitOfWork(lDatabase.Name, It.IsAny(Of TimeZoneId)(), It.IsAny(Of String)(), It.IsAny(Of Boolean)())).Returns(lUnitOfWork.Object)
         Next
         Return New Synchronizer("Lab", "Plant", "admin", New TimeZoneId("Etc/UTC", TimeZoneDatabase.Iana), aObjects, lUnitsOfWork.Object)
@@ -119,6 +123,21 @@ Public Class Part019Tests
         Assert.Equal("No operational lifecycle in the target.", lResponses("NO_LC").Message)
         Assert.Equal(SynchronisationStatus.Transferable, lResponses("SAME").Status)
         Assert.Equal(SynchronisationStatus.No_Transferability, lResponses("MISSING").Status)
+    End Sub
+
+    <Fact>
+    Public Sub TheOnlineRunReportsARefusedObjectAndGoesOnWithTheNext()
+        Dim lObjects As New TransferObjectFactory
+        lObjects.Objects("NO_LC") = New TransferObject(ParameterProfile("NO_LC"), aRefusal:="No operational lifecycle in the target.")
+        lObjects.Objects("NEW") = New TransferObject(ParameterProfile("NEW"))
+        Dim lEvents As New Mock(Of IEventManagerClient)
+        Dim lFeedback As New Mock(Of ISynchronizationFeedbackProvider)
+
+        Synchronizer(lObjects, "7.2", "7.2", lEvents.Object).Execute({"NO_LC", "NEW"}.Select(Function(x) ParameterProfile(x)).ToList(), lFeedback.Object)
+
+        lFeedback.Verify(Sub(x) x.SendProgress(It.IsAny(Of Double)(), It.Is(Of SyncObjectDTO)(Function(d) d.ContextKey1 = "NO_LC"), SynchronizationProgressStatus.Fail, "No operational lifecycle in the target.", "LabDb", Nothing, Guid.Empty))
+        lFeedback.Verify(Sub(x) x.SendProgress(It.IsAny(Of Double)(), It.Is(Of SyncObjectDTO)(Function(d) d.ContextKey1 = "NEW"), SynchronizationProgressStatus.Success, Nothing, "LabDb", Nothing, Guid.Empty))
+        lEvents.Verify(Sub(x) x.ProcessEvents(42L, "PlantDb", It.IsAny(Of TimeZoneId)(), Nothing, Guid.Empty), Times.Once())
     End Sub
 
     <Fact>
