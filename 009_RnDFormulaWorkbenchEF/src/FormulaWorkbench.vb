@@ -154,10 +154,10 @@ Public Class FormulaWorkbench
                 ' Cards are matched on both ID and node number, because the same card ID can
                 ' occur at several nodes.
                 Dim lOldIc = aOldInfoCardDTOs.FirstOrDefault(Function(aIc) aIc.ID.Value = ic.ID.Value AndAlso aIc.InfoCardNodeNumber.Value = ic.InfoCardNodeNumber.Value)
-                For Each infofield In ic.InfoFields
-                    Dim lOldInfoField = lOldIc?.InfoFields.FirstOrDefault(Function(aIi) aIi.Identifier = infofield.Identifier)
-                    If CheckInfoFieldIsDirty(infofield, lOldInfoField) Then
-                        Dim lInfoFieldFormula = GetInfoFieldDisplayTextInFormula(infofield, ic)
+                For Each lNewInfoField In ic.InfoFields
+                    Dim lOldInfoField = lOldIc?.InfoFields.FirstOrDefault(Function(aIi) aIi.Identifier = lNewInfoField.Identifier)
+                    If CheckInfoFieldIsDirty(lNewInfoField, lOldInfoField) Then
+                        Dim lInfoFieldFormula = GetInfoFieldDisplayTextInFormula(lNewInfoField, ic)
                         If InfoFieldIsUsedInCalculations(lInfoFieldFormula, lFormulationLayoutDetailFormulas, lCalculationFormulas) Then
                             lIsDirty = True
                         End If
@@ -347,7 +347,7 @@ Public Class FormulaWorkbench
     Private Function ValidateDataBeforeBuilderAfterSave(aMaterials As List(Of FormulationMaterialDTO)) As Boolean
         'Checks if structure of materials was respected after builder save.
         'The Builder updates only the materials modified in it.
-        Dim lRoot = aMaterials.Where(Function(x) x.Parent = 0).ToList
+        Dim lRoot = aMaterials.Where(Function(x) x.ParentUniqueId = 0).ToList
         ' The checks run in this order so the tree walk only runs when no MaterialUniqueID is
         ' 0. A root with id 0 would match its own Parent = 0 in GetChildsCount and recurse
         ' without end.
@@ -376,7 +376,7 @@ Public Class FormulaWorkbench
     ''' increased by all descendants, not only by the direct children.
     ''' </summary>
     Private Sub GetChildsCount(aParent As FormulationMaterialDTO, aMaterials As List(Of FormulationMaterialDTO), ByRef aCount As Integer)
-        Dim lChildren = aMaterials.Where(Function(x) x.Parent = aParent.MaterialUniqueID).ToList
+        Dim lChildren = aMaterials.Where(Function(x) x.ParentUniqueId = aParent.MaterialUniqueID).ToList
         aCount += lChildren.Count
         For Each lMaterial In lChildren
             GetChildsCount(lMaterial, aMaterials, aCount)

@@ -1182,7 +1182,7 @@ Public Class FormulationBuilder
 		For Each lFormulation As RndvFbSheetColumn In lOrderedFormulations
 			' Each column's header is its request's row with Parent = 0. First throws if a
 			' column's request has no such row.
-			Dim lHeaderMaterial = lResultMaterials.First(Function(x) x.Request = lFormulation.RQ AndAlso x.Parent = 0)
+			Dim lHeaderMaterial = lResultMaterials.First(Function(x) x.Request = lFormulation.RQ AndAlso x.ParentUniqueId = 0)
 			lMaterialsInColumns.Add(lHeaderMaterial)
 
 			lResult.Formulations.Add(New FormulationBuilderColumnDTO With
@@ -1269,7 +1269,7 @@ Public Class FormulationBuilder
 	End Sub
 
 	Private Shared Function GetChildren(aMats As List(Of FormulationMaterialDTO), aMaterial As FormulationMaterialDTO) As List(Of FormulationMaterialDTO)
-		Dim lMats = aMats.Where(Function(x) x.Request = aMaterial.Request AndAlso x.Parent = aMaterial.MaterialUniqueID).ToList()
+		Dim lMats = aMats.Where(Function(x) x.Request = aMaterial.Request AndAlso x.ParentUniqueId = aMaterial.MaterialUniqueID).ToList()
 		For Each lMat In lMats
 			lMat.Children = GetChildren(aMats, lMat)
 		Next

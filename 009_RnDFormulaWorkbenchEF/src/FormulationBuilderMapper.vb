@@ -12,7 +12,7 @@ Public Module FormulationBuilderMapper
 			.MaterialValue = aFormulation.MaterialValue,
 			.SP = aFormulation.Specification,
 			.SP_Version = aFormulation.SpecificationVersion,
-			.parentId = aFormulation.Parent,
+			.parentId = aFormulation.ParentUniqueId,
 			.id = aFormulation.MaterialUniqueID,
 			.Level = aFormulation.Level,
 			.Order = aFormulation.Order
@@ -41,7 +41,7 @@ Public Module FormulationBuilderMapper
 		}
 		With rowCellDTO
 			.MaterialUniqueId = aFormulation.MaterialUniqueID
-			.ParentUniqueId = aFormulation.Parent
+			.ParentUniqueId = aFormulation.ParentUniqueId
 			' CDbl converts the relative quantity to Double for the cell; the other quantities
 			' are copied unchanged.
 			.RelativeQuantity = CDbl(aFormulation.RelativeQuantity)

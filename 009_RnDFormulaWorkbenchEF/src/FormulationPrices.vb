@@ -50,6 +50,125 @@ Partial Public Class FormulationPrices
         MyBase.New(aSession)
     End Sub
 
+    ''' <summary>
+    ''' The price headers (price books) a formulation can take its prices from, filtered, ordered
+    ''' and paged as the price headers are.
+    ''' </summary>
+    Public Function GetFormulationPricesPossibilities(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aSkip As Integer, aTake As Integer) As ODataWrapper(Of PriceHeaderDTO) Implements IFormulationPrices.GetFormulationPricesPossibilities
+        Return DynamicQueryHelper.GetHeaders(Of RndvPc, PriceHeaderDTO)(aTaskFilters, ModelAssemblers.PriceAssembler.RndvPc_HeaderDto, aOrderBy, aSkip, aTake)
+    End Function
+
+    ''' <summary>
+    ''' The distinct materials of several roots, merged under their MA as for one root.
+    ''' </summary>
+    Private Function GetDistinctMaterials(aMaterials As List(Of FormulationMaterialDTO)) As Dictionary(Of Decimal, List(Of FormulationMaterialDTO))
+        Dim lResult As New Dictionary(Of Decimal, List(Of FormulationMaterialDTO))
+        Dim lCache As New Dictionary(Of ValueTuple(Of Decimal, Decimal), Decimal)
+        For Each lMaterial In aMaterials
+            For Each lItem In GetDistinctMaterials(Of FormulationMaterialDTO)(lMaterial, lCache)
+                If lResult.ContainsKey(lItem.Key) Then
+                    lResult(lItem.Key).AddRange(lItem.Value)
+                Else
+                    lResult.Add(lItem.Key, lItem.Value)
+                End If
+            Next
+        Next
+        Return lResult
+    End Function
+
+    ''' <summary>
+    ''' For each requested price (type, plant, dynamic), one price per material: the price book
+    ''' entry of the material's MA in force on aEffectiveDate, else an empty price (ID 0) that
+    ''' keeps the price and discount the same material had in aSyncMaterial's tree.
+    ''' </summary>
+    Private Function GetPrices(Of T)(aDistinctMaterials As Dictionary(Of Decimal, List(Of T)),
+                                     aEffectiveDate As DateTimeOffset,
+                                     aPriceTypes As List(Of Tuple(Of Decimal, Decimal, Boolean)),
+                                     aSyncMaterial As FormulationMaterialDTO) As Dictionary(Of Tuple(Of Decimal, Decimal, Boolean), List(Of FormulationPriceDTO))
+        Dim lResult As New Dictionary(Of Tuple(Of Decimal, Decimal, Boolean), List(Of FormulationPriceDTO))
+        Dim lMaterialIds = aDistinctMaterials.Keys.ToList()
+        Dim lPriceTypes = aPriceTypes.Select(Function(aTuple) aTuple.Item1).ToList()
+        Dim lPcs = (From lPc In Session.Context.RndvPc.Include(Function(aPc) aPc.RndvPcTypes)
+                    Where lPc.OBJECT_TYPE = "RndvMaterial" AndAlso lPc.OBJ_UNIQUE_ID.HasValue AndAlso lMaterialIds.Contains(lPc.OBJ_UNIQUE_ID.Value) AndAlso lPriceTypes.Contains(lPc.PRICE_TYPE) AndAlso lPc.EFFECTIVE_FROM.HasValue AndAlso
+                          lPc.EFFECTIVE_FROM <= aEffectiveDate AndAlso (Not lPc.EFFECTIVE_TILL.HasValue OrElse lPc.EFFECTIVE_TILL >= aEffectiveDate)
+                    Order By lPc.EFFECTIVE_FROM Descending
+                    Group By lKey = lPc.OBJ_UNIQUE_ID.Value Into lGroup = Group
+                    Select MaterialId = lKey, Prices = lGroup).ToList()
+
+        ' The plant of a price is the context key whose detail row is of the plant location type.
+        Dim lContexts As List(Of Decimal?) = lPcs.SelectMany(Function(aGroup) aGroup.Prices).Select(Function(lPrice) lPrice.CONTEXT).Distinct().ToList()
+        Dim lContextKeys = (From lContextKey In Session.Context.RndvContextDetails
+                            Where lContexts.Contains(lContextKey.CONTEXT) AndAlso lContextKey.KEY_TP = 2D AndAlso lContextKey.KEY_ID = PlantLoType
+                            Select Context = lContextKey.CONTEXT, Sequence = lContextKey.SEQ).Distinct().ToList().ToDictionary(Function(aItem) aItem.Context, Function(aItem) aItem.Sequence)
+
+        For Each lMats In aDistinctMaterials
+            Dim lMatPrices = lPcs.Where(Function(aItems) aItems.MaterialId = lMats.Key).SelectMany(Function(aItems) aItems.Prices).ToList()
+            Dim lPrices As New List(Of FormulationPriceDTO)
+            For Each lPc In lMatPrices
+                Dim lPrice = FormulationPriceAssembler.RndvPc_FormulationPriceDtoCompiled(lPc)
+                Dim lSeq = If(lPc.CONTEXT.HasValue AndAlso lContextKeys.ContainsKey(lPc.CONTEXT.Value), lContextKeys(lPc.CONTEXT.Value), 0D)
+                lPrice.PlantContext = If(lSeq = 1, lPc.CONTEXT_KEY1, If(lSeq = 2, lPc.CONTEXT_KEY2, If(lSeq = 3, lPc.CONTEXT_KEY3, If(lSeq = 4, lPc.CONTEXT_KEY4, If(lSeq = 5, lPc.CONTEXT_KEY5, "")))))
+                lPrice.PlantLO = GetPlantLO(lPrice.PlantContext)
+                lPrices.Add(lPrice)
+            Next
+
+            For Each lPriceType In aPriceTypes
+                Dim lTypePrice = lPrices.FirstOrDefault(Function(lPrice) lPrice.PriceType = lPriceType.Item1 AndAlso lPrice.PlantLO = lPriceType.Item2)
+                For Each lMat In lMats.Value
+                    Dim lMaterialUniqueId As Decimal = CObj(lMat).MaterialUniqueID
+                    Dim lNewPrice As FormulationPriceDTO
+                    If lTypePrice IsNot Nothing Then
+                        lNewPrice = DeepCopy.Copy(lTypePrice)
+                    Else
+                        lNewPrice = InitPriceToDefault(lPriceType.Item1, lPriceType.Item2)
+                        Dim lSyncPrice = FindSyncPrice(aSyncMaterial, lMaterialUniqueId, lPriceType)
+                        If lSyncPrice IsNot Nothing Then
+                            lNewPrice.Price = lSyncPrice.Price
+                            lNewPrice.Discount = lSyncPrice.Discount
+                        End If
+                    End If
+                    If lPriceType.Item3 Then
+                        lNewPrice.IsDynamic = True
+                        lNewPrice.DynamicPlant = lNewPrice.PlantLO
+                    End If
+                    lNewPrice.MaterialUniqueID = lMaterialUniqueId
+                    If Not lResult.ContainsKey(lPriceType) Then lResult.Add(lPriceType, New List(Of FormulationPriceDTO))
+                    lResult(lPriceType).Add(lNewPrice)
+                Next
+            Next
+        Next
+
+        ' Every requested price type has its list, also when there is no material.
+        For Each lPriceType In aPriceTypes
+            If Not lResult.ContainsKey(lPriceType) Then lResult.Add(lPriceType, New List(Of FormulationPriceDTO))
+        Next
+        Return lResult
+    End Function
+
+    ''' <summary>
+    ''' The price of that type and plant the material with this unique id has in the sync tree.
+    ''' </summary>
+    Private Function FindSyncPrice(aSyncMaterial As FormulationMaterialDTO, aMaterialUniqueId As Decimal, aPriceType As Tuple(Of Decimal, Decimal, Boolean)) As FormulationPriceDTO
+        If aSyncMaterial Is Nothing Then Return Nothing
+        If aSyncMaterial.MaterialUniqueID = aMaterialUniqueId Then
+            Return aSyncMaterial.Prices?.FirstOrDefault(Function(aPrice) aPrice.PriceType = aPriceType.Item1 AndAlso
+                                                           If(aPrice.IsDynamic, aPrice.DynamicPlant, aPrice.PlantLO) = aPriceType.Item2)
+        End If
+        For Each lChild In aSyncMaterial.Children
+            Dim lPrice = FindSyncPrice(lChild, aMaterialUniqueId, aPriceType)
+            If lPrice IsNot Nothing Then Return lPrice
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' The plant location of that short description; 0 for none or an unknown plant.
+    ''' </summary>
+    Private Function GetPlantLO(aPlantShortDesc As String) As Decimal
+        If String.IsNullOrEmpty(aPlantShortDesc) Then Return 0
+        Return Session.Context.RndvLo.Where(Function(lLo) lLo.LO_TYPE = PlantLoType AndAlso lLo.SHORT_DESC = aPlantShortDesc).Select(Function(lLo) lLo.LO).FirstOrDefault()
+    End Function
+
 #Region "Prices in Specifications"
 
     ''' <summary>

@@ -17,6 +17,50 @@ Public MustInherit Class QuantityCalculatorBase(Of T As IHasQuantitiesIdentifier
 	Public MustOverride Property CalculationInProcess As Boolean Implements IQuantityCalculatorBase(Of T).CalculationInProcess
 	Public MustOverride Property CalculationsEnabled As Boolean Implements IQuantityCalculatorBase(Of T).CalculationsEnabled
 
+	''' <summary>
+	''' The rolled-up quantity of a material is the sum of its children's quantities (children
+	''' first when aRecursive); a material without children rolls up its own quantity.
+	''' </summary>
+	Public Sub CalculateMaterialRolledUpQuantities(aMaterial As T, Optional aRecursive As Boolean = True) Implements IQuantityCalculatorBase(Of T).CalculateMaterialRolledUpQuantities
+		If aMaterial Is Nothing Then Return
+		If aMaterial.Children Is Nothing OrElse aMaterial.Children.Count = 0 Then
+			aMaterial.RolledupQuantity = aMaterial.Quantity
+			Return
+		End If
+		Dim lSum As Double = 0
+		For Each lChild In aMaterial.Children
+			If aRecursive Then CalculateMaterialRolledUpQuantities(lChild, True)
+			lSum += lChild.Quantity
+		Next
+		aMaterial.RolledupQuantity = lSum
+	End Sub
+
+	''' <summary>
+	''' Each child's share of its parent's rolled-up quantity, in percent (0 under a parent that
+	''' rolls up nothing); the root is 100 percent of itself.
+	''' </summary>
+	Public Sub CalculateRelativeQuantities(aMaterial As T, Optional aRecursive As Boolean = True) Implements IQuantityCalculatorBase(Of T).CalculateRelativeQuantities
+		If aMaterial Is Nothing Then Return
+		If aMaterial.Parent Is Nothing Then aMaterial.RelativeQuantity = 100
+		If aMaterial.Children Is Nothing Then Return
+		For Each lChild In aMaterial.Children
+			lChild.RelativeQuantity = If(aMaterial.RolledupQuantity <> 0, lChild.Quantity / aMaterial.RolledupQuantity * 100, 0)
+			If aRecursive Then CalculateRelativeQuantities(lChild, True)
+		Next
+	End Sub
+
+	''' <summary>
+	''' Pre-order: each child's rescaled quantity is its relative share of its parent's rescaled
+	''' quantity; the material handed in keeps its own.
+	''' </summary>
+	Public Sub CalculateReScaledQuantities(aMaterial As T) Implements IQuantityCalculatorBase(Of T).CalculateReScaledQuantities
+		If aMaterial Is Nothing OrElse aMaterial.Children Is Nothing Then Return
+		For Each lChild In aMaterial.Children
+			lChild.RescaledQuantity = aMaterial.RescaledQuantity * lChild.RelativeQuantity / 100
+			CalculateReScaledQuantities(lChild)
+		Next
+	End Sub
+
 	Protected Sub DoPriceCalculations(aMaterial As IHasCalculatedQuantities, aMaterialPrice As IHasPriceValuesAndCalculatedValues,
 																	 aParentMaterial As IHasCalculatedQuantities, aHasChildren As Boolean,
 																	 aPriceCalculationResultDTO As IHasCalculatedPrices,

@@ -179,7 +179,7 @@ Namespace Formulation
                 ' left as Nothing. The found branch instead sets the contributed quantity to 0.
                 lFormulationParameter = New FormulationParameterDTO With {.MaterialUniqueID = aMaterial.MaterialUniqueID,
                     .ParameterID = Convert.ToDecimal(aSelectedParameter.ID, Globalization.CultureInfo.InvariantCulture),
-                    .ParameterVersion = Convert.ToDecimal(aSelectedParameter.ParameterVersion, Globalization.CultureInfo.InvariantCulture),
+                    .ParameterVersion = Convert.ToDecimal(aSelectedParameter.ObjectVersion, Globalization.CultureInfo.InvariantCulture),
                     .Header = aValueField,
                     .ParameterSequence = aSelectedParameter.Sequence,
                     .InfoCard = Nothing,

@@ -20,7 +20,7 @@ Partial Public Class FormulationMaterials
 
 #Region "Maintenance - GET"
 
-  Private Sub IFormulationMaterials_SetSpecificationStatus(aHasSpecificationInfo As IHasSpecificationInfo) Implements IFormulationMaterials.SetSpecificationStatus
+  Public Sub SetSpecificationStatus(aHasSpecificationInfo As IHasSpecificationInfo) Implements IFormulationMaterials.SetSpecificationStatus
 
     If mStatusesList Is Nothing Then
       mStatusesList = (From lSs In Session.Context.RndvSs Select lSs).ToList()
@@ -110,8 +110,7 @@ Partial Public Class FormulationMaterials
   End Sub
 
   Private Shared Function GetChildMaterials(aParentMaterial As FormulationMaterialDTO, aAllMaterials As List(Of FormulationMaterialDTO)) As IEnumerable(Of FormulationMaterialDTO)
-    ' Children point to their parent through the parent's Order, not its unique id.
-    Return aAllMaterials.Where(Function(x) x.ParentMaterial = aParentMaterial.Order).OrderBy(Function(mat) mat.Order)
+    Return aAllMaterials.Where(Function(x) x.ParentUniqueId = aParentMaterial.MaterialUniqueID).OrderBy(Function(mat) mat.Order)
   End Function
 
   Private Sub SaveOrUpdate(aRequestId As Decimal, aNewMaterials As List(Of FormulationMaterialDTO))
@@ -170,12 +169,12 @@ Partial Public Class FormulationMaterials
 
         ' Child rows are found in the change tracker by the material's UNIQUE_ID, so only tracked
         ' rows are removed, such as those loaded by the Include calls above.
-        Dim lDbUomEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmPs)() Where lEntry.Entity.RNDVFM_MAT = lMatUid Select lEntry.Entity).ToList
-        Dim lDbCpsEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmCPs)() Where lEntry.Entity.RNDVFM_MAT = lMatUid Select lEntry.Entity).ToList
-        Dim lDbMatPriceEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmMatPrice)() Where lEntry.Entity.FM_MAT = lMatUid Select lEntry.Entity).ToList
-        Dim lDbMatAuditEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmMatAu)() Where lEntry.Entity.FM_MAT = lMatUid Select lEntry.Entity).ToList
-        Dim lDbComposites = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmComp)() Where lEntry.Entity.FM_MAT = lMatUid Select lEntry.Entity).ToList
-        Dim lDbRolledupComposites = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmRolledupComp)() Where lEntry.Entity.FM_MAT = lMatUid Select lEntry.Entity).ToList
+        Dim lDbUomEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmPs)() Where lEntry.Entity.MAT = lMatUid Select lEntry.Entity).ToList
+        Dim lDbCpsEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmCPs)() Where lEntry.Entity.MAT = lMatUid Select lEntry.Entity).ToList
+        Dim lDbMatPriceEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmMatPrice)() Where lEntry.Entity.MAT_UNIQUE_ID = lMatUid Select lEntry.Entity).ToList
+        Dim lDbMatAuditEntries = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmMatAu)() Where lEntry.Entity.MAT = lMatUid Select lEntry.Entity).ToList
+        Dim lDbComposites = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmComp)() Where lEntry.Entity.MAT = lMatUid Select lEntry.Entity).ToList
+        Dim lDbRolledupComposites = (From lEntry In Session.Context.ChangeTracker.Entries(Of RndvFmRolledupComp)() Where lEntry.Entity.MAT = lMatUid Select lEntry.Entity).ToList
 
         Session.Context.RndvFmPs.RemoveRange(lDbUomEntries)
         Session.Context.RndvFmCPs.RemoveRange(lDbCpsEntries)

@@ -44,7 +44,7 @@ Namespace Formulation
             SetWhatIfRequired(aMaterialFromDb, aMaterialDTO)
 
             aMaterialFromDb.ORDER = aMaterialDTO.Order
-            aMaterialFromDb.PARENT = aMaterialDTO.Parent
+            aMaterialFromDb.PARENT = aMaterialDTO.ParentUniqueId
             aMaterialFromDb.LEVEL = aMaterialDTO.Level
             aMaterialFromDb.MATERIAL_VALUE = aMaterialDTO.MaterialValue
             aMaterialFromDb.DESCRIPTION = aMaterialDTO.Description
@@ -146,10 +146,10 @@ Namespace Formulation
                 If aMaterial.CalculatedParameters IsNot Nothing Then
                     For Each lCalculatedParam In aMaterial.CalculatedParameters
                         ' An existing formula is never overwritten. Only empty ones are filled,
-                        ' from the first layout formula whose symbol matches the VariantId.
+                        ' from the first layout formula whose symbol matches its parameter.
                         If String.IsNullOrEmpty(lCalculatedParam.CalculationFormula) Then
                             Dim lCalcFormula = aCalculationFormulas.FirstOrDefault(
-                                 Function(x) x.SymbolCalculatedParameterId = lCalculatedParam.VariantId)
+                                 Function(x) x.ParameterID = lCalculatedParam.ParameterID)
                             If lCalcFormula IsNot Nothing Then
                                 lCalculatedParam.CalculationFormula = lCalcFormula.CalculationFormula
                             End If

@@ -138,7 +138,7 @@ Partial Public Class FormulationMaterials
 
         For Each lChild In aMaterial.Children
             lChild.Level = aMaterial.Level + 1
-            lChild.Parent = aMaterial.MaterialUniqueID
+            lChild.ParentUniqueId = aMaterial.MaterialUniqueID
             lChild.Parent = aMaterial
             UpdateChildLevels(lChild)
         Next
@@ -280,9 +280,9 @@ Partial Public Class FormulationMaterials
         'Build Children Parameters
         If aDoRecursive Then
             For Each lChild In aMaterial.Children
-                ' The sync child is matched by Material, and the first match is taken. A child
+                ' The sync child is matched by its unique id, and the first match is taken. A child
                 ' with no match gets defaults without earlier values.
-                Dim lMaterial As FormulationMaterialDTO = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.FirstOrDefault(Function(aChildSync) aChildSync.Material = lChild.Material), Nothing)
+                Dim lMaterial As FormulationMaterialDTO = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.FirstOrDefault(Function(aChildSync) aChildSync.MaterialUniqueID = lChild.MaterialUniqueID), Nothing)
                 Me.BuildParameters(lChild, aParameterList, aParameterDefinitionList, aParamsFromSpecs, aDoRecursive, lMaterial)
             Next
         End If

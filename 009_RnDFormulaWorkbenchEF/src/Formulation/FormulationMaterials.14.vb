@@ -154,7 +154,7 @@ Namespace Formulation
                 For Each mat In aMaterial.Children
                     ' Sync children are matched by ID here, whereas the BoM pass matches them by
                     ' specification and position.
-                    Dim syncMat As FormulationMaterialDTO = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.FirstOrDefault(Function(m) m.ID = mat.ID), Nothing)
+                    Dim syncMat As FormulationMaterialDTO = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.FirstOrDefault(Function(m) m.MaterialUniqueID = mat.MaterialUniqueID), Nothing)
                     BuildSpecificationAttributes(mat, aAttributeList, aAttributeDefinitionList, aAttributeFromSpecs, aDoRecursive, aReinitCollection, syncMat)
                 Next
 

@@ -63,7 +63,7 @@ Namespace Formulation
                     Dim lAllFavorites As List(Of FormulationFavoriteDTO) = aRequest.FormulaWorkbench?.FormulationFavorites?.ToList()
                     If lAllFavorites IsNot Nothing AndAlso lAllFavorites.Any() Then
                         ' Remove favorites
-                        lAllFavorites.RemoveAll(Function(aFavMat) aFavMat.MaterialUniqueID = aMaterialToRemove.MaterialUniqueID)
+                        lAllFavorites.RemoveAll(Function(aFavMat) aFavMat.MaterialID = aMaterialToRemove.MaterialUniqueID)
                     End If
                 End If
             End If
@@ -84,7 +84,7 @@ Namespace Formulation
                 aMaterialToAdd.Level = aParentMaterial.Level + 1
 
                 ' Set parent
-                aMaterialToAdd.Parent = aParentMaterial.MaterialUniqueID
+                aMaterialToAdd.ParentUniqueId = aParentMaterial.MaterialUniqueID
 
                 ' Set reference to the parent material
                 aMaterialToAdd.Parent = aParentMaterial

@@ -133,7 +133,7 @@ Partial Public Class FormulationMaterials
 
     Public Sub ResequenceOrder(aMaterial As FormulationMaterialDTO) Implements IFormulationMaterials.ResequenceOrder
         ' Only a top-level material is forced to order 0. Nested roots keep their order.
-        If aMaterial.Parent = 0 Then
+        If aMaterial.ParentUniqueId = 0 Then
             aMaterial.Order = 0
         End If
         ResequenceOrderRecursively(aMaterial)
@@ -223,14 +223,14 @@ Partial Public Class FormulationMaterials
             ' Counts only children with a nonzero ID. For example, 3 saved children give order 40.
             aNewMaterial.Order = aParentMaterial.Children.Where(Function(x) x.MaterialUniqueID <> 0).Count * 10 + 10
             SetLevelForMaterialHierarchy(aNewMaterial, aParentMaterial.Level + 1)
-            aNewMaterial.Parent = aParentMaterial.MaterialUniqueID
+            aNewMaterial.ParentUniqueId = aParentMaterial.MaterialUniqueID
             aNewMaterial.Request = aParentMaterial.Request
             aNewMaterial.Unit = aParentMaterial.Unit
         Else
             ' Root values match what ResequenceOrder assumes for a top-level material.
             aNewMaterial.Order = 0
             aNewMaterial.Level = 0
-            aNewMaterial.Parent = 0
+            aNewMaterial.ParentUniqueId = 0
         End If
     End Sub
 

@@ -27,7 +27,7 @@ Partial Public Class FormulationMaterials
         Dim lMaterialIndex = aParentMaterial.Children.FindIndex(Function(material) material.MaterialUniqueID = lMaterialId)
 
         aLevelMaterial.Parent = aParentMaterial
-        aLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
+        aLevelMaterial.ParentUniqueId = aParentMaterial.MaterialUniqueID
         SetLevelForMaterialHierarchy(aLevelMaterial, aParentMaterial.Level + 1)
         aLevelMaterial.Request = aParentMaterial.Request
 
@@ -54,7 +54,7 @@ Partial Public Class FormulationMaterials
         lLevelMaterial.Description = If(String.IsNullOrEmpty(aBomHeader.Description), aBomHeader.MaterialValue, aBomHeader.Description)
         lLevelMaterial.Unit = aBomHeader.Unit
         lLevelMaterial.Parent = aParentMaterial
-        lLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
+        lLevelMaterial.ParentUniqueId = aParentMaterial.MaterialUniqueID
         ' The quantity is taken from the selected children before AttachMaterialsToLevelMaterial
         ' moves them under the new level.
         lLevelMaterial.Quantity = GetChildrenMaterialQuantities(aParentMaterial, aSelectedMaterials)
@@ -73,7 +73,7 @@ Partial Public Class FormulationMaterials
 
     Private Sub AttachMaterialsToLevelMaterial(aLevelMaterial As FormulationMaterialDTO, aParentMaterial As FormulationMaterialDTO, aSelectedMaterials As List(Of Decimal))
         aLevelMaterial.Parent = aParentMaterial
-        aLevelMaterial.Parent = aParentMaterial.MaterialUniqueID
+        aLevelMaterial.ParentUniqueId = aParentMaterial.MaterialUniqueID
         aLevelMaterial.Level = aParentMaterial.Level + 1
         aLevelMaterial.Request = aParentMaterial.Request
 
@@ -104,7 +104,7 @@ Partial Public Class FormulationMaterials
         For Each lChildMaterial In aLevelMaterial.Children
             lOrder += 10
             lChildMaterial.Parent = aLevelMaterial
-            lChildMaterial.Parent = aLevelMaterial.MaterialUniqueID
+            lChildMaterial.ParentUniqueId = aLevelMaterial.MaterialUniqueID
             lChildMaterial.Order = lOrder
             ' The moved children drop one level deeper, and so do all of their descendants.
             SetLevelForMaterialHierarchy(lChildMaterial, aLevelMaterial.Level + 1)
@@ -160,12 +160,12 @@ Partial Public Class FormulationMaterials
     Public Shared Function FindParameter(aParameters As List(Of FormulationParameterDTO), aParameterId As Decimal, aParameterHeader As String) As FormulationParameterDTO
         If aParameters Is Nothing Then Return Nothing
 
-        Return aParameters.FirstOrDefault(Function(p) p.ID = aParameterId AndAlso p.Header = aParameterHeader)
+        Return aParameters.FirstOrDefault(Function(p) p.ParameterID = aParameterId AndAlso p.Header = aParameterHeader)
     End Function
     Public Shared Function FindAttribute(aAttributes As List(Of FormulationAttributeDTO), aAttributeId As Decimal, aType As Decimal) As FormulationAttributeDTO
         If aAttributes Is Nothing Then Return Nothing
 
-        Return aAttributes.FirstOrDefault(Function(p) p.ID = aAttributeId AndAlso p.Type = aType)
+        Return aAttributes.FirstOrDefault(Function(p) p.AttributeId = aAttributeId AndAlso p.Type = aType)
     End Function
 
     Public Shared Function FindPrice(aPrices As List(Of FormulationPriceDTO), aPriceType As Decimal, aPlantLO As Decimal, aIsDynamic As Boolean, Optional aDynamicPlant As Decimal = -1) As FormulationPriceDTO
@@ -226,7 +226,7 @@ Partial Public Class FormulationMaterials
                 ' Entries with an empty material value or an id of 0 are never matched here, so
                 ' their stored rows stay in the removal list.
                 If (Not String.IsNullOrEmpty(lMaterial.MaterialValue) AndAlso Not lMaterial.MaterialUniqueID = 0) Then
-                    Dim lExisting = lCurentMaterials.FirstOrDefault(Function(x) x.MATERIAL_UNIQUE_ID = lMaterial.MaterialUniqueID)
+                    Dim lExisting = lCurentMaterials.FirstOrDefault(Function(x) x.UNIQUE_ID = lMaterial.MaterialUniqueID)
 
                     If lExisting IsNot Nothing Then
                         CalculatedParameters.SaveOrUpdate(lExisting, lMaterial)

@@ -129,7 +129,7 @@ Namespace Formulation
       If CalculationsEnabled() = False Then Return
       ' A root material (Parent = 0) has no siblings to balance, so a change to it triggers
       ' nothing here.
-      If aResultMat.Parent = 0 Then Return
+      If aResultMat.ParentUniqueId = 0 Then Return
       If aResultMat.Parent Is Nothing Then Return
 
       ' This must run before the flag is set, because AdjustMakeUpMaterial returns immediately
@@ -238,7 +238,7 @@ Namespace Formulation
 
       Dim lRes As FormulationMaterialDTO
       ' A material whose Parent is 0, or whose ParentObject is not loaded, is treated as the root.
-      If aResultMat.Parent <> 0 AndAlso aResultMat.Parent IsNot Nothing Then
+      If aResultMat.ParentUniqueId <> 0 AndAlso aResultMat.Parent IsNot Nothing Then
         ' root material gesucht.. weiterlaufen
         lRes = GetRootMaterial(aResultMat.Parent)
       Else
