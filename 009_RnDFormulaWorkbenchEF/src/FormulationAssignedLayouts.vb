@@ -209,7 +209,7 @@ Public Class FormulationAssignedLayouts
             Dim lActiveLayout = Layout.GetActiveLayout(lAssignedLayout.LY)
             ' The active version of the type's layout is used, not a version stored on the
             ' assignment.
-            Dim lNewFmLayout = Layouts.GetFull(lActiveLayout.ID.Value, lActiveLayout.LayoutVersion.Value)
+            Dim lNewFmLayout = Layouts.GetFull(lActiveLayout.ID.Value, lActiveLayout.ObjectVersion.Value)
             For Each lLayoutDetail In lNewFmLayout.LayoutDetails
                 ' Description columns of a dietary-law default layout are protected.
                 If InStr(lLayoutDetail.ColumnType, "Description") <> 0 AndAlso aLayoutType = LayoutType.FormulationDietaryLaws Then
@@ -244,7 +244,7 @@ Public Class FormulationAssignedLayouts
                 lNewFormulationLayoutDetails.Add(lFwbGridLayoutDetail)
             Next
             lRet.FormulationGridLayoutDetails = lNewFormulationLayoutDetails
-            lRet.DefaultCalculationFormulas = Session.Context.RndvLyDetailsCPs.Where(Function(aLy) aLy.LY = aLayout.ID.Value AndAlso aLy.LY_VERSION = aLayout.LayoutVersion.Value).Select(CustomMapper.RndvLyDetailsCPs_FullDto).ToList()
+            lRet.DefaultCalculationFormulas = Session.Context.RndvLyDetailsCPs.Where(Function(aLy) aLy.LY = aLayout.ID.Value AndAlso aLy.LY_VERSION = aLayout.ObjectVersion.Value).Select(CustomMapper.RndvLyDetailsCPs_FullDto).ToList()
         End If
         Return lRet
     End Function
