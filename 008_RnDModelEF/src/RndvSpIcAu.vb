@@ -87,6 +87,19 @@ Partial Public Class RndvSpIcAu
     <IgnoreSerialization> Public Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
     ''' <summary>
+    ''' Public name of the language delegate, set by callers that create a new value.
+    ''' </summary>
+    <IgnoreSerialization>
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
+        Get
+            Return UpdateLanguageInstanceDelegate
+        End Get
+        Set(value As AddLanguageInstance)
+            UpdateLanguageInstanceDelegate = value
+        End Set
+    End Property
+
+    ''' <summary>
     ''' Local language collection view
     ''' </summary>    
     Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView

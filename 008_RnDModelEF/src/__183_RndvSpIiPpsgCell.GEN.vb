@@ -86,6 +86,19 @@ Partial Public Class RndvSpIiPpsgCell
     <IgnoreSerialization>
     Private Property UpdateLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
+    ''' <summary>
+    ''' Public name of the language delegate, set by callers that create a new value.
+    ''' </summary>
+    <IgnoreSerialization>
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance
+        Get
+            Return UpdateLanguageInstanceDelegate
+        End Get
+        Set(value As AddLanguageInstance)
+            UpdateLanguageInstanceDelegate = value
+        End Set
+    End Property
+
     Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get
             Return Me.RndvSpIiPpsgCellLang.Cast(Of ILanguageEntity).ToList
