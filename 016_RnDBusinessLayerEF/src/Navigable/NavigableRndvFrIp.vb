@@ -4,7 +4,7 @@ Imports RnD.Model.EF.ExtensionMethods
 
 Namespace Navigable
 ''' <summary>
-''' Follows a RndvFrIp link of a frame to its RndvIp, at the version the link leads to.
+''' Follows a RndvFrIp link of a frame to its RndvIp (at the version the link leads to) and to the link's attributes.
 ''' </summary>
 Partial Friend Class NavigableRndvFrIp
     Inherits NavigableBase(Of RndvFrIp)
@@ -24,5 +24,15 @@ Partial Friend Class NavigableRndvFrIp
         End Get
     End Property
     Private mMaster As RndvIp
+
+    ''' <summary>
+    ''' The link's attributes: those of the frame version, context, info profile and sequence.
+    ''' </summary>
+    Public ReadOnly Property RndvFrIpAu As IEnumerable(Of RndvFrIpAu)
+        Get
+            Dim lLink = mNavigableEntity
+            Return Session.Context.RndvFrIpAu.Where(Function(x) x.FR = lLink.FR AndAlso x.FR_VERSION = lLink.FR_VERSION AndAlso x.CONTEXT = lLink.CONTEXT AndAlso x.IP = lLink.IP AndAlso x.SEQ = lLink.SEQ).ToList()
+        End Get
+    End Property
 End Class
 End Namespace
