@@ -148,7 +148,7 @@ Namespace Specification
                 If attribute Is Nothing Then Continue For
 
                 ' The source row must match both the attribute id and its version.
-                Dim lSpAu = aSpecAttributes.FirstOrDefault(Function(spau) spau.AU = attribute.ID.Value AndAlso spau.AU_VERSION = attribute.Version.Value)
+                Dim lSpAu = aSpecAttributes.FirstOrDefault(Function(spau) spau.AU = attribute.ID.Value AndAlso spau.AU_VERSION = attribute.ObjectVersion.Value)
                 If lSpAu Is Nothing Then Continue For
 
                 attribute.Value = lSpAu.VALUE

@@ -17,7 +17,7 @@ Public Class SpecificationComponentAttributes
 
     Friend Function GetHeaders(aUniqueId As Decimal?) As IQueryable(Of AttributeDTO)
 
-        Dim lComponent As Model.EF.RndvSpIiComp = Session.Context.RndvSpIiComp.FindFast(aUniqueId)
+        Dim lComponent As Model.EF.RndvSpIiComp = Session.Context.RndvSpIiComp.FindFast(Session.Context, aUniqueId)
 
         Dim lList As New List(Of AttributeDTO)
 
@@ -111,14 +111,14 @@ Public Class SpecificationComponentAttributes
         Dim lReturn As New Dictionary(Of String, Object)
 
         Dim lComponent As Model.EF.RndvSpIiComp =
-                Session.Context.RndvSpIiComp.FindFast(aUniqueId)
+                Session.Context.RndvSpIiComp.FindFast(Session.Context, aUniqueId)
 
         ' An unknown component gives an empty dictionary. A missing info item gives an empty
         ' title.
         If lComponent IsNot Nothing Then
 
             Dim compSub As Model.EF.RndvSpIi =
-                Session.Context.RndvSpIi.FindFast(lComponent.SP, lComponent.SP_VERSION, lComponent.IC, lComponent.ICNODE, lComponent.IINODE)
+                Session.Context.RndvSpIi.FindFast(Session.Context, lComponent.SP, lComponent.SP_VERSION, lComponent.IC, lComponent.ICNODE, lComponent.IINODE)
 
             lReturn.Add("COMP_SHORT_DESC", lComponent.SHORT_DESC)
             lReturn.Add("ORDER_NUMBER", lComponent.ORDER_NUMBER)

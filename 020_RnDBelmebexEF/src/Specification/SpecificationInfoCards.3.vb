@@ -24,7 +24,7 @@ Partial Public Class SpecificationInfoCards
     ''' found, the profile is not in the frame, or it is last.
     ''' </summary>
     Protected Overrides Function GetNextInfoProfiles(aInfoCardToAdd As InfoCardStub) As List(Of Decimal)
-        Dim lSpec As RndvSp = Me.Session.Context.RndvSp.FindFast(aInfoCardToAdd.ParentId, aInfoCardToAdd.ParentVersion)
+        Dim lSpec As RndvSp = Me.Session.Context.RndvSp.FindFast(Session.Context, aInfoCardToAdd.ParentId, aInfoCardToAdd.ParentVersion)
         If lSpec IsNot Nothing Then
             ' If the profile occurs several times, its highest SEQ is used.
             Dim lLastInfoCard As RndvFrIp = (From x In Me.Session.Context.RndvFrIp
@@ -46,7 +46,7 @@ Partial Public Class SpecificationInfoCards
     Protected Overrides Function CreateAndAddInfoCards(aInitializer As InitializerStub, aModifyFlag As ModifyFlag, aInfoProfiles As List(Of GenericDTOKeys), ByRef aErrors As List(Of String)) As IEnumerable(Of InfoCardStub)
         ' Without a reference date, the current time in the client time zone is used.
         Dim lModifyDate As DateTimeOffset = If(aInitializer.ReferenceDate.HasValue, aInitializer.ReferenceDate.Value, TimeZone.ClientTimeZoneNow)
-        Dim lSp As RndvSp = Me.Session.Context.RndvSp.FindFast(aInitializer.SpecificationId, aInitializer.SpecificationVersion)
+        Dim lSp As RndvSp = Me.Session.Context.RndvSp.FindFast(Session.Context, aInitializer.SpecificationId, aInitializer.SpecificationVersion)
         ' The configuration check is skipped only when the specification allows any info profile.
         If lSp.ALLOW_ANY_IP <> NullableBool.True Then
             If Not areConfigured(lSp.FR, lSp.FR_VERSION, aInfoProfiles) Then
@@ -69,7 +69,7 @@ Partial Public Class SpecificationInfoCards
     End Function
 
     Public Function UpdateInfoFields(aInfoFields As List(Of InfoFieldDTO), aInfoCardId As Decimal, aInfoCardNode As Decimal, aParentId As Decimal, Optional aParentVersion As Decimal = Nothing) As List(Of InfoFieldDTO) Implements ISpecificationInfoCards.UpdateInfoFields
-        Dim lInfoCard As SpecificationInfoCardRecord = Me.Session.Context.RndvSpIc.FindFast(aParentId, aParentVersion, aInfoCardId, aInfoCardNode)
+        Dim lInfoCard As SpecificationInfoCardRecord = Me.Session.Context.RndvSpIc.FindFast(Session.Context, aParentId, aParentVersion, aInfoCardId, aInfoCardNode)
         ' A protected card is rejected before any field is created, changed or deleted.
         If lInfoCard.IS_PROTECTED = RnD.Common.Enums.ThreeState.Yes Then
             Throw New BusinessException(GetTranslatedException("InfoCardProtected"))

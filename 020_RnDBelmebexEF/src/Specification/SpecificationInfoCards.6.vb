@@ -135,7 +135,7 @@ Namespace Specification
                                                                                                           x.ICNODE = lSourceInfoField.ICNODE AndAlso
                                                                                                           x.IINODE = lSourceInfoField.IINODE).
                                                                                                  Select(Function(x) x.LO).FirstOrDefault()
-                        Dim lExistingBom = lAttachedLOs.Any(Function(x) x.RM_CMPS_LOCATION_ID = lKeepOriginalParamValue)
+                        Dim lExistingBom = lAttachedLOs.Any(Function(x) x.LO = lKeepOriginalParamValue)
                         ' A BOM field is merged when the target material's source is "ELRIVEL". For
                         ' any other source, it is merged only when the target has the source
                         ' header's LO attached. With no specification DTO or material, nothing is

@@ -81,9 +81,9 @@ Namespace Specification
                 ' A source row matches a target row by ParameterUniqueId first. The matched row is
                 ' removed from aTargetParams, so each target row is merged at most once and is not
                 ' appended again below.
-                If aTargetParams.Any(Function(x) x.Key.ParameterUniqueId = lParam.Key.ParameterUniqueId) Then
+                If aTargetParams.Any(Function(x) x.Key.PR_SEQ = lParam.Key.PR_SEQ) Then
 
-                    Dim similarParam = aTargetParams.FirstOrDefault(Function(x) x.Key.ParameterUniqueId = lParam.Key.ParameterUniqueId)
+                    Dim similarParam = aTargetParams.FirstOrDefault(Function(x) x.Key.PR_SEQ = lParam.Key.PR_SEQ)
                     aTargetParams.Remove(similarParam)
                     MergeParams(param, similarParam, aTargetInfoFieldEntity, aTargetInfoCardEntity, aLayoutFields)
                     mergedParams.Add(similarParam)

@@ -61,7 +61,7 @@ Namespace Specification
                 Dim compLangEntities = Me.Session.Context.RndvSpIiCompLang.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
                 ' Language texts are found by the old UNIQUE_ID and stored under the new one.
                 If compLangEntities.Any Then
-                    Dim compLangEntitiesToMerge As List(Of RndvSpIiCompLang) = compLangEntities.Select(Function(x) New RndvSpIiCompLang() With {.COMPDSC = x.COMPDSC, .COMPDSCLONG = x.COMPDSCLONG, .RNDLANGID = x.RNDLANGID, .UNIQUE_ID = aComponentEntity.UNIQUE_ID}).ToList
+                    Dim compLangEntitiesToMerge As List(Of RndvSpIiCompLang) = compLangEntities.Select(Function(x) New RndvSpIiCompLang() With {.SHORT_DESC = x.SHORT_DESC, .DESCRIPTION = x.DESCRIPTION, .LANG_ID = x.LANG_ID, .UNIQUE_ID = aComponentEntity.UNIQUE_ID}).ToList
 
                     Session.Context.RndvSpIiCompLang.AddRange(compLangEntitiesToMerge)
                 End If
@@ -77,8 +77,8 @@ Namespace Specification
                                                 ' target version's alternatives. Otherwise
                                                 ' FirstOrDefault returns Nothing and reading its id
                                                 ' throws.
-                                                aNewCompAlEntity.SP_COMP_UNIQUE_ID = targetCompAlEntities.FirstOrDefault(Function(x) x.SP_COMP_UNIQUE_ID = aCompAlEntity.SP_COMP_UNIQUE_ID).SP_COMP_UNIQUE_ID
-                                                aNewCompAlEntity.SP_COMP_ID = aNewCompAlEntity.SP_COMP_UNIQUE_ID
+                                                aNewCompAlEntity.AL = targetCompAlEntities.FirstOrDefault(Function(x) x.AL = aCompAlEntity.AL).AL
+                                                aNewCompAlEntity.IS_DIRECT = aCompAlEntity.IS_DIRECT
                                                 aCompAlEntitiesToMerge.Add(aNewCompAlEntity)
                                             End Sub)
                     Session.Context.RndvSpIiCompAl.AddRange(aCompAlEntitiesToMerge)
@@ -95,9 +95,9 @@ Namespace Specification
                                                ' author is skipped, because the standard authors
                                                ' are added below. Only unmatched authors are copied
                                                ' as new ones.
-                                               Dim targetCompAu = selected.Where(Function(a) a.CHECKSUM = x.CHECKSUM).FirstOrDefault
+                                               Dim targetCompAu = selected.Where(Function(a) a.AU = x.AU).FirstOrDefault
                                                If targetCompAu Is Nothing Then
-                                                   Dim aNewCompAuEntity As New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AUNEW = x.AUNEW, .LASTN = x.LASTN, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .TITLE = x.TITLE, .ROLE = x.ROLE, .MAIL = x.MAIL, .AUSEQ = targetAuNewSeqId}
+                                                   Dim aNewCompAuEntity As New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = targetAuNewSeqId}
                                                    compAuEntitiesToMerge.Add(aNewCompAuEntity)
                                                    ' New authors are numbered in a row from the
                                                    ' starting value, so a start of 5 with two new
@@ -108,13 +108,13 @@ Namespace Specification
                     ' Standard authors keep their own AUSEQ and are added only when the source
                     ' component had authors.
                     If selected.Any Then
-                        selected.ForEach(Sub(x) Session.Context.RndvSpIiCompAu.Add(New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .LASTN = x.LASTN, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .TITLE = x.TITLE, .ROLE = x.ROLE, .MAIL = x.MAIL, .AUSEQ = x.AUSEQ, .SP_COMP_AUTHOR_UNIQUE_ID = x.SP_COMP_AUTHOR_UNIQUE_ID}))
+                        selected.ForEach(Sub(x) Session.Context.RndvSpIiCompAu.Add(New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = x.AUSEQ}))
                     End If
                     MyBase.Session.Context.RndvSpIiCompAu.AddRange(compAuEntitiesToMerge)
 
                     Dim compAuLangEntities = Me.Session.Context.RndvSpIiCompAuLang.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
                     If compAuLangEntities.Any Then
-                        Dim compAuLangEntitiesToMerge As List(Of RndvSpIiCompAuLang) = compAuLangEntities.Select(Function(x) New RndvSpIiCompAuLang() With {.AUNEW = x.AUNEW, .MIDDLEN = x.MIDDLEN, .FIRSTN = x.FIRSTN, .RNDLANGID = x.RNDLANGID, .TITLE = x.TITLE, .ROLE = x.ROLE, .AUSEQ = x.AUSEQ, .SP_COMP_AUTHOR_UNIQUE_ID = x.SP_COMP_AUTHOR_UNIQUE_ID}).ToList
+                        Dim compAuLangEntitiesToMerge As List(Of RndvSpIiCompAuLang) = compAuLangEntities.Select(Function(x) New RndvSpIiCompAuLang() With {.AU = x.AU, .LANG_ID = x.LANG_ID, .VALUE = x.VALUE, .AUSEQ = x.AUSEQ}).ToList
 
                         MyBase.Session.Context.RndvSpIiCompAuLang.AddRange(compAuLangEntitiesToMerge)
                     End If

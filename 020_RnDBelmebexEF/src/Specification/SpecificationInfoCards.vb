@@ -76,7 +76,7 @@ Partial Public Class SpecificationInfoCards
             Union(
                 (From lIc In Session.Context.RndvSpIc.Local Where lIc.SP = aStub.ParentId AndAlso lIc.SP_VERSION = aStub.ParentVersion AndAlso lIc.SP = aStub.ParentId).
                     Select(Function(lIc) lIc.ICNODE).
-                    Distinct(Of Decimal)
+                    Distinct()
             )
 
     End Function

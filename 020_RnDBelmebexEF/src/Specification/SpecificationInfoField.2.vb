@@ -51,7 +51,7 @@ Partial Public Class SpecificationInfoField
                 Try
                     Dim lyData = Layout.GetLayoutDefinitionFromPreference("us", "bomitemlistLy")
                     defaultBomGridLy = lyData.ID
-                    defaultBomGridLyVersion = lyData.LayoutVersion
+                    defaultBomGridLyVersion = lyData.ObjectVersion
                 Catch ex As Exception
                     Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = 1 AndAlso x.ACTIVE = 1)
                     If activeLayout IsNot Nothing Then
@@ -99,7 +99,7 @@ Partial Public Class SpecificationInfoField
                         ' return.
                         Dim specContext = Session.Context.RndvSpContext.Local.FirstOrDefault(Function(x) x.SP = aBomInformation.SP AndAlso x.SP_VERSION = aBomInformation.SP_Version)
                         If specContext IsNot Nothing Then
-                            material = Session.Context.RndvMaterial.Local.FirstOrDefault(Function(x) x.ID = specContext.MA_ID)
+                            material = Session.Context.RndvMaterial.Local.FirstOrDefault(Function(x) x.MA = specContext.MA)
                             If material IsNot Nothing Then
                                 materialSource = material.MA_SOURCE
                             End If

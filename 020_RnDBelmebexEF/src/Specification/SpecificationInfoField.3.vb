@@ -23,7 +23,7 @@ Namespace Specification
             Dim specContext As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FirstOrDefault(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
             ' The parent type and parent object are set from the found card before any field is
             ' read.
-            SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.PL_SP_SPECIFICATION
+            SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.Specification
             SpecificationInfoCard.ParentObject = SpecificationInfoCard.GetSpecificationInfoCardParentObject(specContext.SP, specContext.SP_VERSION)
 
             Return GetInfoFields(specContext, aFetchValueList).AsQueryable
@@ -35,7 +35,7 @@ Namespace Specification
         ''' </summary>
         Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, aInfoFieldId As Decimal) As InfoFieldFullDTO Implements ISpecificationInfoField.GetLazy
             Dim specContext As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FirstOrDefault(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
-            SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.PL_SP_SPECIFICATION
+            SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.Specification
             SpecificationInfoCard.ParentObject = SpecificationInfoCard.GetSpecificationInfoCardParentObject(specContext.SP, specContext.SP_VERSION)
 
             Return GetInfoField(specContext, aInfoFieldId)

@@ -191,7 +191,7 @@ Partial Public Class SpecificationInfoField
 
         ' This must run before the stub is mapped onto the DTO, so it sees the stored state.
         aComparisonResult.SetObjectDifferenceOnly(lInfoField)
-        lInfoField.Map(aInfoFieldStub)
+        CustomMapper.Map(lInfoField, aInfoFieldStub)
         SpecificationInfoFieldAssambler.Map(aInfoFieldStub, lDbInfoField)
 
         lDbInfoField.WHY = lComment
@@ -199,7 +199,7 @@ Partial Public Class SpecificationInfoField
         ' a result change.
         lDbInfoField.WHAT = If(lDbInfoField.DSP_TP = DisplayType.LinkedDocument, What.ModifyWorkableLinkResults.GetDescription(), What.ModifyWorkableResults.GetDescription())
 
-        aInfoFieldStub.Map(lInfoField)
+        CustomMapper.Map(aInfoFieldStub, lInfoField)
         InfoCardValueList.UpdateLocalizableValues(lDbInfoField, lDbInfoField.RndvIe, lValueList, InfoCardValueList.GetValueListType(lLookUpPtrIe), False)
         ' The DTO carries the version the caller asked for.
         lInfoField.ParentVersion = aInfoFieldStub.ParentVersion

@@ -52,12 +52,12 @@ Namespace Specification
           ' If no dynamic attribute has this index, the id stays zero. Then only attributes whose
           ' AU_ID is zero can match below.
           Dim VALU_AU_ID As Decimal = Nothing
-          If aPpsgRowStub.DYNAMIC_ATTRIBUTES.Any(Function(x) x.DYNAMIC_ATTRIBUTE_IDX = dynamicAttributeSequence) Then
-            VALU_AU_ID = aPpsgRowStub.DYNAMIC_ATTRIBUTES.FirstOrDefault(Function(x) x.DYNAMIC_ATTRIBUTE_IDX = dynamicAttributeSequence).AU_ID
+          If aPpsgRowStub.DYNAMIC_ATTRIBUTES.Any(Function(x) x.SEQ = dynamicAttributeSequence) Then
+            VALU_AU_ID = aPpsgRowStub.DYNAMIC_ATTRIBUTES.FirstOrDefault(Function(x) x.SEQ = dynamicAttributeSequence).AU_ID
           End If
           Dim attributeType As String = GetDynamicAttributeColumnType(VALU_AU_ID, dynamicAttributeSequence)
           Dim currentAttr = aPpsgRowAttributes.
-              Where(Function(x) x.AU_ID = VALU_AU_ID).
+              Where(Function(x) x.AU = VALU_AU_ID).
               OrderBy(Function(x) x.AU_SEQ)
           ' With several attributes for one AU_ID, the lowest AU_SEQ is used.
           Dim firstAttr = currentAttr.FirstOrDefault()

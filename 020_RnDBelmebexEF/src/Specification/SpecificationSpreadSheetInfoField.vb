@@ -178,7 +178,7 @@ Namespace Specification
             ' and the row's cells in the change tracker number no more than the cells being
             ' removed. The count covers Local only, so cells that were never loaded are not
             ' counted.
-            If aShouldDeleteRow AndAlso (aWsRow.HEIGHT Is Nothing) AndAlso Session.Context.RndvSpIiSpreadSheetCell.Local.Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
+            If aShouldDeleteRow AndAlso (aWsRow.HEIGHT Is Nothing) AndAlso Session.Context.RndvSpIiSpreadSheetCell.Local.AsEnumerable().Count(Function(x) x.SS_ID = aWsRow.SS_ID AndAlso
                             x.WS_ID = aWsRow.WS_ID AndAlso
                             x.ROW_ID = aWsRow.ID) <= aWsCells.Count Then
                 RemoveWorkSheetRow(aWsRow)
