@@ -46,11 +46,11 @@ Namespace Specification
         End Function
 
         Private Function GetBomItemFromSpecs(ByVal aBomHeader As BillOfMaterialHeaderKeyDTO, ByVal aParentSpec As DbEntry.RndvSp, ByVal aComponentSpec As DbEntry.RndvSp) As BillOfMaterialItemFullDTO
-            Dim lComponentMaterial = GetMaterialOfSpecification(aComponentSpec)
+            Dim lComponentMaterial = GetMaterialOfSpecification(aComponentSpec.SP)
 
             ' Location-specific settings may be missing; the defaults further down cover that
             ' case.
-            Dim lComponentMaterialLo = lComponentMaterial.RndvMaterialLo.Where(Function(x) x.LO = aBomHeader.Location).FirstOrDefault
+            Dim lComponentMaterialLo = lComponentMaterial.RndvMaterialLo.Where(Function(x) If(x.LO = aBomHeader.Location, False)).FirstOrDefault
 
             ' The info field at the header's card and field nodes supplies the display format.
             ' Each header key must have a value, or .Value throws.

@@ -126,7 +126,7 @@ Namespace Specification
             Dim lInfoItem = Me.Session.Context.RndvSpIi.FindFast(Me.Session.Context, aSpecId, aVersion, aInfoCardId, aInfoCardNodeNumber, aInfoFieldNodeNumber)
             Dim lDefaultLayout = GetDefaultLayoutOfInfoFieldDefinition(lInfoItem.RndvIe, LayoutType.BomItemList)
 
-            Dim lMaterialEntity As RndvMaterial = GetMaterialOfSpecification(lSpecificationEntity)
+            Dim lMaterialEntity As RndvMaterial = GetMaterialOfSpecification(lSpecificationEntity.SP)
 
             ' GridHeight is DSP_ROWS minus 190, so 500 rows gives 310. Base quantity and units
             ' come from the material of the specification.

@@ -66,7 +66,7 @@ Namespace Specification
                     Catch ex As Exception
                         ' Restores the entities so the failed edit is not saved together with
                         ' later specifications.
-                        Session.Context.RestoreAllEntities()
+                        RestoreAllEntities(Session.Context)
                         Log.Error("Error when processing this specification", ex)
                     End Try
                 Else
@@ -84,7 +84,7 @@ Namespace Specification
                             If lNextStatus.StatusToDef.ACTIVE = NullableBool.True Then
                                 lSpec.EFFECTIVE_FROM = aReferenceDate
                             End If
-                            StatusModifierProperty.ModifyStatusWithAllAllTransitions(lNextStatus.SS_TO, lItemsToChangeStatus, My.Resources.HistoryStrings.ResourceManager.GetString(What.AllAllSSChanged.GetDescription()))
+                            StatusModifierProperty.ModifyStatusWithAllTransitions(lNextStatus.SS_TO, lItemsToChangeStatus, My.Resources.HistoryStrings.ResourceManager.GetString(What.AllAllSSChanged.GetDescription()))
                             Log.Info($"Status changed from '{lNextStatus.SS_FROM}' TO '{lNextStatus.SS_TO}' of the Specification with SP:'{lSpec.SP}', VERSION:'{lSpec.SP_VERSION}'")
                             ' The list holds only the current specification, so each status change
                             ' touches just that one.
