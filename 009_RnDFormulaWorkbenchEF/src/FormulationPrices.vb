@@ -105,7 +105,7 @@ Partial Public Class FormulationPrices
             Dim lMatPrices = lPcs.Where(Function(aItems) aItems.MaterialId = lMats.Key).SelectMany(Function(aItems) aItems.Prices).ToList()
             Dim lPrices As New List(Of FormulationPriceDTO)
             For Each lPc In lMatPrices
-                Dim lPrice = FormulationPriceAssembler.RndvPc_FormulationPriceDtoCompiled(lPc)
+                Dim lPrice = ModelAssemblers.FormulationPriceAssembler.RndvPc_FormulationPriceDtoCompiled(lPc)
                 Dim lSeq = If(lPc.CONTEXT.HasValue AndAlso lContextKeys.ContainsKey(lPc.CONTEXT.Value), lContextKeys(lPc.CONTEXT.Value), 0D)
                 lPrice.PlantContext = If(lSeq = 1, lPc.CONTEXT_KEY1, If(lSeq = 2, lPc.CONTEXT_KEY2, If(lSeq = 3, lPc.CONTEXT_KEY3, If(lSeq = 4, lPc.CONTEXT_KEY4, If(lSeq = 5, lPc.CONTEXT_KEY5, "")))))
                 lPrice.PlantLO = GetPlantLO(lPrice.PlantContext)

@@ -64,7 +64,7 @@ Namespace Formulation
                         ' rows; FirstOrDefault yields Nothing when none exist.
                         Dim dbMaxVersion = (
                                 From spec In modifiableSpecs
-                                Select spec_version = spec.SP_VERSION
+                                Select spec_version = CType(spec.SP_VERSION, Decimal?)
                                 Order By spec_version Descending
                             ).FirstOrDefault
 

@@ -139,22 +139,22 @@ Partial Public Class FormulationMaterials
             ' not remove them.
             Dim lSpIiCompLang As List(Of RndvSpIiCompLang) = (From lItem In lSpIiCompLangs Where lItem.UNIQUE_ID = lCompItem.Identifier).ToList()
             If lSpIiCompLang.Any() Then
-                Session.Context.RndvSpIiCompLang.AddRange(lSpIiCompLang.Select(Function(lItem) New RndvSpIiCompLang With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .NR = lItem.NR, .LANG_KEY = lItem.LANG_KEY, .COMP_TEXT = lItem.COMP_TEXT}).ToList())
+                Session.Context.RndvSpIiCompLang.AddRange(lSpIiCompLang.Select(Function(lItem) New RndvSpIiCompLang With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .LANG_ID = lItem.LANG_ID, .SHORT_DESC = lItem.SHORT_DESC, .DESCRIPTION = lItem.DESCRIPTION}).ToList())
             End If
 
             Dim lSpIiCompAl = (From lItem In lSpIiCompAls Where lItem.UNIQUE_ID = lCompItem.Identifier).ToList()
             If lSpIiCompAl.Any() Then
-                Session.Context.RndvSpIiCompAl.AddRange(lSpIiCompAl.Select(Function(lItem) New RndvSpIiCompAl With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .AL_ID = lItem.AL_ID, .AL_VALUE = lItem.AL_VALUE, .ALMN_ID = lItem.ALMN_ID, .ALMN_VAL_CHAR = lItem.ALMN_VAL_CHAR, .ALMN_VAL_FROM_F = lItem.ALMN_VAL_FROM_F, .ALMN_VAL_TO_F = lItem.ALMN_VAL_TO_F}).ToList())
+                Session.Context.RndvSpIiCompAl.AddRange(lSpIiCompAl.Select(Function(lItem) New RndvSpIiCompAl With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .AL = lItem.AL, .IS_DIRECT = lItem.IS_DIRECT}).ToList())
             End If
 
             Dim lSpIiCompAu = (From lItem In lSpIiCompAus Where lItem.UNIQUE_ID = lCompItem.Identifier).ToList()
             If lSpIiCompAu.Any() Then
-                Session.Context.RndvSpIiCompAu.AddRange(lSpIiCompAu.Select(Function(lItem) New RndvSpIiCompAu With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .AU_ID = lItem.AU_ID, .AU_VALUE = lItem.AU_VALUE}).ToList())
+                Session.Context.RndvSpIiCompAu.AddRange(lSpIiCompAu.Select(Function(lItem) New RndvSpIiCompAu With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .ROOT_PARENT_ID = lItem.ROOT_PARENT_ID, .AU = lItem.AU, .AU_VERSION = lItem.AU_VERSION, .AUSEQ = lItem.AUSEQ, .SP = lItem.SP, .SP_VERSION = lItem.SP_VERSION, .VALUE = lItem.VALUE}).ToList())
             End If
 
             Dim lSpIiCompAuLang = (From lItem In lSpIiCompAuLangs Where lItem.UNIQUE_ID = lCompItem.Identifier).ToList()
             If lSpIiCompAuLang.Any() Then
-                Session.Context.RndvSpIiCompAuLang.AddRange(lSpIiCompAuLang.Select(Function(lItem) New RndvSpIiCompAuLang With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .NR = lItem.NR, .AU_LANG = lItem.AU_LANG, .AU_ID = lItem.AU_ID, .TEXT_LINE = lItem.TEXT_LINE}).ToList())
+                Session.Context.RndvSpIiCompAuLang.AddRange(lSpIiCompAuLang.Select(Function(lItem) New RndvSpIiCompAuLang With {.UNIQUE_ID = lDictionary(lItem.UNIQUE_ID), .AU = lItem.AU, .AUSEQ = lItem.AUSEQ, .LANG_ID = lItem.LANG_ID, .VALUE = lItem.VALUE}).ToList())
             End If
 
             ' SingleOrDefault throws if two formulation components share this identifier.

@@ -1018,6 +1018,24 @@ Namespace Common
             aTarget.Study = aSource.Study
             Return aTarget
         End Function
+
+        ''' <summary>
+        ''' A formulation favourite's compare row: what the favourite shows (type, titles, key,
+        ''' gauger flag) on the material it points at (material value, level, formulation), with
+        ''' an empty cell dictionary for the formulations' cells.
+        ''' </summary>
+        Public Shared Function Map(aFavorite As efm.RndvFmFavorite, aMaterial As efm.RndvFmMat, aTarget As bli.FWB.Model.MaterialFavoriteCompareRowDTO) As bli.FWB.Model.MaterialFavoriteCompareRowDTO
+            aTarget.Type = aFavorite.TYPE
+            aTarget.Title = aFavorite.TITLE
+            aTarget.FieldTitle = aFavorite.FIELD_TITLE
+            aTarget.Key = aFavorite.KEY
+            aTarget.AsGauger = aFavorite.AS_GAUGER
+            aTarget.MaterialValue = aMaterial.MATERIAL_VALUE
+            aTarget.Level = aMaterial.LEVEL
+            aTarget.Formulation = aMaterial.RQ
+            If aTarget.Cells Is Nothing Then aTarget.Cells = New Dictionary(Of String, bli.FWB.Model.MaterialFavoriteCompareRowDTO.MaterialFavoriteGridCellBaseDTO)
+            Return aTarget
+        End Function
     End Class
 
 End Namespace

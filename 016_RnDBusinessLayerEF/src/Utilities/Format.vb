@@ -20,6 +20,8 @@ Public Enum Format
     <Description("N")> Numeric
     <Description("V")> Variable
     <Description("M")> Mask
+    ''' <summary>Date and time format (formulation attributes); its code is a guess: no caller shows it.</summary>
+    <Description("DT")> DateTime
     <Description("")> Undefined
 End Enum
 End Namespace

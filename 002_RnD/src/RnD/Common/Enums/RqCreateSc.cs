@@ -25,6 +25,10 @@ namespace RnD.Common.Enums
         /// <summary>
         /// The creation preference the integration layer (014) passes when it creates a request; no rule of the business layer tests for it.
         /// </summary>
-        RaiseError
+        RaiseError,
+        /// <summary>
+        /// The creation preference the formula workbench (009) passes when it creates the request of a new formulation column.
+        /// </summary>
+        Explore
     }
 }
