@@ -109,7 +109,7 @@ Namespace Specification
         Public Function IsBomInfofield(aSp As Decimal, aVersion As Decimal, aInfoCard As Decimal, aInfoCardNode As Decimal, aInfoField As Decimal, aInfoFieldNode As Decimal) As Boolean Implements IBillOfMaterial.IsBomInfofield
             ' True only when a field matches all six keys at exactly this spec version and has the
             ' BillOfMaterials display source type; any other match or no match gives False.
-            Return Me.Session.Context.RndvSpIi.Any(Function(x) x.SP = aSp AndAlso x.SP_VERSION = aVersion AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = aInfoField AndAlso x.IINODE = aInfoFieldNode AndAlso x.DSP_TP = CInt(ExtendedDocumentSourceType.BillOfMaterials))
+            Return Me.Session.Context.RndvSpIi.Any(Function(x) x.SP = aSp AndAlso x.SP_VERSION = aVersion AndAlso x.IC = aInfoCard AndAlso x.ICNODE = aInfoCardNode AndAlso x.II = aInfoField AndAlso x.IINODE = aInfoFieldNode AndAlso x.DSP_TP = CInt(DisplayType.BillOfMaterial))
         End Function
 
         Public Function GetEmptyHeader(ByVal aSpecId As Decimal, ByVal aVersion As Decimal, ByVal aInfoCardId As Decimal, ByVal aInfoCardNodeNumber As Decimal, aInfoFieldId As Decimal, aInfoFieldNodeNumber As Decimal, ByVal aPlantId As Decimal) As BillOfMaterialHeaderDTO Implements IBillOfMaterial.GetEmptyHeader

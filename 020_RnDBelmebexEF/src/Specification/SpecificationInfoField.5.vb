@@ -84,10 +84,10 @@ Partial Public Class SpecificationInfoField
             ' The highest LCVERSION for SC_LC is read once through the session cache and then
             ' reused. First() throws when no row exists for that lifecycle.
             aInfoField.LC_VERSION = DirectCast(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(.SC_LC.Value, Function(aId)
-                                                                                                   Return Session.Context.RndvSpLc _
+                                                                                                   Return Session.Context.RndvLc _
                                                                                                        .Where(Function(lSplc) lSplc.LC = .SC_LC) _
-                                                                                                       .OrderByDescending(Function(lSplc) lSplc.LCVERSION) _
-                                                                                                       .Select(Function(lSplc) lSplc.LCVERSION) _
+                                                                                                       .OrderByDescending(Function(lSplc) lSplc.VERSION) _
+                                                                                                       .Select(Function(lSplc) lSplc.VERSION) _
                                                                                                        .First()
                                                                                                End Function)
 
