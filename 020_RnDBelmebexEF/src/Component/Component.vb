@@ -397,7 +397,7 @@ Namespace Component
             ' SingleOrDefault throws if one component has more than one modifiable temporary
             ' version. aId must have a value. Only the record is mapped, without related lists or
             ' translations.
-            Dim lEditableComponent As Model.EF.RndvComp = Session.Context.RndvComp.SingleOrDefault(Function(x) x.CP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = Active.Temporary)
+            Dim lEditableComponent As Model.EF.RndvComp = Session.Context.RndvComp.SingleOrDefault(Function(x) x.CP = aId.Value AndAlso x.ALLOW_MODIFY = AllowModify.Yes AndAlso x.ACTIVE = NullableBool.False)
 
             If lEditableComponent IsNot Nothing Then
                 Dim lResult As New ComponentFullDTO()
