@@ -104,7 +104,7 @@ Partial Public Class RndvMaterialAu
     ''' to VALUE_MAIN.
     ''' </summary>
     <IgnoreSerialization>
-    Private Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
+    Public Property AddLanguageInstanceDelegate As AddLanguageInstance Implements IHasLanguageEntity.UpdateLanguageInstanceDelegate
 
     Friend ReadOnly Property LanguageView As ICollection(Of ILanguageEntity) Implements IHasLanguageEntity.LanguageView
         Get

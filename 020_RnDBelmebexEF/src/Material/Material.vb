@@ -142,7 +142,7 @@ Public Class Material
     ''' <returns>Materials with total count value</returns>
     Public Function GetHeaders(ByVal aTaskFilters As List(Of TaskFilterDTO), aLayoutFields As List(Of String), aOrderBy As String, aSkip As Integer, aTake As Integer, Optional aIncludeCount As Boolean = False, Optional ByVal workspaceIds As System.Collections.Generic.List(Of Decimal) = Nothing, Optional aFilterExpression As String = Nothing) As ODataWrapper(Of MaterialDTO) Implements IMaterial.GetHeaders
         Dim lMapping = MaterialAssembler.RndvMaterial_HeaderDto
-        Dim lAdditionalFields = Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields)
+        Dim lAdditionalFields = BusinessLayer.EF.Layout.LayoutHelpers.AdditionalMappingFields(aLayoutFields)
 
         ' Attach expressions to map Material attributes
         MapAttributesFromLayout(lAdditionalFields.AttributeIds, lMapping)
@@ -728,7 +728,7 @@ Public Class Material
 
     Private ReadOnly Property Location As ILocation
         Get
-            If mLocation Is Nothing Then mLocation = New Location.Location(Session)
+            If mLocation Is Nothing Then mLocation = New BusinessLayer.EF.Location.Location(Session)
             Return mLocation
         End Get
     End Property

@@ -125,7 +125,7 @@ Public Class MaterialAttributes
     Protected Overrides Function GetObjectLevelAttributes(aConfigurationalObject As RndvFr) As List(Of [AttributeToBeAssigned])
         'Get all the configuration attributes that should be defaulted to material Attributes.
         Dim lConfigurationAUToBeAssigned As List(Of AttributeToBeAssigned) = (From lNavigable In aConfigurationalObject.RndvFrAu
-                                   Select New AttributeToBeAssigned(lNavigable, AttributeToBeAssigned.Header)) _
+                                   Select New AttributeToBeAssigned(lNavigable, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)) _
                                    .ToList()
         NormalizeAttributeVersions(lConfigurationAUToBeAssigned)
         Return lConfigurationAUToBeAssigned
@@ -147,7 +147,7 @@ Public Class MaterialAttributes
                                                                         aConfigurationalObject.RndvFrAu
                                    Where New NavigableRndvFrAu(Me.Session, lNavigable, False).RndvAu.INHERIT_AU =
                                        ThreeState.Yes
-                                    Select New AttributeToBeAssigned(lNavigable, AttributeToBeAssigned.Header)) _
+                                    Select New AttributeToBeAssigned(lNavigable, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)) _
                                         .ToList()
         NormalizeAttributeVersions(lAttributesToBeAssigned)
         Return lAttributesToBeAssigned
