@@ -71,5 +71,16 @@ Namespace Specification
             If lMaterial.BASE_UOM <> aUnit Then lMaterial.BASE_UOM = aUnit
         End Sub
 
+        ''' <summary>
+        ''' After a frame change: the info field's bill-of-material header layout link (the one
+        ''' GetBomHeaderLayout reads) moves to the current version of its layout.
+        ''' </summary>
+        Public Sub UpdateBomHeaderLayoutToCurrentVersion(aInfoField As SpecificationInfoItemRecord, aHeader As RndvBomHeader)
+            Dim lLink = Session.Context.RndvSpIiLy.FirstOrDefault(Function(x) x.SP = aInfoField.SP AndAlso x.SP_VERSION = aInfoField.SP_VERSION AndAlso x.ICNODE = aInfoField.ICNODE AndAlso x.IINODE = aInfoField.IINODE)
+            If lLink Is Nothing Then Return
+            Dim lVersion = GetActiveLayoutVersion(lLink.LY, -1)
+            If lLink.LY_VERSION <> lVersion Then lLink.LY_VERSION = lVersion
+        End Sub
+
     End Class
 End Namespace

@@ -507,7 +507,7 @@ Namespace Specification
                 Return
             End If
 
-            BillOfMaterial.UpdateBomHeaderLayoutToCurrentVerion(aRndvSpIi, lBomHeader)
+            BillOfMaterial.UpdateBomHeaderLayoutToCurrentVersion(aRndvSpIi, lBomHeader)
             BillOfMaterial.UpdateBomItemGridLayoutToCurrentVersion(lBomHeader)
             BillOfMaterial.UpdateBomItemAttributes(lBomHeader)
         End Sub

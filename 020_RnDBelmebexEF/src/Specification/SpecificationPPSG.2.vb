@@ -143,7 +143,7 @@ Namespace Specification
             For Each lSpecEntity As RndvIpIePs In aSpecSets
                 If lSpecEntity.FREQ_TP = FrequencyType.INFOFIELD_LEVEL Then
                     Dim lSelectedPrEntity As RndvPr = (New NavigableRndvIpIePs(Session, lSpecEntity, True)).RndvPr
-                    Dim lInfoFieldPp As RndvPpPr = aPpPrs.FirstOrDefault(Function(x) x.RndvPp.PP = lSelectedPrEntity.RndvPp.PP AndAlso x.PP_VERSION = lSelectedPrEntity.RndvPp.PP_VERSION AndAlso x.PR = lSelectedPrEntity.PR AndAlso x.PR_VERSION = lSelectedPrEntity.PR_VERSION)
+                    Dim lInfoFieldPp As RndvPpPr = aPpPrs.FirstOrDefault(Function(x) x.PR = lSelectedPrEntity.PR AndAlso x.PR_VERSION = lSelectedPrEntity.PR_VERSION)
                     Dim lNewSpecSetStub = ParameterSpecSetAssembler.Map(aInfoField, lSpecEntity, lSelectedPrEntity, lSpecEntity.PR_SEQ, lInfoFieldPp)
                     Dim lAttributeStubs As List(Of PPSGAttributeStub) = ParameterAttributeAssembler.Map(lSpecEntity.RndvIpIePsAu.ToList)
                     CreateOrUpdatePpsgRow(lNewSpecSetStub, lAttributeStubs, aLayoutFields, NewRowHistorySetter)
