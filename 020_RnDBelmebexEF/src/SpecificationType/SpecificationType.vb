@@ -58,7 +58,7 @@ Namespace SpecificationType
             Dim lSpecificationTypeDef As New RndvStype
             ' Each lookup below uses the result of the previous one. If any row is missing, the
             ' next line hits a null reference.
-            Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = RndvObjects.SPEC_TYPE).Select(Function(lDef) lDef).FirstOrDefault
+            Dim DefaultObjects = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.SpecificationType).Select(Function(lDef) lDef).FirstOrDefault
             Dim LcTransitions = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = DefaultObjects.DEF_LC AndAlso lSs.SS_FROM = 1000006D).Select(Function(lSs) lSs).FirstOrDefault
             Dim lSystemScheme = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = LcTransitions.SS_FROM).Select(Function(lFlags) lFlags).FirstOrDefault
             Dim lActiveLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = DefaultObjects.DEF_LC And lLifeCycle.ACTIVE = EOmnisBool.Yes).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
@@ -193,6 +193,25 @@ Namespace SpecificationType
         ''' entries set Up and CountUp, user entries set Us, and each entry carries its status and
         ''' SEQ.
         ''' </summary>
+        ''' <summary>
+        ''' The type's approval configuration (RndvStypeApproval) as one ApprovalStatusInfo per status, ordered
+        ''' by status: its user profiles (APPROVER_UP with COUNT_UP) and users (APPROVER_US), each by SEQ. The
+        ''' reverse of ExtractInfo.
+        ''' </summary>
+        Private Sub FillApprovals(aSpecificationType As SpecificationTypeFullDTO)
+            Dim lRows = Session.Context.RndvStypeApproval.Where(Function(x) x.STYPE = aSpecificationType.ID.Value).OrderBy(Function(x) x.SS).ThenBy(Function(x) x.SEQ).ToList()
+            aSpecificationType.ApprovalStatuses = lRows.GroupBy(Function(x) x.SS).Select(Function(aStatus) New ApprovalStatusInfo With {
+                .SS = aStatus.Key,
+                .SS_Description = Session.Context.RndvSs.Where(Function(x) x.SS = aStatus.Key).Select(Function(x) x.DESCRIPTION).FirstOrDefault(),
+                .UserProfiles = aStatus.Where(Function(x) x.APPROVER_UP.HasValue).Select(Function(x) New UserProfileInfo With {
+                    .SEQ = x.SEQ, .ID = x.APPROVER_UP.Value, .Number = x.COUNT_UP,
+                    .Description = Session.Context.RndvUp.Where(Function(u) u.UP = x.APPROVER_UP.Value).Select(Function(u) u.DESCRIPTION).FirstOrDefault()}).ToList(),
+                .Users = aStatus.Where(Function(x) x.APPROVER_US.HasValue).Select(Function(x) Session.Context.RndvUs.Where(Function(u) u.US = x.APPROVER_US.Value).Select(Function(u) New UserInfo With {
+                    .SEQ = x.SEQ, .ID = u.US, .UserName = u.USERNAME, .Title = u.RndvContact.TITLE, .FirstName = u.RndvContact.FIRST_NAME,
+                    .MiddleName = u.RndvContact.MIDDLE_NAME, .LastName = u.RndvContact.LAST_NAME, .Email = u.RndvContact.PRIMARY_EMAIL}).FirstOrDefault()).
+                    Where(Function(u) u IsNot Nothing).ToList()}).ToList()
+        End Sub
+
         Private Shared Function ExtractInfo(approvalList As IEnumerable(Of ApprovalStatusInfo)) As List(Of UserProfilesAndUsersIds)
             Dim lApproverList As New List(Of UserProfilesAndUsersIds)
 
