@@ -319,6 +319,19 @@ Namespace ParameterSpecSet
             Return MyBase.GetSpecificationParameterUnits(aInfoFieldId, aInfoFieldVersion, aParameter)
         End Function
 
+        ''' <summary>
+        ''' The parameter definitions the grid of an info field definition offers: those of its
+        ''' parameter group, in SEQ order, each in its active version.
+        ''' </summary>
+        Public Function GetParametersForSpecsGrid(aInfoFieldId As Decimal, aInfoFieldVersion As Decimal) As IQueryable(Of ParameterDefinitionFullDTO) Implements ISpecificationInfoFieldParameterSpecSet.GetParametersForSpecsGrid
+            Dim lIeVersion = GetCorrectVersion(Of RndvIe)(aInfoFieldId, aInfoFieldVersion)
+            Dim lIePp = Session.Context.RndvIePp.FirstOrDefault(Function(x) x.IE = aInfoFieldId AndAlso x.IE_VERSION = lIeVersion)
+            Return (From lPpPr In GetPpPrsOfParameterGroup(lIePp).OrderBy(Function(x) x.SEQ)
+                    Let lPr = Session.Context.RndvPr.FindFast(Session.Context, lPpPr.PR, GetCorrectVersion(Of RndvPr)(lPpPr.PR, lPpPr.PR_VERSION.GetValueOrDefault(-1)))
+                    Where lPr IsNot Nothing
+                    Select Global.RnD.BusinessLayer.EF.Common.CustomMapper.RndvPr_FullDtoCompiled(lPr)).ToList.AsQueryable
+        End Function
+
         Public Function GetEmptySpecSetFromPpPr(ByVal id As Decimal, ByVal paramId As Decimal) As ParameterPPSGFullDTO Implements ISpecificationInfoFieldParameterSpecSet.GetEmptySpecSetFromPpPr
 
             ' First throws InvalidOperationException when paramId is not in the assignable grid.
@@ -376,7 +389,7 @@ Namespace ParameterSpecSet
             End If
 
 
-            Dim lResult = lQuery.Select(RnD.BusinessLayer.EF.Common.CustomMapper.RndvSpIiPpsgAu_Dto).ToList
+            Dim lResult = lQuery.AsQueryable.Select(RnD.BusinessLayer.EF.Common.CustomMapper.RndvSpIiPpsgAu_Dto).ToList
 
             Return lResult
         End Function
