@@ -1,0 +1,33 @@
+Imports RnD.Belmebex.EF.ComponentList
+Imports RnD.BusinessLayer.Interfaces.Belmebex.Model
+Imports Xunit
+
+Public Class Part020ComponentListTests
+
+    Private Shared Function Item(aId As Decimal, aIdentifier As Decimal, aParent As Decimal?, aQuantity As Decimal, ParamArray aAllergenIds As Decimal()) As ComponentFullDTO
+        Return New ComponentFullDTO With {.ID = aId, .Identifier = aIdentifier, .ParentIdentifier = aParent, .Quantity = aQuantity,
+                                          .Allergens = aAllergenIds.Select(Function(x) New AllergenDTO With {.ID = x}).ToList(),
+                                          .DirectAllergens = New List(Of AllergenDTO)}
+    End Function
+
+    ''' <summary>
+    ''' Exploding a component of a component list: its children take its place, rescaled so that they make up
+    ''' its quantity; a child that is already on that level is merged into it with its allergens.
+    ''' </summary>
+    <Fact>
+    Public Sub ExplodedComponentIsReplacedByItsRescaledChildren()
+        Dim lTree As New ComponentListTree(Nothing)
+        Dim lRoot = lTree.FromComponentFlatList(New List(Of ComponentFullDTO) From {
+            Item(10, 1, Nothing, 50), Item(20, 2, 1, 2, 7), Item(30, 3, 1, 3), Item(20, 4, Nothing, 10)})
+
+        Call New ComponentExploder(lTree).ExplodeComponent(lRoot, 1)
+
+        Dim lList = lTree.ToComponentFlatList(lRoot)
+        Assert.Equal({30D, 20D}, lList.Select(Function(x) x.ID.Value))
+        Assert.Equal(30D, lList(0).Quantity.Value)
+        Assert.Null(lList(0).ParentIdentifier)
+        Assert.Equal(30D, lList(1).Quantity.Value)
+        Assert.Equal({7D}, lList(1).Allergens.Select(Function(x) x.ID.Value))
+    End Sub
+
+End Class
