@@ -30,4 +30,19 @@ Public Class Part020ComponentListTests
         Assert.Equal({7D}, lList(1).Allergens.Select(Function(x) x.ID.Value))
     End Sub
 
+    ''' <summary>
+    ''' Declaring a component list: the declared components of a level are scaled to make up 100; the others keep their quantity.
+    ''' </summary>
+    <Fact>
+    Public Sub DeclaredComponentsAreRecalculatedTo100()
+        Dim lTree As New ComponentListTree(Nothing)
+        Dim lItems As New List(Of ComponentFullDTO) From {Item(10, 1, Nothing, 30), Item(20, 2, Nothing, 20), Item(30, 3, Nothing, 50)}
+        lItems(0).Declared = True
+        lItems(1).Declared = True
+
+        lTree.RecalculateTo100(lTree.FromComponentFlatList(lItems))
+
+        Assert.Equal({60D, 40D, 50D}, lItems.Select(Function(x) x.Quantity.Value))
+    End Sub
+
 End Class
