@@ -128,6 +128,7 @@ Partial Public Class RndvSpIiPpsgCell
     Public Property LY_SEQ As Decimal Implements IPPSGCellEntity.LY_SEQ
     Public Property LY As Decimal
     Public Property LY_VERSION As Decimal
+    Public Property ORDER_NUMBER As Decimal?
     <Obsolete>
     Public Overridable Property LY_DSP_TITLE_COMPUTED As String
     <Obsolete>

@@ -22,7 +22,7 @@ Namespace Specification
                                                         aTargetInfoField As SpecificationInfoItemRecord) Implements IBillOfMaterial.UpdateBomHeaderLayoutToCurrentVerion
 
 
-            Dim lTargetInfo = aTargetInfoField
+            Dim lTargetInfo = Session.Context.RndvSpIiLy.FirstOrDefault(Function(x) x.SP = aTargetInfoField.SP AndAlso x.SP_VERSION = aTargetInfoField.SP_VERSION AndAlso x.ICNODE = aTargetInfoField.ICNODE AndAlso x.IINODE = aTargetInfoField.IINODE)
             ' No layout for the source means the target is left unchanged.
             Dim lLayout = GetBomHeaderLayout(aSourceInfoField)
             If lLayout IsNot Nothing Then

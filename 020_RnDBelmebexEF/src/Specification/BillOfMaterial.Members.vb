@@ -82,5 +82,37 @@ Namespace Specification
             If lLink.LY_VERSION <> lVersion Then lLink.LY_VERSION = lVersion
         End Sub
 
+        ''' <summary>
+        ''' After a frame change: the items of the header take their component specification's
+        ''' attributes, keeping the values the items held (GetSpecAttributesWithValues), and are saved.
+        ''' </summary>
+        Public Sub UpdateBomItemAttributes(aHeader As RndvBomHeader)
+            For Each lItem In aHeader.RndvBomItem.ToList()
+                Dim lOld = GetAttributesOfBomItem(lItem, False).ToList()
+                Dim lNew = GetComponentAttributes(lItem.COMPONENT_SP, lItem.COMPONENT_VERSION, lOld, lItem.SP, lItem.SP_VERSION)
+                If lNew IsNot Nothing Then BomItemAttributes.Update(lNew, lOld, lItem)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The same for item DTOs (copied items): their attribute lists are replaced.
+        ''' </summary>
+        Public Sub UpdateBomItemAttributes(aBomItems As List(Of BillOfMaterialItemFullDTO))
+            For Each lItem In aBomItems
+                Dim lNew = GetComponentAttributes(lItem.ComponentSp, lItem.ComponentSpVersion, If(lItem.Attributes, New List(Of AttributeDTO)).ToList(), lItem.SP, lItem.SP_Version)
+                If lNew IsNot Nothing Then lItem.Attributes = lNew
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The component specification's attributes with the item's values; Nothing when the
+        ''' component version is not found.
+        ''' </summary>
+        Private Function GetComponentAttributes(aComponentSp As Decimal, aComponentVersion As Decimal?, aItemAttributes As List(Of AttributeDTO), aSp As Decimal?, aSpVersion As Decimal?) As List(Of AttributeDTO)
+            Dim lSpec = Session.Context.RndvSp.FirstOrDefault(Function(x) x.SP = aComponentSp AndAlso x.SP_VERSION = aComponentVersion)
+            If lSpec Is Nothing Then Return Nothing
+            Return GetSpecAttributesWithValues(GetAttributesFromSpecification(lSpec), aItemAttributes, aSp, aSpVersion)
+        End Function
+
     End Class
 End Namespace

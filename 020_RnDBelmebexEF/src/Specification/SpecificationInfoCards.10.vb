@@ -87,7 +87,7 @@ Partial Public Class SpecificationInfoCards
 								 Where x.SP = aTargetInfoField.SP AndAlso x.SP_VERSION = aTargetInfoField.SP_VERSION AndAlso
 								  x.ICNODE = aTargetInfoField.ICNODE AndAlso x.IINODE = aTargetInfoField.IINODE AndAlso
 								  x.ITEM_NUMBER = lRndvBomItem.ITEM_NUMBER AndAlso x.ALTERNATIVE = lRndvBomHeader.ALTERNATIVE AndAlso
-								  x.UNIQUE_ID = lRndvBomItem.UNIQUE_ID
+								  x.COMPONENT_SP = lRndvBomItem.COMPONENT_SP
 
 				' A new item is added with a move audit message. A duplicate only gets a merge
 				' audit message and is never attached.
