@@ -218,4 +218,54 @@ Public Class Part016Tests
         Assert.Equal("UnauthorizedNoConcurrentLicense", UserLicenseAuthorizationOf(lBothPools).GetUserLicenseMessage(APPLIC.Formulation))
     End Sub
 
+    ''' <summary>A licence server for the grant rules: it grants the server licences it is given and counts the user-licence requests that reach it.</summary>
+    <ServiceBehavior(InstanceContextMode:=InstanceContextMode.Single)>
+    Public Class GivenLicencesServer
+        Inherits LicenseServerStandIn.RefusingLicenseServer
+        Implements RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager
+        Public Licences As RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses
+        Public UserLicenceRequests As Integer
+        Public Shadows Function TryGrant(aDatabaseName As String) As RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses Implements RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager.TryGrant
+            Return Licences
+        End Function
+        Public Shadows Function TryGrantUserLicense(aDatabase As String, aModule As String, aUsername As String, aHost As String, aNamedUser As Boolean, aExternalUser As Boolean) As Boolean Implements RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager.TryGrantUserLicense
+            UserLicenceRequests += 1
+            Return False
+        End Function
+    End Class
+
+    Private Shared Function GrantOf(aServer As GivenLicencesServer, aDatabase As String, aIsGsmSession As Boolean) As String
+        Using lHost As New ServiceHost(aServer, New Uri("http://localhost:18733/LicenseServer"))
+            lHost.AddServiceEndpoint(GetType(RnD.BusinessLayer.EF.LicenseServer.IServerLicenseManager), New BasicHttpBinding(), String.Empty)
+            lHost.Open()
+            Return Assert.Throws(Of BusinessException)(Function() LicenseManager.TryGrant(aDatabase, "WSDualHttpBinding_IServerLicenseChecker", aIsGsmSession)).Message
+        End Using
+    End Function
+
+    ''' <summary>A GSM session needs the GSM licence, any other session one of the four suite licences: each is refused with only the other kind.</summary>
+    <Fact>
+    Public Sub TryGrant_RefusesASessionTheLicencesOfTheOtherKind()
+        Dim lSuiteOnly As New GivenLicencesServer With {.Licences = New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {
+            .RnDSuiteQualityManagement = True, .RnDSuiteSpecificationManagement = True, .RnDSuiteQualityTask = True, .RnDSuiteSCC = True}}
+        Assert.Equal("No server license is available!", GrantOf(lSuiteOnly, "GsmDb", True))
+        Dim lGsmOnly As New GivenLicencesServer With {.Licences = New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.RnDSuiteGSM = True}}
+        Assert.Equal("No server license is available!", GrantOf(lGsmOnly, "SuiteDb", False))
+    End Sub
+
+    ''' <summary>A refused first grant leaves no entry behind: a later user licence for that database is refused without asking the server.</summary>
+    <Fact>
+    Public Sub TryGrant_RefusedFirst_LeavesNoClientForUserLicences()
+        Dim lServer As New GivenLicencesServer With {.Licences = New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses}
+        GrantOf(lServer, "NotGrantedDb", False)
+        Assert.False(UserLicenseAuthorizationOfAnUngrantedDatabase().TryGrantUserLicense(APPLIC.Quality))
+        Assert.Equal(0, lServer.UserLicenceRequests)
+    End Sub
+
+    ''' <summary>A connection name the configuration lacks ends the session's start before the licence server is asked.</summary>
+    <Fact>
+    Public Sub ASessionForAnUnknownConnection_NamesTheMissingConnectionString()
+        Dim lError = Assert.Throws(Of BusinessException)(Function() New SessionFactory().Create("NoSuchConnection", DatabaseAccessMode.InMove))
+        Assert.Equal("Connection String with name 'NoSuchConnection' can not be found.", lError.Message)
+    End Sub
+
 End Class
