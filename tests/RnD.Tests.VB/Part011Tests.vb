@@ -70,4 +70,18 @@ Public Class Part011Tests
         Return lHost
     End Function
 
+    ''' <summary>
+    ''' The handler per event type: created and deleted objects are ignored on purpose, both method
+    ''' result updates share one handler, and a type no Case lists gets the lifecycle evaluation of
+    ''' the default handler.
+    ''' </summary>
+    <Fact>
+    Public Sub EventHandlerFactory_ChoosesTheHandlerOfTheEventType()
+        Dim lFactory As New RnD.EventManager.EventHandler.EventHandlerFactory(New Moq.Mock(Of RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))().Object)
+        Dim lHandlerOf = Function(aType As RnD.Common.Enums.EventType) lFactory.Create(New RnD.BusinessLayer.EF.EventManager.EventData With {.EventType = aType}).GetType()
+        Assert.Equal(GetType(RnD.EventManager.EventHandler.NullEventHandler), lHandlerOf(RnD.Common.Enums.EventType.SampleCreated))
+        Assert.Equal(GetType(RnD.EventManager.EventHandler.MethodResultUpdatedEventHandler), lHandlerOf(RnD.Common.Enums.EventType.WorksheetMethodResultUpdated))
+        Assert.Equal(GetType(RnD.EventManager.EventHandler.DefaultEventHandler), lHandlerOf(RnD.Common.Enums.EventType.SampleStatusChanged))
+    End Sub
+
 End Class
