@@ -120,8 +120,7 @@ namespace RnD.Common.MetaData
                     // A List of the first type argument is built for any generic property, for
                     // example Dictionary<string,int> gives List<string>, not only for collections.
                     mEnumerableType = typeof(List<>).MakeGenericType(mGenericType);
-                    // Only property metadata gets a creator. Field metadata leaves it null, so
-                    // CreateInstance throws for fields.
+                    // Build the creator used by CreateInstance.
                     this.mCreatorFunction = this.GetConstructor();
                 }
             }
@@ -135,11 +134,16 @@ namespace RnD.Common.MetaData
             this.mField = item;
             this.mPropertyName = this.mField.Name;
             this.mType = this.mField.FieldType;
-            // Field metadata records GenericType but never sets mEnumerableType or
+            // Field metadata records GenericType and, for generic types, mEnumerableType and
             // mCreatorFunction.
             if (mField.FieldType.GenericTypeArguments != null)
             {
                 this.mGenericType = this.mField.FieldType.GenericTypeArguments.FirstOrDefault();
+                if (this.mGenericType != null)
+                {
+                    mEnumerableType = typeof(List<>).MakeGenericType(mGenericType);
+                    this.mCreatorFunction = this.GetConstructor();
+                }
             }
 
             this.mPropManager = new FieldManager(item);
@@ -167,8 +171,7 @@ namespace RnD.Common.MetaData
         }
 
         /// <summary>
-        /// Throws NullReferenceException when no creator was built: non-generic types, and all
-        /// fields.
+        /// Throws NullReferenceException when no creator was built: non-generic types.
         /// </summary>
         public IList CreateInstance()
         {
