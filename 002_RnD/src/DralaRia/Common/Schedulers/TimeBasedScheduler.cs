@@ -30,10 +30,12 @@ namespace RnD.Common.Schedulers
 
             DateTimeOffset vNextDate;
             // Each branch steps forward by whole increments until past now. A zero or negative
-            // increment makes these loops never end.
+            // increment makes these loops never end unless the branch rejects it first.
             if (string.Equals(aFrequencyUnit, FrequencyUnit.Days.GetDescription()))
             {
                 vNextDate = vLastScheduled.AddDays(vIncrement);
+                if (vIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddDays(vIncrement);
@@ -75,9 +77,11 @@ namespace RnD.Common.Schedulers
             if (string.Equals(aFrequencyUnit, FrequencyUnit.Months.GetDescription()))
             {
                 // Months and years truncate the decimal toward zero, so 1.5 becomes 1 and 0.5
-                // becomes 0, which would loop forever.
+                // becomes 0, which is rejected when stepping is needed.
                 var vMonthIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddMonths(vMonthIncrement);
+                if (vMonthIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddMonths(vMonthIncrement);
@@ -120,6 +124,8 @@ namespace RnD.Common.Schedulers
             {
                 var vYearIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddYears(vYearIncrement);
+                if (vYearIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddYears(vYearIncrement);
@@ -155,6 +161,8 @@ namespace RnD.Common.Schedulers
             if (string.Equals(aFrequencyUnit, FrequencyUnit.Days.GetDescription()))
             {
                 vNextDate = vLastScheduled.AddDays(vIncrement);
+                if (vIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
@@ -218,6 +226,8 @@ namespace RnD.Common.Schedulers
             {
                 var vMonthIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddMonths(vMonthIncrement);
+                if (vMonthIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
@@ -269,6 +279,8 @@ namespace RnD.Common.Schedulers
             {
                 var vYearIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddYears(vYearIncrement);
+                if (vYearIncrement <= 0 && vNextDate <= vUtcNow)
+                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
