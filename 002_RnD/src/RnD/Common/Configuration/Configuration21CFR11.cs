@@ -14,12 +14,14 @@ namespace RnD.Common.Configuration
         /// </summary>
         public static bool IsEnabled()
         {
-            // TryParse writes false into the shared field whenever the key is missing or not a
+            // TryParse writes false into a local value whenever the key is missing or not a
             // valid boolean, so every call reflects the current setting rather than an earlier
             // result.
-            Boolean.TryParse(ConfigurationManager.AppSettings.Get(CFRKey), out mIsEnabled);
+            bool isEnabled;
+            Boolean.TryParse(ConfigurationManager.AppSettings.Get(CFRKey), out isEnabled);
+            mIsEnabled = isEnabled;
 
-            return mIsEnabled;
+            return isEnabled;
         }
     }
 }
