@@ -61,6 +61,11 @@ namespace RnD.Common.Converters
                 return null;
             }
 
+            if (reader.TokenType != JsonToken.StartObject)
+            {
+                return Convert.ToDouble(reader.Value, System.Globalization.CultureInfo.InvariantCulture);
+            }
+
             // Load JObject from stream
             JObject lJObject = JObject.Load(reader);
 
