@@ -82,7 +82,7 @@ namespace RnD.Common.Enums
     private Expression[] ReplaceArguments(Expression[] arguments, int argIndex)
     {
       //find the enum value inside the arguments array by index argIndex
-      var enumValue = (ObjectType) (((ConstantExpression) ((UnaryExpression) ((MethodCallExpression) arguments[argIndex]).Arguments[0]).Operand).Value);
+      var enumValue = (Enum) (((ConstantExpression) ((UnaryExpression) ((MethodCallExpression) arguments[argIndex]).Arguments[0]).Operand).Value);
 
       //replace method to get the description by a compile time constant which has the descriptor as a value
       arguments[argIndex] = Expression.Constant(((Enum) enumValue).GetDescription());
