@@ -39,8 +39,8 @@ namespace RnD.Common.Enums
     protected override Expression VisitMember(MemberExpression aNode)
     {
       // Only enum properties on IEntity types are rewritten; aNode.Expression is null for static
-      // members, which would throw here.
-      if (aNode.Type.IsEnum && typeof(IEntity).IsAssignableFrom(aNode.Expression.Type))
+      // members, which are skipped here.
+      if (aNode.Type.IsEnum && aNode.Expression != null && typeof(IEntity).IsAssignableFrom(aNode.Expression.Type))
       {
         var enumStringPropertyName = aNode.Member.Name + @"_STR";
         var converterMethodName = @"Convert" + aNode.Type.Name;
