@@ -37,7 +37,7 @@ namespace RnD.Common.Enums
 
       // Enum comparisons compile as Convert(enumMember) against an int constant, which is the
       // shape matched here.
-      if (leftMemberExpression != null && rightMemberExpression != null && leftMemberExpression.Operand.Type.IsEnum && IntegerType == rightMemberExpression.Type)
+      if ((node.NodeType == ExpressionType.Equal || node.NodeType == ExpressionType.NotEqual) && leftMemberExpression != null && rightMemberExpression != null && leftMemberExpression.Operand.Type.IsEnum && IntegerType == rightMemberExpression.Type)
       {
         retVal = GetNewExpression(leftMemberExpression, rightMemberExpression, node.NodeType);
       }
