@@ -11,14 +11,14 @@ namespace RnD.Common.Utilities
         static sbyte[] InitTable()
         {
             var lTable = new sbyte[64];
-            lTable[0x00] = 7;
-            lTable[0x18] = 6;
-            lTable[0x05] = 5;
-            lTable[0x09] = 4;
-            lTable[0x33] = 3;
-            lTable[0x3C] = 2;
-            lTable[0x3A] = 1;
-            lTable[0x3D] = 0;
+            lTable[0x20] = 7;
+            lTable[0x37] = 6;
+            lTable[0x2B] = 5;
+            lTable[0x27] = 4;
+            lTable[0x19] = 3;
+            lTable[0x32] = 2;
+            lTable[0x14] = 1;
+            lTable[0x03] = 0;
             return lTable;
         }
 
