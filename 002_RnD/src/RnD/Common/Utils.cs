@@ -127,11 +127,14 @@ namespace RnD.Common
             return new string(aInputString.Where(x => !char.IsWhiteSpace(x)).ToArray());
         }
 
+        /// <summary>
+        /// True when the two values differ: unequal values, or a value against null.
+        /// </summary>
         public static bool CompareNullabelDecimals(decimal? aSource, decimal? aDestination)
         {
             if (aSource.HasValue && aDestination.HasValue)
             {
-                return aSource.Value == aDestination.Value;
+                return aSource.Value != aDestination.Value;
             }
 
             return (aSource.HasValue == false && aDestination.HasValue) || (aSource.HasValue && aDestination.HasValue == false);
