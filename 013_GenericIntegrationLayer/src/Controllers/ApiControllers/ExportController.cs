@@ -31,6 +31,17 @@ namespace GenericIntegrationLayer.Controllers.ApiControllers
             }
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                if (bof != null)
+                    bof.Dispose();
+                bof = null;
+            }
+            base.Dispose(disposing);
+        }
+
         [HttpGet]
         public HttpResponseMessage SpecificationToXml(int spid, int spversion)
         {
