@@ -165,8 +165,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 
         protected IHttpActionResult BadRequest(System.Web.Http.ModelBinding.ModelStateDictionary modelState)
         {
-            // Joins the exception messages of all model errors with ". ".
-            string message = string.Join(". ", modelState.Values.SelectMany(e => e.Errors.Select(er => er.Exception.Message)));
+            // Joins the exception messages (or error messages when no exception is set) of all model errors with ". ".
+            string message = string.Join(". ", modelState.Values.SelectMany(e => e.Errors.Select(er => er.Exception != null ? er.Exception.Message : er.ErrorMessage)));
             return BadRequest(message);
         }
 
