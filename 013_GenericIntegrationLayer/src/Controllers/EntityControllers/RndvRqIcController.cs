@@ -185,6 +185,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 else
                 {
                     RndvRqIc entity = GetInternal(unitOfWork).FirstOrDefault(x => x.RQ == RQ && x.IC == IC && x.ICNODE == ICNODE);
+                    if (entity == null)
+                        return NotFound("Info Card can not be found.");
 
                     // The status change and its comment go through StatusModifier, and nothing is
                     // persisted until SaveChanges runs.
