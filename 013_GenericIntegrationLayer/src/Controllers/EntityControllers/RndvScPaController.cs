@@ -137,13 +137,18 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                     return Unauthorized(result);
                 }
 
-                // A missing row is not reported as 404 here; scPa may be null when handed to
+                // A missing row is reported as 404 here, so scPa is never null when handed to
                 // ChangeStatus.
                 var scPa = GetInternal(bolFactory).FirstOrDefault(x => x.SC == SC
                         && x.PG == PG
                         && x.PGNODE == PGNODE
                         && x.PA == PA
                         && x.PANODE == PANODE);
+
+                if (scPa == null)
+                {
+                    return NotFound("Parameter can not be found.");
+                }
 
                 var statusOps = new StatusModifier();
                 // StatusTo is converted with Convert.ToDecimal, so a value that cannot be
