@@ -19,7 +19,7 @@ namespace GenericIntegrationLayer.Helpers.Cache
         {
             bool isCached = IsCached(key);
 
-            if (!isCached)
+            if (!isCached && HttpContext.Current != null)
             {
                 HttpContext.Current.Items.Add(key, value);
             }
