@@ -12,7 +12,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             // The key of this set is built from these HasKey calls, in this order.
             typeConfig.HasKey(x => x.LC);
             typeConfig.HasKey(x => x.VERSION);
-            typeConfig.HasKey(x => x.LC);
+            typeConfig.HasKey(x => x.SS);
         }
 
         protected override EntitySetConfiguration<RnD.Model.EF.RndvLcSs> RegisterEntitySet(ODataModelBuilder builder)
