@@ -10,7 +10,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
     public class RndvRScMe_ModelBuilder : ModelBuilderBase<RndvRScMe>
     {
         /// <summary>
-        /// Each HasKey call adds a property to one composite key, so all seven fields together
+        /// Each HasKey call adds a property to one composite key, so all eight fields together
         /// identify a method result.
         /// </summary>
         protected override void RegisterEntityKeys(EntityTypeConfiguration<RndvRScMe> typeConfig)
@@ -22,6 +22,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             typeConfig.HasKey(x => x.PANODE);
             typeConfig.HasKey(x => x.ME);
             typeConfig.HasKey(x => x.MENODE);
+            typeConfig.HasKey(x => x.REANALYSIS);
         }
 
         protected override EntitySetConfiguration<RndvRScMe> RegisterEntitySet(ODataModelBuilder builder)
