@@ -13,8 +13,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void RegisterEntityKeys(EntityTypeConfiguration<RndvSchEv> typeConfig)
         {
-            // SCH alone is the key here, while info fields add EV, IC, ICNODE and IINODE.
+            // SCH and EV form the key here, while info fields add IC, ICNODE and IINODE.
             typeConfig.HasKey(x => x.SCH);
+            typeConfig.HasKey(x => x.EV);
         }
 
         /// <summary>
