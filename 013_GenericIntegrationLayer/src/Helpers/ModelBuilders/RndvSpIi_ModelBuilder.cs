@@ -116,9 +116,8 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
             ActionConfiguration createBomAction = typeConfig.Action("CreateBom");
             createBomAction.Parameter<BomArguments>("arguments");
-            // This sets the return type on updateAction again, not on createBomAction, so
-            // CreateBom is declared with no return type.
-            updateAction.Returns<string>();
+            // CreateBom returns its result as a string.
+            createBomAction.Returns<string>();
 
 
             // ClearBom takes no body; the addressed item alone identifies what is cleared.
