@@ -187,28 +187,33 @@ namespace RALSATO.Helpers.Custom
                 // building a fresh one.
                 FactoryCache.ForceAddToCache(bof);
 
-                using (IRDNLTransaction transaction = bof.BeginTransaction())
+                try
                 {
-                    ODataBatchResponseItem response = await changeSet.SendRequestAsync(Invoker, cancellation);
-                    ChangeSetResponseItem responseSet = (ChangeSetResponseItem)response;
-                    responses.Add(responseSet);
-                    if (responseSet.Responses.All(r => r.IsSuccessStatusCode))
+                    using (IRDNLTransaction transaction = bof.BeginTransaction())
                     {
-                        // The save block is lifted only here, just before the single save that
-                        // precedes commit.
-                        bof.PreventSaveChanges = false;
+                        ODataBatchResponseItem response = await changeSet.SendRequestAsync(Invoker, cancellation);
+                        ChangeSetResponseItem responseSet = (ChangeSetResponseItem)response;
+                        responses.Add(responseSet);
+                        if (responseSet.Responses.All(r => r.IsSuccessStatusCode))
+                        {
+                            // The save block is lifted only here, just before the single save that
+                            // precedes commit.
+                            bof.PreventSaveChanges = false;
 
-                        bof.SaveChanges();
-                        transaction.Commit();
-                    }
-                    else
-                    {
-                        transaction.Rollback();
+                            bof.SaveChanges();
+                            transaction.Commit();
+                        }
+                        else
+                        {
+                            transaction.Rollback();
+                        }
                     }
                 }
-
-                // Cleared so the surrounding using statement can actually dispose the factory.
-                bof.PreventDispose = false;
+                finally
+                {
+                    // Cleared so the surrounding using statement can actually dispose the factory.
+                    bof.PreventDispose = false;
+                }
             }
         }
     }
