@@ -61,7 +61,7 @@ namespace RALSATO.Common.Operations
                     if (changedProperties.Any(x => x.Key == "VALUE_S"))
                     {
                         double value_f = Convert.ToDouble(changedProperties["VALUE_F"]);
-                        string value_s = changedProperties["VALUE_S"].ToString();
+                        string value_s = changedProperties["VALUE_S"]?.ToString();
                         ((ISupportsValueSaving)entity).SaveValue(value_f, value_s, "", "", false);
                     }
                 }
