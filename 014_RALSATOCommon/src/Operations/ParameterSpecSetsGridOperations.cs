@@ -73,8 +73,8 @@ namespace RALSATO.Common.Operations
             {
                 // Takes the higher of the maximum sequence before and after removal, so a new row
                 // never reuses the sequence of a row removed in this same call. For example, with
-                // sequences 1, 2 and 5 and row 5 removed, new rows still start at 6, not 3. Max
-                // throws on an empty list, so adding needs at least one existing spec set.
+                // sequences 1, 2 and 5 and row 5 removed, new rows still start at 6, not 3. With
+                // no spec sets at all, new rows start at 1.
                 decimal maxSeq = GetMaxSequence(specSetsBeforeUpdate.ToList(), specSetsList);
 
                 specSetsList = AddSpecSets(uow, SP, SP_VERSION, ICNODE, specInfofield, arguments.ItemsToAdd, specSetsList, maxSeq);
@@ -138,9 +138,9 @@ namespace RALSATO.Common.Operations
                 maxSequnece += 1;
                 dto.Sequence = maxSequnece;
                 // The order number is taken from the current list, which already holds rows added
-                // earlier in this loop, so each added row gets the next number. Max throws if
-                // every row was removed and the list is empty.
-                dto.OrderNumber = newSpecSets.Max(x => x.OrderNumber) + 1;
+                // earlier in this loop, so each added row gets the next number. An empty list
+                // starts from the default value.
+                dto.OrderNumber = newSpecSets.Select(x => x.OrderNumber).DefaultIfEmpty().Max() + 1;
                 //Add Attributes
                 if (argument.Attributes != null)
                 {
@@ -198,8 +198,8 @@ namespace RALSATO.Common.Operations
                     throw new Exception(string.Format("Parameter with sequence {0} does not exist.", item.PR_SEQUENCE));
                 }
 
-                // Attributes are only applied when Changes is not null, so an item with attributes
-                // but no property changes does nothing.
+                // Property changes are only applied when Changes is not null. Attributes are
+                // applied independently of property changes.
                 if (item.Changes != null)
                 {
                     // The unit is checked against the allowed units before any property is
@@ -215,12 +215,11 @@ namespace RALSATO.Common.Operations
                     {
                         UpdatePPSGProperty(parameter, change);
                     }
+                }
 
-                    if (item.Attributes != null)
-                    {
-                        UpdateSpecSetAttribute(item.Attributes, parameter);
-                    }
-
+                if (item.Attributes != null)
+                {
+                    UpdateSpecSetAttribute(item.Attributes, parameter);
                 }
             }
         }
@@ -362,8 +361,8 @@ namespace RALSATO.Common.Operations
 
         private decimal GetMaxSequence(List<ParameterPPSGFullDTO> oldSpecSets, List<ParameterPPSGFullDTO> newSpecSets)
         {
-            decimal oldMaxSeq = oldSpecSets.Max(x => x.Sequence);
-            decimal newMaxSeq = newSpecSets.Max(x => x.Sequence);
+            decimal oldMaxSeq = oldSpecSets.Select(x => x.Sequence).DefaultIfEmpty().Max();
+            decimal newMaxSeq = newSpecSets.Select(x => x.Sequence).DefaultIfEmpty().Max();
 
             return oldMaxSeq > newMaxSeq ? oldMaxSeq : newMaxSeq;
         }
