@@ -113,9 +113,9 @@ namespace RALSATO.Common.Operations
             List<DocumentHeaderDTO> documentHeaders = new List<DocumentHeaderDTO> ();
             foreach(var document in documents)
             {
-                // Always reads the header at version 1, whatever VERSION the caller passed;
-                // document.VERSION is used only as the Version copied into the result below.
-                var x = this.GetDocument(uow, document.DC, 1);
+                // Reads the header at the VERSION the caller passed; document.VERSION is also
+                // the Version copied into the result below.
+                var x = this.GetDocument(uow, document.DC, document.VERSION);
                 if (x != null)
                 {
                     // Only ID, the requested version and ShortDescription are filled; every other
