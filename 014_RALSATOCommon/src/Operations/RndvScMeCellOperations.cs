@@ -28,14 +28,13 @@ namespace RALSATO.Common.Operations
         public IMethodCell GetMethodCell(IEventAwareObjectFactory bof, decimal entityId, decimal PG, decimal PGNODE, decimal PA, decimal PANODE,
             decimal ME, decimal MENODE, decimal CELL)
         {
-            // Each level takes the first match and dereferences it directly, so a missing
-            // parameter group, parameter or method throws NullReferenceException; only a missing
-            // cell returns null.
+            // Each level takes the first match, so a missing sample, parameter group, parameter,
+            // method or cell returns null.
             return ((ICustomizationObjectFactory)bof.GetCustomizationObjectFactory)
-                    .AdvancedAPI.Sample.GetSample(entityId).ParameterGroups
-                    .FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE).Parameters
-                    .FirstOrDefault(x => x.Parameter == PA && x.ParameterNode == PANODE).Methods
-                    .FirstOrDefault(x => x.Method == ME && x.MethodNode == MENODE).MethodCells
+                    .AdvancedAPI.Sample.GetSample(entityId)?.ParameterGroups
+                    .FirstOrDefault(x => x.ParameterGroup == PG && x.ParameterGroupNode == PGNODE)?.Parameters
+                    .FirstOrDefault(x => x.Parameter == PA && x.ParameterNode == PANODE)?.Methods
+                    .FirstOrDefault(x => x.Method == ME && x.MethodNode == MENODE)?.MethodCells
                     .FirstOrDefault(x => x.Cell == CELL)
                 ;
         }
