@@ -246,11 +246,10 @@ namespace RALSATO.Common.Operations
             // so a missing or locked specification is reported first.
             ValidateInput(accessRight);
 
-            // The match uses OR, so an entry whose user id or profile id equals the given one is
-            // taken; when one identifier is null, entries with a null id on that side also match,
-            // and the first such entry wins.
+            // The match uses only the identifier that was given: the user id when set, otherwise
+            // the profile id.
             var accessRights = uow.AccessRightDefinition.GetAssignableAccessRights()
-                .FirstOrDefault(ar => ar.UserId == accessRight.USER_ID || ar.UserProfileId == accessRight.USER_PROFILE_ID);
+                .FirstOrDefault(ar => accessRight.USER_ID != null ? ar.UserId == accessRight.USER_ID : ar.UserProfileId == accessRight.USER_PROFILE_ID);
 
             // Throws when no assignable access right matches either identifier.
             if (accessRights == null)
@@ -285,8 +284,8 @@ namespace RALSATO.Common.Operations
 
             ValidateInput(accessRight);
 
-            // Same OR match as when adding: the first entry matching either identifier is taken.
-            var accessRightToRemove = specNew.AccessRights.FirstOrDefault(ar => ar.UserId == accessRight.USER_ID || ar.UserProfileId == accessRight.USER_PROFILE_ID);
+            // Same match as when adding: only the identifier that was given is compared.
+            var accessRightToRemove = specNew.AccessRights.FirstOrDefault(ar => accessRight.USER_ID != null ? ar.UserId == accessRight.USER_ID : ar.UserProfileId == accessRight.USER_PROFILE_ID);
 
             // If nothing matches, the null result is passed to Remove, which on a List returns
             // false, and the update below still runs with unchanged rights.
@@ -312,8 +311,8 @@ namespace RALSATO.Common.Operations
 
             ValidateInput(accessRight);
 
-            // Same OR match; only the first matching entry has its access type changed.
-            var accessRightToUpdate = specNew.AccessRights.FirstOrDefault(ar => ar.UserId == accessRight.USER_ID || ar.UserProfileId == accessRight.USER_PROFILE_ID);
+            // Same match; only the first matching entry has its access type changed.
+            var accessRightToUpdate = specNew.AccessRights.FirstOrDefault(ar => accessRight.USER_ID != null ? ar.UserId == accessRight.USER_ID : ar.UserProfileId == accessRight.USER_PROFILE_ID);
 
             if (accessRightToUpdate == null)
             {
@@ -325,13 +324,18 @@ namespace RALSATO.Common.Operations
         }
 
         /// <summary>
-        /// Supplying both identifiers is rejected; supplying neither passes this check.
+        /// Supplying both identifiers is rejected; supplying neither is rejected too.
         /// </summary>
         private void ValidateInput(AccessRightArgumentsBase accessRightBase)
         {
             if (accessRightBase.USER_ID != null && accessRightBase.USER_PROFILE_ID != null)
             {
                 throw new Exception("Only one identifier should be provided!");
+            }
+
+            if (accessRightBase.USER_ID == null && accessRightBase.USER_PROFILE_ID == null)
+            {
+                throw new Exception("One identifier should be provided!");
             }
 
             // The access type is checked only for AccessRightArguments; the base type used for
