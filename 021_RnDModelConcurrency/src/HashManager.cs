@@ -6,8 +6,8 @@ using RnD.Model.EF;
 namespace RnD.Model.Concurrency
 {
     /// <summary>
-    /// Collects the added and modified entries of one context and writes a fingerprint of the child
-    /// rows onto each affected parent.
+    /// Collects the added, modified and deleted entries of one context and writes a fingerprint of
+    /// the child rows onto each affected parent.
     /// </summary>
     internal class HashManager
     {
@@ -37,9 +37,9 @@ namespace RnD.Model.Concurrency
 
         private void MapEntities()
         {
-            // Deleted entries are not collected, so removing a child row alone does not put it in
+            // Deleted entries are collected too, so removing a child row alone puts its parent in
             // this batch.
-            var lEntityStates = mContext.ObjectContext.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added | System.Data.Entity.EntityState.Modified)
+            var lEntityStates = mContext.ObjectContext.ObjectStateManager.GetObjectStateEntries(System.Data.Entity.EntityState.Added | System.Data.Entity.EntityState.Modified | System.Data.Entity.EntityState.Deleted)
                 .ToList();
 
             lEntityStates.ForEach(x =>

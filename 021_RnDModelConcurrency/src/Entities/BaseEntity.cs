@@ -164,6 +164,8 @@ namespace RnD.Model.Concurrency.Entities
         /// </summary>
         private static Values[] MergeValues(Values[] aDbValues, List<EntityWrapper> aEntities)
         {
+            // A deleted row is left out of the stored rows by its id and is not added back here.
+            aEntities = aEntities.Where(x => x.State != EntityState.Deleted).ToList();
             var lDbEntitiesCount = aDbValues.Length;
             var lResult = new Values[aEntities.Count + lDbEntitiesCount];
             var lResultIndex = 0;
