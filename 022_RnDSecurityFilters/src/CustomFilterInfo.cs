@@ -23,11 +23,15 @@ namespace RnD.Security.Filters
                 if (obj1.Instance is IBaseAttribute)
                 {
                     var objToComp = (IBaseAttribute)obj1.Instance;
+                    if (!(this.Instance is IBaseAttribute))
+                    {
+                        return 1;
+                    }
                     return (this.Instance as IBaseAttribute).Position.CompareTo(objToComp.Position);
                 }
                 else
                 {
-                    throw new ArgumentException("Object is of wrong type");
+                    return this.Instance is IBaseAttribute ? -1 : 0;
                 }
             }
             else
