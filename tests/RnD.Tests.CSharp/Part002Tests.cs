@@ -1,5 +1,7 @@
+using System;
 using System.Configuration;
 using System.Linq;
+using System.Threading.Tasks;
 using PostSharp.Aspects;
 using RnD.Common;
 using RnD.Common.Attributes.Licenses;
@@ -9,6 +11,7 @@ using RnD.Common.Configuration.Sections.CallCommands;
 using RnD.Common.Enums;
 using RnD.Common.Exceptions;
 using RnD.Common.Interfaces;
+using RnD.Common.Schedulers;
 using Xunit;
 
 namespace RnD.Tests.CSharp
@@ -90,6 +93,29 @@ namespace RnD.Tests.CSharp
         {
             Assert.Equal("#", AllowModify.InTransition.GetDescription());
             Assert.Equal("99", ((AllowModify)99).GetDescription());
+        }
+
+        /// <summary>
+        /// A past schedule that never steps forward (0 days, or half a month that truncates to 0) is refused,
+        /// for the next date and for the next time-out date alike, instead of looping for ever.
+        /// </summary>
+        [Fact]
+        public void TimeBasedScheduler_RefusesAFrequencyThatNeverStepsForward()
+        {
+            var lScheduler = new TimeBasedScheduler();
+            var lLastScheduled = DateTimeOffset.UtcNow.AddDays(-3);
+            var lCalls = new Func<DateTimeOffset>[]
+            {
+                () => lScheduler.GetNextDate(FrequencyUnit.Days.GetDescription(), 0m, lLastScheduled, TimeZoneInfo.Utc, NullableBool.False, null, null, NullableBool.False, null, null),
+                () => lScheduler.GetNextTimeOutDate(FrequencyUnit.Months.GetDescription(), 0.5m, lLastScheduled, TimeZoneInfo.Utc, NullableBool.False, null, null),
+            };
+
+            foreach (var lCall in lCalls)
+            {
+                var lTask = Task.Run(lCall);
+                Assert.True(((Task)lTask).ContinueWith(t => { }).Wait(TimeSpan.FromSeconds(10)), "the scheduler did not return");
+                Assert.IsType<BusinessException>(lTask.Exception.InnerException);
+            }
         }
 
         private class LicensedObject : IHasLicenses

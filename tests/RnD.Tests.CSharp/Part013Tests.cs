@@ -89,6 +89,26 @@ namespace RnD.Tests.CSharp
             Assert.DoesNotContain("EV_SEQ", lNames);
         }
 
+        /// <summary>
+        /// Status, method result and event sets are keyed by every column that tells their rows apart, and the
+        /// bound CreateBom action declares its string result.
+        /// </summary>
+        [Fact]
+        public void ModelBuilders_KeyEachRowApartAndDeclareCreateBomsResult()
+        {
+            var lBuilder = new ODataConventionModelBuilder();
+            new RndvLcSs_ModelBuilder().BuildModel(lBuilder);
+            new RndvRScMe_ModelBuilder().BuildModel(lBuilder);
+            new RndvSchEv_ModelBuilder().BuildModel(lBuilder);
+            new RndvSpIi_ModelBuilder().BuildModel(lBuilder);
+
+            Func<string, string[]> lKeys = aSet => lBuilder.EntitySets.Single(s => s.Name == aSet).EntityType.Keys.Select(k => k.Name).ToArray();
+            Assert.Equal(new[] { "LC", "VERSION", "SS" }, lKeys("RndvLcSs"));
+            Assert.Contains("REANALYSIS", lKeys("RndvRScMe"));
+            Assert.Equal(new[] { "SCH", "EV" }, lKeys("RndvSchEv"));
+            Assert.NotNull(lBuilder.Operations.Single(p => p.Name == "CreateBom").ReturnType);
+        }
+
         [Fact]
         public void Service_AnswersMetadataAndServiceDocumentToTheIntegrationUserOnly()
         {
