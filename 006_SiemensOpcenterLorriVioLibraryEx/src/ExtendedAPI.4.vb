@@ -1,5 +1,0 @@
-Partial Public Class ExtendedAPI
-	Inherits RnD.API.AdvancedAPI
-	Implements IExtendedAPI
-
-End Class
