@@ -11,7 +11,7 @@ Imports RnD.Model.EF
 Partial Public Class DeepCopy
 
 
-#Region "14"
+#Region "Copy"
 
 #Region "TransitionAuthorizationDTO"
 
