@@ -270,7 +270,7 @@ Partial Public Class FormulationMaterials
                     InitParameter(aMaterial, lParamFromSpec, lColumn, lNewFGParameter)
                 Else
                     ' Init param FG with default param values
-                    InitParameterToDefault(aMaterial, aParameterDefinitionList.Item(CDec(lParamID)), lColumn, lNewFGParameter, lOldParamFG)
+                    InitParameterToDefault(aMaterial, aParameterDefinitionList.Item(lParamID), lColumn, lNewFGParameter, lOldParamFG)
                 End If
 
                 aMaterial.Parameters.Add(lNewFGParameter)

@@ -127,7 +127,7 @@ Namespace Formulation
                 Dim nAttribute As New FormulationAttributeDTO
                 Dim syncAttribute As FormulationAttributeDTO = Nothing
                 If aSyncMaterial IsNot Nothing Then
-                    syncAttribute = FindAttribute(aSyncMaterial.Attributes, attributeId, 0D)
+                    syncAttribute = FindAttribute(aSyncMaterial.Attributes, attributeId, FormulationAttributeType.Specification)
                 End If
 
                 ' A spec value that is Nothing or empty counts as missing, and the default is used
@@ -183,7 +183,7 @@ Namespace Formulation
                 Dim nAttribute As New FormulationAttributeDTO
                 Dim syncAttribute As FormulationAttributeDTO = Nothing
                 If aSyncMaterial IsNot Nothing Then
-                    syncAttribute = FindAttribute(aSyncMaterial.Attributes, attributeId, 1D)
+                    syncAttribute = FindAttribute(aSyncMaterial.Attributes, attributeId, FormulationAttributeType.BillOfMaterial)
                 End If
 
                 If ext IsNot Nothing AndAlso Not String.IsNullOrEmpty(ext.VALUE) Then
@@ -272,7 +272,7 @@ Namespace Formulation
                 .Value = aAttributeFromSpec.Value
                 .ValueList = aAttributeFromSpec.ValueList
                 .ValueListType = aAttributeFromSpec.ValueListType
-                .Type = CDec(aType)
+                .Type = aType
                 .OriginalValue = aAttributeFromSpec.OriginalValue
             End With
         End Sub
@@ -291,7 +291,7 @@ Namespace Formulation
                 .AttributeSequence = If(aMat.Attributes.Count <> 0, aMat.Attributes.Max(Function(x) x.AttributeSequence) + 1, 1)
                 .Value = aAttribute.VALUE
                 .Format = aAttributeDefinition.Format
-                .Type = CDec(aType)
+                .Type = aType
                 ' The BoM value also becomes the original value, whereas spec attributes keep the
                 ' original value given by the spec.
                 .OriginalValue = aAttribute.VALUE

@@ -165,9 +165,7 @@ Partial Public Class FormulationMaterials
                 Session.Context.RndvFmComp.Remove(lFmComp)
 
                 Dim lNewFmComp = New RndvFmComp With {.RQ = aMaterial.Request, .MAT = aMaterial.MaterialUniqueID, .UNIQUE_ID = lSpIiComp.UNIQUE_ID, .SP = aMaterial.Specification, .SP_VERSION = aMaterial.SpecificationVersion, .CP = lSpIiComp.CP, .CP_VERSION = lSpIiComp.CP_VERSION, .IC = lSpIiComp.IC, .ICNODE = lSpIiComp.ICNODE, .IINODE = lSpIiComp.IINODE, .SHORT_DESCRIPTION = lSpIiComp.SHORT_DESC, .QUANTITY = lSpIiComp.QUANTITY, .ORDER_NUMBER = lSpIiComp.ORDER_NUMBER, .PARENT_IDENTIFIER = lSpIiComp.PARENT_IDENTIFIER, .LOG_HS = lSpIiComp.LOG_HS, .DECLARED = lSpIiComp.DECLARED}
-                Dim lFmComp1 = lNewFmComp
-
-                Session.Context.RndvFmComp.AddFast(Session.Context, lFmComp1)
+                Session.Context.RndvFmComp.AddFast(Session.Context, lNewFmComp)
             End If
 
             ' This runs last in the loop because the lookups above still need the old identifier.

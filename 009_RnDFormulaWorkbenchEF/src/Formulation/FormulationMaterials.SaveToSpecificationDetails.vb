@@ -21,7 +21,7 @@ Partial Public Class FormulationMaterials
             For Each attributeValue As FormulationAttributeDTO In aMaterial.Attributes
                 Dim existingAttributeValue As RndvSpAu = Nothing
                 ' Only type 0 attributes are written; other types are skipped.
-                If attributeValue.Type = 0 Then
+                If attributeValue.Type = MATERIAL_ATTRIBUTE_TYPE Then
                     ' If several rows match, only the one with the lowest AUSEQ is updated.
                     existingAttributeValue = existingAttributeValues.Where(Function(x) x.SP = aMaterial.Specification And x.SP_VERSION = aMaterial.SpecificationVersion And x.AU = attributeValue.AttributeId And x.AU_VERSION = attributeValue.AttributeVersion).OrderBy(Function(x) x.AUSEQ).FirstOrDefault
                     If Not existingAttributeValue Is Nothing Then

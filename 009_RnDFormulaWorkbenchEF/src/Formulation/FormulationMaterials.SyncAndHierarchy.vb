@@ -39,8 +39,8 @@ Partial Public Class FormulationMaterials
             End If
 
             If aReferenceMaterial.Attributes IsNot Nothing AndAlso aReferenceMaterial.Attributes.Count > 0 Then
-                For Each referenceAttribute In aReferenceMaterial.Attributes.Where(Function(a) a.Type = 0)
-                    Dim materialAttribute = FindAttribute(aMaterialToSynchronize.Attributes, referenceAttribute.AttributeId, 0D)
+                For Each referenceAttribute In aReferenceMaterial.Attributes.Where(Function(a) a.Type = MATERIAL_ATTRIBUTE_TYPE)
+                    Dim materialAttribute = FindAttribute(aMaterialToSynchronize.Attributes, referenceAttribute.AttributeId, MATERIAL_ATTRIBUTE_TYPE)
                     If materialAttribute IsNot Nothing Then
                         materialAttribute.OriginalValue = referenceAttribute.OriginalValue
                         materialAttribute.Value = referenceAttribute.Value
@@ -248,7 +248,7 @@ Partial Public Class FormulationMaterials
         ' of the new nodes.
         Dim firstId = SequenceGenerator.GetSequenceRange(Of RndvFmMat)(itemsCount)
 
-        Dim expolsion = New FormulationMaterialDTO(requestId, aExplosionResult, firstId, CType(Nothing, FormulationMaterialDTO), QuantityCalculator)
+        Dim expolsion = New FormulationMaterialDTO(requestId, aExplosionResult, firstId, Nothing, QuantityCalculator)
         BuildMaterialHierarchy(expolsion, aExplosionResult, requestId, firstId)
         Dim layout = If(aRequest.FormulaWorkbench.FormulationGridLayouts IsNot Nothing, aRequest.FormulaWorkbench.FormulationGridLayouts.FirstOrDefault(Function(x) x.LayoutType = LayoutType.Material), Nothing)
         LoadAllData(expolsion, layout, bomHeader, aExplosionResult, Nothing)
