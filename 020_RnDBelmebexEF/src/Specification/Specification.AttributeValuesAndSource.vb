@@ -62,7 +62,7 @@ Partial Public Class Specification
 
     Public Function GetSourceSpecificationData(aSpecId As Decimal, aVersion As Decimal) As SourceSpecificationDTO Implements ISpecification.GetSourceSpecificationData
         Dim result = New SourceSpecificationDTO()
-        Dim uvSpContext = DirectCast(Nothing, RndvSpContext)
+        Dim uvSpContext As RndvSpContext = Nothing
         ' All versions of the spec are loaded once: the requested one is picked in memory and the
         ' full list fills AvailableVersions.
         Dim lSpecs = Me.Session.Context.RndvSp.Where(Function(spec) spec.SP = aSpecId).ToList()

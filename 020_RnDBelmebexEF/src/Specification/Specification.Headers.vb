@@ -162,16 +162,15 @@ Partial Public Class Specification
             If lContainsEffFrom Then
                 ' PreActiveStatus is only computed when the layout contains the EffectiveFrom
                 ' column. Otherwise it keeps its default value and no PED limits are set.
-                DirectCast(lHeader, SpecificationHeaderDTO).PreActiveStatus = IsPreActiveStatus(DirectCast(lHeader, SpecificationHeaderDTO).LifeCycle, DirectCast(lHeader, SpecificationHeaderDTO).LifeCycleVersion, DirectCast(lHeader, SpecificationHeaderDTO).Status)
+                lHeader.PreActiveStatus = IsPreActiveStatus(lHeader.LifeCycle, lHeader.LifeCycleVersion, lHeader.Status)
 
-                ' change requested 10.02.2014 pre-active projects
-                If DirectCast(lHeader, SpecificationHeaderDTO).PreActiveStatus Then
+                If lHeader.PreActiveStatus Then
                     SetPEDLimits(lHeader)
                 End If
             End If
 
             If lHeader.Attributes IsNot Nothing Then
-                lHeader.Attributes = DirectCast(SpecificationAttributes, AttributeBase(Of RndvSpAu, RndvSp)).FormatAttributeValues(lHeader.Attributes.ToList())
+                lHeader.Attributes = SpecificationAttributes.FormatAttributeValues(lHeader.Attributes.ToList())
             End If
 
             If (lTaskNeedsImplosion) Then

@@ -54,7 +54,7 @@ Namespace Specification
             Dim lResult As Boolean
             ' For example, lifecycle 5, version 2 and status 10 give the key "5_2_10", shared with
             ' the keys built in ProcessTransitions.
-            Dim lLifeCycleStatusCacheKey As String = CStr($"{aSpec.LC}_{aSpec.LC_VERSION}_{aSpec.SS}")
+            Dim lLifeCycleStatusCacheKey As String = $"{aSpec.LC}_{aSpec.LC_VERSION}_{aSpec.SS}"
 
             If _lifeCycleStatusCanReachEditableStatusCache.ContainsKey(lLifeCycleStatusCacheKey) Then
                 lResult = _lifeCycleStatusCanReachEditableStatusCache(lLifeCycleStatusCacheKey)
@@ -77,7 +77,7 @@ Namespace Specification
         ''' <remarks>This is meant to used recursively and aProcessedTransitions is used as parameter to avoid unecessary processing</remarks>
         Private Function ProcessTransitions(aLc As Decimal, aLcVersion As Decimal, aStatus As Decimal, aTransitions As List(Of DBModel.RndvLcTr), aProcessedTransitions As List(Of KeyValuePair(Of Decimal, Decimal))) As Boolean
             Dim lResult As Boolean
-            Dim lLifeCycleStatusCacheKey As String = CStr($"{aLc}_{aLcVersion}_{aStatus}")
+            Dim lLifeCycleStatusCacheKey As String = $"{aLc}_{aLcVersion}_{aStatus}"
 
             If _lifeCycleStatusCanReachEditableStatusCache.ContainsKey(lLifeCycleStatusCacheKey) Then
                 lResult = _lifeCycleStatusCanReachEditableStatusCache(lLifeCycleStatusCacheKey)

@@ -40,11 +40,9 @@ Namespace Specification
             ' first check for update of existing attributes
             For Each lExisting In lExistingAttributes
 
-                Dim lExisting1 = lExisting
-
                 ' The matched entry is removed so that each tracked entry takes at most one source
                 ' value.
-                Dim lNew = lNewEntities.FirstOrDefault(Function(x) x.AU = lExisting1.AU)
+                Dim lNew = lNewEntities.FirstOrDefault(Function(x) x.AU = lExisting.AU)
                 If Not lNew Is Nothing Then
 
                     lNew.VALUE = lExisting.VALUE

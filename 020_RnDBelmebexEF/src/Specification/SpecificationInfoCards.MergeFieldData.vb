@@ -37,7 +37,6 @@ Namespace Specification
                 Return
             End If
             Dim targetType As Type = lTarget.[GetType]()
-            Dim targetProperties As System.Reflection.PropertyInfo() = targetType.GetProperties()
             Dim mappedProperties = lSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
 
             ' Only properties marked with MappedField are copied.
@@ -56,7 +55,6 @@ Namespace Specification
                 Return
             End If
             Dim targetType As Type = lTarget.[GetType]()
-            Dim targetProperties As System.Reflection.PropertyInfo() = targetType.GetProperties()
             Dim mappedProperties = lSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
 
             For Each lTargetPropertyInfo In targetType.GetProperties().Where(Function(x) mappedProperties.Contains(x) AndAlso x.GetCustomAttributes(Of MappedField)().Any)

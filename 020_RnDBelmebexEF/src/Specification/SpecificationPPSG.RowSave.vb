@@ -35,7 +35,7 @@ Namespace Specification
           ' The layout field name of an attribute column must be numeric. Integer.Parse throws on
           ' anything else, so one bad column aborts the whole row save.
           Dim attributeSequence As Integer = Integer.Parse(layoutFieldOrig.GetFieldNameFromLayout())
-          Dim attributeType As String = GetAttributeColumnType(CDec(attributeSequence))
+          Dim attributeType As String = GetAttributeColumnType(attributeSequence)
           If aPpsgRowAttributes.Any(Function(x) x.AU_SEQ = attributeSequence) Then
             Dim currentAttr = aPpsgRowAttributes.
               Where(Function(x) x.AU_SEQ = attributeSequence).
