@@ -62,9 +62,9 @@ Partial Public Class Specification
         ' frame, not from the source's own frame row.
         Dim lFrame = GetValidatedFrame(lTemplate.FR_VALUE, lTemplate.CONTEXT)
 
-        Dim Material3 = Session.Context.RndvMaterial.FirstOrDefault(Function(ma) ma.MA_VALUE = lSpecification.SP_VALUE)
+        Dim lMaterial = Session.Context.RndvMaterial.FirstOrDefault(Function(ma) ma.MA_VALUE = lSpecification.SP_VALUE)
 
-        If Material3 Is Nothing Then
+        If lMaterial Is Nothing Then
             Throw New BusinessException(GetTranslatedException("NullMaterial"))
         End If
 
@@ -93,8 +93,8 @@ Partial Public Class Specification
         ' For materials not sourced from "ELRIVEL", the description and translations come from the
         ' material. For "ELRIVEL" materials, the source specification version's own translations are
         ' copied.
-        If Material3.MA_SOURCE <> "ELRIVEL" Then
-            Dim lMaterialTranslations = Session.Context.RndvMaterialLang.Where(Function(s) s.MA.Equals(Material3.MA)).ToList
+        If lMaterial.MA_SOURCE <> "ELRIVEL" Then
+            Dim lMaterialTranslations = Session.Context.RndvMaterialLang.Where(Function(s) s.MA.Equals(lMaterial.MA)).ToList
             Dim lTranslations As New List(Of RndvSpLang)
             For Each lTranslation In lMaterialTranslations
                 Dim lLang As New RndvSpLang()
@@ -102,7 +102,7 @@ Partial Public Class Specification
                 lLang.DESCRIPTION = lTranslation.DESCRIPTION
                 lTranslations.Add(lLang)
             Next
-            lTargetSpCreateInfo.MaterialDescription = Material3.DESCRIPTION
+            lTargetSpCreateInfo.MaterialDescription = lMaterial.DESCRIPTION
             lTargetSpCreateInfo.Translations = UpdateTranslations(lTranslations)
 
         Else
@@ -111,7 +111,7 @@ Partial Public Class Specification
             lTargetSpCreateInfo.Translations = UpdateTranslations(lSpecTranslations)
         End If
 
-        Dim lTargetSpecificationDetails = CreateFullSpecification(lInit, lFrame, Material3, lTargetSpCreateInfo, Nothing)
+        Dim lTargetSpecificationDetails = CreateFullSpecification(lInit, lFrame, lMaterial, lTargetSpCreateInfo, Nothing)
 
         '** Initialize the specification context!!!
 
@@ -124,7 +124,7 @@ Partial Public Class Specification
 
         ' Must run after CreateFullSpecification because it needs the new ID and Version. The
         ' .Value calls throw if either is missing.
-        Dim lSpecContext = SpecificationContexts.InitializeContext(lTargetSpecificationDetails.ID.Value, lTargetSpecificationDetails.Version.Value, lTargetSpecificationDetails.Context, Material3.MA, lKeys)
+        Dim lSpecContext = SpecificationContexts.InitializeContext(lTargetSpecificationDetails.ID.Value, lTargetSpecificationDetails.Version.Value, lTargetSpecificationDetails.Context, lMaterial.MA, lKeys)
 
         SpecificationContexts.AddContext(lSpecContext)
 
