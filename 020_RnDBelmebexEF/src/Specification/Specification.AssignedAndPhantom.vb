@@ -24,7 +24,7 @@ Namespace Specification
       ' enumerate the result directly.
       If lSp Is Nothing Then Return lSpecs
 
-      'Per customer request we need to attach
+      ' Links to fixed child versions
       Dim lParents As List(Of AssignedSpecificationDTO) = _
         Session.Context.RndvSpSp.Where(Function(x) x.SP = aSpecId _
                                                     AndAlso x.SP_VERSION = aSpecVersion _

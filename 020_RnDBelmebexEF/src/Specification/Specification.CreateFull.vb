@@ -82,7 +82,7 @@ Partial Public Class Specification
 
         MyBase.Session.Context.RndvSpLang.AddRange(lSpecLangs)
 
-        'CHANGED ON DEMAND: Map main properties
+        'Map main properties
         Dim lInitialSpec = Assembler.Map(lSpec)
 
         lRes = Assembler.Map(lInitialSpec)

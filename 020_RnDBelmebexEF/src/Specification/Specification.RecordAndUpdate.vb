@@ -137,7 +137,7 @@ Namespace Specification
             Dim updatedRecord As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aNewSpecification.ID.Value, aNewSpecification.Version.Value)
             ' save audit and cascade for updated records
 
-            ' new function LifeCycleID - change event 213
+            ' Life cycle changed
             If aOldSpecification.LifeCycle <> aNewSpecification.LifeCycle Then
 
                 Dim strFunctionalAccessRightsErrorMessage As String = "NoFARToChangeLifeCycle"
@@ -153,7 +153,7 @@ Namespace Specification
                 InsertEvent(updatedRecord, EventType.BeforeLifeCycleChange)
             End If
 
-            ' cycle start time and cycle end time - change event 29
+            ' Effective-from date changed
             If aOldSpecification.EffectiveFrom <> aNewSpecification.EffectiveFrom Then
                 InsertEvent(updatedRecord, EventType.SpecificationAttributeUpdated)
             End If
