@@ -136,7 +136,7 @@ Partial Public Class Document
         ' Keys are not deduplicated, so a document linked in two info fields appears twice in the
         ' result.
         lKeysOfDocuments.ForEach(Sub(k)
-                                     lResult.Add(CType(GetDocument(k, False), DocumentDTO))
+                                     lResult.Add(GetDocument(k, False))
                                  End Sub)
         Return lResult
     End Function
