@@ -1005,7 +1005,7 @@ Partial Public Class Session
     ''' <param name="aLockName">The name of the lock. Lock wit same name cannot be acquired by multiple connections.</param>
     ''' <param name="aAllowCallsFromSameSession">If False, the lock will compare lock names across other Session instances in the process. Set to False only when you need to differentiate lock names between different Sessions. Default True.</param>
     Friend Sub AcquireNamedLock(ByVal aLockName As String, Optional ByVal aAllowCallsFromSameSession As Boolean = True) Implements ISession(Of RnD.Model.EF.RnDConnection).AcquireNamedLock
-        'THB-606 Set of global mutex locks. 
+        'Set of global mutex locks. 
         'Currently used for NextInstanceCacheProvider.
         Dim lDisposableEmLock As IDisposable
         ' A lock already held under this name is kept when same-session calls are allowed.
@@ -1073,7 +1073,7 @@ Partial Public Class Session
     ''' <remarks>
     ''' If the connection string is Integrated Security only one session can be created per application
     ''' If the SQL Server Instance is Express (Microsoft SQL Server 2005 Express) and the DB is in the 
-    ''' Application folder the AttachDbFilename property can be used to specify the DB full path. DEF-43531
+    ''' Application folder the AttachDbFilename property can be used to specify the DB full path.
     ''' </remarks>
     Public Shared Function CreateUnimpersonatedSession(ByVal aConnectionString As String, Optional ByVal aTimeZoneId As TimeZoneId = Nothing,
                                                        Optional ByVal aUserAppLanguagePref As String = Nothing) As Session

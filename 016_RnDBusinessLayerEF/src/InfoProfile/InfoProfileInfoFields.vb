@@ -292,7 +292,6 @@ Namespace InfoProfile
     Friend Sub Update(ByVal aNewInfoFields As List(Of InfoProfileInfoFieldDefinitionFullDTO),
                        ByVal aOldInfoFields As List(Of InfoProfileInfoFieldDefinitionFullDTO),
                        ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
-      '#19308 - Fix formulas after check in document prompt. 
       If aNewInfoFields.Count > 0 AndAlso aOldInfoFields.Count = 0 Then
         ' This runs only when nothing existed before and items arrive, as on a new version or
         ' copy. It runs before UpdateParentInfo reassigns IP and Version.
@@ -581,7 +580,7 @@ Namespace InfoProfile
     Private Sub UpdateInfoField(ByVal aNewInfoFieldDefinition As InfoProfileInfoFieldDefinitionFullDTO,
                             ByVal aOldInfoFieldDefinition As InfoProfileInfoFieldDefinitionFullDTO,
                             ByVal aItemFromDb As RndvIpIe)
-      ' #19308 Refactoring, doesn't use extensionmethod GetDifferences for performance issues
+      ' Compared with a CompareLogic object rather than the GetDifferences extension method, for performance
       Dim lObjectsComparer As KellermanSoftware.CompareNetObjects.CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(InfoProfileInfoFieldDefinitionFullDTO))
       ' The parent profile is marked as saved whenever one of its fields goes through an update.
       Dim lItemFromDb = Session.Context.RndvIp.FindFast(Session.Context, aItemFromDb.IP, aItemFromDb.VERSION)
@@ -677,7 +676,7 @@ Namespace InfoProfile
                            If(aOldInfoFieldDefinition IsNot Nothing AndAlso aOldInfoFieldDefinition.Attributes IsNot Nothing, aOldInfoFieldDefinition.Attributes.ToList, New List(Of AttributeDTO)),
                            lDatabaseInfoFieldDefinitionForAttribute)
 
-      'TVS #16352: sync parameter spec set grid
+      'Sync parameter spec set grid
       If aNewInfoFieldDefinition.DisplayType = DisplayType.ParameterProfileGrid Then
         lDatabaseInfoFieldDefinitionForAttribute.WHAT = What.ModifyInfoFieldDefinitionPBS.ToString()
         Dim lAuditTrailAttributes As New Dictionary(Of String, Object)

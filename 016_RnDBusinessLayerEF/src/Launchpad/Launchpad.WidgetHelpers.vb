@@ -143,7 +143,7 @@ Namespace Launchpad
 		''' launchpad links.
 		''' </summary>
 		Private Sub RemoveRequestClassWidgets(item As RequestClassDTO)
-			' PS-1773 : when changing the modeling type, all existing widgets for the licence classes should be deleted
+			' When changing the modeling type, all existing widgets for the licence classes should be deleted
 			Dim requestClassWidgets = Me.Session.Context.
 									RndvWdg.
 									Where(Function(w) w.OBJECT_TYPE = NameOf(RndvRtCl) _

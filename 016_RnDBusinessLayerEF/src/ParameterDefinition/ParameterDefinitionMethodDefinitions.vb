@@ -61,10 +61,10 @@ Namespace ParameterDefinition
 
                 ' Undefined flags get fixed defaults here: allow-add Yes, ignore-other No and
                 ' invert-frequency Yes. A zero accuracy becomes 2.
-                lPrMt.ALLOW_ADD = If(lPrMt.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, lPrMt.ALLOW_ADD) 'IDW-1608
-                lPrMt.IGNORE_OTHER = If(lPrMt.IGNORE_OTHER = NullableBool.Undefined, NullableBool.False, lPrMt.IGNORE_OTHER) 'IDW-1608
-                lPrMt.ACCURACY = If(lPrMt.ACCURACY = 0, 2, lPrMt.ACCURACY) 'IDW-1608
-                lPrMt.INVERT_FREQ = If(lPrMt.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lPrMt.INVERT_FREQ) 'IDW-1608
+                lPrMt.ALLOW_ADD = If(lPrMt.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, lPrMt.ALLOW_ADD)
+                lPrMt.IGNORE_OTHER = If(lPrMt.IGNORE_OTHER = NullableBool.Undefined, NullableBool.False, lPrMt.IGNORE_OTHER)
+                lPrMt.ACCURACY = If(lPrMt.ACCURACY = 0, 2, lPrMt.ACCURACY)
+                lPrMt.INVERT_FREQ = If(lPrMt.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, lPrMt.INVERT_FREQ)
                 ' aParentVersion is required; .Value throws when it is Nothing.
                 lPrMt.VERSION = aParentVersion.Value
                 lPrMt.WHAT = What.Ins.ToString
@@ -237,8 +237,8 @@ Namespace ParameterDefinition
             .MT = aMethodDefinition.MT.Value,
             .MT_VERSION = aMethodDefinition.MT_Version,
             .FORMAT = aMethodDefinition.Format,
-            .FREQ_TP = If(aMethodDefinition.FrequencyType = FrequencyType.Undefined, FrequencyType.Always, aMethodDefinition.FrequencyType),'IDW-1608
-            .INHERIT_AU = If(aMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.NotSpecified, aMethodDefinition.InheritAttributes),'IDW-1608
+            .FREQ_TP = If(aMethodDefinition.FrequencyType = FrequencyType.Undefined, FrequencyType.Always, aMethodDefinition.FrequencyType),
+            .INHERIT_AU = If(aMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.NotSpecified, aMethodDefinition.InheritAttributes),
             .FREQ_UNIT = aMethodDefinition.FrequencyUnit,
             .FREQ_VAL = aMethodDefinition.FrequencyValue,
             .IGNORE_OTHER = aMethodDefinition.IgnoreOther,
@@ -253,14 +253,14 @@ Namespace ParameterDefinition
             With lRndvPrMt
                 ' The initializer above does not set ALLOW_ADD, so the new row receives the Yes
                 ' default whenever the entity starts as Undefined.
-                .ALLOW_ADD = If(.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, .ALLOW_ADD)'IDW-1608
-                .ACCURACY = If(.ACCURACY Is Nothing, 2, .ACCURACY)'IDW-1608
-                .INVERT_FREQ = If(.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, .INVERT_FREQ)'IDW-1608
+                .ALLOW_ADD = If(.ALLOW_ADD = NullableBool.Undefined, NullableBool.True, .ALLOW_ADD)
+                .ACCURACY = If(.ACCURACY Is Nothing, 2, .ACCURACY)
+                .INVERT_FREQ = If(.INVERT_FREQ = NullableBool.Undefined, NullableBool.True, .INVERT_FREQ)
                 .WHAT = What.Ins.ToString()
                 AddDescriptionToAudit(lRndvPrMt)
                 ' A stop-counter frequency always stores the unit "sc" and overrides the unit
                 ' supplied.
-                .FREQ_UNIT = If(.FREQ_TP = FrequencyType.CountBased, "sc", .FREQ_UNIT)'IDW-1608
+                .FREQ_UNIT = If(.FREQ_TP = FrequencyType.CountBased, "sc", .FREQ_UNIT)
             End With
 
             Session.Context.RndvPrMt.AddFast(Session.Context, lRndvPrMt)
@@ -305,7 +305,7 @@ Namespace ParameterDefinition
                 lCompareResul.SetObjectDifferenceOnly(lObjDiff)
                 ' On update an undefined inherit flag becomes No. On add it becomes
                 ' InheritFromParent.
-                lObjDiff.InheritAttributes = If(aNewMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.No, aNewMethodDefinition.InheritAttributes)'IDW-1608
+                lObjDiff.InheritAttributes = If(aNewMethodDefinition.InheritAttributes = RnD.Common.Enums.ThreeState.Undefined, RnD.Common.Enums.ThreeState.No, aNewMethodDefinition.InheritAttributes)
 
                 ' Sequence is part of the row key, so a changed sequence cannot be edited in
                 ' place. The old row is removed and a copy carrying the changed fields is added

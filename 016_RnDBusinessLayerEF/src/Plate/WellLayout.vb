@@ -51,7 +51,7 @@ Namespace Plate
          HeaderItems.Columns.Cells = New List(Of RnDSuiteGridHeaderCellDTO)
 
          'It is RnDSuiteXtendGrid in RowsBased mode, so the columns represent the rows.
-         'For SLC-7035 discussed with PM to change it hardcoded to avoid confusion as its a draft list.
+         'Hardcoded to avoid confusion, as it is a draft list.
          HeaderItems.Columns.Cells.Add(New RnDSuiteGridHeaderCellDTO() With {
                                        .CellRows = New List(Of String)({String.Empty}),
                                        .DataObject = "RowHeaderPlate",

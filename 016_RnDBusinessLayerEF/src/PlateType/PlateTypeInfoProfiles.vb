@@ -225,7 +225,7 @@ Namespace PlateType
                 .VERSION = aParentVersion.Value,
                 .IP = aNewInfoProfile.IP.Value,
                 .FREQ_TP = aNewInfoProfile.FrequencyType,
-                .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit, String.Empty), 'RQC-448 Use empty string to replace the null value
+                .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit, String.Empty), 'Use empty string to replace the null value
                 .FREQ_VAL = aNewInfoProfile.FrequencyValue,
                 .INVERT_FREQ = NullableBool.[False],
                 .LAST_CNT = aNewInfoProfile.LastCount,

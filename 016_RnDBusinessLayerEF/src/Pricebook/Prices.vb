@@ -319,7 +319,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
         ''' </summary>
         ''' <param name="attributeIds">Attribute ids from layout</param>
         ''' <param name="priceMapping">PriceMapping expression</param>
-        Private Sub MapAttributesFromLayout(attributeIds As ICollection(Of Decimal), ByRef priceMapping As Expression(Of Func(Of RndvPc, PriceHeaderDTO))) '##240674
+        Private Sub MapAttributesFromLayout(attributeIds As ICollection(Of Decimal), ByRef priceMapping As Expression(Of Func(Of RndvPc, PriceHeaderDTO)))
             ' attributeIds must not be Nothing. An empty collection leaves priceMapping unchanged.
             If attributeIds.Count > 0 Then
                 ' Only attributes whose AU is in the layout's IDs are included, ordered by VALUE.

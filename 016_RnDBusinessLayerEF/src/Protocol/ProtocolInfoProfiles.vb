@@ -207,7 +207,7 @@ Namespace Protocol
                         .INHERIT_AU = lProtocol.INHERIT_AU
                     }
 
-            'RQO-1551 When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
+            'When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
 
             If lItemToAdd.FREQ_TP = FrequencyType.TimeBased Then
                 ' A stored LAST_SCHED is kept; only a missing one is filled with the client time
@@ -292,7 +292,7 @@ Namespace Protocol
                     oldItem.WHAT = What.Update.ToString
                     Session.Context.RndvPtIp.AddFast(Session.Context, oldItem)
                 Else
-                    'RQO-1551 When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
+                    'When Freq. Tp. is 'Parallel To', Last scheduled mustn't be NULL (Stream issue)
                     Map(lItemWithOnlyUpdatedParameters, aItemFromDb)
                     If aItemFromDb.FREQ_TP = FrequencyType.TimeBased Then
                         aItemFromDb.LAST_SCHED = If(aItemFromDb.LAST_SCHED.HasValue, aItemFromDb.LAST_SCHED,

@@ -116,7 +116,6 @@ Partial Friend Class Request
     End Sub
 
     Public Function GetSamples(aRequestId As Decimal?) As IEnumerable(Of Decimal) Implements IRequest.GetSamples
-        'Reason: Ticket 17059
         'If certain samples have been removed from a request in the current context, then query of rnd_v_rq_sc will return additional sample SC
         'of those removed samples. Thus to avoid it a nested query is done
         Dim lRqSc = (From lRndvRqSc As Global.RnD.Model.EF.RndvRqSc In Session.Context.RndvRqSc

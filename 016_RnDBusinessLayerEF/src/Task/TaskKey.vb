@@ -120,7 +120,7 @@ Partial Public Class TaskKey
                 Return GetResultForFilterableEntity(valueFromBuilder, lEntityMetaData)
             Else
                 Dim lColumn As PropertyMetaData = Nothing
-                'Bug#1255 - Donot run any queries for RndvSpIiPpsgCell.VALUE and RndvRqIiPpsgCell.VALUE columns.
+                'Do not run any queries for RndvSpIiPpsgCell.VALUE and RndvRqIiPpsgCell.VALUE columns.
                 If Not IsValueListSupported(lEntityMetaData) OrElse
                     Not lEntityMetaData.PropertyDictionary.TryGetValue(mColumnID.ToUpper, lColumn) Then
                     Return New TaskKeyValueListDTO
@@ -179,10 +179,8 @@ Partial Public Class TaskKey
         End Function
 
         Private Function GetFilteredObjectsByType(lFilterColumnType As Type, lQuery As String) As List(Of Object)
-            ' Bug 247: In the running instances the Sort Key values were displayed not sorted in pull down of Sort Key.
-            '          Implemented sorting method by using "Linq To Entities"
-            ' Bug 1230, 1231: Created a method that returns List of Objects for specific column type
-            '                 [NOTE - Begin: (1230) The SQL query is not properly formed for VALUE_ID column, it is working for VALUE column
+            ' Runs the query as an ObjectQuery of the column's type (String, Decimal, Double or DateTime)
+            ' and returns its non-null values as a list of objects; other types are not supported.
 
             Select Case lFilterColumnType
                 Case GetType(String)
@@ -221,7 +219,6 @@ Partial Public Class TaskKey
 
     End Class
 
-    'Bug#1139
     Private Class SqlQueryValueListProvider
         Implements IValueListProvider
         Private mContext As RnDConnection
@@ -318,7 +315,7 @@ Partial Public Class TaskKey
                 aTake = Integer.Parse(lDto.Total.ToString())
             End If
             If Not lDto.Values Is Nothing Then
-                'Bug#2227 - when user scroll up down, filtering is not working
+                'All values are filtered before the page is taken, so the filter holds while scrolling
                 Dim lFulltFilterData As List(Of Object) = lDto.Values.Where(Function(s) s.ToString().IndexOf(lFilter, 0, StringComparison.InvariantCultureIgnoreCase) >= 0).ToList()
                 lDto.Total = lFulltFilterData.Count
                 lDto.Values = lFulltFilterData.OrderBy(Function(x) x).Skip(aSkip).Take(aTake)

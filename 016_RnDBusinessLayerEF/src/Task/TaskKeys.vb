@@ -142,7 +142,7 @@ Namespace Task
                     ' before it is cleared below.
                     AddTaskKeyDependencies(lTaskKeyDto, lResultList)
 
-                    'Clear sql statement so it does not get to client side (see bug #11011)
+                    'Clear sql statement so it does not get to client side
                     lTaskKeyDto.SqlStatement = String.Empty
 
                     If lTaskKeyDto.ColumnID = "CREATED_BY" AndAlso lTaskKeyDto.DefaultValueFunction = CurrentUserNameCustomFunction Then

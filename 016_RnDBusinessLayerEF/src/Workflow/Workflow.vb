@@ -583,7 +583,7 @@ Public Partial Class Workflow
             Next
         End If
 
-        '#672 Assign the attached samples to the free rows of the referenced sample sheets
+        'Assign the attached samples to the free rows of the referenced sample sheets
         Dim lSampleFieldIDs = lWorkflowFull.InfoCards _
             .SelectMany(Function(i) i.InfoFields) _
             .Where(Function(i) i.DisplayType = DisplayType.ObjectSelect _

@@ -14,8 +14,6 @@ Namespace Unilink.EntityLoaders
 	Class RequestEntityLoader
 		Inherits EntityLoaderBase(Of RequestRecord)
 
-		'FDR-BL-EF-SS-UNI-014, FDR-BL-EF-SS-UNI-015, FDR-BL-EF-SS-UNI-025
-
 		Public Sub New(aObjectContext As ObjectContext, aPropertyFilters As Dictionary(Of String, String), aAttributeFilters As Dictionary(Of String, String))
 			' Handlers are appended only after the base constructor has run, so the handler lists
 			' already exist.
@@ -70,8 +68,6 @@ Namespace Unilink.EntityLoaders
 	Class SampleEntityLoader
 		Inherits EntityLoaderBase(Of SampleSequenceRecord)
 
-		'FDR-BL-EF-SS-UNI-017, FDR-BL-EF-SS-UNI-018, FDR-BL-EF-SS-UNI-027
-
 		Public Sub New(aObjectContext As ObjectContext, aPropertyFilters As Dictionary(Of String, String), aAttributeFilters As Dictionary(Of String, String))
 			MyBase.New(aObjectContext, aPropertyFilters, aAttributeFilters)
 
@@ -114,8 +110,6 @@ Namespace Unilink.EntityLoaders
 	''' </summary>
 	Class ParameterEntityLoader
 		Inherits EntityLoaderBase(Of RndvScPa)
-
-		'FDR-BL-EF-SS-UNI-020, FDR-BL-EF-SS-UNI-034, FDR-BL-EF-SS-UNI-021, FDR-BL-EF-SS-UNI-035
 
 		Private ReadOnly _mSampleId As Decimal
 		''' <summary>
