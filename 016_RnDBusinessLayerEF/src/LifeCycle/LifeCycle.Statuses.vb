@@ -127,7 +127,7 @@ Namespace LifeCycle
                     {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lItemFromDatabase.SS).NAME}
                 }
                 ' WHAT must be set first because it is passed into the audit description.
-                lItemFromDatabase.WHAT = CType(What.LifeCycleStatusRemoved, What).GetDescription
+                lItemFromDatabase.WHAT = What.LifeCycleStatusRemoved.GetDescription
                 lItemFromDatabase.SetAuditWhatDescription(lItemFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                 Session.Context.RndvLcSs.RemoveFast(Session.Context, lItemFromDatabase)
             Next
@@ -142,7 +142,7 @@ Namespace LifeCycle
                 Dim lAuditDescriptionMapping = New Dictionary(Of String, Object) From {
                     {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lDTOFromDatabase.SS).NAME}
                 }
-                lDTOFromDatabase.WHAT = CType(What.LifeCycleStatusAdded, What).GetDescription
+                lDTOFromDatabase.WHAT = What.LifeCycleStatusAdded.GetDescription
                 lDTOFromDatabase.SetAuditWhatDescription(lDTOFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                 ' New rows take the parent's ID and version. Both must have a value here, or Value
                 ' throws.
@@ -156,7 +156,7 @@ Namespace LifeCycle
                     Dim lAuditDescriptionMapping = New Dictionary(Of String, Object) From {
                         {"STATUS_NAME", Session.Context.RndvSs.FindFast(Session.Context, lItemFromDatabase.SS).NAME}
                     }
-                    lItemFromDatabase.WHAT = CType(What.LifeCycleStatusUpdated, What).GetDescription
+                    lItemFromDatabase.WHAT = What.LifeCycleStatusUpdated.GetDescription
                     lItemFromDatabase.SetAuditWhatDescription(lItemFromDatabase.WHAT, Session, Nothing, lAuditDescriptionMapping)
                     CustomMapper.Map(aLifeCycleStatus, lItemFromDatabase)
                 End If

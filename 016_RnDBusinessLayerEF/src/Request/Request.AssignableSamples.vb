@@ -35,12 +35,12 @@ Namespace Request
                 ' taken against the in-memory list.
                 lReturn = lAllSTs.Where(Function(x) CInt(x.Active) = 1 AndAlso (Not lRq.CONTEXT.HasValue OrElse ((x.SampleTypeContext = lRq.CONTEXT).HasValue AndAlso (x.SampleTypeContext = lRq.CONTEXT).Value))).ToList() _
                                  .Select(Function(lSampleType) New With {.lSt = lSampleType, .lCount = lExistingSTs.Where(Function(x) x.Template = lSampleType.ID AndAlso x.TemplateVersion = lSampleType.ObjectVersion).Count()}) _
-                                 .Select(Function(lSampleTypeAndCount) New AssignableSampleTypeDTO() With {.ID = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).ID.Value,
-                                                                                                           .Version = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).ObjectVersion.Value,
-                                                                                                           .Description = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).Description,
-                                                                                                           .PlannedSamples = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).PlannedSamples,
+                                 .Select(Function(lSampleTypeAndCount) New AssignableSampleTypeDTO() With {.ID = lSampleTypeAndCount.lSt.ID.Value,
+                                                                                                           .Version = lSampleTypeAndCount.lSt.ObjectVersion.Value,
+                                                                                                           .Description = lSampleTypeAndCount.lSt.Description,
+                                                                                                           .PlannedSamples = lSampleTypeAndCount.lSt.PlannedSamples,
                                                                                                            .ExistingSamples = lSampleTypeAndCount.lCount,
-                                                                                                           .ShortDescription = (CType(lSampleTypeAndCount.lSt, SampleTypeHeaderDTO)).ShortDescription}).ToList().AsQueryable()
+                                                                                                           .ShortDescription = lSampleTypeAndCount.lSt.ShortDescription}).ToList().AsQueryable()
             Else
 
                 ' Get active STs and filter them based on request context
@@ -50,8 +50,8 @@ Namespace Request
                 ' Populate DTO objects
                 Dim lAssignableSamples As IEnumerable(Of AssignableSampleTypeDTO) = lAllSTs _
                     .Select(Function(lSampleType) New With {lSampleType.ID, .Version = lSampleType.ObjectVersion, lSampleType.Description, lSampleType.PlannedSamples, lSampleType.ShortDescription, lSampleType.Sequence}).ToList() _
-                    .Join(New RequestTemplate.RequestTemplateSampleTypes(Session).GetFullRelations(lRq.RT, lRq.RT_VERSION), Function(lSt) lSt.ID, Function(lRtSt) CType(lRtSt, RequestTemplateSampleTypeHeaderDTO).ST, Function(lSt, lRtSt) New With {lSt, lRtSt}) _
-                    .Where(Function(p) CType(p.lRtSt, RequestTemplateSampleTypeHeaderDTO).Sequence = p.lSt.Sequence) _
+                    .Join(New RequestTemplate.RequestTemplateSampleTypes(Session).GetFullRelations(lRq.RT, lRq.RT_VERSION), Function(lSt) lSt.ID, Function(lRtSt) lRtSt.ST, Function(lSt, lRtSt) New With {lSt, lRtSt}) _
+                    .Where(Function(p) p.lRtSt.Sequence = p.lSt.Sequence) _
                     .Select(Function(p) New With {.lStAndRtSt = p, .lCount = lExistingSTs.Where(Function(x) x.Template = p.lSt.ID AndAlso x.TemplateVersion = p.lSt.Version).Count()}) _
                     .Select(Function(p) New AssignableSampleTypeDTO() With {.ID = p.lStAndRtSt.lSt.ID.Value,
                                                                             .Version = p.lStAndRtSt.lSt.Version.Value,
@@ -60,7 +60,7 @@ Namespace Request
                                                                             .ExistingSamples = p.lCount,
                                                                             .ShortDescription = p.lStAndRtSt.lSt.ShortDescription,
                                                                             .Sequence = p.lStAndRtSt.lSt.Sequence,
-                                                                            .Position = CType(p.lStAndRtSt.lRtSt, RequestTemplateSampleTypeHeaderDTO).Position})
+                                                                            .Position = p.lStAndRtSt.lRtSt.Position})
 
                 ' Only this branch is ordered, by template position. The any-type branch has no
                 ' position and keeps the source order. ToList().AsQueryable() means operators
