@@ -34,7 +34,7 @@ Partial Public Class SpecificationApprover
             'rndvspssapproval -> rndvup -> rndvupus
             Dim lCustomApprovers = (From x In Session.Context.RndvSpSsApproval Where x.SP = mEntity.SP AndAlso x.SP_VERSION = mEntity.SP_VERSION _
                                                             AndAlso x.SS = ASsTo _
-                                    Join y In Session.Context.RndvUp On x.APPROVER_UP Equals CType(y.UP, Decimal?) Where y.ACTIVE = 1 Join z In Session.Context.RndvUpUs On z.UP Equals y.UP Where Not lCustomApproverUss.Contains(z.US) _
+                                    Join y In Session.Context.RndvUp On x.APPROVER_UP Equals CType(y.UP, Decimal?) Where y.ACTIVE = NullableBool.True Join z In Session.Context.RndvUpUs On z.UP Equals y.UP Where Not lCustomApproverUss.Contains(z.US) _
                                     Select z.US Distinct).ToList
 
             ' False marks users who came in through a group.

@@ -18,7 +18,7 @@ Partial Public Class SpecificationApprover
         If Not lSs.HasValue Then
             Return lRet
         End If
-        Dim lSsApprovals = From SpAp In aSession.Context.RndvSpApproval Where SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = 0 AndAlso SpAp.MUST_APPROVE
+        Dim lSsApprovals = From SpAp In aSession.Context.RndvSpApproval Where SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = NullableBool.Undefined AndAlso SpAp.MUST_APPROVE
 
         Dim lUsersApproval = (From SpAp In lSsApprovals Join lUs In aSession.Context.RndvUs
                          Join lC In aSession.Context.RndvContact On lUs.US Equals lC.CONTACT On SpAp.US Equals lUs.US
@@ -27,7 +27,7 @@ Partial Public Class SpecificationApprover
         ' profile, because they are added before the grouping below.
         lUsersApproval.ForEach(Sub(x) lRet.UsersApproval.Add(x))
 
-        Dim lSsApprovalsAux = From SpAp In aSession.Context.RndvSpApproval Where SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = 0 AndAlso Not SpAp.MUST_APPROVE
+        Dim lSsApprovalsAux = From SpAp In aSession.Context.RndvSpApproval Where SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = NullableBool.Undefined AndAlso Not SpAp.MUST_APPROVE
 
         Dim lUsersApprovalAux = (From SpAp In lSsApprovalsAux Join lUs In aSession.Context.RndvUs
                          Join lC In aSession.Context.RndvContact On lUs.US Equals lC.CONTACT On SpAp.US Equals lUs.US
@@ -42,7 +42,7 @@ Partial Public Class SpecificationApprover
 
             If lProfile IsNot Nothing Then
                 Dim lProfileMaxNumber = aSession.Context.RndvUpUs.Where(Function(x) x.UP = lProfile.UP And x.VERSION = lProfile.VERSION).Count()
-                Dim lProfileSpApprovals = aSession.Context.RndvSpApproval.Where(Function(SpAp) SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = 1)
+                Dim lProfileSpApprovals = aSession.Context.RndvSpApproval.Where(Function(SpAp) SpAp.SP = aSp AndAlso SpAp.SP_VERSION = aVersion AndAlso SpAp.SS = lSs.Value AndAlso SpAp.PASSED = NullableBool.True)
                 Dim lProfileApprovals = (From SpAp In lProfileSpApprovals Join UpUs In aSession.Context.RndvUpUs On SpAp.US Equals UpUs.US Where UpUs.UP = lProfile.UP Select SpAp.US).Count()
 
                 ' Approvals owed are COUNT_UP capped at the profile's member count, or every
