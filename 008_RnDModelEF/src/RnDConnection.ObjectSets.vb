@@ -141,7 +141,7 @@ Partial Public Class RnDConnection
     ''' <summary>
     ''' Zero marks an access-right user id as unspecified.
     ''' </summary>
-    Private Const AccessRight_UserId_Undspecified As Decimal = 0D
+    Private Const AccessRight_UserId_Unspecified As Decimal = 0D
     ''' <summary>
     ''' This is Shared, so one flag covers every context in the AppDomain, not each instance. It
     ''' starts as False.

@@ -48,8 +48,8 @@ Partial Public Class RnDConnection
             For Each lPk As PrimaryKey In lPrimaryKeys
                 lAccessRightEntity.GetType().GetProperty(lPk.Name).SetValue(lAccessRightEntity, lPk.Value)
             Next
-            lAccessRightEntity.UP = -4
-            lAccessRightEntity.US = 0
+            lAccessRightEntity.UP = AccessRight_ViewUserProfileId
+            lAccessRightEntity.US = AccessRight_UserId_Unspecified
 
             ' Attaching a second instance with a key already tracked makes EF throw.
             ' IsEntityAttached replaces the stub with the tracked instance, so Remove acts on
