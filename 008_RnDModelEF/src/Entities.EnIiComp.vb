@@ -43,7 +43,7 @@ Public Class RndvEnIiComp
             End If
         End Get
         Set(value As String)
-            ' Temporary fix #3727 case 2
+            ' A blank or whitespace-only value is stored as Nothing.
 
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' With a language delegate attached, the text goes to the language instance and
@@ -57,7 +57,6 @@ Public Class RndvEnIiComp
             ' This is always assigned, so the getter returns the new text at once when a delegate
             ' is attached.
             SHORT_DESC_COMPUTED = value
-            ' Temporary fix #3727 case 2
         End Set
     End Property
 
@@ -71,7 +70,7 @@ Public Class RndvEnIiComp
             End If
         End Get
         Set(value As String)
-            ' Temporary fix #3727 case 2
+            ' A blank or whitespace-only value is stored as Nothing.
 
             If String.IsNullOrWhiteSpace(value) Then value = Nothing
             ' With a delegate attached, DESCRIPTION_MAIN stays as it was. Single throws unless the
@@ -84,7 +83,6 @@ Public Class RndvEnIiComp
             ' This is always assigned, so a read-back through DESCRIPTION matches the last value
             ' set.
             DESCRIPTION_COMPUTED = value
-            ' Temporary fix #3727 case 2
         End Set
     End Property
 

@@ -12,7 +12,7 @@ Public Class RndvScPgAuLang
     Implements Common.Interfaces.ILanguageEntityHasValue
     Implements Common.Interfaces.IHasAuditableEntity
 
-#Region " #7100 NutritionCategory Property Changes "
+#Region " Columns "
 
     ''' <summary>
     ''' The EntityKey numbers set the order of the composite key parts. LANG_ID is always the
@@ -83,7 +83,7 @@ Public Class RndvMaterialLang
     Inherits BaseEntity
     Implements Common.Interfaces.ILanguageEntity
 
-#Region " #7080 Material Property Changes "
+#Region " Columns "
 
     <EntityKey(1)> _
     Public Property MA As Decimal
@@ -128,7 +128,7 @@ Public Class RndvSsLang
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
-#Region " #6860 SupplierSpec Property Changes "
+#Region " Columns "
 
 
     <EntityKey(1)> _
@@ -202,7 +202,7 @@ Public Class RndvStLang
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
-#Region " #6858 SupInputSpec Property Changes "
+#Region " Columns "
 
     <EntityKey(1)> _
     Public Property ST As Decimal
@@ -272,7 +272,7 @@ Public Class RndvStAuLang
     Implements Common.History.IAuditable
     Implements Common.Interfaces.IHasAuditableEntity
 
-#Region " #6857 Property Changes "
+#Region " Columns "
 
     <EntityKey(1)> _
     Public Property ST As Decimal
@@ -341,7 +341,7 @@ Public Class RndvStIpAuLang
     Implements Common.Interfaces.ILanguageEntityHasValue
     Implements Common.Interfaces.IHasAuditableEntity
 
-#Region " #7070 Property Changes "
+#Region " Columns "
 
     <EntityKey(1)> _
     Public Property ST As Decimal
