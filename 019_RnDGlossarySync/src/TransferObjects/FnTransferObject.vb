@@ -108,8 +108,8 @@ Partial Public Class FnTransferObject
 
 	Protected Overrides Sub SetSpecificHistoryEntityProperties(aTargetEntity As RndvFn, aTargetHistoryEntity As RndvFnHs)
 		aTargetHistoryEntity.FN = aTargetEntity.FN
-		' The history entry stores the description text of SYNCHRONIZED, not the enum value.
-		aTargetHistoryEntity.WHAT = CType(What.ComponentFunctionTransferred, What).GetDescription()
+		' The history entry stores the description text of ComponentFunctionTransferred, not the enum value.
+		aTargetHistoryEntity.WHAT = What.ComponentFunctionTransferred.GetDescription()
 	End Sub
 
 	Protected Overrides Sub AfterObjectIsCreated(aDestinationObject As RndvFn)
