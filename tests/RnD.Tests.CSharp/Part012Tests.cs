@@ -10,7 +10,7 @@ namespace RnD.Tests.CSharp
     public class Part012Tests
     {
         /// <summary>
-        /// The console's job (J2): Ninject builds the event-aware factory from the program's arguments, the
+        /// The console's job: Ninject builds the event-aware factory from the program's arguments, the
         /// factory opens a backend session, and the session asks the licence server (the refusing stand-in,
         /// hosted here at the address App.config's client endpoint names) before anything else.
         /// </summary>
