@@ -61,7 +61,7 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 var updater = new RndvSpIcOperations();
                 // The loader is addressed by the entity type name and its result is cast to a
                 // typed query so the key filter can be applied to it.
-                var spIc = ((IQueryable<RndvSpIc>)(object)db.GenericEntityLoader.GetEntities(
+                var spIc = ((IQueryable<RndvSpIc>)db.GenericEntityLoader.GetEntities(
                     typeof(RndvSpIc).Name,
                     false))
                     .FirstOrDefault(x => x.SP == SP && x.SP_VERSION == SP_VERSION && x.IC == IC && x.ICNODE == ICNODE);
