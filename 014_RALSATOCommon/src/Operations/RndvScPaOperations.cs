@@ -21,7 +21,7 @@ namespace RALSATO.Common.Operations
         
         public NewAttributeResult AddAttributeToSampleParameter(IEventAwareObjectFactory uow, decimal SC, decimal PG, decimal PGNODE, decimal PA, decimal PANODE, NewAttribute newAttribute)
         {
-            var conmanSdk = uow.GetCustomizationObjectFactory;
+            var customizationObjectFactory = uow.GetCustomizationObjectFactory;
 
             // The header for the short description supplies the attribute definition; only its
             // value is set before assignment.
