@@ -21,7 +21,7 @@ namespace AldaZa.ApiInitializer
         public static void Main(string[] args)
         {
             int  samId = 30001;
-            string orepCustomization = "OpcenterLorriVio";
+            string connectionName = "OpcenterLorriVio";
             // Automatic extension scanning is off, so the XML module is passed in by hand; without
             // it the kernel cannot read the XML configuration loaded next.
             var kernel = new StandardKernel(new NinjectSettings { LoadExtensions = false }, new Ninject.Extensions.Xml.XmlExtensionModule());
@@ -31,7 +31,7 @@ namespace AldaZa.ApiInitializer
             // Ninject matches each ConstructorArgument by parameter name, so these names must
             // match the constructor exactly or resolution fails.
             var aBusinessObjectFactory = kernel.Get<IEventAwareObjectFactory>(
-                new ConstructorArgument("aConnectionName", orepCustomization),
+                new ConstructorArgument("aConnectionName", connectionName),
                 new ConstructorArgument("aDatabaseAccessMode", DatabaseAccessMode.InMove),
                 new ConstructorArgument("aEventManagerType", EventManagerType.DesignTimeDesigner),
                 new ConstructorArgument("aTask", ""),
@@ -63,7 +63,7 @@ namespace AldaZa.ApiInitializer
 
             Console.WriteLine("Creating sample...");
             // Создаем пробу
-            var newNewSample = aBusinessObjectFactory.Sample.Create(
+            var newSample = aBusinessObjectFactory.Sample.Create(
                 sample.ST,
                 sample.ST_VERSION,
                 filterList,
@@ -75,9 +75,9 @@ namespace AldaZa.ApiInitializer
 
             // The cast throws InvalidCastException unless FactorySession is an
             // ISession<RnDConnection>; the API then shares the factory's session.
-            var newNewApi = new API(new BusinessObjectFactory((ISession<RnDConnection>)aBusinessObjectFactory.FactorySession));
-            var newNewSampleAttributes = new Sample(newNewSample, newNewApi);
-            Console.WriteLine(newNewSampleAttributes.Status);
+            var newApi = new API(new BusinessObjectFactory((ISession<RnDConnection>)aBusinessObjectFactory.FactorySession));
+            var newSampleWrapper = new Sample(newSample, newApi);
+            Console.WriteLine(newSampleWrapper.Status);
             // The factory is disposed last because the API above uses its session.
             aBusinessObjectFactory.Dispose();
         }
