@@ -41,8 +41,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            RndvSyn_ModelBuilder eb = new RndvSyn_ModelBuilder();
-            eb.BuildModel(builder);
+            new RndvSyn_ModelBuilder().BuildModel(builder);
 
 
         }

@@ -62,20 +62,15 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            RndvCompAl_ModelBuilder eb1 = new RndvCompAl_ModelBuilder();
-            eb1.BuildModel(builder);
+            new RndvCompAl_ModelBuilder().BuildModel(builder);
 
-            RndvCompSyn_ModelBuilder eb2 = new RndvCompSyn_ModelBuilder();
-            eb2.BuildModel(builder);
+            new RndvCompSyn_ModelBuilder().BuildModel(builder);
 
-            RndvCompGr_ModelBuilder eb3 = new RndvCompGr_ModelBuilder();
-            eb3.BuildModel(builder);
+            new RndvCompGr_ModelBuilder().BuildModel(builder);
 
-            RndvCompAu_ModelBuilder eb4 = new RndvCompAu_ModelBuilder();
-            eb4.BuildModel(builder);
+            new RndvCompAu_ModelBuilder().BuildModel(builder);
 
-            RndvCompFn_ModelBuilder eb5 = new RndvCompFn_ModelBuilder();
-            eb5.BuildModel(builder);
+            new RndvCompFn_ModelBuilder().BuildModel(builder);
 
 
         }

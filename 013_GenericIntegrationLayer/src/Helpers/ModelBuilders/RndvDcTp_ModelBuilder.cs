@@ -37,8 +37,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            RndvDcTpFlTp_ModelBuilder eb1 = new RndvDcTpFlTp_ModelBuilder();
-            eb1.BuildModel(builder);
+            new RndvDcTpFlTp_ModelBuilder().BuildModel(builder);
 
         }
 

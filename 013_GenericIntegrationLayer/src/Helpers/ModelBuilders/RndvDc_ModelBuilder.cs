@@ -66,8 +66,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Related builders run from here, so RndvDcAu is only in the model if this builder
 			// runs.
-			var relModelBuilder0 = new RndvDcAu_ModelBuilder();
-			relModelBuilder0.BuildModel(builder);
+			new RndvDcAu_ModelBuilder().BuildModel(builder);
 		}
 
 

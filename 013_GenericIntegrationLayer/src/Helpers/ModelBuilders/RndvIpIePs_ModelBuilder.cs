@@ -54,10 +54,8 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            var parntModelBuilder = new RndvIpIePsAu_ModelBuilder();
-            parntModelBuilder.BuildModel(builder);
-            var parntModelBuilder2 = new RndvIpIePsDa_ModelBuilder();
-            parntModelBuilder2.BuildModel(builder);
+            new RndvIpIePsAu_ModelBuilder().BuildModel(builder);
+            new RndvIpIePsDa_ModelBuilder().BuildModel(builder);
         }
     }
 }

@@ -35,8 +35,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            var parntModelBuilder = new RndvIpIeSpreadSheetCell_ModelBuilder();
-            parntModelBuilder.BuildModel(builder);
+            new RndvIpIeSpreadSheetCell_ModelBuilder().BuildModel(builder);
         }
     }
 }

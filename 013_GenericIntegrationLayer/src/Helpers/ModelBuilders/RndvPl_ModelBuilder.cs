@@ -78,14 +78,11 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Each linked type is built into the same builder; the types registered here differ
             // from the ones RndvPlt registers.
-            var RndvPlAu_ModelBuilder = new RndvPlAu_ModelBuilder();
-            RndvPlAu_ModelBuilder.BuildModel(builder);
+            new RndvPlAu_ModelBuilder().BuildModel(builder);
 
-            var RndvPlIc_ModelBuilder = new RndvPlIc_ModelBuilder();
-            RndvPlIc_ModelBuilder.BuildModel(builder);
+            new RndvPlIc_ModelBuilder().BuildModel(builder);
 
-            var RndvPlSc_ModelBuilder = new RndvPlSc_ModelBuilder();
-            RndvPlSc_ModelBuilder.BuildModel(builder);
+            new RndvPlSc_ModelBuilder().BuildModel(builder);
 
         }
         

@@ -88,17 +88,13 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Registers the linked sub-record types on the same builder, so they become part of
             // the one published model.
-            var RndvPltAu_ModelBuilder = new RndvPltAu_ModelBuilder();
-            RndvPltAu_ModelBuilder.BuildModel(builder);
+            new RndvPltAu_ModelBuilder().BuildModel(builder);
 
-            var RndvPltIp_ModelBuilder = new RndvPltIp_ModelBuilder();
-            RndvPltIp_ModelBuilder.BuildModel(builder);
+            new RndvPltIp_ModelBuilder().BuildModel(builder);
 
-            var RndvPltMtCells_ModelBuilder = new RndvPltMtCells_ModelBuilder();
-            RndvPltMtCells_ModelBuilder.BuildModel(builder);
+            new RndvPltMtCells_ModelBuilder().BuildModel(builder);
 
-            var RndvPltWell_ModelBuilder = new RndvPltWell_ModelBuilder();
-            RndvPltWell_ModelBuilder.BuildModel(builder);
+            new RndvPltWell_ModelBuilder().BuildModel(builder);
 
         }
         

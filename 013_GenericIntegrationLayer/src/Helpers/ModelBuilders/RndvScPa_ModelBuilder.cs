@@ -124,23 +124,17 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // The related builders register their own sets on the same builder, so they must run
             // before the model is finalised.
-            var meModelBuilder = new RndvScMe_ModelBuilder();
-            meModelBuilder.BuildModel(builder);
+            new RndvScMe_ModelBuilder().BuildModel(builder);
 
-            var auModelBuilder = new RndvScPaAu_ModelBuilder();
-            auModelBuilder.BuildModel(builder);
+            new RndvScPaAu_ModelBuilder().BuildModel(builder);
 
-            var dcModelBuilder = new RndvScPaDc_ModelBuilder();
-            dcModelBuilder.BuildModel(builder);
+            new RndvScPaDc_ModelBuilder().BuildModel(builder);
 
-            var saModelBuilder = new RndvScPaSpa_ModelBuilder();
-            saModelBuilder.BuildModel(builder);
+            new RndvScPaSpa_ModelBuilder().BuildModel(builder);
 
-            var sbModelBuilder = new RndvScPaSpb_ModelBuilder();
-            sbModelBuilder.BuildModel(builder);
+            new RndvScPaSpb_ModelBuilder().BuildModel(builder);
 
-            var scModelBuilder = new RndvScPaSpc_ModelBuilder();
-            scModelBuilder.BuildModel(builder);
+            new RndvScPaSpc_ModelBuilder().BuildModel(builder);
         }
 
         protected override void

@@ -37,8 +37,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            RndvSpIiSpreadSheetCell_ModelBuilder pModelBuilder = new RndvSpIiSpreadSheetCell_ModelBuilder();
-            pModelBuilder.BuildModel(builder);
+            new RndvSpIiSpreadSheetCell_ModelBuilder().BuildModel(builder);
         }
 
     }

@@ -87,26 +87,19 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Each child builder adds its own entity set to the shared builder, so every related
             // feed is registered whenever this model is built.
-            RndvStAu_ModelBuilder rndvStAuModelBuilder = new RndvStAu_ModelBuilder();
-            rndvStAuModelBuilder.BuildModel(builder);
+            new RndvStAu_ModelBuilder().BuildModel(builder);
 
-            RndvStDc_ModelBuilder rndvStDcModelBuilder = new RndvStDc_ModelBuilder();
-            rndvStDcModelBuilder.BuildModel(builder);
+            new RndvStDc_ModelBuilder().BuildModel(builder);
 
-            RndvStIp_ModelBuilder rndvStIpModelBuilder = new RndvStIp_ModelBuilder();
-            rndvStIpModelBuilder.BuildModel(builder);
+            new RndvStIp_ModelBuilder().BuildModel(builder);
 
-            RndvStLo_ModelBuilder rndvStLoModelBuilder = new RndvStLo_ModelBuilder();
-            rndvStLoModelBuilder.BuildModel(builder);
+            new RndvStLo_ModelBuilder().BuildModel(builder);
 
-            RndvStPp_ModelBuilder rndvStPpModelBuilder = new RndvStPp_ModelBuilder();
-            rndvStPpModelBuilder.BuildModel(builder);
+            new RndvStPp_ModelBuilder().BuildModel(builder);
 
-            RndvStPrFreq_ModelBuilder rndvStPrFreqModelBuilder = new RndvStPrFreq_ModelBuilder();
-            rndvStPrFreqModelBuilder.BuildModel(builder);
+            new RndvStPrFreq_ModelBuilder().BuildModel(builder);
 
-            RndvStSt_ModelBuilder rndvStStModelBuilder = new RndvStSt_ModelBuilder();
-            rndvStStModelBuilder.BuildModel(builder);
+            new RndvStSt_ModelBuilder().BuildModel(builder);
         }
     }
 }

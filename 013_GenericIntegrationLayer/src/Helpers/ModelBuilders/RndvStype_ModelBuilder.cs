@@ -66,8 +66,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Related approval records get their own entity set, built against the same
             // ODataModelBuilder so they land in this model.
-            RndvStypeApproval_ModelBuilder rndvStypeApprovalModelBuilder = new RndvStypeApproval_ModelBuilder();
-            rndvStypeApprovalModelBuilder.BuildModel(builder);
+            new RndvStypeApproval_ModelBuilder().BuildModel(builder);
         }
     }
 }

@@ -50,8 +50,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         /// </summary>
         protected override void BuildRelatedEntities(ODataModelBuilder builder)
         {
-            var relatedModelBuilder = new RndvUnitLang_ModelBuilder();
-            relatedModelBuilder.BuildModel(builder);
+            new RndvUnitLang_ModelBuilder().BuildModel(builder);
         }
     }
 }
