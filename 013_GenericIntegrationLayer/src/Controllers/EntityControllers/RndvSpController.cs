@@ -148,15 +148,15 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!string.IsNullOrEmpty(db_error))
                     return Unauthorized(db_error);
 
-                var rndvSpOpertaions = new RndvSpOperations();
-                RnD.Model.ISpecification spec = rndvSpOpertaions.GetSpecification(boFactory, SP, sp_version);
+                var rndvSpOperations = new RndvSpOperations();
+                RnD.Model.ISpecification spec = rndvSpOperations.GetSpecification(boFactory, SP, sp_version);
 
                 // Lookup happens after the access check, so an unauthorised caller gets
                 // Unauthorized even for a specification that does not exist.
                 if (spec == null)
                     return NotFound("Specification can not be found.");
 
-                rndvSpOpertaions.Update(boFactory, spec, arguments);
+                rndvSpOperations.Update(boFactory, spec, arguments);
 
                 boFactory.SaveChanges();
             }
@@ -176,8 +176,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!string.IsNullOrEmpty(db_error))
                     return Unauthorized(db_error);
 
-                var rndvSpOpertaions = new RndvSpOperations();
-                attribute = rndvSpOpertaions.AddAttributeToSpecification(boFactory, SP, SP_VERSION, newAttribute);
+                var rndvSpOperations = new RndvSpOperations();
+                attribute = rndvSpOperations.AddAttributeToSpecification(boFactory, SP, SP_VERSION, newAttribute);
                 boFactory.SaveChanges();
             }
 
@@ -198,8 +198,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!string.IsNullOrEmpty(db_error))
                     return Unauthorized(db_error);
 
-                var rndvSpOpertaions = new RndvSpOperations();
-                result = rndvSpOpertaions.UpdateSpecAttribute(boFactory, SP, SP_VERSION, attribute);
+                var rndvSpOperations = new RndvSpOperations();
+                result = rndvSpOperations.UpdateSpecAttribute(boFactory, SP, SP_VERSION, attribute);
                 
                 // A false result means nothing matched, and returning here skips SaveChanges so no
                 // partial edit is stored.
@@ -226,8 +226,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
                 if (!string.IsNullOrEmpty(db_error))
                     return Unauthorized(db_error);
 
-                var rndvSpOpertaions = new RndvSpOperations();
-                result = rndvSpOpertaions.RemoveSpecAttribute(boFactory, SP, SP_VERSION, attribute);
+                var rndvSpOperations = new RndvSpOperations();
+                result = rndvSpOperations.RemoveSpecAttribute(boFactory, SP, SP_VERSION, attribute);
 
                 if (!result)
                     return BadRequest("The attribute was not found!");

@@ -94,7 +94,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Bound to a single record; the function's name, return type and parameter names form
             // the public contract that controller methods must match.
-            var getnextavailablestatususesFunction = typeConfig
+            typeConfig
                 .Function("GetNextAvailableStatuses")
                 .Returns<List<NextStatus>>();				 
             var updateAction = typeConfig
