@@ -49,14 +49,14 @@ namespace Actions
                         }
                     }
                     
-                    var ctype = lSample.Attributes.Where(a => a.ShortDescription == "ContainerType").FirstOrDefault();
-                    if (ctype != null)
+                    var containerType = lSample.Attributes.Where(a => a.ShortDescription == "ContainerType").FirstOrDefault();
+                    if (containerType != null)
                     {
                         // Site 6 needs one of the listed filling container types; any other site
                         // needs only a ContainerType attribute to be present.
                         if (loId == 6)
                         {
-                            if (ctype.Value == "Filling A / C" || ctype.Value == "Filling W / C"  || ctype.Value == "А / Ц"  || ctype.Value == "В / Ц"  || ctype.Value == "A / C"  || ctype.Value == "W / C" || ctype.Value == "Filling")
+                            if (containerType.Value == "Filling A / C" || containerType.Value == "Filling W / C"  || containerType.Value == "А / Ц"  || containerType.Value == "В / Ц"  || containerType.Value == "A / C"  || containerType.Value == "W / C" || containerType.Value == "Filling")
                             {
                                 needUpdatePassportNumber = true;
                             }
@@ -134,8 +134,7 @@ namespace Actions
             // Left-pads to four digits and keeps the last four, e.g. "7" becomes "0007" and "1234"
             // stays "1234".
             newNumber = "000" + newNumber;
-            string loStr = newNumber.Substring(newNumber.Length - 4);
-            return loStr;
+            return newNumber.Substring(newNumber.Length - 4);
 
         }
 
@@ -144,10 +143,10 @@ namespace Actions
             var loId = (int) DatabaseContext.RndvScLo.Where(i => i.SC == lSample.ID).Select(l => l.LO).FirstOrDefault();
             locationId = loId;
 
-            // If no location row matches, loArr is null and the next line throws.
-            var loArr = DatabaseContext.RndvLo.Where(l => l.LO == loId).FirstOrDefault();
+            // If no location row matches, location is null and the next line throws.
+            var location = DatabaseContext.RndvLo.Where(l => l.LO == loId).FirstOrDefault();
 
-            locationName = loArr.SHORT_DESC;
+            locationName = location.SHORT_DESC;
         }
 
         public string getDate()
