@@ -30,7 +30,7 @@ namespace RnD.Model.Concurrency.Entities
         }
 
         internal Sample(RnDConnection aContext)
-            : base((RnDConnection)aContext)
+            : base(aContext)
         {
         }
 

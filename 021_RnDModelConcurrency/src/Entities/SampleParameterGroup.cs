@@ -23,7 +23,7 @@ namespace RnD.Model.Concurrency.Entities
         }
 
         internal SampleParameterGroup(RnDConnection aContext)
-            : base((RnDConnection)aContext)
+            : base(aContext)
         {
         }
 
