@@ -42,28 +42,28 @@ namespace RnD.Model.Concurrency.Entities
         /// </summary>
         protected override void GroupEntities()
         {
-            var aGroupedEntities = mEntities.GroupBy(x => new
+            var lGroupedEntities = mEntities.GroupBy(x => new
             {
                 x.Entity.SC
             });
 
-            foreach (var item in aGroupedEntities)
+            foreach (var item in lGroupedEntities)
             {
-                var aStateObject = new StateObject();
-                var _itemKey = item.Key;
-                aStateObject.Entities = item.ToList();
+                var lStateObject = new StateObject();
+                var lItemKey = item.Key;
+                lStateObject.Entities = item.ToList();
                 // Records the PGNODE of each child already held here, so these children can be
                 // told apart from the rest of the group.
-                aStateObject.ExcludedIds = aStateObject.Entities.Select(x => x.Entity.PGNODE).ToList();
+                lStateObject.ExcludedIds = lStateObject.Entities.Select(x => x.Entity.PGNODE).ToList();
                 // Find checks the context's tracked entities before querying, so a parent already
                 // loaded and edited is the one that gets updated.
-                aStateObject.ParentEntity = mParentDbSet.Find(_itemKey.SC);
-                aStateObject.QueryKeys = new List<EntityKey>
+                lStateObject.ParentEntity = mParentDbSet.Find(lItemKey.SC);
+                lStateObject.QueryKeys = new List<EntityKey>
                     {
-                        new EntityKey { Name = "SC", Value = _itemKey.SC }
+                        new EntityKey { Name = "SC", Value = lItemKey.SC }
                     };
 
-                mGroupedEntities.Add(aStateObject);
+                mGroupedEntities.Add(lStateObject);
             }
         }
 
@@ -71,23 +71,23 @@ namespace RnD.Model.Concurrency.Entities
         {
             foreach (var item in mGroupedEntities)
             {
-                var aHash = GenerateHash(item);
+                var lHash = GenerateHash(item);
 
-                var aParentEntity = item.ParentEntity;
+                var lParentEntity = item.ParentEntity;
                 // The hash is written only when it differs, so an unchanged group never changes
                 // the parent's stored hash.
-                if (!string.Equals(aHash, aParentEntity.HASH_PG))
+                if (!string.Equals(lHash, lParentEntity.HASH_PG))
                 {
-                    aParentEntity.HASH_PG = aHash;
+                    lParentEntity.HASH_PG = lHash;
 
-                    var aDbEntityEntry = mContext.Entry(aParentEntity);
+                    var lDbEntityEntry = mContext.Entry(lParentEntity);
                     // An Added parent is inserted with all its columns, so only Modified and
                     // Unchanged parents need the column flagged explicitly.
-                    if (aDbEntityEntry.State == EntityState.Modified || aDbEntityEntry.State == EntityState.Unchanged)
+                    if (lDbEntityEntry.State == EntityState.Modified || lDbEntityEntry.State == EntityState.Unchanged)
                     {
                         // Flagging HASH_PG moves an Unchanged parent to Modified, so the new hash
                         // is saved.
-                        aDbEntityEntry.Property("HASH_PG").IsModified = true;
+                        lDbEntityEntry.Property("HASH_PG").IsModified = true;
                     }
                 }
             }

@@ -33,7 +33,7 @@ namespace RnD.Model.Concurrency.Entities
         {
             // The five-part key matches the key of RndvScPa. For example, SC "S1", PG "G", PGNODE
             // 1, PA "P", PANODE 2 finds exactly one parent.
-            var aGroupedEntities = mEntities.GroupBy(x => new
+            var lGroupedEntities = mEntities.GroupBy(x => new
             {
                 x.Entity.SC,
                 x.Entity.PG,
@@ -42,26 +42,26 @@ namespace RnD.Model.Concurrency.Entities
                 x.Entity.PANODE
             });
 
-            foreach (var item in aGroupedEntities)
+            foreach (var item in lGroupedEntities)
             {
-                var aStateObject = new StateObject();
-                var _itemKey = item.Key;
-                aStateObject.Entities = item.ToList();
+                var lStateObject = new StateObject();
+                var lItemKey = item.Key;
+                lStateObject.Entities = item.ToList();
                 // Keeps the MENODE of every child in this group.
-                aStateObject.ExcludedIds = aStateObject.Entities.Select(x => x.Entity.MENODE).ToList();
+                lStateObject.ExcludedIds = lStateObject.Entities.Select(x => x.Entity.MENODE).ToList();
                 // The arguments must follow the order of the parent's key columns, or Find fails
                 // or returns the wrong row.
-                aStateObject.ParentEntity = mParentDbSet.Find(_itemKey.SC, _itemKey.PG, _itemKey.PGNODE, _itemKey.PA, _itemKey.PANODE);
-                aStateObject.QueryKeys = new List<EntityKey>
+                lStateObject.ParentEntity = mParentDbSet.Find(lItemKey.SC, lItemKey.PG, lItemKey.PGNODE, lItemKey.PA, lItemKey.PANODE);
+                lStateObject.QueryKeys = new List<EntityKey>
                     {
-                        new EntityKey { Name = "SC", Value = _itemKey.SC },
-                        new EntityKey { Name = "PG", Value = _itemKey.PG },
-                        new EntityKey { Name = "PGNODE", Value = _itemKey.PGNODE },
-                        new EntityKey { Name = "PA", Value = _itemKey.PA },
-                        new EntityKey { Name = "PANODE", Value = _itemKey.PANODE }
+                        new EntityKey { Name = "SC", Value = lItemKey.SC },
+                        new EntityKey { Name = "PG", Value = lItemKey.PG },
+                        new EntityKey { Name = "PGNODE", Value = lItemKey.PGNODE },
+                        new EntityKey { Name = "PA", Value = lItemKey.PA },
+                        new EntityKey { Name = "PANODE", Value = lItemKey.PANODE }
                     };
 
-                mGroupedEntities.Add(aStateObject);
+                mGroupedEntities.Add(lStateObject);
             }
         }
 
@@ -69,21 +69,21 @@ namespace RnD.Model.Concurrency.Entities
         {
             foreach (var item in mGroupedEntities)
             {
-                var aHash = GenerateHash(item);
+                var lHash = GenerateHash(item);
 
-                var aParentEntity = item.ParentEntity;
+                var lParentEntity = item.ParentEntity;
                 // The comparison also accepts a null HASH_ME on a parent that has never been
                 // hashed.
-                if (!string.Equals(aHash, aParentEntity.HASH_ME))
+                if (!string.Equals(lHash, lParentEntity.HASH_ME))
                 {
-                    aParentEntity.HASH_ME = aHash;
+                    lParentEntity.HASH_ME = lHash;
 
-                    var aDbEntityEntry = mContext.Entry(aParentEntity);
+                    var lDbEntityEntry = mContext.Entry(lParentEntity);
                     // Added parents are already written in full when saved. Other states are left
                     // alone.
-                    if (aDbEntityEntry.State == EntityState.Modified || aDbEntityEntry.State == EntityState.Unchanged)
+                    if (lDbEntityEntry.State == EntityState.Modified || lDbEntityEntry.State == EntityState.Unchanged)
                     {
-                        aDbEntityEntry.Property("HASH_ME").IsModified = true;
+                        lDbEntityEntry.Property("HASH_ME").IsModified = true;
                     }
                 }
             }

@@ -33,29 +33,29 @@ namespace RnD.Model.Concurrency.Entities
         {
             // SC, PG and PGNODE together make up the RndvScPg key. Leaving one out would merge
             // children of different parents into one group.
-            var aGroupedEntities = mEntities.GroupBy(x => new
+            var lGroupedEntities = mEntities.GroupBy(x => new
             {
                 x.Entity.SC,
                 x.Entity.PG,
                 x.Entity.PGNODE
             });
 
-            foreach (var item in aGroupedEntities)
+            foreach (var item in lGroupedEntities)
             {
-                var aStateObject = new StateObject();
-                var _itemKey = item.Key;
-                aStateObject.Entities = item.ToList();
-                aStateObject.ExcludedIds = aStateObject.Entities.Select(x => x.Entity.PANODE).ToList();
+                var lStateObject = new StateObject();
+                var lItemKey = item.Key;
+                lStateObject.Entities = item.ToList();
+                lStateObject.ExcludedIds = lStateObject.Entities.Select(x => x.Entity.PANODE).ToList();
                 // The argument order must match the parent's key order.
-                aStateObject.ParentEntity = mParentDbSet.Find(_itemKey.SC, _itemKey.PG, _itemKey.PGNODE);
-                aStateObject.QueryKeys = new List<EntityKey>
+                lStateObject.ParentEntity = mParentDbSet.Find(lItemKey.SC, lItemKey.PG, lItemKey.PGNODE);
+                lStateObject.QueryKeys = new List<EntityKey>
                     {
-                        new EntityKey { Name = "SC", Value = _itemKey.SC },
-                        new EntityKey { Name = "PG", Value = _itemKey.PG },
-                        new EntityKey { Name = "PGNODE", Value = _itemKey.PGNODE }
+                        new EntityKey { Name = "SC", Value = lItemKey.SC },
+                        new EntityKey { Name = "PG", Value = lItemKey.PG },
+                        new EntityKey { Name = "PGNODE", Value = lItemKey.PGNODE }
                     };
 
-                mGroupedEntities.Add(aStateObject);
+                mGroupedEntities.Add(lStateObject);
             }
         }
 
@@ -63,21 +63,21 @@ namespace RnD.Model.Concurrency.Entities
         {
             foreach (var item in mGroupedEntities)
             {
-                var aHash = GenerateHash(item);
+                var lHash = GenerateHash(item);
 
-                var aParentEntity = item.ParentEntity;
+                var lParentEntity = item.ParentEntity;
                 // Skipping an equal hash keeps an untouched parent Unchanged, so its concurrency
                 // value stays as it is.
-                if (!string.Equals(aHash, aParentEntity.HASH_PA))
+                if (!string.Equals(lHash, lParentEntity.HASH_PA))
                 {
-                    aParentEntity.HASH_PA = aHash;
+                    lParentEntity.HASH_PA = lHash;
 
-                    var aDbEntityEntry = mContext.Entry(aParentEntity);
-                    if (aDbEntityEntry.State == EntityState.Modified || aDbEntityEntry.State == EntityState.Unchanged)
+                    var lDbEntityEntry = mContext.Entry(lParentEntity);
+                    if (lDbEntityEntry.State == EntityState.Modified || lDbEntityEntry.State == EntityState.Unchanged)
                     {
                         // Only HASH_PA is flagged, so the other columns of an Unchanged parent are
                         // not marked for update.
-                        aDbEntityEntry.Property("HASH_PA").IsModified = true;
+                        lDbEntityEntry.Property("HASH_PA").IsModified = true;
                     }
                 }
             }
