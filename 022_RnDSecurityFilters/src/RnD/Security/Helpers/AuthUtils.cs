@@ -97,13 +97,13 @@ namespace RnD.Security.Helpers
 
         public static string BuildExternalAuthUrl(string returnUrl)
         {
-            var mBaseUrl = ConfigurationManager.AppSettings["ApplicationBaseURL"];
-            var mUmcUrl = ConfigurationManager.AppSettings["UmcUrl"];
-            var service = CombineUri(mBaseUrl, returnUrl).ToString();
+            var baseUrl = ConfigurationManager.AppSettings["ApplicationBaseURL"];
+            var umcUrl = ConfigurationManager.AppSettings["UmcUrl"];
+            var service = CombineUri(baseUrl, returnUrl).ToString();
             var ctx = $"{DateTime.Now:s}" + "Z";
             var nonce = Guid.NewGuid();
             Nonce = nonce;
-            return $"{mUmcUrl}?action=loginrequest&service={service}&ctx={ctx}&nonce={nonce}&silent=no&sigalg=PS256&cancancel=no";
+            return $"{umcUrl}?action=loginrequest&service={service}&ctx={ctx}&nonce={nonce}&silent=no&sigalg=PS256&cancancel=no";
         }
 
         public static bool VerifyToken(string token, string nonce = "")
