@@ -30,7 +30,7 @@ namespace AldaZa.ApiInitializer
 
             // Ninject matches each ConstructorArgument by parameter name, so these names must
             // match the constructor exactly or resolution fails.
-            var aBusinessObjectFactory = kernel.Get<IEventAwareObjectFactory>(
+            var businessObjectFactory = kernel.Get<IEventAwareObjectFactory>(
                 new ConstructorArgument("aConnectionName", connectionName),
                 new ConstructorArgument("aDatabaseAccessMode", DatabaseAccessMode.InMove),
                 new ConstructorArgument("aEventManagerType", EventManagerType.DesignTimeDesigner),
@@ -58,12 +58,12 @@ namespace AldaZa.ApiInitializer
 
             // The reference sample supplies only its specification and specification version to
             // the new sample.
-            var sample = aBusinessObjectFactory.Sample.GetSample(samId);
+            var sample = businessObjectFactory.Sample.GetSample(samId);
 
 
             Console.WriteLine("Creating sample...");
             // Создаем пробу
-            var newSample = aBusinessObjectFactory.Sample.Create(
+            var newSample = businessObjectFactory.Sample.Create(
                 sample.ST,
                 sample.ST_VERSION,
                 filterList,
@@ -71,15 +71,15 @@ namespace AldaZa.ApiInitializer
                 (List<ContextKeyDTO>)null);
             // Save runs before the API wrapper is built, so the status is read after the new
             // sample is written.
-            aBusinessObjectFactory.SaveChanges(null, true);
+            businessObjectFactory.SaveChanges(null, true);
 
             // The cast throws InvalidCastException unless FactorySession is an
             // ISession<RnDConnection>; the API then shares the factory's session.
-            var newApi = new API(new BusinessObjectFactory((ISession<RnDConnection>)aBusinessObjectFactory.FactorySession));
+            var newApi = new API(new BusinessObjectFactory((ISession<RnDConnection>)businessObjectFactory.FactorySession));
             var newSampleWrapper = new Sample(newSample, newApi);
             Console.WriteLine(newSampleWrapper.Status);
             // The factory is disposed last because the API above uses its session.
-            aBusinessObjectFactory.Dispose();
+            businessObjectFactory.Dispose();
         }
 
         private static void tryUpdateEventManager(API api, ICustomizationObjectWithLifeCycle newSample)
