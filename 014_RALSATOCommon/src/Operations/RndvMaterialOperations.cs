@@ -38,11 +38,11 @@ namespace RALSATO.Common.Operations
             // Plants whose SHORT_DESC is empty or only whitespace are dropped before import; a
             // null SHORT_DESC makes Trim throw instead of being skipped.
             List<IMaterialLocationFull> materialLocations = plants.Where(plant => !string.IsNullOrEmpty(plant.SHORT_DESC.Trim())).Select<MaterialPlant, IMaterialLocationFull>(plant => GetMaterialLocationFullDTO(plant)).ToList();
-            var CBof = (RnD.ICustomizationObjectFactory)bof.GetCustomizationObjectFactory;
+            var customizationObjectFactory = (RnD.ICustomizationObjectFactory)bof.GetCustomizationObjectFactory;
             // translations must not be null here, since GetTranslationsFromArguments loops over it
             // without a null check.
-            var converteTranslations = GetTranslationsFromArguments(translations);
-            var material = CBof.AdvancedAPI.Material.ImportMaterialFromERP(oldELRIVELCode, newERPCode, description, unitOfMeasurement, ma_source, materialLocations, converteTranslations);
+            var convertedTranslations = GetTranslationsFromArguments(translations);
+            var material = customizationObjectFactory.AdvancedAPI.Material.ImportMaterialFromERP(oldELRIVELCode, newERPCode, description, unitOfMeasurement, ma_source, materialLocations, convertedTranslations);
             return material;
         }
 
