@@ -20,9 +20,7 @@ namespace GenericIntegrationLayer.Helpers
             EventManagerType eventManagerType = BusinessObjectFactoryConfigurationProvider.GetEventManagerType(request);
             string dataLanguage = BusinessObjectFactoryConfigurationProvider.GetDataLanguage(request);
 
-            var factory = GetFactoryObject(connectionString, eventManagerType, dataLanguage);
-
-            return factory;
+            return GetFactoryObject(connectionString, eventManagerType, dataLanguage);
         }
 
         private static IEventAwareObjectFactory GetFactoryObject(string connectionString, EventManagerType eventManagerType, string dataLanguage)
@@ -54,8 +52,7 @@ namespace GenericIntegrationLayer.Helpers
                 throw new InvalidOperationException("No HttpContext");
             }
 
-            var result = FactoryCache.AddToCacheIfNeeded(request, GetFactoryObjectUsingRequest);
-            return result;
+            return FactoryCache.AddToCacheIfNeeded(request, GetFactoryObjectUsingRequest);
         }
 
         /// <summary>

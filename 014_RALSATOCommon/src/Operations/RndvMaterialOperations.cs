@@ -42,8 +42,7 @@ namespace RALSATO.Common.Operations
             // translations must not be null here, since GetTranslationsFromArguments loops over it
             // without a null check.
             var convertedTranslations = GetTranslationsFromArguments(translations);
-            var material = customizationObjectFactory.AdvancedAPI.Material.ImportMaterialFromERP(oldELRIVELCode, newERPCode, description, unitOfMeasurement, ma_source, materialLocations, convertedTranslations);
-            return material;
+            return customizationObjectFactory.AdvancedAPI.Material.ImportMaterialFromERP(oldELRIVELCode, newERPCode, description, unitOfMeasurement, ma_source, materialLocations, convertedTranslations);
         }
 
         public MaterialDTO CreateExternalMaterial(IEventAwareObjectFactory bof, ExternalMaterialArguments arguments)

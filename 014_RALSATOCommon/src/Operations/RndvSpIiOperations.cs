@@ -28,8 +28,7 @@ namespace RALSATO.Common.Operations
             }
             // An info field is found by its ID together with its node number, because the same ID
             // can repeat within a section.
-            var infoField = section.InfoFields.FirstOrDefault(x => x.ID == II && x.InfoFieldNodeNumber == IINODE);
-            return infoField;
+            return section.InfoFields.FirstOrDefault(x => x.ID == II && x.InfoFieldNodeNumber == IINODE);
         }
 
         /// <summary>

@@ -43,8 +43,7 @@ namespace GenericIntegrationLayer.Helpers.Custom
                 AddKeySegmentsToControllerContext(odataPath, controllerContext);
             }
 
-            var result = base.SelectAction(odataPath, controllerContext, actionMap);
-            return result;
+            return base.SelectAction(odataPath, controllerContext, actionMap);
         }
 
         private static void AddKeySegmentsToControllerContext(ODataPath odataPath, HttpControllerContext controllerContext)

@@ -16,8 +16,7 @@ namespace GenericIntegrationLayer.Helpers.Custom
 
         public override ODataPath Parse(string serviceRoot, string odataPath, IServiceProvider requestContainer)
         {
-            var result = base.Parse(serviceRoot, odataPath, requestContainer);
-            return result;
+            return base.Parse(serviceRoot, odataPath, requestContainer);
         }
 
         public override ODataPathTemplate ParseTemplate(string odataPathTemplate, IServiceProvider requestContainer)

@@ -77,8 +77,7 @@ namespace GenericIntegrationLayer.Helpers.Custom
         {
             AggregateException aEx = (AggregateException)exception;
             List<Exception> exceptions = aEx.InnerExceptions.ToList();
-            string messages = string.Join("\n", exceptions.Select(x => x.Message));
-            return messages;
+            return string.Join("\n", exceptions.Select(x => x.Message));
         }
 
         public class ExceptionResult

@@ -11,8 +11,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
     {
         protected override EntitySetConfiguration<RndvSc> RegisterEntitySet(ODataModelBuilder builder)
         {
-            EntitySetConfiguration<RndvSc> entitySet = builder.EntitySet<RndvSc>("RndvSc");
-            return entitySet;
+            return builder.EntitySet<RndvSc>("RndvSc");
         }
 
         protected override void RegisterEntityKeys(EntityTypeConfiguration<RndvSc> typeConfig)

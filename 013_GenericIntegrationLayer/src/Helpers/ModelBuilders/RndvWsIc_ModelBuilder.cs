@@ -20,9 +20,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
         protected override EntitySetConfiguration<RndvWsIc> RegisterEntitySet(ODataModelBuilder builder)
         {
-            var entitySet = builder.EntitySet<RndvWsIc>("RndvWsIc");
-
-            return entitySet;
+            return builder.EntitySet<RndvWsIc>("RndvWsIc");
         }
 
         protected override void IgnoreProperties(EntityTypeConfiguration<RndvWsIc> typeConfig)

@@ -21,9 +21,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
         protected override EntitySetConfiguration<RndvWsIiSpreadSheetCell> RegisterEntitySet(ODataModelBuilder builder)
         {
-            var entitySet = builder.EntitySet<RndvWsIiSpreadSheetCell>("RndvWsIiSpreadSheetCell");
-
-            return entitySet;
+            return builder.EntitySet<RndvWsIiSpreadSheetCell>("RndvWsIiSpreadSheetCell");
         }
 
         protected override void IgnoreProperties(EntityTypeConfiguration<RndvWsIiSpreadSheetCell> typeConfig)

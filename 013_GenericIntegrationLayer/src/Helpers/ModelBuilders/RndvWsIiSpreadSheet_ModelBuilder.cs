@@ -23,9 +23,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
         protected override EntitySetConfiguration<RndvWsIiSpreadSheet> RegisterEntitySet(ODataModelBuilder builder)
         {
-            var entitySet = builder.EntitySet<RndvWsIiSpreadSheet>("RndvWsIiSpreadSheet");
-
-            return entitySet;
+            return builder.EntitySet<RndvWsIiSpreadSheet>("RndvWsIiSpreadSheet");
         }
 
         protected override void IgnoreProperties(EntityTypeConfiguration<RndvWsIiSpreadSheet> typeConfig)

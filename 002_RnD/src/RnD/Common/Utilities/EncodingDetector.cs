@@ -61,8 +61,7 @@ namespace RnD.Common.Utilities
                     // 00 00 FE FF is the UTF-32 big-endian BOM.
                     if (aLen > 3 && srcByte0 == 0x00 && aSrc[1] == 0x00 && aSrc[2] == 0xFE && aSrc[3] == 0xFF)
                     {
-                        var utf32 = new UTF32Encoding(true, true);
-                        return utf32;
+                        return new UTF32Encoding(true, true);
                     }
                 }
             }

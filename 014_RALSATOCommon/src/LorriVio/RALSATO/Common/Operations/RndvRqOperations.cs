@@ -27,8 +27,7 @@ namespace LorriVio.RALSATO.Common.Operations
             // throws.
             var customizationObjectFactory = bof.GetCustomizationObjectFactory as ICustomizationObjectFactory;
             var api = customizationObjectFactory.AdvancedAPI;
-            var request = api.Request.GetRequest(requestId);
-            return request;
+            return api.Request.GetRequest(requestId);
         }
 
         public RequestFullDTO Create(IEventAwareObjectFactory bof, decimal requestTypeId, string newRqValue, string newRqDescription)
@@ -49,9 +48,7 @@ namespace LorriVio.RALSATO.Common.Operations
             // Looks up the active request type by short description. Reading .Value throws when no
             // type is found.
             var requestTypeIdResult = bof.RequestTemplate.GetActiveRequestIdByItsShortDescription(requestTypeShortDescription);
-            var request = Create(bof, requestTypeIdResult.Value, newRqValue, newRqDescription);
-
-            return request;
+            return Create(bof, requestTypeIdResult.Value, newRqValue, newRqDescription);
         }
 
         public RequestResponse GetRequestResponse(RequestFullDTO request)
@@ -162,8 +159,7 @@ namespace LorriVio.RALSATO.Common.Operations
                 case ObjectType.Request:
                 case ObjectType.Sample:
                 case ObjectType.Specification:
-                    var result = bof.Request.AssignObjectToRequest(rq, objType, genericDtoKeys);
-                    return result;
+                    return bof.Request.AssignObjectToRequest(rq, objType, genericDtoKeys);
                 default:
                     throw new NotImplementedException();
             }
@@ -183,9 +179,7 @@ namespace LorriVio.RALSATO.Common.Operations
                 }
             };
 
-            var assignResult = bof.Request.AssignPhantomObjectToRequest(rq,ObjectType.Specification,genericDtoKeys);
-
-            return assignResult;
+            return bof.Request.AssignPhantomObjectToRequest(rq,ObjectType.Specification,genericDtoKeys);
         }
 
         /// <summary>

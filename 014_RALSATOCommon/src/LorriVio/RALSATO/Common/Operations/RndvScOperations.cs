@@ -28,8 +28,7 @@ namespace LorriVio.RALSATO.Common.Operations
             // throws.
             var customizationObjectFactory = bof.GetCustomizationObjectFactory as ICustomizationObjectFactory;
             var api = customizationObjectFactory.AdvancedAPI;
-            var sample = api.Sample.GetSample(sampleId);
-            return sample;
+            return api.Sample.GetSample(sampleId);
         }
 
         public SampleFullDTO Create(IEventAwareObjectFactory bof, decimal sampleTypeId, string newScValue, string newScDescription)
@@ -48,9 +47,7 @@ namespace LorriVio.RALSATO.Common.Operations
             const int revision = -1;
             // The ID from the short-description lookup is passed on without any check.
             var sampleTypeId = bof.SampleType.GetSampleTypeIdByShortDescription(sampleTypeShortDesc);
-            var value = bof.Sample.Create(sampleTypeId, revision, ScCreatePg.RaiseError, newScValue,newScDescription);
-
-            return value;
+            return bof.Sample.Create(sampleTypeId, revision, ScCreatePg.RaiseError, newScValue,newScDescription);
         }
 
         public SampleResponse GetSampleResponse(SampleFullDTO sample)
