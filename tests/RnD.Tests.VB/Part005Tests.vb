@@ -9,7 +9,7 @@ Imports Xunit
 Public Class Part005Tests
 
     ''' <summary>
-    ''' J12: the library's substitution functions, handed on as the scripting API hands them to the
+    ''' The library's substitution functions, handed on as the scripting API hands them to the
     ''' evaluation context, are called by type and method name from a VB substitution, with the
     ''' context's sample as argument.
     ''' </summary>

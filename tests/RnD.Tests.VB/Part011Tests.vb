@@ -12,7 +12,7 @@ Public Class Part011Tests
     Private Const Refusal As String = "No server license is available!"
 
     ''' <summary>
-    ''' J8: EventManagerService.ProcessEvents opens a backend session for the transaction; the
+    ''' EventManagerService.ProcessEvents opens a backend session for the transaction; the
     ''' licence server (the refusing stand-in, at App.config's address) grants nothing, and the
     ''' service logs the refusal and returns without rethrowing.
     ''' </summary>
@@ -27,7 +27,7 @@ Public Class Part011Tests
     End Sub
 
     ''' <summary>
-    ''' J9: a timed event's time-out opens a backend session for its database; the refusal is
+    ''' A timed event's time-out opens a backend session for its database; the refusal is
     ''' logged and rethrown, so that the fault reaches the caller.
     ''' </summary>
     <Fact>
@@ -39,7 +39,7 @@ Public Class Part011Tests
     End Sub
 
     ''' <summary>
-    ''' J10: a transaction put on the queue is read by the consumer, processed up to the refusal,
+    ''' A transaction put on the queue is read by the consumer, processed up to the refusal,
     ''' tried MaxRetryCycles times (App.config: 2) and moved to the queue's poison subqueue.
     ''' </summary>
     <Fact>

@@ -7,7 +7,7 @@ Imports Xunit
 Public Class Part016CustomFunctionTests
 
     ''' <summary>
-    ''' J12: a customer library and its pdb put in the Approved folder are date-stamped, moved to Current and loaded
+    ''' A customer library and its pdb put in the Approved folder are date-stamped, moved to Current and loaded
     ''' from its bytes, as the assembly manager does; the loaded library exports 024's custom action
     ''' under its CustomFunction attribute.
     ''' </summary>

@@ -44,7 +44,7 @@ Public Class Part016Tests
         End Using
     End Sub
 
-    ''' <summary>J16: a session made as the programs make it (connection string from App.config) asks for the server licence first and is refused.</summary>
+    ''' <summary>A session made as the programs make it (connection string from App.config) asks for the server licence first and is refused.</summary>
     <Fact>
     Public Sub ASessionFromTheConfiguredConnection_IsRefusedItsServerLicence()
         Using HostLicenseServer()
@@ -58,7 +58,7 @@ Public Class Part016Tests
             .CellType = If(aFormula Is Nothing, CellType.SingleLineEditBox, CellType.CalculatedField)}
     End Function
 
-    ''' <summary>J13: a sample method's calculated cell, evaluated through the business layer's method sheet and 007's evaluator.</summary>
+    ''' <summary>A sample method's calculated cell, evaluated through the business layer's method sheet and 007's evaluator.</summary>
     <Fact>
     Public Sub MethodSheetEvaluation_CalculatesTheCellFromTheOtherCells()
         Dim lMethod As New MethodFullDTO With {.MethodCells = New List(Of MethodCellHeaderDTO) From {
@@ -98,7 +98,7 @@ Public Class Part016Tests
     End Function
 
     ''' <summary>
-    ''' J14: the values of a task's SQL substitutions, with the context the business layer builds
+    ''' The values of a task's SQL substitutions, with the context the business layer builds
     ''' for them (TaskKey.GetSubstitutions): the task's keys and the conversion functions.
     ''' </summary>
     <Fact>
@@ -132,7 +132,7 @@ Public Class Part016Tests
     End Class
 
     ''' <summary>
-    ''' J15: 001's element and 011's section read from the configuration file. Mono leaves a
+    ''' 001's element and 011's section read from the configuration file. Mono leaves a
     ''' missing required attribute unset (where .NET refuses the section), so the element gives no value.
     ''' </summary>
     <Fact>
@@ -193,7 +193,7 @@ Public Class Part016Tests
         Return UserLicenseAuthorizationOf(New RnD.BusinessLayer.EF.LicenseServer.RnDSuiteLicenses With {.QualityMgtConcurrentClient = 5})
     End Function
 
-    ''' <summary>J16: a user licence for a licensed module is refused without a server licence for the session's database.</summary>
+    ''' <summary>A user licence for a licensed module is refused without a server licence for the session's database.</summary>
     <Fact>
     Public Sub UserLicence_ForALicensedModuleWithoutAServerLicence_IsRefused()
         Assert.False(UserLicenseAuthorizationOfAnUngrantedDatabase().TryGrantUserLicense(APPLIC.Quality))

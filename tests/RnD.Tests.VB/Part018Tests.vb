@@ -11,7 +11,7 @@ Imports Xunit
 Public Class Part018Tests
 
     ''' <summary>
-    ''' J12: a custom action asked of the scripting API over a program's connection (as 012 builds it):
+    ''' A custom action asked of the scripting API over a program's connection (as 012 builds it):
     ''' the API's session asks the licence server first, before the custom-function folder (the
     ''' database's DYNAMIC_LIBRARY_FOLDER setting) is read, and is refused.
     ''' </summary>

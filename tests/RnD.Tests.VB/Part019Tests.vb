@@ -18,7 +18,7 @@ Imports Xunit
 Public Class Part019Tests
 
     ''' <summary>
-    ''' J11: the business layer's ObjectFactory resolves the synchroniser through the Ninject bindings; the check and
+    ''' The business layer's ObjectFactory resolves the synchroniser through the Ninject bindings; the check and
     ''' the online run between App.config's two glossarySync connections open the target database, whose session the
     ''' licence server (the refusing stand-in, at App.config's address) refuses.
     ''' </summary>
