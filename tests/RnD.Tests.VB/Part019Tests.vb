@@ -172,7 +172,7 @@ Public Class Part019Tests
         Dim lOtherVersion = ParameterProfile("LAB1")
         lOtherVersion.Version = 3D
         Dim lOtherLayoutType = ParameterProfile("LAB1")
-        lOtherLayoutType.LayoutType = CType(1, LayoutType)
+        lOtherLayoutType.LayoutType = LayoutType.BomItemList
 
         Assert.True(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), ParameterProfile("LAB1")))
         Assert.False(SyncObjectDTOEqualityComparer.CheckIfEqual(ParameterProfile("LAB1"), ParameterProfile("LAB2")))

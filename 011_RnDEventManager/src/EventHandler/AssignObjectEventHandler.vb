@@ -75,7 +75,7 @@ Namespace EventHandler
                     For Each lSampleParameterGroup In lSampleParameterGroupHeaders
                         Dim lParameterGroupStub = New ParameterGroupStub()
                         CustomMapper.Map(lSampleParameterGroup, lParameterGroupStub)
-                        lParameterGroupStub.ModifyFlag = CType(-8, ModifyFlag) ' Keep DB value
+                        lParameterGroupStub.ModifyFlag = ModifyFlag.Assignment ' Keep DB value
                         lParameterGroupsToSave.Add(lParameterGroupStub)
                     Next
 
@@ -131,7 +131,7 @@ Namespace EventHandler
                             For Each lSampleParameter In lSampleParameters
                                 Dim lParameterStub = New ParameterStub()
                                 CustomMapper.Map(lSampleParameter, lParameterStub)
-                                lParameterStub.ModifyFlag = CType(-8, ModifyFlag) ' Keep DB value
+                                lParameterStub.ModifyFlag = ModifyFlag.Assignment ' Keep DB value
                                 lSampleParameterHeaders.Add(lParameterStub)
                             Next
                         End If
@@ -193,7 +193,7 @@ Namespace EventHandler
                                 For Each lSampleMethod In lSampleMethods
                                     Dim lMethodStub = New MethodStub()
                                     CustomMapper.Map(lSampleMethod, lMethodStub)
-                                    lMethodStub.ModifyFlag = CType(-8, ModifyFlag) ' Keep DB value
+                                    lMethodStub.ModifyFlag = ModifyFlag.Assignment ' Keep DB value
                                     lSampleMethodHeaders.Add(lMethodStub)
                                 Next
                             End If
