@@ -68,7 +68,7 @@ Public Class AsyncEventManagerService
                                                                         .Description = lEvent.EV_TP,
                                                                         .Operation = TimedEventSchedule.TimedEventSchedulingOperation.CreateOrUpdate})
         Next
-        CType(aSession, BusinessLayer.Interfaces.ISession).SaveChanges("EventManager.RescheduleTimedEvents")
+        aSession.SaveChanges("EventManager.RescheduleTimedEvents")
 
         sLogger.InfoFormat("{0} timed events rescheduled.", lEvents.Count)
         Return String.Format("{0} timed events rescheduled.", lEvents.Count)

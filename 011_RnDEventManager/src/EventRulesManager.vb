@@ -70,7 +70,7 @@ Public Class EventRulesManager
 
         ' An empty rule field (OBJECT_ID, OBJECT_LC, OBJECT_LC_VERSION, OBJECT_SS or EV_TP) acts
         ' as a wildcard. A rule with all of them empty matches every event of this object type.
-        Dim lvResult = CType(Session, IBusinessLayerSession).Cache.
+        Dim lvResult = Session.Cache.
                                  GetEvRules(lvObjectTypeName, Session.Context).
                                  Where(Function(x) (x.OBJECT_ID Is Nothing OrElse x.OBJECT_ID = aEventData.ObjectId.Value.ToString) AndAlso
                                         (Not x.OBJECT_LC.HasValue OrElse x.OBJECT_LC.Equals(aEventData.ObjectLifeCycle)) AndAlso

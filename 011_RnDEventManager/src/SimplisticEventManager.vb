@@ -78,7 +78,7 @@ Public Class SimplisticEventManager
 
                 ' Inner sessions have already saved and copied their integration responses into
                 ' this session, so this save runs last.
-                CType(lEventsSession, BusinessLayer.Interfaces.ISession).SaveChanges("EventManager.ProcessEvents")
+                lEventsSession.SaveChanges("EventManager.ProcessEvents")
 
                 ' Responses are copied out and sent only after the session is disposed. If any
                 ' earlier step throws, nothing is sent.
@@ -139,8 +139,8 @@ Public Class SimplisticEventManager
         Dim lLevel As Integer
         Dim lSavedTree As BusinessLayer.EF.EventManager.EventTree
         Try
-            CType(lSession, BusinessLayer.Interfaces.ISession).Configuration.IsAllowModifyCheckDisabled = True
-            lCache = CType(lSession, BusinessLayer.EF.IBusinessLayerSession).Cache
+            lSession.Configuration.IsAllowModifyCheckDisabled = True
+            lCache = lSession.Cache
             ' Sub-events are looked up under this session's transaction id, not aTransactionId, so
             ' it is kept for the second session.
             lTransactionId = lSession.TransactionId
@@ -159,7 +159,7 @@ Public Class SimplisticEventManager
             sLogger.InfoFormat("Processing of events with transaction #{0} has been finished.", aTransactionId)
             sLogger.InfoFormat("Committing transaction #{0}...", aTransactionId)
             'Saves changes into database. To have transaction in database saved
-            CType(lSession, BusinessLayer.Interfaces.ISession).SaveChanges("EventManager.ProcessEvents")
+            lSession.SaveChanges("EventManager.ProcessEvents")
 
             sLogger.InfoFormat("Processing of events with transaction #{0} has been finished.", aTransactionId)
 
@@ -203,7 +203,7 @@ Public Class SimplisticEventManager
                                                         aExistingSession:=aSession,
                                                         aIsGsmSession:=aIsGsmSession)
         Try
-            CType(lSession, BusinessLayer.Interfaces.ISession).Configuration.IsAllowModifyCheckDisabled = True
+            lSession.Configuration.IsAllowModifyCheckDisabled = True
             lSession.Context.IsHistoryEnabled = Configuration.EventManagerConfiguration.Instance.IsHistoryEnabled
             lSession.EventTree.SyncSequence(lSavedTree)
 
@@ -239,7 +239,7 @@ Public Class SimplisticEventManager
             sLogger.Info("Committing transaction...")
 
             'Saves changes into database. To have transaction in database saved
-            CType(lSession, BusinessLayer.Interfaces.ISession).SaveChanges("EventManager.ProcessEvents")
+            lSession.SaveChanges("EventManager.ProcessEvents")
 
             sLogger.InfoFormat("Processing of sub-events with transaction #{0} has been finished.", lTransactionId)
 
@@ -280,7 +280,7 @@ Public Class SimplisticEventManager
                                                                                                            TransactionScopeOption.Required,
                                                                                                            aCache,
                                                                                                            aSubeventTransactionId)
-            CType(lSubEventsSession, BusinessLayer.Interfaces.ISession).Configuration.IsAllowModifyCheckDisabled = True
+            lSubEventsSession.Configuration.IsAllowModifyCheckDisabled = True
             lSubEventsSession.Context.IsHistoryEnabled = Configuration.EventManagerConfiguration.Instance.IsHistoryEnabled
 
             If lSubEventsSession.Context.IsHistoryEnabled Then
@@ -304,7 +304,7 @@ Public Class SimplisticEventManager
             sLogger.Info("Committing transaction...")
 
             'Saves changes into database. To have transaction in database saved
-            CType(lSubEventsSession, BusinessLayer.Interfaces.ISession).SaveChanges("EventManager.ProcessEvents")
+            lSubEventsSession.SaveChanges("EventManager.ProcessEvents")
 
             sLogger.InfoFormat("Processing of sub-events with transaction #{0} has been finished.", aSubeventTransactionId)
         End Using

@@ -2348,12 +2348,11 @@ Namespace UOW
 
 #Region "VARIABLES"
     ''' <summary>
-    ''' Read through the non-generic ISession view of the session. DirectCast requires the session
-    ''' object to implement that interface as well, or it throws InvalidCastException.
+    ''' The session's transaction id.
     ''' </summary>
     Public ReadOnly Property TransactionId As Long Implements IUnitOfWork.TransactionId
       Get
-        Return DirectCast(mSession, ISession).TransactionId
+        Return mSession.TransactionId
       End Get
     End Property
 
@@ -2400,8 +2399,7 @@ Namespace UOW
     ''' RemoveFromDbSet or Session.Context directly.
     ''' </summary>
     Public Sub SaveChanges(aReason As String) Implements IUnitOfWork.SaveChanges
-      ' Uses the same non-generic ISession view as TransactionId, with the same cast requirement.
-      DirectCast(mSession, ISession).SaveChanges(aReason)
+      mSession.SaveChanges(aReason)
     End Sub
 
     ''' <summary>
