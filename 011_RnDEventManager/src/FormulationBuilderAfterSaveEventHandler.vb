@@ -21,7 +21,7 @@ Public Class FormulationBuilderAfterSaveEventHandler : Inherits BusinessLayer.EF
     '-group the key value pairs - they will form the list of materials and the new list
     '-in case we want to have multiple copies or copy to different base formulations in the future
 
-    For Each lKeyValue In CType(mEvent.EventDetails, List(Of Common.Utilities.CustomKeyValuePair(Of String, Object)))
+    For Each lKeyValue In mEvent.EventDetails
       Dim lKeyMat As Decimal = Decimal.Parse(lKeyValue.Key)
       Dim lValMat As Decimal = Decimal.Parse(lKeyValue.Value.ToString())
 

@@ -81,7 +81,7 @@ Namespace DomainModel
     Protected Overrides Sub OnStatusChanged(ByVal aSender As Object, ByVal aEventArgs As LifecycleManagement.EntityStatusChangedEventArgs)
       ' The What property must be set before EventFactory.Create, so the status-change event is
       ' built from an entity already marked as a sample change.
-      Utils.Utils.SetWhatProperty(Entity, CType(What.SampleChange, System.Enum).GetDescription)
+      Utils.Utils.SetWhatProperty(Entity, What.SampleChange.GetDescription)
       Session.EventTree.Insert(Session, EventFactory.Create(Entity, EventType.ENTITY_STATUS_CHANGE, EventManagerConfiguration.Instance.EventManagerName))
     End Sub
 

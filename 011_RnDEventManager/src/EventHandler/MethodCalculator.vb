@@ -114,7 +114,7 @@ Namespace EventHandler
         ''' </summary>
         Private Shadows Function GetFormat(aMethod As RnD.EventManager.DomainModel.Method, ByVal aCustomizationParameter As RnD.Model.IParameter) As String
 
-            Dim lCalculatedFormat As String = DirectCast(aCustomizationParameter, RnD.Common.Interfaces.IHasUnitAndFormat).Format
+            Dim lCalculatedFormat As String = aCustomizationParameter.Format
             If String.IsNullOrWhiteSpace(lCalculatedFormat) Then
                 lCalculatedFormat = aMethod.Entity.FORMAT
             End If
@@ -358,17 +358,17 @@ Namespace EventHandler
             Dim lArguments As Boolean = False
 
             ' apply unit conversion if needed
-            If Not String.IsNullOrWhiteSpace(DirectCast(aCustomizationParameter, IHasUnitAndFormat).Unit) AndAlso
-                                        String.Compare(DirectCast(aCustomizationParameter, IHasUnitAndFormat).Unit, lLastExecutedMethod.Entity.UNIT) <> 0 Then
+            If Not String.IsNullOrWhiteSpace(aCustomizationParameter.Unit) AndAlso
+                                        String.Compare(aCustomizationParameter.Unit, lLastExecutedMethod.Entity.UNIT) <> 0 Then
                 If lConvertedValue.DecimalValue IsNot Nothing Then
-                    lConvertedValue.DecimalValue = UnitConverter.Convert(lLastExecutedMethod.Entity.UNIT, lConvertedValue.DecimalValue.Value, DirectCast(aCustomizationParameter, IHasUnitAndFormat).Unit)
+                    lConvertedValue.DecimalValue = UnitConverter.Convert(lLastExecutedMethod.Entity.UNIT, lConvertedValue.DecimalValue.Value, aCustomizationParameter.Unit)
                     lArguments = True
                 End If
             End If
 
             ' analyze if the format is different
-            If Not String.IsNullOrWhiteSpace(DirectCast(aCustomizationParameter, IHasUnitAndFormat).Format) AndAlso
-                    String.Compare(DirectCast(aCustomizationParameter, IHasUnitAndFormat).Format, lLastExecutedMethod.Entity.FORMAT) <> 0 Then
+            If Not String.IsNullOrWhiteSpace(aCustomizationParameter.Format) AndAlso
+                    String.Compare(aCustomizationParameter.Format, lLastExecutedMethod.Entity.FORMAT) <> 0 Then
                 If lConvertedValue.DecimalValue IsNot Nothing Then
                     lArguments = True
                 End If
