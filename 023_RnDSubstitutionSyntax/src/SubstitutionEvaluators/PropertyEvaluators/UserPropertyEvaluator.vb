@@ -38,16 +38,16 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 New Dictionary(Of String, Func(Of UserFullDTO, String, ISubstitutionContextFactory, Object)) From {
                     {"Attributes", Function(x, t, p) EvaluateCurrentExpressionAsAttribute(t, x, p, ObjectType.User)},
                     {"UserProfiles", Function(x, t, p) EvaluateCollectionIndex(Of UserProfileHeaderDTO)(t, x.UserProfiles)},
-                    {"ID", Function(x, t, p) CType(x, UserHeaderDTO).ID},
-                    {"LogHistory", Function(x, t, p) CType(x, UserHeaderDTO).LogHistory},
-                    {"IsActive", Function(x, t, p) CType(x, UserHeaderDTO).Active},
-                    {"StatusDescription", Function(x, t, p) CType(x, UserHeaderDTO).StatusDescription},
-                    {"EffectiveTill", Function(x, t, p) CType(x, UserHeaderDTO).EffectiveTill},
-                    {"EffectiveFrom", Function(x, t, p) CType(x, UserHeaderDTO).EffectiveFrom},
-                    {"IsTemplate", Function(x, t, p) CType(x, UserHeaderDTO).IsTemplate},
-                    {"UserName", Function(x, t, p) CType(x, UserHeaderDTO).UserName},
-                    {"Contact", Function(x, t, p) CType(x, UserHeaderDTO).Contact},
-                    {"LanguageId", Function(x, t, p) CType(x, UserHeaderDTO).LanguageId}
+                    {"ID", Function(x, t, p) x.ID},
+                    {"LogHistory", Function(x, t, p) x.LogHistory},
+                    {"IsActive", Function(x, t, p) x.Active},
+                    {"StatusDescription", Function(x, t, p) x.StatusDescription},
+                    {"EffectiveTill", Function(x, t, p) x.EffectiveTill},
+                    {"EffectiveFrom", Function(x, t, p) x.EffectiveFrom},
+                    {"IsTemplate", Function(x, t, p) x.IsTemplate},
+                    {"UserName", Function(x, t, p) x.UserName},
+                    {"Contact", Function(x, t, p) x.Contact},
+                    {"LanguageId", Function(x, t, p) x.LanguageId}
                 }
         End Sub
     End Class
