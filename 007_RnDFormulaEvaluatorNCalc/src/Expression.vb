@@ -219,11 +219,11 @@ Public Class Expression
     ''' 90 degrees gives 90/180*PI = 1.5708 radians.
     ''' </summary>
     Private Function FromDegreesToRadians(angle As Double) As Double
-        Return CDbl(angle / 180) * PI
+        Return angle / 180 * PI
     End Function
 
     Private Function FromRadianToDegree(angle As Double) As Double
-        Return CDbl(angle * 180) / PI
+        Return angle * 180 / PI
     End Function
 
     ''' <summary>

@@ -58,7 +58,7 @@ Public Class SheetEvaluator
         Dim l = aDictionaryOfExpressions.Count
         Dim failed = New Dictionary(Of String, CellExpression)
         For Each kvp In aDictionaryOfExpressions
-            Dim iTag As CellExpression = DirectCast(kvp.Value, CellExpression), aKey As String = kvp.Key
+            Dim iTag As CellExpression = kvp.Value, aKey As String = kvp.Key
             Try
                 Dim aResult = iTag.Evaluate()
 
