@@ -4,6 +4,7 @@ Imports RnD.BusinessLayer.EF.EventManager
 Imports RnD.BusinessLayer.EF.Timezone
 Imports RnD.BusinessLayer.EF.Utilities
 Imports RnD.Common
+Imports RnD.Common.Constant
 Imports RnD.Common.Enums
 Imports RnD.Common.Exceptions
 Imports RnD.Common.CustomFunctions
@@ -89,7 +90,7 @@ Namespace EventHandler
 
             Dim lResultsList = aMethod.Parameter.Methods.Where(Function(x) x.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(x.Entity.VALUE_S))
             ' A result is a numeric VALUE_F or a non-empty VALUE_S. Unlike the average, this count
-            ' does not exclude SS 1000026D. A MIN_NR_RESULTS of 0 or -1 always passes.
+            ' does not exclude SS CANCELED_SS. A MIN_NR_RESULTS of 0 or -1 always passes.
             Dim lCalculate = lResultsList.Count() >= aMethod.Parameter.Entity.MIN_NR_RESULTS
             If Not lCalculate Then Return
 
@@ -153,15 +154,15 @@ Namespace EventHandler
         End Sub
 
         ''' <summary>
-        ''' Methods with SS 1000026D are neither counted nor waited for. Every other method must
+        ''' Methods with SS CANCELED_SS are neither counted nor waited for. Every other method must
         ''' have EXEC_END_DATE before anything is saved.
         ''' </summary>
         Private Sub CalculateAverage(ByVal aMethod As RnD.EventManager.DomainModel.Method, ByVal aCustomizationParameter As RnD.Model.IParameter)
 
             CheckMinNrResultConvention(aMethod)
 
-            Dim lResultsCount = aMethod.Parameter.Methods.Where(Function(x) x.Entity.SS.Value <> 1000026D AndAlso (x.Entity.VALUE_F.HasValue OrElse (x.Entity.VALUE_S IsNot Nothing AndAlso x.Entity.VALUE_S.Length > 0))).Count()
-            Dim lAllMethodsWithResultsDone = aMethod.Parameter.Methods.All(Function(aPa) aPa.Entity.EXEC_END_DATE.HasValue OrElse aPa.Entity.SS.Value = 1000026D)
+            Dim lResultsCount = aMethod.Parameter.Methods.Where(Function(x) x.Entity.SS.Value <> DBConstants.CANCELED_SS AndAlso (x.Entity.VALUE_F.HasValue OrElse (x.Entity.VALUE_S IsNot Nothing AndAlso x.Entity.VALUE_S.Length > 0))).Count()
+            Dim lAllMethodsWithResultsDone = aMethod.Parameter.Methods.All(Function(aPa) aPa.Entity.EXEC_END_DATE.HasValue OrElse aPa.Entity.SS.Value = DBConstants.CANCELED_SS)
 
             If lResultsCount >= aMethod.Parameter.Entity.MIN_NR_RESULTS Then
 
@@ -188,7 +189,7 @@ Namespace EventHandler
 
                         ' Uses the same filter as lResultsCount, so exactly one method matches
                         ' here.
-                        Dim lSingleMethodWithResult = aMethod.Parameter.Methods.Single(Function(x) x.Entity.SS.Value <> 1000026D AndAlso (x.Entity.VALUE_F.HasValue OrElse (x.Entity.VALUE_S IsNot Nothing AndAlso x.Entity.VALUE_S.Length > 0)))
+                        Dim lSingleMethodWithResult = aMethod.Parameter.Methods.Single(Function(x) x.Entity.SS.Value <> DBConstants.CANCELED_SS AndAlso (x.Entity.VALUE_F.HasValue OrElse (x.Entity.VALUE_S IsNot Nothing AndAlso x.Entity.VALUE_S.Length > 0)))
                         lNewFormat = GetFormat(lSingleMethodWithResult, aCustomizationParameter)
 
                         Dim lConvertedValue As ConvertResult = GetConvertedValue(aCustomizationParameter, lSingleMethodWithResult, lNewFormat)
@@ -205,7 +206,7 @@ Namespace EventHandler
                             ' MIN_NR_RESULTS but are skipped here. Each value is converted into
                             ' lNewUnit before summing, e.g. 10 and 20 in the same unit give a sum
                             ' of 30 over 2 methods, so 15.
-                            If (lPa1Me1.Entity.SS <> 1000026D) AndAlso lPa1Me1.Entity.VALUE_F IsNot Nothing Then
+                            If (lPa1Me1.Entity.SS <> DBConstants.CANCELED_SS) AndAlso lPa1Me1.Entity.VALUE_F IsNot Nothing Then
                                 lCalculateValue += UnitConverter.Convert(lPa1Me1.Entity.UNIT, lPa1Me1.Entity.VALUE_F.Value, lNewUnit)
                                 lNumberOfMethods += 1
                             End If
@@ -239,7 +240,7 @@ Namespace EventHandler
 
         ''' <summary>
         ''' Waits until every method, without exception, has EXEC_END_DATE. It then takes the latest
-        ''' one whose Status.SS is not 1000026D.
+        ''' one whose Status.SS is not CANCELED_SS.
         ''' </summary>
         Private Sub CalculateLastExecuted(ByVal aMethod As RnD.EventManager.DomainModel.Method, ByVal aCustomizationParameter As RnD.Model.IParameter)
 
@@ -253,7 +254,7 @@ Namespace EventHandler
                 If lAllMethodsWithResultsDone Then
 
                     ' get the last executed method
-                    Dim lLastExecutedMethod = aMethod.Parameter.Methods.OrderByDescending(Function(x) x.Entity.EXEC_END_DATE).FirstOrDefault(Function(x) x.Entity.EXEC_END_DATE.HasValue AndAlso x.Status.SS <> 1000026D)
+                    Dim lLastExecutedMethod = aMethod.Parameter.Methods.OrderByDescending(Function(x) x.Entity.EXEC_END_DATE).FirstOrDefault(Function(x) x.Entity.EXEC_END_DATE.HasValue AndAlso x.Status.SS <> DBConstants.CANCELED_SS)
 
                     aCustomizationParameter.ExecutionEndDate = TimeZone.ClientTimeZoneNow
                     ' Without a result on the selected method, nothing is saved and the lifecycle
@@ -300,7 +301,7 @@ Namespace EventHandler
 
         ''' <summary>
         ''' Unlike last-executed, this does not wait for all methods to finish. It takes the
-        ''' earliest EXEC_END_DATE among methods whose SS is not 1000026D, and sets the end date
+        ''' earliest EXEC_END_DATE among methods whose SS is not CANCELED_SS, and sets the end date
         ''' only when a value is saved.
         ''' </summary>
         Private Sub CalculateFirstExecuted(ByVal aMethod As RnD.EventManager.DomainModel.Method, ByVal aCustomizationParameter As RnD.Model.IParameter)
@@ -311,7 +312,7 @@ Namespace EventHandler
             Dim lCalculate = lResultsList.Count() >= aMethod.Parameter.Entity.MIN_NR_RESULTS
             If Not lCalculate Then Return
 
-            Dim lFirstExecutedMethod = aMethod.Parameter.Methods.Where(Function(x) x.Entity.EXEC_END_DATE.HasValue AndAlso x.Entity.SS.Value <> 1000026D).OrderBy(Function(x) x.Entity.EXEC_END_DATE).FirstOrDefault
+            Dim lFirstExecutedMethod = aMethod.Parameter.Methods.Where(Function(x) x.Entity.EXEC_END_DATE.HasValue AndAlso x.Entity.SS.Value <> DBConstants.CANCELED_SS).OrderBy(Function(x) x.Entity.EXEC_END_DATE).FirstOrDefault
             If lFirstExecutedMethod.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(lFirstExecutedMethod.Entity.VALUE_S) Then
 
                 Dim lConvertedValue As New ConvertResult
