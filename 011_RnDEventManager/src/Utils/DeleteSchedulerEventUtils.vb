@@ -58,9 +58,9 @@ Namespace Utils
             Dim lRelatedIiLang = Session.Context.RndvSchEvIiLang.Where(Function(x) x.EV = aRndvSchEvIi.EV AndAlso x.IC = aRndvSchEvIi.IC AndAlso x.ICNODE = aRndvSchEvIi.ICNODE AndAlso x.IINODE = aRndvSchEvIi.IINODE).ToList
             Session.Context.RndvSchEvIiLang.RemoveRange(lRelatedIiLang)
 
-            ' Display choices are removed only for display type 22, and only when the collection
+            ' Documents are removed only for the document list view, and only when the collection
             ' is set.
-            If aRndvSchEvIi.DSP_TP = 22 AndAlso aRndvSchEvIi.RndvSchEvIiDc IsNot Nothing Then
+            If aRndvSchEvIi.DSP_TP = Common.Enums.DisplayType.DocumentListView AndAlso aRndvSchEvIi.RndvSchEvIiDc IsNot Nothing Then
                 Session.Context.RndvSchEvIiDc.RemoveRange(aRndvSchEvIi.RndvSchEvIiDc)
             End If
         End Sub

@@ -42,8 +42,8 @@ Namespace Utils
         Public Sub DeleteInfoField(aRndvSpIi As RndvSpIi)
             Session.Context.RndvSpIiLang.RemoveRange(aRndvSpIi.RndvSpIiLang.ToList())
 
-            ' Display choices exist only for display type 22.
-            If aRndvSpIi.DSP_TP = 22 AndAlso aRndvSpIi.RndvSpIiDc IsNot Nothing Then
+            ' Documents exist only for the document list view.
+            If aRndvSpIi.DSP_TP = Common.Enums.DisplayType.DocumentListView AndAlso aRndvSpIi.RndvSpIiDc IsNot Nothing Then
                 Session.Context.RndvSpIiDc.RemoveRange(aRndvSpIi.RndvSpIiDc.ToList())
             End If
 
