@@ -5,8 +5,9 @@ Imports bli = RnD.BusinessLayer.Interfaces
 Namespace Common
 
     ''' <summary>
-    ''' The CustomMapper members that need a DTO or business object not in the build yet (the file is
-    ''' pending with them).
+    ''' The CustomMapper members that map to and from the business layer's stubs (info card, info
+    ''' field, method, method cell and its output, parameter, parameter group, plate and sample
+    ''' stubs), and a formulation favourite's compare row.
     ''' </summary>
     Partial Public Class CustomMapper
 
