@@ -141,7 +141,7 @@ Namespace Sample
             '... new behaviour: purge starts always from the rounded value 
             Call MethodCells.ManageInputCells(aParameterToSave)
 
-            ' Resolve the possible seq of the parameter (for localizable lookup - issue 21360)
+            ' Resolve the possible seq of the parameter (for localizable lookup)
             If aParameterToSave.ValueF.HasValue AndAlso Not String.IsNullOrWhiteSpace(lParameterToUpdate.FORMAT) Then
                 ' Only the first character of FORMAT decides the type, compared without regard to
                 ' case; the rest of the string is passed on as the lookup list.
