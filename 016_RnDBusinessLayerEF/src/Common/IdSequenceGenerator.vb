@@ -29,8 +29,7 @@ Namespace Common
                     lContext.RndprGetSeqNextValue(aSequence, mOp)
                 End Using
             End Using
-            Dim lResult As Decimal = Decimal.Parse(mOp.Value.ToString)
-            Return lResult
+            Return Decimal.Parse(mOp.Value.ToString)
         End Function
 
         ''' <summary>

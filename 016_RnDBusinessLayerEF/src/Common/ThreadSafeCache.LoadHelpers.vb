@@ -77,8 +77,7 @@ Partial Public NotInheritable Class ThreadSafeCache
     Private Shared Function GetLuNumValue(ByVal aContext As RnDConnection, ByVal aLuName As String, ByVal aValue As String) As Double?
         ' No OrderBy is applied, so when several rows share this list name and string value, which
         ' row's number comes back is not defined. Nothing comes back when no row matches.
-        Dim result = aContext.RndvLu.Where(Function(lU) lU.LU = aLuName AndAlso lU.STRING_VAL = aValue).[Select](Function(lU) lU.NUM_VAL).FirstOrDefault()
-        Return result
+        Return aContext.RndvLu.Where(Function(lU) lU.LU = aLuName AndAlso lU.STRING_VAL = aValue).[Select](Function(lU) lU.NUM_VAL).FirstOrDefault()
     End Function
 
     Private Shared Function GetLcVersion(ByVal aContext As RnDConnection, ByVal aLcValue As Decimal?) As Decimal

@@ -321,8 +321,7 @@ Namespace Common
             ElseIf aValue.Contains("[Rq]Seq0") OrElse aValue.Contains("[Rq]Seq1") Then
                 ' The "[Rq]" prefix is stripped, and the remaining "Seq0" or "Seq1" is passed as
                 ' the sequence type.
-                Dim lResult2 As String = HandleSequenceCounter(aObjectId, aValue.Replace("[Rq]", String.Empty), aObjectType)
-                Return lResult2
+                Return HandleSequenceCounter(aObjectId, aValue.Replace("[Rq]", String.Empty), aObjectType)
 
             ElseIf aValue = "pt" Then
                 Throw New NotSupportedException()

@@ -102,8 +102,7 @@ Namespace History
             Dim mergedStatement As String = New HistoryDynamicQueryBuilder().BuildMergedDynamicQuery(primaryKeys, tableNames, -1, -1, False)
 
             'Execute the sql statement
-            Dim result = Session.Context.AsObjectContext().CreateQuery(Of DbDataRecord)(mergedStatement).ToList().Count
-            Return result
+            Return Session.Context.AsObjectContext().CreateQuery(Of DbDataRecord)(mergedStatement).ToList().Count
         End Function
 
 
@@ -120,8 +119,7 @@ Namespace History
             ' Waiting on the task blocks the caller, and any query error surfaces wrapped in an
             ' AggregateException.
             operation.Wait()
-            Dim historyDTOs As IEnumerable(Of HistoryDTO) = GetHistoryList(operation.Result)
-            Return historyDTOs
+            Return GetHistoryList(operation.Result)
         End Function
 
         Public Function GetHistoryCount(aObjectId As List(Of Decimal), aObjectVersion As Integer, aObjectType As String, aIsMerged As Boolean, Optional aContextKeys As List(Of String) = Nothing) As Integer Implements IHistory.GetHistoryCount
@@ -213,8 +211,7 @@ Namespace History
 
             Dim operation = Session.Context.Set(entityType).SqlQuery(selectStatement).AsNoTracking.ToListAsync()
             operation.Wait()
-            Dim result As Int32 = operation.Result.Count
-            Return result
+            Return operation.Result.Count
         End Function
 
         Public Function GetHistoryList(aList As IEnumerable(Of Object)) As IEnumerable(Of HistoryDTO)

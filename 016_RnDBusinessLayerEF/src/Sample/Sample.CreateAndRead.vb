@@ -192,8 +192,7 @@ Namespace Sample
             ' The link cell is keyed by the parent template's RT and VERSION plus the sample type
             ' and its Sequence within the template.
             Dim requestTemplateLinkCell = Session.Context.RndvRtSt.FindFast(Session.Context, aParentRequestTemplate.RT, aParentRequestTemplate.VERSION, aSampleType.SampleType, aSampleType.Sequence)
-            Dim sample = CreateInternal(initializer, extendedParameters, aContext, ScCreatePg.WhenInfoAvailable, aInfoCards, aParameterGroups, requestTemplateLinkCell)
-            Return sample
+            Return CreateInternal(initializer, extendedParameters, aContext, ScCreatePg.WhenInfoAvailable, aInfoCards, aParameterGroups, requestTemplateLinkCell)
         End Function
 
 #End Region

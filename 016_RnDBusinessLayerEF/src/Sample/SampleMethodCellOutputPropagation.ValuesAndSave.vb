@@ -98,8 +98,7 @@ Namespace Sample
 			' whatever that property yields for the id.
 			Dim tMethodCellGetter = New SpreadsheetCellGetter(aMethodCell)
 			Dim tSpreadsheetCellProperty = tMethodCellGetter.GetStringProperty(aCEllId)
-			Dim tSpreadsheetCellPropertyValue = tSpreadsheetCellProperty.GetValue()
-			Return tSpreadsheetCellPropertyValue
+			Return tSpreadsheetCellProperty.GetValue()
 		End Function
 
 
