@@ -322,7 +322,7 @@ Namespace Common
             End Function
         End Class
 
-        Partial Private Class BarccodeScanOrderComparer
+        Partial Private Class BarcodeScanOrderComparer
             Implements IComparer(Of Decimal)
 
             Private ReadOnly customOrder As List(Of Decimal)

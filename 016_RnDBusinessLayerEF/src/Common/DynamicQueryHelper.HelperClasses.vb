@@ -21,7 +21,7 @@ Namespace Common
 
     Partial Public Class DynamicQueryHelper
 
-        Partial Private Class BarccodeScanOrderComparer
+        Partial Private Class BarcodeScanOrderComparer
             Implements IComparer(Of Decimal)
             Public Sub New(customOrder As List(Of Decimal))
                 Me.customOrder = customOrder

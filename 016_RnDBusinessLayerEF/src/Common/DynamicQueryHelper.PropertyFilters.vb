@@ -231,12 +231,12 @@ Namespace Common
       ' closing the clause.
       Dim lIndexOfInsert As Integer = lWhereClause.LastIndexOf(")")
       ' Drops the leading WHERE so the condition can follow " AND".
-      Dim lWherePartToInject = RemoveFirtstOccurence(aNewFilterClause.WhereFilter.ToString(), "WHERE")
+      Dim lWherePartToInject = RemoveFirstOccurrence(aNewFilterClause.WhereFilter.ToString(), "WHERE")
       Dim lNewWhereClause As String = lWhereClause.Insert(lIndexOfInsert, " AND" & lWherePartToInject)
 
       aWhere.Clear().Append(lNewWhereClause)
     End Sub
-    Private Function RemoveFirtstOccurence(ByVal text As String, ByVal oldValue As String) As String
+    Private Function RemoveFirstOccurrence(ByVal text As String, ByVal oldValue As String) As String
       ' Start 1 keeps the whole string and count 1 replaces only the first match. The match is
       ' case-sensitive under the default binary compare.
       Return Replace(text, oldValue, "", 1, 1)

@@ -24,7 +24,7 @@ Namespace Common
 #Region "Fields"
 
         Private mTaskSearchWithUpperCasePref As String = Enums.Preferences.taskSearchWithUpper.ToString
-        Private mJoinStatementsForTakKey As List(Of IJoinStatementForTaskKey) = New List(Of IJoinStatementForTaskKey) _
+        Private mJoinStatementsForTaskKey As List(Of IJoinStatementForTaskKey) = New List(Of IJoinStatementForTaskKey) _
             From {
                         New UserQueryTaskKeyFilter(),
                          New StatusQueryTaskKeyFilter(),
@@ -154,13 +154,13 @@ Namespace Common
             ' requested. An explicit sort always wins. Every result must have a SampleId, because
             ' its Value is read.
             If Not aScannedElements Is Nothing AndAlso aScannedElements.Any AndAlso String.IsNullOrEmpty(aOrderBy) Then
-                lMethodsList = lResults.value.OrderBy(Of Decimal)(Function(x) x.SampleId.Value, New BarccodeScanOrderComparer(aScannedElements.ToList)).ToList
+                lMethodsList = lResults.value.OrderBy(Of Decimal)(Function(x) x.SampleId.Value, New BarcodeScanOrderComparer(aScannedElements.ToList)).ToList
                 lResults.value = lMethodsList
             End If
         End Sub
 
         Private Function OrderByScannedElements(Of T As IHasId)(list As List(Of T), scannedElements As List(Of Decimal)) As List(Of T)
-            Return list.OrderBy(Function(x) x.ID.Value, New BarccodeScanOrderComparer(scannedElements)).ToList()
+            Return list.OrderBy(Function(x) x.ID.Value, New BarcodeScanOrderComparer(scannedElements)).ToList()
         End Function
 
         ''' <summary>

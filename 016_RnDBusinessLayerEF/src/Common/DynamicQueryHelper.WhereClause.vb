@@ -40,7 +40,7 @@ Partial Public Class DynamicQueryHelper
             End If
 
             'in case we have an eq operator with an OR condition changes them to IN
-            If lTaskKey.Operator = "eq" And lTaskKey.Value.Contains(",") OrElse mJoinStatementsForTakKey.Any(Function(x) x.FilterProperties.Contains(lTaskKey.ColumnID)) Then
+            If lTaskKey.Operator = "eq" And lTaskKey.Value.Contains(",") OrElse mJoinStatementsForTaskKey.Any(Function(x) x.FilterProperties.Contains(lTaskKey.ColumnID)) Then
                 ' "3,7" becomes two typed values and IN. lValue keeps the last split value, which
                 ' decides the enum check below, and lIsDecimalValue is forced True for the list.
                 Dim lArray() As String = lTaskKey.Value.Split(","c)

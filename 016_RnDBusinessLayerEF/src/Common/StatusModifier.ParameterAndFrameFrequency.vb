@@ -26,7 +26,7 @@ Partial Public Class StatusModifier
   ''' a new version is made.
   ''' </summary>
   Private Class ParameterProfileAssignmentFrequencyHandler
-    Inherits AssignmentFrquencyHandlerBase(Of RndvPp)
+    Inherits AssignmentFrequencyHandlerBase(Of RndvPp)
 
     Public Overrides Sub CopyAssignmentFrequencyData(ByVal aActiveObject As RndvPp, ByVal aHistoricObject As RndvPp)
       ' The active object's links are passed first and the historic object's second.
@@ -40,7 +40,7 @@ Partial Public Class StatusModifier
   ''' Same copy for a parameter definition, held on its RndvPrMt links.
   ''' </summary>
   Private Class ParameterDefinitionAssignmentFrequencyHandler
-    Inherits AssignmentFrquencyHandlerBase(Of RndvPr)
+    Inherits AssignmentFrequencyHandlerBase(Of RndvPr)
 
     Public Sub New()
     End Sub
@@ -56,7 +56,7 @@ Partial Public Class StatusModifier
   ''' Same copy for a frame, held on its RndvFrIp links.
   ''' </summary>
   Private Class FrameAssignmentFrequencyHandler
-    Inherits AssignmentFrquencyHandlerBase(Of RndvFr)
+    Inherits AssignmentFrequencyHandlerBase(Of RndvFr)
 
     Public Sub New()
     End Sub

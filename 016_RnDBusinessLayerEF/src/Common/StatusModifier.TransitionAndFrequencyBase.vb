@@ -63,7 +63,7 @@ Namespace Common
         ''' HandleLinks only fills values on the active version's links and never changes the
         ''' historic links.
         ''' </summary>
-        Private MustInherit Class AssignmentFrquencyHandlerBase(Of T As IStatusChangingConfigurationEntity)
+        Private MustInherit Class AssignmentFrequencyHandlerBase(Of T As IStatusChangingConfigurationEntity)
 
 
             Protected Sub HandleLinks(aLinksFromActiveObject As IEnumerable(Of IHasAssignmentFrequency), aLinksFromHistoricObject As IEnumerable(Of IHasAssignmentFrequency), aWhat As What)
@@ -132,7 +132,7 @@ Namespace Common
         ''' Handles the copying of assignment frequency data from history object to active object for sampletypes.
         ''' </summary>
         Private Class SampleTypeAssignmentFrequencyHandler
-            Inherits AssignmentFrquencyHandlerBase(Of SampleTypeRecord)
+            Inherits AssignmentFrequencyHandlerBase(Of SampleTypeRecord)
 
             Public Sub New(aContext As RnD.Model.EF.RnDConnection)
 
@@ -166,7 +166,7 @@ Namespace Common
         ''' Handles the copying of assignment frequency data from history object to active object for request type.
         ''' </summary>
         Private Class RequestTypeAssignmentFrequencyHandler
-            Inherits AssignmentFrquencyHandlerBase(Of RequestTemplateRecord)
+            Inherits AssignmentFrequencyHandlerBase(Of RequestTemplateRecord)
 
             Public Sub New(aContext As RnD.Model.EF.RnDConnection)
 
