@@ -5,7 +5,6 @@ namespace RnD.Common.Configuration
 {
     public class Configuration21CFR11
     {
-        private static bool mIsEnabled;
         private const string CFRKey = "21CFR11Enabled";
 
         /// <summary>
@@ -19,7 +18,6 @@ namespace RnD.Common.Configuration
             // result.
             bool isEnabled;
             Boolean.TryParse(ConfigurationManager.AppSettings.Get(CFRKey), out isEnabled);
-            mIsEnabled = isEnabled;
 
             return isEnabled;
         }

@@ -85,7 +85,7 @@ namespace RnD.Common.Enums
       var enumValue = (Enum) (((ConstantExpression) ((UnaryExpression) ((MethodCallExpression) arguments[argIndex]).Arguments[0]).Operand).Value);
 
       //replace method to get the description by a compile time constant which has the descriptor as a value
-      arguments[argIndex] = Expression.Constant(((Enum) enumValue).GetDescription());
+      arguments[argIndex] = Expression.Constant(enumValue.GetDescription());
       return arguments;
     }
   }
