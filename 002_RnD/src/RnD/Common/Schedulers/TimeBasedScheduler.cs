@@ -34,8 +34,7 @@ namespace RnD.Common.Schedulers
             if (string.Equals(aFrequencyUnit, FrequencyUnit.Days.GetDescription()))
             {
                 vNextDate = vLastScheduled.AddDays(vIncrement);
-                if (vIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddDays(vIncrement);
@@ -80,8 +79,7 @@ namespace RnD.Common.Schedulers
                 // becomes 0, which is rejected when stepping is needed.
                 var vMonthIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddMonths(vMonthIncrement);
-                if (vMonthIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vMonthIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddMonths(vMonthIncrement);
@@ -124,8 +122,7 @@ namespace RnD.Common.Schedulers
             {
                 var vYearIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddYears(vYearIncrement);
-                if (vYearIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vYearIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 while (vNextDate <= vUtcNow)
                 {
                     vNextDate = vNextDate.AddYears(vYearIncrement);
@@ -161,8 +158,7 @@ namespace RnD.Common.Schedulers
             if (string.Equals(aFrequencyUnit, FrequencyUnit.Days.GetDescription()))
             {
                 vNextDate = vLastScheduled.AddDays(vIncrement);
-                if (vIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
@@ -226,8 +222,7 @@ namespace RnD.Common.Schedulers
             {
                 var vMonthIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddMonths(vMonthIncrement);
-                if (vMonthIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vMonthIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
@@ -279,8 +274,7 @@ namespace RnD.Common.Schedulers
             {
                 var vYearIncrement = decimal.ToInt32(aFrequencyValue);
                 vNextDate = vLastScheduled.AddYears(vYearIncrement);
-                if (vYearIncrement <= 0 && vNextDate <= vUtcNow)
-                    throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
+                RejectIncrementThatNeverPassesNow(vYearIncrement, vNextDate, vUtcNow, aFrequencyValue);
                 if (aWarnGrace == NullableBool.True && aGraceValue.HasValue)
                 {
                     var vGraceEndDate = GetNextGraceEndDate(vNextDate, aGraceUnit, aGraceValue.Value);
@@ -379,6 +373,15 @@ namespace RnD.Common.Schedulers
             var vUpfrontStart = (aWarnUpfront == NullableBool.True && aUpfrontValue.HasValue)? GetNextUpfrontStartDate(aNextDate, aUpfrontUnit, aUpfrontValue.Value) : aNextDate;
             var vGraceEnd = (aWarnGrace == NullableBool.True && aGraceValue.HasValue) ? GetNextGraceEndDate(aNextDate, aGraceUnit, aGraceValue.Value) : aNextDate;
             return vUpfrontStart <= aUtcNow && aUtcNow <= vGraceEnd;
+        }
+
+        /// <summary>
+        /// A zero or negative increment never steps a date that is not after now past it.
+        /// </summary>
+        private static void RejectIncrementThatNeverPassesNow(double aIncrement, DateTimeOffset aNextDate, DateTimeOffset aUtcNow, decimal aFrequencyValue)
+        {
+            if (aIncrement <= 0 && aNextDate <= aUtcNow)
+                throw new BusinessException(string.Format("{0} is not a valid frequency value for a time based scheduler", aFrequencyValue));
         }
 
         /// <summary>
