@@ -269,31 +269,31 @@ Public Class Enquiry
         If aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 1) IsNot Nothing Then
             aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 1).Value = If(aCreationObject.ContextKey1 IsNot Nothing, aCreationObject.ContextKey1, " ")
         Else
-            aCreationObject.ContextKeys.Add(SetEmptyContextKey(1))
+            aCreationObject.ContextKeys.Add(SetEmptyContextKey(1, If(aCreationObject.ContextKey1 IsNot Nothing, aCreationObject.ContextKey1, " ")))
         End If
 
         If aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 2) IsNot Nothing Then
             aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 2).Value = If(aCreationObject.ContextKey2 IsNot Nothing, aCreationObject.ContextKey2, " ")
         Else
-            aCreationObject.ContextKeys.Add(SetEmptyContextKey(2))
+            aCreationObject.ContextKeys.Add(SetEmptyContextKey(2, If(aCreationObject.ContextKey2 IsNot Nothing, aCreationObject.ContextKey2, " ")))
         End If
 
         If aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 3) IsNot Nothing Then
             aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 3).Value = If(aCreationObject.ContextKey3 IsNot Nothing, aCreationObject.ContextKey3, " ")
         Else
-            aCreationObject.ContextKeys.Add(SetEmptyContextKey(3))
+            aCreationObject.ContextKeys.Add(SetEmptyContextKey(3, If(aCreationObject.ContextKey3 IsNot Nothing, aCreationObject.ContextKey3, " ")))
         End If
 
         If aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 4) IsNot Nothing Then
             aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 4).Value = If(aCreationObject.ContextKey4 IsNot Nothing, aCreationObject.ContextKey4, " ")
         Else
-            aCreationObject.ContextKeys.Add(SetEmptyContextKey(4))
+            aCreationObject.ContextKeys.Add(SetEmptyContextKey(4, If(aCreationObject.ContextKey4 IsNot Nothing, aCreationObject.ContextKey4, " ")))
         End If
 
         If aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 5) IsNot Nothing Then
             aCreationObject.ContextKeys.FirstOrDefault(Function(context) context.Sequence = 5).Value = If(aCreationObject.ContextKey5 IsNot Nothing, aCreationObject.ContextKey5, " ")
         Else
-            aCreationObject.ContextKeys.Add(SetEmptyContextKey(5))
+            aCreationObject.ContextKeys.Add(SetEmptyContextKey(5, If(aCreationObject.ContextKey5 IsNot Nothing, aCreationObject.ContextKey5, " ")))
         End If
     End Sub
 
