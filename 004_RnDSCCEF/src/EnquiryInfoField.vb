@@ -110,6 +110,10 @@ Public Class EnquiryInfoField
     ' SingleOrDefault throws when more than one card matches the enquiry and card node.
     Dim lRndvEnIc As RndvEnIc = Session.Context.RndvEnIc.SingleOrDefault(Function(lRndvEnIcs) lRndvEnIcs.EN = aEnquiry AndAlso lRndvEnIcs.ICNODE = aInfoCardNodeNumber)
 
+    If lRndvEnIc Is Nothing Then
+      Return New List(Of InfoFieldFullDTO)().AsQueryable()
+    End If
+
     Return GetInfoFields(lRndvEnIc).AsQueryable()
   End Function
 
