@@ -17,7 +17,7 @@ Public Class EnquiryInfoFieldComponentList
   Friend Sub CreateComponentList(aExistingIi As Model.EF.RndvSpIi, aInfoFielld As Model.EF.RndvEnIi)
     Dim lComponents As IQueryable(Of Model.EF.RndvSpIiComp)
 
-    ' This stays a query: Any and each of the two loops below run it against the database again.
+    ' This stays a query: Any and each of the loops below run it against the database again.
     lComponents = (From x In
                  Session.Context.RndvSpIiComp Where
                    x.SP = aExistingIi.SP AndAlso
@@ -39,25 +39,25 @@ Public Class EnquiryInfoFieldComponentList
       Dim lNewParentComponentUniqueKeys As New Dictionary(Of Nullable(Of Decimal), Nullable(Of Decimal))
 
       For Each vFreezingComp In lComponents
+        lNewParentComponentUniqueKeys.Add(vFreezingComp.UNIQUE_ID, SequenceGenerator.GetSequence(Of Model.EF.RndvEnIiComp)())
+      Next
+
+      For Each vFreezingComp In lComponents
         Dim lNewComponent As Model.EF.RndvEnIiComp
 
         lNewComponent = EnquiryComponentAssembler.Map(vFreezingComp, aInfoFielld)
 
         If lParentComponentUniqueKeys.ContainsKey(vFreezingComp.UNIQUE_ID) Then
-          lNewComponent.UNIQUE_ID = SequenceGenerator.GetSequence(Of Model.EF.RndvEnIiComp)()
+          lNewComponent.UNIQUE_ID = lNewParentComponentUniqueKeys(vFreezingComp.UNIQUE_ID).Value
 
-          ' The parent must have been copied earlier in this loop, or this lookup throws
-          ' KeyNotFoundException. For example, with parent 10 copied as 501, child 11 gets
+          ' Every new id is reserved before this loop, so the parent's new id is found in any
+          ' order. For example, with parent 10 copied as 501, child 11 gets
           ' PARENT_IDENTIFIER 501.
           lNewComponent.PARENT_IDENTIFIER = lNewParentComponentUniqueKeys(lParentComponentUniqueKeys(vFreezingComp.UNIQUE_ID))
-
-          lNewParentComponentUniqueKeys.Add(vFreezingComp.UNIQUE_ID, lNewComponent.UNIQUE_ID)
         Else
-          lNewComponent.UNIQUE_ID = SequenceGenerator.GetSequence(Of Model.EF.RndvEnIiComp)()
-
-          ' Recorded even without a parent, so later children of this component can find its new
-          ' id.
-          lNewParentComponentUniqueKeys.Add(vFreezingComp.UNIQUE_ID, lNewComponent.UNIQUE_ID)
+          ' Reserved before this loop even without a parent, so children of this component can
+          ' find its new id.
+          lNewComponent.UNIQUE_ID = lNewParentComponentUniqueKeys(vFreezingComp.UNIQUE_ID).Value
         End If
 
         lNewComponent.WHAT = RnD.Common.Enums.What.HistoryDown.ToString
