@@ -179,7 +179,7 @@ Public Class EnquiryParameterSpecSet
                 ParameterSpecSetAssembler.Map(lNewSpec, aParent, aItemFromDb)
             End If
         End If
-        EnquiryParameterSpecSetAttributes.Update(If(aNewSpec.Attributes IsNot Nothing, aNewSpec.Attributes.ToList, New List(Of AttributeDTO)), If(aOldSpec.Attributes IsNot Nothing, aOldSpec.Attributes.ToList, New List(Of AttributeDTO)), lItem)
+        EnquiryParameterSpecSetAttributes.Update(If(aNewSpec.Attributes IsNot Nothing, aNewSpec.Attributes.ToList, New List(Of AttributeDTO)), If(lOld.Attributes IsNot Nothing, lOld.Attributes.ToList, New List(Of AttributeDTO)), lItem)
     End Sub
 
 
