@@ -62,7 +62,7 @@ Namespace Extensions
             Dim lScAuForAttribute = aDatabaseContext.RndvScAu.Where(Function(aScAu) aScAu.SC = aSample.ID AndAlso
                                                                           aScAu.AU = aAttributeDefinition.AU)
             Dim lScAuForAttributeLocal = aDatabaseContext.RndvScAu.Local.Where(Function(aScAu) aScAu.SC = aSample.ID AndAlso
-                                                                          aScAu.AU = aAttributeDefinition.AU)
+                                                                          aScAu.AU = aAttributeDefinition.AU).ToList()
 
             If lScAuForAttribute.Any Then
                 ' Marks the stored rows for deletion; they go on the next save.
@@ -90,7 +90,7 @@ Namespace Extensions
                                                                       x.AU = aAttributeDefinition.AU).ToList
             Dim lLocaldbContext = aDatabaseContext.RndvScAu.Local.Where(Function(x) x.SC = aSample.ID AndAlso
                                                                             x.AU = aAttributeDefinition.AU).ToList
-            lLocalScUAs.AddRange(lLocaldbContext)
+            lLocalScUAs.AddRange(lLocaldbContext.Except(lLocalScUAs).ToList())
             Return lLocalScUAs
         End Function
 
