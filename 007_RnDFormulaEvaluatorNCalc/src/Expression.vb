@@ -84,13 +84,15 @@ Public Class Expression
     End Sub
 
     ''' <summary>
-    ''' The host gets a copy of HasResult and Result, not the NCalc args.
+    ''' The host gets a copy of HasResult and Result, not the NCalc args; a result it sets is
+    ''' handed back to NCalc.
     ''' </summary>
     Private Sub ParameterEvaluated(name As String, args As ParameterArgs)
         Dim lParameterArgs As WParameterArgs = New WParameterArgs()
         lParameterArgs.HasResult = args.HasResult
         lParameterArgs.Result = args.Result
         RaiseEvent EvaluateParameter(name, lParameterArgs)
+        If lParameterArgs.HasResult OrElse lParameterArgs.Result IsNot Nothing Then args.Result = lParameterArgs.Result
     End Sub
 
     ''' <summary>
