@@ -34,7 +34,7 @@ Public Class SpecialFunctions
     End Function
 
     Public Shared Function Tanh(ByVal x As Double) As Double
-        Return Sinh(x) / Cosh(x)
+        Return Math.Tanh(x)
     End Function
 
 #End Region
@@ -132,9 +132,9 @@ Public Class SpecialFunctions
                 Loop
             Else
                 Dim tox As Double = (2.0 / ax)
-                ' The division is floating-point, so m works out to n + round(sqrt(40 * n)).
-                ' Example: n = 2 gives 2 + 9 = 11.
-                Dim m As Integer = CInt(2 * ((n + CInt(Math.Sqrt(ACCUR * n))) / 2))
+                ' The division is integer, so m is n + round(sqrt(40 * n)) rounded down to even.
+                ' Example: n = 2 gives 2 + 9 = 11, so m = 10.
+                Dim m As Integer = CInt(2 * ((n + CInt(Math.Sqrt(ACCUR * n))) \ 2))
                 Dim jsum As Boolean = False
                 Dim bjp As Double = 0.0
                 Dim bj As Double = 1.0
