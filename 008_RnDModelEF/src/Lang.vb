@@ -342,7 +342,7 @@ Public Class RndvSpAuLang
 
     '===  Unique Key
     <EntityKey(1)> Public Property SP() As Decimal
-    Public Property SP_VERSION() As Decimal
+    <EntityKey(2)> Public Property SP_VERSION() As Decimal
     <EntityKey(3)> Public Property AU() As Decimal
 
     <EntityKey(4)> Public Property AUSEQ() As Decimal
