@@ -223,7 +223,7 @@ Partial Public Class RnDConnection
   ''' <summary>
   ''' Drawn once per instance when it is constructed.
   ''' </summary>
-  Public ConnectionID As Integer = New Random().Next()
+  Public ConnectionID As Integer = New Random(Guid.NewGuid().GetHashCode()).Next()
 #End Region
 
   Friend Property UseDataLanguagePref As NullableBool
@@ -299,10 +299,6 @@ Partial Public Class RnDConnection
       ' This is reached only when the save did not throw, so audit rows and access-right clearing
       ' follow a completed save.
       ExecutePostSaveOperations(aSkipAccessRights)
-    Catch ex As DbEntityValidationException
-      ' The original exception is kept as the inner exception. This catch is checked before the
-      ' general one below.
-      Throw New Exception("Entity validation failed", ex)
     Catch ex As Exception
       ' Rollback happens only when the caller passed its transaction. The exception is rethrown
       ' afterwards, and the caller still owns the transaction object.
@@ -319,7 +315,7 @@ Partial Public Class RnDConnection
             lStringBuilder.AppendLine()
           Next
         Next
-        Throw New DbEntityValidationException("Entity Validation Failed - errors follow:" & vbLf & lStringBuilder.ToString(), lValidationException)
+        Throw New DbEntityValidationException("Entity Validation Failed - errors follow:" & vbLf & lStringBuilder.ToString(), lValidationException.EntityValidationErrors, lValidationException)
       End If
       Throw
     Finally
