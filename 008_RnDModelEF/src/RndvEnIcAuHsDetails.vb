@@ -15,23 +15,27 @@ Public Class RndvEnIcAuHsDetails
 
     ''' <summary>Gets or sets the ID of the containing folder.</summary>
     ''' <returns></returns>
+    <Attributes.EntityKey(2)>
     Public Property IC As Decimal
 
     ''' <summary>
-    ''' Unlike RndvEnIcHsDetails, ICNODE carries no EntityKey here, so EN is the only key part this
-    ''' class declares.
+    ''' As in RndvEnIcHsDetails, IC and ICNODE carry an EntityKey here, so EN is not the only key
+    ''' part this class declares.
     ''' </summary>
+    <Attributes.EntityKey(3)>
     Public Property ICNODE As Decimal
 
 	''' <summary>
-	''' AU is an ordinary column and is not part of the key.
+	''' AU is part of the key.
 	''' </summary>
+	<Attributes.EntityKey(4)>
 	Public Property AU As Decimal
 
 	''' <summary>
-	''' AUSEQ is not a key part either, so rows sharing one EN are not told apart by any key this
+	''' AUSEQ is a key part as well, so rows sharing one EN are told apart by the key this
 	''' class declares.
 	''' </summary>
+	<Attributes.EntityKey(5)>
 	Public Property AUSEQ As Decimal
 
 	''' <summary>Gets or sets the ID of the log holding this detail.</summary>
