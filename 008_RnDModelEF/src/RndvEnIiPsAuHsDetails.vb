@@ -23,18 +23,24 @@ Public Class RndvEnIiPsAuHsDetails
 
 
     ''' <summary>
-    ''' IC through AUSEQ carry no EntityKey attribute, so EN alone is the declared key.
+    ''' IC through AUSEQ carry EntityKey attributes, so together with EN they form the declared key.
     ''' </summary>
+    <EntityKey(2)>
     Public Property IC As Decimal
 
+    <EntityKey(3)>
     Public Property ICNODE As Decimal
 
+    <EntityKey(4)>
     Public Property IINODE As Decimal
 
+    <EntityKey(5)>
     Public Property PR_SEQ As Decimal
 
+    <EntityKey(6)>
     Public Property AU As Decimal
 
+    <EntityKey(7)>
     Public Property AUSEQ As Decimal
 
     Public Property TR_SEQ As Decimal Implements IExtendedAuditEntity.TR_SEQ
