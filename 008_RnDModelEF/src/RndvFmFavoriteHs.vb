@@ -26,8 +26,8 @@ Public Class RndvFmFavoriteHs
 	Public Property EV_SEQ As Decimal Implements IStandardAuditEntity.EV_SEQ
 	Public Property DETAILS As String Implements IStandardAuditEntity.DETAILS
 	''' <summary>
-	''' This is not part of IStandardAuditEntity, so code that handles entries through that
-	''' interface never reads it. Nothing is allowed.
+	''' This is part of IStandardAuditEntity, so code that handles entries through that
+	''' interface can read it. Nothing is allowed.
 	''' </summary>
 	Public Property LANG_ID As System.Nullable(Of Decimal) Implements IStandardAuditEntity.LANG_ID
 
