@@ -106,6 +106,7 @@ Public Class RndvIpIe
     <EntityKey(1)>
     Public Property IP As Decimal
 
+    <EntityKey(2)>
     Public Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
 
     <EntityKey(3)>
