@@ -113,10 +113,11 @@ Partial Public Class RndvIpIePsAu
     <Attributes.EntityKey(5)>
     Public Property IE_SEQ As Decimal
     ''' <summary>
-    ''' PR_SEQ is key position 6 here; positions 4 and 7 carry no mark.
+    ''' PR_SEQ is key position 6 here; position 4 carries no mark.
     ''' </summary>
     <Attributes.EntityKey(6)>
     Public Property PR_SEQ As Decimal
+    <Attributes.EntityKey(7)>
     Public Property AU As Decimal Implements IAttributeEntity.AU
     Public Property AU_VERSION As Decimal Implements IAttributeEntityBase.AU_VERSION
     <Attributes.EntityKey(8)>
