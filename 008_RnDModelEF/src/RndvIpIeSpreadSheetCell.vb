@@ -24,15 +24,15 @@ Public Class RndvIpIeSpreadSheetCell
     End Sub
 
     ''' <summary>
-    ''' The key positions here are 1, 2 and 5. The details row instead numbers all six ids from
+    ''' The key positions here are 1, 2, 5, 6, 7 and 8. The details row instead numbers all six ids from
     ''' 1 to 6.
     ''' </summary>
     <EntityKey(1)> Public Property IP As Decimal
     <EntityKey(2)> Public Property VERSION As Decimal
     <EntityKey(5)> Public Property SS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).SS_ID
-    Public Property WS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).WS_ID
-    Public Property ROW_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).ROW_ID
-    Public Property ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).ID
+    <EntityKey(6)> Public Property WS_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).WS_ID
+    <EntityKey(7)> Public Property ROW_ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).ROW_ID
+    <EntityKey(8)> Public Property ID As Decimal Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).ID
 
     Public Property BACKGROUND As String Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).BACKGROUND
     Public Property BOLD As String Implements ISpreadSheetCell(Of RndvSpreadSheetCoRow).BOLD
