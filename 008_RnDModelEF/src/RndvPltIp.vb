@@ -79,11 +79,12 @@ Public Class RndvPltIp
         Me.RndvPltIpLang.Add(aLangEntity)
     End Sub
     ''' <summary>
-    ''' Keys here are numbered 1, 3 and 5. VERSION and IP_VERSION carry no EntityKey, while in
+    ''' Keys here are numbered 1, 2, 3 and 5. IP_VERSION carries no EntityKey, and as in
     ''' RndvPltIpAu VERSION takes position 2.
     ''' </summary>
     <EntityKey(1)>
     Public Property PT() As Decimal
+    <EntityKey(2)>
     Public Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
     <EntityKey(3)>
     Public Property IP() As Decimal
