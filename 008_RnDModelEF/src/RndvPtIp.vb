@@ -178,7 +178,6 @@ Public Class RndvPtIp
         End Set
     End Property
 
-    <Global.RnD.Model.EF.Attributes.EntityKey(12)>
     Public Property FREQ_VAL As Decimal
         Get
             Return _FREQ_VAL
@@ -232,7 +231,6 @@ Public Class RndvPtIp
         End Set
     End Property
 
-    <Global.RnD.Model.EF.Attributes.EntityKey(17)>
     Public Property LAST_CNT As Decimal
         Get
             Return _LAST_CNT
