@@ -69,7 +69,7 @@ Public Class RndvWtAuLang
         End Get
 
         Set(value As String)
-            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_LANG) Then mWHAT = value
+            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_AU_LANG) Then mWHAT = value
         End Set
     End Property
 
