@@ -62,13 +62,15 @@ Partial Public Class RndvSpIiPpsgCell
     End Property
 
     Private Property VALUE_S_COMPUTED_TEMP As String
+    Private mVALUE_S_SET As Boolean
     <IgnoreTrack>
     Public Property VALUE_S As String Implements IHasLocalizableValue.VALUE, IPPSGCellEntityWithAttributes.VALUE_S, IPPSGCellEntity.VALUE_S
         Get
             ' With a delegate set, this returns the value last set through VALUE_S, or the
-            ' VALUE_S_COMPUTED copy taken at construction, rather than VALUE_S_MAIN.
+            ' stored VALUE_S_COMPUTED, rather than VALUE_S_MAIN.
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
-                Return VALUE_S_COMPUTED_TEMP
+                If mVALUE_S_SET Then Return VALUE_S_COMPUTED_TEMP
+                Return VALUE_S_COMPUTED
             End If
             Return VALUE_S_MAIN
         End Get
@@ -80,6 +82,7 @@ Partial Public Class RndvSpIiPpsgCell
             VALUE_S_MAIN = value
 
             VALUE_S_COMPUTED_TEMP = value
+            mVALUE_S_SET = True
         End Set
     End Property
 
