@@ -252,7 +252,10 @@ Public Class FormulaWorkbench
         ' saved.
         If lBomHeader Is Nothing AndAlso lMaterials.Count > 0 Then
             'Get BomHeader of a Sp from the request or create default one
-            Dim lMaterial As FormulationMaterialDTO = lMaterials.First(Function(x) x.Level = 0)
+            Dim lMaterial As FormulationMaterialDTO = lMaterials.FirstOrDefault(Function(x) x.Level = 0)
+            If lMaterial Is Nothing Then
+                Throw New BusinessException($"Cannot find root material of Formula Workbench with id {aRequestId}")
+            End If
             If lMaterial.Specification > 0 Then
                 Dim lSp = Session.Context.RndvSp.FindFast(Session.Context, lMaterial.Specification, lMaterial.SpecificationVersion)
                 lBomHeader = FormulationMaterials.GetFormulationBomHeader(aRequestId, FormulationMaterials.TryGetBomHeaderForSpec(lSp, Nothing))
