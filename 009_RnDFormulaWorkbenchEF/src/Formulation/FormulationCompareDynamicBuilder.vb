@@ -71,8 +71,13 @@ Namespace Formulation
         ''' materials and "s" for the joined entity.
         ''' </summary>
         Private Sub BuildSelectClause(ByRef lSelect As StringBuilder, aValueField As String, aNavigationPropertyEntity As String)
-            lSelect.AppendFormat("SELECT r.{0}, r.{1}, r.{2}, r.{3}, r.{4}, r.{5}, r.{6}, {7}.{8} ",
-                                 Request, MaterialUniqueId, MaterialParent, MaterialLevel, MaterialOrder, MaterialValue, MaterialDescription, aNavigationPropertyEntity, aValueField)
+            ' When the value column is already one of the r columns, it is projected only once.
+            Dim lValueColumn As String = String.Format(", {0}.{1}", aNavigationPropertyEntity, aValueField)
+            If aNavigationPropertyEntity = "r" AndAlso (String.Equals(aValueField, MaterialValue, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(aValueField, MaterialDescription, StringComparison.OrdinalIgnoreCase)) Then
+                lValueColumn = String.Empty
+            End If
+            lSelect.AppendFormat("SELECT r.{0}, r.{1}, r.{2}, r.{3}, r.{4}, r.{5}, r.{6}{7} ",
+                                 Request, MaterialUniqueId, MaterialParent, MaterialLevel, MaterialOrder, MaterialValue, MaterialDescription, lValueColumn)
         End Sub
 
         ''' <summary>
