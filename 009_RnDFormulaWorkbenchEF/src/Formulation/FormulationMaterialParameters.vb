@@ -46,9 +46,9 @@ Namespace Formulation
 
             'PLEASE NOTE THAT Child materials don’t have in the FWB tree their related parameters, thus no additional management related to parameters is required here   
             For Each lParameterDTO In aMaterialDTO.Parameters
-                ' A DTO matches a row by material, request, parameter ID and parameter version,
+                ' A DTO matches a row by material, request, parameter ID, parameter version and header,
                 ' and the first match wins.
-                Dim lParameterFromDb As RndvFmPs = lAddedParameters.FirstOrDefault(Function(x) x.MAT = lParameterDTO.MaterialUniqueID AndAlso x.RQ = lParameterDTO.Request AndAlso x.PR = lParameterDTO.ParameterID AndAlso x.PR_VERSION = lParameterDTO.ParameterVersion)
+                Dim lParameterFromDb As RndvFmPs = lAddedParameters.FirstOrDefault(Function(x) x.MAT = lParameterDTO.MaterialUniqueID AndAlso x.RQ = lParameterDTO.Request AndAlso x.PR = lParameterDTO.ParameterID AndAlso x.PR_VERSION = lParameterDTO.ParameterVersion AndAlso x.HEADER = lParameterDTO.Header)
 
                 If lParameterFromDb IsNot Nothing Then
                     Update(lParameterFromDb, lParameterDTO)
