@@ -29,7 +29,7 @@ Namespace Formulation
                Not Equals(aMaterialFromDb.ORDER, aMaterialDTO.Order) OrElse
                Not Equals(aMaterialFromDb.LEVEL, aMaterialDTO.Level) OrElse
                Not Equals(aMaterialFromDb.DESCRIPTION, aMaterialDTO.Description) OrElse
-               Not Equals(aMaterialFromDb.UNIT, aMaterialDTO.Unit) OrElse
+               Not Equals(aMaterialFromDb.UNIT, UnitPropertyHandler.GetUnitMainProperty(aMaterialDTO.Unit)) OrElse
                Not Equals(aMaterialFromDb.IS_MAKEUP, aMaterialDTO.IsMakeUp) Then
 
                 'formulation version want to be changed
