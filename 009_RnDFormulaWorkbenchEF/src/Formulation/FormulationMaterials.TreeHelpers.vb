@@ -31,8 +31,9 @@ Partial Public Class FormulationMaterials
         SetLevelForMaterialHierarchy(aLevelMaterial, aParentMaterial.Level + 1)
         aLevelMaterial.Request = aParentMaterial.Request
 
+        Dim lRemovedBefore = aParentMaterial.Children.Take(lMaterialIndex).Count(Function(material) aToRemove.Contains(material.MaterialUniqueID))
         aParentMaterial.Children.RemoveAll(Function(material) aToRemove.Contains(material.MaterialUniqueID))
-        aParentMaterial.Children.Insert(lMaterialIndex, aLevelMaterial)
+        aParentMaterial.Children.Insert(lMaterialIndex - lRemovedBefore, aLevelMaterial)
 
         Dim lOrder = 0
         For Each lMaterial In aParentMaterial.Children
