@@ -276,6 +276,10 @@ Namespace Formulation
         Public Function CreateMaterial(ByVal aRequest As RequestFullDTO, ByVal aSpecificationId As Decimal, ByVal aSpecVersion As Decimal, ByVal aBomHeader As BillOfMaterialHeaderDTO,
                                        Optional ByVal aParentMaterialId As Decimal = -1) As FormulationMaterialDTO Implements IFormulationMaterials.CreateMaterial
 
+            If aRequest.FormulaWorkbench Is Nothing Then
+                aRequest.FormulaWorkbench = New FormulaWorkbenchDTO
+            End If
+
             Dim specAdByBoMHeader As BillOfMaterialHeaderDTO = aBomHeader
             Dim spec = GetSpecification(aSpecificationId, aSpecVersion)
             If specAdByBoMHeader Is Nothing Then
@@ -374,7 +378,7 @@ Namespace Formulation
 
             ' A base quantity on the key overrides the quantity the explosion computed for the
             ' root.
-            If aBillOfMaterialKey IsNot Nothing AndAlso aBillOfMaterialKey.BaseQuantity.HasValue Then
+            If billOfMaterialExplosion IsNot Nothing AndAlso aBillOfMaterialKey IsNot Nothing AndAlso aBillOfMaterialKey.BaseQuantity.HasValue Then
                 If aBillOfMaterialKey.BaseQuantity.HasValue Then
                     billOfMaterialExplosion.Quantity = aBillOfMaterialKey.BaseQuantity.Value
                 End If
@@ -424,7 +428,7 @@ Namespace Formulation
             Dim billOfMaterialExplosion As RnD.BusinessLayer.Interfaces.Model.BillOfMaterialExplosionItemDTO = Me.BillOfMaterialExplosion.Explode(aBillOfMaterialKey, quantityCalculationStrategy, False)
 
             ' A base quantity on the key replaces the root quantity from the explosion.
-            If aBillOfMaterialKey IsNot Nothing Then
+            If aBillOfMaterialKey IsNot Nothing AndAlso billOfMaterialExplosion IsNot Nothing Then
                 If aBillOfMaterialKey.BaseQuantity.HasValue Then
                     If aBillOfMaterialKey.BaseQuantity.HasValue Then
                         billOfMaterialExplosion.Quantity = aBillOfMaterialKey.BaseQuantity.Value
