@@ -139,9 +139,9 @@ Namespace Formulation
 			}
 			' GetProblemConstraintsData lowercases the objective text, so only lowercase values
 			' are compared.
-			If Me.ConstraintData.ObjectiveType.Equals("minimize") Then
+			If "minimize".Equals(Me.ConstraintData.ObjectiveType) Then
 				ProblemData.Objective = LorriVioSolverObjective.Minimize
-			ElseIf Me.ConstraintData.ObjectiveType.Equals("maximize") Then
+			ElseIf "maximize".Equals(Me.ConstraintData.ObjectiveType) Then
 				ProblemData.Objective = LorriVioSolverObjective.Maximize
 			End If
 
@@ -459,7 +459,7 @@ Namespace Formulation
 		End Sub
 
 		Private Function GetSolverConfigurationParameters(aSolverConfigurationName As String) As List(Of LorriVioSolverParameter)
-			Dim SolverConfiguration As SolverConfigurationElement = SolverConfigurations(aSolverConfigurationName)
+			Dim SolverConfiguration As SolverConfigurationElement = If(SolverConfigurations Is Nothing, Nothing, SolverConfigurations(aSolverConfigurationName))
 
 			If SolverConfiguration IsNot Nothing AndAlso SolverConfiguration.SolverParameters IsNot Nothing Then
 				Dim Parameters As New List(Of LorriVioSolverParameter)
