@@ -282,7 +282,7 @@ Public Class FormulationAssignedLayouts
                 ' Details are written only when the new layout has any. An empty list leaves
                 ' stored details as they are.
                 If lNewFormulationLayoutGrid.FormulationGridLayoutDetails.Count() > 0 Then
-                    AddOrUpdate(lNewFormulationLayoutGrid.FormulationGridLayoutDetails.ToList(), lOldFormulationLayoutGrid.FormulationGridLayoutDetails.ToList(), aNewRequestId)
+                    AddOrUpdate(lNewFormulationLayoutGrid.FormulationGridLayoutDetails.ToList(), If(lOldFormulationLayoutGrid IsNot Nothing, lOldFormulationLayoutGrid.FormulationGridLayoutDetails.ToList(), New List(Of FormulationLayoutDetailDTO)()), aNewRequestId)
                 End If
             End If
         Next
