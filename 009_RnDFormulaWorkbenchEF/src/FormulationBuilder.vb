@@ -352,8 +352,8 @@ Public Class FormulationBuilder
 		End If
 
 		Dim lResultList As New List(Of FormulationBuilderRowDTO) From {aMaterial}
-		LoadAllData(lResultList)
 		PopulateCells(aMaterial.parentId, aMaterial, Nothing, New List(Of FormulationBuilderRowDTO) From {aParent}, aFormulations, aIsLoadAsSpec)
+		LoadAllData(lResultList)
 
 		Dim lRoot = lResultList.First()
 		If aIsLoadAsSpec Then
@@ -439,13 +439,13 @@ Public Class FormulationBuilder
 		' 10 return the 21st to 30th matching sheets.
 		Dim lFilter = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()
 		'Order by descending first, then apply the contains filter, paging is done on the filtered result.
-		Dim lFormulationBuilderSheets = (From i In Session.Context.RndvFbSheet
+		Dim lFilteredSheets = (From i In Session.Context.RndvFbSheet
 										 Order By i.CREATED_ON Descending).Select(RnD.BusinessLayer.EF.Common.CustomMapper.RndvFbSheet_Dto).
-										 Where(Function(x) x.ShortDescription.ToLower().Contains(lFilter) OrElse x.Description.ToLower().Contains(lFilter)).
-										 Skip(aSkip).Take(aTake).ToList()
+										 Where(Function(x) x.ShortDescription.ToLower().Contains(lFilter) OrElse x.Description.ToLower().Contains(lFilter))
+		Dim lFormulationBuilderSheets = lFilteredSheets.Skip(aSkip).Take(aTake).ToList()
 		Return New FormulationBuilderData With {
 				.sheets = lFormulationBuilderSheets,
-				.count = GetFormulationBuilderSheetsCount()
+				.count = lFilteredSheets.Count()
 		}
 
 	End Function
@@ -666,6 +666,8 @@ Public Class FormulationBuilder
 	End Sub
 
 	Private Sub UpdateBuilderSheet(aFormulationBuilderSaveData As FormulationBuilderSaveDTO, aSheet As RndvFbSheet)
+		aSheet.DESCRIPTION = aFormulationBuilderSaveData.Description
+		aSheet.SHORT_DESC = aFormulationBuilderSaveData.ShortDescription
 		Dim lFormulations = aSheet.RndvFbSheetColumn.ToList()
 		UpdateFormulations(aFormulationBuilderSaveData.Formulations, lFormulations)
 	End Sub
