@@ -205,7 +205,7 @@ Public Class FormulationBuilderQuantityCalculations
                ' If only root material remained clear all values
                If RemainedOnlyRootMaterial(lCells) Then
                    lReturn.Results.Add(New Tuple(Of Decimal, IEnumerable(Of CalculationsResult))(lCurrentFormulationIndex, lCells))
-                   Return lReturn
+                   Continue For
                End If
 
                Dim lParent = lCells.First(Function(x) x.MaterialUniqueId = aRemovedMaterial.Cells(lCurrentFormulationIndex).ParentUniqueId)
@@ -425,7 +425,7 @@ Public Class FormulationBuilderQuantityCalculations
            End If
 
            For Each lChild In aMaterial.Children
-               If IsRolledupRelative100(lChild) Then
+               If lChild.Children.Count > 0 AndAlso Not IsRolledupRelative100(lChild) Then
                    Return False
                End If
            Next
