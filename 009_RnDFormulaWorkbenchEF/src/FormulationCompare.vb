@@ -207,8 +207,11 @@ Public Class FormulationCompare
         Dim lResultedList As New List(Of FormulationCompareDTO)
         ' ColumnType has the form "<type>@<key>". The key is prefixed to name the value field
         ' read for the column. A ComponentQuantity column keyed "12_X" gives "Quantity_12".
-        ' Column types not listed here produce no entry. Requires a GridLayout layout assigned
-        ' to the formulation.
+        ' Column types not listed here produce no entry. Without a GridLayout layout assigned
+        ' to the formulation the list is empty.
+        If lActiveLayout Is Nothing Then
+            Return lResultedList.AsEnumerable
+        End If
         For Each lLayoutAttr In lActiveLayout.FormulationGridLayoutDetails
             Dim lColumnType() As String = lLayoutAttr.ColumnType.Split("@")
             Dim lColumnttype = lColumnType(0)
@@ -319,8 +322,8 @@ Public Class FormulationCompare
             lIndex += 1
         Next
         ' With no comparable favourites a single placeholder row is returned, naming the first
-        ' formulation in the requested order.
-        If lInnerData.Rows.Count = 0 Then
+        ' formulation found in the requested order. With none found, Rows stays empty.
+        If lInnerData.Rows.Count = 0 AndAlso Not lRndvRqs Is Nothing Then
             Dim lFavoriteRow As MaterialFavoriteCompareRowDTO = CreateDefaultFavoriteRow(String.Format("[{0}] {1}", lOrderedRqs.First.RQ_VALUE, lOrderedRqs.First.DESCRIPTION), aFormulations.Count)
             lInnerData.Rows.Add(lFavoriteRow)
         End If
@@ -494,8 +497,8 @@ Public Class FormulationCompare
                             lStartingParentRow.Material = "Grouped Materials"
                         End If
                     Next
+                    lStartingParentRow.Grouping = lGroupingItem.GroupingId
                 End If
-                lStartingParentRow.Grouping = lGroupingItem.GroupingId
             Next
         End If
     End Sub
