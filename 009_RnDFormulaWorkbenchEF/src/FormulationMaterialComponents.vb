@@ -210,6 +210,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
 
                 'Actual deletion of component
                 aMaterialFromDb.RndvFmComp.Remove(lComponentDeleted)
+                If lComponentsNotSyncedWithDB.Contains(lComponentDeleted) Then Session.Context.Entry(lComponentDeleted).State = EntityState.Detached
             Next
         End If
     End Sub
@@ -251,6 +252,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                                                             .IINODE = If(aComponentDTO.InfoFieldNode <> 0, aComponentDTO.InfoFieldNode, aInfoFieldNodeNumber), _
                                                             .SHORT_DESCRIPTION = aComponentDTO.ShortDescription, _
                                                             .QUANTITY = aComponentDTO.Quantity, _
+                                                            .STRING_QUANTITY = aComponentDTO.StringQuantity, _
                                                             .ORDER_NUMBER = aComponentDTO.OrderNumber, _
                                                             .PARENT_IDENTIFIER = aComponentDTO.ParentIdentifier, _
                                                             .LOG_HS = aComponentDTO.LogHistory, _
@@ -322,6 +324,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
             For Each lRolledupComponentDeleted As RndvFmRolledupComp In lRolledupComponentsFromDb
                 'Actual deletion of rolledup component
                 aMaterialFromDb.RndvFmRolledupComp.Remove(lRolledupComponentDeleted)
+                If lComponentsNotSyncedWithDB.Contains(lRolledupComponentDeleted) Then Session.Context.Entry(lRolledupComponentDeleted).State = EntityState.Detached
             Next
         End If
     End Sub
