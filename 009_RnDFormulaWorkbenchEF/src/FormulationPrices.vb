@@ -469,7 +469,11 @@ Partial Public Class FormulationPrices
         End If
 
         For Each lDeleted In lDeletedPrices
-            aMaterialFromDb.RndvFmMatPrice.Remove(lDeleted)
+            If lModifiedFromUiPrices.Contains(lDeleted) Then
+                Session.Context.RndvFmMatPrice.Remove(lDeleted)
+            Else
+                aMaterialFromDb.RndvFmMatPrice.Remove(lDeleted)
+            End If
         Next
 
     End Sub
