@@ -55,7 +55,7 @@ Public Class FwbCalculationsHelper
             For Each lChild In aMaterial.Children
                 ' Every material visited gives exactly one quantity entry, even when its
                 ' quantities are empty.
-                lResults.AddRange(GetResultsForMaterial(lChild))
+                lResults.AddRange(GetResultsForMaterial(lChild, aSkipForMaterials))
             Next
         End If
 
@@ -89,7 +89,7 @@ Public Class FwbCalculationsHelper
 
         If aMaterial.Children IsNot Nothing AndAlso aMaterial.Children.Any Then
             For Each lChild In aMaterial.Children
-                lResults.AddRange(GetResultsForCalculatedParameters(lChild))
+                lResults.AddRange(GetResultsForCalculatedParameters(lChild, aSkipForMaterials))
             Next
         End If
 
@@ -126,7 +126,7 @@ Public Class FwbCalculationsHelper
 
         If aMaterial.Children IsNot Nothing AndAlso aMaterial.Children.Any Then
             For Each lChild In aMaterial.Children
-                lResults.AddRange(GetResultsForParameters(lChild))
+                lResults.AddRange(GetResultsForParameters(lChild, aSkipForMaterials))
             Next
         End If
 
@@ -165,7 +165,7 @@ Public Class FwbCalculationsHelper
 
         If aMaterial.Children IsNot Nothing AndAlso aMaterial.Children.Any Then
             For Each lChild In aMaterial.Children
-                lResults.AddRange(GetResultsForPrices(lChild))
+                lResults.AddRange(GetResultsForPrices(lChild, aSkipForMaterials))
             Next
         End If
 
@@ -256,8 +256,8 @@ Public Class FwbCalculationsHelper
         'go recursively
         If aMaterial.Children IsNot Nothing AndAlso aMaterial.Children.Any Then
             For Each lChild In aMaterial.Children
-                ' Unlike the other result walks, this one passes both the reference list and the
-                ' skip list on to each child.
+                ' Like the other result walks, this one passes the skip list on to each child,
+                ' and it also passes the reference list.
                 lResults.AddRange(GetResultsForRolledupComponents(lChild, aReferenceRolledupComponentsList, aSkipForMaterials))
             Next
         End If
