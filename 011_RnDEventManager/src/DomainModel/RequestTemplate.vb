@@ -6,7 +6,7 @@ Imports RnD.Model.EF
 
 Namespace DomainModel
     Public Class RequestTemplate
-        Inherits GenericDomainObject(Of Model.EF.RndvSt)
+        Inherits GenericDomainObject(Of Model.EF.RndvRt)
 
         Public Sub New(aSession As ISession(Of RnDConnection), aRequestTemplate As RndvRt)
             MyBase.New(aSession, aRequestTemplate)
