@@ -11,7 +11,7 @@ Namespace DomainModel
     ''' changes.
     ''' </summary>
     Public Class Workspace
-        Inherits GenericDomainObject(Of RndvPp)
+        Inherits GenericDomainObject(Of RndvWp)
 
 
         Public Sub New(aSession As ISession(Of RnDConnection), aWorkspace As RndvWp)
