@@ -137,7 +137,7 @@ Namespace EventHandler
                         End If
 
                         'calculate new parameter position and add them to the save list
-                        For Each lParameterStub In lParameterDefinitions
+                        For Each lParameterStub In lParameterDefinitionsToSave
                             Dim lPosition = CalculatePosition(lSampleParameterHeaders, lParameterStub)
                             ' CalculatePosition for parameters can return a position taken from
                             ' the profile definition, and that can be larger than the list, e.g.
@@ -199,7 +199,7 @@ Namespace EventHandler
                             End If
 
 
-                            For Each lMethodStub In lMethodDefinitions
+                            For Each lMethodStub In lMethodDefinitionsToSave
                                 ' All three CalculatePosition overloads return 0 to Count here, so
                                 ' no bounds check is needed.
                                 lSampleMethodHeaders.Insert(CalculatePosition(lSampleMethodHeaders, lMethodStub, mEvent.ObjectId), lMethodStub)
