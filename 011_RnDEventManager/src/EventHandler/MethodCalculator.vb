@@ -51,32 +51,35 @@ Namespace EventHandler
 
             Dim lDisableAuthorizationCheck = Session.DisableAuthorizationCheck
             Session.DisableAuthorizationCheck = True
-            ' The helper must return an IParameter, otherwise a BusinessException is thrown before
-            ' any calculation runs.
-            Dim lParameter = TryCast(CustomizationHelper.GetCustomizationObject(aMethod.Parameter.OriginalEntity), RnD.Model.IParameter)
-            If lParameter Is Nothing Then Throw New RnD.Common.Exceptions.BusinessException("The object received as an argument is not a parameter!")
+            Try
+                ' The helper must return an IParameter, otherwise a BusinessException is thrown
+                ' before any calculation runs.
+                Dim lParameter = TryCast(CustomizationHelper.GetCustomizationObject(aMethod.Parameter.OriginalEntity), RnD.Model.IParameter)
+                If lParameter Is Nothing Then Throw New RnD.Common.Exceptions.BusinessException("The object received as an argument is not a parameter!")
 
-            ' A CALC_METHOD value not listed here leaves the parameter untouched.
-            Select Case aMethod.Parameter.Entity.CALC_METHOD
+                ' A CALC_METHOD value not listed here leaves the parameter untouched.
+                Select Case aMethod.Parameter.Entity.CALC_METHOD
 
-                Case CalculationMethod.A
-                    CalculateAverage(aMethod, lParameter)
+                    Case CalculationMethod.A
+                        CalculateAverage(aMethod, lParameter)
 
-                Case CalculationMethod.C
-                    CalculateCustomFunction(aMethod, lParameter)
+                    Case CalculationMethod.C
+                        CalculateCustomFunction(aMethod, lParameter)
 
-                Case CalculationMethod.F
-                    CalculateFirstExecuted(aMethod, lParameter)
+                    Case CalculationMethod.F
+                        CalculateFirstExecuted(aMethod, lParameter)
 
-                Case CalculationMethod.L
-                    CalculateLastExecuted(aMethod, lParameter)
+                    Case CalculationMethod.L
+                        CalculateLastExecuted(aMethod, lParameter)
 
-                Case CalculationMethod.N
-                    NoCalculation(aMethod, lParameter)
+                    Case CalculationMethod.N
+                        NoCalculation(aMethod, lParameter)
 
-            End Select
+                End Select
 
-            Session.DisableAuthorizationCheck = lDisableAuthorizationCheck
+            Finally
+                Session.DisableAuthorizationCheck = lDisableAuthorizationCheck
+            End Try
 
         End Sub
 
@@ -259,7 +262,7 @@ Namespace EventHandler
                     aCustomizationParameter.ExecutionEndDate = TimeZone.ClientTimeZoneNow
                     ' Without a result on the selected method, nothing is saved and the lifecycle
                     ' is not evaluated, although the end date is already set.
-                    If lLastExecutedMethod.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(lLastExecutedMethod.Entity.VALUE_S) Then
+                    If lLastExecutedMethod IsNot Nothing AndAlso (lLastExecutedMethod.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(lLastExecutedMethod.Entity.VALUE_S)) Then
 
                         Dim lConvertedValue As New ConvertResult
                         lConvertedValue.DecimalValue = lLastExecutedMethod.Entity.VALUE_F
@@ -313,7 +316,7 @@ Namespace EventHandler
             If Not lCalculate Then Return
 
             Dim lFirstExecutedMethod = aMethod.Parameter.Methods.Where(Function(x) x.Entity.EXEC_END_DATE.HasValue AndAlso x.Entity.SS.Value <> DBConstants.CANCELED_SS).OrderBy(Function(x) x.Entity.EXEC_END_DATE).FirstOrDefault
-            If lFirstExecutedMethod.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(lFirstExecutedMethod.Entity.VALUE_S) Then
+            If lFirstExecutedMethod IsNot Nothing AndAlso (lFirstExecutedMethod.Entity.VALUE_F.HasValue OrElse Not String.IsNullOrEmpty(lFirstExecutedMethod.Entity.VALUE_S)) Then
 
                 Dim lConvertedValue As New ConvertResult
                 lConvertedValue.DecimalValue = lFirstExecutedMethod.Entity.VALUE_F
