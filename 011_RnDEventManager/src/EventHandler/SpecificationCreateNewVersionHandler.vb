@@ -20,7 +20,7 @@ Namespace EventHandler
         Implements IEventHandler
 
         Private mEvent As EventData
-        Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(EventManager.EventHandler.SpecificationFrameRefreshHandler))
+        Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(SpecificationCreateNewVersionHandler))
 
         Public Sub New(ByVal aSession As BusinessLayer.EF.Interfaces.ISession(Of RnDConnection), ByVal aEvent As EventData)
             MyBase.New(aSession)
@@ -59,6 +59,7 @@ Namespace EventHandler
             Catch ex As Exception
                 ' The exception is not rethrown. The browser gets the failure key with the same
                 ' arguments as on success.
+                sLogger.Error("SpecificationCreateNewVersionHandler: creating a new version of spec with id " & spec.SP.ToString & " failed.", ex)
                 SendMessage(spec, FailedMessage, NotificationType.Error)
             End Try
 
