@@ -47,6 +47,7 @@ Namespace EventHandler
                 Session.Context.SaveChanges()
                 SendFrameRefreshSucceededMessage(spec)
             Catch ex As Exception
+                sLogger.Error("SpecificationFrameRefreshHandler: processing failed.", ex)
                 SendFrameRefreshFailedMessage(spec)
             End Try
 
