@@ -40,8 +40,8 @@ Public Class WorkflowInfoFieldUpdatedEventHandler
         Dim aEventData As New RnD.BusinessLayer.EF.EventManager.EventData()
         ' prepares the event arguments containing the object identifiers.
         aEventData.SetObjectIds(New Dictionary(Of String, Object) From {{"SP", aSpecification.Entity.SP},
-                                                                        {"SP_VERSION", 1D}})
-        ' The version sent is always 1, whatever specification the field belongs to.
+                                                                        {"SP_VERSION", aSpecification.Entity.SP_VERSION}})
+        ' The version sent is that of the specification the field belongs to.
         aEventData.ObjectType = Common.Enums.ObjectType.Specification
 
         aLifecycleManager.EvaluateLifecycle(aSpecification, aEventData)
