@@ -17,8 +17,9 @@ Public Class EventManagerRESTService
     Dim lTransactions As IEnumerable(Of Decimal)
     Using lContext = BusinessLayer.EF.Factory.SessionFactoryLocator.Factory.Create(aDatabase)
       lTransactions = (From x In lContext.Context.RndvEv
-                      Order By x.CREATED_ON Descending
-                      Select x.TR_SEQ).Distinct.ToList()
+                      Group By x.TR_SEQ Into LastCreatedOn = Max(x.CREATED_ON)
+                      Order By LastCreatedOn Descending
+                      Select TR_SEQ).ToList()
 
       If aNumberOfTransactions > 0 Then
         lTransactions = lTransactions.Take(aNumberOfTransactions)
