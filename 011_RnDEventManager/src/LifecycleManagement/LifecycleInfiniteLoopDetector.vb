@@ -16,7 +16,7 @@ Public Class LifecycleInfiniteLoopDetector
     ''' 1,2,1,2,1,2 gives window {1,2} 3 appearances, which does not exceed half of 6.
     ''' </summary>
     Shared Function CheckLoop(aTransitions As List(Of Decimal?)) As Boolean
-        If aTransitions.Count = 0 Then
+        If aTransitions.Count < 2 Then
             Return False
         End If
 
