@@ -91,6 +91,7 @@ Public Module LoginDataLogger
         Dim tEventData As AuditEventData
         ' This cast assumes AUDIT_EVENT_TYPES and EventType share numeric values.
         Dim tEventType As EventType = CType(eventData.EventType, EventType)
+        Dim tRemoved As Boolean = False
 
         ' One lock guards every cached list, because List is not thread-safe and handlers for the
         ' same key can run concurrently.
@@ -106,17 +107,19 @@ Public Module LoginDataLogger
                 ' A repeated sign-in from an already cached connection is ignored.
                 aExistingData.Add(eventData)
             End If
+
+            'nothing should be logged - we either save log in with messages or we have logout without log in
+            'the database at least NameOfUser table is a must. In case of log out we should not create new record if users with particular username is removed.
+            If aExistingData.Count = 0 Then
+                ' Only a sign-out can empty the list. That sign-out closed the last open connection,
+                ' so it is saved as the final sign-out.
+                tRemoved = DirectCast(ConnectionsCache, ICollection(Of KeyValuePair(Of LoginCacheDataKey, List(Of AuditEventData)))).Remove(
+                    New KeyValuePair(Of LoginCacheDataKey, List(Of AuditEventData))(aAuditEvent, aExistingData))
+            End If
         End SyncLock
 
-        'nothing should be logged - we either save log in with messages or we have logout without log in
-        'the database at least NameOfUser table is a must. In case of log out we should not create new record if users with particular username is removed.
-        If aExistingData.Count = 0 Then
-            ' Only a sign-out can empty the list. That sign-out closed the last open connection,
-            ' so it is saved as the final sign-out.
-            ConnectionsCache.TryRemove(aAuditEvent, aExistingData)
-            If tEventType = EventType.SignOut Then
-                SaveLoginData(eventData)
-            End If
+        If tRemoved AndAlso tEventType = EventType.SignOut Then
+            SaveLoginData(eventData)
         End If
 
     End Sub
