@@ -135,7 +135,7 @@ Namespace AccessRight
                 lAcEntities = ReflectionHelper.GetAcEntities(lEntityWAccessRights)
 
                 'the RIGHT object bom_header is a very big, so initialization via SQL can be very performant
-                If lEntityWAccessRights.GetType() Is GetType(RndvBomHeader) Then
+                If lType Is GetType(RndvBomHeader) Then
                     AssignBomHeaderAccessRights(TryCast(aDomainObjectWithLifecycle, RndvBomHeader))
 
                     Return
