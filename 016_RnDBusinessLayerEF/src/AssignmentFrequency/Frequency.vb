@@ -49,6 +49,7 @@ Namespace AssignmentFrequency
 
             If lFrequencyType = FrequencyType.Once OrElse lFrequencyType = FrequencyType.Always Then
                 Log.Info("Assign once")
+                lReturn.EvaluationResult = True
                 If Not lInvertFrequency Then lReturn.LastScheduled = DateTimeOffset.UtcNow
             ElseIf lFrequencyType = FrequencyType.Manual OrElse lFrequencyType = FrequencyType.CountBased AndAlso aEntity.FREQ_VAL <= 0 Then
                 Log.Info("Never assign")
