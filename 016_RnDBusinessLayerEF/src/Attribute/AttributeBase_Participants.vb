@@ -142,7 +142,7 @@ Namespace Attribute
                         aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.VERSION = aAttribute.ObjectVersion).ToList.FirstOrDefault.FORMAT
                     End If
                 Else
-                    aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.ACTIVE = 1).ToList.LastOrDefault.FORMAT
+                    aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.ACTIVE = 1).ToList.Select(Function(au) au.FORMAT).LastOrDefault
                 End If
             End If
 
@@ -225,6 +225,7 @@ Namespace Attribute
 
             ' Retrieve the item from DB in order to be attached to the context in suitable state for delete
             lAttributeEntity = AttributeDbSet.Find(lAttributeEntity.GetPrimaryIds())
+            If lAttributeEntity Is Nothing Then Return
             ' WHAT and the audit description are set before Remove, so the removed entity carries
             ' them into the audit record.
             Dim lAttributeAuditDetails As AttributeAuditDetails = GetDeletedState(lAttributeEntity)
