@@ -157,10 +157,9 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
             aAllAttributesToBeAssigned = New List(Of AttributeToBeAssigned)
             aAllAttributesToBeAssigned.AddRange(aAttributeDefinitions)
         Else
-            ' Object-level definitions are always appended, even when their Id is already in the
-            ' list. Link-level definitions are only appended when no entry with the same Id exists
-            ' yet, so earlier entries win for them.
-            Dim toAdd = aAttributeDefinitions.Where(Function(x) x.AssignedOnLevel = AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject OrElse Not aAllAttributesToBeAssigned.Any(Function(y) y.Id = x.Id)).ToList
+            ' Definitions of either level are only appended when no entry with the same Id exists
+            ' in the list yet, so earlier entries win.
+            Dim toAdd = aAttributeDefinitions.Where(Function(x) Not aAllAttributesToBeAssigned.Any(Function(y) y.Id = x.Id)).ToList
             aAllAttributesToBeAssigned.AddRange(toAdd)
         End If
 
