@@ -77,8 +77,8 @@ Namespace Attribute
         End Function
 
         Protected Overrides Function GetFixedValueListTranslations(aParentInstance As RndvAu, aSequence As Decimal, aAllLang As Boolean) As List(Of ILanguageEntityHasValue)
-            ' Translations in the session's own language are left out.
-            Return Me.Session.Context.RndvAuListLang.Where(Function(x) x.AU = aParentInstance.AU AndAlso x.VERSION = aParentInstance.VERSION AndAlso x.SEQ = aSequence AndAlso x.LANG_ID <> Me.Session.LanguageId).OfType(Of ILanguageEntityHasValue).ToList()
+            ' Translations in the session's own language are left out unless all languages are asked for.
+            Return Me.Session.Context.RndvAuListLang.Where(Function(x) x.AU = aParentInstance.AU AndAlso x.VERSION = aParentInstance.VERSION AndAlso x.SEQ = aSequence AndAlso (aAllLang OrElse x.LANG_ID <> Me.Session.LanguageId)).OfType(Of ILanguageEntityHasValue).ToList()
         End Function
 
         Protected Overrides Function IsFixedValueListLocalizable(aEntity As RndvAu) As Boolean
