@@ -157,7 +157,7 @@ Namespace Authorization
 
                     ' Both found and not-found outcomes are stored, keyed by the stub object
                     ' itself.
-                    mSchedulerAuthorizationCache.Add(aScheduler, lResultVal)
+                    mSchedulerAuthorizationCache(aScheduler) = lResultVal
 
                     lResult = lResultVal
                 End If
@@ -213,7 +213,7 @@ Namespace Authorization
                             Case AllowModify.InTransition
                                 SetInTransitionAuthorisationResult(lResult, "InfoProfile", aUvip.ShortDescription)
                             Case Else
-                                Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTIP.ALLOW_MODIFY column of the '{0}' InfoProfile has an illegal value: '{1}'", aUvip.ShortDescription, aUvip.AllowModify.ToString()))
+                                Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTIP.ALLOW_MODIFY column of the '{0}' InfoProfile has an illegal value: '{1}'", aUvip.ShortDescription, lIp.ALLOW_MODIFY.ToString()))
                         End Select
 
                     Case Global.RnD.Common.Enums.AccessRight.Read
@@ -276,7 +276,7 @@ Namespace Authorization
             If lMt Is Nothing Then
                 lResultVal.AuthorizationResult = AuthorizationResult.NoObject
                 'Set MethodDefinition default values
-                Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.InfoProfile)
+                Dim lDefaultValues As Common.ObjectDefaultValues = New Common.ObjectDefaultValues(Session, ObjectType.MethodDefinition)
                 aUvmt.Active = lDefaultValues.Active
                 aUvmt.StatusAllowModify = lDefaultValues.AllowModify
                 aUvmt.LifeCycle = lDefaultValues.LifeCycle
@@ -304,7 +304,7 @@ Namespace Authorization
                             Case AllowModify.InTransition
                                 SetInTransitionAuthorisationResult(lResultVal, "MethodDefinition", aUvmt.ShortDescription)
                             Case Else
-                                Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTMT.ALLOW_MODIFY column of the '{0}' MethodDefinition has an illegal value: '{1}'", aUvmt.ShortDescription, aUvmt.AllowModify.ToString()))
+                                Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTMT.ALLOW_MODIFY column of the '{0}' MethodDefinition has an illegal value: '{1}'", aUvmt.ShortDescription, lMt.ALLOW_MODIFY.ToString()))
                         End Select
 
                     ' As for info profiles, the access-right switch lifts a ReadOnly right.
