@@ -27,7 +27,7 @@ Namespace Authorization
             ' ObjectDefaultValues settings instead of stored ones.
             If lUvdc Is Nothing Then
                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lDocumentDefaultValues = New ObjectDefaultValues(Session, ObjectType.Sample)
+                Dim lDocumentDefaultValues = New ObjectDefaultValues(Session, ObjectType.Document)
 
                 aUvdc.ACTIVE = lDocumentDefaultValues.Active
                 aUvdc.ALLOW_MODIFY = lDocumentDefaultValues.AllowModify
@@ -203,7 +203,7 @@ Namespace Authorization
                 ' SingleOrDefault throws when more than one row has this SC and yields Nothing
                 ' when there is none. A found projection overwrites the AR on the record from
                 ' FindFast.
-                If lAR IsNot Nothing Then
+                If lAR IsNot Nothing AndAlso lSample IsNot Nothing Then
                     lSample.AR = lAR.AR
                 End If
             End If
