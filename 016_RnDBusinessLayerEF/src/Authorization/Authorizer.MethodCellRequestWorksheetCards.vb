@@ -50,9 +50,16 @@ Namespace Authorization
       End If
 
       If lInfoCard IsNot Nothing Then
-        ' A cache hit returns before the stub fields below are copied. The caller's stub keeps
-        ' whatever values it already had.
+        ' A cache hit copies the stored card's settings to the stub before it returns the cached
+        ' result.
         If mRequestInfoCardAuthorizationCache.ContainsKey(lInfoCard) Then
+          aInfoCard.IsActive = lInfoCard.ACTIVE
+          aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
+          aInfoCard.Lifecycle = lInfoCard.LC
+          aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
+          aInfoCard.LogHistory = lInfoCard.LOG_HS
+          aInfoCard.Status = lInfoCard.SS
+          aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
           Return mRequestInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
@@ -223,8 +230,15 @@ Namespace Authorization
       End If
 
       If lInfoCard IsNot Nothing Then
-        ' A cache hit returns before the stub fields are copied.
+        ' A cache hit copies the stub fields before it returns.
         If mWorksheetInfoCardAuthorizationCache.ContainsKey(lInfoCard) Then
+          aInfoCard.IsActive = lInfoCard.ACTIVE
+          aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
+          aInfoCard.Lifecycle = lInfoCard.LC
+          aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
+          aInfoCard.LogHistory = lInfoCard.LOG_HS
+          aInfoCard.Status = lInfoCard.SS
+          aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
           Return mWorksheetInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
