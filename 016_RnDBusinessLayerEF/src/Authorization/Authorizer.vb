@@ -152,7 +152,7 @@ Namespace Authorization
                                 CustomConstants.Culture,
                                 "The UTIE.ALLOW_MODIFY column of the '{0}' InfoField has an illegal value: '{1}'",
                                 aUvie.ShortDescription,
-                                aUvie.AllowModify.ToString))
+                                lUvie.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
@@ -359,6 +359,7 @@ Namespace Authorization
                 aEvent.Active = lDefaults.Active
                 aEvent.AllowModify = lDefaults.AllowModify
                 aEvent.LifeCycle = lDefaults.LifeCycle
+                aEvent.LifeCycleVersion = lDefaults.LifeCycleVersion
                 aEvent.LogHistory = lDefaults.LogHistory
                 aEvent.Status = lDefaults.Status
 
