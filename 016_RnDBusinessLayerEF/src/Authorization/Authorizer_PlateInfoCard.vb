@@ -28,9 +28,15 @@ Partial Public Class Authorizer
         If Not aGetFromParent Then
             lPlateInfoCard = Session.Context.RndvPlIc.FindFast(Session.Context, aInfoCard.ParentId, aInfoCard.ID, aInfoCard.NodeNumber)
         End If
-        ' A cache hit returns before aInfoCard is filled in, so on repeat calls the stub keeps
-        ' whatever values the caller gave it.
+        ' A cache hit fills in aInfoCard from the stored row before it returns the cached result.
         If lPlateInfoCard IsNot Nothing AndAlso mPlateInfoCardAuthorizationCache.ContainsKey(lPlateInfoCard) Then
+            aInfoCard.IsActive = lPlateInfoCard.ACTIVE
+            aInfoCard.AllowModify = lPlateInfoCard.ALLOW_MODIFY
+            aInfoCard.Lifecycle = lPlateInfoCard.LC
+            aInfoCard.LifeCycleVersion = lPlateInfoCard.LC_VERSION
+            aInfoCard.LogHistory = lPlateInfoCard.LOG_HS
+            aInfoCard.Status = lPlateInfoCard.SS
+            aInfoCard.InfoProfileVersion = lPlateInfoCard.IP_VERSION
             Return mPlateInfoCardAuthorizationCache(lPlateInfoCard)
         ElseIf lPlateInfoCard IsNot Nothing Then
             If lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
