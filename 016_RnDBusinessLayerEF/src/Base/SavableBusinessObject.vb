@@ -320,7 +320,7 @@ Namespace Base
                             'found last Enabled node
                             If lLastVisibleNode.Equals(lNextNode) Then
                                 'if lNextNode holds the highest node number, take the instances that follow it in aInstances
-                                If lNextNode.NodeNumber = lNodeNumbers.Max() Then
+                                If lNodeNumbers.Any() AndAlso lNextNode.NodeNumber = lNodeNumbers.Max() Then
                                     ' Instances after the node holding the highest stored number
                                     ' are renumbered after that maximum further down.
                                     lInstancesWithUpdatedFlagTMP = aInstances.Skip(lI + 1).ToList()
@@ -340,28 +340,30 @@ Namespace Base
                         lP1 = If(lNodeNumbersLower.Any(), lNodeNumbersLower.Max(), 0)
 
                         'get the upper limit
-                        Dim lNodeNumbersUpperOrdered = (From x In lNodeNumbers Where x >= lP1 Order By Math.Abs(x - lP1))
+                        Dim lNodeNumbersUpperOrdered = (From x In lNodeNumbers Where x > lP1 Order By Math.Abs(x - lP1))
 
                         Dim lP1Upper, lP2 As Decimal
 
-                        'searching for the near upper limit that is different from previous, if not available, P2 takes the value of the first upper limit + 1000000
-                        If lNodeNumbersUpperOrdered.Count > 1 Then
-                            lP1Upper = lNodeNumbersUpperOrdered.First()
-                            lP2 = lNodeNumbersUpperOrdered(1)
+                        'searching for the near upper limit above the lower limit, if not available, P2 takes the value of the lower limit + 1000000
+                        If lNodeNumbersUpperOrdered.Any() Then
+                            lP1Upper = lP1
+                            lP2 = lNodeNumbersUpperOrdered.First()
                         Else
-                            lP1Upper = lNodeNumbersUpperOrdered.First()
-                            ' With only one candidate above lP1, the gap is taken as 1000000 wide.
+                            lP1Upper = lP1
+                            ' With no stored number above lP1, the gap is taken as 1000000 wide.
                             lP2 = lP1Upper + 1000000
                         End If
 
                         'find the step
                         lInstancesInMemoryOnlyWithStubs = lInstancesInMemoryOnlyWithStubs.Where(Function(aInstance) aInstance.Entity.NodeNumber > lP1 Or aInstance.Stub.NodeNumber = 0).ToList()
 
-                        ' Whole-number step that spreads the new instances evenly across the gap.
+                        ' Whole-number step (fractional when the gap is too narrow) that spreads the
+                        ' new instances evenly across the gap.
                         ' Example: lP1Upper 1000000, lP2 2000000 and 3 new instances give
                         ' Truncate(1000000 / 4) = 250000, so the numbers are 1250000, 1500000 and
                         ' 1750000.
                         lStep = Math.Truncate(Math.Abs(lP1Upper - lP2) / (lInstancesInMemoryOnlyWithStubs.Count + 1))
+                        If lStep = 0 Then lStep = Math.Abs(lP1Upper - lP2) / (lInstancesInMemoryOnlyWithStubs.Count + 1)
 
                         UpdateNodeNumberAndDependencies(lInstancesInMemoryOnlyWithStubs, lP1, lStep)
                     Else
