@@ -132,12 +132,12 @@ Namespace Calculation
         '******************** Assigns the value to the property.
         '*****************************************************************************************************************
         Friend Sub SetPropertyValue(aProperty As String, aResult As IValueType)
-            ' Amount stays Nothing for a missing or empty result, and for any result that is not
-            ' TwoValuedNumeric.
+            ' Amount stays Nothing for a missing or empty result, and for any result that is neither
+            ' TwoValuedNumeric nor a number (NumericValue or DecimalValue).
             Dim Amount As Decimal?
             If aResult Is Nothing OrElse aResult.IsEmpty Then
                 Amount = Nothing
-            ElseIf aResult.ValueType = ValueTypes.TwoValuedNumeric Then
+            ElseIf aResult.ValueType = ValueTypes.TwoValuedNumeric OrElse aResult.ValueType = ValueTypes.NumericValue OrElse aResult.ValueType = ValueTypes.DecimalValue Then
                 Amount = Convert.ToDecimal(aResult.GetValue())
             Else
                 Amount = Nothing
