@@ -85,7 +85,6 @@ Namespace Calculation
             ' For any other cell type, Resolved stays True and the stored values are left
             ' unchanged.
             Resolved = True
-            Failed = False
 
             Select Case CellValueType
                 Case CellValueType.Numeric
@@ -113,6 +112,9 @@ Namespace Calculation
                         CalculationFailed()
                     End If
             End Select
+            If Resolved Then
+                Failed = False
+            End If
         End Sub
 
         Public Function GetNumericValue() As Decimal? Implements ICalculatedCell.GetNumericValue
