@@ -200,6 +200,7 @@ Namespace Calculation
 
             ' These are set first so that the Else branch's CalculationFailed can still clear
             ' them.
+            Dim wasFailed As Boolean = Failed
             Resolved = True
             Failed = False
 
@@ -221,6 +222,7 @@ Namespace Calculation
             Else
 
                 ' Any other result type counts as a failed calculation.
+                Failed = wasFailed
                 CalculationFailed()
             End If
 
