@@ -26,7 +26,7 @@ Namespace Calculation
             ' same instance. It is keyed by parameter id, then by material unique id.
             AllCalculatedCellsInFormulation = aAllCalcParamEvaluators
             ' Now we enhance the calculated cells with this formulation if not there already
-            For Each calcCell As FormulationCalculatedParameterEvaluator In GetCalculatedCellsForMaterial()
+            For Each calcCell As FormulationCalculatedParameterEvaluator In If(GetCalculatedCellsForMaterial(), New List(Of FormulationCalculatedParameterEvaluator))
                 Dim lParameterId As Decimal = calcCell.ParameterId
                 ' Each material unique id may appear only once per parameter. A second Add of the
                 ' same pair throws ArgumentException, so an evaluator must be constructed only
