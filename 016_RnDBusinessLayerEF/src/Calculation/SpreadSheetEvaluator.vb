@@ -39,7 +39,7 @@ Namespace Calculation
                 If lRowNr < 0 OrElse lRowNr > 2000 OrElse lColumnNr < 0 OrElse lColumnNr > 50 Then
                     Throw New InvalidCellReference(aProperty)
                 Else
-                    Return New PrimitiveCellEvaluator(GetValueOfCell(lRowNr, lColumnNr))
+                    Return New PrimitiveCellEvaluator(GetValueOfCell(GetSpreadSheet.Sheets(0), lRowNr, lColumnNr))
                 End If
             Else
                 ' here we should check if it is not a defined name in the Spreadsheet
@@ -58,9 +58,9 @@ Namespace Calculation
             Return GetSpreadSheet.Names.FirstOrDefault(Function(x) x.Name.Equals(aName, StringComparison.InvariantCultureIgnoreCase))
         End Function
 
-        Private Function GetValueOfCell(aRowNr As Integer, aColumnNr As Integer) As IValueType
+        Private Function GetValueOfCell(aSheet As WorkSheetDTO, aRowNr As Integer, aColumnNr As Integer) As IValueType
             ' Rows and cells are matched on their ID, not on their position in the list.
-            Dim lRow As SheetRowDTO = GetSpreadSheet.Sheets(0).Rows.FirstOrDefault(Function(x) x.ID = aRowNr)
+            Dim lRow As SheetRowDTO = aSheet.Rows.FirstOrDefault(Function(x) x.ID = aRowNr)
             ' A missing row, a missing cell or a cell without a value all give EmptyValue.
             Dim lResult As IValueType = EmptyValue.Instance
             If lRow IsNot Nothing Then
@@ -86,7 +86,7 @@ Namespace Calculation
                 ' The sheet name must match exactly, and case counts here.
                 Dim lSheet As WorkSheetDTO = GetSpreadSheet.Sheets.FirstOrDefault(Function(x) x.Name.Equals(lCellReference.SheetName))
                 If lSheet IsNot Nothing Then
-                    Return GetValueOfCell(lCellReference.Row, lCellReference.Column)
+                    Return GetValueOfCell(lSheet, lCellReference.Row, lCellReference.Column)
                 Else
                     Return EmptyValue.Instance
                 End If
