@@ -31,7 +31,7 @@ Namespace Chart
 
             ' Only an explicit True sorts by XValueS. Any other flag value returns the points in
             ' whatever order the query yields them.
-            If Session.Context.RndvCh.FindFast(Session.Context, aChartId).SORT_BY_X = NullableBool.True Then
+            If Session.Context.RndvCh.FindFast(Session.Context, aChartId)?.SORT_BY_X = NullableBool.True Then
                 Return From x In lDatapoints
                        Order By x.XValueS
             End If
