@@ -96,7 +96,7 @@ Namespace Comment
             ' LC and VERSION are considered.
             Dim aLcTrs = From lctr In mSession.Context.RndvLcTr
                 Join lc1 In mSession.Context.RndvLc On New With {Key .LC = lctr.LC, Key .VERSION = lctr.VERSION, Key .SS = lctr.SS_TO} Equals New With {Key .LC = lc1.LC, Key .VERSION = lc1.VERSION, Key .SS = lc1.SS_AFTER_REANALYSIS.Value}
-                Where lctr.SS_FROM = ssfrom
+                Where lctr.SS_FROM = ssfrom AndAlso lctr.LC = lc
                 Select lctr.COMMENT_REQUIRED
 
             ' This is true if any matching transition requires a comment. No matching transition
