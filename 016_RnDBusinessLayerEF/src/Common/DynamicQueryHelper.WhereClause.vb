@@ -114,9 +114,9 @@ Partial Public Class DynamicQueryHelper
 
             'compare the ColumnType in upper case so that it works also if it is written as is in the db 'RNDVSP'
             If String.Equals(lTaskKey.ColumnType.ToUpper, lEntityName.ToUpper) Then
-                ' Only a plain "IN" uses the list overload; every other operator passes the single
-                ' value.
-                If lOperator.Equals("IN") Then
+                ' Only "IN" and "NOT IN" use the list overload; every other operator passes the
+                ' single value.
+                If lOperator.Equals("IN") OrElse lOperator.Equals("NOT IN") Then
                     FilterOnStandardProperty(lTaskKey, lQueryHelper, lValueList, lColumnName, lIsDecimalValue, lOperator, lWhere, aIsPartialExpression)
                     Continue For
                 End If
