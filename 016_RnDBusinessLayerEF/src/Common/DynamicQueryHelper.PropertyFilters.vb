@@ -298,7 +298,7 @@ Namespace Common
           Dim lFrom As String = BuildNavigationPropertiesExpression(path, ComputedAlias & (index - 1).ToString(), path.IndexOf(collections(index - 1)) + 1, path.IndexOf(collections(index)) - path.IndexOf(collections(index - 1)))
 
           'Get the select clause path
-          Dim lSelect As String = BuildNavigationPropertiesExpression(path, ComputedAlias & index.ToString(), path.IndexOf(collections(index)), path.Count - path.IndexOf(collections(index)) - 1)
+          Dim lSelect As String = BuildNavigationPropertiesExpression(path, ComputedAlias & index.ToString(), path.IndexOf(collections(index)) + 1, path.Count - path.IndexOf(collections(index)) - 1)
           Dim lAdditionlWhere As New Text.StringBuilder()
           'Create Additional Where clause
           lAdditionlWhere = BuildWhereExpressionWithFilter(lAdditionlWhere, taskFilter, lQueryHelper, lValue, lIsDecimalValue, lOperator, lSelect, False)
