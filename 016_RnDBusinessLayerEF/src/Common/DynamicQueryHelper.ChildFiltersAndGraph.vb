@@ -102,9 +102,9 @@ Namespace Common
             Get
                 If mDistinctEntities Is Nothing Then
                     'define list of vertices (unique node names don't repeat)
-                    mDistinctEntities = EntityMapping.Select(Function(t) t.Item1).ToList()
-                    mDistinctEntities.AddRange(EntityMapping.Select(Function(t) t.Item2).ToList())
-                    mDistinctEntities = mDistinctEntities.Distinct().ToList()
+                    Dim lEntities As List(Of String) = EntityMapping.Select(Function(t) t.Item1).ToList()
+                    lEntities.AddRange(EntityMapping.Select(Function(t) t.Item2).ToList())
+                    mDistinctEntities = lEntities.Distinct().ToList()
                 End If
                 Return mDistinctEntities
             End Get
