@@ -32,7 +32,7 @@ Namespace Common
             ' NoTracking keeps the results out of the context. The whole result is loaded by
             ' ToList, even though only the first element is used.
             Dim lResultCollection As List(Of Object) = DirectCast(Session.Context, IObjectContextAdapter).ObjectContext.CreateQuery(Of Object)(aQuery).Execute(Objects.MergeOption.NoTracking).ToList
-            If lResultCollection Is Nothing OrElse lResultCollection.Count = 0 Then
+            If lResultCollection Is Nothing OrElse lResultCollection.Count = 0 OrElse lResultCollection(0) Is Nothing Then
                 If aThrowOnNothing Then
                     Throw New BusinessException(GetTranslatedException("ResultQuery") & aQuery)
                 Else
