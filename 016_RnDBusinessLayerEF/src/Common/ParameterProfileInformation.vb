@@ -63,7 +63,12 @@ Namespace Common
                 Else
                     ' Arguments follow the entity's composite key order, because Find matches
                     ' values to key columns by position.
-                    mValidatedParameterProfileVersion = Session.Context.RndvPp.Find(ParameterProfile, mParameterProfileVersion, mContext, ContextKey1, ContextKey2, ContextKey3, ContextKey4, ContextKey5).VERSION
+                    Dim lParameterProfile As RndvPp = Session.Context.RndvPp.Find(ParameterProfile, mParameterProfileVersion, mContext, ContextKey1, ContextKey2, ContextKey3, ContextKey4, ContextKey5)
+                    If lParameterProfile IsNot Nothing Then
+                        mValidatedParameterProfileVersion = lParameterProfile.VERSION
+                    Else
+                        Log.[Error]($"Parameter Profile {ParameterProfile} has no version {mParameterProfileVersion}!")
+                    End If
                 End If
                 Return mValidatedParameterProfileVersion
             End Get
