@@ -297,10 +297,9 @@ Namespace Common
 
             Dim lExistingKeys = New String() {}
             If Not lIsOrderByNullOrWhitespace Then
-                ' Each comma-separated entry is cut at its first space to drop the direction. An
-                ' entry that starts with a space (as in "Name, Id") is left whole, so " Id" will
-                ' not match "Id" and Id is appended again.
-                lExistingKeys = aOrderBy.Split(","c)
+                ' Each comma-separated entry is trimmed and cut at its first space to drop the
+                ' direction, so " Id" (as in "Name, Id") matches "Id".
+                lExistingKeys = aOrderBy.Split(","c).Select(Function(lEntry) lEntry.Trim()).ToArray()
                 For lPom = 0 To lExistingKeys.Count() - 1
                     Dim lPosition = lExistingKeys(lPom).IndexOf(" "c)
                     If lPosition > 0 Then
