@@ -19,6 +19,9 @@ Namespace Common
                 _SheetName = lMatch.Groups("sheet").Value
                 Dim lCell = $"{lMatch.Groups("column").Value}{lMatch.Groups("row").Value}"
                 Dim lCellMatch = SpreadSheetBase.CELL_ID_PATTERN.Match(lCell)
+                If Not lCellMatch.Success Then
+                    Throw New InvalidSpreadSheetCellReference(aCellReference)
+                End If
 
                 _Row = aSpreadSheetUtils.GetRowNumber(lCellMatch)
                 _Column = aSpreadSheetUtils.GetColumnNumber(lCellMatch)
