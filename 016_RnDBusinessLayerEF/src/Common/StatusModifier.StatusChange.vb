@@ -70,7 +70,7 @@ Partial Public Class StatusModifier
 
         ' ModifyStatus returns silently when the rules or the transition lookup fail, so WHAT and
         ' the dates below are still set in that case.
-        ModifyStatus(lCanceled.SS, lObject, True)
+        ModifyStatus(lCanceled.SS, lObject, False)
         ' This overwrites the WHAT that ModifyStatus assigned.
         lObject.WHAT = Me.GetCancelingWhat(lObject.GetType)
         Dim lOEntity As IEntityWithExecDates = TryCast(lObject, IEntityWithExecDates)
@@ -84,6 +84,7 @@ Partial Public Class StatusModifier
                 lOEntity.EXEC_END_DATE = If(aEndDate.HasValue, aEndDate.Value, TimeZone.ClientTimeZoneNow)
             End If
         End If
+        Me.Session.Context.SaveChanges("Status modified!", False, False, Nothing)
     End Sub
 
     ''' <summary>
@@ -206,6 +207,7 @@ Partial Public Class StatusModifier
 
                     Dim lApprover As IEntityApprover = EntityApproverFactory.GetEntityApprover(lEntity)
                     If lApprover IsNot Nothing Then
+                        Try
                         ' Entering an active state fills EffectiveFrom, leaving one fills
                         ' EffectiveTill, and neither happens otherwise.
                         If VerifyIsActiveState(lToStatus) Then
@@ -263,7 +265,9 @@ Partial Public Class StatusModifier
                         ' The last status change is filled after any recursive transition, then
                         ' the approver is disposed.
                         lApprover.FillLastStatusChange()
+                        Finally
                         lApprover.Dispose()
+                        End Try
                     End If
                 End If
 
