@@ -22,7 +22,7 @@ Partial Public Class StatusModifier
         ' Entities the context already tracks are searched first, so a match there needs no
         ' database query.
         Dim retVal As RndvUs =
-            Session.Context.RndvUs.Local.FirstOrDefault(Function(x) x.USERNAME.ToUpper() = aUsername)
+            Session.Context.RndvUs.Local.FirstOrDefault(Function(x) x.USERNAME.ToUpper() = aUsername AndAlso x.ACTIVE = 1)
         If retVal Is Nothing Then
             aUsername = aUsername.ToUpperInvariant()
             ' Both sides are upper-cased, so the database match ignores case, and only users with
