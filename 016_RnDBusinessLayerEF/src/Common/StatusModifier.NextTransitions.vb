@@ -63,7 +63,7 @@ Namespace Common
           Throw New BusinessException(GetTranslatedException("NoTransitionDefined"))
         Else
           Dim transitionFormat = "in lifecycle {0} from status {1} to status {2}"
-          Dim description = $"There are no transitions defined {String.Join(", ", correctTransitions.Select(Function(t) String.Format(transitionFormat, t.RndvLcTr.LC, t.RndvLcTr.SS_FROM, t.RndvLcTr.SS_TO)))}."
+          Dim description = $"There are no transitions defined {String.Format(transitionFormat, aEntity.LC, aEntity.SS, aTargetedStatus)}."
           sLogger.Info(description)
         End If
       End If
