@@ -37,11 +37,13 @@ Namespace Common
                 ' We have already verified before that aCredentials contains the required ES data, in case any transition requires electronic signature. (If any of the transitions required ES, then aCredentials.ContainsES holds.)
                 If Not aCredentials.IsUMC Then
                     ' regular user and standalone installation (no SSO) -> check password
-                    If Not (New PrincipalContext(ContextType.Machine).ValidateCredentials(aCredentials.Username, aCredentials.Password)) Then
-                        InsertAuditEntry(aEntity, What.StatusChangeNotAllowed, String.Empty)
-                        Call String.Format("Invalid credentials for user '{0}'. Status change not allowed!", aCredentials.Username)
-                        Throw New BusinessException(String.Format(GetTranslatedException("InvalidCredentials"), aCredentials.Username))
-                    End If
+                    Using machineContext As New PrincipalContext(ContextType.Machine)
+                        If Not machineContext.ValidateCredentials(aCredentials.Username, aCredentials.Password) Then
+                            InsertAuditEntry(aEntity, What.StatusChangeNotAllowed, String.Empty)
+                            Call String.Format("Invalid credentials for user '{0}'. Status change not allowed!", aCredentials.Username)
+                            Throw New BusinessException(String.Format(GetTranslatedException("InvalidCredentials"), aCredentials.Username))
+                        End If
+                    End Using
                 ElseIf aCredentials.Claim Is Nothing OrElse aCredentials.Signature Is Nothing OrElse
                     Not AuthUtils.VerifyToken($"{aCredentials.Claim}.{aCredentials.Signature}", "") Then
                     ' SSO user -> check AD token
