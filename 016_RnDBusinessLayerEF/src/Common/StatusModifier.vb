@@ -90,6 +90,7 @@ Partial Public Class StatusModifier
                 If lApprover.IsPendingApproval Then
                     lApprover.ClearApproval(False)
                 End If
+                lApprover.Dispose()
             End If
             ' The fifth argument is True only in the manual-only overloads. The approve/reject and
             ' all-transitions paths pass False.
