@@ -371,17 +371,28 @@ Partial Public NotInheritable Class ThreadSafeCache
         If methods Is Nothing Then
             methods = New List(Of RndvScMe)()
             methods.Add(lookup.ScMeEntity)
-            ' The return value is ignored. If another thread stored a list for this equipment
-            ' first, the list built here is not kept.
-            mEquipmentUsedCache.GetOrAdd(aEquipment, methods)
+            ' If another thread stored a list for this equipment first, the method is recorded in
+            ' that stored list instead of the list built here.
+            Dim stored As List(Of RndvScMe) = mEquipmentUsedCache.GetOrAdd(aEquipment, methods)
             isUsed = False
-        ElseIf methods IsNot Nothing AndAlso methods.Count > 0 Then
-            If methods.Find(AddressOf lookup.MatchesKey) Is Nothing Then
-                methods.Add(lookup.ScMeEntity)
-                isUsed = False
-            Else
-                isUsed = True
+            If stored IsNot methods Then
+                SyncLock stored
+                    If stored.Find(AddressOf lookup.MatchesKey) Is Nothing Then
+                        stored.Add(lookup.ScMeEntity)
+                    Else
+                        isUsed = True
+                    End If
+                End SyncLock
             End If
+        ElseIf methods IsNot Nothing AndAlso methods.Count > 0 Then
+            SyncLock methods
+                If methods.Find(AddressOf lookup.MatchesKey) Is Nothing Then
+                    methods.Add(lookup.ScMeEntity)
+                    isUsed = False
+                Else
+                    isUsed = True
+                End If
+            End SyncLock
         Else
             isUsed = True
         End If
