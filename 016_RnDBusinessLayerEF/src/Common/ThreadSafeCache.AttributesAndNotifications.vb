@@ -1,5 +1,6 @@
 Imports System.Collections.Concurrent
 Imports System.Linq.Expressions
+Imports System.Threading
 Imports RnD.Common.Interfaces
 Imports RnD.Model.EF
 
@@ -8,9 +9,9 @@ Namespace Common
     Partial Public NotInheritable Class ThreadSafeCache
 
         Public Function GetAttributeQueryExpression(aType As String) As Func(Of RnDConnection, Decimal, IEnumerable(Of IAttributeEntity))
-            ' Filled on first use. Two threads can both find the dictionary empty; TryAdd keeps
+            ' Filled on first use. Two threads can both find the name missing; TryAdd keeps
             ' the first entry for each name and ignores the second.
-            If mAttributeQueryCachedFuncs.Count = 0 Then
+            If Not mAttributeQueryCachedFuncs.ContainsKey(aType) Then
                 ' The query is deferred. It runs against the database only when the result is
                 ' enumerated, filtered by the parent object's id.
                 mAttributeQueryCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) aContext.RndvRqAu.Where(Function(x) x.RQ = aID))
@@ -34,7 +35,7 @@ Namespace Common
         End Function
 
         Public Function GetAttributeSearchExpression(aType As String) As Func(Of IEnumerable(Of IAttributeEntity), Decimal(), IAttributeEntity)
-            If mAttributeSearchCachedFuncs.Count = 0 Then
+            If Not mAttributeSearchCachedFuncs.ContainsKey(aType) Then
                 ' The cast succeeds only if the sequence's runtime element type is the named
                 ' record type. aID must hold two values for every type except RndvScMeAu.
                 mAttributeSearchCachedFuncs.TryAdd(GetType(RndvRqAu).Name, Function(aContext, aID) FindRequestAuthorisation(aContext, aID))
@@ -71,7 +72,7 @@ Namespace Common
         ''' AU_VERSION = aIds(2), so aIds needs at least propertyPath.Count - 1 entries.
         ''' </summary>
         Private Function GetDynamicWhereExpression(Of T As IAttributeEntity)(aIds As Decimal()) As Expression(Of Func(Of T, Boolean))
-            If mEntityPrimaryKeys.Count = 0 Then
+            If Not mEntityPrimaryKeys.ContainsKey(GetType(T).Name) Then
                 mEntityPrimaryKeys.TryAdd(GetType(RndvRqAu).Name, GetEntityKeys(Of RndvRqAu)())
                 mEntityPrimaryKeys.TryAdd(GetType(RndvRqIcAu).Name, GetEntityKeys(Of RndvRqIcAu)())
                 mEntityPrimaryKeys.TryAdd(GetType(RndvWsAu).Name, GetEntityKeys(Of RndvWsAu)())
@@ -131,7 +132,7 @@ Namespace Common
             Get
                 ' The bag is created on first access.
                 If mAfterSaveChangesNotifications Is Nothing Then
-                    mAfterSaveChangesNotifications = New ConcurrentBag(Of MessageDispatcher.NotficationMessage)
+                    Interlocked.CompareExchange(mAfterSaveChangesNotifications, New ConcurrentBag(Of MessageDispatcher.NotficationMessage), Nothing)
                 End If
                 Return mAfterSaveChangesNotifications
             End Get
