@@ -63,7 +63,7 @@ Namespace Common
             Dim ToUnit = unitHandler.GetTranslatedUnit(aToUnit)
             Dim fromUnit = unitHandler.GetTranslatedUnit(aFromUnit)
 
-            If aFromUnit = ToUnit Then Return True
+            If fromUnit = ToUnit Then Return True
 
             Dim fromU = Session.Context.RndvUnit.FirstOrDefault(Function(x) x.UNIT.Equals(fromUnit))
             Dim toU = Session.Context.RndvUnit.FirstOrDefault(Function(x) x.UNIT.Equals(ToUnit))
