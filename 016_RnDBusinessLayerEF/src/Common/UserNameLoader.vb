@@ -53,6 +53,7 @@ Namespace Common
               ' a scan of all tracked entities; the previous setting is restored afterwards.
               Dim cahceAutoDetectChangesEnabled = mSession.Context.Configuration.AutoDetectChangesEnabled
               mSession.Context.Configuration.AutoDetectChangesEnabled = False
+              Try
               ' Users already loaded into the context are checked first to avoid a database round
               ' trip.
               Dim liUser = mSession.Context.RndvUs.Local.FirstOrDefault(Function(x) x.US = userId AndAlso x.ACTIVE = RnD.Common.Enums.NullableBool.True)
@@ -75,6 +76,9 @@ Namespace Common
               Else
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format("User with Id {0} is not found!", userId))
               End If
+              Finally
+                mSession.Context.Configuration.AutoDetectChangesEnabled = cahceAutoDetectChangesEnabled
+              End Try
             Else
               Throw New RnD.Common.Exceptions.BusinessException("UserId for " & fioAttrMtdt.PropertyName & " is not a decimal")
             End If
