@@ -175,7 +175,7 @@ Namespace Common
 
 						If SPECIAL_CHARACTERS.Contains(lPrefix) Then
 							lPrefixLen = lPrefix.Length
-							lLength = lLength + lPrefixLen
+							lLength = Math.Min(lLength + lPrefixLen, lResult.StringValue.Length)
 						End If
 					End If
 
@@ -306,10 +306,10 @@ Namespace Common
 					End If
 
 				ElseIf Not ConvertToDecimal(aTextValue, lResult.DecimalValue) Then
-					TrimSpecialCharacters(aTextValue)
+					Dim lLookupText As String = TrimSpecialCharacters(aTextValue)
 
 					lLookupValue =
-						(From lU In Session.Context.RndvLu Where lU.LU = aFormatValue AndAlso lU.STRING_VAL = aTextValue Order By lU.STRING_VAL Select lU.NUM_VAL).
+						(From lU In Session.Context.RndvLu Where lU.LU = aFormatValue AndAlso lU.STRING_VAL = lLookupText Order By lU.STRING_VAL Select lU.NUM_VAL).
 							FirstOrDefault()
 
 					If lLookupValue IsNot Nothing AndAlso lLookupValue.HasValue Then
@@ -649,6 +649,7 @@ Namespace Common
 				lResult = InternalFormat(Format.Numeric, aFormat, Convert.ToDecimal(lTempValue, Globalization.CultureInfo.InvariantCulture))
 
 				' Trailing zeros and a trailing separator are dropped, so "1.50" shows as "1.5".
+				lDecimalSeparatorPosition = lResult.IndexOf(sDecimalSeparator, StringComparison.Ordinal)
 				If lDecimalSeparatorPosition <> -1 Then
 					lResult = String.Format(sCulture, "{0}.{1}", lResult.Substring(0, lDecimalSeparatorPosition), lResult.Substring(lDecimalSeparatorPosition + 1).TrimEnd("0"c))
 					If lResult.EndsWith(sDecimalSeparator, StringComparison.Ordinal) Then
@@ -656,6 +657,8 @@ Namespace Common
 					End If
 				End If
 			Catch ex As InvalidCastException
+				Throw New BusinessException(BusinessError.FormatNotSupported)
+			Catch ex As FormatException
 				Throw New BusinessException(BusinessError.FormatNotSupported)
 			End Try
 			Return lResult
@@ -696,8 +699,8 @@ Namespace Common
 		Private Shared Function FormatInteger(aFormatSpecifier As FormattedNumber, aDecimalValue As Decimal) As String
 			Dim lResult As String = String.Empty
 
-			' Values above Integer.MaxValue show as '#' repeated to the width.
-			If aDecimalValue > Integer.MaxValue Then
+			' Values outside the Integer range show as '#' repeated to the width.
+			If aDecimalValue > Integer.MaxValue OrElse aDecimalValue < Integer.MinValue Then
 				lResult = "#".ToString(sCulture).PadRight(aFormatSpecifier.Width, CType("#", Char))
 			Else
 
