@@ -46,7 +46,7 @@ Namespace Common
                 Dim attributeFilter = CreateAttributeFilter(lWhereUsedFilters, aQueryHelper, aDynamicQueryHelper)
                 ' Component clauses carry their own leading WHERE, but the attribute clause does
                 ' not, so WHERE is added only for the attribute clause.
-                If String.IsNullOrEmpty(compFilters) Then
+                If String.IsNullOrEmpty(compFilters) AndAlso Not String.IsNullOrEmpty(attributeFilter) Then
                     lMainFilter = Replace(lMainFilter, mInjectPlaceholder, $"WHERE {attributeFilter}")
                 ElseIf String.IsNullOrEmpty(attributeFilter) Then
                     lMainFilter = Replace(lMainFilter, mInjectPlaceholder, compFilters)
