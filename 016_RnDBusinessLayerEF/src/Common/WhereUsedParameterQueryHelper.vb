@@ -46,7 +46,7 @@ Namespace Common
 
 			' The cell filter is a bare EXISTS expression and needs its own WHERE. The row filter
 			' already begins with one.
-			If String.IsNullOrEmpty(lPpsgRowFilter) Then
+			If String.IsNullOrEmpty(lPpsgRowFilter) AndAlso Not String.IsNullOrEmpty(lPpsgCellFilter) Then
 				lIsWhereUsedRowClause = Replace(lIsWhereUsedRowClause, mInjectPlaceholder, $"WHERE {lPpsgCellFilter}")
 			ElseIf String.IsNullOrEmpty(lPpsgCellFilter) Then
 				lIsWhereUsedRowClause = Replace(lIsWhereUsedRowClause, mInjectPlaceholder, lPpsgRowFilter)
