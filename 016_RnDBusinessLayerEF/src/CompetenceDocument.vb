@@ -35,7 +35,7 @@ Public Class CompetenceDocument
             ' The link stores the version returned by GetDocument, together with the current
             ' user and the current time in the client time zone.
             Session.Context.RndvCmDc.AddFast(Session.Context, New RndvCmDc With {.CM = aCompetenceId, .DC = lDocVersion.DC, .DC_VERSION = lDocVersion.VERSION,
-                                             .ASSIGN_BY = Session.User.UserId, .ASSIGN_DATE = TimeZone.ClientTimeZoneNow(), .LAST_COMMENT = aNewDocument.LastCheckoutUrl})
+                                             .ASSIGN_BY = Session.User.UserId, .ASSIGN_DATE = TimeZone.ClientTimeZoneNow(), .LAST_COMMENT = aNewDocument.LastComment})
         End If
     End Sub
 
