@@ -140,10 +140,14 @@ Namespace CompetenceManagement
 										lCmRt.RT = lTrainingRq.RT).Select(Function(lCmRt) lCmRt.REPLAN).Any
 
 				If lCmRtReplanQuery Then
-					' Any user holding the competence passes this check. The trainee is not part
-					' of the filter.
-					Dim lUsCmReplanQuery = (From lUsCm In Session.Context.RndvUsCm
-											Where lUsCm.CM = lTrainingCompetenceId).Select(Function(lUsCm) lUsCm.CM).Any
+					' Only the trainee of this training passes this check, and only while holding
+					' the competence.
+					Dim lTraineeIdField = GetInfoFieldConfig("TR Trainee")
+					Dim lTraineeId = (From lTrainee In Session.Context.RndvRqIi
+									  Where lTrainee.IC = lTrainingInfoProfile AndAlso
+									  lTrainee.RQ = lTrainingRq.RQ AndAlso
+									  lTrainee.II = lTraineeIdField).Select(Function(lTrainee) lTrainee.IIVALUEF).FirstOrDefault
+					Dim lUsCmReplanQuery = GetusersPerCompetence(Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture)).Contains(Convert.ToDecimal(lTraineeId, CultureInfo.InvariantCulture))
 
 					If lUsCmReplanQuery Then
 						Dim lCmRtValidity = (From lCmRt In Session.Context.RndvCmRt
@@ -253,8 +257,12 @@ Namespace CompetenceManagement
 										lCmRt.RT = lTrainingRq.RT).Select(Function(lCmRt) lCmRt.REPLAN).Any
 
 				If lCmRtReplanQuery Then
-					Dim lUsCmReplanQuery = (From lUsCm In Session.Context.RndvUsCm
-											Where lUsCm.CM = lTrainingCompetenceId).Select(Function(lUsCm) lUsCm.CM).Any
+					Dim lTraineeIdField = GetInfoFieldConfig("TR Trainee")
+					Dim lTraineeId = (From lTrainee In Session.Context.RndvRqIi
+									  Where lTrainee.IC = lTrainingInfoProfile AndAlso
+									  lTrainee.RQ = lTrainingRq.RQ AndAlso
+									  lTrainee.II = lTraineeIdField).Select(Function(lTrainee) lTrainee.IIVALUEF).FirstOrDefault
+					Dim lUsCmReplanQuery = GetusersPerCompetence(Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture)).Contains(Convert.ToDecimal(lTraineeId, CultureInfo.InvariantCulture))
 
 					If lUsCmReplanQuery Then
 
