@@ -49,6 +49,9 @@ Partial Public Class Context
         As IQueryable(Of ContextKeyDTO) Implements IContext.GetContextDetailsForSample
         Dim lContextDetails As IQueryable(Of ContextKeyDTO) = GetContextDetails(aContextId, False)
         Dim lSample As SampleSequenceRecord = Session.Context.RndvSc.FindFast(Session.Context, aSampleId)
+        If lSample Is Nothing Then
+            Return lContextDetails
+        End If
         'Load SC-attributes
         For Each lContextDetail As ContextKeyDTO In lContextDetails.OrderBy(Function(x) x.Sequence)
             'Search. AU like..(TP)
