@@ -247,7 +247,7 @@ Namespace ContextKeys
         ''' in one message.
         ''' </summary>
         Public Function MandatoryContextKeyCheck(aContext As Decimal?, aDto As IHasContextKeys) As List(Of String) Implements IContextKey.MandatoryContextKeyCheck
-            Dim lResult As List(Of String)
+            Dim lResult As List(Of String) = New List(Of String)()
             Dim lContext = Session.Context.RndvContextDetails.Where(Function(cd) cd.CONTEXT = aContext).ToList()
 
             Dim lCk As List(Of String) = New List(Of String)
