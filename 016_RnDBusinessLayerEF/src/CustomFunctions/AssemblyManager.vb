@@ -79,6 +79,7 @@ Namespace CustomFunctions
                         mLastCheckDate = DateTimeOffset.UtcNow
 
                         mIsLoading = True
+                        Try
 
                         Dim lAssembliesToLoad As List(Of AssemblyWrapper) = New List(Of AssemblyWrapper)
 
@@ -120,7 +121,9 @@ Namespace CustomFunctions
                                 lAssemblyToLoad.Assembly.FullName, mCurrentFolder
                                 )
                         Next
-                        mIsLoading = False
+                        Finally
+                            mIsLoading = False
+                        End Try
                     End If
                 End If
             End SyncLock
@@ -136,6 +139,7 @@ Namespace CustomFunctions
 
             Dim returnType As Type = Nothing
 
+            SyncLock sLocker
             For Each lAssembly In DynamicAssemblies.Values
                 returnType = lAssembly.GetTypeByName(aTypeName)
 
@@ -143,6 +147,7 @@ Namespace CustomFunctions
                     Return returnType
                 End If
             Next
+            End SyncLock
 
             Return returnType
         End Function
@@ -204,6 +209,7 @@ Namespace CustomFunctions
             mLogger.InfoFormat("Assembly manager tries to build folder infrastructure!")
 
             If String.IsNullOrEmpty(mDynamicFolder) Then mDynamicFolder = GetDynamicLibraryFolder()
+            If String.IsNullOrEmpty(mDynamicFolder) Then Return
 
             Dim dir = New DirectoryInfo(mDynamicFolder)
             mApprovedFolder = IO.Path.Combine(dir.FullName, "Approved")
@@ -233,6 +239,7 @@ Namespace CustomFunctions
             ' The rescan after locking sees any files another holder moved meanwhile.
             Dim lApprovedAssemblys = GetAssemblies(mApprovedFolder)
 
+            Try
             If lApprovedAssemblys.Any() Then
                 Session.AcquireNamedLock(mDatabaseDynamicLibrarySettingName, False)
 
@@ -275,16 +282,18 @@ Namespace CustomFunctions
                 lAssemblyToMove.MoveFile(mHistoricFolder)
             Next
 
-            Session.ReleaseNamedLock(mDatabaseDynamicLibrarySettingName)
-
             ' Returns the whole Current set. The caller's CreatedOn comparison skips unchanged
             ' entries.
             Return lCurrentAssemblies
+            Finally
+                Session.ReleaseNamedLock(mDatabaseDynamicLibrarySettingName)
+            End Try
         End Function
 
 
         Public Sub Dispose() Implements IDisposable.Dispose
-
+            RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf AssemblyManager.ResolveAssembly
+            RemoveHandler AppDomain.CurrentDomain.ReflectionOnlyAssemblyResolve, AddressOf AssemblyManager.ResolveAssembly
         End Sub
 
         Private Shared sLocker As Object
