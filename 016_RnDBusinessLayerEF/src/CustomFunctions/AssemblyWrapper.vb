@@ -107,7 +107,8 @@ Public Class AssemblyWrapper
     End Function
 
     Private Sub TryMoveFile(aSourcePath As String, aTargetPath As String)
-        If Not String.IsNullOrWhiteSpace(aSourcePath) AndAlso Not String.IsNullOrWhiteSpace(aTargetPath) Then
+        If Not String.IsNullOrWhiteSpace(aSourcePath) AndAlso Not String.IsNullOrWhiteSpace(aTargetPath) AndAlso
+                Not String.Equals(aSourcePath, aTargetPath, StringComparison.OrdinalIgnoreCase) Then
             ' File.Move fails when the destination exists, so any file already at the target is
             ' deleted first.
             TryDeleteFile(aTargetPath)
