@@ -79,7 +79,7 @@ Namespace CustomFunctions
                     lCustomFunctionIdentifier.CustomFunctionId = Decimal.Parse(aCustomFunctionShortDescription)
                     lCustomFunctionIdentifier.CustomFunctionVersion = 1
                 ElseIf aCustomFunctionShortDescription.StartsWith("!") Then
-                    Dim itemRegex As String = "^<(?<id>\d+);(?<version>\d+)>$"
+                    Dim itemRegex As String = "^!<(?<id>\d+);(?<version>\d+)>$"
                     Dim regEx = New Regex(itemRegex)
                     Dim match = regEx.Match(aCustomFunctionShortDescription)
                     lCustomFunctionIdentifier.CustomFunctionId = Decimal.Parse(match.Groups("id").Value)
@@ -219,7 +219,12 @@ Namespace CustomFunctions
                         lVersion = x.CustomFunctionVersion.Value
                     End If
 
-                    If x.CustomFunctionVersion.Value = lVersion Then
+                    Dim lOtherVersion As Decimal = 1
+                    If y.CustomFunctionVersion.HasValue AndAlso y.CustomFunctionVersion.Value <> 0 Then
+                        lOtherVersion = y.CustomFunctionVersion.Value
+                    End If
+
+                    If lOtherVersion = lVersion Then
                         Return True
                     End If
                 End If
