@@ -621,7 +621,7 @@ Namespace CustomizationHelpers
         Private Function GetContact(aContactId As Decimal) As IContact
             Dim lContact = Session.Cache.GetOrAddContactFullDTO(aContactId, BusinessObjectFactory)
             If lContact Is Nothing Then
-                Throw New BusinessException(GetTranslatedException("UserNotFound"))
+                Throw New BusinessException(GetTranslatedException("ContactNotFound"))
             End If
             Dim lResult As IContact = Nothing
             Session.Cache.CustomisationContact.TryGetValue(aContactId, lResult)
