@@ -14,7 +14,7 @@ Namespace DataReader.EntityQueryFilters
 		End Sub
 
 		Friend Function BuildString(aEntitySetAliasProvider As IEntitySetAliasProvider) As String Implements IEntityQueryFilter.BuildString
-			Dim lResult As String = String.Join(OperatorBetween, mFilters.Select(Function(x) x.BuildString(aEntitySetAliasProvider)))
+			Dim lResult As String = String.Join(OperatorBetween, mFilters.Select(Function(x) x.BuildString(aEntitySetAliasProvider)).Where(Function(s) Not String.IsNullOrWhiteSpace(s)))
 			' The parentheses keep the group intact inside an outer filter. A blank result returns
 			' "", so a group with no filters adds nothing.
 			If Not String.IsNullOrWhiteSpace(lResult) Then Return $"({lResult})" Else Return ""
