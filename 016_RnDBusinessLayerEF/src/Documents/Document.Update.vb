@@ -61,10 +61,12 @@ Partial Public Class Document
     ''' <param name="aNewDocument">Der neue Wert des Dokument</param>
     ''' <param name="aOldDocument">Der alte Wert des Dokument</param>
     Public Overloads Sub UpdateDocument(aNewDocument As DocumentDTO, aOldDocument As DocumentDTO) Implements IDocument.UpdateDocument
-        ' Authorization is judged on an entity mapped from the submitted DTO, not on the stored
-        ' record, so rights follow the new values.
-        Dim lDocument = New RndvDc
-        CustomMapper.Map(aNewDocument, lDocument)
+        ' Authorization is judged on the stored record, not on the submitted DTO, so rights
+        ' follow the values already saved.
+        Dim lDocument As RndvDc = Me.Session.Context.RndvDc.FindFast(Me.Session.Context, aNewDocument.ID, aNewDocument.Version)
+        If lDocument Is Nothing Then
+            Throw New ArgumentException(String.Format(GetTranslatedException("DocumentNotFound")))
+        End If
         ' Check authorization regarding this document
         Dim lAuth = Me.Session.Authorizer.GetDocumentAuthorization(lDocument)
         If Not lAuth.IsAuthorized Then
