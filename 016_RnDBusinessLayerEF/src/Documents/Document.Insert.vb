@@ -145,10 +145,10 @@ Partial Public Class Document
  End Function
 
  Private Function GetCurentVersion(ByVal aDc As Decimal) As Decimal
-  Dim lDocument As RndvDc = Session.Context.RndvDc.Where(Function(lDoc) lDoc.DC = aDc).FirstOrDefault
+  Dim lDocument As RndvDc = Session.Context.RndvDc.Where(Function(lDoc) lDoc.DC = aDc).OrderByDescending(Function(lDoc) lDoc.VERSION).FirstOrDefault
   If lDocument Is Nothing Then
-   ' With no row at all, version 1 is reported.
-   Return 1
+   ' With no row at all, -1 is reported.
+   Return -1
   Else
    Return lDocument.VERSION
   End If
