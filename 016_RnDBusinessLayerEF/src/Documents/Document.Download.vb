@@ -28,7 +28,7 @@ Partial Public Class Document
     Private Function GetDocumentHighestMinor(ByVal aDc As Decimal) As Decimal?
         Return (From lUvdc As RndvDc In Session.Context.RndvDc
                 Where lUvdc.DC = aDc
-                Select lUvdc.VERSION).ToList.Select(Function(aY) Convert.ToDecimal(aY)).OrderBy(Function(aX) aX).FirstOrDefault
+                Select lUvdc.VERSION).ToList.Select(Function(aY) Convert.ToDecimal(aY)).OrderByDescending(Function(aX) aX).FirstOrDefault
     End Function
 
     ''' <summary>
