@@ -40,7 +40,7 @@ Partial Public Class Document
 
         Dim lInfoProfile = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfileId, aInfoProfileVersion)
 
-        Dim lInfoEntity = Session.Context.RndvIe.Where(Function(lIe) lIe.IE = aInfoFieldDefId).FirstOrDefault()
+        Dim lInfoEntity = Session.Context.RndvIe.FindFast(Session.Context, aInfoFieldDefId, aInfoFieldDefVersion)
 
         Dim lDocumentRndv As RndvDc
         'If is viewing phantom document
