@@ -282,6 +282,10 @@ Partial Public Class Equipment
                                                                                         aOldIntervention.InterventionId.Equals(lIntervention.InterventionId) AndAlso
                                                                                         aOldIntervention.Version.Equals(lIntervention.Version))
 
+            If lOldIntervention Is Nothing Then
+                Continue For
+            End If
+
             Dim lDifferences = lComparer.Compare(lNewIntervention.Translations, lOldIntervention.Translations)
 
             ' The loop goes on after a hit, so every intervention whose translations changed is
