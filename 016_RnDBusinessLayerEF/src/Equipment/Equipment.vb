@@ -104,7 +104,7 @@ Partial Public Class Equipment
         Dim lEquipment = Session.Context.RndvEq.FindFast(Session.Context, aEquipmentId, aEquipmentVersion)
 
         If lEquipment Is Nothing Then
-            Throw New BusinessException(String.Format(GetTranslatedException("EquipmentNotFound")))
+            Throw New BusinessException(String.Format(GetTranslatedException("EquipmentNotFound"), aEquipmentId))
         End If
 
         Dim lEquipmentHeaderDTO As New EquipmentHeaderDTO
@@ -239,6 +239,9 @@ Partial Public Class Equipment
 
         lCustomMethodCell.DataLayerSyncronizationEnabled = True
 
+        If lAssignableEquipments Is Nothing Then
+            Return Nothing
+        End If
         ' Unlike the method overload, this one does not fill HasSOP.
         Dim lEquipments = lAssignableEquipments.Select(Function(lAssignableEquipment)
                                                            Dim lEquipment = Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of EquipmentFullDTO)(lAssignableEquipment)
