@@ -43,7 +43,7 @@ Namespace Equipment
 
             For Each lEqEq In lEquipmentEquipmentsFromDb
                 Dim lEquipmentFromDb = (From lEq In lEquipmentRepo
-                                        Where lEq.EQ = lEqEq.EQ_CHILD AndAlso lEq.VERSION = lEqEq.VERSION
+                                        Where lEq.EQ = lEqEq.EQ_CHILD AndAlso lEq.VERSION = lEqEq.EQ_CHILD_VERSION
                                         Select lEq).FirstOrDefault
                 Dim lEquipment As New EquipmentHeaderDTO()
 
