@@ -721,7 +721,7 @@ Partial Public Class EquipmentInterventions
 
             ' The caller's DTO receives the new sample fields only when it has a SampleType and
             ' its Sample differs from the one just assigned.
-            If aInterventionDto.SampleType IsNot Nothing AndAlso aInterventionDto.Sample <> lOldIntervention.Sample Then
+            If aInterventionDto.SampleType IsNot Nothing AndAlso Not Object.Equals(aInterventionDto.Sample, lOldIntervention.Sample) Then
                 aInterventionDto.Sample = lOldIntervention.Sample
                 aInterventionDto.ParameterGroup = lOldIntervention.ParameterGroup
                 aInterventionDto.ParameterGroupNode = lOldIntervention.ParameterGroupNode
