@@ -109,9 +109,13 @@ Namespace EventManager
 
                     'try insert in higher nodes
                     For Each lHigherNode As DomainObjectNode In lHigherNodes
-                        ' Only the first parent that accepts the node receives it. Children is not
-                        ' rebuilt on this path.
+                        ' Only the first parent that accepts the node receives it. Children is
+                        ' rebuilt so that nodes moved under aInsertValue leave this level.
                         If lHigherNode.TryAddChild(aInsertValue, aSession) Then
+                            Me.Children = New ConcurrentBag(Of DomainObjectNode)
+                            AddItems(lHigherNodes)
+                            AddItems(lLowerNodes)
+                            AddItems(lHighestNodes)
                             Return True
                         End If
                     Next
