@@ -31,7 +31,7 @@ Public Class EventData
         Me.EventManagerName = aEventData.EventManagerName
         Me.ObjectType = aEventData.ObjectType
         Me.ObjectId = aEventData.ObjectId
-        Me.SetObjectIds(aObjectIds)
+        If aObjectIds IsNot Nothing Then Me.SetObjectIds(aObjectIds)
         Me.ObjectLifeCycle = aEventData.ObjectLifeCycle
         Me.ObjectLifeCycleVersion = aEventData.ObjectLifeCycleVersion
         Me.ObjectStatus = aEventData.ObjectStatus
@@ -44,7 +44,7 @@ Public Class EventData
             Me.EventDetails = aEventData.EventDetails.Select(Function(x) New CustomKeyValuePair(Of String, Object) With {.Key = x.Key, .Value = x.Value}).ToList()
         End If
 
-        If aObjectIds Is Nothing Then SetObjectIds(aObjectIds)
+        If aObjectIds Is Nothing AndAlso TypeOf aEventData Is EventData Then Me.ObjectIds = New List(Of PrimaryKey)(DirectCast(aEventData, EventData).ObjectIds)
     End Sub
 
     Public Property ClientId As String Implements IEventData.ClientId
@@ -87,7 +87,7 @@ Public Class EventData
                 .DbApiName = aEvent.DBAPI_NAME,
                 .EventManagerName = aEvent.EVMGR_NAME,
                 .ObjectType = GetObjectType(aEvent.OBJECT_TP),
-                .ObjectId = Decimal.Parse(aEvent.OBJECT_ID),
+                .ObjectId = If(String.IsNullOrEmpty(aEvent.OBJECT_ID), CType(Nothing, Decimal?), Decimal.Parse(aEvent.OBJECT_ID)),
                 .ObjectIds = ObjectIdsSerializer.Deserialize(aEvent.OBJECT_IDS),
                 .ObjectLifeCycle = aEvent.OBJECT_LC,
                 .ObjectLifeCycleVersion = aEvent.OBJECT_LC_VERSION,
@@ -109,7 +109,7 @@ Public Class EventData
                 .DbApiName = aEvent.DBAPI_NAME,
                 .EventManagerName = aEvent.EVMGR_NAME,
                 .ObjectType = GetObjectType(aEvent.OBJECT_TP),
-                .ObjectId = Decimal.Parse(aEvent.OBJECT_ID),
+                .ObjectId = If(String.IsNullOrEmpty(aEvent.OBJECT_ID), CType(Nothing, Decimal?), Decimal.Parse(aEvent.OBJECT_ID)),
                 .ObjectIds = ObjectIdsSerializer.Deserialize(aEvent.OBJECT_IDS),
                 .ObjectLifeCycle = aEvent.OBJECT_LC,
                 .ObjectLifeCycleVersion = aEvent.OBJECT_LC_VERSION,
