@@ -61,8 +61,10 @@ Public Class AsyncEventManagerClient
     ''' first use.
     ''' </summary>
     Private Shared _messageQueue As MessageQueue
+    Private Shared ReadOnly _messageQueueLock As New Object()
     Private ReadOnly Property HttpMessageQueue As MessageQueue
         Get
+            SyncLock _messageQueueLock
             If _messageQueue Is Nothing Then
                 ' Direct format name built from the MessageQueueHttp app setting. If that setting
                 ' is missing, ToString throws NullReferenceException.
@@ -72,6 +74,7 @@ Public Class AsyncEventManagerClient
                 _messageQueue.Formatter = New XmlMessageFormatter(New Type() {GetType(EventDataMessage)})
             End If
             Return _messageQueue
+            End SyncLock
         End Get
     End Property
 End Class
