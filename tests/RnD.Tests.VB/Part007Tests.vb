@@ -108,6 +108,20 @@ Public Class Part007Tests
     End Sub
 
     <Fact>
+    Public Sub BesselAndHyperbolicFunctionsGiveTheirValues()
+        Dim lSheet = Evaluate(New TestSheet(), "J=jn(2, 1)", "T=tanh(800)")
+        Assert.Equal(0.1149034849, CDbl(Result(lSheet, "J")), 8)
+        Assert.Equal(1.0, CDbl(Result(lSheet, "T")))
+    End Sub
+
+    <Fact>
+    Public Sub ExpressionTakesTheParameterValueTheHostSupplies()
+        Dim lExpression As IExpression = New Expression("[x] * 2")
+        AddHandler lExpression.EvaluateParameter, Sub(aName As String, aArgs As IParameterArgs) aArgs.Result = 21.0
+        Assert.Equal(42.0, CDbl(lExpression.Evaluate()))
+    End Sub
+
+    <Fact>
     Public Sub InvalidFormulaIsRejected()
         Assert.Throws(Of Global.NCalc.EvaluationException)(Sub() Evaluate(New TestSheet(), "A=1 + * 2"))
     End Sub
