@@ -54,6 +54,7 @@ Public Class RequestInfoField
     Public Function GetLazy(ByVal aRequestId As Decimal, ByVal aInfoCard As Decimal, ByVal aInfoCardNodeNumber As Decimal,
                             Optional ByVal aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements IRequestInfoField.GetLazy
         Dim lInfoCard As RndvRqIc = Session.Context.RndvRqIc.FindFast(Session.Context, aRequestId, aInfoCard, aInfoCardNodeNumber)
+        If lInfoCard Is Nothing Then Return New List(Of InfoFieldFullDTO)().AsQueryable()
 
         Return MyBase.GetInfoFields(lInfoCard, aFetchValueList).AsQueryable()
     End Function
