@@ -116,11 +116,11 @@ Namespace Workflow
 
 #Region "IWorkflowInfoField members"
         ''' <summary>
-        ''' A card with this node must exist for the workflow, because GetInfoFields reads its keys
-        ''' without checking for Nothing.
+        ''' No card with this node for the workflow gives an empty result.
         ''' </summary>
         Public Function GetLazy(aSpecId As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements IWorkflowInfoField.GetLazy
             Dim lSpecInfoCard = Session.Context.RndvWfIc.FirstOrDefault(Function(lSpIc) lSpIc.WF = aSpecId AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
+            If lSpecInfoCard Is Nothing Then Return New List(Of InfoFieldFullDTO)().AsQueryable()
             Return GetInfoFields(lSpecInfoCard, aFetchValueList).AsQueryable()
         End Function
 
