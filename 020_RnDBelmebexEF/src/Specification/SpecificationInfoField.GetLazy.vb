@@ -21,6 +21,7 @@ Namespace Specification
         ''' </summary>
         Public Function GetLazy(aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal, Optional aFetchValueList As Boolean = True) As IQueryable(Of InfoFieldFullDTO) Implements ISpecificationInfoField.GetLazy
             Dim specContext As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FirstOrDefault(Function(lSpIc) lSpIc.SP = aSpecId AndAlso lSpIc.SP_VERSION = aVersion AndAlso lSpIc.ICNODE = aInfoCardNodeNumber)
+            If specContext Is Nothing Then Return New List(Of InfoFieldFullDTO)().AsQueryable()
             ' The parent type and parent object are set from the found card before any field is
             ' read.
             SpecificationInfoCard.ParentType = HasInfoCardsAndAttributesImplementations.Specification
