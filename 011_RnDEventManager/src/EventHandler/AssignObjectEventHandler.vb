@@ -33,7 +33,7 @@ Namespace EventHandler
         Private mSampleParameterGroups As SampleParameterGroups
         Private mSampleParameters As SampleParameters
         Private mSampleParameterMethods As SampleParameterMethods
-        Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(DefaultEventHandler))
+        Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(AssignObjectEventHandler))
 
 #End Region
 
@@ -44,7 +44,7 @@ Namespace EventHandler
 
             mEvent = aEvent
 
-            sLogger.Info("DefaultEventHandler instance created.")
+            sLogger.Info("AssignObjectEventHandler instance created.")
         End Sub
 
 #End Region
