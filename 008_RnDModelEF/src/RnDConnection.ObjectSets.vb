@@ -15,7 +15,7 @@ Partial Public Class RnDConnection
         MyBase.New("name=RnDConnection")
         ' Random().Next() gives a value from 0 to Int32.MaxValue - 1, chosen once for each
         ' context instance.
-        ConnectionID = New Random().Next()
+        ConnectionID = New Random(Guid.NewGuid().GetHashCode()).Next()
     End Sub
 
     Public Sub New(aConnection As DbConnection)
@@ -25,7 +25,7 @@ Partial Public Class RnDConnection
         MyBase.New(aConnection, True)
         ' Set the same way as in the parameterless constructor, so both ways of creating the
         ' context carry an ID.
-        ConnectionID = New Random().Next()
+        ConnectionID = New Random(Guid.NewGuid().GetHashCode()).Next()
     End Sub
 
     Protected Overrides Sub OnModelCreating(modelBuilder As DbModelBuilder)
