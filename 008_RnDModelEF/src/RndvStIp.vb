@@ -64,12 +64,13 @@ Public Class RndvStIp
 
 
   ''' <summary>
-  ''' ST, IP and SEQ carry key positions 1, 3 and 5, and VERSION carries none. Keep these numbers
+  ''' ST, VERSION, IP and SEQ carry key positions 1, 2, 3 and 5. Keep these numbers
   ''' when adding key parts.
   ''' </summary>
   <EF.Attributes.EntityKey(1)>
   Public Property ST() As Decimal
 
+  <EF.Attributes.EntityKey(2)>
   Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
@@ -321,6 +322,7 @@ Public Class RndvRtIp
   <EF.Attributes.EntityKey(1)>
   Public Property RT() As Decimal
 
+  <EF.Attributes.EntityKey(2)>
   Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
   <EF.Attributes.EntityKey(3)>
   Public Property IP() As Decimal
