@@ -50,6 +50,7 @@ Public Class RndvWtIp
 #Region " IConfigurationalAssociationEntityWithVersioning "
     <Attributes.EntityKey(1)>
     Public Property WT As Decimal
+    <Attributes.EntityKey(2)>
     Public Property VERSION As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.VERSION
     <Attributes.EntityKey(3)>
     Public Property IP As Decimal
