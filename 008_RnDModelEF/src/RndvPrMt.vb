@@ -17,6 +17,7 @@ Public Class RndvPrMt
 
 	<EntityKey(1)>
 	Property PR As Decimal
+	<EntityKey(2)>
 	Property VERSION As Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
 	<EntityKey(3)>
 	Property MT As Decimal
