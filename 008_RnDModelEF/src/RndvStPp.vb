@@ -62,6 +62,7 @@ Public Class RndvStPp
     Private _ST As Decimal
 
     ''' <summary>The Configurational entities version.</summary>
+    <EntityKey(2)>
     Public Property VERSION() As System.Decimal Implements IConfigurationalAssociationEntityWithVersioning.VERSION
 
     ''' <summary>
