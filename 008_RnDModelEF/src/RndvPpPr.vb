@@ -20,6 +20,7 @@ Public Class RndvPpPr
     ''' </summary>
     <EntityKey(1)>
     Public Property PP As Decimal
+    <EntityKey(2)>
     Public Property VERSION As Decimal Implements Common.Interfaces.IConfigurationalAssociationEntityWithVersioning.VERSION
     ''' <summary>
     ''' CONTEXT is required here, while the history detail rows allow it to be empty.
