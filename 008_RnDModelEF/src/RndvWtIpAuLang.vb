@@ -73,7 +73,7 @@ Public Class RndvWtIpAuLang
         End Get
 
         Set(value As String)
-            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_LANG) Then mWHAT = value
+            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_IP_AU_LANG) Then mWHAT = value
         End Set
     End Property
 
