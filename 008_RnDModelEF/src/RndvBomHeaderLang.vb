@@ -53,7 +53,7 @@ Public Class RndvBomHeaderLang
         End Get
 
         Set(value As String)
-            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_WT_LANG) Then mWHAT = value
+            If Not mWHAT = Common.Enums.EnumExtensions.GetDescription(Common.Enums.What.RNDV_BOM_HEADER_LANG) Then mWHAT = value
         End Set
     End Property
 
