@@ -14,8 +14,8 @@ Partial Public Class RndvSpIiCompAu
     Implements IHasAuditableEntity
 
     Public Sub New()
-        ' Copies VALUE_COMPUTED at construction. While a language delegate is set, VALUE returns
-        ' this copy until VALUE is assigned.
+        ' While a language delegate is set, VALUE returns the stored VALUE_COMPUTED until VALUE is
+        ' assigned.
         VALUE_COMPUTED_TEMP = VALUE_COMPUTED
         EnableHistory = True
         Me.RndvSpIiCompAuLang = New HashSet(Of RndvSpIiCompAuLang)
@@ -57,13 +57,15 @@ Partial Public Class RndvSpIiCompAu
     End Property
 
     Private Property VALUE_COMPUTED_TEMP As String
+    Private mVALUE_SET As Boolean
 
     Friend Property OverridableParentView As IHasLanguageEntity Implements IHasOverridableLanguageEntity.OverridableParentView
     Public Property VALUE As String Implements IHasLocalizableValue.VALUE, IAttributeEntityWithoutRootId.VALUE
         Get
             ' Without a language delegate, the main column is read directly.
             If UpdateLanguageInstanceDelegate Is Nothing Then Return VALUE_MAIN
-            Return VALUE_COMPUTED_TEMP
+            If mVALUE_SET Then Return VALUE_COMPUTED_TEMP
+            Return VALUE_COMPUTED
         End Get
         Set(value As String)
             ' Blank or whitespace-only input is stored as Nothing.
@@ -75,6 +77,7 @@ Partial Public Class RndvSpIiCompAu
             ' Both stores get the same value, so the getter returns it whether or not a delegate
             ' is set.
             VALUE_COMPUTED_TEMP = value
+            mVALUE_SET = True
         End Set
     End Property
 
