@@ -66,6 +66,7 @@ Namespace Formulation
             'Remove unused parameters
             For Each lParameterFromDb In lAddedParameters
                 aMaterialFromDb.RndvFmPs.Remove(lParameterFromDb)
+                If lNewParameters.Contains(lParameterFromDb) Then Session.Context.Entry(lParameterFromDb).State = EntityState.Detached
             Next
 
         End Sub
