@@ -84,6 +84,7 @@ Namespace Formulation
             'All attributes still left in 'attributesDb' need to be deleted
             For Each attributeFromDb In attributesDb
                 aMaterialFromDb.RndvFmMatAu.Remove(attributeFromDb)
+                If attrib.Contains(attributeFromDb) Then Me.Session.Context.Entry(attributeFromDb).State = EntityState.Detached
             Next
         End Sub
 
