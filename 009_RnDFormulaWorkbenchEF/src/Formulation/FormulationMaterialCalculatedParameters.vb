@@ -94,6 +94,7 @@ Namespace Formulation
             ' including unsaved added ones.
             For Each lCalculatedParameterFromDB In lCalculatedParametersFromDB
                 aMaterialFromDb.RndvFmCPs.Remove(lCalculatedParameterFromDB)
+                If lLocalItemsFromDBInAddedStateNotSaved.Contains(lCalculatedParameterFromDB) Then Session.Context.Entry(lCalculatedParameterFromDB).State = EntityState.Detached
             Next
         End Sub
 
