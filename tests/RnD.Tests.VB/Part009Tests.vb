@@ -35,4 +35,51 @@ Public Class Part009Tests
         Assert.Equal(140, lRoot.RescaledQuantity.Value, 6)
     End Sub
 
+    ''' <summary>
+    ''' Removing a material in the builder recalculates every formulation: one that is left with only its
+    ''' root is reset, and the formulations after it are still recalculated and returned.
+    ''' </summary>
+    <Fact>
+    Public Sub RemovingAMaterialRecalculatesTheFormulationsAfterOneLeftWithOnlyItsRoot()
+        Dim lFirst As New FormulationBuilderColumnDTO With {.MaterialUniqueId = 10, .RescaledQuantity = 50, .RelativeQuantity = 100}
+        Dim lSecond As New FormulationBuilderColumnDTO With {.MaterialUniqueId = 20, .RescaledQuantity = 50, .RelativeQuantity = 100}
+        Dim lKept As New FormulationBuilderRowDTO
+        lKept.Cells.Add(New FormulationBuilderRowCellDTO With {.MaterialUniqueId = 11, .ParentUniqueId = 10})
+        lKept.Cells.Add(New FormulationBuilderRowCellDTO With {.MaterialUniqueId = 21, .ParentUniqueId = 20, .Quantity = 30, .RescaledQuantity = 30, .RelativeQuantity = 60})
+        Dim lRemoved As New FormulationBuilderRowDTO
+        lRemoved.Cells.Add(New FormulationBuilderRowCellDTO With {.MaterialUniqueId = 12, .ParentUniqueId = 10, .Quantity = 50, .RescaledQuantity = 50, .RelativeQuantity = 100})
+        lRemoved.Cells.Add(New FormulationBuilderRowCellDTO With {.MaterialUniqueId = 22, .ParentUniqueId = 20, .Quantity = 20, .RescaledQuantity = 20, .RelativeQuantity = 40})
+
+        Dim lResult = New FormulationBuilderQuantityCalculations(Nothing).OnMaterialRemove(New List(Of FormulationBuilderRowDTO) From {lKept},
+            New List(Of FormulationBuilderColumnDTO) From {lFirst, lSecond}, New List(Of Double) From {50, 20}, lRemoved)
+
+        Assert.Equal({0D, 1D}, lResult.Results.Select(Function(x) x.Item1))
+        Assert.Equal(0, lFirst.RescaledQuantity.Value, 6)
+        Assert.Equal(30, lSecond.RescaledQuantity.Value, 6)
+        Assert.Equal(100, lKept.Cells(1).RelativeQuantity.Value, 6)
+    End Sub
+
+    ''' <summary>
+    ''' A material on the skip list is left out of every result walk with its subtree, also when it lies
+    ''' below the material the walk starts from.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculationResultsLeaveOutASkippedDescendant()
+        Dim lGrandchild As New FormulationMaterialDTO With {.MaterialUniqueID = 3}
+        Dim lChild As New FormulationMaterialDTO With {.MaterialUniqueID = 2, .Children = New List(Of FormulationMaterialDTO) From {lGrandchild}}
+        Dim lRoot As New FormulationMaterialDTO With {.MaterialUniqueID = 1, .Children = New List(Of FormulationMaterialDTO) From {lChild}}
+        For Each lMaterial In {lRoot, lChild, lGrandchild}
+            lMaterial.Parameters.Add(New FormulationParameterDTO)
+            lMaterial.CalculatedParameters.Add(New FormulationCalculatedParameterDTO)
+            lMaterial.Prices.Add(New FormulationPriceDTO)
+        Next
+
+        Dim lResults = New FwbCalculationsHelper().GetAllResults(lRoot, Nothing, New List(Of Decimal) From {3})
+
+        Assert.Equal({1D, 2D}, lResults.MaterialsResults.Select(Function(x) x.MaterialUniqueID))
+        Assert.Equal({1D, 2D}, lResults.ParametersResults.Select(Function(x) x.MaterialUniqueID))
+        Assert.Equal({1D, 2D}, lResults.CalculatedParametersResults.Select(Function(x) x.MaterialUniqueID))
+        Assert.Equal({1D, 2D}, lResults.PricesResults.Select(Function(x) x.MaterialUniqueID))
+    End Sub
+
 End Class
