@@ -52,11 +52,11 @@ Namespace InfoFieldDefinition
         End Function
 
         Protected Overrides Function GetFixedValueListTranslations(ByVal aParentInstance As RndvIe, ByVal aSequence As Decimal, ByVal aAllLang As Boolean) As List(Of ILanguageEntityHasValue)
-            ' The session's own language is excluded.
+            ' The session's own language is excluded unless all languages are asked for.
             Return Session.Context.RndvIeListLang.Where(Function(x) x.IE = aParentInstance.IE _
                                                                AndAlso x.VERSION = aParentInstance.VERSION _
                                                                AndAlso x.SEQ = aSequence _
-                                                               AndAlso x.LANG_ID <> Session.LanguageId).OfType(Of ILanguageEntityHasValue).ToList
+                                                               AndAlso (aAllLang OrElse x.LANG_ID <> Session.LanguageId)).OfType(Of ILanguageEntityHasValue).ToList
         End Function
 
         Protected Overrides Function GetAllFixedValueListTranslations(ByVal aEntity As RndvIe) As Dictionary(Of Integer, List(Of CustomKeyValuePair(Of Integer, String)))
