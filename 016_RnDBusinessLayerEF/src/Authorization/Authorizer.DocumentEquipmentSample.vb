@@ -61,7 +61,7 @@ Namespace Authorization
                         ' the values it came in with.
                         Case Else
                             ' very strange
-                            Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTDC.ALLOW_MODIFY column of the '{0}' document has an illegal value: '{1}'", aUvdc.DC_VALUE, aUvdc.ALLOW_MODIFY.ToString))
+                            Throw New InvalidOperationException(String.Format(CustomConstants.Culture, "The UTDC.ALLOW_MODIFY column of the '{0}' document has an illegal value: '{1}'", aUvdc.DC_VALUE, lUvdc.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     If Session.Configuration.IsAccessRightCheckDisabled Then
