@@ -59,7 +59,7 @@ Namespace Authorization
                             ' Any ALLOW_MODIFY value outside Yes, NotStart and InTransition aborts
                             ' with an exception instead of a result. Because this happens before
                             ' the copy below, the DTO's status fields are left unchanged.
-                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPR.ALLOW_MODIFY column of the '{0}' ParameterDefinition has an illegal value: '{1}'", aUvpr.ID, aUvpr.AllowModify.ToString))
+                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPR.ALLOW_MODIFY column of the '{0}' ParameterDefinition has an illegal value: '{1}'", aUvpr.ID, lUvpr.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, ReadOnly and Blocked both become
@@ -143,7 +143,7 @@ Namespace Authorization
                         Case AllowModify.InTransition
                             SetInTransitionAuthorisationResult(lResult, "ParameterProfile", aUvpp.ShortDescription)
                         Case Else
-                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPP.ALLOW_MODIFY column of the '{0}' ParameterProfile has an illegal value: '{1}'", aUvpp.ShortDescription, aUvpp.AllowModify.ToString))
+                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTPP.ALLOW_MODIFY column of the '{0}' ParameterProfile has an illegal value: '{1}'", aUvpp.ShortDescription, lUvpp.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     ' Disabling the access-right check lifts both ReadOnly and Blocked, but not
@@ -225,7 +225,7 @@ Namespace Authorization
                         Case AllowModify.InTransition
                             SetInTransitionAuthorisationResult(lResult, "SampleType", aUvst.ShortDescription)
                         Case Else
-                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTST.ALLOW_MODIFY column of the '{0}' SampleType has an illegal value: '{1}'", aUvst.ShortDescription, aUvst.AllowModify.ToString))
+                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTST.ALLOW_MODIFY column of the '{0}' SampleType has an illegal value: '{1}'", aUvst.ShortDescription, lUvst.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, ReadOnly and Blocked both become
@@ -310,7 +310,7 @@ Namespace Authorization
                         Case AllowModify.InTransition
                             SetInTransitionAuthorisationResult(lResult, "RequestTemplate", aUvrt.SHORT_DESC)
                         Case Else
-                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTRT.ALLOW_MODIFY column of the '{0}' RequestTemplate has an illegal value: '{1}'", aUvrt.SHORT_DESC, aUvrt.ALLOW_MODIFY.ToString))
+                            Throw New InvalidOperationException(String.Format(Constants.CustomConstants.Culture, "The UTRT.ALLOW_MODIFY column of the '{0}' RequestTemplate has an illegal value: '{1}'", aUvrt.SHORT_DESC, lUvrt.ALLOW_MODIFY.ToString))
                     End Select
                 Case Global.RnD.Common.Enums.AccessRight.Read
                     ' With the access-right check disabled, both ReadOnly and Blocked become
