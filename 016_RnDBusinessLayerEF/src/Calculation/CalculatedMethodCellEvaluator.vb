@@ -81,9 +81,9 @@ Namespace Calculation
             Dim lRawValue As Decimal?
 
             ' Set before formatting because HandleFormatResult may still call CalculationFailed
-            ' and undo both flags.
+            ' and undo it. Failed is cleared only at the end, so CalculationFailed still sees an
+            ' earlier failure.
             Resolved = True
-            Failed = False
 
             If aStringValueSet.IsEmpty Then
                 lStringValue = Nothing
@@ -143,6 +143,7 @@ Namespace Calculation
                     ))
                 End If
             End If
+            If Resolved Then Failed = False
         End Sub
 
         Private Sub HandleFormatResult(aFormatResult As FormattedValueDTO)
