@@ -67,7 +67,6 @@ Namespace Calculation
       ' If the result type does not match, CalculationFailed clears Resolved again, so read
       ' Resolved only after this call.
       Me.mResolved = True
-      Me.Failed = False
       Select Case CellValueType
       Case CellValueType.Numeric
         If aResult.ValueType = ValueTypes.NumericValue Or aResult.ValueType = ValueTypes.DecimalValue Then
@@ -92,6 +91,7 @@ Namespace Calculation
             Me.NumericResult = Nothing
           End If
       End Select
+      If Me.mResolved Then Me.Failed = False
     End Sub
 
     Public Function GetNumericValue() As Decimal? Implements ICalculatedCell.GetNumericValue
