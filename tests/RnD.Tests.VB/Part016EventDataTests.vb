@@ -3,7 +3,7 @@ Imports RnD.Common.Enums
 Imports RnD.Model.EF
 Imports Xunit
 
-Public Class Part016MendTestsC
+Public Class Part016EventDataTests
 
     ''' <summary>
     ''' An event without an object id is written to either event table with an empty OBJECT_ID

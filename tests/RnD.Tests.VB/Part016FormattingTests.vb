@@ -3,7 +3,7 @@ Imports RnD.BusinessLayer.EF.Common
 Imports RnD.BusinessLayer.Interfaces.Common
 Imports Xunit
 
-Public Class Part016MendTestsB
+Public Class Part016FormattingTests
 
     ''' <summary>
     ''' Formats that need no lookup: a numeric value that rounds up to 10 keeps its integer digits,

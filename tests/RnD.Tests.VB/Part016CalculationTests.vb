@@ -5,7 +5,7 @@ Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
 Imports RnD.Common.Enums
 Imports Xunit
 
-Public Class Part016MendTestsA
+Public Class Part016CalculationTests
 
     ''' <summary>A BOM row's calculated quantity takes the formula's number, whether the evaluator gives it as a Double or a Decimal.</summary>
     <Fact>
