@@ -50,16 +50,16 @@ Namespace Authorization
       End If
 
       If lInfoCard IsNot Nothing Then
-        ' A cache hit copies the stored card's settings to the stub before it returns the cached
-        ' result.
+        ' The stub takes the stored card's settings, including lifecycle and info profile version,
+        ' on a cache hit too. The parent path below fills only four of these.
+        aInfoCard.IsActive = lInfoCard.ACTIVE
+        aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
+        aInfoCard.Lifecycle = lInfoCard.LC
+        aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
+        aInfoCard.LogHistory = lInfoCard.LOG_HS
+        aInfoCard.Status = lInfoCard.SS
+        aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
         If mRequestInfoCardAuthorizationCache.ContainsKey(lInfoCard) Then
-          aInfoCard.IsActive = lInfoCard.ACTIVE
-          aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
-          aInfoCard.Lifecycle = lInfoCard.LC
-          aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
-          aInfoCard.LogHistory = lInfoCard.LOG_HS
-          aInfoCard.Status = lInfoCard.SS
-          aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
           Return mRequestInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
@@ -150,16 +150,6 @@ Namespace Authorization
                           lInfoCard.IC_SHORT_DESC)
         End If
 
-        ' The stub takes the stored card's settings, including lifecycle and info profile version.
-        ' The parent path below fills only four of these.
-        aInfoCard.IsActive = lInfoCard.ACTIVE
-        aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
-        aInfoCard.Lifecycle = lInfoCard.LC
-        aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
-        aInfoCard.LogHistory = lInfoCard.LOG_HS
-        aInfoCard.Status = lInfoCard.SS
-        aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
-
         ' The entry is added only after a full evaluation. The ContainsKey check above prevents a
         ' duplicate-key error on Add.
         mRequestInfoCardAuthorizationCache.Add(lInfoCard, lObjectAuthorization)
@@ -230,15 +220,15 @@ Namespace Authorization
       End If
 
       If lInfoCard IsNot Nothing Then
-        ' A cache hit copies the stub fields before it returns.
+        ' The stub takes the stored card's settings, on a cache hit too.
+        aInfoCard.IsActive = lInfoCard.ACTIVE
+        aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
+        aInfoCard.Lifecycle = lInfoCard.LC
+        aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
+        aInfoCard.LogHistory = lInfoCard.LOG_HS
+        aInfoCard.Status = lInfoCard.SS
+        aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
         If mWorksheetInfoCardAuthorizationCache.ContainsKey(lInfoCard) Then
-          aInfoCard.IsActive = lInfoCard.ACTIVE
-          aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
-          aInfoCard.Lifecycle = lInfoCard.LC
-          aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
-          aInfoCard.LogHistory = lInfoCard.LOG_HS
-          aInfoCard.Status = lInfoCard.SS
-          aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
           Return mWorksheetInfoCardAuthorizationCache(lInfoCard)
         End If
         'UTCONCC.ALLOWED_CONTEXT is ignored because those information cards are read-only by default. Otherwise, the system would have to create a new version of the request each time a new context is declared.
@@ -320,14 +310,6 @@ Namespace Authorization
                           "The user does not have access to the following infocard: '{0}'",
                           lInfoCard.IC_SHORT_DESC)
         End If
-
-        aInfoCard.IsActive = lInfoCard.ACTIVE
-        aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
-        aInfoCard.Lifecycle = lInfoCard.LC
-        aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
-        aInfoCard.LogHistory = lInfoCard.LOG_HS
-        aInfoCard.Status = lInfoCard.SS
-        aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
 
         ' The entry is added only after full evaluation, and ContainsKey above keeps Add from
         ' meeting a duplicate key.

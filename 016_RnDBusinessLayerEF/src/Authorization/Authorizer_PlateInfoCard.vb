@@ -28,8 +28,9 @@ Partial Public Class Authorizer
         If Not aGetFromParent Then
             lPlateInfoCard = Session.Context.RndvPlIc.FindFast(Session.Context, aInfoCard.ParentId, aInfoCard.ID, aInfoCard.NodeNumber)
         End If
-        ' A cache hit fills in aInfoCard from the stored row before it returns the cached result.
-        If lPlateInfoCard IsNot Nothing AndAlso mPlateInfoCardAuthorizationCache.ContainsKey(lPlateInfoCard) Then
+        ' The stub takes its values from the stored row, on a cache hit too, so callers see what
+        ' the database holds.
+        If lPlateInfoCard IsNot Nothing Then
             aInfoCard.IsActive = lPlateInfoCard.ACTIVE
             aInfoCard.AllowModify = lPlateInfoCard.ALLOW_MODIFY
             aInfoCard.Lifecycle = lPlateInfoCard.LC
@@ -37,6 +38,8 @@ Partial Public Class Authorizer
             aInfoCard.LogHistory = lPlateInfoCard.LOG_HS
             aInfoCard.Status = lPlateInfoCard.SS
             aInfoCard.InfoProfileVersion = lPlateInfoCard.IP_VERSION
+        End If
+        If lPlateInfoCard IsNot Nothing AndAlso mPlateInfoCardAuthorizationCache.ContainsKey(lPlateInfoCard) Then
             Return mPlateInfoCardAuthorizationCache(lPlateInfoCard)
         ElseIf lPlateInfoCard IsNot Nothing Then
             If lPlateInfoCard.AR = Global.RnD.Common.Enums.AccessRight.Write Then
@@ -115,15 +118,7 @@ Partial Public Class Authorizer
                 End If
             End If
 
-            ' The stub takes its values from the stored row so callers see what the database
-            ' holds. Only results for rows that were found are cached.
-            aInfoCard.IsActive = lPlateInfoCard.ACTIVE
-            aInfoCard.AllowModify = lPlateInfoCard.ALLOW_MODIFY
-            aInfoCard.Lifecycle = lPlateInfoCard.LC
-            aInfoCard.LifeCycleVersion = lPlateInfoCard.LC_VERSION
-            aInfoCard.LogHistory = lPlateInfoCard.LOG_HS
-            aInfoCard.Status = lPlateInfoCard.SS
-            aInfoCard.InfoProfileVersion = lPlateInfoCard.IP_VERSION
+            ' Only results for rows that were found are cached.
             ' The entry is keyed by the row that was found. The ContainsKey check above keeps this
             ' from being added twice.
             mPlateInfoCardAuthorizationCache.Add(lPlateInfoCard, lResult)
