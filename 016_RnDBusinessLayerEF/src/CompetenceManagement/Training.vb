@@ -142,12 +142,7 @@ Namespace CompetenceManagement
 				If lCmRtReplanQuery Then
 					' Only the trainee of this training passes this check, and only while holding
 					' the competence.
-					Dim lTraineeIdField = GetInfoFieldConfig("TR Trainee")
-					Dim lTraineeId = (From lTrainee In Session.Context.RndvRqIi
-									  Where lTrainee.IC = lTrainingInfoProfile AndAlso
-									  lTrainee.RQ = lTrainingRq.RQ AndAlso
-									  lTrainee.II = lTraineeIdField).Select(Function(lTrainee) lTrainee.IIVALUEF).FirstOrDefault
-					Dim lUsCmReplanQuery = GetusersPerCompetence(Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture)).Contains(Convert.ToDecimal(lTraineeId, CultureInfo.InvariantCulture))
+					Dim lUsCmReplanQuery = TraineeHoldsCompetence(lTrainingRq.RQ, lTrainingInfoProfile, Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture))
 
 					If lUsCmReplanQuery Then
 						Dim lCmRtValidity = (From lCmRt In Session.Context.RndvCmRt
@@ -257,12 +252,7 @@ Namespace CompetenceManagement
 										lCmRt.RT = lTrainingRq.RT).Select(Function(lCmRt) lCmRt.REPLAN).Any
 
 				If lCmRtReplanQuery Then
-					Dim lTraineeIdField = GetInfoFieldConfig("TR Trainee")
-					Dim lTraineeId = (From lTrainee In Session.Context.RndvRqIi
-									  Where lTrainee.IC = lTrainingInfoProfile AndAlso
-									  lTrainee.RQ = lTrainingRq.RQ AndAlso
-									  lTrainee.II = lTraineeIdField).Select(Function(lTrainee) lTrainee.IIVALUEF).FirstOrDefault
-					Dim lUsCmReplanQuery = GetusersPerCompetence(Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture)).Contains(Convert.ToDecimal(lTraineeId, CultureInfo.InvariantCulture))
+					Dim lUsCmReplanQuery = TraineeHoldsCompetence(lTrainingRq.RQ, lTrainingInfoProfile, Convert.ToDecimal(lTrainingCompetenceId, CultureInfo.InvariantCulture))
 
 					If lUsCmReplanQuery Then
 
@@ -387,6 +377,18 @@ Namespace CompetenceManagement
 
 			GetTrainingTemplates = (From lTemplate In lTemplates
 									Select lTemplate.ID).ToList
+		End Function
+
+		''' <summary>
+		''' Whether the trainee of the training request holds the competence.
+		''' </summary>
+		Private Function TraineeHoldsCompetence(aTrainingRq As Decimal, aTrainingInfoProfile As Decimal, aCompetenceId As Decimal) As Boolean
+			Dim lTraineeIdField = GetInfoFieldConfig("TR Trainee")
+			Dim lTraineeId = (From lTrainee In Session.Context.RndvRqIi
+							  Where lTrainee.IC = aTrainingInfoProfile AndAlso
+							  lTrainee.RQ = aTrainingRq AndAlso
+							  lTrainee.II = lTraineeIdField).Select(Function(lTrainee) lTrainee.IIVALUEF).FirstOrDefault
+			Return GetusersPerCompetence(aCompetenceId).Contains(Convert.ToDecimal(lTraineeId, CultureInfo.InvariantCulture))
 		End Function
 
 		Private Function GetusersPerCompetence(aCompetenceId As Decimal) As List(Of Decimal)
