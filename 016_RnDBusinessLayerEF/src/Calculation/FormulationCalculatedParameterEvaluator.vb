@@ -198,11 +198,9 @@ Namespace Calculation
 
         Sub SetResult(aResult As IValueType) Implements ICalculatedCell.SetResult
 
-            ' These are set first so that the Else branch's CalculationFailed can still clear
-            ' them.
-            Dim wasFailed As Boolean = Failed
+            ' Set first so that the Else branch's CalculationFailed can still clear it. Failed is
+            ' cleared only at the end, so CalculationFailed still sees an earlier failure.
             Resolved = True
-            Failed = False
 
             ' An EmptyValue result goes through the same numeric conversion as a number.
             If (aResult.ValueType = ValueTypes.NumericValue _
@@ -222,9 +220,9 @@ Namespace Calculation
             Else
 
                 ' Any other result type counts as a failed calculation.
-                Failed = wasFailed
                 CalculationFailed()
             End If
+            If Resolved Then Failed = False
 
         End Sub
 
