@@ -369,22 +369,13 @@ Partial Public NotInheritable Class ThreadSafeCache
         Dim methods As List(Of RndvScMe) = Nothing
         mEquipmentUsedCache.TryGetValue(aEquipment, methods)
         If methods Is Nothing Then
-            methods = New List(Of RndvScMe)()
-            methods.Add(lookup.ScMeEntity)
+            Dim lNewMethods As New List(Of RndvScMe) From {lookup.ScMeEntity}
             ' If another thread stored a list for this equipment first, the method is recorded in
-            ' that stored list instead of the list built here.
-            Dim stored As List(Of RndvScMe) = mEquipmentUsedCache.GetOrAdd(aEquipment, methods)
-            isUsed = False
-            If stored IsNot methods Then
-                SyncLock stored
-                    If stored.Find(AddressOf lookup.MatchesKey) Is Nothing Then
-                        stored.Add(lookup.ScMeEntity)
-                    Else
-                        isUsed = True
-                    End If
-                End SyncLock
-            End If
-        ElseIf methods IsNot Nothing AndAlso methods.Count > 0 Then
+            ' that stored list below instead of the list built here.
+            methods = mEquipmentUsedCache.GetOrAdd(aEquipment, lNewMethods)
+            If methods Is lNewMethods Then Return False
+        End If
+        If methods.Count > 0 Then
             SyncLock methods
                 If methods.Find(AddressOf lookup.MatchesKey) Is Nothing Then
                     methods.Add(lookup.ScMeEntity)
