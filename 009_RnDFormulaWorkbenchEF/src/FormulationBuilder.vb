@@ -1277,8 +1277,4 @@ Public Class FormulationBuilder
 		Next
 		Return lMats
 	End Function
-
-	Private Function GetFormulationBuilderSheetsCount() As Int32
-		Return Session.Context.RndvFbSheet.Count()
-	End Function
 End Class
