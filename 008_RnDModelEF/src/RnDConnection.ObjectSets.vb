@@ -13,9 +13,6 @@ Partial Public Class RnDConnection
         ' throws if the entry is missing. Without it, the text could be taken as a database
         ' name.
         MyBase.New("name=RnDConnection")
-        ' Random().Next() gives a value from 0 to Int32.MaxValue - 1, chosen once for each
-        ' context instance.
-        ConnectionID = New Random(Guid.NewGuid().GetHashCode()).Next()
     End Sub
 
     Public Sub New(aConnection As DbConnection)
@@ -23,9 +20,6 @@ Partial Public Class RnDConnection
         ' disposes the connection. The connection must carry the model metadata, or
         ' construction falls back to OnModelCreating and throws.
         MyBase.New(aConnection, True)
-        ' Set the same way as in the parameterless constructor, so both ways of creating the
-        ' context carry an ID.
-        ConnectionID = New Random(Guid.NewGuid().GetHashCode()).Next()
     End Sub
 
     Protected Overrides Sub OnModelCreating(modelBuilder As DbModelBuilder)
