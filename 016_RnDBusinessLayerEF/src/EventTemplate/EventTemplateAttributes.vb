@@ -36,6 +36,9 @@ Namespace EventTemplate
 
 
             Dim lEventTemplate As RndvEt = Session.Context.RndvEt.FindFast(Session.Context, aEventTemplateId, aEventTemplateVersion)
+            If lEventTemplate Is Nothing Then
+                Return New List(Of AttributeDTO)().AsQueryable
+            End If
 
             Dim lEventTemplateAttributes As List(Of AttributeDTO) = New List(Of AttributeDTO)
 
