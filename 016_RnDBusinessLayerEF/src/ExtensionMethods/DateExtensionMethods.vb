@@ -17,7 +17,9 @@ Public Module DateExtensionMethods
             ' Same day of month, or both on a month's last day, counts as whole months with no
             ' fraction.
             If aDate1.Day = aDate2.Day OrElse (aDate1.Day = Date.DaysInMonth(aDate1.Year, aDate1.Month) AndAlso aDate2.Day = Date.DaysInMonth(aDate2.Year, aDate2.Month)) Then
-                lMonths = ((lSpan.Years * 12) + lSpan.Months) * lCompare
+                ' Days left over are a month that AddMonths cut short at a month's end.
+                Dim lWholeSpan = DateTimeSpan.CompareDates(aDate1.Date, aDate2.Date)
+                lMonths = ((lWholeSpan.Years * 12) + lWholeSpan.Months + If(lWholeSpan.Days > 0, 1, 0)) * lCompare
             Else
                 ' Leftover days are always divided by 31; 10 days adds about 0.32.
                 lMonths = ((lSpan.Years * 12) + lSpan.Months + (lSpan.Days + (lSpan.Hours / 24) + (lSpan.Minutes / 1440) + (lSpan.Seconds / 86400) + (lSpan.Milliseconds / 86400000)) / 31) * lCompare
