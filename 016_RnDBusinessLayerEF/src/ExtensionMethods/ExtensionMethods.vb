@@ -402,11 +402,13 @@ Public Module ExtensionMethods
         ElseIf aOperator.Equals("NOTCONTAINS", StringComparison.InvariantCultureIgnoreCase) Then
 
             If aPrefix = "NavigationAlias" Then
-                lWhereClause = String.Format("NOT Contains(ToUpper({0}.{1}),ToUpper({2}))", aPrefix,
-                                             lPropertyName.ToUpper(), aValue)
+                lWhereClause = String.Format("NOT Contains({0},{1})",
+                                             InjectToUpperSQL(String.Format("{0}.{1}", aPrefix, lPropertyName.ToUpper())),
+                                             InjectToUpperSQL(aValue))
             Else
-                lWhereClause = String.Format("NOT Contains(ToUpper({0}.{1}),ToUpper({2}))", aPrefix.ToUpper(),
-                                             lPropertyName.ToUpper(), aValue.ToUpper())
+                lWhereClause = String.Format("NOT Contains({0},{1})",
+                                             InjectToUpperSQL(String.Format("{0}.{1}", ToUpperString(aPrefix), lPropertyName.ToUpper())),
+                                             InjectToUpperSQL(ToUpperString(aValue)))
             End If
 
         ElseIf aOperator.Equals("STARTSWITH", StringComparison.InvariantCultureIgnoreCase) Then
@@ -483,6 +485,8 @@ Public Module ExtensionMethods
                     String.Format("{0}.{1} {2} {3} {4} {5}.{6} {7} {8}", aPrefix, aColumnName, ">=", aValue, " AND ",
                                   aPrefix, aColumnName, "<",
                                   aDateValue)
+            Else
+                lWhereClause = String.Format("{0}.{1} {2} {3}", aPrefix, aColumnName, aOperator, aValue)
             End If
         Else
 
