@@ -16,9 +16,9 @@ Public Class EntityApproverFactory
 
     Public Function GetEntityApprover(aEntity As IEntity) As IEntityApprover
 
-        ' Only an exact direct base type of RndvSp matches, so RndvSp itself and deeper subclasses
-        ' get Nothing. A Nothing entity throws here.
-        If (aEntity.GetType().BaseType() Is GetType(RndvSp)) Then
+        ' Any RndvSp, including RndvSp itself, proxy subclasses and deeper subclasses, matches.
+        ' Other entities, and a Nothing entity, get Nothing.
+        If (TypeOf aEntity Is RndvSp) Then
             Return New SpecificationApprover(mSession, DirectCast(aEntity, RndvSp))
         Else
             Return Nothing
