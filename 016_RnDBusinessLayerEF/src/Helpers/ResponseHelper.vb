@@ -65,7 +65,12 @@ Namespace Helpers
 				Return GetMapObject(lObjectValue, lPartialObjectPropertyName)
 			Else
 				Try
-					Return JsonConvert.SerializeObject(aObject.[GetType]().GetProperty(aPropertyName).GetValue(aObject))
+					Dim lLastIndex As String = Regex.Match(aPropertyName, "(?<=\[)(\d+)(?=\])").Value
+					Dim lLastValue = aObject.[GetType]().GetProperty(Regex.Replace(aPropertyName, "\[(\d+)\]", String.Empty)).GetValue(aObject)
+					If Not String.IsNullOrEmpty(lLastIndex) AndAlso Integer.TryParse(lLastIndex, lElementIndex) AndAlso TypeOf lLastValue Is IEnumerable Then
+						lLastValue = CType(lLastValue, IEnumerable).Cast(Of Object)().ElementAtOrDefault(lElementIndex)
+					End If
+					Return JsonConvert.SerializeObject(lLastValue)
 				Catch ex As Exception
 					LogManager.GetLogger(GetType(ResponseHelper)).Debug(ex.Message)
 					Return Nothing
