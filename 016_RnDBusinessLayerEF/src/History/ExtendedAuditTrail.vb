@@ -205,7 +205,11 @@ Namespace History
                                 Dim lSplittedCurrentValue = lCurrentValue.Split(New Char() {"#"c})
                                 If lSplittedCurrentValue.Count = 2 Then
                                     Dim lItem1 = Session.Context.RndvDc.FindFast(Session.Context, Decimal.Parse(lSplittedCurrentValue(0)), 1)
-                                    lCurrentValueList.Add(lItem1.DC_VALUE & "#" & lSplittedCurrentValue(1))
+                                    If lItem1 IsNot Nothing Then
+                                        lCurrentValueList.Add(lItem1.DC_VALUE & "#" & lSplittedCurrentValue(1))
+                                    Else
+                                        lCurrentValueList.Add(lCurrentValue)
+                                    End If
                                 End If
                             End If
                         Next
