@@ -285,8 +285,8 @@ Namespace History
                 Try
                     Dim resourceManager As System.Resources.ResourceManager = GetResource("AuditProperties")
                     ' GetString returns Nothing for a missing key rather than throwing, so the
-                    ' fallback below only runs on exceptions.
-                    item.PropertyName = resourceManager.GetString(item.PropertyKeyName, aCultureInfo)
+                    ' key name is used directly in that case.
+                    item.PropertyName = If(resourceManager.GetString(item.PropertyKeyName, aCultureInfo), item.PropertyKeyName)
 
                     FillAuditValues(item, detailsTableType, resourceManager, aCultureInfo)
                 Catch ex As Exception
