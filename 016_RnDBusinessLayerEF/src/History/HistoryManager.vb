@@ -476,24 +476,22 @@ Done:
         End Function
 
         Private Function GetCachedEntityKey(aEntity As Object, lParentEntityType As Type) As EntityKey
-            If Not mCachedEntityKeys.ContainsKey(lParentEntityType) Then
-                Dim lPrimaryKeysNames As List(Of String) = EntityMetaData.GetPrimaryKeysNames(lParentEntityType)
-                Dim lPrimaryKeys As New List(Of EntityKeyMember)
+            Dim lPrimaryKeysNames As List(Of String) = EntityMetaData.GetPrimaryKeysNames(lParentEntityType)
+            Dim lPrimaryKeys As New List(Of EntityKeyMember)
 
-                ' For these entities II is not read from the entity. It is looked up in RndvRqIi
-                ' by RQ, IC, ICNODE and IINODE, and removed from the remaining key names so it is
-                ' not added twice. If no row is found, the value is 0.
-                If mDontHaveInfofieldValue Then
-                    Dim lIiValue = GetRqIiValueForPpsg(aEntity)
-                    lPrimaryKeys.Add(New EntityKeyMember(InfoField, lIiValue))
-                    lPrimaryKeysNames = If(lPrimaryKeysNames.FirstOrDefault(Function(x) x.Equals(InfoField)) IsNot Nothing, lPrimaryKeysNames.Where(Function(l) Not l.Equals(InfoField)).ToList(), lPrimaryKeysNames)
-                End If
-
-                Dim lOtherPrimaryKeys As List(Of EntityKeyMember) = lPrimaryKeysNames.Select(Function(lKey) New EntityKeyMember(lKey, EntityEntryHelper.GetEntry(ObjectContext.GetObjectType(aEntity.GetType())).GetValue(lKey, aEntity))).ToList()
-                lPrimaryKeys.AddRange(lOtherPrimaryKeys)
-                Dim lParentEntityKey As EntityKey = New EntityKey(String.Format(CustomConstants.Culture, "RnDConnection.{0}", lParentEntityType.Name), lPrimaryKeys)
-                mCachedEntityKeys.Add(lParentEntityType, lParentEntityKey)
+            ' For these entities II is not read from the entity. It is looked up in RndvRqIi
+            ' by RQ, IC, ICNODE and IINODE, and removed from the remaining key names so it is
+            ' not added twice. If no row is found, the value is 0.
+            If mDontHaveInfofieldValue Then
+                Dim lIiValue = GetRqIiValueForPpsg(aEntity)
+                lPrimaryKeys.Add(New EntityKeyMember(InfoField, lIiValue))
+                lPrimaryKeysNames = If(lPrimaryKeysNames.FirstOrDefault(Function(x) x.Equals(InfoField)) IsNot Nothing, lPrimaryKeysNames.Where(Function(l) Not l.Equals(InfoField)).ToList(), lPrimaryKeysNames)
             End If
+
+            Dim lOtherPrimaryKeys As List(Of EntityKeyMember) = lPrimaryKeysNames.Select(Function(lKey) New EntityKeyMember(lKey, EntityEntryHelper.GetEntry(ObjectContext.GetObjectType(aEntity.GetType())).GetValue(lKey, aEntity))).ToList()
+            lPrimaryKeys.AddRange(lOtherPrimaryKeys)
+            Dim lParentEntityKey As EntityKey = New EntityKey(String.Format(CustomConstants.Culture, "RnDConnection.{0}", lParentEntityType.Name), lPrimaryKeys)
+            mCachedEntityKeys(lParentEntityType) = lParentEntityKey
 
             Return mCachedEntityKeys(lParentEntityType)
         End Function
@@ -574,7 +572,7 @@ Done:
             Dim lHistoryMapping As HistoryKeyMappingAttribute
             ' The key mapping renames only the whole name. Nested names have already been split,
             ' so their segments are not remapped.
-            If mHistoryKeyMappingAttribute.TryGetValue(ObjectContext.GetObjectType(aObject.GetType()), lHistoryMapping) Then
+            If aObject IsNot Nothing AndAlso mHistoryKeyMappingAttribute.TryGetValue(ObjectContext.GetObjectType(aObject.GetType()), lHistoryMapping) Then
                 If lHistoryMapping.ParentKey.Equals(aPropertyName) Then
                     aPropertyName = lHistoryMapping.ChildKey
                 End If
@@ -614,7 +612,7 @@ Done:
 
             Dim lSubResult As EvaluationResult = EvaluationResult.Success
             If lObject IsNot Nothing Then
-                lReturnValue = GetRecursivePropertyValue(lObject, lNestedProperties.Where(Function(x) Not String.Equals(x, lCurrentProperty)).ToArray(), lSubResult)
+                lReturnValue = GetRecursivePropertyValue(lObject, lNestedProperties.Skip(1).ToArray(), lSubResult)
             End If
 
             Return lReturnValue
@@ -792,14 +790,12 @@ Done:
 
             Public Shared Function GetEntry(aType As Type) As EntityEntryHelper
                 Dim lEntry As EntityEntryHelper
-                If Not mEntries.TryGetValue(aType, lEntry) Then
-                    SyncLock mLock
-                        If Not mEntries.TryGetValue(aType, lEntry) Then
-                            lEntry = New EntityEntryHelper(aType)
-                            mEntries.Add(aType, lEntry)
-                        End If
-                    End SyncLock
-                End If
+                SyncLock mLock
+                    If Not mEntries.TryGetValue(aType, lEntry) Then
+                        lEntry = New EntityEntryHelper(aType)
+                        mEntries.Add(aType, lEntry)
+                    End If
+                End SyncLock
                 Return lEntry
             End Function
 
@@ -813,16 +809,14 @@ Done:
                 End If
 
                 Dim lProperty As Reflection.PropertyInfo
-                If Not mProperties.TryGetValue(aProp, lProperty) Then
-                    SyncLock mLock
-                        If Not mProperties.TryGetValue(aProp, lProperty) Then
-                            ' A missing property is cached as Nothing too, so an unknown name is
-                            ' reflected only once per type.
-                            lProperty = mType.GetProperty(aProp, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
-                            mProperties.Add(aProp, lProperty)
-                        End If
-                    End SyncLock
-                End If
+                SyncLock mLock
+                    If Not mProperties.TryGetValue(aProp, lProperty) Then
+                        ' A missing property is cached as Nothing too, so an unknown name is
+                        ' reflected only once per type.
+                        lProperty = mType.GetProperty(aProp, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
+                        mProperties.Add(aProp, lProperty)
+                    End If
+                End SyncLock
                 If lProperty Is Nothing Then
                     Return Nothing
                 End If
