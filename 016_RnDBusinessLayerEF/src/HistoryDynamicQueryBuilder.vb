@@ -49,7 +49,7 @@ Public Class HistoryDynamicQueryBuilder
         If aTake <> mDefaultValue Then
             ' Entity SQL accepts SKIP only after ORDER BY, so paging needs aOrderByDateDesc set;
             ' aTake at -1 turns paging off.
-            lFinalQuery.Append($"SKIP {aSkip} LIMIT {aTake}")
+            lFinalQuery.Append(If(aSkip <> mDefaultValue, "SKIP " & aSkip & " ", String.Empty) & "LIMIT " & aTake)
         End If
 
         Return lFinalQuery.ToString()
@@ -103,9 +103,9 @@ Public Class HistoryDynamicQueryBuilder
         Dim result As String
         Dim number As Decimal
 
-        ' A value that parses as a number becomes a decimal literal, so 42 yields 42M; anything
+        ' A non-text value that parses as a number becomes a decimal literal, so 42 yields 42M; anything
         ' else is quoted, with quotes doubled, so O'Brien yields 'O''Brien'.
-        If Decimal.TryParse(If(aValue IsNot Nothing, aValue.ToString(), String.Empty), number) Then
+        If TypeOf aValue IsNot String AndAlso Decimal.TryParse(If(aValue IsNot Nothing, aValue.ToString(), String.Empty), number) Then
             result = number.ToString(Globalization.CultureInfo.InvariantCulture) & "M"
         Else
             Dim primaryKeyValue As String = CType(aValue, IConvertible).ToString(Globalization.CultureInfo.InvariantCulture)
