@@ -190,7 +190,7 @@ Public Class OrderedSession
                     ' first one returned is kept. With no rows, First throws.
                     _AlignLabelToLeftInstallDateForMeAndIp = (From m In Context.RndvVersionInfo Where m.MESSAGE = "AlignLabelToLeftInstallDateForMeAndIp"
                                                               Select m.DATE).ToList.First()
-                Catch
+                Catch ex As InvalidOperationException
                     Throw New BusinessException("Instal date AlignLabelToLeftInstallDateForMeAndIp is not added in the database in VersionInfo")
                 End Try
 
