@@ -60,15 +60,15 @@ Namespace InfoCard
 					Dim vQuantities = Me.CalculateQuantities(vBomHeader.Unit, vBomHeader.ToUnit, vBomItemList)
 					vBomHeader.BaseQuantity = Convert.ToDecimal(vQuantities.Item1, System.Globalization.CultureInfo.InvariantCulture)
 					vBomHeader.ConversionQuantity = Convert.ToDecimal(vQuantities.Item2, System.Globalization.CultureInfo.InvariantCulture)
-					' ConversionFactor is a property passed ByRef, so VB writes the new factor
-					' back to the header after the call.
-					CalculateConversionFactor(vBomHeader.BaseQuantity, Convert.ToDecimal(vQuantities.Item2, System.Globalization.CultureInfo.InvariantCulture), vBomHeader.ConversionFactor)
+					' ConversionQuantity and ConversionFactor are properties passed ByRef, so VB
+					' writes the recomputed values back to the header after the call.
+					CalculateConversionFactor(vBomHeader.BaseQuantity, vBomHeader.ConversionQuantity, vBomHeader.ConversionFactor)
 				Case "Q"
 					vBomHeader.BaseQuantity = Convert.ToDecimal(Me.CalculateBaseQuantity(vBomHeader.Unit, vBomItemList), System.Globalization.CultureInfo.InvariantCulture)
 				Case "C"
 					Dim vConversionQuantity As Decimal? = Convert.ToDecimal(Me.CalculateConversionQuantity(vBomHeader.ToUnit, vBomItemList), System.Globalization.CultureInfo.InvariantCulture)
-					vBomHeader.ConversionQuantity = vConversionQuantity
 					CalculateConversionFactor(vBomHeader.BaseQuantity, vConversionQuantity, vBomHeader.ConversionFactor)
+					vBomHeader.ConversionQuantity = vConversionQuantity
 				' "N" means no calculation; any other flag is rejected below.
 				Case "N"
 				Case Else
@@ -243,6 +243,10 @@ Namespace InfoCard
 		''' </summary>
 		Private Sub CalculateConversionFactor(ByVal aBaseQuantity As Decimal?, ByRef aConversionQuantity As Decimal?, ByRef aConversionFactor As Decimal?)
 			'This is just for excluding rounding issues, because if we calculate conv factor from calculated con quantity, then we will have changed conv factor to calculated one, whereas it should stay the same.
+			' A zero base quantity gives no factor, so the stored factor is kept.
+			If aBaseQuantity.HasValue AndAlso aBaseQuantity.Value = 0 Then
+				Return
+			End If
 			Dim vCalculatedConvFactor = aConversionQuantity / aBaseQuantity
 			Dim vConvQty = aBaseQuantity * aConversionFactor
 			If vConvQty <> aConversionQuantity Then
