@@ -147,18 +147,19 @@ Namespace InfoCard
                 Dim lErrorMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", lDvi.POSTACTION_CF, GetType(IPostInfofieldEditAction).Name)
                 Log.Error(lErrorMessage, ex)
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostInfofieldEditAction).Name))
-            End Try
-            ' Restoring reverses the set-up order: tracking goes off and sync comes back for each
-            ' field, then for the card. Saving is re-enabled last, once every instance syncs
-            ' again.
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+            Finally
+                ' Restoring reverses the set-up order: tracking goes off and sync comes back for each
+                ' field, then for the card. Saving is re-enabled last, once every instance syncs
+                ' again.
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
 
-            Session.SaveChangesDisabled = False
+                Session.SaveChangesDisabled = False
+            End Try
 
             Return lResult
         End Function
@@ -210,16 +211,16 @@ Namespace InfoCard
                 Dim lErrorMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", lDvi.POSTACTION_CF, GetType(IPostInfofieldEditAction).Name)
                 Log.Error(lErrorMessage, ex)
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostInfofieldEditAction).Name))
+            Finally
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+
+                Session.SaveChangesDisabled = False
             End Try
-
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
-
-            Session.SaveChangesDisabled = False
 
             Return lInfoCard
 
@@ -340,16 +341,16 @@ Namespace InfoCard
                 Dim lErrorMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", lDvi.POSTACTION_CF, GetType(IPostComponentListEditAction).Name)
                 Log.Error(lErrorMessage, ex)
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostComponentListEditAction).Name))
+            Finally
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+
+                Session.SaveChangesDisabled = False
             End Try
-
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
-
-            Session.SaveChangesDisabled = False
 
             Return lInfoCard
 
@@ -461,16 +462,16 @@ Namespace InfoCard
                 Dim lErrorMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", lDvi.POSTACTION_CF, GetType(IPostBomEditAction).Name)
                 Log.Error(lErrorMessage, ex)
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostBomEditAction).Name))
+            Finally
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+
+                Session.SaveChangesDisabled = False
             End Try
-
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
-
-            Session.SaveChangesDisabled = False
 
             Return lInfoCard
 
@@ -515,6 +516,7 @@ Namespace InfoCard
 
             Dim lInfoField = lInfoCardInstance.InfoFields.FirstOrDefault(Function(x) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lInfoCard As IInfoCard = Nothing
+            Try
             ' Header changes are applied before item changes, so item recalculations see the
             ' updated header.
             If (aBomAction.ModifiedBomHeader IsNot Nothing) Then
@@ -662,14 +664,16 @@ Namespace InfoCard
                 End If
             End If
 
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+            Finally
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
 
-            Session.SaveChangesDisabled = False
+                Session.SaveChangesDisabled = False
+            End Try
 
             ' The card is Nothing when neither the header property nor any item property matched a
             ' case above.
@@ -773,16 +777,16 @@ Namespace InfoCard
                 Dim lErrorMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", lDvi.POSTACTION_CF, GetType(IPostPPSGEditAction).Name)
                 Log.Error(lErrorMessage, ex)
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostPPSGEditAction).Name))
+            Finally
+                CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
+                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                    lTrackedInfoField.ChangeTrackingEnabled = False
+                    CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
+                Next
+                CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
+
+                Session.SaveChangesDisabled = False
             End Try
-
-            CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
-                lTrackedInfoField.ChangeTrackingEnabled = False
-                CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
-            Next
-            CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = True
-
-            Session.SaveChangesDisabled = False
 
             Return lInfoCard
 
