@@ -819,14 +819,13 @@ Partial Public Class InfoFieldPostChangeActions
                     If aPostaction.AttributeID.HasValue Then
                         lIObjectWithValue = New SpecificationBomItemAttributeCellValue(bomItem.Attributes.First(Function(x) x.ID.Value = aPostaction.AttributeID.Value), aPostaction.BomItemNumber.Value, aValidationResult)
                     ElseIf SpecificationBomItemCellValue.PropertyHasFormat(aPostaction.BomProperty) Then
-                        lIObjectWithValue = New SpecificationBomItemCellValue(bomItem, aPostaction.BomProperty)
+                        lIObjectWithValue = New SpecificationBomItemCellValue(bomItem, aPostaction.BomProperty, aValidationResult)
                     Else
                         lIObjectWithValue = New InfoFieldValue(lInfoField, aValidationResult)
                     End If
                 Else
-                    ' Without a BomItemNumber the edit is a header field edit. The header wrapper
-                    ' also gets no validation result.
-                    lIObjectWithValue = New SpecificationBomHeaderFieldValue(lInfoField.BillOfMaterial, aPostaction.BomProperty)
+                    ' Without a BomItemNumber the edit is a header field edit.
+                    lIObjectWithValue = New SpecificationBomHeaderFieldValue(lInfoField.BillOfMaterial, aPostaction.BomProperty, aValidationResult)
                 End If
             Case Else
                 lIObjectWithValue = New InfoFieldValue(lInfoField, aValidationResult)
