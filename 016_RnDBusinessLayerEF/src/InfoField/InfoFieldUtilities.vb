@@ -7,8 +7,11 @@ Namespace InfoField
 
         Friend Shared Function GetNumericValueOfProperty(prop As PropertyInfo, aObject As Object) As Nullable(Of Decimal)
             Dim lValue = prop.GetValue(aObject)
-            ' Convert.ToDecimal turns Nothing into 0, so an unset property comes back as 0 rather
-            ' than Nothing.
+            ' Convert.ToDecimal turns Nothing into 0, so an unset property is returned as Nothing
+            ' before the conversion.
+            If lValue Is Nothing Then
+                Return Nothing
+            End If
             Return Convert.ToDecimal(lValue)
         End Function
 
