@@ -27,6 +27,7 @@ Namespace InfoProfile
 #Region "Public methods"
         Friend Function GetFull(aInfoProfileId As Decimal, aInfoProfileVersion As Decimal) As InfoProfileFullDTO Implements IInfoProfile.GetFull
             Dim infoProfileDTO As InfoProfileHeaderDTO = GetHeaders(aInfoProfileId, aInfoProfileVersion)
+            If infoProfileDTO Is Nothing Then Return Nothing
             Dim infoProfile As New InfoProfileFullDTO
             CustomMapper.Map(infoProfileDTO, infoProfile)
 
@@ -576,6 +577,8 @@ Namespace InfoProfile
                             Function(findBy) findBy.IE = newInfoFieldDefinition.IE AndAlso
                                               findBy.Version = newInfoFieldDefinition.Version AndAlso
                                               findBy.IP = newInfoFieldDefinition.IP)
+
+                If oldInfoFieldDefinition Is Nothing Then Continue For
 
                 If objComparer.Compare(newInfoFieldDefinition.Translations, oldInfoFieldDefinition.Translations).
                    Differences.Any Then
