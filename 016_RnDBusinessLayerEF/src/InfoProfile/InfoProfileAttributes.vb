@@ -22,6 +22,7 @@ Namespace InfoProfile
     Implements BusinessLayer.Interfaces.IInfoProfileAttributes.GetHeaders
       Dim lInfoProfile = Session.Context.RndvIp.FindFast(Session.Context, aInfoProfileId, aInfoProfileVersion)
       Dim lAttributeDTOs As New List(Of BusinessLayer.Interfaces.Model.AttributeDTO)
+      If lInfoProfile Is Nothing Then Return lAttributeDTOs
       For Each lInfoProfileAttribute In lInfoProfile.RndvIpAu
         Dim lAttribute = (New Navigable.NavigableRndvIpAu(Me.Session, lInfoProfileAttribute, True)).RndvAu
         Dim lAttributeDTO As BusinessLayer.Interfaces.Model.AttributeDTO = GetAssociatedAttributeEntity(lAttribute, lInfoProfileAttribute)
