@@ -99,16 +99,21 @@ Namespace Integration
                 '//STAP 10 : Open the stream to the EXFN instance
                 aPostStream = aEXFNRequest.GetRequestStream()
 
-                '//STAP 11 : Upload the message on the way (stream)
-                aPostStream.Write(aBuffer, 0, aBuffer.Length)
+                Try
+                    '//STAP 11 : Upload the message on the way (stream)
+                    aPostStream.Write(aBuffer, 0, aBuffer.Length)
 
-                '//STAP 12 : Close Stream
-                Dim aReceiveStream As HttpWebResponse = aEXFNRequest.GetResponse()
-                aReceiveStream.Close()
-                aPostStream.Close()
+                    '//STAP 12 : Close Stream
+                    Dim aReceiveStream As HttpWebResponse = aEXFNRequest.GetResponse()
+                    aReceiveStream.Close()
+                Finally
+                    aPostStream.Close()
+                End Try
 
                 Log.InfoFormat("The information from the integration response object {0} was sent.", aIntegResponseObj.ID)
             Catch ex As Exception
+                Dim aWebEx As WebException = TryCast(ex, WebException)
+                If aWebEx IsNot Nothing AndAlso aWebEx.Response IsNot Nothing Then aWebEx.Response.Close()
                 Dim aExceptionMessage As String = String.Format("An exception has been thrown while sending the HTTP request.
                                     The message from the integration response object {0} was NOT sent.", aIntegResponseObj.ID)
                 Log.Error(aExceptionMessage, ex)
@@ -135,19 +140,22 @@ Namespace Integration
             aAuthRequest.ContentLength = aBuffer.Length
 
             Dim aPostStream As Stream = aAuthRequest.GetRequestStream()
-            aPostStream.Write(aBuffer, 0, aBuffer.Length)
-
-            Dim aAuthResponse As HttpWebResponse = aAuthRequest.GetResponse()
-
+            Dim aAuthResponse As HttpWebResponse = Nothing
             Dim aResponseBody As String = Nothing
-            Using aStream As Stream = aAuthResponse.GetResponseStream()
-                Dim aReader As StreamReader = New StreamReader(aStream)
-                aResponseBody = JObject.Parse(aReader.ReadToEnd()).SelectToken("access_token").ToString()
-                aReader.Close()
-            End Using
+            Try
+                aPostStream.Write(aBuffer, 0, aBuffer.Length)
 
-            aAuthResponse.Close()
-            aPostStream.Close()
+                aAuthResponse = aAuthRequest.GetResponse()
+
+                Using aStream As Stream = aAuthResponse.GetResponseStream()
+                    Dim aReader As StreamReader = New StreamReader(aStream)
+                    aResponseBody = JObject.Parse(aReader.ReadToEnd()).SelectToken("access_token").ToString()
+                    aReader.Close()
+                End Using
+            Finally
+                If aAuthResponse IsNot Nothing Then aAuthResponse.Close()
+                aPostStream.Close()
+            End Try
             Return aResponseBody
         End Function
 
