@@ -78,7 +78,7 @@ Namespace Layout
             'Get the layout Id
             Dim lsht = Session.Context.RndvTk.FirstOrDefault(Function(tk) tk.TK = CDec(aTask.Task) AndAlso tk.TK_TP = aTask.TaskType AndAlso tk.ACTIVE = 1)
             If lsht IsNot Nothing Then
-                Dim lLayoutId As Decimal = Layout.GetLayoutIdForTaskType(Session.Task.TaskType, lsht.SHORT_DESC, aLayoutPreference.GetDescription)
+                Dim lLayoutId As Decimal = Layout.GetLayoutIdForTaskType(aTask.TaskType, lsht.SHORT_DESC, aLayoutPreference.GetDescription)
                 'Get Ly object
                 Dim lLy As RndvLy = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLayoutId AndAlso x.ACTIVE = 1)
                 If lLy IsNot Nothing Then
