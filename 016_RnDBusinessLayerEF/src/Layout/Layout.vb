@@ -40,7 +40,7 @@ Namespace Layout
         InsertPhantomLayoutDetails(lLayout)
         lLayout.Translations = MultiLanguage.GetTranslations(lLayout)
         lLayout.LocalizableProperties = MultiLanguage.GetProperties(lLayout)
-        lLayout.Preferences = LayoutPreferences.GetPreferencesForLayout(aLayoutId, aLayoutVersion).ToList
+        lLayout.Preferences = LayoutPreferences.GetPreferencesForLayout(aLayoutId, lLayout.ObjectVersion.Value).ToList
 
       End If
 
