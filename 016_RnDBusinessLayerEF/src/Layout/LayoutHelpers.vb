@@ -255,7 +255,7 @@ Public Class LayoutHelpers
                 lDictionary.Add("DescriptionDocumentVersion", "DESCR_DOC_VERSION")
                 lDictionary.Add("AllowAnyParameterProfile", "ALLOW_ANY_PP")
                 lDictionary.Add("SampleClass", "SC_CLASS")
-                lDictionary.Add("LifeCycleDescription", Utils.GetLocalizedPropertyName(Of SampleSequenceRecord, String)(Function(x) x.RndvLc.DESCRIPTION))
+                lDictionary.Add("LifeCycleDescription", LifeCycleDescription)
                 lDictionary.Add("Status", "SS")
                 lDictionary.Add("Date1", "DATE1")
                 lDictionary.Add("Date2", "DATE2")
