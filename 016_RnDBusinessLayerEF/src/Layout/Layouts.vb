@@ -203,7 +203,7 @@ Namespace Layout
         <Log>
         Public Function GetSamplePropertiesForLayoutType(aLayoutType As LayoutType) As IQueryable(Of PropertyMetadataDTO) Implements ILayouts.GetSamplePropertiesForLayoutType
             Dim lConfig As ILayoutConfiguration = LayoutConfigurationFactory.GetConfiguration(Session, aLayoutType)
-            If aLayoutType = LayoutType.SiUnmixtureSubstance AndAlso GetType(IHasMethodPropertiesInLayout).IsAssignableFrom(lConfig.GetType()) Then
+            If aLayoutType = LayoutType.SiUnmixtureSubstance AndAlso GetType(IHasSamplePropertiesInLayout).IsAssignableFrom(lConfig.GetType()) Then
 
                 Dim lListMeta = DirectCast(lConfig, IHasSamplePropertiesInLayout).GetSampleProperties().ToList
                 ' Only the first sample Comment entry (ANY_TP, SC_VTP) is removed, and the rest of
