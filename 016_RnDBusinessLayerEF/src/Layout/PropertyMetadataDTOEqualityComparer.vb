@@ -33,11 +33,11 @@ Namespace Layout
         ''' other.
         ''' </summary>
         Public Overloads Function GetHashCode(obj As PropertyMetadataDTO) As Integer Implements IEqualityComparer(Of PropertyMetadataDTO).GetHashCode
-            Dim lNameHash As Integer = If(obj.Name Is Nothing, 0, obj.Name.GetHashCode)
-            Dim lColumnIdHash As Integer = If(obj.ColumnId Is Nothing, 0, obj.ColumnId.GetHashCode)
-            Dim lColumnIdSelectorHash As Integer = If(obj.ColumnIdSelector Is Nothing, 0, obj.ColumnIdSelector.GetHashCode)
-            Dim lColumnTypeHash As Integer = If(obj.ColumnType Is Nothing, 0, obj.ColumnType.GetHashCode)
-            Dim lColumnTypeSelectorHash As Integer = If(obj.ColumnTypeSelector Is Nothing, 0, obj.ColumnTypeSelector.GetHashCode)
+            Dim lNameHash As Integer = If(obj.Name Is Nothing, String.Empty, obj.Name).GetHashCode
+            Dim lColumnIdHash As Integer = If(obj.ColumnId Is Nothing, String.Empty, obj.ColumnId).GetHashCode
+            Dim lColumnIdSelectorHash As Integer = If(obj.ColumnIdSelector Is Nothing, String.Empty, obj.ColumnIdSelector).GetHashCode
+            Dim lColumnTypeHash As Integer = If(obj.ColumnType Is Nothing, String.Empty, obj.ColumnType).GetHashCode
+            Dim lColumnTypeSelectorHash As Integer = If(obj.ColumnTypeSelector Is Nothing, String.Empty, obj.ColumnTypeSelector).GetHashCode
 
             Return lNameHash Xor lColumnIdHash Xor lColumnIdSelectorHash Xor lColumnTypeHash Xor lColumnTypeSelectorHash
         End Function
