@@ -40,7 +40,7 @@ Partial Public Class LifeCycle
 
         If item Is Nothing Then
 
-            Dim lc = Session.Context.RndvLc.FindFast(Session.Context, aParentId, aNewEntity.VERSION)
+            Dim lc = Session.Context.RndvLc.FindFast(Session.Context, aParentId, aParentVersion.Value)
             aNewEntity.StatusFromDef = Session.Context.RndvSs.FindFast(Session.Context, aNewEntity.SS_FROM)
             aNewEntity.StatusToDef = Session.Context.RndvSs.FindFast(Session.Context, aNewEntity.SS_TO)
 
