@@ -73,7 +73,7 @@ Namespace LifeCycle
 
 			If existingLifeCycleDbo Is Nothing Then
 				If aNewLifeCycle.Id = aOldLifeCycle.Id Then
-					InsertLifeCycle(aNewLifeCycle)
+					InsertLifeCycle(aNewLifeCycle, aBaseEntityVersion:=aOldLifeCycle.Version)
 				Else
 					InsertLifeCycle(aNewLifeCycle, aOldLifeCycleDto:=aOldLifeCycle)
 				End If
