@@ -38,7 +38,7 @@ Namespace LifeCycle
       Dim lReturnValue As IQueryable(Of StatusDTO)
       Select Case aTaskType
         Case "dclist"
-          lReturnValue = GetStatuses(Session.Context.RndvDc.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvDc.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "melist"
           lReturnValue = GetStatuses(Session.Context.RndvScMe.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
         Case "rqcreate"
@@ -62,7 +62,7 @@ Namespace LifeCycle
         Case "framelist"
           lReturnValue = GetStatuses(Session.Context.RndvFr.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
         Case Else
-          Throw New BusinessException(String.Format(GetTranslatedException("GetPossbileStatusesFailed"), Session.Task.Task))
+          Throw New BusinessException(String.Format(GetTranslatedException("GetPossbileStatusesFailed"), aTaskType))
       End Select
       Return lReturnValue
     End Function
