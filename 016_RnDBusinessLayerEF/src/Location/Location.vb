@@ -148,7 +148,8 @@ Namespace Location
                                      aNewLocation.ID)
                 Call Me.UpdateLastModifiedAndTransferredProperties(aNewLocation)
             ElseIf aOldLocation.Allergens IsNot Nothing AndAlso aOldLocation.Allergens.Any AndAlso
-                    Not updateTranslations Then
+                    Not updateTranslations AndAlso
+                    Not (aNewLocation.LocationType = 1000000D OrElse aNewLocation.LocationType = 1000002D) Then
 
                 ' With an empty new list, every allergen in the old DTO becomes a removal.
                 Call UpdateAllergens(New List(Of AllergenDTO), aOldLocation.Allergens, aNewLocation.ID)
