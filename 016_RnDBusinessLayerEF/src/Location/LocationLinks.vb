@@ -242,7 +242,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
         If aContext IsNot Nothing Then
             filteredLocations = New List(Of LocationTypeDTO)
             For Each aLocationType As LocationTypeDTO In aLocationsToAssign
-                If aContext.Any(Function(x) x.Key.HasValue AndAlso x.Key.Value = aLocationType.ID.Value) Then
+                If aContext.Any(Function(x) x.Key.HasValue AndAlso x.Key.Value = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location) Then
                     ' Throws unless exactly one key of KeyType LocationType carries this ID.
                     Dim singleContextKey As ContextKeyDTO = aContext.Single(Function(x) If(x.Key, Decimal.Zero) = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location)
                     Dim lLocationName As String = ""
@@ -280,14 +280,15 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
         End If
     End Sub
     ''' <summary>
-    ''' Every source row gets the destination SC and is added through AddFast. Sequences are kept as
-    ''' they are, not renumbered. Each returned DTO carries every location of its type.
+    ''' Every source row is read untracked, gets the destination SC and is added through AddFast as
+    ''' a new row; the source rows stay as they are. Sequences are kept as they are, not renumbered.
+    ''' Each returned DTO carries every location of its type.
     ''' </summary>
     Friend Function CopySampleLocations(aSourceSampleId As Decimal, aDestinationSampleId As Decimal) As IEnumerable(Of LocationTypeDTO)
         Dim locationsToAssign As New List(Of LocationTypeDTO)
-        Dim reqLocations As IQueryable(Of RndvScLo) = From lLocation In Session.Context.RndvScLo _
+        Dim reqLocations As IQueryable(Of RndvScLo) = From lLocation In Session.Context.RndvScLo.AsNoTracking _
                                                       Where lLocation.SC = aSourceSampleId
-        For Each dbLocation As RndvScLo In reqLocations
+        For Each dbLocation As RndvScLo In reqLocations.ToList
             dbLocation.SC = aDestinationSampleId
             Session.Context.RndvScLo.AddFast(Session.Context, dbLocation)
             Dim lLocation As New LocationTypeDTO
@@ -300,11 +301,11 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
     End Function
     Friend Function CopyRequestLocations(aSourceRequestId As Decimal, aDestinationRequestId As Decimal) As IEnumerable(Of LocationTypeDTO)
         Dim locationsToAssign As New List(Of LocationTypeDTO)
-        Dim reqLocations As IQueryable(Of RndvRqLo) = From lLocation In Session.Context.RndvRqLo _
+        Dim reqLocations As IQueryable(Of RndvRqLo) = From lLocation In Session.Context.RndvRqLo.AsNoTracking _
                                                       Where lLocation.RQ = aSourceRequestId
-        ' Same as CopySampleLocations: each source row gets the destination RQ and is added
-        ' through AddFast. Sequences are kept as they are.
-        For Each dbLocation As RndvRqLo In reqLocations
+        ' Same as CopySampleLocations: each untracked source row gets the destination RQ and is
+        ' added through AddFast as a new row. Sequences are kept as they are.
+        For Each dbLocation As RndvRqLo In reqLocations.ToList
             dbLocation.RQ = aDestinationRequestId
             Session.Context.RndvRqLo.AddFast(Session.Context, dbLocation)
             Dim lLocation As New LocationTypeDTO
