@@ -92,7 +92,7 @@ Namespace MeasurementRanges
         ' Each matched old entry is removed from the caller's list, so the entries left after this
         ' loop are the ones to delete.
         Dim lOldMeasurementRange As MeasurementRangesDTO =
-            aOldMeasurementRanges.FirstOrDefault(Function(x) x.ComponentName = lNewMeasurementRange.ComponentName)
+            aOldMeasurementRanges.FirstOrDefault(Function(x) String.Equals(x.ComponentName, lNewMeasurementRange.ComponentName, StringComparison.OrdinalIgnoreCase))
 
         Dim lAssumptionValueFromDb As TMeasurementRangesEntityType =
             GetMeasurementRangeEntity(aParentInstance, lNewMeasurementRange)
