@@ -29,7 +29,7 @@ Namespace MetaData
                 ' compare against the type a caller would pass.
                 mParameterTypeList.Add(If(lPara.ParameterType.IsByRef, lPara.ParameterType.GetElementType(), lPara.ParameterType))
             Next
-            IsFunction = Not aMethodInfo.ReturnType Is Nothing
+            IsFunction = aMethodInfo.ReturnType <> GetType(Void)
             ' The delegate is built once here; the parameterless constructor leaves it unset, so
             ' CallMe then returns Nothing.
             mCaller = Create(mMethodInfo)
@@ -127,7 +127,13 @@ Namespace MetaData
 
                 ' Value-type arguments arrive boxed and are unboxed to the exact parameter type. A
                 ' Nothing element for such a parameter throws at call time.
-                If paramType.IsValueType Then
+                If paramType.IsByRef Then
+                    Dim elementType As Type = paramType.GetElementType()
+                    ilGen.Emit(OpCodes.Unbox_Any, elementType)
+                    Dim byRefLocal As LocalBuilder = ilGen.DeclareLocal(elementType)
+                    ilGen.Emit(OpCodes.Stloc, byRefLocal)
+                    ilGen.Emit(OpCodes.Ldloca, byRefLocal)
+                ElseIf paramType.IsValueType Then
                     ilGen.Emit(OpCodes.Unbox_Any, paramType)
                 End If
             Next
