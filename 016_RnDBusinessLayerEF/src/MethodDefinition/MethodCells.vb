@@ -372,9 +372,9 @@ Namespace MethodDefinition
 
             ' Value list and equipment links are updated even when the cell's own fields show no
             ' differences.
-            Me.UpdateValueListEntries(aNewMethodDefinitionMethodCell, aOldMethodDefinitionMethodCell)
+            Me.UpdateValueListEntries(aNewMethodDefinitionMethodCell, lOldTp)
             ' Equipment links are keyed by the old cell's Method, Version and CellId.
-            Me.MethodCellEquipmentTypes.Update(If(aNewMethodDefinitionMethodCell.EquipmentTypes IsNot Nothing, aNewMethodDefinitionMethodCell.EquipmentTypes, New List(Of EquipmentTypeLinkDTO)), If(aOldMethodDefinitionMethodCell.EquipmentTypes IsNot Nothing, aOldMethodDefinitionMethodCell.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)), aOldMethodDefinitionMethodCell.Method, aOldMethodDefinitionMethodCell.Version, aOldMethodDefinitionMethodCell.CellId)
+            Me.MethodCellEquipmentTypes.Update(If(aNewMethodDefinitionMethodCell.EquipmentTypes IsNot Nothing, aNewMethodDefinitionMethodCell.EquipmentTypes, New List(Of EquipmentTypeLinkDTO)), If(lOldTp.EquipmentTypes IsNot Nothing, lOldTp.EquipmentTypes.ToList, New List(Of EquipmentTypeLinkDTO)), lOldTp.Method, lOldTp.Version, lOldTp.CellId)
         End Sub
 
         Private Sub AddMethodCell(ByVal aNewMethodDefinitionMethodCell As MethodDefinitionMethodCellDTO)
