@@ -343,6 +343,11 @@ Namespace MethodDefinition
                 ' Nothing on either side.
                 Dim lOldCell = lOldMethodCells.FirstOrDefault(Function(findBy) findBy.Method.Value = lNewCell.Method.Value AndAlso findBy.Version.Value = lNewCell.Version.Value AndAlso findBy.CellId.Value = lNewCell.CellId.Value)
 
+                ' A cell with no old counterpart has nothing to compare, so it is skipped.
+                If lOldCell Is Nothing Then
+                    Continue For
+                End If
+
                 ' Every changed cell is saved. The loop continues so all cells are checked.
                 If lEntityComparer.Compare(lNewCell.Translations, lOldCell.Translations).Differences.Any Then
                     Me.MultiLanguage.UpdateTranslations(lNewCell)
@@ -381,9 +386,8 @@ Namespace MethodDefinition
                 If lEntityComparer.Compare(lNewCell.ValueList.Values, lOldCell.ValueList.Values).Differences.Any Then
                     Me.MethodCells.UpdateValueListEntries(lNewCell, lOldCell)
 
-                    ' This stops at the first cell whose values differ. Later cells are not
-                    ' compared in this call.
-                    Return True
+                    ' Every changed cell is saved. The loop continues so all cells are checked.
+                    lResult = True
                 End If
             Next
 
