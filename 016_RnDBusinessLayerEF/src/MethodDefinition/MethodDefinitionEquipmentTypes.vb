@@ -79,8 +79,7 @@ Namespace MethodDefinition
 
             For Each lNewEquipmentType In aNewEquipmentTypes
                 'Link
-                Dim lOldEquipmentType = aOldEquipmentTypes.FirstOrDefault(Function(x) x.ParentId.Equals(lNewEquipmentType.ParentId) AndAlso x.ParentVersion.Equals(lNewEquipmentType.ParentVersion) AndAlso
-                                                                                       x.ShortDescription.Equals(lNewEquipmentType.ShortDescription) AndAlso x.Sequence.Equals(lNewEquipmentType.Sequence) AndAlso x.EQ_TP.Equals(lNewEquipmentType.EQ_TP))
+                Dim lOldEquipmentType = aOldEquipmentTypes.FirstOrDefault(Function(x) x.Sequence.Equals(lNewEquipmentType.Sequence) AndAlso x.EQ_TP.Equals(lNewEquipmentType.EQ_TP))
 
                 ' Whether a link is added or updated depends on this database row, not on the old
                 ' list.
