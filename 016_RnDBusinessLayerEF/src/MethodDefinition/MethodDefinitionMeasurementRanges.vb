@@ -34,7 +34,7 @@ Namespace MethodDefinition
         End Function
 
         Protected Overrides Function GetAddedState() As String
-            Return What.SDL_UPDATED.ToString()
+            Return What.MethodDefMeasurementRangeAdded.ToString()
         End Function
 
         Protected Overrides Function GetDeletedState() As String
