@@ -40,7 +40,7 @@ Partial Public Class ModelMappers
             .ForMember(Function(aOpt) aOpt.IsProtected, _
             Sub(aOpt) aOpt.MapFrom(Function(aSrc) If(aSrc.RndvAu Is Nothing, ThreeState.Undefined, aSrc.RndvAu.IS_PROTECTED))) _
             .ForMember(Function(aOpt) aOpt.IsMultivalued, _
-            Sub(aOpt) aOpt.MapFrom(Function(aSrc) If(aSrc.RndvAu Is Nothing, NullableBool.True, aSrc.RndvAu.SINGLE_VALUED))) _
+            Sub(aOpt) aOpt.MapFrom(Function(aSrc) If(aSrc.RndvAu Is Nothing, NullableBool.True, If(aSrc.RndvAu.SINGLE_VALUED = NullableBool.True, NullableBool.False, If(aSrc.RndvAu.SINGLE_VALUED = NullableBool.False, NullableBool.True, aSrc.RndvAu.SINGLE_VALUED))))) _
             .ForMember(Function(aOpt) aOpt.IsNewValAllowed, _
             Sub(aOpt) aOpt.MapFrom(Function(aSrc) If(aSrc.RndvAu Is Nothing, NullableBool.False, aSrc.RndvAu.NEW_VAL_ALLOWED))) _
             .ForMember(Function(aOpt) aOpt.IsReadonly, _
