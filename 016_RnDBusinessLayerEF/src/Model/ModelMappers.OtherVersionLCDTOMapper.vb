@@ -49,13 +49,21 @@ Partial Public Class ModelMappers
     End Function
 
     ''' <summary>
-    ''' Only the display, access and link members are named here. The other InfoFieldDTO members are
-    ''' left to AutoMapper's default matching by name, so renamed sources such as II, IE_VERSION or
-    ''' DSP_TITLE are not copied by this map.
+    ''' The renamed sources such as II, IE_VERSION or DSP_TITLE and the display, access and link
+    ''' members are named here. The other InfoFieldDTO members are left to AutoMapper's default
+    ''' matching by name.
     ''' </summary>
     Private Shared Function SetInfoField2RndvRqIi() As IMappingExpression(Of RndvRqIi, InfoFieldDTO)
 
         Return LCDTOMapper.CreateMap(Of RndvRqIi, InfoFieldDTO)().
+            ForMember(Of Nullable(Of Decimal))(Function(aDst) aDst.ID, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.II)).
+            ForMember(Of Nullable(Of Decimal))(Function(aDst) aDst.VERSIONNUMBER, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.IE_VERSION)).
+            ForMember(Of Decimal)(Function(aDst) aDst.X, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.POS_X)).
+            ForMember(Of Decimal)(Function(aDst) aDst.Y, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.POS_Y)).
+            ForMember(Of ThreeState)(Function(aDst) aDst.PROTECTED, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.IS_PROTECTED)).
+            ForMember(Of String)(Function(aDst) aDst.TITLE, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.DSP_TITLE)).
+            ForMember(Of Decimal)(Function(aDst) aDst.COLUMNS, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.DSP_LEN)).
+            ForMember(Of DisplayType)(Function(aDst) aDst.DISPLAY, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.DSP_TP)).
             ForMember(Of Decimal)(Function(aDst) aDst.ROWS, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.DSP_ROWS)).
             ForMember(Of String)(Function(aDst) aDst.II_CLASS, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.II_CLASS)).
             ForMember(Of NullableBool)(Function(aDst) aDst.LOG_HS, Function(aOpt) aOpt.MapFrom(Function(aSrc) aSrc.LOG_HS)).
