@@ -319,7 +319,7 @@ Namespace MultiColumn
             ''' <returns>The ValueListBaseDTO object containing the localized row data.</returns>
             Private Function OnDataReadingLoc(ByVal aDataReader As IDataReader) As ValueListBaseDTO
                 Dim row = ValueListBase(Of RndvIeList, RndvIeSql, RndvIe).LocalizaedSqlSelector(_queryReader, aDataReader, _mLang)
-                If _filter IsNot Nothing AndAlso (ApplyFilter(row.Value_S, 0) <= 0) Then
+                If _filter IsNot Nothing AndAlso (ApplyFilter(row.Value_S, 0) < _filter.Length) Then
                     Return Nothing
                 End If
                 Return Count(row)
@@ -404,11 +404,13 @@ Namespace MultiColumn
             resultDataReader.SetSqlCommand(sqlCommand)
             provider = New DataProvider(resultDataReader, aPostData.filter, aPostData.skip, aPostData.take, aPostData.multiLanguage)
             Dim resultDTO As MultiColumnValueListDTO
-            resultDTO = If(aPostData.multiLanguage, provider.GetLocalizedResult(), provider.GetResult())
-
-            If sqlCommand IsNot Nothing Then sqlCommand.Dispose()
-            resultDataReader.Dispose()
-            provider.Dispose()
+            Try
+                resultDTO = If(aPostData.multiLanguage, provider.GetLocalizedResult(), provider.GetResult())
+            Finally
+                If sqlCommand IsNot Nothing Then sqlCommand.Dispose()
+                resultDataReader.Dispose()
+                provider.Dispose()
+            End Try
 
             Return resultDTO
         End Function
@@ -485,7 +487,9 @@ Namespace MultiColumn
                 .LocalizedData = New ValueList(Of ValueListBaseDTO)
             }
             Dim resultDataReader As New ESqlQueryReaderHelper(Session, aPostData.sql, Nothing, Nothing)
-            Return New DataProvider(resultDataReader, aPostData.filter, aPostData.skip, aPostData.take, aPostData.multiLanguage).GetResult()
+            Using provider As New DataProvider(resultDataReader, aPostData.filter, aPostData.skip, aPostData.take, aPostData.multiLanguage)
+                Return provider.GetResult()
+            End Using
         End Function
 
         ''' <summary>
@@ -565,7 +569,8 @@ Namespace MultiColumn
             aSql = New SqlQueryMethods(Session).GetChangedQueryAfterSubstitution(aSql, Nothing)
 
             ' get index of substring "top", if it exists
-            Dim topIdx As Integer = aSql.IndexOf("top ", StringComparison.OrdinalIgnoreCase)
+            Dim topMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(aSql, "^select\s+(distinct\s+|all\s+)?top ", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim topIdx As Integer = If(topMatch.Success, topMatch.Index + topMatch.Length - 4, -1)
             If topIdx > 0 Then
                 Return aSql.Substring(0, topIdx) + aTop + aSql.Substring(aSql.IndexOf(" "c, topIdx + 4))
             Else
