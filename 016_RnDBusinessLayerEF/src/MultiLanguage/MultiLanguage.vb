@@ -63,6 +63,9 @@ Namespace MultiLanguage
                 Dim lEntity As IHasLanguageEntity = Nothing
                 lEntity = aDTO.GetEntity(Of IHasLanguageEntity)(Me.Session)
                 UpdateTranslations(lEntity, New List(Of ITranslation))
+                For Each lLanguage In lEntity.LanguageView.ToList()
+                    Session.Context.Set(ObjectContext.GetObjectType(lLanguage.GetType)).Remove(lLanguage)
+                Next
             End If
         End Sub
 
@@ -167,7 +170,7 @@ Namespace MultiLanguage
             Dim PropertyTranslated = propertyName
             Try
                 ' If the lookup throws, the property name itself is returned.
-                PropertyTranslated = mCurrentResources.GetString("Properties." & propertyName, applicationCulture)
+                PropertyTranslated = If(mCurrentResources.GetString("Properties." & propertyName, applicationCulture), propertyName)
             Catch ex As Exception
 
             End Try
