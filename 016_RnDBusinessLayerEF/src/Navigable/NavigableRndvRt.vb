@@ -13,8 +13,11 @@ Partial Friend Class NavigableRndvRt
         mRndvRt = aRndvRt
     End Sub
 
+    Private mChildRequestTemplatesIncludeInactiveFlag As Boolean
+
     Friend Function ChildRequestTemplates(Optional ByVal aIncludeInactiveVersions As Boolean = False) As IQueryable(Of RequestTemplateRecord)
-        If mChildRequestTemplates Is Nothing Then
+        If mChildRequestTemplates Is Nothing OrElse mChildRequestTemplatesIncludeInactiveFlag <> aIncludeInactiveVersions Then
+            mChildRequestTemplatesIncludeInactiveFlag = aIncludeInactiveVersions
             Dim lQueryChildren = mRndvRt.ChildRequestTemplates
             ' Only the query is cached, not its results. Each enumeration builds new
             ' NavigableRndvRtRt wrappers, so their lookups are not shared between enumerations.
