@@ -54,7 +54,7 @@ Namespace Navigable
 			' only when GetVersion for their sample type and version equals this sample type's
 			' VERSION.
 			Return Session.Context.RndvRtSt.Where(Function(x) x.RT = aRequestTemplateId AndAlso x.VERSION = aRequestTemplateVersion AndAlso _
-    			x.ST = mNavigableEntity.ST).ToList.Where(Function(x) GetVersion(Of SampleTypeRecord)(x.ST, x.VERSION) = mNavigableEntity.VERSION).ToList
+    			x.ST = mNavigableEntity.ST).ToList.Where(Function(x) GetVersion(Of SampleTypeRecord)(x.ST, x.ST_VERSION) = mNavigableEntity.VERSION).ToList
 
         End Function
 
