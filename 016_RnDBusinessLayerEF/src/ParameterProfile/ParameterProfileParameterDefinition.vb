@@ -39,6 +39,7 @@ Namespace ParameterProfile
                 Dim lParameterProfileParameterHeaderSF As New ParameterProfileParameterDefinitionFullDTO
 
                 Map(lRndvPpPr, lParameterProfileParameterHeaderSF)
+                If lParameterProfileParameterHeaderSF.Sequence <> aSeq Then Continue For
 
                 ' PR_Version is nullable on the DTO, but the attribute lookup needs a plain
                 ' decimal, so it is converted here.
@@ -48,8 +49,10 @@ Namespace ParameterProfile
                                                                                                 DecimalConverter.ToNotNullable(lParameterProfileParameterHeaderSF.PR_Version),
                                                                                                 lParameterProfileParameterHeaderSF.Sequence)
 
-                lResult.Specs = ParameterProfileParameterDefinitionSpecs.GetHeaders(aParameterProfileId, aParameterProfileVersion, aContext, aKey1, aKey2, aKey3, aKey4, aKey5, lResult.PR,
-                                                                                    lResult.Sequence)
+                lParameterProfileParameterHeaderSF.Specs = ParameterProfileParameterDefinitionSpecs.GetHeaders(aParameterProfileId, aParameterProfileVersion, aContext, aKey1, aKey2, aKey3, aKey4, aKey5, lParameterProfileParameterHeaderSF.PR,
+                                                                                    lParameterProfileParameterHeaderSF.Sequence)
+                lResult = lParameterProfileParameterHeaderSF
+                Exit For
             Next
 
 
