@@ -191,6 +191,11 @@ Namespace PivotTable.Helpers
               lRow.RowSeqNumber += 1
             End If
           Next
+          For Each lHandled In mHandledCells
+            If lHandled.RowSeqNumber >= aIndex Then
+              lHandled.RowSeqNumber += 1
+            End If
+          Next
         End If
         Dim lNewRow = New PivotTableDataDTO.RowDto With {
           .RowSeqNumber = aIndex,
@@ -371,14 +376,15 @@ Namespace PivotTable.Helpers
               Dim lFormats = String.Empty
               For Each lAttribute In lAttributes
                 ' Each pass adds a separator before the new item, so both strings start with a
-                ' comma that Remove(0, 1) drops. For example, formats F1 and F2 give ",F1,F2",
+                ' separator that Remove drops (", " for values, "," for formats). For example,
+                ' formats F1 and F2 give ",F1,F2",
                 ' which becomes "F1,F2".
                 lValues = String.Format("{0}, {1}", lValues, lAttribute.Value)
                 lFormats = String.Format("{0},{1}", lFormats, lAttribute.Format)
               Next
               lResult.Add(New RndSuitePivotTableHeaderCellRowsDTO With {
                 .LYPropertyCaption = lCaption,
-                .DisplayedValue = lValues.Remove(0, 1),
+                .DisplayedValue = lValues.Remove(0, 2),
                 .FormatValue = lFormats.Remove(0, 1)})
             End If
           ElseIf lField.Item1.Equals("STDPROP_VTP") AndAlso lField.Item2.Equals("ShortDescription") Then
