@@ -286,7 +286,7 @@ Namespace PlateType
 
           If lPltWell IsNot Nothing Then
             UpdatePlateTypeWell(lPltWell, lCell)
-          Else
+          ElseIf lCell.WellType IsNot Nothing Then
             AddPlateTypeWell(aPlateTypeId, aPlateTypeVersion, lCell)
           End If
 
