@@ -24,9 +24,13 @@ Namespace PlateType
             Dim aEntities As List(Of AttributeDTO)
             Dim aRndvPlt As RndvPlt
 
-            ' The plate type must exist for this id and version, because the loop reads its
-            ' attribute collection directly.
+            ' A missing plate type is a business error, because the loop reads its attribute
+            ' collection directly.
             aRndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aPlateTypeId, aPlateTypeVersion)
+
+            If aRndvPlt Is Nothing Then
+                Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("PlateTypeNotFound"))
+            End If
 
             aEntities = New List(Of AttributeDTO)
 
