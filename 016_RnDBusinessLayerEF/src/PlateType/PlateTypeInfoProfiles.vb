@@ -346,11 +346,11 @@ Namespace PlateType
             ' The row is looked up by the new key, so after a sequence change the attributes go to
             ' the newly added row, not the removed one.
             Dim lItemFromDB As RndvPltIp = Session.Context.RndvPltIp.FindFast(Session.Context, aNewInfoProfile.PT, aNewInfoProfile.Version, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
-            Me.Attributes.Update(If(aNewInfoProfile.Attributes IsNot Nothing, aNewInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), If(aOldInfoProfile.Attributes IsNot Nothing, aOldInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), lItemFromDB)
+            Me.Attributes.Update(If(aNewInfoProfile.Attributes IsNot Nothing, aNewInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), If(lOldInfoProfileDTO.Attributes IsNot Nothing, lOldInfoProfileDTO.Attributes.ToList, New List(Of AttributeDTO)), lItemFromDB)
             aItemFromDb.WHAT = What.RndvPltIp_UPD.ToString
             'Search Ip Description
             ldicNewValues.Clear()
-            ldicNewValues.Add("IP_SHORT_DESC", aOldInfoProfile.ShortDescription)
+            ldicNewValues.Add("IP_SHORT_DESC", lOldInfoProfileDTO.ShortDescription)
             aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Session, Nothing, ldicNewValues)
         End Sub
 
