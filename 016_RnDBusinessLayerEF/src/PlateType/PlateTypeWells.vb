@@ -178,7 +178,14 @@ Public Class PlateTypeWells
     For Each lOldCell In lRemainingOldCells
       Dim lCell As New RndvPltMtCells
       Call CustomMapper.Map(lOldCell, lCell)
-      Call Session.Context.RndvPltMtCells.Remove(lCell)
+      Dim lTrackedCell = Session.Context.RndvPltMtCells.FirstOrDefault(Function(x) x.PT = lCell.PT AndAlso
+                                                                                   x.VERSION = lCell.VERSION AndAlso
+                                                                                   x.X_COORDINATE = lCell.X_COORDINATE AndAlso
+                                                                                   x.Y_COORDINATE = lCell.Y_COORDINATE AndAlso
+                                                                                   x.CELL = lCell.CELL)
+      If lTrackedCell IsNot Nothing Then
+        Call Session.Context.RndvPltMtCells.Remove(lTrackedCell)
+      End If
     Next
   End Sub
 
