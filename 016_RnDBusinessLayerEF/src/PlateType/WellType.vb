@@ -50,7 +50,7 @@ Namespace PlateType
 
             'Set identifier for new well type to guarantee uniqueness
             If aNewWellType.ID = 0 Then
-                aNewWellType.ID = SequenceGenerator.GetSequence(Of RndvPlt)()
+                aNewWellType.ID = SequenceGenerator.GetSequence(Of RndvWellType)()
             End If
 
             Dim cr As ComparisonResult = comparer.Compare(aNewWellType, aOldWellType)
