@@ -85,13 +85,14 @@ Public Class ProtocolConditionSetCondition
         'Add or update
         For Each lNewConditionSetCondition In aNewConditionSetConditions
 
-            ' Old entries are matched on protocol, version, row and condition set only, while the
-            ' database lookup below also uses condition and condition sequence.
+            ' Old entries are matched on protocol, version, row, condition set and condition. The
+            ' database lookup below uses the matched old entry's condition sequence when there is one.
             Dim lOldConditionSetConditions = aOldConditionSetConditions.FirstOrDefault(Function(aX) aX.Protocol.Equals(lNewConditionSetCondition.Protocol) AndAlso
                                                                                            aX.Version.Equals(lNewConditionSetCondition.Version) AndAlso
                                                                                            aX.ProtocolRow.Equals(lNewConditionSetCondition.ProtocolRow) AndAlso
-                                                                                           aX.ConditionSet.Equals(lNewConditionSetCondition.ConditionSet))
-            Dim lItemFromDatabase = Session.Context.RndvPtCsCn.FindFast(Session.Context, aParentId, aParentVersion, lNewConditionSetCondition.ProtocolRow, lNewConditionSetCondition.ConditionSet, lNewConditionSetCondition.Condition, lNewConditionSetCondition.ConditionSequence)
+                                                                                           aX.ConditionSet.Equals(lNewConditionSetCondition.ConditionSet) AndAlso
+                                                                                           aX.Condition.Equals(lNewConditionSetCondition.Condition))
+            Dim lItemFromDatabase = Session.Context.RndvPtCsCn.FindFast(Session.Context, aParentId, aParentVersion, lNewConditionSetCondition.ProtocolRow, lNewConditionSetCondition.ConditionSet, lNewConditionSetCondition.Condition, If(lOldConditionSetConditions IsNot Nothing, lOldConditionSetConditions.ConditionSequence, lNewConditionSetCondition.ConditionSequence))
 
 
             If lOldConditionSetConditions IsNot Nothing Then
