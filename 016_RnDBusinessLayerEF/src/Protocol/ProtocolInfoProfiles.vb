@@ -122,15 +122,16 @@ Namespace Protocol
                                                             aX.Version.Equals(lNewInfoProfile.Version) AndAlso
                                                             aX.InfoProfile.Equals(lNewInfoProfile.InfoProfile) AndAlso
                                                             aX.Sequence.Equals(lNewInfoProfile.Sequence))
-                ' A stored row is found only if all seven values match, including FrequencyValue
-                ' and LastCount. With no match, AddOrUpdate inserts a new link.
+                ' A stored row is found only if all seven values match; FrequencyValue and LastCount
+                ' are taken from the paired old entry when there is one. With no match, AddOrUpdate
+                ' inserts a new link.
                 Dim lItemFromDatabase As RndvPtIp = Session.Context.RndvPtIp.FindFast(Session.Context,
                                                                                       aParentId, aParentVersion,
                                                                                       lNewInfoProfile.InfoProfile,
                                                                                       lNewInfoProfile.InfoProfileVersion,
                                                                                       lNewInfoProfile.Sequence,
-                                                                                      lNewInfoProfile.FrequencyValue,
-                                                                                      lNewInfoProfile.LastCount)
+                                                                                      If(lOldInfoProfile IsNot Nothing, lOldInfoProfile.FrequencyValue, lNewInfoProfile.FrequencyValue),
+                                                                                      If(lOldInfoProfile IsNot Nothing, lOldInfoProfile.LastCount, lNewInfoProfile.LastCount))
 
                 ' Paired entries are taken out of the caller's old list, so after the loop it
                 ' holds only the links to delete. This mutates the list that was passed in.
@@ -255,9 +256,12 @@ Namespace Protocol
                 ' the row already holds.
                 Map(aItemFromDb, lItemWithOnlyUpdatedParameters)
                 SetObjectDifferenceOnly(lCompareresult, lItemWithOnlyUpdatedParameters)
-                ' The sequence is part of the link's identity and cannot be updated in place, so a
-                ' changed sequence deletes the stored row and inserts a rebuilt one.
-                If (lItemWithOnlyUpdatedParameters.Sequence.Value <> aItemFromDb.SEQ) Then
+                ' The sequence, frequency value and last count are part of the link's identity and
+                ' cannot be updated in place, so a change deletes the stored row and inserts a
+                ' rebuilt one.
+                If (lItemWithOnlyUpdatedParameters.Sequence.Value <> aItemFromDb.SEQ OrElse
+                    lItemWithOnlyUpdatedParameters.FrequencyValue <> aItemFromDb.FREQ_VAL OrElse
+                    lItemWithOnlyUpdatedParameters.LastCount <> aItemFromDb.LAST_CNT) Then
                     ' Every stored column except SEQ is copied here, so values the comparison did
                     ' not touch survive the re-creation. The new sequence comes from the mapped
                     ' DTO below.
