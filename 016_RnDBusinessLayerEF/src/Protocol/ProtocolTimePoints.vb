@@ -76,7 +76,7 @@ Namespace Protocol
 
             ' Dropped points that have no stored row are skipped rather than deleted.
             For Each lItemToRemove In From lOldTimePoint In aOldTimePoints
-                                      Select lItemFromDatabase = Session.Context.RndvPtTp.FindFast(Session.Context, aParentId, aParentVersion, lOldTimePoint.TimePoint, lOldTimePoint.ProtocolColumn)
+                                      Select lItemFromDatabase = Session.Context.RndvPtTp.FindFast(Session.Context, aParentId, aParentVersion, lOldTimePoint.ProtocolColumn)
                                       Where lItemFromDatabase IsNot Nothing
                 ' The audit tag is set before removal so the deleted entity carries it.
                 lItemToRemove.WHAT = What.DeletedTAC.ToString
