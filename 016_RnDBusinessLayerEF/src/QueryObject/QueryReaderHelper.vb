@@ -82,9 +82,8 @@ Namespace QueryObject
                     QueryHasRequiredLang = QueryHasRequiredLang And SwampValues(Columns, lCurrentLang, DefaultLanguage + QueryHasRequiredLang)
                 End If
 
-                ' When the user's language is the default, lCurrentLang still holds its id 1, so
-                ' this is True.
-                _hasDefaultLang = lCurrentLang >= 0
+                ' True only when a column for the default language exists in the result.
+                _hasDefaultLang = Array.IndexOf(Columns(0), DefaultLanguage) >= 0
             End If
         End Sub
 
