@@ -180,7 +180,7 @@ Namespace QueryObject
             Dim lChangedQuery = GetChangedQueryAfterSubstitution(aQuery)
 
             Using lTransaction = lContext.StoreConnection.BeginTransaction
-                Dim lCommand As DbCommand = lContext.StoreConnection.CreateCommand()
+                Using lCommand As DbCommand = lContext.StoreConnection.CreateCommand()
                 lCommand.CommandType = CommandType.Text
                 lCommand.Connection = lContext.StoreConnection
                 lCommand.Transaction = lTransaction
@@ -194,6 +194,7 @@ Namespace QueryObject
                 Finally
                     lTransaction.Rollback()
                 End Try
+                End Using
             End Using
 
             Return lCleanedQuery
@@ -268,7 +269,12 @@ Namespace QueryObject
             End Sub
 
             Friend Function GetParameterizedQuery(aQuery As Char()) As Tuple(Of String, List(Of SqlParameter))
-                Return GetParameterizedQueryInternal(aQuery, Function(x, start, [end]) x.Substring(1, x.Length - 2))
+                Return GetParameterizedQueryInternal(aQuery, Function(x, start, [end]) UnquoteLiteral(x))
+            End Function
+
+            Private Shared Function UnquoteLiteral(aLiteral As String) As String
+                Dim lStart = aLiteral.IndexOf("'"c)
+                Return aLiteral.Substring(lStart + 1, aLiteral.Length - lStart - 2).Replace("''", "'")
             End Function
 
             Friend Function GetParameterizedQueryWithSubstitution(aQuery As Char(),
@@ -280,7 +286,7 @@ Namespace QueryObject
                                                                  Dim lSubstitutionsInRange = lSubstitutions.Where(
                                                                       Function(y) y.StartPosition > start AndAlso y.EndPosition < [end]).ToList()
                                                                  If lSubstitutionsInRange.Count = 0 Then
-                                                                     Return x.Substring(1, x.Length - 2)
+                                                                     Return UnquoteLiteral(x)
                                                                  End If
 
                                                                  Dim lYStr = x.ToCharArray()
@@ -382,7 +388,10 @@ Namespace QueryObject
 
                 Dim lText = lTableCtx.GetText()
                 If lText.StartsWith(mTablePrefix) Then
-                    mTablesMap.TryGetValue(lText, lText)
+                    Dim lView As String = Nothing
+                    If mTablesMap.TryGetValue(lText, lView) Then
+                        lText = lView
+                    End If
                 End If
 
                 aBuffer.Append(lText)
