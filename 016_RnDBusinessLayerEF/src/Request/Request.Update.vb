@@ -114,11 +114,12 @@ Partial Friend Class Request
         If Session.Licenses.RnDSuiteQualityManagement OrElse Session.Licenses.RnDSuiteQualityTask Then
 
             If aNewRequest.Samples IsNot Nothing AndAlso aNewRequest.Samples.Any Then
-                ' Samples are paired by index, so the old list must hold at least as many samples
-                ' as the new one, in the same order.
+                ' Samples are paired by index. A new sample with no old sample at its index is
+                ' skipped, as UpdateSample needs both.
                 For i = 0 To (aNewRequest.Samples.Count - 1)
                     oNewSample = aNewRequest.Samples(i)
-                    oOldSample = aOldRequest.Samples(i)
+                    oOldSample = If(aOldRequest.Samples IsNot Nothing AndAlso i < aOldRequest.Samples.Count, aOldRequest.Samples(i), Nothing)
+                    If oOldSample Is Nothing Then Continue For
 
                     'Treat the difference between specific root objects
                     Dim oDifference = ls_comparer.Compare(oNewSample, oOldSample)
