@@ -110,12 +110,15 @@ Namespace Request
                     Me.Session, True)
             ' The mapper and the source object must be set before ContextResolver is read, because
             ' children take their context from a deep copy of the parent request.
-            cafc.SetMapper(AddressOf DeepCopy.Copy) _
-                .SetContextSourceObject(aRequestCreated)
+            Try
+                cafc.SetMapper(AddressOf DeepCopy.Copy) _
+                    .SetContextSourceObject(aRequestCreated)
 
-            ' The value this overload returns is not used here.
-            CreateChildRequest(aRequestCreated, aRndvRt, aExtendedParameters, cafc.ContextResolver, aContext)
-            cafc.Dispose()
+                ' The value this overload returns is not used here.
+                CreateChildRequest(aRequestCreated, aRndvRt, aExtendedParameters, cafc.ContextResolver, aContext)
+            Finally
+                cafc.Dispose()
+            End Try
 
         End Sub
 
@@ -198,15 +201,18 @@ Namespace Request
                 ' This is required to create the request in all the necessary Originators
                 Dim cafc = New CustomAssignmentFrequencyContext(Of RequestFullDTO, RequestFullDTO, Global.RnD.Model.IRequest)(
                         Me.Session, True)
-                cafc.SetMapper(AddressOf DeepCopy.Copy) _
-                    .SetContextSourceObject(_request)
+                Try
+                    cafc.SetMapper(AddressOf DeepCopy.Copy) _
+                        .SetContextSourceObject(_request)
 
-                ' The caller's preference is passed on to the children here, but not in the
-                ' task-filter path.
-                Dim _result = CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList,
-                                                 aPreference)
-                cafc.Dispose()
-                Return _result
+                    ' The caller's preference is passed on to the children here, but not in the
+                    ' task-filter path.
+                    Dim _result = CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList,
+                                                     aPreference)
+                    Return _result
+                Finally
+                    cafc.Dispose()
+                End Try
             Else
                 Return _request
             End If
@@ -260,12 +266,15 @@ Namespace Request
                 ' This is required to create the request in all the necessary Originators
                 Dim cafc = New CustomAssignmentFrequencyContext(Of RequestFullDTO, RequestFullDTO, Global.RnD.Model.IRequest)(
                         Me.Session, True)
-                cafc.SetMapper(AddressOf DeepCopy.Copy) _
-                    .SetContextSourceObject(_request)
+                Try
+                    cafc.SetMapper(AddressOf DeepCopy.Copy) _
+                        .SetContextSourceObject(_request)
 
-                Dim _result = CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList)
-                cafc.Dispose()
-                Return _result
+                    Dim _result = CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList)
+                    Return _result
+                Finally
+                    cafc.Dispose()
+                End Try
             Else
                 Return _request
             End If
