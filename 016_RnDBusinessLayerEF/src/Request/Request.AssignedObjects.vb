@@ -25,13 +25,13 @@ Namespace Request
             ' source row detached, and the copy is built as a new RequestRecord from its DTO.
             Dim lRequest As RequestRecord = Session.Context.RndvRq.AsNoTracking().Where(Function(x) x.RQ = aRequest.Value).FirstOrDefault()
 
-            Dim resultDTO = CustomMapper.RndvRq_FullDtoCompiled.Invoke(lRequest)
-            Dim newRndvRq = New RequestRecord()
-            newRndvRq = CustomMapper.Map(resultDTO, newRndvRq)
-
             If lRequest Is Nothing Then
                 Throw New BusinessException(GetTranslatedException("RequestNotFound"))
             End If
+
+            Dim resultDTO = CustomMapper.RndvRq_FullDtoCompiled.Invoke(lRequest)
+            Dim newRndvRq = New RequestRecord()
+            newRndvRq = CustomMapper.Map(resultDTO, newRndvRq)
 
             Log.InfoFormat("Copy request with ID: {0}", aRequest)
 
@@ -80,6 +80,10 @@ Namespace Request
             Dim lInitializerStub = New InitializerStub()
 
             Dim lRequest As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
+
+            If lRequest Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("RequestNotFound"))
+            End If
 
             lInitializerStub.RequestId = aRequestId
             lInitializerStub.ShortDescription = lRequest.DESCRIPTION
