@@ -102,19 +102,25 @@ Partial Class Request
                 If lTransactionScope IsNot Nothing Then
                     lTransactionScope.Commit()
                     lTransactionScope.Dispose()
+                    lTransactionScope = Nothing
                 End If
 
                 Return lCreatedSamples
             Catch ex As Exception
-                ' Rollback runs only for failures while saving; the scope is disposed on both the
+                ' Rollback runs here for failures while saving; the scope is disposed on both the
                 ' commit and rollback paths.
                 If lTransactionScope IsNot Nothing Then
                     lTransactionScope.Rollback()
                     lTransactionScope.Dispose()
+                    lTransactionScope = Nothing
                 End If
                 Throw
             End Try
         Finally
+            If lTransactionScope IsNot Nothing Then
+                lTransactionScope.Rollback()
+                lTransactionScope.Dispose()
+            End If
         End Try
     End Function
 
@@ -237,6 +243,7 @@ Partial Class Request
                 If lTransactionScope IsNot Nothing Then
                     lTransactionScope.Commit()
                     lTransactionScope.Dispose()
+                    lTransactionScope = Nothing
                 End If
 
                 Return lCreatedSamples
@@ -244,10 +251,15 @@ Partial Class Request
                 If lTransactionScope IsNot Nothing Then
                     lTransactionScope.Rollback()
                     lTransactionScope.Dispose()
+                    lTransactionScope = Nothing
                 End If
                 Throw
             End Try
         Finally
+            If lTransactionScope IsNot Nothing Then
+                lTransactionScope.Rollback()
+                lTransactionScope.Dispose()
+            End If
         End Try
 
     End Function
@@ -277,6 +289,7 @@ Partial Class Request
                                                                           lRequestId, aReferenceDate, lRndvRq.RQ_VALUE)
         Dim lCreatedSamples = New List(Of SampleFullDTO)
 
+        Dim lSequence As Decimal = GetNextSampleSequenceNumber(lRequestId)
         For Each lSampleStub In lSamples
             CheckNullable(lSampleStub.SampleType, lSampleStub.SampleTypeVersion)
 
@@ -287,8 +300,9 @@ Partial Class Request
             For lCnt As Decimal = 1 To lSampleStub.NumberOfPlannedSamples
                 Dim lSample = CreateSample(aRequestTemplate, lRequestId,
                                            lSampleTypeInfo, aReferenceDate,
-                                           lParameterProfiles, lSampleStub.Sequence, lContext, "")
+                                           lParameterProfiles, lSequence, lContext, "")
                 lCreatedSamples.Add(lSample)
+                lSequence = lSequence + 1
             Next
         Next
 
