@@ -30,6 +30,9 @@ Namespace Request
     ''' </summary>
     Friend Function GetAssignableRequests(aId As Decimal?, aRequestType As String) As IQueryable(Of AssignableRequestTemplateDTO) Implements RnD.BusinessLayer.Interfaces.Request.IRequest.GetAssignableRequests
       Dim requestEntity As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aId)
+      If requestEntity Is Nothing Then
+        Throw New BusinessException(GetTranslatedException("RequestNotFound"))
+      End If
       Dim childRequestTemplates = requestEntity.RndvRt.ChildRequestTemplates
       Dim childRequests = requestEntity.ChildRequests
 
