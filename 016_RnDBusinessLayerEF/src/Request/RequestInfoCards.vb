@@ -242,7 +242,7 @@ Namespace Request
         End If
       Next lInfoField
       ' IC_II_UPDATED is recorded on every call, even when nothing differs. INFO_VALUE_CHANGED
-      ' depends only on the layout comparison in MapInfoField.
+      ' depends on the value and layout comparison in MapInfoField.
       InsertEvent(lInfoCard, EventType.IC_II_UPDATED)
       If lChanged Then
         InsertEvent(lInfoCard, EventType.INFO_VALUE_CHANGED)
@@ -339,10 +339,11 @@ Namespace Request
         aDestination = New RndvRqIi
       End If
 
-      ' The change flag is computed before the destination is overwritten. It covers only
+      ' The change flag is computed before the destination is overwritten. It covers the value,
       ' position, title, rows and length. VB string comparison treats Nothing and "" as equal, so
       ' switching a title between those two does not count as a change.
-      Dim lIsChanged As Boolean = aSource.PositionX <> aDestination.POS_X OrElse
+      Dim lIsChanged As Boolean = aSource.InfoFieldValue <> aDestination.IIVALUE OrElse
+                                   aSource.PositionX <> aDestination.POS_X OrElse
                                    aSource.PositionY <> aDestination.POS_Y OrElse
                                    aSource.DisplayTitle <> aDestination.DSP_TITLE OrElse
                                    aSource.DisplayRows <> aDestination.DSP_ROWS OrElse
