@@ -226,13 +226,14 @@ Public Class RequestInfoField
             What.AssignedInfoFieldToInfoCard.GetDescription()
         lNewRequestInfoField.RADIO_BUTTON_GROUP = If(String.IsNullOrEmpty(aInfoProfileInfoField.RADIO_BUTTON_GROUP),
                                                      aInfoFieldDefinition.RADIO_BUTTON_GROUP, aInfoProfileInfoField.RADIO_BUTTON_GROUP)
-        ' Throws before the field is added to the context, so a definition without a life cycle
-        ' leaves nothing tracked.
-        If aInfoFieldDefinition.LC.HasValue = False OrElse aInfoFieldDefinition.LC_VERSION.HasValue = False Then
+        ' Throws before the field is added to the context, so a definition or field without a
+        ' life cycle leaves nothing tracked.
+        If aInfoFieldDefinition.LC.HasValue = False OrElse aInfoFieldDefinition.LC_VERSION.HasValue = False OrElse
+                lNewRequestInfoField.LC.HasValue = False Then
             Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
         End If
         Dim lInfoFieldLifeCycleVersion As Decimal =
-                VersionValidator.GetActiveVersion(Of RndvLc)(aInfoFieldDefinition.SC_LC.Value, -1D)
+                VersionValidator.GetActiveVersion(Of RndvLc)(lNewRequestInfoField.LC.Value, -1D)
         lNewRequestInfoField.LC_VERSION = lInfoFieldLifeCycleVersion
         lNewRequestInfoField.OverridableParentView = aInfoProfileInfoField
 
