@@ -150,13 +150,13 @@ Namespace Request
             Next
 
             Dim lNewScPgAus = New List(Of RndvScPgAu)
-            ' Except compares by AU only and also returns distinct items. A profile attribute is
-            ' dropped when the request template supplies the same AU, even for another parameter
-            ' group, and profile attributes repeating an AU across groups collapse to the first
-            ' one.
+            ' Except compares by AU, parameter group and node and also returns distinct items. A
+            ' profile attribute is dropped when the request template supplies the same AU for the
+            ' same parameter group and node.
             lNewScPgAus.AddRange(lScPgAus.Except(lRtPpAus, New RndvScPgAuEqualityComparer()))
-            ' The request-template attributes are not deduplicated, so an AU reached through
-            ' several template links is kept once per link.
+            ' The request-template attributes are deduplicated the same way, so an AU reached
+            ' through several template links is kept once.
+            lRtPpAus = lRtPpAus.Distinct(New RndvScPgAuEqualityComparer()).ToList()
             For Each lRtPpAu In lRtPpAus
                 Dim x = lRtPpAu
                 ' Shifts template attributes by 500, e.g. AUSEQ 3 becomes 503, so they follow
@@ -189,7 +189,7 @@ Namespace Request
                                                                            lRndvPpAu))
                 Else
                     ' With several template links, one attribute can be added once per link. The
-                    ' Except in the caller collapses these by AU.
+                    ' Except in the caller collapses these by AU, parameter group and node.
                     For Each lNavRndvRtPp In lNavigableRndvPp.GetRndvRtPps(mRequestTemplate)
                         If lNavRndvRtPp.INHERIT_AU = ThreeState.Yes Then
                             lAttributeList.Add(CreateSampleParameterGroupAttribute(aSampleCode, aParameterGroup.ParameterGroup,
@@ -299,21 +299,21 @@ Namespace Request
             Implements IEqualityComparer(Of RndvScPgAu)
 
             ''' <summary>
-            ''' Equality rests on AU alone, so version, parameter group and value are ignored. A
+            ''' Equality rests on AU, parameter group and node, so version and value are ignored. A
             ''' Nothing on either side is never equal, not even to another Nothing.
             ''' </summary>
             Public Overloads Function Equals(ByVal aX As RndvScPgAu, ByVal aY As RndvScPgAu) As Boolean Implements IEqualityComparer(Of RndvScPgAu).Equals
                 If aX Is Nothing OrElse aY Is Nothing Then
                     Return False
                 Else
-                    Return aX.AU = aY.AU
+                    Return aX.AU = aY.AU AndAlso aX.PG = aY.PG AndAlso aX.PGNODE = aY.PGNODE
                 End If
             End Function
 
             Public Overloads Function GetHashCode(ByVal aObject As RndvScPgAu) As Integer Implements IEqualityComparer(Of RndvScPgAu).GetHashCode
                 ' Hashing Nothing throws, so sequences passed to Except must not contain Nothing.
                 If aObject Is Nothing Then Throw New ArgumentNullException()
-                Return aObject.AU.GetHashCode()
+                Return aObject.AU.GetHashCode() Xor aObject.PG.GetHashCode() Xor aObject.PGNODE.GetHashCode()
             End Function
 
         End Class
