@@ -138,6 +138,9 @@ Public Class RequestSpecifications
 
         Dim response As New AssignObjectToRequestResponseDTO
         Dim lRequest = Session.Context.RndvRq.FindFast(Session.Context, aId)
+        If lRequest Is Nothing Then
+            Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("ParentRequestWithIdNotFound"), aId))
+        End If
 
         For Each lObject In aObjects
 
