@@ -33,7 +33,7 @@ Namespace Request
 
         Private Function DefaultGeneration(aCustomFunction As String, aParentContext As SampleHeaderDTO, lCodeMask As String, Optional aReferenceDate As DateTimeOffset? = Nothing) As String
             ' The second attempt evaluates the same rule against the parent alone.
-            If TryGetCodeMask(Of ISample)(aCustomFunction, Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aParentContext), lCodeMask, Nothing) Then
+            If TryGetCodeMask(Of ISample)(aCustomFunction, Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aParentContext), lCodeMask, aReferenceDate) Then
                 Return lCodeMask
             Else
                 ' Default code mask for a child element is Parent code plus "-" plus a progressive number
