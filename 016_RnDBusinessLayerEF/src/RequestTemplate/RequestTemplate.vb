@@ -121,6 +121,10 @@ Namespace RequestTemplate
         <Title>
         Friend Function CreateNewVersion(aId As Decimal?, aVersion As Decimal?) As RequestTemplateFullDTO Implements IRequestTemplate.CreateNewVersion
             Dim lLastRequestTemplate As RequestTemplateFullDTO = GetFull(aId, aVersion)
+            If lLastRequestTemplate Is Nothing Then
+                Throw New Exception(GetTranslatedException("GetRequestTemplate"))
+            End If
+
             ' GetFull leaves attributes and access rights empty, so they are loaded here from the
             ' source version.
             lLastRequestTemplate.AccessRights = AccessRights.GetHeaders(aId.Value, aVersion.Value)
@@ -129,10 +133,6 @@ Namespace RequestTemplate
             ' The new version starts without an effective period.
             lLastRequestTemplate.EffectiveFrom = Nothing
             lLastRequestTemplate.EffectiveTill = Nothing
-
-            If lLastRequestTemplate Is Nothing Then
-                Throw New Exception(GetTranslatedException("GetRequestTemplate"))
-            End If
 
             ' The source version is needed after Version is overwritten. It becomes the base
             ' version in the audit entry and the source for copying favourites.
