@@ -20,6 +20,7 @@ Public Class RequestTemplateAttributes
 
         Dim lRequestTemplate As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aRequestTemplateId, aRequestTemplateVersion)
         Dim lResult As New List(Of AttributeDTO)
+        If lRequestTemplate Is Nothing Then Return lResult.AsQueryable
         ' Entries come out in sequence number order, not insertion order.
         For Each lAssociation In lRequestTemplate.RndvRtAu.OrderBy(Function(x) x.AUSEQ)
             Dim lAttribute As RndvAu = New Navigable.NavigableRndvRtAu(Session, lAssociation, True).RndvAu
