@@ -99,7 +99,7 @@ Namespace RequestTemplate
                 lRndvIpDto = lIps.Where(Function(x) x.ObjectVersion.Value = lIps.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
 
-            lFormAuDetails.Add("IP_SHORT_DESC", lRndvIpDto.ShortDescription)
+            lFormAuDetails.Add("IP_SHORT_DESC", lRndvIpDto?.ShortDescription)
             Return lFormAuDetails
         End Function
     End Class
