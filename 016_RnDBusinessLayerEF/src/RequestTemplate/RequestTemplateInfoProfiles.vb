@@ -343,13 +343,13 @@ Public Class RequestTemplateInfoProfiles
     Dim fRndvRtIp = Session.Context.RndvRtIp.FindFast(Session.Context, aNewInfoProfile.RT, aNewInfoProfile.Version, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
 
     Attributes.Update(If(aNewInfoProfile.Attributes IsNot Nothing, aNewInfoProfile.Attributes.ToList, New List(Of AttributeDTO)),
-                      If(aOldInfoProfile.Attributes IsNot Nothing, aOldInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), fRndvRtIp)
+                      If(lOldInfoProfile.Attributes IsNot Nothing, lOldInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), fRndvRtIp)
     aItemFromDb.WHAT = What.U.ToString
     Dim fRndvIp = New NavigableRndvRtIp(Session, aItemFromDb, True).RndvIp
     If fRndvIp Is Nothing Then
       fRndvIp = Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = aItemFromDb.IP)
     End If
-    Dim fDescription = fRndvIp.SHORT_DESC
+    Dim fDescription As String = If(fRndvIp IsNot Nothing, fRndvIp.SHORT_DESC, Nothing)
     Dim fAdditionalDataString As New Dictionary(Of String, Object)
     fAdditionalDataString.Add("IP_SHORT_DESC", fDescription)
 
