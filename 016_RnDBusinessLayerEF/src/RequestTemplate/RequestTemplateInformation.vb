@@ -40,8 +40,8 @@ Namespace RequestTemplate
             Get
 
                 ' A negative version is resolved on every read, never cached. If the lookup
-                ' throws, the error is logged and the previous result is returned: -1 before any
-                ' success.
+                ' throws, the error is logged and -1 is returned, which callers (AssignSamples,
+                ' the API's CreateSamplingDetails) take as no active version.
                 If (mRequestTemplateVersion < 0) Then
                     Try
                         mValidatedRequestTemplateVersion = VersionValidator.GetActiveVersion(Of RequestTemplateRecord)(Me.RequestTemplate, mRequestTemplateVersion)
@@ -49,6 +49,7 @@ Namespace RequestTemplate
                     Catch ex As Exception
 
                         Log.ErrorFormat("Request Type {0} has no active version!", Me.RequestTemplate)
+                        mValidatedRequestTemplateVersion = -1
                     End Try
                 Else
                     ' Find uses the template and version as the key. When no row matches it
