@@ -87,7 +87,7 @@ Namespace RequestTemplate
                 Dim lHeaders As IQueryable(Of RequestTemplateFullDTO) = Session.Context.RndvRt.Where(Function(lUvRT) lUvRT.RT = aRndvRtRtAu.RT_CHILD).Select(Common.CustomMapper.RndvRt_Dto)
                 lHeader = lHeaders.Where(Function(x) x.ObjectVersion.Value = lHeaders.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault
             End If
-            audit.Add("RT_CHILD_SHORT_DESC", lHeader.ShortDescription)
+            audit.Add("RT_CHILD_SHORT_DESC", If(lHeader Is Nothing, Nothing, lHeader.ShortDescription))
 
             Return audit
         End Function
