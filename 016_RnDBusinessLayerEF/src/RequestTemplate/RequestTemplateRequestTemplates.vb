@@ -179,9 +179,8 @@ Namespace RequestTemplate
                                 Session.Context.RndvRt.FirstOrDefault(
                                     Function(x) x.RT = lOldItem.lItemFromDatabase.RT_CHILD)
 
-                        If lchildRndvRtOutOfFilter Is Nothing Then Continue For
-
-                        lChildShortDescription = lchildRndvRtOutOfFilter.SHORT_DESC
+                        If lchildRndvRtOutOfFilter IsNot Nothing Then _
+                            lChildShortDescription = lchildRndvRtOutOfFilter.SHORT_DESC
                     Else
                         lChildShortDescription = lchildRndvRt.SHORT_DESC
                     End If
