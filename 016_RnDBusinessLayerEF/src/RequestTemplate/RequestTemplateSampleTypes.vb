@@ -202,7 +202,7 @@ Namespace RequestTemplate
         Private Sub Save(aNewSampleTypes As IEnumerable(Of RequestTemplateSampleTypeFullDTO), aOldSampleTypes As ICollection(Of RequestTemplateSampleTypeFullDTO), aParentId As Decimal?, aParentVersion As Decimal?)
             For Each lNewSampleType In aNewSampleTypes
                 If lNewSampleType.UseCurrentVersion Then
-                    If lNewSampleType.ST_Version IsNot Nothing AndAlso lNewSampleType.ST_Version <> -1 Then
+                    If lNewSampleType.ST_Version Is Nothing OrElse lNewSampleType.ST_Version <> -1 Then
                         lNewSampleType.ST_Version = -1
                     End If
                 End If
@@ -376,11 +376,12 @@ Namespace RequestTemplate
             Attributes.Update(If(aNewSampleType.Attributes IsNot Nothing, aNewSampleType.Attributes.ToList, New List(Of AttributeDTO)), If(aOldSampleType IsNot Nothing AndAlso aOldSampleType.Attributes IsNot Nothing, aOldSampleType.Attributes.ToList, New List(Of AttributeDTO)), lDbItem)
 
             ' The STUpdate audit text is set on every call, even when no field differed.
-            aItemFromDb.WHAT = What.STUpdate.ToString
+            Dim lAuditItem As RndvRtSt = If(lDbItem IsNot Nothing, lDbItem, aItemFromDb)
+            lAuditItem.WHAT = What.STUpdate.ToString
             Dim lParameters = New Dictionary(Of String, Object)
             lParameters.Add("ST_SHORT_DESC", aNewSampleType.ShortDescription)
-            aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Session, Nothing, lParameters)
-            Session.Context.Entry(aItemFromDb).CurrentValues.SetValues(aItemFromDb)
+            lAuditItem.SetAuditWhatDescription(lAuditItem.WHAT, Session, Nothing, lParameters)
+            Session.Context.Entry(lAuditItem).CurrentValues.SetValues(lAuditItem)
         End Sub
 
         ''' <summary>
