@@ -50,6 +50,10 @@ Namespace Sample
                 Throw New BusinessException(String.Format(GetTranslatedException("SampleExists"), aParams.ShortDescription))
             End If
 
+            If lSampleType Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("SampleTemplateNotFound"))
+            End If
+
             lSample = GetSampleRecord(aParams, lSampleType, lSampleCreationUserPreference)
             lSample.RndvSt = lSampleType
             ' The generated sample code replaces the caller's short description. Info card and
@@ -82,53 +86,53 @@ Namespace Sample
             ' parameter groups below are written inside it, and it is committed only after the
             ' sub-sample tasks finish.
             Dim lTransactionWrapper As DbContextTransaction = CreateInternalSubSamples(lSample, aParams.ReferenceDate)
+            Try
 
-            lResult.Attributes = Attributes.AddAttributes(lSample, lSampleType, aConfigurationalLinkObject, aContext)
-            lResult.LocationTypes = Locations.AddSampleLocations(lSample, lSampleType, aContext)
+                lResult.Attributes = Attributes.AddAttributes(lSample, lSampleType, aConfigurationalLinkObject, aContext)
+                lResult.LocationTypes = Locations.AddSampleLocations(lSample, lSampleType, aContext)
 
-            Dim lAfCustomContext = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, Global.RnD.Model.ISample)(Session, True)
+                Dim lAfCustomContext = New CustomAssignmentFrequencyContext(Of SampleFullDTO, SampleFullDTO, Global.RnD.Model.ISample)(Session, True)
 
-            lAfCustomContext.SetMapper(Sub(lSrc, dst) Global.RnD.BusinessLayer.Interfaces.DeepCopy.Copy(lSrc, dst)).SetContextSourceObject(lResult)
+                lAfCustomContext.SetMapper(Sub(lSrc, dst) Global.RnD.BusinessLayer.Interfaces.DeepCopy.Copy(lSrc, dst)).SetContextSourceObject(lResult)
 
-            If aInfoCards Is Nothing Then
-                InfoCards.SetContextResolver(lAfCustomContext.ContextResolver)
-                lInfoCardStubs = InfoCards.InitializeDetails(aParams, ModifyFlag.Insert)
-            Else
-                lInfoCardStubs = aInfoCards
-            End If
-
-            lResult.InfoCards = InfoCards.CreateDetails(lInfoCardStubs).AsQueryable
-
-            ' AndAlso binds tighter than OrElse, so Basic always creates parameter groups, while
-            ' Default creates them only when no info field is mandatory. Any other preference
-            ' leaves the list empty.
-            If lSampleCreationUserPreference = ScCreatePg.OnSampleCreation OrElse lSampleCreationUserPreference = ScCreatePg.WhenInfoAvailable AndAlso Not HasMandatoryInfoFields(lResult) Then
-
-                If aParameterGroups Is Nothing Then
-                    ParameterGroups.SetContextResolver(lAfCustomContext.ContextResolver)
-                    lParameterGroupStubs = ParameterGroups.InitializeDetails(aParams, ModifyFlag.Insert, aContext)
+                If aInfoCards Is Nothing Then
+                    InfoCards.SetContextResolver(lAfCustomContext.ContextResolver)
+                    lInfoCardStubs = InfoCards.InitializeDetails(aParams, ModifyFlag.Insert)
                 Else
-                    lParameterGroupStubs = aParameterGroups
+                    lInfoCardStubs = aInfoCards
                 End If
 
-                Log.Info("Creating details for parameterGroups.")
-                lResult.ParameterGroups = ParameterGroups.CreateDetails(lParameterGroupStubs)
+                lResult.InfoCards = InfoCards.CreateDetails(lInfoCardStubs).AsQueryable
 
-                ' ID must have a value before .Value is read for the event key.
-                CheckNullable(lResult.ID)
-                Dim lKeys = New List(Of PrimaryKey) From {New PrimaryKey With {.Name = "SC", .Value = lResult.ID.Value}}
-                InsertEvent(lKeys, ObjectType.Sample, aParams.SampleId, EventType.SampleDetailsCreated, New CustomKeyValuePair(Of String, Object) With {.Key = "ST", .Value = aParams.Template.Value}, New CustomKeyValuePair(Of String, Object) With {.Key = "ST_VERSION", .Value = aParams.TemplateVersion.Value})
+                ' AndAlso binds tighter than OrElse, so Basic always creates parameter groups, while
+                ' Default creates them only when no info field is mandatory. Any other preference
+                ' leaves the list empty.
+                If lSampleCreationUserPreference = ScCreatePg.OnSampleCreation OrElse lSampleCreationUserPreference = ScCreatePg.WhenInfoAvailable AndAlso Not HasMandatoryInfoFields(lResult) Then
 
-            Else
-                lResult.ParameterGroups = New List(Of ParameterGroupFullDTO)
-            End If
+                    If aParameterGroups Is Nothing Then
+                        ParameterGroups.SetContextResolver(lAfCustomContext.ContextResolver)
+                        lParameterGroupStubs = ParameterGroups.InitializeDetails(aParams, ModifyFlag.Insert, aContext)
+                    Else
+                        lParameterGroupStubs = aParameterGroups
+                    End If
 
-            ' The context is disposed before the save, and on the success path only.
-            lAfCustomContext.Dispose()
-            ' The sub-sample tasks are awaited and saved before commit. If any of them fails,
-            ' everything in the transaction is rolled back and the exception is rethrown with its
-            ' stack intact.
-            Try
+                    Log.Info("Creating details for parameterGroups.")
+                    lResult.ParameterGroups = ParameterGroups.CreateDetails(lParameterGroupStubs)
+
+                    ' ID must have a value before .Value is read for the event key.
+                    CheckNullable(lResult.ID)
+                    Dim lKeys = New List(Of PrimaryKey) From {New PrimaryKey With {.Name = "SC", .Value = lResult.ID.Value}}
+                    InsertEvent(lKeys, ObjectType.Sample, aParams.SampleId, EventType.SampleDetailsCreated, New CustomKeyValuePair(Of String, Object) With {.Key = "ST", .Value = aParams.Template.Value}, New CustomKeyValuePair(Of String, Object) With {.Key = "ST_VERSION", .Value = aParams.TemplateVersion.Value})
+
+                Else
+                    lResult.ParameterGroups = New List(Of ParameterGroupFullDTO)
+                End If
+
+                ' The context is disposed before the save, and on the success path only.
+                lAfCustomContext.Dispose()
+                ' The sub-sample tasks are awaited and saved before commit. If any of them fails,
+                ' everything in the transaction is rolled back and the exception is rethrown with its
+                ' stack intact.
                 SampleSubSampleHandler?.InitTasksWaitAndSave(lSample)
                 ' The transaction can be Nothing, and then there is nothing to commit or roll back
                 ' here.
@@ -158,21 +162,21 @@ Namespace Sample
             Dim lContextKeyDtos = ContextKeys.GetContextDetails(aParentSample)
 
             Dim lTransactionWrapper = TransactionUtils.TryEnlistConnectionInTransaction(Session.Context)
-
-            ' The parent must already have ST and ST_VERSION set, which GetSampleRecord copies
-            ' from the sample type.
-            For Each lSubSample In Samples.InitSamplingDetails(aParentSample.ST.Value, aParentSample.ST_VERSION.Value, aReferenceDate, aParentSample.SC, aParentSample.SC_VALUE)
-                Dim lSubSampleTypeInformation = New SampleTypeInformation(Session, lSubSample.SampleType, lSubSample.SampleTypeVersion, lSubSample.Sequence)
-                ' When NumberOfPlannedSamples is 0 or less, no task is started for that entry.
-                ' Each planned copy, e.g. 3, starts its own task.
-                For lPlannedSampleIndex As Decimal = 1 To lSubSample.NumberOfPlannedSamples
-                    ' Each task draws its own session sequence number here, in loop order.
-                    Dim lTask = CreateSubSampleInTask(aParentSample.ST.Value, aParentSample.ST_VERSION.Value, aParentSample, lSubSampleTypeInformation, aReferenceDate.Value, SampleSubSampleHandler.GetNextSessionSequence, lSessions, ConcurrentTaskFactory.GetTaskFactory(), lContextKeyDtos)
-                    lSubSamplingTasks.Add(lTask)
-                Next
-            Next
-
             Try
+
+                ' The parent must already have ST and ST_VERSION set, which GetSampleRecord copies
+                ' from the sample type.
+                For Each lSubSample In Samples.InitSamplingDetails(aParentSample.ST.Value, aParentSample.ST_VERSION.Value, aReferenceDate, aParentSample.SC, aParentSample.SC_VALUE)
+                    Dim lSubSampleTypeInformation = New SampleTypeInformation(Session, lSubSample.SampleType, lSubSample.SampleTypeVersion, lSubSample.Sequence)
+                    ' When NumberOfPlannedSamples is 0 or less, no task is started for that entry.
+                    ' Each planned copy, e.g. 3, starts its own task.
+                    For lPlannedSampleIndex As Decimal = 1 To lSubSample.NumberOfPlannedSamples
+                        ' Each task draws its own session sequence number here, in loop order.
+                        Dim lTask = CreateSubSampleInTask(aParentSample.ST.Value, aParentSample.ST_VERSION.Value, aParentSample, lSubSampleTypeInformation, aReferenceDate.Value, SampleSubSampleHandler.GetNextSessionSequence, lSessions, ConcurrentTaskFactory.GetTaskFactory(), lContextKeyDtos)
+                        lSubSamplingTasks.Add(lTask)
+                    Next
+                Next
+
                 ' With no tasks the insert is skipped, but the transaction is still returned for
                 ' the caller to commit.
                 If lSubSamplingTasks.Count > 0 Then
@@ -235,7 +239,8 @@ Namespace Sample
             Dim lParameterGroups = ParameterGroups.InitializeDetails(lChildSampleParameters, ModifyFlag.Insert, aContext)
             lAfCustomContext.Dispose()
 
-            lExecutionIdentity = WindowsIdentity.GetCurrent(True)?.AccessToken  'clone the access token of the user in order to use it in the thread
+            Dim lCurrentIdentity = WindowsIdentity.GetCurrent(True)
+            lExecutionIdentity = lCurrentIdentity?.AccessToken  'clone the access token of the user in order to use it in the thread
 
             ' Only CreateChildSample runs on the pool thread. Lookups, code generation and detail
             ' initialization above run on the caller's thread, one sub-sample at a time.
@@ -243,7 +248,16 @@ Namespace Sample
                 Function()
 
                     '' creates the child sample
-                    Return SampleSubSampleHandler.CreateChildSample(aParentSample, aChildSampleTypeInformation, lChildSampleParameters, aReferenceDate, aSequenceNumber, aSessions, lInfoCards, lParameterGroups)
+                    Dim lCreate As Func(Of SubSampleCreationResult) = Function() SampleSubSampleHandler.CreateChildSample(aParentSample, aChildSampleTypeInformation, lChildSampleParameters, aReferenceDate, aSequenceNumber, aSessions, lInfoCards, lParameterGroups)
+                    Try
+                        If lExecutionIdentity Is Nothing Then
+                            Return lCreate()
+                        End If
+                        Return WindowsIdentity.RunImpersonated(lExecutionIdentity, lCreate)
+                    Finally
+                        lExecutionIdentity?.Dispose()
+                        lCurrentIdentity?.Dispose()
+                    End Try
 
                 End Function)
 
