@@ -55,6 +55,9 @@ Partial Public Class Sample
     Public Function AddInfoCards(aInfoProfiles As List(Of GenericDTOKeys), aSampleId As Decimal, Optional aVersion As Decimal = 0) As AssignInfoCardResponseDTO Implements ISample.AddInfoCards
         Dim lInitiazliser = New RnD.BusinessLayer.EF.Stubs.InitializerStub
         Dim lSample = Me.Session.Context.RndvSc.FindFast(Me.Session.Context, aSampleId)
+        If lSample Is Nothing Then
+            Throw New BusinessException(GetTranslatedException("SampleNotFound"))
+        End If
         lInitiazliser.SampleId = aSampleId
         lInitiazliser.ShortDescription = lSample.DESCRIPTION
         Return InfoCards.CreateInfoCards(aInfoProfiles, lInitiazliser)
@@ -87,6 +90,7 @@ Partial Public Class Sample
         ' The transaction is taken before any task starts, so every sub-sample insert commits
         ' together or rolls back together if any step throws, and the exception is then rethrown.
         Dim lCurrentOpenedTransaction As DbContextTransaction = TransactionUtils.TryEnlistConnectionInTransaction(Session.Context)
+        Try
         For Each lSampleType In aSampleTypes
             Dim lNewSampleTypeInformation = New SampleTypeInformation(Session, lSampleType.ID, lSampleType.Version, Nothing)
             ' A count of zero or less creates no sub-samples for that type.
@@ -96,7 +100,6 @@ Partial Public Class Sample
                 lTasks.Add(lTask)
             Next
         Next
-        Try
             ' When no sub-samples were requested, no insert is attempted, but the handler still
             ' waits and saves.
             If lTasks.Count > 0 Then
@@ -130,6 +133,9 @@ Partial Public Class Sample
     Public Function GetAssignableSamples(aId As Decimal) As IQueryable(Of AssignableSampleTypeDTO) Implements ISample.GetAssignableSamples
 
         Dim lCurrentSampleInfo = Me.Session.Context.RndvSc.FindFast(Me.Session.Context, aId)
+        If lCurrentSampleInfo Is Nothing Then
+            Throw New BusinessException(GetTranslatedException("SampleNotFound"))
+        End If
         Dim lSamples = Me.Samples.GetChildSamplesHeaders(aId)
         Dim lExistingSamples = (From lSc In lSamples Select Template = lSc.TemplateId, TemplateVersion = lSc.TemplateVersion).ToList
         ' Only active sample types are offered. When the sample has a context, only types with
