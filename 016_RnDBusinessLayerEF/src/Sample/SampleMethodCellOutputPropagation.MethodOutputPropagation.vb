@@ -72,7 +72,7 @@ Namespace Sample
                                                               lRefModel.UNIT, lRefModel.FORMAT)
 
                 If lMethodStub.ValueF.AreNotEqual(lTransformedObservation.DecimalValue) OrElse
-                                String.Compare(lMethodStub.ValueS, lTransformedObservation.StringValue) = -1 Then
+                                String.Compare(lMethodStub.ValueS, lTransformedObservation.StringValue) <> 0 Then
                     lMethodStub.ValueF = lTransformedObservation.DecimalValue
                     lMethodStub.ValueS = lTransformedObservation.StringValue
                     TryOverrideFormatAndUnit(lMethodStub, lMethodCellOutputStub.Format, lMethodCellOutputStub.Unit)
@@ -98,21 +98,23 @@ Namespace Sample
                 ' sees just the stubs saved here. It is removed afterwards so that later saves
                 ' through Method do not reach it.
                 AddHandler Method.StubSaved, AddressOf lValueListHandler.Handler
-                ' Any CreateNew value other than "1" or "2" creates nothing, but the output is
-                ' still updated.
-                Select Case lMethodCellOutputStub.CreateNew
-                    Case "1"
-                        InitAndSaveMethod(lMethodCellOutputStub, lMeVersion)
+                Try
+                    ' Any CreateNew value other than "1" or "2" creates nothing, but the output is
+                    ' still updated.
+                    Select Case lMethodCellOutputStub.CreateNew
+                        Case "1"
+                            InitAndSaveMethod(lMethodCellOutputStub, lMeVersion)
 
-                    Case "2"
-                        ' The parameter is saved before the method, because the new method is
-                        ' created beneath it.
-                        Dim lPrVersion As Decimal = InternalSearchPrVersion(lMethodCellOutputStub)
-                        InitandSaveParameter(lMethodCellOutputStub, lPrVersion, False)
-                        InitAndSaveMethod(lMethodCellOutputStub, lMeVersion)
-                End Select
-
-                RemoveHandler Method.StubSaved, AddressOf lValueListHandler.Handler
+                        Case "2"
+                            ' The parameter is saved before the method, because the new method is
+                            ' created beneath it.
+                            Dim lPrVersion As Decimal = InternalSearchPrVersion(lMethodCellOutputStub)
+                            InitandSaveParameter(lMethodCellOutputStub, lPrVersion, False)
+                            InitAndSaveMethod(lMethodCellOutputStub, lMeVersion)
+                    End Select
+                Finally
+                    RemoveHandler Method.StubSaved, AddressOf lValueListHandler.Handler
+                End Try
                 UpdateSaveOutput(lMethodCellOutputStub)
             End If
         End Sub
