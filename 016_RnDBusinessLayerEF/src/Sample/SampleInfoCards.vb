@@ -341,7 +341,6 @@ Namespace Sample
 
 
         Friend Function CopyInfoCards(aSourceSampleId As Decimal, aDestinationSampleId As Decimal) As List(Of InfoCardFullDTO)
-            Dim lAttributes As New List(Of AttributeDTO)()
             Dim lIcDtos As New List(Of InfoCardFullDTO)()
 
             ' AsNoTracking leaves the loaded rows detached, so they can be given the destination
@@ -381,7 +380,7 @@ Namespace Sample
                 ' Info fields are copied after the card row is added, using the card's unchanged
                 ' IC and ICNODE.
                 lDto.InfoFields = InfoFields.CopyInfoFields(lInfoCard.IC, lInfoCard.ICNODE, aSourceSampleId, aDestinationSampleId)
-                lDto.Attributes = lAttributes
+                lDto.Attributes = lAttributeDtOs
 
                 lIcDtos.Add(lDto)
             Next
@@ -603,7 +602,8 @@ Namespace Sample
             If aSource Is Nothing Then
                 Throw New ArgumentNullException("aSource")
             End If
-            If aDestination Is Nothing Then aDestination = New RndvScIi()
+            Dim lIsNewDestination As Boolean = aDestination Is Nothing
+            If lIsNewDestination Then aDestination = New RndvScIi()
             ' Only position, title, rows and length count as a data change. A change of value,
             ' protection, mandatory flag or status alone does not raise UpdateSampleInfoData.
             Dim lInfoCardDataModified As Boolean = (aSource.PositionX <> aDestination.POS_X OrElse
@@ -635,6 +635,7 @@ Namespace Sample
             aDestination.SS = aSource.Status
             aDestination.AR = aSource.AccessRight
             aDestination.RADIO_BUTTON_GROUP = aSource.RadioButtonGroup
+            If lIsNewDestination Then Session.Context.RndvScIi.AddFast(Session.Context, aDestination)
 
             Return lInfoCardDataModified
         End Function
