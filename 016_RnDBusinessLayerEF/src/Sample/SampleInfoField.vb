@@ -103,7 +103,8 @@ Namespace Sample
             Dim whats As New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.SampleInfoCardDocumentCreated}, {DocumentsWhatType.DocumentsUpdated, What.SampleInfoCardDocumentUpdated}, {DocumentsWhatType.DocumentsRemoved, What.SampleInfoCardDocumentDeleted}}
             ' The new document headers are compared against the old ones to decide what is added,
             ' updated or deleted.
-            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoFieldEntity, whats, AdditionalIdentifierValues)
+            ' A field with no old counterpart is compared against an empty list, so all its documents count as added.
+            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)), lInfoFieldEntity, whats, AdditionalIdentifierValues)
         End Sub
         Friend Overrides Sub CheckCommentRequired(aInfoFields As List(Of InfoFieldFullDTO), aSampleId As Decimal?)
             ' AsNoTracking reads the values stored in the database, not edits pending in this
