@@ -40,8 +40,8 @@ Namespace Sample
                         Not aMethodCellOutput.SaveType = SaveType.RestoreCellTypeWithinParamGroup) Then
                     'use only method from existing method node, change current method node
                     Dim lParameterNodeFound As Boolean = False
-                    ' A full parameter match switches the sort key to the distance from the
-                    ' current MethodNode instead of from each row's own MENODE.
+                    ' A full parameter match switches the sort key to each row's MENODE distance
+                    ' from the current MethodNode instead of its PANODE distance from its MENODE.
                     If aMethodCellOutput.SaveParameterGroup = aMethodCellOutput.ParameterGroup AndAlso
                         aMethodCellOutput.SaveParameterGroupNode = aMethodCellOutput.ParameterGroupNode AndAlso
                         aMethodCellOutput.SaveParameter = aMethodCellOutput.Parameter AndAlso
@@ -59,7 +59,7 @@ Namespace Sample
                                                                              AndAlso lMe.PA = aMethodCellOutput.SaveParameter _
                                                                              AndAlso lMe.PANODE = aMethodCellOutput.SaveParameterNode _
                                                                              AndAlso lMe.ME = aMethodCellOutput.SaveMethod) _
-                                                                         .OrderBy(Function(lMe) Math.Abs(lMe.PANODE - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE))) _
+                                                                         .OrderBy(Function(lMe) Math.Abs(If(lParameterNodeFound, lMe.MENODE, lMe.PANODE) - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE))) _
                                                                          .ThenBy(Function(lMe) lMe.MENODE)
                     ' Local covers only entries the context already tracks, including ones added
                     ' but not yet saved.
@@ -67,8 +67,8 @@ Namespace Sample
                         (From lMe As RndvScMe In lOrderByParameterNodeDifference
                         Select lMe.MENODE).ToList()
 
-                    ' With the parameter matched, the first sort key is equal for all rows, since
-                    ' PANODE is fixed by the filter, so the lowest MENODE wins. Otherwise, for
+                    ' With the parameter matched, the MENODE nearest the current MethodNode wins,
+                    ' the lower one on a tie. Otherwise, for
                     ' PANODE 2 and MENODE 1, 2 and 4, the distances are 1, 0 and 2, so 2 is
                     ' chosen.
                     If lFoundMeNode.Any Then 'use existing method node with min parameter node difference
@@ -83,7 +83,7 @@ Namespace Sample
                                 AndAlso lMe.PA = aMethodCellOutput.SaveParameter _
                                 AndAlso lMe.PANODE = aMethodCellOutput.SaveParameterNode _
                                 AndAlso lMe.ME = aMethodCellOutput.SaveMethod
-                            Order By Math.Abs(lMe.PANODE - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE)), lMe.MENODE
+                            Order By Math.Abs(If(lParameterNodeFound, lMe.MENODE, lMe.PANODE) - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE)), lMe.MENODE
                             Select lMe.MENODE).ToList()
 
                         ' The database query applies the same filter and ordering as the local
