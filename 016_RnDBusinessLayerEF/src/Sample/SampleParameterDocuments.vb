@@ -129,9 +129,9 @@ Public Class SampleParameterDocuments
 
             InsertEvent(lScPa, EventType.ObjectDocumentRemoved, New CustomKeyValuePair(Of String, Object)("SC", lScPa.SC), New CustomKeyValuePair(Of String, Object)("PG", lScPa.PG), New CustomKeyValuePair(Of String, Object)("PGNODE", lScPa.PGNODE), New CustomKeyValuePair(Of String, Object)("PA", lScPa.PA), New CustomKeyValuePair(Of String, Object)("PANODE", lScPa.PANODE))
             Dim lScPaDc = Session.Context.RndvScPaDc.FindFast(Session.Context, aDocument.SampleId, aDocument.ParameterGroup, aDocument.ParameterGroupNode, aDocument.Parameter, aDocument.ParameterNode, aDocument.DocumentId, aDocument.Version)
-            lScPaDc.SetAuditWhatDescription(What.ScpaDcRemoved.ToString(), Session, lScPaDc, Nothing)
 
             If Not lScPaDc Is Nothing Then
+                lScPaDc.SetAuditWhatDescription(What.ScpaDcRemoved.ToString(), Session, lScPaDc, Nothing)
                 Session.Context.RndvScPaDc.RemoveFast(Session.Context, lScPaDc)
             Else
                 Throw New BusinessException(GetTranslatedException("ParameterDocumentNotFound"))
