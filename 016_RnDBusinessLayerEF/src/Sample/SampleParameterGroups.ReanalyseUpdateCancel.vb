@@ -104,9 +104,9 @@ Namespace Sample
             For i As Integer = 0 To count - 1
                 Try
                     Dim pg = Session.Context.RndvScPg.FindFast(Session.Context, aNewParameterGroups(i).SampleId, aNewParameterGroups(i).ParameterGroup, aNewParameterGroups(i).ParameterGroupNode)
-                    ' The comparison covers both whole lists rather than item i, so when any group
-                    ' differs, every group in the new list gets a stub.
-                    If (CompareObjectsUtils.GetObjectComparer(GetType(ParameterGroupFullDTO)).Compare(aNewParameterGroups, aOldParameterGroups)).Differences.Any Then
+                    ' The comparison covers item i only, so only a group that differs from its old
+                    ' version gets a stub.
+                    If (CompareObjectsUtils.GetObjectComparer(GetType(ParameterGroupFullDTO)).Compare(aNewParameterGroups(i), aOldParameterGroups(i))).Differences.Any Then
                         Dim lParameterGroupStub As New ParameterGroupStub
                         CustomMapper.Map(aNewParameterGroups(i), lParameterGroupStub)
                         lParameterGroupStub.ModifyFlag = ModifyFlag.Update
@@ -132,7 +132,7 @@ Namespace Sample
 
                     'Setting Parameters
                     If ((newPgDTO.Parameters IsNot Nothing) Or (oldPgDTO.Parameters IsNot Nothing)) Then
-                        SampleParameters.Update(newPgDTO.Parameters.ToList, oldPgDTO.Parameters.ToList)
+                        SampleParameters.Update(If(newPgDTO.Parameters, Enumerable.Empty(Of ParameterFullDTO)()).ToList, If(oldPgDTO.Parameters, Enumerable.Empty(Of ParameterFullDTO)()).ToList)
                     End If
 
 
