@@ -66,6 +66,9 @@ Partial Public Class SampleParameters
 		' on each header's key.
 		Dim lParameter = AutoMapper.Mapper.Map(Of ParameterHeaderDTO, ParameterFullDTO)(GetHeaders(aSampleCode, aParameterGroup, aParameterGroupNode).
 																	 FirstOrDefault(Function(aX) aX.Parameter.Value = aParameter.Value AndAlso aX.ParameterNode.Value = aParameterNode.Value))
+		If lParameter Is Nothing Then
+			Return Nothing
+		End If
 		' This overload always includes method cells and applies no layout-field filter.
 		lParameter.Methods = Methods.GetAll(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode, True, Nothing)
 		lParameter.AllSpecs = SampleParameterSpecs.GetSpecHeaders(lParameter.SampleId, lParameter.ParameterGroup, lParameter.ParameterGroupNode, lParameter.Parameter, lParameter.ParameterNode)
@@ -81,7 +84,9 @@ Partial Public Class SampleParameters
 		If aParameter IsNot Nothing Then
 			lReturnedParameter = GetAll(aParameter.SampleId, aParameter.ParameterGroup, aParameter.ParameterGroupNode, aParameter.Parameter, aParameter.ParameterNode)
 			' HasAttributes is computed from the DTO passed in, not from the reloaded one.
-			lReturnedParameter.HasAttributes = Attributes.HasLayoutBasedAttributes(aParameter, Preferences.Parameters Or Preferences.Attributes)
+			If lReturnedParameter IsNot Nothing Then
+				lReturnedParameter.HasAttributes = Attributes.HasLayoutBasedAttributes(aParameter, Preferences.Parameters Or Preferences.Attributes)
+			End If
 		End If
 		Return lReturnedParameter
 	End Function
