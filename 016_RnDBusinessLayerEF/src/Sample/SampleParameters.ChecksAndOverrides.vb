@@ -107,14 +107,14 @@ Partial Class SampleParameters
             Dim lParameter = DirectCast(aEntity, RndvScPa)
 
             ' All the matching sets are collected before any node number is changed.
-            Dim lParameterAuthorizations = Session.Context.RndvScPaAu.Local.Where(Function(x) x.PANODE = lParameter.PANODE).ToList
-            Dim lResultsCellOutputs = Session.Context.RndvScMeCellOutput.Local.Where(Function(x) x.SAVE_PANODE = lParameter.PANODE).ToList
-            Dim lSpreadSheetCellOutputs = Session.Context.RndvScMeCellSpreadSheetCellOutput.Local.Where(Function(x) x.SAVE_PANODE = lParameter.PANODE).ToList
-            Dim lInputParameters = Session.Context.RndvScMeCellInput.Local.Where(Function(x) x.INPUT_PANODE = lParameter.PANODE).ToList
-            Dim lSpa = Session.Context.RndvScPaSpa.Local.Where(Function(x) x.PANODE = lParameter.PANODE).ToList
-            Dim lSpb = Session.Context.RndvScPaSpb.Local.Where(Function(x) x.PANODE = lParameter.PANODE).ToList
-            Dim lSpc = Session.Context.RndvScPaSpc.Local.Where(Function(x) x.PANODE = lParameter.PANODE).ToList
-            Dim lChDp = Session.Context.RndvChDpPa.Local.Where(Function(x) x.PANODE = lParameter.PANODE).ToList
+            Dim lParameterAuthorizations = Session.Context.RndvScPaAu.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.PG = lParameter.PG AndAlso x.PGNODE = lParameter.PGNODE AndAlso x.PA = lParameter.PA AndAlso x.PANODE = lParameter.PANODE).ToList
+            Dim lResultsCellOutputs = Session.Context.RndvScMeCellOutput.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.SAVE_PG = lParameter.PG AndAlso x.SAVE_PGNODE = lParameter.PGNODE AndAlso x.SAVE_PA = lParameter.PA AndAlso x.SAVE_PANODE = lParameter.PANODE).ToList
+            Dim lSpreadSheetCellOutputs = Session.Context.RndvScMeCellSpreadSheetCellOutput.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.SAVE_PG = lParameter.PG AndAlso x.SAVE_PGNODE = lParameter.PGNODE AndAlso x.SAVE_PA = lParameter.PA AndAlso x.SAVE_PANODE = lParameter.PANODE).ToList
+            Dim lInputParameters = Session.Context.RndvScMeCellInput.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.INPUT_PG = lParameter.PG AndAlso x.INPUT_PGNODE = lParameter.PGNODE AndAlso x.INPUT_PA = lParameter.PA AndAlso x.INPUT_PANODE = lParameter.PANODE).ToList
+            Dim lSpa = Session.Context.RndvScPaSpa.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.PG = lParameter.PG AndAlso x.PGNODE = lParameter.PGNODE AndAlso x.PA = lParameter.PA AndAlso x.PANODE = lParameter.PANODE).ToList
+            Dim lSpb = Session.Context.RndvScPaSpb.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.PG = lParameter.PG AndAlso x.PGNODE = lParameter.PGNODE AndAlso x.PA = lParameter.PA AndAlso x.PANODE = lParameter.PANODE).ToList
+            Dim lSpc = Session.Context.RndvScPaSpc.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.PG = lParameter.PG AndAlso x.PGNODE = lParameter.PGNODE AndAlso x.PA = lParameter.PA AndAlso x.PANODE = lParameter.PANODE).ToList
+            Dim lChDp = Session.Context.RndvChDpPa.Local.Where(Function(x) x.SC = lParameter.SC AndAlso x.PG = lParameter.PG AndAlso x.PGNODE = lParameter.PGNODE AndAlso x.PA = lParameter.PA AndAlso x.PANODE = lParameter.PANODE).ToList
 
 
             ' Only authorizations accepted by IsAdded are renumbered. All the other related
