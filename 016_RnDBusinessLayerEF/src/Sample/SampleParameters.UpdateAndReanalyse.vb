@@ -206,7 +206,7 @@ Namespace Sample
             End If
             ' Runs after the values are reset, so cells fed by this parameter are cleared.
             MethodCells.ClearWhereUsedAsInput(aNewParameterStub)
-            Return aParameterStub
+            Return aNewParameterStub
         End Function
 
         ''' <summary>
