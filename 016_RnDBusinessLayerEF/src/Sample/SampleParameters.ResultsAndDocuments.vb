@@ -88,8 +88,8 @@ Partial Public Class SampleParameters
             Session.Context.RndvScPa.AddFast(Session.Context, lParameterToCopy)
 
             ' Only groups already loaded into the local context are linked; Local does not query
-            ' the database, and SingleOrDefault throws if two local groups share this PG.
-            Dim lParameterGroup = Session.Context.RndvScPg.Local.SingleOrDefault(Function(lParameterGroupToCheck) lParameterGroupToCheck.PG = aParameterGroup)
+            ' the database, and only the destination sample's group with this PG and node matches.
+            Dim lParameterGroup = Session.Context.RndvScPg.Local.SingleOrDefault(Function(lParameterGroupToCheck) lParameterGroupToCheck.SC = aDestinationSampleId AndAlso lParameterGroupToCheck.PG = aParameterGroup AndAlso lParameterGroupToCheck.PGNODE = aParameterGroupNode)
             If lParameterGroup IsNot Nothing Then
                 lParameterToCopy.RndvScPg = lParameterGroup
             End If
@@ -177,9 +177,9 @@ Partial Public Class SampleParameters
             Dim lErrorMessage = $"Custom function invocation 'ValidateParameter' of type '{GetType(ICustomParameterValueValidation).Name}' failed!"
             Log.Error(lErrorMessage, ex)
             Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), "ValidateParameter", GetType(ICustomParameterValueValidation).Name))
+        Finally
+            Session.SaveChangesDisabled = False
         End Try
-
-        Session.SaveChangesDisabled = False
 
         If lValidationResult IsNot Nothing Then
             lResult.HasChanged = False
