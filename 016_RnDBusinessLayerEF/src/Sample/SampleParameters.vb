@@ -68,7 +68,8 @@ Partial Public Class SampleParameters
         Dim lNeAddveirt = From lUvscpa In Me.Session.Context.ChangeTracker.Entries(Of RnD.Model.EF.RndvScPa)()
                           Where lUvscpa.Entity.SC = aSampleCode.Value AndAlso
                                 lUvscpa.Entity.PG = aParameterGroup AndAlso
-                                lUvscpa.Entity.PGNODE = aParameterGroupNode
+                                lUvscpa.Entity.PGNODE = aParameterGroupNode AndAlso
+                                lUvscpa.State = System.Data.Entity.EntityState.Added
         Dim lDbEntityEntries As IEnumerable(Of RnD.BusinessLayer.Interfaces.Model.ParameterFullDTO) = From lUvscpa In lNeAddveirt
                                                                                                       Select Common.CustomMapper.RndvScPa_FullDtoCompiled(lUvscpa.Entity)
         lDTOs.AddRange(lDbEntityEntries)
