@@ -128,12 +128,14 @@ Namespace Sample
                     Dim lSpecInstance = lSpecValue.Value
                     If lSpecInstance IsNot Nothing Then
                         ReflectionHelper.GetEntityMetaData(lSpecInstance)
+                        Dim lSpecDto As New SpecSetDTO
+                        MapInstances(lSpecInstance, lSpecDto)
                         With lReturnData
                             ' Every failure in this block is caught by the empty Catch, including
                             ' the InconsistencyException thrown below. The row is then skipped,
                             ' and the value and info of earlier rows are kept.
                             Try
-                                lSpecFormattedValue = .GetValueByPropertyName(strDispTitle)
+                                lSpecFormattedValue = lSpecDto.GetValueByPropertyName(strDispTitle)
                                 Dim lFormattedValue = ValueFormatter.FormatResult(Nothing, lSpecFormattedValue, aFormat)
                                 ' A null DecimalValue stays Nothing rather than becoming 0.
                                 Dim lConvertedValue As Double? = If(lFormattedValue.DecimalValue Is Nothing, Nothing, CType(Convert.ToDouble(lFormattedValue.DecimalValue, CultureInfo.InvariantCulture), Double?))
