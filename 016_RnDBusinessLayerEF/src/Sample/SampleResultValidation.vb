@@ -284,10 +284,12 @@ Partial Public Class SampleResultValidation
         lData.Total = aSamples.Count
         Dim lNumberOfSamples = lSamples.Count
         Const lStatisticsColumns As Integer = 4
-        ' Each row has one cell per sample on the page, then four statistics cells. With 3 samples
-        ' a row holds Cell0..Cell2 for samples and Cell3..Cell6 for statistics. The header numbers
-        ' its statistics columns from the same sample count.
-        Dim lNumberOfCells As Integer = lNumberOfSamples + lStatisticsColumns
+        Dim lLayoutDetails = GetLayoutDetails(LayoutType.ConfirmationLayoutDetail, Preferences.LayoutDetail.ToString)
+        ' Each row has one cell per sample on the page, then four statistics cells, or one per
+        ' layout column when there are more. With 3 samples and four statistics cells a row holds
+        ' Cell0..Cell2 for samples and Cell3..Cell6 for statistics. The header numbers its
+        ' statistics columns from the same sample count.
+        Dim lNumberOfCells As Integer = lNumberOfSamples + Math.Max(lStatisticsColumns, lLayoutDetails.Count)
         Dim lColIndex As Integer = 0
 
         Dim lParameters = New List(Of ParameterFullDTO)()
@@ -301,7 +303,6 @@ Partial Public Class SampleResultValidation
             lParameters.Add(lParameter)
         Next
 
-        Dim lLayoutDetails = GetLayoutDetails(LayoutType.ConfirmationLayoutDetail, Preferences.LayoutDetail.ToString)
         For Each lSample In lSamples
             Dim lSampeResult As IEnumerable(Of ParameterFullDTO) = lParameters.Where(Function(x) x.SampleId = lSample.ID)
             If lSampeResult IsNot Nothing Then
@@ -493,7 +494,9 @@ Partial Public Class SampleResultValidation
             Dim lStatColumn As Integer = -1
             Dim lError As Double = 0
             For lColumnPrefForStatistics As Integer = 0 To aLayoutDetails.Count - 1
+                lError = 0
                 Dim lChartColumnType As String = aLayoutDetails.ElementAt(lColumnPrefForStatistics).ColumnTypeDescription
+                If lParameterChart IsNot Nothing Then
                 Select Case lChartColumnType
                     Case ChartStatisticsColumns.SqcAverage.ToString()
                         lError = If(lParameterChart.SqcAverage.HasValue, lParameterChart.SqcAverage.Value, 0)
@@ -505,6 +508,7 @@ Partial Public Class SampleResultValidation
                         lError = If(lParameterChart.SqcStandardDeviation.HasValue,
                                     lParameterChart.SqcStandardDeviation.Value, 0)
                 End Select
+                End If
                 ' Statistics cells get negative IDs (-1, -2, ...) so they are not confused with
                 ' real sample IDs.
                 Dim lHeader As New SampleHeaderDTO() With
