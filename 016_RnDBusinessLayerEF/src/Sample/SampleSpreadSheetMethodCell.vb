@@ -143,15 +143,17 @@ Namespace Sample
                                                                                                      x.MENODE = aCell.MENODE AndAlso
                                                                                                      x.ID = aCell.SS_ID)
 
-            ' The database is searched first. The parent cell is matched on SC, PG, PA, PANODE, ME
-            ' and MENODE only, without PGNODE or CELL. If the sheet is found here but its parent
+            ' The database is searched first. The parent cell is matched on SC, PG, PGNODE, PA,
+            ' PANODE, ME, MENODE and CELL. If the sheet is found here but its parent
             ' is not, Local is not searched and the name is empty.
             Dim lParent = If(lParentSheet Is Nothing, Nothing, Session.Context.RndvScMeCell.FirstOrDefault(Function(x) x.SC = lParentSheet.SC AndAlso
                                                                                                                         x.PG = lParentSheet.PG AndAlso
+                                                                                                                        x.PGNODE = lParentSheet.PGNODE AndAlso
                                                                                                                         x.PA = lParentSheet.PA AndAlso
                                                                                                                         x.PANODE = lParentSheet.PANODE AndAlso
                                                                                                                         x.ME = lParentSheet.ME AndAlso
-                                                                                                                        x.MENODE = lParentSheet.MENODE))
+                                                                                                                        x.MENODE = lParentSheet.MENODE AndAlso
+                                                                                                                        x.CELL = lParentSheet.CELL))
             ' Fall back to Local when the link exists only in the context, for example when it was
             ' added in this session and not saved yet.
             If lParentSheet Is Nothing Then
@@ -165,10 +167,12 @@ Namespace Sample
                 If lParentSheet IsNot Nothing Then
                     lParent = Session.Context.RndvScMeCell.Local.FirstOrDefault(Function(x) x.SC = lParentSheet.SC AndAlso
                                                                                            x.PG = lParentSheet.PG AndAlso
+                                                                                           x.PGNODE = lParentSheet.PGNODE AndAlso
                                                                                            x.PA = lParentSheet.PA AndAlso
                                                                                            x.PANODE = lParentSheet.PANODE AndAlso
                                                                                            x.ME = lParentSheet.ME AndAlso
-                                                                                           x.MENODE = lParentSheet.MENODE)
+                                                                                           x.MENODE = lParentSheet.MENODE AndAlso
+                                                                                           x.CELL = lParentSheet.CELL)
                 End If
             End If
             ' An empty string, not Nothing, is returned when no parent cell is found in either
