@@ -222,8 +222,8 @@ Namespace Sample
                         For Each lDependencySession In lSessions
                             Session.EventTree.Insert(lDependencySession, lDependencySession.EventTree)
                             ' The head session's cache is merged into each dependent session.
-                            ' ToDictionary throws if the same key is present in both caches.
-                            lDependencySession.Authorizer.SampleAuthorizationCache = Session.Authorizer.SampleAuthorizationCache.Concat(lDependencySession.Authorizer.SampleAuthorizationCache).ToDictionary(Function(x) x.Key, Function(x) x.Value)
+                            ' When a key is present in both caches, the dependent session's entry is kept.
+                            lDependencySession.Authorizer.SampleAuthorizationCache = Session.Authorizer.SampleAuthorizationCache.Concat(lDependencySession.Authorizer.SampleAuthorizationCache).GroupBy(Function(x) x.Key).ToDictionary(Function(g) g.Key, Function(g) g.Last().Value)
 
                             lDependencySession.SaveChanges("CreateSampleSubSamples", False)
                             lDependencySession.CleanUp(False)
