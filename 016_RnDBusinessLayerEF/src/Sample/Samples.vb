@@ -305,59 +305,62 @@ Namespace Sample
 
                                End Sub)
 
-            For Each lRndvRtSt In lRndvRtStCol
-                Dim localSampleType = lRndvRtSt
-                ' ST_VERSION.Value throws InvalidOperationException when the template row has no
-                ' version.
-                Dim lVersion = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localSampleType.ST, localSampleType.ST_VERSION.Value)
-                Dim lStVersion = localSampleType.ST_VERSION
-                ' A missing or inactive version only logs an error and skips this sample type, and
-                ' the remaining rows still produce stubs. Otherwise the stub gets the version
-                ' returned by the validator, which may differ from ST_VERSION.
-                If lVersion Is Nothing Then
-                    Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
-                                      Where lRndvSt.ST = localSampleType.ST
-                                      Select lRndvSt.SHORT_DESC).FirstOrDefault()
-                    Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Request {1}.", lShordDesc, aParentShortDescription))
-                    Continue For
-                ElseIf Not lVersion.IsActive Then
-                    Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
-                                      Where lRndvSt.ST = localSampleType.ST
-                                      Select lRndvSt.SHORT_DESC).FirstOrDefault()
-                    Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Request {2}.", lStVersion, lShordDesc, aParentShortDescription))
-                    Continue For
-                Else
-                    lStVersion = lVersion.Version
-                End If
-
-                Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localSampleType, ObjectType.Sampling, aReferenceDate, lContext.ContextResolver, True)
-                localSampleType.WHAT = What.Sampling.GetDescription()
-                If lResultProto Then
-                    Dim lRstubResult = New SampleStub()
-                    lRstubResult.SampleType = localSampleType.ST
-                    lRstubResult.SampleTypeVersion = lStVersion
-                    lRstubResult.Delay = localSampleType.DELAY
-                    lRstubResult.DelayUnit = localSampleType.DELAY_UNIT
-                    lRstubResult.InheritAttributes = localSampleType.INHERIT_AU
-                    lRstubResult.Sequence = localSampleType.SEQ
-
-                    Dim lNumberOfPlannedSamplesDec As Decimal = Nothing
-                    If localSampleType.NR_PLANNED_SC.HasValue Then
-                        ' The planned count is copied through a string. ToString and TryParse both
-                        ' use the current culture, so 3 comes back as 3. A failed parse leaves 0,
-                        ' the same as a missing count.
-                        Decimal.TryParse(localSampleType.NR_PLANNED_SC.Value.ToString(), lNumberOfPlannedSamplesDec)
+            Try
+                For Each lRndvRtSt In lRndvRtStCol
+                    Dim localSampleType = lRndvRtSt
+                    ' ST_VERSION.Value throws InvalidOperationException when the template row has no
+                    ' version.
+                    Dim lVersion = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localSampleType.ST, localSampleType.ST_VERSION.Value)
+                    Dim lStVersion = localSampleType.ST_VERSION
+                    ' A missing or inactive version only logs an error and skips this sample type, and
+                    ' the remaining rows still produce stubs. Otherwise the stub gets the version
+                    ' returned by the validator, which may differ from ST_VERSION.
+                    If lVersion Is Nothing Then
+                        Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
+                                          Where lRndvSt.ST = localSampleType.ST
+                                          Select lRndvSt.SHORT_DESC).FirstOrDefault()
+                        Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Request {1}.", lShordDesc, aParentShortDescription))
+                        Continue For
+                    ElseIf Not lVersion.IsActive Then
+                        Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
+                                          Where lRndvSt.ST = localSampleType.ST
+                                          Select lRndvSt.SHORT_DESC).FirstOrDefault()
+                        Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Request {2}.", lStVersion, lShordDesc, aParentShortDescription))
+                        Continue For
                     Else
-                        lNumberOfPlannedSamplesDec = 0
+                        lStVersion = lVersion.Version
                     End If
-                    lRstubResult.NumberOfPlannedSamples = lNumberOfPlannedSamplesDec
-                    lRstubResult.RequestId = aRequest
-                    lRstubResult.RequestTemplate = aRequestTemplate
-                    lRstubResult.RequestTemplateVersion = aRequestTemplateVersion
-                    lResult.Add(lRstubResult)
-                End If
-            Next
-            lContext.Dispose()
+
+                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localSampleType, ObjectType.Sampling, aReferenceDate, lContext.ContextResolver, True)
+                    localSampleType.WHAT = What.Sampling.GetDescription()
+                    If lResultProto Then
+                        Dim lRstubResult = New SampleStub()
+                        lRstubResult.SampleType = localSampleType.ST
+                        lRstubResult.SampleTypeVersion = lStVersion
+                        lRstubResult.Delay = localSampleType.DELAY
+                        lRstubResult.DelayUnit = localSampleType.DELAY_UNIT
+                        lRstubResult.InheritAttributes = localSampleType.INHERIT_AU
+                        lRstubResult.Sequence = localSampleType.SEQ
+
+                        Dim lNumberOfPlannedSamplesDec As Decimal = Nothing
+                        If localSampleType.NR_PLANNED_SC.HasValue Then
+                            ' The planned count is copied through a string. ToString and TryParse both
+                            ' use the current culture, so 3 comes back as 3. A failed parse leaves 0,
+                            ' the same as a missing count.
+                            Decimal.TryParse(localSampleType.NR_PLANNED_SC.Value.ToString(), lNumberOfPlannedSamplesDec)
+                        Else
+                            lNumberOfPlannedSamplesDec = 0
+                        End If
+                        lRstubResult.NumberOfPlannedSamples = lNumberOfPlannedSamplesDec
+                        lRstubResult.RequestId = aRequest
+                        lRstubResult.RequestTemplate = aRequestTemplate
+                        lRstubResult.RequestTemplateVersion = aRequestTemplateVersion
+                        lResult.Add(lRstubResult)
+                    End If
+                Next
+            Finally
+                lContext.Dispose()
+            End Try
             Return lResult
         End Function
 
@@ -396,54 +399,57 @@ Namespace Sample
                                 Where lStSt.ST = aSampleTemplate AndAlso lStSt.VERSION = aSampleTemplateVersion
                                 Order By lStSt.POSITION).ToList()
 
-            For Each lRndvStSt In lRndvStStCol
-                Dim localChildSampleType = lRndvStSt
-                ' ST_CHILD_VERSION.Value throws InvalidOperationException when the row has no
-                ' child version.
-                Dim version = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localChildSampleType.ST_CHILD, localChildSampleType.ST_CHILD_VERSION.Value)
-                Dim lStVersion = localChildSampleType.ST_CHILD_VERSION
-                If version Is Nothing Then
-                    Dim chSt = (From lRndvSt In Session.Context.RndvSt
-                                Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
-                                Select lRndvSt.SHORT_DESC).FirstOrDefault()
-                    Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Sample {1}.", chSt, aParentObjectShortDesc))
-                    Continue For
-                ElseIf Not version.IsActive Then
-                    Dim chSt = (From lRndvSt In Session.Context.RndvSt
-                                Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
-                                Select lRndvSt.SHORT_DESC).FirstOrDefault()
-                    Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Sample {2}.", lStVersion, chSt, aParentObjectShortDesc))
-                    Continue For
-                Else
-                    lStVersion = version.Version
-                End If
-
-                Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localChildSampleType, ObjectType.Subsampling, aReferenceDate, lContextStSt.ContextResolver, True)
-                If lResultProto Then
-                    Dim lRstubResult = New SampleStub()
-                    lRstubResult.SampleId = aSampleId
-                    lRstubResult.SampleType = localChildSampleType.ST_CHILD
-                    lRstubResult.SampleTypeVersion = lStVersion
-                    lRstubResult.Delay = localChildSampleType.DELAY
-                    lRstubResult.DelayUnit = localChildSampleType.DELAY_UNIT
-                    lRstubResult.InheritAttributes = localChildSampleType.INHERIT_AU
-                    lRstubResult.Sequence = localChildSampleType.SEQ
-
-                    Dim numberOfPlannedSubSamplesDec As Decimal = Nothing
-                    If localChildSampleType.NR_PLANNED_ST.HasValue Then
-                        ' This uses the same culture-consistent round trip as the request variant;
-                        ' a failed parse or a missing count yields 0.
-                        Decimal.TryParse(localChildSampleType.NR_PLANNED_ST.Value.ToString(), numberOfPlannedSubSamplesDec)
+            Try
+                For Each lRndvStSt In lRndvStStCol
+                    Dim localChildSampleType = lRndvStSt
+                    ' ST_CHILD_VERSION.Value throws InvalidOperationException when the row has no
+                    ' child version.
+                    Dim version = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localChildSampleType.ST_CHILD, localChildSampleType.ST_CHILD_VERSION.Value)
+                    Dim lStVersion = localChildSampleType.ST_CHILD_VERSION
+                    If version Is Nothing Then
+                        Dim chSt = (From lRndvSt In Session.Context.RndvSt
+                                    Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
+                                    Select lRndvSt.SHORT_DESC).FirstOrDefault()
+                        Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Sample {1}.", chSt, aParentObjectShortDesc))
+                        Continue For
+                    ElseIf Not version.IsActive Then
+                        Dim chSt = (From lRndvSt In Session.Context.RndvSt
+                                    Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
+                                    Select lRndvSt.SHORT_DESC).FirstOrDefault()
+                        Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Sample {2}.", lStVersion, chSt, aParentObjectShortDesc))
+                        Continue For
                     Else
-                        numberOfPlannedSubSamplesDec = 0
+                        lStVersion = version.Version
                     End If
 
-                    lRstubResult.NumberOfPlannedSamples = numberOfPlannedSubSamplesDec
-                    lResult.Add(lRstubResult)
-                End If
+                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localChildSampleType, ObjectType.Subsampling, aReferenceDate, lContextStSt.ContextResolver, True)
+                    If lResultProto Then
+                        Dim lRstubResult = New SampleStub()
+                        lRstubResult.SampleId = aSampleId
+                        lRstubResult.SampleType = localChildSampleType.ST_CHILD
+                        lRstubResult.SampleTypeVersion = lStVersion
+                        lRstubResult.Delay = localChildSampleType.DELAY
+                        lRstubResult.DelayUnit = localChildSampleType.DELAY_UNIT
+                        lRstubResult.InheritAttributes = localChildSampleType.INHERIT_AU
+                        lRstubResult.Sequence = localChildSampleType.SEQ
 
-            Next
-            lContextStSt.Dispose()
+                        Dim numberOfPlannedSubSamplesDec As Decimal = Nothing
+                        If localChildSampleType.NR_PLANNED_ST.HasValue Then
+                            ' This uses the same culture-consistent round trip as the request variant;
+                            ' a failed parse or a missing count yields 0.
+                            Decimal.TryParse(localChildSampleType.NR_PLANNED_ST.Value.ToString(), numberOfPlannedSubSamplesDec)
+                        Else
+                            numberOfPlannedSubSamplesDec = 0
+                        End If
+
+                        lRstubResult.NumberOfPlannedSamples = numberOfPlannedSubSamplesDec
+                        lResult.Add(lRstubResult)
+                    End If
+
+                Next
+            Finally
+                lContextStSt.Dispose()
+            End Try
 
             Return lResult
         End Function
