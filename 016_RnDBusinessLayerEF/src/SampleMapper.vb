@@ -529,7 +529,7 @@ Public Class SampleMapper
         mNewEntity.POSTACTION_CF = iCopyFromEntity.POSTACTION_CF
         mNewEntity.VALUE_R = iCopyFromEntity.VALUE_R
         mNewEntity.RADIO_BUTTON_GROUP = iCopyFromEntity.RADIO_BUTTON_GROUP
-        mNewEntity.WHAT = What.i18n332.ToString()
+        mNewEntity.WHAT = What.i18n332.GetDescription()
         Return mNewEntity
     End Function
     ''' <summary>
