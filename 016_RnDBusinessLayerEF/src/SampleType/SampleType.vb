@@ -452,7 +452,7 @@ Namespace SampleType
                 ' INHERIT_AU to Yes.
                 lSampleType.ALLOW_ANY_PP = If(aNewSampleType.AllowAnyParameterProfile = NullableBool.Undefined, NullableBool.False, aNewSampleType.AllowAnyParameterProfile)
                 lSampleType.INHERIT_AU = If(aNewSampleType.InheritAttribute = ThreeState.Undefined, ThreeState.Yes, aNewSampleType.InheritAttribute)
-                lSampleType.WHAT = What.ObjectLastScheduledUpdated.ToString()
+                lSampleType.WHAT = What.ObjectUpdated.ToString()
             End If
         End Sub
 
