@@ -214,10 +214,10 @@ Namespace SampleType
 
         ''' <summary>
         ''' Both arguments must have values. When aIncludeInactiveVersions is True and no active
-        ''' version exists, the version stays Nothing for FindFast.
+        ''' version exists, the given version is passed to FindFast.
         ''' </summary>
         Private Function GetParameterDefinition(aParameterDefinitionId As Decimal?, aParameterDefinitionVersion As Decimal?, Optional aIncludeInactiveVersions As Boolean = False) As RndvPr
-            Dim lParPrDefVersion As Decimal? = Nothing
+            Dim lParPrDefVersion As Decimal? = aParameterDefinitionVersion
 
             If aIncludeInactiveVersions Then
                 Dim lParPrActiveDefinition = VersionValidator.TryGetActiveVersion(Of RndvPr)(aParameterDefinitionId.Value, aParameterDefinitionVersion.Value)
