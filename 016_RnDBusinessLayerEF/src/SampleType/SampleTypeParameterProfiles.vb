@@ -481,8 +481,8 @@ Namespace SampleType
             Dim lRndvPpParam = Session.Context.RndvStPp.FindFast(Session.Context, aNewParameterProfile.ST, aNewParameterProfile.Version, aNewParameterProfile.PP, aNewParameterProfile.Context, aNewParameterProfile.CONTEXT_KEY1, aNewParameterProfile.CONTEXT_KEY2, aNewParameterProfile.CONTEXT_KEY3, aNewParameterProfile.CONTEXT_KEY4, aNewParameterProfile.CONTEXT_KEY5, aNewParameterProfile.Sequence)
             ' Attribute changes are applied to the row found under the new DTO's key. That row is
             ' the one added above when the sequence changed.
-            Attributes.Update(If(aNewParameterProfile.Attributes Is Nothing, New List(Of AttributeDTO), aNewParameterProfile.Attributes.ToList), If(aOldParameterProfile.Attributes Is Nothing, New List(Of AttributeDTO), aOldParameterProfile.Attributes.ToList), lRndvPpParam)
-            AddContextDescription(aItemFromDb, aOldParameterProfile, AuditActions.Update)
+            Attributes.Update(If(aNewParameterProfile.Attributes Is Nothing, New List(Of AttributeDTO), aNewParameterProfile.Attributes.ToList), If(lDto.Attributes Is Nothing, New List(Of AttributeDTO), lDto.Attributes.ToList), lRndvPpParam)
+            AddContextDescription(aItemFromDb, lDto, AuditActions.Update)
         End Sub
 
         Private Sub AddParameterProfile(ByVal aNewParameterProfile As SampleTypeParameterProfileFullDTO, ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
