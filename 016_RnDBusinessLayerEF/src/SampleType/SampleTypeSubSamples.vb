@@ -271,26 +271,26 @@ Namespace SampleType
           CustomMapper.Map(lDifferenceAfterSaving, aItemFromDb)
           aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = Enums.FrequencyType.CountBased, "sc", aItemFromDb.FREQ_UNIT)
         End If
-      End If
-      aItemFromDb.WHAT = Enums.What.UpdateSampleTemplateParameter.ToString
-      Dim lChildItem As String
-      Dim bChildInherited As RndvSt = New NavigableRndvStSt(Me.Session, aItemFromDb, True).RndvStChild
+        aItemFromDb.WHAT = Enums.What.UpdateSampleTemplateParameter.ToString
+        Dim lChildItem As String
+        Dim bChildInherited As RndvSt = New NavigableRndvStSt(Me.Session, aItemFromDb, True).RndvStChild
 
-      If bChildInherited Is Nothing Then
-        Dim lChildItemObject = Me.Session.Context.RndvSt.FirstOrDefault(Function(x) x.ST = aItemFromDb.ST_CHILD)
-        ' If the sample type is not found, the audit entry gets no short description.
-        If lChildItemObject IsNot Nothing Then
-          lChildItem = lChildItemObject.SHORT_DESC
+        If bChildInherited Is Nothing Then
+          Dim lChildItemObject = Me.Session.Context.RndvSt.FirstOrDefault(Function(x) x.ST = aItemFromDb.ST_CHILD)
+          ' If the sample type is not found, the audit entry gets no short description.
+          If lChildItemObject IsNot Nothing Then
+            lChildItem = lChildItemObject.SHORT_DESC
+          End If
+        Else
+          lChildItem = bChildInherited.SHORT_DESC
         End If
-      Else
-        lChildItem = bChildInherited.SHORT_DESC
-      End If
 
-      Dim lChangeDescriptions As New Dictionary(Of String, Object)
-      lChangeDescriptions.Add("ST_CHILD_SHORT_DESC", lChildItem)
-      aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Me.Session, Nothing, lChangeDescriptions)
-      'set updated values from UI
-      CType(Me.Session.Context, DbContext).Entry(aItemFromDb).CurrentValues.SetValues(aItemFromDb)
+        Dim lChangeDescriptions As New Dictionary(Of String, Object)
+        lChangeDescriptions.Add("ST_CHILD_SHORT_DESC", lChildItem)
+        aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Me.Session, Nothing, lChangeDescriptions)
+        'set updated values from UI
+        CType(Me.Session.Context, DbContext).Entry(aItemFromDb).CurrentValues.SetValues(aItemFromDb)
+      End If
 
     End Sub
 
