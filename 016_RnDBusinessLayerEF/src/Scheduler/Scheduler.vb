@@ -356,7 +356,7 @@ Namespace Scheduler
             If Not aId.HasValue And Not String.IsNullOrEmpty(lShortDescription) Then
                 ' Duplicates are detected ignoring case, so "Lab A" and "lab a" count as the same
                 ' group.
-                Dim lExistsDescription As RndvSchGroup = Me.Session.Context.RndvSchGroup.FirstOrDefault(Function(x) lShortDescription.Equals(x.SHORT_DESC, StringComparison.OrdinalIgnoreCase))
+                Dim lExistsDescription As RndvSchGroup = Me.Session.Context.RndvSchGroup.FirstOrDefault(Function(x) x.SHORT_DESC.ToUpper().Equals(lShortDescription.ToUpper()))
 
                 If lExistsDescription IsNot Nothing Then
                     Throw New BusinessException("Scheduler Group description must be unique")
