@@ -343,11 +343,15 @@ Namespace Scheduler
                 ' rows.
                 lTempInfoCards = aNewEvent.InfoCards
                 CreateNewEvent(aNewEvent, SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvSchEv), aSkipException)
-                MergeInfoFieldValues(aNewEvent, lTempInfoCards)
+                If lTempInfoCards IsNot Nothing Then
+                    MergeInfoFieldValues(aNewEvent, lTempInfoCards)
+                End If
 
                 If lTempInfoCards IsNot Nothing AndAlso lTempInfoCards.Any() Then
                     EventInfoCards.UpdateInfoCards(
-                        lTempInfoCards.ToList(), aOldEvent.InfoCards.ToList(), aNewEvent.ID, aNewEvent
+                        lTempInfoCards.ToList(),
+                        If(aOldEvent IsNot Nothing, aOldEvent.InfoCards.ToList(), New List(Of InfoCardFullDTO)()),
+                        aNewEvent.ID, aNewEvent
                     )
                 End If
                 If aOldEvent IsNot Nothing Then
@@ -417,7 +421,7 @@ Namespace Scheduler
                 aEvent.END_DATE = GetLastRecurrence(aStart, aEnd, aEvent.RECURRENCE_RULE, aEvent.RECURRENCE_EXCEPTION)
 
             Else
-                If Not aEvent.START_DATE.Equals(aStart) OrElse Not aEvent.Equals(aEnd) Then
+                If Not aEvent.START_DATE.Equals(aStart) OrElse Not aEvent.END_DATE.Equals(aEnd) Then
                     aEvent.START_DATE = aStart
                     aEvent.END_DATE = aEnd
                     aEvent.DURATION = GetDifferenceInMinutes(aStart, aEnd)
