@@ -31,7 +31,7 @@ Public Class SchedulerEventInfoCardAccessRights
 		' are taken from the change tracker in the Added state.
 		Dim added = (From obj In Me.Session.Context.ChangeTracker.Entries()
 					 Where obj.State = EntityState.Added
-					 Select obj.Entity).OfType(Of RndvSchEvIcAc).Where(Function(x) x.EV = aEventId.Value AndAlso x.IC = aInfoCardId.Value AndAlso x.ICNODE = aInfoCardNode.Value).ToList()
+					 Select obj.Entity).OfType(Of RndvSchEvIcAc).Where(Function(x) x.EV = aEventId.Value AndAlso aInfoCardId.Equals(x.IC) AndAlso aInfoCardNode.Equals(x.ICNODE)).ToList()
 
 		' Added entities have no saved row yet, so the two lists do not overlap.
 		addedAcrs.AddRange(added)
