@@ -84,7 +84,7 @@ Namespace Scheduler
         If strict And _
           IsValidValue(year, 1900, 2900) And _
           IsValidValue(month, 1, 12) And _
-          IsValidValue(day, 1, 31) And _
+          IsValidValue(day, 1, If(IsValidValue(month, 1, 12) AndAlso year >= 1, Date.DaysInMonth(year, month), 31)) And _
           IsValidValue(hour, 0, 23) And _
           IsValidValue(minute, 0, 59) And _
           IsValidValue(second, 0, 59) Then
@@ -136,7 +136,7 @@ Namespace Scheduler
 
     Private Function FormatDateTime(ByVal dateArgument As DateTimeOffset, ByVal containsTime As Boolean, Optional ByVal utc As Boolean = True) As String
       Dim universalDate = dateArgument.ToUniversalTime
-      Return universalDate.ToString("yyyy''MM''dd'T'HH''mm''ss'''ZZZ'")
+      Return universalDate.ToString("yyyy''MM''dd'T'HH''mm''ss'''Z'")
     End Function
 
   End Class
