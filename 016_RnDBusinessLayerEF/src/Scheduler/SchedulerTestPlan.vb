@@ -105,7 +105,9 @@ Namespace Scheduler
             Dim testPlanWithoutState = aEvent.RndvSchEvTestPlan.Where(Function(x) x.OBJ_TYPE <> ObjectType.SampleType).ToList
             Dim testPlanStateLvl = aEvent.RndvSchEvTestPlan.FirstOrDefault(Function(x) x.OBJ_TYPE = ObjectType.SampleType)
 
-            testPlanList.AddRange(ProcessFlatList(testPlanWithoutState, testPlanStateLvl.ID, Nothing))
+            If testPlanStateLvl IsNot Nothing Then
+                testPlanList.AddRange(ProcessFlatList(testPlanWithoutState, testPlanStateLvl.ID, Nothing))
+            End If
 
             Return testPlanList
         End Function
