@@ -317,7 +317,7 @@ Namespace SchedulerTemplate
                 ' This is set explicitly so that a version re-resolved after a lifecycle change is
                 ' stored.
                 lDBSchedulerTemplate.SCH_LC_VERSION = aSchedulerTemplateDto.SchedulerLifeCycleVersion
-                lDBSchedulerTemplate.WHAT = What.leModify606.ToString()
+                lDBSchedulerTemplate.WHAT = What.leModify606.GetDescription()
                 Session.Context.Entry(lDBSchedulerTemplate).CurrentValues.SetValues(lDBSchedulerTemplate)
             End If
         End Sub
