@@ -131,11 +131,12 @@ Public Class SchedulerTemplateEventTemplates
                 If lRndvET Is Nothing Then
                     Dim lEventET = Session.Context.RndvET.FirstOrDefault(Function(x) x.ET = lItemFromDatabase.lItemFromDatabase.ET)
                     If lEventET Is Nothing Then
-                        ' When no event template with this ET exists at all, this link is neither
-                        ' audited nor removed, even though WHAT was already set.
-                        Continue For
+                        ' When no event template with this ET exists at all, this link is audited
+                        ' without a short description and still removed.
+                        lET_SHORT_DESC = Nothing
+                    Else
+                        lET_SHORT_DESC = lEventET.SHORT_DESC
                     End If
-                    lET_SHORT_DESC = lEventET.SHORT_DESC
                 Else
                     lET_SHORT_DESC = lRndvET.SHORT_DESC
                 End If
