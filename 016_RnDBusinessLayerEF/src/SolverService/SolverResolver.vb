@@ -14,16 +14,19 @@ Namespace SolverService
 		Private mPath As String = String.Empty
 		Private mSolver As IRDnLSolver = Nothing
 		Private mIsInitialized As Boolean = False
+		Private ReadOnly mLock As New Object()
 
 		''' <summary>
 		''' The flag is set only after InitializeSolver returns. If it throws, the next call tries
 		''' again.
 		''' </summary>
 		Friend Function GetSolver(ByVal aSession As ISession(Of RnDConnection)) As IRDnLSolver
-			If Not mIsInitialized Then
-				InitializeSolver(aSession)
-				mIsInitialized = True
-			End If
+			SyncLock mLock
+				If Not mIsInitialized Then
+					InitializeSolver(aSession)
+					mIsInitialized = True
+				End If
+			End SyncLock
 			Return mSolver
 		End Function
 
@@ -33,8 +36,11 @@ Namespace SolverService
 			' The handler is attached only while the solver is created. Other load failures in the
 			' process are not redirected to this folder.
 			AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssembly
-			mSolver = ServiceLocator.Instance.GetSolver()
-			RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssembly
+			Try
+				mSolver = ServiceLocator.Instance.GetSolver()
+			Finally
+				RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssembly
+			End Try
 		End Sub
 
 		Private Function ResolveAssembly(ByVal sender As Object, ByVal args As ResolveEventArgs) As Assembly
