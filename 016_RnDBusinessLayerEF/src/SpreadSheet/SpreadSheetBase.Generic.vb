@@ -448,7 +448,7 @@ Namespace SpreadSheet
                     ' AndAlso binds tighter than OrElse. With tracking on, a sheet is updated only
                     ' when Changes has an entry under its lower-case name; sheets without an entry
                     ' are left untouched, including their leftover rows and columns.
-                    If (Not mUpdateBasedOnChangeTracking) OrElse (aChanges IsNot Nothing) AndAlso (aChanges.TryGetValue(vDtoWs.Name.ToLower, vChanges)) Then
+                    If (Not mUpdateBasedOnChangeTracking) OrElse (aChanges IsNot Nothing) AndAlso (vDtoWs.Name IsNot Nothing) AndAlso (aChanges.TryGetValue(vDtoWs.Name.ToLower, vChanges)) Then
 
                         UpdateWorkSheetLayout(vDtoWs, vExistingWs)
 
@@ -715,7 +715,7 @@ Namespace SpreadSheet
                 Dim vRowNumEnd = SpreadSheetUtilities.GetRowNumber(vMatch)
                 Dim vColNumEnd = SpreadSheetUtilities.GetColumnNumber(vMatch)
                 If vSheet IsNot Nothing Then
-                    AddCellsToSheet(aSpreadSheet, vSheet, aCells, vRowNumStart, vColNumStart, vRowNumEnd, vColNumEnd)
+                    AddCellsToSheet(aSpreadSheet, vSheet, aCells, Math.Min(vRowNumStart, vRowNumEnd), Math.Min(vColNumStart, vColNumEnd), Math.Max(vRowNumStart, vRowNumEnd), Math.Max(vColNumStart, vColNumEnd))
                 End If
             End If
         End Sub
