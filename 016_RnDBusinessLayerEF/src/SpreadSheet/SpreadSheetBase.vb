@@ -98,8 +98,11 @@ Partial Public Class SpreadSheetBase
 
         ' Change tracking is off only while the callback runs.
         mUpdateBasedOnChangeTracking = False
-        aCallback.Invoke()
-        mUpdateBasedOnChangeTracking = True
+        Try
+            aCallback.Invoke()
+        Finally
+            mUpdateBasedOnChangeTracking = True
+        End Try
 
     End Sub
 #End Region
