@@ -83,9 +83,9 @@ Namespace SpreadSheet
             aWorkSheet.MERGED_CELLS = SpreadSheetBase.GetMergedCells(aSsWs.MergedCells)
             aWorkSheet.FROZEN_COLUMNS = aSsWs.FrozenColumns
             aWorkSheet.FROZEN_ROWS = aSsWs.FrozenRows
-            ' Only True stores Nothing. False or an unset value stores "0", which the reading map
+            ' True or an unset value stores Nothing. Only False stores "0", which the reading map
             ' turns back into hidden grid lines.
-            aWorkSheet.SHOW_GRID_LINES = If(aSsWs.ShowGridLines.GetValueOrDefault(), Nothing, "0")
+            aWorkSheet.SHOW_GRID_LINES = If(aSsWs.ShowGridLines.GetValueOrDefault(True), Nothing, "0")
             Return aWorkSheet
         End Function
 
