@@ -159,8 +159,8 @@ Namespace SpreadSheet
 					lRowData.Dilution = If(mDilutionValue.HasValue, mDilutionValue, GetDilution(lCurRow, mDilutionColumn))
 					' A duplicate row ID throws here.
 					lData.Add(lRowNumber, lRowData)
-					lI += 1
 				End If
+				lI += 1
 
 			End While
 
