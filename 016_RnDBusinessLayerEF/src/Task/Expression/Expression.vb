@@ -191,21 +191,36 @@ Public Class Expression
 
 	''' <summary>
 	''' Drops keys with empty values and groups left empty. A group left with a single key collapses
-	''' to that key. Returns Nothing when nothing remains.
+	''' to that key. A dropped leading item leaves its operator to the item that takes its place.
+	''' Returns Nothing when nothing remains.
 	''' </summary>
 	Private Function Reduce(aGroup As Group) As IExpressionItem
 		Dim reducedGroup As New Group()
+		Dim droppedLogic As String = Nothing
 
 		For Each item As IExpressionItem In aGroup
 			If TypeOf item Is Key Then
 				Dim itemKey As Key = CType(item, Key)
 				If Not String.IsNullOrEmpty(itemKey.TaskKey.Value) Then
+					If droppedLogic IsNot Nothing Then
+						itemKey.TaskKey.Logic = droppedLogic
+						droppedLogic = Nothing
+					End If
 					reducedGroup.Add(New Key(itemKey.TaskKey))
+				ElseIf Not reducedGroup.Any() AndAlso droppedLogic Is Nothing Then
+					droppedLogic = itemKey.TaskKey.Logic
 				End If
 			ElseIf TypeOf item Is Group Then
 				Dim reducedSubGroup As IExpressionItem = Reduce(CType(item, Group))
 				If reducedSubGroup IsNot Nothing Then
+					If droppedLogic IsNot Nothing Then
+						Dim firstKey As Key = If(TypeOf reducedSubGroup Is Key, CType(reducedSubGroup, Key), CType(reducedSubGroup, Group).Flat().First())
+						firstKey.TaskKey.Logic = droppedLogic
+					End If
 					reducedGroup.Add(reducedSubGroup)
+					droppedLogic = Nothing
+				ElseIf Not reducedGroup.Any() AndAlso droppedLogic Is Nothing Then
+					droppedLogic = CType(item, Group).Flat().Select(Function(k) k.Logic()).FirstOrDefault()
 				End If
 			End If
 		Next
