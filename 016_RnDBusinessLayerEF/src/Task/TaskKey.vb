@@ -204,7 +204,7 @@ Partial Public Class TaskKey
 
                     Return filteredQuery.ToObjectList()
 
-                Case GetType(DateTime)
+                Case GetType(DateTime), GetType(DateTime?)
                     Dim lFilterableResult As ObjectQuery(Of DateTime?) = mContext.ObjectContext.CreateQuery(Of DateTime?)(lQuery)
 
                     Dim filteredQuery = lFilterableResult.Where(Function(queryResult) queryResult IsNot Nothing)
@@ -270,7 +270,8 @@ Partial Public Class TaskKey
             Try
                 Dim lList = New List(Of Object)()
 
-                With lEntityConnection.StoreConnection.CreateCommand()
+                Using lCommand As Data.Common.DbCommand = lEntityConnection.StoreConnection.CreateCommand()
+                With lCommand
                     .CommandType = Data.CommandType.Text
                     .Connection = lEntityConnection.StoreConnection
                     .CommandText = aSQLQuery
@@ -280,6 +281,7 @@ Partial Public Class TaskKey
                         Loop
                     End Using
                 End With
+                End Using
 
                 Return lList
             Catch ex As Exception
@@ -310,7 +312,7 @@ Partial Public Class TaskKey
     Private Function ApplyFilter(aValueListProvider As IValueListProvider, aFilter As String, aSkip As Integer, aTake As Integer) As TaskKeyValueListDTO
         Dim lFilter As String = aFilter
         Dim lDto As TaskKeyValueListDTO = aValueListProvider.GetValueList()
-        If Not lFilter Is Nothing Then
+        If Not lFilter Is Nothing AndAlso Not lDto Is Nothing Then
             If aTake = 0 Then
                 aTake = Integer.Parse(lDto.Total.ToString())
             End If
