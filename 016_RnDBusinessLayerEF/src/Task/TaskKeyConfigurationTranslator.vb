@@ -21,7 +21,9 @@ Namespace Task
         ''' </summary>
         Public Function GetObjectDisplayName(ByVal aPropertyName As String) As String Implements ITaskKeyConfigurationTranslator.GetObjectDisplayName
             Try
-                Return Me.mResource.GetString($"TaskKeysObjects.{aPropertyName}", Me.mCultureInfo)
+                Dim lDisplayName As String = Me.mResource.GetString($"TaskKeysObjects.{aPropertyName}", Me.mCultureInfo)
+                If lDisplayName Is Nothing Then Return OnPropertyNotFound(aPropertyName)
+                Return lDisplayName
             Catch ex As Exception
                 Return OnPropertyNotFound(aPropertyName)
             End Try
