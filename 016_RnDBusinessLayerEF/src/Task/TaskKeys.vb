@@ -390,7 +390,10 @@ Namespace Task
                 Dim lSqlStatement = lSqlStatementBuilder.Append(lJoinStatementBuilder).Append(lWhereCondition).ToString()
                 Dim lQueryResult = Session.Context.ObjectContext.CreateQuery(Of String)(lSqlStatement, New ObjectParameter("DefaultValue", lDefaultValue)).ToObjectList()
 
-                aTaskKeyDto.DefaultValueString = lQueryResult.FirstOrDefault().ToString()
+                Dim lFirstValue = lQueryResult.FirstOrDefault()
+                If lFirstValue IsNot Nothing Then
+                    aTaskKeyDto.DefaultValueString = lFirstValue.ToString()
+                End If
             End If
         End Sub
 
