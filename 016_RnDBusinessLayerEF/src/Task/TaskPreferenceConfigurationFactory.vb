@@ -139,8 +139,8 @@ Public Class UserTaskPreferenceConfigurationFactory
 
     ''' <summary>
     ''' Every path builds a new configuration, so the result is never Nothing. This factory has no
-    ''' cases for "speccreate", "selectDialog" or "schevlist". "speccreate" goes to the create
-    ''' fallback, "schevlist" to the list fallback, and "selectDialog" to the empty configuration.
+    ''' cases for "speccreate" or "selectDialog". "speccreate" goes to the create
+    ''' fallback, and "selectDialog" to the empty configuration.
     ''' </summary>
     Public Shared Function GetTaskKeyConfiguration(ByVal aTaskType As String, ByVal aLayoutProvider As ILayoutProvider,
                                               ByVal aTaskProvider As ITaskProvider, ByVal aPreferenceProvider As IPreferenceProvider,
@@ -223,6 +223,9 @@ Public Class UserTaskPreferenceConfigurationFactory
             Case "wflist"
                 'Workflows
                 wConfiguration = New WorkflowListPreferenceConfiguration(aLayoutProvider, aTaskProvider, aPreferenceProvider, aTaskPreferenceProvider, userTaskPreferenceProvider)
+            Case "schevlist"
+                'SchedulerEvents
+                wConfiguration = New EmptyPreferenceConfiguration(aLayoutProvider, aTaskProvider, aPreferenceProvider, aTaskPreferenceProvider, userTaskPreferenceProvider)
             ' A Nothing task type also lands here, because Visual Basic string comparison treats
             ' Nothing as "". This keeps EndsWith below from throwing on Nothing.
             Case ""
