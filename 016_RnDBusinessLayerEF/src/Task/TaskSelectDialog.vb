@@ -138,11 +138,13 @@ Namespace Task
             If sqlCommand IsNot Nothing Then
                 sqlCommand = SqlQueryMethods.TryGetCleanSqlQuery(sqlCommand)
                 Dim substitutions = (New SqlQueryMethods(Session)).GetSubstitutionsFromQuery(sqlCommand, JsonConvert.DeserializeObject(Of DataTable)(aSubstitutionValues))
-                Dim aCommand As SqlCommand = SqlQueryMethods.GetSqlCommand(sqlCommand, substitutions, TryCast(Session.Context.Database.Connection, SqlConnection))
-                If aCommand IsNot Nothing Then
-                    Dim dataAdapter As SqlDataAdapter = New SqlDataAdapter(aCommand)
-                    dataAdapter.Fill(resultDataTable)
-                End If
+                Using aCommand As SqlCommand = SqlQueryMethods.GetSqlCommand(sqlCommand, substitutions, TryCast(Session.Context.Database.Connection, SqlConnection))
+                    If aCommand IsNot Nothing Then
+                        Using dataAdapter As SqlDataAdapter = New SqlDataAdapter(aCommand)
+                            dataAdapter.Fill(resultDataTable)
+                        End Using
+                    End If
+                End Using
             End If
             For Each column As DataColumn In resultDataTable.Columns
                 ' Removes spaces from column names, so "Sample Name" becomes "SampleName". Two
