@@ -110,7 +110,12 @@ Public Class TaskDefinitionDetails : Inherits Base.BusinessObject
         ' This uses the comparer for a single TaskKeyDTO, not the list comparer from Update.
         Dim lTaskDetailComparer As CompareLogic = Utilities.CompareObjectsUtils.GetObjectComparer(GetType(TaskKeyDTO))
         If lTaskDetailComparer.Compare(aNewTaskDetail, aOldTaskDetail).Differences.Any() Then
+            Dim lParentTk = aItemFromDb.TK
+            Dim lParentVersion = aItemFromDb.VERSION
             Common.CustomMapper.Map(aNewTaskDetail, aItemFromDb)
+            ' The row keeps the parent key it was found by, whatever TK or VERSION the DTO has.
+            aItemFromDb.TK = lParentTk
+            aItemFromDb.VERSION = lParentVersion
             Dim lRtskDetailsSqlFromDb = aItemFromDb.RndvTkDetailsSql
             aItemFromDb.WHAT = What.UPD.ToString
             SetWhatDescription(aItemFromDb)
