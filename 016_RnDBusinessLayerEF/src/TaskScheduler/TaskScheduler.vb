@@ -115,9 +115,9 @@ Namespace TaskScheduler
 
         Public Sub SetTask(ByVal aValue As DateTimeOffset)
 
-            Dim service = GetTaskService()
+            Using service = GetTaskService()
 
-            Dim lDateToRun = FixDate(aValue.Date)
+            Dim lDateToRun = FixDate(aValue.DateTime)
             Dim lDateToRunString = String.Format("{0:" & ConstantValues.NormalDatePattern & "}", lDateToRun)
 
             ' The task name carries the slot's formatted time, so each slot gets one task. Later
@@ -127,13 +127,13 @@ Namespace TaskScheduler
             Dim lServicePath = String.Format("\{0}\{1}", mTaskFolderName, mServiceTaskName)
 
             If service.GetTask(lTaskPath) Is Nothing Then
-                Dim td = service.NewTask()
+                Using td = service.NewTask()
                 td.RegistrationInfo.Description = lTaskName
                 td.RegistrationInfo.Date = TimeZone.ClientTimeZoneNow.Date
                 td.RegistrationInfo.Author = Environment.UserName
                 ' Each argument is quoted so the URL, slot and connection name reach the script as
                 ' three separate arguments.
-                Dim action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerActionPath, String.Format("""{0}"" ""{1}"" ""{2}""", mWebEventManagerProcessUrl, lDateToRunString, Session.ConnectionName))
+                Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerActionPath, String.Format("""{0}"" ""{1}"" ""{2}""", mWebEventManagerProcessUrl, lDateToRunString, Session.ConnectionName))
                 td.Actions.Add(action)
 
                 Dim lRndFolder = service.RootFolder.SubFolders.FirstOrDefault(Function(ix) ix.Name = mTaskFolderName)
@@ -142,7 +142,7 @@ Namespace TaskScheduler
                     lRndFolder = service.GetFolder(mTaskFolderName)
                 End If
 
-                Dim startTime As Microsoft.Win32.TaskScheduler.TimeTrigger = New Microsoft.Win32.TaskScheduler.TimeTrigger()
+                Using startTime As Microsoft.Win32.TaskScheduler.TimeTrigger = New Microsoft.Win32.TaskScheduler.TimeTrigger()
                 startTime.StartBoundary = lDateToRun
                 ' The trigger may only start within 5 seconds of the slot. Combined with
                 ' DeleteExpiredTaskAfter, the task removes itself shortly after it expires, which
@@ -160,28 +160,28 @@ Namespace TaskScheduler
                     CreateServiceTask()
                 End If
 
-                action.Dispose()
-                startTime.Dispose()
-                td.Dispose()
+                End Using
+                End Using
+                End Using
             End If
 
-            service.Dispose()
+            End Using
 
         End Sub
 
         Private Sub CreateServiceTask()
 
-            Dim service = GetTaskService()
+            Using service = GetTaskService()
 
             Dim lTaskName As String = String.Format("{0}", mServiceTaskName)
             Dim lTaskPath = String.Format("\{0}\{1}", mTaskFolderName, lTaskName)
 
             If service.GetTask(lTaskPath) Is Nothing Then
-                Dim td = service.NewTask()
+                Using td = service.NewTask()
                 td.RegistrationInfo.Description = lTaskName
                 td.RegistrationInfo.Author = Environment.UserName
                 td.RegistrationInfo.Date = DateTime.Now
-                Dim action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerServicePath, String.Format("{0} {1}", mWebEventManagerFixUrl, Session.ConnectionName))
+                Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerServicePath, String.Format("""{0}"" ""{1}""", mWebEventManagerFixUrl, Session.ConnectionName))
                 td.Actions.Add(action)
 
                 Dim lRndFolder = service.GetFolder(mTaskFolderName)
@@ -190,7 +190,7 @@ Namespace TaskScheduler
                     lRndFolder = service.GetFolder(mTaskFolderName)
                 End If
 
-                Dim startTime As Microsoft.Win32.TaskScheduler.DailyTrigger = New Microsoft.Win32.TaskScheduler.DailyTrigger()
+                Using startTime As Microsoft.Win32.TaskScheduler.DailyTrigger = New Microsoft.Win32.TaskScheduler.DailyTrigger()
                 ' The first run is today at 22:00 local machine time, then once a day after that.
                 startTime.StartBoundary = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, 22, 0, 0)
                 startTime.DaysInterval = 1
@@ -200,12 +200,12 @@ Namespace TaskScheduler
                 td.Principal.RunLevel = Microsoft.Win32.TaskScheduler.TaskRunLevel.Highest
                 lRndFolder.RegisterTaskDefinition(lTaskName, td, Microsoft.Win32.TaskScheduler.TaskCreation.CreateOrUpdate, Nothing, Nothing, Microsoft.Win32.TaskScheduler.TaskLogonType.Group)
 
-                action.Dispose()
-                startTime.Dispose()
-                td.Dispose()
+                End Using
+                End Using
+                End Using
             End If
 
-            service.Dispose()
+            End Using
 
         End Sub
 
