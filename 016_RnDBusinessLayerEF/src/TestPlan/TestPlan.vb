@@ -382,7 +382,7 @@ Public Class TestPlan
             ' Collects every marked item for this sample into the single event's "TestPlanItem"
             ' payload. Marking the same item twice yields two entries, because each mark gets its
             ' own Guid key.
-            Dim testPlanItemDtoList = mObjectsToAssign.Where(Function(x) x.Value.Sample = sample).[Select](Function(x) x.Value.TestPlanItem).ToList()
+            Dim testPlanItemDtoList = mObjectsToAssign.Where(Function(x) x.Value.Sample = sample AndAlso x.Value.TransactionId = Session.TransactionId).[Select](Function(x) x.Value.TestPlanItem).ToList()
             'Create event after successful assignments
             InsertEventInNewTransaction(New List(Of PrimaryKey) From {
                     New PrimaryKey With {.Name = "SC", .Value = sample}
