@@ -41,9 +41,12 @@ Namespace UserManagement.ActiveDirectory
                         Dim ret As Forest
                         ret = System.DirectoryServices.ActiveDirectory.Forest.GetCurrentForest()
 
-                        For Each lDomain As Domain In ret.Domains
-                            lResult.Add(lDomain.Name)
-                        Next
+                        Using ret
+                            For Each lDomain As Domain In ret.Domains
+                                lResult.Add(lDomain.Name)
+                                lDomain.Dispose()
+                            Next
+                        End Using
                     Catch ex As Exception
                         ' Wraps every failure, including the forest lookup, in one translated
                         ' message.
@@ -88,7 +91,7 @@ Namespace UserManagement.ActiveDirectory
                             adUsers.PageSize = Integer.MaxValue
 
 
-                            Dim theUsers As SearchResultCollection = adUsers.FindAll()
+                            Using theUsers As SearchResultCollection = adUsers.FindAll()
 
                             If theUsers IsNot Nothing Then
                                 For Each user As SearchResult In theUsers
@@ -118,6 +121,7 @@ Namespace UserManagement.ActiveDirectory
                                     End If
                                 Next
                             End If
+                            End Using
                             ' Paging happens in memory after all matches are loaded and sorted by
                             ' FullName. Each call reads the whole matching set. Skip counts refer
                             ' to the list after entries without a FullName were dropped.
@@ -198,12 +202,14 @@ Namespace UserManagement.ActiveDirectory
             ' authentication check. It uses the WinNT provider on this machine.
             Using localMachine As New DirectoryEntry("WinNT://" & Environment.MachineName)
                 For Each child As DirectoryEntry In localMachine.Children
+                    Using child
                     If child.SchemaClassName.Equals("User") _
                     AndAlso (CInt(child.Properties("UserFlags").Value) And CInt(Security.UserFlags.Disabled)) <> Security.UserFlags.Disabled Then
                         ' The local account name doubles as FirstName, and AccountName takes the
                         ' MACHINE\name form.
                         lResult.Add(New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO With {.FirstName = child.Name, .AccountName = $"{Environment.MachineName}\{child.Name}"})
                     End If
+                    End Using
                 Next
             End Using
             Return lResult.AsQueryable
@@ -212,6 +218,7 @@ Namespace UserManagement.ActiveDirectory
         Private Function GetDirectoryEntryForDomain(ByVal aDomainName As String) As System.DirectoryServices.DirectoryEntry
             Dim lForest As Forest = Forest.GetCurrentForest()
             Dim lDirectoryEntry As DirectoryEntry = Nothing
+            Using lForest
 
             For Each dm As Domain In lForest.Domains
                 ' Equals is case-sensitive, so the domain name must match the forest's spelling
@@ -221,6 +228,10 @@ Namespace UserManagement.ActiveDirectory
                     Exit For
                 End If
             Next
+            For Each dm As Domain In lForest.Domains
+                dm.Dispose()
+            Next
+            End Using
             If lDirectoryEntry Is Nothing Then
                 Throw New System.Exception(GetTranslatedException("DirectoryNotFound"))
             End If
@@ -231,7 +242,7 @@ Namespace UserManagement.ActiveDirectory
         Private Function IsWindowsAuthenticationEnabled() As Boolean
             Dim lConfiguration As Configuration
             ' The configuration is opened on every call, and this virtual path decides the result.
-            lConfiguration = WebConfigurationManager.OpenWebConfiguration("/aspnetTest")
+            lConfiguration = WebConfigurationManager.OpenWebConfiguration(HostingEnvironment.ApplicationVirtualPath)
 
             Dim oAuthenticationSection As AuthenticationSection = CType(lConfiguration.GetSection("system.web/authentication"), AuthenticationSection)
 
