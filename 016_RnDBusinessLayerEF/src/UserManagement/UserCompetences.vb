@@ -190,7 +190,7 @@ Namespace UserManagement
 										 Where lRq.RQ = lTrainee.RQ AndAlso lCm.Any(Function(x) x = lRq.RT)).FirstOrDefault
 							If lItem IsNot Nothing Then
 								' Requests with SS 1000032 never reach the grouping below, so they
-								' can neither pass nor fail a required rating.
+								' cannot pass a required rating.
 								If lItem.SS <> 1000032 Then	 ' Not ''NO
 									lApp.Add(lItem)
 								End If
@@ -201,7 +201,12 @@ Namespace UserManagement
 						' drops them from lApp, and fails unless at least one has SS 1000029. For
 						' example, RTs {5, 5, 7} where one RT 5 request has 1000029 and the RT 7
 						' request does not: the first pass continues, the second returns False. If
-						' lApp ends up empty, the result is True.
+						' every pass succeeds, the result is True.
+						For Each lRt In lCm
+							If Not (From lItem In lApp Where lItem.RT = lRt).Any Then
+								Return NullableBool.False
+							End If
+						Next
 						While lApp.Count > 0
 							' Now I take and remove all ratings of the same required rating
 							Dim lAppB = (From lItem In lApp Where lItem.RT = lApp(0).RT).ToList
