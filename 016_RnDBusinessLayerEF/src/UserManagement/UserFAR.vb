@@ -19,12 +19,13 @@ Namespace UserManagement
         End Sub
 
         ''' <summary>
-        ''' Kept across calls, so a topic can be added only once per instance; Dictionary.Add throws
+        ''' Rebuilt on each call, so a topic can be added only once per call; Dictionary.Add throws
         ''' on a repeated key.
         ''' </summary>
         Private mFAR As New Dictionary(Of String, Boolean)
 
         Public Function GetFAR(ByVal application As String, ByVal feature As String) As Dictionary(Of String, Boolean) Implements IUserFAR.GetFAR
+            mFAR = New Dictionary(Of String, Boolean)
             For Each userFARItem In (From t In Session.Context.RndvMyFaList Where t.APPLIC = application AndAlso
                                          t.FEATURE = feature)
                 ' Any FA value other than Yes is recorded as no access.
