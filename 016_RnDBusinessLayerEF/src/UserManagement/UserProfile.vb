@@ -70,7 +70,11 @@ Namespace UserManagement
         lUpVersion = aVersion.Value
       End If
 
-      CustomMapper.Map((From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.VERSION = lUpVersion).FirstOrDefault(), lReturnValue)
+      Dim lUpRow As Global.RnD.Model.EF.RndvUp = (From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.VERSION = lUpVersion).FirstOrDefault()
+      If lUpRow Is Nothing Then
+        Return Nothing
+      End If
+      CustomMapper.Map(lUpRow, lReturnValue)
       Return lReturnValue
     End Function
 
