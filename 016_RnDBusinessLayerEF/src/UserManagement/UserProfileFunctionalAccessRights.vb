@@ -87,13 +87,17 @@ Namespace UserManagement
                         lAddInf.Add(WhatDescriptionProperties.FarApplication.GetDescription(), lNewFar.Application)
 
                         ' With no stored row an override row is added; a stored row is audited as
-                        ' a modification and then removed.
+                        ' a modification and then updated, or removed when the override is Undefined.
                         If lDbEntity Is Nothing Then
                             AddFar(lNewFar, aParentInstance, lAddInf)
                         Else
                             lDbEntity.WHAT = What.ModifyUserProfileOverridenFunctionalAccessRightsEntity.ToString()
                             lDbEntity.SetAuditWhatDescription(lDbEntity.WHAT, Session, Nothing, lAddInf)
-                            Session.Context.RndvUpFa.RemoveFast(Session.Context, lDbEntity)
+                            If lNewFar.OverridenFunctionalAccess = NullableBool.Undefined Then
+                                Session.Context.RndvUpFa.RemoveFast(Session.Context, lDbEntity)
+                            Else
+                                lDbEntity.FA = lNewFar.OverridenFunctionalAccess
+                            End If
                         End If
                     End If
                 Next
