@@ -152,15 +152,22 @@ Namespace UserManagement
         End Sub
 
         ''' <summary>
-        ''' Looks for the highest SEQ stored for this profile ID and version.
+        ''' Looks for the highest SEQ stored, or added to the context and not yet saved, for this
+        ''' profile ID and version.
         ''' </summary>
         Private Function ComputeNewSequence(aUserProfile As UserProfileHeaderDTO) As Decimal
             Dim lExistingItem = (From lUpUs In Me.Session.Context.RndvUpUs
                                 Where lUpUs.UP = aUserProfile.ID AndAlso lUpUs.VERSION = aUserProfile.Version).OrderByDescending(Function(aX) aX.SEQ).FirstOrDefault
+            Dim lMaxSeq As Decimal = 0
             If lExistingItem IsNot Nothing Then
-                Return lExistingItem.SEQ + 1
+                lMaxSeq = lExistingItem.SEQ
             End If
-            Return 1
+            For Each lAdded In Me.Session.Context.RndvUpUs.Local.Where(Function(aX) aX.UP = aUserProfile.ID AndAlso aX.VERSION = aUserProfile.Version)
+                If lAdded.SEQ > lMaxSeq Then
+                    lMaxSeq = lAdded.SEQ
+                End If
+            Next
+            Return lMaxSeq + 1
         End Function
 
         Private Sub RecalculateSequences(aUserProfileId As Decimal, aUserProfileVersion As Decimal, aRemovedSequence As Decimal)
