@@ -9,7 +9,7 @@ Namespace Utilities
 Friend Class FormattedNumber
 
   Private ReadOnly mFormatType As Format
-  Private mDotPosition As Integer
+  Private mDotPosition As Integer = -1
   Private Const SPACE_FOR_SIGN As String = " "
   Private Const ZERO_PADDING As String = "0"
   Private Const SHOW_SIGN As String = "+"
