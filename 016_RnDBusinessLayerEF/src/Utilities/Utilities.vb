@@ -145,7 +145,7 @@ Namespace Utilities
 
 		Public Function GetAllowAnyPref() As Boolean Implements IUtilities.GetAllowAnyPref
 			' True only when the preference value is exactly "1".
-			Return Session.Context.RndvPref.FirstOrDefault(Function(x) x.PREF_TP = "fef" AndAlso x.PREF_NAME = "EnableAllowAnyAssign").PREF_VALUE = "1"
+			Return Session.Context.RndvPref.FirstOrDefault(Function(x) x.PREF_TP = "fef" AndAlso x.PREF_NAME = "EnableAllowAnyAssign")?.PREF_VALUE = "1"
 		End Function
 
 
