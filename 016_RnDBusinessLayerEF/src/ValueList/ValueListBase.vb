@@ -378,8 +378,6 @@ Namespace ValueList
                             Dim lEntityFromDb = GetListEntity(aParentInstance, lOldSpec)
                             If lEntityFromDb IsNot Nothing Then
                                 UpdateSqlValueList(lEntityFromDb, lValueList, lOldSpec.Value_S)
-                            Else
-                                UpdateSqlValueList(GetListEntity(aParentInstance, lOldSpec), lValueList, lOldSpec.Value_S)
                             End If
                         Next
                     End If
