@@ -60,11 +60,11 @@ Namespace Workflow
 			For Each lStub As InfoCardStub In aStubs
 				' Node number 0 marks a stub that has no row yet, so it gets a fresh entity.
 				If lStub.NodeNumber = 0D Then
-					lResult.Add(New StubEntityPair(Of IHasNodeNumber)() With {.Stub = lStub, .Entity = New RndvWsIc()})
+					lResult.Add(New StubEntityPair(Of IHasNodeNumber)() With {.Stub = lStub, .Entity = New RndvWfIc()})
 				Else
 					' Rows already saved are not returned; only rows still in the Added state
 					' count as newly added.
-					Dim lEntity = Session.Context.RndvWsIc.Find({lStub.ParentId, lStub.ID, lStub.NodeNumber})
+					Dim lEntity = Session.Context.RndvWfIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
 					If lEntity IsNot Nothing AndAlso Session.Context.Entry(lEntity).State = EntityState.Added Then
 						lResult.Add(New StubEntityPair(Of IHasNodeNumber)() With {.Stub = lStub, .Entity = lEntity})
 					End If
