@@ -416,7 +416,7 @@ Namespace WorkflowTemplate
                 CustomMapper.Map(lNewWorkflowTemplate, lRndvWfTp)
 
                 lRndvWfTp.INHERIT_AU = If(lRndvWfTp.INHERIT_AU = ThreeState.NotSet, ThreeState.Yes, lRndvWfTp.INHERIT_AU)
-                lRndvWfTp.WHAT = What.WftEdited.ToString()
+                lRndvWfTp.WHAT = EnumExtensions.GetDescription(What.WftEdited)
 
                 Session.Context.Entry(lRndvWfTp).CurrentValues.SetValues(lRndvWfTp)
             End If
