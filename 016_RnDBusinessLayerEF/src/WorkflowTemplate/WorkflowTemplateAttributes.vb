@@ -21,6 +21,9 @@ Namespace WorkflowTemplate
             Implements IWorkflowTemplateAttributes.GetHeaders
 
             Dim lParentInstance = Session.Context.RndvWfTp.FindFast(Session.Context, aWorkflowTemplateId, aWorkflowTemplateVersion)
+            If lParentInstance Is Nothing Then
+                Throw New Global.RnD.Common.Exceptions.BusinessException(GetTranslatedException("WorkflowTemplateNotFound"))
+            End If
             Dim lResultList As List(Of AttributeDTO) = New List(Of AttributeDTO)
 
             ' Attributes are returned in AUSEQ order, so callers see them in their stored
