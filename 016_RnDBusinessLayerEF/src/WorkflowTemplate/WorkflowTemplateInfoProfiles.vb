@@ -193,7 +193,7 @@ Namespace WorkflowTemplate
       For Each lNewInfoProfile In aNewInfoProfiles
         ' The value -1 means "use the current version"; it is written here and read back the same
         ' way when listing.
-        If lNewInfoProfile.UseCurrentVersion AndAlso lNewInfoProfile.IP_Version <> -1 Then lNewInfoProfile.IP_Version = -1
+        If lNewInfoProfile.UseCurrentVersion AndAlso (lNewInfoProfile.IP_Version Is Nothing OrElse lNewInfoProfile.IP_Version.Value <> -1) Then lNewInfoProfile.IP_Version = -1
         ' Sequence is part of the match, so a moved item finds no old counterpart.
         ' UpdateInfoProfile then rebuilds the old state from the stored row.
         Dim lOldInfoProfile = aOldInfoProfiles.FirstOrDefault(Function(aX) aX.WF_TP.Equals(lNewInfoProfile.WF_TP) AndAlso
@@ -352,11 +352,11 @@ Namespace WorkflowTemplate
       ' The lookup uses the new sequence, so after a resequence the attributes go to the
       ' replacement row.
       Dim lItemFromDbEntry As Global.RnD.Model.EF.RndvWfTpIp = Session.Context.RndvWfTpIp.FindFast(Session.Context, aNewInfoProfile.WF_TP, aNewInfoProfile.Version, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
-      Attributes.Update(If(Not aNewInfoProfile.Attributes Is Nothing, aNewInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)), If(Not aOldInfoProfile.Attributes Is Nothing, aOldInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)), lItemFromDbEntry)
+      Attributes.Update(If(Not aNewInfoProfile.Attributes Is Nothing, aNewInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)), If(Not lOldInfoProfileDto.Attributes Is Nothing, lOldInfoProfileDto.Attributes.ToList(), New List(Of AttributeDTO)), lItemFromDbEntry)
       aItemFromDb.WHAT = What.RNDVWFTPIP_UPDATED.ToString()
       lShortDescriptions.Clear()
       ' The audit text uses the old item's short description.
-      lShortDescriptions.Add("IP_SHORT_DESC", aOldInfoProfile.ShortDescription)
+      lShortDescriptions.Add("IP_SHORT_DESC", lOldInfoProfileDto.ShortDescription)
       aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Session, Nothing, lShortDescriptions)
     End Sub
     Private Function GetSequenceNumber(aParentId As Decimal?, aParentVersion As Decimal?) As Decimal
