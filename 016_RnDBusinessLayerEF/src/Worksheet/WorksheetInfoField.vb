@@ -96,7 +96,7 @@ Namespace Worksheet
         ''' <summary>
         ''' A field is rejected only when its comment is blank, its stored value is non-empty, the
         ''' stored value differs from the new one, and the stored COMMENT_REQUIRED equals
-        ''' NullableBool.FALSE. An empty stored value never needs a comment. The first match throws,
+        ''' NullableBool.TRUE. An empty stored value never needs a comment. The first match throws,
         ''' so only one field is named per call.
         ''' </summary>
         Friend Overloads Overrides Sub CheckCommentRequired(aInfoFields As List(Of InfoFieldFullDTO), aWorkSheetId As Decimal?)
@@ -110,7 +110,7 @@ Namespace Worksheet
                                                                                                x.ICNODE = mIi.InfoCardNodeNumber.Value AndAlso
                                                                                                x.II = mIi.ID.Value AndAlso
                                                                                                x.IINODE = mIi.InfoFieldNodeNumber.Value)
-                                    Where lWsIi.COMMENT_REQUIRED = NullableBool.FALSE AndAlso
+                                    Where lWsIi.COMMENT_REQUIRED = NullableBool.TRUE AndAlso
                                           Not String.IsNullOrWhiteSpace(lWsIi.IIVALUE) AndAlso
                                           lWsIi.IIVALUE <> mIi.InfoFieldValue
                                     Select mIi)
@@ -160,7 +160,7 @@ Namespace Worksheet
                 Throw New BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
             End If
 
-            Dim lLifecycleActiveVersion As Decimal = (VersionValidator.GetActiveVersion(Of RndvLc)(aInfoFieldDefinition.SC_LC.Value, -1D))
+            Dim lLifecycleActiveVersion As Decimal = (VersionValidator.GetActiveVersion(Of RndvLc)(CDec(lNewObject.LC), -1D))
 
             lNewObject.LC_VERSION = lLifecycleActiveVersion
             lNewObject.WHAT = What.WRKSH_INF.GetDescription()
