@@ -341,7 +341,7 @@ Namespace WorksheetType
         ''' A Nothing worksheet type is skipped.
         ''' </summary>
         Private Sub TryPopulateAttributes(aWorksheetType As WorksheetTypeFullDTO)
-            If aWorksheetType IsNot Nothing Then
+            If aWorksheetType IsNot Nothing AndAlso aWorksheetType.InfoProfiles IsNot Nothing Then
                 For Each lInfoProfile In aWorksheetType.InfoProfiles
                     If lInfoProfile.Attributes IsNot Nothing AndAlso Not lInfoProfile.Attributes.Any Then
                         lInfoProfile.Attributes = WorksheetTypeInfoProfileAttributes.GetHeaders(lInfoProfile.WT, lInfoProfile.Version, lInfoProfile.IP, lInfoProfile.IP_Version, lInfoProfile.Sequence)
