@@ -35,6 +35,9 @@ Namespace WorksheetType
         <Log()>
         Friend Overloads Function GetHeaders(aWorksheetTypeId As Decimal?, aWorksheetTypeVersion As Decimal?) As IQueryable(Of AttributeDTO) Implements IWorksheetTypeAttributes.GetHeaders
             Dim lRndvWt As RndvWt = Session.Context.RndvWt.FindFast(Session.Context, aWorksheetTypeId, aWorksheetTypeVersion)
+            If lRndvWt Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("WorksheetTypeNotFound"))
+            End If
             Dim lAttributes As New List(Of AttributeDTO)
 
             ' Attributes are returned in AUSEQ order, which is the order GetSequenceNumber
