@@ -131,7 +131,7 @@ Friend Class WorksheetTypeInfoProfileAttributes
         End If
 
         ' The audit names the profile by its short description under the key IP_SHORT_DESC.
-        lValues.Add("IP_SHORT_DESC", lIPHeader.ShortDescription)
+        lValues.Add("IP_SHORT_DESC", If(IsNothing(lIPHeader), Nothing, lIPHeader.ShortDescription))
 
         Return lValues
 
