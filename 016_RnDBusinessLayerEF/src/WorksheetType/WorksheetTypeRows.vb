@@ -55,9 +55,9 @@ Namespace WorksheetType
           If Not IsNothing(lItem.ST) Then
 
             Dim lSt As RndvSt
-            ' An ST_VERSION of -1, which AddRow stores for R-rows, means the row follows the
-            ' active or default ST version.
-            If lItem.ST_VERSION = -1 Then
+            ' An ST_VERSION of -1, which AddRow stores for R-rows, or none, which it stores for
+            ' C-rows that also name an ST, means the row follows the active or default ST version.
+            If lItem.ST_VERSION Is Nothing OrElse lItem.ST_VERSION = -1 Then
               Dim lVersion = VersionValidator.TryGetActiveOrDefaultVersion(Of RndvSt)(lItem.ST, -1, True).Version
               lSt = Session.Context.RndvSt.FindFast(Session.Context, lItem.ST, lVersion)
             Else
