@@ -28,6 +28,9 @@ Namespace Workspace
         ''' <remarks></remarks>
         Friend Overloads Function GetHeaders(aWorkspaceId As Decimal?) As IQueryable(Of AttributeDTO) Implements BusinessLayer.Interfaces.Workspace.IWorkspaceAttributes.GetHeaders
             Dim lWorkspace = Session.Context.RndvWp.FindFast(Session.Context, aWorkspaceId)
+            If IsNothing(lWorkspace) Then
+                Throw New BusinessException(GetTranslatedException("NoWorkspace"))
+            End If
             Dim lAttributesHeadersList = New List(Of AttributeDTO)()
             For Each wpAu As RndvWpAu In lWorkspace.RndvWpAu
                 Dim attribute = New NavigableRndvWpAu(Session, wpAu, True).RndvAu
