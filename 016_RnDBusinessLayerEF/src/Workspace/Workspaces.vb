@@ -834,7 +834,7 @@ Public Class Workspaces
             Dim lObj As IAssignableToWorkspace = Session.Context.GetWorkspaceAssignableItem(Of IAssignableToWorkspace)(lWpContent.OBJECT_TYPE, lWpContent.UNIQUE_ID)
 
             If lObj Is Nothing Then
-                Return False
+                Continue For
             End If
 
             ' Matches on either DESCRIPTION or SHORT_DESC of any item in the workspace.
