@@ -39,7 +39,7 @@ Partial Public Class DeepCopy
         target.AllowUpfrontUnit = source.AllowUpfrontUnit
         target.AllowOverdue = source.AllowOverdue
         target.AllowOverDueUnit = source.AllowOverDueUnit
-        Return newTemp
+        Return target
     End Function
 
 End Class
