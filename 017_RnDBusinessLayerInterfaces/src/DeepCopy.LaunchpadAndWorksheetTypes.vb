@@ -79,7 +79,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
 
-        Return result
+        Return target
     End Function
 
 #End Region
