@@ -20,7 +20,7 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         ' When either record is missing, no field of target is written.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New CategoryDTO
+        Dim _result As CategoryDTO = target
         ' Values are written onto target in place, so every other holder of a reference to target
         ' sees the change.
         target.Category = source.Category
@@ -54,7 +54,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New TranslationDTO
+        Dim _result As TranslationDTO = target
         target.LanguageId = source.LanguageId
         target.LocalizedProperties = source.LocalizedProperties
         Return _result
@@ -140,7 +140,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New BillOfMaterialItemFullSubstitutionDTO
+        Dim _result As BillOfMaterialItemFullSubstitutionDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -288,7 +288,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New BillOfMaterialItemFullDTO
+        Dim _result As BillOfMaterialItemFullDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -418,7 +418,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New BillOfMaterialItem
+        Dim _result As BillOfMaterialItem = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -544,7 +544,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New BillOfMaterialItemHeaderDTO
+        Dim _result As BillOfMaterialItemHeaderDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -650,7 +650,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New StatusTransitionDTO
+        Dim _result As StatusTransitionDTO = target
         ' LifeCycleID and LifeCycleVersion are copied as a pair, so the target points at the
         ' source's lifecycle version.
         target.LifeCycleID = source.LifeCycleID
@@ -712,7 +712,7 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As New TransitionActionDTO
+        Dim _result As TransitionActionDTO = target
         target.Sequence = source.Sequence
         target.Action = source.Action
         Return _result
