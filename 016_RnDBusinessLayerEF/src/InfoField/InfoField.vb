@@ -91,8 +91,9 @@ Namespace InfoField
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aTargetCf, GetType(IInfoFieldValidationFunction(Of IInfoCard)).Name)
 					Log.Error(lMessage, ex)
 					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aTargetCf, GetType(IInfoFieldValidationFunction(Of IInfoCard)).Name))
+				Finally
+					Session.SaveChangesDisabled = False
 				End Try
-				Session.SaveChangesDisabled = False
 
 				Dim lDtoResult As InfoFieldValidationResult = New InfoFieldValidationResult
 				' If the function returned no result, an empty result object is still returned.
@@ -269,9 +270,9 @@ Namespace InfoField
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IParameterProfileGridValidationFunction).Name)
 					Log.Error(lMessage, ex)
 					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IParameterProfileGridValidationFunction).Name))
+				Finally
+					Session.SaveChangesDisabled = False
 				End Try
-
-				Session.SaveChangesDisabled = False
 
 				Return lResult
 			End If
@@ -430,9 +431,9 @@ Namespace InfoField
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IComponentListValidationFunction).Name)
 					Log.Error(lMessage, ex)
 					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IComponentListValidationFunction).Name))
+				Finally
+					Session.SaveChangesDisabled = False
 				End Try
-
-				Session.SaveChangesDisabled = False
 
 				Return lResult
 			End If
@@ -603,9 +604,9 @@ Namespace InfoField
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name)
 					Log.Error(lMessage, ex)
 					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
+				Finally
+					Session.SaveChangesDisabled = False
 				End Try
-
-				Session.SaveChangesDisabled = False
 
 				Return lResult
 			End If
@@ -708,9 +709,9 @@ Namespace InfoField
 					Dim lMessage = String.Format("Custom function invocation '{0}' of type '{1}' failed!", aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name)
 					Log.Error(lMessage, ex)
 					Throw New Global.RnD.Common.Exceptions.BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), aValidationFunction.ShortDescription, GetType(IBillOfMaterialValidationFunction).Name))
+				Finally
+					Session.SaveChangesDisabled = False
 				End Try
-
-				Session.SaveChangesDisabled = False
 
 				Return lResult
 			End If
