@@ -1,4 +1,5 @@
 Imports RnD.BusinessLayer.EF.Calculation
+Imports RnD.BusinessLayer.EF.ExtensionMethods
 Imports RnD.BusinessLayer.EF.MethodDefinition
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
@@ -28,6 +29,15 @@ Public Class Part016CalculationTests
             New MethodCellHeaderDTO With {.CellId = 2, .Cell = "Volume", .CalculationFormula = "Mass * Sheet['Rate']", .CellType = CellType.CalculatedField},
             New MethodCellHeaderDTO With {.CellId = 3, .Cell = "Sheet", .CellType = CellType.SpreadSheet, .SpreadSheet = lSpreadSheet}}}
         Assert.Equal(7.5D, New MethodSheetEvaluator(Nothing).EvaluateCalculations(lMethod, 2).ValueF)
+    End Sub
+
+    ''' <summary>Two dates on their months' last days are whole months apart, also where the later month is the shorter one.</summary>
+    <Theory>
+    <InlineData(2020, 1, 31, 2020, 2, 29, 1.0)>
+    <InlineData(2020, 1, 31, 2020, 3, 31, 2.0)>
+    <InlineData(2020, 3, 31, 2020, 4, 30, 1.0)>
+    Public Sub MonthsBetween_MonthEnds_CountsWholeMonths(aYear1 As Integer, aMonth1 As Integer, aDay1 As Integer, aYear2 As Integer, aMonth2 As Integer, aDay2 As Integer, aExpected As Double)
+        Assert.Equal(aExpected, New Date(aYear2, aMonth2, aDay2).MonthsBetween(New Date(aYear1, aMonth1, aDay1)))
     End Sub
 
     Private Shared Function SheetWithA1(aName As String, aValue As String) As WorkSheetDTO
