@@ -70,15 +70,10 @@ Namespace MethodDefinition
         Private Sub Save(ByVal aNewEquipmentTypes As IEnumerable(Of EquipmentTypeLinkDTO), ByVal aOldEquipmentTypes As List(Of EquipmentTypeLinkDTO), ByVal aMethodId As Decimal?, aMethodVersion As Decimal?, ByVal aCellId As Decimal?)
             For Each lNewEquipmentTypeDTO As EquipmentTypeLinkDTO In aNewEquipmentTypes
                 Dim lOldEquipmentTypeDTO As EquipmentTypeLinkDTO = aOldEquipmentTypes.FirstOrDefault(Function(x)
-                                                                                                         ' All six fields must be equal for a match. Equals
-                                                                                                         ' is called on the old entry's values, so its
-                                                                                                         ' ShortDescription must not be Nothing.
-                                                                                                         Return x.ParentId.Equals(lNewEquipmentTypeDTO.ParentId) AndAlso
-                                                                                                         x.ParentVersion.Equals(lNewEquipmentTypeDTO.ParentVersion) AndAlso
-                                                                                                         x.ShortDescription.Equals(lNewEquipmentTypeDTO.ShortDescription) AndAlso
-                                                                                                         x.Sequence.Equals(lNewEquipmentTypeDTO.Sequence) AndAlso
-                                                                                                         x.EQ_TP.Equals(lNewEquipmentTypeDTO.EQ_TP) AndAlso
-                                                                                                         x.SecondaryId.Equals(lNewEquipmentTypeDTO.SecondaryId)
+                                                                                                         ' Matched by sequence and type, the same fields that
+                                                                                                         ' find the stored row here and in Remove.
+                                                                                                         Return x.Sequence.Equals(lNewEquipmentTypeDTO.Sequence) AndAlso
+                                                                                                         x.EQ_TP.Equals(lNewEquipmentTypeDTO.EQ_TP)
                                                                                                      End Function)
 
                 ' The row is looked up by the DTO's own sequence and type. If none exists, a new
@@ -92,8 +87,7 @@ Namespace MethodDefinition
 
                 If lOldEquipmentTypeDTO IsNot Nothing Then
                     ' Matched entries are taken out of the caller's old list, so whatever is left
-                    ' afterwards is deleted below. An entry that differs in any compared field is
-                    ' not matched here, so it stays in the old list and is deleted.
+                    ' afterwards is deleted below.
                     aOldEquipmentTypes.Remove(lOldEquipmentTypeDTO)
                 End If
                 AddOrUpdate(lNewEquipmentTypeDTO, lOldEquipmentTypeDTO, lItemFromDb, aMethodId, aMethodVersion, aCellId)
