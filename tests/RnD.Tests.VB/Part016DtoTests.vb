@@ -27,4 +27,31 @@ Public Class Part016DtoTests
         Assert.Equal("MONTH", lTarget.SHELF_LIFE_UNIT)
     End Sub
 
+    <Fact>
+    Public Sub ColumnsThatCompareEqualHashAlikeWhenOneNameIsNothing()
+        Dim lComparer As New RnD.BusinessLayer.EF.Layout.PropertyMetadataDTOEqualityComparer
+        Dim lNoName As New PropertyMetadataDTO With {.Name = Nothing, .ColumnId = "SC", .ColumnType = "SC_VTP"}
+        Dim lEmptyName As New PropertyMetadataDTO With {.Name = "", .ColumnId = "SC", .ColumnType = "SC_VTP"}
+        Assert.True(lComparer.Equals(lNoName, lEmptyName))
+        Assert.Equal(lComparer.GetHashCode(lNoName), lComparer.GetHashCode(lEmptyName))
+        Assert.Single({lNoName, lEmptyName}.Distinct(lComparer))
+    End Sub
+
+    Public Shared Sub DoNothing()
+    End Sub
+
+    Public Shared Function Twice(aValue As Integer) As Integer
+        Return aValue * 2
+    End Function
+
+    <Fact>
+    Public Sub MethodMetaDataTellsSubsFromFunctions()
+        Dim lSub As New RnD.BusinessLayer.EF.MetaData.MethodMetaData(GetType(Part016DtoTests).GetMethod("DoNothing"))
+        Dim lFunction As New RnD.BusinessLayer.EF.MetaData.MethodMetaData(GetType(Part016DtoTests).GetMethod("Twice"))
+        Assert.False(lSub.IsFunction)
+        Assert.Null(lSub.CallMe(Nothing, New Object() {}))
+        Assert.True(lFunction.IsFunction)
+        Assert.Equal(42, lFunction.CallMe(Nothing, New Object() {21}))
+    End Sub
+
 End Class
