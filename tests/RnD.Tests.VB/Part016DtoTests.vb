@@ -54,4 +54,24 @@ Public Class Part016DtoTests
         Assert.Equal(42, lFunction.CallMe(Nothing, New Object() {21}))
     End Sub
 
+    <Fact>
+    Public Sub APivotHeaderListsAnAttributesValuesWithoutALeadingSeparator()
+        Dim lRequest As New RequestFullDTO With {.Attributes = New List(Of AttributeDTO) From {
+            New AttributeDTO With {.ID = 7D, .Value = "A", .Format = "F1"},
+            New AttributeDTO With {.ID = 7D, .Value = "B", .Format = "F2"}}}
+        Dim lLayout As New List(Of Tuple(Of String, String, String)) From {Tuple.Create("AU_VTP", "7", "Batch")}
+        Dim lSource = GetType(RnD.BusinessLayer.EF.PivotTable.Helpers.PivotTableHelper).GetNestedType("PivotTableHeaderSource", Reflection.BindingFlags.NonPublic)
+        Dim lRows = DirectCast(lSource.GetMethod("GetLayoutResult").Invoke(Nothing, New Object() {lRequest, lLayout}), List(Of RnD.BusinessLayer.Interfaces.Model.RnDSuiteGrid.RndSuitePivotTableHeaderCellRowsDTO))
+        Assert.Equal("A, B", lRows.Single().DisplayedValue)
+        Assert.Equal("F1,F2", lRows.Single().FormatValue)
+    End Sub
+
+    <Fact>
+    Public Sub AQuotedSqlLiteralBecomesAParameterHoldingItsText()
+        Dim lParse = GetType(RnD.BusinessLayer.EF.QueryObject.SqlQueryMethods).GetMethod("ParseSQL", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim lResult = DirectCast(lParse.Invoke(Nothing, New Object() {"SELECT NAME FROM CUSTOMERS WHERE NAME = 'O''Brien'", Nothing}), Tuple(Of String, List(Of Data.SqlClient.SqlParameter)))
+        Assert.Equal("SELECT NAME FROM CUSTOMERS WHERE NAME = @p0", lResult.Item1)
+        Assert.Equal("O'Brien", lResult.Item2.Single().Value)
+    End Sub
+
 End Class
