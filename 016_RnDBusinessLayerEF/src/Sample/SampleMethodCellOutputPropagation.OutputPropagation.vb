@@ -181,9 +181,12 @@ Namespace Sample
             ' Attached only around the save, so the handler receives just the newly created
             ' parameter.
             AddHandler Parameter.StubSaved, AddressOf lValueListHandler.Handler
-            Dim lPrVers = InternalSearchPrVersion(lMethodCellOutputStub)
-            InitandSaveParameter(lMethodCellOutputStub, lPrVers, True)
-            RemoveHandler Parameter.StubSaved, AddressOf lValueListHandler.Handler
+            Try
+              Dim lPrVers = InternalSearchPrVersion(lMethodCellOutputStub)
+              InitandSaveParameter(lMethodCellOutputStub, lPrVers, True)
+            Finally
+              RemoveHandler Parameter.StubSaved, AddressOf lValueListHandler.Handler
+            End Try
           End If
 
           ' Reset to "0" whether or not a parameter was created.
