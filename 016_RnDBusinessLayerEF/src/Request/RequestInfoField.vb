@@ -322,7 +322,7 @@ Public Class RequestInfoField
                 {DocumentsWhatType.DocumentsRemoved, What.DeletedDocumentFromInfoField}
             }
 
-        AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders,
+        AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)),
                                                  lNewInfoField, lReplacer, lParameters)
 
     End Sub

@@ -125,7 +125,7 @@ Namespace Scheduler
                     {DocumentsWhatType.DocumentsUpdated, What.InfoFieldDocumentsConfig},
                     {DocumentsWhatType.DocumentsRemoved, What.InfoFieldDcConfig}
                 }
-            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoField, lWhatConverter, lAdditionalConfigObjectDescKeyValues)
+            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)), lInfoField, lWhatConverter, lAdditionalConfigObjectDescKeyValues)
         End Sub
 
         Function GetSchedulerEventInfoFields(ByVal aEventId As Decimal) As List(Of InfoFieldForSchedulerEventsDTO) Implements ISchedulerEventInfoField.GetSchedulerEventInfoFields

@@ -136,7 +136,7 @@ Namespace Workflow
             lEventMessages.Add(DocumentsWhatType.DocumentsRemoved, RnD.Common.Enums.What.DOCUMENT_ASSIGNED_TO_SPEC_INFOFIELD_DELETED)
             ' Old and new header lists are compared, and each created, relabelled or removed
             ' document is logged with the matching event.
-            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoField, lEventMessages, lParameters)
+            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)), lInfoField, lEventMessages, lParameters)
         End Sub
 #End Region
 

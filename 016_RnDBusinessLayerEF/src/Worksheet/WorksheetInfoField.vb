@@ -404,7 +404,7 @@ Namespace Worksheet
 
             ' Document headers are compared new against old to decide what is assigned, updated or
             ' removed. The info card's short description is passed as an extra column.
-            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lInfoField, lDocumentWhatTypes, lCustomColumns)
+            AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)), lInfoField, lDocumentWhatTypes, lCustomColumns)
         End Sub
 
     End Class
