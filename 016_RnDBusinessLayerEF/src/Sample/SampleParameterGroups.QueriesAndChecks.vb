@@ -61,10 +61,9 @@ Namespace Sample
                         .Select(CustomMapper.RndvScPg_FullDtoCompiled) _
                         .ToList()
 
-            ' Also picks up groups the context is tracking, such as ones added in this session and
-            ' not yet saved. They are appended after the database rows, so they are not in PGNODE
-            ' order.
-            lFullParameterGroupList.AddRange(Me.Session.Context.ChangeTracker.Entries(Of RndvScPg).Where(Function(x) x.Entity.SC = aSampleID).Select(Function(x) CustomMapper.RndvScPg_FullDtoCompiled.Invoke(x.Entity)))
+            ' Also picks up groups added in this session and not yet saved. They are appended
+            ' after the database rows, so they are not in PGNODE order.
+            lFullParameterGroupList.AddRange(Me.Session.Context.ChangeTracker.Entries(Of RndvScPg).Where(Function(x) x.State = EntityState.Added AndAlso x.Entity.SC = aSampleID).Select(Function(x) CustomMapper.RndvScPg_FullDtoCompiled.Invoke(x.Entity)))
 
 
             '/ load all user names and check Reanalysis rights
