@@ -183,7 +183,7 @@ Public Class TaskDefinitionDetails : Inherits Base.BusinessObject
                 Dim lUserPrefferedCultureInfo = New Globalization.CultureInfo(Session.UserAppLanguagePref)
                 ' The resource key is the upper-cased COL_ID, read in the user's preferred
                 ' language.
-                lColTypeDescription = GetResource("AuditProperties").GetString(aDbItem.COL_ID.ToUpper, lUserPrefferedCultureInfo)
+                lColTypeDescription = If(GetResource("AuditProperties").GetString(aDbItem.COL_ID.ToUpper, lUserPrefferedCultureInfo), aDbItem.COL_ID)
             Catch ex As Exception
                 ' When the lookup fails, the raw COL_ID is used so the audit text still names
                 ' the column.

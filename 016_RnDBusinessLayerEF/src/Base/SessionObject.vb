@@ -84,7 +84,7 @@ Namespace Base
                 ' Throws for an unknown culture name or a Nothing preference; the Catch below
                 ' handles this.
                 Dim userCulture As New CultureInfo(userLanguage)
-                translatedMessage = GetResource("BusinessExceptions").GetString(message, userCulture)
+                translatedMessage = If(GetResource("BusinessExceptions").GetString(message, userCulture), message)
             Catch ex As Exception
                 ' Any failure returns the untranslated key, so error reporting itself never throws
                 ' here.

@@ -15,12 +15,12 @@ Namespace Task
         End Sub
 
         ''' <summary>
-        ''' Uses the property name itself as the resource key, with no prefix. If the lookup throws,
-        ''' the untranslated name is returned.
+        ''' Uses the property name itself as the resource key, with no prefix. If the key is missing or
+        ''' the lookup throws, the untranslated name is returned.
         ''' </summary>
         Public Function Map(aPropertyName As String) As String Implements ITaskKeyPropertyDisplayValueMapper.Map
             Try
-                Return Me.mResource.GetString(aPropertyName, Me.mCultureInfo)
+                Return If(Me.mResource.GetString(aPropertyName, Me.mCultureInfo), aPropertyName)
             Catch ex As Exception
                 Return aPropertyName
             End Try
