@@ -164,7 +164,7 @@ Namespace Plate
             If Not aInfoFieldDefinition.LC.HasValue OrElse Not aInfoFieldDefinition.LC_VERSION.HasValue Then
                 Throw New BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
             End If
-            Dim lLifeCycleVersion = VersionValidator.GetActiveVersion(Of RndvLc)(aInfoFieldDefinition.SC_LC.Value, -1D)
+            Dim lLifeCycleVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lInfoField.LC.Value, -1D)
             lInfoField.LC_VERSION = lLifeCycleVersion
             lInfoField.WHAT = What.EventRnDIiCreated.GetDescription()
 
