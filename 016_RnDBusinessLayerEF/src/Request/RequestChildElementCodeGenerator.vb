@@ -28,7 +28,7 @@ Namespace Request
 
             ' The header DTOs are mapped to full DTOs so the mask sees both parent and child
             ' fields. On success the resolved code is returned as is.
-            If TryGetCodeMask(Of IRequest, ISample)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aChildContext), lCodeMask, Nothing) Then
+            If TryGetCodeMask(Of IRequest, ISample)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aChildContext), lCodeMask, aReferenceDate) Then
                 Return lCodeMask
             Else
                 ' Parent-only resolution is tried next, and only then the description-based
@@ -52,14 +52,14 @@ Namespace Request
 
         Public Function TryGenerate_CodeMaskRequestSampleChild(ByVal aParentContext As RequestHeaderDTO, aRndvRt As RequestTemplateRecord, ByVal aOriginalSampleType As SampleTypeRecord, ByVal aChildContext As SampleHeaderDTO, Optional ByVal aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
             Dim codeMask As String = If(String.IsNullOrWhiteSpace(aRndvRt.SC_UC), aOriginalSampleType.SC_UC, aRndvRt.SC_UC)
-            Dim lCodeMaskDetails As CodeMaskDetails = TryGetCodeMask_child(Of IRequest, ISample)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aChildContext), Nothing)
+            Dim lCodeMaskDetails As CodeMaskDetails = TryGetCodeMask_child(Of IRequest, ISample)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of SampleHeaderDTO, SampleFullDTO)(aChildContext), aReferenceDate)
 
             Return lCodeMaskDetails
         End Function
 
         Public Function TryGenerate_CodeMaskRequest_BaseCodeMask(ByVal aParentContext As RequestHeaderDTO, aRndvRt As RequestTemplateRecord, ByVal aOriginalSampleType As SampleTypeRecord, ByVal aChildContext As SampleHeaderDTO, Optional ByVal aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
             Dim codeMask As String = If(String.IsNullOrWhiteSpace(aRndvRt.SC_UC), aOriginalSampleType.SC_UC, aRndvRt.SC_UC)
-            Dim lCodeMaskDetails As CodeMaskDetails = TryGet_BaseCodeMask(Of IRequest)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Nothing)
+            Dim lCodeMaskDetails As CodeMaskDetails = TryGet_BaseCodeMask(Of IRequest)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), aReferenceDate)
 
             Return lCodeMaskDetails
         End Function
@@ -67,7 +67,7 @@ Namespace Request
 
         Public Function TryGenerate_CodeMaskRequest_BaseCustomCodeMask(ByVal aParentContext As RequestHeaderDTO, aRndvRt As RequestTemplateRecord, ByVal aOriginalSampleType As SampleTypeRecord, ByVal aChildContext As SampleHeaderDTO, Optional ByVal aReferenceDate As DateTimeOffset? = Nothing) As CodeMaskDetails
             Dim codeMask As String = If(String.IsNullOrWhiteSpace(aRndvRt.SC_UC), aOriginalSampleType.SC_UC, aRndvRt.SC_UC)
-            Dim lCodeMaskDetails As CodeMaskDetails = TryGet_BaseCustomCodeMask(Of IRequest)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Nothing)
+            Dim lCodeMaskDetails As CodeMaskDetails = TryGet_BaseCustomCodeMask(Of IRequest)(codeMask, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), aReferenceDate)
 
             Return lCodeMaskDetails
         End Function
@@ -79,7 +79,7 @@ Namespace Request
 
             ' Here the custom function string itself is the mask. When it is left at its default
             ' "", resolution falls through to the default mask.
-            If TryGetCodeMask(Of IRequest, IRequest)(aCustomFunction, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aChildContext), lCodeMask, Nothing) Then
+            If TryGetCodeMask(Of IRequest, IRequest)(aCustomFunction, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aChildContext), lCodeMask, aReferenceDate) Then
                 Return lCodeMask
             Else
                 Return DefaultGeneration(aCustomFunction, aParentContext, lCodeMask, aReferenceDate)
@@ -89,7 +89,7 @@ Namespace Request
         Private Function DefaultGeneration(ByVal aCustomFunction As String, ByVal aParentContext As RequestHeaderDTO, ByVal lCodeMask As String, Optional ByVal aReferenceDate As DateTimeOffset? = Nothing) As String
             ' This tries the same mask again with only the parent request as context, before
             ' giving up on it.
-            If TryGetCodeMask(Of IRequest)(aCustomFunction, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), lCodeMask, Nothing) Then
+            If TryGetCodeMask(Of IRequest)(aCustomFunction, Mapper.Map(Of RequestHeaderDTO, RequestFullDTO)(aParentContext), lCodeMask, aReferenceDate) Then
                 Return lCodeMask
             End If
 
