@@ -344,7 +344,9 @@ Public Class RequestTemplateInfoProfiles
 
     Attributes.Update(If(aNewInfoProfile.Attributes IsNot Nothing, aNewInfoProfile.Attributes.ToList, New List(Of AttributeDTO)),
                       If(lOldInfoProfile.Attributes IsNot Nothing, lOldInfoProfile.Attributes.ToList, New List(Of AttributeDTO)), fRndvRtIp)
-    aItemFromDb.WHAT = What.U.ToString
+    ' After a sequence change the audit goes to the re-added row, not to the removed one.
+    Dim fAuditItem As RnD.Model.EF.RndvRtIp = If(fRndvRtIp IsNot Nothing, fRndvRtIp, aItemFromDb)
+    fAuditItem.WHAT = What.U.ToString
     Dim fRndvIp = New NavigableRndvRtIp(Session, aItemFromDb, True).RndvIp
     If fRndvIp Is Nothing Then
       fRndvIp = Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = aItemFromDb.IP)
@@ -353,7 +355,7 @@ Public Class RequestTemplateInfoProfiles
     Dim fAdditionalDataString As New Dictionary(Of String, Object)
     fAdditionalDataString.Add("IP_SHORT_DESC", fDescription)
 
-    aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Session, Nothing, fAdditionalDataString)
+    fAuditItem.SetAuditWhatDescription(fAuditItem.WHAT, Session, Nothing, fAdditionalDataString)
 
   End Sub
 
