@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports RnD.BusinessLayer.EF.Common
+Imports RnD.BusinessLayer.EF.Sample
 Imports RnD.BusinessLayer.Interfaces.Common
+Imports RnD.BusinessLayer.Interfaces.Model
+Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
 Imports Xunit
 
 Public Class Part016FormattingTests
@@ -24,6 +27,16 @@ Public Class Part016FormattingTests
     <Fact>
     Public Sub GetCellReference_OfALowerCaseCell_IsAnInvalidReference()
         Assert.Throws(Of InvalidSpreadSheetCellReference)(Function() New SpreadSheetUtilities().GetCellReference("Sheet1!b5"))
+    End Sub
+
+    ''' <summary>A range given from its right end to its left end writes its cells from the left column (B, index 1) on.</summary>
+    <Fact>
+    Public Sub SetCells_OfARangeGivenRightToLeft_WritesFromTheLeftColumn()
+        Dim lCells As New List(Of SheetCellDTO) From {New SheetCellDTO(), New SheetCellDTO(), New SheetCellDTO()}
+        Dim lField As New InfoFieldDTO With {.SpreadSheet = New SpreadSheetDTO With {.Sheets = New List(Of WorkSheetDTO) From {New WorkSheetDTO With {.Name = "Sheet1", .Rows = New List(Of SheetRowDTO)}}}}
+        Dim lInfoFields As New SampleSpreadSheetInfoField(Nothing)
+        lInfoFields.SetCells(lField, "D1:B1", New List(Of List(Of SheetCellDTO)) From {lCells})
+        Assert.Equal(New Decimal() {1D, 2D, 3D}, lCells.Select(Function(aCell) aCell.ID).ToArray())
     End Sub
 
 End Class
