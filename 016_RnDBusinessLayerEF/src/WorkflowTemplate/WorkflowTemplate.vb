@@ -380,8 +380,7 @@ Namespace WorkflowTemplate
         End Function
 
         Private Sub TryPopulateAttributes(aWorkflowTemplate As WorkflowTemplateFullDTO)
-            If aWorkflowTemplate IsNot Nothing Then
-                ' InfoProfiles must not be Nothing, because For Each over Nothing throws.
+            If aWorkflowTemplate IsNot Nothing AndAlso aWorkflowTemplate.InfoProfiles IsNot Nothing Then
                 For Each lInfoProfile In aWorkflowTemplate.InfoProfiles
                     If lInfoProfile.Attributes IsNot Nothing AndAlso Not lInfoProfile.Attributes.Any() Then
                         lInfoProfile.Attributes = WorkflowTemplateInfoProfileAttributes.GetHeaders(lInfoProfile.WF_TP, lInfoProfile.Version, lInfoProfile.IP, lInfoProfile.IP_Version, lInfoProfile.Sequence)
