@@ -156,7 +156,7 @@ Namespace PlateType
         Private Sub Save(ByVal aNewInfoProfiles As IEnumerable(Of PlateTypeInfoProfileFullDTO), ByVal aOldInfoProfiles As ICollection(Of PlateTypeInfoProfileFullDTO), ByVal aParentId As Decimal?, ByVal aParentVersion As Decimal?)
             For Each lNewInfoProfile In aNewInfoProfiles
                 'if the use_current_version is true, force the current version (-1)
-                If lNewInfoProfile.UseCurrentVersion AndAlso lNewInfoProfile.IP_Version <> -1 Then lNewInfoProfile.IP_Version = -1
+                If lNewInfoProfile.UseCurrentVersion AndAlso (lNewInfoProfile.IP_Version Is Nothing OrElse lNewInfoProfile.IP_Version <> -1) Then lNewInfoProfile.IP_Version = -1
                 ' A new item matches an old one only when plate type, version, IP and sequence are
                 ' all equal. Each match is removed from aOldInfoProfiles, which is the caller's
                 ' list. Whatever remains after this loop is treated as deleted, so an entry whose

@@ -168,7 +168,7 @@ Public Class RequestTemplateInfoProfiles
 
       ' Keeps IP_Version at -1 whenever UseCurrentVersion is set, whatever version the DTO
       ' carried.
-      If fNewInfoProfile.UseCurrentVersion AndAlso fNewInfoProfile.IP_Version <> -1 Then
+      If fNewInfoProfile.UseCurrentVersion AndAlso (fNewInfoProfile.IP_Version Is Nothing OrElse fNewInfoProfile.IP_Version <> -1) Then
         fNewInfoProfile.IP_Version = -1
       End If
       Dim fOldInfoProfile As RequestTemplateInfoProfileFullDTO = aOldInfoProfiles.FirstOrDefault(Function(aX) aX.RT.Equals(fNewInfoProfile.RT) AndAlso aX.Version.Equals(fNewInfoProfile.Version) AndAlso

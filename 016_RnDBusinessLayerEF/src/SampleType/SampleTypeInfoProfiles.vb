@@ -186,7 +186,7 @@ Namespace SampleType
 
                 ' The UseCurrentVersion flag wins over any stored version number, so ticking it
                 ' always stores -1.
-                If lNewInfoProfile.UseCurrentVersion AndAlso lNewInfoProfile.IP_Version <> -1 Then
+                If lNewInfoProfile.UseCurrentVersion AndAlso (lNewInfoProfile.IP_Version Is Nothing OrElse lNewInfoProfile.IP_Version <> -1) Then
                     lNewInfoProfile.IP_Version = -1
                 End If
 

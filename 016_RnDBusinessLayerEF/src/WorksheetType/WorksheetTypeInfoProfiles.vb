@@ -206,7 +206,7 @@ Namespace WorksheetType
             For Each lNewInfoProfile In aNewInfoProfiles
                 ' The UseCurrentVersion flag is turned back into the stored -1 marker before the
                 ' entry is matched or saved.
-                If lNewInfoProfile.UseCurrentVersion AndAlso lNewInfoProfile.IP_Version IsNot Nothing AndAlso lNewInfoProfile.IP_Version <> -1 Then
+                If lNewInfoProfile.UseCurrentVersion AndAlso (lNewInfoProfile.IP_Version Is Nothing OrElse lNewInfoProfile.IP_Version <> -1) Then
                     lNewInfoProfile.IP_Version = -1
                 End If
                 Dim lOldInfoProfile As WorksheetTypeInfoProfileFullDTO = aOldInfoProfiles.FirstOrDefault(Function(aX) aX.WT.Equals(lNewInfoProfile.WT) AndAlso
