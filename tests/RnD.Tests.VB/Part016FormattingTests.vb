@@ -11,12 +11,15 @@ Public Class Part016FormattingTests
     ''' <summary>
     ''' Formats that need no lookup: a numeric value that rounds up to 10 keeps its integer digits,
     ''' fixed-length text whose width is its own length keeps a leading sign, and an integer format
-    ''' shows a value below the Integer range as '#'.
+    ''' shows a value below the Integer range as '#'. A format without a '.' keeps the default
+    ''' precision (zero shows as "0", a float gets 6 decimals).
     ''' </summary>
     <Theory>
     <InlineData(9.9999, Nothing, "N3", "10")>
     <InlineData(Nothing, "<12", "C3", "<12")>
     <InlineData(-3000000000.0, Nothing, "I5", "#####")>
+    <InlineData(0.0, Nothing, "I", "0")>
+    <InlineData(1.5, Nothing, "F", "1.500000")>
     Public Sub FormatResult_ShowsTheFormattedText(aValue As Double?, aText As String, aFormat As String, aExpected As String)
         Dim lFormatter = DirectCast(Activator.CreateInstance(GetType(ValueFormatter), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, New Object() {Nothing}, Nothing), ValueFormatter)
         Dim lValue As Decimal? = If(aValue.HasValue, CDec(aValue.Value), CType(Nothing, Decimal?))

@@ -43,6 +43,19 @@ Public Class Part017Tests
     End Sub
 
     <Fact>
+    Public Sub DeepCopyOntoATargetReturnsThatTarget()
+        Dim lTimePoint As New StudyTimePointDTO
+        Assert.Same(lTimePoint, DeepCopy.Copy(New StudyTimePointDTO With {.TimePoint = 3D}, lTimePoint))
+        Assert.Equal(3D, lTimePoint.TimePoint)
+
+        Dim lCategory As New CategoryDTO
+        Assert.Same(lCategory, DeepCopy.Copy(New CategoryDTO With {.Category = "pH"}, lCategory))
+
+        Dim lProfile As New SampleTypeParameterProfileHeaderDTO
+        Assert.Same(lProfile, DeepCopy.Copy(New SampleTypeParameterProfileHeaderDTO With {.ShortDescription = "pH"}, lProfile))
+    End Sub
+
+    <Fact>
     Public Sub SpecialCopyDetachesAndRestoresTheParentMaterial()
         Dim lParent As New FormulationMaterialDTO
         Dim lChild As New FormulationMaterialDTO With {.Parent = lParent}
