@@ -33,7 +33,7 @@ Partial Public Class DeepCopy
         target.UserProfileId = source.UserProfileId
         target.UserId = source.UserId
 
-        Return newTarget
+        Return target
     End Function
 
 
@@ -78,7 +78,7 @@ Partial Public Class DeepCopy
         target.AccessRightType = source.AccessRightType
         target.AccessRightDescription = source.AccessRightDescription
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

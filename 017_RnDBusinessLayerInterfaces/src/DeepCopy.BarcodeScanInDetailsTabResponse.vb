@@ -34,7 +34,7 @@ Partial Public Class DeepCopy
         target.MessageType = source.MessageType
         target.Refresh = source.Refresh
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

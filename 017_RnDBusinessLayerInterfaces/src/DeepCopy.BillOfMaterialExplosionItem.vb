@@ -149,7 +149,7 @@ Partial Public Class DeepCopy
         target.ComponentAlternative = source.ComponentAlternative
         target.IsAccessible = source.IsAccessible
         target.Components = source.Components
-        Return newTemp
+        Return target
     End Function
 
 End Class

@@ -24,7 +24,7 @@ Partial Public Class DeepCopy
         target.IsDevelopment = source.IsDevelopment
         target.BaseQuantity = source.BaseQuantity
         target.Unit = source.Unit
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -71,7 +71,7 @@ Partial Public Class DeepCopy
         target.InfoCard = source.InfoCard
         target.InfoField = source.InfoField
 
-        Return result
+        Return target
     End Function
     ''' <summary>
     ''' Builds a new full header from source. Several quantities appear twice, as a value and as a
@@ -168,7 +168,7 @@ Partial Public Class DeepCopy
         target.GridHeight = source.GridHeight
         target.LogHistory = source.LogHistory
         target.Format = source.Format
-        Return result
+        Return target
     End Function
     ''' <summary>
     ''' New request class from source, and a null source gives Nothing. Translations and
@@ -203,6 +203,6 @@ Partial Public Class DeepCopy
         target.UNIQUE_ID = source.UNIQUE_ID
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return result
+        Return target
     End Function
 End Class

@@ -116,7 +116,7 @@ Partial Public Class DeepCopy
     target.SqcMin = source.SqcMin
     target.SqcMax = source.SqcMax
 
-    Return res
+    Return target
   End Function
 
 End Class

@@ -135,7 +135,7 @@ Partial Public Class DeepCopy
         target.Version = source.Version
         target.ParameterNode = source.ParameterNode
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

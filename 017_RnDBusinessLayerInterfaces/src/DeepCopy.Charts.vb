@@ -93,7 +93,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">The <see cref="ChartTypeHeaderDTO" /> instance that we are copying from.</param>
     ''' <param name="target">The <see cref="ChartTypeHeaderDTO" /> instance that we are copying to.</param>
     ''' <param name="counter">Do not set manually.</param>
-    ''' <returns>A new, empty instance.</returns>
+    ''' <returns>The target instance, or Nothing when the copy is stopped or an argument is Nothing.</returns>
     Public Shared Function Copy(ByVal source As ChartTypeHeaderDTO,
                                 ByVal target As ChartTypeHeaderDTO,
                                 ParamArray ByVal counter() As Integer) As ChartTypeHeaderDTO
@@ -109,9 +109,7 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, no property is written and Nothing is returned, the
         ' same result as a stop from ShouldBreak.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' This is the instance that gets returned, and none of its properties are set. The
-        ' copied values end up only on target, so callers must keep their own reference to
-        ' target.
+        ' Not used. The copied values go onto target, and target is what gets returned.
         Dim result = New ChartTypeHeaderDTO()
 
         ' Every listed property of target is overwritten, including ID, ObjectVersion and
@@ -168,8 +166,8 @@ Partial Public Class DeepCopy
         target.Active = source.Active
         target.AllowModify = source.AllowModify
 
-        ' Returns the fresh, unpopulated instance, not target, as stated in the summary.
-        Return result
+        ' Returns target, now holding the copied values, as stated in the summary.
+        Return target
 
     End Function
 
@@ -265,7 +263,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">The <see cref="ChartFullDTO" /> instance that we are copying from.</param>
     ''' <param name="target">The <see cref="ChartFullDTO" /> instance that we are copying to.</param>
     ''' <param name="counter">Do not set manually.</param>
-    ''' <returns>A new, empty instance.</returns>
+    ''' <returns>The target instance, or Nothing when the copy is stopped or an argument is Nothing.</returns>
     Public Shared Function Copy(ByVal source As ChartFullDTO,
                                 ByVal target As ChartFullDTO,
                                 ParamArray ByVal counter() As Integer) As ChartFullDTO
@@ -345,9 +343,8 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.AccessRights = source.AccessRights
 
-        ' Returns the empty instance, not target. Callers that need the copied data should
-        ' read it from target.
-        Return result
+        ' Returns target, so callers can read the copied data from the result or from target.
+        Return target
 
     End Function
 
@@ -436,7 +433,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">The <see cref="ChartHeaderDTO" /> instance that we are copying from.</param>
     ''' <param name="target">The <see cref="ChartHeaderDTO" /> instance that we are copying to.</param>
     ''' <param name="counter">Do not set manually.</param>
-    ''' <returns>A new, empty instance.</returns>
+    ''' <returns>The target instance, or Nothing when the copy is stopped or an argument is Nothing.</returns>
     Public Shared Function Copy(ByVal source As ChartHeaderDTO,
                                 ByVal target As ChartHeaderDTO,
                                 ParamArray ByVal counter() As Integer) As ChartHeaderDTO
@@ -450,7 +447,7 @@ Partial Public Class DeepCopy
         ' Either argument being Nothing gives the same Nothing result as a stop from
         ' ShouldBreak. In both cases target is not written.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' Returned as-is with no properties set.
+        ' Not used. No properties are set on it.
         Dim result = New ChartHeaderDTO()
 
         ' Overwrites every listed property of target, identity and status fields included.
@@ -513,9 +510,8 @@ Partial Public Class DeepCopy
         target.Active = source.Active
         target.AllowModify = source.AllowModify
 
-        ' Returns the empty instance, not target. The populated object is the target the
-        ' caller passed in.
-        Return result
+        ' Returns target, the populated object the caller passed in.
+        Return target
 
     End Function
 
@@ -608,7 +604,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">The <see cref="PlateHeaderDTO" /> instance that we are copying from.</param>
     ''' <param name="target">The <see cref="PlateHeaderDTO" /> instance that we are copying to.</param>
     ''' <param name="counter">Do not set manually.</param>
-    ''' <returns>A new, empty instance.</returns>
+    ''' <returns>The target instance, or Nothing when the copy is stopped or an argument is Nothing.</returns>
     Public Shared Function Copy(ByVal source As PlateHeaderDTO,
                                 ByVal target As PlateHeaderDTO,
                                 ParamArray ByVal counter() As Integer) As PlateHeaderDTO
@@ -622,7 +618,7 @@ Partial Public Class DeepCopy
         ' A Nothing source or target returns Nothing with no writes. A Nothing result always
         ' means target is unchanged.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' No properties are set on this instance. It is only what the function returns.
+        ' No properties are set on this instance, and it is not returned.
         Dim result = New PlateHeaderDTO()
 
         ' Every listed property of target is overwritten, including ID, UNIQUE_ID, Status and
@@ -686,9 +682,8 @@ Partial Public Class DeepCopy
         target.UNIQUE_ID = source.UNIQUE_ID
         target.HasDocumentsInInfofield = source.HasDocumentsInInfofield
 
-        ' Returns the empty instance, not target. The copied plate header data is only on
-        ' target.
-        Return result
+        ' Returns target, which now holds the copied plate header data.
+        Return target
 
     End Function
 

@@ -34,7 +34,7 @@ Partial Public Class DeepCopy
         target.Sequence = source.Sequence
         target.Comment = source.Comment
 
-        Return newTarget
+        Return target
     End Function
 
 
@@ -68,7 +68,7 @@ Partial Public Class DeepCopy
         target.Sequence = source.Sequence
         target.Comment = source.Comment
 
-        Return newTarget
+        Return target
     End Function
 
 
@@ -102,7 +102,7 @@ Partial Public Class DeepCopy
         target.Sequence = source.Sequence
         target.Comment = source.Comment
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

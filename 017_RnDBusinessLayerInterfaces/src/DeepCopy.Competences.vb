@@ -65,7 +65,7 @@ Partial Public Class DeepCopy
         target.AssignedDocument = source.AssignedDocument
         target.TrainingsDetails = source.TrainingsDetails
 
-        Return newTarget
+        Return target
     End Function
 
 
@@ -121,7 +121,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.Certification = source.Certification
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

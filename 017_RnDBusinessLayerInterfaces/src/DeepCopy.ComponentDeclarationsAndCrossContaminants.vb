@@ -90,7 +90,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.LifecycleVersion = source.LifecycleVersion
         target.UNIQUE_ID = source.UNIQUE_ID
-        Return copiedObject
+        Return target
     End Function
 
 
@@ -157,7 +157,7 @@ Partial Public Class DeepCopy
         target.ComponentScrapSync = source.ComponentScrapSync
         target.ActualStatus = source.ActualStatus
         target.PlannedStatus = source.PlannedStatus
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -190,7 +190,7 @@ Partial Public Class DeepCopy
         target.LifeCycleType = source.LifeCycleType
         target.LifeCycleTypeDescription = source.LifeCycleTypeDescription
         target.UNIQUE_ID = source.UNIQUE_ID
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -228,7 +228,7 @@ Partial Public Class DeepCopy
         target.Value = source.Value
         target.Field = source.Field
         target.ValueType = source.ValueType
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -261,7 +261,7 @@ Partial Public Class DeepCopy
         target.Value_F = source.Value_F
         target.Value_S = source.Value_S
         target.LocalizedValues = source.LocalizedValues
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -294,7 +294,7 @@ Partial Public Class DeepCopy
         target.ConditionShortDescription = source.ConditionShortDescription
         target.ConditionSequence = source.ConditionSequence
         target.Value = source.Value
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -342,7 +342,7 @@ Partial Public Class DeepCopy
         target.IsDefintion = source.IsDefintion
         target.AssignmentState = source.AssignmentState
         target.Loaded = source.Loaded
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -377,7 +377,7 @@ Partial Public Class DeepCopy
         target.MergedComponents = source.MergedComponents
         target.CrossContaminants = source.CrossContaminants
         target.ComponentLevel = source.ComponentLevel
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -406,7 +406,7 @@ Partial Public Class DeepCopy
         Dim copiedObject As New CrossContaminantDTO()
         target.ShortDescription = source.ShortDescription
         target.MayContain = source.MayContain
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -437,7 +437,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.MayContain = source.MayContain
         target.ParameterDefinition = source.ParameterDefinition
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -471,7 +471,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -506,7 +506,7 @@ Partial Public Class DeepCopy
         target.Format = source.Format
         target.CalculationDate = source.CalculationDate
         target.CheckForCrossContaminants = source.CheckForCrossContaminants
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>
@@ -539,7 +539,7 @@ Partial Public Class DeepCopy
         target.ComponentLevel = source.ComponentLevel
         target.Format = source.Format
         target.CalculationDate = source.CalculationDate
-        Return copiedObject
+        Return target
     End Function
 
     Public Shared Function Copy(source As ComponentDeclarationFromBillOfMaterialParametersDTO) As ComponentDeclarationFromBillOfMaterialParametersDTO
@@ -578,7 +578,7 @@ Partial Public Class DeepCopy
         ' differently.
         target.Item = source.Item
         target.InfoCard = source.InfoCard
-        Return copiedObject
+        Return target
     End Function
 
     ''' <summary>

@@ -120,7 +120,7 @@ Partial Public Class DeepCopy
         target.AccessRights = source.AccessRights
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -218,7 +218,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.Active = source.Active
         target.AllowModify = source.AllowModify
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -348,7 +348,7 @@ Partial Public Class DeepCopy
         target.Synonyms = source.Synonyms
         target.Groups = source.Groups
         target.Functions = source.Functions
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -463,7 +463,7 @@ Partial Public Class DeepCopy
         target.EffectiveFrom = source.EffectiveFrom
         target.EffectiveTill = source.EffectiveTill
         target.LogHistory = source.LogHistory
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -527,7 +527,7 @@ Partial Public Class DeepCopy
         ' Regulations is the member that only the full synonym carries. After this line, target
         ' and source share the same instance.
         target.Regulations = source.Regulations
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -587,7 +587,7 @@ Partial Public Class DeepCopy
         target.EffectiveFrom = source.EffectiveFrom
         target.EffectiveTill = source.EffectiveTill
         target.LogHistory = source.LogHistory
-        Return result
+        Return target
     End Function
 
     ''' <summary>

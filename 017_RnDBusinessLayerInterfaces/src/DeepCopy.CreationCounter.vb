@@ -24,7 +24,7 @@ Partial Public Class DeepCopy
         target.ID = source.ID
         target.Version = source.Version
         target.Counter = source.Counter
-        Return newTemp
+        Return target
     End Function
 
 End Class

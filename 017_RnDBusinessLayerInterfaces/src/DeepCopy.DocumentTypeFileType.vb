@@ -27,7 +27,7 @@ Partial Public Class DeepCopy
         target.DocumentType = source.DocumentType
         target.FileTypeId = source.FileTypeId
         target.FileType = source.FileType
-        Return newTemp
+        Return target
     End Function
 
 End Class

@@ -179,7 +179,7 @@ Partial Public Class DeepCopy
         target.LayoutId = source.LayoutId
         target.LayoutDetails = source.LayoutDetails
         target.DocumentHeaders = source.DocumentHeaders
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -227,7 +227,7 @@ Partial Public Class DeepCopy
         ' The single-argument overload copies Document through Copy, but this one assigns it as a
         ' reference, so target shares the source's document object.
         target.Document = source.Document
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -255,7 +255,7 @@ Partial Public Class DeepCopy
         ' This overload shares FileType with source, whereas the single-argument overload gives
         ' the new record its own copy.
         target.FileType = source.FileType
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -286,7 +286,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.CodeMask = source.CodeMask
         target.DocumentTypeFileType = source.DocumentTypeFileType
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -346,7 +346,7 @@ Partial Public Class DeepCopy
         target.MethodNode = source.MethodNode
         target.MethodShortDescription = source.MethodShortDescription
         target.EquipmentDescription = source.EquipmentDescription
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -402,7 +402,7 @@ Partial Public Class DeepCopy
         target.ContextKey3Type = source.ContextKey3Type
         target.ContextKey4Type = source.ContextKey4Type
         target.ContextKey5Type = source.ContextKey5Type
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -473,7 +473,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.Active = source.Active
         target.ObjectType = source.ObjectType
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -554,7 +554,7 @@ Partial Public Class DeepCopy
         target.LifeCycleTypes = source.LifeCycleTypes
         target.LocalizableProperties = source.LocalizableProperties
         target.Translations = source.Translations
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -616,7 +616,7 @@ Partial Public Class DeepCopy
         target.UseCurrentVersion = source.UseCurrentVersion
         target.ImageLink = source.ImageLink
         target.DisplayTitle = source.DisplayTitle
-        Return newObj
+        Return target
     End Function
 
     ''' <summary>
@@ -686,7 +686,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return newObj
+        Return target
     End Function
 
 End Class

@@ -116,7 +116,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "InterventionDTO"
@@ -225,7 +225,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "EnquiryFullDTO"
@@ -304,7 +304,7 @@ Partial Public Class DeepCopy
         target.InfoFields = source.InfoFields
         target.AccessRights = source.AccessRights
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "EnquiryHeaderDTO"
@@ -374,7 +374,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
         target.ObjectType = source.ObjectType
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "SampleTypeSampleTypeHeaderDTO"
@@ -443,7 +443,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "SampleTypeSampleTypeFullDTO"
@@ -512,7 +512,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "FormulationPriceDTO"
@@ -578,7 +578,7 @@ Partial Public Class DeepCopy
         target.DynamicPlant = source.DynamicPlant
         target.LogHistory = source.LogHistory
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "FormulationPriceValuesDTO"
@@ -633,7 +633,7 @@ Partial Public Class DeepCopy
         target.RolledupPrice = source.RolledupPrice
         target.ResolvedPrice = source.ResolvedPrice
 
-        Return result
+        Return target
     End Function
 #End Region
 #Region "FormulationMaterialDTO"
@@ -737,7 +737,7 @@ Partial Public Class DeepCopy
         target.ImageLink = source.ImageLink
         target.Prices = source.Prices
 
-        Return result
+        Return target
     End Function
 #End Region
 End Class

@@ -47,7 +47,7 @@ Partial Public Class DeepCopy
             target.StringRolledupQuantity = source.StringRolledupQuantity
             target.AllowModify = source.AllowModify
 
-            Return tmp
+            Return target
         End If
     End Function
 #End Region
@@ -97,7 +97,7 @@ Partial Public Class DeepCopy
             target.ShortDescription = source.ShortDescription
             target.CreatedOn = source.CreatedOn
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -160,7 +160,7 @@ Partial Public Class DeepCopy
             target.RolledupPrice = source.RolledupPrice
             target.ResolvedPrice = source.ResolvedPrice
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class DeepCopy
             target.ShortDescription = source.ShortDescription
             target.RQ = source.RQ
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -292,7 +292,7 @@ Partial Public Class DeepCopy
             target.FormulationId = source.FormulationId
             target.Comment = source.Comment
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -352,7 +352,7 @@ Partial Public Class DeepCopy
             target.Level = source.Level
             target.Order = source.Order
 
-            Return tmp
+            Return target
         End If
     End Function
 #End Region
@@ -400,7 +400,7 @@ Partial Public Class DeepCopy
             target.FormulationGridLayoutDetails = source.FormulationGridLayoutDetails
             target.DefaultCalculationFormulas = source.DefaultCalculationFormulas
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -440,7 +440,7 @@ Partial Public Class DeepCopy
             target.LayoutVersion = source.LayoutVersion
             target.LayoutType = source.LayoutType
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -532,7 +532,7 @@ Partial Public Class DeepCopy
             target.LogHistory = source.LogHistory
             target.DefaultFormula = source.DefaultFormula
 
-            Return tmp
+            Return target
         End If
     End Function
 #End Region
@@ -594,7 +594,7 @@ Partial Public Class DeepCopy
             target.ValueList = source.ValueList
             target.AllowsNewValues = source.AllowsNewValues
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -655,7 +655,7 @@ Partial Public Class DeepCopy
             target.ValueList = source.ValueList
             target.AllowsNewValues = source.AllowsNewValues
 
-            Return tmp
+            Return target
         End If
     End Function
 
@@ -709,7 +709,7 @@ Partial Public Class DeepCopy
             target.FormulationComponentDetails = source.FormulationComponentDetails
             target.FormulationBomHeader = source.FormulationBomHeader
 
-            Return tmp
+            Return target
         End If
     End Function
 #End Region
@@ -789,7 +789,7 @@ Partial Public Class DeepCopy
             target.ImageLink = source.ImageLink
             target.DisplayTitle = source.DisplayTitle
 
-            Return tmp
+            Return target
         End If
     End Function
 #End Region

@@ -94,7 +94,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.AddedByUser = source.AddedByUser
         target.RefreshedByUser = source.RefreshedByUser
-        Return t
+        Return target
     End Function
 
 
@@ -129,7 +129,7 @@ Partial Public Class DeepCopy
         Dim t = New SpecItemsValueDTO()
         target.MaterialList = source.MaterialList
         target.ItemList = source.ItemList
-        Return t
+        Return target
     End Function
 
 
@@ -170,7 +170,7 @@ Partial Public Class DeepCopy
         target.LY = source.LY
         target.LY_Version = source.LY_Version
         target.LayoutType = source.LayoutType
-        Return t
+        Return target
     End Function
 
 
@@ -208,7 +208,7 @@ Partial Public Class DeepCopy
         target.Location = source.Location
         target.Alternative = source.Alternative
         target.BomUsage = source.BomUsage
-        Return t
+        Return target
     End Function
 
 
@@ -278,7 +278,7 @@ Partial Public Class DeepCopy
         target.Unit = source.Unit
         target.Format = source.Format
         target.LogHistory = source.LogHistory
-        Return t
+        Return target
     End Function
 
 
@@ -356,7 +356,7 @@ Partial Public Class DeepCopy
         target.InfoCard = source.InfoCard
         target.InfoCardNode = source.InfoCardNode
         target.InfoFieldNode = source.InfoFieldNode
-        Return t
+        Return target
     End Function
 
 
@@ -492,7 +492,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
         target.ValueField = source.ValueField
-        Return t
+        Return target
     End Function
 
 
@@ -563,7 +563,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.CalculationFormula = source.CalculationFormula
         target.ValueS = source.ValueS
-        Return t
+        Return target
     End Function
 
 
@@ -622,7 +622,7 @@ Partial Public Class DeepCopy
         target.InfoCardNode = source.InfoCardNode
         target.InfoFieldNode = source.InfoFieldNode
         target.AddedByUser = source.AddedByUser
-        Return t
+        Return target
     End Function
 
 
@@ -691,7 +691,7 @@ Partial Public Class DeepCopy
         target.Quantity = source.Quantity
         target.StringQuantity = source.StringQuantity
         target.AllowModify = source.AllowModify
-        Return t
+        Return target
     End Function
 
 

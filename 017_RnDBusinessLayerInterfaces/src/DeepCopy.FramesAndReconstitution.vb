@@ -50,7 +50,7 @@ Partial Public Class DeepCopy
             target.Attributes = source.Attributes
             target.Translations = source.Translations
             target.LocalizableProperties = source.LocalizableProperties
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -130,7 +130,7 @@ Partial Public Class DeepCopy
             target.Attributes = source.Attributes
             target.Translations = source.Translations
             target.LocalizableProperties = source.LocalizableProperties
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -203,7 +203,7 @@ Partial Public Class DeepCopy
             target.UseCurrentVersion = source.UseCurrentVersion
             target.ImageLink = source.ImageLink
             target.DisplayTitle = source.DisplayTitle
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -267,7 +267,7 @@ Partial Public Class DeepCopy
             target.EffectiveFrom = source.EffectiveFrom
             target.EffectiveTill = source.EffectiveTill
             target.LogHistory = source.LogHistory
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -313,7 +313,7 @@ Partial Public Class DeepCopy
             target.LastScheduled = source.LastScheduled
             target.LastCount = source.LastCount
             target.LastValue = source.LastValue
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -377,7 +377,7 @@ Partial Public Class DeepCopy
             target.EffectiveFrom = source.EffectiveFrom
             target.EffectiveTill = source.EffectiveTill
             target.LogHistory = source.LogHistory
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -420,7 +420,7 @@ Partial Public Class DeepCopy
             target.Translations = source.Translations
             target.LocalizableProperties = source.LocalizableProperties
             target.LogHistory = source.LogHistory
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -482,7 +482,7 @@ Partial Public Class DeepCopy
             target.EffectiveFrom = source.EffectiveFrom
             target.EffectiveTill = source.EffectiveTill
             target.LogHistory = source.LogHistory
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -518,7 +518,7 @@ Partial Public Class DeepCopy
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
             target.Format = source.Format
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -549,7 +549,7 @@ Partial Public Class DeepCopy
             Dim newTarget As New Belmebex.Model.ComponentListDataContextDTO
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -581,7 +581,7 @@ Partial Public Class DeepCopy
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
             target.Option = source.Option
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -615,7 +615,7 @@ Partial Public Class DeepCopy
             target.Type = source.Type
             target.SourceComponent = source.SourceComponent
             target.ReconstitutionComponent = source.ReconstitutionComponent
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -646,7 +646,7 @@ Partial Public Class DeepCopy
             Dim newTarget As New Belmebex.Model.SourceComponentDTO
             target.ShortDescription = source.ShortDescription
             target.ReconstitutedQuantity = source.ReconstitutedQuantity
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -679,7 +679,7 @@ Partial Public Class DeepCopy
             target.ShortDescription = source.ShortDescription
             target.QuantityNeeded = source.QuantityNeeded
             target.QuantityAvailable = source.QuantityAvailable
-            Return newTarget
+            Return target
         End Function
 
         ''' <summary>
@@ -708,7 +708,7 @@ Partial Public Class DeepCopy
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
             Dim newTarget As New Belmebex.Model.ComponentListComponentsDTO
             target.ComponentList = source.ComponentList
-            Return newTarget
+            Return target
         End Function
 
 End Class

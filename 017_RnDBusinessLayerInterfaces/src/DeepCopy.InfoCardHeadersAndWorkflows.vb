@@ -67,7 +67,7 @@ Partial Public Class DeepCopy
         target.StepStatus = source.StepStatus
         target.UNIQUE_ID = source.UNIQUE_ID
         target.ObjectType = source.ObjectType
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -181,7 +181,7 @@ Partial Public Class DeepCopy
         target.StepStatus = source.StepStatus
         target.UNIQUE_ID = source.UNIQUE_ID
         target.ObjectType = source.ObjectType
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -290,7 +290,7 @@ Partial Public Class DeepCopy
         target.StepStatus = source.StepStatus
         target.UNIQUE_ID = source.UNIQUE_ID
         target.ObjectType = source.ObjectType
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -415,7 +415,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -543,7 +543,7 @@ Partial Public Class DeepCopy
         ' types, target and source share the same instances afterwards.
         target.Attributes = source.Attributes
         target.Specs = source.Specs
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -589,7 +589,7 @@ Partial Public Class DeepCopy
         target.Sequence = source.Sequence
         target.AssignDate = source.AssignDate
         target.AssignedBy = source.AssignedBy
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -633,7 +633,7 @@ Partial Public Class DeepCopy
         target.CellInfoProfiles = source.CellInfoProfiles
         target.CellParameterProfiles = source.CellParameterProfiles
         target.CellSampleTypes = source.CellSampleTypes
-        Return item
+        Return target
     End Function
 
     ''' <summary>
@@ -738,7 +738,7 @@ Partial Public Class DeepCopy
         target.StatusTransitions = source.StatusTransitions
         target.AccessRights = source.AccessRights
         target.TransactionId = source.TransactionId
-        Return item
+        Return target
     End Function
 
 End Class

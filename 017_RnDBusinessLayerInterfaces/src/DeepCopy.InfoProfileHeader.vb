@@ -96,7 +96,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

@@ -17,7 +17,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">SampleTypeParameterProfileHeaderDTO</param>
     ''' <param name="target">SampleTypeParameterProfileHeaderDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New SampleTypeParameterProfileHeaderDTO</returns>
+    ''' <returns>The target SampleTypeParameterProfileHeaderDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As SampleTypeParameterProfileHeaderDTO,
                                           target As SampleTypeParameterProfileHeaderDTO,
                                           ParamArray counter() As Integer) As SampleTypeParameterProfileHeaderDTO
@@ -147,7 +147,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">SampleTypeParameterProfileFullDTO</param>
     ''' <param name="target">SampleTypeParameterProfileFullDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New SampleTypeParameterProfileFullDTO</returns>
+    ''' <returns>The target SampleTypeParameterProfileFullDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As SampleTypeParameterProfileFullDTO,
                                           target As SampleTypeParameterProfileFullDTO,
                                           ParamArray counter() As Integer) As SampleTypeParameterProfileFullDTO
@@ -208,7 +208,7 @@ Partial Public Class DeepCopy
         ' assigned as one value, and this method makes no per-item copy.
         target.Attributes = source.Attributes
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -248,7 +248,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">LaunchpadDTO</param>
     ''' <param name="target">LaunchpadDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New LaunchpadDTO</returns>
+    ''' <returns>The target LaunchpadDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As LaunchpadDTO,
                                           target As LaunchpadDTO,
                                           ParamArray counter() As Integer) As LaunchpadDTO
@@ -278,7 +278,7 @@ Partial Public Class DeepCopy
         target.Widgets = source.Widgets
         target.IsAssigned = source.IsAssigned
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -332,7 +332,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">WidgetDTO</param>
     ''' <param name="target">WidgetDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New WidgetDTO</returns>
+    ''' <returns>The target WidgetDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As WidgetDTO,
                                           target As WidgetDTO,
                                           ParamArray counter() As Integer) As WidgetDTO
@@ -377,7 +377,7 @@ Partial Public Class DeepCopy
         target.PositionX = source.PositionX
         target.PositionY = source.PositionY
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -439,7 +439,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">TaskShortcutWidgetDTO</param>
     ''' <param name="target">TaskShortcutWidgetDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New TaskShortcutWidgetDTO</returns>
+    ''' <returns>The target TaskShortcutWidgetDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As TaskShortcutWidgetDTO,
                                           target As TaskShortcutWidgetDTO,
                                           ParamArray counter() As Integer) As TaskShortcutWidgetDTO
@@ -490,7 +490,7 @@ Partial Public Class DeepCopy
         target.FilterList = source.FilterList
         target.FilterExpression = source.FilterExpression
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -556,7 +556,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">WorksheetTypeHeaderDTO</param>
     ''' <param name="target">WorksheetTypeHeaderDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New WorksheetTypeHeaderDTO</returns>
+    ''' <returns>The target WorksheetTypeHeaderDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As WorksheetTypeHeaderDTO,
                                           target As WorksheetTypeHeaderDTO,
                                           ParamArray counter() As Integer) As WorksheetTypeHeaderDTO
@@ -612,7 +612,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -681,7 +681,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">WorksheetTypeFullDTO</param>
     ''' <param name="target">WorksheetTypeFullDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New WorksheetTypeFullDTO</returns>
+    ''' <returns>The target WorksheetTypeFullDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As WorksheetTypeFullDTO,
                                           target As WorksheetTypeFullDTO,
                                           ParamArray counter() As Integer) As WorksheetTypeFullDTO
@@ -742,7 +742,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -788,7 +788,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">ProtocolTimePointDTO</param>
     ''' <param name="target">ProtocolTimePointDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New ProtocolTimePointDTO</returns>
+    ''' <returns>The target ProtocolTimePointDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As ProtocolTimePointDTO,
                                           target As ProtocolTimePointDTO,
                                           ParamArray counter() As Integer) As ProtocolTimePointDTO
@@ -819,7 +819,7 @@ Partial Public Class DeepCopy
         target.AllowOverdue = source.AllowOverdue
         target.AllowOverdueUnit = source.AllowOverdueUnit
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -871,7 +871,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">ProtocolInfoProfileDTO</param>
     ''' <param name="target">ProtocolInfoProfileDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New ProtocolInfoProfileDTO</returns>
+    ''' <returns>The target ProtocolInfoProfileDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As ProtocolInfoProfileDTO,
                                           target As ProtocolInfoProfileDTO,
                                           ParamArray counter() As Integer) As ProtocolInfoProfileDTO
@@ -912,7 +912,7 @@ Partial Public Class DeepCopy
         ' Attributes is taken whole from source, so no per-item copy is made here.
         target.Attributes = source.Attributes
 
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -950,7 +950,7 @@ Partial Public Class DeepCopy
     ''' <param name="source">ConditionDTO</param>
     ''' <param name="target">ConditionDTO</param>
     ''' <param name="counter">Optional recursion counter</param>
-    ''' <returns>New ConditionDTO</returns>
+    ''' <returns>The target ConditionDTO, or Nothing when no copy is made</returns>
     Public Shared Function Copy(source As ConditionDTO,
                                           target As ConditionDTO,
                                           ParamArray counter() As Integer) As ConditionDTO
@@ -975,7 +975,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
 
-        Return result
+        Return target
     End Function
 
 #End Region

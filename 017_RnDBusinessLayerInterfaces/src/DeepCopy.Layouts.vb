@@ -67,7 +67,7 @@ Partial Public Class DeepCopy
     target.LocalizableProperties = source.LocalizableProperties
     target.Preferences = source.Preferences
 
-    Return res
+    Return target
   End Function
 
   ''' <summary>
@@ -89,7 +89,7 @@ Partial Public Class DeepCopy
     target.Description = source.Description
     target.LayoutType = source.LayoutType
 
-    Return res
+    Return target
   End Function
 
 End Class

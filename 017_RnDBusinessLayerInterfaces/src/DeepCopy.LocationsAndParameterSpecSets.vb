@@ -73,7 +73,7 @@ Partial Public Class DeepCopy
         target.Active = source.Active
         target.AllowModify = source.AllowModify
         target.StatusDescription = source.StatusDescription
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -141,7 +141,7 @@ Partial Public Class DeepCopy
         target.LocalizableProperties = source.LocalizableProperties
         target.Translations = source.Translations
         target.Allergens = source.Allergens
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -209,7 +209,7 @@ Partial Public Class DeepCopy
         ' Here ChartType is assigned directly, so target ends up holding the same ChartType object
         ' as source.
         target.ChartType = source.ChartType
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -277,7 +277,7 @@ Partial Public Class DeepCopy
         target.Active = source.Active
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -347,7 +347,7 @@ Partial Public Class DeepCopy
         target.InfoCards = source.InfoCards
         target.TestPlan = source.TestPlan
         target.Attributes = source.Attributes
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -441,7 +441,7 @@ Partial Public Class DeepCopy
         ' IsNewEntity is copied along with the data, so target takes on whatever value source has
         ' rather than keeping its own.
         target.IsNewEntity = source.IsNewEntity
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -539,7 +539,7 @@ Partial Public Class DeepCopy
         target.DynamicAttributes = source.DynamicAttributes
         target.SP = source.SP
         target.SP_VERSION = source.SP_VERSION
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -635,7 +635,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.DynamicAttributes = source.DynamicAttributes
         target.RQ = source.RQ
-        Return result
+        Return target
     End Function
 
     ''' <summary>

@@ -30,6 +30,6 @@ Partial Public Class DeepCopy
         target.Value_S = source.Value_S
         target.LocalizedValues = source.LocalizedValues
         target.LookUp = source.LookUp
-        Return result
+        Return target
     End Function
 End Class

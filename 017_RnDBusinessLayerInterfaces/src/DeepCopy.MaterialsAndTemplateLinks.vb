@@ -76,7 +76,7 @@ Partial Public Class DeepCopy
         target.StatusStyle1 = source.StatusStyle1
         target.ModifyReason = source.ModifyReason
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Header variant, 27 fields from PR through UseCurrentVersion. The Full variant copies this
@@ -153,7 +153,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Full variant: the same 27 fields as the header overload, then Attributes.
@@ -233,7 +233,7 @@ Partial Public Class DeepCopy
         ' Attributes is the only field this overload writes beyond the 27 written by the in-place
         ' header overload.
         target.Attributes = source.Attributes
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Worksheet info profile header, 21 fields. The layout is the same as
@@ -299,7 +299,7 @@ Partial Public Class DeepCopy
         target.ImageLink = source.ImageLink
         target.DisplayTitle = source.DisplayTitle
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Full worksheet variant: the 21 header fields plus Attributes, Translations and
@@ -372,7 +372,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Copies six fields, from UserProfile through FunctionalAccess. Version is copied along with
@@ -407,7 +407,7 @@ Partial Public Class DeepCopy
         target.Topic = source.Topic
         target.FunctionalAccess = source.FunctionalAccess
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Only these five fields are copied for this type: SCHT, Version, IP, IP_Version and Sequence.
@@ -439,7 +439,7 @@ Partial Public Class DeepCopy
         target.IP_Version = source.IP_Version
         target.Sequence = source.Sequence
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Request template header, 20 fields. RT_Child and RT_Child_Version are copied as a pair, so
@@ -502,7 +502,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.ShortDescription = source.ShortDescription
         target.UseCurrentVersion = source.UseCurrentVersion
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Full request template variant: the 20 header fields, then Attributes.
@@ -568,7 +568,7 @@ Partial Public Class DeepCopy
         ' Attributes is the only field this overload writes beyond the 20 written by the in-place
         ' header overload.
         target.Attributes = source.Attributes
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Formulation favorite, 13 fields. Both ID and MaterialID are copied, so the clone keeps
@@ -617,7 +617,7 @@ Partial Public Class DeepCopy
         target.Max = source.Max
         target.AlwaysSelectedMaterial = source.AlwaysSelectedMaterial
         target.LogHistory = source.LogHistory
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Plate info profile header, 21 fields. It mirrors the worksheet header overload, with PT in
@@ -682,7 +682,7 @@ Partial Public Class DeepCopy
         target.ImageLink = source.ImageLink
         target.DisplayTitle = source.DisplayTitle
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Full plate variant: the 21 header fields plus Attributes, Translations and
@@ -753,7 +753,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' The Full event-template overload copies the same six fields as the
@@ -788,7 +788,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.ShortDescription = source.ShortDescription
 
-        Return clone
+        Return target
     End Function
     ''' <summary>
     ''' Six fields: SCHT with Version, ET with ET_Version, and the two descriptions.
@@ -822,7 +822,7 @@ Partial Public Class DeepCopy
         target.Description = source.Description
         target.ShortDescription = source.ShortDescription
 
-        Return clone
+        Return target
     End Function
 
 End Class

@@ -89,7 +89,7 @@ Partial Public Class DeepCopy
         target.Active = source.Active
         target.AllowModify = source.AllowModify
         target.UNIQUE_ID = source.UNIQUE_ID
-        Return newTemp
+        Return target
     End Function
 
     ''' <summary>
@@ -205,7 +205,7 @@ Partial Public Class DeepCopy
         ' target holds the same value source holds.
         target.AssignedDocument = source.AssignedDocument
         target.Competences = source.Competences
-        Return newTemp
+        Return target
     End Function
 
 End Class

@@ -88,7 +88,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
         target.Active = source.Active
         target.Status = source.Status
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -262,7 +262,7 @@ Partial Public Class DeepCopy
         target.CompetenceCertified = source.CompetenceCertified
         target.TrainingMode = source.TrainingMode
         target.HasSOP = source.HasSOP
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -437,7 +437,7 @@ Partial Public Class DeepCopy
         target.TrainingMode = source.TrainingMode
         target.HasSOP = source.HasSOP
         target.ShouldSaveChanges = source.ShouldSaveChanges
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -503,7 +503,7 @@ Partial Public Class DeepCopy
         target.AddStIp = source.AddStIp
         target.MaximumNumberOfSamples = source.MaximumNumberOfSamples
         target.InheritAttribute = source.InheritAttribute
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -573,7 +573,7 @@ Partial Public Class DeepCopy
         target.InheritAttribute = source.InheritAttribute
         ' Target takes source's Attributes reference rather than a separate collection.
         target.Attributes = source.Attributes
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -698,7 +698,7 @@ Partial Public Class DeepCopy
         target.BomItems = source.BomItems
         target.BomHeaderLayout = source.BomHeaderLayout
         target.GridLayout = source.GridLayout
-        Return shallow
+        Return target
     End Function
 
 #End Region
@@ -746,7 +746,7 @@ Partial Public Class DeepCopy
         target.Location = source.Location
         target.BomUsage = source.BomUsage
         target.ItemNumber = source.ItemNumber
-        Return shallow
+        Return target
     End Function
 
 #End Region

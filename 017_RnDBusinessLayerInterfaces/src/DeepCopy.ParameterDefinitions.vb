@@ -76,7 +76,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return newTarget
+        Return target
     End Function
 
 
@@ -194,7 +194,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return newTarget
+        Return target
     End Function
 
 End Class

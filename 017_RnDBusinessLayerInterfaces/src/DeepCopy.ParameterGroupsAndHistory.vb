@@ -177,7 +177,7 @@ Partial Public Class DeepCopy
         target.Parameters = source.Parameters
         target.Attributes = source.Attributes
         target.AccessRights = source.AccessRights
-        Return result
+        Return target
     End Function
 
 
@@ -339,7 +339,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.AllowModify = source.AllowModify
         target.Active = source.Active
-        Return result
+        Return target
     End Function
 
 
@@ -401,7 +401,7 @@ Partial Public Class DeepCopy
         target.DetailsCount = source.DetailsCount
         target.LanguageId = source.LanguageId
         target.Language = source.Language
-        Return result
+        Return target
     End Function
 
 
@@ -440,7 +440,7 @@ Partial Public Class DeepCopy
         target.Min = source.Min
         target.Max = source.Max
         target.SpinStep = source.SpinStep
-        Return result
+        Return target
     End Function
 
 
@@ -487,7 +487,7 @@ Partial Public Class DeepCopy
         target.ConditionShortDescription = source.ConditionShortDescription
         target.ConditionSequence = source.ConditionSequence
         target.Value = source.Value
-        Return result
+        Return target
     End Function
 
 
@@ -526,7 +526,7 @@ Partial Public Class DeepCopy
         target.Location = source.Location
         target.ConditionSet = source.ConditionSet
         target.Sequence = source.Sequence
-        Return result
+        Return target
     End Function
 
 
@@ -676,7 +676,7 @@ Partial Public Class DeepCopy
         target.Styles = source.Styles
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return result
+        Return target
     End Function
 
 

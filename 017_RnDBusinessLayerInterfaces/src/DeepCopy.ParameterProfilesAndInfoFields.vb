@@ -28,7 +28,7 @@ Partial Public Class DeepCopy
     target.ImplosionId = source.ImplosionId
     target.Results = source.Results
 
-    Return cpy
+    Return target
   End Function
 
   ''' <summary>
@@ -168,7 +168,7 @@ Partial Public Class DeepCopy
     target.AllowModify = source.AllowModify
     target.UNIQUE_ID = source.UNIQUE_ID
 
-    Return cpy
+    Return target
   End Function
 
   ''' <summary>
@@ -315,7 +315,7 @@ Partial Public Class DeepCopy
     target.LocalizableProperties = source.LocalizableProperties
 
 
-    Return cpy
+    Return target
   End Function
 
   ''' <summary>
@@ -494,7 +494,7 @@ Partial Public Class DeepCopy
     target.LayoutDetails = source.LayoutDetails
     target.LayoutId = source.LayoutId
 
-    Return cpy
+    Return target
   End Function
 
   ''' <summary>
@@ -681,7 +681,7 @@ Partial Public Class DeepCopy
     target.Attributes = source.Attributes
     target.AccessRights = source.AccessRights
 
-    Return cpy
+    Return target
   End Function
 
 End Class

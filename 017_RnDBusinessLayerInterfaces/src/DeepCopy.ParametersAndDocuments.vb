@@ -122,8 +122,7 @@ Partial Public Class DeepCopy
     End Function
     ''' <summary>
     ''' Writes the source values onto an existing target in place, using the same property list
-    ''' as the overload above. The returned object is not target, so the copied values must be
-    ''' read from target.
+    ''' as the overload above, and returns target.
     ''' </summary>
     Public Shared Function Copy(source As ParameterHeaderDTO, target As ParameterHeaderDTO, ParamArray counter() As Integer) As ParameterHeaderDTO
 
@@ -240,7 +239,7 @@ Partial Public Class DeepCopy
         target.TargetB = source.TargetB
         target.TargetC = source.TargetC
 
-        Return result
+        Return target
     End Function
 
     ' Deep copy of ParameterFullDTO
@@ -372,8 +371,7 @@ Partial Public Class DeepCopy
         Return result
     End Function
     ''' <summary>
-    ''' Writes the ParameterFullDTO values onto an existing target in place. The returned object
-    ''' is not target, so the copied values must be read from target.
+    ''' Writes the ParameterFullDTO values onto an existing target in place and returns target.
     ''' </summary>
     Public Shared Function Copy(source As ParameterFullDTO, target As ParameterFullDTO, ParamArray counter() As Integer) As ParameterFullDTO
 
@@ -498,7 +496,7 @@ Partial Public Class DeepCopy
         target.HasDocuments = source.HasDocuments
         target.HasAttributes = source.HasAttributes
 
-        Return result
+        Return target
     End Function
     ' Deep copy of DocumentHeaderDTO
 
@@ -555,8 +553,7 @@ Partial Public Class DeepCopy
 
     End Function
     ''' <summary>
-    ''' Writes the DocumentHeaderDTO values onto an existing target in place. The returned
-    ''' object is not target, so the copied values must be read from target.
+    ''' Writes the DocumentHeaderDTO values onto an existing target in place and returns target.
     ''' </summary>
     Public Shared Function Copy(source As DocumentHeaderDTO, target As DocumentHeaderDTO, ParamArray counter() As Integer) As DocumentHeaderDTO
 
@@ -609,7 +606,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
 
-        Return result
+        Return target
 
     End Function
     ' Deep copy of DocumentDTO
@@ -667,8 +664,7 @@ Partial Public Class DeepCopy
 
     End Function
     ''' <summary>
-    ''' Writes the DocumentDTO values onto an existing target in place. The returned object is
-    ''' not target, so the copied values must be read from target.
+    ''' Writes the DocumentDTO values onto an existing target in place and returns target.
     ''' </summary>
     Public Shared Function Copy(source As DocumentDTO, target As DocumentDTO, ParamArray counter() As Integer) As DocumentDTO
 
@@ -724,7 +720,7 @@ Partial Public Class DeepCopy
         ' DocumentDTO.
         target.Data = source.Data
 
-        Return result
+        Return target
 
     End Function
 #End Region

@@ -102,7 +102,7 @@ Partial Public Class DeepCopy
         target.DocumentHeaders = source.DocumentHeaders
         target.LayoutId = source.LayoutId
         target.LayoutDetails = source.LayoutDetails
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -183,7 +183,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
         target.AccessRights = source.AccessRights
         target.Objects = source.Objects
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -238,7 +238,7 @@ Partial Public Class DeepCopy
         target.ColumnTypeSelector = source.ColumnTypeSelector
         target.DisplayType = source.DisplayType
         target.Mandatory = source.Mandatory
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -298,7 +298,7 @@ Partial Public Class DeepCopy
         target.Mandatory = source.Mandatory
         target.HasPostAction = source.HasPostAction
         target.HasValidation = source.HasValidation
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -366,7 +366,7 @@ Partial Public Class DeepCopy
         target.HasPlants = source.HasPlants
         target.HasSpecSets = source.HasSpecSets
         target.StandardProperties = source.StandardProperties
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -413,7 +413,7 @@ Partial Public Class DeepCopy
         target.Style = source.Style
         target.AssignmentObjectType = source.AssignmentObjectType
         target.LogHistory = source.LogHistory
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -454,7 +454,7 @@ Partial Public Class DeepCopy
 
         target.Rows = source.Rows
         target.Total = source.Total
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -497,7 +497,7 @@ Partial Public Class DeepCopy
         target.RowHeaderPlate = source.RowHeaderPlate
         target.RowSeqNumber = source.RowSeqNumber
         target.Cells = source.Cells
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -555,7 +555,7 @@ Partial Public Class DeepCopy
         target.Icon = source.Icon
         target.ExtProps = source.ExtProps
         target.WellType = source.WellType
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -609,7 +609,7 @@ Partial Public Class DeepCopy
         target.IsPartialRollUp = source.IsPartialRollUp
         target.NutritionalParameters = source.NutritionalParameters
         target.PPSGLevel = source.PPSGLevel
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -658,7 +658,7 @@ Partial Public Class DeepCopy
         target.Value = source.Value
         target.StringValue = source.StringValue
         target.Unit = source.Unit
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -711,7 +711,7 @@ Partial Public Class DeepCopy
         target.InfoField = source.InfoField
         target.InfoFieldNodeNumber = source.InfoFieldNodeNumber
         target.ValuePropertyName = source.ValuePropertyName
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -755,7 +755,7 @@ Partial Public Class DeepCopy
         target.SpecVersion = source.SpecVersion
         target.CalculationDate = source.CalculationDate
         target.PPSGLevel = source.PPSGLevel
-        Return result
+        Return target
     End Function
 
 #End Region
@@ -803,7 +803,7 @@ Partial Public Class DeepCopy
         target.NrSamples = source.NrSamples
         target.SampleParameterAssociation = source.SampleParameterAssociation
         target.SampleParameterGroupAssociation = source.SampleParameterGroupAssociation
-        Return result
+        Return target
     End Function
 
 #End Region

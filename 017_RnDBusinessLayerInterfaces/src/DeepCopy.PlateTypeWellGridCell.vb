@@ -27,6 +27,6 @@ Partial Public Class DeepCopy
         target.ColumnNumber = source.ColumnNumber
         target.Cell = source.Cell
         target.CellDescription = source.CellDescription
-        Return result
+        Return target
     End Function
 End Class

@@ -173,7 +173,7 @@ Partial Public Class DeepCopy
         target.Wells = source.Wells
         target.PlateIdAttribute = source.PlateIdAttribute
         target.PlateWorklistTaskId = source.PlateWorklistTaskId
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -336,7 +336,7 @@ Partial Public Class DeepCopy
         ' This must stay in this overload as well. Otherwise an in-place copy keeps the target's
         ' old ShouldSaveChanges while a clone takes the source's value.
         target.ShouldSaveChanges = source.ShouldSaveChanges
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -381,7 +381,7 @@ Partial Public Class DeepCopy
         target.HDtrm = source.HDtrm
         target.HDtct = source.HDtct
         target.Unit = source.Unit
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -410,7 +410,7 @@ Partial Public Class DeepCopy
         Dim target1 As New ComponentDTO
         target.ID = source.ID
         target.ComponentName = source.ComponentName
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -448,7 +448,7 @@ Partial Public Class DeepCopy
         target.CreatedBy = source.CreatedBy
         target.ToolTip = source.ToolTip
         target.Data = source.Data
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -532,7 +532,7 @@ Partial Public Class DeepCopy
         target.DynamicAttributeIds = source.DynamicAttributeIds
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -622,7 +622,7 @@ Partial Public Class DeepCopy
         ' takes the source's position.
         target.POS_X = source.POS_X
         target.POS_Y = source.POS_Y
-        Return target1
+        Return target
     End Function
 
     ''' <summary>
@@ -682,7 +682,7 @@ Partial Public Class DeepCopy
         target.EffectiveTill = source.EffectiveTill
         target.LogHistory = source.LogHistory
         target.UNIQUE_ID = source.UNIQUE_ID
-        Return target1
+        Return target
     End Function
 
 End Class

@@ -72,7 +72,7 @@ Partial Public Class DeepCopy
     target.ProtocolColumn = source.ProtocolColumn
     target.Sequence = source.Sequence
 
-    Return res
+    Return target
   End Function
 
 End Class

@@ -34,6 +34,6 @@ Partial Public Class DeepCopy
         target.Condition = source.Condition
         target.ConditionSequence = source.ConditionSequence
         target.Value = source.Value
-        Return result
+        Return target
     End Function
 End Class

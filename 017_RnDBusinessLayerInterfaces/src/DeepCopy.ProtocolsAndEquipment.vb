@@ -35,7 +35,7 @@ Partial Public Class DeepCopy
         target.Sequence = source.Sequence
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return deep
+        Return target
     End Function
 #End Region
 #Region "Study InfoCard"
@@ -119,7 +119,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
         target.AllowModify = source.AllowModify
 
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -176,7 +176,7 @@ Partial Public Class DeepCopy
         target.LocationStartDate = source.LocationStartDate
         target.LocationEndDate = source.LocationEndDate
 
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -281,7 +281,7 @@ Partial Public Class DeepCopy
         target.LifeCycleDescription = source.LifeCycleDescription
         target.AllowModify = source.AllowModify
 
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -409,7 +409,7 @@ Partial Public Class DeepCopy
         target.InfoProfiles = source.InfoProfiles
         target.TimePoints = source.TimePoints
 
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -457,7 +457,7 @@ Partial Public Class DeepCopy
         target.CcContactList = source.CcContactList
         target.BccContactList = source.BccContactList
 
-        Return deep
+        Return target
     End Function
 #End Region
 
@@ -505,7 +505,7 @@ Partial Public Class DeepCopy
         target.Equipments = source.Equipments
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -546,7 +546,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
         target.UNIQUE_ID = source.UNIQUE_ID
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -678,7 +678,7 @@ Partial Public Class DeepCopy
         target.AssignedDocument = source.AssignedDocument
         target.LastComment = source.LastComment
 
-        Return deep
+        Return target
     End Function
 
 #End Region
@@ -787,7 +787,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.Comment = source.Comment
 
-        Return deep
+        Return target
     End Function
 
 #End Region

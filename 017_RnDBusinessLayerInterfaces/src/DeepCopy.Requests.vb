@@ -187,7 +187,7 @@ Partial Public Class DeepCopy
         target.FormulaWorkbench = source.FormulaWorkbench
         target.TransactionId = source.TransactionId
         target.HasAnyChildren = source.HasAnyChildren
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "RequestHeaderDTO"
@@ -338,7 +338,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.UNIQUE_ID = source.UNIQUE_ID
         target.HasDocumentsInInfofield = source.HasDocumentsInInfofield
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "RequestGridRowDTO"
@@ -517,7 +517,7 @@ Partial Public Class DeepCopy
         target.TransactionId = source.TransactionId
         target.HasAnyChildren = source.HasAnyChildren
         target.ShouldSaveChanges = source.ShouldSaveChanges
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "ProtocolConditionSetDTO"
@@ -556,7 +556,7 @@ Partial Public Class DeepCopy
         target.ProtocolRow = source.ProtocolRow
         target.ConditionSet = source.ConditionSet
         target.Description = source.Description
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "HistoryDetailsDTO"
@@ -601,7 +601,7 @@ Partial Public Class DeepCopy
         target.OldValue = source.OldValue
         target.NewValue = source.NewValue
         target.Sanitize = source.Sanitize
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "EquipmentTypeLinkDTO"
@@ -645,7 +645,7 @@ Partial Public Class DeepCopy
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
         target.AllowModify = source.AllowModify
-        Return Result
+        Return target
     End Function
 #End Region
 #Region "RequestClassHierarchyDTO"

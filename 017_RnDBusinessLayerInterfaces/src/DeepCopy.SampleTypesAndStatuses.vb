@@ -70,7 +70,7 @@ Partial Public Class DeepCopy
             target.Attributes = source.Attributes
             target.DynamicAttributes = source.DynamicAttributes
 
-            Return result
+            Return target
         End If
 
 
@@ -235,7 +235,7 @@ Partial Public Class DeepCopy
             ' going through DeepCopy.Copy, so target and source end up holding the same value.
             target.AssignedDocument = source.AssignedDocument
 
-            Return result
+            Return target
         End If
 
 
@@ -374,7 +374,7 @@ Partial Public Class DeepCopy
             target.AllowModify = source.AllowModify
             target.UNIQUE_ID = source.UNIQUE_ID
 
-            Return result
+            Return target
         End If
 
 
@@ -409,7 +409,7 @@ Partial Public Class DeepCopy
             target.Version = source.Version
             target.Count = source.Count
 
-            Return result
+            Return target
         End If
 
 
@@ -450,7 +450,7 @@ Partial Public Class DeepCopy
             target.ShortDescription = source.ShortDescription
             target.Sequence = source.Sequence
 
-            Return result
+            Return target
         End If
 
 
@@ -498,7 +498,7 @@ Partial Public Class DeepCopy
             target.SsStyle2 = source.SsStyle2
             target.ObjectType = source.ObjectType
 
-            Return result
+            Return target
         End If
 
 
@@ -548,7 +548,7 @@ Partial Public Class DeepCopy
             target.Historic = source.Historic
             target.SsActive = source.SsActive
 
-            Return result
+            Return target
         End If
 
 
@@ -606,7 +606,7 @@ Partial Public Class DeepCopy
             target.LocalizableProperties = source.LocalizableProperties
             target.Translations = source.Translations
 
-            Return result
+            Return target
         End If
 
 
@@ -668,7 +668,7 @@ Partial Public Class DeepCopy
             target.MaximumDelay = source.MaximumDelay
             target.MaximumDelayUnit = source.MaximumDelayUnit
 
-            Return result
+            Return target
         End If
 
 
@@ -710,7 +710,7 @@ Partial Public Class DeepCopy
             target.TransitionOrder = source.TransitionOrder
             target.TransitionOnlyManual = source.TransitionOnlyManual
 
-            Return result
+            Return target
         End If
 
 

@@ -165,7 +165,7 @@ Partial Public Class DeepCopy
     target.HasSOP = source.HasSOP
     target.TransactionId = source.TransactionId
 
-    Return tmpTarget
+    Return target
 
   End Function
 
@@ -327,7 +327,7 @@ Partial Public Class DeepCopy
     ' properties.
     target.ShouldSaveChanges = source.ShouldSaveChanges
 
-    Return tmpTarget
+    Return target
 
   End Function
 
@@ -469,7 +469,7 @@ Partial Public Class DeepCopy
     target.UNIQUE_ID = source.UNIQUE_ID
     target.HasDocumentsInInfofield = source.HasDocumentsInInfofield
 
-    Return tmpTarget
+    Return target
 
   End Function
 
@@ -653,7 +653,7 @@ Partial Public Class DeepCopy
     target.ParentNode = source.ParentNode
     target.UNIQUE_ID = source.UNIQUE_ID
 
-    Return tmpTarget
+    Return target
 
   End Function
 

@@ -92,7 +92,7 @@ Partial Public Class DeepCopy
     target.AssignedFormulationLayout = source.AssignedFormulationLayout
     target.EventTemplates = source.EventTemplates
 
-    Return res
+    Return target
   End Function
 
   ''' <summary>
@@ -168,7 +168,7 @@ Partial Public Class DeepCopy
     target.CONTEXT = source.CONTEXT
 
 
-    Return res
+    Return target
   End Function
 
 End Class

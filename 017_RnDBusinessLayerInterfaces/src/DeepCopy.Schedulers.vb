@@ -78,7 +78,7 @@ Partial Public Class DeepCopy
     target.AccessRights = source.AccessRights
     target.Attributes = source.Attributes
 
-    Return res
+    Return target
   End Function
 
   ''' <summary>
@@ -149,7 +149,7 @@ Partial Public Class DeepCopy
     target.LogHistory = source.LogHistory
 
 
-    Return res
+    Return target
   End Function
 
 End Class

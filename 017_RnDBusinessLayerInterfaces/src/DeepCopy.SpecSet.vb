@@ -132,7 +132,7 @@ Partial Public Class DeepCopy
         target.StringTarget = source.StringTarget
         ' Target takes source's IsNewEntity flag, replacing whatever target had before.
         target.IsNewEntity = source.IsNewEntity
-        Return newTemp
+        Return target
     End Function
 
 End Class

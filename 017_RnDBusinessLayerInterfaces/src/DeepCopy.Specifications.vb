@@ -95,7 +95,7 @@ Partial Public Class DeepCopy
         target.ConfigApprovals = source.ConfigApprovals
         target.TransactionId = source.TransactionId
 
-        Return result
+        Return target
 
     End Function
 
@@ -173,8 +173,7 @@ Partial Public Class DeepCopy
 
     ''' <summary>
     ''' Refreshes target's header members from source with the same counter and null guards as the
-    ''' other in-place overloads. As there, the returned instance is new and left at its defaults;
-    ''' the copied values end up in target.
+    ''' other in-place overloads. As there, the copied values end up in target, which is returned.
     ''' </summary>
     Public Shared Function Copy(source As SpecificationHeaderDTO, target As SpecificationHeaderDTO, ParamArray counter() As Integer) As SpecificationHeaderDTO
         ' An omitted counter arrives as an empty array. HandleCounter's return value replaces it
@@ -189,7 +188,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' result is returned as constructed. None of the assignments below touch it.
+        ' result is not used. None of the assignments below touch it.
         Dim result As New SpecificationHeaderDTO
 
         target.AllowModify = source.AllowModify
@@ -246,7 +245,7 @@ Partial Public Class DeepCopy
         target.Level = source.Level
         target.IsFromExternalSystem = source.IsFromExternalSystem
 
-        Return result
+        Return target
 
     End Function
 
@@ -278,9 +277,8 @@ Partial Public Class DeepCopy
     End Function
 
     ''' <summary>
-    ''' Writes the thirteen assigned-specification members onto target. The returned instance is new
-    ''' and unfilled, so the refreshed values are on target only. If ShouldBreak stops the copy or
-    ''' either argument is Nothing, target is not modified.
+    ''' Writes the thirteen assigned-specification members onto target and returns target. If
+    ''' ShouldBreak stops the copy or either argument is Nothing, target is not modified.
     ''' </summary>
     Public Shared Function Copy(source As AssignedSpecificationDTO, target As AssignedSpecificationDTO, ParamArray counter() As Integer) As AssignedSpecificationDTO
         counter = HandleCounter(counter)
@@ -293,7 +291,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Not assigned below. This is the object handed back to the caller.
+        ' Not assigned below. Target, not this object, is handed back to the caller.
         Dim result As New AssignedSpecificationDTO
 
         target.Status = source.Status
@@ -310,7 +308,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.TypeName = source.TypeName
 
-        Return result
+        Return target
 
     End Function
 
@@ -347,8 +345,8 @@ Partial Public Class DeepCopy
 
     ''' <summary>
     ''' In-place form of the overload above. It writes the same seventeen members onto target and
-    ''' returns a new, unfilled instance. Which overload runs depends on the declared type of the
-    ''' arguments, so a variable typed AssignedSpecificationDTO reaches the thirteen-member version.
+    ''' returns target. Which overload runs depends on the declared type of the arguments, so a
+    ''' variable typed AssignedSpecificationDTO reaches the thirteen-member version.
     ''' </summary>
     Public Shared Function Copy(source As AssignedPhantomSpecificationDTO, target As AssignedPhantomSpecificationDTO, ParamArray counter() As Integer) As AssignedPhantomSpecificationDTO
         counter = HandleCounter(counter)
@@ -361,7 +359,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Returned as is. The copied members go to target.
+        ' Not used. The copied members go to target, which is returned.
         Dim result As New AssignedPhantomSpecificationDTO
 
         target.Status = source.Status
@@ -382,7 +380,7 @@ Partial Public Class DeepCopy
         target.Historic = source.Historic
         target.Approved = source.Approved
 
-        Return result
+        Return target
 
     End Function
 
@@ -471,9 +469,8 @@ Partial Public Class DeepCopy
     End Function
 
     ''' <summary>
-    ''' Writes all grid-row members, including ShouldSaveChanges, onto target. The return value is
-    ''' the fresh instance below with default members, so callers must use target. Both guards leave
-    ''' target unmodified when they return Nothing.
+    ''' Writes all grid-row members, including ShouldSaveChanges, onto target and returns target.
+    ''' Both guards leave target unmodified when they return Nothing.
     ''' </summary>
     Public Shared Function Copy(source As SpecificationGridRowDTO, target As SpecificationGridRowDTO, ParamArray counter() As Integer) As SpecificationGridRowDTO
         ' With no counter supplied, ParamArray yields a zero-length array, which HandleCounter
@@ -488,7 +485,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Never filled. It is what the method returns.
+        ' Never filled or returned. The method returns target.
         Dim result As New SpecificationGridRowDTO
 
         target.AllowModify = source.AllowModify
@@ -557,7 +554,7 @@ Partial Public Class DeepCopy
         target.TransactionId = source.TransactionId
         target.ShouldSaveChanges = source.ShouldSaveChanges
 
-        Return result
+        Return target
 
     End Function
 
@@ -593,9 +590,8 @@ Partial Public Class DeepCopy
     End Function
 
     ''' <summary>
-    ''' Writes the seventeen specification-type members onto target. The returned instance is new
-    ''' and left at its defaults. When ShouldBreak or the null check ends the call, target keeps its
-    ''' previous values.
+    ''' Writes the seventeen specification-type members onto target and returns target. When
+    ''' ShouldBreak or the null check ends the call, target keeps its previous values.
     ''' </summary>
     Public Shared Function Copy(source As SpecificationTypeDTO, target As SpecificationTypeDTO, ParamArray counter() As Integer) As SpecificationTypeDTO
         counter = HandleCounter(counter)
@@ -608,7 +604,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' result is returned without any member being set.
+        ' result is not used, and no member of it is set.
         Dim result As New SpecificationTypeDTO
 
         target.ID = source.ID
@@ -629,7 +625,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.StatusDescription = source.StatusDescription
 
-        Return result
+        Return target
 
     End Function
 
@@ -670,8 +666,8 @@ Partial Public Class DeepCopy
 
     ''' <summary>
     ''' In-place form of the twenty-member overload above. Target receives the values and the caller
-    ''' gets back a new, unfilled instance. The counter check runs first, so a stopped copy never
-    ''' reaches the null check.
+    ''' gets target back. The counter check runs first, so a stopped copy never reaches the null
+    ''' check.
     ''' </summary>
     Public Shared Function Copy(source As SpecificationTypeFullDTO, target As SpecificationTypeFullDTO, ParamArray counter() As Integer) As SpecificationTypeFullDTO
         counter = HandleCounter(counter)
@@ -708,7 +704,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.ApprovalStatuses = source.ApprovalStatuses
 
-        Return result
+        Return target
 
     End Function
 
@@ -746,9 +742,9 @@ Partial Public Class DeepCopy
     End Function
 
     ''' <summary>
-    ''' Writes the eighteen allergen members onto target. The returned instance is new and left at
-    ''' its defaults, so the refreshed record is target. If ShouldBreak reports true or either
-    ''' argument is Nothing, target is unchanged and Nothing is returned.
+    ''' Writes the eighteen allergen members onto target and returns target, the refreshed record.
+    ''' If ShouldBreak reports true or either argument is Nothing, target is unchanged and Nothing
+    ''' is returned.
     ''' </summary>
     Public Shared Function Copy(source As AllergenDTO, target As AllergenDTO, ParamArray counter() As Integer) As AllergenDTO
         ' An omitted counter is an empty array here. Whatever HandleCounter returns is what
@@ -763,7 +759,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Returned without any member being assigned.
+        ' Not used. No member of it is assigned.
         Dim result As New AllergenDTO
 
         target.ID = source.ID
@@ -785,7 +781,7 @@ Partial Public Class DeepCopy
         target.EffectiveTill = source.EffectiveTill
         target.LogHistory = source.LogHistory
 
-        Return result
+        Return target
 
     End Function
 

@@ -85,6 +85,6 @@ Partial Public Class DeepCopy
         target.DisplayLength = source.DisplayLength
         target.TaskKeyDependencies = source.TaskKeyDependencies
         target.TaskKeyValueSource = source.TaskKeyValueSource
-        Return result
+        Return target
     End Function
 End Class

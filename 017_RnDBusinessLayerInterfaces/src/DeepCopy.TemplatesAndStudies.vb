@@ -21,7 +21,7 @@ Partial Public Class DeepCopy
         target.RequestClasses = source.RequestClasses
         target.ObjectType = source.ObjectType
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -112,7 +112,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -189,7 +189,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -221,7 +221,7 @@ Partial Public Class DeepCopy
         target.CustomFunctionArguments = source.CustomFunctionArguments
         target.ImplementedInterfaces = source.ImplementedInterfaces
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -310,7 +310,7 @@ Partial Public Class DeepCopy
         target.ObjectType = source.ObjectType
         target.AllowModify = source.AllowModify
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -422,7 +422,7 @@ Partial Public Class DeepCopy
         target.TimePoints = source.TimePoints
         target.TransactionId = source.TransactionId
 
-        Return result
+        Return target
     End Function
 
     Public Shared Function Copy(source As ProtocolCellInfoProfileDTO) As ProtocolCellInfoProfileDTO
@@ -454,7 +454,7 @@ Partial Public Class DeepCopy
         target.ProtocolColumn = source.ProtocolColumn
         target.Sequence = source.Sequence
 
-        Return result
+        Return target
     End Function
 
     Public Shared Function Copy(source As FileTypeDTO) As FileTypeDTO
@@ -483,7 +483,7 @@ Partial Public Class DeepCopy
         target.FileTypeExtensions = source.FileTypeExtensions
         target.DocumentTypeFileType = source.DocumentTypeFileType
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -559,7 +559,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
         target.UNIQUE_ID = source.UNIQUE_ID
 
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -648,7 +648,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return result
+        Return target
     End Function
 
 End Class

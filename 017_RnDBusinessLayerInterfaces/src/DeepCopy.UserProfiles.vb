@@ -85,7 +85,7 @@ Partial Public Class DeepCopy
         target.Users = source.Users
         target.Tasks = source.Tasks
         target.Fars = source.Fars
-        Return result
+        Return target
     End Function
 
 
@@ -161,7 +161,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
         target.AllowModify = source.AllowModify
-        Return result
+        Return target
     End Function
 
     ''' <summary>
@@ -189,6 +189,6 @@ Partial Public Class DeepCopy
         target.ID = source.ID
         target.Version = source.Version
         target.Description = source.Description
-        Return result
+        Return target
     End Function
 End Class

@@ -76,7 +76,7 @@ Partial Public Class DeepCopy
         target.Unit = source.Unit
         target.MethodNode = source.MethodNode
 
-        Return result
+        Return target
 
     End Function
 
@@ -144,7 +144,7 @@ Partial Public Class DeepCopy
         ' cells afterwards.
         target.AssignedCells = source.AssignedCells
 
-        Return result
+        Return target
 
     End Function
 
@@ -192,7 +192,7 @@ Partial Public Class DeepCopy
         target.ColumnNumber = source.ColumnNumber
         target.Cell = source.Cell
 
-        Return result
+        Return target
 
     End Function
 
@@ -295,7 +295,7 @@ Partial Public Class DeepCopy
         target.InfoFieldVersion = source.InfoFieldVersion
         target.InfoFieldNodeNumber = source.InfoFieldNodeNumber
 
-        Return result
+        Return target
 
     End Function
 
@@ -402,7 +402,7 @@ Partial Public Class DeepCopy
         target.Specification = source.Specification
         target.SpecificationVersion = source.SpecificationVersion
 
-        Return result
+        Return target
 
     End Function
 
@@ -509,7 +509,7 @@ Partial Public Class DeepCopy
         target.LayoutDetails = source.LayoutDetails
         target.Request = source.Request
 
-        Return result
+        Return target
 
     End Function
 
@@ -612,7 +612,7 @@ Partial Public Class DeepCopy
         target.SpecSet = source.SpecSet
         target.LayoutDetails = source.LayoutDetails
 
-        Return result
+        Return target
 
     End Function
 
@@ -663,7 +663,7 @@ Partial Public Class DeepCopy
         target.Format = source.Format
         target.Id = source.Id
 
-        Return result
+        Return target
 
     End Function
 
@@ -735,7 +735,7 @@ Partial Public Class DeepCopy
         target.ItemNumber = source.ItemNumber
         target.IsRecursive = source.IsRecursive
 
-        Return result
+        Return target
 
     End Function
 

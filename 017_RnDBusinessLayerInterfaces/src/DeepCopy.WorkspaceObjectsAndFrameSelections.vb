@@ -108,7 +108,7 @@ Partial Public Class DeepCopy
 
         target.CanBeOpened = source.CanBeOpened
 
-        Return deepCopy
+        Return target
     End Function
 
 #End Region
@@ -144,7 +144,7 @@ Partial Public Class DeepCopy
         target.SpecificationType = source.SpecificationType
         target.SpLifeCycle = source.SpLifeCycle
 
-        Return deepCopy
+        Return target
     End Function
 
 #End Region
@@ -216,7 +216,7 @@ Partial Public Class DeepCopy
         target.DisplayTitle = source.DisplayTitle
         target.StepStatus = source.StepStatus
 
-        Return deepCopy
+        Return target
     End Function
 
 #End Region
@@ -297,7 +297,7 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
 
-        Return deepCopy
+        Return target
     End Function
 
 #End Region

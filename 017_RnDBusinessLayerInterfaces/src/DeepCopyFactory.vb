@@ -64,7 +64,7 @@ Partial Public Class DeepCopy
     target.Status = source.Status
     target.StatusDescription = source.StatusDescription
     target.UNIQUE_ID = source.UNIQUE_ID
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
@@ -187,7 +187,7 @@ Public Shared Function Copy(source As PlateTypeFullDTO, target As PlateTypeFullD
     target.Translations = source.Translations
     target.LocalizableProperties = source.LocalizableProperties
     target.InfoProfiles = source.InfoProfiles
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
@@ -333,7 +333,7 @@ Public Shared Function Copy(source As RequestTemplateFullDTO, target As RequestT
     target.Translations = source.Translations
     target.LocalizableProperties = source.LocalizableProperties
     target.AssignedFormulationLayout = source.AssignedFormulationLayout
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
@@ -459,7 +459,7 @@ Public Shared Function Copy(source As RequestTemplateHeaderDTO, target As Reques
     target.StatusDescription = source.StatusDescription
     target.Status = source.Status
     target.UNIQUE_ID = source.UNIQUE_ID
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
@@ -491,7 +491,7 @@ Public Shared Function Copy(source As AssignableRequestTemplateDTO, target As As
     target.Description = source.Description
     target.ExistingRequests = source.ExistingRequests
     target.ShortDescription = source.ShortDescription
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
@@ -519,7 +519,7 @@ Public Shared Function Copy(source As AssignedRequestTemplateDTO, target As Assi
     target.ID = source.ID
     target.Version = source.Version
     target.Count = source.Count
-  Return newObject
+  Return target
 End Function
 
 ''' <summary>
