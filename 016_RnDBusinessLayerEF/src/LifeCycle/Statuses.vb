@@ -40,27 +40,27 @@ Namespace LifeCycle
         Case "dclist"
           lReturnValue = GetStatuses(Session.Context.RndvDc.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "melist"
-          lReturnValue = GetStatuses(Session.Context.RndvScMe.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvScMe.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "rqcreate"
-          lReturnValue = GetStatuses(Session.Context.RndvRt.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvRt.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "rqlist"
-          lReturnValue = GetStatuses(Session.Context.RndvRq.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvRq.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "wslist"
-          lReturnValue = GetStatuses(Session.Context.RndvWs.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvWs.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "sccreate"
-          lReturnValue = GetStatuses(Session.Context.RndvSt.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvSt.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "sclist"
-          lReturnValue = GetStatuses(Session.Context.RndvSc.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvSc.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "sdlist"
-          lReturnValue = GetStatuses(Session.Context.RndvSd.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvSd.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "chlist"
-          lReturnValue = GetStatuses(Session.Context.RndvCh.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvCh.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "eqlist"
-          lReturnValue = GetStatuses(Session.Context.RndvEq.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvEq.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "speclist"
-          lReturnValue = GetStatuses(Session.Context.RndvSp.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvSp.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case "framelist"
-          lReturnValue = GetStatuses(Session.Context.RndvFr.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Select(Function(x) x.StatusId.Value))
+          lReturnValue = GetStatuses(Session.Context.RndvFr.Select(Function(dc) New With {.StatusId = dc.SS}).Distinct().Where(Function(x) x.StatusId.HasValue).Select(Function(x) x.StatusId.Value))
         Case Else
           Throw New BusinessException(String.Format(GetTranslatedException("GetPossbileStatusesFailed"), aTaskType))
       End Select
