@@ -517,72 +517,12 @@ Namespace InfoCard
             Dim lInfoField = lInfoCardInstance.InfoFields.FirstOrDefault(Function(x) x.ID.Value = aInfoFieldId AndAlso x.InfoFieldNodeNumber.Value = aInfoFieldNodeNumber)
             Dim lInfoCard As IInfoCard = Nothing
             Try
-            ' Header changes are applied before item changes, so item recalculations see the
-            ' updated header.
-            If (aBomAction.ModifiedBomHeader IsNot Nothing) Then
-                Select Case aBomAction.ModifiedBomHeader.Property
-                    ' A flag, Unit or ToUnit change triggers a full header recalculation. A
-                    ' CalculationException is returned in the result instead of being thrown.
-                    Case "CalculationFlag"
-                        Try
-                            BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                        Catch ex As CalculationException
-                            lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
-                        End Try
-                        lInfoCard = lInfoCardInstance
-                    Case "BaseQuantity"
-                        Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
-                        If lBomHeader.BaseQuantity.HasValue AndAlso lBomHeader.ConversionFactor.HasValue Then
-                            ' This recalculates only when both values are present; otherwise the
-                            ' previous ConversionQuantity is kept. For example, BaseQuantity 2
-                            ' times ConversionFactor 1.5 gives 3.
-                            lBomHeader.ConversionQuantity = lBomHeader.BaseQuantity.Value * lBomHeader.ConversionFactor.Value
-                        End If
-                        lInfoCard = lInfoCardInstance
-                    Case "ConversionFactor"
-                        Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
-                        ' The old quantity is cleared first, so a factor that was removed leaves
-                        ' no stale ConversionQuantity. With BaseQuantity 4 and no factor, the
-                        ' result is Nothing.
-                        lBomHeader.ConversionQuantity = Nothing
-                        If lBomHeader.BaseQuantity.HasValue AndAlso lBomHeader.ConversionFactor.HasValue Then
-                            lBomHeader.ConversionQuantity = lBomHeader.BaseQuantity.Value * lBomHeader.ConversionFactor.Value
-                        End If
-                        lInfoCard = lInfoCardInstance
-                    Case "ConversionQuantity"
-                        Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
-                        If lBomHeader.BaseQuantity.HasValue AndAlso aBomAction.ModifiedBomHeader.DecimalValue.HasValue Then
-                            ' The factor is derived from the submitted value, not from the
-                            ' header's ConversionQuantity. For example, 3 / 2 gives a factor of
-                            ' 1.5. A zero BaseQuantity makes Decimal division throw
-                            ' DivideByZeroException, which is not caught here.
-                            lBomHeader.ConversionFactor = aBomAction.ModifiedBomHeader.DecimalValue.Value / lBomHeader.BaseQuantity.Value
-                        End If
-                        lInfoCard = lInfoCardInstance
-                    Case "Unit"
-                        Try
-                            BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                        Catch ex As CalculationException
-                            lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
-                        End Try
-                        lInfoCard = lInfoCardInstance
-                    Case "ToUnit"
-                        Try
-                            BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                        Catch ex As CalculationException
-                            lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
-                        End Try
-                        lInfoCard = lInfoCardInstance
-                End Select
-            End If
-
-            If (aBomAction.ModifiedBomItems IsNot Nothing) Then
-                ' Items are handled in order, and the header is recalculated once for each
-                ' matching item. A later item's error result overwrites an earlier one.
-                For Each aModifiedBomItem In aBomAction.ModifiedBomItems
-
-
-                    Select Case aModifiedBomItem.Property
+                ' Header changes are applied before item changes, so item recalculations see the
+                ' updated header.
+                If (aBomAction.ModifiedBomHeader IsNot Nothing) Then
+                    Select Case aBomAction.ModifiedBomHeader.Property
+                        ' A flag, Unit or ToUnit change triggers a full header recalculation. A
+                        ' CalculationException is returned in the result instead of being thrown.
                         Case "CalculationFlag"
                             Try
                                 BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
@@ -590,47 +530,34 @@ Namespace InfoCard
                                 lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
                             End Try
                             lInfoCard = lInfoCardInstance
-
-                        Case "Quantity"
-                            ' The item's conversion quantity is recalculated outside the Try, so
-                            ' any exception it throws leaves this method. Only the header
-                            ' recalculation errors are turned into a result.
-                            BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
-                            Try
-                                BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                            Catch ae As CalculationException
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
-                            Catch bex As BusinessException
-                                ' A BusinessException is reported as a message rather than a code.
-                                ' ErrorCode then keeps its default value in the new result object.
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
-                            End Try
-
-                            ' This runs after the header recalculation even when that
-                            ' recalculation reported an error.
-                            BillOfMaterialAutoCalculation.CalculateBomHeaderConversionQuantity(lInfoField)
+                        Case "BaseQuantity"
+                            Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
+                            If lBomHeader.BaseQuantity.HasValue AndAlso lBomHeader.ConversionFactor.HasValue Then
+                                ' This recalculates only when both values are present; otherwise the
+                                ' previous ConversionQuantity is kept. For example, BaseQuantity 2
+                                ' times ConversionFactor 1.5 gives 3.
+                                lBomHeader.ConversionQuantity = lBomHeader.BaseQuantity.Value * lBomHeader.ConversionFactor.Value
+                            End If
                             lInfoCard = lInfoCardInstance
                         Case "ConversionFactor"
-                            BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
-                            Try
-                                BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                            Catch ae As CalculationException
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
-                            Catch bex As BusinessException
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
-                            End Try
-
+                            Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
+                            ' The old quantity is cleared first, so a factor that was removed leaves
+                            ' no stale ConversionQuantity. With BaseQuantity 4 and no factor, the
+                            ' result is Nothing.
+                            lBomHeader.ConversionQuantity = Nothing
+                            If lBomHeader.BaseQuantity.HasValue AndAlso lBomHeader.ConversionFactor.HasValue Then
+                                lBomHeader.ConversionQuantity = lBomHeader.BaseQuantity.Value * lBomHeader.ConversionFactor.Value
+                            End If
                             lInfoCard = lInfoCardInstance
-                        Case "Yield"
-                            BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
-                            Try
-                                BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                            Catch ae As CalculationException
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
-                            Catch bex As BusinessException
-                                lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
-                            End Try
-
+                        Case "ConversionQuantity"
+                            Dim lBomHeader = lInfoField.BillOfMaterial.BomHeader
+                            If lBomHeader.BaseQuantity.HasValue AndAlso aBomAction.ModifiedBomHeader.DecimalValue.HasValue Then
+                                ' The factor is derived from the submitted value, not from the
+                                ' header's ConversionQuantity. For example, 3 / 2 gives a factor of
+                                ' 1.5. A zero BaseQuantity makes Decimal division throw
+                                ' DivideByZeroException, which is not caught here.
+                                lBomHeader.ConversionFactor = aBomAction.ModifiedBomHeader.DecimalValue.Value / lBomHeader.BaseQuantity.Value
+                            End If
                             lInfoCard = lInfoCardInstance
                         Case "Unit"
                             Try
@@ -639,30 +566,103 @@ Namespace InfoCard
                                 lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
                             End Try
                             lInfoCard = lInfoCardInstance
-
                         Case "ToUnit"
-
                             Try
                                 BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
                             Catch ex As CalculationException
                                 lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
                             End Try
-
                             lInfoCard = lInfoCardInstance
-
                     End Select
-
-                Next
-                'Recalculate BOM quantities on item removal
-                If aBomAction.Type.Equals(BomActionType.RemoveBomItem) Then
-                    Try
-                        BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
-                    Catch ex As CalculationException
-                        lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
-                    End Try
-                    lInfoCard = lInfoCardInstance
                 End If
-            End If
+
+                If (aBomAction.ModifiedBomItems IsNot Nothing) Then
+                    ' Items are handled in order, and the header is recalculated once for each
+                    ' matching item. A later item's error result overwrites an earlier one.
+                    For Each aModifiedBomItem In aBomAction.ModifiedBomItems
+
+
+                        Select Case aModifiedBomItem.Property
+                            Case "CalculationFlag"
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ex As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
+                                End Try
+                                lInfoCard = lInfoCardInstance
+
+                            Case "Quantity"
+                                ' The item's conversion quantity is recalculated outside the Try, so
+                                ' any exception it throws leaves this method. Only the header
+                                ' recalculation errors are turned into a result.
+                                BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ae As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
+                                Catch bex As BusinessException
+                                    ' A BusinessException is reported as a message rather than a code.
+                                    ' ErrorCode then keeps its default value in the new result object.
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
+                                End Try
+
+                                ' This runs after the header recalculation even when that
+                                ' recalculation reported an error.
+                                BillOfMaterialAutoCalculation.CalculateBomHeaderConversionQuantity(lInfoField)
+                                lInfoCard = lInfoCardInstance
+                            Case "ConversionFactor"
+                                BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ae As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
+                                Catch bex As BusinessException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
+                                End Try
+
+                                lInfoCard = lInfoCardInstance
+                            Case "Yield"
+                                BillOfMaterialAutoCalculation.CalculateBomItemConversionQuantity(aModifiedBomItem.Identifier.Value, lInfoField)
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ae As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ae.ErrorCode}
+                                Catch bex As BusinessException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorMessage = bex.Message}
+                                End Try
+
+                                lInfoCard = lInfoCardInstance
+                            Case "Unit"
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ex As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
+                                End Try
+                                lInfoCard = lInfoCardInstance
+
+                            Case "ToUnit"
+
+                                Try
+                                    BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                                Catch ex As CalculationException
+                                    lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
+                                End Try
+
+                                lInfoCard = lInfoCardInstance
+
+                        End Select
+
+                    Next
+                    'Recalculate BOM quantities on item removal
+                    If aBomAction.Type.Equals(BomActionType.RemoveBomItem) Then
+                        Try
+                            BillOfMaterialAutoCalculation.CalculateBomHeaderQuantities(lInfoField)
+                        Catch ex As CalculationException
+                            lResult = New QuantityCalculationValidationResult() With {.InfoFieldNodeNumber = aInfoFieldNodeNumber, .ErrorCode = ex.ErrorCode}
+                        End Try
+                        lInfoCard = lInfoCardInstance
+                    End If
+                End If
 
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False

@@ -181,19 +181,19 @@ Namespace QueryObject
 
             Using lTransaction = lContext.StoreConnection.BeginTransaction
                 Using lCommand As DbCommand = lContext.StoreConnection.CreateCommand()
-                lCommand.CommandType = CommandType.Text
-                lCommand.Connection = lContext.StoreConnection
-                lCommand.Transaction = lTransaction
-                Try
-                    lCommand.CommandText = lChangedQuery
-                    Using lReader = lCommand.ExecuteReader()
-                    End Using
-                Catch ex As Exception
-                    Log.Error($"Query validation failed. Query: {lChangedQuery}; Error: {ex.ToString}")
-                    Throw New BusinessException(ex.Message)
-                Finally
-                    lTransaction.Rollback()
-                End Try
+                    lCommand.CommandType = CommandType.Text
+                    lCommand.Connection = lContext.StoreConnection
+                    lCommand.Transaction = lTransaction
+                    Try
+                        lCommand.CommandText = lChangedQuery
+                        Using lReader = lCommand.ExecuteReader()
+                        End Using
+                    Catch ex As Exception
+                        Log.Error($"Query validation failed. Query: {lChangedQuery}; Error: {ex.ToString}")
+                        Throw New BusinessException(ex.Message)
+                    Finally
+                        lTransaction.Rollback()
+                    End Try
                 End Using
             End Using
 

@@ -91,15 +91,15 @@ Partial Public Class Sample
         ' together or rolls back together if any step throws, and the exception is then rethrown.
         Dim lCurrentOpenedTransaction As DbContextTransaction = TransactionUtils.TryEnlistConnectionInTransaction(Session.Context)
         Try
-        For Each lSampleType In aSampleTypes
-            Dim lNewSampleTypeInformation = New SampleTypeInformation(Session, lSampleType.ID, lSampleType.Version, Nothing)
-            ' A count of zero or less creates no sub-samples for that type.
-            For i As Integer = 1 To lSampleType.Count
-                Dim lTask = CreateSubSampleInTask(lParentSample.ST.Value, lParentSample.ST_VERSION.Value, lParentSample, lNewSampleTypeInformation,
-                                        lNow, SampleSubSampleHandler.GetNextSessionSequence(), lTaskSessions, ConcurrentTaskFactory.GetTaskFactory(Nothing), lAdditionalContexts, Nothing)
-                lTasks.Add(lTask)
+            For Each lSampleType In aSampleTypes
+                Dim lNewSampleTypeInformation = New SampleTypeInformation(Session, lSampleType.ID, lSampleType.Version, Nothing)
+                ' A count of zero or less creates no sub-samples for that type.
+                For i As Integer = 1 To lSampleType.Count
+                    Dim lTask = CreateSubSampleInTask(lParentSample.ST.Value, lParentSample.ST_VERSION.Value, lParentSample, lNewSampleTypeInformation,
+                                            lNow, SampleSubSampleHandler.GetNextSessionSequence(), lTaskSessions, ConcurrentTaskFactory.GetTaskFactory(Nothing), lAdditionalContexts, Nothing)
+                    lTasks.Add(lTask)
+                Next
             Next
-        Next
             ' When no sub-samples were requested, no insert is attempted, but the handler still
             ' waits and saves.
             If lTasks.Count > 0 Then

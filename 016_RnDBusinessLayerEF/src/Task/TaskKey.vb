@@ -271,16 +271,16 @@ Partial Public Class TaskKey
                 Dim lList = New List(Of Object)()
 
                 Using lCommand As Data.Common.DbCommand = lEntityConnection.StoreConnection.CreateCommand()
-                With lCommand
-                    .CommandType = Data.CommandType.Text
-                    .Connection = lEntityConnection.StoreConnection
-                    .CommandText = aSQLQuery
-                    Using dr As Data.Common.DbDataReader = .ExecuteReader()
-                        Do While dr.Read()
-                            lList.Add(dr.GetValue(0).ToString())
-                        Loop
-                    End Using
-                End With
+                    With lCommand
+                        .CommandType = Data.CommandType.Text
+                        .Connection = lEntityConnection.StoreConnection
+                        .CommandText = aSQLQuery
+                        Using dr As Data.Common.DbDataReader = .ExecuteReader()
+                            Do While dr.Read()
+                                lList.Add(dr.GetValue(0).ToString())
+                            Loop
+                        End Using
+                    End With
                 End Using
 
                 Return lList

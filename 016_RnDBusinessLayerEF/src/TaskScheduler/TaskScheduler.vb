@@ -117,53 +117,53 @@ Namespace TaskScheduler
 
             Using service = GetTaskService()
 
-            Dim lDateToRun = FixDate(aValue.DateTime)
-            Dim lDateToRunString = String.Format("{0:" & ConstantValues.NormalDatePattern & "}", lDateToRun)
+                Dim lDateToRun = FixDate(aValue.DateTime)
+                Dim lDateToRunString = String.Format("{0:" & ConstantValues.NormalDatePattern & "}", lDateToRun)
 
-            ' The task name carries the slot's formatted time, so each slot gets one task. Later
-            ' requests for the same slot find it and do nothing.
-            Dim lTaskName As String = String.Format("{0}-{1}", mTaskNameTemplate, lDateToRunString)
-            Dim lTaskPath = String.Format("\{0}\{1}", mTaskFolderName, lTaskName)
-            Dim lServicePath = String.Format("\{0}\{1}", mTaskFolderName, mServiceTaskName)
+                ' The task name carries the slot's formatted time, so each slot gets one task. Later
+                ' requests for the same slot find it and do nothing.
+                Dim lTaskName As String = String.Format("{0}-{1}", mTaskNameTemplate, lDateToRunString)
+                Dim lTaskPath = String.Format("\{0}\{1}", mTaskFolderName, lTaskName)
+                Dim lServicePath = String.Format("\{0}\{1}", mTaskFolderName, mServiceTaskName)
 
-            If service.GetTask(lTaskPath) Is Nothing Then
-                Using td = service.NewTask()
-                td.RegistrationInfo.Description = lTaskName
-                td.RegistrationInfo.Date = TimeZone.ClientTimeZoneNow.Date
-                td.RegistrationInfo.Author = Environment.UserName
-                ' Each argument is quoted so the URL, slot and connection name reach the script as
-                ' three separate arguments.
-                Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerActionPath, String.Format("""{0}"" ""{1}"" ""{2}""", mWebEventManagerProcessUrl, lDateToRunString, Session.ConnectionName))
-                td.Actions.Add(action)
+                If service.GetTask(lTaskPath) Is Nothing Then
+                    Using td = service.NewTask()
+                        td.RegistrationInfo.Description = lTaskName
+                        td.RegistrationInfo.Date = TimeZone.ClientTimeZoneNow.Date
+                        td.RegistrationInfo.Author = Environment.UserName
+                        ' Each argument is quoted so the URL, slot and connection name reach the script as
+                        ' three separate arguments.
+                        Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerActionPath, String.Format("""{0}"" ""{1}"" ""{2}""", mWebEventManagerProcessUrl, lDateToRunString, Session.ConnectionName))
+                            td.Actions.Add(action)
 
-                Dim lRndFolder = service.RootFolder.SubFolders.FirstOrDefault(Function(ix) ix.Name = mTaskFolderName)
-                If lRndFolder Is Nothing Then
-                    service.RootFolder.CreateFolder(mTaskFolderName)
-                    lRndFolder = service.GetFolder(mTaskFolderName)
+                            Dim lRndFolder = service.RootFolder.SubFolders.FirstOrDefault(Function(ix) ix.Name = mTaskFolderName)
+                            If lRndFolder Is Nothing Then
+                                service.RootFolder.CreateFolder(mTaskFolderName)
+                                lRndFolder = service.GetFolder(mTaskFolderName)
+                            End If
+
+                            Using startTime As Microsoft.Win32.TaskScheduler.TimeTrigger = New Microsoft.Win32.TaskScheduler.TimeTrigger()
+                                startTime.StartBoundary = lDateToRun
+                                ' The trigger may only start within 5 seconds of the slot. Combined with
+                                ' DeleteExpiredTaskAfter, the task removes itself shortly after it expires, which
+                                ' frees the name for reuse.
+                                startTime.EndBoundary = lDateToRun.AddSeconds(5)
+                                startTime.Enabled = True
+
+                                td.Triggers.Add(startTime)
+                                td.Settings.DeleteExpiredTaskAfter = New TimeSpan(0, 0, 10)
+
+                                lRndFolder.RegisterTaskDefinition(lTaskName, td, Microsoft.Win32.TaskScheduler.TaskCreation.CreateOrUpdate, Nothing, Nothing, Microsoft.Win32.TaskScheduler.TaskLogonType.S4U)
+
+                                ' The fallback task is only checked for when a new slot task is registered.
+                                If service.GetTask(lServicePath) Is Nothing Then
+                                    CreateServiceTask()
+                                End If
+
+                            End Using
+                        End Using
+                    End Using
                 End If
-
-                Using startTime As Microsoft.Win32.TaskScheduler.TimeTrigger = New Microsoft.Win32.TaskScheduler.TimeTrigger()
-                startTime.StartBoundary = lDateToRun
-                ' The trigger may only start within 5 seconds of the slot. Combined with
-                ' DeleteExpiredTaskAfter, the task removes itself shortly after it expires, which
-                ' frees the name for reuse.
-                startTime.EndBoundary = lDateToRun.AddSeconds(5)
-                startTime.Enabled = True
-
-                td.Triggers.Add(startTime)
-                td.Settings.DeleteExpiredTaskAfter = New TimeSpan(0, 0, 10)
-
-                lRndFolder.RegisterTaskDefinition(lTaskName, td, Microsoft.Win32.TaskScheduler.TaskCreation.CreateOrUpdate, Nothing, Nothing, Microsoft.Win32.TaskScheduler.TaskLogonType.S4U)
-
-                ' The fallback task is only checked for when a new slot task is registered.
-                If service.GetTask(lServicePath) Is Nothing Then
-                    CreateServiceTask()
-                End If
-
-                End Using
-                End Using
-                End Using
-            End If
 
             End Using
 
@@ -173,37 +173,37 @@ Namespace TaskScheduler
 
             Using service = GetTaskService()
 
-            Dim lTaskName As String = String.Format("{0}", mServiceTaskName)
-            Dim lTaskPath = String.Format("\{0}\{1}", mTaskFolderName, lTaskName)
+                Dim lTaskName As String = String.Format("{0}", mServiceTaskName)
+                Dim lTaskPath = String.Format("\{0}\{1}", mTaskFolderName, lTaskName)
 
-            If service.GetTask(lTaskPath) Is Nothing Then
-                Using td = service.NewTask()
-                td.RegistrationInfo.Description = lTaskName
-                td.RegistrationInfo.Author = Environment.UserName
-                td.RegistrationInfo.Date = DateTime.Now
-                Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerServicePath, String.Format("""{0}"" ""{1}""", mWebEventManagerFixUrl, Session.ConnectionName))
-                td.Actions.Add(action)
+                If service.GetTask(lTaskPath) Is Nothing Then
+                    Using td = service.NewTask()
+                        td.RegistrationInfo.Description = lTaskName
+                        td.RegistrationInfo.Author = Environment.UserName
+                        td.RegistrationInfo.Date = DateTime.Now
+                        Using action As Microsoft.Win32.TaskScheduler.ExecAction = New Microsoft.Win32.TaskScheduler.ExecAction(TaskSchedulerServicePath, String.Format("""{0}"" ""{1}""", mWebEventManagerFixUrl, Session.ConnectionName))
+                            td.Actions.Add(action)
 
-                Dim lRndFolder = service.GetFolder(mTaskFolderName)
-                If lRndFolder Is Nothing Then
-                    service.RootFolder.CreateFolder(mTaskFolderName)
-                    lRndFolder = service.GetFolder(mTaskFolderName)
+                            Dim lRndFolder = service.GetFolder(mTaskFolderName)
+                            If lRndFolder Is Nothing Then
+                                service.RootFolder.CreateFolder(mTaskFolderName)
+                                lRndFolder = service.GetFolder(mTaskFolderName)
+                            End If
+
+                            Using startTime As Microsoft.Win32.TaskScheduler.DailyTrigger = New Microsoft.Win32.TaskScheduler.DailyTrigger()
+                                ' The first run is today at 22:00 local machine time, then once a day after that.
+                                startTime.StartBoundary = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, 22, 0, 0)
+                                startTime.DaysInterval = 1
+                                startTime.Enabled = True
+
+                                td.Triggers.Add(startTime)
+                                td.Principal.RunLevel = Microsoft.Win32.TaskScheduler.TaskRunLevel.Highest
+                                lRndFolder.RegisterTaskDefinition(lTaskName, td, Microsoft.Win32.TaskScheduler.TaskCreation.CreateOrUpdate, Nothing, Nothing, Microsoft.Win32.TaskScheduler.TaskLogonType.Group)
+
+                            End Using
+                        End Using
+                    End Using
                 End If
-
-                Using startTime As Microsoft.Win32.TaskScheduler.DailyTrigger = New Microsoft.Win32.TaskScheduler.DailyTrigger()
-                ' The first run is today at 22:00 local machine time, then once a day after that.
-                startTime.StartBoundary = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, 22, 0, 0)
-                startTime.DaysInterval = 1
-                startTime.Enabled = True
-
-                td.Triggers.Add(startTime)
-                td.Principal.RunLevel = Microsoft.Win32.TaskScheduler.TaskRunLevel.Highest
-                lRndFolder.RegisterTaskDefinition(lTaskName, td, Microsoft.Win32.TaskScheduler.TaskCreation.CreateOrUpdate, Nothing, Nothing, Microsoft.Win32.TaskScheduler.TaskLogonType.Group)
-
-                End Using
-                End Using
-                End Using
-            End If
 
             End Using
 

@@ -93,34 +93,34 @@ Namespace UserManagement.ActiveDirectory
 
                             Using theUsers As SearchResultCollection = adUsers.FindAll()
 
-                            If theUsers IsNot Nothing Then
-                                For Each user As SearchResult In theUsers
-                                    Dim adUser As New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO
-                                    ' Results without sAMAccountName are skipped. The other
-                                    ' attributes are optional, hence the Count checks.
-                                    If user.Properties.Contains("sAMAccountName") Then
+                                If theUsers IsNot Nothing Then
+                                    For Each user As SearchResult In theUsers
+                                        Dim adUser As New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO
+                                        ' Results without sAMAccountName are skipped. The other
+                                        ' attributes are optional, hence the Count checks.
+                                        If user.Properties.Contains("sAMAccountName") Then
 
-                                        adUser.AccountName = user.Properties("sAMAccountName")(0).ToString()
-                                        If user.Properties("sn").Count > 0 Then
-                                            adUser.LastName = user.Properties("sn")(0).ToString()
+                                            adUser.AccountName = user.Properties("sAMAccountName")(0).ToString()
+                                            If user.Properties("sn").Count > 0 Then
+                                                adUser.LastName = user.Properties("sn")(0).ToString()
+                                            End If
+                                            If user.Properties("middleName").Count > 0 Then
+                                                adUser.MiddleName = user.Properties("middleName")(0).ToString()
+                                            End If
+                                            If user.Properties("givenName").Count > 0 Then
+                                                adUser.FirstName = user.Properties("givenName")(0).ToString()
+                                            End If
+                                            If user.Properties("mail").Count > 0 Then
+                                                adUser.PrimaryEmail = user.Properties("mail")(0).ToString()
+                                            End If
+                                            ' Entries whose FullName is empty are left out of the
+                                            ' result.
+                                            If Not String.IsNullOrEmpty(adUser.FullName) Then
+                                                lResult.Add(adUser)
+                                            End If
                                         End If
-                                        If user.Properties("middleName").Count > 0 Then
-                                            adUser.MiddleName = user.Properties("middleName")(0).ToString()
-                                        End If
-                                        If user.Properties("givenName").Count > 0 Then
-                                            adUser.FirstName = user.Properties("givenName")(0).ToString()
-                                        End If
-                                        If user.Properties("mail").Count > 0 Then
-                                            adUser.PrimaryEmail = user.Properties("mail")(0).ToString()
-                                        End If
-                                        ' Entries whose FullName is empty are left out of the
-                                        ' result.
-                                        If Not String.IsNullOrEmpty(adUser.FullName) Then
-                                            lResult.Add(adUser)
-                                        End If
-                                    End If
-                                Next
-                            End If
+                                    Next
+                                End If
                             End Using
                             ' Paging happens in memory after all matches are loaded and sorted by
                             ' FullName. Each call reads the whole matching set. Skip counts refer
@@ -203,12 +203,12 @@ Namespace UserManagement.ActiveDirectory
             Using localMachine As New DirectoryEntry("WinNT://" & Environment.MachineName)
                 For Each child As DirectoryEntry In localMachine.Children
                     Using child
-                    If child.SchemaClassName.Equals("User") _
-                    AndAlso (CInt(child.Properties("UserFlags").Value) And CInt(Security.UserFlags.Disabled)) <> Security.UserFlags.Disabled Then
-                        ' The local account name doubles as FirstName, and AccountName takes the
-                        ' MACHINE\name form.
-                        lResult.Add(New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO With {.FirstName = child.Name, .AccountName = $"{Environment.MachineName}\{child.Name}"})
-                    End If
+                        If child.SchemaClassName.Equals("User") _
+                        AndAlso (CInt(child.Properties("UserFlags").Value) And CInt(Security.UserFlags.Disabled)) <> Security.UserFlags.Disabled Then
+                            ' The local account name doubles as FirstName, and AccountName takes the
+                            ' MACHINE\name form.
+                            lResult.Add(New Global.RnD.BusinessLayer.Interfaces.Model.ContactFullDTO With {.FirstName = child.Name, .AccountName = $"{Environment.MachineName}\{child.Name}"})
+                        End If
                     End Using
                 Next
             End Using
@@ -220,17 +220,17 @@ Namespace UserManagement.ActiveDirectory
             Dim lDirectoryEntry As DirectoryEntry = Nothing
             Using lForest
 
-            For Each dm As Domain In lForest.Domains
-                ' Equals is case-sensitive, so the domain name must match the forest's spelling
-                ' exactly. Only the first match is used.
-                If dm.Name.Equals(aDomainName) Then
-                    lDirectoryEntry = dm.GetDirectoryEntry()
-                    Exit For
-                End If
-            Next
-            For Each dm As Domain In lForest.Domains
-                dm.Dispose()
-            Next
+                For Each dm As Domain In lForest.Domains
+                    ' Equals is case-sensitive, so the domain name must match the forest's spelling
+                    ' exactly. Only the first match is used.
+                    If dm.Name.Equals(aDomainName) Then
+                        lDirectoryEntry = dm.GetDirectoryEntry()
+                        Exit For
+                    End If
+                Next
+                For Each dm As Domain In lForest.Domains
+                    dm.Dispose()
+                Next
             End Using
             If lDirectoryEntry Is Nothing Then
                 Throw New System.Exception(GetTranslatedException("DirectoryNotFound"))
