@@ -42,7 +42,6 @@ Namespace History
 #End Region
         Private ReadOnly mSession As ISession(Of RnDConnection)
 
-        Private ReadOnly mCachedEntityKeys As Dictionary(Of Type, EntityKey)
         Private ReadOnly mCachedHistoryTables As Dictionary(Of Type, Type)
         Private ReadOnly mCachedParents As Dictionary(Of EntityKey, Object)
         Private mTrackerAddedEntries As List(Of DbEntry)
@@ -72,7 +71,6 @@ Namespace History
         Friend Sub New(ByVal aSession As ISession(Of RnDConnection))
 
             mSession = aSession
-            mCachedEntityKeys = New Dictionary(Of Type, EntityKey)
             mCachedHistoryTables = New Dictionary(Of Type, Type)
             mCachedParents = New Dictionary(Of EntityKey, Object)
         End Sub
@@ -436,13 +434,13 @@ Done:
 
             Dim lParentEntityType As Type = GetParentEntityType(ObjectContext.GetObjectType(aAuditableEntity.GetType()))
 
-            ' This flag must be set before GetCachedEntityKey runs, because that method reads it
+            ' This flag must be set before GetParentEntityKey runs, because that method reads it
             ' to decide how the II key member is built.
             mDontHaveInfofieldValue = TypeOf aAuditableEntity Is IHasPpsgInfoFieldParent
 
-            Dim lEntityKey As EntityKey = GetCachedEntityKey(aAuditableEntity, lParentEntityType)
+            Dim lEntityKey As EntityKey = GetParentEntityKey(aAuditableEntity, lParentEntityType)
             ' Entities with a negative UP return 0 rather than Y, so no history is written for
-            ' them. The parent key has already been built and cached at this point.
+            ' them. The parent key has already been built at this point.
             If HasSystemUp(aAuditableEntity) Then
                 Return 0
             End If
@@ -451,7 +449,7 @@ Done:
             If lParentEntity Is Nothing Then
                 Try
 
-                    lParentEntity = mSession.Context.AsObjectContext().GetObjectByKey(mCachedEntityKeys(lParentEntityType))
+                    lParentEntity = mSession.Context.AsObjectContext().GetObjectByKey(lEntityKey)
 
                 Catch ex As ObjectNotFoundException
                     sLogger.Info($"Audit not created: {ex.Message}")
@@ -475,7 +473,7 @@ Done:
             Return lAccessEntity.UP < 0
         End Function
 
-        Private Function GetCachedEntityKey(aEntity As Object, lParentEntityType As Type) As EntityKey
+        Private Function GetParentEntityKey(aEntity As Object, lParentEntityType As Type) As EntityKey
             Dim lPrimaryKeysNames As List(Of String) = EntityMetaData.GetPrimaryKeysNames(lParentEntityType)
             Dim lPrimaryKeys As New List(Of EntityKeyMember)
 
@@ -490,10 +488,7 @@ Done:
 
             Dim lOtherPrimaryKeys As List(Of EntityKeyMember) = lPrimaryKeysNames.Select(Function(lKey) New EntityKeyMember(lKey, EntityEntryHelper.GetEntry(ObjectContext.GetObjectType(aEntity.GetType())).GetValue(lKey, aEntity))).ToList()
             lPrimaryKeys.AddRange(lOtherPrimaryKeys)
-            Dim lParentEntityKey As EntityKey = New EntityKey(String.Format(CustomConstants.Culture, "RnDConnection.{0}", lParentEntityType.Name), lPrimaryKeys)
-            mCachedEntityKeys(lParentEntityType) = lParentEntityKey
-
-            Return mCachedEntityKeys(lParentEntityType)
+            Return New EntityKey(String.Format(CustomConstants.Culture, "RnDConnection.{0}", lParentEntityType.Name), lPrimaryKeys)
         End Function
 
         Private Function GetRqIiValueForPpsg(aEntity As Object) As Decimal
