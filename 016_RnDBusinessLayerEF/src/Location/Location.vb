@@ -138,7 +138,8 @@ Namespace Location
 
             ' Allergens are kept only for these two location types, the same ones GetFull loads
             ' allergens for.
-            If (aNewLocation.LocationType = 1000000D OrElse aNewLocation.LocationType = 1000002D) AndAlso
+            Dim lKeepsAllergens As Boolean? = aNewLocation.LocationType = 1000000D OrElse aNewLocation.LocationType = 1000002D
+            If lKeepsAllergens AndAlso
                     (changedAllergens OrElse updateTranslations) Then
                 ' For a new location the old list is treated as empty, so every selected allergen
                 ' is inserted as an addition.
@@ -149,7 +150,7 @@ Namespace Location
                 Call Me.UpdateLastModifiedAndTransferredProperties(aNewLocation)
             ElseIf aOldLocation.Allergens IsNot Nothing AndAlso aOldLocation.Allergens.Any AndAlso
                     Not updateTranslations AndAlso
-                    Not (aNewLocation.LocationType = 1000000D OrElse aNewLocation.LocationType = 1000002D) Then
+                    Not lKeepsAllergens Then
 
                 ' With an empty new list, every allergen in the old DTO becomes a removal.
                 Call UpdateAllergens(New List(Of AllergenDTO), aOldLocation.Allergens, aNewLocation.ID)
