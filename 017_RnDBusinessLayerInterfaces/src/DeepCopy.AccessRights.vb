@@ -28,7 +28,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New AccessRightKeyDTO
 
         target.UserProfileId = source.UserProfileId
         target.UserId = source.UserId
@@ -66,7 +65,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New AccessRightDTO
 
         target.UserProfileId = source.UserProfileId
         target.UserId = source.UserId

@@ -28,7 +28,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New BarcodeScanInDetailsTabResponseDTO
         target.TransactionId = source.TransactionId
         target.Message = source.Message
         target.MessageType = source.MessageType

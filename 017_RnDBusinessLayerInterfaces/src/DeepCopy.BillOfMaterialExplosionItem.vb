@@ -84,7 +84,6 @@ Partial Public Class DeepCopy
         ' The counter check runs before this null check, so a break returns Nothing even when both
         ' arguments are present. The caller cannot tell the two cases apart by the return value.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.BillOfMaterialExplosionItemDTO
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version

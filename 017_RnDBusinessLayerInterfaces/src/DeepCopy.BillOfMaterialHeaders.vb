@@ -12,7 +12,6 @@ Partial Public Class DeepCopy
         ' A stop here returns before any assignment, so target is left exactly as it was.
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.BillOfMaterialExplosionParametersDTO
         ' Nothing is written to target until all three guards have passed.
         target.SP = source.SP
         target.SP_Version = source.SP_Version
@@ -58,7 +57,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.BillOfMaterialHeaderKeyDTO
 
         target.SP = source.SP
         target.SP_Version = source.SP_Version
@@ -130,7 +128,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.BillOfMaterialHeaderDTO
 
         target.SP = source.SP
         target.SP_Version = source.SP_Version
@@ -195,7 +192,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.RequestClassDTO
 
         target.RequestType = source.RequestType
         target.Description = source.Description

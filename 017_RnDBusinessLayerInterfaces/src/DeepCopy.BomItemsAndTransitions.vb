@@ -20,12 +20,11 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         ' When either record is missing, no field of target is written.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As CategoryDTO = target
         ' Values are written onto target in place, so every other holder of a reference to target
         ' sees the change.
         target.Category = source.Category
         target.Description = source.Description
-        Return _result
+        Return target
     End Function
 
 
@@ -54,10 +53,9 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As TranslationDTO = target
         target.LanguageId = source.LanguageId
         target.LocalizedProperties = source.LocalizedProperties
-        Return _result
+        Return target
     End Function
 #End Region
 
@@ -140,7 +138,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As BillOfMaterialItemFullSubstitutionDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -205,7 +202,7 @@ Partial Public Class DeepCopy
         ' no nested Copy is applied.
         target.Attributes = source.Attributes
         target.InfoCards = source.InfoCards
-        Return _result
+        Return target
     End Function
 
 #End Region
@@ -288,7 +285,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As BillOfMaterialItemFullDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -344,7 +340,7 @@ Partial Public Class DeepCopy
         target.ObjectType = source.ObjectType
         ' Attributes replaces the target's value as a whole.
         target.Attributes = source.Attributes
-        Return _result
+        Return target
     End Function
 
 #End Region
@@ -418,7 +414,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As BillOfMaterialItem = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -465,7 +460,7 @@ Partial Public Class DeepCopy
         target.ConversionQuantity = source.ConversionQuantity
         target.StringConversionFactor = source.StringConversionFactor
         target.ComponentSpSType = source.ComponentSpSType
-        Return _result
+        Return target
     End Function
 
 #End Region
@@ -544,7 +539,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As BillOfMaterialItemHeaderDTO = target
         target.SP = source.SP
         target.MaterialValue = source.MaterialValue
         target.SP_Version = source.SP_Version
@@ -599,7 +593,7 @@ Partial Public Class DeepCopy
         ' IsNewEntity is overwritten with the source's value.
         target.IsNewEntity = source.IsNewEntity
         target.ObjectType = source.ObjectType
-        Return _result
+        Return target
     End Function
 
 #End Region
@@ -650,7 +644,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As StatusTransitionDTO = target
         ' LifeCycleID and LifeCycleVersion are copied as a pair, so the target points at the
         ' source's lifecycle version.
         target.LifeCycleID = source.LifeCycleID
@@ -683,7 +676,7 @@ Partial Public Class DeepCopy
         target.TransitionOnlyManual = source.TransitionOnlyManual
         ' StopFurtherEval is copied like the other flags.
         target.StopFurtherEval = source.StopFurtherEval
-        Return _result
+        Return target
     End Function
 
 #End Region
@@ -712,10 +705,9 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim _result As TransitionActionDTO = target
         target.Sequence = source.Sequence
         target.Action = source.Action
-        Return _result
+        Return target
     End Function
 
 #End Region

@@ -70,7 +70,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.ChartDataPointDTO
     target.Sample = source.Sample
     target.Chart = source.Chart
     target.DatapointSequence = source.DatapointSequence

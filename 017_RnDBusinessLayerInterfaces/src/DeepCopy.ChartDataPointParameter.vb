@@ -81,7 +81,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New ChartDataPointParameterDTO
 
         ' Keep this list identical to the one above; nothing ties the two lists together, so a
         ' field added to only one makes the overloads differ.

@@ -109,8 +109,6 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, no property is written and Nothing is returned, the
         ' same result as a stop from ShouldBreak.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' Not used. The copied values go onto target, and target is what gets returned.
-        Dim result = New ChartTypeHeaderDTO()
 
         ' Every listed property of target is overwritten, including ID, ObjectVersion and
         ' UNIQUE_ID. After the call, target carries the source's identity. Properties not
@@ -277,8 +275,6 @@ Partial Public Class DeepCopy
         ' A Nothing source or target also returns Nothing without writing anything. A Nothing
         ' result therefore always means target was not changed.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' Never populated. The copied values go only onto target.
-        Dim result = New ChartFullDTO()
 
         ' All listed properties of target are overwritten, including ID, Status and the access
         ' fields. Anything not listed keeps the value target already had.
@@ -447,8 +443,6 @@ Partial Public Class DeepCopy
         ' Either argument being Nothing gives the same Nothing result as a stop from
         ' ShouldBreak. In both cases target is not written.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' Not used. No properties are set on it.
-        Dim result = New ChartHeaderDTO()
 
         ' Overwrites every listed property of target, identity and status fields included.
         ' Other properties of target are kept.
@@ -618,8 +612,6 @@ Partial Public Class DeepCopy
         ' A Nothing source or target returns Nothing with no writes. A Nothing result always
         ' means target is unchanged.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
-        ' No properties are set on this instance, and it is not returned.
-        Dim result = New PlateHeaderDTO()
 
         ' Every listed property of target is overwritten, including ID, UNIQUE_ID, Status and
         ' the row, column and slot counts. Properties not listed keep their earlier values on

@@ -28,7 +28,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New CommentDTO
 
         target.CommentGroup = source.CommentGroup
         target.Sequence = source.Sequence
@@ -62,7 +61,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New SingleCommentDTO
 
         target.CommentGroup = source.CommentGroup
         target.Sequence = source.Sequence
@@ -96,7 +94,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New MultipleCommentDTO
 
         target.CommentGroup = source.CommentGroup
         target.Sequence = source.Sequence

@@ -45,7 +45,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New CompetenceFullDTO
 
         target.ID = source.ID
         target.Description = source.Description
@@ -104,7 +103,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New CompetenceHeaderDTO
 
         target.ID = source.ID
         target.Description = source.Description

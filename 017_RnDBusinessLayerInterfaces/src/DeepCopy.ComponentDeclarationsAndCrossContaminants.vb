@@ -62,7 +62,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New WorkflowHeaderDTO()
         ' Assignments run one by one with no rollback. If a property setter throws part way
         ' through, target keeps the values already written.
         target.AllowModify = source.AllowModify
@@ -122,7 +121,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New MaterialLocationFullDTO()
         ' Properties are written in the same order as the initializer above, which makes the two
         ' lists easier to compare when one of them changes.
         target.ID = source.ID
@@ -185,7 +183,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New LifeCycleTypeDTO()
         target.ID = source.ID
         target.LifeCycleType = source.LifeCycleType
         target.LifeCycleTypeDescription = source.LifeCycleTypeDescription
@@ -218,7 +215,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New TaskFilterDTO()
         target.TaskId = source.TaskId
         target.ColumnID = source.ColumnID
         target.ColumnType = source.ColumnType
@@ -256,7 +252,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ValueListBaseDTO()
         target.Sequence = source.Sequence
         target.Value_F = source.Value_F
         target.Value_S = source.Value_S
@@ -288,7 +283,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ConditionSetConditionDTO()
         target.ConditionSet = source.ConditionSet
         target.Condition = source.Condition
         target.ConditionShortDescription = source.ConditionShortDescription
@@ -322,7 +316,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New SchedulerEventTestPlanDTO()
         target.ID = source.ID
         target.ParentId = source.ParentId
         target.EventId = source.EventId
@@ -370,7 +363,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ComponentDeclarationDTO()
         target.ExplosionRoot = source.ExplosionRoot
         target.ExplosionIsValid = source.ExplosionIsValid
         target.IsPartialRollUp = source.IsPartialRollUp
@@ -403,7 +395,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New CrossContaminantDTO()
         target.ShortDescription = source.ShortDescription
         target.MayContain = source.MayContain
         Return target
@@ -433,7 +424,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New CrossContaminantParameterDTO()
         target.ShortDescription = source.ShortDescription
         target.MayContain = source.MayContain
         target.ParameterDefinition = source.ParameterDefinition
@@ -465,7 +455,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New CrossContaminantFullDTO()
         target.ShortDescription = source.ShortDescription
         target.MayContain = source.MayContain
         target.Description = source.Description
@@ -499,7 +488,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ComponentDeclarationParametersDTO()
         target.SpecId = source.SpecId
         target.SpecVersion = source.SpecVersion
         target.ComponentLevel = source.ComponentLevel
@@ -533,7 +521,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ComponentDeclarationBillOfMaterialParametersDTO()
         target.SpecId = source.SpecId
         target.SpecVersion = source.SpecVersion
         target.ComponentLevel = source.ComponentLevel
@@ -566,7 +553,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim copiedObject As New ComponentDeclarationFromBillOfMaterialParametersDTO()
         target.SpecId = source.SpecId
         target.SpecVersion = source.SpecVersion
         target.ComponentLevel = source.ComponentLevel

@@ -75,7 +75,6 @@ Partial Public Class DeepCopy
         ' A Nothing target also returns Nothing without writing anything. There is no fallback to
         ' building a new object here, unlike the one-argument overload.
         If target Is Nothing Then Return Nothing
-        Dim result As New FrameFullDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -180,7 +179,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing Then Return Nothing
         If target Is Nothing Then Return Nothing
-        Dim result As New FrameHeaderDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -294,7 +292,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing Then Return Nothing
         If target Is Nothing Then Return Nothing
-        Dim result As New ComponentFullDTO
         target.ID = source.ID
         target.ObjectVersion = source.ObjectVersion
         target.ShortDescription = source.ShortDescription
@@ -417,7 +414,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing Then Return Nothing
         If target Is Nothing Then Return Nothing
-        Dim result As New ComponentHeaderDTO
         target.ID = source.ID
         target.ObjectVersion = source.ObjectVersion
         target.ShortDescription = source.ShortDescription
@@ -505,7 +501,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing Then Return Nothing
         If target Is Nothing Then Return Nothing
-        Dim result As New SynonymFullDTO
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
@@ -568,7 +563,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing Then Return Nothing
         If target Is Nothing Then Return Nothing
-        Dim result As New SynonymHeaderDTO
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description

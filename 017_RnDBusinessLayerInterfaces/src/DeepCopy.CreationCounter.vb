@@ -20,7 +20,6 @@ Partial Public Class DeepCopy
         ' target is written only after both the counter check and this null check pass. Otherwise
         ' it keeps its old values.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.CreationCounterDTO
         target.ID = source.ID
         target.Version = source.Version
         target.Counter = source.Counter

@@ -20,7 +20,6 @@ Partial Public Class DeepCopy
 		If ShouldBreak(counter) Then Return Nothing
 
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.DocumentTypeFileTypeDTO
         target.DocumentTypeId = source.DocumentTypeId
         ' Unlike the single-argument overload, DocumentType and FileType are assigned directly
         ' here, with no Copy call, so target holds exactly what source holds.

@@ -101,7 +101,6 @@ Partial Public Class DeepCopy
         ' A missing source or target also leaves target untouched. No partial copy happens,
         ' because every assignment below comes after this check.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.MethodDefinitionMethodCellDTO
         target.EquipmentTypes = source.EquipmentTypes
         target.Method = source.Method
         target.Cell = source.Cell
@@ -212,7 +211,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.ParameterDocumentDTO
         target.SampleId = source.SampleId
         target.ParameterGroup = source.ParameterGroup
         target.ParameterGroupNode = source.ParameterGroupNode
@@ -248,7 +246,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.FileTypeExtensionDTO
         target.FileTypeId = source.FileTypeId
         target.Extension = source.Extension
         target.MimeType = source.MimeType
@@ -281,7 +278,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.DocumentTypeDTO
         target.ID = source.ID
         target.Description = source.Description
         target.CodeMask = source.CodeMask
@@ -326,7 +322,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.EquipmentConstantDTO
         target.EquipmentId = source.EquipmentId
         target.EquipmentVersion = source.EquipmentVersion
         target.Sequence = source.Sequence
@@ -384,7 +379,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.ContextKeysDTO
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
         target.CONTEXT_KEY2 = source.CONTEXT_KEY2
@@ -448,7 +442,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.LifeCycleDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -524,7 +517,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.LifeCycleFullDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -592,7 +584,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.SampleTypeInfoProfileHeaderDTO
         target.ST = source.ST
         target.Version = source.Version
         target.IP = source.IP
@@ -661,7 +652,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newObj = New Model.SampleTypeInfoProfileFullDTO
         target.ST = source.ST
         target.Version = source.Version
         target.IP = source.IP

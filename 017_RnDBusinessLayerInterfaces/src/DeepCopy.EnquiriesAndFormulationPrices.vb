@@ -75,7 +75,6 @@ Partial Public Class DeepCopy
         ' A Nothing source or target also returns Nothing before any field of target is written,
         ' so target is never partly updated by this path.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New InfoProfileFullDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -182,7 +181,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New InterventionDTO()
 
         target.EquipmentId = source.EquipmentId
         target.Version = source.Version
@@ -276,7 +274,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SCC.Model.EnquiryFullDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -350,7 +347,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SCC.Model.EnquiryHeaderDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -420,7 +416,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SampleTypeSampleTypeHeaderDTO()
 
         target.ST = source.ST
         target.Version = source.Version
@@ -489,7 +484,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SampleTypeSampleTypeFullDTO()
 
         target.ST = source.ST
         target.Version = source.Version
@@ -555,7 +549,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New FormulationPriceDTO()
 
         target.ID = source.ID
         target.PriceType = source.PriceType
@@ -616,7 +609,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New FormulationPriceValuesDTO()
 
         target.ID = source.ID
         target.PriceType = source.PriceType
@@ -698,7 +690,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New FormulationMaterialDTO()
 
         target.Request = source.Request
         target.MaterialUniqueID = source.MaterialUniqueID

@@ -22,7 +22,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationRolledupComponentDTO
 
             'Handle the trivial properties of the object
             target.ID = source.ID
@@ -87,7 +86,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationBuilderDTO
 
             'Handle the trivial properties of the object
             target.Id = source.Id
@@ -145,7 +143,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationBuilderQuantitiesAndIdentifiers
 
             'Handle the trivial properties of the object
             target.MaterialUniqueId = source.MaterialUniqueId
@@ -210,7 +207,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationBuilderColumnDTO
 
             'Handle the trivial properties of the object
             target.MaterialUniqueId = source.MaterialUniqueId
@@ -275,7 +271,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationBuilderRowCellDTO
 
             'Handle the trivial properties of the object
             target.MaterialUniqueId = source.MaterialUniqueId
@@ -336,7 +331,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationBuilderRowDTO
 
             'Handle the trivial properties of the object
             target.Cells = source.Cells
@@ -390,7 +384,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationLayoutDTO
 
             'Handle the trivial properties of the object
             target.Request = source.Request
@@ -432,7 +425,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationLayoutHeaderDTO
 
             'Handle the trivial properties of the object
             target.Request = source.Request
@@ -500,7 +492,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationLayoutDetailDTO
 
             'Handle the trivial properties of the object
             target.Request = source.Request
@@ -577,7 +568,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationAttributeDTO
 
             'Handle the trivial properties of the object
             target.Request = source.Request
@@ -638,7 +628,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulationAttributeHeaderDTO
 
             'Handle the trivial properties of the object
             target.Request = source.Request
@@ -699,7 +688,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New FormulaWorkbenchDTO
 
             'Handle the trivial properties of the object
             target.RequestId = source.RequestId
@@ -764,7 +752,6 @@ Partial Public Class DeepCopy
         If (source Is Nothing OrElse target Is Nothing) Then
             Return Nothing
         Else
-            Dim tmp As New RequestTemplateInfoProfileHeaderDTO
 
             'Handle the trivial properties of the object
             target.RT = source.RT

@@ -64,7 +64,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New FormulationMaterialHeaderDTO()
         target.Request = source.Request
         target.MaterialUniqueID = source.MaterialUniqueID
         target.Order = source.Order
@@ -126,7 +125,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New SpecItemsValueDTO()
         target.MaterialList = source.MaterialList
         target.ItemList = source.ItemList
         Return target
@@ -164,7 +162,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New AssignedFormulationTypeLayoutDTO()
         target.RT = source.RT
         target.RT_Version = source.RT_Version
         target.LY = source.LY
@@ -203,7 +200,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New FormulationBomHeaderDTO()
         target.Request = source.Request
         target.Location = source.Location
         target.Alternative = source.Alternative
@@ -258,7 +254,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim t = New FormulationParameterHeaderDTO()
         target.Request = source.Request
         target.ParameterID = source.ParameterID
         target.ParameterVersion = source.ParameterVersion
@@ -334,7 +329,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim t = New FormulationParameterDTO()
         target.Request = source.Request
         target.ParameterID = source.ParameterID
         target.ParameterVersion = source.ParameterVersion
@@ -439,7 +433,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New SelectedParameter()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -543,7 +536,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New FormulationCalculatedParameterDTO()
         target.Request = source.Request
         target.ParameterID = source.ParameterID
         target.ParameterVersion = source.ParameterVersion
@@ -607,7 +599,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New FormulationComponentHeaderDTO()
         target.ID = source.ID
         target.ObjectVersion = source.ObjectVersion
         target.ShortDescription = source.ShortDescription
@@ -672,7 +663,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim t = New FormulationComponentDTO()
         target.ID = source.ID
         target.ObjectVersion = source.ObjectVersion
         target.ShortDescription = source.ShortDescription

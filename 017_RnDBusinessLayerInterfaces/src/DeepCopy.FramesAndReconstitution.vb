@@ -20,7 +20,6 @@ Partial Public Class DeepCopy
             ' A Nothing source or target also gives Nothing with no field written. The return
             ' value alone cannot tell this case apart from the ShouldBreak case.
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New RequestTemplateInfoProfileFullDTO
             ' Fields are set one at a time with no checks. If a setter on target throws, the
             ' fields above it are already overwritten and the fields below it are unchanged.
             target.RT = source.RT
@@ -103,7 +102,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.FrameInfoProfileFullDTO
             target.FR = source.FR
             target.Version = source.Version
             target.FrameValue = source.FrameValue
@@ -179,7 +177,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.FrameInfoProfileHeaderDTO
             target.FR = source.FR
             target.Version = source.Version
             target.FrameValue = source.FrameValue
@@ -248,7 +245,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ComponentGroupDTO
             target.ID = source.ID
             target.ShortDescription = source.ShortDescription
             target.Description = source.Description
@@ -303,7 +299,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.FrameSectionDTO
             target.ID = source.ID
             target.FrameValue = source.FrameValue
             target.Version = source.Version
@@ -358,7 +353,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.RegulationDTO
             target.ID = source.ID
             target.ShortDescription = source.ShortDescription
             target.Description = source.Description
@@ -411,7 +405,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.UnitDTO
             target.ID = source.ID
             target.Unit = source.Unit
             target.UnitType = source.UnitType
@@ -463,7 +456,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ComponentFunctionDTO
             target.ID = source.ID
             target.ShortDescription = source.ShortDescription
             target.Description = source.Description
@@ -514,7 +506,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ExplodeComponentDataContextDTO
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
             target.Format = source.Format
@@ -546,7 +537,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ComponentListDataContextDTO
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
             Return target
@@ -577,7 +567,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ReconstitutionContextDTO
             target.ComponentList = source.ComponentList
             target.SelectedComponent = source.SelectedComponent
             target.Option = source.Option
@@ -611,7 +600,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ReconstitutionValidationResultDTO
             target.Type = source.Type
             target.SourceComponent = source.SourceComponent
             target.ReconstitutionComponent = source.ReconstitutionComponent
@@ -643,7 +631,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.SourceComponentDTO
             target.ShortDescription = source.ShortDescription
             target.ReconstitutedQuantity = source.ReconstitutedQuantity
             Return target
@@ -675,7 +662,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ReconstitutionComponentDTO
             target.ShortDescription = source.ShortDescription
             target.QuantityNeeded = source.QuantityNeeded
             target.QuantityAvailable = source.QuantityAvailable
@@ -706,7 +692,6 @@ Partial Public Class DeepCopy
             End If
 
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Dim newTarget As New Belmebex.Model.ComponentListComponentsDTO
             target.ComponentList = source.ComponentList
             Return target
         End Function

@@ -27,7 +27,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New WorkSheetInfoCardHeaderDTO
         ' ID and UNIQUE_ID are copied along with every other value, so afterwards target carries
         ' the same identity as source. A lookup by either value will match both objects.
         target.ID = source.ID
@@ -142,7 +141,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New PlateInfoCardHeaderDTO
         ' ID and UNIQUE_ID are written along with the rest, so target takes on source's identity.
         target.ID = source.ID
         target.ParentID = source.ParentID
@@ -250,7 +248,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New WorkflowInfoCardHeaderDTO
         ' target takes on source's ID and UNIQUE_ID here, so both objects describe the same record
         ' afterwards.
         target.ID = source.ID
@@ -367,7 +364,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New ParameterProfileParameterDefinitionHeaderDTO
         ' The context keys are overwritten first, along with everything else. Nothing is written
         ' unless both checks above have passed, so target never ends up half-copied by an early
         ' return.
@@ -494,7 +490,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New ParameterProfileParameterDefinitionFullDTO
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
         target.CONTEXT_KEY2 = source.CONTEXT_KEY2
@@ -580,7 +575,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New StudySampleDTO
         ' Study and Sample are overwritten, so after this call target refers to source's study and
         ' sample.
         target.Study = source.Study
@@ -625,7 +619,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New ProtocolRowDTO
         target.CurrentSampleTypeNumber = source.CurrentSampleTypeNumber
         target.ConditionSetShortDescription = source.ConditionSetShortDescription
         ' Assigned directly. If CellInfoProfiles, CellParameterProfiles and CellSampleTypes are
@@ -701,7 +694,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim item As New WorkflowFullDTO
         ' From this point every property is overwritten, including ID, UNIQUE_ID and
         ' TransactionId, so target takes on source's identity.
         target.AllowModify = source.AllowModify

@@ -58,7 +58,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New InfoProfileHeaderDTO
 
         ' Keep this list in step with the new-instance overload above; a field added to only
         ' one of them makes the two copies differ.

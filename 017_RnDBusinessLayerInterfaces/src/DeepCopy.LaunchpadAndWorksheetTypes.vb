@@ -41,7 +41,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New SampleTypeParameterProfileHeaderDTO
         ' Properties are written one at a time, in this order. If a setter throws partway
         ' through, the properties assigned before it keep their new values on target.
         target.CONTEXT = source.CONTEXT
@@ -167,7 +166,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New SampleTypeParameterProfileFullDTO
         ' Assignments run in the same order as the single-argument Full overload. A setter
         ' that throws leaves the earlier members updated on target.
         target.CONTEXT = source.CONTEXT
@@ -268,7 +266,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New LaunchpadDTO
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Type = source.Type
@@ -352,7 +349,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New WidgetDTO
         target.ID = source.ID
         target.Title = source.Title
         target.Description = source.Description
@@ -459,7 +455,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New TaskShortcutWidgetDTO
         target.ID = source.ID
         target.Title = source.Title
         target.Description = source.Description
@@ -576,7 +571,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New WorksheetTypeHeaderDTO
         ' Assignments are not atomic. A setter that throws leaves the members before it
         ' updated on target and the rest unchanged.
         target.AllowModify = source.AllowModify
@@ -700,7 +694,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New WorksheetTypeFullDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -808,7 +801,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ProtocolTimePointDTO
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.ProtocolColumn = source.ProtocolColumn
@@ -891,7 +883,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ProtocolInfoProfileDTO
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.InfoProfile = source.InfoProfile
@@ -970,7 +961,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ConditionDTO
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description

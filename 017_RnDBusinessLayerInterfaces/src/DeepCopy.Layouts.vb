@@ -43,7 +43,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.LayoutFullDTO
     target.ID = source.ID
     target.ObjectVersion = source.ObjectVersion
     target.ShortDescription = source.ShortDescription
@@ -85,7 +84,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.LayoutTypeDTO
     target.Description = source.Description
     target.LayoutType = source.LayoutType
 

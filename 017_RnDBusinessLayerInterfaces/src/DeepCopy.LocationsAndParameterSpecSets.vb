@@ -50,7 +50,6 @@ Partial Public Class DeepCopy
         ' A missing source or target returns Nothing before any assignment, so target is either
         ' fully written or not written at all.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New LocationHeaderDTO()
         ' The assignments go straight onto target in this order. Later steps do not read target,
         ' so the order carries no meaning.
         target.ID = source.ID
@@ -117,7 +116,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New LocationFullDTO()
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
@@ -184,7 +182,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New ParameterDefinitionChartTypeDTO()
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
         target.CONTEXT_KEY2 = source.CONTEXT_KEY2
@@ -256,7 +253,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SchedulerEventHeaderDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -323,7 +319,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New SchedulerEventFullDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -404,7 +399,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New ParameterSpecSetDTO()
         target.ID = source.ID
         target.Sequence = source.Sequence
         target.ParameterDefinition = source.ParameterDefinition
@@ -500,7 +494,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New ParameterPPSGSpecificationDTO()
         target.ID = source.ID
         target.Sequence = source.Sequence
         target.ParameterDefinition = source.ParameterDefinition
@@ -597,7 +590,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New ParameterPPSGRequestDTO()
         target.ID = source.ID
         target.Sequence = source.Sequence
         target.ParameterDefinition = source.ParameterDefinition

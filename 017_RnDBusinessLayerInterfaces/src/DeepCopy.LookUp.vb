@@ -24,7 +24,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.LookUpDTO
         target.Sequence = source.Sequence
         target.Value_F = source.Value_F
         target.Value_S = source.Value_S

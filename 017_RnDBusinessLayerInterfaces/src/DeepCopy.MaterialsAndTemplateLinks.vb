@@ -53,7 +53,6 @@ Partial Public Class DeepCopy
         ' modified after this line, so an early exit never leaves it half updated.
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New Belmebex.Model.MaterialDTO()
 
         ' These assignments match the single-argument overload field for field. When MaterialDTO
         ' gains or loses a property, update both lists, or one path will drop the value without
@@ -123,7 +122,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New ParameterDefinitionMethodDefinitionHeaderDTO()
 
         target.PR = source.PR
         target.Version = source.Version
@@ -201,7 +199,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New ParameterDefinitionMethodDefinitionFullDTO()
 
         target.PR = source.PR
         target.Version = source.Version
@@ -275,7 +272,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New WorksheetTypeInfoProfileHeaderDTO()
 
         target.WT = source.WT
         target.Version = source.Version
@@ -344,7 +340,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New WorksheetTypeInfoProfileFullDTO()
 
         target.WT = source.WT
         target.Version = source.Version
@@ -398,7 +393,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New UserProfileFunctionalAccessRightDTO()
 
         target.UserProfile = source.UserProfile
         target.Version = source.Version
@@ -431,7 +425,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New SchedulerTemplateInfoProfileHeaderDTO()
 
         target.SCHT = source.SCHT
         target.Version = source.Version
@@ -480,7 +473,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New RequestTemplateRequestTemplateHeaderDTO()
 
         target.RT = source.RT
         target.Version = source.Version
@@ -543,7 +535,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New RequestTemplateRequestTemplateFullDTO()
 
         target.RT = source.RT
         target.Version = source.Version
@@ -602,7 +593,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New FormulationFavoriteDTO()
 
         target.ID = source.ID
         target.MaterialID = source.MaterialID
@@ -658,7 +648,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New PlateTypeInfoProfileHeaderDTO()
 
         target.PT = source.PT
         target.Version = source.Version
@@ -727,7 +716,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New PlateTypeInfoProfileFullDTO()
 
         target.PT = source.PT
         target.Version = source.Version
@@ -779,7 +767,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New SchedulerTemplateEventTemplateFullDTO()
 
         target.SCHT = source.SCHT
         target.Version = source.Version
@@ -813,7 +800,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then : Return Nothing : End If
         If source Is Nothing OrElse target Is Nothing Then : Return Nothing : End If
 
-        Dim clone As New SchedulerTemplateEventTemplateDTO()
 
         target.SCHT = source.SCHT
         target.Version = source.Version

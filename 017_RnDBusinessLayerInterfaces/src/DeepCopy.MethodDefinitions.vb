@@ -56,7 +56,6 @@ Partial Public Class DeepCopy
         ' Because the counter check runs first, Nothing can come back even when both arguments are
         ' present. The caller cannot tell the two cases apart by the return value.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.MethodDefinitionHeaderDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ObjectId = source.ObjectId
@@ -159,7 +158,6 @@ Partial Public Class DeepCopy
 		If ShouldBreak(counter) Then Return Nothing
 
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.MethodDefinitionFullDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ObjectId = source.ObjectId

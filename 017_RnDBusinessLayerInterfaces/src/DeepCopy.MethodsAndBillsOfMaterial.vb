@@ -29,7 +29,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.MethodHeaderDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.SampleId = source.SampleId
@@ -193,7 +192,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.MethodFullDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.SampleId = source.SampleId
@@ -368,7 +366,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.WorklistMethodDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.SampleId = source.SampleId
@@ -487,7 +484,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.ProtocolCellSampleTypeHeaderDTO()
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.SampleType = source.SampleType
@@ -555,7 +551,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.ProtocolCellSampleTypeFullDTO()
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.SampleType = source.SampleType
@@ -657,7 +652,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.BillOfMaterialFullDTO()
         target.SP = source.SP
         target.SP_Version = source.SP_Version
         target.Alternative = source.Alternative
@@ -739,7 +733,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim shallow = New Model.BillOfMaterialHeaderKey()
         target.SP = source.SP
         target.SP_Version = source.SP_Version
         target.Alternative = source.Alternative

@@ -18,7 +18,6 @@ Partial Public Class DeepCopy
         ' If either object is Nothing, nothing is written and Nothing is returned. The result
         ' alone cannot tell this case apart from the depth limit.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New ParameterDefinitionFullDTO
 
         ' Fields are assigned one by one. A field added to ParameterDefinitionFullDTO stays
         ' unset on target until a line for it is added here.
@@ -147,7 +146,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTarget As New ParameterDefinitionHeaderDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight

@@ -108,7 +108,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ParameterGroupFullDTO()
         ' From here on, only target is written and source is only read. The list of properties
         ' must match the single-argument overload above.
         target.AllowModify = source.AllowModify
@@ -273,7 +272,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ParameterGroupHeaderDTO()
         ' This property list must stay the same as in the single-argument header copy, so a
         ' property added to the DTO needs a line in both places.
         target.AllowModify = source.AllowModify
@@ -386,7 +384,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New HistoryDTO()
         target.ID = source.ID
         target.Who = source.Who
         target.WhoDescription = source.WhoDescription
@@ -436,7 +433,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New SpinSpecificInformationDTO()
         target.Min = source.Min
         target.Max = source.Max
         target.SpinStep = source.SpinStep
@@ -479,7 +475,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New StudyConditionSetConditionDTO()
         target.Study = source.Study
         target.ConditionSetNode = source.ConditionSetNode
         target.ConditionSet = source.ConditionSet
@@ -522,7 +517,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New LocationConditionSetDTO()
         target.Location = source.Location
         target.ConditionSet = source.ConditionSet
         target.Sequence = source.Sequence
@@ -618,7 +612,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New ChartTypeFullDTO()
         ' This list of properties must stay the same as in the single-argument chart type copy
         ' above.
         target.AllowModify = source.AllowModify

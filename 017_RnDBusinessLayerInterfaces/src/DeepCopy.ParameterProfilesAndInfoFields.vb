@@ -20,7 +20,6 @@ Partial Public Class DeepCopy
     ' therefore get the same result for "too deep" and "nothing to copy".
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim cpy As BillOfMaterialImplosionDTO = New BillOfMaterialImplosionDTO
 
     ' Only these three members are carried over. Any other member of the target keeps its current
     ' value.
@@ -112,7 +111,6 @@ Partial Public Class DeepCopy
     ' half-updated by this check.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim cpy As ParameterProfileHeaderDTO = New ParameterProfileHeaderDTO
 
     ' The member list matches the one-argument header overload. Adding a member to the header
     ' means adding it to both overloads.
@@ -253,7 +251,6 @@ Partial Public Class DeepCopy
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim cpy As ParameterProfileFullDTO = New ParameterProfileFullDTO
 
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
@@ -419,7 +416,6 @@ Partial Public Class DeepCopy
     ' A null source or target returns Nothing with target unchanged.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim cpy As InfoFieldDTO = New InfoFieldDTO
 
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
@@ -601,7 +597,6 @@ Partial Public Class DeepCopy
     ' A null source or target returns Nothing before any assignment.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim cpy As InfoFieldFullDTO = New InfoFieldFullDTO
 
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight

@@ -136,7 +136,6 @@ Partial Public Class DeepCopy
         ' is never partly overwritten by this overload.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New ParameterHeaderDTO()
 
         'Simple properties
         target.AllowModify = source.AllowModify
@@ -384,7 +383,6 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, nothing is written to target.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New ParameterFullDTO()
 
         'Simple properties
         target.AllowModify = source.AllowModify
@@ -565,7 +563,6 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, nothing is written to target.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New DocumentHeaderDTO()
 
         ' The order here follows the object initializer of the overload that creates a new
         ' DocumentHeaderDTO, which makes the two lists easy to compare.
@@ -676,7 +673,6 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, nothing is written to target.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New DocumentDTO()
 
         ' This is the same sequence as the DocumentHeaderDTO target overload, with Data added
         ' at the end.

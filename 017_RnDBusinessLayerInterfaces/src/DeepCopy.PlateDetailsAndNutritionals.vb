@@ -26,7 +26,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.MethodCellHeaderDTO()
 
         target.SampleId = source.SampleId
         target.ParameterGroup = source.ParameterGroup
@@ -161,7 +160,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.WorkspaceFullDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -227,7 +225,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.PropertyMetadataDTO()
 
         target.Sequence = source.Sequence
         target.Name = source.Name
@@ -285,7 +282,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.InfoFieldMetadataDTO()
 
         target.Sequence = source.Sequence
         target.Name = source.Name
@@ -349,7 +345,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.LayoutConfigurationDTO()
 
         target.LayoutType = source.LayoutType
         target.SupportedColumnOptions = source.SupportedColumnOptions
@@ -406,7 +401,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.WellTypeDTO()
 
         target.ID = source.ID
         target.Description = source.Description
@@ -450,7 +444,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.PlateDetailsDataDTO()
 
         target.Rows = source.Rows
         target.Total = source.Total
@@ -492,7 +485,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.PlateDetailsRowDTO()
 
         target.RowHeaderPlate = source.RowHeaderPlate
         target.RowSeqNumber = source.RowSeqNumber
@@ -543,7 +535,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.PlateWellDto()
 
         target.Status = source.Status
         target.AssignedObjects = source.AssignedObjects
@@ -599,7 +590,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.NutritionalCalculationResultDTO()
 
         ' The context is assigned directly here, so target and source hold the same
         ' NutritionalContextDTO. A change made through one is seen through the other.
@@ -650,7 +640,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.NutritionalParameterDTO()
 
         target.ParameterDefinition = source.ParameterDefinition
         target.ShortDescription = source.ShortDescription
@@ -701,7 +690,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.NutritionalContextDTO()
 
         target.SpecID = source.SpecID
         target.SpecValue = source.SpecValue
@@ -749,7 +737,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.NutritionalCalculationParametersDTO()
 
         target.SpecId = source.SpecId
         target.SpecVersion = source.SpecVersion
@@ -796,7 +783,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        Dim result As New Model.PivotTableDTO()
 
         target.Request = source.Request
         target.Samples = source.Samples

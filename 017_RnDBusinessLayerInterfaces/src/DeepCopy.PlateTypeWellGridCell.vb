@@ -22,7 +22,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.PlateTypeWellGridCellDTO
         target.RowNumber = source.RowNumber
         target.ColumnNumber = source.ColumnNumber
         target.Cell = source.Cell

@@ -104,7 +104,6 @@ Partial Public Class DeepCopy
         ' untouched, and a missing source leaves target as it was.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New PlateFullDTO
         ' Keep this list field for field in step with the clone overload above. A property added
         ' to PlateFullDTO has to be added to both, or one of the two copy paths silently drops it.
         target.AllowModify = source.AllowModify
@@ -266,7 +265,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New PlateGridRowDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -371,7 +369,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New MeasurementRangesDTO
         target.ID = source.ID
         target.ComponentName = source.ComponentName
         target.ParentId = source.ParentId
@@ -407,7 +404,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New ComponentDTO
         target.ID = source.ID
         target.ComponentName = source.ComponentName
         Return target
@@ -441,7 +437,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New ContactImageDTO
         target.ID = source.ID
         target.Description = source.Description
         target.CreationDate = source.CreationDate
@@ -503,7 +498,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New LayoutDetailDTO
         target.Layout = source.Layout
         target.LayoutVersion = source.LayoutVersion
         target.LayoutType = source.LayoutType
@@ -589,7 +583,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New BomHeaderLayoutDetailDTO
         target.Layout = source.Layout
         target.LayoutVersion = source.LayoutVersion
         target.LayoutType = source.LayoutType
@@ -665,7 +658,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim target1 As New LayoutHeaderDTO
         target.ID = source.ID
         target.ObjectVersion = source.ObjectVersion
         target.ShortDescription = source.ShortDescription

@@ -46,7 +46,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.ProtocolCellParameterProfileDTO
     target.CONTEXT = source.CONTEXT
     target.CONTEXT_KEY1 = source.CONTEXT_KEY1
     target.CONTEXT_KEY2 = source.CONTEXT_KEY2

@@ -26,7 +26,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New BusinessLayer.Interfaces.Model.ProtocolConditionSetConditionDTO
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.ProtocolRow = source.ProtocolRow

@@ -25,7 +25,6 @@ Partial Public Class DeepCopy
         ' is not created here, so it stays Nothing for the caller.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New ReportHeaderDTO
 
         target.ID = source.ID
         target.Version = source.Version
@@ -90,7 +89,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New StudyInfoCardDTO
 
         ' This list must stay in step with the one in the single-argument StudyInfoCardDTO
         ' overload. A property added to only one list is carried by one kind of copy and silently
@@ -163,7 +161,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New StudyCellSampleDTO
 
         target.Study = source.Study
         target.ConditionSetNode = source.ConditionSetNode
@@ -243,7 +240,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New ProtocolHeaderDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -360,7 +356,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New ProtocolFullDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -447,7 +442,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
 
-        Dim deep As New EmailDataDTO
         ' Each of the three contact lists on target is replaced by source's value as a whole, not
         ' merged with what target already holds.
         target.Subject = source.Subject
@@ -496,7 +490,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New EquipmentTypeFullDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
@@ -540,7 +533,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New EquipmentTypeHeaderDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
@@ -624,7 +616,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New EquipmentFullDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -747,7 +738,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim deep As New EquipmentHeaderDTO
 
         ' Only the scalar header properties are written here. Any collection properties target may
         ' hold are left as they were.

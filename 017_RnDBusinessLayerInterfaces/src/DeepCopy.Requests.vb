@@ -111,7 +111,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As RequestFullDTO = New RequestFullDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -276,7 +275,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As RequestHeaderDTO = New RequestHeaderDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -441,7 +439,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As RequestGridRowDTO = New RequestGridRowDTO()
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -550,7 +547,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As ProtocolConditionSetDTO = New ProtocolConditionSetDTO()
         target.Protocol = source.Protocol
         target.Version = source.Version
         target.ProtocolRow = source.ProtocolRow
@@ -592,7 +588,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As HistoryDetailsDTO = New HistoryDetailsDTO()
         target.ID = source.ID
         target.PropertyName = source.PropertyName
         target.PropertyKeyName = source.PropertyKeyName
@@ -636,7 +631,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim Result As EquipmentTypeLinkDTO = New EquipmentTypeLinkDTO()
         target.ParentId = source.ParentId
         target.ParentVersion = source.ParentVersion
         target.SecondaryId = source.SecondaryId

@@ -23,7 +23,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.ParameterPPSGFullDTO = New Model.ParameterPPSGFullDTO()
 
             ' ID and, further down, IsNewEntity come across as well, so target takes on the
             ' source's identity and new-entity flag rather than keeping its own.
@@ -171,7 +170,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.SampleTypeFullDTO = New Model.SampleTypeFullDTO()
 
             target.AllowModify = source.AllowModify
             target.AccessRight = source.AccessRight
@@ -321,7 +319,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.SampleTypeHeaderDTO = New Model.SampleTypeHeaderDTO()
 
             target.AllowModify = source.AllowModify
             target.AccessRight = source.AccessRight
@@ -403,7 +400,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.AssignedSampleTypeDTO = New Model.AssignedSampleTypeDTO()
 
             target.ID = source.ID
             target.Version = source.Version
@@ -438,7 +434,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.AssignableSampleTypeDTO = New Model.AssignableSampleTypeDTO()
 
             ' These are the same seven members as the clone above, so both lists must change
             ' together for the two overloads to agree.
@@ -482,7 +477,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.BaseStatusDTO = New Model.BaseStatusDTO()
 
             target.ID = source.ID
             target.Name = source.Name
@@ -526,7 +520,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.StatusTypeDTO = New Model.StatusTypeDTO()
 
             ' Keep this list in step with the StatusTypeDTO clone. A member present in one and not
             ' the other would make the two overloads produce different results.
@@ -580,7 +573,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.StatusDTO = New Model.StatusDTO()
 
             target.ID = source.ID
             target.Name = source.Name
@@ -638,7 +630,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.LifeCycleStatusDTO = New Model.LifeCycleStatusDTO()
 
             target.ID = source.ID
             target.Name = source.Name
@@ -699,7 +690,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         Else
-            Dim result As Model.StatusInfoDTO = New Model.StatusInfoDTO()
 
             ' LifeCycleID and LifeCycleVersion are copied with the status pair, so target refers
             ' to the same lifecycle version as source.

@@ -101,7 +101,6 @@ Partial Public Class DeepCopy
     ' does not raise an error.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim tmpTarget As New Model.SampleFullDTO
 
     ' From here on every assignment goes to target, in the same order and over the same properties
     ' as the single-argument overload. Keep the two lists matched.
@@ -264,7 +263,6 @@ Partial Public Class DeepCopy
     ' A Nothing source or target returns Nothing before any property is written.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim tmpTarget As New Model.SampleGridRowDTO
 
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
@@ -417,7 +415,6 @@ Partial Public Class DeepCopy
     ' A Nothing source or target means no header property is written.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim tmpTarget As New Model.SampleHeaderDTO
 
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
@@ -582,7 +579,6 @@ Partial Public Class DeepCopy
     ' A Nothing source or target returns Nothing before any property is written.
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-    Dim tmpTarget As New Model.AttributeDTO
 
     ' This is the same property list, in the same order, as the single-argument attribute copy.
     ' Keep the two in step when AttributeDTO changes.

@@ -58,7 +58,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.SchedulerTemplateFullDTO
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID
@@ -140,7 +139,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.SchedulerTemplateHeaderDTO
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID

@@ -50,7 +50,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.SchedulerFullDTO
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID
@@ -123,7 +122,6 @@ Partial Public Class DeepCopy
     counter = HandleCounter(counter)
     If ShouldBreak(counter) Then Return Nothing
     If source Is Nothing OrElse target Is Nothing Then Return Nothing
-    Dim res = New Model.SchedulerHeaderDTO
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID

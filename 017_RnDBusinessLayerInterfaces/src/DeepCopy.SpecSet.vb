@@ -75,7 +75,6 @@ Partial Public Class DeepCopy
         ' Because the counter check comes first, Nothing can come back here even with both
         ' arguments present.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.SpecSetDTO
         ' The five context keys, with their descriptions and types, are copied as independent
         ' values. No check ties a key to its description or type.
         target.CONTEXT = source.CONTEXT

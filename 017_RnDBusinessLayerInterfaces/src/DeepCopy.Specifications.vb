@@ -26,8 +26,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Nothing below assigns to result. Only target receives the copied members.
-        Dim result As New SpecificationFullDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -188,8 +186,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' result is not used. None of the assignments below touch it.
-        Dim result As New SpecificationHeaderDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -292,7 +288,6 @@ Partial Public Class DeepCopy
         End If
 
         ' Not assigned below. Target, not this object, is handed back to the caller.
-        Dim result As New AssignedSpecificationDTO
 
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
@@ -359,8 +354,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Not used. The copied members go to target, which is returned.
-        Dim result As New AssignedPhantomSpecificationDTO
 
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
@@ -485,8 +478,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Never filled or returned. The method returns target.
-        Dim result As New SpecificationGridRowDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -604,8 +595,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' result is not used, and no member of it is set.
-        Dim result As New SpecificationTypeDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
@@ -680,8 +669,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Nothing below writes to result.
-        Dim result As New SpecificationTypeFullDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
@@ -759,8 +746,6 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        ' Not used. No member of it is assigned.
-        Dim result As New AllergenDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription

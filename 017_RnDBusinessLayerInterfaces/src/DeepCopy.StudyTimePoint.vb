@@ -30,7 +30,6 @@ Partial Public Class DeepCopy
         ' Nothing is returned and target keeps its old values whenever source or target is
         ' missing.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim newTemp = New Model.StudyTimePointDTO
         target.Study = source.Study
         target.TimePointNode = source.TimePointNode
         target.TimePoint = source.TimePoint

@@ -52,7 +52,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Model.TaskKeyDTO()
 
         target.LocalizableProperties = source.LocalizableProperties
         target.Translations = source.Translations

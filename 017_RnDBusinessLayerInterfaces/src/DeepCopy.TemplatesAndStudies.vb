@@ -14,7 +14,6 @@ Partial Public Class DeepCopy
         ' written halfway.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New RequestClassHierarchyDTO
 
         ' Only these two properties are carried over. Both are plain assignments with no nested
         ' Copy call, so the counter is not passed any deeper.
@@ -78,7 +77,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New EventTemplateFullDTO
 
         ' This covers the same fields as the single-argument event template copy. A property added
         ' to one of the two needs adding to the other.
@@ -162,7 +160,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New EventTemplateHeaderDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -214,7 +211,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New CustomFunctionDTO
 
         target.ShortDescription = source.ShortDescription
         target.CustomFunctionType = source.CustomFunctionType
@@ -277,7 +273,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New StudyHeaderDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -377,7 +372,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New StudyFullDTO
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -444,7 +438,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New ProtocolCellInfoProfileDTO
 
         target.Protocol = source.Protocol
         target.Version = source.Version
@@ -475,7 +468,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New FileTypeDTO
 
         target.ID = source.ID
         target.Description = source.Description
@@ -533,7 +525,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New WorkflowTemplateHeaderDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID
@@ -615,7 +606,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
 
-        Dim result = New WorkflowTemplateFullDTO
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
         target.ID = source.ID

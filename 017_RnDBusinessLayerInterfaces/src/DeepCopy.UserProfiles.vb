@@ -52,7 +52,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Model.UserProfileFullDTO()
 
         target.AllowModify = source.AllowModify
         ' Same cast as in the new-copy overload, so the header's AccessRight is the one read and
@@ -134,7 +133,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Model.UserProfileHeaderDTO()
 
         target.AllowModify = source.AllowModify
         target.AccessRight = source.AccessRight
@@ -184,7 +182,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim result As New Model.UserProfileIdentificationDTO()
 
         target.ID = source.ID
         target.Version = source.Version

@@ -56,7 +56,6 @@ Partial Public Class DeepCopy
         ' target stays exactly as it was and the caller gets Nothing back.
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As WellDTO = New WellDTO()
 
         ' Values are written in place on target, so every other holder of that same target
         ' reference sees them at once.
@@ -126,7 +125,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As PlateTypeWellDTO = New PlateTypeWellDTO()
 
         target.PlateTypeId = source.PlateTypeId
         target.PlateTypeVersion = source.PlateTypeVersion
@@ -184,7 +182,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As PlateTypeWellCellDTO = New PlateTypeWellCellDTO()
 
         target.PlateTypeId = source.PlateTypeId
         target.PlateTypeVersion = source.PlateTypeVersion
@@ -261,7 +258,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As ParameterSpecSetGridDTO = New ParameterSpecSetGridDTO()
 
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
@@ -364,7 +360,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As PPSGGridSpecificationDTO = New PPSGGridSpecificationDTO()
 
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
@@ -472,7 +467,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As PPSGGridRequestDTO = New PPSGGridRequestDTO()
 
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
@@ -576,7 +570,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As PPSGGridFullDTO = New PPSGGridFullDTO()
 
         target.CONTEXT = source.CONTEXT
         target.CONTEXT_KEY1 = source.CONTEXT_KEY1
@@ -654,7 +647,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As ComponentListFullDTO = New ComponentListFullDTO()
 
         target.Components = source.Components
         target.LayoutDetails = source.LayoutDetails
@@ -716,7 +708,6 @@ Partial Public Class DeepCopy
         If (ShouldBreak(counter)) Then Return Nothing
         If (source Is Nothing OrElse target Is Nothing) Then Return Nothing
 
-        Dim result As BillOfMaterialImplosionItemDTO = New BillOfMaterialImplosionItemDTO()
 
         target.Sequence = source.Sequence
         target.SP = source.SP

@@ -68,7 +68,6 @@ Partial Public Class DeepCopy
         ' If either argument is Nothing, the method returns Nothing and leaves target
         ' unchanged.
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim deepCopy As New WorkspaceObjectDTO
 
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
@@ -138,7 +137,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim deepCopy As New FrameSelectionDTO
 
         target.FrameContexts = source.FrameContexts
         target.SpecificationType = source.SpecificationType
@@ -192,7 +190,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim deepCopy As New WorkflowTemplateInfoProfileHeaderDTO
 
         target.WF_TP = source.WF_TP
         target.Version = source.Version
@@ -270,7 +267,6 @@ Partial Public Class DeepCopy
         counter = HandleCounter(counter)
         If ShouldBreak(counter) Then Return Nothing
         If source Is Nothing OrElse target Is Nothing Then Return Nothing
-        Dim deepCopy As New WorkflowTemplateInfoProfileFullDTO
 
         target.WF_TP = source.WF_TP
         target.Version = source.Version

@@ -20,7 +20,6 @@ Partial Public Class DeepCopy
   ' Either argument being Nothing ends the call with Nothing before any member is assigned. No
   ' exception is raised for a missing source or target.
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New PlateTypeHeaderDTO()
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     ' ID, ObjectVersion and UNIQUE_ID are copied along with the rest, so target carries the
@@ -138,7 +137,6 @@ Public Shared Function Copy(source As PlateTypeFullDTO, target As PlateTypeFullD
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New PlateTypeFullDTO()
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID
@@ -271,7 +269,6 @@ Public Shared Function Copy(source As RequestTemplateFullDTO, target As RequestT
   If (ShouldBreak(counter)) Then Return Nothing 
   ' A Nothing source or target returns Nothing with target unchanged, as in the plate-type forms.
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New RequestTemplateFullDTO()
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID
@@ -407,7 +404,6 @@ Public Shared Function Copy(source As RequestTemplateHeaderDTO, target As Reques
   ' The depth check comes first, so a Nothing argument still passes through HandleCounter before
   ' Nothing is returned.
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New RequestTemplateHeaderDTO()
     target.AllowModify = source.AllowModify
     target.AccessRight = source.AccessRight
     target.ID = source.ID
@@ -485,7 +481,6 @@ Public Shared Function Copy(source As AssignableRequestTemplateDTO, target As As
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New AssignableRequestTemplateDTO()
     target.ID = source.ID
     target.Version = source.Version
     target.Description = source.Description
@@ -515,7 +510,6 @@ Public Shared Function Copy(source As AssignedRequestTemplateDTO, target As Assi
   counter = HandleCounter(counter)
   If (ShouldBreak(counter)) Then Return Nothing 
   If source Is Nothing OrElse target Is Nothing Then Return Nothing
-  Dim newObject As New AssignedRequestTemplateDTO()
     target.ID = source.ID
     target.Version = source.Version
     target.Count = source.Count
