@@ -59,7 +59,7 @@ Namespace Sample
                                                                              AndAlso lMe.PA = aMethodCellOutput.SaveParameter _
                                                                              AndAlso lMe.PANODE = aMethodCellOutput.SaveParameterNode _
                                                                              AndAlso lMe.ME = aMethodCellOutput.SaveMethod) _
-                                                                         .OrderBy(Function(lMe) Math.Abs(If(lParameterNodeFound, lMe.MENODE, lMe.PANODE) - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE))) _
+                                                                         .OrderBy(Function(lMe) If(lParameterNodeFound, Math.Abs(lMe.MENODE - aMethodCellOutput.MethodNode.Value), Math.Abs(lMe.PANODE - lMe.MENODE))) _
                                                                          .ThenBy(Function(lMe) lMe.MENODE)
                     ' Local covers only entries the context already tracks, including ones added
                     ' but not yet saved.
@@ -83,7 +83,7 @@ Namespace Sample
                                 AndAlso lMe.PA = aMethodCellOutput.SaveParameter _
                                 AndAlso lMe.PANODE = aMethodCellOutput.SaveParameterNode _
                                 AndAlso lMe.ME = aMethodCellOutput.SaveMethod
-                            Order By Math.Abs(If(lParameterNodeFound, lMe.MENODE, lMe.PANODE) - If(lParameterNodeFound, aMethodCellOutput.MethodNode.Value, lMe.MENODE)), lMe.MENODE
+                            Order By If(lParameterNodeFound, Math.Abs(lMe.MENODE - aMethodCellOutput.MethodNode.Value), Math.Abs(lMe.PANODE - lMe.MENODE)), lMe.MENODE
                             Select lMe.MENODE).ToList()
 
                         ' The database query applies the same filter and ordering as the local

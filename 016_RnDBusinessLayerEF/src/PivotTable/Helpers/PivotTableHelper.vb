@@ -377,8 +377,7 @@ Namespace PivotTable.Helpers
               For Each lAttribute In lAttributes
                 ' Each pass adds a separator before the new item, so both strings start with a
                 ' separator that Remove drops (", " for values, "," for formats). For example,
-                ' formats F1 and F2 give ",F1,F2",
-                ' which becomes "F1,F2".
+                ' formats F1 and F2 give ",F1,F2", which becomes "F1,F2".
                 lValues = String.Format("{0}, {1}", lValues, lAttribute.Value)
                 lFormats = String.Format("{0},{1}", lFormats, lAttribute.Format)
               Next
