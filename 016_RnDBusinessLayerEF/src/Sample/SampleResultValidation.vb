@@ -497,17 +497,17 @@ Partial Public Class SampleResultValidation
                 lError = 0
                 Dim lChartColumnType As String = aLayoutDetails.ElementAt(lColumnPrefForStatistics).ColumnTypeDescription
                 If lParameterChart IsNot Nothing Then
-                Select Case lChartColumnType
-                    Case ChartStatisticsColumns.SqcAverage.ToString()
-                        lError = If(lParameterChart.SqcAverage.HasValue, lParameterChart.SqcAverage.Value, 0)
-                    Case ChartStatisticsColumns.SqcMin.ToString()
-                        lError = If(lParameterChart.SqcMin.HasValue, lParameterChart.SqcMin.Value, 0)
-                    Case ChartStatisticsColumns.SqcMax.ToString()
-                        lError = If(lParameterChart.SqcMax.HasValue, lParameterChart.SqcMax.Value, 0)
-                    Case ChartStatisticsColumns.SqcStandardDeviation.ToString()
-                        lError = If(lParameterChart.SqcStandardDeviation.HasValue,
-                                    lParameterChart.SqcStandardDeviation.Value, 0)
-                End Select
+                    Select Case lChartColumnType
+                        Case ChartStatisticsColumns.SqcAverage.ToString()
+                            lError = If(lParameterChart.SqcAverage.HasValue, lParameterChart.SqcAverage.Value, 0)
+                        Case ChartStatisticsColumns.SqcMin.ToString()
+                            lError = If(lParameterChart.SqcMin.HasValue, lParameterChart.SqcMin.Value, 0)
+                        Case ChartStatisticsColumns.SqcMax.ToString()
+                            lError = If(lParameterChart.SqcMax.HasValue, lParameterChart.SqcMax.Value, 0)
+                        Case ChartStatisticsColumns.SqcStandardDeviation.ToString()
+                            lError = If(lParameterChart.SqcStandardDeviation.HasValue,
+                                        lParameterChart.SqcStandardDeviation.Value, 0)
+                    End Select
                 End If
                 ' Statistics cells get negative IDs (-1, -2, ...) so they are not confused with
                 ' real sample IDs.
