@@ -229,9 +229,9 @@ Partial Public Class DeepCopy
             target.AccessRights = source.AccessRights
             target.Translations = source.Translations
             target.LocalizableProperties = source.LocalizableProperties
-            ' Unlike the single-argument overload, this assigns AssignedDocument directly without
-            ' going through DeepCopy.Copy, so target and source end up holding the same value.
-            target.AssignedDocument = source.AssignedDocument
+            ' As in the single-argument overload, AssignedDocument goes through DeepCopy.Copy, so
+            ' target gets its own copy rather than the value source holds.
+            target.AssignedDocument = DeepCopy.Copy(source.AssignedDocument)
 
             Return target
         End If
