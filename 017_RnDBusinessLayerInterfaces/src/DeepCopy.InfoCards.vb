@@ -379,9 +379,8 @@ Partial Public Class DeepCopy
         target.AccessRights = source.AccessRights
         target.Attributes = source.Attributes
         target.InfoFields = source.InfoFields
-        ' Unlike the new-object overload, Image is assigned as is here rather than passed through
-        ' Copy.
-        target.Image = source.Image
+        ' As in the new-object overload, Image goes through Copy rather than being assigned as is.
+        target.Image = Copy(source.Image)
         Return target
     End Function
 
