@@ -27,7 +27,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New TaskDefinitionFullDTO
 
 
         target.ShortDescription = source.ShortDescription
@@ -62,7 +61,7 @@ Partial Public Class DeepCopy
         target.Expression = source.Expression
         target.RqClassesLayouts = source.RqClassesLayouts
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. Every member in the initializer is taken as it stands in
@@ -117,7 +116,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New TaskDefinitionHeaderDTO
 
 
         target.ShortDescription = source.ShortDescription
@@ -145,7 +143,7 @@ Partial Public Class DeepCopy
         target.IsPersonalTask = source.IsPersonalTask
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. Only TaskType and Description are carried over.
@@ -177,14 +175,13 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New TaskTypeDTO
 
 
         target.TaskType = source.TaskType
         target.Description = source.Description
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' SpinInformation is the only member passed through Copy, so it is built by whichever overload
@@ -248,7 +245,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New InfoProfileInfoFieldDefinitionHeaderDTO
 
 
         target.IP = source.IP
@@ -287,7 +283,7 @@ Partial Public Class DeepCopy
         target.DocumentHeaders = source.DocumentHeaders
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' SpinInformation and ParameterSpecSetGrid go through Copy. CalculationFormulas, Attributes,
@@ -358,7 +354,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New InfoProfileInfoFieldDefinitionFullDTO
 
 
         target.IP = source.IP
@@ -406,7 +401,7 @@ Partial Public Class DeepCopy
         target.LocalizableProperties = source.LocalizableProperties
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. Both FunctionalAccess and OverridenFunctionalAccess are
@@ -445,7 +440,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New FunctionalAccessRightDTO
 
 
         target.Application = source.Application
@@ -458,7 +452,7 @@ Partial Public Class DeepCopy
         target.OverridenFunctionalAccess = source.OverridenFunctionalAccess
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. Members are set one statement at a time rather than in an
@@ -519,7 +513,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New ContactFullDTO
 
 
         target.AllowModify = source.AllowModify
@@ -554,7 +547,7 @@ Partial Public Class DeepCopy
         target.Attributes = source.Attributes
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. The header type has no Image or Attributes, so only the shared
@@ -609,7 +602,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New ContactHeaderDTO
 
 
         target.AllowModify = source.AllowModify
@@ -639,7 +631,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. ValueList and AttributeValues are assigned as they stand in
@@ -679,7 +671,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New ContextKeyDTO
 
 
         target.Context = source.Context
@@ -696,7 +687,7 @@ Partial Public Class DeepCopy
         target.Mandatory = source.Mandatory
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. ParameterProfileGridInfoField goes through Copy and is built
@@ -728,7 +719,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New NutritionalGridConfigurationDTO
 
 
         ' ParameterProfileGridInfoField is assigned directly here, while the source-only overload
@@ -737,7 +727,7 @@ Partial Public Class DeepCopy
         target.ValueColumn = source.ValueColumn
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. Locations and every other member are assigned as they stand in
@@ -788,7 +778,6 @@ Partial Public Class DeepCopy
         If source Is Nothing OrElse target Is Nothing Then
             Return Nothing
         End If
-        Dim r As New LocationTypeDTO
 
 
         target.ID = source.ID
@@ -813,7 +802,7 @@ Partial Public Class DeepCopy
         target.StatusDescription = source.StatusDescription
 
 
-        Return r
+        Return target
     End Function
     ''' <summary>
     ''' Nothing in gives Nothing out. This type has only a source-only overload, and Results is
