@@ -112,7 +112,7 @@ Partial Public Class DeepCopy
       target.StatusDescription = source.StatusDescription
       target.Data = source.Data
       target.Historic = source.Historic
-      Return New AssignedDocumentDTO()
+      Return target
     End Function
 
     ''' <summary>
