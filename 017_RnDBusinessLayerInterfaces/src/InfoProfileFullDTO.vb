@@ -75,7 +75,7 @@ Public Class InfoProfileHeaderDTO
     End Function
 
     Public Overrides Function ToString() As String
-        Return String.Format(ShortDescription)
+        Return String.Format("{0}", ShortDescription)
     End Function
 
     ''' <summary>
