@@ -149,7 +149,7 @@ Namespace Model
         End Function
 
         Public Overrides Function ToString() As String
-            Return String.Format(ShortDescription)
+            Return String.Format("{0}", ShortDescription)
         End Function
     End Class
 
