@@ -70,11 +70,11 @@ Namespace Model
         <PreventCustomExport> Public Property AccessRights As List(Of AccessRightDTO)
         Public Property DataHash As String
         ''' <summary>
-        ''' ShortDescription is passed as the format string itself, so any braces in it are read as
-        ''' format items.
+        ''' ShortDescription is passed as a format argument, so any braces in it are kept as plain
+        ''' text.
         ''' </summary>
         Public Overrides Function ToString() As String
-            Return String.Format(ShortDescription)
+            Return String.Format("{0}", ShortDescription)
         End Function
         ''' <summary>
         ''' Turns a lazily built Attributes sequence into a List, so later enumerations read one
