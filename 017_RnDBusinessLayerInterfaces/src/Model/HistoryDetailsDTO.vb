@@ -24,7 +24,7 @@ Namespace Model
         <MaxRangeDecimal(38, 0)>
         Public Property EvSeq As Decimal
 
-        <MaxRangeDecimal(38, 0)>
+        <MaxLength(2000)>
         Public Property OldValue As String
 
         <MaxLength(2000)>
