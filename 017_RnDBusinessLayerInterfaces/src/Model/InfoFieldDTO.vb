@@ -202,7 +202,7 @@ Namespace Model
             Return String.Format("IC: {0} ICNode: {1} IF: {2} IFNode: {3}.", InfoCard, InfoCardNodeNumber, ShortDescription, InfoFieldNodeNumber)
         End Function
         Public Overrides Function ToString() As String
-            Return String.Format(Me.ShortDescription)
+            Return String.Format("{0}", Me.ShortDescription)
         End Function
 
         <UnilinkCustomObjectMapper()>
