@@ -137,7 +137,7 @@ Public Class MethodDefinitionHeaderDTO
     End Function
 
     Public Overrides Function ToString() As String
-        Return String.Format(Me.ShortDescription)
+        Return String.Format("{0}", Me.ShortDescription)
     End Function
 
     Public Property StatusDescription As String
