@@ -284,7 +284,7 @@ Namespace Model
             End Set
         End Property
         Public Overrides Function ToString() As String
-            Return String.Format(ShortDescription)
+            Return String.Format("{0}", ShortDescription)
         End Function
 
         <YAXDontSerialize>
