@@ -40,6 +40,9 @@ Namespace Model
             If Me.ParameterDefinitionMethodDefinitions IsNot Nothing Then
                 Me.ParameterDefinitionMethodDefinitions = Me.ParameterDefinitionMethodDefinitions.ToList()
             End If
+            If Me.MethodDefinitions IsNot Nothing Then
+                Me.MethodDefinitions = Me.MethodDefinitions.ToList()
+            End If
             If Me.Attributes IsNot Nothing Then
                 Me.Attributes = Me.Attributes.ToList
             End If
