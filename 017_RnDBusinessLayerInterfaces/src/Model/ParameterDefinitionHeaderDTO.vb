@@ -146,7 +146,7 @@ Namespace Model
         End Function
 
         Public Overrides Function ToString() As String
-            Return String.Format(Me.ShortDescription)
+            Return String.Format("{0}", Me.ShortDescription)
         End Function
 
         Property StatusDescription As String
