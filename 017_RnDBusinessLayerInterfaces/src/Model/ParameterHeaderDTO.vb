@@ -317,7 +317,7 @@ Namespace Model
         ''' Display text is ShortDescription passed through String.Format.
         ''' </summary>
         Public Overrides Function ToString() As String
-            Return String.Format(Me.ShortDescription)
+            Return String.Format("{0}", Me.ShortDescription)
         End Function
 
         <YaxDontSerialize>
