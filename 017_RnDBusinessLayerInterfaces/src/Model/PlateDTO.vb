@@ -91,9 +91,8 @@ Namespace Model
         End Property
 
         Public Overrides Function ToString() As String
-            ' CodeMask is passed as the format pattern with no arguments, so any braces in it are
-            ' parsed as format items.
-            Return String.Format(CodeMask)
+            ' CodeMask is passed as an argument, so any braces in it are kept as text.
+            Return String.Format("{0}", CodeMask)
         End Function
 
         <MaxRangeDecimal(12, 0)> Public Property LifeCycle As Nullable(Of Decimal)
