@@ -247,7 +247,7 @@ Namespace Model
         End Function
 
         Public Overrides Function ToString() As String
-            Return String.Format(Me.ShortDescription)
+            Return String.Format("{0}", Me.ShortDescription)
         End Function
 
 
