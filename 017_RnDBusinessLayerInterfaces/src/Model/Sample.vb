@@ -51,6 +51,9 @@ Namespace Model
             If (Attributes IsNot Nothing) Then
                 Attributes = Attributes.ToList()
             End If
+            If (LocationTypes IsNot Nothing) Then
+                LocationTypes = LocationTypes.ToList()
+            End If
             If (InfoFields IsNot Nothing) Then
                 InfoFields = InfoFields.ToList()
             End If
@@ -203,7 +206,7 @@ Namespace Model
         End Property
 
         Public Overrides Function ToString() As String
-            Return String.Format(CodeMask)
+            Return String.Format("{0}", CodeMask)
         End Function
         ''' <summary>
         ''' LifeCycle reads and writes this field directly, with no other logic.
