@@ -64,6 +64,9 @@ Public Class SampleTypeFullDTO
         If InfoProfiles IsNot Nothing Then
             InfoProfiles = InfoProfiles.ToList()
         End If
+        If SubSamples IsNot Nothing Then
+            SubSamples = SubSamples.ToList()
+        End If
     End Sub
 End Class
 
