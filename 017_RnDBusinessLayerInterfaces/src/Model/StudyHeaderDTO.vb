@@ -63,7 +63,7 @@ Namespace Model
         Public Overloads Property AllowModify As AllowModify
 
         Public Overrides Function ToString() As String
-            Return String.Format(ShortDescription)
+            Return String.Format("{0}", ShortDescription)
         End Function
 
     End Class
