@@ -53,9 +53,9 @@ Namespace Model
         Public Overloads Property AllowModify As AllowModify
 
         Public Overrides Function ToString() As System.String
-            ' The description itself is the format string, so any brace in it is read as a
-            ' placeholder rather than shown as text.
-            Return String.Format(InfoCardShortDescription)
+            ' The description is passed as an argument, so any brace in it is shown as
+            ' text rather than read as a placeholder.
+            Return String.Format("{0}", InfoCardShortDescription)
         End Function
 
     End Class
