@@ -63,9 +63,8 @@ Namespace Model
         Public Overloads Property AllowModify As AllowModify
 
         Public Overrides Function ToString() As System.String
-            ' The description itself is the format string, so any brace in it is read as a
-            ' placeholder.
-            Return String.Format(InfoFieldShortDescription)
+            ' The description is passed as an argument, so any brace in it is kept as text.
+            Return String.Format("{0}", InfoFieldShortDescription)
         End Function
 
     End Class
