@@ -133,7 +133,7 @@ Namespace Model
 		End Function
 
 		Public Overrides Function ToString() As String
-			Return String.Format(Description)
+			Return String.Format("{0}", Description)
 		End Function
 
 		<MaxRangeDecimal(12, 0)>
