@@ -156,7 +156,7 @@ Namespace Model
         End Property
 
         Public Overrides Function ToString() As String
-            Return String.Format(CodeMask)
+            Return String.Format("{0}", CodeMask)
         End Function
 
         <MaxRangeDecimal(12, 0)>
