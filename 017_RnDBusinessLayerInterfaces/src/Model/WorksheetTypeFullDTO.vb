@@ -58,7 +58,7 @@ Public Class WorksheetTypeFullDTO
 #End Region
 
     ''' <summary>
-    ''' Turns Attributes and InfoProfiles into concrete lists before sending. Members typed as List
+    ''' Turns Attributes, InfoProfiles and Rows into concrete lists before sending. Members typed as List
     ''' need no step, and null members stay null. Unlike the worksheet DTO, items inside are not
     ''' evaluated further.
     ''' </summary>
@@ -69,6 +69,10 @@ Public Class WorksheetTypeFullDTO
 
         If InfoProfiles IsNot Nothing Then
             InfoProfiles = InfoProfiles.ToList()
+        End If
+
+        If Rows IsNot Nothing Then
+            Rows = Rows.ToList()
         End If
     End Sub
 
