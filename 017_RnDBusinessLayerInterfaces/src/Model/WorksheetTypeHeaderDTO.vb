@@ -88,7 +88,7 @@ Public Class WorksheetTypeHeaderDTO
     Public Property WorksheetLayout As Nullable(Of Decimal)
 
     Public Overrides Function ToString() As String
-        Return String.Format(ShortDescription)
+        Return String.Format("{0}", ShortDescription)
     End Function
 
 #Region "IDTOWithLifecycle Members"
