@@ -44,6 +44,9 @@ Namespace Model
             If Fars IsNot Nothing Then
                 Fars = Fars.ToList
             End If
+            If Competences IsNot Nothing Then
+                Competences = Competences.ToList
+            End If
         End Sub
 
     End Class
