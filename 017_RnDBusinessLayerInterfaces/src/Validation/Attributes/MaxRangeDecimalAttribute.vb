@@ -37,10 +37,10 @@ Namespace Validation.Attributes
 			If (aValue Is Nothing) Then Return ValidationResult.Success
 			' Parsing the text form lets boxed numbers of any numeric type be checked.
 			Dim decimalValue As Decimal = Decimal.Parse(aValue.ToString())
-			Dim integerPart As Integer = CInt(Decimal.Floor(decimalValue))
+			Dim integerPart As Decimal = Decimal.Truncate(decimalValue)
 			Dim fractionalPart As Decimal = decimalValue - Decimal.Floor(decimalValue)
 			' Counts the digits of the whole-number part, e.g. 12345.6 gives 5.
-			If integerPart.ToString().Length > mIntegerLength Then
+			If Math.Abs(integerPart).ToString().Length > mIntegerLength Then
 				Return New ValidationResult(ErrorMessage)
 			End If
 
