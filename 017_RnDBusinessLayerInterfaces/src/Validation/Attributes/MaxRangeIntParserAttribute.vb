@@ -17,8 +17,8 @@ Namespace Validation.Attributes
 			If (aValue Is Nothing) Then Return ValidationResult.Success
 			' Rounding happens before digits are counted, so 999.6 becomes 1000 and fails a limit
 			' of 3.
-			Dim integerValue As Integer = Integer.Parse(Math.Round(Decimal.Parse(aValue.ToString())).ToString())
-			If integerValue.ToString().Length > mMaxLength Then
+			Dim roundedText As String = Math.Round(Decimal.Parse(aValue.ToString())).ToString()
+			If roundedText.Length > mMaxLength Then
 				Return New ValidationResult(ErrorMessage)
 			End If
 
