@@ -75,7 +75,7 @@ Public Class WorkspaceObjectDTO
     Public Property Version As Decimal
 
     Public Overrides Function ToString() As String
-        Return String.Format(ShortDescription)
+        Return String.Format("{0}", ShortDescription)
     End Function
 
 
