@@ -431,7 +431,7 @@ Namespace API
 
             If GetType(IInfoField).IsAssignableFrom(wType) Then
                 Dim wInfocardData As IInfoField = CType(aCustomizationObj, IInfoField)
-                wResult.Add(If(wInfocardData.ParentInstance.GetType() Is GetType(IRequest), "RQ", "SC"), wInfocardData.RootId.Value)
+                wResult.Add(If(TypeOf wInfocardData.ParentInstance Is IRequest OrElse (TypeOf wInfocardData.ParentInstance Is IInfoCard AndAlso TypeOf CType(wInfocardData.ParentInstance, IInfoCard).ParentInstance Is IRequest), "RQ", "SC"), wInfocardData.RootId.Value)
                 wResult.Add("IC", wInfocardData.InfoCard.Value)
                 wResult.Add("ICNODE", wInfocardData.InfoCardNodeNumber.Value)
                 wResult.Add("II", wInfocardData.ID.Value)
@@ -1417,7 +1417,7 @@ Namespace API
             Dim wInfoProfile = CType(aInfoProfile, InfoProfile)
             Dim wOldDTO As BusinessLayer.Interfaces.InfoProfileFullDTO = aInfoProfile.GetInitialInternalDTO(Of BusinessLayer.Interfaces.InfoProfileFullDTO)()
             Dim wDTO As BusinessLayer.Interfaces.InfoProfileFullDTO = aInfoProfile.GetInternalDTO(Of BusinessLayer.Interfaces.InfoProfileFullDTO)()
-            BusinessObjectFactory.InfoProfile.UpdateInfoProfile(wOldDTO, wOldDTO)
+            BusinessObjectFactory.InfoProfile.UpdateInfoProfile(wDTO, wOldDTO)
             wInfoProfile.UpdateCopy(wDTO)
 
         End Sub
