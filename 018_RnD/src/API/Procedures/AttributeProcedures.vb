@@ -50,7 +50,7 @@ Namespace API.Procedures
                     End If
 
                 Case GetType(Model.ISampleType)
-                    Dim lScAu = BusinessObjectFactory.GenericFactorySession.Context.RndvScAu.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aAttribute.ParentId, aAttribute.ID.Value, aAttribute.Sequence)
+                    Dim lScAu = BusinessObjectFactory.GenericFactorySession.Context.RndvStAu.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aAttribute.ParentId, aAttribute.ID.Value, aAttribute.Sequence)
                     If Not lScAu Is Nothing Then
                         lAttribute = lScAu.RndvAu
                     End If
