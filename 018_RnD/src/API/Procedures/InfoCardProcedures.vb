@@ -42,8 +42,9 @@ Namespace API.Procedures
             ' applied, so when both kinds of row exist, whichever comes first is used. Reading
             ' IE_VERSION.Value throws for a row whose IE_VERSION is null.
             Dim lHeader As RnD.Model.EF.RndvIpIe = BusinessObjectFactory.GenericFactorySession.Context.RndvIpIe.Where(Function(x) x.IP = aInfoCard.ID.Value AndAlso x.VERSION = aInfoCard.InfoProfileVersion.Value AndAlso x.IE = aInfoField.ID.Value AndAlso x.IDENTIFIER = aInfoField.Identifier).ToList.Where(Function(x) x.IE_VERSION.Value = aInfoField.InfoFieldVersion.Value OrElse x.IE_VERSION.Value = -1).FirstOrDefault
-            ' If no row matched, lHeader is Nothing and this line throws. Otherwise it builds one
+            ' If no row matched, an empty list is returned. Otherwise it builds one
             ' attribute per header row returned.
+            If lHeader Is Nothing Then Return New List(Of Model.IAttribute)
             Return (From au In BusinessObjectFactory.InfoProfileInfoFieldAttributes.GetHeaders(lHeader.IP, lHeader.VERSION, lHeader.IE, lHeader.IE_VERSION, lHeader.SEQ) Select New Attribute(Of RnD.Model.EF.RndvAu)(au, API, Nothing)).Cast(Of Model.IAttribute).ToList
         End Function
 
