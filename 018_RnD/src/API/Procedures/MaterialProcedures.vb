@@ -34,7 +34,7 @@ Namespace API.Procedures
             erpMaterial.Plants = New List(Of RnD.BusinessLayer.Interfaces.Model.MaterialLocationFullDTO)
             ' Only the plant short description is carried over. Every other location field keeps
             ' its DTO default, unlike the IMaterialLocationFull overload.
-            erpMaterial.Plants.AddRange(aListOfPlants?.Select(Function(plant) New RnD.BusinessLayer.Interfaces.Model.MaterialLocationFullDTO() With {.ShortDescription = plant}).ToList())
+            If aListOfPlants IsNot Nothing Then erpMaterial.Plants.AddRange(aListOfPlants.Select(Function(plant) New RnD.BusinessLayer.Interfaces.Model.MaterialLocationFullDTO() With {.ShortDescription = plant}).ToList())
             erpMaterial.Translations = New List(Of RnD.BusinessLayer.Interfaces.Model.TranslationDTO)
             ' aTranslations must not be Nothing, since For Each over Nothing throws
             ' NullReferenceException. An empty list imports the material with no translations.
