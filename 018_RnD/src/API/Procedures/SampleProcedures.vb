@@ -307,10 +307,10 @@ Namespace API.Procedures
             Dim lCacheSample = BusinessLayerAPI.GetInstance(Of BusinessLayer.Interfaces.Model.SampleFullDTO)(aSample)
 
             Dim lSampleParameterGroup = lCacheSample.ParameterGroups.ToList()
-            ' Tracked RndvScPg rows whose (SC, PG, PGNODE) key has no match in the cached list are
-            ' treated as newly assigned and appended.
+            ' Tracked RndvScPg rows of this sample whose (SC, PG, PGNODE) key has no match in the
+            ' cached list are treated as newly assigned and appended.
             Dim lNewAssignedParameterGroups = (From ipg In BusinessObjectFactory.GenericFactorySession.Context.RndvScPg.Local
-                                               Where (Not (From pg In lSampleParameterGroup
+                                               Where ipg.SC = aSample.ID.Value AndAlso (Not (From pg In lSampleParameterGroup
                                                            Where ipg.SC = pg.SampleId.Value AndAlso
                                                            ipg.PG = pg.ParameterGroup.Value AndAlso
                                                            ipg.PGNODE = pg.ParameterGroupNode.Value).Any()
