@@ -151,10 +151,8 @@ Namespace API.Procedures
     Public Sub RemoveAttribute(aWorkspace As IWorkspace, aAttribute As IAttribute) Implements IWorkspaceProcedures.RemoveAttribute
       Dim lDTO = aAttribute.GetInternalDTO(Of BusinessLayer.Interfaces.Model.AttributeDTO)()
       lDTO.ParentId = aWorkspace.ID
-      ' Sequence is taken from the workspace's last attribute, not from aAttribute. If the
-      ' workspace has no attributes, LastOrDefault gives Nothing and reading Sequence throws
-      ' NullReferenceException.
-      lDTO.Sequence = aWorkspace.Attributes.LastOrDefault.Sequence
+      ' Sequence is taken from aAttribute itself.
+      lDTO.Sequence = aAttribute.Sequence
       BusinessObjectFactory.WorkspaceAttributes.DeleteAttribute(lDTO)
     End Sub
 
