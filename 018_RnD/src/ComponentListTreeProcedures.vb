@@ -77,7 +77,7 @@ Class ComponentListTreeProcedures
       Next
     End If
 
-    Return lResult.Distinct().ToList()
+    Return lResult.Distinct(AllergenComparer).ToList()
   End Function
 
 
