@@ -365,9 +365,9 @@ Namespace Model
                             InternalDTO.Value = Me.API.ValueFormatter.FormatResult(Nothing, value, InternalDTO.Format).StringValue
                         End If
                     Else
-                        ' With no format, or with Nothing, the formatted Value is cleared.
+                        ' With no format, or with Nothing, the entry is stored as Value unformatted.
                         ' RawValue still keeps whatever was entered here, including Nothing.
-                        InternalDTO.Value = Nothing
+                        InternalDTO.Value = value
                     End If
                     ' Change tracking records the entry as given, not the formatted result. It
                     ' must run after the DTO fields are updated, so that listeners reading Value
