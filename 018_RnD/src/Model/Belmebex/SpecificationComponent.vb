@@ -33,7 +33,8 @@ Public Class SpecificationComponent
         Utils.GetPropertyName(Of ComponentFullDTO, Decimal?)(Function(x) x.Quantity),
         Utils.GetPropertyName(Of ComponentFullDTO, String)(Function(x) x.GroupName),
         Utils.GetPropertyName(Of ComponentFullDTO, NullableBool)(Function(x) x.ShowPercent),
-        Utils.GetPropertyName(Of ComponentFullDTO, Decimal?)(Function(x) x.AbsoluteQuantity)
+        Utils.GetPropertyName(Of ComponentFullDTO, Decimal?)(Function(x) x.AbsoluteQuantity),
+        Utils.GetPropertyName(Of ComponentFullDTO, Decimal?)(Function(x) x.SynonymID)
     }.ToList()
 
     Private mInfoField As IInfoField
@@ -412,6 +413,7 @@ Public Class SpecificationComponent
         Dim lAllergens As List(Of AllergenDTO) = Me.InternalDTO.Allergens.ToList
         lAllergens.Add(lAllergenDTO)
         Me.InternalDTO.Allergens = lAllergens.AsEnumerable
+        mAllergens = Nothing
         ValueChanged(AllergensPropertyName, Me.InternalDTO.Allergens)
         NotifyPropertyChanged()
     End Sub
@@ -425,6 +427,7 @@ Public Class SpecificationComponent
         ' Everything with a matching ID is filtered out, so any duplicates of that ID are removed
         ' together.
         Me.InternalDTO.Allergens = Me.InternalDTO.Allergens.ToList.Where(Function(x) Not x.ID.Equals(aAllergenID)).AsEnumerable
+        mAllergens = Nothing
         ValueChanged(AllergensPropertyName, Me.InternalDTO.Allergens)
         NotifyPropertyChanged()
     End Sub
