@@ -138,6 +138,10 @@ Public Class SpecificationComponentList
             Throw New BusinessException($"Parent Component with Identifier {aParentComponentIdentifier} is not part of the List!")
         End If
 
+        If InternalDTO.Components.Any(Function(x) x.Identifier.Equals(aComponentToAdd.Identifier)) Then
+            Throw New BusinessException("Component with same Identifier already added!")
+        End If
+
         If InternalDTO.Components.Any(Function(x) x.ID.Equals(aComponentToAdd.Id) AndAlso x.ParentIdentifier.Equals(aParentComponentIdentifier)) Then
             Throw New BusinessException("Component already added to the parent Component")
         End If
