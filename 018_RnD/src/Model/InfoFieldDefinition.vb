@@ -300,6 +300,7 @@ Friend Class InfoFieldDefinition
             ' ToList materializes the converted items once, so the DTO holds a concrete list
             ' rather than a deferred sequence.
             InternalDTO.ValueList = WrapperConverter.SetValueList(value).ToList
+            Me.NotifyPropertyChanged()
         End Set
     End Property
 
