@@ -28,7 +28,7 @@ Public Class Method
 		' has stored the DTO. All seven key parts must match one row.
 		mRndvScMe = lContext.RndvScMe.FindFast(lContext, Sample, ParameterGroup, ParameterGroupNode, Parameter, ParameterNode, Method, MethodNode)
 
-		' A missing row is fatal here, because the three date getters read from mRndvScMe.
+		' A missing row is fatal here.
 		If mRndvScMe Is Nothing Then
 			Throw New BusinessException("Method not found!")
 		End If
@@ -408,13 +408,11 @@ Public Class Method
 	<EventPublication("DirtyEvent")>
 	Public Property ExecutionEndDate As DateTimeOffset? Implements IMethod.ExecutionEndDate
 		Get
-			' The value is read from the entity row located in the constructor, while the setter
-			' writes to InternalDTO.
-			Return mRndvScMe.EXEC_END_DATE
+			' The value is read from InternalDTO, which is where the setter writes.
+			Return InternalDTO.ExecutionEndDate
 		End Get
 		Set(ByVal value As DateTimeOffset?)
-			' The comparison uses the getter, which is the entity row value, not
-			' InternalDTO.ExecutionEndDate.
+			' The comparison uses the getter, which is InternalDTO.ExecutionEndDate.
 			If Not Equals(value, ExecutionEndDate) Then
 				InternalDTO.ExecutionEndDate = value
 				NotifyPropertyChanged()
@@ -425,7 +423,7 @@ Public Class Method
 	<EventPublication("DirtyEvent")>
 	Public Property ExecutionStartDate As DateTimeOffset? Implements IMethod.ExecutionStartDate
 		Get
-			Return mRndvScMe.EXEC_START_DATE
+			Return InternalDTO.ExecutionStartDate
 		End Get
 		Set(ByVal value As DateTimeOffset?)
 			If Not Equals(value, ExecutionStartDate) Then
@@ -438,7 +436,7 @@ Public Class Method
 	<EventPublication("DirtyEvent")>
 	Public Property AssignDate As DateTimeOffset? Implements IMethod.AssignDate
 		Get
-			Return mRndvScMe.ASSIGN_DATE
+			Return InternalDTO.AssignDate
 		End Get
 		Set(ByVal value As DateTimeOffset?)
 			If Not Equals(value, AssignDate) Then
