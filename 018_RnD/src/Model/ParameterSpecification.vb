@@ -194,7 +194,7 @@ Namespace Model
         ' stored.
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
         ' If formatting fails, the number is still stored and only its text is cleared.
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -211,7 +211,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.HighLimit)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -228,7 +228,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.LowSpec)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -245,7 +245,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.HighSpec)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -263,7 +263,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.LowDeviation)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -280,7 +280,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.HighDeviation)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
@@ -297,7 +297,7 @@ Namespace Model
 
         Dim aPropertyName = Utils.GetPropertyName(Function(x As ParameterPPSGFullDTO) x.Target)
         Dim aFV = API.ValueFormatter.FormatResult(If(value.HasValue, Convert.ToDecimal(value.Value, Globalization.CultureInfo.InvariantCulture), Nothing), Nothing, Format)
-        If aFV.IsValid Then
+        If aFV.IsValid AndAlso value.HasValue Then
           SetValue(value, aFV.StringValue, aPropertyName)
         Else
           SetValue(value, Nothing, aPropertyName)
