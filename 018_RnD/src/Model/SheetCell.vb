@@ -85,11 +85,11 @@ Namespace Model
                 Return InternalDTO.Background
             End Get
             Set(value As String)
-                ' Text setters call CompareTo on the new value, so Nothing cannot be assigned. A
-                ' current Nothing compares as different and is replaced. The comparison is
+                ' Text setters compare with String.Compare, so Nothing can be assigned. Nothing
+                ' compares as different from any text and is replaced. The comparison is
                 ' culture-sensitive and case-sensitive, so changing "Red" to "red" is still
                 ' written.
-                If value.CompareTo(Background) <> 0 Then
+                If String.Compare(value, Background) <> 0 Then
                     InternalDTO.Background = value
                 End If
             End Set
@@ -118,7 +118,7 @@ Namespace Model
                 Return InternalDTO.Color
             End Get
             Set(value As String)
-                If value.CompareTo(Color) <> 0 Then
+                If String.Compare(value, Color) <> 0 Then
                     InternalDTO.Color = value
                 End If
             End Set
@@ -132,7 +132,7 @@ Namespace Model
                 Return InternalDTO.Editor
             End Get
             Set(value As String)
-                If value.CompareTo(Editor) <> 0 Then
+                If String.Compare(value, Editor) <> 0 Then
                     InternalDTO.Editor = value
                 End If
             End Set
@@ -161,7 +161,7 @@ Namespace Model
                 Return InternalDTO.FontFamily
             End Get
             Set(value As String)
-                If value.CompareTo(FontFamily) <> 0 Then
+                If String.Compare(value, FontFamily) <> 0 Then
                     InternalDTO.FontFamily = value
                 End If
             End Set
@@ -189,7 +189,7 @@ Namespace Model
             End Get
             Set(value As String)
                 ' The format is stored as given, and Value is not reformatted here.
-                If value.CompareTo(Format) <> 0 Then
+                If String.Compare(value, Format) <> 0 Then
                     InternalDTO.Format = value
                 End If
             End Set
@@ -205,7 +205,7 @@ Namespace Model
             End Get
             Set(value As String)
                 ' The formula text is stored as given, and Value is not recalculated here.
-                If value.CompareTo(Formula) <> 0 Then
+                If String.Compare(value, Formula) <> 0 Then
                     InternalDTO.Formula = value
                 End If
             End Set
@@ -234,7 +234,7 @@ Namespace Model
                 Return InternalDTO.Link
             End Get
             Set(value As String)
-                If value.CompareTo(Link) <> 0 Then
+                If String.Compare(value, Link) <> 0 Then
                     InternalDTO.Link = value
                 End If
             End Set
@@ -248,7 +248,7 @@ Namespace Model
                 Return InternalDTO.TextAlign
             End Get
             Set(value As String)
-                If value.CompareTo(TextAlign) <> 0 Then
+                If String.Compare(value, TextAlign) <> 0 Then
                     InternalDTO.TextAlign = value
                 End If
             End Set
@@ -278,7 +278,7 @@ Namespace Model
             Set(value As String)
                 ' Compared against InternalDTO.Value directly. The same Nothing rule as the other
                 ' text setters applies.
-                If value.CompareTo(InternalDTO.Value) <> 0 Then
+                If String.Compare(value, InternalDTO.Value) <> 0 Then
                     InternalDTO.Value = value
                 End If
             End Set
@@ -293,7 +293,7 @@ Namespace Model
                 Return InternalDTO.VerticalAlign
             End Get
             Set(value As String)
-                If value.CompareTo(VerticalAlign) <> 0 Then
+                If String.Compare(value, VerticalAlign) <> 0 Then
                     InternalDTO.VerticalAlign = value
                 End If
             End Set
