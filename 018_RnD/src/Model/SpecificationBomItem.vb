@@ -314,7 +314,7 @@ Namespace Model
 
         If IsNullableBoolProperty(aPropertyName) OrElse IsBoolProperty(aPropertyName) Then
           Dim lProperty = GetProperty(aPropertyName)
-          lProperty.SetValue(InternalDTO, aBoolValue)
+          lProperty.SetValue(InternalDTO, If(IsNullableBoolProperty(aPropertyName), CObj(If(aBoolValue, Enums.NullableBool.True, Enums.NullableBool.False)), CObj(aBoolValue)))
           ValueChanged(aPropertyName, lProperty.GetValue(InternalDTO))
           NotifyPropertyChanged()
         End If
@@ -349,9 +349,9 @@ Namespace Model
     End Function
 
     Private Function IsNumericProperty(aPropertyName As String) As Boolean
-      ' GetProperty with a return type matches only when the type is exactly Decimal?, so a plain
-      ' Decimal property does not count as numeric here.
-      Return mDTOType.GetProperty(aPropertyName, GetType(Decimal?)) IsNot Nothing
+      ' GetProperty with a return type matches only the exact type, so Decimal? and plain Decimal
+      ' are each checked.
+      Return mDTOType.GetProperty(aPropertyName, GetType(Decimal?)) IsNot Nothing OrElse mDTOType.GetProperty(aPropertyName, GetType(Decimal)) IsNot Nothing
     End Function
 
     Private Function IsNullableBoolProperty(aPropertyName As String) As Boolean
