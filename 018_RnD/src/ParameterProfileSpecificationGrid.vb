@@ -92,7 +92,7 @@ Public Class ParameterProfileSpecificationGrid
     End Sub
 
     Public Sub RemoveParameterSpecification(aSequence As Decimal) Implements IParameterProfileSpecificationGrid.RemoveParameterSpecification
-        Dim parameterSpecificationToDelete As IParameterSpecification = ParameterSpecifications.FirstOrDefault(Function(x) x.OrderNumber.Equals(aSequence))
+        Dim parameterSpecificationToDelete As IParameterSpecification = ParameterSpecifications.FirstOrDefault(Function(x) x.Sequence.Equals(aSequence))
 
         ' An unknown value throws before anything is detached or removed.
         If parameterSpecificationToDelete Is Nothing Then
