@@ -130,7 +130,9 @@ Friend Class SpecificationComponentProcedures
 			Dim lItem = aIntermediateRollup.Intermadiates.First(Function(x) x.GUID = item.GUID)
 			lItem.ComponentList = item.ComponentList.GetInternalDTO(Of BusinessLayer.Interfaces.Model.ComponentListFullDTO)()
 			If item.Quantity <> lItem.Quantity Then
-				lItem.BomExplosionItem.Quantity = item.BomExplosionItem.Quantity
+				If lItem.BomExplosionItem IsNot Nothing Then
+					lItem.BomExplosionItem.Quantity = item.BomExplosionItem.Quantity
+				End If
 				lItem.Quantity = item.Quantity
 			End If
 		Next
@@ -146,7 +148,9 @@ Friend Class SpecificationComponentProcedures
 
 			lItem.ComponentList = lComponents
 			If item.Quantity <> lItem.Quantity Then
-				lItem.BomExplosionItem.Quantity = item.BomExplosionItem.Quantity
+				If lItem.BomExplosionItem IsNot Nothing Then
+					lItem.BomExplosionItem.Quantity = item.BomExplosionItem.Quantity
+				End If
 				lItem.Quantity = item.Quantity
 			End If
 		Next
