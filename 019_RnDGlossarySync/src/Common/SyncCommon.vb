@@ -1012,6 +1012,7 @@ Namespace Common
         Dim lUserCultureInfo As New Globalization.CultureInfo(lUserCulture)
         Dim lResourceManager As Resources.ResourceManager = GetResource("BusinessExceptions")
         Dim lTranslation As String = lResourceManager.GetString(message, lUserCultureInfo)
+        If lTranslation Is Nothing Then Return message
         Return lTranslation
       Catch ex As Exception
         Return message
