@@ -362,9 +362,10 @@ Public Class PrTransferObject
 #Region "Transfer associations"
 
        Private Sub TransferPrAuAssociation(aAssociatedAuTransferObject As AuTransferObject)
-           ' Rows are selected by attribute id, not version. The version is remapped per row
-           ' below.
-           Dim lPrAuToTransfer As List(Of RndvPrAu) = ObjectFromSourceDB.RndvPrAu.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso x.VERSION = ObjectFromSourceDB.VERSION AndAlso x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU).ToList()
+           ' Rows are selected by attribute id and by the attribute version they resolve to. The
+           ' version is remapped per row below.
+           Dim lPrAuToTransfer As List(Of RndvPrAu) = ObjectFromSourceDB.RndvPrAu.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso x.VERSION = ObjectFromSourceDB.VERSION AndAlso x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU AndAlso
+                                                                                             SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION).ToList()
 
            If lPrAuToTransfer IsNot Nothing AndAlso lPrAuToTransfer.Count > 0 Then
                For Each lPrAuFromDB In lPrAuToTransfer
@@ -394,7 +395,8 @@ Public Class PrTransferObject
        End Sub
 
        Private Sub TransferPrMtAssociation(aAssociatedMtTranferObject As MtTransferObject)
-           Dim lPrMtToTransfer As List(Of RndvPrMt) = ObjectFromSourceDB.RndvPrMt.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso x.VERSION = ObjectFromSourceDB.VERSION AndAlso x.MT = aAssociatedMtTranferObject.ObjectFromSourceDB.MT).ToList()
+           Dim lPrMtToTransfer As List(Of RndvPrMt) = ObjectFromSourceDB.RndvPrMt.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso x.VERSION = ObjectFromSourceDB.VERSION AndAlso x.MT = aAssociatedMtTranferObject.ObjectFromSourceDB.MT AndAlso
+                                                                                             SyncCommon.GetMethodByAssocIdAndVersion(SourceUnitOfWork, x.MT, x.MT_VERSION).VERSION = aAssociatedMtTranferObject.ObjectFromSourceDB.VERSION).ToList()
 
            If lPrMtToTransfer IsNot Nothing AndAlso lPrMtToTransfer.Count > 0 Then
                For Each lPrMtFromDB In lPrMtToTransfer
