@@ -61,6 +61,9 @@ Public Class SpreadSheetTransferer
 
         Next
 
+        ' Names are matched on the spreadsheet id alone, so they are copied once per spreadsheet.
+        TransferSpreadSheetCoNameAssociatedData(New RndvSpreadSheetCoRow() With {.SS_ID = aSpreadsheetIdFromSource}, lSpreadsheetIdForTarget)
+
         Return lSpreadsheetIdForTarget
     End Function
 
@@ -92,10 +95,6 @@ Public Class SpreadSheetTransferer
             Dim lNewRndvSpreadSheetCoRow = GetShallowCopyRndvSpreadSheetCoRow(lSpreadSheetCoRow)
             lNewRndvSpreadSheetCoRow.SS_ID = aTargetSsId
             TargetUnitOfWork.SpreadSheetCoRowRepository.Create(lNewRndvSpreadSheetCoRow)
-
-            ' Names are matched on the spreadsheet id alone, so every row call reads all names of
-            ' the spreadsheet. For example, 3 rows and 2 names give 6 Create calls.
-            TransferSpreadSheetCoNameAssociatedData(lSpreadSheetCoRow, aTargetSsId)
 
         Next
 
