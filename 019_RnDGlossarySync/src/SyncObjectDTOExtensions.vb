@@ -21,14 +21,14 @@ Public Module SyncObjectDTOExtensions
         ' Context and its five keys are listed only for parameter profiles with a positive
         ' context.
         If aSyncObjectDTO.Type = Enums.ObjectType.ParameterProfile AndAlso aSyncObjectDTO.Context > 0 Then
-            lParameters = String.Format(lParameters & ", PpContext ""{0}"", PpKey1 ""{1}"", PpKey2 ""{2}"", PpKey3 ""{3}"", PpKey4 ""{4}"" and PpKey5 ""{5}""", aSyncObjectDTO.Context, aSyncObjectDTO.ContextKey1, aSyncObjectDTO.ContextKey2, aSyncObjectDTO.ContextKey3, aSyncObjectDTO.ContextKey4, aSyncObjectDTO.ContextKey5)
+            lParameters = lParameters & String.Format(", PpContext ""{0}"", PpKey1 ""{1}"", PpKey2 ""{2}"", PpKey3 ""{3}"", PpKey4 ""{4}"" and PpKey5 ""{5}""", aSyncObjectDTO.Context, aSyncObjectDTO.ContextKey1, aSyncObjectDTO.ContextKey2, aSyncObjectDTO.ContextKey3, aSyncObjectDTO.ContextKey4, aSyncObjectDTO.ContextKey5)
         End If
 
         ' Task type and layout type are alternatives chosen by object type; no object gets both.
         If aSyncObjectDTO.Type = Enums.ObjectType.Task Then
-            lParameters = String.Format(lParameters & ", TaskType ""{0}""", aSyncObjectDTO.TaskType)
+            lParameters = lParameters & String.Format(", TaskType ""{0}""", aSyncObjectDTO.TaskType)
         ElseIf aSyncObjectDTO.Type = Enums.ObjectType.Layout Then
-            lParameters = String.Format(lParameters & ", LayoutType ""{0}""", aSyncObjectDTO.LayoutType.GetDescription())
+            lParameters = lParameters & String.Format(", LayoutType ""{0}""", aSyncObjectDTO.LayoutType.GetDescription())
         End If
 
         Return lParameters
