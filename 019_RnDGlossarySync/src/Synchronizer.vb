@@ -85,6 +85,7 @@ Public Class Synchronizer
         If aSyncObjectDTOs.Count > 0 Then
             mAlreadyTransferedObjects.Clear()
             mAlreadyCheckedForTransferedObjects.Clear()
+            mProcessedObjects = 0
 
             ' Sorts the caller's list in place, so objects are processed in
             ' SyncObjectDTOComparer order.
@@ -131,8 +132,8 @@ Public Class Synchronizer
                                 ' produces a Progress message and then a Completed_With_Errors
                                 ' message for the same object.
                                 If aFeedbackProvider IsNot Nothing Then
-                                    ' mProcessedObjects is not reset by Execute, so it also
-                                    ' counts objects from earlier calls on this instance. The
+                                    ' mProcessedObjects is reset at the start of Execute, so it
+                                    ' counts only objects from the current call. The
                                     ' quotient is a Double and Math.Round rounds halves to
                                     ' even: object 1 of 8 gives 12.5, reported as 12, and 3 of
                                     ' 4 gives 75.
