@@ -156,9 +156,10 @@ Namespace TransferObjects
             Return lSetOfAssociatedRndvEq
         End Function
         Private Sub TransferEqEqTpAssociation(ByVal aAssociatedEqTransferObject As EqTransferObject)
-            ' The filter matches on EQ and EQ_TP only, not VERSION. Every version of the equipment
-            ' found on the source entry is processed.
+            ' The filter matches on EQ, VERSION and EQ_TP. Only the version of the equipment
+            ' being transferred is processed.
             Dim lLsAssociatedRndvEqEqTp = ObjectFromSourceDB.RndvEqEqTp.Where(Function(x) x.EQ = aAssociatedEqTransferObject.ObjectFromSourceDB.EQ AndAlso
+                                                                              x.VERSION = aAssociatedEqTransferObject.ObjectFromSourceDB.VERSION AndAlso
                                                                               x.EQ_TP = ObjectFromSourceDB.EQ_TP).ToList
             If Not lLsAssociatedRndvEqEqTp Is Nothing AndAlso lLsAssociatedRndvEqEqTp.Count > 0 Then
                 For Each lAssociatedRndvEqEqTp In lLsAssociatedRndvEqEqTp
