@@ -396,35 +396,42 @@ Public Class EqTransferObject
         Dim lRndvEqInt = SourceUnitOfWork.EquipmentInterventions.Read.Where(Function(x) x.EQ = ObjectFromSourceDB.EQ AndAlso x.VERSION = ObjectFromSourceDB.VERSION).ToList()
 
         For Each lEquipmentIntervention In lRndvEqInt
-            ' Only interventions naming both a sample type and a method get a tuple here. Those
-            ' naming neither are created by TransferEqIntAssociationsWithoutSampleType. Those with
-            ' only one of ST and MT set are created by neither path.
-            If lEquipmentIntervention.ST IsNot Nothing AndAlso lEquipmentIntervention.MT IsNot Nothing Then
-                Dim lSampleTypeDefinition = SyncCommon.GetSampleTypeByAssocIdAndVersion(SourceUnitOfWork, lEquipmentIntervention.ST.Value, lEquipmentIntervention.ST_VERSION)
-                Dim lMethodDefinition = SyncCommon.GetMethodByAssocIdAndVersion(SourceUnitOfWork, lEquipmentIntervention.MT.Value, lEquipmentIntervention.MT_VERSION)
+            ' Interventions naming a sample type, a method or both get a tuple here; the tuple item
+            ' for one that is not named stays Nothing. Those naming neither are created by
+            ' TransferEqIntAssociationsWithoutSampleType.
+            If lEquipmentIntervention.ST IsNot Nothing OrElse lEquipmentIntervention.MT IsNot Nothing Then
+                Dim lAssociatedEqIntStTransferObject As StTransferObject = Nothing
+                Dim lAssociatedEqIntMtTransferObject As MtTransferObject = Nothing
 
-                Dim lAssociatedEqIntStTransferObject = New StTransferObject(lSampleTypeDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
-                Dim lAssociatedEqIntMtTransferObject = New MtTransferObject(lMethodDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
+                If lEquipmentIntervention.ST IsNot Nothing Then
+                    Dim lSampleTypeDefinition = SyncCommon.GetSampleTypeByAssocIdAndVersion(SourceUnitOfWork, lEquipmentIntervention.ST.Value, lEquipmentIntervention.ST_VERSION)
+                    lAssociatedEqIntStTransferObject = New StTransferObject(lSampleTypeDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
 
-                'Add a reference of the related sample type to the associated sample types if it is not part of them yet
-                If Not AssociatedSampleTypes.Any(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.VERSION) Then
-                    AssociatedSampleTypes.Add(lAssociatedEqIntStTransferObject)
-                Else
-                    ' Matching is on SHORT_DESC and VERSION, so interventions using the same
-                    ' sample type share one transfer object. The fresh object is dropped in favour
-                    ' of the listed one, because only the listed instance is returned from
-                    ' GetAssociatedTransferObjects. Its NewTargetObjectToTransfer is the one the
-                    ' intervention reads later.
-                    lAssociatedEqIntStTransferObject = AssociatedSampleTypes.Where(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.VERSION).First()
+                    'Add a reference of the related sample type to the associated sample types if it is not part of them yet
+                    If Not AssociatedSampleTypes.Any(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.VERSION) Then
+                        AssociatedSampleTypes.Add(lAssociatedEqIntStTransferObject)
+                    Else
+                        ' Matching is on SHORT_DESC and VERSION, so interventions using the same
+                        ' sample type share one transfer object. The fresh object is dropped in favour
+                        ' of the listed one, because only the listed instance is returned from
+                        ' GetAssociatedTransferObjects. Its NewTargetObjectToTransfer is the one the
+                        ' intervention reads later.
+                        lAssociatedEqIntStTransferObject = AssociatedSampleTypes.Where(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntStTransferObject.ObjectFromSourceDB.VERSION).First()
+                    End If
                 End If
 
-                'Add a reference of the related method to the associated methods if it is not part of them yet
-                If Not AssociatedMethods.Any(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.VERSION) Then
-                    AssociatedMethods.Add(lAssociatedEqIntMtTransferObject)
-                Else
-                    ' As for sample types: the tuple must hold the method instance that is in
-                    ' AssociatedMethods.
-                    lAssociatedEqIntMtTransferObject = AssociatedMethods.Where(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.VERSION).First()
+                If lEquipmentIntervention.MT IsNot Nothing Then
+                    Dim lMethodDefinition = SyncCommon.GetMethodByAssocIdAndVersion(SourceUnitOfWork, lEquipmentIntervention.MT.Value, lEquipmentIntervention.MT_VERSION)
+                    lAssociatedEqIntMtTransferObject = New MtTransferObject(lMethodDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
+
+                    'Add a reference of the related method to the associated methods if it is not part of them yet
+                    If Not AssociatedMethods.Any(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.VERSION) Then
+                        AssociatedMethods.Add(lAssociatedEqIntMtTransferObject)
+                    Else
+                        ' As for sample types: the tuple must hold the method instance that is in
+                        ' AssociatedMethods.
+                        lAssociatedEqIntMtTransferObject = AssociatedMethods.Where(Function(x) x.SourceSyncObjectDTO.ShortDescription = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.SHORT_DESC AndAlso x.SourceSyncObjectDTO.Version = lAssociatedEqIntMtTransferObject.ObjectFromSourceDB.VERSION).First()
+                    End If
                 End If
 
                 AssociatedInterventions.Add(New Tuple(Of StTransferObject, MtTransferObject, RndvEqInt)(lAssociatedEqIntStTransferObject, lAssociatedEqIntMtTransferObject, lEquipmentIntervention))
@@ -613,13 +620,17 @@ Public Class EqTransferObject
             newEqInt.EQ = NewTargetObjectToTransfer.EQ
             newEqInt.VERSION = NewTargetObjectToTransfer.VERSION
 
-            newEqInt.ST = aTuple.Item1.NewTargetObjectToTransfer.ST
-            ' A -1 stays -1; otherwise the sample type's version in the target is used. ST_VERSION
-            ' must have a value, and IIf reads the target sample type's VERSION in both cases.
-            newEqInt.ST_VERSION = CType(IIf(aTuple.Item3.ST_VERSION.Value = -1, -1, aTuple.Item1.NewTargetObjectToTransfer.VERSION), Decimal)
-            newEqInt.MT = aTuple.Item2.NewTargetObjectToTransfer.MT
-            ' Same rule for the method version, taken from the method transfer object.
-            newEqInt.MT_VERSION = CType(IIf(aTuple.Item3.MT_VERSION.Value = -1, -1, aTuple.Item2.NewTargetObjectToTransfer.VERSION), Decimal)
+            If aTuple.Item1 IsNot Nothing Then
+                newEqInt.ST = aTuple.Item1.NewTargetObjectToTransfer.ST
+                ' A -1 stays -1; otherwise the sample type's version in the target is used. ST_VERSION
+                ' must have a value, and IIf reads the target sample type's VERSION in both cases.
+                newEqInt.ST_VERSION = CType(IIf(aTuple.Item3.ST_VERSION.Value = -1, -1, aTuple.Item1.NewTargetObjectToTransfer.VERSION), Decimal)
+            End If
+            If aTuple.Item2 IsNot Nothing Then
+                newEqInt.MT = aTuple.Item2.NewTargetObjectToTransfer.MT
+                ' Same rule for the method version, taken from the method transfer object.
+                newEqInt.MT_VERSION = CType(IIf(aTuple.Item3.MT_VERSION.Value = -1, -1, aTuple.Item2.NewTargetObjectToTransfer.VERSION), Decimal)
+            End If
 
             TargetUnitOfWork.EquipmentInterventions.Create(newEqInt)
 
