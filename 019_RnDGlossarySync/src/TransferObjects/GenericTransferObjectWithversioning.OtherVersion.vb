@@ -105,7 +105,7 @@ Namespace TransferObjects
                         Logger.Instance.ErrorFormat("Context with id ""{0}"" of {1} was not found in source database.",
                                                      lObjectFromSourceDB.CONTEXT,
                                                      SourceSyncObjectDTO.GetIdentityInformation())
-                        Throw New SynchronizationException("Context with id ""{0}"" of {1} was not found in source database.", lObjectFromSourceDB.CONTEXT.ToString())
+                        Throw New SynchronizationException("Context with id ""{0}"" of {1} was not found in source database.", lObjectFromSourceDB.CONTEXT.ToString(), SourceSyncObjectDTO.GetIdentityInformation())
                     End If
                 End If
             End If
