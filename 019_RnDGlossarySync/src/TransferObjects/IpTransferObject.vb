@@ -423,7 +423,7 @@ Namespace TransferObjects
                         Dim aIeSpreadsheetFromSource As RndvIpIeSpreadSheet = SourceUnitOfWork.InfoProfileInfoFieldsSpreadsheetRepository.Read().
                             FirstOrDefault(Function(x) x.IP = aRndvIpIe.IP AndAlso x.VERSION = aRndvIpIe.VERSION AndAlso x.IE = aRndvIpIe.IE AndAlso x.SEQ = aRndvIpIe.SEQ)
                         If aIeSpreadsheetFromSource Is Nothing Then
-                            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.RndvIpIeTable.ToString(), String.Empty)
+                            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.RndvIpIeTable.ToString(), aRndvIpIe.IE.ToString(), aRndvIpIe.IE_VERSION.ToString())
                         End If
 
                         ' The spreadsheet is transferred first, because both the link row and its
@@ -570,6 +570,10 @@ Namespace TransferObjects
                 For Each aIpIePsDa In aIpIePsDas
                     Dim aAssociatedPs As PrTransferObject = Me.GetAssociatedPrFromTarget(aIpIePsDa)
                     Dim aAssociatedAttribute As RndvAu = Me.GetAssociatedAttributeFromTarget(aIpIePsDa)
+                    If aAssociatedAttribute Is Nothing Then
+                        Logger.Instance.Error($"Association of type ""{ObjectType.Attribute.ToString()}"" with id ""{aIpIePsDa.AU.ToString()}"" not found")
+                        Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" not found", ObjectType.Attribute.ToString(), aIpIePsDa.AU.ToString())
+                    End If
 
                     Dim aNewIpIePsDa As New RndvIpIePsDa() With {
                         .IP = Me.NewTargetObjectToTransfer.IP,
