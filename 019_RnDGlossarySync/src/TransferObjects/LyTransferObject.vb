@@ -400,6 +400,7 @@ Namespace TransferObjects
 			aRndvLyDetailsToUpdate.COL_FROZEN = aRndvLyDetails.COL_FROZEN
 			aRndvLyDetailsToUpdate.COL_RESIZABLE = aRndvLyDetails.COL_RESIZABLE
 			aRndvLyDetailsToUpdate.COL_FILTER = aRndvLyDetails.COL_FILTER
+			aRndvLyDetailsToUpdate.COL_AGGREGATE = aRndvLyDetails.COL_AGGREGATE
 		End Sub
 
 		''' <summary>
@@ -524,7 +525,8 @@ Namespace TransferObjects
 				aSourceLyDetails.COL_ASC = aDestinationLyDetails.COL_ASC AndAlso aSourceLyDetails.COL_ALIGNMENT_HEADER = aDestinationLyDetails.COL_ALIGNMENT_HEADER AndAlso
 				aSourceLyDetails.COL_ALIGNMENT = aDestinationLyDetails.COL_ALIGNMENT AndAlso aSourceLyDetails.COL_HIDDEN = aDestinationLyDetails.COL_HIDDEN AndAlso
 				aSourceLyDetails.COL_PROTECTED = aDestinationLyDetails.COL_PROTECTED AndAlso aSourceLyDetails.COL_FROZEN = aDestinationLyDetails.COL_FROZEN AndAlso
-				aSourceLyDetails.COL_RESIZABLE = aDestinationLyDetails.COL_RESIZABLE AndAlso aSourceLyDetails.COL_FILTER = aDestinationLyDetails.COL_FILTER
+				aSourceLyDetails.COL_RESIZABLE = aDestinationLyDetails.COL_RESIZABLE AndAlso aSourceLyDetails.COL_FILTER = aDestinationLyDetails.COL_FILTER AndAlso
+				Object.Equals(aSourceLyDetails.COL_AGGREGATE, aDestinationLyDetails.COL_AGGREGATE)
 		End Function
 
 #End Region
