@@ -552,7 +552,7 @@ Namespace TransferObjects
                     ' the transfer throws SynchronizationException.
                     If aRndvMtCell.CELL_TP = CellType.SpreadSheet Then
                         Dim mRndvMtCellSpreadSheet = SourceUnitOfWork.MethodDefinitionCellSpreadSheet.Read.FirstOrDefault(Function(x) x.MT = aRndvMtCell.MT AndAlso x.VERSION = aRndvMtCell.VERSION AndAlso x.CELL = aRndvMtCell.CELL)
-                        If mRndvMtCellSpreadSheet Is Nothing Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), "")
+                        If mRndvMtCellSpreadSheet Is Nothing Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), aRndvMtCell.CELL.ToString(CultureInfo.InvariantCulture), aRndvMtCell.VERSION.ToString(CultureInfo.InvariantCulture))
                         ' The spreadsheet gets a new id on the target. The link row is created
                         ' first with that id, and the spreadsheet cells are then copied with SS_ID
                         ' rewritten to it.
