@@ -207,7 +207,7 @@ Partial Public Class StypeTransferObject
 
                 ' The required approver count must not exceed the users in the target profile. For
                 ' example, COUNT_UP = 3 against 2 users throws, while 2 against 2 passes.
-                If aStypeApprovalFromSource.COUNT_UP.HasValue Then
+                If aStypeApprovalFromSource.COUNT_UP.HasValue AndAlso approverUpFromTarget.HasValue Then
                     Dim usersCountFromTarget As Integer = SyncCommon.GetUserProfileUsersCount(Me.TargetUnitOfWork, approverUpFromTarget.Value)
                     If usersCountFromTarget < aStypeApprovalFromSource.COUNT_UP.Value Then
                         Logger.Instance.ErrorFormat($"The approvers count ""{aStypeApprovalFromSource.COUNT_UP.Value}"" on the Specification Type ""{Me.ObjectFromSourceDB.STYPE_VALUE}"" in the source database is greater than the User profile's ""{approverUpEntity}"" users count ""{usersCountFromTarget}"" in the target database")
