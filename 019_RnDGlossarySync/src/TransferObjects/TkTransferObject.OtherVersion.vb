@@ -407,7 +407,7 @@ Namespace TransferObjects
 		Private Sub GetAssociatedAttributes()
 			Dim lAttributeDefinitionIds As IEnumerable(Of Decimal) = GetDecimalIds((From tkDetail In ObjectFromSourceDB.RndvTkDetails
 				Where tkDetail.COL_TP.EndsWith("Au")
-				Select tkDetail.COL_ID))
+				Select tkDetail.COL_ID.Replace(".MAIN", "")))
 
 			' Every referenced id must have an active (ACTIVE = 1) source version. Otherwise the
 			' whole gathering step throws.
@@ -430,7 +430,7 @@ Namespace TransferObjects
 		Private Sub GetAssociatedInfoField()
 			Dim lInfoFieldDefinitionIds As IEnumerable(Of Decimal) = GetDecimalIds((From tkDetail In ObjectFromSourceDB.RndvTkDetails
 				Where tkDetail.COL_TP.EndsWith("Ii")
-				Select tkDetail.COL_ID))
+				Select tkDetail.COL_ID.Replace(".MAIN", "")))
 
 			For Each lInfoFieldDefinitionId As Decimal In lInfoFieldDefinitionIds
 				Dim lRndvIe As RndvIe = (From aRndvIe In SourceUnitOfWork.InfoFieldDefinitionRepository.Read()
