@@ -390,7 +390,7 @@ Public Class TkTransferObject
         Dim attributes As IEnumerable(Of Decimal) = GetDecimalIds(From tkDetail As RndvTkDetails
                                                                   In ObjectFromSourceDB.RndvTkDetails
                                                                   Where tkDetail.COL_TP.EndsWith("Au")
-                                                                  Select tkDetail.COL_ID)
+                                                                  Select tkDetail.COL_ID.Replace(".MAIN", ""))
 
         For Each auId As Decimal In attributes
             ' Only the active version of an attribute is linked. Its VERSION goes into the DTO, so
@@ -484,7 +484,7 @@ Public Class TkTransferObject
     Private Function GetDecimalIds(aStringIds As IEnumerable(Of String)) As IEnumerable(Of Decimal)
         Return From x As Decimal? In aStringIds.Select(Function(y As String)
                                                             Dim parsedId As Decimal
-                                                            Return New Decimal?(If(Decimal.TryParse(y, parsedId), parsedId, Decimal.Zero))
+                                                            Return If(Decimal.TryParse(y, parsedId), New Decimal?(parsedId), New Decimal?())
                                                         End Function)
                Where x.HasValue
                Select x.Value
