@@ -378,10 +378,11 @@ Public Class WtTransferObject
   End Sub
 
   Private Sub TransferWtAuAssociation(ByVal aAssociatedAuTransferObject As AuTransferObject)
-    ' The filter ignores AU_VERSION, so every row that points at this attribute id is recreated
-    ' for this one transfer object.
+    ' Only rows whose attribute resolves to the version of this transfer object are recreated
+    ' for it.
     Dim lListOfAssociatedWtAus = ObjectFromSourceDB.RndvWtAu.Where(Function(x) x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU AndAlso
-    x.WT = ObjectFromSourceDB.WT AndAlso x.VERSION = ObjectFromSourceDB.VERSION).ToList
+    x.WT = ObjectFromSourceDB.WT AndAlso x.VERSION = ObjectFromSourceDB.VERSION AndAlso
+    SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION).ToList
     If lListOfAssociatedWtAus IsNot Nothing AndAlso lListOfAssociatedWtAus.Count > 0 Then
       For Each lWtAu In lListOfAssociatedWtAus
         'Set version depending on if the attribute is versioned or not.
