@@ -81,7 +81,7 @@ Namespace Component
 			End If
 
 			Dim lComparisonResult2 = lComparerDTO.Compare(aNewSynonym.Regulations, aOldSynonym.Regulations)
-			If lComparisonResult2.Differences.Any() = True Then
+			If lComparisonResult2.Differences.Any() = True OrElse lIsNewSynonym = True Then
 				UpdateRelatedProperties(aNewSynonym, aOldSynonym, lIsNewSynonym)
 				UpdateLastModifiedAndTransferred(aNewSynonym)
 			End If
