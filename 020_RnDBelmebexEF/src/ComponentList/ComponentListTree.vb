@@ -601,7 +601,7 @@ Public Class ComponentListTree
         End If
 
         'create a list of nodes which are different
-        If aNodeA.Childs.Except(aNodeB.Childs, ComponentNodeComparer).Any Then
+        If aNodeA.Childs.Except(aNodeB.Childs, ComponentNodeComparer).Any OrElse aNodeB.Childs.Except(aNodeA.Childs, ComponentNodeComparer).Any Then
             aReturnValue = False
         Else
 
