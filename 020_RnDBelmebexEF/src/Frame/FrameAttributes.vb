@@ -20,6 +20,9 @@ Namespace Frame
 
         Friend Function GetHeaders(ByVal aFrameId As Decimal?, ByVal aFrameVersion As Decimal?, ByVal aFrameContext As Decimal) As IQueryable(Of AttributeDTO) Implements IFrameAttributes.GetHeaders
             Dim lEntity = Session.Context.RndvFr.FindFast(Session.Context, aFrameId, aFrameVersion, aFrameContext)
+            If lEntity Is Nothing Then
+                Throw New Common.Exceptions.BusinessException(GetTranslatedException("FrameTypeNotFound"))
+            End If
             Dim lList As New List(Of AttributeDTO)
             For Each lAUEntity As RndvFrAu In lEntity.RndvFrAu
                 Dim lAttribute As RndvAu = New NavigableRndvFrAu(Session, lAUEntity, True).RndvAu
