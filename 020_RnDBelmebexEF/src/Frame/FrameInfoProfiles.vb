@@ -319,7 +319,7 @@ Public Class FrameInfoProfiles
         End If
         Dim lRndvFrIp = Session.Context.RndvFrIp.FindFast(Session.Context, aNewInfoProfile.FR, aNewInfoProfile.Version, aNewInfoProfile.FrameContext, aNewInfoProfile.IP, aNewInfoProfile.Sequence)
         Attributes.Update(If(aNewInfoProfile.Attributes IsNot Nothing, aNewInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)),
-                        If(aOldInfoProfile.Attributes IsNot Nothing, aOldInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)),
+                        If(lOldInfoProfile.Attributes IsNot Nothing, lOldInfoProfile.Attributes.ToList(), New List(Of AttributeDTO)),
                         lRndvFrIp)
 
         ' Marked as edited and given an audit description on every call, even when the comparison
