@@ -23,7 +23,7 @@ Namespace ModelAssemblers
         '''   Maps source <see cref="RndvAl" /> object to destination
         '''   <see cref="AllergenDTO" /> object.
         ''' </summary>
-        Friend Sub Map(ByVal aSource As RndvAl, ByVal aDest As AllergenDTO)
+        Friend Sub Map(ByVal aSource As RndvAl, ByRef aDest As AllergenDTO)
 
             If (aDest Is Nothing) Then
                 aDest = New AllergenDTO
