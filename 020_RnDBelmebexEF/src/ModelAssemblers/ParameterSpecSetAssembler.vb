@@ -223,7 +223,7 @@ Public Class ParameterSpecSetAssembler
         ' Missing parent or parameter identifiers become 0 instead of throwing. The other mappings
         ' that take an InfoFieldDTO do throw on missing values.
         Return New RndvEnIiPs() With {
-            .EN = If(aParent.ID Is Nothing, 0, aParent.ParentId.Value),
+            .EN = If(aParent.ParentId Is Nothing, 0, aParent.ParentId.Value),
             .IC = If(aParent.InfoCard Is Nothing, 0, aParent.InfoCard.Value),
             .ICNODE = If(aParent.InfoCardNodeNumber Is Nothing, 0, aParent.InfoCardNodeNumber.Value),
             .IINODE = If(aParent.InfoFieldNodeNumber Is Nothing, 0, aParent.InfoFieldNodeNumber.Value),
@@ -287,7 +287,7 @@ Public Class ParameterSpecSetAssembler
     ''' </summary>
     <Global.AspectOriented.BoundaryAspect()> _
     Public Sub Map(ByVal aSpecSet As Global.RnD.BusinessLayer.Interfaces.Model.ParameterPPSGSpecificationDTO, ByVal aParent As Global.RnD.BusinessLayer.Interfaces.Model.InfoFieldDTO, ByVal aRndvEnIiPs As RndvEnIiPs)
-        aRndvEnIiPs.EN = If(aParent.ID Is Nothing, 0, aParent.ParentId.Value)
+        aRndvEnIiPs.EN = If(aParent.ParentId Is Nothing, 0, aParent.ParentId.Value)
         aRndvEnIiPs.IC = If(aParent.InfoCard Is Nothing, 0, aParent.InfoCard.Value)
         aRndvEnIiPs.ICNODE = If(aParent.InfoCardNodeNumber Is Nothing, 0, aParent.InfoCardNodeNumber.Value)
         aRndvEnIiPs.IINODE = If(aParent.InfoFieldNodeNumber Is Nothing, 0, aParent.InfoFieldNodeNumber.Value)
@@ -323,6 +323,7 @@ Public Class ParameterSpecSetAssembler
                 .PR_VERSION = aRndvIpIePs.PR_VERSION,
                 .PR_SEQ = aRndvIpIePs.PR_SEQ,
                 .SHORT_DESC = aRndvIpIePs.SHORT_DESC,
+                .FREQ_TP = aRndvIpIePs.FREQ_TP,
                 .UNIT = aRndvIpIePs.UNIT,
                 .LOW_LIMIT = aRndvIpIePs.LOW_LIMIT,
                 .HIGH_LIMIT = aRndvIpIePs.HIGH_LIMIT,
