@@ -12,7 +12,7 @@ Public Class SynonymAssembler
     ''' Maps the Synonym EF model to the relevant DTO
     ''' </summary>
     <ExcludeFromCodeCoverage>
-    Friend Sub Map(ByVal aSource As RndvSyn, ByVal aDest As SynonymHeaderDTO)
+    Friend Sub Map(ByVal aSource As RndvSyn, ByRef aDest As SynonymHeaderDTO)
         If aDest Is Nothing Then
             aDest = New SynonymHeaderDTO
         End If
