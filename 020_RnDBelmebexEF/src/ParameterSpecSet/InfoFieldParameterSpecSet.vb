@@ -160,14 +160,16 @@ Namespace ParameterSpecSet
             For Each lIiPs In lIpIePs
                 ' Only Continuous and Batch pass through. Every other frequency is reported as
                 ' Undefined.
-                lIiPs.FREQ_TP = If(lIiPs.FREQ_TP = FrequencyType.Continuous Or lIiPs.FREQ_TP = FrequencyType.Batch, lIiPs.FREQ_TP, FrequencyType.Undefined)
                 Dim lRndvPr = New NavigableRndvIpIePs(MyBase.Session, lIiPs, True).RndvPr
                 Dim lSpecification = Assembler.Map(lIiPs, lRndvPr)
+                lSpecification.FrequencyType = If(lIiPs.FREQ_TP = FrequencyType.Continuous Or lIiPs.FREQ_TP = FrequencyType.Batch, lSpecification.FrequencyType, FrequencyType.Undefined)
                 ' Formatted strings are filled after mapping, using the spec's own format for
                 ' every limit and for the target.
                 FillFormattedProperties(lSpecification, lSpecification.Format)
                 lSpecification.Attributes = Attributes.GetFull(aInfoProfileId, aInfoProfileVersion, aInfoFieldId, aInfoFieldSequence, lIiPs.PR_SEQ)
-                lSpecification.DynamicAttributes = DynamicAttributes.GetDynamicAttributes(lIiPs.IP, lIiPs.VERSION, lIiPs.IE, lIiPs.IE_VERSION, lIiPs.IE_SEQ, lLayout.ID.Value, lIiPs.PR, lIiPs.PR_VERSION, lIiPs.PR_SEQ, Nothing)
+                If lLayout IsNot Nothing Then
+                    lSpecification.DynamicAttributes = DynamicAttributes.GetDynamicAttributes(lIiPs.IP, lIiPs.VERSION, lIiPs.IE, lIiPs.IE_VERSION, lIiPs.IE_SEQ, lLayout.ID.Value, lIiPs.PR, lIiPs.PR_VERSION, lIiPs.PR_SEQ, Nothing)
+                End If
                 lSpecList.Add(lSpecification)
             Next
             lDto.SpecSet = lSpecList
@@ -407,7 +409,7 @@ Namespace ParameterSpecSet
 
             If lIe Is Nothing Then
                 'Get the info field
-                Dim lIeEntity = MyBase.Session.Context.RndvIe.FirstOrDefault(Function(x) x.IE = aRndvIpIePs.IE AndAlso x.VERSION = aRndvIpIePs.VERSION)
+                Dim lIeEntity = MyBase.Session.Context.RndvIe.FirstOrDefault(Function(x) x.IE = aRndvIpIePs.IE AndAlso x.VERSION = aRndvIpIePs.IE_VERSION)
                 If lIeEntity IsNot Nothing Then
                     lShortDesc = lIeEntity.SHORT_DESC
                 End If
