@@ -65,14 +65,14 @@ Partial Public Class BillOfMaterial
 
     ''' <summary>
     ''' Removes the access and language rows and every item that shares the header's SP, SP_VERSION,
-    ''' ICNODE and IINODE, then the header itself.
+    ''' ICNODE, IINODE, LO, ALTERNATIVE and BOM_USAGE, then the header itself.
     ''' </summary>
     Private Sub DeleteRndvBomHeader(ByVal lOldEntity As RndvBomHeader)
         lOldEntity.RndvBomHeaderAc.Clear()
         lOldEntity.RndvBomHeaderLang.Clear()
 
-        ' Items are matched on these four keys only, so LO and BOM_USAGE do not narrow the delete.
-        Dim lItems = Session.Context.RndvBomItem.Where(Function(x) x.SP = lOldEntity.SP AndAlso x.SP_VERSION = lOldEntity.SP_VERSION AndAlso x.ICNODE = lOldEntity.ICNODE AndAlso x.IINODE = lOldEntity.IINODE).ToList
+        ' Items are matched on the header's whole key, so only this header's items are deleted.
+        Dim lItems = Session.Context.RndvBomItem.Where(Function(x) x.SP = lOldEntity.SP AndAlso x.SP_VERSION = lOldEntity.SP_VERSION AndAlso x.ICNODE = lOldEntity.ICNODE AndAlso x.IINODE = lOldEntity.IINODE AndAlso x.LO = lOldEntity.LO AndAlso x.ALTERNATIVE = lOldEntity.ALTERNATIVE AndAlso x.BOM_USAGE = lOldEntity.BOM_USAGE).ToList
 
         ' Each item gets its deletion audit text before RemoveRange, so the text is already on the
         ' entity when it is deleted.
