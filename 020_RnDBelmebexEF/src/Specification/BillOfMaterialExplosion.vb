@@ -90,6 +90,9 @@ Public Class BillOfMaterialExplosion
 
         'create final result
         Dim lFinalBomTree = ProcessBomTree(lLevelOrderedExplosionResult)
+        If lFinalBomTree Is Nothing AndAlso Not aAlternativeCalculationStrategy Is Nothing Then
+            Return New BillOfMaterialExplosionItemDTO
+        End If
 
         'calculate quantity
         Dim lCalculationStrategy = aAlternativeCalculationStrategy
