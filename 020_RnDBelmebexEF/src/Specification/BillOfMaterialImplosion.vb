@@ -46,8 +46,9 @@ Namespace Specification
 						' missing location is passed as Nothing.
 						Me.Session.Context.RndprBomImplosion(lImplosionId.ImplosionId, sp.SP, sp.SP_VERSION, aLocationId, If(aIncludeAlternatives, "1", "0"))
 
-						lImplosionId.Results.AddRange((From x In Me.Session.Context.RndvBomImplosion Where x.IMPLOSION_ID = lImplosionId.ImplosionId).Select(BillOfMaterialImplosionAssembler.RndvBomImplosion_Dto).ToList)
 					Next
+
+					lImplosionId.Results.AddRange((From x In Me.Session.Context.RndvBomImplosion Where x.IMPLOSION_ID = lImplosionId.ImplosionId).Select(BillOfMaterialImplosionAssembler.RndvBomImplosion_Dto).ToList)
 
 				End If
 
