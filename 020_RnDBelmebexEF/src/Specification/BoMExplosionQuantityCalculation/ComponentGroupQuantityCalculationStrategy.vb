@@ -26,6 +26,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
 
     Private mCustomFunction As IComponentDeclarationGroupOperations
     Private mAttributes As RnD.Belmebex.EF.Component.ComponentAttributes
+    Private mRollupChildIndexes As Dictionary(Of String, Integer)
 
     Private ReadOnly Property CustomFunction() As IComponentDeclarationGroupOperations
       Get
@@ -432,6 +433,14 @@ Namespace Specification.BoMExplosionQuantityCalculation
         End If
       Next
 
+      Dim childIndexes As New Dictionary(Of String, Integer)
+      For Each list In intermadiatesList
+        childIndexes(list.GUID) = aParent.ChildItems.FindIndex(Function(child) child.BomItem Is list.BomExplosionItem)
+      Next
+      For Each list In currentLevelComponents
+        childIndexes(list.GUID) = aParent.ChildItems.FindIndex(Function(child) child.BomItem Is list.BomExplosionItem)
+      Next
+
       ' Deep copies are taken so that the zero cleanup and the hook below change only these lists.
       ' The trees in aParent.ChildItems keep their values, and GroupComponents later reads those
       ' trees.
@@ -478,6 +487,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
             intermediateRollupResult.CurrentLevelComponents.Add(New IntermadiateComponents(result.GUID, result.ItemQuantity, result.SourceComponentList, result.BomExplosionItem))
           Next
 
+          mRollupChildIndexes = childIndexes
           Using scope As New CustomCodeStopwatchScope(Session, CustomFunction)
             InvokeOnIntermediateRollup(aParent, aUnit, aInfoCard, sumOfChildBomItems, intermadiatesList, currentLevelComponents, intermediateRollupResult)
           End Using
@@ -555,9 +565,9 @@ Namespace Specification.BoMExplosionQuantityCalculation
       aOriginalIntermediateList.ItemQuantity = aChangedIntermediate.Quantity
 
       Dim intermediateRollupResult As IntermadiateComponents = aChangedIntermediate.DeepClone()
-      ' Children are matched by ComponentDescription, so only the first sibling with that
-      ' description is replaced. A description not found gives index -1 and the assignment throws.
-      Dim index As Integer = aParent.ChildItems.FindIndex(Function(child) child.BomItem.ComponentDescription = intermediateRollupResult.BomExplosionItem.ComponentDescription)
+      ' The child is found by the position recorded for this list's GUID before the lists were
+      ' copied.
+      Dim index As Integer = mRollupChildIndexes(aOriginalIntermediateList.GUID)
       Dim intermediate As ComponentList.ComponentTreeNode = mComponentListTree.FromComponentFlatList(intermediateRollupResult.ComponentList.Components)
 
       aParent.ChildItems(index).BomItem = intermediateRollupResult.BomExplosionItem
@@ -580,7 +590,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
       Dim intermediate As ComponentList.ComponentTreeNode = mComponentListTree.FromComponentFlatList(currentLevelChangedResultComps.ComponentList.Components)
       updatedChild.Intermediate = intermediate
 
-      Dim index As Integer = aParent.ChildItems.FindIndex(Function(child) child.BomItem.ComponentDescription = updatedChild.BomItem.ComponentDescription)
+      Dim index As Integer = mRollupChildIndexes(aOriginalCurrentCompList.GUID)
 
       'Replacing the original currentCurrentLevelcomps with new cf currentlevelcomps
       aParent.ChildItems(index) = updatedChild
