@@ -50,8 +50,8 @@ Public Class NutritionalCalculation
             .ExplosionIsValid = True
         }
 
-        ' The calculation date only affects which root is chosen. The explosion parameters below
-        ' are stamped with the current time.
+        ' The calculation date chooses the root. The explosion parameters below are stamped with
+        ' the calculation date, or with the current time when none is given.
         Dim lRegulatoryExplosionRoot = lNutritionalConfiguration.FindRegulatoryExplosionRoot(aSP, aVersion, aCalculationDate)
         lResult.ExplosionRoot = New RegulatorySpecificationHeaderDTO With {.ID = lRegulatoryExplosionRoot.SpecificationHeader.ID, .Version = lRegulatoryExplosionRoot.SpecificationHeader.Version, .SpecificationValue = lRegulatoryExplosionRoot.SpecificationHeader.SpecificationValue, .Context = lRegulatoryExplosionRoot.SpecificationHeader.Context, .ContextDescription = lRegulatoryExplosionRoot.SpecificationHeader.ContextDescription}
         Dim lRegulatoryExplosionParams = New BillOfMaterialExplosionParametersDTO With {
@@ -60,7 +60,7 @@ Public Class NutritionalCalculation
             .Location = lRegulatoryExplosionRoot.BillofMaterialHeader.Location,
             .Alternative = lRegulatoryExplosionRoot.BillofMaterialHeader.Alternative,
             .BomUsage = lRegulatoryExplosionRoot.BillofMaterialHeader.BomUsage,
-            .ExplosionDate = DateTime.Now
+            .ExplosionDate = If(aCalculationDate.HasValue, aCalculationDate.Value.LocalDateTime, DateTime.Now)
         }
         ' The root header's main unit and quantity are written into the parameters before Explode
         ' reads them.
