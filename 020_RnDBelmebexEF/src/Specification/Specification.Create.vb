@@ -82,6 +82,10 @@ Namespace Specification
                 lSpecification = Session.Context.RndvSp.Local.FirstOrDefault(Function(x) x.SP = aSpecificationId AndAlso x.SP_VERSION = aSpecificationVersion)
             End If
 
+            If lSpecification Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("SpecificationNotFound"))
+            End If
+
             Return lSpecification.UNIQUE_ID
         End Function
 
