@@ -81,6 +81,9 @@ Namespace Specification
         Public Function AddInfoCards(aInfoProfiles As Generic.List(Of GenericDTOKeys), aSpecId As Decimal, Optional aSpecVersion As Decimal = 0) As AssignInfoCardResponseDTO Implements Specifications.ISpecification.AddInfoCards
             Dim infocardStub = New BusinessLayer.EF.Stubs.InitializerStub()
             Dim specEntity = Session.Context.RndvSp.FindFast(Session.Context, aSpecId, aSpecVersion)
+            If specEntity Is Nothing Then
+                Throw New BusinessException(GetTranslatedException("SpecificationNotExists"))
+            End If
             infocardStub.SpecificationId = aSpecId
             infocardStub.SpecificationVersion = aSpecVersion
             infocardStub.ShortDescription = specEntity.SP_VALUE
@@ -132,7 +135,7 @@ Namespace Specification
         End Function
 
         ''' <summary>
-        ''' Returns False as soon as any version of this id is not modifiable or can get back to a
+        ''' Returns False as soon as any version of this id is modifiable or can get back to a
         ''' modifiable status; with no rows at all it returns True.
         ''' </summary>
         Public Function IsCreateNewVersionAllowed(id As Decimal) As Boolean Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.IsCreateNewVersionAllowed
@@ -140,7 +143,7 @@ Namespace Specification
 
             For Each status In allStatuses
 
-                If status.ALLOW_MODIFY = AllowModify.No Then Return False
+                If status.ALLOW_MODIFY <> AllowModify.No Then Return False
                 If CanGetBackToModifiableStatus(status) Then Return False
 
             Next
