@@ -101,11 +101,10 @@ Namespace Specification
                         End If
                     End If
                 Next
-                ' A recursive call through a cycle may already have cached this same key, and
-                ' Dictionary.Add throws on a duplicate key, so the check must come first.
-                If Not _lifeCycleStatusCanReachEditableStatusCache.ContainsKey(lLifeCycleStatusCacheKey) Then
-                    _lifeCycleStatusCanReachEditableStatusCache.Add(lLifeCycleStatusCacheKey, lResult)
-                End If
+                ' A recursive call through a cycle may already have cached this same key with an
+                ' incomplete result, and Dictionary.Add throws on a duplicate key, so the indexer
+                ' stores this call's result over any earlier entry.
+                _lifeCycleStatusCanReachEditableStatusCache(lLifeCycleStatusCacheKey) = lResult
             End If
 
             Return lResult
