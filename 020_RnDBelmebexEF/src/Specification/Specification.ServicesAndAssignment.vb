@@ -170,12 +170,12 @@ Namespace Specification
             Return lNewSpecAssignments
         End Function
         ''' <summary>
-        ''' A self-link needs the same ID plus either the requested version or the version of the
-        ''' looked-up child row matching the parent's. For example, with parent 10 version 2, a
-        ''' request for 10 version -1 is rejected when the row found for ID 10 has version 2.
+        ''' A self-link needs the same ID plus either the requested version matching the parent's
+        ''' or an unversioned request. For example, with parent 10 version 2, a request for 10
+        ''' version -1 is rejected.
         ''' </summary>
         Private Shared Function IsSameSpec(ByVal aId As Decimal, ByVal aVersion As Decimal, ByVal aObject As GenericDTOKeys, ByVal lChildSpec As MODELS.RndvSp) As Boolean
-            Return aObject.ID = aId AndAlso (aObject.Version = aVersion OrElse lChildSpec.SP_VERSION = aVersion)
+            Return aObject.ID = aId AndAlso (aObject.Version = aVersion OrElse aObject.Version = -1)
         End Function
         Private Shared Function IsAssignedTwice(ByVal aSpec As MODELS.RndvSp, ByVal aObject As GenericDTOKeys) As Boolean
             Dim lResult As Boolean = aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID AndAlso x.CHILD_SP_VERSION = aObject.Version)
