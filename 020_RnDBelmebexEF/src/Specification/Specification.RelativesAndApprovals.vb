@@ -54,8 +54,10 @@ Partial Public Class Specification
                 Dim phantomSpec = Session.Context.RndvSp.Where(Function(x) x.SP = phantomHeader.ID AndAlso x.SP_VERSION = phantomHeader.Version).Select(rndvSpDto).FirstOrDefault()
                 ' This flag is what separates a phantom child from a regular one in the combined
                 ' list.
-                phantomSpec.IsPhantom = True
-                specifications.Add(phantomSpec)
+                If phantomSpec IsNot Nothing Then
+                    phantomSpec.IsPhantom = True
+                    specifications.Add(phantomSpec)
+                End If
             End If
         Next
 
