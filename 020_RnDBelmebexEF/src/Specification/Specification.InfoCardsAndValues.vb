@@ -39,8 +39,8 @@ Partial Public Class Specification
 
     'Load lifecycle from the db and cache it in static dictionary.
     Private Sub GetStatusesBeforeTheActive(aLcId As Decimal, aLcVersion As Decimal, ByRef lStatuses As List(Of decimal?))
-        ' The key is the two numbers joined as text: lifecycle 12 with version 3 gives "123".
-        Dim uniqueId As String = aLcId & aLcVersion
+        ' The key is the two numbers joined as text with a separator: lifecycle 12 with version 3 gives "12_3".
+        Dim uniqueId As String = aLcId & "_" & aLcVersion
         If _lifeCycleCache.ContainsKey(uniqueId) Then
             ' The caller receives the cached list instance itself, so changing it changes what
             ' later calls get for the same lifecycle.
