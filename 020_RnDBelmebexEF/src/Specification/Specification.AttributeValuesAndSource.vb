@@ -67,10 +67,12 @@ Partial Public Class Specification
         ' full list fills AvailableVersions.
         Dim lSpecs = Me.Session.Context.RndvSp.Where(Function(spec) spec.SP = aSpecId).ToList()
         Dim sp = lSpecs.Where(Function(spec) spec.SP_VERSION = aVersion).FirstOrDefault()
-        ' Expects the requested version to exist and to have a context and lifecycle, since sp,
-        ' CONTEXT and LC are read without checks.
+        ' Expects the requested version to exist and to have a lifecycle, since sp and LC are
+        ' read without checks; an unset CONTEXT is read as 0 (taken before the query, which cannot
+        ' translate GetValueOrDefault).
+        Dim lContext As Decimal = sp.CONTEXT.GetValueOrDefault()
         Dim lFr = Me.Session.Context.RndvFr.Where(Function(fr) fr.FR = sp.FR AndAlso fr.FR_VERSION = sp.FR_VERSION AndAlso
-                                                               fr.CONTEXT = sp.CONTEXT.Value).FirstOrDefault()
+                                                               fr.CONTEXT = lContext).FirstOrDefault()
         Dim lMa = Me.Session.Context.RndvMaterial.Where(Function(ma) ma.MA_VALUE = sp.SP_VALUE).FirstOrDefault()
 
         ' Context keys are read only for a set, non-zero context; otherwise the ContextKey fields
@@ -85,7 +87,7 @@ Partial Public Class Specification
         result.SpecificationType = sp.STYPE
         result.SpecificationLifeCycleId = sp.LC.Value
         result.AvailableVersions = lSpecs.Select(Function(item) item.SP_VERSION).ToList()
-        result.Context = sp.CONTEXT.Value
+        result.Context = sp.CONTEXT.GetValueOrDefault()
         result.FrameContexts = Me.Frame.GetFrameContexts(lFr.FR_VALUE).FrameContexts
         If uvSpContext IsNot Nothing Then
             result.ContextKey1 = uvSpContext.SP_KEY1
