@@ -405,9 +405,11 @@ Namespace Specification
             ' Without a version, every version of the code matches and the highest one wins. For
             ' example, with 1.0, 1.1 and 2.0 stored, 2.0 is returned. With a version, only that
             ' exact version matches, and Nothing is returned if it does not exist.
+            Dim lHasVersion As Boolean = aVersion.HasValue
+            Dim lVersion As Decimal = aVersion.GetValueOrDefault()
             Return Session.Context.RndvSp _
                 .Where(Function(lSp) lSp.SP_VALUE = aSpecValue AndAlso
-                                     (Not aVersion.HasValue OrElse lSp.SP_VERSION = aVersion.Value)) _
+                                     (Not lHasVersion OrElse lSp.SP_VERSION = lVersion)) _
                 .OrderByDescending(Function(lSp) lSp.SP_VERSION) _
                 .Select(Function(lSp) New SpecificationKeysDTO() With {.ID = lSp.SP, .Version = lSp.SP_VERSION}) _
                 .FirstOrDefault()
