@@ -44,7 +44,7 @@ Namespace Specification
             ' not yet saved are appended from the change tracker. These rows come after the
             ' ordered saved rows and are not sorted by AUSEQ. aSpecificationId must have a value
             ' here, because .Value throws when it is Nothing.
-            Dim lNewAttributes = From attributes In Session.Context.ChangeTracker.Entries().Where(Function(x) x.State = Data.Entity.EntityState.Added).Select(Function(x) x.Entity).OfType(Of RndvSpAu)() Where attributes.SP = aSpecificationId.Value
+            Dim lNewAttributes = From attributes In Session.Context.ChangeTracker.Entries().Where(Function(x) x.State = Data.Entity.EntityState.Added).Select(Function(x) x.Entity).OfType(Of RndvSpAu)() Where attributes.SP = aSpecificationId.Value AndAlso attributes.SP_VERSION = aSpecificationVersion
             lSpauList.AddRange(lNewAttributes)
 
 
@@ -93,8 +93,8 @@ Namespace Specification
             If Not lAttributesChanged OrElse lBothAttributesNothing Then Return
 
             Dim lRndvSp = Session.Context.RndvSp.FindFast(Session.Context, aNewSpecification.ID, aNewSpecification.Version)
-            Dim lNewAttributes As List(Of AttributeDTO) = aNewSpecification.Attributes.ToList
-            Dim lOldAttributes = aOldSpecification.Attributes.ToList
+            Dim lNewAttributes As List(Of AttributeDTO) = If(aNewSpecification.Attributes, Enumerable.Empty(Of AttributeDTO)()).ToList
+            Dim lOldAttributes = If(aOldSpecification.Attributes, Enumerable.Empty(Of AttributeDTO)()).ToList
 
             MyBase.Update(lNewAttributes, lOldAttributes, lRndvSp)
 
@@ -154,7 +154,7 @@ Namespace Specification
                 attribute.Value = lSpAu.VALUE
 
                 'If new data row was modified in current specification, then update its VALUE as well
-                Dim lSpAuDR = Session.Context.RndvSpAu.Local.FirstOrDefault(Function(spau) spau.SP = aSpecification.SP AndAlso spau.SP_VERSION = aSpecification.SP_VERSION AndAlso spau.AU = attribute.ID.Value)
+                Dim lSpAuDR = Session.Context.RndvSpAu.Local.FirstOrDefault(Function(spau) spau.SP = aSpecification.SP AndAlso spau.SP_VERSION = aSpecification.SP_VERSION AndAlso spau.AU = attribute.ID.Value AndAlso spau.AU_VERSION = attribute.ObjectVersion.Value)
                 If lSpAuDR Is Nothing Then Continue For
 
                 lSpAuDR.VALUE = lSpAu.VALUE
