@@ -21,6 +21,8 @@ Public Class SpecificationComponentAttributes
 
         Dim lList As New List(Of AttributeDTO)
 
+        If lComponent Is Nothing Then Return lList.AsQueryable
+
         ' Get all component Attributes 
         For Each lCompAU As Model.EF.RndvSpIiCompAu In lComponent.RndvSpIiCompAu
 
