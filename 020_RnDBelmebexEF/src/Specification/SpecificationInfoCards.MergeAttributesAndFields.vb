@@ -168,8 +168,8 @@ Namespace Specification
         End Function
 
         ''' <summary>
-        ''' Each source translation becomes a new row. SP and SP_VERSION come from the target card,
-        ''' while IC and ICNODE come from the source translation.
+        ''' Each source translation becomes a new row. SP, SP_VERSION, IC and ICNODE come from the
+        ''' target card.
         ''' </summary>
         Private Sub CopyInfoCardTransaltions(ByVal aSourceInfoCardEntity As SpecificationInfoCardRecord, ByVal aTargetInfoCardEntity As SpecificationInfoCardRecord)
 
@@ -178,8 +178,8 @@ Namespace Specification
                 lTargetTranslation.SP = aTargetInfoCardEntity.SP
                 lTargetTranslation.SP_VERSION = aTargetInfoCardEntity.SP_VERSION
                 lTargetTranslation.IC_SHORT_DESC = lTranslation.IC_SHORT_DESC
-                lTargetTranslation.IC = lTranslation.IC
-                lTargetTranslation.ICNODE = lTranslation.ICNODE
+                lTargetTranslation.IC = aTargetInfoCardEntity.IC
+                lTargetTranslation.ICNODE = aTargetInfoCardEntity.ICNODE
                 lTargetTranslation.LANG_ID = lTranslation.LANG_ID
                 lTargetTranslation.DESCRIPTION = lTranslation.DESCRIPTION
                 lTargetTranslation.LAST_COMMENT = lTranslation.LAST_COMMENT
@@ -191,18 +191,18 @@ Namespace Specification
 
         ''' <summary>
         ''' Each source translation becomes a new row on the target field, with every key value
-        ''' taken from the source translation.
+        ''' taken from the target field.
         ''' </summary>
         Private Sub CopyInfoFieldValueTransaltions(ByVal aSourceInfoFieldEntity As SpecificationInfoItemRecord, ByVal aTargetInfoFieldEntity As SpecificationInfoItemRecord)
 
             For Each lTranslation In aSourceInfoFieldEntity.RndvSpIiLang
                 Dim lTargetTranslation As New RndvSpIiLang()
-                lTargetTranslation.SP = lTranslation.SP
-                lTargetTranslation.SP_VERSION = lTranslation.SP_VERSION
+                lTargetTranslation.SP = aTargetInfoFieldEntity.SP
+                lTargetTranslation.SP_VERSION = aTargetInfoFieldEntity.SP_VERSION
                 lTargetTranslation.II_SHORT_DESC = lTranslation.II_SHORT_DESC
-                lTargetTranslation.IC = lTranslation.IC
-                lTargetTranslation.ICNODE = lTranslation.ICNODE
-                lTargetTranslation.IINODE = lTranslation.IINODE
+                lTargetTranslation.IC = aTargetInfoFieldEntity.IC
+                lTargetTranslation.ICNODE = aTargetInfoFieldEntity.ICNODE
+                lTargetTranslation.IINODE = aTargetInfoFieldEntity.IINODE
                 lTargetTranslation.LANG_ID = lTranslation.LANG_ID
                 lTargetTranslation.IIVALUE = lTranslation.IIVALUE
                 lTargetTranslation.DSP_TITLE = lTranslation.DSP_TITLE
