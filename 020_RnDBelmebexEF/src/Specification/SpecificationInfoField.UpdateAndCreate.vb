@@ -83,11 +83,11 @@ Namespace Specification
                 lIsAnyPropertyChanged = If(lIsAnyPropertyChanged = True, True, lBomPropertiesChanged)
             End If
 
-            If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
+            If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid AndAlso aOldInfoFieldDTO IsNot Nothing Then
                 Dim lParameterSpecSetPropertiesChanged As Boolean = Me.SpecificationParameterSpecSet.Update(aNewInfoFieldDTO.ParameterSpecSetGrid, aOldInfoFieldDTO.ParameterSpecSetGrid, aNewInfoFieldDTO)
                 ' Or evaluates both sides, but the set update has already run above either way.
                 lIsAnyPropertyChanged = lIsAnyPropertyChanged Or lParameterSpecSetPropertiesChanged
-            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.ComponentList Then
+            ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.ComponentList AndAlso aOldInfoFieldDTO IsNot Nothing Then
                 Dim lComponentListChenged = Me.InfoFieldComponentList.UpdateComponents(aNewInfoFieldDTO, aNewInfoFieldDTO.ComponentList, aOldInfoFieldDTO.ComponentList)
                 lIsAnyPropertyChanged = lIsAnyPropertyChanged Or lComponentListChenged
             ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.SpreadSheet Then
