@@ -80,7 +80,7 @@ Partial Public Class SpecificationInfoField
             aInfoField.IDENTIFIER = aInfoPofileInfoField.IDENTIFIER
             aInfoField.RADIO_BUTTON_GROUP = aInfoPofileInfoField.RADIO_BUTTON_GROUP
             ' A definition without both LC and LC_VERSION cannot be placed in a lifecycle.
-            If Not .LC.HasValue OrElse Not .LC_VERSION.HasValue Then Throw New BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
+            If Not .LC.HasValue OrElse Not .LC_VERSION.HasValue OrElse Not .SC_LC.HasValue Then Throw New BusinessException(GetTranslatedException("InfoFieldLifeCycle"))
             ' The highest LCVERSION for SC_LC is read once through the session cache and then
             ' reused. First() throws when no row exists for that lifecycle.
             aInfoField.LC_VERSION = DirectCast(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(.SC_LC.Value, Function(aId)
