@@ -97,6 +97,8 @@ Namespace Specification
                             End If
                         End While
                     Catch ex As Exception
+                        lItemsToChangeStatus.Clear()
+                        RestoreAllEntities(Session.Context)
                         Log.Error($"An error occurred during processing the Specification with SP VALUE: {lSpec.SP_VALUE}; and Version: {lSpec.SP_VERSION};", ex)
                     End Try
                 End If
