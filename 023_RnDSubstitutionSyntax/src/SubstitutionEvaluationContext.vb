@@ -67,10 +67,11 @@ Public Class SubstitutionEvaluationContext
         ' overload of one name gets the same key.
         Dim lFuncKey As String = String.Format("{0}.{1}", aObject.GetType().Name, lMethodInfo.Name)
         Dim lFunc As IVbFunction = New SubstitutionEvaluators.VbFunction(aObject, lMethodInfo, mObjectFactory)
-        ' Dictionary.Add throws ArgumentException when the key already exists. That happens with
-        ' overloads, with two types sharing a name, or with the same object added twice. Functions
-        ' added before the exception stay in the table.
-        mFunctions.Add(lFuncKey, lFunc)
+        ' A key can already exist with overloads, with two types sharing a name, or with the same
+        ' object added twice. The entry already in the table is kept and this method is skipped.
+        If Not mFunctions.ContainsKey(lFuncKey) Then
+          mFunctions.Add(lFuncKey, lFunc)
+        End If
       End If
     Next
   End Sub
