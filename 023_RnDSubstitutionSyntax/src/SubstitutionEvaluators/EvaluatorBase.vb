@@ -283,7 +283,7 @@ Namespace SubstitutionEvaluators
 
                 ' Stops at the first index where the counts balance. In "{a{b}c}d" that is the
                 ' last "}", so "{b}" remains part of the outer expression.
-                If lOpeningCount = lClosingCount AndAlso lClosingCount <> 0 AndAlso Not IsEscaped(aTemplate, lindex) Then
+                If lOpeningCount = lClosingCount AndAlso lClosingCount <> 0 AndAlso aTemplate(lindex).Equals(cClosingBracket) AndAlso Not IsEscaped(aTemplate, lindex) Then
                     lClosingPosition = lindex
                     Exit For
                 End If
