@@ -189,11 +189,11 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
 
             If (Not String.IsNullOrEmpty(tShortDescription)) Then
                 Try
-                    ' Attributes are fetched through the provider only when the context has none.
-                    ' The result is written back onto the context object, so later lookups on it
-                    ' reuse that list.
-                    If aSubsContextFactory IsNot Nothing AndAlso Not tCurrentContext.Attributes.Any() Then ' load attributes 
-                        tCurrentContext.Attributes = aSubsContextFactory.GetAttributesProvider(DatabaseContext).GetAttributesByShortDescription(tCurrentContext, aParentObjectType, tShortDescription)
+                    ' Attributes are fetched through the provider only when the context has none
+                    ' with this short description. The result is added to the context object's list,
+                    ' so later lookups on it reuse that list.
+                    If aSubsContextFactory IsNot Nothing AndAlso Not tCurrentContext.Attributes.Any(Function(x) x.ShortDescription.Equals(tShortDescription)) Then ' load attributes 
+                        tCurrentContext.Attributes = tCurrentContext.Attributes.Concat(aSubsContextFactory.GetAttributesProvider(DatabaseContext).GetAttributesByShortDescription(tCurrentContext, aParentObjectType, tShortDescription)).ToList()
                     End If
 
                     ' Matching is exact and case-sensitive. Any exception in this block, including
@@ -403,7 +403,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             If (Not String.IsNullOrEmpty(tShortDescription)) Then
                 Try
                     ' A null list or a null ShortDescription throws, and the exception is caught
-                    ' below, giving Nothing without logging.
+                    ' below, logged and gives Nothing.
                     tSelectedInfoFields = tSelectedInfoFields.Where(Function(x) x.ShortDescription.Equals(tShortDescription)).ToList()
                     tSelectedInfoFields = tSelectedInfoFields.OrderBy(Function(x) x.InfoFieldNodeNumber).ToList()
                     If tSelectedInfoFields IsNot Nothing AndAlso tSelectedInfoFields.Count > 0 Then
@@ -421,9 +421,9 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                                 Return tSelectedInfoFields(tIndex).InfoFieldValue
                             End If
                         ElseIf tIndex = -1 Then            'if info[["SD"]].Value -> we return FullDTO; if info[["SD"]] -> we return infofield value
-                            ' Unlike the indexed branch, any '.' anywhere in the template counts
-                            ' here, including one inside the quoted description.
-                            If aTemplate.Contains(".") Then
+                            ' As in the indexed branch, the helper decides whether the template
+                            ' has a property access operator.
+                            If mSubstitutionEvaluatorHelper.IsTemplateContainsPropertyAccessOperator(aTemplate) Then
                                 Return tSelectedInfoFields.First()
                             Else
                                 Return tSelectedInfoFields.First().InfoFieldValue
@@ -437,6 +437,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                     End If
 
                 Catch ex As Exception
+                    Log.Error($"Info field with short description '{tShortDescription}' is not available in the given context.")
                     Return Nothing
                 End Try
             End If
