@@ -76,7 +76,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 Catch ex As Exception
                     ' Any failure while matching is logged and turns into Nothing, so templates
                     ' never throw here.
-                    Log.Error($"Task Key '{lTTInfo.ToString()}' is not available in the context of '{lTaskKeys.GetType().Name}'.")
+                    Log.Error($"Matching Task Key '{lTTInfo.ToString()}' in the context of '{lTaskKeys.GetType().Name}' failed: {ex}")
 
                     Return Nothing
                 End Try
