@@ -21,6 +21,8 @@ Namespace SubstitutionEvaluators
         Public Function Execute(ByVal aParameters As IEnumerable(Of Object)) As Object Implements IVbFunction.Execute
             Try
                 Return Method.Invoke(ParentObject, aParameters)
+            Catch ex As Reflection.TargetInvocationException
+                Throw
             Catch ex As Exception
                 'Invoke did not work because of a wrong type. try to convert it to the right one
             End Try
@@ -39,7 +41,8 @@ Namespace SubstitutionEvaluators
                 Next
                 Return Method.Invoke(ParentObject, lParameters.ToArray())
             Catch ex As Exception
-                'Still an error. Give up and return nothing
+                'Still an error. Give up and pass it on to the caller
+                Throw
             End Try
 
             Return Nothing
