@@ -59,11 +59,14 @@ Public Class VbFunctionSubstitutionEvaluator
         If parameterString.Length <= 0 Then Return Nothing
 
         Dim params As New List(Of SubstitutionExpression)
+        Dim searchFrom = aTemplate.IndexOf("("c) + 1
         ' Splits on runs of commas and whitespace only outside double quotes, single quotes and
         ' parentheses, e.g. 1, "a b", F(2, 3) gives 1, "a b" and F(2, 3).
         Dim resolvedParams = New Regex("[,\s]+(?=(?:(?:[^""]*""){2})*[^""]*$)(?=(?:(?:[^']*'){2})*[^']*$)(?=(?:[^()]*\([^()]*\))*[^()]*$)").Split(parameterString)
         For Each param In resolvedParams
             param = param.Trim()
+            Dim paramPosition = aTemplate.IndexOf(param, searchFrom)
+            If paramPosition >= 0 Then searchFrom = paramPosition + param.Length
             Dim expression As New SubstitutionExpression
             ' Parts starting with "{" are not literals and are left out of this list.
             If param.StartsWith("{") Then
@@ -75,8 +78,8 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim intParam As Integer
             Try
                 intParam = Integer.Parse(param)
-                ' The position is the first occurrence of this text anywhere in the template.
-                expression.StartPosition = aTemplate.IndexOf(param)
+                ' The position is the first occurrence of this text after the previous argument.
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = intParam
                 params.Add(expression)
@@ -87,7 +90,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim shortParam As Short
             Try
                 shortParam = Short.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = shortParam
                 params.Add(expression)
@@ -98,7 +101,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim byteParam As Byte
             Try
                 byteParam = Byte.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = byteParam
                 params.Add(expression)
@@ -110,7 +113,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim longParam As Long
             Try
                 longParam = Long.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = longParam
                 params.Add(expression)
@@ -123,7 +126,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim decParam As Decimal
             Try
                 decParam = Decimal.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = decParam
                 params.Add(expression)
@@ -135,7 +138,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim doubleParam As Double
             Try
                 doubleParam = Double.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = doubleParam
                 params.Add(expression)
@@ -147,7 +150,7 @@ Public Class VbFunctionSubstitutionEvaluator
             Dim boolParam As Boolean
             Try
                 boolParam = Boolean.Parse(param)
-                expression.StartPosition = aTemplate.IndexOf(param)
+                expression.StartPosition = paramPosition
                 expression.EndPosition = expression.StartPosition + param.Length
                 expression.Value = boolParam
                 params.Add(expression)
@@ -157,7 +160,7 @@ Public Class VbFunctionSubstitutionEvaluator
 
             ' Anything else is passed as text with surrounding double quotes removed. Single
             ' quotes are kept.
-            expression.StartPosition = aTemplate.IndexOf(param)
+            expression.StartPosition = paramPosition
             expression.EndPosition = expression.StartPosition + param.Length
             expression.Value = param.Trim("""")
             params.Add(expression)
