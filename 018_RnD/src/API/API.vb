@@ -1426,7 +1426,7 @@ Namespace API
             Dim wMethodDefinition = CType(aMethodDefinition, MethodDefinition)
             Dim wOldDTO = aMethodDefinition.GetInitialInternalDTO(Of MethodDefinitionFullDTO)()
             Dim wDTO = aMethodDefinition.GetInternalDTO(Of MethodDefinitionFullDTO)()
-            BusinessObjectFactory.MethodDefinition.UpdateMethodDefinition(wOldDTO, wDTO)
+            BusinessObjectFactory.MethodDefinition.UpdateMethodDefinition(wDTO, wOldDTO)
             wMethodDefinition.UpdateCopy(wDTO)
         End Sub
 
@@ -1434,7 +1434,7 @@ Namespace API
             Dim wParameterDefinition = CType(aParameterDefinition, ParameterDefinition)
             Dim wOldDTO = aParameterDefinition.GetInitialInternalDTO(Of ParameterDefinitionFullDTO)()
             Dim wDTO = aParameterDefinition.GetInternalDTO(Of ParameterDefinitionFullDTO)()
-            BusinessObjectFactory.ParameterDefinition.UpdateParameterDefinition(wOldDTO, wDTO)
+            BusinessObjectFactory.ParameterDefinition.UpdateParameterDefinition(wDTO, wOldDTO)
             wParameterDefinition.UpdateCopy(wDTO)
         End Sub
 
@@ -1442,7 +1442,7 @@ Namespace API
             Dim wParameterProfile = CType(aParameterProfile, ParameterProfile)
             Dim wOldDTO As ParameterProfileFullDTO = aParameterProfile.GetInitialInternalDTO(Of ParameterProfileFullDTO)()
             Dim wDTO As ParameterProfileFullDTO = aParameterProfile.GetInternalDTO(Of ParameterProfileFullDTO)()
-            BusinessObjectFactory.ParameterProfiles.UpdateParameterProfile(wOldDTO, wDTO)
+            BusinessObjectFactory.ParameterProfiles.UpdateParameterProfile(wDTO, wOldDTO)
             wParameterProfile.UpdateCopy(wDTO)
         End Sub
 
@@ -1450,7 +1450,7 @@ Namespace API
             Dim wAttributeDefinition = CType(aAttributeDefinition, Attributedefinition)
             Dim wOldDTO As AttributeDTO = aAttributeDefinition.GetInitialInternalDTO(Of AttributeDTO)()
             Dim wDTO As AttributeDTO = aAttributeDefinition.GetInternalDTO(Of AttributeDTO)()
-            BusinessObjectFactory.Attribute.UpdateAttribute(wOldDTO, wDTO)
+            BusinessObjectFactory.Attribute.UpdateAttribute(wDTO, wOldDTO)
             wAttributeDefinition.UpdateCopy(wDTO)
         End Sub
 
