@@ -162,7 +162,7 @@ Namespace API
             ElseIf TypeOf lCustomizationObject Is Model.ISpecification Then
                 Return (New Model.InfoCard(Of Model.EF.RndvSpIc, Model.EF.RndvSpIcAu, Model.EF.RndvSpIi)(lInfoCardDTO, Me, DirectCast(lCustomizationObject, IStandardCustomizationObject)))
             ElseIf TypeOf lCustomizationObject Is Model.ISchedulerEvent Then
-                Return (New Model.InfoCard(Of Model.EF.RndvSchEvIc, Model.EF.RndvSpIcAu, Model.EF.RndvSchEvIi)(lInfoCardDTO, Me, DirectCast(lCustomizationObject, IStandardCustomizationObject)))
+                Return (New Model.InfoCard(Of Model.EF.RndvSchEvIc, Model.EF.RndvAu, Model.EF.RndvSchEvIi)(lInfoCardDTO, Me, DirectCast(lCustomizationObject, IStandardCustomizationObject)))
             Else
                 Return Nothing
             End If
