@@ -92,7 +92,7 @@ Namespace API.Procedures
                     End If
 
                 Case GetType(Model.IPlate)
-                    Dim lScAu = BusinessObjectFactory.GenericFactorySession.Context.RndvWsAu.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aAttribute.ParentId, aAttribute.ID.Value, aAttribute.Sequence)
+                    Dim lScAu = BusinessObjectFactory.GenericFactorySession.Context.RndvPlAu.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aAttribute.ParentId, aAttribute.ID.Value, aAttribute.Sequence)
                     If Not lScAu Is Nothing Then
                         lAttribute = lScAu.RndvAu
                     End If
