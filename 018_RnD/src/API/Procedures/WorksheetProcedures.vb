@@ -228,9 +228,8 @@ Namespace API.Procedures
         Public Sub RemoveAttribute(aWorksheet As IWorksheet, aAttribute As Model.IAttribute) Implements IWorksheetProcedures.RemoveAttribute
             Dim lAttr = aAttribute.GetInternalDTO(Of AttributeDTO)()
             lAttr.ParentId = aWorksheet.ID
-            ' The sequence comes from the worksheet's last attribute. With no attributes,
-            ' LastOrDefault returns Nothing and this access throws.
-            lAttr.Sequence = aWorksheet.Attributes.LastOrDefault.Sequence
+            ' Sequence is taken from aAttribute itself.
+            lAttr.Sequence = aAttribute.Sequence
 
             Me.BusinessObjectFactory.WorksheetAttributes.DeleteAttribute(lAttr)
         End Sub
