@@ -29,9 +29,9 @@ Namespace Model
                 Return InternalDTO.ActiveCell
             End Get
             Set(value As String)
-                ' The new value must not be Nothing because CompareTo is called on it. A current
-                ' value of Nothing compares as different, so it gets replaced.
-                If value.CompareTo(ActiveCell) <> 0 Then
+                ' String.Compare lets Nothing be assigned. Nothing compares as different from any
+                ' text, so it gets replaced.
+                If String.Compare(value, ActiveCell) <> 0 Then
                     InternalDTO.ActiveCell = value
                 End If
             End Set
@@ -94,8 +94,7 @@ Namespace Model
 
             End Get
             Set(value As String)
-                ' As with ActiveCell, Nothing cannot be assigned as a new name.
-                If value.CompareTo(Name) <> 0 Then
+                If String.Compare(value, Name) <> 0 Then
                     InternalDTO.Name = value
                 End If
             End Set
@@ -128,8 +127,7 @@ Namespace Model
 
             End Get
             Set(value As String)
-                ' As with ActiveCell, Nothing cannot be assigned as a new selection.
-                If value.CompareTo(Selection) <> 0 Then
+                If String.Compare(value, Selection) <> 0 Then
                     InternalDTO.Selection = value
                 End If
             End Set
