@@ -44,6 +44,37 @@ Public Class Part018Tests
     End Sub
 
     ''' <summary>
+    ''' A sheet cell's and a worksheet's text attributes are cleared by assigning Nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub SpreadSheetTextAttributesAreClearedWithNothing()
+        Dim lCell As New SheetCell(New RnD.BusinessLayer.Interfaces.Model.SpreadSheet.SheetCellDTO With {.Value = "12", .Formula = "=A1*2"}, Nothing)
+        lCell.Value = Nothing
+        lCell.Formula = Nothing
+        Assert.Null(lCell.Value)
+        Assert.Null(lCell.Formula)
+
+        Dim lSheet As New SpreadWorkSheet(New RnD.BusinessLayer.Interfaces.Model.SpreadSheet.WorkSheetDTO With {.Selection = "A1:B2"}, Nothing)
+        lSheet.Selection = Nothing
+        Assert.Null(lSheet.Selection)
+    End Sub
+
+    ''' <summary>
+    ''' A sub-component whose identifier is already in the list is refused, as a top-level one is,
+    ''' and the list stays as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub ASubComponentWithAnIdentifierAlreadyInTheListIsRefused()
+        Dim lList As New SpecificationComponentList(New RnD.BusinessLayer.Interfaces.Model.ComponentListFullDTO With {
+            .Components = New List(Of RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO) From {
+                New RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO With {.ID = 10D, .Identifier = 1D}}}, Nothing)
+        Dim lSameIdentifier As New SpecificationComponent(New RnD.BusinessLayer.Interfaces.Belmebex.Model.ComponentFullDTO With {.ID = 20D, .Identifier = 1D}, Nothing)
+
+        Assert.Throws(Of BusinessException)(Sub() lList.AddSubComponent(1D, lSameIdentifier))
+        Assert.Equal(1, lList.Components.Count)
+    End Sub
+
+    ''' <summary>
     ''' A plain-text label: only the members the formatters call do anything.
     ''' </summary>
     Private Class TextLabel
