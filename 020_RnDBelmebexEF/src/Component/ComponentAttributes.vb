@@ -25,6 +25,7 @@ Namespace Component
 
         Friend Function GetHeaders(aComponentId As Decimal?, aComponentVersion As Decimal?, Optional aWithValueList As Boolean = False) As IQueryable(Of AttributeDTO) Implements IComponentAttributes.GetHeaders
             Dim lComponentIOs As RndvComp = Session.Context.RndvComp.FindFast(Session.Context, aComponentId, aComponentVersion)
+            If lComponentIOs Is Nothing Then Throw New Common.Exceptions.BusinessException(GetTranslatedException("ComponentNotFound"))
             Dim lResult As New List(Of AttributeDTO)
             For Each lCompAu As RndvCompAu In lComponentIOs.RndvCompAu
                 Dim lAU As RndvAu = (New NavigableRndvCompAu(Session, lCompAu, True)).RndvAu
