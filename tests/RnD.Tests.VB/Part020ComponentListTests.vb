@@ -45,4 +45,18 @@ Public Class Part020ComponentListTests
         Assert.Equal({60D, 40D, 50D}, lItems.Select(Function(x) x.Quantity.Value))
     End Sub
 
+    ''' <summary>
+    ''' Looking for the same component with child differences checked: a component whose match has an extra child is
+    ''' not the same.
+    ''' </summary>
+    <Fact>
+    Public Sub FindSameComponent_RejectsAMatchWithMoreChildren()
+        Dim lTree As New ComponentListTree(Nothing)
+        Dim lRootA = lTree.FromComponentFlatList(New List(Of ComponentFullDTO) From {Item(10, 1, Nothing, 100), Item(20, 2, 1, 100)})
+        Dim lRootB = lTree.FromComponentFlatList(New List(Of ComponentFullDTO) From {Item(10, 1, Nothing, 100), Item(20, 2, 1, 50), Item(30, 3, 1, 50)})
+
+        Assert.Null(lTree.FindSameComponent(lRootA.Childs(0), lRootB.Childs, False))
+        Assert.Same(lRootB.Childs(0), lTree.FindSameComponent(lRootB.Childs(0), lRootB.Childs, False))
+    End Sub
+
 End Class
