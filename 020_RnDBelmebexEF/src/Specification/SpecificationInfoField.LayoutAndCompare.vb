@@ -34,7 +34,7 @@ Namespace Specification
             ' Documents are matched on the short description of the info card that owns this
             ' field.
             lColumnsMatchingDict.Add(NameOf(SpecificationInfoCardRecord.IC_SHORT_DESC), lSpecInfoField.RndvSpIc.IC_SHORT_DESC)
-            Return AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, aOldInfoFieldDto.DocumentHeaders, lSpecInfoField, lDocumentsWhat, lColumnsMatchingDict)
+            Return AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, If(aOldInfoFieldDto IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO)), lSpecInfoField, lDocumentsWhat, lColumnsMatchingDict)
         End Function
 
         <Memoize>
