@@ -265,8 +265,8 @@ Public Class PrTransferObject
             ' Adding Method definition.
             Dim lMtDef As RndvMt = SyncCommon.GetMethodByAssocIdAndVersion(SourceUnitOfWork, lAssociatedPrMt.MT, lAssociatedPrMt.MT_VERSION)
             ' Only the first RndvPrMt row for a given method creates a transfer object and
-            ' collects per-method attributes. Later rows with an equal RndvMt are skipped here,
-            ' though TransferPrMtAssociation still copies every row.
+            ' collects per-method attributes. Later rows with an equal RndvMt are skipped here;
+            ' TransferPrMtAssociation copies every row that resolves to this method version.
             If Not lSetOfMtDef.Contains(lMtDef) Then
                 Dim lMtTransferObject As New TransferObjects.MtTransferObject(lMtDef, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, Me.LanguageEntityTransferer)
                 AssociatedMethods.Add(lMtTransferObject)
@@ -302,11 +302,12 @@ Public Class PrTransferObject
     End Sub
 
     Private Sub TransferPrAuAssociation(ByVal aAssociatedAuTransferObject As AuTransferObject)
-        ' Rows are selected by attribute id alone. Every source row for that id, whatever its
-        ' AU_VERSION, is recreated under the one target attribute.
+        ' Rows are selected by attribute id and by the attribute version their AU_VERSION
+        ' resolves to, so each row is recreated under its own target attribute only.
         Dim aListPrAuOfPrTransferObject As List(Of RndvPrAu) = Me.ObjectFromSourceDB.RndvPrAu.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso
                                                                                   x.VERSION = ObjectFromSourceDB.VERSION AndAlso
-                                                                                  x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU).ToList()
+                                                                                  x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU AndAlso
+                                                                                  SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION).ToList()
         If aListPrAuOfPrTransferObject IsNot Nothing AndAlso aListPrAuOfPrTransferObject.Count > 0 Then
             For Each lPrAuOfPrTransferObject As RndvPrAu In aListPrAuOfPrTransferObject
                 ' A source version of -1 stays -1. Any other version is replaced by the version
@@ -328,11 +329,13 @@ Public Class PrTransferObject
     End Sub
 
     Private Sub TransferPrMtAssociation(ByVal aAssociatedMtTranferObject As MtTransferObject)
-        ' Rows are selected by method id alone. Each row keeps its SEQ and other settings through
-        ' the shallow copy; only the key columns and FREQ_VAL are replaced.
+        ' Rows are selected by method id and by the method version their MT_VERSION resolves to.
+        ' Each row keeps its SEQ and other settings through the shallow copy; only the key
+        ' columns and FREQ_VAL are replaced.
         Dim aListPrMtOfPrTransferObject As List(Of RndvPrMt) = Me.ObjectFromSourceDB.RndvPrMt.Where(Function(x) x.PR = ObjectFromSourceDB.PR AndAlso
                                                                                   x.VERSION = ObjectFromSourceDB.VERSION AndAlso
-                                                                                  x.MT = aAssociatedMtTranferObject.ObjectFromSourceDB.MT).ToList()
+                                                                                  x.MT = aAssociatedMtTranferObject.ObjectFromSourceDB.MT AndAlso
+                                                                                  SyncCommon.GetMethodByAssocIdAndVersion(SourceUnitOfWork, x.MT, x.MT_VERSION).VERSION = aAssociatedMtTranferObject.ObjectFromSourceDB.VERSION).ToList()
         If aListPrMtOfPrTransferObject IsNot Nothing AndAlso aListPrMtOfPrTransferObject.Count > 0 Then
             For Each lPrMtOfPrTransferObject As RndvPrMt In aListPrMtOfPrTransferObject
 
