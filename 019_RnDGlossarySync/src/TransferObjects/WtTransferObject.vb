@@ -287,7 +287,7 @@ Namespace TransferObjects
         Private Function GetSetOfAssociatedRndvAu() As HashSet(Of RndvAu)
             ' The comparer collapses several WT-AU rows that point at the same attribute into one
             ' transfer object. TransferWtAuAssociation later creates a target row for every source
-            ' row with that AU.
+            ' row with that AU whose AU_VERSION resolves to that attribute version.
             Dim lSetOfAssociatedRndvAu = New HashSet(Of RndvAu)(New AttributeDefinitionComparer())
             Dim lRndvAu As RndvAu
 
@@ -425,7 +425,8 @@ Namespace TransferObjects
         Private Sub TransferWtAuAssociation(aAssociatedAuTransferObject As AuTransferObject)
             Dim lWtAtts As List(Of RndvWtAu) = New List(Of RndvWtAu)(ObjectFromSourceDB.RndvWtAu.Where(Function(x) x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU _
                                                                                                                     AndAlso x.WT = ObjectFromSourceDB.WT _
-                                                                                                                    AndAlso x.VERSION = ObjectFromSourceDB.VERSION))
+                                                                                                                    AndAlso x.VERSION = ObjectFromSourceDB.VERSION _
+                                                                                                                    AndAlso SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION))
 
             If lWtAtts IsNot Nothing AndAlso lWtAtts.Count > 0 Then
                 For Each lWorksheetTypeAttribute As RndvWtAu In lWtAtts
