@@ -319,7 +319,8 @@ Public Class FrTransferObject
   End Sub
 
   Private Sub TransferFrAuAssociation(aTransferObject As AuTransferObject)
-    Dim lFrAuAssociations As List(Of RndvFrAu) = ObjectFromSourceDB.RndvFrAu.Where(Function(x) x.AU = aTransferObject.ObjectFromSourceDB.AU AndAlso x.FR = ObjectFromSourceDB.FR AndAlso x.FR_VERSION = ObjectFromSourceDB.FR_VERSION AndAlso x.CONTEXT = ObjectFromSourceDB.CONTEXT).ToList()
+    Dim lFrAuAssociations As List(Of RndvFrAu) = ObjectFromSourceDB.RndvFrAu.Where(Function(x) x.AU = aTransferObject.ObjectFromSourceDB.AU AndAlso x.FR = ObjectFromSourceDB.FR AndAlso x.FR_VERSION = ObjectFromSourceDB.FR_VERSION AndAlso x.CONTEXT = ObjectFromSourceDB.CONTEXT AndAlso
+                                                                                   SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aTransferObject.ObjectFromSourceDB.VERSION).ToList()
     For Each lFrAu As RndvFrAu In lFrAuAssociations
       Dim lAddRndvFrAu As New RndvFrAu With {.FR = NewTargetObjectToTransfer.FR,
                                              .FR_VERSION = NewTargetObjectToTransfer.FR_VERSION,

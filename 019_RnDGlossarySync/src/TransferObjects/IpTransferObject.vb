@@ -369,7 +369,8 @@ Namespace TransferObjects
         Private Sub TransferIpAuAssociation(aAssociatedAuTransferObject As AuTransferObject)
             Dim aIpAttributes As List(Of RndvIpAu) = Me.ObjectFromSourceDB.RndvIpAu.Where(Function(x) x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU AndAlso
                                                                                                       x.IP = Me.ObjectFromSourceDB.IP AndAlso
-                                                                                                      x.VERSION = Me.ObjectFromSourceDB.VERSION).ToList
+                                                                                                      x.VERSION = Me.ObjectFromSourceDB.VERSION AndAlso
+                                                                                                      SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION).ToList
             If aIpAttributes IsNot Nothing AndAlso aIpAttributes.Count > 0 Then
                 For Each aIpAu As RndvIpAu In aIpAttributes
                     ' A source AU_VERSION of -1 is kept as -1; any other value becomes the version

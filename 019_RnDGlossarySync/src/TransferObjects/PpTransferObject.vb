@@ -159,7 +159,8 @@ Namespace TransferObjects
             End If
 
             For Each lAuTransferObject As AuTransferObject In AssociatedAttributes
-                For Each lPpAu As RndvPpAu In ObjectFromSourceDB.RndvPpAu.Where(Function(x) x.AU = lAuTransferObject.ObjectFromSourceDB.AU).ToList()
+                For Each lPpAu As RndvPpAu In ObjectFromSourceDB.RndvPpAu.Where(Function(x) x.AU = lAuTransferObject.ObjectFromSourceDB.AU AndAlso
+                        SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = lAuTransferObject.ObjectFromSourceDB.VERSION).ToList()
                     Dim lNewPpAu As RndvPpAu = WithTargetKeys(New RndvPpAu() With {
                         .PP = NewTargetObjectToTransfer.PP, .VERSION = NewTargetObjectToTransfer.VERSION,
                         .AU = lAuTransferObject.NewTargetObjectToTransfer.AU,

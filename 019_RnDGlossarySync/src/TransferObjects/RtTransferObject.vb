@@ -430,12 +430,13 @@ Namespace TransferObjects
 #Region "Transfer Associated Objects"
 
         Private Sub TransferRtAuAssociation(aAssociatedAuTransferObject As AuTransferObject)
-            ' This matches on AU only. Attributes that reached AssociatedAttributes only through
-            ' info profile, sample type or child request type rows match nothing here, so no row
-            ' is created for them.
+            ' This matches on AU and on the attribute version the row's AU_VERSION resolves to.
+            ' Attributes that reached AssociatedAttributes only through info profile, sample type
+            ' or child request type rows match nothing here, so no row is created for them.
             Dim lRtAuItemColl As List(Of RndvRtAu) = ObjectFromSourceDB.RndvRtAu.Where(Function(x) x.AU = aAssociatedAuTransferObject.ObjectFromSourceDB.AU AndAlso
                                                                                                    x.RT = ObjectFromSourceDB.RT AndAlso
-                                                                                                   x.VERSION = ObjectFromSourceDB.VERSION).ToList()
+                                                                                                   x.VERSION = ObjectFromSourceDB.VERSION AndAlso
+                                                                                                   SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAssociatedAuTransferObject.ObjectFromSourceDB.VERSION).ToList()
             If lRtAuItemColl IsNot Nothing AndAlso lRtAuItemColl.Count > 0 Then
                 For Each lRtAuItem As RndvRtAu In lRtAuItemColl
                     ' -1 is copied unchanged; any other source version is replaced by the version

@@ -313,7 +313,8 @@ Namespace TransferObjects
         ''' of the associated object as written to the target.
         ''' </summary>
         Private Sub TransferStAuAssociation(aAuTransferObject As AuTransferObject)
-            For Each lStAu As RndvStAu In ObjectFromSourceDB.RndvStAu.Where(Function(x) x.AU = aAuTransferObject.ObjectFromSourceDB.AU).ToList()
+            For Each lStAu As RndvStAu In ObjectFromSourceDB.RndvStAu.Where(Function(x) x.AU = aAuTransferObject.ObjectFromSourceDB.AU AndAlso
+                    SyncCommon.GetAttributeByAssocIdAndVersion(SourceUnitOfWork, x.AU, x.AU_VERSION).VERSION = aAuTransferObject.ObjectFromSourceDB.VERSION).ToList()
                 Dim lNewStAu As New RndvStAu() With {
                     .ST = NewTargetObjectToTransfer.ST,
                     .VERSION = NewTargetObjectToTransfer.VERSION,
