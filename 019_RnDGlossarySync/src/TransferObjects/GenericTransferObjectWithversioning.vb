@@ -107,7 +107,7 @@ Partial Public MustInherit Class GenericTransferObjectWithversioning(Of T As {Cl
                         End If
                     Else
                         Common.Logger.Instance.ErrorFormat("Context with id ""{0}"" of {1} was not found in source database.", .CONTEXT, SourceSyncObjectDTO.GetIdentityInformation)
-                        Throw New SynchronizationException("Context with id ""{0}"" of {1} was not found in source database.", .CONTEXT.ToString)
+                        Throw New SynchronizationException("Context with id ""{0}"" of {1} was not found in source database.", .CONTEXT.ToString, SourceSyncObjectDTO.GetIdentityInformation)
                     End If
                 End If
             End With
