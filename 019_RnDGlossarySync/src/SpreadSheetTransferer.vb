@@ -31,7 +31,7 @@ Public Class SpreadSheetTransferer
 
         Dim lSpreadSheetFromSource = SourceUnitOfWork.SpreadSheetCoRepository.Read().Where(Function(x) x.ID = aSpreadsheetIdFromSource).FirstOrDefault()
 
-        If lSpreadSheetFromSource Is Nothing Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), "")
+        If lSpreadSheetFromSource Is Nothing Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), aSpreadsheetIdFromSource.ToString(), "")
 
         Dim lNewSpreadSheet = GetShallowCopyRndvSpreadSheetCo(lSpreadSheetFromSource)
         ' Replaces the source id copied by GetShallowCopyRndvSpreadSheetCo. Worksheets, columns,
@@ -44,7 +44,7 @@ Public Class SpreadSheetTransferer
         Dim lSpreadSheetCoWsesFromSource = SourceUnitOfWork.SpreadSheetCoWsRepository.Read().Where(Function(x) x.SS_ID = aSpreadsheetIdFromSource).ToList()
 
         ' This check runs after the spreadsheet was already passed to Create on the target.
-        If lSpreadSheetCoWsesFromSource.Count = 0 Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), "")
+        If lSpreadSheetCoWsesFromSource.Count = 0 Then Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString(), aSpreadsheetIdFromSource.ToString(), "")
 
         ' Each helper receives the source worksheet, whose SS_ID is still the source id, so their
         ' source queries match. Passing the copied worksheet would filter on the target id

@@ -377,7 +377,7 @@ Namespace TransferObjects
                         Dim lDbSpreadSheet As RndvIpIeSpreadSheet = SourceUnitOfWork.InfoProfileInfoFieldsSpreadsheetRepository.Read.FirstOrDefault(Function(x) x.IP = lIpIe.IP AndAlso x.VERSION = lIpIe.VERSION AndAlso x.IE = lIpIe.IE AndAlso x.SEQ = lIpIe.SEQ)
 
                         If lDbSpreadSheet Is Nothing Then
-                            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", Enums.ObjectType.SS.ToString, "")
+                            Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", Enums.ObjectType.SS.ToString, lIpIe.IE.ToString, lIpIe.IE_VERSION.ToString)
                         End If
 
                         ' Get Spreadsheet ID in the target database.

@@ -550,7 +550,7 @@ Public Class MtTransferObject
                         'rndv_mt_cell_spread_sheet_cell
                         TransferMtCellSpreadSheetCells(mtCellSps.ID, targetMtCellSs)
                     Else
-                        Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString, "")
+                        Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.SpreadSheet.ToString, item.CELL.ToString(CultureInfo.InvariantCulture), item.VERSION.ToString(CultureInfo.InvariantCulture))
                     End If
                 End If
             Next
