@@ -353,6 +353,7 @@ Namespace TransferObjects
             aRndvLyDetailsToUpdate.COL_FROZEN = aRndvLyDetails.COL_FROZEN
             aRndvLyDetailsToUpdate.COL_RESIZABLE = aRndvLyDetails.COL_RESIZABLE
             aRndvLyDetailsToUpdate.COL_FILTER = aRndvLyDetails.COL_FILTER
+            aRndvLyDetailsToUpdate.COL_AGGREGATE = aRndvLyDetails.COL_AGGREGATE
         End Sub
 
         ''' <summary>
@@ -475,8 +476,7 @@ Namespace TransferObjects
         ''' <summary>
         ''' The source ids are remapped before comparing, so a reference that only differs by
         ''' database id does not count as a change. This can throw if a referenced definition is
-        ''' missing. COL_AGGREGATE is neither compared nor copied by UpdateRndvLyDetails, so an
-        ''' existing target row keeps its own value.
+        ''' missing.
         ''' </summary>
         Private Function CompareLyDetails(aSourceLyDetails As RndvLyDetails, aDestinationLyDetails As RndvLyDetails) As Boolean
             Return GetColumnWithUpdatedReferenceId(aSourceLyDetails.COL_ID) = aDestinationLyDetails.COL_ID AndAlso
@@ -495,7 +495,8 @@ Namespace TransferObjects
                 aSourceLyDetails.COL_PROTECTED = aDestinationLyDetails.COL_PROTECTED AndAlso
                 aSourceLyDetails.COL_FROZEN = aDestinationLyDetails.COL_FROZEN AndAlso
                 aSourceLyDetails.COL_RESIZABLE = aDestinationLyDetails.COL_RESIZABLE AndAlso
-                aSourceLyDetails.COL_FILTER = aDestinationLyDetails.COL_FILTER
+                aSourceLyDetails.COL_FILTER = aDestinationLyDetails.COL_FILTER AndAlso
+                Object.Equals(aSourceLyDetails.COL_AGGREGATE, aDestinationLyDetails.COL_AGGREGATE)
         End Function
     End Class
 End Namespace
