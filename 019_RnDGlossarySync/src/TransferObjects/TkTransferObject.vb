@@ -415,7 +415,7 @@ Public Class TkTransferObject
         Dim infoFields As IEnumerable(Of Decimal) = GetDecimalIds(From tkDetail As RndvTkDetails
                                                                   In ObjectFromSourceDB.RndvTkDetails
                                                                   Where tkDetail.COL_TP.EndsWith("Ii")
-                                                                  Select tkDetail.COL_ID)
+                                                                  Select tkDetail.COL_ID.Replace(".MAIN", ""))
         For Each ieId As Decimal In infoFields
             Dim rndvIe As RndvIe = SourceUnitOfWork.InfoFieldDefinitionRepository.Read().FirstOrDefault(Function(x) ieId = x.IE AndAlso x.ACTIVE = NullableBool.True)
             If rndvIe IsNot Nothing Then
