@@ -6,10 +6,10 @@ Public Class SynchronizationException
 
     ''' <summary>
     ''' aMessage is a format string whose placeholders are filled from aMessageArguments by
-    ''' String.Format.
+    ''' String.Format. Without arguments it is an already formatted message and is kept as it is.
     ''' </summary>
     Sub New(ByVal aMessage As String, ByVal ParamArray aMessageArguments As String())
-        MyBase.New(String.Format(aMessage, aMessageArguments))
+        MyBase.New(If(aMessageArguments.Length = 0, aMessage, String.Format(aMessage, aMessageArguments)))
     End Sub
 End Class
 End Namespace
