@@ -141,6 +141,30 @@ Public Class Part019Tests
     End Sub
 
     <Fact>
+    Public Sub ASecondRunOnTheSameSynchronizerReportsOnlyItsOwnProgress()
+        Dim lObjects As New TransferObjectFactory
+        lObjects.Objects("NEW") = New TransferObject(ParameterProfile("NEW"))
+        Dim lFeedback As New Mock(Of ISynchronizationFeedbackProvider)
+        Dim lSynchronizer = Synchronizer(lObjects, "7.2", "7.2", New Mock(Of IEventManagerClient)().Object)
+
+        lSynchronizer.Execute(New List(Of SyncObjectDTO) From {ParameterProfile("NEW")}, lFeedback.Object)
+        lSynchronizer.Execute(New List(Of SyncObjectDTO) From {ParameterProfile("NEW")}, lFeedback.Object)
+
+        lFeedback.Verify(Sub(x) x.SendProgress(100.0R, It.IsAny(Of SyncObjectDTO)(), SynchronizationProgressStatus.Success, Nothing, "LabDb", Nothing, Guid.Empty), Times.Exactly(2))
+    End Sub
+
+    <Fact>
+    Public Sub AShortDescriptionWithACurlyBraceIsReportedAsItIs()
+        Dim lProfile = ParameterProfile("LAB1")
+        lProfile.ShortDescription = "pH {1}"
+
+        Dim lIdentity = lProfile.GetIdentityInformation()
+
+        Assert.Contains(" with short description ""pH {1}"" and version ""2"", PpContext ""1"", PpKey1 ""LAB1""", lIdentity)
+        Assert.Equal(lIdentity & " is not transferable.", New SynchronizationException(lIdentity & " is not transferable.").Message)
+    End Sub
+
+    <Fact>
     Public Sub DatabasesOfAnotherVersionAreNotCheckedAtAll()
         Dim lObjects As New TransferObjectFactory
         lObjects.Objects("NEW") = New TransferObject(ParameterProfile("NEW"))
