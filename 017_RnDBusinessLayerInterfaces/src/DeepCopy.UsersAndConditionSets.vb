@@ -29,7 +29,6 @@ Partial Public Class DeepCopy
 
         ' If either argument is Nothing, no field is written and Nothing is returned.
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New TransitionAuthorizationDTO()
 
         target.StatusFrom = source.StatusFrom
         target.StatusTo = source.StatusTo
@@ -41,7 +40,7 @@ Partial Public Class DeepCopy
         ' overload, so target ends up holding the same values source holds.
         target.Users = source.Users
         target.UserProfiles = source.UserProfiles
-        Return [result]
+        Return target
 
     End Function
 
@@ -77,7 +76,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New StyleDto()
 
 
         ' Every field is assigned directly. A property that holds an object ends up shared
@@ -87,7 +85,7 @@ Partial Public Class DeepCopy
         target.PropertyValue = source.PropertyValue
         target.Sequence = source.Sequence
         target.PropertyValueOptions = source.PropertyValueOptions
-        Return [result]
+        Return target
 
     End Function
 
@@ -123,7 +121,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New ObjectDocumentTypeDTO()
 
 
         target.Object = source.Object
@@ -131,7 +128,7 @@ Partial Public Class DeepCopy
         ' Assigned as-is, not through Copy, so target refers to the same DocumentType as
         ' source.
         target.DocumentType = source.DocumentType
-        Return [result]
+        Return target
 
     End Function
 
@@ -167,7 +164,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New ContextDTO()
 
 
         target.Context = source.Context
@@ -176,7 +172,7 @@ Partial Public Class DeepCopy
         target.CustomFunction = source.CustomFunction
         target.Active = source.Active
         target.AccessRight = source.AccessRight
-        Return [result]
+        Return target
 
     End Function
 
@@ -210,14 +206,13 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New ConditionSetHeaderDTO()
 
 
         ' The ID is overwritten as well, so target takes on the identity of source.
         target.ID = source.ID
         target.ShortDescription = source.ShortDescription
         target.Description = source.Description
-        Return [result]
+        Return target
 
     End Function
 
@@ -254,7 +249,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New ConditionSetFullDTO()
 
 
         target.ID = source.ID
@@ -264,7 +258,7 @@ Partial Public Class DeepCopy
         ' hold the same values afterwards.
         target.Attributes = source.Attributes
         target.Conditions = source.Conditions
-        Return [result]
+        Return target
 
     End Function
 
@@ -298,14 +292,13 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New TrainingTemplateDetailsDTO()
 
 
         target.ID = source.ID
         target.TrainingVersion = source.TrainingVersion
         target.ValidityInDays = source.ValidityInDays
         target.ReplanBeforeExpiration = source.ReplanBeforeExpiration
-        Return [result]
+        Return target
 
     End Function
 
@@ -370,7 +363,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New UserFullDTO()
 
         target.AllowModify = source.AllowModify
         ' Same cast as in the new-object overload, so the AccessRight member seen on
@@ -407,7 +399,7 @@ Partial Public Class DeepCopy
         target.Fars = source.Fars
         target.Competences = source.Competences
 
-        Return [result]
+        Return target
 
     End Function
 
@@ -461,7 +453,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New UserHeaderDTO()
 
 
         target.AllowModify = source.AllowModify
@@ -488,7 +479,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
         target.AllowModify = source.AllowModify
-        Return [result]
+        Return target
 
     End Function
 
@@ -524,7 +515,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New UserIdentificationDTO()
 
 
         target.ID = source.ID
@@ -532,7 +522,7 @@ Partial Public Class DeepCopy
         target.FirstName = source.FirstName
         target.MiddleName = source.MiddleName
         target.LastName = source.LastName
-        Return [result]
+        Return target
 
     End Function
 
@@ -585,7 +575,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New RequestTemplateSampleTypeHeaderDTO()
 
         target.RT = source.RT
         target.Version = source.Version
@@ -608,7 +597,7 @@ Partial Public Class DeepCopy
         target.InheritAttributes = source.InheritAttributes
         target.NumberOfPlannedSamples = source.NumberOfPlannedSamples
         target.UseCurrentVersion = source.UseCurrentVersion
-        Return [result]
+        Return target
 
     End Function
 
@@ -663,7 +652,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New RequestTemplateSampleTypeFullDTO()
 
         target.RT = source.RT
         target.Version = source.Version
@@ -687,7 +675,7 @@ Partial Public Class DeepCopy
         target.NumberOfPlannedSamples = source.NumberOfPlannedSamples
         target.UseCurrentVersion = source.UseCurrentVersion
         target.Attributes = source.Attributes
-        Return [result]
+        Return target
 
     End Function
 
@@ -745,7 +733,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New StudyInfoFieldDTO()
 
 
         target.AllowModify = source.AllowModify
@@ -775,7 +762,7 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
         target.AllowModify = source.AllowModify
-        Return [result]
+        Return target
 
     End Function
 
@@ -811,7 +798,6 @@ Partial Public Class DeepCopy
         If ShouldBreak(counter) Then Return Nothing
 
         If (source Is Nothing) OrElse (target Is Nothing) Then Return Nothing
-        Dim [result] As New StudyConditionSetDTO()
 
 
         target.Study = source.Study
@@ -820,7 +806,7 @@ Partial Public Class DeepCopy
         target.ConditionSetShortDescription = source.ConditionSetShortDescription
         target.Description = source.Description
         target.TimeZeroDate = source.TimeZeroDate
-        Return [result]
+        Return target
 
     End Function
 

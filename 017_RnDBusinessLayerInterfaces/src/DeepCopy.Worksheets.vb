@@ -166,7 +166,7 @@ Partial Public Class DeepCopy
       target.Method = source.Method
       target.MethodShortDescription = source.MethodShortDescription
       target.MethodNode = source.MethodNode
-      Return New InputOutputIdentifierDTO()
+      Return target
     End Function
 
     ''' <summary>
@@ -222,7 +222,7 @@ Partial Public Class DeepCopy
       target.StatusDescription = source.StatusDescription
       target.LifecycleVersion = source.LifecycleVersion
       target.Status = source.Status
-      Return New WorkspaceHeaderDTO()
+      Return target
     End Function
 
 
@@ -343,7 +343,7 @@ Partial Public Class DeepCopy
       target.UNIQUE_ID = source.UNIQUE_ID
       target.HasDocumentsInInfofield = source.HasDocumentsInInfofield
       target.Comment = source.Comment
-      Return New WorksheetHeaderDTO()
+      Return target
     End Function
 
     ''' <summary>
@@ -479,7 +479,7 @@ Partial Public Class DeepCopy
       target.AccessRights = source.AccessRights
       target.Samples = source.Samples
       target.InfoCards = source.InfoCards
-      Return New WorksheetFullDTO()
+      Return target
     End Function
 
     ''' <summary>
@@ -617,7 +617,7 @@ Partial Public Class DeepCopy
       ' Without this line, a target filled from a row marked for saving would keep its own earlier
       ' ShouldSaveChanges value.
       target.ShouldSaveChanges = source.ShouldSaveChanges
-      Return New WorksheetGridRowDTO()
+      Return target
     End Function
 
     ''' <summary>
@@ -647,7 +647,7 @@ Partial Public Class DeepCopy
       target.WorkSheetID = source.WorkSheetID
       target.SampleID = source.SampleID
       target.RowNumber = source.RowNumber
-      Return New WorksheetDetailsRowDTO()
+      Return target
     End Function
 
     ''' <summary>
@@ -685,7 +685,7 @@ Partial Public Class DeepCopy
       ' Unlike the one-argument overload, this assigns the source's Selection reference directly,
       ' so the target and source share that object after the call.
       target.Selection = source.Selection
-      Return New BarcodeScanWorksheetSelectionReponseDTO()
+      Return target
     End Function
 
 End Class
