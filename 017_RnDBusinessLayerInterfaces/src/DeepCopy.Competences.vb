@@ -38,8 +38,8 @@ Partial Public Class DeepCopy
 
 
     ''' <summary>
-    ''' Writes onto target after the depth and null checks. Here AssignedDocument is assigned
-    ''' directly, without the nested Copy call the new-instance overload uses.
+    ''' Writes onto target after the depth and null checks. As in the new-instance overload,
+    ''' AssignedDocument goes through the nested Copy call.
     ''' </summary>
     Public Shared Function Copy(ByVal source As CompetenceFullDTO, ByVal target As CompetenceFullDTO, ByVal ParamArray counter() As Integer) As CompetenceFullDTO
         counter = HandleCounter(counter)
@@ -61,7 +61,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.Certification = source.Certification
         target.Trainings = source.Trainings
-        target.AssignedDocument = source.AssignedDocument
+        target.AssignedDocument = Copy(source.AssignedDocument)
         target.TrainingsDetails = source.TrainingsDetails
 
         Return target

@@ -199,9 +199,9 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
         target.MeasurementRanges = source.MeasurementRanges
-        ' Unlike the single-argument overload, AssignedDocument is assigned directly here, so
-        ' target holds the same value source holds.
-        target.AssignedDocument = source.AssignedDocument
+        ' As in the single-argument overload, AssignedDocument goes through Copy, so target gets
+        ' its own copy rather than the value source holds.
+        target.AssignedDocument = Copy(source.AssignedDocument)
         target.Competences = source.Competences
         Return target
     End Function

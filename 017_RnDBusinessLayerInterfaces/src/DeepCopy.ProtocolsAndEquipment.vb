@@ -599,9 +599,7 @@ Partial Public Class DeepCopy
         deep.LocalizableProperties = source.LocalizableProperties
         deep.MeasurementRanges = source.MeasurementRanges
         ' AssignedDocument is passed through another Copy overload, chosen at compile time by the
-        ' property's declared type. The overload that writes onto a target instead assigns
-        ' source's value straight across, so the two kinds of copy handle this property
-        ' differently.
+        ' property's declared type, here and in the overload that writes onto a target.
         deep.AssignedDocument = Copy(source.AssignedDocument)
         deep.LastComment = source.LastComment
 
@@ -664,9 +662,8 @@ Partial Public Class DeepCopy
         target.Translations = source.Translations
         target.LocalizableProperties = source.LocalizableProperties
         target.MeasurementRanges = source.MeasurementRanges
-        ' Here the value is assigned directly from source, with no Copy call, unlike the
-        ' single-argument overload.
-        target.AssignedDocument = source.AssignedDocument
+        ' As in the single-argument overload, the value goes through Copy.
+        target.AssignedDocument = Copy(source.AssignedDocument)
         target.LastComment = source.LastComment
 
         Return target
