@@ -99,9 +99,9 @@ Partial Public Class DeepCopy
         target.EffectiveTill = source.EffectiveTill
         target.Context = source.Context
         target.ImageLink = source.ImageLink
-        ' Here Image is assigned directly, so target ends up holding the same Image instance as
-        ' source. The one-argument overload goes through Copy instead.
-        target.Image = source.Image
+        ' As in the one-argument overload, Image goes through Copy, so target gets its own Image
+        ' rather than the instance source holds.
+        target.Image = Copy(source.Image)
         target.AllowAnyInfoProfile = source.AllowAnyInfoProfile
         target.ModifyReason = source.ModifyReason
         target.UNIQUE_ID = source.UNIQUE_ID
@@ -203,9 +203,8 @@ Partial Public Class DeepCopy
         target.EffectiveTill = source.EffectiveTill
         target.Context = source.Context
         target.ImageLink = source.ImageLink
-        ' Image is shared with source here, as in the into-target FrameFullDTO overload, and not
-        ' passed through Copy.
-        target.Image = source.Image
+        ' Image goes through Copy here, as in the into-target FrameFullDTO overload.
+        target.Image = Copy(source.Image)
         target.AllowAnyInfoProfile = source.AllowAnyInfoProfile
         target.ModifyReason = source.ModifyReason
         target.UNIQUE_ID = source.UNIQUE_ID

@@ -542,8 +542,8 @@ Partial Public Class DeepCopy
         target.Status = source.Status
         target.StatusDescription = source.StatusDescription
         target.AllowModify = source.AllowModify
-        ' Image is assigned directly here, while the source-only overload passes it through Copy.
-        target.Image = source.Image
+        ' As in the source-only overload, Image is passed through Copy.
+        target.Image = Copy(source.Image)
         target.Attributes = source.Attributes
 
 
