@@ -2,6 +2,8 @@ Imports RnD.BusinessLayer.Interfaces
 Imports RnD.BusinessLayer.Interfaces.FWB.Model
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.Model.Interfaces
+Imports RnD.BusinessLayer.Interfaces.Validation.Attributes
+Imports System.ComponentModel.DataAnnotations
 Imports RnD.Common.Enums
 Imports Xunit
 
@@ -65,6 +67,31 @@ Public Class Part017Tests
 
         lChild.RestoreDataAfterCopy(lData)
         Assert.Same(lParent, lChild.Parent)
+    End Sub
+
+    Private Shared Function Passes(aAttribute As ValidationAttribute, aValue As Object) As Boolean
+        Return aAttribute.GetValidationResult(aValue, New ValidationContext(New Object())) Is ValidationResult.Success
+    End Function
+
+    <Fact>
+    Public Sub MaxRangeDecimalCountsTheDigitsOfLargeAndNegativeWholeParts()
+        Assert.True(Passes(New MaxRangeDecimalAttribute(12, 0), 123456789012D))
+        Assert.True(Passes(New MaxRangeDecimalAttribute(38, 0), 12345678901234567890123D))
+        Assert.True(Passes(New MaxRangeDecimalAttribute(3, 1), -999.5D))
+        Assert.False(Passes(New MaxRangeDecimalAttribute(3, 1), -1000.5D))
+    End Sub
+
+    <Fact>
+    Public Sub MaxRangeIntParserRejectsAValueBeyondTheIntegerRange()
+        Assert.False(Passes(New MaxRangeIntParserAttribute(4), 12345678901D))
+        Assert.True(Passes(New MaxRangeIntParserAttribute(4), 9999.4D))
+    End Sub
+
+    <Fact>
+    Public Sub HistoryDetailsWithATextOldValuePassValidation()
+        Dim lHistory As New HistoryDetailsDTO With {.ID = 1, .PropertyName = "Status", .OldValue = "Draft", .NewValue = "Approved"}
+
+        Assert.True(Validator.TryValidateObject(lHistory, New ValidationContext(lHistory), New List(Of ValidationResult), True))
     End Sub
 
 End Class
