@@ -85,7 +85,7 @@ Namespace PivotTable
                     ' because the edited values are only copied in afterwards.
                     Dim lAuthorization = Session.Authorizer.GetParameterAuthorization(lParameter, False)
                     If lAuthorization.IsAuthorized = False Then
-                        lExceptions.Add(New RnD.Common.Exceptions.BusinessException(String.Format(lAuthorization.AuthorizationResultMessage)))
+                        lExceptions.Add(New RnD.Common.Exceptions.BusinessException(lAuthorization.AuthorizationResultMessage))
                     Else
                         ' Both the numeric and the text form of the cell are written, so each edit
                         ' replaces both stored values.
