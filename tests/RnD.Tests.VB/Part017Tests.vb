@@ -94,4 +94,24 @@ Public Class Part017Tests
         Assert.True(Validator.TryValidateObject(lHistory, New ValidationContext(lHistory), New List(Of ValidationResult), True))
     End Sub
 
+    <Fact>
+    Public Sub ToStringGivesTheDescriptionAsText()
+        Assert.Equal("pH {1}", (New AttributeDTO With {.ShortDescription = "pH {1}"}).ToString())
+        Assert.Equal("S-{0}", (New SampleHeaderDTO With {.CodeMask = "S-{0}"}).ToString())
+        Assert.Equal("Flow {", (New WorkflowHeaderDTO With {.Description = "Flow {"}).ToString())
+        Assert.Equal("", New WorksheetTypeHeaderDTO().ToString())
+    End Sub
+
+    <Fact>
+    Public Sub EvaluateNestedTypesKeepsOneListOfEachLazySequence()
+        Dim lSample As New SampleFullDTO With {.LocationTypes = Enumerable.Range(1, 2).Select(Function(i) New LocationTypeDTO)}
+        Dim lSampleType As New SampleTypeFullDTO With {.SubSamples = Enumerable.Range(1, 2).Select(Function(i) New SampleTypeSampleTypeFullDTO)}
+
+        lSample.EvaluateNestedTypes()
+        lSampleType.EvaluateNestedTypes()
+
+        Assert.Same(lSample.LocationTypes.First(), lSample.LocationTypes.First())
+        Assert.Same(lSampleType.SubSamples.First(), lSampleType.SubSamples.First())
+    End Sub
+
 End Class
