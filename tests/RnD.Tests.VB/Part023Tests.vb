@@ -52,4 +52,47 @@ Public Class Part023Tests
         Assert.False(lHelper.IsTemplateContainsPropertyAccessOperator("[""a.b""]"))
         Assert.True(lHelper.IsTemplateContainsPropertyAccessOperator("Request.ID"))
     End Sub
+
+    <Fact>
+    Public Sub AStrayClosingBraceBeforeAnExpressionEndsTheScan()
+        Assert.Empty(New Substitutions().GetSubstitutions("a} b {Request.ID} c"))
+    End Sub
+
+    ''' <summary>Overloads of one name, a digit in the type name, and a function that fails.</summary>
+    Public Class Calc2
+        Implements RnD.Common.SubstitutionSyntax.ISubstitutable
+        Public Calls As Integer
+        Public Function Minus(a As Integer, b As Integer) As Integer
+            Return a - b
+        End Function
+        Public Function Minus(a As Decimal, b As Decimal) As Decimal
+            Return a - b
+        End Function
+        Public Function Fail() As Integer
+            Calls += 1
+            Throw New InvalidOperationException()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub VbFunctionsTakeTheirArgumentsInTemplateOrderAndRunOnceWhenTheyFail()
+        Dim lCalc As New Calc2()
+        Dim lContext As New SubstitutionEvaluationContext(Nothing)
+        lContext.Add(lCalc)
+        Assert.Equal("3", New Substitutions().Substitute("{VB:Calc2.Minus(5, 2)}", lContext))
+        Assert.Equal("", New Substitutions().Substitute("{VB:Calc2.Fail()}", lContext))
+        Assert.Equal(1, lCalc.Calls)
+    End Sub
+
+    <Fact>
+    Public Sub SqlPlaceholderTextValuesGoIntoTheQueryAsParameters()
+        Dim lGet = GetType(Substitutions).Assembly.GetType("RnD.SubstitutionSyntax.SubstitutionEvaluators.SQLSubstitutionEvaluator").GetMethod("GetParameterizedSql", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim lTemplate = "select NAME from T where ID = {Request.ID} and D like '%{Request.Description}%' and K = 'a'"
+        Dim lNested = New Substitutions().GetSubstitutions(lTemplate)
+        lNested(0).Value = 7D
+        lNested(1).Value = "O'Brien"
+        Dim lParameters As New List(Of Object)
+        Assert.Equal("select NAME from T where ID = 7 and D like @p0 and K = 'a'", lGet.Invoke(Nothing, New Object() {lTemplate, lNested, lParameters}))
+        Assert.Equal(New Object() {"%O'Brien%"}, lParameters.ToArray())
+    End Sub
 End Class
