@@ -394,7 +394,7 @@ Public Class RequestInfoField
         Dim lPropertiesToUpdate As KellermanSoftware.CompareNetObjects.ComparisonResult =
                 Utilities.CompareObjectsUtils.GetObjectComparer(GetType(InfoFieldDTO)) _
                     .Compare(aNewInfoFieldDTO, aOldInfoFieldDTO)
-        If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid Then
+        If aNewInfoFieldDTO.DisplayType = DisplayType.ParameterProfileGrid AndAlso aOldInfoFieldDTO IsNot Nothing Then
             RequestPPSG.Update(aNewInfoFieldDTO.ParameterSpecSetGrid, aOldInfoFieldDTO.ParameterSpecSetGrid,
                                aNewInfoFieldDTO)
         ElseIf aNewInfoFieldDTO.DisplayType = DisplayType.SpreadSheet Then
