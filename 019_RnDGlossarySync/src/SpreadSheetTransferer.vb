@@ -62,7 +62,7 @@ Public Class SpreadSheetTransferer
         Next
 
         ' Names are matched on the spreadsheet id alone, so they are copied once per spreadsheet.
-        TransferSpreadSheetCoNameAssociatedData(New RndvSpreadSheetCoRow() With {.SS_ID = aSpreadsheetIdFromSource}, lSpreadsheetIdForTarget)
+        TransferSpreadSheetCoNameAssociatedData(aSpreadsheetIdFromSource, lSpreadsheetIdForTarget)
 
         Return lSpreadsheetIdForTarget
     End Function
@@ -113,9 +113,9 @@ Public Class SpreadSheetTransferer
         Next
     End Sub
 
-    Private Sub TransferSpreadSheetCoNameAssociatedData(aSpreadSheetCoRow As RndvSpreadSheetCoRow, aSsId As Decimal)
+    Private Sub TransferSpreadSheetCoNameAssociatedData(aSsIdFromSource As Decimal, aSsId As Decimal)
         Dim lSpreadSheetCoNamesFromSource =
-                 SourceUnitOfWork.SpreadSheetCoNameRepository.Read().Where(Function(x) x.SS_ID = aSpreadSheetCoRow.SS_ID).ToList()
+                 SourceUnitOfWork.SpreadSheetCoNameRepository.Read().Where(Function(x) x.SS_ID = aSsIdFromSource).ToList()
         For Each lSpreadSheetCoName In lSpreadSheetCoNamesFromSource
             Dim lNewSpreadSheetCoName = GetShallowCopyRndvSpreadSheetCoName(lSpreadSheetCoName)
             lNewSpreadSheetCoName.SS_ID = aSsId
