@@ -42,7 +42,7 @@ Namespace Model.Belmebex
 		Public Shared Function ToNutritionalColumn(aColumnString As String) As NutritionalDataValueColumn?
 			Dim lColumn As NutritionalDataValueColumn
 			If Not String.IsNullOrEmpty(aColumnString) AndAlso [Enum].TryParse(aColumnString, lColumn) Then
-				Return CType(lColumn, NutritionalDataValueColumn?)
+				Return lColumn
 			End If
 
 			Return Nothing
