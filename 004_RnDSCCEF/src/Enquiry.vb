@@ -217,7 +217,7 @@ Public Class Enquiry
 
     Private Sub SetEnquiryDefaultValues(ByVal aEnquiry As RndvEn)
 
-        Dim lObjects = CType(Me.Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.Enquiry, Me.Session.Context)
+        Dim lObjects = Me.Session.Cache.GetRndvObjects(ObjectType.Enquiry, Me.Session.Context)
 
         ' An LC already on the record is kept. Otherwise the cached default for enquiries is used.
         ' LC must be settled before this point because LC_VERSION is looked up for it.
@@ -226,7 +226,7 @@ Public Class Enquiry
         End If
         aEnquiry.LOG_HS = lObjects.LOG_HS
 
-        Dim lCurLCVersion = CType(Me.Session, IBusinessLayerSession).Cache.GetCurrentLifeCycleVersion(aEnquiry.LC, Me.Session.Context)
+        Dim lCurLCVersion = Me.Session.Cache.GetCurrentLifeCycleVersion(aEnquiry.LC, Me.Session.Context)
         aEnquiry.LC_VERSION = lCurLCVersion
         aEnquiry.ACTIVE = NullableBool.Undefined
         aEnquiry.SS = 1000000
@@ -320,7 +320,7 @@ Public Class Enquiry
 
         ' If no enquiry has this ID, the update is skipped without an error.
         If lOldEnquiry IsNot Nothing Then
-            Dim lOldEnquiryDto = Me.Assembler.Map(CType(aNewEnquiry, EnquiryHeaderDTO))
+            Dim lOldEnquiryDto = Me.Assembler.Map(aNewEnquiry)
             ' SetValues copies every DTO property whose name matches an entity property onto the
             ' tracked entity.
             Me.Session.Context.Entry(lOldEnquiry).CurrentValues.SetValues(aNewEnquiry)

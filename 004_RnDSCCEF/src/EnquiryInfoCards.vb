@@ -112,7 +112,7 @@ Public Class EnquiryInfoCards
         lEnquiryInfoCard.LOG_HS = aStubToAdd.LogHistory
         lEnquiryInfoCard.SS = 1000000D
         lEnquiryInfoCard.ALLOW_MODIFY = CType(3, Common.Enums.AllowModify)
-        lEnquiryInfoCard.ACTIVE = CType(0, Common.Enums.NullableBool)
+        lEnquiryInfoCard.ACTIVE = 0
 
         lEnquiryInfoCard.LC = aStubToAdd.Lifecycle
         lEnquiryInfoCard.LC_VERSION = aStubToAdd.LifeCycleVersion
