@@ -119,7 +119,7 @@ Public Class SpecialFunctions
 
             ' When |x| > n, upward recurrence from J0 and J1 is used. Otherwise downward
             ' recurrence starts at order m and is normalised at the end.
-            If (ax > CDbl(n)) Then
+            If (ax > n) Then
                 Dim tox As Double = 2.0 / ax
                 Dim bjm As Double = J0(ax)
                 bjn = J1(ax)
@@ -134,7 +134,7 @@ Public Class SpecialFunctions
                 Dim tox As Double = (2.0 / ax)
                 ' The division is integer, so m is n + round(sqrt(40 * n)) rounded down to even.
                 ' Example: n = 2 gives 2 + 9 = 11, so m = 10.
-                Dim m As Integer = CInt(2 * ((n + CInt(Math.Sqrt(ACCUR * n))) \ 2))
+                Dim m As Integer = 2 * ((n + CInt(Math.Sqrt(ACCUR * n))) \ 2)
                 Dim jsum As Boolean = False
                 Dim bjp As Double = 0.0
                 Dim bj As Double = 1.0
