@@ -44,7 +44,7 @@ Public Class RndvEqTp
                 ' The delegate receives the SHORT_DESC metadata and writes the language row,
                 ' and SHORT_DESC_MAIN is left untouched. Single throws unless the cache for
                 ' "RndvEqTp" has exactly one entry named SHORT_DESC.
-                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvEqTp").Single(Function(x) x.Name = "SHORT_DESC"), value, CType(Me, IHasLanguageEntity))
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvEqTp").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
             Else
                 SHORT_DESC_MAIN = value
             End If
@@ -67,7 +67,7 @@ Public Class RndvEqTp
             End If
 
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvEqTp").Single(Function(x) x.Name = "DESCRIPTION"), value, CType(Me, IHasLanguageEntity))
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvEqTp").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If
@@ -234,7 +234,7 @@ Public Class RndvIeAu
                 value = Nothing
             End If
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvIeAu").Single(Function(x) x.Name = "VALUE"), value, CType(Me, IHasLanguageEntity))
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvIeAu").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If
@@ -413,7 +413,7 @@ Public Class RndvIeList
             End If
 
             If AddLanguageInstanceDelegate IsNot Nothing Then
-                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvIeList").Single(Function(x) x.Name = "VALUE"), value, CType(Me, IHasLanguageEntity))
+                AddLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvIeList").Single(Function(x) x.Name = "VALUE"), value, Me)
             Else
                 VALUE_MAIN = value
             End If

@@ -81,7 +81,7 @@ Partial Public Class RndvPl
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
         ' Single throws if the cached metadata for RndvPl holds no property named PT_SHORT_DESC,
         ' or more than one.
-        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvPl)).Single(Function(x) x.Name = NameOf(PT_SHORT_DESC)), value, DirectCast(Me, IHasLanguageEntity))
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvPl)).Single(Function(x) x.Name = NameOf(PT_SHORT_DESC)), value, Me)
       Else
         PT_SHORT_DESC_MAIN = value
       End If
@@ -106,7 +106,7 @@ Partial Public Class RndvPl
       If UpdateLanguageInstanceDelegate IsNot Nothing Then
         ' Single throws unless exactly one localizable property named DESCRIPTION is cached for
         ' RndvPl.
-        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvPl)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, DirectCast(Me, IHasLanguageEntity))
+        UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties(NameOf(RndvPl)).Single(Function(x) x.Name = NameOf(DESCRIPTION)), value, Me)
       Else
         DESCRIPTION_MAIN = value
       End If

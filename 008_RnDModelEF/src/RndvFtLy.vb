@@ -55,7 +55,7 @@ Public Class RndvFtLy
     Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' Assignments after WHAT holds the What.Unknown description have no effect.
-            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> Common.Enums.What.Unknown.GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT

@@ -86,7 +86,7 @@ Partial Public Class RndvPp
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata cache holds exactly one "SHORT_DESC" entry for
                 ' "RndvPp", so renaming the property requires the same change in that metadata.
-                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvPp").Single(Function(x) x.Name = "SHORT_DESC"), value, CType(Me, IHasLanguageEntity))
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvPp").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
                 'Otherwise update _Main, even for non-Main language context
             Else
                 ' Without a language delegate only the main text is written, whatever language is
@@ -116,7 +116,7 @@ Partial Public Class RndvPp
             If UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata cache holds exactly one "DESCRIPTION" entry
                 ' for "RndvPp".
-                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvPp").Single(Function(x) x.Name = "DESCRIPTION"), value, CType(Me, IHasLanguageEntity))
+                UpdateLanguageInstanceDelegate.Invoke(Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvPp").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 DESCRIPTION_MAIN = value
             End If

@@ -123,7 +123,7 @@ Implements RnD.Common.Interfaces.IEventRules, IHasLanguageEntity, IHasParentLang
     Friend Sub AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         ' Nothing is ignored. Any other argument is narrowed to RndvRScMeLang by the Add call, and
         ' one of a different type throws InvalidCastException.
-        If aLangEntity IsNot Nothing Then CType(Me.RndvRScMeLang, ICollection(Of RndvRScMeLang)).Add(aLangEntity)
+        If aLangEntity IsNot Nothing Then Me.RndvRScMeLang.Add(aLangEntity)
     End Sub
 
 #End Region

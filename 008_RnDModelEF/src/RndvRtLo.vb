@@ -49,7 +49,7 @@ Public Class RndvRtLo
     Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' The What.Unknown description is sticky: once stored, WHAT keeps it.
-            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> Common.Enums.What.Unknown.GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT

@@ -33,7 +33,7 @@ Public Class RndvScMeCellList
             If DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
                 ' Single throws unless the metadata cache lists exactly one localizable property
                 ' named VALUE_S for this entity.
-                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMeCellList").Single(Function(x) x.Name = "VALUE_S"), value, DirectCast(Me, IHasLanguageEntity))
+                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvScMeCellList").Single(Function(x) x.Name = "VALUE_S"), value, Me)
             Else
                 VALUE_S_MAIN = value
             End If

@@ -50,7 +50,7 @@ Public Class RndvScPaDc : Inherits BaseEntity : Implements IEventRules, IEntity,
     Public ReadOnly Property AuditableEntity As Common.History.IAuditable Implements Common.Interfaces.IHasAuditableEntity.AuditableEntity
         Get
             ' The entity is its own audit subject.
-            Return CType(Me, Common.History.IAuditable)
+            Return Me
         End Get
     End Property
 

@@ -74,7 +74,7 @@ Public Class RndvSch
 			If DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
 				' Single throws unless the cache holds exactly one SHORT_DESC entry under
 				' "RndvSch". Renaming the class or the property breaks this lookup at runtime.
-				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSch").Single(Function(x) x.Name = "SHORT_DESC"), value, DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity))
+				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSch").Single(Function(x) x.Name = "SHORT_DESC"), value, Me)
 			Else
 				SHORT_DESC_MAIN = value
 			End If
@@ -99,7 +99,7 @@ Public Class RndvSch
 			If DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
 				' Single throws unless the cache holds exactly one DESCRIPTION entry under
 				' "RndvSch".
-				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSch").Single(Function(x) x.Name = "DESCRIPTION"), value, DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity))
+				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSch").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
 			Else
 				DESCRIPTION_MAIN = value
 			End If

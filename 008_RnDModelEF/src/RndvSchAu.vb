@@ -68,7 +68,7 @@ Public Class RndvSchAu
 			If String.IsNullOrWhiteSpace(value) Then value = Nothing
 			If DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing Then
 				' Single throws unless the cache holds exactly one VALUE entry under "RndvSchAu".
-				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchAu").Single(Function(x) x.Name = "VALUE"), value, DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity))
+				DirectCast(Me, RnD.Common.Interfaces.IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(RnD.Common.MetaData.LanguageMetadataCache.LocalizableProperties("RndvSchAu").Single(Function(x) x.Name = "VALUE"), value, Me)
 			Else
 				VALUE_MAIN = value
 			End If

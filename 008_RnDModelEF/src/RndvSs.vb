@@ -99,7 +99,7 @@ Public Class RndvSs
             ' delegate and NAME_MAIN is left unchanged. Single throws unless LanguageMetadataCache
             ' lists exactly one "NAME" property for "RndvSs".
             If (CType(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing) Then
-                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSs").Single(Function(x) x.Name = "NAME"), value, CType(Me, IHasLanguageEntity))
+                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSs").Single(Function(x) x.Name = "NAME"), value, Me)
             Else
                 Me.NAME_MAIN = value
             End If
@@ -124,7 +124,7 @@ Public Class RndvSs
             ' Same routing as NAME. Single throws unless the cache lists exactly one "DESCRIPTION"
             ' entry for "RndvSs".
             If (CType(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate IsNot Nothing) Then
-                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSs").Single(Function(x) x.Name = "DESCRIPTION"), value, CType(Me, IHasLanguageEntity))
+                DirectCast(Me, IHasLanguageEntity).UpdateLanguageInstanceDelegate.Invoke(LanguageMetadataCache.LocalizableProperties("RndvSs").Single(Function(x) x.Name = "DESCRIPTION"), value, Me)
             Else
                 Me.DESCRIPTION_MAIN = value
             End If

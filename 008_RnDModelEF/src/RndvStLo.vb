@@ -48,7 +48,7 @@ Public Class RndvStLo
     Public Property WHAT As String Implements IAuditable.WHAT
         Set(value As String)
             ' After WHAT takes the What.Unknown description, later values are dropped.
-            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> Common.Enums.What.Unknown.GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT

@@ -78,6 +78,6 @@ Imports RnD.Model.EF.Enums
         End Get
     End Property
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction()
+        Return Me.GetStringFunction()
     End Function
 End Class

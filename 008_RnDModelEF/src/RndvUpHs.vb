@@ -32,6 +32,6 @@ Public Class RndvUpHs
     Public Property LANG_ID As Decimal? Implements IStandardAuditEntity.LANG_ID
 
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction
+        Return Me.GetStringFunction
     End Function
 End Class

@@ -24,6 +24,6 @@ Public Class RndvUpHsDetails
     Public Property NEW_VALUE() As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction
+        Return Me.GetStringFunction
     End Function
 End Class

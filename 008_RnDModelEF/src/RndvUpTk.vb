@@ -42,6 +42,6 @@ Public Class RndvUpTk
     Public Overridable Property RndvUp() As RndvUp
 
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction()
+        Return Me.GetStringFunction()
     End Function
 End Class

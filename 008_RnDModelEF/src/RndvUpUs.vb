@@ -51,6 +51,6 @@ Imports RnD.Model.EF.Attributes
         End Get
     End Property
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction()
+        Return Me.GetStringFunction()
     End Function
 End Class

@@ -26,7 +26,7 @@ Public Class RndvUsAuHsDetails
     Public Property NEW_VALUE() As String Implements IExtendedAuditEntity.NEW_VALUE
 
     Public Overrides Function ToString() As String
-        Return DirectCast(Me, IEntity).GetStringFunction
+        Return Me.GetStringFunction
     End Function
 
 End Class

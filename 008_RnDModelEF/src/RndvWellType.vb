@@ -60,7 +60,7 @@ Public Class RndvWellType
         Set(ByVal value As String)
             ' Once WHAT holds the TR_VERB_SCOPE description, later assignments are silently
             ' ignored.
-            If Not mWHAT = CType(Common.Enums.What.TR_VERB_SCOPE, Common.Enums.What).GetDescription Then mWHAT = value
+            If Not mWHAT = Common.Enums.What.TR_VERB_SCOPE.GetDescription Then mWHAT = value
         End Set
     End Property
 

@@ -56,7 +56,7 @@ Public Class RndvWfAc
         End Get
         Set(ByVal value As String)
             ' Once WHAT holds the TR_VERB_SCOPE description, later assignments are ignored.
-            If Not mWHAT = CType(Common.Enums.What.TR_VERB_SCOPE, Common.Enums.What).GetDescription Then mWHAT = value
+            If Not mWHAT = Common.Enums.What.TR_VERB_SCOPE.GetDescription Then mWHAT = value
         End Set
     End Property
 

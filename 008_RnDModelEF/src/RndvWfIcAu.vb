@@ -26,7 +26,7 @@ Partial Public Class RndvWfIcAu
     _EnableHistory = True
     ' Start with an empty collection so AttachLanguageEntity and LanguageView work before
     ' anything is loaded.
-    Me.RndvWfIcAuLang = CType(New HashSet(Of RndvWfIcAuLang), ICollection(Of RndvWfIcAuLang))
+    Me.RndvWfIcAuLang = New HashSet(Of RndvWfIcAuLang)
   End Sub
 
 #Region "IHasParentLanguageEntity"

@@ -69,7 +69,7 @@ Public Class RndvWsScMe
         Set(value As String)
             ' Once WHAT holds the description of What.Unknown, every later assignment is silently
             ' ignored.
-            If mWHAT <> CType(Common.Enums.What.Unknown, Common.Enums.What).GetDescription Then mWHAT = value
+            If mWHAT <> Common.Enums.What.Unknown.GetDescription Then mWHAT = value
         End Set
         Get
             Return mWHAT

@@ -36,7 +36,7 @@ Namespace ExtensionMethods
                 aContext.Configuration.AutoDetectChangesEnabled = False
                 ' Key values must be given in the entity's key order. If no entity matches, the
                 ' result is Nothing.
-                Return CType(aDbSet.Find(aKeyValues), TEntity)
+                Return aDbSet.Find(aKeyValues)
             Finally
                 aContext.Configuration.AutoDetectChangesEnabled = lAutoDetectChangesVal
             End Try
@@ -59,7 +59,7 @@ Namespace ExtensionMethods
             ' For example, a key of OrderId = 5 and LineNo = 2 yields two entries, in the order of
             ' lEntityMetadata.Keys.
             Dim lKeys = From lKey As PropertyMetaData In lEntityMetadata.Keys
-                        Select lKey, lValue = CObj(lKey.GetValue(aEntity))
+                        Select lKey, lValue = lKey.GetValue(aEntity)
 
             Return (From lKey In lKeys
                     Select New PrimaryKey With {
@@ -84,7 +84,7 @@ Namespace ExtensionMethods
             ' These are the same values as GetPrimaryKey without the names, e.g. {5, 2}, in the
             ' order of lEntityMetadata.Keys.
             Dim lKeys = From lKey As PropertyMetaData In lEntityMetadata.Keys
-                        Select lKey, lValue = CObj(lKey.GetValue(aEntity))
+                        Select lKey, lValue = lKey.GetValue(aEntity)
 
             Return (From lKey In lKeys
                     Select lKey.lValue).ToArray()
@@ -107,7 +107,7 @@ Namespace ExtensionMethods
                 ' Lazy loading is on only for the duration of Find. It is set back before the
                 ' entity reaches the caller.
                 aContext.Configuration.LazyLoadingEnabled = True
-                Return CType(aDbSet.Find(aKeyValues), TEntity)
+                Return aDbSet.Find(aKeyValues)
             Finally
                 aContext.Configuration.AutoDetectChangesEnabled = lAutoDetectChangesVal
                 aContext.Configuration.LazyLoadingEnabled = lLazyLoadingVal
