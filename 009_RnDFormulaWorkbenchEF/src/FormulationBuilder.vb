@@ -489,7 +489,7 @@ Public Class FormulationBuilder
 			lFwLoaded = (From lMaterial In lFormulationSession.Context.RndvFmMat
 						 Where lMaterial.RQ = lRq Select lMaterial).ToList()
 
-			lSessions.Add(New RnD.BusinessLayer.EF.OrderedSession(lFormulationCounter, lFormulationSession, CType(lFormulationSession, BusinessLayer.EF.Interfaces.ISession(Of Model.EF.RnDConnection)).CustomizationObjectFactory))
+			lSessions.Add(New RnD.BusinessLayer.EF.OrderedSession(lFormulationCounter, lFormulationSession, lFormulationSession.CustomizationObjectFactory))
 
 			Dim lTmp = lFormulationCounter
 			' lTmp copies the loop counter so that each task captures its own column index

@@ -22,7 +22,7 @@ Public Class FormulationBuilderQuantityCalculations
        ''' </summary>
        Public Overrides Property CalculationInProcess As Boolean
            Get
-               Return CType(mSession, IBusinessLayerSession).Cache.FBCalculationInProcess
+               Return mSession.Cache.FBCalculationInProcess
            End Get
            Set(value As Boolean)
 			CType(mSession, IBusinessLayerSession).Cache.FBCalculationInProcess = value
@@ -31,7 +31,7 @@ Public Class FormulationBuilderQuantityCalculations
 
        Public Overrides Property CalculationsEnabled As Boolean
            Get
-               Return CType(mSession, IBusinessLayerSession).Cache.FBCalculationsEnabled
+               Return mSession.Cache.FBCalculationsEnabled
            End Get
            Set(value As Boolean)
 			CType(mSession, IBusinessLayerSession).Cache.FBCalculationsEnabled = value

@@ -80,7 +80,7 @@ Public Class FormulationMaterialComponents : Inherits FWBBusinessObject
                 Session.Context.RndvSpIi.Include(Function(aSpIi) aSpIi.RndvIe).Include(Function(aSpIi) aSpIi.RndvSpIiComp)
             Where lField.SP = aSpecId AndAlso
                         lField.SP_VERSION = aSpecVersion AndAlso
-                        lField.DSP_TP = CType(DisplayType.ComponentList, Integer)
+                        lField.DSP_TP = DisplayType.ComponentList
             Select lField).FirstOrDefault
 
         Dim lComponentList = New List(Of FormulationComponentDTO)

@@ -627,7 +627,7 @@ Partial Public Class FormulationPrices
             For Each lFormPrice In aRq.FormulaWorkbench.FormulationMaterial.Prices
                 Dim lIdent As New FormulationPriceIdentifier
 
-                lIdent = CType(CustomMapper.Map(lFormPrice, lIdent), FormulationPriceIdentifier)
+                lIdent = CustomMapper.Map(lFormPrice, lIdent)
 
                 QuantityCalculator.CalculatePriceQuantities(lIdent,
                                                    aRq.FormulaWorkbench.FormulationMaterial,

@@ -123,7 +123,7 @@ Public Class FormulationTypeFavorites
   Private Sub AddFormulationFavoriteItem(ByVal aNewFormulationFavorite As FormulationFavoriteDTO, ByVal aRequestTemplateId As Decimal, ByVal aRequestTemplateVersion As Decimal)
 
     Dim lNewFormulationTypeFavoriteItem As New RndvFtFavorite
-    lNewFormulationTypeFavoriteItem = CType(CustomMapper.Map(aNewFormulationFavorite, lNewFormulationTypeFavoriteItem), RndvFtFavorite)
+    lNewFormulationTypeFavoriteItem = CustomMapper.Map(aNewFormulationFavorite, lNewFormulationTypeFavoriteItem)
     ' RT and RT_VERSION are set after mapping, so the target template wins over anything the DTO
     ' carried. Copying depends on this.
     lNewFormulationTypeFavoriteItem.RT = aRequestTemplateId

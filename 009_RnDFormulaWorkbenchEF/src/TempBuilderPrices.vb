@@ -164,7 +164,7 @@ Public Class TempBuilderPrices
 
         ' For each price context, the detail row whose KEY_ID is the plant LO type gives, through
         ' SEQ, which CONTEXT_KEY column holds the plant.
-        Dim lPcsKeys = From lContextKey In mSession.Context.RndvContextDetails Where lContexts.Contains(lContextKey.CONTEXT) AndAlso lContextKey.KEY_TP = CDec(CInt(2)) AndAlso lContextKey.KEY_ID = PlantLoType Select lContextKey
+        Dim lPcsKeys = From lContextKey In mSession.Context.RndvContextDetails Where lContexts.Contains(lContextKey.CONTEXT) AndAlso lContextKey.KEY_TP = CDec(2) AndAlso lContextKey.KEY_ID = PlantLoType Select lContextKey
         Dim lContextKeys = (From lContextKey In lPcsKeys Select Context = lContextKey.CONTEXT, Sequence = lContextKey.SEQ).Distinct().ToDictionary(Function(aItem) aItem.Context, Function(aItem) aItem.Sequence)
         ' Context 0 maps to sequence 0, which selects no plant key.
         lContextKeys.Add(0, 0)

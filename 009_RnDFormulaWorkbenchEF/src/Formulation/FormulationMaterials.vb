@@ -76,7 +76,7 @@ Namespace Formulation
         End Sub
 
         Public Function GetAutoPersistChangesValue() As Boolean Implements IFormulationMaterials.GetAutoPersistChangesValue
-            Return DirectCast(Session, IBusinessLayerSession).Cache.FWBAutoPersistChanges
+            Return Session.Cache.FWBAutoPersistChanges
         End Function
 
         Private _mUnitPropertyHandler As UnitPropertyHandler = Nothing

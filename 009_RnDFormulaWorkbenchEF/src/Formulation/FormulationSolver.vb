@@ -205,11 +205,11 @@ Namespace Formulation
 			Dim ColumnToConstraintDictionary As Dictionary(Of String, Integer) = ConstraintData.ColumnToConstraintDictionary
 			Dim OtherFixedValues As Dictionary(Of String, Double) = QuantityData.FixedCalculatedValues
 
-			Response.ConstraintValues(ColumnToConstraintDictionary(mQuantity)) = CType(FormulationMaterial, FormulationMaterialHeaderDTO).RolledupQuantity
+			Response.ConstraintValues(ColumnToConstraintDictionary(mQuantity)) = FormulationMaterial.RolledupQuantity
 			For Each FormulationParameter As FormulationParameterDTO In FormulationMaterial.Parameters
-				Dim ParameterID = String.Format(mPaIDPattern, CType(FormulationParameter, FormulationParameterHeaderDTO).ParameterID)
+				Dim ParameterID = String.Format(mPaIDPattern, FormulationParameter.ParameterID)
 				If ColumnToConstraintDictionary.ContainsKey(ParameterID) Then
-					Response.ConstraintValues(ColumnToConstraintDictionary(ParameterID)) = CType(FormulationParameter, FormulationParameterHeaderDTO).RolledupQuantity.GetValueOrDefault
+					Response.ConstraintValues(ColumnToConstraintDictionary(ParameterID)) = FormulationParameter.RolledupQuantity.GetValueOrDefault
 				End If
 			Next
 
@@ -238,9 +238,9 @@ Namespace Formulation
 			For Each FormulationPrice As FormulationPriceDTO In FormulationMaterial.Prices
 				' The key must be built exactly as in GetProblemConstraintsData, or the price
 				' constraint never receives a value.
-				Dim FormulationPaID = String.Format(mPcIDPattern, CType(FormulationPrice, FormulationPriceValuesDTO).PriceType, CType(FormulationPrice, FormulationPriceValuesDTO).PlantLO)
+				Dim FormulationPaID = String.Format(mPcIDPattern, FormulationPrice.PriceType, FormulationPrice.PlantLO)
 				If ColumnToConstraintDictionary.ContainsKey(FormulationPaID) Then
-					Response.ConstraintValues(ColumnToConstraintDictionary(FormulationPaID)) = CType(FormulationPrice, FormulationPriceValuesDTO).RolledupPrice.GetValueOrDefault
+					Response.ConstraintValues(ColumnToConstraintDictionary(FormulationPaID)) = FormulationPrice.RolledupPrice.GetValueOrDefault
 				End If
 			Next
 
@@ -251,8 +251,8 @@ Namespace Formulation
 			Select Case ConstraintData.ObjectiveEntityType
 				Case "Parameter"
 					For Each FormulationParameter As FormulationParameterDTO In FormulationMaterial.Parameters
-						If CType(FormulationParameter, FormulationParameterHeaderDTO).ParameterID = ObjectiveIDPartOne Then
-							Response.ObjectiveValue = CType(FormulationParameter, FormulationParameterHeaderDTO).RolledupQuantity.GetValueOrDefault
+						If FormulationParameter.ParameterID = ObjectiveIDPartOne Then
+							Response.ObjectiveValue = FormulationParameter.RolledupQuantity.GetValueOrDefault
 						End If
 					Next
 				' Mirrors the constraint calculation: variable materials' results plus the fixed
@@ -271,8 +271,8 @@ Namespace Formulation
 					End If
 				Case "Price"
 					For Each FormulationPrice As FormulationPriceDTO In FormulationMaterial.Prices
-						If CType(FormulationPrice, FormulationPriceValuesDTO).PriceType = ObjectiveIDPartOne AndAlso CType(FormulationPrice, FormulationPriceValuesDTO).PlantLO = ObjectiveIDPartTwo Then
-							Response.ObjectiveValue = CType(FormulationPrice, FormulationPriceValuesDTO).RolledupPrice.GetValueOrDefault
+						If FormulationPrice.PriceType = ObjectiveIDPartOne AndAlso FormulationPrice.PlantLO = ObjectiveIDPartTwo Then
+							Response.ObjectiveValue = FormulationPrice.RolledupPrice.GetValueOrDefault
 						End If
 					Next
 				Case Else
