@@ -165,7 +165,7 @@ Public Class CompetenceTrainingTemplates
             lResult.SetObjectDifferenceOnly(lDTO)
             Map(lDTO, aItemFromDb)
             ' WHAT is set before SetAuditWhatDescription, which is given it as the audit text.
-            aItemFromDb.WHAT = CType(What.TrainingUpdated, What).GetDescription()
+            aItemFromDb.WHAT = What.TrainingUpdated.GetDescription()
             aItemFromDb.SetAuditWhatDescription(aItemFromDb.WHAT, Session, Nothing, GetDescription(aItemFromDb.RT, aItemFromDb.RT_VERSION, aItemFromDb.CM))
         End If
     End Sub
@@ -181,7 +181,7 @@ Public Class CompetenceTrainingTemplates
         ' Missing validity or replan is stored as 0.
         lNewRndvCmRt.VALID_IN_DAYS = If(aNewTrainingTemplateDetailsDTO.ValidityInDays, 0)
         lNewRndvCmRt.REPLAN = If(aNewTrainingTemplateDetailsDTO.ReplanBeforeExpiration, 0)
-        lNewRndvCmRt.WHAT = CType(What.TrainingAdded, What).GetDescription()
+        lNewRndvCmRt.WHAT = What.TrainingAdded.GetDescription()
         ' The audit description uses the header's version, while the row itself stores -1.
         lNewRndvCmRt.SetAuditWhatDescription(lNewRndvCmRt.WHAT, Session, Nothing, GetDescription(aNewTrainingTemplateDTO.ID.Value, aNewTrainingTemplateDTO.ObjectVersion.Value, aParentId.Value))
         Session.Context.RndvCmRt.AddFast(Session.Context, lNewRndvCmRt)
@@ -196,7 +196,7 @@ Public Class CompetenceTrainingTemplates
 
             If lRndvCmRt IsNot Nothing Then
                 lRndvCmRt.RndvCm = Session.Context.RndvCm.FindFast(Session.Context, aParentId)
-                lRndvCmRt.WHAT = CType(What.TrainingRemoved, What).GetDescription()
+                lRndvCmRt.WHAT = What.TrainingRemoved.GetDescription()
                 lRndvCmRt.SetAuditWhatDescription(lRndvCmRt.WHAT, Session, Nothing, GetDescription(lRndvCmRt.RT, lRndvCmRt.RT_VERSION, lRndvCmRt.CM))
                 Session.Context.RndvCmRt.RemoveFast(Session.Context, lRndvCmRt)
             End If

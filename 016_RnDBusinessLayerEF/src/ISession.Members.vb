@@ -244,7 +244,7 @@ Public Class OrderedSession
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The wrapped session is disposed first, so it must not be used after this wrapper is
         ' disposed.
-        DirectCast(mSession, IDisposable).Dispose()
+        mSession.Dispose()
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
@@ -266,13 +266,13 @@ Public Class OrderedSession
         Get
             ' Requires the wrapped session to also implement IBusinessLayerSession, otherwise
             ' DirectCast throws InvalidCastException. Authorizer below relies on the same cast.
-            Return DirectCast(mSession, IBusinessLayerSession).Cache
+            Return mSession.Cache
         End Get
     End Property
 
     Public ReadOnly Property Authorizer As RnD.BusinessLayer.EF.Authorization.Authorizer Implements ISession(Of RnD.Model.EF.RnDConnection).Authorizer
         Get
-            Return DirectCast(mSession, IBusinessLayerSession).Authorizer
+            Return mSession.Authorizer
         End Get
     End Property
 

@@ -35,7 +35,7 @@ Partial Public Class SpecificationApprover
                     .SP = lSP,
                     .SP_VERSION = lSP_VERSION,
                     .US = Approver2.UserID,
-                    .SS = CDec(aSsTo),
+                    .SS = aSsTo,
                     .MUST_APPROVE = Approver2.MustApprove})
             End If
         Next

@@ -187,8 +187,8 @@ Namespace Attribute
             ' Sequence, both as Decimal. A missing Sequence becomes 0.
             Dim lKeyValues As New List(Of Object)
             lKeyValues.AddRange(aParentInstance.GetPrimaryIds())
-            lKeyValues.Add(CDec(aAttributeDto.ID.Value))
-            lKeyValues.Add(CDec(aAttributeDto.Sequence.GetValueOrDefault()))
+            lKeyValues.Add(aAttributeDto.ID.Value)
+            lKeyValues.Add(aAttributeDto.Sequence.GetValueOrDefault())
 
             Dim result As TAttributeEntityType
 
@@ -283,7 +283,7 @@ Namespace Attribute
         Private Function AddOrUpdate(ByVal aNewAttributeDTO As BusinessLayer.Interfaces.Model.AttributeDTO, ByVal aOldAttributeDto As BusinessLayer.Interfaces.Model.AttributeDTO, ByVal aItemFromDb As TAttributeEntityType, ByVal aOperationalEntity As TEntity) As Boolean
             ' Without a database row the attribute is added; otherwise it is updated against the
             ' old DTO.
-            If CObj(aItemFromDb) Is Nothing Then
+            If aItemFromDb Is Nothing Then
                 Return AddAttribute(aNewAttributeDTO, aOperationalEntity)
             Else
                 Return UpdateAttribute(aNewAttributeDTO, aOldAttributeDto, aItemFromDb, aOperationalEntity)

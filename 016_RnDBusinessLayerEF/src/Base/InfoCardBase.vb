@@ -502,7 +502,7 @@ Namespace Base
 				End If
 
 				If lInfoCardStub.InfoProfileVersion < 0 Then
-					lInfoCardStub.InfoProfileVersion = CType(Session, IBusinessLayerSession).Cache.InfoProfileVersionCache.GetOrAdd(lInfoCardStub.ID,
+					lInfoCardStub.InfoProfileVersion = Session.Cache.InfoProfileVersionCache.GetOrAdd(lInfoCardStub.ID,
 						Function()
 							Dim lActiveProfileVersion As ObjectVersion = VersionValidator.TryGetActiveVersion(Of RndvIp)(lInfoCardStub.ID, lInfoCardStub.InfoProfileVersion.Value)
 							If lActiveProfileVersion Is Nothing Then
@@ -764,7 +764,7 @@ Namespace Base
 			' Only -1 is resolved to the active version through the session cache. Any other value
 			' is used as given.
 			If lInfoProfileVersion = -1 Then
-				lInfoProfileVersion = CType(Session, IBusinessLayerSession).Cache.InfoProfileVersionCache.GetOrAdd(aInfoCard.ID,
+				lInfoProfileVersion = Session.Cache.InfoProfileVersionCache.GetOrAdd(aInfoCard.ID,
 					Function() VersionValidator.GetActiveVersion(Of RndvIp)(aInfoCard.ID, aInfoCard.InfoProfileVersion.Value))
 			End If
 

@@ -80,7 +80,7 @@ Public MustInherit Class InfoFieldBase
 		Dim infoFields = New List(Of InfoFieldFullDTO)()
 
 		'Retrieve the info field object state list
-		Dim objState = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.InfoField, Session.Context)
+		Dim objState = Session.Cache.GetRndvObjects(ObjectType.InfoField, Session.Context)
 
 		'Retrieve info field definitions
 		Dim infoFieldDefs = (From lIpie In Session.Context.RndvIpIe Where lIpie.IP = aInfoCardStub.ID AndAlso (lIpie.VERSION = aInfoCardStub.InfoProfileVersion)).ToList()
@@ -131,7 +131,7 @@ Public MustInherit Class InfoFieldBase
 		' retrieve infofield for given version
 		If (ipie.IE_VERSION < 0) Then
 			' retrieve latest version for info field
-			Dim objectVersion As ObjectVersion = DirectCast(Session, IBusinessLayerSession).Cache.InfoFieldVersionCache.GetOrAdd(ipie.IE, Function(aType) VersionValidator.TryGetActiveVersion(Of RndvIe)(ipie.IE, ipie.IE_VERSION.Value))
+			Dim objectVersion As ObjectVersion = Session.Cache.InfoFieldVersionCache.GetOrAdd(ipie.IE, Function(aType) VersionValidator.TryGetActiveVersion(Of RndvIe)(ipie.IE, ipie.IE_VERSION.Value))
 
 			' Version 0 is treated the same as no active version.
 			If (objectVersion Is Nothing) OrElse (objectVersion.Version = 0) Then
@@ -177,7 +177,7 @@ Public MustInherit Class InfoFieldBase
 
 		' The cache is keyed by the card entry, not by the version, so the first version loaded
 		' for an entry is reused for the rest of the session cache's life.
-		Dim lInfoField As RndvIe = DirectCast(Session, IBusinessLayerSession).Cache.InfoFieldCache.GetOrAdd(aIpIe, Function(x) Session.Context.RndvIe.FindAsNoTracking(Session, aIpIe.IE, aVersion)).CreateCopy(Session)
+		Dim lInfoField As RndvIe = Session.Cache.InfoFieldCache.GetOrAdd(aIpIe, Function(x) Session.Context.RndvIe.FindAsNoTracking(Session, aIpIe.IE, aVersion)).CreateCopy(Session)
 		If lInfoField Is Nothing Then
 			Throw New BusinessException(String.Format(CustomConstants.Culture, "The InfoField with the Username: ""{0}"" and Version: ""{1}"" was not found", aIpIe.IE, aIpIe.VERSION), BusinessError.NotFound)
 		End If

@@ -123,7 +123,7 @@ Namespace Calculation
             If Resolved Then
                 'return the numeric value
                 If InternalDto.InfoFieldValueF.HasValue Then
-                    Return Convert.ToDecimal(CObj(InternalDto.InfoFieldValueF))
+                    Return Convert.ToDecimal(InternalDto.InfoFieldValueF)
                 Else
                     Return Nothing
                 End If

@@ -36,11 +36,11 @@ Public Class FormulaWorkbenchCustomFunctionResolver
                 CType(mRequest, RnD.Model.BaseTypes.ISynchronizable).DataLayerSyncronizationEnabled = False
 
                 If mRequestDTO.InfoCards IsNot Nothing AndAlso mRequestDTO.InfoCards.Any() Then
-                    For Each Card As RnD.Model.IInfoCard In CType(mRequest, RnD.Model.BaseTypes.IHasInfoCards).InfoCards
+                    For Each Card As RnD.Model.IInfoCard In mRequest.InfoCards
                         CType(Card, RnD.Model.BaseTypes.ISynchronizable).DataLayerSyncronizationEnabled = False
                         ' Single throws if no card, or more than one, matches both ID and node
                         ' number.
-                        Dim infoCard = CType(mRequest, RnD.Model.BaseTypes.IHasInfoCards).InfoCards.Single(Function(aCard) aCard.ID.Value = Card.ID.Value AndAlso aCard.NodeNumber.Value = Card.NodeNumber.Value)
+                        Dim infoCard = mRequest.InfoCards.Single(Function(aCard) aCard.ID.Value = Card.ID.Value AndAlso aCard.NodeNumber.Value = Card.NodeNumber.Value)
                         If infoCard.InfoFields IsNot Nothing AndAlso infoCard.InfoFields.Any() Then
                             For Each ifc In Card.InfoFields
                                 CType(ifc, RnD.Model.BaseTypes.ISynchronizable).DataLayerSyncronizationEnabled = False

@@ -23,7 +23,7 @@ Namespace Calculation
 
             ' The Id combines the material unique ID, the description of the attribute type and
             ' the attribute ID.
-            Id = String.Format("Material_{0}].{1}[{2}]", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID, mAttributeType.GetDescription(), CType(mAttributeDTO, FormulationAttributeHeaderDTO).AttributeId)
+            Id = String.Format("Material_{0}].{1}[{2}]", mMaterialDTO.MaterialUniqueID, mAttributeType.GetDescription(), mAttributeDTO.AttributeId)
         End Sub
 
         Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
@@ -56,8 +56,8 @@ Namespace Calculation
         Public Function GetValue() As IValueType Implements IVariableCell.GetValue
             ' A null or empty OriginalValue yields EmptyValue.Instance rather than a StringValue,
             ' so formulas see no value.
-            If Not String.IsNullOrEmpty(CType(mAttributeDTO, FormulationAttributeHeaderDTO).OriginalValue) Then
-                Return New StringValue(CType(mAttributeDTO, FormulationAttributeHeaderDTO).OriginalValue)
+            If Not String.IsNullOrEmpty(mAttributeDTO.OriginalValue) Then
+                Return New StringValue(mAttributeDTO.OriginalValue)
 
             End If
 

@@ -20,7 +20,7 @@ Namespace Calculation
         Public Sub New(aMaterial As FormulationMaterialDTO, aParameter As FormulationCalculatedParameterDTO)
             mMaterialDTO = aMaterial
             mParameterDTO = aParameter
-            Id = String.Format("Material_{0}.CalculatedParameters[{1}]", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID, CType(mParameterDTO, FormulationParameterHeaderDTO).ParameterID)
+            Id = String.Format("Material_{0}.CalculatedParameters[{1}]", mMaterialDTO.MaterialUniqueID, mParameterDTO.ParameterID)
         End Sub
 
         Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
@@ -33,13 +33,13 @@ Namespace Calculation
 
         Public ReadOnly Property ParameterId As Decimal
             Get
-                Return CType(mParameterDTO, FormulationParameterHeaderDTO).ParameterID
+                Return mParameterDTO.ParameterID
             End Get
         End Property
 
         Public ReadOnly Property MaterialUniqueId As Decimal
             Get
-                Return CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID
+                Return mMaterialDTO.MaterialUniqueID
             End Get
         End Property
 
@@ -83,23 +83,23 @@ Namespace Calculation
 
                 Case "ShortDescription"
 
-                    Return New PrimitiveCellEvaluator(New StringValue(CType(mParameterDTO, FormulationParameterHeaderDTO).ShortDescription))
+                    Return New PrimitiveCellEvaluator(New StringValue(mParameterDTO.ShortDescription))
 
                 Case "Unit"
 
-                    Return New PrimitiveCellEvaluator(New StringValue(CType(mParameterDTO, FormulationParameterHeaderDTO).Unit))
+                    Return New PrimitiveCellEvaluator(New StringValue(mParameterDTO.Unit))
 
                 Case "Format"
 
-                    Return New PrimitiveCellEvaluator(New StringValue(CType(mParameterDTO, FormulationParameterHeaderDTO).Format))
+                    Return New PrimitiveCellEvaluator(New StringValue(mParameterDTO.Format))
 
                 Case "Quantity"
 
-                    Return New PrimitiveCellEvaluator(New NumericValue(CType(mParameterDTO, FormulationParameterHeaderDTO).Quantity))
+                    Return New PrimitiveCellEvaluator(New NumericValue(mParameterDTO.Quantity))
 
                 Case "ContributedQuantity"
 
-                    Return New PrimitiveCellEvaluator(New NumericValue(CType(mParameterDTO, FormulationParameterHeaderDTO).ContributedQuantity))
+                    Return New PrimitiveCellEvaluator(New NumericValue(mParameterDTO.ContributedQuantity))
 
                 Case "StringValue"
 
@@ -186,11 +186,11 @@ Namespace Calculation
         Function GetNumericValue() As Decimal? Implements ICalculatedCell.GetNumericValue
 
             ' A null Quantity maps to Nothing, not zero.
-            Dim value As Double? = CType(mParameterDTO, FormulationParameterHeaderDTO).Quantity
+            Dim value As Double? = mParameterDTO.Quantity
 
             If value.HasValue Then
 
-                Return Convert.ToDecimal(CType(mParameterDTO, FormulationParameterHeaderDTO).Quantity, CultureInfo.InvariantCulture)
+                Return Convert.ToDecimal(mParameterDTO.Quantity, CultureInfo.InvariantCulture)
             End If
 
             Return Nothing
@@ -265,7 +265,7 @@ Namespace Calculation
             mCalculatedParameterEvaluators = aParameterEvaluators
             mDependsOnAllLevels = aDependsOnAllLevels
 
-            Id = String.Format("Material_{0}.CalculatedParameters", CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID)
+            Id = String.Format("Material_{0}.CalculatedParameters", mMaterialDTO.MaterialUniqueID)
         End Sub
 
         Public ReadOnly Property ObjectType As CalculationObject Implements IVariableCell.ObjectType
@@ -292,7 +292,7 @@ Namespace Calculation
 
             ' Both lookups must succeed. A missing index or no evaluator for this material raises
             ' IndexNotFoundException.
-            If mCalculatedParameterEvaluators.TryGetValue(aIndex, leveledParameters) AndAlso leveledParameters.TryGetValue(CType(mMaterialDTO, FormulationMaterialHeaderDTO).MaterialUniqueID, mCalculatedParameterEvaluator) Then
+            If mCalculatedParameterEvaluators.TryGetValue(aIndex, leveledParameters) AndAlso leveledParameters.TryGetValue(mMaterialDTO.MaterialUniqueID, mCalculatedParameterEvaluator) Then
 
                 ' The evaluator instance is shared through the dictionary, so each access replaces
                 ' the RelatedEvaluators set by an earlier access.

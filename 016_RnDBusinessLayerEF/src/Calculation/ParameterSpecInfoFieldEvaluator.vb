@@ -263,7 +263,7 @@ Namespace Calculation
         End Function
 
         Public Function GetCellDTO() As BaseDTO Implements IVariableCell.GetCellDTO
-            Return CType(InfoField, BaseDTO)
+            Return InfoField
         End Function
 
         Public ReadOnly Property ObjectType() As CalculationObject Implements IVariableEvaluatorBase.ObjectType

@@ -100,7 +100,7 @@ Public Class Chart
         ' default mask).
         Dim lCodeContext As ChartFullDTO = ToDto(lCh)
         lCh.SHORT_DESC = CodeGenerator.Generate(lCodeContext, lCy)
-        lCh.WHAT = CType(What.ChartCreated, What).ToString()
+        lCh.WHAT = What.ChartCreated.ToString()
         Session.Context.RndvCh.AddFast(Session.Context, lCh)
 
         ' A new chart gets the initial access rights configured for charts.
@@ -179,7 +179,7 @@ Public Class Chart
         lCh.VALID_SQC_RULE7 = lNewChart.ValidSqcRule7
         lCh.LAST_COMMENT = lNewChart.LastComment
         lCh.CH_CLASS = lNewChart.ChartClass
-        lCh.WHAT = CType(What.Edit, What).ToString()
+        lCh.WHAT = What.Edit.ToString()
     End Sub
 
     ''' <summary>

@@ -304,7 +304,7 @@ Partial Public Class ChartType
       CustomMapper.Map(aNewChartType, lExistedCy)
       ' Inherit is stored as Boolean_True; other values are stored unchanged.
       lExistedCy.INHERIT_AU = If(aNewChartType.InheritAttribute = ThreeState.NotSpecified, ThreeState.Yes, aNewChartType.InheritAttribute)
-      lExistedCy.WHAT = CType(What.Edit, What).ToString()
+      lExistedCy.WHAT = What.Edit.ToString()
     End If
 
 
@@ -343,14 +343,14 @@ Partial Public Class ChartType
     ' Only a new version records its base version in the audit description.
     If aBaseEntityVersion.HasValue Then
       Dim lAdditionalProperties = New Dictionary(Of String, Object)()
-      lAdditionalProperties.Add(CType(WhatDescriptionProperties.BaseEntityVersion, WhatDescriptionProperties).GetDescription(), aBaseEntityVersion)
-      lNewChartTypeEntity.SetAuditWhatDescription(CType(What.NewVersion, What).GetDescription(), Session, , lAdditionalProperties)
+      lAdditionalProperties.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription(), aBaseEntityVersion)
+      lNewChartTypeEntity.SetAuditWhatDescription(What.NewVersion.GetDescription(), Session, , lAdditionalProperties)
     End If
 
     If aOldChartTypeDto Is Nothing Then
-      lNewChartTypeEntity.WHAT = CType(What.NewObject, What).ToString()
+      lNewChartTypeEntity.WHAT = What.NewObject.ToString()
     Else
-      lNewChartTypeEntity.WHAT = CType(What.NewVariant, What).ToString()
+      lNewChartTypeEntity.WHAT = What.NewVariant.ToString()
       CustomMapper.Map(aOldChartTypeDto, lOldEntity)
       lNewChartTypeEntity.SetAuditWhatDescription(lNewChartTypeEntity.WHAT, Session, lOldEntity)
     End If

@@ -108,7 +108,7 @@ Namespace Comment
             Dim lEntity = aDTO.GetEntity(Of IAuditable)(mSession)
             ' Single throws unless the entity type carries exactly one HistoryTableAttribute.
             Dim lHistoryTableType = lEntity.GetType().GetCustomAttributes().OfType(Of HistoryTableAttribute)().Single().TableType
-            Dim lPrimaryKeys = CType(lEntity, IEntity).GetPrimaryKey()
+            Dim lPrimaryKeys = lEntity.GetPrimaryKey()
             Dim lQuery As String = GetSelectQuery(lPrimaryKeys, lHistoryTableType.Name, True)
             ' AsNoTracking keeps the audit rows out of the change tracker.
             Dim lData = mSession.Context.Set(lHistoryTableType).SqlQuery(lQuery).AsNoTracking().ToListAsync()
@@ -207,7 +207,7 @@ Namespace Comment
                 Throw New BusinessException($"The Entity {ObjectContext.GetObjectType(lEntity.GetType())} is not auditable.")
             End If
 
-            AddHistoryComment(CType(lAuditableEntity, IEntity), aComment, True)
+            AddHistoryComment(lAuditableEntity, aComment, True)
 
             Dim lResultDto = New BusinessLayer.Interfaces.Model.HistoryDTO
             ' The returned DTO is mapped from a separate audit entry filled with the same comment,
@@ -300,7 +300,7 @@ Namespace Comment
 
                 aHistoryManager.SetStandardAuditTrail(lHistoryEntity, aComment, lEntityAuditable, Nothing, False)
                 ' The serialized primary key links the history row to its entity.
-                historyObjects.Add(New HistoryObject With {.EntityKey = ObjectIdsSerializer.Serialize(CType(lEntityAuditable, IEntity).GetPrimaryKey()), .StandardAuditEntity = lHistoryEntity})
+                historyObjects.Add(New HistoryObject With {.EntityKey = ObjectIdsSerializer.Serialize(lEntityAuditable.GetPrimaryKey()), .StandardAuditEntity = lHistoryEntity})
                 mSession.Context.AddHistoryEntities(historyObjects)
             End If
             If Not String.IsNullOrEmpty(lOriginalWhat) Then

@@ -38,7 +38,7 @@ Namespace Common
         End Sub
 
         Private Sub Init(aObjectType As ObjectType)
-            Dim lRndvObjects As RndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(aObjectType, Session.Context)
+            Dim lRndvObjects As RndvObjects = Session.Cache.GetRndvObjects(aObjectType, Session.Context)
             If lRndvObjects Is Nothing Then
                 ' The message is the translated "ObjectNotFound" text with the object type filled
                 ' in.
@@ -48,7 +48,7 @@ Namespace Common
             LogHistory = lRndvObjects.LOG_HS
             ' The life cycle is optional; without one, LifeCycleVersion stays Nothing.
             If LifeCycle.HasValue Then
-                Dim lLifeCycleVersion As Decimal = DirectCast(Session, IBusinessLayerSession).Cache.GetCurrentLifeCycleVersion(LifeCycle, Session.Context)
+                Dim lLifeCycleVersion As Decimal = Session.Cache.GetCurrentLifeCycleVersion(LifeCycle, Session.Context)
                 ' A current version of 0 means the life cycle has no version, which is raised as
                 ' an error instead of being stored.
                 If lLifeCycleVersion = 0 Then

@@ -251,7 +251,7 @@ Partial Public Class StatusModifier
                             If (lApprover.HasEverybodyApproved()) AndAlso lTransitionToRejectState IsNot Nothing Then
                                 Dim lTargetedStatusRejected As Decimal = lTransitionToRejectState.RndvLcTr.SS_TO
                                 If VerifyIsRejectState(lTargetedStatusRejected) = False Then
-                                    lEntity.WHAT = CType(What.APPROVER_APPROVED, What).GetDescription()
+                                    lEntity.WHAT = What.APPROVER_APPROVED.GetDescription()
                                 End If
                                 ' A pending approval is cleared before the recursive change.
                                 If lApprover.IsPendingApproval Then

@@ -203,7 +203,7 @@ Namespace Common
         ' Example: aKey "Far" with LC 3, SS 5 and LC_VERSION 1 gives "Far3_5_1". Nothing separates
         ' aKey from LC, so aKey must be unique per query, or two queries could build the same key
         ' and share an entry.
-        lKey = aKey & CStr(aEntity.LC.Value) & "_" & CStr(aEntity.SS.Value) & "_" & CStr(aEntity.LC_VERSION.Value)
+        lKey = aKey & aEntity.LC.Value & "_" & aEntity.SS.Value & "_" & aEntity.LC_VERSION.Value
       Else
         ' Without an entity every call with this aKey shares one entry, whatever lifecycle it
         ' would have matched.

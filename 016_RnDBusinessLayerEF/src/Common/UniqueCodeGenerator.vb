@@ -536,8 +536,8 @@ Namespace Common
             ElseIf lContextType.IsAssignableFrom(GetType(RnD.BusinessLayer.Interfaces.Belmebex.Model.SpecificationFullDTO)) Then
                 lContextName = "specification"
             End If
-            Dim lAuditEntry As New RndvUcHs() With {.WHO = CType(Session, RnD.BusinessLayer.Interfaces.ISession).User.UserId,
-                                                          .WHO_DESCRIPTION = CType(Session, RnD.BusinessLayer.Interfaces.ISession).User.Username,
+            Dim lAuditEntry As New RndvUcHs() With {.WHO = Session.User.UserId,
+                                                          .WHO_DESCRIPTION = Session.User.Username,
                                                           .WHAT = "CodeMaskCreated",
                                                           .WHAT_DESCRIPTION = "Unique code with value '" & aCodeMask & "' generated for " & lContextName & " '" & aContext.TemplateId & If(aContext.TemplateVersion Is Nothing, "'.", "' with version '" & aContext.TemplateVersion.Value & "'."),
                                                           .LOGDATE = TimeZone.ClientTimeZoneNow()}

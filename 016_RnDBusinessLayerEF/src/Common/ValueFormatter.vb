@@ -295,7 +295,7 @@ Namespace Common
 					If String.IsNullOrEmpty(aFormatValue) Then
 						aFormatValue = "L"
 					End If
-					lLookupValue = CType(Session, IBusinessLayerSession).Cache.GetOrAddLu(aFormatValue, aTextValue, Session.Context)
+					lLookupValue = Session.Cache.GetOrAddLu(aFormatValue, aTextValue, Session.Context)
 
 					If lLookupValue IsNot Nothing AndAlso lLookupValue.HasValue Then
 						' A Double outside Decimal's range becomes zero instead of overflowing
@@ -638,13 +638,13 @@ Namespace Common
 
 
 				Dim lTempValue As Double = Convert.ToDouble(aValue)
-				lTempValue *= Math.Pow(10, CType(lNumOfDecimals, Double))
+				lTempValue *= Math.Pow(10, lNumOfDecimals)
 
 				lTempValue += 0.5
 
 				lTempValue = Math.Floor(lTempValue)
 
-				lTempValue /= Math.Pow(10, CType(lNumOfDecimals, Double))
+				lTempValue /= Math.Pow(10, lNumOfDecimals)
 
 				lResult = InternalFormat(Format.Numeric, aFormat, Convert.ToDecimal(lTempValue, Globalization.CultureInfo.InvariantCulture))
 

@@ -49,7 +49,7 @@ Namespace CustomizationHelpers
             ' Every result gets the API instance here, whether it was built just now or taken from
             ' a cache. The cast requires every returned object to implement ICustomizationObject.
             ' A Nothing result would raise a NullReferenceException on this call.
-            CType(lReturn, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+            lReturn.SetAPIInstance(Session.CustomizationObjectFactory.API)
             Return lReturn
         End Function
 
@@ -266,7 +266,7 @@ Namespace CustomizationHelpers
             Else
                 ' A reused object is rebound to the current API instance. A new one gets it later
                 ' in GetCustomizationObject.
-                CType(equip, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                equip.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return equip
         End Function
@@ -295,7 +295,7 @@ Namespace CustomizationHelpers
             End If
             ' Here the API instance is set on both new and cached objects. It comes from the
             ' factory's GenericFactorySession rather than from Session directly.
-            CType(lspCached, ICustomizationObject).SetAPIInstance(BusinessObjectFactory.GenericFactorySession.CustomizationObjectFactory.API)
+            lspCached.SetAPIInstance(BusinessObjectFactory.GenericFactorySession.CustomizationObjectFactory.API)
             Return lspCached
         End Function
 
@@ -315,7 +315,7 @@ Namespace CustomizationHelpers
             End If
             ' Set on every return, as for specifications, using the factory's
             ' GenericFactorySession API.
-            CType(lEnquiry, ICustomizationObject).SetAPIInstance(BusinessObjectFactory.GenericFactorySession.CustomizationObjectFactory.API)
+            lEnquiry.SetAPIInstance(BusinessObjectFactory.GenericFactorySession.CustomizationObjectFactory.API)
             Return lEnquiry
         End Function
 
@@ -336,7 +336,7 @@ Namespace CustomizationHelpers
                 lChart = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IChart)(lChartFull)
                 Session.Cache.CustomisationChartCache.Add(aChartId, lChart)
             Else
-                CType(lChart, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lChart.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lChart
         End Function
@@ -356,7 +356,7 @@ Namespace CustomizationHelpers
                 lWorksheet = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IWorksheet)(lWorksheetFull)
                 Session.Cache.CustomisationWorkSheetCache.Add(aWorksheetId, lWorksheet)
             Else
-                CType(lWorksheet, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lWorksheet.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lWorksheet
         End Function
@@ -376,7 +376,7 @@ Namespace CustomizationHelpers
                 lPlate = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IPlate)(lPlateFull)
                 Session.Cache.CustomisationPlateCache.Add(aPlateId, lPlate)
             Else
-                CType(lPlate, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lPlate.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lPlate
         End Function
@@ -428,7 +428,7 @@ Namespace CustomizationHelpers
                 lWorkflow = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IWorkflow)(lWorkflowFullFull)
                 Session.Cache.CustomisationWorkflowCache.Add(aWorkflowId, lWorkflow)
             Else
-                CType(lWorkflow, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lWorkflow.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lWorkflow
         End Function
@@ -448,7 +448,7 @@ Namespace CustomizationHelpers
                 lRequest = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IRequest)(lRequestFull)
                 Session.Cache.CustomisationRequest.Add(aRequestId, lRequest)
             Else
-                CType(lRequest, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lRequest.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lRequest
         End Function
@@ -466,7 +466,7 @@ Namespace CustomizationHelpers
                 lCustDoc = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IDocument)(lDocument)
                 Session.Cache.CustomisationDocument.Add(String.Format("{0},{1}", aDc, aVersion), lCustDoc)
             Else
-                CType(lCustDoc, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lCustDoc.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lCustDoc
         End Function
@@ -487,7 +487,7 @@ Namespace CustomizationHelpers
                 lcacheSample = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of ISample)(lsampleFullDTO)
                 Session.Cache.CustomisationSample.Add(aSampleId, lcacheSample)
             Else
-                CType(lcacheSample, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lcacheSample.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lcacheSample
         End Function
@@ -610,7 +610,7 @@ Namespace CustomizationHelpers
                 lResult = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IUser)(lUser)
                 Session.Cache.CustomisationUser.Add(aUserId, lResult)
             Else
-                CType(lResult, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lResult.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lResult
         End Function
@@ -629,7 +629,7 @@ Namespace CustomizationHelpers
                 lResult = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IContact)(lContact)
                 Session.Cache.CustomisationContact.Add(aContactId, lResult)
             Else
-                CType(lResult, ICustomizationObject).SetAPIInstance(Session.CustomizationObjectFactory.API)
+                lResult.SetAPIInstance(Session.CustomizationObjectFactory.API)
             End If
             Return lResult
         End Function

@@ -85,21 +85,21 @@ Public Class DocumentAttributes
     Protected Friend Overrides Function GetUpdatedState(aEntityObject As Object) As RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails
         Return New RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails() With
             {
-                .What = CType(What.DocumentAttributeUpdated, RnD.Common.Enums.What).GetDescription()
+                .What = What.DocumentAttributeUpdated.GetDescription()
             }
     End Function
 
     Protected Friend Overrides Function GetAddedState(aEntityObject As Object) As RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails
         Return New RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails() With
             {
-                .What = CType(What.AttributeDocumentAdded, RnD.Common.Enums.What).GetDescription()
+                .What = What.AttributeDocumentAdded.GetDescription()
             }
     End Function
 
     Protected Friend Overrides Function GetDeletedState(aEntityObject As Object) As RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails
         Return New RnD.BusinessLayer.EF.Attribute.AttributeAuditDetails() With
            {
-               .What = CType(What.DocumentAttributeDeleted, RnD.Common.Enums.What).GetDescription()
+               .What = What.DocumentAttributeDeleted.GetDescription()
            }
     End Function
 

@@ -88,7 +88,7 @@ Partial Public Class Equipment
                     ' save is rejected as read-only.
                     If lTranslationsUpdated Or lInterventionsUpdated Then
                         lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                        lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                        lEquipmentEntity.TRANSFERRED = NullableBool.False
                     Else
                         Throw New BusinessException(GetTranslatedException("ReadOnlyItem"))
                     End If
@@ -126,7 +126,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lAccessRightsChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -139,7 +139,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lEquipmentTypesChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -154,7 +154,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lAttributeChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -167,7 +167,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lInterventionsChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -180,7 +180,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lMeasurementRangesChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -193,7 +193,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lChiledEquipmentsChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -206,7 +206,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lConstantsChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -216,7 +216,7 @@ Partial Public Class Equipment
         If lEquipmentEntity IsNot Nothing Then
             If lInterventionsTranslationChanged Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
 
@@ -230,7 +230,7 @@ Partial Public Class Equipment
 
             If lEquipmentEntity IsNot Nothing Then
                 lEquipmentEntity.LAST_MODIFIED = DateTime.UtcNow
-                lEquipmentEntity.TRANSFERRED = CInt(NullableBool.False)
+                lEquipmentEntity.TRANSFERRED = NullableBool.False
             End If
         End If
     End Sub
@@ -394,7 +394,7 @@ Partial Public Class Equipment
             ' The cast to the header type selects the header mapping onto the tracked entity.
             CustomMapper.Map(CType(aNewEquipment, EquipmentHeaderDTO), lNewEquipment)
             lNewEquipment.LAST_MODIFIED = DateTime.UtcNow
-            lNewEquipment.TRANSFERRED = CInt(NullableBool.False)
+            lNewEquipment.TRANSFERRED = NullableBool.False
             lNewEquipment.WHAT = What.EquipmentUpdated.ToString
         End If
     End Sub
@@ -419,7 +419,7 @@ Partial Public Class Equipment
         End Using
 
         lEquipment.LAST_MODIFIED = DateTime.UtcNow
-        lEquipment.TRANSFERRED = CInt(NullableBool.False)
+        lEquipment.TRANSFERRED = NullableBool.False
         lEquipment.WHAT = What.EquipmentCreated.GetDescription()
 
         Session.Context.RndvEq.AddFast(Session.Context, lEquipment)

@@ -56,7 +56,7 @@ Namespace EventManager
                 Return
             End If
 
-            Dim mL_AutoDetectChangesEnabled = DirectCast(aSession.Context, DbContext).Configuration.AutoDetectChangesEnabled
+            Dim mL_AutoDetectChangesEnabled = aSession.Context.Configuration.AutoDetectChangesEnabled
             ' Inner recursive calls capture False and restore False. Only the outermost call
             ' restores the caller's setting.
             DirectCast(aSession.Context, DbContext).Configuration.AutoDetectChangesEnabled = False

@@ -99,7 +99,7 @@ Namespace ExportObject
                     If prop.Value IsNot Nothing
                         Dim propVal as string = prop.Value.ToString()
                         ' NotSet is never written; it goes out as NotAvailable.
-                        If TypeOf prop.Value Is NullableBool andalso CInt(prop.Value) = CInt(NullableBool.Undefined)
+                        If TypeOf prop.Value Is NullableBool andalso CInt(prop.Value) = NullableBool.Undefined
                             propVal = NullableBool.Undefined.ToString()
                         End If
                         ' Other values use ToString, so numbers and dates follow the current

@@ -54,7 +54,7 @@ Namespace ExportObject
                     If CBool(value) Then
                         ' The raw text includes the quotes, so the output is the JSON string
                         ' "True", not the literal true.
-                        writer.WriteRawValue(DirectCast("""True""", String))
+                        writer.WriteRawValue("""True""")
                     Else
                         writer.WriteRawValue("""False""")
                     End If

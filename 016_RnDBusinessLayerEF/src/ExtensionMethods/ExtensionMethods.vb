@@ -236,7 +236,7 @@ Public Module ExtensionMethods
     <Extension()>
     Friend Function CreateCopy(Of T)(ByVal aEntity As T, ByVal aSession As ISession(Of RnDConnection)) As T
         'copy without the navigation properties
-        Dim lastingNavProps As IEnumerable(Of String) = DirectCast(aSession, IBusinessLayerSession).Cache.GetNavigationProperties(aEntity)
+        Dim lastingNavProps As IEnumerable(Of String) = aSession.Cache.GetNavigationProperties(aEntity)
         Return DeepCopy(Of T)(aEntity, lastingNavProps.ToList())
     End Function
 

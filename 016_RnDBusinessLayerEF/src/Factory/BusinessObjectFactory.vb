@@ -128,7 +128,7 @@ Namespace Factory
 
         Public ReadOnly Property GenericFactorySession As Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection)
             Get
-                Return CType(mFactorySession, Interfaces.ISession(Of Global.RnD.Model.EF.RnDConnection))
+                Return mFactorySession
             End Get
         End Property
 
@@ -149,7 +149,7 @@ Namespace Factory
 
         Public ReadOnly Property User As Global.RnD.BusinessLayer.Interfaces.UserManagement.IUser Implements Global.RnD.BusinessLayer.Interfaces.Factory.IBusinessObjectFactory.User
             Get
-                Return CType(mFactorySession, Global.RnD.BusinessLayer.Interfaces.ISession).User
+                Return mFactorySession.User
             End Get
         End Property
 

@@ -100,7 +100,7 @@ Namespace Factory
 
                 ' The session's own transaction is notified first, then each underlying one, all
                 ' through the same client.
-                lEventManager.ProcessEvents(mFactorySession.TransactionId, mFactorySession.ConnectionName, mFactorySession.TimeZoneId, CType(mFactorySession, ISession).User.DatabaseUser, mFactorySession.BrowserGuid, False)
+                lEventManager.ProcessEvents(mFactorySession.TransactionId, mFactorySession.ConnectionName, mFactorySession.TimeZoneId, mFactorySession.User.DatabaseUser, mFactorySession.BrowserGuid, False)
 
                 Dim lTransactionId As Long
 
@@ -110,7 +110,7 @@ Namespace Factory
 
                     sLogger.InfoFormat("Sending notification to the EventManager: TransactionId: {0}, Connection name: {1}", lTransactionId, mFactorySession.ConnectionName)
 
-                    lEventManager.ProcessEvents(lTransactionId, mFactorySession.ConnectionName, mFactorySession.TimeZoneId, CType(mFactorySession, ISession).User.DatabaseUser, mFactorySession.BrowserGuid, False)
+                    lEventManager.ProcessEvents(lTransactionId, mFactorySession.ConnectionName, mFactorySession.TimeZoneId, mFactorySession.User.DatabaseUser, mFactorySession.BrowserGuid, False)
 
                 Next
 

@@ -38,7 +38,7 @@ Namespace Factory
         Public Function BeginTransaction() As IRDNLTransaction Implements ITransactionalObjectFactory.BeginTransaction
             ' This assumes the session context is a DbContext, and the cast throws otherwise. The
             ' caller owns the returned transaction and must commit or roll it back.
-            Return New LORRIVIOTransaction(DirectCast(mFactorySession.Context, DbContext).Database.BeginTransaction())
+            Return New LORRIVIOTransaction(mFactorySession.Context.Database.BeginTransaction())
         End Function
 
         Public Property PreventDispose As Boolean Implements ITransactionalObjectFactory.PreventDispose

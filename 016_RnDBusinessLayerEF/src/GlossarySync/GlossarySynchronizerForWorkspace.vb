@@ -98,7 +98,7 @@ Namespace GlossarySync
             If lSynObjDtoList IsNot Nothing AndAlso lSynObjDtoList.Any Then
                 ' The feedback provider receives this instance, so any conversion it makes uses
                 ' the keys stored here for this request.
-                Call New Factory.ObjectFactory().GlossarySynchronizer.SynchronizeOnline(lSynObjDtoList, aSourceDbConnection, aTargetDbConnection, aTargetUserName, Session.TimeZoneId, aSourcerUserName, aBrowserGuid, DirectCast(New SynchronizationProviderForWorkspace(Me), ISynchronizationFeedbackProvider))
+                Call New Factory.ObjectFactory().GlossarySynchronizer.SynchronizeOnline(lSynObjDtoList, aSourceDbConnection, aTargetDbConnection, aTargetUserName, Session.TimeZoneId, aSourcerUserName, aBrowserGuid, New SynchronizationProviderForWorkspace(Me))
 
             End If
         End Sub

@@ -69,7 +69,7 @@ Namespace History
             If lTargetEntity Is Nothing Then Throw New BusinessException(String.Format(GetTranslatedException("EntityNotAuditable"), (aDbEntityEntry.Entity).ToString()))
 
             ' SingleOrDefault throws if the type carries more than one HistoryDetailsAttribute.
-            Dim lAuditAttribute = CType(lTargetEntity.GetType().GetCustomAttributes().OfType(Of HistoryDetailsAttribute).SingleOrDefault, HistoryDetailsAttribute)
+            Dim lAuditAttribute = lTargetEntity.GetType().GetCustomAttributes().OfType(Of HistoryDetailsAttribute).SingleOrDefault
             ' An entity without the attribute yields Nothing, not an empty list.
             If lAuditAttribute Is Nothing Then
                 Return Nothing

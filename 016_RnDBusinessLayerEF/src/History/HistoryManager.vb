@@ -281,7 +281,7 @@ Done:
             If lNestedEntityProperty Is Nothing Then
                 ' If the first segment is not a property of the entity, the lifecycle status SS is
                 ' returned instead, or 0 when the entity has no lifecycle.
-                Return CType(GetStatusId(dbEntityEntry.Entity), Decimal)
+                Return GetStatusId(dbEntityEntry.Entity)
             End If
             Dim lNestedEntityType As Type = lNestedEntityProperty.PropertyType
             ' The nested entity's key names must exist, with the same names, among this entry's
@@ -418,7 +418,7 @@ Done:
         Private Function GetLogHistory(aAuditableEntity As IAuditable) As NullableBool
             ' LOG_HS is read from the entity itself when it has that property; otherwise it is
             ' read from its parent.
-            Dim lLogHistoryPropertyMetadata As PropertyMetaData = CType(ReflectionHelper.GetEntityMetaData(ObjectContext.GetObjectType(aAuditableEntity.GetType())), TypeMetaData).Properties.FirstOrDefault(Function(x) x.PropertyName = LogHsPropName)
+            Dim lLogHistoryPropertyMetadata As PropertyMetaData = ReflectionHelper.GetEntityMetaData(ObjectContext.GetObjectType(aAuditableEntity.GetType())).Properties.FirstOrDefault(Function(x) x.PropertyName = LogHsPropName)
             Dim lLogHistoryPropertyValue As NullableBool
             If lLogHistoryPropertyMetadata Is Nothing Then
                 lLogHistoryPropertyValue = GetLogHistoryFromParent(aAuditableEntity)
@@ -457,7 +457,7 @@ Done:
                     Return 0
                 End Try
             End If
-            Dim lLogHistoryPropertyMetadata As PropertyMetaData = CType(ReflectionHelper.GetEntityMetaData(ObjectContext.GetObjectType(lParentEntity.GetType())), TypeMetaData).Properties.FirstOrDefault(Function(x) x.PropertyName = LogHsPropName)
+            Dim lLogHistoryPropertyMetadata As PropertyMetaData = ReflectionHelper.GetEntityMetaData(ObjectContext.GetObjectType(lParentEntity.GetType())).Properties.FirstOrDefault(Function(x) x.PropertyName = LogHsPropName)
             If lLogHistoryPropertyMetadata Is Nothing Then
                 Return 0
             End If

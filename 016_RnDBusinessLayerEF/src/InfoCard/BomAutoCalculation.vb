@@ -45,7 +45,7 @@ Namespace InfoCard
 			Dim vBomItemList = New List(Of BomHeaderCalculationItemDTO)
 			For Each vBomItem In vBomItems
 				If vBomItem.CalculationFlag Then
-					vBomItemList.Add(New BomHeaderCalculationItemDTO() With {.ConvQuantity = CType(vBomItem.ConversionQuantity, Double?), .Unit = vBomItem.Unit, .ToUnit = vBomItem.ToUnit, .Quantity = CType(vBomItem.Quantity, Double?), .[Yield] = vBomItem.[Yield]})
+					vBomItemList.Add(New BomHeaderCalculationItemDTO() With {.ConvQuantity = vBomItem.ConversionQuantity, .Unit = vBomItem.Unit, .ToUnit = vBomItem.ToUnit, .Quantity = vBomItem.Quantity, .[Yield] = vBomItem.[Yield]})
 				End If
 			Next
 

@@ -120,7 +120,7 @@ Namespace InfoCard
             ' The fields are cast through the non-generic IEnumerable. Every field must implement
             ' both IHasChangeTracking and ISynchronizable, or the cast throws
             ' InvalidCastException.
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -152,7 +152,7 @@ Namespace InfoCard
                 ' field, then for the card. Saving is re-enabled last, once every instance syncs
                 ' again.
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next
@@ -192,7 +192,7 @@ Namespace InfoCard
             'disable change tracking for entities
             CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = False
             CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = True
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -213,7 +213,7 @@ Namespace InfoCard
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostInfofieldEditAction).Name))
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next
@@ -253,7 +253,7 @@ Namespace InfoCard
             'disable change tracking for entities
             CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = False
             CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = True
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -343,7 +343,7 @@ Namespace InfoCard
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostComponentListEditAction).Name))
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next
@@ -383,7 +383,7 @@ Namespace InfoCard
             'disable change tracking for entities
             CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = False
             CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = True
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -464,7 +464,7 @@ Namespace InfoCard
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostBomEditAction).Name))
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next
@@ -509,7 +509,7 @@ Namespace InfoCard
             'disable change tracking for entities
             CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = False
             CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = True
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -666,7 +666,7 @@ Namespace InfoCard
 
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next
@@ -715,7 +715,7 @@ Namespace InfoCard
             'disable change tracking for entities
             CType(lInfoCardInstance, ISynchronizable).DataLayerSyncronizationEnabled = False
             CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = True
-            For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+            For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                 lTrackedInfoField.ChangeTrackingEnabled = True
                 CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = False
             Next
@@ -779,7 +779,7 @@ Namespace InfoCard
                 Throw New BusinessException(String.Format(GetTranslatedException("CustomFunctionInvocationFailed"), lDvi.POSTACTION_CF, GetType(IPostPPSGEditAction).Name))
             Finally
                 CType(lInfoCardInstance, IHasChangeTracking).ChangeTrackingEnabled = False
-                For Each lTrackedInfoField As IHasChangeTracking In CType(lInfoCardInstance.InfoFields, IEnumerable).Cast(Of IHasChangeTracking)()
+                For Each lTrackedInfoField As IHasChangeTracking In lInfoCardInstance.InfoFields.Cast(Of IHasChangeTracking)()
                     lTrackedInfoField.ChangeTrackingEnabled = False
                     CType(lTrackedInfoField, ISynchronizable).DataLayerSyncronizationEnabled = True
                 Next

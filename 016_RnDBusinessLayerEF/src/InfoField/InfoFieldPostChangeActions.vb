@@ -611,7 +611,7 @@ Partial Public Class InfoFieldPostChangeActions
                                                             lPostAction.InfoCardId, lPostAction.InfoCardNodeNumber, lPostAction.BomProperty, lPostAction.TargetCf, _
                                                            InfoCardParent,
                                                                                 lPostAction.DecimalValue, BomHeaderFieldOldValues(lPostAction.Id),
-                                                                                CStr(lPostAction.StringValue), CStr(BomHeaderFieldOldStringValues(lPostAction.Id)))
+                                                                                lPostAction.StringValue, BomHeaderFieldOldStringValues(lPostAction.Id))
                         End If
                         Result.Results(lPostAction.Id).ValidationResult = lFieldValidationStatus
                     Case Else

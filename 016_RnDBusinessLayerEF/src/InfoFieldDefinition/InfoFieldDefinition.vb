@@ -174,7 +174,7 @@ Namespace InfoFieldDefinition
                 Dim lRndvIeSqlInstance = New RndvIeSql With {.IE = lInfoField.ID.Value,
                                               .VERSION = lInfoField.ObjectVersion.Value,
                                               .SQLTEXT = lInfoField.SqlValue}
-                lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
+                lRndvIeSqlInstance.WHAT = What.AddInfofieldSql.ToString
                 Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
             End If
 
@@ -651,7 +651,7 @@ Namespace InfoFieldDefinition
                 ' row is mapped.
                 If aComparisonResult.Differences.Any(Function(x) x.PropertyName.Equals(lSqlProperty)) Then
                     Dim lRndvIeSqlInstance As New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
-                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = What.AddInfofieldSql.ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                     'The Lookup type is changed to sql automatically when the InfoField sql value is set
                     aInfoField.LookUpPtr = LookUpPtrIE.Sql
@@ -665,7 +665,7 @@ Namespace InfoFieldDefinition
                      .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                      }
 
-                    lReference.WHAT = CType(What.AddInfofieldReferencedObject, What).ToString
+                    lReference.WHAT = What.AddInfofieldReferencedObject.ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lReference, aInfoField)
                     Session.Context.RndvIeReference.AddFast(Session.Context, lReference)
@@ -693,11 +693,11 @@ Namespace InfoFieldDefinition
                 Dim lRndvIeSqlInstance = Session.Context.RndvIeSql.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
                 If lRndvIeSqlInstance IsNot Nothing Then
                     lRndvIeSqlInstance.SQLTEXT = aInfoField.SqlValue
-                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = What.AddInfofieldSql.ToString
                     Session.Context.Entry(lRndvIeSqlInstance).CurrentValues.SetValues(lRndvIeSqlInstance)
                 Else
                     lRndvIeSqlInstance = New RndvIeSql With {.IE = aInfoField.ID.Value, .VERSION = aInfoField.ObjectVersion.Value, .SQLTEXT = aInfoField.SqlValue}
-                    lRndvIeSqlInstance.WHAT = CType(What.AddInfofieldSql, What).ToString
+                    lRndvIeSqlInstance.WHAT = What.AddInfofieldSql.ToString
                     Session.Context.RndvIeSql.AddFast(Session.Context, lRndvIeSqlInstance)
                 End If
             End If
@@ -712,7 +712,7 @@ Namespace InfoFieldDefinition
                 If lRndvIeReferenceInstance IsNot Nothing Then
                     lRndvIeReferenceInstance.REFERENCE = aInfoField.ReferencedObject
                     lRndvIeReferenceInstance.OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
-                    lRndvIeReferenceInstance.WHAT = CType(What.ModifyInfofieldReferencedObject, What).ToString
+                    lRndvIeReferenceInstance.WHAT = What.ModifyInfofieldReferencedObject.ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lRndvIeReferenceInstance, aInfoField)
                     Session.Context.Entry(lRndvIeReferenceInstance).CurrentValues.SetValues(lRndvIeReferenceInstance)
@@ -724,7 +724,7 @@ Namespace InfoFieldDefinition
                         .OBJECT_TYPE = aInfoField.ReferencedObjectType.ToString
                         }
 
-                    lReference.WHAT = CType(What.ModifyInfofieldReferencedObject, What).ToString
+                    lReference.WHAT = What.ModifyInfofieldReferencedObject.ToString
                     'The RndvIeReference object cannot be connected to the RndvIe object, so we need to add the audit trail handling here
                     SetInfoFieldDefAudit(lReference, aInfoField)
                     Session.Context.RndvIeReference.AddFast(Session.Context, lReference)
@@ -756,7 +756,7 @@ Namespace InfoFieldDefinition
             lRndvIeInstance.MANDATORY = If(aInfoField.IsMandatory = ThreeState.Yes OrElse aInfoField.IsMandatory = ThreeState.No, aInfoField.IsMandatory, ThreeState.No)
             ' Empty inherit-attribute is stored as No. Any other value is kept.
             lRndvIeInstance.INHERIT_AU = If(aInfoField.InheritAttribute = ThreeState.Undefined, ThreeState.No, aInfoField.InheritAttribute)
-            lRndvIeInstance.WHAT = CType(What.ModifyInfofield, What).ToString
+            lRndvIeInstance.WHAT = What.ModifyInfofield.ToString
             Session.Context.Entry(lRndvIeInstance).CurrentValues.SetValues(lRndvIeInstance)
         End Sub
         ''' <summary>

@@ -60,7 +60,7 @@ Namespace LifeCycle
 			UpdateLifeCycleTypes(If(aNewLifeCycle.LifeCycleTypes IsNot Nothing, aNewLifeCycle.LifeCycleTypes.ToList(), New List(Of LifeCycleTypeDTO)), If(aOldLifeCycle.LifeCycleTypes IsNot Nothing AndAlso Not isNewLifeCycleVersion, aOldLifeCycle.LifeCycleTypes.ToList, New List(Of LifeCycleTypeDTO)), aNewLifeCycle.Id, aNewLifeCycle.Version)
 
 			If objectLogic.Compare(aNewLifeCycle.Translations, aOldLifeCycle.Translations).Differences.Any OrElse isNewLifeCycleVersion Then
-				MultiLanguage.UpdateTranslations(CType(aNewLifeCycle, IConfigurationalDTOWithTranslations))
+				MultiLanguage.UpdateTranslations(aNewLifeCycle)
 			End If
 		End Sub
 
@@ -69,7 +69,7 @@ Namespace LifeCycle
 		Private Sub UpdateOrAddLifeCycleRecord(aNewLifeCycle As LifeCycleFullDTO, aOldLifeCycle As LifeCycleFullDTO)
 			' The lookup is by (Id, Version). A missing row means a new version or a new id, so
 			' the row is inserted rather than edited.
-			Dim existingLifeCycleDbo = CType(Session.Context.RndvLc.FindFast(Session.Context, {aNewLifeCycle.Id, aNewLifeCycle.Version}), RndvLc)
+			Dim existingLifeCycleDbo = Session.Context.RndvLc.FindFast(Session.Context, {aNewLifeCycle.Id, aNewLifeCycle.Version})
 
 			If existingLifeCycleDbo Is Nothing Then
 				If aNewLifeCycle.Id = aOldLifeCycle.Id Then
@@ -122,7 +122,7 @@ Namespace LifeCycle
 			If (From lLc In Session.Context.RndvLc Where (lLc.NAME.ToLower = newLifecycle.NAME.ToLower OrElse (Not String.IsNullOrEmpty(newLifecycle.LC_DESC) AndAlso lLc.LC_DESC = newLifecycle.LC_DESC)) AndAlso lLc.LC <> newLifecycle.LC).Select(Function(lLc) lLc).Any() Then
 				Throw New BusinessException(GetTranslatedException("SameObjectNameAndShortDesc"))
 			End If
-			Dim rndvObject = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.LifeCycle, Session.Context)
+			Dim rndvObject = Session.Cache.GetRndvObjects(ObjectType.LifeCycle, Session.Context)
 			' Falls back to TRUE when the cache has no entry for this object type.
 			newLifecycle.LOG_HS = If(rndvObject IsNot Nothing, rndvObject.LOG_HS, NullableBool.TRUE)
 			' WHAT always ends as the INSERT description. The values set above only feed

@@ -131,7 +131,7 @@ Namespace Location
             End If
 
             If changedTranslations OrElse updateTranslations Then
-                Me.MultiLanguage.UpdateTranslations((CType(aNewLocation, IConfigurationalDTOWithTranslations)))
+                Me.MultiLanguage.UpdateTranslations((aNewLocation))
 
                 Call Me.UpdateLastModifiedAndTransferredProperties(aNewLocation)
             End If

@@ -322,7 +322,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
     End Function
     Friend Function AddRequestLocations(aRequestId As Decimal, lRequestTemplate As RequestTemplateRecord, Optional aContext As List(Of ContextKeyDTO) = Nothing) As IEnumerable(Of LocationTypeDTO)
         ' The request must be findable in the context, because AddLocationToDbSet reads its RQ.
-        Dim lRequest As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, CType(aRequestId, Object))
+        Dim lRequest As RequestRecord = Session.Context.RndvRq.FindFast(Session.Context, aRequestId)
         Return PopulateLocationsFor(lRequest, lRequestTemplate, aContext)
     End Function
     Private Sub Save(aNewLocationTypes As List(Of LocationTypeDTO), aOldLocationTypes As List(Of LocationTypeDTO), aParentId As Decimal, aParentVersion As Decimal, aParentType As ObjectType)

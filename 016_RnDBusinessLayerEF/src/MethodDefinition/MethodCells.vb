@@ -262,7 +262,7 @@ Namespace MethodDefinition
                                                                     Where lCell.Method = lItemToRemove.MT AndAlso _
                                                                                 lCell.Version = lItemToRemove.VERSION AndAlso _
                                                                                 lCell.CellId = lItemToRemove.CELL
-                                                                    Select CType(lCell, MethodDefinitionMethodCellDTO)).FirstOrDefault
+                                                                    Select lCell).FirstOrDefault
 
                 ' Value list and SQL rows are deleted through stub entities keyed by the removed
                 ' cell and taken from the old DTO. Rows not present in the old DTO's ValueList are

@@ -404,11 +404,11 @@ Namespace MethodDefinition
             ' flags and the active life cycle must all exist. They are dereferenced without
             ' checks. Only the default sample life cycle may be missing.
             Dim lDefDc = (From lDef In Session.Context.RndvObjects
-                          Where lDef.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.MethodDefinition, Integer)
+                          Where lDef.OBJECT = Global.RnD.Common.Enums.ObjectType.MethodDefinition
                           Select lDef).FirstOrDefault
 
             Dim lDefaultLifeCycle = (From lDefLc In Session.Context.RndvObjects
-                                     Where lDefLc.OBJECT = CType(Global.RnD.Common.Enums.ObjectType.Sample, Integer)).FirstOrDefault
+                                     Where lDefLc.OBJECT = Global.RnD.Common.Enums.ObjectType.Sample).FirstOrDefault
 
             Dim lLifeCycleSs = (From lSs In Session.Context.RndvLcTr
                                 Where lSs.LC = lDefDc.DEF_LC AndAlso lSs.SS_FROM = 1000002

@@ -141,7 +141,7 @@ Namespace MethodDefinition
             Dim lMethodSheet As New MethodSheet(lCalculatedCells, lVariableReplacer, lVariableResolver, lMethodCellCustomFunctionResolver)
 
             ' Get all evaluators based on dependencies
-            Dim lAllEvaluators = New ConcreteFormulaEvaluatorFactory().GetSheetEvaluator(CType(lMethodSheet, ISheet))
+            Dim lAllEvaluators = New ConcreteFormulaEvaluatorFactory().GetSheetEvaluator(lMethodSheet)
             ' evaluate changed cells
             lAllEvaluators.Evaluate(lMethodSheet.GetCalculatedCells())
 

@@ -44,7 +44,7 @@ Namespace ModelAssemblers
                 .StatusDescription = If(aWfIc.RndvSs Is Nothing, Nothing, aWfIc.RndvSs.DESCRIPTION),
                 .StatusStyle1 = If(aWfIc.RndvSs Is Nothing, Nothing, aWfIc.RndvSs.SS_STYLE1),
                 .UNIQUE_ID = aWfIc.UNIQUE_ID,
-                .IpEffectiveDateTime = If(aWfIc.RndvIp Is Nothing, CType(Nothing, DateTimeOffset?), aWfIc.RndvIp.EFFECTIVE_FROM),
+                .IpEffectiveDateTime = If(aWfIc.RndvIp Is Nothing, Nothing, aWfIc.RndvIp.EFFECTIVE_FROM),
                 .Attributes = aWfIc.RndvWfIcAus.OrderBy(Function(lAu) lAu.AUSEQ).Select(CustomMapper.RndvWfIcAu_DtoCompiled).ToList()
             }
         End Function

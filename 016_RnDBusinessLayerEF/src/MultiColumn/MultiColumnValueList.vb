@@ -220,7 +220,7 @@ Namespace MultiColumn
             ''' Disposes the data provider and releases resources.
             ''' </summary>
             Public Sub Dispose() Implements IDisposable.Dispose
-                CType(_queryReader, IDisposable).Dispose()
+                _queryReader.Dispose()
                 _queryReader = Nothing
                 _result = Nothing
                 _filter = Nothing

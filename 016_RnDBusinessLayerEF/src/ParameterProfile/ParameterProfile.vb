@@ -234,12 +234,12 @@ Namespace ParameterProfile
             lRNDVPP.LC = lDEFLIFECYCLE.DEF_LC
             lRNDVPP.LC_VERSION = lLifeCycle.VERSION
             lRNDVPP.LOG_HS = lDEFLIFECYCLE.LOG_HS
-            lRNDVPP.SS = CType(lDefaultStatus.SS_TO, Decimal?)
+            lRNDVPP.SS = lDefaultStatus.SS_TO
             ' CreateNewVersion relies on the first version being 1.
             lRNDVPP.VERSION = 1
             lRNDVPP.NEVER_CREATE_METHODS = NullableBool.Undefined
             lRNDVPP.INHERIT_AU = ThreeState.No
-            lRNDVPP.SC_LC = If(lDefaultLifeCycle Is Nothing, CType(Nothing, Decimal?), lDefaultLifeCycle.DEF_LC)
+            lRNDVPP.SC_LC = If(lDefaultLifeCycle Is Nothing, Nothing, lDefaultLifeCycle.DEF_LC)
             lRNDVPP.ALLOW_ANY_PR = NullableBool.Undefined
             lRNDVPP.CONFIRM_ASSIGN = NullableBool.No
 

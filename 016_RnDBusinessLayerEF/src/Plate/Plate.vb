@@ -1159,7 +1159,7 @@ Namespace Plate
         End Sub
 
         Public Function GetPlateDetailsHeaders(aPlateId As Decimal) As RnDSuiteMatrixHeaderDTO Implements IPlate.GetPlateDetailsHeaders
-            Dim lDal As PlateDetailsReader = DirectCast(New PlateDetailsReader(Session), PlateDetailsReader)
+            Dim lDal As PlateDetailsReader = New PlateDetailsReader(Session)
             Dim lPlateHeader As RnD.Model.IPlateHeader = lDal.GetPlateDetailsHeader(aPlateId)
             Dim lHeaderSource As PlateDetailsHeaderSource = New PlateDetailsHeaderSource()
             Dim lResult = lHeaderSource.PopulateHeader(lPlateHeader)
@@ -1167,7 +1167,7 @@ Namespace Plate
         End Function
 
         Public Function GetPlateDetailsData(aPlateId As Decimal, aWellLayoutID As Decimal) As PlateDetailsDataDTO Implements IPlate.GetPlateDetailsData
-            Dim lDal As PlateDetailsReader = DirectCast(New PlateDetailsReader(Session), PlateDetailsReader)
+            Dim lDal As PlateDetailsReader = New PlateDetailsReader(Session)
             ' The well layout definition is read first, and the data is then shaped by it.
             Dim lDefinition As PlateWellLayoutDefinition = lDal.GetPlateWellLayoutDefinition(aPlateId, aWellLayoutID)
             Dim lResult As PlateDetailsDataDTO = lDal.GetPlateDetailsData(aPlateId, lDefinition)

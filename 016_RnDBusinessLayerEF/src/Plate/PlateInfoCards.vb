@@ -324,7 +324,7 @@ Namespace Plate
 
             ' The info field profile object comes from the session cache, not from a query of its
             ' own.
-            Dim lInfoFieldsPFId As RndvObjects = CType(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.PlateInfoField, Session.Context)
+            Dim lInfoFieldsPFId As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.PlateInfoField, Session.Context)
 
             ' Convert.ToInt32 throws OverflowException for a node above 2147483647. At 1000000 per
             ' new field, that limit is passed after about 2147 steps above zero.
@@ -563,7 +563,7 @@ Namespace Plate
         End Function
 
         Protected Overrides Function GetAuthorization(aStubToAuthorize As InfoCardStub, Optional aGetFromParent As Boolean = False) As ObjectAuthorization
-            Return CType(Session, IBusinessLayerSession).Authorizer.GetPlateInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
+            Return Session.Authorizer.GetPlateInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
         End Function
 
         Friend Overrides Function InitializeDetails(aInitializer As InitializerStub, aModifyFlag As ModifyFlag, Optional aContext As List(Of ContextKeyDTO) = Nothing) As ICollection(Of InfoCardStub)

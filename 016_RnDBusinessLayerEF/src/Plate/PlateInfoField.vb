@@ -264,7 +264,7 @@ Namespace Plate
                     ' lowest AUSEQ.
                     If aInfoFieldDefinition.DEF_AU_LEVEL = ObjectType.Objects.GetDescription() Then
                         lDefaultValueString = (From lUvpltau In Session.Context.RndvPltAu
-                                               Where lUvpltau.PT = CType(lPlate.PT, Decimal?) AndAlso lUvpltau.VERSION = lPlate.PT_VERSION AndAlso lUvpltau.AU = lDefaultValueAsAu
+                                               Where lUvpltau.PT = lPlate.PT AndAlso lUvpltau.VERSION = lPlate.PT_VERSION AndAlso lUvpltau.AU = lDefaultValueAsAu
                                                Order By lUvpltau.AUSEQ).Select(Function(lUvpltau) lUvpltau.VALUE).FirstOrDefault()
 
                         lDefaultValueString = If(String.IsNullOrEmpty(lDefaultValueString), String.Empty, lDefaultValueString)

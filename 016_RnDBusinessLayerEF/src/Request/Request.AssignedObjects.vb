@@ -155,7 +155,7 @@ Namespace Request
 
             ' Existence is checked before authorization, so a missing request reports "not found"
             ' rather than an authorization message.
-            Dim requestAuth = CType(Session, IBusinessLayerSession).Authorizer.GetRequestAuthorization(aId)
+            Dim requestAuth = Session.Authorizer.GetRequestAuthorization(aId)
             If Not requestAuth.IsAuthorized Then
                 Throw New BusinessException(requestAuth.AuthorizationResultMessage)
             End If

@@ -196,11 +196,11 @@ Namespace Request
 
         Private Sub SetRequestDefaultValues(aRequest As RequestRecord)
 
-            Dim lRndvObjects As RndvObjects = CType(Me.Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.Request, Me.Session.Context)
+            Dim lRndvObjects As RndvObjects = Me.Session.Cache.GetRndvObjects(ObjectType.Request, Me.Session.Context)
 
             aRequest.LC = lRndvObjects.DEF_LC
             aRequest.LOG_HS = lRndvObjects.LOG_HS
-            Dim lCurrentLifeCycleVersion = CType(Session, IBusinessLayerSession).Cache.GetCurrentLifeCycleVersion(aRequest.LC, Session.Context)
+            Dim lCurrentLifeCycleVersion = Session.Cache.GetCurrentLifeCycleVersion(aRequest.LC, Session.Context)
             ' Zero means no current version, so LC_VERSION keeps whatever it had.
             If lCurrentLifeCycleVersion <> Decimal.Zero Then
                 aRequest.LC_VERSION = lCurrentLifeCycleVersion

@@ -202,7 +202,7 @@ Namespace Request
           ' The source is mapped to an RndvScPg first and then to dst. The typed Nothing only
           ' selects the intermediate type.
           CustomMapper.Map(
-            CustomMapper.Map(src, CType(Nothing, RndvScPg)), dst)
+            CustomMapper.Map(src, Nothing), dst)
         End Sub)
 
       sampleParameters.SetContextResolver(parameterGroupContext.ContextResolver)

@@ -53,7 +53,7 @@ Partial Friend Class Request
         Dim oAuth As ObjectAuthorization
 
         'Authorization check     
-        oAuth = DirectCast(Session, IBusinessLayerSession).Authorizer.GetRequestAuthorization(aNewRequest.ID.Value)
+        oAuth = Session.Authorizer.GetRequestAuthorization(aNewRequest.ID.Value)
         ' The authorization check runs before any comparison or write, so an unauthorized caller
         ' gets a BusinessException and nothing of the request is changed.
         If Not oAuth.IsAuthorized Then

@@ -591,7 +591,7 @@ Public Class RequestInfoField
             ' Throws if LC is Nothing. The active version is cached per life cycle in the session
             ' cache, so copying many fields does only one lookup per life cycle.
             lSampleInfoField.LC_VERSION =
-                DirectCast(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(lSampleInfoField.LC.Value,
+                Session.Cache.LifeCycleVersionCache.GetOrAdd(lSampleInfoField.LC.Value,
                                                              Function()
                                                                  Return VersionValidator.GetActiveVersion(Of RndvLc)(
                                                                      lSampleInfoField.LC.Value, -1D)

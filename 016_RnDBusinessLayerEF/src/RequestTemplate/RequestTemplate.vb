@@ -149,7 +149,7 @@ Namespace RequestTemplate
             ' The record must be added before the lookup below, because the attributes are
             ' attached to that record.
             InsertRequestTemplate(lLastRequestTemplate, lOldVersion)
-            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion), RequestTemplateRecord)
+            Dim lRndvRt As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, lLastRequestTemplate.ID, lLastRequestTemplate.ObjectVersion)
             Attributes.Update(lLastRequestTemplate.Attributes.ToList(), New List(Of AttributeDTO), lRndvRt)
 
             ' These info profiles still carry the keys of the copied version, so empty attribute
@@ -402,7 +402,7 @@ Namespace RequestTemplate
 
             ' Fetched after the possible insert above, so attributes attach to the stored or newly
             ' added record.
-            Dim lRndvRt As RequestTemplateRecord = CType(Session.Context.RndvRt.FindFast(Session.Context, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion), RequestTemplateRecord)
+            Dim lRndvRt As RequestTemplateRecord = Session.Context.RndvRt.FindFast(Session.Context, aNewRequestTemplate.ID, aNewRequestTemplate.ObjectVersion)
             Attributes.Update(If(aNewRequestTemplate.Attributes IsNot Nothing, aNewRequestTemplate.Attributes.ToList(), New List(Of AttributeDTO)), If(aOldRequestTemplate.Attributes IsNot Nothing AndAlso Not lSkipFirstVersion, aOldRequestTemplate.Attributes.ToList, New List(Of AttributeDTO)), lRndvRt)
 
             ' For new templates, empty info profile attribute lists are filled only after the
@@ -525,7 +525,7 @@ Namespace RequestTemplate
                 ' before any update or insert.
                 RemoveRequestClasses(aNewRequestClassHierarchy.RequestClasses, aOldRequestClassHierarchy.RequestClasses)
                 For Each lNewRtClRequestType As RequestClassDTO In aNewRequestClassHierarchy.RequestClasses
-                    Dim lRTClDefinition As RndvRtCl = CType(Session.Context.RndvRtCl.FindFast(Session.Context, lNewRtClRequestType.RequestType), RndvRtCl)
+                    Dim lRTClDefinition As RndvRtCl = Session.Context.RndvRtCl.FindFast(Session.Context, lNewRtClRequestType.RequestType)
                     If lRTClDefinition IsNot Nothing Then 'Update
                         ' An existing class is rewritten only when its description differs. It is
                         ' then flagged as transferred and stamped with the UTC time.

@@ -85,8 +85,8 @@ Public Class RequestTemplateInfoProfiles
         End If
       End If
       infoProfile.Attributes = New List(Of AttributeDTO)
-      infoProfile.Translations = MultiLanguage.GetTranslations(CType(infoProfile, IConfigurationalDTOWithTranslations))
-      infoProfile.LocalizableProperties = MultiLanguage.GetProperties(CType(infoProfile, IConfigurationalDTOWithTranslations))
+      infoProfile.Translations = MultiLanguage.GetTranslations(infoProfile)
+      infoProfile.LocalizableProperties = MultiLanguage.GetProperties(infoProfile)
       ' An IP_Version of -1 means the template follows the profile's current version. Save maps
       ' UseCurrentVersion back to -1.
       infoProfile.UseCurrentVersion = (infoProfile.IP_Version = -1)

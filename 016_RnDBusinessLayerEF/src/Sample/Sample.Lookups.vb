@@ -68,7 +68,7 @@ Namespace Sample
                         From sc In Me.Session.Context.RndvSc
                         Join id In aSampleIds.Skip(i).Take(1000) On sc.SC Equals id
                         Join ss In Me.Session.Context.RndvSs
-                            On sc.SS Equals CType(ss.SS, Decimal?)
+                            On sc.SS Equals ss.SS
                         Select New SampleForPlateAssignmentDTO With
                         {
                             .Id = sc.SC,

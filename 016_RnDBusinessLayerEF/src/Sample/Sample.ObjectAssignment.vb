@@ -90,9 +90,9 @@ Namespace Sample
                 If lChildSample Is Nothing Then
                     Throw New BusinessException(String.Format(GetTranslatedException(NameOf(ErrorMessages.SampleWithIdNotFound)), lSampleToAssign.ID))
                 ElseIf lItem.ChildSamples.Any(Function(x) x.SC_CHILD = lSampleToAssign.ID) Then
-                    DirectCast(lResult, AssignObjectsResultDTO).Errors.Add(String.Format(GetTranslatedException(NameOf(ErrorMessages.ObjectCanNotBeAssignedTwice)), lChildSample.SC_VALUE))
+                    lResult.Errors.Add(String.Format(GetTranslatedException(NameOf(ErrorMessages.ObjectCanNotBeAssignedTwice)), lChildSample.SC_VALUE))
                 ElseIf lSampleToAssign.ID = aId Then
-                    DirectCast(lResult, AssignObjectsResultDTO).Errors.Add(String.Format(GetTranslatedException(NameOf(ErrorMessages.ObjectCanNotBeAssignedToIteself)), lChildSample.SC_VALUE))
+                    lResult.Errors.Add(String.Format(GetTranslatedException(NameOf(ErrorMessages.ObjectCanNotBeAssignedToIteself)), lChildSample.SC_VALUE))
                 Else
                     ' SEQ is the highest existing SEQ plus 1, or 0 for the first child. With SEQs
                     ' 0, 1 and 4 the next is 5; gaps are never refilled.

@@ -108,7 +108,7 @@ Namespace Sample
 
             ' Authorization is checked on a stub mapped from the new data, so a refused sample
             ' throws before any comparison or write.
-            Dim lObjectAuthorization As ObjectAuthorization = DirectCast(Session, IBusinessLayerSession).Authorizer.GetSampleAuthorization(lSample, aGetFromParent:=False)
+            Dim lObjectAuthorization As ObjectAuthorization = Session.Authorizer.GetSampleAuthorization(lSample, aGetFromParent:=False)
             If lObjectAuthorization.IsAuthorized = False Then
                 Throw New BusinessException(lObjectAuthorization.AuthorizationResultMessage)
             End If

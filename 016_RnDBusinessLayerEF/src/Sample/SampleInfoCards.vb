@@ -117,7 +117,7 @@ Namespace Sample
         Protected Overrides Function GetAuthorization(aStubToAuthorize As InfoCardStub, Optional aGetFromParent As Boolean = False) As ObjectAuthorization
             ' Authorization comes from the session's Authorizer, which can read it from the parent
             ' when aGetFromParent is set.
-            Return DirectCast(Session, IBusinessLayerSession).Authorizer.GetSampleInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
+            Return Session.Authorizer.GetSampleInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
         End Function
 
         ''' <summary>
@@ -368,7 +368,7 @@ Namespace Sample
                 ' The copy starts at status 1,000,000 whatever the source status was. Its
                 ' lifecycle version is reset to the active version, cached per lifecycle id.
                 lInfoCard.SS = 1000000D
-                lInfoCard.LC_VERSION = DirectCast(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(lInfoCard.LC.Value, Function() VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(lInfoCard.LC.Value, -1D))
+                lInfoCard.LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(lInfoCard.LC.Value, Function() VersionValidator.GetActiveVersion(Of RnD.Model.EF.RndvLc)(lInfoCard.LC.Value, -1D))
                 lInfoCard.WHAT = What.Sample.GetDescription()
 
                 Session.Context.RndvScIc.AddFast(Session.Context, lInfoCard)
@@ -507,7 +507,7 @@ Namespace Sample
             Where lIc.InfoFields IsNot Nothing AndAlso lIc.Attributes IsNot Nothing
             From lIcAu As AttributeDTO In lIc.Attributes
             Select New AttributeHelper() With
-                {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.ObjectVersion.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, CType(0, Decimal)), lIcAu.ObjectVersion.Value}}).ToList()
+                {.AttributeId = lIcAu.ID.Value, .Comment = lIcAu.Comment, .Value = lIcAu.Value, .AttributeVersion = lIcAu.ObjectVersion.Value, .PathIds = {lIc.ID.Value, lIc.InfoCardNodeNumber.Value, lIcAu.ID.Value, If(lIcAu.Sequence.HasValue, lIcAu.Sequence.Value, 0), lIcAu.ObjectVersion.Value}}).ToList()
             Attributes.CheckCommentRequired(Of RndvScIcAu)(lAttributeHelpers, aSampleId)
         End Sub
 #End Region
@@ -581,7 +581,7 @@ Namespace Sample
             Dim lDbIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
             Dim lDbInfoFieldDetail = New RndvIpIe() With {.IE = lInfoField.ID.Value, .POS_X = lInfoField.PositionX, .POS_Y = lInfoField.PositionY, .IS_PROTECTED = lInfoField.IsProtected, .MANDATORY = lInfoField.IsMandatory, .HIDDEN = lInfoField.IsHidden, .DSP_TITLE = lInfoField.DisplayTitle, .DSP_ROWS = lInfoField.DisplayRows, .DSP_LEN = lInfoField.DisplayLength, .IDENTIFIER = lInfoField.Identifier, .RADIO_BUTTON_GROUP = lInfoField.RadioButtonGroup}
 
-            Dim lDbRndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.SampleInfoField, Session.Context)
+            Dim lDbRndvObjects = Session.Cache.GetRndvObjects(ObjectType.SampleInfoField, Session.Context)
 
             ' Convert.ToInt32 throws OverflowException once the node passes Int32.MaxValue
             ' (2,147,483,647). At 1,000,000 per step that is past the 2147th node.

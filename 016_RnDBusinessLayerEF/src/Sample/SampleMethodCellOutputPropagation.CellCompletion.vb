@@ -78,7 +78,7 @@ Namespace Sample
                 Next
             End If
 
-            Dim aMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aMethod.SampleId), CDec(aMethod.ParameterGroup), CDec(aMethod.ParameterGroupNode), CDec(aMethod.Parameter), CDec(aMethod.ParameterNode), CDec(aMethod.Method), CDec(aMethod.NodeNumber)).CONFIRM_COMPLETE
+            Dim aMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aMethod.SampleId), CDec(aMethod.ParameterGroup), CDec(aMethod.ParameterGroupNode), CDec(aMethod.Parameter), CDec(aMethod.ParameterNode), CDec(aMethod.Method), aMethod.NodeNumber).CONFIRM_COMPLETE
             Dim aMeValueEnabled As Boolean = If(aMethod.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aMethod.ValueS), True, False)
 
             Return CheckAllCellCompleted(aMethod.MethodCells.ToList, aMethod.Completed, aMeConfirmComplete, aMeValueEnabled)

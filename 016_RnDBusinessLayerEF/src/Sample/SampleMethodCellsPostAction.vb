@@ -203,7 +203,7 @@ Namespace Sample
                     ' cell's ChangeSet.
                     Session.SaveChangesDisabled = True
                     DirectCast(iCalMethod, ISynchronizable).DataLayerSyncronizationEnabled = False
-                    For Each lMeCell As IHasChangeTracking In DirectCast(iCalMethod.MethodCells, IEnumerable).Cast(Of IHasChangeTracking)()
+                    For Each lMeCell As IHasChangeTracking In iCalMethod.MethodCells.Cast(Of IHasChangeTracking)()
                         lMeCell.ChangeTrackingEnabled = True
                         DirectCast(lMeCell, ISynchronizable).DataLayerSyncronizationEnabled = False
                     Next

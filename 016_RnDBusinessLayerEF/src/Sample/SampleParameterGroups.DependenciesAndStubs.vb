@@ -101,7 +101,7 @@ Namespace Sample
 
                 ' The stub is mapped to a temporary RndvScPg and then to the DTO, so the context
                 ' sees the same shape as a stored group.
-                lCustomAssignmentFrequencyContext.SetMapper(Sub(stub, dto) CustomMapper.Map(CustomMapper.Map(stub, CType(Nothing, RndvScPg)), dto))
+                lCustomAssignmentFrequencyContext.SetMapper(Sub(stub, dto) CustomMapper.Map(CustomMapper.Map(stub, Nothing), dto))
                 lCustomAssignmentFrequencyContext.SetContextSourceObject(lParameterGroupStub)
                 ' The resolver must be set before InitParameterGroupDetails so the details resolve
                 ' against this stub's context.

@@ -83,7 +83,7 @@ Partial Public Class SampleParameters
             lParameterToCopy.SS = 1000000D
             ' The version is cached per LC in the session, so the first parameter copied with a
             ' given LC decides the version for all later ones.
-            lParameterToCopy.LC_VERSION = CType(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(lParameterToCopy.LC.Value, Function(x) VersionValidator.GetActiveVersion(Of RndvLc)(x, -1D))
+            lParameterToCopy.LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(lParameterToCopy.LC.Value, Function(x) VersionValidator.GetActiveVersion(Of RndvLc)(x, -1D))
             lParameterToCopy.WHAT = EnumExtensions.GetDescription(What.CopyOfParameter)
             Session.Context.RndvScPa.AddFast(Session.Context, lParameterToCopy)
 

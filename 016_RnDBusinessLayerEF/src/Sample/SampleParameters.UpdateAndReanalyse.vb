@@ -214,7 +214,7 @@ Namespace Sample
         ''' False selects the ReanalyseOnTransition event with transition number 0.
         ''' </summary>
         Friend Function ReanalyseParameterFromDetails(aParameter As ParameterStub) As ParameterStub
-            Dim aObjectAuthorization = DirectCast(Session, IBusinessLayerSession).Authorizer.GetParameterAuthorization(aParameter, False)
+            Dim aObjectAuthorization = Session.Authorizer.GetParameterAuthorization(aParameter, False)
             If (Not aObjectAuthorization.IsAuthorized) Then
                 aParameter.ErrorContainer = New ErrorContainer(aObjectAuthorization.AuthorizationResultMessage, aObjectAuthorization.AuthorizationResult)
                 Return aParameter

@@ -113,7 +113,7 @@ Namespace Scheduler
 
 
         Protected Overrides Function GetAuthorization(aStubToAuthorize As InfoCardStub, Optional aGetFromParent As Boolean = False) As ObjectAuthorization
-            Return CType(Session, IBusinessLayerSession).Authorizer.GetSchedulerEventInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
+            Return Session.Authorizer.GetSchedulerEventInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
         End Function
 
         Protected Overrides Function UpdateEntity(aStubToUpdate As InfoCardStub) As InfoCardFullDTO

@@ -225,7 +225,7 @@ Namespace Scheduler
                 End If
                 ' The active version is cached per life cycle, so later fields with the same life
                 ' cycle reuse the first lookup.
-                .LC_VERSION = CType(Session, IBusinessLayerSession).Cache.LifeCycleVersionCache.GetOrAdd(.LC.Value, Function(value) VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(.LC.Value, -1D))
+                .LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(.LC.Value, Function(value) VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(.LC.Value, -1D))
                 .WHAT = What.SchedulerEventInfoFieldCreated.GetDescription
                 .OverridableParentView = aInfoProfileInfoField
             End With

@@ -108,7 +108,7 @@ Public Class SchedulerTemplateEventTemplates
             ' The database row is looked up by the parent id and version passed in, not by the
             ' DTO's SCHT and Version. Whether that row exists, not whether an old item matched,
             ' decides add versus update.
-            Dim lItemFromDb As RndvSchtEt = Session.Context.RndvSchtEt.FindFast(Session.Context, aParentId, aParentVersion, CType(lNewEventTemplate.ET, Decimal?))
+            Dim lItemFromDb As RndvSchtEt = Session.Context.RndvSchtEt.FindFast(Session.Context, aParentId, aParentVersion, lNewEventTemplate.ET)
             If lOldEventTemplate IsNot Nothing Then
                 aOldEventTemplates.Remove(lOldEventTemplate)
             End If

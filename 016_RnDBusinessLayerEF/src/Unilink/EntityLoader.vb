@@ -32,7 +32,7 @@ Namespace Unilink
 			' The session's context is unwrapped once, so every loader created by this instance
 			' queries through the same ObjectContext. A context that does not implement
 			' IObjectContextAdapter fails this cast.
-			_mObjectContext = CType(CType(Session.Context, IObjectContextAdapter).ObjectContext, ObjectContext)
+			_mObjectContext = CType(Session.Context, IObjectContextAdapter).ObjectContext
 		End Sub
 
 #Region "Samples"

@@ -33,7 +33,7 @@ Namespace Workflow
             Log.InfoFormat("The predefined code mask: {0} has to be used.", UNIQUE_CODE_MASK_STRUCTURE)
             ' Casting to IBaseDTO selects the overload that takes an explicit mask, rather than
             ' calling this one again.
-            Return Generate(CType(aContext, IBaseDTO), UNIQUE_CODE_MASK_STRUCTURE, aReferenceDate)
+            Return Generate(aContext, UNIQUE_CODE_MASK_STRUCTURE, aReferenceDate)
         End Function
 
     End Class

@@ -281,7 +281,7 @@ Namespace WorkflowTemplate
                 If lLifeCycleType IsNot Nothing Then
                     ' Enum.Parse is case-sensitive and throws ArgumentException unless
                     ' LifeCycleType has a member named exactly like the stored value.
-                    lLifeCycleType.LifeCycleTypeDescription = EnumExtensions.GetDescription(CType(DirectCast([Enum].Parse(GetType(LifeCycleType), lLifeCycleType.LifeCycleType), LifeCycleType), LifeCycleType))
+                    lLifeCycleType.LifeCycleTypeDescription = EnumExtensions.GetDescription(DirectCast([Enum].Parse(GetType(LifeCycleType), lLifeCycleType.LifeCycleType), LifeCycleType))
                     lLifeCycle.LifeCycleTypes = New List(Of LifeCycleTypeDTO) From {lLifeCycleType}
                 End If
             End If
