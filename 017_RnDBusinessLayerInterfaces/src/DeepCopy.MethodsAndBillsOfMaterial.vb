@@ -25,7 +25,7 @@ Partial Public Class DeepCopy
 
         ' A missing source or missing target writes nothing and returns Nothing, and neither case
         ' throws. CObj makes this a plain reference test on the object itself.
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -101,7 +101,7 @@ Partial Public Class DeepCopy
     ''' is shared with source.
     ''' </summary>
     Public Shared Function Copy(source As Model.MethodFullDTO) As Model.MethodFullDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -188,7 +188,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -273,7 +273,7 @@ Partial Public Class DeepCopy
     ''' another Copy call, and the remaining members are assigned directly.
     ''' </summary>
     Public Shared Function Copy(source As Model.WorklistMethodDTO) As Model.WorklistMethodDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -362,7 +362,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -446,7 +446,7 @@ Partial Public Class DeepCopy
     ''' assigned directly. A missing source returns Nothing.
     ''' </summary>
     Public Shared Function Copy(source As Model.ProtocolCellSampleTypeHeaderDTO) As Model.ProtocolCellSampleTypeHeaderDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -480,7 +480,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -511,7 +511,7 @@ Partial Public Class DeepCopy
     ''' A missing source returns Nothing.
     ''' </summary>
     Public Shared Function Copy(source As Model.ProtocolCellSampleTypeFullDTO) As Model.ProtocolCellSampleTypeFullDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -547,7 +547,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -581,7 +581,7 @@ Partial Public Class DeepCopy
     ''' copy then shares with source.
     ''' </summary>
     Public Shared Function Copy(source As Model.BillOfMaterialFullDTO) As Model.BillOfMaterialFullDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -648,7 +648,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -704,7 +704,7 @@ Partial Public Class DeepCopy
     ''' Nothing.
     ''' </summary>
     Public Shared Function Copy(source As Model.BillOfMaterialHeaderKey) As Model.BillOfMaterialHeaderKey
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 
@@ -729,7 +729,7 @@ Partial Public Class DeepCopy
             Return Nothing
         End If
 
-        If ((CObj(source) Is Nothing) OrElse (CObj(target) Is Nothing)) Then
+        If ((source Is Nothing) OrElse (target Is Nothing)) Then
             Return Nothing
         End If
 
@@ -751,7 +751,7 @@ Partial Public Class DeepCopy
     ''' ExplosionDate, IsDevelopment, BaseQuantity and Unit. A missing source returns Nothing.
     ''' </summary>
     Public Shared Function Copy(source As Model.BillOfMaterialExplosionParametersDTO) As Model.BillOfMaterialExplosionParametersDTO
-        If (CObj(source) Is Nothing) Then
+        If (source Is Nothing) Then
             Return Nothing
         End If
 

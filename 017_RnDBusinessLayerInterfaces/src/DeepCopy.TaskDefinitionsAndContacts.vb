@@ -467,7 +467,7 @@ Partial Public Class DeepCopy
         r.AllowModify = source.AllowModify
         ' The cast binds the assignment to AccessRight as declared on ContactHeaderDTO on both
         ' sides, even if ContactFullDTO declares its own member of that name.
-        DirectCast(r, ContactHeaderDTO).AccessRight = DirectCast(source, ContactHeaderDTO).AccessRight
+        DirectCast(r, ContactHeaderDTO).AccessRight = source.AccessRight
         r.ID = source.ID
         r.ApplicationUser = source.ApplicationUser
         r.PrimaryEmail = source.PrimaryEmail
@@ -482,7 +482,7 @@ Partial Public Class DeepCopy
         r.MiddleName = source.MiddleName
         r.LastName = source.LastName
         r.FullName = source.FullName
-        DirectCast(r, ContactHeaderDTO).AccessRight = DirectCast(source, ContactHeaderDTO).AccessRight
+        DirectCast(r, ContactHeaderDTO).AccessRight = source.AccessRight
         r.ObjectType = source.ObjectType
         r.LifeCycle = source.LifeCycle
         r.LifecycleVersion = source.LifecycleVersion
@@ -518,7 +518,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         ' The cast makes both sides use AccessRight as declared on ContactHeaderDTO, not any
         ' member of that name declared on ContactFullDTO.
-        DirectCast(target, ContactHeaderDTO).AccessRight = DirectCast(source, ContactHeaderDTO).AccessRight
+        DirectCast(target, ContactHeaderDTO).AccessRight = source.AccessRight
         target.ID = source.ID
         target.ApplicationUser = source.ApplicationUser
         target.PrimaryEmail = source.PrimaryEmail
@@ -533,7 +533,7 @@ Partial Public Class DeepCopy
         target.MiddleName = source.MiddleName
         target.LastName = source.LastName
         target.FullName = source.FullName
-        DirectCast(target, ContactHeaderDTO).AccessRight = DirectCast(source, ContactHeaderDTO).AccessRight
+        DirectCast(target, ContactHeaderDTO).AccessRight = source.AccessRight
         target.ObjectType = source.ObjectType
         target.LifeCycle = source.LifeCycle
         target.LifecycleVersion = source.LifecycleVersion

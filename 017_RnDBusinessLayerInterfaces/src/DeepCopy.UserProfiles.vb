@@ -13,7 +13,7 @@ Partial Public Class DeepCopy
         ' DirectCast binds this assignment to the AccessRight declared on UserProfileHeaderDTO.
         ' That member is the one read and set, even if the full type declares a member of the same
         ' name.
-        DirectCast(result, Model.UserProfileHeaderDTO).AccessRight = DirectCast(source, Model.UserProfileHeaderDTO).AccessRight
+        DirectCast(result, Model.UserProfileHeaderDTO).AccessRight = source.AccessRight
         result.ID = source.ID
         result.Version = source.Version
         result.EffectiveFrom = source.EffectiveFrom
@@ -30,7 +30,7 @@ Partial Public Class DeepCopy
         result.LogHistory = source.LogHistory
         result.LifecycleVersion = source.LifecycleVersion
         result.StatusStyle1 = source.StatusStyle1
-        DirectCast(result, Model.UserProfileHeaderDTO).AccessRight = DirectCast(source, Model.UserProfileHeaderDTO).AccessRight
+        DirectCast(result, Model.UserProfileHeaderDTO).AccessRight = source.AccessRight
         result.ObjectType = source.ObjectType
         result.LifeCycle = source.LifeCycle
         result.Active = source.Active
@@ -56,7 +56,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         ' Same cast as in the new-copy overload, so the header's AccessRight is the one read and
         ' written.
-        DirectCast(target, Model.UserProfileHeaderDTO).AccessRight = DirectCast(source, Model.UserProfileHeaderDTO).AccessRight
+        DirectCast(target, Model.UserProfileHeaderDTO).AccessRight = source.AccessRight
         target.ID = source.ID
         target.Version = source.Version
         target.EffectiveFrom = source.EffectiveFrom
@@ -73,7 +73,7 @@ Partial Public Class DeepCopy
         target.LogHistory = source.LogHistory
         target.LifecycleVersion = source.LifecycleVersion
         target.StatusStyle1 = source.StatusStyle1
-        DirectCast(target, Model.UserProfileHeaderDTO).AccessRight = DirectCast(source, Model.UserProfileHeaderDTO).AccessRight
+        DirectCast(target, Model.UserProfileHeaderDTO).AccessRight = source.AccessRight
         target.ObjectType = source.ObjectType
         target.LifeCycle = source.LifeCycle
         target.Active = source.Active

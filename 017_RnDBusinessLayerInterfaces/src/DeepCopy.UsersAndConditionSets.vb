@@ -319,7 +319,7 @@ Partial Public Class DeepCopy
         ' The cast routes the assignment through the AccessRight seen on UserHeaderDTO. If
         ' UserFullDTO declares its own AccessRight, this sets the base one, which a plain
         ' result.AccessRight would not reach.
-        CType([result], UserHeaderDTO).AccessRight = CType(source, UserHeaderDTO).AccessRight
+        CType([result], UserHeaderDTO).AccessRight = source.AccessRight
         [result].ID = source.ID
         [result].UserName = source.UserName
         [result].EffectiveFrom = source.EffectiveFrom
@@ -335,7 +335,7 @@ Partial Public Class DeepCopy
         ' Tasks, Preferences, Fars and Competences below are assigned directly.
         [result].Contact = Copy(source.Contact)
         [result].Sequence = source.Sequence
-        CType([result], UserHeaderDTO).AccessRight = CType(source, UserHeaderDTO).AccessRight
+        CType([result], UserHeaderDTO).AccessRight = source.AccessRight
         [result].ObjectType = source.ObjectType
         [result].AssignedLaunchpad = source.AssignedLaunchpad
         [result].LifeCycle = source.LifeCycle
@@ -367,7 +367,7 @@ Partial Public Class DeepCopy
         target.AllowModify = source.AllowModify
         ' Same cast as in the new-object overload, so the AccessRight member seen on
         ' UserHeaderDTO is the one written on target.
-        CType(target, UserHeaderDTO).AccessRight = CType(source, UserHeaderDTO).AccessRight
+        CType(target, UserHeaderDTO).AccessRight = source.AccessRight
         target.ID = source.ID
         target.UserName = source.UserName
         target.EffectiveFrom = source.EffectiveFrom
@@ -383,7 +383,7 @@ Partial Public Class DeepCopy
         ' same Contact as source.
         target.Contact = source.Contact
         target.Sequence = source.Sequence
-        CType(target, UserHeaderDTO).AccessRight = CType(source, UserHeaderDTO).AccessRight
+        CType(target, UserHeaderDTO).AccessRight = source.AccessRight
         target.ObjectType = source.ObjectType
         target.AssignedLaunchpad = source.AssignedLaunchpad
         target.LifeCycle = source.LifeCycle

@@ -411,7 +411,7 @@ Namespace ExtensionMethods
                 ' When the formatter reports an invalid result, both values keep what they held
                 ' before.
                 If formattedValue.IsValid Then
-                    aObjectHavingValues.ValueF = CType(formattedValue.DecimalValue, Nullable(Of Double))
+                    aObjectHavingValues.ValueF = formattedValue.DecimalValue
                     aObjectHavingValues.ValueS = formattedValue.StringValue
                 End If
 

@@ -86,7 +86,7 @@ Namespace FWB.Formulation
         ''' When aDoCalculationsFor is omitted, it is the CalculationsFor value with underlying
         ''' number 0, whether or not a named member has that value.
         ''' </summary>
-        Function TriggerCalculations(ByVal aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = CType(0, CalculationsFor), Optional aIncludeCalculatedParameters As Boolean = True, Optional ByVal aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO
+        Function TriggerCalculations(ByVal aRequest As RequestFullDTO, Optional aDoCalculationsFor As CalculationsFor = 0, Optional aIncludeCalculatedParameters As Boolean = True, Optional ByVal aSkipResultsForMaterials As List(Of Decimal) = Nothing) As FwbCalculationsResultsDTO
 
         Function ComputeCalculatedParameters(aRequest As RequestFullDTO) As List(Of FwbCalculationResultDTO)
 
