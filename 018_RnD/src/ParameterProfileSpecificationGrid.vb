@@ -224,7 +224,7 @@ Public Class ParameterProfileSpecificationGrid
         ' covers calls made before that.
         If mParameterSpecifications IsNot Nothing Then
             For Each parameterSpecification In mParameterSpecifications
-                CType(parameterSpecification, ICustomizationObject).SetAPIInstance(aApi)
+                parameterSpecification.SetAPIInstance(aApi)
             Next
         End If
     End Sub

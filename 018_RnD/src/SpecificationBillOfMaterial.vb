@@ -83,8 +83,8 @@ Public Class SpecificationBillOfMaterial
 
         ' The casts below need all three interfaces. Checking first stops an unsuitable type from
         ' failing with an invalid cast after the DTO has already been partly changed.
-        If Not IsAssignableBomItem(DirectCast(aBomItemToAdd, ISpecificationBomItem)) Then
-            Throw New BusinessException(String.Format("Type '{0}' cannot be assigned as Bom Item to the Bom Item List.", DirectCast(aBomItemToAdd, ISpecificationBomItem).[GetType]().ToString()))
+        If Not IsAssignableBomItem(aBomItemToAdd) Then
+            Throw New BusinessException(String.Format("Type '{0}' cannot be assigned as Bom Item to the Bom Item List.", aBomItemToAdd.[GetType]().ToString()))
         End If
 
         Dim newInternalDTOObject = DirectCast(aBomItemToAdd, IHasInternalDTO(Of BillOfMaterialItemFullDTO)).InternalDTO
@@ -386,13 +386,13 @@ Public Class SpecificationBillOfMaterial
     Protected Overrides Sub PropagateAPI(aApi As IAPI)
         If mBomItems IsNot Nothing Then
             For Each specificationBomItem In mBomItems
-                DirectCast(specificationBomItem, ICustomizationObject).SetAPIInstance(aApi)
+                specificationBomItem.SetAPIInstance(aApi)
             Next
         End If
 
         If mLayout IsNot Nothing Then
             For Each layout In mLayout
-                DirectCast(layout, ICustomizationObject).SetAPIInstance(aApi)
+                layout.SetAPIInstance(aApi)
             Next
         End If
         DirectCast(mBomHeader, ICustomizationObject).SetAPIInstance(aApi)

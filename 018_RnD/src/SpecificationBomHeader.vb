@@ -108,7 +108,7 @@ Public Class SpecificationBomHeader
     ''' </summary>
     Public Property Location As Decimal? Implements ISpecificationBomHeader.Location
         Get
-            Return CType(Me.InternalDTO, BillOfMaterialHeaderKey).Location
+            Return Me.InternalDTO.Location
         End Get
         Set(ByVal value As Decimal?)
             SetValue(value, Nothing, GetPropertyName(Of BillOfMaterialHeaderDTO, Decimal?)(Function(x) x.Location))
@@ -117,7 +117,7 @@ Public Class SpecificationBomHeader
 
     Public Property Alternative As Decimal? Implements ISpecificationBomHeader.Alternative
         Get
-            Return CType(Me.InternalDTO, BillOfMaterialHeaderKey).Alternative
+            Return Me.InternalDTO.Alternative
         End Get
         Set(ByVal value As Decimal?)
             SetValue(value, Nothing, GetPropertyName(Of BillOfMaterialHeaderDTO, Decimal?)(Function(x) x.Alternative))
@@ -126,7 +126,7 @@ Public Class SpecificationBomHeader
 
     Public Property BomUsage As Decimal? Implements ISpecificationBomHeader.BomUsage
         Get
-            Return CType(Me.InternalDTO, BillOfMaterialHeaderKey).BomUsage
+            Return Me.InternalDTO.BomUsage
         End Get
         Set(ByVal value As Decimal?)
             SetValue(value, Nothing, GetPropertyName(Of BillOfMaterialHeaderDTO, Decimal?)(Function(x) x.BomUsage))

@@ -379,7 +379,7 @@ Namespace API
 
             ' The returned DTO comes from the session cache by attribute id and version. It is not
             ' built from the entity read above; that entity only supplies the key.
-            Return CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.
+            Return BusinessObjectFactory.GenericFactorySession.Cache.
                 GetOrAddAttributeDTO(
                     wAttribute.AU, wAttribute.VERSION, BusinessObjectFactory)
         End Function
@@ -1195,7 +1195,7 @@ Namespace API
                         If Not String.IsNullOrEmpty(wTaskid) AndAlso Not String.IsNullOrEmpty(wTaskType) Then
                             ' The task id is held as text on the session. It is parsed to an
                             ' integer and then widened to Decimal for the lookup.
-                            Dim wTaskDefDto = BusinessObjectFactory.TaskDefinition.GetHeader(wTaskType, CDec(wTaskid.ParseToInt))
+                            Dim wTaskDefDto = BusinessObjectFactory.TaskDefinition.GetHeader(wTaskType, wTaskid.ParseToInt)
                             Dim wStartedTask = New TaskDefinition(wTaskDefDto, Me)
                             mCustomizationSession = New CustomizationSession(wUser, wStartedTask, BusinessObjectFactory)
                         End If

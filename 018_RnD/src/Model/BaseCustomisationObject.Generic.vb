@@ -54,14 +54,14 @@ Namespace Model
 
         Private ReadOnly Property InitialInternalDTO_ As IBaseDTO Implements IBaseCustomizationObject.InitialInternalDTO
             Get
-                Return DirectCast(InitialInternalDTO, IBaseDTO)
+                Return InitialInternalDTO
 
             End Get
         End Property
 
         Private ReadOnly Property InternalDTO_ As IBaseDTO Implements IBaseCustomizationObject.InternalDTO
             Get
-                Return DirectCast(InternalDTO, IBaseDTO)
+                Return InternalDTO
 
             End Get
         End Property

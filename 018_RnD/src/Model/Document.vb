@@ -262,7 +262,7 @@ Friend Class Document
         Get
             ' Active is read through the DocumentHeaderDTO type. The cast throws
             ' InvalidCastException if the DTO instance is not one.
-            Return CType(InternalDTO, BusinessLayer.Interfaces.Model.DocumentHeaderDTO).Active
+            Return InternalDTO.Active
         End Get
     End Property
 

@@ -255,20 +255,20 @@ Public Class Equipment
 
         If (mAttributes IsNot Nothing) Then
             For Each lAttribute In mAttributes
-                CType(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+                lAttribute.SetAPIInstance(aApi)
             Next
         End If
 
         If (mAccessRights IsNot Nothing) Then
             For Each lAccessRight In mAccessRights
-                CType(lAccessRight, ICustomizationObject).SetAPIInstance(aApi)
+                lAccessRight.SetAPIInstance(aApi)
             Next
         End If
 
 
         If (mInterventions IsNot Nothing) Then
             For Each lIntervention In mInterventions
-                CType(lIntervention, ICustomizationObject).SetAPIInstance(aApi)
+                lIntervention.SetAPIInstance(aApi)
             Next
         End If
 

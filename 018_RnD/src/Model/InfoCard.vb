@@ -81,19 +81,19 @@ Friend Class InfoCard(Of TInfoCardEntityType As {Class, Common.IEntity, IInfoCar
   Protected Overrides Sub PropagateAPI(aApi As API.IAPI)
     If Me.mInfoFields IsNot Nothing Then
       For Each lInfoField As IInfoField In Me.mInfoFields
-        CType(lInfoField, ICustomizationObject).SetAPIInstance(aApi)
+        lInfoField.SetAPIInstance(aApi)
       Next
     End If
 
     If Me.mAttributes IsNot Nothing Then
       For Each lAttribute As IAttribute In Me.mAttributes
-        CType(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+        lAttribute.SetAPIInstance(aApi)
       Next
     End If
 
     If Me.mAccessRights IsNot Nothing Then
       For Each lAccessRight As IAccessRight In Me.mAccessRights
-        CType(lAccessRight, ICustomizationObject).SetAPIInstance(aApi)
+        lAccessRight.SetAPIInstance(aApi)
       Next
     End If
   End Sub

@@ -692,7 +692,7 @@ Namespace Model
             If ComponentList IsNot Nothing Then
                 DirectCast(ComponentList, IHasNestedObjectsWithChangeTracking).SyncChanges()
 
-                Dim lChangeSet = DirectCast(ComponentList, IHasChangeTracking).ChangeSet
+                Dim lChangeSet = ComponentList.ChangeSet
 
                 ' An empty or Nothing nested change set is skipped. Any entry already stored under
                 ' that key is left as it was, not cleared.
@@ -703,7 +703,7 @@ Namespace Model
             ElseIf BillOfMaterial IsNot Nothing Then
                 DirectCast(BillOfMaterial, IHasNestedObjectsWithChangeTracking).SyncChanges()
 
-                Dim lChangeSet = DirectCast(BillOfMaterial, IHasChangeTracking).ChangeSet
+                Dim lChangeSet = BillOfMaterial.ChangeSet
 
                 If lChangeSet IsNot Nothing AndAlso lChangeSet.Any Then
                     DirectCast(Me, IHasChangeTracking).ChangeSet(mBillOfMaterial_STR) = lChangeSet
@@ -712,7 +712,7 @@ Namespace Model
             ElseIf PPSG IsNot Nothing Then
                 DirectCast(PPSG, IHasNestedObjectsWithChangeTracking).SyncChanges()
 
-                Dim lChangeSet = DirectCast(PPSG, IHasChangeTracking).ChangeSet
+                Dim lChangeSet = PPSG.ChangeSet
 
                 If lChangeSet IsNot Nothing AndAlso lChangeSet.Any Then
                     DirectCast(Me, IHasChangeTracking).ChangeSet(mPPSG_STR) = lChangeSet
@@ -727,7 +727,7 @@ Namespace Model
         ''' </summary>
         Protected Overrides Sub PropagateAPI(aApi As RnD.API.IAPI)
             If mComponentList IsNot Nothing Then
-                DirectCast(mComponentList, ICustomizationObject).SetAPIInstance(aApi)
+                mComponentList.SetAPIInstance(aApi)
             End If
 
             If mPPSG IsNot Nothing Then

@@ -130,7 +130,7 @@ Public Class Material
     Protected Overrides Sub PropagateAPI(ByVal aApi As IAPI)
         If mAttributes IsNot Nothing Then
             For Each lAttribute In mAttributes
-                DirectCast(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+                lAttribute.SetAPIInstance(aApi)
             Next
         End If
     End Sub

@@ -19,7 +19,7 @@ Namespace Model
             Get
                 ' Requires the DTO to also be a ComponentDTO. If it is not, DirectCast throws
                 ' InvalidCastException when this is read.
-                Return DirectCast(Me.InternalDTO, ComponentDTO).ComponentName
+                Return Me.InternalDTO.ComponentName
             End Get
         End Property
 
@@ -45,7 +45,7 @@ Namespace Model
             Get
                 ' Uses the same ComponentDTO cast as ComponentName, so the same
                 ' InvalidCastException applies.
-                Return DirectCast(Me.InternalDTO, ComponentDTO).ID
+                Return Me.InternalDTO.ID
             End Get
         End Property
 

@@ -122,13 +122,13 @@ Public Class Method
 
 		If mAttributes IsNot Nothing Then
 			For Each lAttribute In mAttributes
-				DirectCast(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+				lAttribute.SetAPIInstance(aApi)
 			Next
 		End If
 
 		If mMethodCells IsNot Nothing Then
 			For Each lMethodCell In mMethodCells
-				DirectCast(lMethodCell, ICustomizationObject).SetAPIInstance(aApi)
+				lMethodCell.SetAPIInstance(aApi)
 			Next
 		End If
 	End Sub

@@ -100,7 +100,7 @@ Namespace Model
             Get
                 ' Uses the same cast as AllowModify, so it fails the same way for a DTO of another
                 ' type.
-                Return DirectCast(InternalDTO, HasComputedAllowModify).AccessRight
+                Return InternalDTO.AccessRight
             End Get
         End Property
 

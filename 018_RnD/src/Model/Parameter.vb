@@ -285,7 +285,7 @@ Namespace Model
             End If
             If (mSpecs IsNot Nothing) Then
                 For Each lSpec In mSpecs
-                    DirectCast(lSpec, ICustomizationObject).SetAPIInstance(aApi)
+                    lSpec.SetAPIInstance(aApi)
                 Next
             End If
         End Sub

@@ -601,17 +601,17 @@ Namespace Model
     Protected Overrides Sub PropagateAPI(aApi As RndApi.IAPI)
       If mAttributes IsNot Nothing Then
         For Each lAttr In mAttributes
-          CType(lAttr, ICustomizationObject).SetAPIInstance(aApi)
+          lAttr.SetAPIInstance(aApi)
         Next
       End If
       If mAccessRights IsNot Nothing Then
         For Each lAccessRight In mAccessRights
-          CType(lAccessRight, ICustomizationObject).SetAPIInstance(aApi)
+          lAccessRight.SetAPIInstance(aApi)
         Next
       End If
       If mParameters IsNot Nothing Then
         For Each lParameter In mParameters
-          CType(lParameter, ICustomizationObject).SetAPIInstance(aApi)
+          lParameter.SetAPIInstance(aApi)
         Next
       End If
     End Sub

@@ -459,7 +459,7 @@ Namespace Model
       ' built through the Attributes property.
       If mAttributes IsNot Nothing Then
         For Each aAttribute In mAttributes
-          DirectCast(aAttribute, ICustomizationObject).SetAPIInstance(aApi)
+          aAttribute.SetAPIInstance(aApi)
         Next
       End If
     End Sub

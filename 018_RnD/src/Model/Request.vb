@@ -680,7 +680,7 @@ Public Class Request
       Next
     End If
     If mFormulation IsNot Nothing Then
-      DirectCast(mFormulation, ICustomizationObject).SetAPIInstance(aApi)
+      mFormulation.SetAPIInstance(aApi)
     End If
   End Sub
 

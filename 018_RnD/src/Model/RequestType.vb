@@ -37,72 +37,72 @@ Namespace Model
             Get
                 ' Every header property reads the same DTO cast to RequestTemplateHeaderDTO. A DTO
                 ' of another type makes each access throw.
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).Active
+                Return InternalDTO.Active
             End Get
         End Property
 
 
         Public ReadOnly Property Status As Decimal? Implements IRequestType.Status
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).Status
+                Return InternalDTO.Status
             End Get
         End Property
 
         Public ReadOnly Property LifeCycle As Decimal? Implements IRequestType.LifeCycle
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LifeCycle
+                Return InternalDTO.LifeCycle
             End Get
         End Property
 
         Public ReadOnly Property LifeCycleVersion As Decimal? Implements IRequestType.LifeCycleVersion
 
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LifeCycleVersion
+                Return InternalDTO.LifeCycleVersion
             End Get
         End Property
 
 
         Public ReadOnly Property ID As Decimal? Implements IRequestType.Id
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).ID
+                Return InternalDTO.ID
             End Get
         End Property
 
 
         Public ReadOnly Property Version As Decimal? Implements IRequestType.Version
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).ObjectVersion
+                Return InternalDTO.ObjectVersion
             End Get
         End Property
 
         Public ReadOnly Property ShortDescription As String Implements IRequestType.ShortDescription
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).ShortDescription
+                Return InternalDTO.ShortDescription
             End Get
         End Property
 
         Public ReadOnly Property StatusDescription As String Implements IRequestType.StatusDescription
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).StatusDescription
+                Return InternalDTO.StatusDescription
             End Get
         End Property
 
 
         Public ReadOnly Property LifeCycleDescription As String Implements IRequestType.LifeCycleDescription
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LifeCycleDescription
+                Return InternalDTO.LifeCycleDescription
             End Get
         End Property
 
         Public Property Description As String Implements IRequestType.Description
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).Description
+                Return InternalDTO.Description
             End Get
             Set(value As String)
                 ' String.Compare is case-sensitive and treats Nothing as less than any string,
                 ' including "". Changing only the case, or replacing Nothing with "", counts as a
                 ' change and notifies.
-                If String.Compare(value, CType(InternalDTO, RequestTemplateHeaderDTO).Description) <> 0 Then
+                If String.Compare(value, InternalDTO.Description) <> 0 Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).Description = value
                     NotifyPropertyChanged()
                 End If
@@ -110,13 +110,13 @@ Namespace Model
         End Property
         Public Property EffectiveFrom As DateTimeOffset? Implements IRequestType.EffectiveFrom
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveFrom
+                Return InternalDTO.EffectiveFrom
             End Get
             Set(value As DateTimeOffset?)
                 ' Object.Equals on DateTimeOffset values compares UTC instants, not offsets. For
                 ' example, 10:00 +02:00 equals 08:00 +00:00, so assigning one over the other keeps
                 ' the old offset and raises no notification. Two Nothing values are also equal.
-                If Not Object.Equals(value, CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveFrom) Then
+                If Not Object.Equals(value, InternalDTO.EffectiveFrom) Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveFrom = value
                     NotifyPropertyChanged()
                 End If
@@ -126,10 +126,10 @@ Namespace Model
 
         Public Property EffectiveTill As DateTimeOffset? Implements IRequestType.EffectiveTill
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveTill
+                Return InternalDTO.EffectiveTill
             End Get
             Set(value As DateTimeOffset?)
-                If Not Object.Equals(value, CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveTill) Then
+                If Not Object.Equals(value, InternalDTO.EffectiveTill) Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).EffectiveTill = value
                     NotifyPropertyChanged()
                 End If
@@ -138,10 +138,10 @@ Namespace Model
 
         Public Property LastScheduled As DateTimeOffset? Implements IRequestType.LastScheduled
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LastScheduled
+                Return InternalDTO.LastScheduled
             End Get
             Set(value As DateTimeOffset?)
-                If Not Object.Equals(value, CType(InternalDTO, RequestTemplateHeaderDTO).LastScheduled) Then
+                If Not Object.Equals(value, InternalDTO.LastScheduled) Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).LastScheduled = value
                     NotifyPropertyChanged()
                 End If
@@ -150,10 +150,10 @@ Namespace Model
 
         Public Property LastValue As String Implements IRequestType.LastValue
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LastValue
+                Return InternalDTO.LastValue
             End Get
             Set(value As String)
-                If String.Compare(value, CType(InternalDTO, RequestTemplateHeaderDTO).LastValue) <> 0 Then
+                If String.Compare(value, InternalDTO.LastValue) <> 0 Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).LastValue = value
                     NotifyPropertyChanged()
                 End If
@@ -163,10 +163,10 @@ Namespace Model
 
         Public Property LabelFormat As String Implements IRequestType.LabelFormat
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).LabelFormat
+                Return InternalDTO.LabelFormat
             End Get
             Set(value As String)
-                If String.Compare(value, CType(InternalDTO, RequestTemplateHeaderDTO).LabelFormat) <> 0 Then
+                If String.Compare(value, InternalDTO.LabelFormat) <> 0 Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).LabelFormat = value
                     NotifyPropertyChanged()
                 End If
@@ -175,12 +175,12 @@ Namespace Model
 
         Public Property AddSampleTypeParameterProfile As ThreeState Implements IRequestType.AddSampleTypeParameterProfile
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).AddSampleTypeParameterProfile
+                Return InternalDTO.AddSampleTypeParameterProfile
             End Get
             Set(value As ThreeState)
                 ' ThreeState values are compared with IsEqualTo rather than <>. Writing an equal
                 ' state leaves the DTO untouched and notifies nobody.
-                If Not value.IsEqualTo(CType(InternalDTO, RequestTemplateHeaderDTO).AddSampleTypeParameterProfile) Then
+                If Not value.IsEqualTo(InternalDTO.AddSampleTypeParameterProfile) Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).AddSampleTypeParameterProfile = value
                     NotifyPropertyChanged()
                 End If
@@ -189,10 +189,10 @@ Namespace Model
 
         Public Property ModifyReason As String Implements IRequestType.ModifyReason
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).ModifyReason
+                Return InternalDTO.ModifyReason
             End Get
             Set(value As String)
-                If String.Compare(value, CType(InternalDTO, RequestTemplateHeaderDTO).ModifyReason) <> 0 Then
+                If String.Compare(value, InternalDTO.ModifyReason) <> 0 Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).ModifyReason = value
                     NotifyPropertyChanged()
                 End If
@@ -202,12 +202,12 @@ Namespace Model
 
         Public Property FrequencyType As FrequencyType Implements IRequestType.FrequencyType
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyType
+                Return InternalDTO.FrequencyType
             End Get
             Set(value As FrequencyType)
                 ' FrequencyType is an enum, so a plain value comparison decides whether to write
                 ' and notify.
-                If value <> CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyType Then
+                If value <> InternalDTO.FrequencyType Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyType = value
                     NotifyPropertyChanged()
                 End If
@@ -216,10 +216,10 @@ Namespace Model
 
         Public Property FrequencyUnit As String Implements IRequestType.FrequencyUnit
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyUnit
+                Return InternalDTO.FrequencyUnit
             End Get
             Set(value As String)
-                If String.Compare(value, CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyUnit) <> 0 Then
+                If String.Compare(value, InternalDTO.FrequencyUnit) <> 0 Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyUnit = value
                     NotifyPropertyChanged()
                 End If
@@ -227,13 +227,13 @@ Namespace Model
         End Property
         Public Property FrequencyValue As Decimal Implements IRequestType.FrequencyValue
             Get
-                Return CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyValue
+                Return InternalDTO.FrequencyValue
             End Get
             Set(value As Decimal)
                 ' The stored value is wrapped in a Decimal? so the same IsEqualTo comparison as
                 ' the nullable fields applies. The value is written and notified only when that
                 ' check reports a difference.
-                If Not value.IsEqualTo(New Decimal?(CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyValue)) Then
+                If Not value.IsEqualTo(New Decimal?(InternalDTO.FrequencyValue)) Then
                     CType(InternalDTO, RequestTemplateHeaderDTO).FrequencyValue = value
                     NotifyPropertyChanged()
                 End If

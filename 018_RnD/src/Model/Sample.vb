@@ -565,17 +565,17 @@ Public Class Sample
     Protected Overrides Sub PropagateAPI(aApi As RnD.API.IAPI)
         If mInfoCards IsNot Nothing Then
             For Each lItem In mInfoCards
-                CType(lItem, ICustomizationObject).SetAPIInstance(aApi)
+                lItem.SetAPIInstance(aApi)
             Next
         End If
         If mAttributes IsNot Nothing Then
             For Each lItem In mAttributes
-                CType(lItem, ICustomizationObject).SetAPIInstance(aApi)
+                lItem.SetAPIInstance(aApi)
             Next
         End If
         If mAccessRights IsNot Nothing Then
             For Each lItem In mAccessRights
-                CType(lItem, ICustomizationObject).SetAPIInstance(aApi)
+                lItem.SetAPIInstance(aApi)
             Next
         End If
         If mParameterGroups IsNot Nothing Then

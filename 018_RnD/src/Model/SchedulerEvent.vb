@@ -103,7 +103,7 @@ Namespace Model
             ' Me.API when they are built.
             If mInfoCards IsNot Nothing Then
                 For Each ic In mInfoCards
-                    DirectCast(ic, ICustomizationObject).SetAPIInstance(aApi)
+                    ic.SetAPIInstance(aApi)
                 Next
             End If
         End Sub

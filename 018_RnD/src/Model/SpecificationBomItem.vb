@@ -314,7 +314,7 @@ Namespace Model
 
         If IsNullableBoolProperty(aPropertyName) OrElse IsBoolProperty(aPropertyName) Then
           Dim lProperty = GetProperty(aPropertyName)
-          lProperty.SetValue(InternalDTO, If(IsNullableBoolProperty(aPropertyName), CObj(If(aBoolValue, Enums.NullableBool.True, Enums.NullableBool.False)), CObj(aBoolValue)))
+          lProperty.SetValue(InternalDTO, If(IsNullableBoolProperty(aPropertyName), If(aBoolValue, Enums.NullableBool.True, Enums.NullableBool.False), CObj(aBoolValue)))
           ValueChanged(aPropertyName, lProperty.GetValue(InternalDTO))
           NotifyPropertyChanged()
         End If
@@ -436,7 +436,7 @@ Namespace Model
     Protected Overrides Sub PropagateAPI(aApi As IAPI)
       If mAttributes IsNot Nothing Then
         For Each lAttribute In mAttributes
-          DirectCast(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+          lAttribute.SetAPIInstance(aApi)
         Next
       End If
     End Sub

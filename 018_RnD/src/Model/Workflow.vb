@@ -402,19 +402,19 @@ Public Class Workflow
             For Each lInfoCard In mInfoCards
                 ' Each wrapper must implement ICustomizationObject, or DirectCast throws
                 ' InvalidCastException.
-                DirectCast(lInfoCard, ICustomizationObject).SetAPIInstance(aApi)
+                lInfoCard.SetAPIInstance(aApi)
             Next
         End If
 
         If mAttributes IsNot Nothing Then
             For Each lAttribute In mAttributes
-                DirectCast(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+                lAttribute.SetAPIInstance(aApi)
             Next
         End If
 
         If mAccessRights IsNot Nothing Then
             For Each lAccessRight In mAccessRights
-                DirectCast(lAccessRight, ICustomizationObject).SetAPIInstance(aApi)
+                lAccessRight.SetAPIInstance(aApi)
             Next
         End If
     End Sub

@@ -48,7 +48,7 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property IsActive As NullableBool Implements IWorksheet.IsActive
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Active
+            Return InternalDTO.Active
         End Get
     End Property
 
@@ -60,13 +60,13 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property LifeCycleVersion As Decimal? Implements IWorksheet.LifeCycleVersion
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).LifeCycleVersion
+            Return InternalDTO.LifeCycleVersion
         End Get
     End Property
 
     Public ReadOnly Property Status As Decimal? Implements IWorksheet.Status
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Status
+            Return InternalDTO.Status
         End Get
     End Property
 
@@ -79,7 +79,7 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property CreatedById As Decimal? Implements IWorksheet.CreatedById
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).CreatedBy
+            Return InternalDTO.CreatedBy
         End Get
     End Property
 
@@ -87,13 +87,13 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property CreationDate As DateTimeOffset? Implements IWorksheet.CreationDate
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).CreationDate
+            Return InternalDTO.CreationDate
         End Get
     End Property
 
     Public Property Date1 As DateTimeOffset? Implements IWorksheet.Date1
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Date1
+            Return InternalDTO.Date1
         End Get
         Set(value As DateTimeOffset?)
             ' Object.Equals on DateTimeOffset compares the instant, not the offset. So 10:00
@@ -109,7 +109,7 @@ Partial Public Class Worksheet
 
     Public Property Date2 As DateTimeOffset? Implements IWorksheet.Date2
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Date2
+            Return InternalDTO.Date2
         End Get
         Set(value As DateTimeOffset?)
             If Not Object.Equals(value, Date2) Then
@@ -121,7 +121,7 @@ Partial Public Class Worksheet
 
     Public Property Date3 As DateTimeOffset? Implements IWorksheet.Date3
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Date3
+            Return InternalDTO.Date3
         End Get
         Set(value As DateTimeOffset?)
             If Not Object.Equals(value, Date3) Then
@@ -133,7 +133,7 @@ Partial Public Class Worksheet
 
     Public Property Date4 As DateTimeOffset? Implements IWorksheet.Date4
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Date4
+            Return InternalDTO.Date4
         End Get
         Set(value As DateTimeOffset?)
             If Not Object.Equals(value, Date4) Then
@@ -145,7 +145,7 @@ Partial Public Class Worksheet
 
     Public Property Date5 As DateTimeOffset? Implements IWorksheet.Date5
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Date5
+            Return InternalDTO.Date5
         End Get
         Set(value As DateTimeOffset?)
             If Not Object.Equals(value, Date5) Then
@@ -159,19 +159,19 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property Description As String Implements IWorksheet.Description
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Description
+            Return InternalDTO.Description
         End Get
     End Property
 
     Public ReadOnly Property Complete As NullableBool Implements IWorksheet.Complete
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Complete
+            Return InternalDTO.Complete
         End Get
     End Property
 
     Public Property ExecutionEndDate As DateTimeOffset? Implements IWorksheet.ExecutionEndDate
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).ExecutionEndDate
+            Return InternalDTO.ExecutionEndDate
         End Get
         Set(value As DateTimeOffset?)
             ' Same instant-based comparison as Date1: a value with a different offset but the same
@@ -185,7 +185,7 @@ Partial Public Class Worksheet
 
     Public Property ExecutionStartDate As DateTimeOffset? Implements IWorksheet.ExecutionStartDate
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).ExecutionStartDate
+            Return InternalDTO.ExecutionStartDate
         End Get
         Set(value As DateTimeOffset?)
             If Not Object.Equals(value, ExecutionStartDate) Then
@@ -200,25 +200,25 @@ Partial Public Class Worksheet
         Get
             ' This one getter serves both IWorksheet.ID and IWorksheet.WorksheetId, so the two
             ' always return the same value.
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).ID
+            Return InternalDTO.ID
         End Get
     End Property
 
     Public ReadOnly Property LifeCycleDescription As String Implements IWorksheet.LifeCycleDescription
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).LifeCycleDescription
+            Return InternalDTO.LifeCycleDescription
         End Get
     End Property
 
     Public ReadOnly Property ObjectType As ObjectType Implements IWorksheet.ObjectType
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).ObjectType
+            Return InternalDTO.ObjectType
         End Get
     End Property
 
     Public Property Priority As Decimal? Implements IWorksheet.Priority
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).Priority
+            Return InternalDTO.Priority
         End Get
         Set(value As Decimal?)
             If Not value.IsEqualTo(Priority) Then
@@ -231,31 +231,31 @@ Partial Public Class Worksheet
     ''' <summary>Property is readonly</summary>
     Public ReadOnly Property ShortDescription As String Implements IWorksheet.ShortDescription
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).CodeMask
+            Return InternalDTO.CodeMask
         End Get
     End Property
 
     Public ReadOnly Property MinRows As Decimal? Implements IWorksheet.MinRows
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).MinRows
+            Return InternalDTO.MinRows
         End Get
     End Property
 
     Public ReadOnly Property MaxRows As Decimal? Implements IWorksheet.MaxRows
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).MaxRows
+            Return InternalDTO.MaxRows
         End Get
     End Property
 
     Public ReadOnly Property StatusDescription As String Implements IWorksheet.StatusDescription
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).StatusDescription
+            Return InternalDTO.StatusDescription
         End Get
     End Property
 
     Public Property WorksheetClass As String Implements IWorksheet.WorksheetClass
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).WorksheetClass
+            Return InternalDTO.WorksheetClass
         End Get
         Set(value As String)
             ' String.Compare here is case-sensitive and uses the current culture, so a change only
@@ -269,20 +269,20 @@ Partial Public Class Worksheet
 
     Public ReadOnly Property WorksheetType As Decimal? Implements IWorksheet.WorksheetType
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateId
+            Return InternalDTO.TemplateId
         End Get
     End Property
 
     Public ReadOnly Property WorksheetTypeDescription As String Implements IWorksheet.WorksheetTypeDescription
         Get
             ' Backed by the worksheet type's short description, not a separate long description.
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateShortDescription
+            Return InternalDTO.TemplateShortDescription
         End Get
     End Property
 
     Public ReadOnly Property WorksheetTypeVersion As Decimal? Implements IWorksheet.WorksheetTypeVersion
         Get
-            Return DirectCast(InternalDTO, WorksheetHeaderDTO).TemplateVersion
+            Return InternalDTO.TemplateVersion
         End Get
     End Property
 
@@ -295,7 +295,7 @@ Partial Public Class Worksheet
             ' An empty list counts as not loaded, so a worksheet with no attributes queries the
             ' factory again on every read. UpdateCopy is called right after the fill.
             If InternalDTO.Attributes Is Nothing OrElse Not InternalDTO.Attributes.Any() Then
-                InternalDTO.Attributes = InstanceAPI.BusinessObjectFactory.WorksheetAttributes.GetHeaders(DirectCast(InternalDTO, WorksheetHeaderDTO).ID).ToList()
+                InternalDTO.Attributes = InstanceAPI.BusinessObjectFactory.WorksheetAttributes.GetHeaders(InternalDTO.ID).ToList()
                 UpdateCopy(InternalDTO)
             End If
             Return WrapperConverter.GetAttributes(Of RndvWsAu)(InternalDTO.Attributes, Me.API, Me)
@@ -307,7 +307,7 @@ Partial Public Class Worksheet
             ' Unlike Attributes, the loaded state is kept in the field. Once fetched, even an
             ' empty result is reused and never fetched again for this wrapper.
             If mAccessRights Is Nothing Then
-                mAccessRights = InstanceAPI.BusinessObjectFactory.WorksheetAccessRights.GetHeaders(DirectCast(InternalDTO, WorksheetHeaderDTO).ID)
+                mAccessRights = InstanceAPI.BusinessObjectFactory.WorksheetAccessRights.GetHeaders(InternalDTO.ID)
                 InternalDTO.AccessRights = mAccessRights
                 UpdateCopy(InternalDTO)
             End If
@@ -337,7 +337,7 @@ Partial Public Class Worksheet
             ' Same rule as Attributes: Nothing or an empty list triggers a reload, followed by
             ' UpdateCopy.
             If InternalDTO.InfoCards Is Nothing OrElse Not InternalDTO.InfoCards.Any() Then
-                InternalDTO.InfoCards = InstanceAPI.BusinessObjectFactory.WorksheetInfoCards.GetAll(DirectCast(InternalDTO, WorksheetHeaderDTO).ID)
+                InternalDTO.InfoCards = InstanceAPI.BusinessObjectFactory.WorksheetInfoCards.GetAll(InternalDTO.ID)
                 UpdateCopy(InternalDTO)
             End If
             Return WrapperConverter.GetInfoCards(Of RndvWsIc, RndvWsIcAu, RndvWsIi)(InternalDTO.InfoCards, Me.API, Me)

@@ -36,41 +36,41 @@ Namespace Model
             Get
                 ' Reads StatusAllowModify, whereas WorksheetType reads AllowModify. DirectCast
                 ' throws InvalidCastException if the DTO is not a HasComputedAllowModify.
-                Return DirectCast(Me.InternalDTO, HasComputedAllowModify).StatusAllowModify
+                Return Me.InternalDTO.StatusAllowModify
             End Get
         End Property
 
 
         Public ReadOnly Property IsActive As NullableBool Implements IWorkspace.IsActive
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Active
+                Return Me.InternalDTO.Active
             End Get
         End Property
 
         Public ReadOnly Property Status As Decimal? Implements IWorkspace.Status
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Status
+                Return Me.InternalDTO.Status
             End Get
         End Property
 
         Public ReadOnly Property ID As Decimal? Implements IWorkspace.ID
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ID
+                Return Me.InternalDTO.ID
             End Get
         End Property
 
         Public ReadOnly Property ShortDescription As String Implements IWorkspace.ShortDescription
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ShortDescription
+                Return Me.InternalDTO.ShortDescription
             End Get
         End Property
 
         Public Property Description As String Implements IWorkspace.Description
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).Description
+                Return Me.InternalDTO.Description
             End Get
             Set(value As String)
-                Dim anInternalDTO As WorkspaceHeaderDTO = DirectCast(Me.InternalDTO, WorkspaceHeaderDTO)
+                Dim anInternalDTO As WorkspaceHeaderDTO = Me.InternalDTO
                 ' String.Compare treats two Nothing values as equal and Nothing as less than any
                 ' string. Assigning the same text again raises no change notification, but going
                 ' from Nothing to an empty string does.
@@ -83,19 +83,19 @@ Namespace Model
 
         Public ReadOnly Property CreatedBy As Decimal? Implements IWorkspace.CreatedBy
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).CreatedBy
+                Return Me.InternalDTO.CreatedBy
             End Get
         End Property
 
         Public ReadOnly Property CreatedByUsername As String Implements IWorkspace.CreatedByUsername
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).CreatedByUsername
+                Return Me.InternalDTO.CreatedByUsername
             End Get
         End Property
 
         Public ReadOnly Property AccessRight As Common.Enums.AccessRight Implements IWorkspace.AccessRight
             Get
-                Return DirectCast(Me.InternalDTO, HasComputedAllowModify).AccessRight
+                Return Me.InternalDTO.AccessRight
             End Get
         End Property
 
@@ -112,7 +112,7 @@ Namespace Model
                 ' Access rights load lazily on first read. An empty list counts as not loaded, so
                 ' a workspace with no rights queries the business layer again on every read.
                 If InternalDTO.AccessRights Is Nothing OrElse Not InternalDTO.AccessRights.Any Then
-                    InternalDTO.AccessRights = Me.InstanceAPI.BusinessObjectFactory.WorkspaceAccessRights.GetHeaders(DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).ID)
+                    InternalDTO.AccessRights = Me.InstanceAPI.BusinessObjectFactory.WorkspaceAccessRights.GetHeaders(Me.InternalDTO.ID)
                     ' The initial snapshot gets a deep copy of the loaded list. It starts equal to
                     ' the live list, and later edits to the live list leave it untouched.
                     Me.InitialInternalDTO.AccessRights = Me.GetDeepCopy(Of List(Of AccessRightDTO))(Me.InternalDTO.AccessRights)
@@ -131,13 +131,13 @@ Namespace Model
 
         Public ReadOnly Property LifeCycle() As Decimal? Implements IWorkspace.LifeCycle
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifeCycle
+                Return Me.InternalDTO.LifeCycle
             End Get
         End Property
 
         Public ReadOnly Property LifeCycleVersion() As Decimal? Implements IWorkspace.LifeCycleVersion
             Get
-                Return DirectCast(Me.InternalDTO, WorkspaceHeaderDTO).LifecycleVersion
+                Return Me.InternalDTO.LifecycleVersion
             End Get
         End Property
 

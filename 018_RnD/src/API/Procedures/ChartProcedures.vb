@@ -87,7 +87,7 @@ Namespace API.Procedures
 
         Public Sub ChangeStatus(aChart As IChart, aStatusId As Decimal?) Implements IChartProcedures.ChangeStatus
             Dim lChart = DirectCast(aChart, Model.Chart)
-            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId.Value, CType(lChart.InternalDTO, IDTOWithLifecycle))
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId.Value, lChart.InternalDTO)
         End Sub
 
         Public Function GetChartsForParameter(aSampleCode As Decimal?, aParameterGroup As Decimal?, aParameterGroupNode As Decimal?, aParameter As Decimal?, aParameterNode As Decimal?) As List(Of String) Implements IChartProcedures.GetChartsForParameter

@@ -27,7 +27,7 @@ Namespace API.Procedures
             ' aContact must be this layer's Contact, or DirectCast throws InvalidCastException.
             Dim lPlant = DirectCast(aContact, Contact)
             ' The change goes through every transition up to aStatusId.
-            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, CType(lPlant.InternalDTO, IDTOWithLifecycle))
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lPlant.InternalDTO)
         End Sub
     End Class
 End Namespace

@@ -27,7 +27,7 @@ Namespace API.Procedures
         Public Function GetEquipment(ByVal aEquipmentId As Decimal, ByVal aEquipmentVersion As Decimal) As RnD.Model.IEquipment Implements IEquipmentProcedures.GetEquipment
             ' The DTO is fetched through the session cache's GetOrAdd call, keyed by id and
             ' version, rather than by querying the context here.
-            Dim lEquipment = New RnD.Model.Equipment(CType(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddEquipmentFullDTO(aEquipmentId, aEquipmentVersion, BusinessObjectFactory), Me.API)
+            Dim lEquipment = New RnD.Model.Equipment(BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddEquipmentFullDTO(aEquipmentId, aEquipmentVersion, BusinessObjectFactory), Me.API)
 
             Return lEquipment
         End Function

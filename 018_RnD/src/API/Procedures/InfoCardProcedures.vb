@@ -67,20 +67,20 @@ Namespace API.Procedures
                 Dim iObject As IInfoCard = DirectCast(aObject, IInfoCard)
                 ' An info card's key depends on its parent kind: parent id, card id and node
                 ' number.
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IRequest Then
+                If TypeOf iObject.ParentInstance Is IRequest Then
                     lEntity = lSession.RndvRqIc.FindFast(lSession, iObject.ParentId, iObject.ID, iObject.NodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IWorksheet Then
+                If TypeOf iObject.ParentInstance Is IWorksheet Then
                     lEntity = lSession.RndvWsIc.FindFast(lSession, iObject.ParentId, iObject.ID, iObject.NodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IPlate Then
+                If TypeOf iObject.ParentInstance Is IPlate Then
                     lEntity = lSession.RndvPlIc.FindFast(lSession, iObject.ParentId, iObject.ID, iObject.NodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is ISample Then
+                If TypeOf iObject.ParentInstance Is ISample Then
                     lEntity = lSession.RndvScIc.FindFast(lSession, iObject.ParentId, iObject.ID, iObject.NodeNumber)
                 End If
                 ' Specification cards also need the parent version in their key.
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is ISpecification Then
+                If TypeOf iObject.ParentInstance Is ISpecification Then
                     lEntity = lSession.RndvSpIc.FindFast(lSession, iObject.ParentId, iObject.ParentVersion, iObject.ID, iObject.NodeNumber)
                 End If
             End If
@@ -89,16 +89,16 @@ Namespace API.Procedures
                 ' Info fields are keyed by root id, card id, card node, field id and field node.
                 ' There is no specification case here, so such a field leaves lEntity unchanged.
                 Dim iObject As IInfoField = DirectCast(aObject, IInfoField)
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IRequest Then
+                If TypeOf iObject.ParentInstance Is IRequest Then
                     lEntity = lSession.RndvRqIi.FindFast(lSession, iObject.RootId, iObject.InfoCard, iObject.InfoCardNodeNumber, iObject.ID, iObject.InfoFieldNodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IWorksheet Then
+                If TypeOf iObject.ParentInstance Is IWorksheet Then
                     lEntity = lSession.RndvWsIi.FindFast(lSession, iObject.RootId, iObject.InfoCard, iObject.InfoCardNodeNumber, iObject.ID, iObject.InfoFieldNodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is IPlate Then
+                If TypeOf iObject.ParentInstance Is IPlate Then
                     lEntity = lSession.RndvPlIi.FindFast(lSession, iObject.RootId, iObject.InfoCard, iObject.InfoCardNodeNumber, iObject.ID, iObject.InfoFieldNodeNumber)
                 End If
-                If TypeOf DirectCast(iObject, ICustomizationObjectWithParent).ParentInstance Is ISample Then
+                If TypeOf iObject.ParentInstance Is ISample Then
                     lEntity = lSession.RndvScIi.FindFast(lSession, iObject.RootId, iObject.InfoCard, iObject.InfoCardNodeNumber, iObject.ID, iObject.InfoFieldNodeNumber)
                 End If
             End If

@@ -54,7 +54,7 @@ Friend Class InfoFieldProcedures
             Case GetType(ISample)
                 ' RootId and InfoCardNodeNumber are nullable, and .Value throws if either is
                 ' empty.
-                Dim wSample = CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(aInfoField.RootId.Value, BusinessObjectFactory, Nothing)
+                Dim wSample = BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSampleFullDTO(aInfoField.RootId.Value, BusinessObjectFactory, Nothing)
                 wSample.InfoCards = BusinessObjectFactory.SampleInfoCards.GetLazy(aInfoField.RootId.Value)
                 ' Replaces the matching card's fields with the caller's current field DTOs before
                 ' the list is filled. Single throws when no card, or more than one card, has this
@@ -68,7 +68,7 @@ Friend Class InfoFieldProcedures
                     wContainer = wSample
                 End If
             Case GetType(IRequest)
-                Dim wRequest = CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddRequestFullDTO(aInfoField.RootId.Value, BusinessObjectFactory, Nothing)
+                Dim wRequest = BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddRequestFullDTO(aInfoField.RootId.Value, BusinessObjectFactory, Nothing)
                 wRequest.InfoCards = BusinessObjectFactory.RequestInfoCards.GetLazy(aInfoField.RootId.Value)
                 wRequest.InfoCards.Single(Function(x) x.ID.Equals(aInfoField.InfoCard) AndAlso x.InfoCardNodeNumber.Equals(aInfoField.InfoCardNodeNumber.Value)).InfoFields = wInfoFields
                 Dim wInfoFieldDefinition = BusinessObjectFactory.GenericFactorySession.Context.RndvRqIi.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aInfoField.RootId, aInfoField.InfoCard, aInfoField.InfoCardNodeNumber, aInfoField.Id, aInfoField.InfoFieldNodeNumber)
@@ -89,7 +89,7 @@ Friend Class InfoFieldProcedures
             Case GetType(ISpecification)
                 ' The specification is keyed by root ID plus the card's ParentVersion, which must
                 ' not be empty.
-                Dim wSpeccification = CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSpecHeaderDTO(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value, BusinessObjectFactory.Belmebex)
+                Dim wSpeccification = BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSpecHeaderDTO(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value, BusinessObjectFactory.Belmebex)
                 wSpeccification.InfoCards = BusinessObjectFactory.Belmebex.SpecificationInfoCards.GetLazy(aInfoField.RootId.Value, aInfoCard.ParentVersion.Value)
                 wSpeccification.InfoCards.Single(Function(x) x.ID.Equals(aInfoField.InfoCard) AndAlso x.InfoCardNodeNumber.Equals(aInfoField.InfoCardNodeNumber.Value)).InfoFields = wInfoFields
                 ' Unlike the other cases, this lookup uses the card's ParentId and ParentVersion.
@@ -102,7 +102,7 @@ Friend Class InfoFieldProcedures
             Case GetType(ISchedulerEvent)
                 ' Scheduler events are not loaded from the cache. The container is the DTO of the
                 ' card's parent object, so the card must implement ICustomizationObjectWithParent.
-                Dim wContainerDTO = CType(aInfoCard, ICustomizationObjectWithParent).ParentInstance.GetInternalDTO(Of SchedulerEventFullDTO)()
+                Dim wContainerDTO = aInfoCard.ParentInstance.GetInternalDTO(Of SchedulerEventFullDTO)()
                 ' Here the description row itself is looked up by field Id and InfoFieldVersion,
                 ' not through a per-object field row.
                 Dim wInfoFieldDefinition = BusinessObjectFactory.GenericFactorySession.Context.RndvIe.FindFast(BusinessObjectFactory.GenericFactorySession.Context, aInfoField.Id, aInfoField.InfoFieldVersion)
@@ -135,15 +135,15 @@ Friend Class InfoFieldProcedures
             Dim wInfoCard = CType(aObject, IInfoCard)
             ' Only request, worksheet and sample cards are resolved. Cards under any other parent
             ' leave the result unchanged.
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is IRequest Then
+            If TypeOf wInfoCard.ParentInstance Is IRequest Then
                 Dim wRndvRqIc = wBusinessSession.RndvRqIc.FindFast(wBusinessSession, wInfoCard.ParentId, wInfoCard.Id, wInfoCard.NodeNumber)
                 wResult = wRndvRqIc
             End If
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is IWorksheet Then
+            If TypeOf wInfoCard.ParentInstance Is IWorksheet Then
                 Dim wRndvWsIc = wBusinessSession.RndvWsIc.FindFast(wBusinessSession, wInfoCard.ParentId, wInfoCard.Id, wInfoCard.NodeNumber)
                 wResult = wRndvWsIc
             End If
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is ISample Then
+            If TypeOf wInfoCard.ParentInstance Is ISample Then
                 Dim wRndvScIc = wBusinessSession.RndvScIc.FindFast(wBusinessSession, wInfoCard.ParentId, wInfoCard.Id, wInfoCard.NodeNumber)
                 wResult = wRndvScIc
             End If
@@ -152,21 +152,21 @@ Friend Class InfoFieldProcedures
             Dim wInfoField = DirectCast(aObject, IInfoField)
             ' The field's parent must be an IInfoCard that exposes its own parent. The card's
             ' parent type then decides which table is searched.
-            Dim wInfoCard = DirectCast(CType(wInfoField, ICustomizationObjectWithParent).ParentInstance, IInfoCard)
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is IRequest Then
+            Dim wInfoCard = DirectCast(wInfoField.ParentInstance, IInfoCard)
+            If TypeOf wInfoCard.ParentInstance Is IRequest Then
                 Dim wRndvRqIi = wBusinessSession.RndvRqIi.FindFast(wBusinessSession, wInfoField.RootId, wInfoField.InfoCard, wInfoField.InfoCardNodeNumber, wInfoField.Id, wInfoField.InfoFieldNodeNumber)
                 wResult = wRndvRqIi
             End If
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is IWorksheet Then
+            If TypeOf wInfoCard.ParentInstance Is IWorksheet Then
                 Dim wRndvWsIi = wBusinessSession.RndvWsIi.FindFast(wBusinessSession, wInfoField.RootId, wInfoField.InfoCard, wInfoField.InfoCardNodeNumber, wInfoField.Id, wInfoField.InfoFieldNodeNumber)
                 wResult = wRndvWsIi
             End If
             ' Plates are handled for fields but not for cards.
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is IPlate Then
+            If TypeOf wInfoCard.ParentInstance Is IPlate Then
                 Dim wRndvPlIi = wBusinessSession.RndvPlIi.FindFast(wBusinessSession, wInfoField.RootId, wInfoField.InfoCard, wInfoField.InfoCardNodeNumber, wInfoField.Id, wInfoField.InfoFieldNodeNumber)
                 wResult = wRndvPlIi
             End If
-            If TypeOf CType(wInfoCard, ICustomizationObjectWithParent).ParentInstance Is ISample Then
+            If TypeOf wInfoCard.ParentInstance Is ISample Then
                 Dim wRndvScIi = wBusinessSession.RndvScIi.FindFast(wBusinessSession, wInfoField.RootId, wInfoField.InfoCard, wInfoField.InfoCardNodeNumber, wInfoField.Id, wInfoField.InfoFieldNodeNumber)
                 wResult = wRndvScIi
             End If
@@ -196,12 +196,12 @@ Friend Class InfoFieldProcedures
             Dim wRequest = CType(aObject, IRequest)
             ' Requests and samples are looked up by their IRootId ID, not by a property of the
             ' interface itself.
-            Dim wRqRequest = wBusinessSession.RndvRq.FindFast(wBusinessSession, CType(wRequest, IRootId).ID)
+            Dim wRqRequest = wBusinessSession.RndvRq.FindFast(wBusinessSession, wRequest.ID)
             wResult = wRqRequest
         End If
         If GetType(ISample).IsAssignableFrom(objecttype) Then
             Dim wSample = CType(aObject, ISample)
-            Dim wScSample = wBusinessSession.RndvSc.FindFast(wBusinessSession, CType(wSample, IRootId).ID)
+            Dim wScSample = wBusinessSession.RndvSc.FindFast(wBusinessSession, wSample.ID)
             wResult = wScSample
         End If
         Return wResult

@@ -97,7 +97,7 @@ Namespace API.Procedures
             ' GenericFactorySession must implement IBusinessLayerSession, or DirectCast throws
             ' InvalidCastException. Reads go through the session cache rather than straight to the
             ' business layer.
-            Return DirectCast(BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddMaterialDTO(aMaterialId, BusinessObjectFactory.Belmebex)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddMaterialDTO(aMaterialId, BusinessObjectFactory.Belmebex)
         End Function
 
         Public Sub UpdateMaterial(aMaterial As RnD.Model.IMaterial)

@@ -93,7 +93,7 @@ Namespace API.Procedures
             Dim lPlate = DirectCast(aPlate, Plate)
             ' aPlate must be this layer's Plate, or DirectCast throws InvalidCastException. The
             ' change goes through every transition up to aStatusId.
-            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, CType(lPlate.InternalDTO, IDTOWithLifecycle))
+            BusinessObjectFactory.StatusModifier.ModifyStatusWithAllTransitions(aStatusId, lPlate.InternalDTO)
         End Sub
 
         Public Function CreatePlate(aPlateTypeId As Decimal?, aPlateTypeVersion As Decimal?) As IPlate _

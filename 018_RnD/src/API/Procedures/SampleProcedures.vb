@@ -44,7 +44,7 @@ Namespace API.Procedures
 
             ' Registers the new wrapper under the copy's id so later customisation lookups in this
             ' session get this same instance.
-            DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.CustomisationSample.Add(lCopiedSample.ID.Value, lISample)
+            BusinessObjectFactory.GenericFactorySession.Cache.CustomisationSample.Add(lCopiedSample.ID.Value, lISample)
 
             Return lISample
         End Function
@@ -98,7 +98,7 @@ Namespace API.Procedures
             If lRndvSc.RndvRqSc.Any() Then
                 Dim lRequestLinks = lRndvSc.RndvRqSc.ToList()
                 For Each lRequestLink In lRequestLinks
-                    Dim lSampleDTO = DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddRequestFullDTO(lRequestLink.RQ, BusinessObjectFactory, Nothing)
+                    Dim lSampleDTO = BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddRequestFullDTO(lRequestLink.RQ, BusinessObjectFactory, Nothing)
                     Dim lSample As New Model.Request(lSampleDTO, API)
                     lRequests.Add(lSample)
                 Next
@@ -126,7 +126,7 @@ Namespace API.Procedures
             Dim lCreatedSample = BusinessObjectFactory.Sample.Create(aSampleTypeId, aSampleTypeVersion, aCreationType, Nothing)
             ' Puts the freshly created DTO into the session cache under its new id, so later
             ' lookups by id go through the cache.
-            DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(lCreatedSample.ID.Value, BusinessObjectFactory, lCreatedSample)
+            BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSampleFullDTO(lCreatedSample.ID.Value, BusinessObjectFactory, lCreatedSample)
             Return New Model.Sample(lCreatedSample, API)
         End Function
 
@@ -157,7 +157,7 @@ Namespace API.Procedures
                                                      Where s.SC.Value = aSample.ID.Value
                                                      Select s).ToList()
             Return (From rndvWs In (From s In lWs Select s.RndvWs).ToList()
-                    Select New Model.Worksheet(DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(rndvWs.WS, BusinessObjectFactory, Nothing), API)
+                    Select New Model.Worksheet(BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddWorksheetFullDTO(rndvWs.WS, BusinessObjectFactory, Nothing), API)
                     ).Cast(Of Model.IWorksheet)().ToList()
         End Function
 
@@ -243,7 +243,7 @@ Namespace API.Procedures
         ''' share one DTO instead of reloading it.
         ''' </summary>
         Private Function GetSampleInternal(aSampleId As Decimal) As BusinessLayer.Interfaces.Model.SampleFullDTO
-            Return DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(aSampleId, BusinessObjectFactory, Nothing)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSampleFullDTO(aSampleId, BusinessObjectFactory, Nothing)
         End Function
 
         ''' <summary>
@@ -266,7 +266,7 @@ Namespace API.Procedures
             If (lSample Is Nothing) Then
                 Throw New BusinessException($"Sample with ShortDescription: '{aSampleShortDescription}' was not found!")
             End If
-            Return DirectCast(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(lSample.SC, BusinessObjectFactory, Nothing)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddSampleFullDTO(lSample.SC, BusinessObjectFactory, Nothing)
         End Function
 
         Private Sub Assign(aSample As Model.ISample, aParameterGroups As IEnumerable(Of BusinessLayer.Interfaces.Model.MixedParameterGroupDTO),

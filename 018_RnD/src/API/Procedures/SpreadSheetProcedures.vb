@@ -30,10 +30,10 @@ Namespace API.Procedures
             Dim lanSheetCell = aCell.GetInternalDTO(Of SheetCellDTO)
             ' The sheet is read before the write and assigned back after it, so the property
             ' setter runs only once the business layer has stored the cell.
-            Dim lanSheet = DirectCast(aInfoField, IHasSpreadSheet).SpreadSheet
+            Dim lanSheet = aInfoField.SpreadSheet
             ' The info field's parent must itself have a parent. Otherwise the cast throws
             ' InvalidCastException. That grandparent picks which writer handles the cell.
-            Dim lanParent = DirectCast(DirectCast(aInfoField, ICustomizationObjectWithParent).ParentInstance, ICustomizationObjectWithParent)
+            Dim lanParent = DirectCast(aInfoField.ParentInstance, ICustomizationObjectWithParent)
             ' Only the first matching type is used. There is no Else branch, so unmatched owners
             ' are skipped silently.
             If TypeOf lanParent.ParentInstance Is IRequest Then
@@ -55,13 +55,13 @@ Namespace API.Procedures
         Public Sub SetCells(aInfoField As IInfoField, aCellRangeId As String, aCells As List(Of List(Of ISheetCell))) Implements ISpreadSheetProcedures.SetCells
             Dim lanInfoFieldDTO = aInfoField.GetInternalDTO(Of InfoFieldFullDTO)
             Dim lanSheetCells = New List(Of List(Of SheetCellDTO))
-            Dim lanSheet = DirectCast(aInfoField, IHasSpreadSheet).SpreadSheet
+            Dim lanSheet = aInfoField.SpreadSheet
             ' Row and cell order are kept, so 2 rows of 3 cells become 2 lists of 3 DTOs. An empty
             ' aCells passes an empty block on.
             For Each lanRow In aCells
                 lanSheetCells.Add(lanRow.Select(Function(c) c.GetInternalDTO(Of SheetCellDTO)).ToList)
             Next
-            Dim lanParent = DirectCast(DirectCast(aInfoField, ICustomizationObjectWithParent).ParentInstance, ICustomizationObjectWithParent)
+            Dim lanParent = DirectCast(aInfoField.ParentInstance, ICustomizationObjectWithParent)
             If TypeOf lanParent.ParentInstance Is IRequest Then
                 BusinessObjectFactory.RequestSpreadSheetInfoField.SetCells(lanInfoFieldDTO, aCellRangeId, lanSheetCells)
             ElseIf TypeOf lanParent.ParentInstance Is ISample Then
@@ -80,7 +80,7 @@ Namespace API.Procedures
         Public Sub SetCell(aMethodCell As IMethodCell, aCellId As String, aCell As ISheetCell) Implements ISpreadSheetProcedures.SetCell
             Dim lanMethodCellHeader = aMethodCell.GetInternalDTO(Of MethodCellHeaderDTO)
             Dim lanSheetCell = aCell.GetInternalDTO(Of SheetCellDTO)
-            Dim lanSheet = DirectCast(aMethodCell, IHasSpreadSheet).SpreadSheet
+            Dim lanSheet = aMethodCell.SpreadSheet
             BusinessObjectFactory.SampleSpreadSheetMethodCell.SetCell(lanMethodCellHeader, aCellId, lanSheetCell)
             DirectCast(aMethodCell, IHasSpreadSheet).SpreadSheet = lanSheet
         End Sub
@@ -88,7 +88,7 @@ Namespace API.Procedures
         Public Sub SetCells(aMethodCell As IMethodCell, aCellRangeId As String, aCells As List(Of List(Of ISheetCell))) Implements ISpreadSheetProcedures.SetCells
             Dim lanMethodCellHeader = aMethodCell.GetInternalDTO(Of MethodCellHeaderDTO)
             Dim lanSheetCells = New List(Of List(Of SheetCellDTO))
-            Dim lanSheet = DirectCast(aMethodCell, IHasSpreadSheet).SpreadSheet
+            Dim lanSheet = aMethodCell.SpreadSheet
             For Each lanRow In aCells
                 lanSheetCells.Add(lanRow.Select(Function(c) c.GetInternalDTO(Of SheetCellDTO)).ToList)
             Next

@@ -99,7 +99,7 @@ Namespace API.Procedures
             Dim lNewWorkflowDto As WorkflowFullDTO = BusinessObjectFactory.Workflow.Create(lCreateWorkflowDto)
             ' Puts the new DTO in the session cache under its new ID, the same cache
             ' GetWorkflowInternal reads.
-            CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorkflowFullDTO(lNewWorkflowDto.ID, BusinessObjectFactory, lNewWorkflowDto)
+            BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddWorkflowFullDTO(lNewWorkflowDto.ID, BusinessObjectFactory, lNewWorkflowDto)
 
             Dim lReturnValue As IWorkflow = New Model.Workflow(lNewWorkflowDto, API)
             Return lReturnValue
@@ -116,7 +116,7 @@ Namespace API.Procedures
 
         Private Function GetWorkflowInternal(aWorkflowId As Decimal) As WorkflowFullDTO
             ' Nothing is passed as the value, so the cache supplies the entry for this id.
-            Return CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorkflowFullDTO(aWorkflowId, BusinessObjectFactory, Nothing)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddWorkflowFullDTO(aWorkflowId, BusinessObjectFactory, Nothing)
         End Function
 
         Private Function GetWorkflowInternal(aWorkflowShortDescription As String) As WorkflowFullDTO
@@ -129,7 +129,7 @@ Namespace API.Procedures
                 Throw New BusinessException($"Workflow with ShortDescription: '{aWorkflowShortDescription}' was not found!")
             End If
 
-            Return CType(BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorkflowFullDTO(lWorkflow.WF, BusinessObjectFactory, Nothing)
+            Return BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddWorkflowFullDTO(lWorkflow.WF, BusinessObjectFactory, Nothing)
         End Function
 
         ''' <summary>

@@ -84,7 +84,7 @@ Namespace Model.Belmebex
 
         Public Property Quantity() As [Decimal]? Implements IComponentGroup.Quantity
             Get
-                Return DirectCast(Data, ISpecificationComponent).Quantity
+                Return Data.Quantity
             End Get
             Set(value As [Decimal]?)
                 DirectCast(Data, ISpecificationComponent).Quantity = value
@@ -93,7 +93,7 @@ Namespace Model.Belmebex
 
         Public Property AbsoluteQuantity() As [Decimal]? Implements IComponentGroup.AbsoluteQuantity
             Get
-                Return DirectCast(Data, ISpecificationComponent).AbsoluteQuantity
+                Return Data.AbsoluteQuantity
             End Get
             Set(value As [Decimal]?)
                 DirectCast(Data, ISpecificationComponent).AbsoluteQuantity = value
@@ -108,7 +108,7 @@ Namespace Model.Belmebex
 
         Public Property ShowPercent() As Common.Enums.NullableBool Implements IComponentGroup.ShowPercent
             Get
-                Return DirectCast(Data, ISpecificationComponent).ShowPercent
+                Return Data.ShowPercent
             End Get
             Set(value As Common.Enums.NullableBool)
                 DirectCast(Data, ISpecificationComponent).ShowPercent = value
@@ -117,7 +117,7 @@ Namespace Model.Belmebex
 
         Public ReadOnly Property RelativeChildQuantities() As Common.Enums.NullableBool Implements IComponentGroup.RelativeChildQuantities
             Get
-                Return DirectCast(Data, ISpecificationComponent).RelativeChildQuantities
+                Return Data.RelativeChildQuantities
             End Get
         End Property
 

@@ -507,25 +507,25 @@ Public Class SpecificationComponent
     Protected Overrides Sub PropagateAPI(aApi As IAPI)
         If mDirectAllergens IsNot Nothing Then
             For Each lAllergen As IAllergen In mDirectAllergens
-                CType(lAllergen, ICustomizationObject).SetAPIInstance(aApi)
+                lAllergen.SetAPIInstance(aApi)
             Next
         End If
 
         If mAttributes IsNot Nothing Then
             For Each lAttribute As IAttribute In mAttributes
-                CType(lAttribute, ICustomizationObject).SetAPIInstance(aApi)
+                lAttribute.SetAPIInstance(aApi)
             Next
         End If
 
         If mAllergens IsNot Nothing Then
             For Each lAllergen As IAllergen In mAllergens
-                CType(lAllergen, ICustomizationObject).SetAPIInstance(aApi)
+                lAllergen.SetAPIInstance(aApi)
             Next
         End If
 
         If mSynonyms IsNot Nothing Then
             For Each lSynonym As ISynonym In mSynonyms
-                CType(lSynonym, ICustomizationObject).SetAPIInstance(aApi)
+                lSynonym.SetAPIInstance(aApi)
             Next
         End If
     End Sub

@@ -321,12 +321,12 @@ Public Class SpecificationComponentList
     Protected Overrides Sub PropagateAPI(ByVal aApi As IAPI)
         If Not Me.mComponents Is Nothing Then
             For Each item In mComponents
-                DirectCast(item, ICustomizationObject).SetAPIInstance(aApi)
+                item.SetAPIInstance(aApi)
             Next
         End If
         If Not Me.mLayoutDetails Is Nothing Then
             For Each item In mLayoutDetails
-                DirectCast(item, ICustomizationObject).SetAPIInstance(aApi)
+                item.SetAPIInstance(aApi)
             Next
         End If
     End Sub

@@ -34,13 +34,13 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
     ''' </summary>
     Public ReadOnly Property ID As Nullable(Of Decimal) Implements IFormulationPrice.ID
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).ID
+            Return InternalDTO.ID
         End Get
     End Property
 
     Public ReadOnly Property PriceType As Decimal Implements IFormulationPrice.PriceType
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).PriceType
+            Return InternalDTO.PriceType
         End Get
     End Property
 
@@ -52,7 +52,7 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
 
     Public ReadOnly Property PlantLO As Decimal Implements IFormulationPrice.PlantLO
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).PlantLO
+            Return InternalDTO.PlantLO
         End Get
     End Property
 
@@ -70,7 +70,7 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
 
     Public Property MinTotalForSolver As Double? Implements IFormulationPrice.MinTotalForSolver
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).MinTotalForSolver
+            Return InternalDTO.MinTotalForSolver
         End Get
         Set(value As Double?)
             ' Object Equals on boxed Double? treats Nothing as equal to Nothing and NaN as equal
@@ -86,7 +86,7 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
 
     Public Property MaxTotalForSolver As Double? Implements IFormulationPrice.MaxTotalForSolver
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).MaxTotalForSolver
+            Return InternalDTO.MaxTotalForSolver
         End Get
         Set(value As Double?)
             If Not Equals(value, MaxTotalForSolver) Then
@@ -98,7 +98,7 @@ Public Class FormulationPrice : Inherits CustomizationObject(Of FormulationPrice
 
     Public Property SolverObjective As String Implements IFormulationPrice.SolverObjective
         Get
-            Return DirectCast(InternalDTO, FormulationPriceValuesDTO).SolverObjective
+            Return InternalDTO.SolverObjective
         End Get
         Set(value As String)
             ' The string comparison is ordinal and case-sensitive, so "Min" and "min" count as
@@ -164,19 +164,19 @@ Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of Fo
         Get
             ' Reads through FormulationParameterHeaderDTO; the DTO must be that type or derive
             ' from it, or DirectCast throws.
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).ContributedQuantity
+            Return InternalDTO.ContributedQuantity
         End Get
     End Property
 
     Public Overloads ReadOnly Property ID As Decimal? Implements FWB.IFormulationCalculatedParameter.ID
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).ParameterID
+            Return InternalDTO.ParameterID
         End Get
     End Property
 
     Public Property Quantity As Double? Implements FWB.IFormulationCalculatedParameter.Quantity
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).Quantity
+            Return InternalDTO.Quantity
         End Get
         Set(value As Double?)
             ' Same change test as the other setters: an equal value, including Nothing over
@@ -202,7 +202,7 @@ Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of Fo
 
     Public Property MinTotalForSolver As Double? Implements FWB.IFormulationCalculatedParameter.MinTotalForSolver
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).MinTotalForSolver
+            Return InternalDTO.MinTotalForSolver
         End Get
         Set(value As Double?)
             If Not Equals(value, MinTotalForSolver) Then
@@ -215,7 +215,7 @@ Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of Fo
 
     Public Property MaxTotalForSolver As Double? Implements FWB.IFormulationCalculatedParameter.MaxTotalForSolver
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).MaxTotalForSolver
+            Return InternalDTO.MaxTotalForSolver
         End Get
         Set(value As Double?)
             If Not Equals(value, MaxTotalForSolver) Then
@@ -227,7 +227,7 @@ Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of Fo
 
     Public Property SolverObjective As String Implements FWB.IFormulationCalculatedParameter.SolverObjective
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).SolverObjective
+            Return InternalDTO.SolverObjective
         End Get
         Set(value As String)
             If Not Equals(value, SolverObjective) Then
@@ -246,25 +246,25 @@ Public Class FormulationCalculatedParameter : Inherits CustomizationObject(Of Fo
 
     Public ReadOnly Property Sequence As Decimal Implements FWB.IFormulationCalculatedParameter.Sequence
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).ParameterSequence
+            Return InternalDTO.ParameterSequence
         End Get
     End Property
 
     Public ReadOnly Property ShortDescription As String Implements FWB.IFormulationCalculatedParameter.ShortDescription
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).ShortDescription
+            Return InternalDTO.ShortDescription
         End Get
     End Property
 
     Public ReadOnly Property Unit As String Implements FWB.IFormulationCalculatedParameter.Unit
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).Unit
+            Return InternalDTO.Unit
         End Get
     End Property
 
     Public ReadOnly Property Version As Decimal Implements FWB.IFormulationCalculatedParameter.Version
         Get
-            Return DirectCast(InternalDTO, FormulationParameterHeaderDTO).ParameterVersion
+            Return InternalDTO.ParameterVersion
         End Get
     End Property
 

@@ -34,7 +34,7 @@ Public Class FormulationMaterial
             ' Every accessor casts InternalDTO to FormulationMaterialHeaderDTO. A material built
             ' from any other FormulationMaterialDTO type constructs fine but throws
             ' InvalidCastException on its first property access.
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Description
+            Return Me.InternalDTO.Description
         End Get
         Set(value As String)
             ' Setting an equal value raises no change notification. Strings compare by content and
@@ -53,7 +53,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public ReadOnly Property Order As Decimal Implements IFormulationMaterial.Order
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Order
+            Return Me.InternalDTO.Order
         End Get
     End Property
 
@@ -63,7 +63,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public ReadOnly Property HierarchicalLevel As Decimal Implements IFormulationMaterial.HierarchicalLevel
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Level
+            Return Me.InternalDTO.Level
         End Get
     End Property
 
@@ -73,7 +73,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public ReadOnly Property ID As Decimal? Implements IFormulationMaterial.ID
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).MaterialUniqueID
+            Return Me.InternalDTO.MaterialUniqueID
         End Get
     End Property
 
@@ -83,7 +83,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property MaterialValue As String Implements IFormulationMaterial.MaterialValue
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).MaterialValue
+            Return Me.InternalDTO.MaterialValue
         End Get
         Set(value As String)
             If Not Object.Equals(value, MaterialValue) Then
@@ -227,7 +227,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property Quantity As Double Implements IFormulationMaterial.Quantity
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Quantity
+            Return Me.InternalDTO.Quantity
         End Get
         Set(value As Double)
             ' Doubles compare exactly after boxing. Going from 0.1 + 0.2 to 0.3 counts as a change
@@ -244,7 +244,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property MinQuantityForSolver As Double? Implements IFormulationMaterial.MinQuantityForSolver
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).MinQuantityForSolver
+            Return Me.InternalDTO.MinQuantityForSolver
         End Get
         Set(value As Double?)
             ' Two Nothing values count as equal, so clearing an unset limit raises no
@@ -262,7 +262,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property MaxQuantityForSolver As Double? Implements IFormulationMaterial.MaxQuantityForSolver
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).MaxQuantityForSolver
+            Return Me.InternalDTO.MaxQuantityForSolver
         End Get
         Set(value As Double?)
             If Not Object.Equals(value, MaxQuantityForSolver) Then
@@ -278,7 +278,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property RescaledQuantity As Double Implements IFormulationMaterial.RescaledQuantity
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).RescaledQuantity
+            Return Me.InternalDTO.RescaledQuantity
         End Get
         Set(value As Double)
             If Not Object.Equals(value, RescaledQuantity) Then
@@ -294,7 +294,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property RelativeQuantity As Double Implements IFormulationMaterial.RelativeQuantity
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).RelativeQuantity
+            Return Me.InternalDTO.RelativeQuantity
         End Get
         Set(value As Double)
             If Not Object.Equals(value, RelativeQuantity) Then
@@ -310,7 +310,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property RolledupQuantity As Double Implements IFormulationMaterial.RolledupQuantity
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).RolledupQuantity
+            Return Me.InternalDTO.RolledupQuantity
         End Get
         Set(value As Double)
             If Not Object.Equals(value, RolledupQuantity) Then
@@ -326,7 +326,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property Specification As Decimal? Implements IFormulationMaterial.Specification
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Specification
+            Return Me.InternalDTO.Specification
         End Get
         Set(value As Decimal?)
             If Not Object.Equals(value, Specification) Then
@@ -344,7 +344,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property SpecificationVersion As Decimal? Implements IFormulationMaterial.SpecificationVersion
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).SpecificationVersion
+            Return Me.InternalDTO.SpecificationVersion
         End Get
         Set(value As Decimal?)
             If Not Object.Equals(value, SpecificationVersion) Then
@@ -361,7 +361,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property Unit As String Implements IFormulationMaterial.Unit
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).Unit
+            Return Me.InternalDTO.Unit
         End Get
         Set(value As String)
             If Not Object.Equals(value, Unit) Then
@@ -377,7 +377,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property ItemChanged As NullableBool Implements IFormulationMaterial.ItemChanged
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).ItemChanged
+            Return Me.InternalDTO.ItemChanged
         End Get
         Set(value As NullableBool)
             If Not Object.Equals(value, ItemChanged) Then
@@ -393,7 +393,7 @@ Public Class FormulationMaterial
     ''' <returns></returns>
     Public Property IsMakeUp As NullableBool Implements IFormulationMaterial.IsMakeUp
         Get
-            Return CType(Me.InternalDTO, FormulationMaterialHeaderDTO).IsMakeUp
+            Return Me.InternalDTO.IsMakeUp
         End Get
         Set(value As NullableBool)
             If Not Object.Equals(value, IsMakeUp) Then
@@ -425,17 +425,17 @@ Public Class FormulationMaterial
         ' been read yet are skipped.
         If mMaterials IsNot Nothing Then
             For Each lvMaterial In mMaterials
-                CType(lvMaterial, ICustomizationObject).SetAPIInstance(aApi)
+                lvMaterial.SetAPIInstance(aApi)
             Next
         End If
         If mParameters IsNot Nothing Then
             For Each lvParam In mParameters
-                CType(lvParam, ICustomizationObject).SetAPIInstance(aApi)
+                lvParam.SetAPIInstance(aApi)
             Next
         End If
         If mCalculatedParameters IsNot Nothing Then
             For Each lvCalcParam In mCalculatedParameters
-                CType(lvCalcParam, ICustomizationObject).SetAPIInstance(aApi)
+                lvCalcParam.SetAPIInstance(aApi)
             Next
         End If
     End Sub

@@ -79,7 +79,7 @@ Public Class FormulationParameter
             ' All accessors except Header cast InternalDTO to FormulationParameterHeaderDTO. They
             ' throw InvalidCastException for any other FormulationParameterDTO type, although
             ' construction succeeds.
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).ContributedQuantity
+            Return Me.InternalDTO.ContributedQuantity
         End Get
     End Property
 
@@ -105,7 +105,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public ReadOnly Property ID As Decimal? Implements IFormulationParameter.ID
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).ParameterID
+            Return Me.InternalDTO.ParameterID
         End Get
     End Property
 
@@ -117,7 +117,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public Property Quantity As Double? Implements IFormulationParameter.Quantity
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).Quantity
+            Return Me.InternalDTO.Quantity
         End Get
         Set(value As Double?)
             ' Equality guard: Nothing to Nothing raises no notification, but Nothing to 0 does.
@@ -137,7 +137,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public Property MinTotalForSolver As Double? Implements IFormulationParameter.MinTotalForSolver
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).MinTotalForSolver
+            Return Me.InternalDTO.MinTotalForSolver
         End Get
         Set(value As Double?)
             ' Both solver limits follow the same equality rule as Quantity. Nothing means no limit
@@ -157,7 +157,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public Property MaxTotalForSolver As Double? Implements IFormulationParameter.MaxTotalForSolver
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).MaxTotalForSolver
+            Return Me.InternalDTO.MaxTotalForSolver
         End Get
         Set(value As Double?)
             If Not Object.Equals(value, MaxTotalForSolver) Then
@@ -180,7 +180,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public Property SolverObjective As String Implements IFormulationParameter.SolverObjective
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).SolverObjective
+            Return Me.InternalDTO.SolverObjective
         End Get
         Set(value As String)
             ' Strings compare by exact content and case, so "A" to "a" counts as a change, while
@@ -202,7 +202,7 @@ Public Class FormulationParameter
         Get
             ' Read-only here, although the material's RolledupQuantity is settable, so scripts
             ' cannot set a parameter's rolled-up total through this wrapper.
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).RolledupQuantity
+            Return Me.InternalDTO.RolledupQuantity
         End Get
     End Property
     
@@ -214,7 +214,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public ReadOnly Property Sequence As Decimal Implements IFormulationParameter.Sequence
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).ParameterSequence
+            Return Me.InternalDTO.ParameterSequence
         End Get
     End Property
     
@@ -226,7 +226,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public ReadOnly Property ShortDescription As String Implements IFormulationParameter.ShortDescription
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).ShortDescription
+            Return Me.InternalDTO.ShortDescription
         End Get
     End Property
     
@@ -238,7 +238,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public ReadOnly Property Unit As String Implements IFormulationParameter.Unit
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).Unit
+            Return Me.InternalDTO.Unit
         End Get
     End Property
     
@@ -250,7 +250,7 @@ Public Class FormulationParameter
     ''' </returns>
     Public ReadOnly Property Version As Decimal Implements IFormulationParameter.Version
         Get
-            Return CType(Me.InternalDTO, FormulationParameterHeaderDTO).ParameterVersion
+            Return Me.InternalDTO.ParameterVersion
         End Get
     End Property
 
