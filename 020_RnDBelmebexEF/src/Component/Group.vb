@@ -55,7 +55,7 @@ Namespace Component
                 If lRndvGr IsNot Nothing AndAlso Not lRndvGr.ALLOW_MODIFY = AllowModify.Yes Then 'It's not possible modify the object
                     differences = ojbectComparer.Compare(aNewGroup.Translations, aOldGroup.Translations)
                     If differences.Differences.Any Then
-                        MultiLanguage.UpdateTranslations(CType(aNewGroup, IConfigurationalDTOWithTranslations))
+                        MultiLanguage.UpdateTranslations(aNewGroup)
                         lRndvGr.TRANSFERRED = NullableBool.Yes
                         lRndvGr.LAST_MODIFIED = CType(DateTime.UtcNow, DateTimeOffset?)
                         Exit Sub
@@ -76,7 +76,7 @@ Namespace Component
             ' changes are picked up like a field edit.
             If differences.Differences.Any OrElse alignDefDetected Then
                 Dim lRndvGr = Session.Context.RndvGr.FindFast(Session.Context, aNewGroup.ID)
-                MultiLanguage.UpdateTranslations(CType(aNewGroup, IConfigurationalDTOWithTranslations))
+                MultiLanguage.UpdateTranslations(aNewGroup)
                 lRndvGr.TRANSFERRED = NullableBool.Yes
                 lRndvGr.LAST_MODIFIED = CType(DateTime.UtcNow, DateTimeOffset?)
             End If
@@ -119,8 +119,8 @@ Namespace Component
                 Dim newGroup As New ComponentGroupDTO()
                 CustomMapper.Map(lGroup, newGroup)
                 'get translations
-                newGroup.Translations = MultiLanguage.GetTranslations(CType(newGroup, IConfigurationalDTOWithTranslations))
-                newGroup.LocalizableProperties = MultiLanguage.GetProperties(CType(newGroup, IConfigurationalDTOWithTranslations))
+                newGroup.Translations = MultiLanguage.GetTranslations(newGroup)
+                newGroup.LocalizableProperties = MultiLanguage.GetProperties(newGroup)
 
                 Return newGroup
             End If

@@ -291,7 +291,7 @@ Namespace Frame
             lNewFrameRecord.SS = lSpLifeCycleTr.SS_TO 'state from DefaultLFLCTR table.
             lNewFrameRecord.INHERIT_AU = ThreeState.Yes
             ' SP_LC stays Nothing when no default specification object exists.
-            lNewFrameRecord.SP_LC = If(lDefaultFlagLcObj Is Nothing, CType(Nothing, Decimal?), lDefaultFlagLcObj.DEF_LC)
+            lNewFrameRecord.SP_LC = If(lDefaultFlagLcObj Is Nothing, Nothing, lDefaultFlagLcObj.DEF_LC)
 
             ' The id is drawn from the sequence now. The frame starts at version 1, and the header
             ' is only mapped, never added to the context.

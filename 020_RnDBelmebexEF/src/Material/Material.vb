@@ -455,7 +455,7 @@ Public Class Material
                 ' description is then swapped for DESCRIPTION_MAIN so that the row keeps its
                 ' main-language text after mapping.
                 UpdateTranslations(aNewMaterial)
-                aNewMaterial.Description = CType(lRndvMaterial, IEntity).GetValueOfPrivateProperty(mLocalizableMainProperty)
+                aNewMaterial.Description = lRndvMaterial.GetValueOfPrivateProperty(mLocalizableMainProperty)
             End If
 
             ' Get Primary key of rnd_unit for Update.
@@ -824,7 +824,7 @@ Public Class Material
         'Get the maximum active version of the life cycle for LO 
         Dim lMaxLcVersion = VersionValidator.GetActiveVersion(Of RndvLc)(lNewLocation.LC, -1)
         ' LC_VERSION comes from the active version of that life cycle.
-        lNewLocation.LC_VERSION = CDec(lMaxLcVersion)
+        lNewLocation.LC_VERSION = lMaxLcVersion
 
         lNewLocation.TRANSFERRED = NullableBool.No
         lNewLocation.LAST_MODIFIED = DateTime.UtcNow

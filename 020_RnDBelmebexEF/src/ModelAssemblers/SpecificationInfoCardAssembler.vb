@@ -40,7 +40,7 @@ Public Class SpecificationInfoCardAssembler
                 .Status = aSpIc.SS,
                 .StatusDescription = If(aSpIc.RndvSs Is Nothing, Nothing, aSpIc.RndvSs.DESCRIPTION),
                 .UNIQUE_ID = aSpIc.UNIQUE_ID,
-                .IpEffectiveDateTime = If(aSpIc.RndvIp Is Nothing, CType(Nothing, DateTimeOffset?), aSpIc.RndvIp.EFFECTIVE_FROM),
+                .IpEffectiveDateTime = If(aSpIc.RndvIp Is Nothing, Nothing, aSpIc.RndvIp.EFFECTIVE_FROM),
                 .StatusStyle1 = If(aSpIc.RndvSs Is Nothing, Nothing, aSpIc.RndvSs.SS_STYLE1)
             }
     End Function
@@ -81,7 +81,7 @@ Public Class SpecificationInfoCardAssembler
             .StatusStyle1 = If(aSpIc.RndvSs Is Nothing, Nothing, aSpIc.RndvSs.SS_STYLE1),
             .LifeCycle = aSpIc.LC,
             .LifeCycleVersion = aSpIc.LC_VERSION,
-            .IpEffectiveDateTime = If(aSpIc.RndvIp Is Nothing, CType(Nothing, DateTimeOffset?), aSpIc.RndvIp.EFFECTIVE_FROM),
+            .IpEffectiveDateTime = If(aSpIc.RndvIp Is Nothing, Nothing, aSpIc.RndvIp.EFFECTIVE_FROM),
             .Attributes = aSpIc.RndvSpIcAus _
                 .OrderBy(Function(lAu) lAu.ICNODE) _
                 .ThenBy(Function(lAu) lAu.AUSEQ) _

@@ -136,7 +136,7 @@ Namespace Specification
             lRndvIpIe.DSP_ROWS = lInfoField.DisplayRows
             lRndvIpIe.DSP_LEN = lInfoField.DisplayLength
             lRndvIpIe.IDENTIFIER = lInfoField.Identifier
-            Dim lRndvObj As RndvObjects = DirectCast(Session, IBusinessLayerSession).Cache.GetRndvObjects(ObjectType.TS, Session.Context)
+            Dim lRndvObj As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.TS, Session.Context)
 
             InfoFields.CreateInfoField(lInfoCardStub, lRndvIe, lRndvIpIe, lInfoFieldNode, lRndvObj, lInfoField.ObjectVersion.Value)
 

@@ -127,7 +127,7 @@ Partial Public Class SpecificationInfoCards
             If stub.NodeNumber = 0 Then
                 logList.Add(New StubEntityPair(Of IHasNodeNumber)() With {
                             .Stub = stub,
-                            .Entity = CType(New RndvWsIc(), IHasNodeNumber)
+                            .Entity = New RndvWsIc()
                         })
             Else
                 ' The key order is ParentId, ID, InfoCardNode, matching the key of RndvWsIc.
@@ -152,7 +152,7 @@ Partial Public Class SpecificationInfoCards
     ''' Session must implement IBusinessLayerSession, or the cast throws InvalidCastException.
     ''' </summary>
     Protected Overrides Function GetAuthorization(aStubToAuthorize As InfoCardStub, Optional aGetFromParent As Boolean = False) As Authorization.ObjectAuthorization
-        Dim lAuthorization = CType(Session, IBusinessLayerSession).Authorizer.GetSpecificationInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
+        Dim lAuthorization = Session.Authorizer.GetSpecificationInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
         Return lAuthorization
     End Function
 

@@ -190,7 +190,7 @@ Namespace Specification
             ' deleted cells do not report an update. Cells are matched to the parent by equal IP.
             Return Session.Context.ChangeTracker.Entries(Of RndvSpIiSpreadSheetCell).Where(
                 Function(x) x.Entity IsNot Nothing AndAlso x.State = EntityState.Modified AndAlso
-                                Not (DirectCast(x.Entity, RndvSpIiSpreadSheetCell).SP <> DirectCast(aParent, InfoFieldDTO).ParentId)).Any
+                                Not (x.Entity.SP <> aParent.ParentId)).Any
         End Function
 
         ''' <summary>
