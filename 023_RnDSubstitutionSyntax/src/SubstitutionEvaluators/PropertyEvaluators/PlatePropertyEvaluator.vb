@@ -38,7 +38,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
                 {NameOf(PlateFullDTO.Status), Function(x, t, p) x.Status},
                 {NameOf(PlateFullDTO.StatusDescription), Function(x, t, p) x.StatusDescription},
                 {NameOf(PlateFullDTO.LifeCycleDescription), Function(x, t, p) x.LifeCycleDescription},
-                {NameOf(PlateFullDTO.AccessRight), Function(x, t, p) CType(x, HasComputedAllowModify).AccessRight},
+                {NameOf(PlateFullDTO.AccessRight), Function(x, t, p) x.AccessRight},
                 {NameOf(PlateFullDTO.Description), Function(x, t, p) x.Description},
                 {"LifeCycle", Function(x, t, p) x.LifeCycle},
                 {NameOf(PlateFullDTO.LifeCycleVersion), Function(x, t, p) x.LifeCycleVersion},
