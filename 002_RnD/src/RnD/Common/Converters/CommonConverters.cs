@@ -23,7 +23,7 @@ namespace RnD.Common.Converters
         {
             // Zero becomes null, so ToNotNullable(ToNullable(0)) gives 0 and a null round-trips to
             // null.
-            return value != decimal.Zero ? (decimal?) value : null;
+            return value != decimal.Zero ? value : null;
         }
     }
 

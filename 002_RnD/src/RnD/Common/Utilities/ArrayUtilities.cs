@@ -61,7 +61,7 @@ namespace RnD.Common.Utilities
                 pos++;
             }
             byte* end;
-            ulong lotsOfMask = (ulong)mask;
+            ulong lotsOfMask = mask;
             // Copies the mask into all 8 bytes of a ulong, so one XOR covers 8 bytes.
             lotsOfMask |= lotsOfMask << 8;
             lotsOfMask |= lotsOfMask << 16;
@@ -114,7 +114,7 @@ namespace RnD.Common.Utilities
                 pos++;
             }
             byte* end;
-            ulong lotsOfv = (ulong)v;
+            ulong lotsOfv = v;
             lotsOfv |= lotsOfv << 8;
             lotsOfv |= lotsOfv << 16;
             lotsOfv |= lotsOfv << 32;
