@@ -38,11 +38,11 @@ namespace AldaZa.ApiInitializer
                 new ConstructorArgument("aTaskType", "scCreate"),
                 new ConstructorArgument("aBrowserGuid", new Guid()),
                 new ConstructorArgument("aUseDataLanguagePref", NullableBool.Undefined),
-                new ConstructorArgument("aDataLanguage", (string)null),
-                new ConstructorArgument("aUserAppLanguagePref", (string)null),
-                new ConstructorArgument("aTimeZoneId", (TimeZoneId)null),
+                new ConstructorArgument("aDataLanguage", null),
+                new ConstructorArgument("aUserAppLanguagePref", null),
+                new ConstructorArgument("aTimeZoneId", null),
                 new ConstructorArgument("aIsGsmSession", false),
-                new ConstructorArgument("aSourceConnectionName", (string)null));
+                new ConstructorArgument("aSourceConnectionName", null));
 
             // Every filter uses "Contains" matching, and all six are passed together to Create for
             // the new sample.
@@ -68,7 +68,7 @@ namespace AldaZa.ApiInitializer
                 sample.ST_VERSION,
                 filterList,
                 null,
-                (List<ContextKeyDTO>)null);
+                null);
             // Save runs before the API wrapper is built, so the status is read after the new
             // sample is written.
             businessObjectFactory.SaveChanges(null, true);
