@@ -66,7 +66,7 @@ namespace GenericIntegrationLayer.Controllers.ApiControllers
 
             var sample = cof.AdvancedAPI.Sample.GetSample(scid);
 
-            LoadInfoCardsAndInfoFields((IHasInfoCards)sample);
+            LoadInfoCardsAndInfoFields(sample);
             // Sample export also walks parameter groups down to their method cells so these appear
             // in the XML.
             LoadParameterGroupsAndTheirChildren(sample);
@@ -82,7 +82,7 @@ namespace GenericIntegrationLayer.Controllers.ApiControllers
 
             var cof = (ICustomizationObjectFactory)BusinessObjectFactory.GetCustomizationObjectFactory;
             var request = cof.AdvancedAPI.Request.GetRequest(rqid);
-            LoadInfoCardsAndInfoFields((IHasInfoCards)request);
+            LoadInfoCardsAndInfoFields(request);
 
             string result = cof.AdvancedAPI.Utilities.ExportToXml(request);
 

@@ -22,7 +22,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
 			// OBJECT is exposed as text: the coded value is ignored and OBJECT_STR is renamed to
 			// OBJECT.
-			typeConfig.Ignore((Expression<Func<RndvObDcTp, ObjectType>>)(x => x.OBJECT));
+			typeConfig.Ignore((x => x.OBJECT));
             typeConfig.Property(x => x.OBJECT_STR).Name = "OBJECT";
         }
 

@@ -31,9 +31,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Parent, LanguageId and LocalizableValue are kept out of the model; only the stored
             // columns are published.
-            typeConfig.Ignore((Expression<Func<RndvPcAuLang, RnD.Common.History.IAuditable>>)(x => x.ParentEntity));
-            typeConfig.Ignore((Expression<Func<RndvPcAuLang, decimal>>)(x => x.LanguageId));
-            typeConfig.Ignore((Expression<Func<RndvPcAuLang, string>>)(x => x.LanguageValue));
+            typeConfig.Ignore((x => x.ParentEntity));
+            typeConfig.Ignore((x => x.LanguageId));
+            typeConfig.Ignore((x => x.LanguageValue));
         }
     }
 }

@@ -26,11 +26,11 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 			typeConfig.HasKey(x => x.AUSEQ);
             // History members are ignored while keys are set; EnableHistory is ignored again in
             // IgnoreProperties, and repeating it adds nothing.
-            typeConfig.Ignore((Expression<Func<RndvPcAu, bool>>)(x => x.EnableHistory));
-            typeConfig.Ignore((Expression<Func<RndvPcAu, decimal>>)(x => x.TR_SEQ));
-            typeConfig.Ignore((Expression<Func<RndvPcAu, decimal>>)(x => x.EV_SEQ));
-            typeConfig.Ignore((Expression<Func<RndvPcAu, string>>)(x => x.WHAT));
-            typeConfig.Ignore((Expression<Func<RndvPcAu, string>>)(x => x.WHAT_DESCRIPTION));
+            typeConfig.Ignore((x => x.EnableHistory));
+            typeConfig.Ignore((x => x.TR_SEQ));
+            typeConfig.Ignore((x => x.EV_SEQ));
+            typeConfig.Ignore((x => x.WHAT));
+            typeConfig.Ignore((x => x.WHAT_DESCRIPTION));
         }
 
         protected override EntitySetConfiguration<RndvPcAu> RegisterEntitySet(ODataModelBuilder builder)
@@ -42,10 +42,10 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
 			// VALUE is exposed under its own name from VALUE_MAIN, with VALUE_COMPUTED published
 			// as VALUE_TRANSLATED; the raw VALUE stays hidden so the names do not clash.
-			typeConfig.Ignore((Expression<Func<RndvPcAu, string>>)(x => x.VALUE));
+			typeConfig.Ignore((x => x.VALUE));
             typeConfig.Property(x => x.VALUE_MAIN).Name = "VALUE";
             typeConfig.Property(x => x.VALUE_COMPUTED).Name = "VALUE_TRANSLATED";
-			typeConfig.Ignore((Expression<Func<RndvPcAu, bool>>)(x => x.EnableHistory));
+			typeConfig.Ignore((x => x.EnableHistory));
         }
     }
 }

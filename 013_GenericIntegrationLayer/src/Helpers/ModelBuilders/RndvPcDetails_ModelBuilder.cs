@@ -26,11 +26,11 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         protected override void IgnoreProperties(EntityTypeConfiguration<RndvPcDetails> typeConfig)
         {
             // History bookkeeping members are left out so they never reach clients.
-            typeConfig.Ignore((Expression<Func<RndvPcDetails, bool>>)(x => x.EnableHistory));
-            typeConfig.Ignore((Expression<Func<RndvPcDetails, decimal>>)(x => x.TR_SEQ));
-            typeConfig.Ignore((Expression<Func<RndvPcDetails, decimal>>)(x => x.EV_SEQ));
-            typeConfig.Ignore((Expression<Func<RndvPcDetails, string>>)(x => x.WHAT));
-            typeConfig.Ignore((Expression<Func<RndvPcDetails, string>>)(x => x.WHAT_DESCRIPTION));
+            typeConfig.Ignore((x => x.EnableHistory));
+            typeConfig.Ignore((x => x.TR_SEQ));
+            typeConfig.Ignore((x => x.EV_SEQ));
+            typeConfig.Ignore((x => x.WHAT));
+            typeConfig.Ignore((x => x.WHAT_DESCRIPTION));
         }
 
         /// <summary>

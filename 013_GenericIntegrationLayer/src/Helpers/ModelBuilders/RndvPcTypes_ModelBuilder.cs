@@ -27,7 +27,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // The material price collection is left out, so the feed offers no navigation from a
             // type to its prices.
-            typeConfig.Ignore((Expression<Func<RndvPcTypes, ICollection<RndvFmMatPrice>>>)(x => x.RndvFmMatPrice));
+            typeConfig.Ignore((x => x.RndvFmMatPrice));
         }
     }
 }

@@ -32,10 +32,10 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// All four fields together identify a record, so one parent version may link many
 			// child versions.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.SP));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.SP_VERSION));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.CHILD_SP));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.CHILD_SP_VERSION));
+			typeConfig.HasKey<decimal>((x => x.SP));
+			typeConfig.HasKey<decimal>((x => x.SP_VERSION));
+			typeConfig.HasKey<decimal>((x => x.CHILD_SP));
+			typeConfig.HasKey<decimal>((x => x.CHILD_SP_VERSION));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpSp> RegisterEntitySet(ODataModelBuilder builder)
@@ -48,15 +48,15 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 			// CHILD_SP and CHILD_SP_VERSION are key parts yet also passed to Ignore; whether they
 			// stay addressable depends on how the builder resolves a property that is both keyed
 			// and ignored.
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.CHILD_SP));
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.CHILD_SP_VERSION));
+			typeConfig.Ignore<decimal>((x => x.CHILD_SP));
+			typeConfig.Ignore<decimal>((x => x.CHILD_SP_VERSION));
 			// The history flag and the TR_SEQ, EV_SEQ, WHAT and WHAT_DESCRIPTION fields are kept
 			// out of the public model, so clients can neither read nor set them.
-			typeConfig.Ignore<bool>((Expression<Func<RnD.Model.EF.RndvSpSp, bool>>)(x => x.EnableHistory));
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.TR_SEQ));
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSp, decimal>>)(x => x.EV_SEQ));
-			typeConfig.Ignore<string>((Expression<Func<RnD.Model.EF.RndvSpSp, string>>)(x => x.WHAT));
-			typeConfig.Ignore<string>((Expression<Func<RnD.Model.EF.RndvSpSp, string>>)(x => x.WHAT_DESCRIPTION));
+			typeConfig.Ignore<bool>((x => x.EnableHistory));
+			typeConfig.Ignore<decimal>((x => x.TR_SEQ));
+			typeConfig.Ignore<decimal>((x => x.EV_SEQ));
+			typeConfig.Ignore<string>((x => x.WHAT));
+			typeConfig.Ignore<string>((x => x.WHAT_DESCRIPTION));
 		}
 	}
 }

@@ -33,10 +33,10 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// SP, SP_VERSION, SS and SEQ together form the key; SEQ lets one SP version and SS
 			// pair hold several approval entries.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.SP));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.SP_VERSION));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.SS));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.SEQ));
+			typeConfig.HasKey<decimal>((x => x.SP));
+			typeConfig.HasKey<decimal>((x => x.SP_VERSION));
+			typeConfig.HasKey<decimal>((x => x.SS));
+			typeConfig.HasKey<decimal>((x => x.SEQ));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpSsApproval> RegisterEntitySet(ODataModelBuilder builder)
@@ -48,17 +48,17 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// The same history fields as on RndvSpSp are hidden here, so neither set exposes
 			// history data.
-			typeConfig.Ignore<bool>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, bool>>)(x => x.EnableHistory));
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.TR_SEQ));
-			typeConfig.Ignore<decimal>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, decimal>>)(x => x.EV_SEQ));
-			typeConfig.Ignore<string>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, string>>)(x => x.WHAT));
-			typeConfig.Ignore<string>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, string>>)(x => x.WHAT_DESCRIPTION));
+			typeConfig.Ignore<bool>((x => x.EnableHistory));
+			typeConfig.Ignore<decimal>((x => x.TR_SEQ));
+			typeConfig.Ignore<decimal>((x => x.EV_SEQ));
+			typeConfig.Ignore<string>((x => x.WHAT));
+			typeConfig.Ignore<string>((x => x.WHAT_DESCRIPTION));
 			// AuditableEntity is typed as an interface, which cannot be described in the model, so
 			// it is excluded.
-			typeConfig.Ignore<RnD.Common.History.IAuditable>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, RnD.Common.History.IAuditable>>)(x => x.AuditableEntity));
+			typeConfig.Ignore<RnD.Common.History.IAuditable>((x => x.AuditableEntity));
 			// The parent RndvSp navigation is hidden, so approvals cannot expand to the full
 			// record they belong to.
-			typeConfig.Ignore<RnD.Model.EF.RndvSp>((Expression<Func<RnD.Model.EF.RndvSpSsApproval, RnD.Model.EF.RndvSp>>)(x => x.RndvSp));
+			typeConfig.Ignore<RnD.Model.EF.RndvSp>((x => x.RndvSp));
 		}
 	}
 }

@@ -33,7 +33,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		protected override void RegisterEntityKeys(Microsoft.AspNet.OData.Builder.EntityTypeConfiguration<RnD.Model.EF.RndvSpreadSheetCo> typeConfig)
 		{
 			// ID alone identifies a record, so entity URLs take a single key segment.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetCo, decimal>>)(x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetCo> RegisterEntitySet(ODataModelBuilder builder)
@@ -56,8 +56,8 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// These link collections are left out of the model, so they cannot be expanded or
 			// returned through this set.
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvMtCellSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetCo, ICollection<RnD.Model.EF.RndvMtCellSpreadSheet>>>)(x => x.RndvMtCellSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvIpIeSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetCo, ICollection<RnD.Model.EF.RndvIpIeSpreadSheet>>>)(x => x.RndvIpIeSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvMtCellSpreadSheet>>((x => x.RndvMtCellSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvIpIeSpreadSheet>>((x => x.RndvIpIeSpreadSheet));
 		}
 	}
 }

@@ -33,10 +33,10 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Each HasKey call adds a part to one composite key rather than replacing the previous
 			// one, so an entity URL must carry SS_ID, WS_ID, ROW_ID and ID together.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpCellValidation, decimal>>)(x => x.SS_ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpCellValidation, decimal>>)(x => x.WS_ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpCellValidation, decimal>>)(x => x.ROW_ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpCellValidation, decimal>>)(x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.SS_ID));
+			typeConfig.HasKey<decimal>((x => x.WS_ID));
+			typeConfig.HasKey<decimal>((x => x.ROW_ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpCellValidation> RegisterEntitySet(ODataModelBuilder builder)

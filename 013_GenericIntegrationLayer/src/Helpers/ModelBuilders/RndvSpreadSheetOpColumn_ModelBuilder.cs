@@ -33,9 +33,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// ID, SS_ID and WS_ID together form the key, so a column ID is only resolved within
 			// its spreadsheet and worksheet.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpColumn, decimal>>)(x => x.ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpColumn, decimal>>)(x => x.SS_ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpColumn, decimal>>)(x => x.WS_ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.SS_ID));
+			typeConfig.HasKey<decimal>((x => x.WS_ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpColumn> RegisterEntitySet(ODataModelBuilder builder)
@@ -47,7 +47,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// The parent worksheet navigation is hidden, so a column cannot expand to its
 			// worksheet and responses do not loop back to the parent.
-			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOpWs>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpColumn, RnD.Model.EF.RndvSpreadSheetOpWs>>)(x => x.RndvSpreadSheetWs));
+			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOpWs>((x => x.RndvSpreadSheetWs));
 		}
 	}
 }

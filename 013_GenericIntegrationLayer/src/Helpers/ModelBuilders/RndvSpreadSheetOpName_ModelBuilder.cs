@@ -33,8 +33,8 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// The key mixes a decimal and a string, so the same NAME may occur under different
 			// SS_ID values but not twice under one.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, decimal>>)(x => x.SS_ID));
-			typeConfig.HasKey<string>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, string>>)(x => x.Name));
+			typeConfig.HasKey<decimal>((x => x.SS_ID));
+			typeConfig.HasKey<string>((x => x.Name));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpName> RegisterEntitySet(ODataModelBuilder builder)
@@ -46,7 +46,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Hiding the parent navigation keeps the spreadsheet from being expanded or serialized
 			// from a name record.
-			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOp>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpName, RnD.Model.EF.RndvSpreadSheetOp>>)(x => x.RndvSpreadSheet));
+			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOp>((x => x.RndvSpreadSheet));
 		}
 	}
 }

@@ -34,9 +34,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Like columns, a row is addressed by ID, SS_ID and WS_ID together; the key parts must
 			// match the properties the data layer uses to look up a single row.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, decimal>>)(x => x.ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, decimal>>)(x => x.SS_ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, decimal>>)(x => x.WS_ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.SS_ID));
+			typeConfig.HasKey<decimal>((x => x.WS_ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpRow> RegisterEntitySet(ODataModelBuilder builder)
@@ -48,18 +48,18 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// The parent worksheet is hidden so a row never expands back to the worksheet that
 			// lists it.
-			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOpWs>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, RnD.Model.EF.RndvSpreadSheetOpWs>>)(x => x.RndvSpreadSheetWs));
+			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOpWs>((x => x.RndvSpreadSheetWs));
 			// The cell collections of the various linked record kinds are all excluded, so none of
 			// them can be reached through a row.
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvScIiSpreadSheetCell>>>)(x => x.RndvScIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScIiSpreadSheetCell>>((x => x.RndvScIiSpreadSheetCell));
 			// Each hidden collection has to be listed individually; a new cell collection on the
 			// row type would appear in the model unless it is added here.
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvRqIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvRqIiSpreadSheetCell>>>)(x => x.RndvRqIiSpreadSheetCell));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWsIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvWsIiSpreadSheetCell>>>)(x => x.RndvWsIiSpreadSheetCell));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvPlIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvPlIiSpreadSheetCell>>>)(x => x.RndvPlIiSpreadSheetCell));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvSpIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvSpIiSpreadSheetCell>>>)(x => x.RndvSpIiSpreadSheetCell));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWfIiSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvWfIiSpreadSheetCell>>>)(x => x.RndvWfIiSpreadSheetCell));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScMeCellSpreadSheetCell>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpRow, ICollection<RnD.Model.EF.RndvScMeCellSpreadSheetCell>>>)(x => x.RndvScMeCellSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvRqIiSpreadSheetCell>>((x => x.RndvRqIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWsIiSpreadSheetCell>>((x => x.RndvWsIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvPlIiSpreadSheetCell>>((x => x.RndvPlIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvSpIiSpreadSheetCell>>((x => x.RndvSpIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWfIiSpreadSheetCell>>((x => x.RndvWfIiSpreadSheetCell));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScMeCellSpreadSheetCell>>((x => x.RndvScMeCellSpreadSheetCell));
 		}
 	}
 }

@@ -33,8 +33,8 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// A worksheet ID is only unique within its spreadsheet, hence SS_ID as a second key
 			// part.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpWs, decimal>>)(x => x.ID));
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpWs, decimal>>)(x => x.SS_ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.SS_ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOpWs> RegisterEntitySet(ODataModelBuilder builder)
@@ -54,7 +54,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Hiding the parent spreadsheet stops the worksheet from expanding back up the
 			// hierarchy.
-			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOp>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOpWs, RnD.Model.EF.RndvSpreadSheetOp>>)(x => x.RndvSpreadSheet));
+			typeConfig.Ignore<RnD.Model.EF.RndvSpreadSheetOp>((x => x.RndvSpreadSheet));
 		}
 	}
 }

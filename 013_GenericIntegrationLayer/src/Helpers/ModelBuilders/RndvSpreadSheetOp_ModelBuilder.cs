@@ -34,7 +34,7 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Only this top-level record uses ID alone as key; its children repeat SS_ID in their
 			// own keys.
-			typeConfig.HasKey<decimal>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, decimal>>)(x => x.ID));
+			typeConfig.HasKey<decimal>((x => x.ID));
 		}
 
 		protected override EntitySetConfiguration<RnD.Model.EF.RndvSpreadSheetOp> RegisterEntitySet(ODataModelBuilder builder)
@@ -46,13 +46,13 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// The spreadsheet link collections for the other record kinds are excluded, so this
 			// set exposes only the spreadsheet's own structure.
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWfIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvWfIiSpreadSheet>>>)(x => x.RndvWfIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvSpIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvSpIiSpreadSheet>>>)(x => x.RndvSpIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvPlIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvPlIiSpreadSheet>>>)(x => x.RndvPlIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWsIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvWsIiSpreadSheet>>>)(x => x.RndvWsIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvRqIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvRqIiSpreadSheet>>>)(x => x.RndvRqIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScIiSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvScIiSpreadSheet>>>)(x => x.RndvScIiSpreadSheet));
-			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScMeCellSpreadSheet>>((Expression<Func<RnD.Model.EF.RndvSpreadSheetOp, ICollection<RnD.Model.EF.RndvScMeCellSpreadSheet>>>)(x => x.RndvScMeCellSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWfIiSpreadSheet>>((x => x.RndvWfIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvSpIiSpreadSheet>>((x => x.RndvSpIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvPlIiSpreadSheet>>((x => x.RndvPlIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvWsIiSpreadSheet>>((x => x.RndvWsIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvRqIiSpreadSheet>>((x => x.RndvRqIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScIiSpreadSheet>>((x => x.RndvScIiSpreadSheet));
+			typeConfig.Ignore<ICollection<RnD.Model.EF.RndvScMeCellSpreadSheet>>((x => x.RndvScMeCellSpreadSheet));
 		}
 
 		protected override void BuildRelatedEntities(ODataModelBuilder builder)
