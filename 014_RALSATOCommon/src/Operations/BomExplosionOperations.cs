@@ -18,7 +18,7 @@ namespace RALSATO.Common.Operations
             BillOfMaterialExplosionParametersDTO parameter = GetExplosionParametersFromInput(argument);
             // The explosion call receives no quantity calculation strategy, since default of an
             // interface type is null, and false as its last flag.
-            BillOfMaterialExplosionItemDTO result = ((IBusinessObjectFactory)uow).Belmebex.BillOfMaterialExplosion.Explode(parameter, default(IBoMExplosionQuantityCalculationStrategy), false);
+            BillOfMaterialExplosionItemDTO result = (uow).Belmebex.BillOfMaterialExplosion.Explode(parameter, default(IBoMExplosionQuantityCalculationStrategy), false);
             return GetResultFromExplosion(result);
         }
 

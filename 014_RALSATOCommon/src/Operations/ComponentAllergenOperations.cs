@@ -42,7 +42,7 @@ namespace RALSATO.Common.Operations
             {
                 foreach (var allergen in arguments)
                 {
-                    AllergenDTO allergenDTO = ((IBusinessObjectFactory)uow).Belmebex.Allergen.GetFull(allergen.SHORT_DESC);
+                    AllergenDTO allergenDTO = (uow).Belmebex.Allergen.GetFull(allergen.SHORT_DESC);
                     AllergenDTO existingAllergenDTO = allergens.FirstOrDefault(x => x.ShortDescription == allergen.SHORT_DESC);
                     // A short description that is unknown and one that is already in the list give
                     // the same error, because both checks share one branch.

@@ -671,7 +671,7 @@ namespace RALSATO.Common.Operations
 
             // The quantity is converted to text and parsed back. A missing value or one that fails
             // to parse becomes 100.
-            double? quantity = !arg.Quantity.HasValue ? (double?)100.0 : this.Utilities.getDoubleValue(arg.Quantity.Value.ToString());
+            double? quantity = !arg.Quantity.HasValue ? 100.0 : this.Utilities.getDoubleValue(arg.Quantity.Value.ToString());
             FormulationMaterial.Quantity = quantity == null ? 100.0 : quantity.Value;
 
             return FormulationMaterial;

@@ -76,7 +76,7 @@ namespace LorriVio.RALSATO.Common.Operations
             var attrHeader = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
             
             var customAttribute = new RnD.Model.Attribute<RndvRqAu>(attrHeader, customizationObjectFactory.API, request);
-            api.Request.AssignAttribute(request,(RnD.Model.IAttribute)customAttribute);
+            api.Request.AssignAttribute(request,customAttribute);
 
             // The attribute is found again by the sequence that AssignAttribute gave the new
             // attribute. If no match is found, the next line throws.

@@ -75,7 +75,7 @@ namespace LorriVio.RALSATO.Common.Operations
             var attrHeader = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
             var customAttribute = new RnD.Model.Attribute<RndvScAu>(attrHeader, customApi, sample);
             
-            api.Sample.AssignAttribute(sample, (RnD.Model.IAttribute)customAttribute);
+            api.Sample.AssignAttribute(sample, customAttribute);
 
             var attribute = sample.Attributes.FirstOrDefault(x => x.Sequence == customAttribute.Sequence.Value);
             attribute.Value = newAttribute.VALUE;
