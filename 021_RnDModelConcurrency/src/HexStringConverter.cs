@@ -27,11 +27,11 @@ namespace RnD.Model.Concurrency
                 // high.
                 if (BitConverter.IsLittleEndian)
                 {
-                    result[i] = ((uint)s[0]) + ((uint)s[1] << 16);
+                    result[i] = (s[0]) + ((uint)s[1] << 16);
                 }
                 else
                 {
-                    result[i] = ((uint)s[1]) + ((uint)s[0] << 16);
+                    result[i] = (s[1]) + ((uint)s[0] << 16);
                 }
             }
             return result;
