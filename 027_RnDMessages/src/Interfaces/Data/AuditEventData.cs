@@ -8,8 +8,8 @@ namespace RnD.Messages.Interfaces.Data;
 /// </summary>
 public enum AUDIT_EVENT_TYPES
 {
-    SignIn = (int)EventType.SignIn,
-    SignOut = (int)EventType.SignOut
+    SignIn = EventType.SignIn,
+    SignOut = EventType.SignOut
 }
 
 /// <summary>
