@@ -54,8 +54,7 @@ Namespace Model
 
             ' aReferenceDate may be Nothing and is passed through unchanged. The "rq" argument is
             ' the same for every context type.
-            Dim result = Me.API.GenerateCodeMask(Me.CodeMask, aReferenceDate, contextDescription, "rq", aIsSampleChild)
-            Return result
+            Return Me.API.GenerateCodeMask(Me.CodeMask, aReferenceDate, contextDescription, "rq", aIsSampleChild)
         End Function
 
         Public ReadOnly Property CodeMaskPattern As String
