@@ -419,13 +419,11 @@ Public Class Enquiry
     End Function
 
     Public Function GetEnquiryInfoCardsLazy(aEnquiryId As Decimal) As IQueryable(Of InfoCardFullDTO) Implements IEnquiry.GetEnquiryInfoCardsLazy
-        Dim lInfoCards = Me.EnquiryInfoCards.GetLazy(aEnquiryId)
-        Return lInfoCards
+        Return Me.EnquiryInfoCards.GetLazy(aEnquiryId)
     End Function
 
     Public Function GetEnquiryInfoFieldsLazy(aEnquiryId As Decimal, aInfoCardNodeNumber As Decimal) As IQueryable(Of InfoFieldFullDTO) Implements IEnquiry.GetEnquiryInfoFieldsLazy
-        Dim lInfoFields As IQueryable(Of InfoFieldFullDTO) = Me.EnquiryInfoFields.GetLazy(aEnquiryId, aInfoCardNodeNumber)
-        Return lInfoFields
+        Return Me.EnquiryInfoFields.GetLazy(aEnquiryId, aInfoCardNodeNumber)
     End Function
 
     ''' <summary>
