@@ -61,8 +61,7 @@ Namespace SubstitutionFunctions
 
             ' Only the rows are returned, with no <table> element. An empty input gives an empty
             ' string.
-            Dim result = String.Join("", columns.ToArray())
-            Return result
+            Return String.Join("", columns.ToArray())
         End Function
     End Class
 End Namespace
