@@ -150,8 +150,7 @@ Namespace Formulation
       ' relative 25 with a parent rolled-up 200 gives 50.
       Dim lCurParentMaterialQty As Double = 100
       If aCurParentMaterial IsNot Nothing Then lCurParentMaterialQty = Convert.ToDouble(aCurParentMaterial.RolledupQuantity, CultureInfo.InvariantCulture)
-      Dim lNewQty As Double = aNewRelativeQuantity / 100 * lCurParentMaterialQty
-      Return lNewQty
+      Return aNewRelativeQuantity / 100 * lCurParentMaterialQty
     End Function
 
     Public Function GetNewMaterialRelativeQtyFromNewRescaledQty(aCurMaterialRelativeQty As Double, aNewRescaledQuantity As Double, aCurParentMaterial As FormulationMaterialDTO) As Double Implements IFormulationQuantityCalculations.GetNewMaterialRelativeQtyFromNewRescaledQty
