@@ -25,8 +25,7 @@ namespace RALSATO.Common.Operations
         public DocumentHeaderDTO GetDocument(IEventAwareObjectFactory bof, decimal entityId, decimal entityVersion)
         {
             // Returns whatever the header lookup gives, including null, which callers must handle.
-            var topLevelDocument = bof.Document.GetHeader(entityId, entityVersion);
-            return topLevelDocument;
+            return bof.Document.GetHeader(entityId, entityVersion);
         }
 
 
