@@ -138,8 +138,7 @@ Public Class InfoProfileInfoFieldFormulas
     Public Function GetAll(aInfoProfileId As Decimal, aInfoProfileVersion As Decimal, aInfoFieldId As Decimal, aInfoFieldVersion As Decimal, aInfoFieldSequence As Decimal) As List(Of CalculationFormulaDTO)
 
         ' Formulas are filtered on the profile ID and version and the field ID and sequence.
-        Dim llResult = Session.Context.RndvIpIeFormula.Where(Function(lFormula) lFormula.IP = aInfoProfileId AndAlso lFormula.IP_VERSION = aInfoProfileVersion AndAlso lFormula.IE = aInfoFieldId AndAlso lFormula.IE_SEQ = aInfoFieldSequence).Select(Function(lFormula) New CalculationFormulaDTO With {.CalculationFormula = lFormula.CALC_FORMULA, .Identifier = lFormula.IDENTIFIER, .ID = lFormula.ID}).ToList()
-        Return llResult
+        Return Session.Context.RndvIpIeFormula.Where(Function(lFormula) lFormula.IP = aInfoProfileId AndAlso lFormula.IP_VERSION = aInfoProfileVersion AndAlso lFormula.IE = aInfoFieldId AndAlso lFormula.IE_SEQ = aInfoFieldSequence).Select(Function(lFormula) New CalculationFormulaDTO With {.CalculationFormula = lFormula.CALC_FORMULA, .Identifier = lFormula.IDENTIFIER, .ID = lFormula.ID}).ToList()
     End Function
 
 #End Region

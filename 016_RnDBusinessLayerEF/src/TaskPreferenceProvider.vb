@@ -52,8 +52,7 @@ Public Class TaskPreferenceProvider
             End If
         Next
 
-        Dim xUniqueValues = xUniqueTaskPreferenceList.ToDictionary(Function(x) x.Key, Function(x) x.Value.Value)
-        Return xUniqueValues
+        Return xUniqueTaskPreferenceList.ToDictionary(Function(x) x.Key, Function(x) x.Value.Value)
     End Function
 
     Private Class TaskPreferenceDTO

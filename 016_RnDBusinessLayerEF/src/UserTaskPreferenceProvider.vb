@@ -56,8 +56,7 @@ Public Class UserTaskPreferenceProvider
             End If
         Next
 
-        Dim xUniqueValues = xUniqueTaskPreferenceList.ToDictionary(Function(x) x.Key, Function(x) x.Value.Value)
-        Return xUniqueValues
+        Return xUniqueTaskPreferenceList.ToDictionary(Function(x) x.Key, Function(x) x.Value.Value)
     End Function
 
     Private Class TaskPreferenceDTO

@@ -49,8 +49,7 @@ Namespace BarcodeScanner
         Public Function GetPreamble() As String Implements IBarcodeScanner.GetPreamble
             ' FirstOrDefault returns Nothing when the setting row is absent. With several rows,
             ' one of them is taken with no defined order.
-            Dim lPreamble As String = Session.Context.RndvSystem.Where(Function(lRndvSystem) lRndvSystem.SETTING_NAME = BarcodeSettingName).Select(Function(lRndvSystem) lRndvSystem.SETTING_VALUE).FirstOrDefault
-            Return lPreamble
+            Return Session.Context.RndvSystem.Where(Function(lRndvSystem) lRndvSystem.SETTING_NAME = BarcodeSettingName).Select(Function(lRndvSystem) lRndvSystem.SETTING_VALUE).FirstOrDefault
         End Function
 
         Public Function ExecuteScan(ByVal aScannedValue As String) As RnD.Common.Model.BarcodeScanner.IBarcodeScanResponse Implements IBarcodeScanner.ExecuteScan

@@ -45,8 +45,7 @@ Namespace Calculation
             If PropertyAmount.HasValue Then
                 ' A new evaluator is made on each call, so it reflects the header's current
                 ' values.
-                Dim result = New PrimitiveCellEvaluator(New NumericValue(PropertyAmount))
-                Return result
+                Return New PrimitiveCellEvaluator(New NumericValue(PropertyAmount))
             End If
             Return New PrimitiveCellEvaluator(EmptyValue.Instance)
         End Function

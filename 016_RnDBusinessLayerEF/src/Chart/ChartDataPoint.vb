@@ -90,8 +90,7 @@ Public Class ChartDataPoint
 
         ' The entity is complete at this point, because CreateInternal stores it and logs the
         ' insert event as is.
-        Dim lNewDto As ChartDataPointParameterDTO = CreateInternal(lNewChartDataPoint)
-        Return lNewDto
+        Return CreateInternal(lNewChartDataPoint)
     End Function
 
     ''' <summary>

@@ -275,8 +275,7 @@ Namespace CustomizationHelpers
             ' Workspaces are read through BusinessObjectFactory rather than the session cache, and
             ' a new object is built on every call.
             Dim lspFull = BusinessObjectFactory.Workspaces.GetFull(aWp)
-            Dim lWorkspace As IWorkspace = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IWorkspace)(lspFull)
-            Return lWorkspace
+            Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IWorkspace)(lspFull)
         End Function
 
         Private Function GetSpecification(aSp As Decimal, aSpVersion As Decimal) As ISpecification

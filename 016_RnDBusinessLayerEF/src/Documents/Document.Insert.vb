@@ -140,8 +140,7 @@ Partial Public Class Document
 
  Private Function GetVersion(aDc As Decimal) As Decimal
   Dim lCurrentVersion As Decimal = GetCurentVersion(aDc)
-  Dim lResult As Decimal = If(lCurrentVersion = -1, -99D, lCurrentVersion)
-  Return lResult
+  Return If(lCurrentVersion = -1, -99D, lCurrentVersion)
  End Function
 
  Private Function GetCurentVersion(ByVal aDc As Decimal) As Decimal

@@ -185,8 +185,7 @@ Partial Public Class Equipment
         ' ToList is needed: with a deferred Select, each enumeration would create new DTOs and the
         ' values set in the loop below would be lost.
         Dim lEquipments = lAssignableEquipments.Select(Function(lItem)
-                                                           Dim lEquipment = Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of EquipmentFullDTO)(lItem)
-                                                           Return lEquipment
+                                                           Return Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of EquipmentFullDTO)(lItem)
                                                        End Function).ToList()
 
         For Each lEquipment In lEquipments
@@ -244,8 +243,7 @@ Partial Public Class Equipment
         End If
         ' Unlike the method overload, this one does not fill HasSOP.
         Dim lEquipments = lAssignableEquipments.Select(Function(lAssignableEquipment)
-                                                           Dim lEquipment = Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of EquipmentFullDTO)(lAssignableEquipment)
-                                                           Return lEquipment
+                                                           Return Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of EquipmentFullDTO)(lAssignableEquipment)
                                                        End Function).ToList()
 
         For Each lEquipment In lEquipments

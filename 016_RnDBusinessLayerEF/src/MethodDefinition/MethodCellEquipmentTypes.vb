@@ -47,8 +47,7 @@ Namespace MethodDefinition
             Next
 
             ' The query sets no order, so the links are sorted by sequence here.
-            Dim lsortedList = lheaders.OrderBy(Function(aX) aX.Sequence).AsQueryable().ToList()
-            Return lsortedList
+            Return lheaders.OrderBy(Function(aX) aX.Sequence).AsQueryable().ToList()
 
         End Function
 

@@ -128,8 +128,7 @@ Public Class ParameterProfiles
                 Return lReturnAll
             End If
             Dim oqpResultAllbjQuery = oqp.ApplyTo(lReturnAll.AsQueryable)
-            Dim lFinalResult = oqpResultAllbjQuery.AsNoTracking.AsQueryable
-            Return lFinalResult
+            Return oqpResultAllbjQuery.AsNoTracking.AsQueryable
 
         End With
 

@@ -49,8 +49,7 @@ Namespace PivotTable
         Public Function GetHeaderDataSource(aRequestId As Decimal, aSkip As Int32, aTake As Int32) As RnDSuitePivotTableHeaderDTO Implements RnD.BusinessLayer.Interfaces.PivotTable.IPivotTable.GetHeaderDataSource
             Dim lSamples = GetSamples(aRequestId, aSkip, aTake)
             Dim lPivotTableLayoutColumns As List(Of Tuple(Of String, String, String)) = Layout.GetHeaderLayout(Session.Task, Preferences.rqlistScHeaderLy)
-            Dim lPivotTableRnDSuiteHeaderDTO = Helpers.PivotTableHelper.GetPivotTableHeaderDataSource(lSamples, lPivotTableLayoutColumns)
-            Return lPivotTableRnDSuiteHeaderDTO
+            Return Helpers.PivotTableHelper.GetPivotTableHeaderDataSource(lSamples, lPivotTableLayoutColumns)
         End Function
 
         Public Function GetDataSource(aRequestId As Decimal, aSkip As Int32, aTake As Int32) As PivotTableDataDTO Implements RnD.BusinessLayer.Interfaces.PivotTable.IPivotTable.GetDataSource

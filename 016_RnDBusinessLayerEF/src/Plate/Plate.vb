@@ -913,8 +913,7 @@ Namespace Plate
         Public Function GetPlateHeadersPlain(aPlateId As Decimal) As IPlateHeader Implements IPlate.GetPlateHeadersPlain
             ' Only the columns and rows of the reader's header are copied into the result.
             Dim lPlateHeader As RnD.Model.IPlateHeader = New PlateDetailsReader(Session).GetPlateDetailsHeader(aPlateId)
-            Dim lResult As IPlateHeader = New PlateHeader() With {.Columns = lPlateHeader.Columns, .Rows = lPlateHeader.Rows}
-            Return lResult
+            Return New PlateHeader() With {.Columns = lPlateHeader.Columns, .Rows = lPlateHeader.Rows}
         End Function
 
 #End Region
@@ -1077,8 +1076,7 @@ Namespace Plate
             ' Cards added later get the plate DESCRIPTION as their short description, whereas
             ' cards made during creation get the plate code.
             lInitData.ShortDescription = lPlate.DESCRIPTION
-            Dim lAssignInfoCardDTO As AssignInfoCardResponseDTO = InfoCards.CreateInfoCards(aInfoProfiles, lInitData)
-            Return lAssignInfoCardDTO
+            Return InfoCards.CreateInfoCards(aInfoProfiles, lInitData)
         End Function
 
         Public Sub DeleteInfoCard(aInfoCard As InfoCardHeaderDTO) Implements IPlate.DeleteInfoCard
@@ -1162,16 +1160,14 @@ Namespace Plate
             Dim lDal As PlateDetailsReader = New PlateDetailsReader(Session)
             Dim lPlateHeader As RnD.Model.IPlateHeader = lDal.GetPlateDetailsHeader(aPlateId)
             Dim lHeaderSource As PlateDetailsHeaderSource = New PlateDetailsHeaderSource()
-            Dim lResult = lHeaderSource.PopulateHeader(lPlateHeader)
-            Return lResult
+            Return lHeaderSource.PopulateHeader(lPlateHeader)
         End Function
 
         Public Function GetPlateDetailsData(aPlateId As Decimal, aWellLayoutID As Decimal) As PlateDetailsDataDTO Implements IPlate.GetPlateDetailsData
             Dim lDal As PlateDetailsReader = New PlateDetailsReader(Session)
             ' The well layout definition is read first, and the data is then shaped by it.
             Dim lDefinition As PlateWellLayoutDefinition = lDal.GetPlateWellLayoutDefinition(aPlateId, aWellLayoutID)
-            Dim lResult As PlateDetailsDataDTO = lDal.GetPlateDetailsData(aPlateId, lDefinition)
-            Return lResult
+            Return lDal.GetPlateDetailsData(aPlateId, lDefinition)
         End Function
 
 #Region "Sub-Objects"

@@ -284,8 +284,7 @@ Partial Public Class PlateAssignProcedures
         Dim lPlates As List(Of RnD.Model.IPlate) = GetPlateEntitiesForCustomization(aPlateIdSets)
         Dim lRequestAndRequestType As RnD.CustomFunctionTypes.RequestsAndRequestTypes = PlateCustomFunctions.ExecuteGetRequestCustomFunction(lRequestsAssignmentCustomFunction, lCustomFunctionName, lPlates)
         ' Only the request types are carried over, with each one holding its own request list.
-        Dim lRequestsToAssign As RnD.BusinessLayer.Interfaces.Model.RequestsAndRequestTypes = PrepareRequestsAndRequestTypes(lRequestAndRequestType)
-        Return lRequestsToAssign
+        Return PrepareRequestsAndRequestTypes(lRequestAndRequestType)
     End Function
 
     ''' <summary>
@@ -339,8 +338,7 @@ Partial Public Class PlateAssignProcedures
         End If
         Dim lPlateTypeWellDTO As New RnD.BusinessLayer.Interfaces.Model.PlateTypeWellDTO
         Call RnD.BusinessLayer.EF.Common.CustomMapper.Map(lTypeWell, lPlateTypeWellDTO)
-        Dim lCustomizationObject As RnD.Model.IPlateTypeWell = Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lPlateTypeWellDTO)
-        Return lCustomizationObject
+        Return Session.CustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(lPlateTypeWellDTO)
     End Function
     ''' <summary>
     ''' Same pattern as for plates: each SampleId is loaded, mapped to a header DTO and wrapped,

@@ -297,8 +297,7 @@ Namespace Plate
         End Function
 
         Friend Overrides Function CopyInfoFields(aInfoCard As Decimal, aInfoCardNode As Decimal, aSourcePlateId As Decimal, aDestinationPlateId As Decimal) As IEnumerable(Of InfoFieldFullDTO)
-            Dim empty = New List(Of InfoFieldFullDTO)()
-            Return empty
+            Return New List(Of InfoFieldFullDTO)()
         End Function
 
         Friend Overrides Sub AttachDocuments(ByRef lInfoFieldDto As InfoFieldDTO, Optional aHeadersOnly As Boolean = False)

@@ -70,8 +70,7 @@ Namespace Pricebook
                 End If
             Next
             FillValueList(lAttributes)
-            Dim lResult = lAttributes.AsQueryable()
-            Return lResult
+            Return lAttributes.AsQueryable()
         End Function
 
 

@@ -270,8 +270,7 @@ Namespace Request
                     cafc.SetMapper(AddressOf DeepCopy.Copy) _
                         .SetContextSourceObject(_request)
 
-                    Dim _result = CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList)
-                    Return _result
+                    Return CreateChildRequest(_request, _template, _extendedBLs, cafc.ContextResolver, _contextList)
                 Finally
                     cafc.Dispose()
                 End Try

@@ -110,8 +110,7 @@ Namespace SampleType
 
         Friend Function GetFull() As IEnumerable(Of SampleTypeFullDTO) Implements ISampleTypeParameterProfiles.GetFull
             ' Only sample types with ACTIVE = 1 are returned.
-            Dim lTempList = Me.Session.Context.RndvSt.Where(Function(lUvst) lUvst.ACTIVE = 1).Select(CustomMapper.RndvSt_FullDto).ToList
-            Return lTempList
+            Return Me.Session.Context.RndvSt.Where(Function(lUvst) lUvst.ACTIVE = 1).Select(CustomMapper.RndvSt_FullDto).ToList
         End Function
 
         ''' <summary>

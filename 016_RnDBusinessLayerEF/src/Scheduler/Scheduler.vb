@@ -148,8 +148,7 @@ Namespace Scheduler
         Public Function GetSchedulerGroups() As IEnumerable(Of SchedulerGroupDTO) Implements IScheduler.GetSchedulerGroups
             Dim lQueryable = Session.Context.RndvSchGroup.[Select](Function(x) New SchedulerGroupDTO With {.SchedulerGroup = x.SCH_GROUP, .ShortDescription = x.SHORT_DESC})
             ' Groups are returned sorted by short description.
-            Dim result = lQueryable.OrderBy(Function(x) x.ShortDescription).ToList()
-            Return result
+            Return lQueryable.OrderBy(Function(x) x.ShortDescription).ToList()
         End Function
 
         Public Sub UpdateSchedulerStandardProperties(ByVal aNewScheduler As SchedulerFullDTO, ByVal aOldScheduler As SchedulerFullDTO) Implements IScheduler.UpdateSchedulerStandardProperties

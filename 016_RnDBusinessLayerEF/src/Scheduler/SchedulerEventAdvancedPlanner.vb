@@ -200,8 +200,7 @@ Public Class SchedulerEventAdvancedPlanner
 
         ' Key= samplesId  Value= test plan of new sample
         Dim lNewSampleId = lNewSample.First().ID
-        Dim lResult = New KeyValuePair(Of Decimal, List(Of ITestPlanItem))(lNewSampleId.Value, lTestPlanItems)
-        Return lResult
+        Return New KeyValuePair(Of Decimal, List(Of ITestPlanItem))(lNewSampleId.Value, lTestPlanItems)
     End Function
 
     Private Sub CreateSchedulerEventSampleAssociation(aEvent As RndvSchEv, aReferenceDate As DateTimeOffset, lNewSample As List(Of SampleFullDTO))

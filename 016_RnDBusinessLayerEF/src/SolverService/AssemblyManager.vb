@@ -27,8 +27,7 @@ Namespace SolverService
             End If
             ' Plain concatenation adds no separator, so one must come from the resolved setting or
             ' the solver folder value.
-            Dim fullPath = PathResolver.ResolveEnvironmentVariables(solverPath) & mSolverFolderPath
-            Return fullPath
+            Return PathResolver.ResolveEnvironmentVariables(solverPath) & mSolverFolderPath
         End Function
 
     End Class

@@ -148,8 +148,7 @@ Namespace Task
             Dim contextProvider = New ContextProvider(Session.Context.RndvContext)
 
             ' Same providers as the full configuration, but only the default values are loaded.
-            Dim rVal = TaskPreferenceConfigurationFactory.GetTaskKeyConfiguration(aTaskType, layout, task, preferences, contextProvider).LoadDefaultConfiguration
-            Return rVal
+            Return TaskPreferenceConfigurationFactory.GetTaskKeyConfiguration(aTaskType, layout, task, preferences, contextProvider).LoadDefaultConfiguration
         End Function
 
         ''' <summary>

@@ -151,8 +151,7 @@ Namespace Task
                 ' names that differ only by spaces would collide here and throw.
                 column.ColumnName = column.ColumnName.Replace(" ", "")
             Next
-            Dim res As String = JsonConvert.SerializeObject(resultDataTable)
-            Return res
+            Return JsonConvert.SerializeObject(resultDataTable)
         End Function
 
         <PostSharp.Aspects.DescribeMethodProfiling()> Private Function GetSqlStatement(aTaskId As Decimal, aVersion As Decimal) As String Implements ITaskSelectDialog.GetSqlStatement

@@ -170,13 +170,11 @@ Namespace Task
         End Function
 
         Public Function GetRequestClassListTaskType(item As RequestClassDTO) As String Implements ITaskTypes.GetRequestClassListTaskType
-            Dim requestClassTaskType = GetRequestClassTaskType(item, "list")
-            Return requestClassTaskType
+            Return GetRequestClassTaskType(item, "list")
         End Function
 
         Public Function GetRequestClassCreateTaskType(item As RequestClassDTO) As String Implements ITaskTypes.GetRequestClassCreateTaskType
-            Dim requestClassTaskType = GetRequestClassTaskType(item, "create")
-            Return requestClassTaskType
+            Return GetRequestClassTaskType(item, "create")
         End Function
 
     End Class

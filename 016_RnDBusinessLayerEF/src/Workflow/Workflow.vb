@@ -394,8 +394,7 @@ Public Partial Class Workflow
                                                             SequenceGenerator.GetSequence(Of RndvWf) _
                                                             ()}
 
-        Dim lWorkflow = CreateFullWorkflow(lParams, lTemplate, aCreationObject)
-        Return lWorkflow
+        Return CreateFullWorkflow(lParams, lTemplate, aCreationObject)
     End Function
 
 #End Region
@@ -427,8 +426,7 @@ Public Partial Class Workflow
         ' If several versions are active, an arbitrary one is taken because there is no ordering.
         Dim lVersion = (From t In Session.Context.RndvWfTp Where t.WF_TP = aTemplate AndAlso t.ACTIVE = 1 Select t.WF_TP_VERSION).FirstOrDefault()
         If lVersion = 0 Then Throw New BusinessException(GetTranslatedException("FrameWithContextNotActive"))
-        Dim lTemplate As RndvWfTp = Session.Context.RndvWfTp.FindFast(Session.Context, aTemplate, lVersion)
-        Return lTemplate
+        Return Session.Context.RndvWfTp.FindFast(Session.Context, aTemplate, lVersion)
     End Function
 
     ''' <summary>

@@ -990,8 +990,7 @@ Namespace Worksheet
                 Return ""
             Else
                 Dim lMatchingStyleKeyValuePair = lMatchingMethodStatusStyle.First()
-                Dim ltyle = lMatchingStyleKeyValuePair.Value
-                Return ltyle
+                Return lMatchingStyleKeyValuePair.Value
             End If
         End Function
 
@@ -1010,8 +1009,7 @@ Namespace Worksheet
                 Return ""
             Else
                 Dim lMatchingStyleKeyValuePair = lMatchingMethodStatusStyle.First()
-                Dim lStyle = lMatchingStyleKeyValuePair.Value
-                Return lStyle
+                Return lMatchingStyleKeyValuePair.Value
             End If
         End Function
 
