@@ -41,8 +41,7 @@ Public Class Utilities
   ''' </summary>
   Public Function Deserialize(aJson As String) As ICustomizationObject Implements IUtilities.Deserialize
     Dim lDTO = aJson.Deserialize(Of BusinessLayer.Interfaces.Model.Interfaces.IDTOWithLifecycle)()
-    Dim lResult = BusinessLayerApiInstance.GetCustomizationObject(lDTO)
-    Return lResult
+    Return BusinessLayerApiInstance.GetCustomizationObject(lDTO)
   End Function
 
   Public Function Deserialize(Of T)(aJson As String) As T Implements IUtilities.Deserialize

@@ -47,14 +47,12 @@ Namespace ExtensionMethods
 		Friend Function Add(Of T)(ByVal e As IEnumerable(Of T), item As T) As IEnumerable(Of T)
 			Dim lItems = New List(Of T)
 			lItems.Add(item)
-			Dim lRes = e.Concat(lItems)
-			Return lRes
+			Return e.Concat(lItems)
 		End Function
 
 		<Runtime.CompilerServices.Extension()>
 		Friend Function AddRange(Of T)(ByVal e As IEnumerable(Of T), items As IEnumerable(Of T)) As IEnumerable(Of T)
-			Dim lRes = e.Concat(items)
-			Return lRes
+			Return e.Concat(items)
 		End Function
 
 	End Module

@@ -111,8 +111,7 @@ Namespace Model
                     UpdateCopy(InternalDTO)
                 End If
 
-                Dim lUserAttributes = WrapperConverter.GetAttributes(Of EF.RndvUsAu)(InternalDTO.Attributes, API, Me)
-                Return lUserAttributes
+                Return WrapperConverter.GetAttributes(Of EF.RndvUsAu)(InternalDTO.Attributes, API, Me)
             End Get
         End Property
 
@@ -124,8 +123,7 @@ Namespace Model
                 End If
 
                 ' The profile wrappers are rebuilt from the DTO list on every call.
-                Dim lUserprofiles = WrapperConverter.GetUserProfiles(InternalDTO.UserProfiles.ToList(), API)
-                Return lUserprofiles
+                Return WrapperConverter.GetUserProfiles(InternalDTO.UserProfiles.ToList(), API)
             End Get
         End Property
 

@@ -566,8 +566,7 @@ Namespace API.Procedures
             Dim lFormulaWorkbench As FormulaWorkbenchDTO = lDTORequest.FormulaWorkbench
             ' Returns the first Formulation-type layout, or Nothing if there is no workbench, no
             ' layouts, or no match. Callers pass Nothing on.
-            Dim lFormulationLayout = lFormulaWorkbench?.FormulationGridLayouts?.FirstOrDefault(Function(aLy) aLy.LayoutType = LayoutType.FormulationList)
-            Return lFormulationLayout
+            Return lFormulaWorkbench?.FormulationGridLayouts?.FirstOrDefault(Function(aLy) aLy.LayoutType = LayoutType.FormulationList)
         End Function
 
     End Class

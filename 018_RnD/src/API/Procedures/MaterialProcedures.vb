@@ -20,8 +20,7 @@ Namespace API.Procedures
         Public Function GetMaterial(ByVal aMaterialId As Decimal?) As RnD.Model.IMaterial Implements IMaterialProcedures.GetMaterial
             ' aMaterialId must have a value; calling .Value on an empty Decimal? throws
             ' InvalidOperationException before the cache is consulted.
-            Dim material As RnD.Model.Material = New RnD.Model.Material(GetMaterialInternal(aMaterialId.Value), API)
-            Return material
+            Return New RnD.Model.Material(GetMaterialInternal(aMaterialId.Value), API)
         End Function
 
         Public Function ImportMaterialFromERP(aMaterialShortDesc As String, aNewERPCode As String, aDescription As String, aUnit As String, aMaterialSource As String, ByVal aListOfPlants As List(Of String), ByVal aTranslations As List(Of ITranslation)) As RnD.Model.IMaterial Implements IMaterialProcedures.ImportMaterialFromERP

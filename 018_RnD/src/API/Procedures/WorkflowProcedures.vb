@@ -24,8 +24,7 @@ Namespace API.Procedures
         ''' </summary>
         Public Function GetWorkflow(aWorkflowId As Decimal?) As IWorkflow Implements IWorkflowProcedures.GetWorkflow
             Dim lDto As WorkflowFullDTO = GetWorkflowInternal(aWorkflowId.Value)
-            Dim lReturnValue As Model.Workflow = New Model.Workflow(lDto, API)
-            Return lReturnValue
+            Return New Model.Workflow(lDto, API)
         End Function
 
         ''' <summary>
@@ -101,8 +100,7 @@ Namespace API.Procedures
             ' GetWorkflowInternal reads.
             BusinessObjectFactory.GenericFactorySession.Cache.GetOrAddWorkflowFullDTO(lNewWorkflowDto.ID, BusinessObjectFactory, lNewWorkflowDto)
 
-            Dim lReturnValue As IWorkflow = New Model.Workflow(lNewWorkflowDto, API)
-            Return lReturnValue
+            Return New Model.Workflow(lNewWorkflowDto, API)
         End Function
 
         ''' <summary>

@@ -241,8 +241,7 @@ Namespace API.Procedures
         ''' Nothing as the last argument makes the cache load the DTO when it is absent.
         ''' </summary>
         Private Function GetWorksheetInternal(aWorksheetId As Decimal) As WorksheetFullDTO
-            Dim lDTO = DirectCast(Me.BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(aWorksheetId, Me.BusinessObjectFactory, Nothing)
-            Return lDTO
+            Return DirectCast(Me.BusinessObjectFactory.GenericFactorySession, BusinessLayer.EF.IBusinessLayerSession).Cache.GetOrAddWorksheetFullDTO(aWorksheetId, Me.BusinessObjectFactory, Nothing)
         End Function
 
         Private Function GetWorksheetInternal(aWorksheetShortDescription As String) As WorksheetFullDTO
