@@ -111,8 +111,7 @@ Namespace Frame
             Dim lSqlQuery = (From lUvfr In Session.Context.RndvFr.Include(String.Format("{0}", Utils.GetPropertyName(Of RndvFr, Global.System.Collections.Generic.ICollection(Of RndvFrAu))(Function(x) x.RndvFrAu)))
                              Select lUvfr)
 
-            Dim lResults = lSqlQuery.Select(ModelAssemblers.FrameAssembler.RndvFr_FullDto).ToList()
-            Return lResults
+            Return lSqlQuery.Select(ModelAssemblers.FrameAssembler.RndvFr_FullDto).ToList()
         End Function
 
 		Public Function GetFrameInfo(ByVal aFrameValue As String) As FrameHeaderDTO Implements IFrame.GetFrameInfo

@@ -49,8 +49,7 @@ Partial Public Class Specification
         ' With no scanned ids, the scanning filter stays Nothing and the count is not narrowed.
         If aScannedElements IsNot Nothing Then spElementExpression = DynamicQueryHelper.GetScanningExpression(aScannedElements, spFindElement)
         '-- Step 1 get count
-        Dim tCountSpecCount As Integer = DynamicQueryHelper.GetCount(Of RndvSp, SpecificationHeaderDTO)(aTaskFilters, SpecificationAssembler.RndvSp_HeaderDto, aOrderBy, spElementExpression, aFilterExpression, aWorkspaceId)
-        Return tCountSpecCount
+        Return DynamicQueryHelper.GetCount(Of RndvSp, SpecificationHeaderDTO)(aTaskFilters, SpecificationAssembler.RndvSp_HeaderDto, aOrderBy, spElementExpression, aFilterExpression, aWorkspaceId)
     End Function
 
     Public Function GetApprovalCount(aTaskFilters As List(Of TaskFilterDTO), aOrderBy As String, aScannedElements() As Decimal, Optional ByVal aFilterExpression As String = Nothing, Optional ByVal aWorkspaceId As Decimal? = Nothing) As Integer Implements ISpecification.GetApprovalCount

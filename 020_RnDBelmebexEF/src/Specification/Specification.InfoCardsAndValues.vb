@@ -104,8 +104,7 @@ Partial Public Class Specification
         aSpecId As Decimal, aVersion As Decimal, aInfoCardNodeNumber As Decimal) _
         As IQueryable(Of InfoFieldFullDTO) Implements ISpecification.GetSpecificationInfoFieldsLazy
 
-        Dim aInfoFields = SpecificationInfoFields.GetLazy(aSpecId, aVersion, aInfoCardNodeNumber, True)
-        Return aInfoFields
+        Return SpecificationInfoFields.GetLazy(aSpecId, aVersion, aInfoCardNodeNumber, True)
     End Function
 
     ''' <summary> Get Specification info fields of type bill of material. </summary>

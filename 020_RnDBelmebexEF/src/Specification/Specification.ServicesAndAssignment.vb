@@ -178,18 +178,15 @@ Namespace Specification
             Return aObject.ID = aId AndAlso (aObject.Version = aVersion OrElse aObject.Version = -1)
         End Function
         Private Shared Function IsAssignedTwice(ByVal aSpec As MODELS.RndvSp, ByVal aObject As GenericDTOKeys) As Boolean
-            Dim lResult As Boolean = aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID AndAlso x.CHILD_SP_VERSION = aObject.Version)
-            Return lResult
+            Return aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID AndAlso x.CHILD_SP_VERSION = aObject.Version)
         End Function
         Private Shared Function IsPhantomAssignedAlready(ByVal aSpec As MODELS.RndvSp, ByVal aObject As GenericDTOKeys) As Boolean
             ' An existing unversioned link blocks any new link to that child.
-            Dim lResult As Boolean = aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID AndAlso x.CHILD_SP_VERSION = -1)
-            Return lResult
+            Return aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID AndAlso x.CHILD_SP_VERSION = -1)
         End Function
         Private Shared Function IsVersionAssignedAlready(ByVal aSpec As MODELS.RndvSp, ByVal aObject As GenericDTOKeys) As Boolean
             ' An unversioned request is refused when the child is already linked in any version.
-            Dim lResult As Boolean = aObject.Version = -1 AndAlso aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID)
-            Return lResult
+            Return aObject.Version = -1 AndAlso aSpec.ChildSpecs.Any(Function(x) x.CHILD_SP = aObject.ID)
         End Function
 
         Private Function AlreadyExist(ByVal aSpecId As Decimal, ByVal aSpecVersion As Decimal, ByVal aInfoProfileId As Decimal) As Boolean

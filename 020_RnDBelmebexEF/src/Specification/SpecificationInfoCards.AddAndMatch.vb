@@ -126,8 +126,7 @@ Partial Public Class SpecificationInfoCards
     Public Function CreateAdditionalInfoCards(aParams As InitializerStub, lRndvFrIps As List(Of RndvFrIp), aFilterFrequency As Boolean) As List(Of InfoCardFullDTO)
         Dim lInfoCardStubs As List(Of InfoCardStub) = GetSpecificationInfoCardStubs(aParams, lRndvFrIps, aFilterFrequency)
 
-        Dim lCreatedInfoCards As List(Of InfoCardFullDTO) = Me.CreateDetails(lInfoCardStubs).ToList
-        Return lCreatedInfoCards
+        Return Me.CreateDetails(lInfoCardStubs).ToList
 
     End Function
 

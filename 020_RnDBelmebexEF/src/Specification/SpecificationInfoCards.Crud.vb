@@ -187,8 +187,7 @@ Namespace Specification
         Public Overrides Function GetExistingInfoCards(aParams As BusinessLayer.EF.Stubs.InitializerStub) As IQueryable(Of InfoCardFullDTO)
 
             ' The query is returned unexecuted and runs only when the caller enumerates it.
-            Dim lData = (From spic In Session.Context.RndvSpIc Where spic.SP = aParams.SpecificationId.Value AndAlso spic.SP_VERSION = aParams.SpecificationVersion.Value).Select(CustomMapper.RndvSpIc_FullDTO)
-            Return lData
+            Return (From spic In Session.Context.RndvSpIc Where spic.SP = aParams.SpecificationId.Value AndAlso spic.SP_VERSION = aParams.SpecificationVersion.Value).Select(CustomMapper.RndvSpIc_FullDTO)
         End Function
 
     End Class

@@ -152,8 +152,7 @@ Partial Public Class SpecificationInfoCards
     ''' Session must implement IBusinessLayerSession, or the cast throws InvalidCastException.
     ''' </summary>
     Protected Overrides Function GetAuthorization(aStubToAuthorize As InfoCardStub, Optional aGetFromParent As Boolean = False) As Authorization.ObjectAuthorization
-        Dim lAuthorization = Session.Authorizer.GetSpecificationInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
-        Return lAuthorization
+        Return Session.Authorizer.GetSpecificationInfoCardAuthorization(aStubToAuthorize, aGetFromParent)
     End Function
 
 #End Region
