@@ -88,10 +88,7 @@ Public Interface ISessionFactory
     ''' <remarks>
     ''' In spite of the work to close the following remarks should be ignored for now
     ''' <para>Some sessions are actually nested so the Licenses have to always be passed in after we device ways to maintain the info 
-    ''' within RnDContext or withing isn't clear.
-    ''' 
-    ''' for a little background review the following tickets
-    ''' (TTP-75352): </para>
+    ''' within RnDContext or withing isn't clear.</para>
     ''' </remarks>
 
     Function Create(
