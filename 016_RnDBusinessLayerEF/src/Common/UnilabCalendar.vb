@@ -39,13 +39,13 @@ Namespace Common
         Public Function GetWeekNumber(ByVal aDate As DateTimeOffset) As Decimal Implements IUnilabCalendar.GetWeekNumber
 
             '***** 1. Cut off the time - only dates are relevent here *****
-            Dim Date1 As Date = CutTimeFromDateTimeOffset(aDate)
+            Dim lDate As Date = CutTimeFromDateTimeOffset(aDate)
 
             '***** 2. Get WeekNr according to the given date *****
-            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, Date1)
+            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, lDate)
             ' This throws BusinessException if the date has no calendar row, so the WEEK_NR read
             ' below never sees Nothing.
-            CheckResult(lRndvWeekNr, Date1)
+            CheckResult(lRndvWeekNr, lDate)
 
             Return lRndvWeekNr.WEEK_NR
 
@@ -58,11 +58,11 @@ Namespace Common
         Public Function GetYearNumber(ByVal aDate As DateTimeOffset) As Decimal Implements IUnilabCalendar.GetYearNumber
 
             '***** 1. Cut off the time - only dates are relevent here *****
-            Dim Date1 As Date = CutTimeFromDateTimeOffset(aDate)
+            Dim lDate As Date = CutTimeFromDateTimeOffset(aDate)
 
             '***** 2. Get WeekNr according to the given date *****
-            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, Date1)
-            CheckResult(lRndvWeekNr, Date1)
+            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, lDate)
+            CheckResult(lRndvWeekNr, lDate)
 
             Return lRndvWeekNr.YEAR_NR
 
@@ -75,11 +75,11 @@ Namespace Common
         Public Function GetDayOfWeek(ByVal aDate As DateTimeOffset) As Decimal Implements IUnilabCalendar.GetDayOfWeek
 
             '***** 1. Cut off the time - only dates are relevent here *****
-            Dim Date1 As Date = CutTimeFromDateTimeOffset(aDate)
+            Dim lDate As Date = CutTimeFromDateTimeOffset(aDate)
 
             '***** 2. Get WeekNr according to the given date *****
-            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, Date1)
-            CheckResult(lRndvWeekNr, Date1)
+            Dim lRndvWeekNr As RndvWeekNr = Session.Context.RndvWeekNr.FindFast(Session.Context, lDate)
+            CheckResult(lRndvWeekNr, lDate)
 
             Return lRndvWeekNr.DAY_OF_WEEK
 
@@ -92,7 +92,7 @@ Namespace Common
         Public Function GetNextDayCounter(ByVal aDate As DateTimeOffset) As Decimal Implements IUnilabCalendar.GetNextDayCounter
 
             '***** 1. Cut off the time - only dates are relevent here *****
-            Dim Date1 As Date = CutTimeFromDateTimeOffset(aDate)
+            Dim lDate As Date = CutTimeFromDateTimeOffset(aDate)
 
             ' This is declared outside the lock so the value can be returned after the lock is
             ' released.
@@ -104,8 +104,8 @@ Namespace Common
                 ' with TransactionScopeOption.Suppress passed to the factory.
                 Dim lLocalSession = GetLocalSession()
                 Try
-                    Dim lRndvWeekNr As RndvWeekNr = lLocalSession.Context.RndvWeekNr.FindFast(lLocalSession.Context, Date1)
-                    CheckResult(lRndvWeekNr, Date1)
+                    Dim lRndvWeekNr As RndvWeekNr = lLocalSession.Context.RndvWeekNr.FindFast(lLocalSession.Context, lDate)
+                    CheckResult(lRndvWeekNr, lDate)
 
                     If (Not lRndvWeekNr.DAY_CNT.HasValue) Then
                         lRndvWeekNr.DAY_CNT = 0
@@ -143,9 +143,9 @@ Namespace Common
             SyncLock SGetNextDayCounterSyncObject
                 Dim lLocalSession = GetLocalSession()
                 Try
-                    Dim Date1 As Date = CutTimeFromDateTimeOffset(aReferenceDate)
-                    Dim lRndvWeekNr As RndvWeekNr = lLocalSession.Context.RndvWeekNr.FindFast(lLocalSession.Context, Date1)
-                    CheckResult(lRndvWeekNr, Date1)
+                    Dim lDate As Date = CutTimeFromDateTimeOffset(aReferenceDate)
+                    Dim lRndvWeekNr As RndvWeekNr = lLocalSession.Context.RndvWeekNr.FindFast(lLocalSession.Context, lDate)
+                    CheckResult(lRndvWeekNr, lDate)
 
                     If (Not lRndvWeekNr.DAY_CNT.HasValue) Then
                         lRndvWeekNr.DAY_CNT = 0
