@@ -25,18 +25,18 @@ Partial Public Class SpecificationApprover
         Dim lSP_VERSION = mEntity.SP_VERSION
 
         ' insert into R_D_VARIABLE_SP_APPROVAL
-        For Each Approver2 In lApprovers
+        For Each lApprover In lApprovers
 
             ' Only users with ACTIVE = 1 get an approval row; unknown or inactive user IDs are
             ' skipped without notice.
-            If Session.Context.RndvUs.FirstOrDefault(Function(x) x.US = Approver2.UserID And x.ACTIVE = 1) IsNot Nothing Then
+            If Session.Context.RndvUs.FirstOrDefault(Function(x) x.US = lApprover.UserID And x.ACTIVE = 1) IsNot Nothing Then
                 ' The row is recorded against the target status aSsTo, not the source status.
                 Session.Context.RndvSpApproval.AddFast(Session.Context, New RndvSpApproval With {
                     .SP = lSP,
                     .SP_VERSION = lSP_VERSION,
-                    .US = Approver2.UserID,
+                    .US = lApprover.UserID,
                     .SS = aSsTo,
-                    .MUST_APPROVE = Approver2.MustApprove})
+                    .MUST_APPROVE = lApprover.MustApprove})
             End If
         Next
     End Sub
