@@ -97,15 +97,15 @@ Namespace History
                         Dim loldvaluetext As Decimal = Decimal.Parse(lOriginalValue.ToString())
 
                         'new value
-                        Dim lsec As RndvSs = Session.Context.RndvSs.FindFast(Session.Context, lcurrentvaluetext)
-                        lCurrentValue = If(lsec IsNot Nothing, lsec.DESCRIPTION, " ")
+                        Dim lNewStatus As RndvSs = Session.Context.RndvSs.FindFast(Session.Context, lcurrentvaluetext)
+                        lCurrentValue = If(lNewStatus IsNot Nothing, lNewStatus.DESCRIPTION, " ")
 
                         'old value
                         If loldvaluetext.Equals(1000000D) Then
                             lOriginalValue = "System"
                         Else
-                            Dim lsec1 As RndvSs = Session.Context.RndvSs.FindFast(Session.Context, loldvaluetext)
-                            lOriginalValue = If(lsec1 IsNot Nothing, lsec1.DESCRIPTION, " ")
+                            Dim lOldStatus As RndvSs = Session.Context.RndvSs.FindFast(Session.Context, loldvaluetext)
+                            lOriginalValue = If(lOldStatus IsNot Nothing, lOldStatus.DESCRIPTION, " ")
                         End If
 
                     ElseIf lEntityType = New RndvSpIi().GetType() Or lEntityType = New RndvScIi().GetType() Or lEntityType = New RndvRqIi().GetType() _
