@@ -63,9 +63,9 @@ Namespace History
         Private Function GetLocationShortDescription(aValue As String) As String
             If (Not String.IsNullOrEmpty(aValue)) Then
 
-                Dim llolId As Decimal = Decimal.Parse(aValue)
+                Dim lLocationId As Decimal = Decimal.Parse(aValue)
 
-                Dim lLocation = Me.Session.Context.RndvLo.FirstOrDefault(Function(x) x.LO = llolId)
+                Dim lLocation = Me.Session.Context.RndvLo.FirstOrDefault(Function(x) x.LO = lLocationId)
 
                 If (lLocation IsNot Nothing) Then
                     Return lLocation.SHORT_DESC
