@@ -142,9 +142,9 @@ Namespace Equipment
         End Sub
 
         Private Sub AddConstant(ByVal aConstant As EquipmentConstantDTO)
-            Dim lDSOstoredConstant = Me.Session.Context.RndvEqCt.FindFast(Me.Session.Context, aConstant.EquipmentId, aConstant.EquipmentVersion, aConstant.Constant)
+            Dim lStoredConstant = Me.Session.Context.RndvEqCt.FindFast(Me.Session.Context, aConstant.EquipmentId, aConstant.EquipmentVersion, aConstant.Constant)
 
-            If lDSOstoredConstant Is Nothing Then
+            If lStoredConstant Is Nothing Then
                 Dim lNewEqCt = New RndvEqCt()
                 CustomMapper.Map(aConstant, lNewEqCt)
                 Me.Session.Context.RndvEqCt.AddFast(Me.Session.Context, lNewEqCt)
@@ -153,7 +153,7 @@ Namespace Equipment
                 ' SaveConstantResult also inserts a ConstantResultChanged event and sets WHAT to
                 ' CtResult. This line must follow it so that CtChanged is the value that stays.
                 SaveConstantResult(aConstant)
-                lDSOstoredConstant.WHAT = What.CtChanged.ToString()
+                lStoredConstant.WHAT = What.CtChanged.ToString()
             End If
         End Sub
 
