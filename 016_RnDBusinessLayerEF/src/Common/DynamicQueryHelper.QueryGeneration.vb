@@ -166,12 +166,12 @@ Namespace Common
 
             ''Empty values get a substitute value so that they are sorted after all other values.
             ''For strings a high text value is used, for decimals a large number.
-            Dim lZZ As String = String.Empty
+            Dim lNullSortValue As String = String.Empty
             Dim lType As Type = lQueryHelper.GetTypeOfProperty(lSort.ColumnType, lSort.PropertyName)
             If lType = GetType(String) Then
-                lZZ = "'ZZZZZZZZZZZZZZZZZ'"
+                lNullSortValue = "'ZZZZZZZZZZZZZZZZZ'"
             ElseIf lType = GetType(Decimal) OrElse lType = GetType(Decimal?) Then
-                lZZ = "99999999999999999"
+                lNullSortValue = "99999999999999999"
             End If
 
 
@@ -185,12 +185,12 @@ Namespace Common
                                                            "WHERE {3}.{4} = {0}.{5}) ",
                                                            ComputedAlias, lSort.PropertyName, lSort.ColumnType, EntityName, lCompProp, lCurrId)
                 ' Descending keys emit the bare expression. Ascending keys are wrapped in a CASE
-                ' so that null is replaced by lZZ and sorts after real values.
+                ' so that null is replaced by lNullSortValue and sorts after real values.
                 If lSort.Direction = SortDirection.Descending Then
                     lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                 Else
                     lOrderBy.sb.Append(" (CASE WHEN ")
-                    lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lZZ)
+                    lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lNullSortValue)
                     lOrderBy.sb.Append(lOrderByClause).Append(" END), ")
 
                     lOrderBy.HasCase = True
@@ -225,7 +225,7 @@ Namespace Common
                             lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                         Else
                             lOrderBy.sb.Append(" (CASE WHEN ")
-                            lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lZZ)
+                            lOrderBy.sb.Append(lOrderByClause).AppendFormat(" IS NULL THEN {0} ELSE ", lNullSortValue)
                             lOrderBy.sb.Append(lOrderByClause).Append(" END), ")
 
                             lOrderBy.HasCase = True
