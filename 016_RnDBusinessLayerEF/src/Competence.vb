@@ -252,7 +252,7 @@ Partial Public Class Competence
         Dim xDef = Session.Context.RndvObjects.Where(Function(lDef) lDef.OBJECT = ObjectType.Competence).First
         Dim xLifecycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = xDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).FirstOrDefault
         ' First throws if this flags row is absent, which stops the insert.
-        Dim xCompFlags = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = 1000006D).First
+        Dim xCompFlags = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = RnD.Common.Constant.DBConstants.INITIAL_USER_MANAGEMENT_STATUS).First
 
         xCompRec.ACTIVE = xCompFlags.ACTIVE
         xCompRec.ALLOW_MODIFY = xCompFlags.ALLOW_MODIFY
