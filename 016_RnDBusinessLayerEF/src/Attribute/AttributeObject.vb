@@ -370,10 +370,10 @@ Namespace Attribute
       Dim lAttributeEf = New Global.RnD.Model.EF.RndvAu
       CustomMapper.Map(aNewAttribute, lAttributeEf)
 
-      Dim lStatus = Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003).Select(Function(lSs) lSs).Single
+      Dim lStatus = Session.Context.RndvSs.Where(Function(lSs) lSs.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS).Select(Function(lSs) lSs).Single
       lAttributeEf.ALLOW_MODIFY = lStatus.ALLOW_MODIFY
       lAttributeEf.ACTIVE = lStatus.ACTIVE
-      lAttributeEf.SS = 1000003
+      lAttributeEf.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
 
       Dim lLifeCyleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeEf.LC, -1)
       lAttributeEf.LC_VERSION = lLifeCyleVersion

@@ -325,12 +325,12 @@ Partial Public Class ChartType
     End Using
     ' Every inserted row starts in status 1000003 and takes its modify and active flags, whatever
     ' the DTO carried. Single throws if that status row is absent.
-    Dim lSs As RndvSs = Session.Context.RndvSs.Where(Function(lState) lState.SS = 1000003D).Select(Function(lState) lState).Single()
+    Dim lSs As RndvSs = Session.Context.RndvSs.Where(Function(lState) lState.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS).Select(Function(lState) lState).Single()
 
 
     lNewChartTypeEntity.ALLOW_MODIFY = lSs.ALLOW_MODIFY
     lNewChartTypeEntity.ACTIVE = lSs.ACTIVE
-    lNewChartTypeEntity.SS = 1000003D
+    lNewChartTypeEntity.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
 
     '9.2.x --- To eliminate the waring in audit method.
     Dim lActiveVersionLC As Decimal = VersionValidator.GetActiveVersion(Of RndvLc)(lNewChartTypeEntity.LC, -1D)

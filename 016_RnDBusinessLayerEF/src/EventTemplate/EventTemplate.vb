@@ -325,11 +325,11 @@ Namespace EventTemplate
 			' The inserted row always gets this status and its ALLOW_MODIFY and ACTIVE flags,
 			' whatever the DTO held. Single throws if the status row is missing or duplicated.
 			Dim lSs = (From x In Session.Context.RndvSs
-						Where x.SS = 1000003D Select x).Single
+						Where x.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS Select x).Single
 
 			lNewRndvEt.ALLOW_MODIFY = lSs.ALLOW_MODIFY
 			lNewRndvEt.ACTIVE = lSs.ACTIVE
-			lNewRndvEt.SS = 1000003D
+			lNewRndvEt.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
 			lNewRndvEt.EV_IP_VERSION = -1
 			lNewRndvEt.COLOR = aNewEventTemplateDto.Color
 

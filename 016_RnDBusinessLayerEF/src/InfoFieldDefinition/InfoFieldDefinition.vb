@@ -808,7 +808,7 @@ Namespace InfoFieldDefinition
             End Using
             ' Status 1000003 must exist exactly once, or Single throws. Every inserted row takes
             ' that status's ACTIVE and ALLOW_MODIFY flags.
-            Dim lSs = (From x In Session.Context.RndvSs Where x.SS = 1000003 Select x).Single
+            Dim lSs = (From x In Session.Context.RndvSs Where x.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS Select x).Single
             lInfoField.AR = aNewInfoField.AccessRight
             lInfoField.ALLOW_MODIFY = lSs.ALLOW_MODIFY
             lInfoField.ACTIVE = lSs.ACTIVE
@@ -827,7 +827,7 @@ Namespace InfoFieldDefinition
             lInfoField.LC_VERSION = lLcVersion
             lInfoField.SC_LC_VERSION = lSCLcVersion
             lInfoField.INHERIT_AU = If(aNewInfoField.InheritAttribute = ThreeState.Undefined, ThreeState.No, aNewInfoField.InheritAttribute)
-            lInfoField.SS = 1000003
+            lInfoField.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
             ' The base-version audit is set before WHAT is assigned below.
             If aBaseEntityVersion.HasValue Then
                 Dim lAuditProperties As New Dictionary(Of String, Object)

@@ -457,13 +457,13 @@ Namespace InfoProfile
             ' Single throws if this status row is missing or duplicated. Status, ALLOW_MODIFY and
             ' ACTIVE always come from this row, whatever the DTO carried.
             Dim flags As Global.RnD.Model.EF.RndvSs =
-                Session.Context.RndvSs.Where(Function(lSs) lSs.SS = 1000003D) _
+                Session.Context.RndvSs.Where(Function(lSs) lSs.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS) _
                     .Single()
 
             ' set record data
             an_iprecord.ALLOW_MODIFY = flags.ALLOW_MODIFY
             an_iprecord.ACTIVE = flags.ACTIVE
-            an_iprecord.SS = 1000003D
+            an_iprecord.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
             ' ThreeState.Undefined is treated as unset and defaults to checked, as HIDDEN is below.
             an_iprecord.IS_PROTECTED = If(an_iprecord.IS_PROTECTED = ThreeState.Undefined, ThreeState.Yes,
                                           an_iprecord.IS_PROTECTED)
