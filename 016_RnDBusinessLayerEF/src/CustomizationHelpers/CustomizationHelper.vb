@@ -230,15 +230,15 @@ Namespace CustomizationHelpers
                     Dim icValue = CType(lOriginalEntity, RndvPl)
                     Return GetPlate(icValue.PL)
                 Case GetType(RndvEt)
-                    Dim kvp = CType(lOriginalEntity, RndvEt)
-                    Return GetEventTemplate(kvp.ET, kvp.VERSION)
+                    Dim lTemplate = CType(lOriginalEntity, RndvEt)
+                    Return GetEventTemplate(lTemplate.ET, lTemplate.VERSION)
                 Case GetType(RndvScht)
-                    Dim kvp = CType(lOriginalEntity, RndvScht)
-                    Return GetSchedulerTemplate(kvp.SCHT, kvp.VERSION)
+                    Dim lTemplate = CType(lOriginalEntity, RndvScht)
+                    Return GetSchedulerTemplate(lTemplate.SCHT, lTemplate.VERSION)
                 Case GetType(RndvFr)
-                    Dim kvp = CType(lOriginalEntity, RndvFr)
+                    Dim lFrame = CType(lOriginalEntity, RndvFr)
                     ' A frame is identified by id, version and context together.
-                    Return GetFrame(kvp.FR, kvp.FR_VERSION, kvp.CONTEXT)
+                    Return GetFrame(lFrame.FR, lFrame.FR_VERSION, lFrame.CONTEXT)
             End Select
             ' Reached only when no Case matched. The translated message gets the entity type name
             ' as its first format argument.
