@@ -182,7 +182,7 @@ Namespace InfoProfile
         End Function
 
         Friend Function CreateInfoProfile() As InfoProfileFullDTO Implements IInfoProfile.CreateInfoProfile
-            Dim fld As New InfoProfileFullDTO
+            Dim lInfoProfile As New InfoProfileFullDTO
 
             Dim lIp As New Global.RnD.Model.EF.RndvIp
             ' The new profile takes the target state of this lifecycle's transition from the given
@@ -194,14 +194,14 @@ Namespace InfoProfile
                     Session.Context.RndvObjects.Where(Function(lDefaultLifeCycle) lDefaultLifeCycle.OBJECT = ObjectType.Sample) _
                         .FirstOrDefault()
 
-            Dim ss As Global.RnD.Model.EF.RndvLcTr =
+            Dim lTransition As Global.RnD.Model.EF.RndvLcTr =
                     Session.Context.RndvLcTr.Where(
-                        Function(lSs) lSs.LC = defObj.DEF_LC AndAlso lSs.SS_FROM = 1000002D) _
-                        .Select(Function(lSs) lSs).FirstOrDefault()
+                        Function(lTr) lTr.LC = defObj.DEF_LC AndAlso lTr.SS_FROM = 1000002D) _
+                        .Select(Function(lTr) lTr).FirstOrDefault()
             Dim flags As Global.RnD.Model.EF.RndvSs =
-                Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = ss.SS_TO) _
+                Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lTransition.SS_TO) _
                     .Select(Function(lFlags) lFlags).FirstOrDefault()
-            Dim ls As Global.RnD.Model.EF.RndvLc =
+            Dim lActiveLifeCycle As Global.RnD.Model.EF.RndvLc =
                 Session.Context.RndvLc.Where(
                     Function(lLifeCycle) lLifeCycle.LC = defObj.DEF_LC AndAlso lLifeCycle.ACTIVE = 1) _
                     .Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
@@ -213,9 +213,9 @@ Namespace InfoProfile
             lIp.ACTIVE = flags.ACTIVE
             lIp.AR = Enums.AccessRight.Owner
             lIp.ALLOW_MODIFY = flags.ALLOW_MODIFY
-            lIp.SS = ss.SS_TO
+            lIp.SS = lTransition.SS_TO
             lIp.LC = defObj.DEF_LC
-            lIp.LC_VERSION = ls.VERSION
+            lIp.LC_VERSION = lActiveLifeCycle.VERSION
             lIp.LOG_HS = defObj.LOG_HS
             lIp.VERSION = 1
             ' SC_LC stays Nothing when no default object of that type exists.
@@ -223,18 +223,18 @@ Namespace InfoProfile
             lIp.INHERIT_AU = ThreeState.Yes
             lIp.IS_PROTECTED = ThreeState.Yes
 
-            CustomMapper.Map(lIp, fld)
+            CustomMapper.Map(lIp, lInfoProfile)
 
             'get lifeCycleDescription
-            fld.LifeCycleDescription = ls.NAME
+            lInfoProfile.LifeCycleDescription = lActiveLifeCycle.NAME
 
             Dim lManager As New AccessRight.AccessRightsManager(Session)
-            fld.AccessRights = lManager.GetInitialAccessRights(ObjectType.InfoProfile)
+            lInfoProfile.AccessRights = lManager.GetInitialAccessRights(ObjectType.InfoProfile)
 
             ' A new profile starts with no attributes, but with the initial access rights for its
             ' object type.
-            fld.Attributes = New List(Of AttributeDTO)
-            Return fld
+            lInfoProfile.Attributes = New List(Of AttributeDTO)
+            Return lInfoProfile
         End Function
 
 
