@@ -79,15 +79,13 @@ Partial Public MustInherit Class AttributeInheriter(Of TAttributeEntityType As {
         'first add all attributes defined on object level
         For Each attribute As AttributeToBeAssigned In attributesToBeAssigned.Where(Function(x) x.AssignedOnLevel = AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject).OrderBy(Function(x) x.Sequence)
             attribute.Sequence = sequence
-            Dim tmp = AddAttributeToDbSet(attribute, aOperationalObject)
-            result.Add(tmp)
+            result.Add(AddAttributeToDbSet(attribute, aOperationalObject))
             sequence += 1
         Next
 
         For Each attribute As AttributeToBeAssigned In attributesToBeAssigned.Where(Function(x) x.AssignedOnLevel = AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink).OrderBy(Function(x) x.Sequence)
             attribute.Sequence = sequence
-            Dim tmp = AddAttributeToDbSet(attribute, aOperationalObject)
-            result.Add(tmp)
+            result.Add(AddAttributeToDbSet(attribute, aOperationalObject))
             sequence += 1
         Next
 
