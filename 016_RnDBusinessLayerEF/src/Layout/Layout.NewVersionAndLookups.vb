@@ -67,12 +67,12 @@ Namespace Layout
     Public Function GetLayoutDetailsForTaskType(ByVal aType As String, ByVal aShortDescription As String, ByVal aPreference As String) As IQueryable(Of LayoutDetailDTO) Implements ILayout.GetLayoutDetailsForTaskType
       ' Only the first row returned is used. Its PREF_VALUE must parse as a decimal layout ID, or
       ' PreferenceTaskTypeFailed is thrown.
-      Dim vv As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsTkPrefList(aType, aShortDescription, aPreference).FirstOrDefault()
-      If vv Is Nothing Then
+      Dim userPreference As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsTkPrefList(aType, aShortDescription, aPreference).FirstOrDefault()
+      If userPreference Is Nothing Then
         Throw New BusinessException(String.Format(GetTranslatedException("PreferenceTaskTypeNotFound"), aType, aPreference))
       Else
         Dim layoutId As Decimal
-        If Decimal.TryParse(vv.PREF_VALUE, layoutId) Then
+        If Decimal.TryParse(userPreference.PREF_VALUE, layoutId) Then
           Dim layoutInfo As LayoutHeaderDTO = GetActiveLayout(layoutId)
           If layoutInfo IsNot Nothing Then
             ' ToList runs the query at once, so the returned IQueryable works over an in-memory
@@ -104,12 +104,12 @@ Namespace Layout
     End Function
 
     Public Function GetLayoutIdForTaskType(ByVal aType As String, ByVal aShortDescription As String, ByVal aPreference As String) As Decimal Implements ILayout.GetLayoutIdForTaskType
-      Dim vv As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsTkPrefList(aType, aShortDescription, aPreference).FirstOrDefault()
-      If vv Is Nothing Then
+      Dim userPreference As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsTkPrefList(aType, aShortDescription, aPreference).FirstOrDefault()
+      If userPreference Is Nothing Then
         Throw New BusinessException(String.Format(GetTranslatedException("PreferenceTaskTypeNotFound"), aType, aPreference))
       Else
         Dim layoutId As Decimal
-        If Decimal.TryParse(vv.PREF_VALUE, layoutId) Then
+        If Decimal.TryParse(userPreference.PREF_VALUE, layoutId) Then
           Return layoutId
         Else
           Throw New BusinessException(String.Format(GetTranslatedException("PreferenceTaskTypeFailed"), aType, aPreference))
@@ -119,12 +119,12 @@ Namespace Layout
 #End Region
 
     Public Function GetLayoutDefinitionFromPreference(ByVal aPrefType As String, ByVal aPreference As String) As LayoutHeaderDTO Implements ILayout.GetLayoutDefinitionFromPreference
-      Dim vv As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsPrefList(aPrefType, aPreference).FirstOrDefault()
-      If vv Is Nothing Then
+      Dim userPreference As RndfGetUsTkPrefList_Result = Session.Context.RndfGetUsPrefList(aPrefType, aPreference).FirstOrDefault()
+      If userPreference Is Nothing Then
         Throw New BusinessException(String.Format(GetTranslatedException("PreferenceTaskTypeNotFound"), aPrefType, aPreference))
       Else
         Dim layoutId As Decimal
-        If Decimal.TryParse(vv.PREF_VALUE, layoutId) Then
+        If Decimal.TryParse(userPreference.PREF_VALUE, layoutId) Then
           Dim layoutInfo As LayoutHeaderDTO = GetActiveLayout(layoutId)
           If layoutInfo Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("LayoutTaskTypeNotFound"), aPrefType, aPreference))
