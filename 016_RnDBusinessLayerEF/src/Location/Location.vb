@@ -266,40 +266,40 @@ Namespace Location
         End Sub
 
         Private Sub InsertLocation(aNewLocation As LocationFullDTO, Optional aOldLocation As LocationFullDTO = Nothing)
-            Dim Entity2 As New RndvLo
+            Dim newLocationEntity As New RndvLo
             Dim oldLocationEntity As New RndvLo
 
-            Call CustomMapper.Map(aNewLocation, Entity2)
+            Call CustomMapper.Map(aNewLocation, newLocationEntity)
 
             ' Short names must be unique regardless of case. The record's own ID is excluded so it
             ' does not clash with itself.
             If (From lLo In Me.Session.Context.RndvLo
-                Where lLo.SHORT_DESC.ToLower = Entity2.SHORT_DESC.ToLower AndAlso
-                    lLo.LO <> Entity2.LO
+                Where lLo.SHORT_DESC.ToLower = newLocationEntity.SHORT_DESC.ToLower AndAlso
+                    lLo.LO <> newLocationEntity.LO
                 Select lLo).Any Then
                 Throw New BusinessException(GetTranslatedException("SameObjectShortDesc"))
             End If
 
             If aOldLocation Is Nothing Then
-                Entity2.WHAT = What.LocationCreated.ToString()
+                newLocationEntity.WHAT = What.LocationCreated.ToString()
                 ' LOG_HS is forced on only for fresh inserts; a copy keeps the value mapped from
                 ' the DTO.
-                Entity2.LOG_HS = NullableBool.True
+                newLocationEntity.LOG_HS = NullableBool.True
             Else
-                Entity2.WHAT = What.LocationCopied.ToString()
+                newLocationEntity.WHAT = What.LocationCopied.ToString()
 
                 Call CustomMapper.Map(aOldLocation, oldLocationEntity)
-                Call Entity2.SetAuditWhatDescription(Entity2.WHAT, Me.Session, oldLocationEntity)
+                Call newLocationEntity.SetAuditWhatDescription(newLocationEntity.WHAT, Me.Session, oldLocationEntity)
             End If
 
             ' LC_VERSION is always the currently active version of the life cycle, whatever the
             ' DTO carried.
-            Dim lcversion = VersionValidator.GetActiveVersion(Of RndvLc)(Entity2.LC, -1D)
+            Dim lcversion = VersionValidator.GetActiveVersion(Of RndvLc)(newLocationEntity.LC, -1D)
 
-            Entity2.LC_VERSION = lcversion
-            Entity2.LAST_MODIFIED = System.DateTime.UtcNow
+            newLocationEntity.LC_VERSION = lcversion
+            newLocationEntity.LAST_MODIFIED = System.DateTime.UtcNow
 
-            Me.Session.Context.RndvLo.AddFast(Me.Session.Context, Entity2)
+            Me.Session.Context.RndvLo.AddFast(Me.Session.Context, newLocationEntity)
         End Sub
 
         Private Function GetLocationOfType(aLocationType As Decimal, orderByFunction As Func(Of LocationHeaderDTO, String)) As IEnumerable(Of LocationHeaderDTO)
@@ -320,12 +320,12 @@ Namespace Location
                 Return
             End If
 
-            For Each Allergen2 In aNewAllergens
+            For Each selectedAllergen In aNewAllergens
                 ' Matched entries are taken out of aOldAllergens, so after this loop the list
                 ' holds only the allergens that were deselected.
-                Dim addedRecord = aOldAllergens.FirstOrDefault(Function(aX) aX.ID.Value = Allergen2.ID.Value)
+                Dim addedRecord = aOldAllergens.FirstOrDefault(Function(aX) aX.ID.Value = selectedAllergen.ID.Value)
 
-                Dim entityRecord = Me.Session.Context.RndvLoAl.FindFast(Me.Session.Context, aParentId, Allergen2.ID)
+                Dim entityRecord = Me.Session.Context.RndvLoAl.FindFast(Me.Session.Context, aParentId, selectedAllergen.ID)
 
                 If addedRecord IsNot Nothing Then
                     aOldAllergens.Remove(addedRecord)
@@ -339,7 +339,7 @@ Namespace Location
 
                 Dim newAllergen = New RndvLoAl With
                         {
-                            .AL = Allergen2.ID,
+                            .AL = selectedAllergen.ID,
                             .LO = aParentId,
                             .WHAT = What.AllergenAdded.GetDescription
                         }
@@ -347,7 +347,7 @@ Namespace Location
                 Call newAllergen.SetAuditWhatDescription(
                     newAllergen.WHAT, Me.Session, Nothing,
                     New Dictionary(Of String, Object) From {
-                                    {"AL_SHORT_DESC", Allergen2.ShortDescription}
+                                    {"AL_SHORT_DESC", selectedAllergen.ShortDescription}
                                 })
 
                 Me.Session.Context.RndvLoAl.Add(newAllergen)

@@ -184,7 +184,7 @@ Namespace Location
 		''' <param name="aNewLocationType">New <see cref="LocationTypeDTO" /></param>
 		''' <param name="aOldLocationType">Old <see cref="LocationTypeDTO" /></param>
 		Private Sub InsertLocationType(aNewLocationType As LocationTypeDTO, Optional aOldLocationType As LocationTypeDTO = Nothing)
-			Dim Entity2 = New RndvLoType
+			Dim lNewLocationType = New RndvLoType
 			Dim lOldLocationType = New RndvLoType
 
 			' Whatever life cycle version the caller set is replaced by the currently active
@@ -192,27 +192,27 @@ Namespace Location
 			Dim lActiveLcVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvLc)(aNewLocationType.LifeCycle, -1D)
 			aNewLocationType.LifeCycleVersion = lActiveLcVersion
 
-			Common.CustomMapper.Map(aNewLocationType, Entity2)
+			Common.CustomMapper.Map(aNewLocationType, lNewLocationType)
 
 			' This uniqueness rule matches the one on the update path.
 			If (From lLoType In Me.Session.Context.RndvLoType _
-				Where lLoType.DESCRIPTION.ToLower() = Entity2.DESCRIPTION.ToLower() AndAlso lLoType.LO_TYPE <> Entity2.LO_TYPE _
+				Where lLoType.DESCRIPTION.ToLower() = lNewLocationType.DESCRIPTION.ToLower() AndAlso lLoType.LO_TYPE <> lNewLocationType.LO_TYPE _
 				Select lLoType).Any Then _
 				Throw New BusinessException(GetTranslatedException("SameObjectShortDesc"))
 
 			If aOldLocationType Is Nothing Then
-				Entity2.WHAT = What.InsertLo.ToString()
-				Entity2.LOG_HS = NullableBool.TRUE
+				lNewLocationType.WHAT = What.InsertLo.ToString()
+				lNewLocationType.LOG_HS = NullableBool.TRUE
 			Else
-				Entity2.WHAT = What.UpdateLo.ToString()
+				lNewLocationType.WHAT = What.UpdateLo.ToString()
 				Common.CustomMapper.Map(aOldLocationType, lOldLocationType)
-				Entity2.SetAuditWhatDescription(Entity2.WHAT, Session, lOldLocationType, Nothing)
+				lNewLocationType.SetAuditWhatDescription(lNewLocationType.WHAT, Session, lOldLocationType, Nothing)
 			End If
 
-			Entity2.LAST_MODIFIED = DateTime.UtcNow
-			Entity2.GUID = Guid.NewGuid().ToString.ToUpper
+			lNewLocationType.LAST_MODIFIED = DateTime.UtcNow
+			lNewLocationType.GUID = Guid.NewGuid().ToString.ToUpper
 			' The row is only added to the context; nothing in this class calls SaveChanges.
-			Session.Context.RndvLoType.AddFast(Session.Context, Entity2)
+			Session.Context.RndvLoType.AddFast(Session.Context, lNewLocationType)
 		End Sub
 
 		''' <summary>
