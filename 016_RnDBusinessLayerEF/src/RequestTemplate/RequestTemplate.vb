@@ -451,17 +451,16 @@ Namespace RequestTemplate
         Private Sub RemoveRequestClasses(ByVal aNewRequestClasses As IEnumerable(Of RequestClassDTO), ByVal aOldRequestClasses As IEnumerable(Of RequestClassDTO))
 
             For Each lOldRtClRequestType As RequestClassDTO In aOldRequestClasses
-                Dim lOldRtClRequestType1 As RequestClassDTO = lOldRtClRequestType
                 ' A class is removed when no new class has its RequestType. SingleOrDefault throws
                 ' if the new list holds that RequestType twice.
-                If aNewRequestClasses.Select(Function(lRt) lRt).Where(Function(lRt) lRt.RequestType = lOldRtClRequestType1.RequestType).SingleOrDefault() Is Nothing Then
-                    Dim lRtDefinition As RndvRtCl = Session.Context.RndvRtCl.Where(Function(lRt) lRt.RT_CL = lOldRtClRequestType1.RequestType).SingleOrDefault()
+                If aNewRequestClasses.Select(Function(lRt) lRt).Where(Function(lRt) lRt.RequestType = lOldRtClRequestType.RequestType).SingleOrDefault() Is Nothing Then
+                    Dim lRtDefinition As RndvRtCl = Session.Context.RndvRtCl.Where(Function(lRt) lRt.RT_CL = lOldRtClRequestType.RequestType).SingleOrDefault()
                     ' WHAT is set before removal, so the removed entity carries the
                     ' RequestClassDeleted reason.
                     lRtDefinition.WHAT = RnD.Common.Enums.What.RequestClassDeleted.ToString
                     Session.Context.RndvRtCl.RemoveFast(Session.Context, lRtDefinition)
                     ' The language rows of a removed class are removed with it.
-                    Dim lLangs As List(Of RndvRtClLang) = Session.Context.RndvRtClLang.Where(Function(lang) lang.RT_CL = lOldRtClRequestType1.RequestType).ToList
+                    Dim lLangs As List(Of RndvRtClLang) = Session.Context.RndvRtClLang.Where(Function(lang) lang.RT_CL = lOldRtClRequestType.RequestType).ToList
 
                     For Each lLang In lLangs
                         Session.Context.RndvRtClLang.RemoveFast(Session.Context, lLang)
@@ -548,9 +547,9 @@ Namespace RequestTemplate
                     ' Changed translations also mark the class as transferred, even when its
                     ' description is unchanged.
                     If lOldRTCl IsNot Nothing Then 'Translation Control
-                        Dim lComparison1 As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(TranslationDTO))
-                        Dim lResult1 As ComparisonResult = lComparison1.Compare(lNewRtClRequestType.Translations, lOldRTCl.Translations)
-                        If Not lResult1.AreEqual Then
+                        Dim lTranslationComparison As CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(TranslationDTO))
+                        Dim lTranslationResult As ComparisonResult = lTranslationComparison.Compare(lNewRtClRequestType.Translations, lOldRTCl.Translations)
+                        If Not lTranslationResult.AreEqual Then
                             lRTClDefinition.LAST_MODIFIED = DateTime.UtcNow
                             lRTClDefinition.TRANSFERRED = RnD.Common.Enums.NullableBool.True
                         End If

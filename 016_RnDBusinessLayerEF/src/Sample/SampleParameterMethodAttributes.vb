@@ -57,8 +57,7 @@ Namespace Sample
                 For Each atId As Decimal In layoutAttributes
                     ' Output is grouped by the order of attribute IDs from the layout, then by
                     ' AUSEQ within each ID.
-                    Dim atId1 As Decimal = atId
-                    allAttributes.AddRange(Session.Context.RndvScMeAu.Where(Function(aX) aX.SC = aSampleId AndAlso aX.PG = aParameterGroup AndAlso aX.PGNODE = aParameterGroupNode AndAlso aX.PA = aParameter AndAlso aX.PANODE = aParameterNode AndAlso aX.ME = aMethod AndAlso aX.MENODE = aMethodNode AndAlso aX.AU = atId1).OrderBy(Function(o) o.AUSEQ).ToList())
+                    allAttributes.AddRange(Session.Context.RndvScMeAu.Where(Function(aX) aX.SC = aSampleId AndAlso aX.PG = aParameterGroup AndAlso aX.PGNODE = aParameterGroupNode AndAlso aX.PA = aParameter AndAlso aX.PANODE = aParameterNode AndAlso aX.ME = aMethod AndAlso aX.MENODE = aMethodNode AndAlso aX.AU = atId).OrderBy(Function(o) o.AUSEQ).ToList())
                 Next
 
                 For Each sampleMethodAttribute In allAttributes

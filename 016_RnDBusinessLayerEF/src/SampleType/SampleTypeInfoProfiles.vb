@@ -223,13 +223,13 @@ Namespace SampleType
                     Dim lShortDescription As String
                     Dim lRndvIp = (New NavigableRndvStIp(Session, lOldInfoProfileDto.lItemFromDatabase, True)).RndvIp
                     If lRndvIp Is Nothing Then
-                        Dim lRndvIp2 = Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lOldInfoProfileDto.lItemFromDatabase.IP)
-                        If lRndvIp2 Is Nothing Then
+                        Dim lAnyVersionRndvIp = Session.Context.RndvIp.FirstOrDefault(Function(x) x.IP = lOldInfoProfileDto.lItemFromDatabase.IP)
+                        If lAnyVersionRndvIp Is Nothing Then
                             ' If no profile with this IP exists in any version, the row is left in
                             ' place and its attributes are not touched.
                             Continue For
                         End If
-                        lShortDescription = lRndvIp2.SHORT_DESC
+                        lShortDescription = lAnyVersionRndvIp.SHORT_DESC
                     Else
                         lShortDescription = lRndvIp.SHORT_DESC
                     End If
@@ -292,7 +292,7 @@ Namespace SampleType
                 ' -1 means "current version": the active version is used, and if none is active,
                 ' the highest version number is used.
                 If aInfoProfile.IP_Version = -1 Then
-                    lRndvIp = Session.Context.RndvIp.Where(Function(lRndvIp2) lRndvIp2.IP = aInfoProfile.IP AndAlso lRndvIp2.ACTIVE = 1).FirstOrDefault()
+                    lRndvIp = Session.Context.RndvIp.Where(Function(aRndvIp) aRndvIp.IP = aInfoProfile.IP AndAlso aRndvIp.ACTIVE = 1).FirstOrDefault()
 
                     If lRndvIp Is Nothing Then
                         lRndvIp = Session.Context.RndvIp.Where(Function(aRndvIp) aRndvIp.IP = aInfoProfile.IP).OrderByDescending(
@@ -309,12 +309,12 @@ Namespace SampleType
                 lItemFromDb.DSP_TITLE = If(aInfoProfile.DisplayTitle = lDspTitle, Nothing, aInfoProfile.DisplayTitle)
             End If
 
-            Dim lRndvIpV1 = (New NavigableRndvStIp(Session, lItemFromDb, True)).RndvIp
+            Dim lLinkedRndvIp = (New NavigableRndvStIp(Session, lItemFromDb, True)).RndvIp
 
-            If lRndvIpV1 IsNot Nothing Then
+            If lLinkedRndvIp IsNot Nothing Then
                 ' An image link equal to the profile's own is stored as Nothing, so the link
                 ' inherits later changes to the profile.
-                If lItemFromDb.IMG_LINK IsNot Nothing AndAlso lItemFromDb.IMG_LINK.Equals(lRndvIpV1.IMG_LINK) Then
+                If lItemFromDb.IMG_LINK IsNot Nothing AndAlso lItemFromDb.IMG_LINK.Equals(lLinkedRndvIp.IMG_LINK) Then
                     lItemFromDb.IMG_LINK = Nothing
                 End If
             End If
@@ -357,14 +357,14 @@ Namespace SampleType
                 CustomMapper.Map(aItemFromDb, lDto)
             End If
             Dim lSdaAddRemoveWhatDescription As New Dictionary(Of String, Object)
-            Dim lComparisonResult2 As ComparisonResult = lComparer.Compare(aNewInfoProfile, lDto)
+            Dim lComparisonResult As ComparisonResult = lComparer.Compare(aNewInfoProfile, lDto)
 
-            If lComparisonResult2.Differences.Any() Then
+            If lComparisonResult.Differences.Any() Then
                 ' The stored row is the base and only the changed fields are applied onto it, so
                 ' values the comparison saw as equal keep their database state.
                 Dim lCloneDto As New SampleTypeInfoProfileFullDTO
                 CustomMapper.Map(aItemFromDb, lCloneDto)
-                lComparisonResult2.SetObjectDifferenceOnly(lCloneDto)
+                lComparisonResult.SetObjectDifferenceOnly(lCloneDto)
 
                 lCloneDto.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.InheritAttributes)
                 lCloneDto.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.Undefined, ThreeState.No, aNewInfoProfile.IsProtected)
