@@ -144,8 +144,8 @@ Namespace MultiLanguage
             Dim translationProperties = LanguageMetadataCache.LocalizableLanguageProperties.Single(Function(x) x.Key = ObjectContext.GetObjectType(aEntityType).Name)
             Dim properties = translationProperties.Value
             For Each prop In properties
-                Dim Proprietà = GetPropertyTranslationFromResources(prop.Name.ToString())
-                Dim pair As New CustomKeyValuePair(Of String, String)(prop.Name.ToString, Proprietà)
+                Dim propertyTranslation = GetPropertyTranslationFromResources(prop.Name.ToString())
+                Dim pair As New CustomKeyValuePair(Of String, String)(prop.Name.ToString, propertyTranslation)
                 resultKvp.Add(pair)
             Next
             Return resultKvp

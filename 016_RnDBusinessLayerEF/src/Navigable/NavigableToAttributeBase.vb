@@ -21,14 +21,14 @@ Namespace Navigable
         Public ReadOnly Property RndvAu() As RndvAu
             Get
                 If mRndvAu Is Nothing Then
-                    Dim mAuVerion = TryGetVersion(Of RndvAu)(mNavigableEntity.AU, mNavigableEntity.AU_VERSION)
+                    Dim lAuVersion = TryGetVersion(Of RndvAu)(mNavigableEntity.AU, mNavigableEntity.AU_VERSION)
                     ' A version of 0D means none was found. Nothing is returned without caching,
                     ' so the next read tries again.
-                    If mAuVerion = 0D Then
+                    If lAuVersion = 0D Then
                         Return Nothing
                     End If
 
-                    mRndvAu = Session.Context.RndvAu.FindFast(Session.Context, mNavigableEntity.AU, mAuVerion)
+                    mRndvAu = Session.Context.RndvAu.FindFast(Session.Context, mNavigableEntity.AU, lAuVersion)
                 End If
 
                 Return mRndvAu

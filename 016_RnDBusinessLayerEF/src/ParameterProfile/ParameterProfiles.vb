@@ -127,8 +127,8 @@ Public Class ParameterProfiles
             If oqp Is Nothing Then
                 Return lReturnAll
             End If
-            Dim oqpResultAllbjQuery = oqp.ApplyTo(lReturnAll.AsQueryable)
-            Return oqpResultAllbjQuery.AsNoTracking.AsQueryable
+            Dim lFilteredQuery = oqp.ApplyTo(lReturnAll.AsQueryable)
+            Return lFilteredQuery.AsNoTracking.AsQueryable
 
         End With
 
@@ -394,9 +394,9 @@ Public Class ParameterProfiles
 
         ' Set WHAT and HistoricalDate in case of insert new version because of updated translations
         If aBaseEntityVersion IsNot Nothing Then
-            Dim PDAux As New Dictionary(Of String, Object)()
-            PDAux.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
-            lNewRndPpForCreation.SetAuditWhatDescription(What.UpdateByTranslation.GetDescription, Session, Nothing, PDAux)
+            Dim lAdditionalProperties As New Dictionary(Of String, Object)()
+            lAdditionalProperties.Add(WhatDescriptionProperties.BaseEntityVersion.GetDescription, aBaseEntityVersion)
+            lNewRndPpForCreation.SetAuditWhatDescription(What.UpdateByTranslation.GetDescription, Session, Nothing, lAdditionalProperties)
         End If
         ' Set WHAT and HistoricalDate in case of insert new version because of change classification or standalone insert new version
         If aOldParameterProfileDto Is Nothing Then
@@ -406,16 +406,16 @@ Public Class ParameterProfiles
                 CustomMapper.Map(aOldParameterProfileDto, lEmptyRndPp)
                 lNewRndPpForCreation.WHAT = What.UpdateByClassificationSystemChange.ToString
                 Dim lContext = Session.Context.RndvContext.FindFast(Session.Context, lNewRndPpForCreation.CONTEXT)
-                Dim PDAux As New Dictionary(Of String, Object)
-                PDAux.Add("CONTEXT_DESC", If(lContext Is Nothing, "", lContext.DESCRIPTION))
-                lNewRndPpForCreation.SetAuditWhatDescription(lNewRndPpForCreation.WHAT, Session, lEmptyRndPp, PDAux)
+                Dim lAdditionalProperties As New Dictionary(Of String, Object)
+                lAdditionalProperties.Add("CONTEXT_DESC", If(lContext Is Nothing, "", lContext.DESCRIPTION))
+                lNewRndPpForCreation.SetAuditWhatDescription(lNewRndPpForCreation.WHAT, Session, lEmptyRndPp, lAdditionalProperties)
             Else
                 CustomMapper.Map(aOldParameterProfileDto, lEmptyRndPp)
                 lNewRndPpForCreation.WHAT = What.UpdateByMenuItem.ToString
                 Dim lContext = Session.Context.RndvContext.FindFast(Session.Context, lNewRndPpForCreation.CONTEXT)
-                Dim PDAux As New Dictionary(Of String, Object)
-                PDAux.Add("CONTEXT_DESC", If(lContext Is Nothing, "", lContext.DESCRIPTION))
-                lNewRndPpForCreation.SetAuditWhatDescription(lNewRndPpForCreation.WHAT, Session, lEmptyRndPp, PDAux)
+                Dim lAdditionalProperties As New Dictionary(Of String, Object)
+                lAdditionalProperties.Add("CONTEXT_DESC", If(lContext Is Nothing, "", lContext.DESCRIPTION))
+                lNewRndPpForCreation.SetAuditWhatDescription(lNewRndPpForCreation.WHAT, Session, lEmptyRndPp, lAdditionalProperties)
             End If
         End If
 

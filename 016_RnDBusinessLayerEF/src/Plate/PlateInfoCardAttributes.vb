@@ -90,13 +90,13 @@ Public Class PlateInfoCardAttributes
     Protected Overrides Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeToBeAssigned, aOperationalObject As RndvPlIc) As AttributeDTO
         ' The key is copied from the parent plate info card, and WHAT holds the same creation
         ' description that GetAddedState returns.
-        Dim aNewAttributeEF = New RndvPlIcAu With {.PL = aOperationalObject.PL, .IC = aOperationalObject.IC, .ICNODE = aOperationalObject.ICNODE, .WHAT = What.CreateInfoCAttribution.GetDescription}
-        aNewAttributeEF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version)
-        aAttributeToBeAssigned.MapTo(aNewAttributeEF)
-        Session.Context.RndvPlIcAu.AddFast(Session.Context, aNewAttributeEF)
-        aNewAttributeEF.OverridableParentView = aAttributeToBeAssigned.ConfigurationalParent
+        Dim lNewAttributeEF = New RndvPlIcAu With {.PL = aOperationalObject.PL, .IC = aOperationalObject.IC, .ICNODE = aOperationalObject.ICNODE, .WHAT = What.CreateInfoCAttribution.GetDescription}
+        lNewAttributeEF.RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version)
+        aAttributeToBeAssigned.MapTo(lNewAttributeEF)
+        Session.Context.RndvPlIcAu.AddFast(Session.Context, lNewAttributeEF)
+        lNewAttributeEF.OverridableParentView = aAttributeToBeAssigned.ConfigurationalParent
         Dim NewAttributeContainer As New AttributeDTO
-        RnD.BusinessLayer.EF.Common.CustomMapper.Map(aNewAttributeEF, NewAttributeContainer)
+        RnD.BusinessLayer.EF.Common.CustomMapper.Map(lNewAttributeEF, NewAttributeContainer)
         Return NewAttributeContainer
     End Function
 

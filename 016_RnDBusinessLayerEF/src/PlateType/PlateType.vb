@@ -480,10 +480,10 @@ Namespace PlateType
             Dim lStyles = lWellTypeStyle.Split(";"c)
 
             For i As Integer = 0 To lStyles.Length - 1
-              Dim valk = lStyles(i).Split(":"c)
+              Dim lKeyValue = lStyles(i).Split(":"c)
 
-              If valk.Length > 1 Then
-                If (valk.ElementAt(0) = "COLOR") Then lColor = valk.ElementAt(1)
+              If lKeyValue.Length > 1 Then
+                If (lKeyValue.ElementAt(0) = "COLOR") Then lColor = lKeyValue.ElementAt(1)
               End If
             Next
 

@@ -223,7 +223,7 @@ Namespace Sample
 
     Protected Overrides Function AddAttributeToDbSet(aAttributeToBeAssigned As AttributeToBeAssigned, aOperationalObject As RndvScPa) As BusinessLayer.Interfaces.Model.AttributeDTO
 
-      Dim updateI As New RndvScPaAu With {
+      Dim newAttribute As New RndvScPaAu With {
                                               .SC = aOperationalObject.SC,
                                               .PG = aOperationalObject.PG,
                                               .PGNODE = aOperationalObject.PGNODE,
@@ -235,17 +235,17 @@ Namespace Sample
       ' The attribute id and version must exist, because its value-list type is read directly from
       ' the result.
       Dim RndvAu = Session.Context.RndvAu.FindFast(Session.Context, aAttributeToBeAssigned.Id, aAttributeToBeAssigned.Version)
-      updateI.RndvAu = RndvAu
+      newAttribute.RndvAu = RndvAu
       ' MapTo fills AU, AU_VERSION and VALUE. The value-list translation call reads those fields,
       ' so it must come after this line.
-      aAttributeToBeAssigned.MapTo(updateI)
-      TrySetValueListTranslations(updateI.AU, updateI.AU_VERSION, updateI.VALUE, RndvAu.VALUE_LIST_TP, updateI)
-      Session.Context.RndvScPaAu.AddFast(Session.Context, updateI)
+      aAttributeToBeAssigned.MapTo(newAttribute)
+      TrySetValueListTranslations(newAttribute.AU, newAttribute.AU_VERSION, newAttribute.VALUE, RndvAu.VALUE_LIST_TP, newAttribute)
+      Session.Context.RndvScPaAu.AddFast(Session.Context, newAttribute)
 
-      updateI.OverridableParentView = aAttributeToBeAssigned.ConfigurationalParent
+      newAttribute.OverridableParentView = aAttributeToBeAssigned.ConfigurationalParent
 
       Dim sampleDTO As New BusinessLayer.Interfaces.Model.AttributeDTO
-      CustomMapper.Map(updateI, sampleDTO)
+      CustomMapper.Map(newAttribute, sampleDTO)
       Return sampleDTO
 
     End Function
