@@ -234,10 +234,10 @@ Partial Friend Class Request
 
                 ' Change tracking is paused only around this assignment and then put back to the
                 ' caller's earlier setting, whatever that was.
-                Dim oRtChildRMDisabledInitial As Boolean = Session.Context.Configuration.AutoDetectChangesEnabled
+                Dim oAutoDetectChangesInitial As Boolean = Session.Context.Configuration.AutoDetectChangesEnabled
                 Session.Context.Configuration.AutoDetectChangesEnabled = False
                 oRequestRequest.WHAT = What.Origin.GetDescription()
-                Session.Context.Configuration.AutoDetectChangesEnabled = oRtChildRMDisabledInitial
+                Session.Context.Configuration.AutoDetectChangesEnabled = oAutoDetectChangesInitial
 
                 If oAssignmentResult Then
                     Dim oPlannedRequests As Decimal = If(Not oRequestRequest.NR_PLANNED_RQ.HasValue, 0D, oRequestRequest.NR_PLANNED_RQ.Value)
@@ -247,33 +247,33 @@ Partial Friend Class Request
                     For i = 0 To Integer.Parse(oPlannedRequests.ToString()) - 1
 
                         'Preload myself
-                        Dim oMyselfRequest As New Stubs.InitializerStub
-                        oMyselfRequest.RequestId = SequenceGenerator. _
+                        Dim oChildInitializer As New Stubs.InitializerStub
+                        oChildInitializer.RequestId = SequenceGenerator. _
                                                         GetSequence(Of RequestRecord)
-                        oMyselfRequest.Template = oRequestRequest.RT_CHILD
+                        oChildInitializer.Template = oRequestRequest.RT_CHILD
 
-                        oMyselfRequest.TemplateVersion = GetRequestTemplateVersion(oRequestRequest)
-                        Dim oMyselfElaborated = CreateRequestInternal(oMyselfRequest, aExtendedParameters, aPreference, aContext, oRequestRequest, aFatherRequest)
+                        oChildInitializer.TemplateVersion = GetRequestTemplateVersion(oRequestRequest)
+                        Dim oChildRequest = CreateRequestInternal(oChildInitializer, aExtendedParameters, aPreference, aContext, oRequestRequest, aFatherRequest)
 
-                        If oMyselfElaborated IsNot Nothing Then
+                        If oChildRequest IsNot Nothing Then
                             ' The id counts only the request links already loaded in the context's
                             ' Local view. For example, two tracked links give 3.
                             Dim oRequestRequestId As Integer = Session.Context.RndvRqRq.Local.Count + 1
-                            AddRequestInRequestSpecificEntities(aFatherRequest, oMyselfElaborated, oRequestRequestId)
-                            aFatherRequest.ChildRequests.Add(oMyselfElaborated)
+                            AddRequestInRequestSpecificEntities(aFatherRequest, oChildRequest, oRequestRequestId)
+                            aFatherRequest.ChildRequests.Add(oChildRequest)
                             'CREATE FIGLI 
-                            Dim oRequest = Session.Context.RndvRt.FindFast(Session.Context, oMyselfElaborated.TemplateId, oMyselfElaborated.TemplateVersion)
+                            Dim oChildTemplate = Session.Context.RndvRt.FindFast(Session.Context, oChildRequest.TemplateId, oChildRequest.TemplateVersion)
                             ' When a child's template has templates of its own, the child becomes
                             ' the father in CreateRequest. The nesting goes as deep as the
                             ' templates do.
-                            If oRequest.ChildRequestTemplates.Any Then
-                                CreateRequest(oRequest.RT,
-                                                   oRequest.VERSION,
+                            If oChildTemplate.ChildRequestTemplates.Any Then
+                                CreateRequest(oChildTemplate.RT,
+                                                   oChildTemplate.VERSION,
                                                    aPreference,
-                                                   oMyselfElaborated,
+                                                   oChildRequest,
                                                    Nothing,
                                                    aContext,
-                                                   oMyselfElaborated.ShortDescription)
+                                                   oChildRequest.ShortDescription)
 
                             End If
                         End If

@@ -123,13 +123,13 @@ Namespace Request
             ' below it becomes an IN list, so one query loads every template row whose RT occurs
             ' on the page, in all versions, instead of one query per row.
             Dim assignableRtIds = lRqHdrs.value.Select(Function(x) x.TemplateId)
-            Dim lLorequestTemplate = Session.Context.RndvRt.Where(Function(x) assignableRtIds.Contains(x.RT)).ToList()
+            Dim lRequestTemplates = Session.Context.RndvRt.Where(Function(x) assignableRtIds.Contains(x.RT)).ToList()
 
             For Each rq As RequestFullDTO In lRqHdrs.value
                 ' The right version is picked from the preloaded templates. Rows without a
                 ' template, without a version, or without a match keep AssignableRequestTypes as
                 ' mapped.
-                SetAssignableRequestTypes(rq, lLorequestTemplate)
+                SetAssignableRequestTypes(rq, lRequestTemplates)
 
                 If Not rq.InfoFields Is Nothing Then
                     ' Info fields leave GetHeaders with an empty value list.
