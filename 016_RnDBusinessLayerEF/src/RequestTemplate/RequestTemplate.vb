@@ -206,11 +206,11 @@ Namespace RequestTemplate
 
         <Title>
         Friend Function GetRequestTypes() As RequestClassHierarchyDTO Implements IRequestTemplate.GetRequestTypes
-            Dim mRequestClassHierarchyDTO As New RequestClassHierarchyDTO()
+            Dim lRequestClassHierarchyDTO As New RequestClassHierarchyDTO()
 
             ' Only RQ is excluded here, while GetRequestClassHierarchy hides TR as well.
-            mRequestClassHierarchyDTO.RequestClasses = Session.Context.RndvRtCl.Where(Function(x) x.RT_CL <> "RQ").Select(CustomMapper.RndvRtCl_Dto).ToList()
-            Return mRequestClassHierarchyDTO
+            lRequestClassHierarchyDTO.RequestClasses = Session.Context.RndvRtCl.Where(Function(x) x.RT_CL <> "RQ").Select(CustomMapper.RndvRtCl_Dto).ToList()
+            Return lRequestClassHierarchyDTO
         End Function
 
         <Title>
@@ -280,12 +280,12 @@ Namespace RequestTemplate
             ' A Nothing or empty filter becomes "", and Contains("") matches every row, so all
             ' active TR templates are returned. Both sides are lowercased for a case-insensitive
             ' match.
-            Dim mFilter As String = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()
+            Dim lFilter As String = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()
 
             Return Session.Context.RndvRt.
                 Where(Function(x) x.RT_CL = "TR" AndAlso
                                    x.ACTIVE = RnD.Common.Enums.ThreeState.Yes AndAlso
-                                   (x.DESCRIPTION.ToLower.Contains(mFilter) Or x.SHORT_DESC.ToLower.Contains(mFilter))).
+                                   (x.DESCRIPTION.ToLower.Contains(lFilter) Or x.SHORT_DESC.ToLower.Contains(lFilter))).
                 Select(CustomMapper.RndvRt_Dto)
 
         End Function
@@ -295,7 +295,7 @@ Namespace RequestTemplate
         ''' </summary>
         <Title>
         Friend Function CreateRequestTemplate() As RequestTemplateFullDTO Implements IRequestTemplate.CreateRequestTemplate
-            Dim mFrom As New RequestTemplateFullDTO()
+            Dim lNewRequestTemplateDto As New RequestTemplateFullDTO()
             Dim lRequestTemplate As RequestTemplateRecord = New RequestTemplateRecord
 
             Dim lDefinition As RndvObjects = (From lDef In Session.Context.RndvObjects
@@ -305,11 +305,11 @@ Namespace RequestTemplate
             ' The initial status is the target of the transition from status 1000002 in the
             ' default life cycle of the request template definition. ACTIVE and ALLOW_MODIFY are
             ' then copied from that status.
-            Dim lDefaultSubstitutionSyntax As RndvLcTr = (From lSs In Session.Context.RndvLcTr
+            Dim lFirstLifeCycleStateTransition As RndvLcTr = (From lSs In Session.Context.RndvLcTr
                                                           Where lSs.LC = lDefinition.DEF_LC AndAlso lSs.SS_FROM = 1000002
                                                           Select lSs).FirstOrDefault()
             Dim lDefaultDynamicFlags As RndvSs = (From lFlags In Session.Context.RndvSs
-                                                  Where lFlags.SS = lDefaultSubstitutionSyntax.SS_TO
+                                                  Where lFlags.SS = lFirstLifeCycleStateTransition.SS_TO
                                                   Select lFlags).FirstOrDefault()
             Dim lDefaultLifeCycleVersion As RndvLc = (From lLifeCycle In Session.Context.RndvLc
                                                       Where lLifeCycle.LC = lDefinition.DEF_LC And lLifeCycle.ACTIVE = RnD.Common.Enums.ThreeState.Yes
@@ -326,26 +326,26 @@ Namespace RequestTemplate
             lRequestTemplate.LC = lDefinition.DEF_LC
             lRequestTemplate.LC_VERSION = lDefaultLifeCycleVersion.VERSION
             lRequestTemplate.LOG_HS = lDefinition.LOG_HS
-            lRequestTemplate.SS = lDefaultSubstitutionSyntax.SS_TO
+            lRequestTemplate.SS = lFirstLifeCycleStateTransition.SS_TO
             lRequestTemplate.VERSION = 1
             lRequestTemplate.INHERIT_AU = RnD.Common.Enums.ThreeState.Yes
             lRequestTemplate.HAS_FORMULAWORKBENCH = RnD.Common.Enums.NullableBool.True
 
-            CustomMapper.Map(lRequestTemplate, mFrom)
+            CustomMapper.Map(lRequestTemplate, lNewRequestTemplateDto)
 
-            mFrom.LifeCycleDescription = lDefaultLifeCycleVersion.NAME
+            lNewRequestTemplateDto.LifeCycleDescription = lDefaultLifeCycleVersion.NAME
 
             Dim lAccessRightsManager As New AccessRight.AccessRightsManager(Session)
 
-            mFrom.Attributes = New List(Of AttributeDTO)
-            mFrom.LocationTypes = New List(Of LocationTypeDTO)
-            mFrom.AccessRights = lAccessRightsManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.RequestTemplate)
+            lNewRequestTemplateDto.Attributes = New List(Of AttributeDTO)
+            lNewRequestTemplateDto.LocationTypes = New List(Of LocationTypeDTO)
+            lNewRequestTemplateDto.AccessRights = lAccessRightsManager.GetInitialAccessRights(RnD.Common.Enums.ObjectType.RequestTemplate)
             ' These are the same three empty layout types that CreateNewVersion passes as old
             ' layouts.
-            mFrom.AssignedFormulationLayout = New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationNode},
+            lNewRequestTemplateDto.AssignedFormulationLayout = New AssignedFormulationTypeLayouts With {.NodeFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationNode},
                                                                                        .ComponentFormulationLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.ComponentListComponents},
                                                                                        .GridFormultaionLayout = New AssignedFormulationTypeLayoutDTO With {.LayoutType = RnD.Common.Enums.LayoutType.FormulationList}}
-            Return mFrom
+            Return lNewRequestTemplateDto
         End Function
 
         <Title>

@@ -430,9 +430,9 @@ Namespace WorkflowTemplate
             CustomMapper.Map(aNewWorkflowTemplateDto, lRndvWfTp)
             ' Single throws if status 1000003 is missing or duplicated; every inserted row takes
             ' that status with its ALLOW_MODIFY and ACTIVE flags, whatever the DTO held.
-            Dim lSSTo2 = (From lSs In Session.Context.RndvSs Where lSs.SS = 1000003 Select lSs).Single()
-            lRndvWfTp.ALLOW_MODIFY = lSSTo2.ALLOW_MODIFY
-            lRndvWfTp.ACTIVE = lSSTo2.ACTIVE
+            Dim lInitialStatus = (From lSs In Session.Context.RndvSs Where lSs.SS = 1000003 Select lSs).Single()
+            lRndvWfTp.ALLOW_MODIFY = lInitialStatus.ALLOW_MODIFY
+            lRndvWfTp.ACTIVE = lInitialStatus.ACTIVE
             lRndvWfTp.INHERIT_AU = If(lRndvWfTp.INHERIT_AU = ThreeState.NotSet, ThreeState.Yes, lRndvWfTp.INHERIT_AU)
             lRndvWfTp.SS = 1000003
 

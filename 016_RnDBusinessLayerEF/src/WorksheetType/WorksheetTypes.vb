@@ -87,8 +87,7 @@ Namespace WorksheetType
 			' materialises them so the loop below can set navigation properties in memory.
 			Dim lUvst = Session.Context.RndvWt.Include(String.Format("{0}", Utils.GetPropertyName(Of RndvWt, ICollection(Of RndvWtAu))(Function(x) x.RndvWtAu))).Select(Function(x) x).ToList()
 			For Each lUvs In lUvst
-				Dim lUvs2 = lUvs
-				For Each lUvsAu In lUvs2.RndvWtAu
+				For Each lUvsAu In lUvs.RndvWtAu
 					' Only links with AU_VERSION -1 are resolved to the active attribute; the
 					' others keep the RndvAu they already have.
 					If lUvsAu.AU_VERSION <> -1 Then Continue For

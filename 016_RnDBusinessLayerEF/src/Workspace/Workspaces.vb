@@ -805,16 +805,16 @@ Public Class Workspaces
         ' query sees only saved rows. Taking the larger of the two keeps SEQ unique when several
         ' items are assigned before one save. Example: saved maximum 4 and pending rows 5 and 6
         ' give 7; a workspace with no content gives 1.
-        Dim lMax1 As Decimal? = Session.Context.RndvWpContent.Local.Where(Function(x) x.WP = aWorkspaceId).Select(Function(y) y.SEQ).Max()
-        Dim lMax2 As Decimal? = Session.Context.RndvWpContent.Where(Function(x) x.WP = aWorkspaceId).Select(Function(y) y.SEQ).Max()
+        Dim lLocalMax As Decimal? = Session.Context.RndvWpContent.Local.Where(Function(x) x.WP = aWorkspaceId).Select(Function(y) y.SEQ).Max()
+        Dim lStoredMax As Decimal? = Session.Context.RndvWpContent.Where(Function(x) x.WP = aWorkspaceId).Select(Function(y) y.SEQ).Max()
 
-        Dim lMax1Val As Decimal = If(lMax1.HasValue, lMax1.Value, 0D)
-        Dim lMax2Val As Decimal = If(lMax2.HasValue, lMax2.Value, 0D)
+        Dim lLocalMaxValue As Decimal = If(lLocalMax.HasValue, lLocalMax.Value, 0D)
+        Dim lStoredMaxValue As Decimal = If(lStoredMax.HasValue, lStoredMax.Value, 0D)
 
-        If lMax1Val > lMax2Val Then
-            Return lMax1Val + 1
+        If lLocalMaxValue > lStoredMaxValue Then
+            Return lLocalMaxValue + 1
         Else
-            Return lMax2Val + 1
+            Return lStoredMaxValue + 1
         End If
     End Function
 
