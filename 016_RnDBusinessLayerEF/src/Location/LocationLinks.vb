@@ -334,8 +334,7 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
         ' Adds and updates run before deletions, and each matched old entry is removed from the
         ' old list. Whatever is left in the old list after this loop is deleted. A Nothing ID
         ' throws at .Value.
-        For Each locationType As LocationTypeDTO In aNewLocationTypes
-            Dim newLocationType As LocationTypeDTO = locationType
+        For Each newLocationType As LocationTypeDTO In aNewLocationTypes
             ' Old and new entries are paired by ID and Sequence together. An entry whose sequence
             ' changed is therefore added as a new row, and its old row is deleted.
             Dim oldLocationType As LocationTypeDTO = aOldLocationTypes.FirstOrDefault(Function(x) x.ID.Value = newLocationType.ID.Value AndAlso x.Sequence = newLocationType.Sequence)
@@ -548,28 +547,28 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
     Private Sub AddSampleLocation(aParentId As Decimal, aNewLocationType As LocationTypeDTO)
         Dim lDto As LocationTypeDTO = aNewLocationType
         ' No version column here: the row is keyed by SC, location type and sequence.
-        Dim lDbUowSt As RndvScLo = New RndvScLo With {.SC = aParentId, .LO_TYPE = lDto.ID,
+        Dim lDbUowSc As RndvScLo = New RndvScLo With {.SC = aParentId, .LO_TYPE = lDto.ID,
                                                  .SEQUENCE = lDto.Sequence,
                                                  .LO = If(String.IsNullOrEmpty(lDto.Value), 0, Convert.ToDecimal(lDto.Value, CultureInfo.InvariantCulture)),
                                                  .RndvLoType = Session.Context.RndvLoType.ToList.SingleOrDefault(Function(locType) locType.LO_TYPE = lDto.ID.Value)}
 
-        lDbUowSt.WHAT = What.ObjectCreated.ToString
+        lDbUowSc.WHAT = What.ObjectCreated.ToString
 
-        Session.Context.RndvScLo.AddFast(Session.Context, lDbUowSt)
+        Session.Context.RndvScLo.AddFast(Session.Context, lDbUowSc)
     End Sub
 
     Private Sub AddRequestLocation(aParentId As Decimal, aNewLocationType As LocationTypeDTO)
 
         Dim lDto As LocationTypeDTO = aNewLocationType
         ' Keyed by RQ, location type and sequence. An empty Value becomes LO 0.
-        Dim lDbUowSt As RndvRqLo = New RndvRqLo With {.RQ = aParentId, .LO_TYPE = lDto.ID,
+        Dim lDbUowRq As RndvRqLo = New RndvRqLo With {.RQ = aParentId, .LO_TYPE = lDto.ID,
                                                  .SEQUENCE = lDto.Sequence,
                                                  .LO = If(String.IsNullOrEmpty(lDto.Value), 0, Convert.ToDecimal(lDto.Value, CultureInfo.InvariantCulture)),
                                                  .RndvLoType = Session.Context.RndvLoType.ToList.SingleOrDefault(Function(locType) locType.LO_TYPE = lDto.ID.Value)}
 
-        lDbUowSt.WHAT = What.ObjectCreated.ToString
+        lDbUowRq.WHAT = What.ObjectCreated.ToString
 
-        Session.Context.RndvRqLo.AddFast(Session.Context, lDbUowSt)
+        Session.Context.RndvRqLo.AddFast(Session.Context, lDbUowRq)
     End Sub
 
     ''' <summary>

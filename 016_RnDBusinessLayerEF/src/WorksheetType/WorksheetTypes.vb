@@ -94,11 +94,11 @@ Namespace WorksheetType
 					' The context's Local cache is searched first so that attributes already
 					' tracked are reused and the database is queried only on a miss.
 					' SingleOrDefault throws if more than one active row shares an AU.
-					Dim lWitmc = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
-					If lWitmc Is Nothing Then
-						lWitmc = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
+					Dim lActiveAttribute = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
+					If lActiveAttribute Is Nothing Then
+						lActiveAttribute = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUvsAu.AU AndAlso x.ACTIVE = NullableBool.True)
 					End If
-					lUvsAu.RndvAu = lWitmc
+					lUvsAu.RndvAu = lActiveAttribute
 				Next
 			Next
 			' The list is already in memory, so the compiled mapper runs as LINQ to Objects;
