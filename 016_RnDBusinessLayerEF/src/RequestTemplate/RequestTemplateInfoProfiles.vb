@@ -222,10 +222,10 @@ Public Class RequestTemplateInfoProfiles
     Dim fItemFromDb As New RnD.Model.EF.RndvRtIp With {.RT = aParentId.Value,
           .VERSION = aParentVersion.Value,
           .IP = aNewInfoProfile.IP.Value,
-          .FREQ_TP = If(aNewInfoProfile.FrequencyType = 0, fRT.FREQ_TP, aNewInfoProfile.FrequencyType),
+          .FREQ_TP = If(aNewInfoProfile.FrequencyType = FrequencyType.Undefined, fRT.FREQ_TP, aNewInfoProfile.FrequencyType),
           .FREQ_UNIT = If(aNewInfoProfile.FrequencyUnit IsNot Nothing, aNewInfoProfile.FrequencyUnit, fRT.FREQ_UNIT),
           .FREQ_VAL = aNewInfoProfile.FrequencyValue,
-          .INVERT_FREQ = If(fRT.INVERT_FREQ = 0, 2, fRT.INVERT_FREQ),
+          .INVERT_FREQ = If(fRT.INVERT_FREQ = NullableBool.Undefined, NullableBool.False, fRT.INVERT_FREQ),
           .LAST_CNT = aNewInfoProfile.LastCount,
           .LAST_SCHED = aNewInfoProfile.LastScheduled,
           .LAST_VAL = aNewInfoProfile.LastValue,
@@ -233,8 +233,8 @@ Public Class RequestTemplateInfoProfiles
           .IMG_LINK = aNewInfoProfile.ImageLink,
           .SEQ = aNewInfoProfile.Sequence.Value,
           .HIDDEN = aNewInfoProfile.IsHidden,
-          .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = 0, 3, aNewInfoProfile.InheritAttributes),
-          .IS_PROTECTED = If(aNewInfoProfile.IsProtected = 0, 3, aNewInfoProfile.IsProtected),
+          .INHERIT_AU = If(aNewInfoProfile.InheritAttributes = ThreeState.NotSet, ThreeState.NotSpecified, aNewInfoProfile.InheritAttributes),
+          .IS_PROTECTED = If(aNewInfoProfile.IsProtected = ThreeState.NotSet, ThreeState.NotSpecified, aNewInfoProfile.IsProtected),
           .POSITION = aNewInfoProfile.Position}
     ' An event-based row with no last-scheduled time starts from the current time in the client's
     ' time zone.
@@ -254,7 +254,7 @@ Public Class RequestTemplateInfoProfiles
     fItemFromDb.WHAT = What.A.ToString
     ' Frequency type 5 always gets unit "rq". The same rule is applied on every write path and
     ' must stay in step.
-    fItemFromDb.FREQ_UNIT = If(fItemFromDb.FREQ_TP = 5, "rq", fItemFromDb.FREQ_UNIT)
+    fItemFromDb.FREQ_UNIT = If(fItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", fItemFromDb.FREQ_UNIT)
     AddDescriptionToAudit(fItemFromDb)
     Session.Context.RndvRtIp.AddFast(Session.Context, fItemFromDb)
 
@@ -292,8 +292,8 @@ Public Class RequestTemplateInfoProfiles
       Dim fInfoProfile = New RequestTemplateInfoProfileFullDTO
       CustomMapper.Map(aItemFromDb, fInfoProfile)
       fResult.SetObjectDifferenceOnly(fInfoProfile)
-      fInfoProfile.InheritAttributes = If(aNewInfoProfile.InheritAttributes = 0, 3, aNewInfoProfile.InheritAttributes)
-      fInfoProfile.IsProtected = If(aNewInfoProfile.IsProtected = 0, 3, aNewInfoProfile.IsProtected)
+      fInfoProfile.InheritAttributes = If(aNewInfoProfile.InheritAttributes = ThreeState.NotSet, ThreeState.NotSpecified, aNewInfoProfile.InheritAttributes)
+      fInfoProfile.IsProtected = If(aNewInfoProfile.IsProtected = ThreeState.NotSet, ThreeState.NotSpecified, aNewInfoProfile.IsProtected)
 
       ' The sequence is part of the key used to find this row, so a changed sequence removes the
       ' stored row and adds a new one. The copy is taken from the stored row before removal, then
@@ -327,14 +327,14 @@ Public Class RequestTemplateInfoProfiles
           fNewInfoProfile.LAST_SCHED = If(fNewInfoProfile.LAST_SCHED, TimeZone.ClientTimeZoneNow)
         End If
 
-        fNewInfoProfile.FREQ_UNIT = If(fNewInfoProfile.FREQ_TP = 5, "rq", fNewInfoProfile.FREQ_UNIT)
+        fNewInfoProfile.FREQ_UNIT = If(fNewInfoProfile.FREQ_TP = FrequencyType.CountBased, "rq", fNewInfoProfile.FREQ_UNIT)
 
         fNewInfoProfile.WHAT = What.U.ToString()
         Session.Context.RndvRtIp.AddFast(Session.Context, fNewInfoProfile)
 
       Else
         CustomMapper.Map(fInfoProfile, aItemFromDb)
-        aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = 5, "rq", aItemFromDb.FREQ_UNIT)
+        aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", aItemFromDb.FREQ_UNIT)
       End If
     End If
 

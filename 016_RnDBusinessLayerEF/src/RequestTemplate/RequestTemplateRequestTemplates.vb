@@ -236,13 +236,13 @@ Namespace RequestTemplate
                     {
                         .DELAY = aNewRequestTemplate.Delay,
                         .DELAY_UNIT = aNewRequestTemplate.DelayUnit,
-                        .FREQ_TP = If(aNewRequestTemplate.FrequencyType = 0, 1, aNewRequestTemplate.FrequencyType),
-                        .FREQ_UNIT = If(aNewRequestTemplate.FrequencyType = 5, "rq", aNewRequestTemplate.FrequencyUnit),
+                        .FREQ_TP = If(aNewRequestTemplate.FrequencyType = FrequencyType.Undefined, FrequencyType.Always, aNewRequestTemplate.FrequencyType),
+                        .FREQ_UNIT = If(aNewRequestTemplate.FrequencyType = FrequencyType.CountBased, "rq", aNewRequestTemplate.FrequencyUnit),
                         .FREQ_VAL = aNewRequestTemplate.FrequencyValue,
                         .INHERIT_AU =
-                            If(aNewRequestTemplate.InheritAttributes = 0, 3, aNewRequestTemplate.InheritAttributes),
+                            If(aNewRequestTemplate.InheritAttributes = ThreeState.NotSet, ThreeState.NotSpecified, aNewRequestTemplate.InheritAttributes),
                         .INVERT_FREQ =
-                            If(aNewRequestTemplate.InvertFrequency = 0, 2, aNewRequestTemplate.InvertFrequency),
+                            If(aNewRequestTemplate.InvertFrequency = NullableBool.Undefined, NullableBool.False, aNewRequestTemplate.InvertFrequency),
                         .LAST_CNT = aNewRequestTemplate.LastCount,
                         .LAST_SCHED = aNewRequestTemplate.LastScheduled,
                         .LAST_VAL = aNewRequestTemplate.LastValue,
@@ -326,7 +326,7 @@ Namespace RequestTemplate
 
                 ' An InheritAttributes value of 0 is replaced by ThreeState.Additional, the same
                 ' kind of default used on insert.
-                lObjectToUpdate.InheritAttributes = If(aNewRequestTemplate.InheritAttributes = 0,
+                lObjectToUpdate.InheritAttributes = If(aNewRequestTemplate.InheritAttributes = ThreeState.NotSet,
                                                        ThreeState.Yes,
                                                        aNewRequestTemplate.InheritAttributes)
 
@@ -342,13 +342,13 @@ Namespace RequestTemplate
 
                     ' Frequency type 5 always stores "rq" as the unit. This is the same rule
                     ' AddRequestTemplate applies on insert.
-                    lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = 5, "rq", lNewItem.FREQ_UNIT)
+                    lNewItem.FREQ_UNIT = If(lNewItem.FREQ_TP = FrequencyType.CountBased, "rq", lNewItem.FREQ_UNIT)
                     Session.Context.RndvRtRt.AddFast(Session.Context, lNewItem)
                 Else
                     CustomMapper.Map(lObjectToUpdate, lItemFromDatabase)
 
                     ' Same rule as on insert: frequency type 5 forces the unit "rq".
-                    lItemFromDatabase.FREQ_UNIT = If(lItemFromDatabase.FREQ_TP = 5, "rq", lItemFromDatabase.FREQ_UNIT)
+                    lItemFromDatabase.FREQ_UNIT = If(lItemFromDatabase.FREQ_TP = FrequencyType.CountBased, "rq", lItemFromDatabase.FREQ_UNIT)
                 End If
             End If
 

@@ -195,11 +195,11 @@ Namespace SampleType
         Dim lNewChild As RndvStSt = New RndvStSt With {
             .DELAY = aNewSampleType.Delay,
             .DELAY_UNIT = aNewSampleType.DelayUnit,
-            .FREQ_TP = If(aNewSampleType.FrequencyType = 0, 1, aNewSampleType.FrequencyType),
+            .FREQ_TP = If(aNewSampleType.FrequencyType = Enums.FrequencyType.Undefined, Enums.FrequencyType.Always, aNewSampleType.FrequencyType),
             .FREQ_UNIT = If(aNewSampleType.FrequencyType = Enums.FrequencyType.CountBased, "sc", aNewSampleType.FrequencyUnit),
             .FREQ_VAL = aNewSampleType.FrequencyValue,
-            .INHERIT_AU = If(aNewSampleType.InheritAttributes = 0, 3, aNewSampleType.InheritAttributes),
-            .INVERT_FREQ = If(aNewSampleType.InvertFrequency = 0, 2, aNewSampleType.InvertFrequency),
+            .INHERIT_AU = If(aNewSampleType.InheritAttributes = ThreeState.NotSet, ThreeState.NotSpecified, aNewSampleType.InheritAttributes),
+            .INVERT_FREQ = If(aNewSampleType.InvertFrequency = NullableBool.Undefined, NullableBool.False, aNewSampleType.InvertFrequency),
             .LAST_CNT = aNewSampleType.LastCount,
             .LAST_SCHED = aNewSampleType.LastScheduled,
             .LAST_VAL = aNewSampleType.LastValue,
@@ -248,7 +248,7 @@ Namespace SampleType
         lResult.SetObjectDifferenceOnly(lDifferenceAfterSaving)
         ' Inherit attributes gets the same zero default as on insert, even if it was not among the
         ' differences.
-        lDifferenceAfterSaving.InheritAttributes = If(aNewSampleType.InheritAttributes = 0, 3, aNewSampleType.InheritAttributes)
+        lDifferenceAfterSaving.InheritAttributes = If(aNewSampleType.InheritAttributes = ThreeState.NotSet, ThreeState.NotSpecified, aNewSampleType.InheritAttributes)
 
         Dim lSequence As Decimal? = lDifferenceAfterSaving.Sequence
         ' Sequence is part of the key used to find the stored row, so a changed sequence cannot be
