@@ -158,11 +158,10 @@ Namespace Request
             ' through several template links is kept once.
             lRtPpAus = lRtPpAus.Distinct(New RndvScPgAuEqualityComparer()).ToList()
             For Each lRtPpAu In lRtPpAus
-                Dim x = lRtPpAu
                 ' Shifts template attributes by 500, e.g. AUSEQ 3 becomes 503, so they follow
                 ' profile attributes numbered below 500. This runs after Except, which ignores
                 ' AUSEQ anyway.
-                x.AUSEQ += 500
+                lRtPpAu.AUSEQ += 500
             Next
             ' Profile-only attributes come first, then the shifted template attributes. The
             ' returned list keeps this order.

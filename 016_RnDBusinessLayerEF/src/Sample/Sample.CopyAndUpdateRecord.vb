@@ -38,7 +38,6 @@ Namespace Sample
 
             ' attach SC to requests
             For Each lSourceRequestDetails In lSourceRequestsDetails
-                Dim lCurrentSourceRequestDetails = lSourceRequestDetails
                 ' A request template entry for this exact sample type and version fixes the
                 ' sample's position. SingleOrDefault throws if more than one entry matches.
                 Dim lCurrentSourceRequestTemplateSTVersion = (From lRtSt In Session.Context.RndvRtSt Where lRtSt.RT = lSourceRequestDetails.RequestTemplate AndAlso lRtSt.VERSION = lSourceRequestDetails.Version AndAlso lRtSt.ST = aCurrentSample.ST AndAlso lRtSt.ST_VERSION = aCurrentSample.ST_VERSION).SingleOrDefault
@@ -46,7 +45,7 @@ Namespace Sample
                 If lCurrentSourceRequestTemplateSTVersion Is Nothing Then
                     ' Without a template entry the sample goes after the request's last sample.
                     ' The source sample's own link to this request keeps the set from being empty.
-                    lSeq = (From lRqSc In Session.Context.RndvRqSc Where lRqSc.RQ = lCurrentSourceRequestDetails.Request Select lRqSc.SEQ).Max()
+                    lSeq = (From lRqSc In Session.Context.RndvRqSc Where lRqSc.RQ = lSourceRequestDetails.Request Select lRqSc.SEQ).Max()
                 Else
                     lSeq = lCurrentSourceRequestTemplateSTVersion.SEQ
                 End If

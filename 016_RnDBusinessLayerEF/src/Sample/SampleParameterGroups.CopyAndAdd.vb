@@ -37,19 +37,18 @@ Partial Public Class SampleParameterGroups
         Dim lParameterGroups = New List(Of ParameterGroupFullDTO)
         ' The rows are read untracked, so changing SC below leaves the source sample's rows alone.
         ' The same objects are then inserted again as new rows for the destination sample.
-        Dim lSampleInfoCards = (From lSampleInfoCard In Session.Context.RndvScPg.AsNoTracking
-            Where lSampleInfoCard.SC = aSourceSampleId).ToList
+        Dim lSourceParameterGroups = (From lScPg In Session.Context.RndvScPg.AsNoTracking
+            Where lScPg.SC = aSourceSampleId).ToList
 
-        For Each lSampleInfoCard As RndvScPg In lSampleInfoCards
-            Dim lParameterGroup = lSampleInfoCard
+        For Each lParameterGroup As RndvScPg In lSourceParameterGroups
             ' Attributes are selected by the source sample, PG and PGNODE, and are copied to the
             ' destination sample. They are returned with the group rather than written onto the
             ' row.
             Dim lAttributes = Attributes.CopyAttributes(Session.Context.RndvScPgAu, Function(x) x.SC = aSourceSampleId AndAlso x.PG = lParameterGroup.PG AndAlso x.PGNODE = lParameterGroup.PGNODE, aDestinationSampleId)
 
             ' Prepare for insert
-            lSampleInfoCard.SC = aDestinationSampleId
-            With lSampleInfoCard
+            lParameterGroup.SC = aDestinationSampleId
+            With lParameterGroup
                 .VALUE_F = Nothing
                 .VALUE_S = Nothing
                 .WHAT = EnumExtensions.GetDescription(What.ParameterGroupCopied)
@@ -64,18 +63,18 @@ Partial Public Class SampleParameterGroups
                 .LC_VERSION = Session.Cache.LifeCycleVersionCache.GetOrAdd(.LC, Function(aLifeCycleId) VersionValidator.GetActiveVersion(Of RndvLc)(aLifeCycleId, -1D))
             End With
 
-            Session.Context.RndvScPg.AddFast(Session.Context, lSampleInfoCard)
+            Session.Context.RndvScPg.AddFast(Session.Context, lParameterGroup)
             ' The creation event records the profile version and an empty target status.
-            InsertEvent(lSampleInfoCard, EventType.ParameterGroupCreated, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lSampleInfoCard.PP_VERSION),
+            InsertEvent(lParameterGroup, EventType.ParameterGroupCreated, New CustomKeyValuePair(Of String, Object)("PP_VERSION", lParameterGroup.PP_VERSION),
                         New CustomKeyValuePair(Of String, Object)("SS_TO", Nothing))
 
             Dim lParameterGroupDto = New ParameterGroupFullDTO()
-            CustomMapper.Map(lSampleInfoCard, lParameterGroupDto)
+            CustomMapper.Map(lParameterGroup, lParameterGroupDto)
             ' Parameters are copied by this group's PG and PGNODE from the source sample to the
             ' destination sample.
-            lParameterGroupDto.Parameters = SampleParameters.CopyParameters(lSampleInfoCard.PG, lSampleInfoCard.PGNODE, aSourceSampleId, aDestinationSampleId)
+            lParameterGroupDto.Parameters = SampleParameters.CopyParameters(lParameterGroup.PG, lParameterGroup.PGNODE, aSourceSampleId, aDestinationSampleId)
             lParameterGroupDto.Attributes = lAttributes
-            lParameterGroupDto.AccessRights = AccessRights.GetAll(lSampleInfoCard)
+            lParameterGroupDto.AccessRights = AccessRights.GetAll(lParameterGroup)
 
             lParameterGroups.Add(lParameterGroupDto)
         Next

@@ -307,23 +307,22 @@ Namespace Sample
 
             Try
                 For Each lRndvRtSt In lRndvRtStCol
-                    Dim localSampleType = lRndvRtSt
                     ' ST_VERSION.Value throws InvalidOperationException when the template row has no
                     ' version.
-                    Dim lVersion = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localSampleType.ST, localSampleType.ST_VERSION.Value)
-                    Dim lStVersion = localSampleType.ST_VERSION
+                    Dim lVersion = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(lRndvRtSt.ST, lRndvRtSt.ST_VERSION.Value)
+                    Dim lStVersion = lRndvRtSt.ST_VERSION
                     ' A missing or inactive version only logs an error and skips this sample type, and
                     ' the remaining rows still produce stubs. Otherwise the stub gets the version
                     ' returned by the validator, which may differ from ST_VERSION.
                     If lVersion Is Nothing Then
                         Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
-                                          Where lRndvSt.ST = localSampleType.ST
+                                          Where lRndvSt.ST = lRndvRtSt.ST
                                           Select lRndvSt.SHORT_DESC).FirstOrDefault()
                         Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Request {1}.", lShordDesc, aParentShortDescription))
                         Continue For
                     ElseIf Not lVersion.IsActive Then
                         Dim lShordDesc = (From lRndvSt In Session.Context.RndvSt
-                                          Where lRndvSt.ST = localSampleType.ST
+                                          Where lRndvSt.ST = lRndvRtSt.ST
                                           Select lRndvSt.SHORT_DESC).FirstOrDefault()
                         Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Request {2}.", lStVersion, lShordDesc, aParentShortDescription))
                         Continue For
@@ -331,23 +330,23 @@ Namespace Sample
                         lStVersion = lVersion.Version
                     End If
 
-                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localSampleType, ObjectType.Sampling, aReferenceDate, lContext.ContextResolver, True)
-                    localSampleType.WHAT = What.Sampling.GetDescription()
+                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(lRndvRtSt, ObjectType.Sampling, aReferenceDate, lContext.ContextResolver, True)
+                    lRndvRtSt.WHAT = What.Sampling.GetDescription()
                     If lResultProto Then
                         Dim lRstubResult = New SampleStub()
-                        lRstubResult.SampleType = localSampleType.ST
+                        lRstubResult.SampleType = lRndvRtSt.ST
                         lRstubResult.SampleTypeVersion = lStVersion
-                        lRstubResult.Delay = localSampleType.DELAY
-                        lRstubResult.DelayUnit = localSampleType.DELAY_UNIT
-                        lRstubResult.InheritAttributes = localSampleType.INHERIT_AU
-                        lRstubResult.Sequence = localSampleType.SEQ
+                        lRstubResult.Delay = lRndvRtSt.DELAY
+                        lRstubResult.DelayUnit = lRndvRtSt.DELAY_UNIT
+                        lRstubResult.InheritAttributes = lRndvRtSt.INHERIT_AU
+                        lRstubResult.Sequence = lRndvRtSt.SEQ
 
                         Dim lNumberOfPlannedSamplesDec As Decimal = Nothing
-                        If localSampleType.NR_PLANNED_SC.HasValue Then
+                        If lRndvRtSt.NR_PLANNED_SC.HasValue Then
                             ' The planned count is copied through a string. ToString and TryParse both
                             ' use the current culture, so 3 comes back as 3. A failed parse leaves 0,
                             ' the same as a missing count.
-                            Decimal.TryParse(localSampleType.NR_PLANNED_SC.Value.ToString(), lNumberOfPlannedSamplesDec)
+                            Decimal.TryParse(lRndvRtSt.NR_PLANNED_SC.Value.ToString(), lNumberOfPlannedSamplesDec)
                         Else
                             lNumberOfPlannedSamplesDec = 0
                         End If
@@ -401,20 +400,19 @@ Namespace Sample
 
             Try
                 For Each lRndvStSt In lRndvStStCol
-                    Dim localChildSampleType = lRndvStSt
                     ' ST_CHILD_VERSION.Value throws InvalidOperationException when the row has no
                     ' child version.
-                    Dim version = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(localChildSampleType.ST_CHILD, localChildSampleType.ST_CHILD_VERSION.Value)
-                    Dim lStVersion = localChildSampleType.ST_CHILD_VERSION
+                    Dim version = VersionValidator.TryGetActiveVersion(Of SampleTypeRecord)(lRndvStSt.ST_CHILD, lRndvStSt.ST_CHILD_VERSION.Value)
+                    Dim lStVersion = lRndvStSt.ST_CHILD_VERSION
                     If version Is Nothing Then
                         Dim chSt = (From lRndvSt In Session.Context.RndvSt
-                                    Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
+                                    Where lRndvSt.ST = (lRndvStSt.ST_CHILD)
                                     Select lRndvSt.SHORT_DESC).FirstOrDefault()
                         Log.[Error](String.Format(Constants.CustomConstants.Culture, "There is no active version for Sample Type {0}. Child Sample cannot be created for Sample {1}.", chSt, aParentObjectShortDesc))
                         Continue For
                     ElseIf Not version.IsActive Then
                         Dim chSt = (From lRndvSt In Session.Context.RndvSt
-                                    Where lRndvSt.ST = (localChildSampleType.ST_CHILD)
+                                    Where lRndvSt.ST = (lRndvStSt.ST_CHILD)
                                     Select lRndvSt.SHORT_DESC).FirstOrDefault()
                         Log.[Error](String.Format(Constants.CustomConstants.Culture, "Version {0} of Sample Type {1} is not active. Child Sample cannot be created for Sample {2}.", lStVersion, chSt, aParentObjectShortDesc))
                         Continue For
@@ -422,22 +420,22 @@ Namespace Sample
                         lStVersion = version.Version
                     End If
 
-                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(localChildSampleType, ObjectType.Subsampling, aReferenceDate, lContextStSt.ContextResolver, True)
+                    Dim lResultProto = AssignmentFrequency.GetAssignmentResult(lRndvStSt, ObjectType.Subsampling, aReferenceDate, lContextStSt.ContextResolver, True)
                     If lResultProto Then
                         Dim lRstubResult = New SampleStub()
                         lRstubResult.SampleId = aSampleId
-                        lRstubResult.SampleType = localChildSampleType.ST_CHILD
+                        lRstubResult.SampleType = lRndvStSt.ST_CHILD
                         lRstubResult.SampleTypeVersion = lStVersion
-                        lRstubResult.Delay = localChildSampleType.DELAY
-                        lRstubResult.DelayUnit = localChildSampleType.DELAY_UNIT
-                        lRstubResult.InheritAttributes = localChildSampleType.INHERIT_AU
-                        lRstubResult.Sequence = localChildSampleType.SEQ
+                        lRstubResult.Delay = lRndvStSt.DELAY
+                        lRstubResult.DelayUnit = lRndvStSt.DELAY_UNIT
+                        lRstubResult.InheritAttributes = lRndvStSt.INHERIT_AU
+                        lRstubResult.Sequence = lRndvStSt.SEQ
 
                         Dim numberOfPlannedSubSamplesDec As Decimal = Nothing
-                        If localChildSampleType.NR_PLANNED_ST.HasValue Then
+                        If lRndvStSt.NR_PLANNED_ST.HasValue Then
                             ' This uses the same culture-consistent round trip as the request variant;
                             ' a failed parse or a missing count yields 0.
-                            Decimal.TryParse(localChildSampleType.NR_PLANNED_ST.Value.ToString(), numberOfPlannedSubSamplesDec)
+                            Decimal.TryParse(lRndvStSt.NR_PLANNED_ST.Value.ToString(), numberOfPlannedSubSamplesDec)
                         Else
                             numberOfPlannedSubSamplesDec = 0
                         End If

@@ -168,8 +168,7 @@ Namespace Worksheet
                 ' A re-analysis holds the cell values; the rest comes from the method's cells.
                 Dim lReanalyzedCellKeys As New List(Of ReanalyzedMethodCellKeys)
                 For Each lMethod In lReanalyzedMethods
-                    Dim lKey = lMethod
-                    lReanalyzedCellKeys.AddRange(Session.Context.RndvRScMeCell.Where(Function(x) x.SC = lKey.SC AndAlso x.PG = lKey.PG AndAlso x.PGNODE = lKey.PGNODE AndAlso x.PA = lKey.PA AndAlso x.PANODE = lKey.PANODE AndAlso x.ME = lKey.ME AndAlso x.MENODE = lKey.MENODE AndAlso x.REANALYSIS = lKey.REANALYSIS).
+                    lReanalyzedCellKeys.AddRange(Session.Context.RndvRScMeCell.Where(Function(x) x.SC = lMethod.SC AndAlso x.PG = lMethod.PG AndAlso x.PGNODE = lMethod.PGNODE AndAlso x.PA = lMethod.PA AndAlso x.PANODE = lMethod.PANODE AndAlso x.ME = lMethod.ME AndAlso x.MENODE = lMethod.MENODE AndAlso x.REANALYSIS = lMethod.REANALYSIS).
                                                  Select(Function(x) New ReanalyzedMethodCellKeys With {.SampleId = x.SC, .ParameterGroupId = x.PG, .ParameterGroupNode = x.PGNODE, .ParameterId = x.PA, .ParameterNode = x.PANODE, .MethodId = x.ME, .MethodNode = x.MENODE, .CellId = x.CELL, .Reanalysis = x.REANALYSIS}).ToList())
                 Next
                 If lReanalyzedCellKeys.Any() Then
