@@ -256,12 +256,11 @@ Namespace MethodDefinition
                 End If
                 Session.Context.RndvMtCell.Remove(lRndvMtCell)
 
-                Dim lItemToRemove = lRndvMtCell
                 ' The old DTO supplies the lookup kind and value list entries of the removed cell.
                 Dim lMethodCell As MethodDefinitionMethodCellDTO = (From lCell In aOldMethodCells
-                                                                    Where lCell.Method = lItemToRemove.MT AndAlso _
-                                                                                lCell.Version = lItemToRemove.VERSION AndAlso _
-                                                                                lCell.CellId = lItemToRemove.CELL
+                                                                    Where lCell.Method = lRndvMtCell.MT AndAlso _
+                                                                                lCell.Version = lRndvMtCell.VERSION AndAlso _
+                                                                                lCell.CellId = lRndvMtCell.CELL
                                                                     Select lCell).FirstOrDefault
 
                 ' Value list and SQL rows are deleted through stub entities keyed by the removed
@@ -273,9 +272,9 @@ Namespace MethodDefinition
                             Dim lRndvMtCellList As New RndvMtCellList()
                             CustomMapper.Map(lValueListBaseDTO, lRndvMtCellList)
 
-                            lRndvMtCellList.MT = lItemToRemove.MT
-                            lRndvMtCellList.VERSION = lItemToRemove.VERSION
-                            lRndvMtCellList.CELL = lItemToRemove.CELL
+                            lRndvMtCellList.MT = lRndvMtCell.MT
+                            lRndvMtCellList.VERSION = lRndvMtCell.VERSION
+                            lRndvMtCellList.CELL = lRndvMtCell.CELL
                             Session.Context.Entry(lRndvMtCellList).State = EntityState.Deleted
                             ' The audit code is set after the entity is marked Deleted, so it is
                             ' carried on the deletion itself.
@@ -289,9 +288,9 @@ Namespace MethodDefinition
                     ' nothing here.
                     If lMethodCell.LookUpPtr = LookUpPtrMTCELL.Sql Then
                         Dim lRndvMtCellSql As New RndvMtCellSql()
-                        lRndvMtCellSql.MT = lItemToRemove.MT
-                        lRndvMtCellSql.VERSION = lItemToRemove.VERSION
-                        lRndvMtCellSql.CELL = lItemToRemove.CELL
+                        lRndvMtCellSql.MT = lRndvMtCell.MT
+                        lRndvMtCellSql.VERSION = lRndvMtCell.VERSION
+                        lRndvMtCellSql.CELL = lRndvMtCell.CELL
                         Session.Context.Entry(lRndvMtCellSql).State = EntityState.Deleted
                         lRndvMtCellSql.WHAT = What.MethodCellValueListValueDeletion.ToString()
 

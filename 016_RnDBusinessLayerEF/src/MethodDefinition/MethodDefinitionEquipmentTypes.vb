@@ -151,12 +151,11 @@ Namespace MethodDefinition
             ' existing number.
             lNewEquipmentType.SEQ = GetSequenceNumber(aParentId, aParentVersion)
 
-            Dim lNewEquipmentTypeToAdd = lNewEquipmentType
             Dim lEquipmentType = Me.Session.Context.RndvEqTp.FindFast(Me.Session.Context, aNewEquipmentTypeDTO.EQ_TP)
-            lNewEquipmentTypeToAdd.RndvEqTp = lEquipmentType
-            lNewEquipmentTypeToAdd.WHAT = Enums.What.CreateFromTechnologySupport.ToString()
+            lNewEquipmentType.RndvEqTp = lEquipmentType
+            lNewEquipmentType.WHAT = Enums.What.CreateFromTechnologySupport.ToString()
 
-            Me.Session.Context.RndvMtEqTp.AddFast(Me.Session.Context, lNewEquipmentTypeToAdd)
+            Me.Session.Context.RndvMtEqTp.AddFast(Me.Session.Context, lNewEquipmentType)
 
         End Sub
 

@@ -197,19 +197,18 @@ Public Class PlateTypeWells
   End Function
 
   Private Function GetAssignedCellEntities(aPlateTypeWell As RndvPltWell) As IEnumerable(Of RndvPltMtCells)
-    Dim lEmptyCell = aPlateTypeWell
     Dim lRndvPltMtCells As IEnumerable(Of RndvPltMtCells)
     ' If the navigation collection is there it is used, and otherwise the cells are queried by the
     ' well's key. ToList takes a snapshot, so RemoveAssignedCells can delete entities while it
     ' iterates.
-    If lEmptyCell.RndvPltMtCells IsNot Nothing Then
-      lRndvPltMtCells = lEmptyCell.RndvPltMtCells.ToList()
+    If aPlateTypeWell.RndvPltMtCells IsNot Nothing Then
+      lRndvPltMtCells = aPlateTypeWell.RndvPltMtCells.ToList()
     Else
       lRndvPltMtCells = Session.Context.RndvPltMtCells.
-        Where(Function(x) x.PT = lEmptyCell.PT AndAlso
-                          x.VERSION = lEmptyCell.VERSION AndAlso
-                          x.X_COORDINATE = lEmptyCell.X_COORDINATE AndAlso
-                          x.Y_COORDINATE = lEmptyCell.Y_COORDINATE).ToList
+        Where(Function(x) x.PT = aPlateTypeWell.PT AndAlso
+                          x.VERSION = aPlateTypeWell.VERSION AndAlso
+                          x.X_COORDINATE = aPlateTypeWell.X_COORDINATE AndAlso
+                          x.Y_COORDINATE = aPlateTypeWell.Y_COORDINATE).ToList
     End If
 
     Return lRndvPltMtCells
