@@ -767,23 +767,23 @@ Namespace Worksheet
                                                         aCellStatus As RnDSuiteGridCellStatus,
                                                         aExtendedProperties As Dictionary(Of String, Object)
                                                        )
-            Dim lszValueDouble As Double?
-            Dim lszValueRaw As Double?
+            Dim lValueDouble As Double?
+            Dim lValueRaw As Double?
             Dim lFormat As String
             Dim lShouldApplyFormat As Boolean
 
-            lszValueDouble = Nothing
+            lValueDouble = Nothing
             lFormat = ""
             lShouldApplyFormat = True
 
             ' Only the result property gets numeric, raw, input and value-list data, and only it
             ' requires a format. Any other editable property is filled with an empty format.
             If CheckIfValueStringPropertyOfCell(aPropertyName) Then
-                lszValueDouble = GetValueDoublePropertyOfCell(aMethodCellProperties.Items)
-                aExtendedProperties.Add(NumericValuePropertyName, lszValueDouble)
+                lValueDouble = GetValueDoublePropertyOfCell(aMethodCellProperties.Items)
+                aExtendedProperties.Add(NumericValuePropertyName, lValueDouble)
 
-                lszValueRaw = GetValueRawPropertyOfCell(aMethodCellProperties.Items)
-                aExtendedProperties.Add(RawValuePropertyName, lszValueRaw)
+                lValueRaw = GetValueRawPropertyOfCell(aMethodCellProperties.Items)
+                aExtendedProperties.Add(RawValuePropertyName, lValueRaw)
 
                 If aMethodCellProperties.Items.ContainsKey(mMethodCellInputSourceProperty) Then
                     aExtendedProperties.Add(MethodCellInputSourcePropertyName, aMethodCellProperties.Items(mMethodCellInputSourceProperty))
@@ -873,14 +873,14 @@ Namespace Worksheet
                                                     aExtendedProperties As Dictionary(Of String, Object)
                                                    )
 
-            Dim lszValueDouble As Double?
+            Dim lValueDouble As Double?
             Dim lFormat As String
 
             lFormat = ""
 
             If CheckIfValueStringPropertyOfMethod(aPropertyName) Then
-                lszValueDouble = GetValueDoublePropertyOfMethod(aMethodProperties.Items)
-                aExtendedProperties.Add(NumericValuePropertyName, lszValueDouble)
+                lValueDouble = GetValueDoublePropertyOfMethod(aMethodProperties.Items)
+                aExtendedProperties.Add(NumericValuePropertyName, lValueDouble)
 
                 If aMethodProperties.Items.ContainsKey(mMethodFormatProperty) Then
                     lFormat = aMethodProperties.Items(mMethodFormatProperty).ToString()
