@@ -107,11 +107,11 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
         GetLocationTypesForTaskKeys = New List(Of LocationTypeForTaskKeysDTO)
 
         For Each locationType As RndvLoType In Session.Context.RndvLoType
-            Dim aLoginTypes As New LocationTypeForTaskKeysDTO
-            aLoginTypes.ID = locationType.LO_TYPE
-            aLoginTypes.Description = locationType.DESCRIPTION
+            Dim lLocationTypeDto As New LocationTypeForTaskKeysDTO
+            lLocationTypeDto.ID = locationType.LO_TYPE
+            lLocationTypeDto.Description = locationType.DESCRIPTION
 
-            GetLocationTypesForTaskKeys.Add(aLoginTypes)
+            GetLocationTypesForTaskKeys.Add(lLocationTypeDto)
         Next
     End Function
     ''' <summary>
@@ -241,20 +241,20 @@ Public Class LocationLinks : Inherits BusinessObject : Implements ILocationLinks
         Dim filteredLocations As List(Of LocationTypeDTO)
         If aContext IsNot Nothing Then
             filteredLocations = New List(Of LocationTypeDTO)
-            For Each aLocationType As LocationTypeDTO In aLocationsToAssign
-                If aContext.Any(Function(x) x.Key.HasValue AndAlso x.Key.Value = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location) Then
+            For Each lLocationType As LocationTypeDTO In aLocationsToAssign
+                If aContext.Any(Function(x) x.Key.HasValue AndAlso x.Key.Value = lLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location) Then
                     ' Throws unless exactly one key of KeyType LocationType carries this ID.
-                    Dim singleContextKey As ContextKeyDTO = aContext.Single(Function(x) If(x.Key, Decimal.Zero) = aLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location)
+                    Dim singleContextKey As ContextKeyDTO = aContext.Single(Function(x) If(x.Key, Decimal.Zero) = lLocationType.ID.Value AndAlso x.KeyType = ContextKeyType.Location)
                     Dim lLocationName As String = ""
                     ' An empty Value is looked up as ID 0. A non-numeric Value makes CDec throw.
                     ' Two locations with the same ID make SingleOrDefault throw.
-                    Dim lLocation = aLocationType.Locations.SingleOrDefault(Function(x) x.ID = If(String.IsNullOrEmpty(aLocationType.Value), 0, CDec(aLocationType.Value)))
+                    Dim lLocation = lLocationType.Locations.SingleOrDefault(Function(x) x.ID = If(String.IsNullOrEmpty(lLocationType.Value), 0, CDec(lLocationType.Value)))
                     If lLocation IsNot Nothing Then lLocationName = lLocation.ShortDescription
                     ' A key with an empty Value always drops the type. The match is case-sensitive
                     ' and uses the current culture.
-                    If String.IsNullOrEmpty(singleContextKey.Value) = False AndAlso String.Compare(lLocationName, singleContextKey.Value) = 0 Then filteredLocations.Add(aLocationType)
+                    If String.IsNullOrEmpty(singleContextKey.Value) = False AndAlso String.Compare(lLocationName, singleContextKey.Value) = 0 Then filteredLocations.Add(lLocationType)
                 Else
-                    filteredLocations.Add(aLocationType)
+                    filteredLocations.Add(lLocationType)
                 End If
             Next
 

@@ -86,12 +86,12 @@ Namespace MethodDefinition
         End Sub
 
         Private Function GetMethod(ByVal aMethodId As Decimal, ByVal aMethodVersion As Decimal) As RndvMt
-            Dim aMethod As RndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = aMethodId AndAlso x.VERSION = aMethodVersion)
+            Dim lMethod As RndvMt = Session.Context.RndvMt.FirstOrDefault(Function(x) x.MT = aMethodId AndAlso x.VERSION = aMethodVersion)
 
-            If aMethod Is Nothing Then
+            If lMethod Is Nothing Then
                 Throw New Exception(GetTranslatedException("MethodNotExists"))
             Else
-                Return aMethod
+                Return lMethod
             End If
         End Function
 

@@ -23,14 +23,14 @@ Namespace MethodDefinition
 
             ' First throws if no cell definition has a short description equal to the result Id.
             ' With duplicate ids, the first match is used.
-            Dim aCellDefinition As RndvScMeCell = mMethod.RndvScMeCell.First(Function(x) x.CELL_SHORT_DESC = aCalculationResult.Id)
+            Dim lCellDefinition As RndvScMeCell = mMethod.RndvScMeCell.First(Function(x) x.CELL_SHORT_DESC = aCalculationResult.Id)
 
             ' MT_VERSION.Value throws if the method has no version set.
-            Dim aMatrixCellDef As RndvMtCell = mMethodSheetEvaluator.GetMethodCellDefintion(mMethod.ME, mMethod.MT_VERSION.Value, aCellDefinition.CELL)
+            Dim lMatrixCellDef As RndvMtCell = mMethodSheetEvaluator.GetMethodCellDefintion(mMethod.ME, mMethod.MT_VERSION.Value, lCellDefinition.CELL)
 
             ' Validity and formatting of the result are decided here against the cell's
             ' measurement ranges.
-            Return mMethodSheetEvaluator.EvaluateMeasurementRanges(aCellDefinition, aMatrixCellDef, mMethod, aNumericValue, aStringValue, aRawValue)
+            Return mMethodSheetEvaluator.EvaluateMeasurementRanges(lCellDefinition, lMatrixCellDef, mMethod, aNumericValue, aStringValue, aRawValue)
 
         End Function
 

@@ -515,12 +515,12 @@ Namespace MultiColumn
                 .Data = New List(Of Dictionary(Of String, String))
             }
 
-            Dim aDb As System.Data.Entity.Database = Session.Context.Database
-            Using cmd As DbCommand = aDb.Connection.CreateCommand()
+            Dim lDb As System.Data.Entity.Database = Session.Context.Database
+            Using cmd As DbCommand = lDb.Connection.CreateCommand()
                 cmd.CommandType = CommandType.Text
                 cmd.Connection = Session.Context.Database.Connection
                 cmd.CommandText = GetCommandText(aSql, "TOP 0")
-                cmd.Transaction = If(aDb.CurrentTransaction Is Nothing, Nothing, aDb.CurrentTransaction.UnderlyingTransaction)
+                cmd.Transaction = If(lDb.CurrentTransaction Is Nothing, Nothing, lDb.CurrentTransaction.UnderlyingTransaction)
 
                 result.Columns = GetResultColumns(cmd)
             End Using

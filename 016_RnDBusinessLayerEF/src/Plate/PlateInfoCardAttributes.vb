@@ -58,31 +58,31 @@ Public Class PlateInfoCardAttributes
     End Function
 
     Protected Overrides Function GetLinkLevelAttributes(aConfigurationalLinkObject As RndvPltIp) As List(Of AttributeToBeAssigned)
-        Dim aLinkLevelAttributes As IEnumerable(Of RndvPltIpAu) = (New Navigable.NavigableRndvPltIp(Session, aConfigurationalLinkObject, False)).RndvPltIpAu
-        Dim attributes As List(Of AttributeToBeAssigned) = (From x In aLinkLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
+        Dim lLinkLevelAttributes As IEnumerable(Of RndvPltIpAu) = (New Navigable.NavigableRndvPltIp(Session, aConfigurationalLinkObject, False)).RndvPltIpAu
+        Dim attributes As List(Of AttributeToBeAssigned) = (From x In lLinkLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes
     End Function
 
     Protected Overrides Function GetObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeToBeAssigned)
-        Dim aObjectLevelAttributes As ICollection(Of RndvIpAu) = aConfigurationalObject.RndvIpAu
-        Dim attributes As List(Of AttributeToBeAssigned) = (From x In aObjectLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
+        Dim lObjectLevelAttributes As ICollection(Of RndvIpAu) = aConfigurationalObject.RndvIpAu
+        Dim attributes As List(Of AttributeToBeAssigned) = (From x In lObjectLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes
     End Function
 
     Protected Overrides Function GetMandatoryLinkLevelAttributes(aConfigurationalLinkObject As RndvPltIp) As List(Of AttributeToBeAssigned)
-        Dim aLinkLevelAttributes As IEnumerable(Of RndvPltIpAu) = (From x In (New Navigable.NavigableRndvPltIp(Session, aConfigurationalLinkObject, False)).RndvPltIpAu
+        Dim lLinkLevelAttributes As IEnumerable(Of RndvPltIpAu) = (From x In (New Navigable.NavigableRndvPltIp(Session, aConfigurationalLinkObject, False)).RndvPltIpAu
                                                                    Where If(New Navigable.NavigableRndvPltIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.Yes, False))
-        Dim attributes As List(Of AttributeToBeAssigned) = (From x In aLinkLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
+        Dim attributes As List(Of AttributeToBeAssigned) = (From x In lLinkLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalLink)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes
     End Function
 
     Protected Overrides Function GetMandatoryObjectLevelAttributes(aConfigurationalObject As RndvIp) As List(Of AttributeToBeAssigned)
-        Dim aObjectLevelAttributes As IEnumerable(Of RndvIpAu) = (From x In aConfigurationalObject.RndvIpAu
+        Dim lObjectLevelAttributes As IEnumerable(Of RndvIpAu) = (From x In aConfigurationalObject.RndvIpAu
                                                                   Where If(New Navigable.NavigableRndvIpAu(Session, x, False).RndvAu?.INHERIT_AU = ThreeState.Yes, False))
-        Dim attributes As List(Of AttributeToBeAssigned) = (From x In aObjectLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
+        Dim attributes As List(Of AttributeToBeAssigned) = (From x In lObjectLevelAttributes Select New AttributeToBeAssigned(x, AttributeToBeAssigned.AttributeAssignmentLevel.ConfigurationalObject)).ToList
         NormalizeAttributeVersions(attributes)
         Return attributes
     End Function

@@ -19,14 +19,14 @@ Namespace PlateType
 
         Friend Function GetHeaders(aId As Decimal?, aVersion As Decimal?) As List(Of AccessRightDTO) Implements IPlateTypeAccessRights.GetHeaders
 
-            Dim aHeaders As List(Of RndvPltAc) 'fetch the access rights headers
+            Dim lHeaders As List(Of RndvPltAc) 'fetch the access rights headers
 
             ' Only rows with UP above -1 are returned, so any header with UP of -1 or lower is
             ' left out.
-            aHeaders = (From lAr In Session.Context.RndvPltAc
+            lHeaders = (From lAr In Session.Context.RndvPltAc
                             Where lAr.PT = aId AndAlso lAr.VERSION = aVersion AndAlso lAr.UP > -1).ToList
 
-            Return MapEntitites(aHeaders)
+            Return MapEntitites(lHeaders)
 
         End Function
 
@@ -35,18 +35,18 @@ Namespace PlateType
                           aWtId As Decimal?, aWtVersion As Decimal?) _
                               Implements IPlateTypeAccessRights.Update
 
-            Dim aWt As RndvPlt
+            Dim lWt As RndvPlt
 
-            aWt = Session.Context.RndvPlt.FindFast(Session.Context, aWtId, aWtVersion)
+            lWt = Session.Context.RndvPlt.FindFast(Session.Context, aWtId, aWtVersion)
 
             ' The plate type must exist for this id and version; otherwise nothing is changed and
             ' a translated business error is raised.
-            If aWt Is Nothing Then
+            If lWt Is Nothing Then
                 Throw New BusinessException _
                     (GetTranslatedException("PlateTypeAccessRights"))
             End If
 
-            SetAccessRights(aNewAccessRights, aOldAccessRights, aWt)
+            SetAccessRights(aNewAccessRights, aOldAccessRights, lWt)
 
         End Sub
 

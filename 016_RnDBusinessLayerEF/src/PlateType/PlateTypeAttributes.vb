@@ -21,38 +21,38 @@ Namespace PlateType
         Friend Function GetHeaders(aPlateTypeId As Decimal?, aPlateTypeVersion As Decimal?) As IQueryable(Of AttributeDTO) _
                                                 Implements IPlateTypeAttributes.GetHeaders
 
-            Dim aEntities As List(Of AttributeDTO)
-            Dim aRndvPlt As RndvPlt
+            Dim lEntities As List(Of AttributeDTO)
+            Dim lRndvPlt As RndvPlt
 
             ' A missing plate type is a business error, because the loop reads its attribute
             ' collection directly.
-            aRndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aPlateTypeId, aPlateTypeVersion)
+            lRndvPlt = Session.Context.RndvPlt.FindFast(Session.Context, aPlateTypeId, aPlateTypeVersion)
 
-            If aRndvPlt Is Nothing Then
+            If lRndvPlt Is Nothing Then
                 Throw New RnD.Common.Exceptions.BusinessException(GetTranslatedException("PlateTypeNotFound"))
             End If
 
-            aEntities = New List(Of AttributeDTO)
+            lEntities = New List(Of AttributeDTO)
 
             ' Ordering by AUSEQ returns the attributes in sequence order.
-            For Each aRndvPltAu In aRndvPlt.RndvPltAu.OrderBy(Function(x) x.AUSEQ)
+            For Each lRndvPltAu In lRndvPlt.RndvPltAu.OrderBy(Function(x) x.AUSEQ)
 
-                Dim aRndvAu As RndvAu
-                Dim aAu As AttributeDTO
+                Dim lRndvAu As RndvAu
+                Dim lAu As AttributeDTO
 
-                aRndvAu = New NavigableRndvPltAu(Session, aRndvPltAu, True).RndvAu
+                lRndvAu = New NavigableRndvPltAu(Session, lRndvPltAu, True).RndvAu
 
-                aAu = GetAssociatedAttributeEntity(aRndvAu, aRndvPltAu)
-                aAu.ParentId = aPlateTypeId
-                aAu.ParentVersion = aPlateTypeVersion
+                lAu = GetAssociatedAttributeEntity(lRndvAu, lRndvPltAu)
+                lAu.ParentId = aPlateTypeId
+                lAu.ParentVersion = aPlateTypeVersion
 
-                aEntities.Add(aAu)
+                lEntities.Add(lAu)
 
             Next
 
             ' The list is already in memory, so further query operators on the result run in
             ' memory, not against the database.
-            Return aEntities.AsQueryable
+            Return lEntities.AsQueryable
 
         End Function
 
@@ -91,24 +91,24 @@ Namespace PlateType
         Protected Overrides Function GetSequenceNumber(aParentInstance As RndvPlt) As Decimal
 
             'Check if there are any local attributes which have already been added to this PT 
-            Dim aLocalAttributes As List(Of RndvPltAu) =
+            Dim lLocalAttributes As List(Of RndvPltAu) =
                     (From x In Session.Context.RndvPltAu.Local
                      Where x.PT = aParentInstance.PT AndAlso x.VERSION = aParentInstance.VERSION).ToList
 
             ' Saved rows are also read from the database, so rows not yet loaded still count. A
             ' row in both sets appears twice, which leaves the maximum unchanged.
-            aLocalAttributes.AddRange((From x In Session.Context.RndvPltAu
+            lLocalAttributes.AddRange((From x In Session.Context.RndvPltAu
                     Where x.PT = aParentInstance.PT AndAlso
                                x.VERSION = aParentInstance.VERSION).ToList)
 
             ' Otherwise the number follows the highest one. For example, sequences 1, 2 and 5 give
             ' 6, and gaps are not filled.
-            If Not aLocalAttributes.Any Then   'There are no local attributes yet on this instance so return 1
+            If Not lLocalAttributes.Any Then   'There are no local attributes yet on this instance so return 1
                 Return 1
             End If
 
             'There are local attributes so get the max seq number
-            Return aLocalAttributes.Select(Function(aX) aX.AUSEQ).Max + 1
+            Return lLocalAttributes.Select(Function(aX) aX.AUSEQ).Max + 1
 
         End Function
 

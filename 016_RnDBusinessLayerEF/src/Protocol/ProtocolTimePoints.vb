@@ -101,12 +101,12 @@ Namespace Protocol
             Dim lParentItemFromDb = Session.Context.RndvPt.FindFast(Session.Context, aParentId, aParentVersion)
             ' The parent id and version, column and time point must all have values here; a
             ' missing one makes Value throw.
-            Dim aItemToAdd As RndvPtTp = New RndvPtTp With {.PT = aParentId.Value, .VERSION = aParentVersion.Value, .PTCOLUMN = aNewTimePoint.ProtocolColumn.Value,
+            Dim lItemToAdd As RndvPtTp = New RndvPtTp With {.PT = aParentId.Value, .VERSION = aParentVersion.Value, .PTCOLUMN = aNewTimePoint.ProtocolColumn.Value,
                 .TP = aNewTimePoint.TimePoint.Value, .TP_UNIT = aNewTimePoint.TimePointUnit, .ALLOW_UPFRONT = aNewTimePoint.AllowUpfront,
                 .ALLOW_UPFRONT_UNIT = aNewTimePoint.AllowUpfrontUnit, .ALLOW_OVERDUE = aNewTimePoint.AllowOverdue,
                 .ALLOW_OVERDUE_UNIT = aNewTimePoint.AllowOverdueUnit}
-            aItemToAdd.WHAT = What.InsertedTAC.ToString
-            Session.Context.RndvPtTp.AddFast(Session.Context, aItemToAdd)
+            lItemToAdd.WHAT = What.InsertedTAC.ToString
+            Session.Context.RndvPtTp.AddFast(Session.Context, lItemToAdd)
         End Sub
 
         Private Sub UpdateTimePoint(ByVal aNewTimePoint As ProtocolTimePointDTO, ByVal aOldTimePoint As ProtocolTimePointDTO, ByVal aItemFromDb As RndvPtTp)
@@ -136,13 +136,13 @@ Namespace Protocol
                 If lLatestDataToBeUpdated.ProtocolColumn.Value <> aItemFromDb.PTCOLUMN Then ''A Detail's primary key is updated; in that case, it must be deleted and re-inserted with the updated values
                     ' The copy is built from the stored row before that row is removed, so all
                     ' values not being changed carry over.
-                    Dim aSplitItem As New RndvPtTp With {.PTCOLUMN = aItemFromDb.PTCOLUMN, .TP = aItemFromDb.TP, .TP_UNIT = aItemFromDb.TP_UNIT, .ALLOW_UPFRONT = aItemFromDb.ALLOW_UPFRONT,
+                    Dim lSplitItem As New RndvPtTp With {.PTCOLUMN = aItemFromDb.PTCOLUMN, .TP = aItemFromDb.TP, .TP_UNIT = aItemFromDb.TP_UNIT, .ALLOW_UPFRONT = aItemFromDb.ALLOW_UPFRONT,
                     .ALLOW_UPFRONT_UNIT = aItemFromDb.ALLOW_UPFRONT_UNIT, .ALLOW_OVERDUE = aItemFromDb.ALLOW_OVERDUE, .ALLOW_OVERDUE_UNIT = aItemFromDb.ALLOW_OVERDUE_UNIT, .PT = aItemFromDb.PT, .VERSION = aItemFromDb.VERSION}
                     aItemFromDb.WHAT = What.DeletedGUI.ToString
                     Session.Context.RndvPtTp.RemoveFast(Session.Context, aItemFromDb)
-                    CustomMapper.Map(lLatestDataToBeUpdated, aSplitItem)
-                    aSplitItem.WHAT = What.DeletedGUI.ToString
-                    Session.Context.RndvPtTp.AddFast(Session.Context, aSplitItem)
+                    CustomMapper.Map(lLatestDataToBeUpdated, lSplitItem)
+                    lSplitItem.WHAT = What.DeletedGUI.ToString
+                    Session.Context.RndvPtTp.AddFast(Session.Context, lSplitItem)
                 Else
                     CustomMapper.Map(lLatestDataToBeUpdated, aItemFromDb)
                 End If

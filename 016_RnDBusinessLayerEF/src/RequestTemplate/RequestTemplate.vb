@@ -253,24 +253,24 @@ Namespace RequestTemplate
 
         <Title>
         Friend Function GetRequestClassHierarchy() As RequestClassHierarchyDTO Implements IRequestTemplate.GetRequestClassHierarchy
-            Dim aRtClDto As New RequestClassHierarchyDTO()
+            Dim lRtClDto As New RequestClassHierarchyDTO()
 
 
-            aRtClDto.RequestClasses = Session.Context.RndvRtCl.
+            lRtClDto.RequestClasses = Session.Context.RndvRtCl.
                 Where(Function(x) x.RT_CL <> "RQ" And x.RT_CL <> "TR").
                 Select(CustomMapper.RndvRtCl_Dto).
                 ToList()
 
             'Populate RTCl translations with correct data
-            For Each lRequestClass As RequestClassDTO In aRtClDto.RequestClasses
+            For Each lRequestClass As RequestClassDTO In lRtClDto.RequestClasses
                 lRequestClass.Translations = MultiLanguage.GetTranslations(lRequestClass)
                 lRequestClass.LocalizableProperties = MultiLanguage.GetProperties(lRequestClass)
             Next
 
             ' Sorting by Description happens in memory, after the translations are loaded.
-            If aRtClDto.RequestClasses.Count > 1 Then aRtClDto.RequestClasses = aRtClDto.RequestClasses.OrderBy(Function(x) x.Description).ToList
+            If lRtClDto.RequestClasses.Count > 1 Then lRtClDto.RequestClasses = lRtClDto.RequestClasses.OrderBy(Function(x) x.Description).ToList
 
-            Return aRtClDto
+            Return lRtClDto
 
         End Function
 

@@ -22,9 +22,9 @@ Namespace RequestTemplate
             ' Results are ordered by AUSEQ so callers see attributes in their sequence order.
             Dim resultList = (From lUvrtstau In Me.[Session].Context.RndvRtStAu.Where(Function(lUvrtstau) lUvrtstau.RT = aRequestTemplateId AndAlso lUvrtstau.VERSION = aRequestTemplateVersion AndAlso lUvrtstau.ST = aSampleTypeId AndAlso lUvrtstau.ST_VERSION = aSampleTypeVersion AndAlso lUvrtstau.SEQ = aSampleTypeSequence) Order By lUvrtstau.AUSEQ).ToList()
             For Each lUvrtstaus As RndvRtStAu In resultList
-                Dim aAttributeTypeDTO = New AttributeDTO()
-                RnD.BusinessLayer.EF.Common.CustomMapper.Map(lUvrtstaus, aAttributeTypeDTO)
-                result.Add(aAttributeTypeDTO)
+                Dim lAttributeTypeDTO = New AttributeDTO()
+                RnD.BusinessLayer.EF.Common.CustomMapper.Map(lUvrtstaus, lAttributeTypeDTO)
+                result.Add(lAttributeTypeDTO)
             Next
             Me.Attributes.TryPopulateDescriptions(result)
             FillValueList(result)
@@ -73,37 +73,37 @@ Namespace RequestTemplate
             ' Entries added but not yet saved are counted too, so several attributes added before
             ' one save get distinct numbers. Rows match only on RT, VERSION and ST, and a row can
             ' appear in both lists, which does not change the maximum.
-            Dim aAttributes = Me.Session.Context.RndvRtStAu.Local.Where(Function(aX) aX.RT = aParentInstance.RT AndAlso aX.VERSION = aParentInstance.VERSION AndAlso aX.ST = aParentInstance.ST).ToList()
-            aAttributes.AddRange((From aX In Me.Session.Context.RndvRtStAu Where aX.RT = aParentInstance.RT AndAlso aX.VERSION = aParentInstance.VERSION AndAlso aX.ST = aParentInstance.ST).ToList())
+            Dim lAttributes = Me.Session.Context.RndvRtStAu.Local.Where(Function(aX) aX.RT = aParentInstance.RT AndAlso aX.VERSION = aParentInstance.VERSION AndAlso aX.ST = aParentInstance.ST).ToList()
+            lAttributes.AddRange((From aX In Me.Session.Context.RndvRtStAu Where aX.RT = aParentInstance.RT AndAlso aX.VERSION = aParentInstance.VERSION AndAlso aX.ST = aParentInstance.ST).ToList())
 
             ' With no attribute for this sample type, numbering starts at 1.
-            If Not aAttributes.Any() Then
+            If Not lAttributes.Any() Then
                 Return 1
             End If
 
             ' For example, existing AUSEQ values 1, 2 and 5 give 6.
-            Return aAttributes.Select(Function(aX) aX.AUSEQ).Max() + 1
+            Return lAttributes.Select(Function(aX) aX.AUSEQ).Max() + 1
         End Function
 
         Private Function GetAuditDetails(ByVal aRndvRtStAu As RndvRtStAu) As Dictionary(Of String, Object)
             Dim result As Dictionary(Of String, Object) = New Dictionary(Of String, Object)()
 
-            Dim aSampleTypeHeaderDTO As SampleTypeHeaderDTO
+            Dim lSampleTypeHeaderDTO As SampleTypeHeaderDTO
             ' An ST_VERSION of -1 selects the active version of the sample type rather than a
             ' fixed one.
             If aRndvRtStAu.ST_VERSION = -1 Then
-                aSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.ACTIVE = 1).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
+                lSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.ACTIVE = 1).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
             Else
-                aSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.VERSION = aRndvRtStAu.ST_VERSION).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
+                lSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.VERSION = aRndvRtStAu.ST_VERSION).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
             End If
 
             ' If no matching version was found, the highest version of the sample type is used.
-            If IsNothing(aSampleTypeHeaderDTO) Then
-                Dim aSampleTypeFullDTOs = Me.Session.Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST).Select(CustomMapper.RndvSt_Dto)
-                aSampleTypeHeaderDTO = aSampleTypeFullDTOs.Where(Function(x) x.ObjectVersion.Value = aSampleTypeFullDTOs.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault()
+            If IsNothing(lSampleTypeHeaderDTO) Then
+                Dim lSampleTypeFullDTOs = Me.Session.Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST).Select(CustomMapper.RndvSt_Dto)
+                lSampleTypeHeaderDTO = lSampleTypeFullDTOs.Where(Function(x) x.ObjectVersion.Value = lSampleTypeFullDTOs.Max(Function(y) y.ObjectVersion.Value)).FirstOrDefault()
             End If
             ' The sample type's short description is the only value recorded in the audit entry.
-            result.Add("ST_SHORT_DESC", aSampleTypeHeaderDTO.ShortDescription)
+            result.Add("ST_SHORT_DESC", lSampleTypeHeaderDTO.ShortDescription)
 
             Return result
         End Function

@@ -46,12 +46,12 @@ Namespace Sample
                 lMethodCells.Add(lMethodCell)
             Next
 
-            Dim aMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aNewMethodFullDTO.SampleId), CDec(aNewMethodFullDTO.ParameterGroup), CDec(aNewMethodFullDTO.ParameterGroupNode), CDec(aNewMethodFullDTO.Parameter), CDec(aNewMethodFullDTO.ParameterNode), CDec(aNewMethodFullDTO.ID), CDec(aNewMethodFullDTO.MethodNode)).CONFIRM_COMPLETE
+            Dim lMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aNewMethodFullDTO.SampleId), CDec(aNewMethodFullDTO.ParameterGroup), CDec(aNewMethodFullDTO.ParameterGroupNode), CDec(aNewMethodFullDTO.Parameter), CDec(aNewMethodFullDTO.ParameterNode), CDec(aNewMethodFullDTO.ID), CDec(aNewMethodFullDTO.MethodNode)).CONFIRM_COMPLETE
             ' A method has a value when ValueF is set or ValueS is not blank.
-            Dim aMeValueEnabled As Boolean = If(aNewMethodFullDTO.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aNewMethodFullDTO.ValueS), True, False)
+            Dim lMeValueEnabled As Boolean = If(aNewMethodFullDTO.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aNewMethodFullDTO.ValueS), True, False)
 
             ' A missing Completed value counts as not completed.
-            Return CheckAllCellCompleted(lMethodCells, If(aNewMethodFullDTO.Completed.HasValue, aNewMethodFullDTO.Completed.Value, False), aMeConfirmComplete, aMeValueEnabled)
+            Return CheckAllCellCompleted(lMethodCells, If(aNewMethodFullDTO.Completed.HasValue, aNewMethodFullDTO.Completed.Value, False), lMeConfirmComplete, lMeValueEnabled)
         End Function
 
         ''' <summary>
@@ -78,10 +78,10 @@ Namespace Sample
                 Next
             End If
 
-            Dim aMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aMethod.SampleId), CDec(aMethod.ParameterGroup), CDec(aMethod.ParameterGroupNode), CDec(aMethod.Parameter), CDec(aMethod.ParameterNode), CDec(aMethod.Method), aMethod.NodeNumber).CONFIRM_COMPLETE
-            Dim aMeValueEnabled As Boolean = If(aMethod.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aMethod.ValueS), True, False)
+            Dim lMeConfirmComplete As NullableBool = Session.Context.RndvScMe.FindFast(Session.Context, CDec(aMethod.SampleId), CDec(aMethod.ParameterGroup), CDec(aMethod.ParameterGroupNode), CDec(aMethod.Parameter), CDec(aMethod.ParameterNode), CDec(aMethod.Method), aMethod.NodeNumber).CONFIRM_COMPLETE
+            Dim lMeValueEnabled As Boolean = If(aMethod.ValueF.HasValue OrElse Not String.IsNullOrWhiteSpace(aMethod.ValueS), True, False)
 
-            Return CheckAllCellCompleted(aMethod.MethodCells.ToList, aMethod.Completed, aMeConfirmComplete, aMeValueEnabled)
+            Return CheckAllCellCompleted(aMethod.MethodCells.ToList, aMethod.Completed, lMeConfirmComplete, lMeValueEnabled)
         End Function
 
         ''' <summary>
@@ -150,12 +150,12 @@ Namespace Sample
 
         Private Function GetMethodCellOutputs(aMethodCells As List(Of Stubs.MethodCellStub)) As List(Of RndvScMeCellOutput)
 
-            Dim aFirstMethodCell As Stubs.MethodCellStub = aMethodCells.First
+            Dim lFirstMethodCell As Stubs.MethodCellStub = aMethodCells.First
             ' Local() searches only entities the context already tracks, including unsaved ones.
             ' The key comes from the first cell, so all cells are assumed to belong to the same
             ' method. First throws on an empty list, so this is only called after the
             ' NoMethodcells check.
-            Dim lFilteredMethodCells = (From x In Session.Context.RndvScMeCellOutput.Local() Where x.SC = aFirstMethodCell.SampleId.Value AndAlso x.PG = aFirstMethodCell.ParameterGroup.Value AndAlso x.PGNODE = aFirstMethodCell.ParameterGroupNode.Value AndAlso x.PA = aFirstMethodCell.Parameter.Value AndAlso x.PANODE = aFirstMethodCell.ParameterNode.Value AndAlso x.ME = aFirstMethodCell.Method.Value AndAlso x.MENODE = aFirstMethodCell.MethodNode.Value)
+            Dim lFilteredMethodCells = (From x In Session.Context.RndvScMeCellOutput.Local() Where x.SC = lFirstMethodCell.SampleId.Value AndAlso x.PG = lFirstMethodCell.ParameterGroup.Value AndAlso x.PGNODE = lFirstMethodCell.ParameterGroupNode.Value AndAlso x.PA = lFirstMethodCell.Parameter.Value AndAlso x.PANODE = lFirstMethodCell.ParameterNode.Value AndAlso x.ME = lFirstMethodCell.Method.Value AndAlso x.MENODE = lFirstMethodCell.MethodNode.Value)
 
             ' Tracked rows are used instead of database rows, not merged with them, so a partly
             ' loaded set hides the rest.
@@ -164,13 +164,13 @@ Namespace Sample
             End If
 
             Return (From x In Session.Context.RndvScMeCellOutput
-                    Where x.SC = aFirstMethodCell.SampleId.Value AndAlso
-                  x.PG = aFirstMethodCell.ParameterGroup.Value AndAlso
-                  x.PGNODE = aFirstMethodCell.ParameterGroupNode.Value AndAlso
-                  x.PA = aFirstMethodCell.Parameter.Value AndAlso
-                  x.PANODE = aFirstMethodCell.ParameterNode.Value AndAlso
-                  x.ME = aFirstMethodCell.Method.Value AndAlso
-                  x.MENODE = aFirstMethodCell.MethodNode.Value).ToList
+                    Where x.SC = lFirstMethodCell.SampleId.Value AndAlso
+                  x.PG = lFirstMethodCell.ParameterGroup.Value AndAlso
+                  x.PGNODE = lFirstMethodCell.ParameterGroupNode.Value AndAlso
+                  x.PA = lFirstMethodCell.Parameter.Value AndAlso
+                  x.PANODE = lFirstMethodCell.ParameterNode.Value AndAlso
+                  x.ME = lFirstMethodCell.Method.Value AndAlso
+                  x.MENODE = lFirstMethodCell.MethodNode.Value).ToList
         End Function
 
 #End Region

@@ -33,61 +33,61 @@ Namespace Sample
         ''' </summary>
         Friend Sub Update(aNewParameters As List(Of ParameterFullDTO), aOldParameters As List(Of ParameterFullDTO)) Implements ISampleParameters.Update
 
-            Dim aCount As Integer = aNewParameters.Count
-            Dim aParameterStubs = New List(Of ParameterStub)()
-            Dim aExceptions = New List(Of Exception)()
-            For i = 0 To aCount - 1
-                Dim aNewParameter As ParameterFullDTO = aNewParameters(i)
-                Dim aOldParameter As ParameterFullDTO = aOldParameters(i)
-                Dim aDifferences As IEnumerable(Of Difference) = CompareObjectsUtils.GetObjectComparer().Compare(aNewParameter, aOldParameter).Differences
-                If (aDifferences.Any()) Then
-                    Dim aInitialScPa = Session.Context.RndvScPa.FindFast(Session.Context, aNewParameter.SampleId, aNewParameter.ParameterGroup, aNewParameter.ParameterGroupNode, aNewParameter.Parameter, aNewParameter.ParameterNode)
+            Dim lCount As Integer = aNewParameters.Count
+            Dim lParameterStubs = New List(Of ParameterStub)()
+            Dim lExceptions = New List(Of Exception)()
+            For i = 0 To lCount - 1
+                Dim lNewParameter As ParameterFullDTO = aNewParameters(i)
+                Dim lOldParameter As ParameterFullDTO = aOldParameters(i)
+                Dim lDifferences As IEnumerable(Of Difference) = CompareObjectsUtils.GetObjectComparer().Compare(lNewParameter, lOldParameter).Differences
+                If (lDifferences.Any()) Then
+                    Dim lInitialScPa = Session.Context.RndvScPa.FindFast(Session.Context, lNewParameter.SampleId, lNewParameter.ParameterGroup, lNewParameter.ParameterGroupNode, lNewParameter.Parameter, lNewParameter.ParameterNode)
                     'save attributes
-                    If (aNewParameter.Attributes IsNot Nothing AndAlso aOldParameter.Attributes IsNot Nothing) Then
-                        Attributes.Update(aNewParameter.Attributes.ToList(), If(aOldParameter.Attributes Is Nothing, New List(Of AttributeDTO)(), aOldParameter.Attributes.ToList()), aInitialScPa)
+                    If (lNewParameter.Attributes IsNot Nothing AndAlso lOldParameter.Attributes IsNot Nothing) Then
+                        Attributes.Update(lNewParameter.Attributes.ToList(), If(lOldParameter.Attributes Is Nothing, New List(Of AttributeDTO)(), lOldParameter.Attributes.ToList()), lInitialScPa)
                     End If
                     'save access rights
-                    If (aNewParameter.AccessRights IsNot Nothing AndAlso aOldParameter.AccessRights IsNot Nothing) Then
-                        SampleParameterAccessRights.Update(aNewParameter.AccessRights, aOldParameter.AccessRights, aInitialScPa)
+                    If (lNewParameter.AccessRights IsNot Nothing AndAlso lOldParameter.AccessRights IsNot Nothing) Then
+                        SampleParameterAccessRights.Update(lNewParameter.AccessRights, lOldParameter.AccessRights, lInitialScPa)
                     End If
                     'update specifications
-                    If (aNewParameter.AllSpecs IsNot Nothing AndAlso aOldParameter.AllSpecs IsNot Nothing) Then
-                        SampleParameterSpecs.AddOrUpdate(aNewParameter.AllSpecs, aOldParameter.AllSpecs)
+                    If (lNewParameter.AllSpecs IsNot Nothing AndAlso lOldParameter.AllSpecs IsNot Nothing) Then
+                        SampleParameterSpecs.AddOrUpdate(lNewParameter.AllSpecs, lOldParameter.AllSpecs)
                     End If
                     'save methods
                     Try
                         ' Only AggregateException is collected here. Any other exception type
                         ' leaves the loop at once and nothing is saved.
-                        Methods.Update(If(aNewParameter.Methods Is Nothing, New List(Of MethodFullDTO), aNewParameter.Methods.ToList()), If(aOldParameter.Methods Is Nothing, New List(Of MethodFullDTO), aOldParameter.Methods.ToList()))
+                        Methods.Update(If(lNewParameter.Methods Is Nothing, New List(Of MethodFullDTO), lNewParameter.Methods.ToList()), If(lOldParameter.Methods Is Nothing, New List(Of MethodFullDTO), lOldParameter.Methods.ToList()))
                     Catch ex As AggregateException
-                        aExceptions.AddRange(ex.InnerExceptions)
+                        lExceptions.AddRange(ex.InnerExceptions)
                     End Try
                     'check if an uncorrection is needed
-                    If (aInitialScPa.EXEC_END_DATE.HasValue AndAlso aInitialScPa.VALUE_F.HasValue AndAlso aInitialScPa.VALUE_F <> aNewParameter.ValueF) Then
-                        aExceptions.Add(New BusinessException("Parameter has already an execution end date filled in!"))
+                    If (lInitialScPa.EXEC_END_DATE.HasValue AndAlso lInitialScPa.VALUE_F.HasValue AndAlso lInitialScPa.VALUE_F <> lNewParameter.ValueF) Then
+                        lExceptions.Add(New BusinessException("Parameter has already an execution end date filled in!"))
                     End If
 
                     ' The type-specific comparer decides which fields go into the modified header,
                     ' so only changed fields are sent to the save.
-                    Dim aComparisonResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer(GetType(ParameterFullDTO)).Compare(aNewParameter, aOldParameter)
-                    If (Not aComparisonResult.AreEqual) Then
-                        Dim aModifiedParameter As ParameterHeaderDTO = GetModifiedParameter(aNewParameter, aComparisonResult)
+                    Dim lComparisonResult As ComparisonResult = CompareObjectsUtils.GetObjectComparer(GetType(ParameterFullDTO)).Compare(lNewParameter, lOldParameter)
+                    If (Not lComparisonResult.AreEqual) Then
+                        Dim lModifiedParameter As ParameterHeaderDTO = GetModifiedParameter(lNewParameter, lComparisonResult)
                         Dim aParameterStub = New ParameterStub()
-                        CustomMapper.Map(aModifiedParameter, aParameterStub)
+                        CustomMapper.Map(lModifiedParameter, aParameterStub)
                         aParameterStub.ModifyFlag = ModifyFlag.Update
-                        aParameterStubs.Add(aParameterStub)
+                        lParameterStubs.Add(aParameterStub)
                     End If
                 End If
             Next
             'save parameters
-            Dim aSaveResult = Save(aParameterStubs)
+            Dim lSaveResult = Save(lParameterStubs)
             ' The save runs even when earlier errors were collected, and those errors are thrown
             ' along with the unsaved items.
-            If (Not aSaveResult.IsCompletelySaved OrElse aExceptions.Any()) Then
+            If (Not lSaveResult.IsCompletelySaved OrElse lExceptions.Any()) Then
                 'collect save exceptions
-                aExceptions.AddRange(aSaveResult.UnsavedItems.[Select](Function(lParameterStub) lParameterStub.ErrorContainer.BusinessException))
+                lExceptions.AddRange(lSaveResult.UnsavedItems.[Select](Function(lParameterStub) lParameterStub.ErrorContainer.BusinessException))
                 'throw save exception
-                Throw New AggregateException(aExceptions)
+                Throw New AggregateException(lExceptions)
             End If
         End Sub
 
@@ -98,19 +98,19 @@ Namespace Sample
         ''' Nothing.
         ''' </summary>
         Public Sub Cancel(aParameterFullDto As ParameterFullDTO) Implements ISampleParameters.Cancel
-            Dim aStatusModifier = New StatusModifier(Session)
-            Dim aNow As DateTimeOffset = TimeZone.ClientTimeZoneNow()
-            aStatusModifier.Cancel(aParameterFullDto, aNow, aNow)
-            Dim aExceptions = New List(Of Exception)()
-            For Each aMethodDto In aParameterFullDto.Methods
+            Dim lStatusModifier = New StatusModifier(Session)
+            Dim lNow As DateTimeOffset = TimeZone.ClientTimeZoneNow()
+            lStatusModifier.Cancel(aParameterFullDto, lNow, lNow)
+            Dim lExceptions = New List(Of Exception)()
+            For Each lMethodDto In aParameterFullDto.Methods
                 Try
-                    Methods.Cancel(aMethodDto)
+                    Methods.Cancel(lMethodDto)
                 Catch ex As Exception
-                    aExceptions.Add(ex)
+                    lExceptions.Add(ex)
                 End Try
             Next
-            If (aExceptions.Count > 0) Then
-                Throw New AggregateException(aExceptions)
+            If (lExceptions.Count > 0) Then
+                Throw New AggregateException(lExceptions)
             End If
         End Sub
 
@@ -132,45 +132,45 @@ Namespace Sample
             End If
             ' A missing counter counts as 0, so the first reanalysis becomes 1.
             Dim aReanalysis = If(aScPa.REANALYSIS, 0) + 1
-            Dim aEventType = EventType.ParameterReanalysis
+            Dim lEventType = EventType.ParameterReanalysis
             If (Not aMethodReanalysis) Then
-                aEventType = EventType.ReanalyseOnTransition
+                lEventType = EventType.ReanalyseOnTransition
                 ' On a transition the counter may jump to the highest method reanalysis, e.g.
                 ' parameter 2 gives 3, but methods at 5 give 5. With no methods, Max yields
                 ' Nothing and the counter stays at 3.
-                Dim aMaxReanalysisValue = (From lMe In Session.Context.RndvScMe Where lMe.SC = aScPa.SC AndAlso lMe.PG = aScPa.PG AndAlso lMe.PGNODE = aScPa.PGNODE AndAlso lMe.PA = aScPa.PA AndAlso lMe.PANODE = aScPa.PANODE Select lMe.REANALYSIS).Max()
-                If (aMaxReanalysisValue.HasValue AndAlso aMaxReanalysisValue > aReanalysis) Then
-                    aReanalysis = aMaxReanalysisValue.Value
+                Dim lMaxReanalysisValue = (From lMe In Session.Context.RndvScMe Where lMe.SC = aScPa.SC AndAlso lMe.PG = aScPa.PG AndAlso lMe.PGNODE = aScPa.PGNODE AndAlso lMe.PA = aScPa.PA AndAlso lMe.PANODE = aScPa.PANODE Select lMe.REANALYSIS).Max()
+                If (lMaxReanalysisValue.HasValue AndAlso lMaxReanalysisValue > aReanalysis) Then
+                    aReanalysis = lMaxReanalysisValue.Value
                 End If
             End If
             'create reanalyze event
-            InsertEvent(aScPa, aEventType, New CustomKeyValuePair(Of String, Object)("OLD_REANALYSIS", aScPa.REANALYSIS), New CustomKeyValuePair(Of String, Object)("NEW_REANALYSIS", aReanalysis), New CustomKeyValuePair(Of String, Object)("TR_NO", aTransitionNumber), New CustomKeyValuePair(Of String, Object)("SS_FROM", aScPa.SS), New CustomKeyValuePair(Of String, Object)("LC_SS_FROM", aScPa.SS), New CustomKeyValuePair(Of String, Object)("PP_VERSION", aScPa.PR_VERSION))
+            InsertEvent(aScPa, lEventType, New CustomKeyValuePair(Of String, Object)("OLD_REANALYSIS", aScPa.REANALYSIS), New CustomKeyValuePair(Of String, Object)("NEW_REANALYSIS", aReanalysis), New CustomKeyValuePair(Of String, Object)("TR_NO", aTransitionNumber), New CustomKeyValuePair(Of String, Object)("SS_FROM", aScPa.SS), New CustomKeyValuePair(Of String, Object)("LC_SS_FROM", aScPa.SS), New CustomKeyValuePair(Of String, Object)("PP_VERSION", aScPa.PR_VERSION))
             'save old values
-            Dim aRnDvScPaSpa = aScPa.RndvScPaSpa
-            Dim aRnDvScPaSpb = aScPa.RndvScPaSpb
-            Dim aRnDvScPaSpc = aScPa.RndvScPaSpc
+            Dim lRnDvScPaSpa = aScPa.RndvScPaSpa
+            Dim lRnDvScPaSpb = aScPa.RndvScPaSpb
+            Dim lRnDvScPaSpc = aScPa.RndvScPaSpc
             ' Archived spec rows carry the old round number, with Nothing counted as 0, so they
             ' stay tied to the results they belonged to.
-            Dim aOldReanlaysis = If(aScPa.REANALYSIS, 0)
-            If (aRnDvScPaSpa IsNot Nothing) Then
-                Dim aRnDvRScPaSpa = Mapper.Map(Of RndvRScPaSpa)(aRnDvScPaSpa)
-                aRnDvRScPaSpa.REANALYSIS = aOldReanlaysis
-                Session.Context.RndvRScPaSpa.AddFast(Session.Context, aRnDvRScPaSpa)
+            Dim lOldReanlaysis = If(aScPa.REANALYSIS, 0)
+            If (lRnDvScPaSpa IsNot Nothing) Then
+                Dim lRnDvRScPaSpa = Mapper.Map(Of RndvRScPaSpa)(lRnDvScPaSpa)
+                lRnDvRScPaSpa.REANALYSIS = lOldReanlaysis
+                Session.Context.RndvRScPaSpa.AddFast(Session.Context, lRnDvRScPaSpa)
             End If
-            If (aRnDvScPaSpb IsNot Nothing) Then
-                Dim aRnDvRScPaSpb = Mapper.Map(Of RndvRScPaSpb)(aRnDvScPaSpb)
-                aRnDvRScPaSpb.REANALYSIS = aOldReanlaysis
-                Session.Context.RndvRScPaSpb.AddFast(Session.Context, aRnDvRScPaSpb)
+            If (lRnDvScPaSpb IsNot Nothing) Then
+                Dim lRnDvRScPaSpb = Mapper.Map(Of RndvRScPaSpb)(lRnDvScPaSpb)
+                lRnDvRScPaSpb.REANALYSIS = lOldReanlaysis
+                Session.Context.RndvRScPaSpb.AddFast(Session.Context, lRnDvRScPaSpb)
             End If
-            If (aRnDvScPaSpc IsNot Nothing) Then
-                Dim aRnDvRScPaSpc = Mapper.Map(Of RndvRScPaSpc)(aRnDvScPaSpc)
-                aRnDvRScPaSpc.REANALYSIS = aOldReanlaysis
-                Session.Context.RndvRScPaSpc.AddFast(Session.Context, aRnDvRScPaSpc)
+            If (lRnDvScPaSpc IsNot Nothing) Then
+                Dim lRnDvRScPaSpc = Mapper.Map(Of RndvRScPaSpc)(lRnDvScPaSpc)
+                lRnDvRScPaSpc.REANALYSIS = lOldReanlaysis
+                Session.Context.RndvRScPaSpc.AddFast(Session.Context, lRnDvRScPaSpc)
             End If
             ' This archive copy must be taken before the fields below are cleared, or it would
             ' hold the reset values instead of the old results.
-            Dim aRnDvRScPa = Mapper.Map(Of RndvRScPa)(aScPa)
-            Session.Context.RndvRScPa.AddFast(Session.Context, aRnDvRScPa)
+            Dim lRnDvRScPa = Mapper.Map(Of RndvRScPa)(aScPa)
+            Session.Context.RndvRScPa.AddFast(Session.Context, lRnDvRScPa)
             'allow the parameter to be modified
             aScPa.ALLOW_MODIFY = AllowModify.Yes
             'set parameter's value to null
@@ -190,23 +190,23 @@ Namespace Sample
             aScPa.VALID_TARGETB = ValidationType.Undefined
             aScPa.VALID_TARGETC = ValidationType.Undefined
             aScPa.PA_CLASS = "0"
-            aScPa.WHAT = aEventType.GetDescription()
-            Dim aNewParameterStub = New ParameterStub()
+            aScPa.WHAT = lEventType.GetDescription()
+            Dim lNewParameterStub = New ParameterStub()
             ' The stub is mapped before REANALYSIS is raised, so its Reanalysis is set separately
             ' below.
-            CustomMapper.Map(aScPa, aNewParameterStub)
+            CustomMapper.Map(aScPa, lNewParameterStub)
             aScPa.REANALYSIS = aReanalysis
-            aNewParameterStub.Reanalysis = aReanalysis
+            lNewParameterStub.Reanalysis = aReanalysis
             If (aMethodReanalysis) Then
-                For Each aScMe In aScPa.RndvScMes
-                    Dim aMethodFullDto = New MethodFullDTO()
-                    CustomMapper.Map(aScMe, aMethodFullDto)
-                    Methods.ReanalyseMethod(aMethodFullDto)
+                For Each lScMe In aScPa.RndvScMes
+                    Dim lMethodFullDto = New MethodFullDTO()
+                    CustomMapper.Map(lScMe, lMethodFullDto)
+                    Methods.ReanalyseMethod(lMethodFullDto)
                 Next
             End If
             ' Runs after the values are reset, so cells fed by this parameter are cleared.
-            MethodCells.ClearWhereUsedAsInput(aNewParameterStub)
-            Return aNewParameterStub
+            MethodCells.ClearWhereUsedAsInput(lNewParameterStub)
+            Return lNewParameterStub
         End Function
 
         ''' <summary>
@@ -214,9 +214,9 @@ Namespace Sample
         ''' False selects the ReanalyseOnTransition event with transition number 0.
         ''' </summary>
         Friend Function ReanalyseParameterFromDetails(aParameter As ParameterStub) As ParameterStub
-            Dim aObjectAuthorization = Session.Authorizer.GetParameterAuthorization(aParameter, False)
-            If (Not aObjectAuthorization.IsAuthorized) Then
-                aParameter.ErrorContainer = New ErrorContainer(aObjectAuthorization.AuthorizationResultMessage, aObjectAuthorization.AuthorizationResult)
+            Dim lObjectAuthorization = Session.Authorizer.GetParameterAuthorization(aParameter, False)
+            If (Not lObjectAuthorization.IsAuthorized) Then
+                aParameter.ErrorContainer = New ErrorContainer(lObjectAuthorization.AuthorizationResultMessage, lObjectAuthorization.AuthorizationResult)
                 Return aParameter
             End If
             Return ReanalyseParameter(aParameter, 0, False)

@@ -298,8 +298,8 @@ Namespace Scheduler
             End If
             ' Only the presence of the requested version is checked; the scheduler type is always
             ' loaded at its active version, whatever version was passed.
-            Dim aSchedulerTypeActiveVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvScht)(aSchedulerTypeId.Value, Decimal.MinusOne)
-            Return Me.Session.Context.RndvScht.FindFast(Me.Session.Context, aSchedulerTypeId, aSchedulerTypeActiveVersion)
+            Dim lSchedulerTypeActiveVersion As Decimal = VersionValidator.GetActiveVersion(Of RndvScht)(aSchedulerTypeId.Value, Decimal.MinusOne)
+            Return Me.Session.Context.RndvScht.FindFast(Me.Session.Context, aSchedulerTypeId, lSchedulerTypeActiveVersion)
         End Function
 
         Private Sub ValidateScheduler(ByVal aNewScheduler As SchedulerFullDTO, ByVal aOldScheduler As SchedulerFullDTO)

@@ -27,21 +27,21 @@ Partial Public Class TaskDefinition
 
 
     Public Sub UpdateTaskDefinition(ByVal aNewtaskDefinition As TaskDefinitionFullDTO, ByVal aOldtaskDefinition As TaskDefinitionFullDTO) Implements ITaskDefinition.UpdateTaskDefinition
-        Dim aWFeature As FunctionalAccessRights.FEATURE = FunctionalAccessRights.FEATURE.FEAR_UPDATE
-        Dim aWTopic As FunctionalAccessRights.TOPIC = FunctionalAccessRights.TOPIC.TOPIC_TASK
+        Dim lWFeature As FunctionalAccessRights.FEATURE = FunctionalAccessRights.FEATURE.FEAR_UPDATE
+        Dim lWTopic As FunctionalAccessRights.TOPIC = FunctionalAccessRights.TOPIC.TOPIC_TASK
 
         Dim lAuthorized = New Authorized(Session)
 
         ' A personal task, or one with a user, needs create rights on the summed personal and
         ' document topics instead of update rights on tasks.
         If (aNewtaskDefinition.IsPersonalTask = ThreeState.Yes) OrElse (aNewtaskDefinition.UserId IsNot Nothing) Then
-            aWFeature = FunctionalAccessRights.FEATURE.FEAR_CREATE
-            aWTopic = FunctionalAccessRights.TOPIC.TOPIC_PERSONAL + FunctionalAccessRights.TOPIC.TOPIC_DOCUMENT
+            lWFeature = FunctionalAccessRights.FEATURE.FEAR_CREATE
+            lWTopic = FunctionalAccessRights.TOPIC.TOPIC_PERSONAL + FunctionalAccessRights.TOPIC.TOPIC_DOCUMENT
         End If
 
         If Not lAuthorized.CheckAuthorization(FunctionalAccessRights.APPLIC.FEAPPL_TASK_MANAGER,
-                                               aWFeature,
-                                               aWTopic) Then _
+                                               lWFeature,
+                                               lWTopic) Then _
                                                        Throw New BusinessException(GetTranslatedException("UnauthorizedNoUserFar"))
         ' Changes on 26/02/2013 for bug: 11359
         Dim lTaskSequenceUpdatedByAdmin As Boolean = False

@@ -413,10 +413,10 @@ Public Partial Class Workflow
                  .Status = aNewWorkflow.Status}
 
         Dim lRndvWf As RndvWf = Session.Context.RndvWf.FindFast(Session.Context, aNewWorkflow.ID)
-        Dim aAuthorize As ObjectAuthorization = Session.Authorizer.GetWorkflowAuthorization(lWorkflow)
+        Dim lAuthorize As ObjectAuthorization = Session.Authorizer.GetWorkflowAuthorization(lWorkflow)
 
-        If Not aAuthorize.IsAuthorized Then
-            Throw New BusinessException(aAuthorize.AuthorizationResultMessage)
+        If Not lAuthorize.IsAuthorized Then
+            Throw New BusinessException(lAuthorize.AuthorizationResultMessage)
         End If
     End Sub
 
@@ -622,13 +622,13 @@ Public Partial Class Workflow
     ''' </summary>
     Private Sub SetSampleAssignAudit(aRndvWfId As Decimal, aSampleId As Decimal)
         Dim lParams As New Dictionary(Of String, Object)
-        Dim aRndvWfSc = Session.Context.RndvWfSc.FindFast(Session.Context, aRndvWfId, aSampleId)
-        Dim aSample = Session.Context.RndvSc.FindFast(Session.Context, aSampleId)
+        Dim lRndvWfSc = Session.Context.RndvWfSc.FindFast(Session.Context, aRndvWfId, aSampleId)
+        Dim lSample = Session.Context.RndvSc.FindFast(Session.Context, aSampleId)
 
-        aRndvWfSc.WHAT = What.But712.GetDescription()
+        lRndvWfSc.WHAT = What.But712.GetDescription()
         lParams = New Dictionary(Of String, Object)()
-        lParams.Add("SC_VALUE", aSample.SC_VALUE)
-        aRndvWfSc.SetAuditWhatDescription(aRndvWfSc.WHAT, Session,
+        lParams.Add("SC_VALUE", lSample.SC_VALUE)
+        lRndvWfSc.SetAuditWhatDescription(lRndvWfSc.WHAT, Session,
                                               Nothing, lParams)
 
     End Sub
