@@ -32,28 +32,28 @@ Namespace Sample
         ''' is True.
         ''' </summary>
         Public Function AllOutputCellsHaveValue() As Boolean
-            Dim mAllCellsHaveValue As Boolean
+            Dim lAllCellsHaveValue As Boolean
             'Handling the output cell of Reference query attribute method and calculation attribute method separately
 
             If Not (SimpleValuedCellsHaveValue()) Then
-                mAllCellsHaveValue = False 'One variable type output cell has not value
+                lAllCellsHaveValue = False 'One variable type output cell has not value
             Else
                 'All variable type output cells have a value
                 If Not (AllSpreadSheetCellsHaveValue()) Then
-                    mAllCellsHaveValue = False 'One spreadsheet output cell has no value
+                    lAllCellsHaveValue = False 'One spreadsheet output cell has no value
                 Else
-                    mAllCellsHaveValue = AllSpreadSheetOutputsHaveValidTarget() 'Spreadsheet cells have a value and if velue should have associated variable
+                    lAllCellsHaveValue = AllSpreadSheetOutputsHaveValidTarget() 'Spreadsheet cells have a value and if velue should have associated variable
                 End If
             End If
 
-            Return mAllCellsHaveValue
+            Return lAllCellsHaveValue
         End Function
 
         Private Function SimpleValuedCellsHaveValue() As Boolean
-            For Each mMethodCell In MethodCellOutputs
+            For Each lMethodCell In MethodCellOutputs
                 ' Each output's CELL must match an entry in MethodCells, since the match is passed
                 ' on without a Nothing check.
-                If Not CellsHasValue(MethodCells.FirstOrDefault(Function(x) x.Cell.Value = mMethodCell.CELL)) Then
+                If Not CellsHasValue(MethodCells.FirstOrDefault(Function(x) x.Cell.Value = lMethodCell.CELL)) Then
                     Return False
                 End If
             Next
@@ -62,11 +62,11 @@ Namespace Sample
         End Function
 
         Private Function AllSpreadSheetOutputsHaveValidTarget() As Boolean
-            For Each mMethodCell In SpreadSheetMethodCellOutputs
-                Select Case mMethodCell.SaveType
+            For Each lMethodCell In SpreadSheetMethodCellOutputs
+                Select Case lMethodCell.SaveType
                     ' A zero SaveMethod or SaveParameter means no target was chosen.
-                    Case SaveType.SaveMethodResult : If mMethodCell.SaveMethod = 0 Then Return False 'Should reference a Formula method
-                    Case SaveType.SaveParameterResult : If mMethodCell.SaveParameter = 0 Then Return False 'Should be linked to a variable
+                    Case SaveType.SaveMethodResult : If lMethodCell.SaveMethod = 0 Then Return False 'Should reference a Formula method
+                    Case SaveType.SaveParameterResult : If lMethodCell.SaveParameter = 0 Then Return False 'Should be linked to a variable
                     ' Any other save type fails the check, so a new SaveType needs its own case
                     ' here.
                     Case Else

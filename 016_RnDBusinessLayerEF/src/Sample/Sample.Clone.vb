@@ -235,11 +235,11 @@ Namespace Sample
                 Dim lCodeMaskType As CodeMaskType
 
                 For Each lNewSampleSC As Decimal In lRequestSequencesList
-                    Dim mSampleDTO As New SampleFullDTO
+                    Dim lSampleDTO As New SampleFullDTO
                     ' The DTO starts as a copy of the source sample. Only the ID and
                     ' ShortDescription are then replaced for the copy.
-                    CustomMapper.Map(lSourceSample, mSampleDTO)
-                    mSampleDTO.ID = lNewSampleSC
+                    CustomMapper.Map(lSourceSample, lSampleDTO)
+                    lSampleDTO.ID = lNewSampleSC
 
                     lNewSCname = String.Empty
 
@@ -253,7 +253,7 @@ Namespace Sample
                         ' with existing SEQs 1, 2 and 3, two copies get 4 and 5. The value is
                         ' written to the request link as SEQ further down.
                         lMaxSequenceValue += 1
-                        lDetails = Me.GetCodeMaskForSampleInRequest(lRequestCodeGenerator, lParentRequest, lParentRequestType, lSampleState, mSampleDTO, lIsNotFirstIteration, lCodeMaskType)
+                        lDetails = Me.GetCodeMaskForSampleInRequest(lRequestCodeGenerator, lParentRequest, lParentRequestType, lSampleState, lSampleDTO, lIsNotFirstIteration, lCodeMaskType)
                         lNewSCname = lDetails.codeMask
                         lCodeMaskType = lDetails.codeMaskType
 
@@ -266,15 +266,15 @@ Namespace Sample
                             lNewSCname = GetNewDescriptionWithCounter(lCounterIncreasedLastTime, lNewSCname, lCounterPlaceholder, lRequestCodeGenerator)
                         End If
                     Else
-                        lDetails = Me.GetCodeMaskForSample(lClonedEntityCodeGenerator, lSampleState, lIsNotFirstIteration, lCodeMaskType, mSampleDTO)
+                        lDetails = Me.GetCodeMaskForSample(lClonedEntityCodeGenerator, lSampleState, lIsNotFirstIteration, lCodeMaskType, lSampleDTO)
                         lNewSCname = lDetails.codeMask
                         lCodeMaskType = lDetails.codeMaskType
                     End If
 
                     ' The generated code is both the DTO's short description and the new sample's
                     ' code passed to CloneSc.
-                    mSampleDTO.CodeMask = lNewSCname
-                    lResultList.Add(mSampleDTO)
+                    lSampleDTO.CodeMask = lNewSCname
+                    lResultList.Add(lSampleDTO)
 
                     ' This is set only after the first copy has been named and added, so the
                     ' generators see the first copy as the first iteration.
@@ -282,7 +282,7 @@ Namespace Sample
 
                     ' One audit entry is added per copy, using the request code generator even
                     ' when no parent request is given.
-                    lAuditEntries.Add(lRequestCodeGenerator.GetAuditEntryForCodeMask(mSampleDTO, lNewSCname))
+                    lAuditEntries.Add(lRequestCodeGenerator.GetAuditEntryForCodeMask(lSampleDTO, lNewSCname))
 
                     ' lNewSampleSC is the key that every cloned child row below is attached to.
                     Dim lSC As SampleSequenceRecord = SampleMapper.CloneSc(lSourceSample, lNewSampleSC, lNewSCname)
