@@ -118,15 +118,15 @@ namespace RnD.Model.Concurrency.Entities
             {
                 // Column 0 is the request id used for grouping; the hashed columns follow from
                 // index 1.
-                var lSampleId = val.GetDecimal(0);
+                var lRequestId = val.GetDecimal(0);
                 var lArray = new string[lColCount];
-                List<string[]> lTemp;
-                if (!lGroupedValues.TryGetValue(lSampleId, out lTemp))
+                List<string[]> lRequestRows;
+                if (!lGroupedValues.TryGetValue(lRequestId, out lRequestRows))
                 {
-                    lTemp = new List<string[]>();
-                    lGroupedValues.Add(lSampleId, lTemp);
+                    lRequestRows = new List<string[]>();
+                    lGroupedValues.Add(lRequestId, lRequestRows);
                 }
-                lTemp.Add(lArray);
+                lRequestRows.Add(lArray);
                 // The columns are shifted down by one so that SC sits first in the array, giving
                 // the key.
                 for (int i = 1; i <= lColCount; i++)
