@@ -1297,11 +1297,11 @@ Namespace UOW
 
 #Region "Tasks"
     ''' <summary>
-    ''' Task repositories. The field names differ from the property names: mTaskHistoryDetails backs
-    ''' TaskHistoryRepository, and mTaskDetails backs TaskDetailsRepository.
+    ''' Task repositories. The field names differ from the property names: mTaskDetails backs
+    ''' TaskDetailsRepository.
     ''' </summary>
     Private mTaskRepository As IRepository(Of RndvTk)
-    Private mTaskHistoryDetails As IRepository(Of RndvTkHs)
+    Private mTaskHistoryRepository As IRepository(Of RndvTkHs)
     Private mTaskDetails As IRepository(Of RndvTkDetails)
     Private mTaskDetailsSql As IRepository(Of RndvTkDetailsSql)
     Private mTaskPreferences As IRepository(Of RndvTkPref)
@@ -1317,10 +1317,10 @@ Namespace UOW
 
     Public ReadOnly Property TaskHistoryRepository() As IRepository(Of RndvTkHs) Implements IUnitOfWork.TaskHistoryRepository
       Get
-        If mTaskHistoryDetails Is Nothing Then
-          mTaskHistoryDetails = New Repositories.GenericRepository(Of RndvTkHs)(mContext)
+        If mTaskHistoryRepository Is Nothing Then
+          mTaskHistoryRepository = New Repositories.GenericRepository(Of RndvTkHs)(mContext)
         End If
-        Return mTaskHistoryDetails
+        Return mTaskHistoryRepository
       End Get
     End Property
 
