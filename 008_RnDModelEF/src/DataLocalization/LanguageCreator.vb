@@ -161,18 +161,18 @@ Namespace DataLocalization
         Public Sub TryGenerateLanguageEntities()
             ' Only entities in the Added state are handled. Their previous version must already be
             ' tracked, since only Local is searched.
-            For Each lEntity In RnDConnection.ChangeTracker.Entries().Where(Function(lEntity1) lEntity1.State = EntityState.Added)
+            For Each lEntity In RnDConnection.ChangeTracker.Entries().Where(Function(lEntry) lEntry.State = EntityState.Added)
 
-                Dim lEntity1 As IConfEntityWithNumericId = TryCast(lEntity.Entity, IConfEntityWithNumericId)
+                Dim lVersionedEntity As IConfEntityWithNumericId = TryCast(lEntity.Entity, IConfEntityWithNumericId)
 
-                If lEntity1 IsNot Nothing Then
+                If lVersionedEntity IsNot Nothing Then
                     Dim lLocalizableType As Type = GetObjectType(lEntity.Entity.GetType())
 
                     Dim lLocalizableDbSet As DbSet = RnDConnection.[Set](lLocalizableType)
 
                     Dim lLocalizableParentEntity As IConfEntityWithNumericId
-                    If GetObjectType(lEntity1.[GetType]()) = GetType(RndvPp) Then
-                        Dim lRndvPp As RndvPp = CType(lEntity1, RndvPp)
+                    If GetObjectType(lVersionedEntity.[GetType]()) = GetType(RndvPp) Then
+                        Dim lRndvPp As RndvPp = CType(lVersionedEntity, RndvPp)
 
                         ' A new RndvPp version takes its translations only from VERSION - 1 with
                         ' identical CONTEXT and CONTEXT_KEY1 to CONTEXT_KEY5. For example, version
@@ -181,13 +181,13 @@ Namespace DataLocalization
                         lLocalizableParentEntity = lLocalizableDbSet.Local.OfType(Of RndvPp)().SingleOrDefault(Function(a) a.ID = lRndvPp.ID AndAlso a.VERSION = (lRndvPp.VERSION - 1) AndAlso a.CONTEXT = lRndvPp.CONTEXT AndAlso a.CONTEXT_KEY1 = lRndvPp.CONTEXT_KEY1 AndAlso a.CONTEXT_KEY2 = lRndvPp.CONTEXT_KEY2 AndAlso a.CONTEXT_KEY3 = lRndvPp.CONTEXT_KEY3 AndAlso a.CONTEXT_KEY4 = lRndvPp.CONTEXT_KEY4 AndAlso a.CONTEXT_KEY5 = lRndvPp.CONTEXT_KEY5)
 
                     Else
-                        lLocalizableParentEntity = lLocalizableDbSet.Local.OfType(Of IConfEntityWithNumericId)().SingleOrDefault(Function(a) a.ID = lEntity1.ID AndAlso a.VERSION = (lEntity1.VERSION - 1))
+                        lLocalizableParentEntity = lLocalizableDbSet.Local.OfType(Of IConfEntityWithNumericId)().SingleOrDefault(Function(a) a.ID = lVersionedEntity.ID AndAlso a.VERSION = (lVersionedEntity.VERSION - 1))
 
                     End If
 
                     If lLocalizableParentEntity IsNot Nothing Then
 
-                        Dim lLanguageEntityAttribute As LanguageEntityTypeAttribute = GetLanguageType(GetObjectType(lEntity1.[GetType]()), lEntity1)
+                        Dim lLanguageEntityAttribute As LanguageEntityTypeAttribute = GetLanguageType(GetObjectType(lVersionedEntity.[GetType]()), lVersionedEntity)
 
                         ' Single throws if the type has no entry in LocalizableLanguageProperties.
                         Dim lLocalizableProperties As List(Of PropertyInfo) = LanguageMetadataCache.LocalizableLanguageProperties.[Single](Function(a) a.Key = lLocalizableType.Name).Value
@@ -198,7 +198,7 @@ Namespace DataLocalization
 
                         Dim lLanguageDbSet As DbSet = RnDConnection.[Set](lLanguageEntityAttribute.LanguageEntityType)
 
-                        CopyLanguageInstances(lEntity1, lLocalizableParentEntity, lLanguageEntityAttribute.LanguageEntityType, lLocalizablePropertyNameMapping, lLanguageDbSet)
+                        CopyLanguageInstances(lVersionedEntity, lLocalizableParentEntity, lLanguageEntityAttribute.LanguageEntityType, lLocalizablePropertyNameMapping, lLanguageDbSet)
                     End If
                 End If
                 ' Handles sub entities copy (No language id)
@@ -435,14 +435,14 @@ Namespace DataLocalization
             Dim lPropertyForOverriding As New KeyValuePair(Of PropertyInfo, String)(lProperty.Key, lOverridingAttribute.PropertyName)
 
             If TypeOf lOverridingInstance Is RndvIpIe Then
-                Dim lOvordingField As RndvIpIe = CType(lOverridingInstance, RndvIpIe)
+                Dim lOverridingField As RndvIpIe = CType(lOverridingInstance, RndvIpIe)
 
-                If lOvordingField.DSP_TP = DisplayType.HyperLink OrElse lOvordingField.DSP_TP = DisplayType.ComponentList Then
+                If lOverridingField.DSP_TP = DisplayType.HyperLink OrElse lOverridingField.DSP_TP = DisplayType.ComponentList Then
 
                     If lProperty.Value.Name = "IEVALUE" Then
                         ' Link fields first try the IEVALUE-specific override. When that returns
                         ' False, the generic override by attribute property name is used.
-                        If Not LanguageCreatorRndvIpIe.OverridePropertyValue(lGlossaryLanguage.LanguageId, lProperty, lOvordingField, lLanguageEntityInstance) Then
+                        If Not LanguageCreatorRndvIpIe.OverridePropertyValue(lGlossaryLanguage.LanguageId, lProperty, lOverridingField, lLanguageEntityInstance) Then
                             ' The LanguageCreatorRndvIpIe instance and AC provided attribute (Attribute always should exist)
                             ' Could not existing LinkedIe has to be ignored by language creator.  
 
