@@ -231,10 +231,10 @@ Namespace ExtensionMethods
             Next
 
             ' This generates Func<TSource, TKey>
-            Dim delegateType__1 As Type = GetType(Func(Of ,)).MakeGenericType(queryType, propertyType)
+            Dim delegateType As Type = GetType(Func(Of ,)).MakeGenericType(queryType, propertyType)
 
             ' Generate the Lambda Expression
-            Dim lambda As LambdaExpression = Expression.Lambda(delegateType__1, expr, arg)
+            Dim lambda As LambdaExpression = Expression.Lambda(delegateType, expr, arg)
 
             ' Determine the sort method
             Dim sortMethod As String = String.Empty
