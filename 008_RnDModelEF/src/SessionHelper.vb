@@ -161,15 +161,15 @@ Public Class SessionHelper
         If mDataLanguage IsNot Nothing Then
           ' When no data language is given, the parameter is left out entirely rather than sent
           ' as null.
-          Dim dataLanguageParamater = .CreateParameter
-          With dataLanguageParamater
+          Dim dataLanguageParameter = .CreateParameter
+          With dataLanguageParameter
             .ParameterName = "@asDataLanguage"
             .DbType = DbType.String
             .Size = 20
             .Direction = ParameterDirection.Input
             .Value = mDataLanguage
           End With
-          .Parameters.Add(dataLanguageParamater)
+          .Parameters.Add(dataLanguageParameter)
         End If
 
       End With
