@@ -183,25 +183,25 @@ Namespace Model
                     ' Used only when all three name parts are empty; this can itself be Nothing.
                     Return Username
                 Else
-                    Dim _retVal As String = String.Empty
+                    Dim lGivenNames As String = String.Empty
 
                     ' The result takes the form "Last, First Middle", e.g. First "A", Middle "B",
                     ' Last "C" gives "C, A B".
                     If Not String.IsNullOrEmpty(FirstName) AndAlso Not String.IsNullOrEmpty(MiddleName) Then
-                        _retVal = String.Join(" ", FirstName, MiddleName)
+                        lGivenNames = String.Join(" ", FirstName, MiddleName)
                     ElseIf Not String.IsNullOrEmpty(FirstName) Then
-                        _retVal = FirstName
+                        lGivenNames = FirstName
                     ElseIf Not String.IsNullOrEmpty(MiddleName) Then
                         ' Without a FirstName, the MiddleName stands alone, e.g. Middle "B", Last
                         ' "C" gives "C, B".
-                        _retVal = MiddleName
+                        lGivenNames = MiddleName
                     End If
 
-                    If Not String.IsNullOrEmpty(_retVal) Then
+                    If Not String.IsNullOrEmpty(lGivenNames) Then
                         If Not String.IsNullOrEmpty(LastName) Then
-                            Return String.Join(", ", LastName, _retVal)
+                            Return String.Join(", ", LastName, lGivenNames)
                         Else
-                            Return _retVal
+                            Return lGivenNames
                         End If
                     Else
                         ' Reached only when LastName is the sole non-empty part.
