@@ -30,10 +30,10 @@ Public Class TaskFilterDTO
             If String.IsNullOrEmpty(Field) Then
                 Return Nothing
             End If
-            Dim z = Field.Split("@"c)
-            If Not z.FirstOrDefault() Is Nothing Then
+            Dim lFieldParts = Field.Split("@"c)
+            If Not lFieldParts.FirstOrDefault() Is Nothing Then
                 Dim temporaryDecimal As Decimal = Nothing
-                If Decimal.TryParse(z.First, temporaryDecimal) Then
+                If Decimal.TryParse(lFieldParts.First, temporaryDecimal) Then
                     Return temporaryDecimal
                 End If
             End If
