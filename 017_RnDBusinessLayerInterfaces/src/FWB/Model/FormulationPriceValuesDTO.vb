@@ -25,7 +25,7 @@ Public Class FormulationPriceValuesDTO
     ''' </summary>
     <JsonIgnore>
     Public Property MaterialObject As FormulationMaterialDTO
-    Private mQuantity As Nullable(Of Double)
+    Private mPrice As Nullable(Of Double)
     ''' <summary>
     ''' Uses its own calculator first, then the parent material's. Returns Nothing when neither is
     ''' set, and the Price setter then skips recalculation.
@@ -68,19 +68,19 @@ Public Class FormulationPriceValuesDTO
 
     Public Property Price As Nullable(Of Double) Implements IHasPriceValuesAndCalculatedValues.Price
         Get
-            Return mQuantity
+            Return mPrice
         End Get
-        Set(aNewQuantity As Nullable(Of Double))
+        Set(aNewPrice As Nullable(Of Double))
             ' Stored first so the calculation reads the new value. The CalculationInProcess check
             ' stops writes made during a calculation from starting another one.
-            mQuantity = aNewQuantity
+            mPrice = aNewPrice
             Dim qtyCal As IFormulationQuantityCalculations = Me.GetQuantityCalculator()
             If qtyCal IsNot Nothing AndAlso Not qtyCal.CalculationInProcess Then
-                Dim aPriceID As New FormulationPriceIdentifier With {
+                Dim lPriceId As New FormulationPriceIdentifier With {
                     .PriceType = PriceType,
                     .PlantLO = PlantLO
                 }
-                qtyCal.CalculatePriceQuantities(aPriceID, MaterialObject, Nothing)
+                qtyCal.CalculatePriceQuantities(lPriceId, MaterialObject, Nothing)
             End If
 
 
