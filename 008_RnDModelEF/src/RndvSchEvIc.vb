@@ -49,7 +49,7 @@ Public Class RndvSchEvIc
 
 
 #Region "Implementation of IInfoCardEntity"
-  Private Property DESCRIPTION1 As String Implements IInfoCardEntity.DESCRIPTION
+  Private Property IInfoCardEntity_DESCRIPTION As String Implements IInfoCardEntity.DESCRIPTION
     Get
       Return DESCRIPTION
     End Get
@@ -57,7 +57,7 @@ Public Class RndvSchEvIc
       DESCRIPTION = value
     End Set
   End Property
-  Private Property DSP_TITLE1 As String Implements IInfoCardEntity.DSP_TITLE
+  Private Property IInfoCardEntity_DSP_TITLE As String Implements IInfoCardEntity.DSP_TITLE
     Get
       Return DSP_TITLE
     End Get
@@ -65,7 +65,7 @@ Public Class RndvSchEvIc
       DSP_TITLE = value
     End Set
   End Property
-  Private Property IC_SHORT_DESC1 As String Implements IInfoCardEntity.IC_SHORT_DESC
+  Private Property IInfoCardEntity_IC_SHORT_DESC As String Implements IInfoCardEntity.IC_SHORT_DESC
     Get
       Return IC_SHORT_DESC
     End Get
@@ -73,7 +73,7 @@ Public Class RndvSchEvIc
       IC_SHORT_DESC = value
     End Set
   End Property
-  Private Property LOG_HS1 As NullableBool Implements IInfoCardEntity.LOG_HS
+  Private Property IInfoCardEntity_LOG_HS As NullableBool Implements IInfoCardEntity.LOG_HS
     Get
       Return LOG_HS
     End Get
@@ -81,7 +81,7 @@ Public Class RndvSchEvIc
       LOG_HS = value
     End Set
   End Property
-  Private Property MANUALLY_ADDED1 As NullableBool Implements IInfoCardEntity.MANUALLY_ADDED
+  Private Property IInfoCardEntity_MANUALLY_ADDED As NullableBool Implements IInfoCardEntity.MANUALLY_ADDED
     Get
       ' Always reports manually added. Values written through the interface are discarded.
       Return NullableBool.True
@@ -90,7 +90,7 @@ Public Class RndvSchEvIc
 
     End Set
   End Property
-  Private Property HIDDEN1 As ThreeState Implements IInfoCardEntity.HIDDEN
+  Private Property IInfoCardEntity_HIDDEN As ThreeState Implements IInfoCardEntity.HIDDEN
     Get
       ' Always reports not hidden. Values written through the interface are discarded.
       Return ThreeState.No
@@ -99,7 +99,7 @@ Public Class RndvSchEvIc
 
     End Set
   End Property
-  Private Property IS_PROTECTED1 As ThreeState Implements IInfoCardEntity.IS_PROTECTED
+  Private Property IInfoCardEntity_IS_PROTECTED As ThreeState Implements IInfoCardEntity.IS_PROTECTED
     Get
       Return IS_PROTECTED
     End Get
@@ -107,7 +107,7 @@ Public Class RndvSchEvIc
       IS_PROTECTED = value
     End Set
   End Property
-  Private Property WINSIZE_Y1 As Decimal Implements IInfoCardEntity.WINSIZE_Y
+  Private Property IInfoCardEntity_WINSIZE_Y As Decimal Implements IInfoCardEntity.WINSIZE_Y
     Get
       ' WINSIZE_Y is nullable. Reading it through the interface requires a value, because
       ' converting an empty Decimal? to Decimal throws.
@@ -117,7 +117,7 @@ Public Class RndvSchEvIc
       WINSIZE_Y = value
     End Set
   End Property
-  Private Property WINSIZE_X1 As Decimal Implements IInfoCardEntity.WINSIZE_X
+  Private Property IInfoCardEntity_WINSIZE_X As Decimal Implements IInfoCardEntity.WINSIZE_X
     Get
       ' WINSIZE_X is nullable. Reading it through the interface requires a value, because
       ' converting an empty Decimal? to Decimal throws.
@@ -127,7 +127,7 @@ Public Class RndvSchEvIc
       WINSIZE_X = value
     End Set
   End Property
-  Private Property IC_CLASS1 As String Implements IInfoCardEntity.IC_CLASS
+  Private Property IInfoCardEntity_IC_CLASS As String Implements IInfoCardEntity.IC_CLASS
     Get
       ' The class code is fixed as "EV" for this entity. Written values are discarded.
       Return "EV"
@@ -136,7 +136,7 @@ Public Class RndvSchEvIc
 
     End Set
   End Property
-  Private Property EXEC_START_DATE1 As DateTimeOffset? Implements IInfoCardEntity.EXEC_START_DATE
+  Private Property IInfoCardEntity_EXEC_START_DATE As DateTimeOffset? Implements IInfoCardEntity.EXEC_START_DATE
     Get
       ' This entity has no execution window. Reads are always Nothing, and writes are discarded.
       Return Nothing
@@ -145,7 +145,7 @@ Public Class RndvSchEvIc
 
     End Set
   End Property
-  Private Property EXEC_END_DATE1 As DateTimeOffset? Implements IInfoCardEntity.EXEC_END_DATE
+  Private Property IInfoCardEntity_EXEC_END_DATE As DateTimeOffset? Implements IInfoCardEntity.EXEC_END_DATE
     Get
       ' This entity has no execution window. Reads are always Nothing, and writes are discarded.
       Return Nothing
