@@ -108,7 +108,7 @@ Public Class RndvFn
         If Not aLangEntity Is Nothing Then Me.RndvFnLang.Add(CType(aLangEntity, RndvFnLang))
     End Sub
 
-    Private Sub _AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
+    Private Sub IHasLanguageEntity_AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         AttachLanguageEntity(aLangEntity)
     End Sub
 

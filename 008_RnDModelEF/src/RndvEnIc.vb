@@ -247,7 +247,7 @@ Public Class RndvEnIc
       Me.RndvEnIcLang.Add(aLangEntity)
     End If
   End Sub
-  Private Sub AttachLanguageEntityI(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
+  Private Sub IHasLanguageEntity_AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
     Me.AttachLanguageEntity(aLangEntity)
   End Sub
 

@@ -208,7 +208,7 @@ Public Class RndvPr
     ''' This is the interface entry point, and it keeps the null check and cast rule by
     ''' forwarding to the Friend method.
     ''' </summary>
-    Private Sub AttachLanguageEntity1(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
+    Private Sub IHasLanguageEntity_AttachLanguageEntity(aLangEntity As ILanguageEntity) Implements IHasLanguageEntity.AttachLanguageEntity
         AttachLanguageEntity(aLangEntity)
     End Sub
 #End Region '"ILanguageEntity"
