@@ -59,7 +59,7 @@ Public Class RndvPlIi
             Me.II_SHORT_DESC = value
         End Set
     End Property
-    Private Property POS_X_Interace As Decimal Implements IInfoFieldEntity.POS_X
+    Private Property POS_X_Interface As Decimal Implements IInfoFieldEntity.POS_X
         Get
             Return Me.POS_X
         End Get
