@@ -10,13 +10,13 @@ Namespace MetaData
         Inherits Global.RnD.Common.MetaData.TypeMetaData
 
 
-        Private Shared Property mSyncLock1 As New Object()
+        Private Shared Property mSyncLock As New Object()
         Private Shared mMetaDatas As List(Of TypeMetaData) = Nothing
 
         Shared Property MetaDatas As List(Of TypeMetaData)
             Get
                 If mMetaDatas Is Nothing Then
-                    SyncLock mSyncLock1
+                    SyncLock mSyncLock
                         ' Checked again under the lock so callers racing past the first check
                         ' build the list only once.
                         If mMetaDatas Is Nothing Then
