@@ -29,9 +29,9 @@ namespace RnD.Security.Filters
         {
             Position = 0;
         }
-        public AuthenticationFilterBase(int positon)
+        public AuthenticationFilterBase(int position)
         {
-            Position = positon;
+            Position = position;
         }
 
         public async Task AuthenticateAsync(HttpAuthenticationContext context,
@@ -66,16 +66,16 @@ namespace RnD.Security.Filters
         public virtual async Task<IPrincipal> Authenticate(
             HttpAuthenticationContext context, CancellationToken cancellationToken)
         {
-            Tuple<string, string> userNameAndPasword =
+            Tuple<string, string> userNameAndPassword =
                 AuthUtils.ExtractUserNameAndPassword(context.Request.Headers.Authorization
                     .Parameter);
-            if (userNameAndPasword == null)
+            if (userNameAndPassword == null)
             {
                 return context.Principal;
             }
 
-            string userName = userNameAndPasword.Item1;
-            string password = userNameAndPasword.Item2;
+            string userName = userNameAndPassword.Item1;
+            string password = userNameAndPassword.Item2;
 
             IPrincipal principal = await AuthenticateAsync(userName, password,
                     cancellationToken);

@@ -19,15 +19,15 @@ namespace RnD.Security.Filters
         {
             if (obj is CustomFilterInfo)
             {
-                var obj1 = (CustomFilterInfo)obj;
-                if (obj1.Instance is IBaseAttribute)
+                var otherInfo = (CustomFilterInfo)obj;
+                if (otherInfo.Instance is IBaseAttribute)
                 {
-                    var objToComp = (IBaseAttribute)obj1.Instance;
+                    var otherAttribute = (IBaseAttribute)otherInfo.Instance;
                     if (!(this.Instance is IBaseAttribute))
                     {
                         return 1;
                     }
-                    return (this.Instance as IBaseAttribute).Position.CompareTo(objToComp.Position);
+                    return (this.Instance as IBaseAttribute).Position.CompareTo(otherAttribute.Position);
                 }
                 else
                 {
