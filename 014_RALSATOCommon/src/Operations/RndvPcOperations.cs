@@ -48,10 +48,10 @@ namespace RALSATO.Common.Operations
                 throw new Exception("The priceable object does not exist!");
             }
 
-            var verifiableContextKeys = VerifyContextKeys(contextDetails, contextKeys);
-            if (verifiableContextKeys.Count > 0)
+            var unsupportedContextKeys = VerifyContextKeys(contextDetails, contextKeys);
+            if (unsupportedContextKeys.Count > 0)
             {
-                throw new Exception(string.Format("The following context keys are not supported: {0}", String.Join(" ", verifiableContextKeys)));
+                throw new Exception(string.Format("The following context keys are not supported: {0}", String.Join(" ", unsupportedContextKeys)));
             }
 
             // Rejects duplicate tier sequences, e.g. SEQ 1,2,2 gives 2 distinct of 3. An empty
@@ -250,9 +250,9 @@ namespace RALSATO.Common.Operations
         /// context detail whose Sequence is N. Empty keys are skipped. A key with no matching
         /// detail counts as unsupported.
         /// </summary>
-        private List<string> VerifyContextKeys(List<ContextKeyDTO> contexDetailstKeys, List<string> contextKeys)
+        private List<string> VerifyContextKeys(List<ContextKeyDTO> contextDetailKeys, List<string> contextKeys)
         {
-            var verifiableContextKeys = new List<string>();
+            var unsupportedContextKeys = new List<string>();
             for (int sequence = 1; sequence <= 5; sequence++)
             {
                 // Expects exactly five entries, ContextKey1 to ContextKey5 in order.
@@ -260,19 +260,19 @@ namespace RALSATO.Common.Operations
 
                 if (!string.IsNullOrEmpty(contextKey))
                 {
-                    var contexttDetailKey = contexDetailstKeys.FirstOrDefault(cdk => cdk.Sequence == sequence);
+                    var contextDetailKey = contextDetailKeys.FirstOrDefault(cdk => cdk.Sequence == sequence);
                     // Null when no detail exists for this sequence, which the != true test treats
                     // as unsupported.
-                    var acceptableContextValues = contexttDetailKey?.ValueList.Any(v => v.Equals(contextKey));
+                    var acceptableContextValues = contextDetailKey?.ValueList.Any(v => v.Equals(contextKey));
                     if (acceptableContextValues != true)
                     {
-                        verifiableContextKeys.Add(contextKey);
+                        unsupportedContextKeys.Add(contextKey);
                         continue;
                     }
                 }
             }
 
-            return verifiableContextKeys;
+            return unsupportedContextKeys;
         }
 
         private bool IsSupportedObjectType(string objectType)
@@ -294,7 +294,7 @@ namespace RALSATO.Common.Operations
 
         private void Map(PriceArguments source, PriceFullDTO destination)
         {
-            var defaultPriceType = 1;
+            var relativeDiscountValue = 1;
             destination.PriceableObjectType = source.OBJECT_TYPE;
             destination.PriceableObjectDescription = source.OBJECT_SHORT_DESCRIPTION;
             destination.PriceableObjectShortDescription = source.OBJECT_SHORT_DESCRIPTION;
@@ -304,7 +304,7 @@ namespace RALSATO.Common.Operations
             destination.PriceType = source.PRICE_TYPE ?? 0;
             // True only when DISCOUNT_RELATIVE equals 1; null or any other value means an absolute
             // discount.
-            destination.IsDiscountRelative = source.DISCOUNT_RELATIVE != null && source.DISCOUNT_RELATIVE == defaultPriceType;
+            destination.IsDiscountRelative = source.DISCOUNT_RELATIVE != null && source.DISCOUNT_RELATIVE == relativeDiscountValue;
             destination.Context = source.CONTEXT;
             destination.CONTEXT_KEY1 = source.CONTEXT_KEY1;
             destination.CONTEXT_KEY2 = source.CONTEXT_KEY2;
