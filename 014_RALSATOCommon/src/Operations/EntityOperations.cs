@@ -37,8 +37,8 @@ namespace RALSATO.Common.Operations
             {
                 // The argument property's CustomizationPropertyAttribute gives the name of the
                 // matching entity property; without the attribute the name is null.
-                CustomizationPropertyAttribute customizationPropetyAttribute = typeof(TArgument).GetProperty(item.Key)?.GetCustomAttribute<CustomizationPropertyAttribute>();
-                string name = customizationPropetyAttribute?.Name;
+                CustomizationPropertyAttribute customizationPropertyAttribute = typeof(TArgument).GetProperty(item.Key)?.GetCustomAttribute<CustomizationPropertyAttribute>();
+                string name = customizationPropertyAttribute?.Name;
 
                 // GetProperty with a null name throws ArgumentNullException, so every changed
                 // property needs the attribute.

@@ -121,7 +121,7 @@ namespace RALSATO.Common.Operations
             return newSpecSetList;
         }
 
-        private List<ParameterPPSGFullDTO> AddSpecSets(IEventAwareObjectFactory uow, decimal SP, decimal SP_VERSION, decimal ICNODE, InfoFieldDTO infofield, List<AddSpecSetArgument> arguments, List<ParameterPPSGFullDTO> newSpecSets, decimal maxSequnece)
+        private List<ParameterPPSGFullDTO> AddSpecSets(IEventAwareObjectFactory uow, decimal SP, decimal SP_VERSION, decimal ICNODE, InfoFieldDTO infofield, List<AddSpecSetArgument> arguments, List<ParameterPPSGFullDTO> newSpecSets, decimal maxSequence)
         {
             foreach (var argument in arguments)
             {
@@ -135,8 +135,8 @@ namespace RALSATO.Common.Operations
                 ParameterPPSGFullDTO dto = GetParameterSpecSetFromArgument(uow, SP, SP_VERSION, ICNODE, infofield.InfoFieldNodeNumber.Value, argument);
 
                 // Sequences run on from the shared maximum, one per added row, in argument order.
-                maxSequnece += 1;
-                dto.Sequence = maxSequnece;
+                maxSequence += 1;
+                dto.Sequence = maxSequence;
                 // The order number is taken from the current list, which already holds rows added
                 // earlier in this loop, so each added row gets the next number. An empty list
                 // starts from the default value.
@@ -239,7 +239,7 @@ namespace RALSATO.Common.Operations
                     LayoutDetailDTO auLayoutDetail = auLayoutDetails.FirstOrDefault(x => x.Sequence == attribute.AUSEQ);
                     if (auLayoutDetail != null)
                     {
-                        decimal attributeId = GetAtttributeIdFromLayoutDetail(auLayoutDetail, newSpecSetDTO);
+                        decimal attributeId = GetAttributeIdFromLayoutDetail(auLayoutDetail, newSpecSetDTO);
 
                         var dbAttr = attributes.FirstOrDefault(x => x.ID == attributeId);
                         // If the row has no attribute with that ID, the value is silently not
@@ -262,7 +262,7 @@ namespace RALSATO.Common.Operations
             }
         }
 
-        private decimal GetAtttributeIdFromLayoutDetail(LayoutDetailDTO auLayout, ParameterPPSGFullDTO newSpecSetDTO)
+        private decimal GetAttributeIdFromLayoutDetail(LayoutDetailDTO auLayout, ParameterPPSGFullDTO newSpecSetDTO)
         {
             decimal id = default(decimal);
 
