@@ -24,8 +24,8 @@ namespace RALSATO.Common.Operations
         /// </summary>
         public IInfoCard GetInfoCard(IEventAwareObjectFactory bof, decimal entityId, decimal IC, decimal ICNODE)
         {
-            RndvRqOperations tst = new RndvRqOperations();
-            IRequest request = tst.GetRequest(bof, entityId);
+            RndvRqOperations requestOperations = new RndvRqOperations();
+            IRequest request = requestOperations.GetRequest(bof, entityId);
             return request?.InfoCards.FirstOrDefault(x => x.ID == IC && x.NodeNumber == ICNODE);
 
 
@@ -39,14 +39,14 @@ namespace RALSATO.Common.Operations
         {
             // The new attribute starts from the active header for its short description, so the
             // header must exist for that code.
-            var headers = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
-            headers.Value = newAttribute.VALUE;
-            headers.ParentId = RQ;
-            headers.ParentNode = ICNODE;
+            var header = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
+            header.Value = newAttribute.VALUE;
+            header.ParentId = RQ;
+            header.ParentNode = ICNODE;
             // The request id is the parent, the card node the parent node and the card id the
             // secondary parent; this mapping must match what GetAll reads back.
-            headers.SecondaryParentId = IC;
-            var attachedAtt = uow.RequestInfoCardAttributes.AssignAttribute(headers);
+            header.SecondaryParentId = IC;
+            var attachedAtt = uow.RequestInfoCardAttributes.AssignAttribute(header);
             NewAttributeResult returnObj = new NewAttributeResult()
             {
                 AUSEQ = attachedAtt.Sequence.Value,

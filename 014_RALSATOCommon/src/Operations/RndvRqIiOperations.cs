@@ -21,8 +21,8 @@ namespace RALSATO.Common.Operations
         /// </summary>
         public override IInfoField GetInfoField(IEventAwareObjectFactory bof, decimal entityId, decimal IC, decimal ICNODE, decimal II, decimal IINODE, decimal? entityVersion = null)
         {
-            RndvRqOperations tst = new RndvRqOperations();
-            IRequest request = tst.GetRequest(bof, entityId);
+            RndvRqOperations requestOperations = new RndvRqOperations();
+            IRequest request = requestOperations.GetRequest(bof, entityId);
             var infoCard = request?.InfoCards.FirstOrDefault(x => x.ID == IC && x.NodeNumber == ICNODE);
             return infoCard?.InfoFields.FirstOrDefault(x => x.ID == II && x.InfoFieldNodeNumber == IINODE);
         }
@@ -32,8 +32,8 @@ namespace RALSATO.Common.Operations
         /// </summary>
         public InfoFieldFullDTO GetInfoFieldLazy(IEventAwareObjectFactory uow, decimal entityId, decimal IC, decimal ICNODE, decimal II, decimal IINODE, decimal? entityVersion = null)
         {
-            var laziness = uow.RequestInfoField.GetLazy(entityId, IC, ICNODE, true);
-            return laziness?.FirstOrDefault(i => i.ID == II && i.InfoFieldNodeNumber == IINODE);
+            var infoFields = uow.RequestInfoField.GetLazy(entityId, IC, ICNODE, true);
+            return infoFields?.FirstOrDefault(i => i.ID == II && i.InfoFieldNodeNumber == IINODE);
         }
 
         /// <summary>

@@ -28,8 +28,8 @@ namespace RALSATO.Common.Operations
         /// </summary>
         public InfoFieldFullDTO GetInfoFieldLazy(IEventAwareObjectFactory uow, decimal entityId, decimal IC, decimal ICNODE, decimal II, decimal IINODE, decimal? entityVersion = null)
         {
-            var laziness = uow.SampleInfoField.GetLazy(entityId, IC, ICNODE, true);
-            return laziness?.FirstOrDefault(i => i.ID == II && i.InfoFieldNodeNumber == IINODE);
+            var infoFields = uow.SampleInfoField.GetLazy(entityId, IC, ICNODE, true);
+            return infoFields?.FirstOrDefault(i => i.ID == II && i.InfoFieldNodeNumber == IINODE);
         }
 
 
