@@ -34,12 +34,12 @@ namespace RALSATO.Common.Operations
         /// </summary>
         public NewAttributeResult AddAttributeToSampleInfoCard(IEventAwareObjectFactory uow, decimal SC, decimal IC, decimal IcNode,NewAttribute newAttribute)
         {
-            var headers = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
-            headers.Value = newAttribute.VALUE;
-            headers.ParentId = SC;
-            headers.ParentNode = IcNode;
-            headers.SecondaryParentId = IC;
-            var attachedAtt = uow.SampleInfoCardAttributes.AssignAttribute(headers);
+            var header = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
+            header.Value = newAttribute.VALUE;
+            header.ParentId = SC;
+            header.ParentNode = IcNode;
+            header.SecondaryParentId = IC;
+            var attachedAtt = uow.SampleInfoCardAttributes.AssignAttribute(header);
             NewAttributeResult returnObj = new NewAttributeResult()
             {
                 AUSEQ = attachedAtt.Sequence.Value,

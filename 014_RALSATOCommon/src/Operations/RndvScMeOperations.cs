@@ -30,18 +30,18 @@ namespace RALSATO.Common.Operations
         public NewAttributeResult AddMethodAttribute(IEventAwareObjectFactory uow, decimal SC, decimal PG, decimal PGNODE, decimal PA, decimal PANODE, decimal ME, decimal MENODE, NewAttribute newAttribute)
         {
             // Starts from the active header for the short description.
-            var headers = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
-            headers.Value = newAttribute.VALUE;
-            headers.ParentId = SC;
-            headers.ParameterGroup = PG;
-            headers.ParameterGroupNode = PGNODE;
-            headers.Parameter = PA;
-            headers.ParameterNode = PANODE;
+            var header = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
+            header.Value = newAttribute.VALUE;
+            header.ParentId = SC;
+            header.ParameterGroup = PG;
+            header.ParameterGroupNode = PGNODE;
+            header.Parameter = PA;
+            header.ParameterNode = PANODE;
             // Here the method is the secondary parent and the method node the parent node, while
             // group and parameter have their own fields.
-            headers.SecondaryParentId = ME;
-            headers.ParentNode = MENODE;
-            var attachedAtt = uow.SampleParameterMethodAttributes.AssignAttribute(headers);
+            header.SecondaryParentId = ME;
+            header.ParentNode = MENODE;
+            var attachedAtt = uow.SampleParameterMethodAttributes.AssignAttribute(header);
             NewAttributeResult returnObj = new NewAttributeResult()
             {
                 AUSEQ = attachedAtt.Sequence.Value,
