@@ -154,17 +154,17 @@ namespace RALSATO.Common.Operations
             attribute.ParentVersion = SPVERSION;
             // The returned attribute's sequence is read with .Value, so a result without a
             // sequence throws.
-            var newAttributeFromInterspac = uow.Belmebex.SpecificationAttributes.AssignAttribute(attribute);
+            var assignedAttribute = uow.Belmebex.SpecificationAttributes.AssignAttribute(attribute);
             return new NewAttributeResult
             {
-                AUSEQ = newAttributeFromInterspac.Sequence.Value,
-                VALUE = newAttributeFromInterspac.Value,
-                SHORT_DESC = newAttributeFromInterspac.ShortDescription,
+                AUSEQ = assignedAttribute.Sequence.Value,
+                VALUE = assignedAttribute.Value,
+                SHORT_DESC = assignedAttribute.ShortDescription,
             };
         }
 
         /// <summary>
-        ///     Updates the atribute value
+        ///     Updates the attribute value
         /// </summary>
         /// <param name="uow">EventAwareObjectFactory</param>
         /// <param name="SP">SP</param>
@@ -176,20 +176,20 @@ namespace RALSATO.Common.Operations
             // GetHeaders is already filtered by SP and SPVERSION; the parent checks in the
             // predicate also drop headers with no parent set.
             var items = uow.Belmebex.SpecificationAttributes.GetHeaders(SP, SPVERSION).ToList();
-            var atribute = items.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ &&
+            var specificationAttribute = items.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ &&
                                                                                  a.ParentId.HasValue && a.ParentId.Value == SP &&
                                                                                  a.ParentVersion.HasValue && a.ParentVersion.Value == SPVERSION);
 
             // False means no attribute with this sequence exists on this specification version;
             // nothing is updated.
-            if (atribute is null)
+            if (specificationAttribute is null)
             {
                 return false;
             }
 
-            atribute.Value = attribute.VALUE;
+            specificationAttribute.Value = attribute.VALUE;
 
-            uow.Belmebex.SpecificationAttributes.UpdateAttribute(atribute);
+            uow.Belmebex.SpecificationAttributes.UpdateAttribute(specificationAttribute);
 
             return true;
         }
@@ -248,22 +248,22 @@ namespace RALSATO.Common.Operations
 
             // The match uses only the identifier that was given: the user id when set, otherwise
             // the profile id.
-            var accessRights = uow.AccessRightDefinition.GetAssignableAccessRights()
+            var accessRightToAdd = uow.AccessRightDefinition.GetAssignableAccessRights()
                 .FirstOrDefault(ar => accessRight.USER_ID != null ? ar.UserId == accessRight.USER_ID : ar.UserProfileId == accessRight.USER_PROFILE_ID);
 
             // Throws when no assignable access right matches either identifier.
-            if (accessRights == null)
+            if (accessRightToAdd == null)
             {
                 throw new Exception("Access Right not found");
             }
 
             // The access type on the found entry is overwritten with "W" or "R" before it is
             // added.
-            accessRights.AccessType = accessRight.ACCESS_TYPE;
+            accessRightToAdd.AccessType = accessRight.ACCESS_TYPE;
 
             // Nothing here checks whether the specification already holds a right for this user or
             // profile, so a second call adds a duplicate entry.
-            specNew.AccessRights.Add(accessRights);
+            specNew.AccessRights.Add(accessRightToAdd);
 
             uow.Belmebex.SpecificationAccessRights.UpdateAccessRights(specNew, specOld);
         }
