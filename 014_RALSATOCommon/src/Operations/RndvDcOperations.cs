@@ -43,8 +43,7 @@ namespace RALSATO.Common.Operations
 
             // The attribute is looked up by short description among active headers, then bound to
             // this document version before it is assigned.
-            var generateAttribute = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
-            var att = generateAttribute;
+            var att = uow.Attribute.GetActiveHeader(newAttribute.SHORT_DESC);
             att.Value = newAttribute.VALUE;
             att.ParentId = DC;
             att.ParentVersion = VERSION;
@@ -114,17 +113,17 @@ namespace RALSATO.Common.Operations
             {
                 // Reads the header at the VERSION the caller passed; document.VERSION is also
                 // the Version copied into the result below.
-                var x = this.GetDocument(uow, document.DC, document.VERSION);
-                if (x != null)
+                var header = this.GetDocument(uow, document.DC, document.VERSION);
+                if (header != null)
                 {
                     // Only ID, the requested version and ShortDescription are filled; every other
                     // header field is left at its default. Documents whose header lookup returns
                     // null are dropped, so the result can be shorter than the input list.
                     documentHeaders.Add(new DocumentHeaderDTO
                     {
-                        ID = x.ID,
+                        ID = header.ID,
                         Version = document.VERSION,
-                        ShortDescription=x.ShortDescription
+                        ShortDescription=header.ShortDescription
                     });
                 }
             }
