@@ -78,7 +78,7 @@ namespace RALSATO.Common.Operations
             MaterialDTO material = bof.Belmebex.Material.CreateMaterial("", "");
 
             MaterialDTO originalMaterial = Copy(material);
-            var baseConvertFactors = bof.Utilities.GetUnits();
+            var units = bof.Utilities.GetUnits();
             material.MaterialValue = arguments.MA_VAL;
             material.Description = arguments.DESCRIPTION;
             material.BaseConvFactor = arguments.BASE_CONV_FACTOR;
@@ -86,9 +86,9 @@ namespace RALSATO.Common.Operations
             // The unit is kept only if it matches an entry in the known unit list exactly; an
             // unknown or null BASE_TO_UNIT becomes an empty string rather than being stored as
             // given.
-            var baseToUnit = baseConvertFactors.FirstOrDefault(u => u.Equals(arguments.BASE_TO_UNIT));
+            var baseToUnit = units.FirstOrDefault(u => u.Equals(arguments.BASE_TO_UNIT));
             material.BaseToUnit = baseToUnit ?? string.Empty;
-            var baseUnit = baseConvertFactors.FirstOrDefault(u => u.Equals(arguments.BASE_UOM));
+            var baseUnit = units.FirstOrDefault(u => u.Equals(arguments.BASE_UOM));
             material.BaseUom = baseUnit ?? string.Empty;
             // IsActive falls back to TRUE when ACTIVE is null, so a request that omits the flag
             // always creates an active material.
@@ -108,15 +108,15 @@ namespace RALSATO.Common.Operations
             }
             // Save a copy of the material as it is now (this is used to determine what changed)
             MaterialDTO originalMaterial = bof.Belmebex.Material.GetFull(MA);
-            var baseConvertFactors = bof.Utilities.GetUnits();
+            var units = bof.Utilities.GetUnits();
             material.Description = arguments.DESCRIPTION ?? material.Description;
             material.BaseConvFactor = arguments.BASE_CONV_FACTOR ?? material.BaseConvFactor;
             material.BaseQuantity = arguments.BASE_QUANTITY ?? material.BaseQuantity;
             // An unmatched or null BASE_TO_UNIT leaves the stored unit unchanged, so an unknown
             // unit is dropped silently here instead of clearing the field as Create does.
-            var baseToUnit = baseConvertFactors.FirstOrDefault(u => u.Equals(arguments.BASE_TO_UNIT));
+            var baseToUnit = units.FirstOrDefault(u => u.Equals(arguments.BASE_TO_UNIT));
             material.BaseToUnit = baseToUnit ?? material.BaseToUnit;
-            var baseUnit = baseConvertFactors.FirstOrDefault(u => u.Equals(arguments.BASE_UOM));
+            var baseUnit = units.FirstOrDefault(u => u.Equals(arguments.BASE_UOM));
             material.BaseUom = baseUnit ?? material.BaseUom;
             // Unlike the other fields, IsActive does not keep the stored value when ACTIVE is
             // null; it resets to TRUE, so an update that omits the flag reactivates an inactive
