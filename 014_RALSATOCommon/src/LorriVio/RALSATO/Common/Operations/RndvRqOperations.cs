@@ -124,14 +124,14 @@ namespace LorriVio.RALSATO.Common.Operations
             var request = api.Request.GetRequest(requestId);
             // This uses the same sequence-and-parent match as the update. A missing attribute
             // gives false, not an exception.
-            var attributeTodelete = request.Attributes.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ && a.ParentId.HasValue && a.ParentId.Value == requestId);
+            var attributeToDelete = request.Attributes.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ && a.ParentId.HasValue && a.ParentId.Value == requestId);
             
-            if (attributeTodelete == null)
+            if (attributeToDelete == null)
             {
                 return false;
             }
 
-            api.Request.RemoveAttribute(request,attributeTodelete);
+            api.Request.RemoveAttribute(request,attributeToDelete);
 
             return true;
         }

@@ -99,14 +99,14 @@ namespace LorriVio.RALSATO.Common.Operations
 
             // The match needs both the sequence and a parent ID equal to SC, so an attribute owned
             // elsewhere is never removed.
-            var attributeTodelete = sample.Attributes.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ && a.ParentId.HasValue && a.ParentId.Value == SC);
+            var attributeToDelete = sample.Attributes.FirstOrDefault(a => a.Sequence.HasValue && a.Sequence.Value == attribute.AUSEQ && a.ParentId.HasValue && a.ParentId.Value == SC);
 
-            if (attributeTodelete == null)
+            if (attributeToDelete == null)
             {
                 return false;
             }
 
-            api.Sample.RemoveAttribute(sample,attributeTodelete);
+            api.Sample.RemoveAttribute(sample,attributeToDelete);
 
             return true;
         }
