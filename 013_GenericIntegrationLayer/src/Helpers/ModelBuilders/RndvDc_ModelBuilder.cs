@@ -76,15 +76,15 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 		{
 			// Action names and parameter names form part of the request URL and body, so clients
 			// must match them exactly.
-			var actionConfig0 = typeConfig.Action("AddAttribute");
-			actionConfig0.Parameter<NewAttribute>("newAttribute");
-			actionConfig0.Returns<NewAttributeResult>();
-			var actionConfig1 = typeConfig.Action("UpdateAttribute");
-			actionConfig1.Parameter<AttributeValue>("attribute");
-			actionConfig1.Returns<string>();
-			var actionConfig2 = typeConfig.Action("RemoveAttribute");
-			actionConfig2.Parameter<AttributeToRemove>("attribute");
-			actionConfig2.Returns<string>();
+			var addAttribute = typeConfig.Action("AddAttribute");
+			addAttribute.Parameter<NewAttribute>("newAttribute");
+			addAttribute.Returns<NewAttributeResult>();
+			var updateAttribute = typeConfig.Action("UpdateAttribute");
+			updateAttribute.Parameter<AttributeValue>("attribute");
+			updateAttribute.Returns<string>();
+			var removeAttribute = typeConfig.Action("RemoveAttribute");
+			removeAttribute.Parameter<AttributeToRemove>("attribute");
+			removeAttribute.Returns<string>();
 		}
 #endregion
 	}

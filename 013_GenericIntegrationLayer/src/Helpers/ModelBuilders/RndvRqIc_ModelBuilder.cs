@@ -98,28 +98,28 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Bound operations resolve to controller methods by name. Renaming one here without
             // renaming the controller method breaks routing.
-            FunctionConfiguration fc = typeConfig.Function("GetNextAvailableStatuses");
-            fc.Returns<System.Collections.Generic.List<RALSATO.Models.NextStatus>>();
+            FunctionConfiguration getNextAvailableStatuses = typeConfig.Function("GetNextAvailableStatuses");
+            getNextAvailableStatuses.Returns<System.Collections.Generic.List<RALSATO.Models.NextStatus>>();
 
-            ActionConfiguration ac1 = typeConfig.Action("Update");
-            ac1.Parameter<RALSATO.Models.UpdateIcArguments>("arguments");
-            ac1.Returns<string>();
+            ActionConfiguration update = typeConfig.Action("Update");
+            update.Parameter<RALSATO.Models.UpdateIcArguments>("arguments");
+            update.Returns<string>();
 
             // ChangeStatus declares no return type, so it responds without a body.
-            ActionConfiguration ac = typeConfig.Action("ChangeStatus");
-            ac.Parameter<RALSATO.Models.NextStatus>("nextStatus");
+            ActionConfiguration changeStatus = typeConfig.Action("ChangeStatus");
+            changeStatus.Parameter<RALSATO.Models.NextStatus>("nextStatus");
 
-            ActionConfiguration ac2 = typeConfig.Action("AddAttribute");
-            ac2.Parameter<RALSATO.Common.Models.NewAttribute>("newAttribute");
-            ac2.Returns<RALSATO.Common.Models.NewAttributeResult>();
+            ActionConfiguration addAttribute = typeConfig.Action("AddAttribute");
+            addAttribute.Parameter<RALSATO.Common.Models.NewAttribute>("newAttribute");
+            addAttribute.Returns<RALSATO.Common.Models.NewAttributeResult>();
 
-            ActionConfiguration ac3 = typeConfig.Action("RemoveAttribute");
-            ac3.Parameter<RALSATO.Common.Models.AttributeToRemove>("attribute");
-            ac3.Returns<string>();
+            ActionConfiguration removeAttribute = typeConfig.Action("RemoveAttribute");
+            removeAttribute.Parameter<RALSATO.Common.Models.AttributeToRemove>("attribute");
+            removeAttribute.Returns<string>();
 
-            ActionConfiguration ac4 = typeConfig.Action("UpdateAttribute");
-            ac4.Parameter<RALSATO.Common.Models.AttributeValue>("attribute");
-            ac4.Returns<string>();
+            ActionConfiguration updateAttribute = typeConfig.Action("UpdateAttribute");
+            updateAttribute.Parameter<RALSATO.Common.Models.AttributeValue>("attribute");
+            updateAttribute.Returns<string>();
         }
     }
 }

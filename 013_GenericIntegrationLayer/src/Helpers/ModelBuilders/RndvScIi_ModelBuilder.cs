@@ -112,12 +112,12 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
             updateAction.Parameter<UpdateIiArguments>("arguments");
             updateAction.Returns<string >();
 
-            var updateExistingDocuments = typeConfig.Action("UploadExistingDocuments");
-            updateExistingDocuments.Parameter<ExistingDocumentsArguments>("argument");
+            var uploadExistingDocuments = typeConfig.Action("UploadExistingDocuments");
+            uploadExistingDocuments.Parameter<ExistingDocumentsArguments>("argument");
 
             // This action takes no parameters and returns an ExistingDocumentsArguments object.
-            var createNewDocuments = typeConfig.Action("UploadNewDocuments");
-            createNewDocuments.Returns<ExistingDocumentsArguments >();
+            var uploadNewDocuments = typeConfig.Action("UploadNewDocuments");
+            uploadNewDocuments.Returns<ExistingDocumentsArguments >();
         }
     }
 }

@@ -92,9 +92,9 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
         {
             // Bound actions are invoked on one cell addressed by the full composite key. The
             // parameter names "arguments" and "argument" are the body keys clients must send.
-            ActionConfiguration updateSca = typeConfig.Action("Update");
-            updateSca.Parameter<UpdateScMeCellArguments>("arguments");
-            updateSca.Returns<string>();
+            ActionConfiguration update = typeConfig.Action("Update");
+            update.Parameter<UpdateScMeCellArguments>("arguments");
+            update.Returns<string>();
 
             ActionConfiguration uploadExistingDocuments = typeConfig.Action("UploadExistingDocuments");
             uploadExistingDocuments.Parameter<ExistingDocumentsArguments>("argument");

@@ -130,12 +130,12 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 
             // The action named "Update" changes status with structured arguments and returns a
             // string. "ChangeStatus" takes a single NextStatus and declares no return type.
-            var changeStatus = typeConfig.Action("Update");
-            changeStatus.Parameter<RALSATO.Common.Models.UpdateScMeArguments>("arguments");
-            changeStatus.Returns<string>();
+            var update = typeConfig.Action("Update");
+            update.Parameter<RALSATO.Common.Models.UpdateScMeArguments>("arguments");
+            update.Returns<string>();
 
-            var changeStatusPatch = typeConfig.Action("ChangeStatus");
-            changeStatusPatch.Parameter<RALSATO.Models.NextStatus>("nextStatus");
+            var changeStatus = typeConfig.Action("ChangeStatus");
+            changeStatus.Parameter<RALSATO.Models.NextStatus>("nextStatus");
 
 
             //Attribute Value functions & actions

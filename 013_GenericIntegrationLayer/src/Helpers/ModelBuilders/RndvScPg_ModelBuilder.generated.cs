@@ -195,39 +195,39 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
 			#region Controller Functions
 			
 			//GetNextAvailableStatuses function
-			var function1 = typeConfig.Function("GetNextAvailableStatuses");
+			var getNextAvailableStatuses = typeConfig.Function("GetNextAvailableStatuses");
 			// A bound function, invoked with GET on a keyed entity, that returns the list of
 			// statuses.
-			function1.Returns<System.Collections.Generic.List<RALSATO.Models.NextStatus>>();
+			getNextAvailableStatuses.Returns<System.Collections.Generic.List<RALSATO.Models.NextStatus>>();
 			
 			#endregion
 			#region Controller Actions
 
 			//Update action
-			var action1 = typeConfig.Action("Update");
+			var update = typeConfig.Action("Update");
 			// The parameter name "arguments" is the JSON property that the request body must use
 			// for this action.
-			action1.Parameter<RALSATO.Common.Models.UpdateScPgArguments>("arguments");
-			action1.Returns<System.String>();
+			update.Parameter<RALSATO.Common.Models.UpdateScPgArguments>("arguments");
+			update.Returns<System.String>();
 			
 			//ChangeStatus action
-			var action2 = typeConfig.Action("ChangeStatus");
-			action2.Parameter<RALSATO.Models.NextStatus>("nextStatus");
+			var changeStatus = typeConfig.Action("ChangeStatus");
+			changeStatus.Parameter<RALSATO.Models.NextStatus>("nextStatus");
 			
 			//AddAttribute action
-			var action3 = typeConfig.Action("AddAttribute");
-			action3.Parameter<RALSATO.Common.Models.NewAttribute>("newAttribute");
-			action3.Returns<RALSATO.Common.Models.NewAttributeResult>();
+			var addAttribute = typeConfig.Action("AddAttribute");
+			addAttribute.Parameter<RALSATO.Common.Models.NewAttribute>("newAttribute");
+			addAttribute.Returns<RALSATO.Common.Models.NewAttributeResult>();
 			
 			//RemoveAttribute action
-			var action4 = typeConfig.Action("RemoveAttribute");
-			action4.Parameter<RALSATO.Common.Models.AttributeToRemove>("attribute");
-			action4.Returns<System.String>();
+			var removeAttribute = typeConfig.Action("RemoveAttribute");
+			removeAttribute.Parameter<RALSATO.Common.Models.AttributeToRemove>("attribute");
+			removeAttribute.Returns<System.String>();
 			
 			//UpdateAttribute action
-			var action5 = typeConfig.Action("UpdateAttribute");
-			action5.Parameter<RALSATO.Common.Models.AttributeValue>("attribute");
-			action5.Returns<System.String>();
+			var updateAttribute = typeConfig.Action("UpdateAttribute");
+			updateAttribute.Parameter<RALSATO.Common.Models.AttributeValue>("attribute");
+			updateAttribute.Returns<System.String>();
 			
 			#endregion
 		}
