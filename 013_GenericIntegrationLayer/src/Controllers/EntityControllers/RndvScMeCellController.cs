@@ -128,15 +128,15 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 
 							// we need to use default here, because SSDT wants a new version,
 							// but any supplied version is wrong
-							var d = uow.Document.CreateNewDocument(doc.Name, doc.Data, doc.ToolTip, null, null);
+							var newDoc = uow.Document.CreateNewDocument(doc.Name, doc.Data, doc.ToolTip, null, null);
 							// throw old versions away, keep current non-checkedout version
-							d.Version = useVersion;
+							newDoc.Version = useVersion;
 
 							// add to list of documents that are going to be added to the Method Cell
-							newMethodCell.DocumentHeaders.Add(d);
+							newMethodCell.DocumentHeaders.Add(newDoc);
 
 							// return the ID and Version of the new document
-							response.Documents.Add(new DocumentArguments((decimal)d.ID, (decimal)d.Version));
+							response.Documents.Add(new DocumentArguments((decimal)newDoc.ID, (decimal)newDoc.Version));
 						}
 
 						// No other archive object is changed so transfer is not necessary
@@ -199,10 +199,10 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 				var oldMethodCell = meCellOperations.GetMethodCellLazy(uow, SC, PG, PGNODE, PA, PANODE, ME, MENODE, CELL);
 
 				// Get existing documents
-				var rdvOperations = new RndvDcOperations();
+				var documentOperations = new RndvDcOperations();
 				// Documents are resolved from the IDs and versions in the request; only what this
 				// call returns is linked to the cell.
-				var documents = rdvOperations.GetDocumentHeadersWithEssentialData(uow, argument.Documents);
+				var documents = documentOperations.GetDocumentHeadersWithEssentialData(uow, argument.Documents);
 				// add them to method cell
 				newMethodCell.DocumentHeaders.AddRange(documents);
 

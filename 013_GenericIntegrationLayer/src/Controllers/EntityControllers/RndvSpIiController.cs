@@ -115,8 +115,8 @@ namespace GenericIntegrationLayer.Controllers.EntityControllers
 						{
 							// Each request part is resolved into a name, data and tooltip before a
 							// document record is built from it.
-							var d = DocumentHelpers.GetDocument(uow, document);
-							var newDoc = uow.Document.CreateNewDocument(d.Name, d.Data, d.ToolTip);
+							var doc = DocumentHelpers.GetDocument(uow, document);
+							var newDoc = uow.Document.CreateNewDocument(doc.Name, doc.Data, doc.ToolTip);
 							newDoc.Version = versionNo;
 							newInfoField.DocumentHeaders.Add(newDoc);
 							// The ID is read right after creation and before SaveChanges, so

@@ -75,8 +75,8 @@ namespace GenericIntegrationLayer.Helpers.Custom
         /// </summary>
         private static string GetAggregateExceptionMessage(Exception exception)
         {
-            AggregateException aEx = (AggregateException)exception;
-            List<Exception> exceptions = aEx.InnerExceptions.ToList();
+            AggregateException aggregateException = (AggregateException)exception;
+            List<Exception> exceptions = aggregateException.InnerExceptions.ToList();
             return string.Join("\n", exceptions.Select(x => x.Message));
         }
 
