@@ -55,35 +55,35 @@ Public Class SheetEvaluator
 
         ' The count is taken before the pass so that afterwards it shows whether any cell
         ' resolved.
-        Dim l = aDictionaryOfExpressions.Count
+        Dim expressionCount = aDictionaryOfExpressions.Count
         Dim failed = New Dictionary(Of String, CellExpression)
         For Each kvp In aDictionaryOfExpressions
-            Dim iTag As CellExpression = kvp.Value, aKey As String = kvp.Key
+            Dim expression As CellExpression = kvp.Value, key As String = kvp.Key
             Try
-                Dim aResult = iTag.Evaluate()
+                Dim result = expression.Evaluate()
 
-                Dim vt = GetValueTypeForResult(iTag.ValueSetHandler.StringValue)
-                Dim vt2 = GetValueTypeForResult(iTag.ValueSetHandler.RawValue)
+                Dim stringValueSet = GetValueTypeForResult(expression.ValueSetHandler.StringValue)
+                Dim rawValueSet = GetValueTypeForResult(expression.ValueSetHandler.RawValue)
                 ' A null result with an empty string value means the cell is not resolved yet, so
                 ' it is queued for the next pass. It is not stored as a result.
-                If aResult Is Nothing AndAlso vt.IsEmpty Then
-                    failed.Add(aKey, iTag)
+                If result Is Nothing AndAlso stringValueSet.IsEmpty Then
+                    failed.Add(key, expression)
                 Else
                     'in a controlever tárolt értéket felülvágja a szám bejegyzés tartalma
-                    Sheet.AddResult(iTag.Cell, GetValueTypeForResult(aResult), vt, vt2)
+                    Sheet.AddResult(expression.Cell, GetValueTypeForResult(result), stringValueSet, rawValueSet)
                 End If
 
             Catch ex As Exception
                 ' Any evaluation error, including UnresolvedValueException from a parameter, only
                 ' queues the cell for a retry in the next pass.
-                failed.Add(aKey, iTag)
+                failed.Add(key, expression)
             End Try
         Next
 
         ' Failed cells are retried while each pass resolves at least one. Every such retry has
         ' fewer entries, so this branch ends. Once a pass resolves nothing, the failures are
         ' reported, and the sheet decides whether to run another pass.
-        If failed.Any() AndAlso l <> failed.Count Then
+        If failed.Any() AndAlso expressionCount <> failed.Count Then
             EvaluateFunctions(failed)
         ElseIf failed.Any() Then
 
@@ -119,28 +119,28 @@ Public Class SheetEvaluator
         End If
     End Function
 
-    Private Sub InjectSpecialFunctions(ex As CellExpression)
+    Private Sub InjectSpecialFunctions(aExpression As CellExpression)
 
-        AddHandler ex.EvaluateFunction,
+        AddHandler aExpression.EvaluateFunction,
             Sub(name As String, ByVal arguments As FunctionArgs, ByVal valueSetHandler As IValueSetHandler, ByVal aCalculatedCell As ICellBase)
                 TryExecuteCustomFunction(name, arguments, valueSetHandler, aCalculatedCell)
             End Sub
 
-        AddHandler ex.EvaluateParameter,
+        AddHandler aExpression.EvaluateParameter,
             Sub(name As String, ByVal arguments As ParameterArgs)
                 ' name is the name of the parameter, eg [My Parameter] name is My Parameter
-                Dim aVariable = Sheet.GetVariable(name)
+                Dim variable = Sheet.GetVariable(name)
                 ' The throw makes the cell fail this pass, so it is retried after the cells it
                 ' depends on have produced results.
-                If Not aVariable.WrappedValue.IsResolved Then 'Ha mégnincs eredménye és számítani sem fogom, akkor sose lesz, dobok egy kivételt, bár 
+                If Not variable.WrappedValue.IsResolved Then 'Ha mégnincs eredménye és számítani sem fogom, akkor sose lesz, dobok egy kivételt, bár 
                     Throw New UnresolvedValueException() 'Ezek biztosan nem voltak definiálva. Vagy fixen él a számítás, de akkor sem volt eredmény
                 Else
                     ' A resolved but empty value gives no result instead of throwing, so the cell
                     ' is not retried because of it.
-                    If aVariable.WrappedValue.IsEmpty Then
+                    If variable.WrappedValue.IsEmpty Then
                         arguments.HasResult = False
                     Else
-                        arguments.Result = aVariable.WrappedValue.GetValue()
+                        arguments.Result = variable.WrappedValue.GetValue()
                         arguments.HasResult = True
                     End If
                 End If
@@ -149,48 +149,48 @@ Public Class SheetEvaluator
 
     End Sub
 
-    Public Sub TryExecuteCustomFunction(lname As String, args As FunctionArgs, valueSetHandler As IValueSetHandler, aCalculatedCell As ICellBase)
+    Public Sub TryExecuteCustomFunction(aFunctionName As String, args As FunctionArgs, valueSetHandler As IValueSetHandler, aCalculatedCell As ICellBase)
 
         Dim resultParams = New List(Of ICellCalculationArgument)
-        Dim res As IValueType
-        For Each itm As Global.NCalc.Expression In args.Parameters
-            Dim tpa = New CellCalculationArgument
+        Dim result As IValueType
+        For Each parameter As Global.NCalc.Expression In args.Parameters
+            Dim argument = New CellCalculationArgument
             ' Identifiers are looked up on the sheet and keep their name as ContextId. Other
             ' arguments are evaluated and have no ContextId.
-            If TypeOf itm.ParsedExpression Is Identifier Then
-                Dim id = CTypeDynamic(Of Identifier)(itm.ParsedExpression)
-                Dim aVariable = Sheet.GetVariable(id.Name)
+            If TypeOf parameter.ParsedExpression Is Identifier Then
+                Dim id = CTypeDynamic(Of Identifier)(parameter.ParsedExpression)
+                Dim variable = Sheet.GetVariable(id.Name)
                 ' A single empty argument makes the whole function return no result, and the sheet
                 ' function is not called.
-                If aVariable.WrappedValue.IsEmpty Then
+                If variable.WrappedValue.IsEmpty Then
                     args.Result = Nothing
                     args.HasResult = False
                     Return
                 End If
-                tpa.ContextId = aVariable.Name
-                tpa.Value = aVariable.WrappedValue
+                argument.ContextId = variable.Name
+                argument.Value = variable.WrappedValue
             Else
 
-                Dim itmresult = itm.Evaluate()
-                If itmresult Is Nothing Then
+                Dim parameterValue = parameter.Evaluate()
+                If parameterValue Is Nothing Then
                     args.Result = Nothing
                     args.HasResult = False
                     Return
                 Else
-                    tpa.ContextId = Nothing
-                    tpa.Value = GetValueTypeForResult(itmresult)
+                    argument.ContextId = Nothing
+                    argument.Value = GetValueTypeForResult(parameterValue)
                 End If
             End If
 
-            resultParams.Add(tpa)
+            resultParams.Add(argument)
         Next
-        res = Sheet.EvaluateFunction(lname, resultParams, valueSetHandler, aCalculatedCell)
+        result = Sheet.EvaluateFunction(aFunctionName, resultParams, valueSetHandler, aCalculatedCell)
 
-        If res.IsEmpty Then
+        If result.IsEmpty Then
             args.Result = Nothing
             args.HasResult = False
         Else
-            args.Result = res.GetValue()
+            args.Result = result.GetValue()
             args.HasResult = True
         End If
     End Sub
