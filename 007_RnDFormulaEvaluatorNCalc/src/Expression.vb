@@ -99,12 +99,12 @@ Public Class Expression
     ''' The marker is stripped before matching, so built-ins match by plain name, ignoring case.
     ''' Only the marker decides which handler an unknown function gets.
     ''' </summary>
-    Public Sub TryExecuteCustomFunction(lname As String, arguments As IFunctionArgs)
+    Public Sub TryExecuteCustomFunction(aName As String, arguments As IFunctionArgs)
         Dim lfunctionName As String
-        If lname.EndsWith(OuterMostFunctionMarker) Then
-            lfunctionName = lname.Substring(0, lname.Length - OuterMostFunctionMarker.Length)
+        If aName.EndsWith(OuterMostFunctionMarker) Then
+            lfunctionName = aName.Substring(0, aName.Length - OuterMostFunctionMarker.Length)
         Else
-            lfunctionName = lname
+            lfunctionName = aName
         End If
 
         Dim baseArgs As Global.NCalc.FunctionArgs = Nothing
@@ -181,8 +181,8 @@ Public Class Expression
                 ' divisor throws DivideByZeroException. The sign follows the dividend: fmod(-7, 3)
                 ' = -1.
                 Dim parameters As Object = baseArgs.Parameters(0).Evaluate()
-                Dim parametersx As Object = baseArgs.Parameters(1).Evaluate()
-                baseArgs.Result = Integer.Parse(parameters.ToString()) Mod Integer.Parse(parametersx.ToString())
+                Dim parameters2 As Object = baseArgs.Parameters(1).Evaluate()
+                baseArgs.Result = Integer.Parse(parameters.ToString()) Mod Integer.Parse(parameters2.ToString())
             Case "fabs"
                 Dim parameters As Object = baseArgs.Parameters(0).Evaluate()
                 baseArgs.Result = System.Math.Abs(Double.Parse(parameters.ToString()))
@@ -208,7 +208,7 @@ Public Class Expression
             Case Else
                 ' The name ends with the marker only for the outermost call, so nested unknown
                 ' functions cannot write to the real handler.
-                If (lname.EndsWith(OuterMostFunctionMarker) ) Then
+                If (aName.EndsWith(OuterMostFunctionMarker) ) Then
                     RaiseEvent EvaluateFunction(lfunctionName, arguments, ValueSetHandler, ExpressionContext)
                 Else
                     RaiseEvent EvaluateFunction(lfunctionName, arguments, FakeValueSetHandler, ExpressionContext)

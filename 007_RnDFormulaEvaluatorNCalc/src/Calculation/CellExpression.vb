@@ -74,14 +74,14 @@ Public Class CellExpression
         RaiseEvent EvaluateParameter(name, args)
     End Sub
 
-    Public Sub TryExecuteCustomFunction(ByVal lname As String, arguments As FunctionArgs)
+    Public Sub TryExecuteCustomFunction(ByVal aName As String, arguments As FunctionArgs)
         Dim name As String
         ' Strips the outermost-call suffix before matching, e.g. "Foo_MainFunction" is matched as
-        ' "Foo". The original name is kept in lname for choosing the handler below.
-        If lname.EndsWith(OuterMostFunctionMarker) Then
-            name = lname.Substring(0, lname.Length - OuterMostFunctionMarker.Length)
+        ' "Foo". The original name is kept in aName for choosing the handler below.
+        If aName.EndsWith(OuterMostFunctionMarker) Then
+            name = aName.Substring(0, aName.Length - OuterMostFunctionMarker.Length)
         Else
-            name = lname
+            name = aName
         End If
 
         With arguments
@@ -244,7 +244,7 @@ Public Class CellExpression
                     ' Only the top-level call gets the real ValueSetHandler; calls nested as
                     ' arguments get FakeValueSetHandler, so their value sets go to that handler
                     ' instead.
-                    If lname.EndsWith(OuterMostFunctionMarker) Then
+                    If aName.EndsWith(OuterMostFunctionMarker) Then
                         ' only add value set with "in" with the "main function" calls and not arguments to it.
                         RaiseEvent EvaluateFunction(name, arguments, ValueSetHandler, Me.Cell)
                     Else
