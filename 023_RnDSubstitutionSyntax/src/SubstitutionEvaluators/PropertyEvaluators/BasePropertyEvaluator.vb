@@ -51,12 +51,11 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             ' DatabaseContext instead of taking it as an argument.
             DatabaseContext = aDatabaseContext
 
-            Dim tTmpOBj As Object = aContext
             ' Text before the first '[' names the property, so "Samples[1].Name" gives "Samples".
             ' A template without '[' is passed whole.
             Dim tTemplate As String = aTemplate.Split(New Char() {"["c}).First()
 
-            Return EvaluateObject(tTmpOBj, tTemplate, aTemplate, aSubsContextFactory)
+            Return EvaluateObject(aContext, tTemplate, aTemplate, aSubsContextFactory)
         End Function
 
         Public MustOverride Function EvaluateObject(<Row> ByVal aContext As Object, <Template> ByVal aPropertyName As String, <Template> ByVal aTemplate As String, ByVal aSubsContextFactory As ISubstitutionContextFactory) As Object
@@ -64,7 +63,6 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
 #End Region
 
 #Region "Protected Methods "
-        'Gity: 9219
         Protected Function GetShortDescription(<Template> ByVal aTemplate As String) As String
             Dim tTemplateParts As String() = mSubstitutionEvaluatorHelper.GetSplittedPartsOfTemplate(aTemplate).First().Split(New Char() {"["c})
             Dim tPropertyName As String = tTemplateParts.First()
@@ -148,7 +146,7 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
         End Function
 
         Protected Function EvaluateCollectionIndex(Of T)(<Template> ByVal aTemplate As String, <Row> ByVal aContext As Object) As Object
-            Dim tRow As IEnumerable(Of T) = CType(aContext, IEnumerable(Of T))
+            Dim tRows As IEnumerable(Of T) = CType(aContext, IEnumerable(Of T))
             Dim tTemplateContent As String = aTemplate.Split("."c).First()
             Dim tIndex As Integer = -1
             ' TryParse leaves tIndex at 0 on failure, so tIsValid must stay in the condition. For
@@ -156,14 +154,14 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             Dim tIsValid As Boolean = Integer.TryParse(tTemplateContent.Split("["c).Last().Trim("]"c), tIndex)
 
             'If we get any index in template like Requests[0] (index 0) or Method[2] (index 2) we should propagate the context (this is a listing substitution): 
-            If (tIndex >= 0 AndAlso tIndex < tRow.Count) AndAlso (tIsValid) Then
+            If (tIndex >= 0 AndAlso tIndex < tRows.Count) AndAlso (tIsValid) Then
                 Try
                     ' The ordering runs lazily when the element is read. A NotImplementedException
                     ' from OrderByChildList therefore surfaces inside this Try and falls back to
                     ' the collection's own order.
-                    Return tRow.OrderBy(Function(x) OrderByChildList(x))(tIndex)         '9724 - This method returns the item that is in the 'tIndex' position from the IEnumerable collection
+                    Return tRows.OrderBy(Function(x) OrderByChildList(x))(tIndex)         'This method returns the item that is in the 'tIndex' position from the IEnumerable collection
                 Catch tNotImplemented As NotImplementedException
-                    Return tRow(tIndex) 'Invoked code is not yet implemented, sorting by position is not defined for T types 
+                    Return tRows(tIndex) 'Invoked code is not yet implemented, sorting by position is not defined for T types 
                 End Try
 
             Else
