@@ -21,7 +21,7 @@ Namespace SubstitutionEvaluators
             End Get
         End Property
 
-        Dim mSubstitutionType As SubstituTionType
+        Dim mSubstitutionType As SubstitutionType
         Private Shared mExpressionEvaluators As List(Of IEvaluator)
 
         Const cOpeningBracket As Char = "{"c
@@ -29,8 +29,8 @@ Namespace SubstitutionEvaluators
 
         Private Shared ReadOnly Log As ILog = LogManager.GetLogger(GetType(EvaluatorBase))
 
-        Public Sub New(aSubstitutionType As SubstituTionType)
-            mSubstitutionType = aSubstituTionType
+        Public Sub New(aSubstitutionType As SubstitutionType)
+            mSubstitutionType = aSubstitutionType
         End Sub
 
         ''' <summary>
@@ -59,10 +59,10 @@ Namespace SubstitutionEvaluators
         ''' Replace into template all expression (is value) selected
         ''' </summary>
         ''' <param name="aTemplate"></param>
-        ''' <param name="lNestedValues"></param>
+        ''' <param name="aNestedValues"></param>
         ''' <returns></returns>
         ''' <remarks>new evaluator implementation NEVER reimplement this method. This is base logic.</remarks>
-        Protected Shared Function ReplaceExpressions(aTemplate As String, lNestedValues As List(Of SubstitutionExpression)) As String
+        Protected Shared Function ReplaceExpressions(aTemplate As String, aNestedValues As List(Of SubstitutionExpression)) As String
             ' Splits the template into the literal segments around each expression, then
             ' interleaves them with the values. Example: "a{X}b{Y}c" gives segments "a", "b", "c"
             ' and the result a+X+b+Y+c.
@@ -70,7 +70,7 @@ Namespace SubstitutionEvaluators
             Dim lResult As New StringBuilder()
             Dim lPointerChar As Integer = 0
 
-            For Each lSubstitution As SubstitutionExpression In lNestedValues.OrderBy(Function(x) x.StartPosition)
+            For Each lSubstitution As SubstitutionExpression In aNestedValues.OrderBy(Function(x) x.StartPosition)
                 lSubstitutions.Add(aTemplate.Substring(lPointerChar, lSubstitution.StartPosition - lPointerChar))
                 lPointerChar = lSubstitution.EndPosition + 1
             Next
@@ -81,18 +81,18 @@ Namespace SubstitutionEvaluators
             ' Values are appended by list index, while segments were built in StartPosition order.
             ' The list must therefore already be sorted and non-overlapping, as the forward scan
             ' produces it.
-            For i As Integer = 0 To lNestedValues.Count - 1
+            For i As Integer = 0 To aNestedValues.Count - 1
                 lResult.Append(lSubstitutions(i))
                 'Il cast implicito di Vb dà il giorno corrente per cui il subscript della substitution non veniva evidenziato ma rimaneva.
-                If TypeOf (lNestedValues(i).Value) Is DateTimeOffset? Then
-                    lResult.Append(DirectCast(lNestedValues(i).Value, DateTimeOffset).ToString(CultureInfo.InvariantCulture))
+                If TypeOf (aNestedValues(i).Value) Is DateTimeOffset? Then
+                    lResult.Append(DirectCast(aNestedValues(i).Value, DateTimeOffset).ToString(CultureInfo.InvariantCulture))
                 Else
-                    lResult.Append(lNestedValues(i).Value)
+                    lResult.Append(aNestedValues(i).Value)
                 End If
 
             Next
             'Se l'ultima espressione della stringa ha {} devo aggiungere anche al template la parte finale
-            If lNestedValues.Count < lSubstitutions.Count Then
+            If aNestedValues.Count < lSubstitutions.Count Then
                 lResult.Append(lSubstitutions.Last())
             End If
 
@@ -225,8 +225,8 @@ Namespace SubstitutionEvaluators
             Dim lSubsValues As New Dictionary(Of String, String)
 
             Try
-                For Each lTable As DataRow In aValues.Rows
-                    lSubsValues.Add(lTable(0).ToString(), lTable(1).ToString())
+                For Each lRow As DataRow In aValues.Rows
+                    lSubsValues.Add(lRow(0).ToString(), lRow(1).ToString())
                 Next
             Catch ex As Exception
                 Log.Error("Error in Substitution Values. Sql command: " & aTemplate & ". Duplicate substitution value. Check the TaskKey configuration")
@@ -305,11 +305,11 @@ Namespace SubstitutionEvaluators
             Dim lInBracketOpeningPosition = aTemplate.IndexOf(cOpeningBracket, lOpeningPosition + 1)
             ' The prefix is the text between the opening brace and the first colon after it. For
             ' "{VV:X}" the prefix is "VV".
-            Dim lInnerColumnIndex As Integer = aTemplate.IndexOf(":"c, lOpeningPosition)
+            Dim lColonIndex As Integer = aTemplate.IndexOf(":"c, lOpeningPosition)
             Dim lType As String = ""
 
-            If lInnerColumnIndex <> -1 Then
-                lType = aTemplate.Substring(lOpeningPosition + 1, lInnerColumnIndex - lOpeningPosition - 1)
+            If lColonIndex <> -1 Then
+                lType = aTemplate.Substring(lOpeningPosition + 1, lColonIndex - lOpeningPosition - 1)
             End If
 
             Dim lIsMatch As Boolean = False
@@ -324,22 +324,22 @@ Namespace SubstitutionEvaluators
             ' An unrecognised prefix is dropped and the whole brace content is treated as
             ' unprefixed, matched against the empty type.
             If Not lIsMatch Then
-                lInnerColumnIndex = -1
+                lColonIndex = -1
                 lType = ""
             End If
 
             Dim lTemplate As String
-            'If the column is not found, the value between the curly brackets is the column itsef. Else, the value is the map of the pair
-            If lInnerColumnIndex = -1 Then
+            'If the colon is not found, the value between the curly brackets is the column itsef. Else, the value is the map of the pair
+            If lColonIndex = -1 Then
                 ' Example: for "{VV:X}" at positions 0..5 with the colon at 3, the prefixed branch
                 ' yields Substring(4, 1) = "X". Without a colon the whole content between the
                 ' braces is taken.
                 lTemplate = aTemplate.Substring(lOpeningPosition + 1, lClosingPosition - 1 - lOpeningPosition)
-            ElseIf lInBracketOpeningPosition < lInnerColumnIndex AndAlso lInBracketOpeningPosition <> -1 Then
+            ElseIf lInBracketOpeningPosition < lColonIndex AndAlso lInBracketOpeningPosition <> -1 Then
                 'if there's another bracket and it's before the colon then the evaluation is done on all {} pair
                 lTemplate = aTemplate.Substring(lOpeningPosition + 1, lClosingPosition - 1 - lOpeningPosition)
             Else
-                lTemplate = aTemplate.Substring(lInnerColumnIndex + 1, lClosingPosition - 1 - lInnerColumnIndex)
+                lTemplate = aTemplate.Substring(lColonIndex + 1, lClosingPosition - 1 - lColonIndex)
             End If
 
 
@@ -392,7 +392,7 @@ Namespace SubstitutionEvaluators
         ''' <param name="aContext">the function has a context or not. It is or not a complex composite expression</param>
         ''' <returns>the evaluation of nested expressions inside the current template expression</returns>
         ''' <remarks></remarks>
-        Protected MustOverride Function EvaluateCurrentExpression(aTemplate As String, aContext As SubstitutionEvaluationContext, lNestedValues As List(Of SubstitutionExpression)) As Object
+        Protected MustOverride Function EvaluateCurrentExpression(aTemplate As String, aContext As SubstitutionEvaluationContext, aNestedValues As List(Of SubstitutionExpression)) As Object
 
     End Class
 

@@ -29,9 +29,9 @@ Namespace SubstitutionEvaluators
                                                         ByVal aObject As Object,
                                                         ByVal aDatabaseContext As RnDConnection,
                                                         ByVal aSubsContextFactory As ISubstitutionContextFactory) As Object
-            Dim lNestedValues As List(Of String) = mSubstitutionEvaluatorHelper.GetSplittedPartsOfTemplate(aTemplate)
+            Dim lTemplateParts As List(Of String) = mSubstitutionEvaluatorHelper.GetSplittedPartsOfTemplate(aTemplate)
 
-            Dim lObjectName As String = lNestedValues.First()
+            Dim lObjectName As String = lTemplateParts.First()
             Dim lContextName As String = ResolveContextName(lObjectName.Split("["c).First())
 
             If Not PropertyEvaluatorMap.ContainsKey(lContextName) Then
@@ -40,15 +40,15 @@ Namespace SubstitutionEvaluators
 
             Dim lPropertyEvaluator As BasePropertyEvaluator = PropertyEvaluatorMap.Item(lContextName)
 
-            lNestedValues.RemoveAt(0)
-            aObject = lPropertyEvaluator.Evaluate(String.Join(".", lNestedValues), aObject, aDatabaseContext, aSubsContextFactory)
+            lTemplateParts.RemoveAt(0)
+            aObject = lPropertyEvaluator.Evaluate(String.Join(".", lTemplateParts), aObject, aDatabaseContext, aSubsContextFactory)
 
-            If lNestedValues.Count > 1 AndAlso aObject IsNot Nothing Then
+            If lTemplateParts.Count > 1 AndAlso aObject IsNot Nothing Then
                 If aObject.GetType().Namespace = "System.Collections.Generic" Then
                     Return Nothing
                 End If
 
-                Dim lNewTemplate As String = String.Join(".", lNestedValues)
+                Dim lNewTemplate As String = String.Join(".", lTemplateParts)
                 aObject = EvaluateNavigationExpression(lNewTemplate, aObject, aDatabaseContext, aSubsContextFactory)
             End If
 
@@ -57,7 +57,7 @@ Namespace SubstitutionEvaluators
 
         Protected Overrides Function EvaluateCurrentExpression(aTemplate As String,
                                                                aContext As SubstitutionEvaluationContext,
-                                                               lNestedValues As List(Of SubstitutionExpression)) As Object
+                                                               aNestedValues As List(Of SubstitutionExpression)) As Object
 
             Dim lSplitedTemplateParts As List(Of String) = mSubstitutionEvaluatorHelper.GetSplittedPartsOfTemplate(aTemplate)
             Dim lEntityName As String = lSplitedTemplateParts.First()

@@ -17,10 +17,10 @@ Namespace SubstitutionEvaluators
 
         Protected Overrides Function EvaluateCurrentExpression(ByVal aTemplate As String,
                                                                ByVal aContext As SubstitutionEvaluationContext,
-                                                               ByVal lNestedValues As List(Of SubstitutionExpression)) As Object
+                                                               ByVal aNestedValues As List(Of SubstitutionExpression)) As Object
 
             Dim lParameters As New List(Of Object)
-            Dim lSql As String = GetParameterizedSql(aTemplate, lNestedValues, lParameters)
+            Dim lSql As String = GetParameterizedSql(aTemplate, aNestedValues, lParameters)
             lSql = lSql.Replace(Consts.Syntax.SqlOpenTag, "")
 
             If lSql.Length <= 0 OrElse aTemplate.Length <= 0 Then
@@ -30,14 +30,14 @@ Namespace SubstitutionEvaluators
             Dim lQuery = lSql
 
             ' Execute query
-            Dim lStoreConnection As EntityConnection = DirectCast(CType(aContext.DatabaseContext, IObjectContextAdapter).ObjectContext.Connection, EntityConnection)
+            Dim lEntityConnection As EntityConnection = DirectCast(CType(aContext.DatabaseContext, IObjectContextAdapter).ObjectContext.Connection, EntityConnection)
             Dim lStringList As New List(Of String)
-            Using lCmd As DbCommand = lStoreConnection.StoreConnection.CreateCommand()
+            Using lCmd As DbCommand = lEntityConnection.StoreConnection.CreateCommand()
                 lCmd.CommandType = System.Data.CommandType.Text
-                lCmd.Connection = lStoreConnection.StoreConnection
+                lCmd.Connection = lEntityConnection.StoreConnection
 
                 Try
-                    lCmd.Transaction = lStoreConnection.CurrentTransaction
+                    lCmd.Transaction = lEntityConnection.CurrentTransaction
                     lCmd.CommandText = lQuery
                     For lIndex As Integer = 0 To lParameters.Count - 1
                         Dim lParameter As DbParameter = lCmd.CreateParameter()

@@ -11,8 +11,8 @@ Namespace SubstitutionEvaluators
 
         Protected Overrides Function EvaluateCurrentExpression(ByVal aTemplate As String,
                                                                ByVal aContext As SubstitutionEvaluationContext,
-                                                               ByVal lNestedValues As List(Of SubstitutionExpression)) As Object
-            Return ResolveEscapedExpressions(ReplaceExpressions(aTemplate, lNestedValues))
+                                                               ByVal aNestedValues As List(Of SubstitutionExpression)) As Object
+            Return ResolveEscapedExpressions(ReplaceExpressions(aTemplate, aNestedValues))
         End Function
 
         Private Function ResolveEscapedExpressions(ByVal aTemplate As String) As Object

@@ -23,7 +23,7 @@ Public Class VbFunctionSubstitutionEvaluator
     Protected Overrides Function EvaluateCurrentExpression(
             aTemplate As String,
             aContext As SubstitutionEvaluationContext,
-            lNestedValues As List(Of SubstitutionExpression)) As Object
+            aNestedValues As List(Of SubstitutionExpression)) As Object
         ' The identifier is the text before the first "(". With no "(", or a "(" at the start, it
         ' is Nothing and the lookup below fails.
         Dim functionIdentifier = GetIdentifier(aTemplate.Replace(Consts.Syntax.VbOpenTag, ""))
@@ -39,12 +39,12 @@ Public Class VbFunctionSubstitutionEvaluator
 
         Dim parameters = ResolvePrimitiveParameters(aTemplate)
         If Not parameters Is Nothing Then
-            lNestedValues.AddRange(parameters)
+            aNestedValues.AddRange(parameters)
         End If
 
         ' Literal and nested arguments are merged and sorted by start position, so their order in
         ' the template decides the call's argument order.
-        Dim evaluatedParameters = lNestedValues.OrderBy(Function(x) x.StartPosition).Select(Function(x) x.Value).ToArray()
+        Dim evaluatedParameters = aNestedValues.OrderBy(Function(x) x.StartPosition).Select(Function(x) x.Value).ToArray()
 
         Try
             Return vbFunc.Execute(evaluatedParameters)
