@@ -48,21 +48,21 @@ Namespace SubstitutionEvaluators
             Return Nothing
         End Function
 
-        Private Function GetFunctionArgumentInstance(ByVal aInstance As Object, ByVal lParameter As Reflection.ParameterInfo) As Object
+        Private Function GetFunctionArgumentInstance(ByVal aInstance As Object, ByVal aParameter As Reflection.ParameterInfo) As Object
             Dim lInstanceWithCorrectType As Object = Nothing
-            If aInstance.GetType() = lParameter.ParameterType Then
-                lInstanceWithCorrectType = Convert.ChangeType(aInstance, lParameter.ParameterType)
+            If aInstance.GetType() = aParameter.ParameterType Then
+                lInstanceWithCorrectType = Convert.ChangeType(aInstance, aParameter.ParameterType)
             Else
                 'Convert dto instance to custo instance
                 Try
-                    lInstanceWithCorrectType = Convert.ChangeType(aInstance, lParameter.ParameterType)
+                    lInstanceWithCorrectType = Convert.ChangeType(aInstance, aParameter.ParameterType)
                     Return lInstanceWithCorrectType
                 Catch ex As Exception
                     'Ignore error, will be handled below
                 End Try
 
                 If TypeOf (aInstance) Is IBaseDTO AndAlso
-                        GetType(Model.ICustomizationObject).IsAssignableFrom(lParameter.ParameterType) Then
+                        GetType(Model.ICustomizationObject).IsAssignableFrom(aParameter.ParameterType) Then
                     'Dirty hack for now to avoid trouble with interfaces
                     lInstanceWithCorrectType = mCustomizationObjectFactory.BusinessLayerAPI.GetCustomizationObject(aInstance)
                 End If

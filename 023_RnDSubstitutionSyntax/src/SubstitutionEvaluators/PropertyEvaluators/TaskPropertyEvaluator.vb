@@ -60,23 +60,23 @@ Namespace SubstitutionEvaluators.PropertyEvaluators
             ' A template with no double quote never resolves to a task key.
             If aTemplate.Split(Chr(34)).Count < 2 Then Return Nothing
 
-            Dim lTTInfo As TaskSubstitutionSyntaxTemplateInfo = GetTemplateInfo(aTemplate)
-            If lTTInfo Is Nothing OrElse String.IsNullOrEmpty(lTTInfo.ColumnType) Then
+            Dim lTemplateInfo As TaskSubstitutionSyntaxTemplateInfo = GetTemplateInfo(aTemplate)
+            If lTemplateInfo Is Nothing OrElse String.IsNullOrEmpty(lTemplateInfo.ColumnType) Then
                 Return Nothing
             Else
                 Try
-                    Dim lTaskKeyElements As List(Of TaskKeyDTO) = GetMatchingTaskKeys(lTTInfo, aContext)
+                    Dim lTaskKeyElements As List(Of TaskKeyDTO) = GetMatchingTaskKeys(lTemplateInfo, aContext)
                     If lTaskKeyElements IsNot Nothing AndAlso lTaskKeyElements.Count > 0 Then
                         ' An index past the end of the matches yields Nothing instead of throwing.
-                        If lTaskKeyElements.Count <= lTTInfo.Index Then Return Nothing
-                        Return lTaskKeyElements(lTTInfo.Index).ColumnValue
+                        If lTaskKeyElements.Count <= lTemplateInfo.Index Then Return Nothing
+                        Return lTaskKeyElements(lTemplateInfo.Index).ColumnValue
                     Else
                         Return Nothing
                     End If
                 Catch ex As Exception
                     ' Any failure while matching is logged and turns into Nothing, so templates
                     ' never throw here.
-                    Log.Error($"Matching Task Key '{lTTInfo.ToString()}' in the context of '{lTaskKeys.GetType().Name}' failed: {ex}")
+                    Log.Error($"Matching Task Key '{lTemplateInfo.ToString()}' in the context of '{lTaskKeys.GetType().Name}' failed: {ex}")
 
                     Return Nothing
                 End Try
