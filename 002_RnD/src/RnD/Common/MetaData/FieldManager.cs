@@ -77,22 +77,22 @@ namespace RnD.Common.MetaData
 
         public Func<object, object> GetGetter(FieldInfo fieldInfo)
         {
-            DynamicMethod dyanamicGet = new DynamicMethod(string.Empty, ObjType, new Type[] { ObjType }, fieldInfo.Module, true);
-            ILGenerator sourceIlget = dyanamicGet.GetILGenerator();
+            DynamicMethod dynamicGet = new DynamicMethod(string.Empty, ObjType, new Type[] { ObjType }, fieldInfo.Module, true);
+            ILGenerator sourceIlGet = dynamicGet.GetILGenerator();
 
-            sourceIlget.Emit(OpCodes.Ldarg_0);
-            sourceIlget.Emit(OpCodes.Castclass, fieldInfo.DeclaringType);
-            sourceIlget.Emit(OpCodes.Ldfld, fieldInfo);
+            sourceIlGet.Emit(OpCodes.Ldarg_0);
+            sourceIlGet.Emit(OpCodes.Castclass, fieldInfo.DeclaringType);
+            sourceIlGet.Emit(OpCodes.Ldfld, fieldInfo);
             if (fieldInfo.FieldType.IsValueType)
             {
                 // Value-typed fields are boxed so the delegate can return object. Reference-typed
                 // fields are returned as they are.
-                sourceIlget.Emit(OpCodes.Box, fieldInfo.FieldType);
+                sourceIlGet.Emit(OpCodes.Box, fieldInfo.FieldType);
             }
 
-            sourceIlget.Emit(OpCodes.Ret);
+            sourceIlGet.Emit(OpCodes.Ret);
 
-            return (Func<object, object>)dyanamicGet.CreateDelegate(typeof(Func<object, object>));
+            return (Func<object, object>)dynamicGet.CreateDelegate(typeof(Func<object, object>));
         }
     }
 }

@@ -10,19 +10,19 @@ namespace RnD.Common.MetaData
     /// </summary>
     public class PropertyManager : IPropertyManager
     {
-        private readonly PropertyInfo mField;
+        private readonly PropertyInfo mProperty;
         private readonly Type mOwnerType;
         private readonly Action<object, object> mSetMe;
         private readonly Func<object, object> mGetMe;
 
         public PropertyManager(PropertyInfo field, Type ownertype)
         {
-            this.mField = field;
+            this.mProperty = field;
             mOwnerType = ownertype;
-            // This runs before mOwnerType is used by GetGetter. The setter reads mField, so mField
+            // This runs before mOwnerType is used by GetGetter. The setter reads mProperty, so mProperty
             // must be assigned first.
-            this.mSetMe = GetSetter(this.mField);
-            this.mGetMe = this.GetGetter(this.mField);
+            this.mSetMe = GetSetter(this.mProperty);
+            this.mGetMe = this.GetGetter(this.mProperty);
         }
 
         public void Set(object target, object value)
@@ -35,7 +35,7 @@ namespace RnD.Common.MetaData
             }
             else
             {
-                this.mField.SetValue(target, value);
+                this.mProperty.SetValue(target, value);
             }
         }
 
@@ -46,35 +46,35 @@ namespace RnD.Common.MetaData
             return this.mGetMe(target);
         }
 
-        public Action<object, object> GetSetter(PropertyInfo mPropertyInfo)
+        public Action<object, object> GetSetter(PropertyInfo propertyInfo)
         {
             // Only a public setter is picked up here, while the getter below also accepts
             // non-public ones.
-            MethodInfo setter = mPropertyInfo.GetSetMethod();
+            MethodInfo setter = propertyInfo.GetSetMethod();
             if (setter == null)
             {
                 return null;
             }
 
-            DynamicMethod sourceMethodSet = new DynamicMethod("_Set" + mPropertyInfo.Name + "_", typeof(void), new Type[] { FieldManager.ObjType, FieldManager.ObjType }, mField.DeclaringType.Module);
+            DynamicMethod sourceMethodSet = new DynamicMethod("_Set" + propertyInfo.Name + "_", typeof(void), new Type[] { FieldManager.ObjType, FieldManager.ObjType }, mProperty.DeclaringType.Module);
 
             ILGenerator sourceIlSet = sourceMethodSet.GetILGenerator();
 
             sourceIlSet.Emit(OpCodes.Ldarg_0);
-            sourceIlSet.Emit(OpCodes.Castclass, mPropertyInfo.DeclaringType);
+            sourceIlSet.Emit(OpCodes.Castclass, propertyInfo.DeclaringType);
             sourceIlSet.Emit(OpCodes.Ldarg_1);
             // IsClass is false for interfaces, so interface-typed properties take Unbox_Any. That
             // acts as a cast for reference types.
-            sourceIlSet.Emit(mPropertyInfo.PropertyType.IsClass ? OpCodes.Castclass : OpCodes.Unbox_Any, mPropertyInfo.PropertyType);
+            sourceIlSet.Emit(propertyInfo.PropertyType.IsClass ? OpCodes.Castclass : OpCodes.Unbox_Any, propertyInfo.PropertyType);
             sourceIlSet.EmitCall(OpCodes.Callvirt, setter, null);
             sourceIlSet.Emit(OpCodes.Ret);
 
             return (Action<object, object>)sourceMethodSet.CreateDelegate(typeof(Action<object, object>));
         }
 
-        public Func<object, object> GetGetter(PropertyInfo mPropertyInfo)
+        public Func<object, object> GetGetter(PropertyInfo propertyInfo)
         {
-            MethodInfo getter = mPropertyInfo.GetGetMethod(true);
+            MethodInfo getter = propertyInfo.GetGetMethod(true);
             if (getter == null)
             {
                 return null;
@@ -82,18 +82,18 @@ namespace RnD.Common.MetaData
 
             // Associating the method with the owner type gives it that type's access, so
             // non-public getters can be called.
-            var lDynamicMethod = new DynamicMethod("_Get" + mPropertyInfo.Name + "_", FieldManager.ObjType, new Type[] { FieldManager.ObjType }, this.mOwnerType);
+            var lDynamicMethod = new DynamicMethod("_Get" + propertyInfo.Name + "_", FieldManager.ObjType, new Type[] { FieldManager.ObjType }, this.mOwnerType);
 
             ILGenerator ilGen = lDynamicMethod.GetILGenerator();
             ilGen.DeclareLocal(FieldManager.ObjType);
             ilGen.Emit(OpCodes.Ldarg_0);
-            ilGen.Emit(OpCodes.Castclass, mPropertyInfo.DeclaringType);
+            ilGen.Emit(OpCodes.Castclass, propertyInfo.DeclaringType);
             ilGen.EmitCall(OpCodes.Callvirt, getter, null);
             // Interface-typed properties are also boxed here, which is a no-op cast for a
             // reference type.
-            if (!mPropertyInfo.PropertyType.IsClass)
+            if (!propertyInfo.PropertyType.IsClass)
             {
-                ilGen.Emit(OpCodes.Box, mPropertyInfo.PropertyType);
+                ilGen.Emit(OpCodes.Box, propertyInfo.PropertyType);
             }
 
             ilGen.Emit(OpCodes.Ret);
