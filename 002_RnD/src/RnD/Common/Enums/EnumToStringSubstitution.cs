@@ -80,10 +80,10 @@ namespace RnD.Common.Enums
       return null;
     }
 
-    private ConstantExpression GetRightMember(ConstantExpression unaryNode, Type aEnumType)
+    private ConstantExpression GetRightMember(ConstantExpression constantNode, Type aEnumType)
     {
       //get enum description
-      return Expression.Constant(GetEnumDescriptionFromIndex((int) unaryNode.Value, aEnumType));
+      return Expression.Constant(GetEnumDescriptionFromIndex((int) constantNode.Value, aEnumType));
     }
 
     private string GetEnumDescriptionFromIndex(int index, Type aEnumType)
