@@ -46,11 +46,11 @@ Public MustInherit Class BaseCustomCodeMask
             lSamplingDate = lSample.SamplingDate
 
         ElseIf TypeOf aObjectContext Is IWorksheet Then
-            Dim lRequest As IWorksheet = CType(aObjectContext, IWorksheet)
+            Dim lWorksheet As IWorksheet = CType(aObjectContext, IWorksheet)
 
-            lShortdescription = lRequest.ShortDescription
+            lShortdescription = lWorksheet.ShortDescription
             ' Worksheets have no sampling date, so the creation date fills that role.
-            lSamplingDate = lRequest.CreationDate
+            lSamplingDate = lWorksheet.CreationDate
         End If
 
         Return API.GenerateCodeMask(CodeMask, lSamplingDate, lShortdescription, "rq", False)
