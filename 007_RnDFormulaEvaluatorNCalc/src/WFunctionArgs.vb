@@ -15,10 +15,10 @@ Public Class WFunctionArgs
     ''' </summary>
     Public Property BaseObject As Object Implements IFunctionArgs.BaseObject
         Get
-            Return mbaseObject
+            Return mBaseObject
         End Get
         Set(value As Object)
-            mbaseObject = value
+            mBaseObject = value
         End Set
     End Property
 
