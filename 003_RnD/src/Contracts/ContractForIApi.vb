@@ -102,7 +102,7 @@ Friend MustInherit Class ContractForIApi
     ''' <summary>
     ''' Takes the worksheet object, unlike the ID-based AssignMethod calls above.
     ''' </summary>
-    Public Sub AssignSample(aWorksheet As IWorksheet, aRownNr As Decimal, aSampleId As Decimal) Implements IAPI.AssignSample
+    Public Sub AssignSample(aWorksheet As IWorksheet, aRowNr As Decimal, aSampleId As Decimal) Implements IAPI.AssignSample
         Throw New NotSupportedException(NOT_PUBLIC_MSG)
     End Sub
 
