@@ -57,10 +57,10 @@ Namespace Specification
                 For Each vRndvIeLy In vInfoField.RndvIe.RndvIeLy
                     ' Copies the loop variable into a local so that the query lambda uses this
                     ' iteration's layout link.
-                    Dim toto = vRndvIeLy
+                    Dim vLayoutLink = vRndvIeLy
                     ' Only the first active layout row with LY_TP equal to 1 is taken for each
                     ' linked LY, so each link adds at most one header.
-                    Dim vRes = Session.Context.RndvLy.Where(Function(x) x.LY = toto.LY _
+                    Dim vRes = Session.Context.RndvLy.Where(Function(x) x.LY = vLayoutLink.LY _
                                                      AndAlso x.ACTIVE = 1 _
                                                      AndAlso x.LY_TP = 1).Select(CustomMapper.RndvLyHeaders_Dto).FirstOrDefault
                     ' Links with no matching active layout are skipped silently.
