@@ -68,8 +68,8 @@ Namespace Specification
                 ' The plug-in sees wrapped copies of the grids, so its choice is mapped back to
                 ' the original DTOs afterwards.
                 Dim lInfoGridIi = (From sg In specSetGridIis Select Me.Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IInfoFieldDefinition)(sg)).ToList
-                Dim lcnp = mCustomNutritionalConfiguration.GetNutritionalParameterProfileGrid(lSpec, lInfoGridIi)
-                Return IdentifyNutritionalPPGrid(specSetGridIis, lcnp)
+                Dim lCustomNutritionalGrid = mCustomNutritionalConfiguration.GetNutritionalParameterProfileGrid(lSpec, lInfoGridIi)
+                Return IdentifyNutritionalPPGrid(specSetGridIis, lCustomNutritionalGrid)
             End If
         End Function
 
