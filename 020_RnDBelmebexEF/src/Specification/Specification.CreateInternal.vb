@@ -48,7 +48,7 @@ Partial Public Class Specification
                                     Optional aInfoCards As ICollection(Of InfoCardStub) = Nothing) As SpecificationFullDTO
 
         Dim lCreatedSpecification As New SpecificationFullDTO
-        Dim lFnt = Session.Context.RndvFr.FindFast(Session.Context, aParams.Template, aParams.TemplateVersion, aParams.Context)
+        Dim lFrame = Session.Context.RndvFr.FindFast(Session.Context, aParams.Template, aParams.TemplateVersion, aParams.Context)
 
         'Before first update, check if ID and 'Version 1' specification already exists.
         If (Not SpecCanBeCreated(aCreationObject)) Then Throw New BusinessException(GetTranslatedException("SpecificationExists"))
@@ -99,7 +99,7 @@ Partial Public Class Specification
         aParams.SpecificationId = SequenceGenerator.GetSequence(Of RndvSp)()
         aParams.SpecificationVersion = 1
 
-        lCreatedSpecification = CreateFullSpecification(aParams, lFnt, lMaterial, aCreationObject,
+        lCreatedSpecification = CreateFullSpecification(aParams, lFrame, lMaterial, aCreationObject,
                                                         aInfoCards)
 
         ' The context row is stored only after the specification exists, because it needs the
