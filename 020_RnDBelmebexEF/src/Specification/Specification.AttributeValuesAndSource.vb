@@ -62,7 +62,7 @@ Partial Public Class Specification
 
     Public Function GetSourceSpecificationData(aSpecId As Decimal, aVersion As Decimal) As SourceSpecificationDTO Implements ISpecification.GetSourceSpecificationData
         Dim result = New SourceSpecificationDTO()
-        Dim uvSpContext As RndvSpContext = Nothing
+        Dim lSpContext As RndvSpContext = Nothing
         ' All versions of the spec are loaded once: the requested one is picked in memory and the
         ' full list fills AvailableVersions.
         Dim lSpecs = Me.Session.Context.RndvSp.Where(Function(spec) spec.SP = aSpecId).ToList()
@@ -78,7 +78,7 @@ Partial Public Class Specification
         ' Context keys are read only for a set, non-zero context; otherwise the ContextKey fields
         ' keep their defaults.
         If sp.CONTEXT IsNot Nothing AndAlso sp.CONTEXT <> 0 Then
-            uvSpContext = Me.Session.Context.RndvSpContext.Where(Function(sContext) sContext.SP = sp.SP AndAlso sContext.SP_VERSION = sp.SP_VERSION AndAlso sContext.MA = lMa.MA AndAlso sContext.CONTEXT = sp.CONTEXT.Value).FirstOrDefault()
+            lSpContext = Me.Session.Context.RndvSpContext.Where(Function(sContext) sContext.SP = sp.SP AndAlso sContext.SP_VERSION = sp.SP_VERSION AndAlso sContext.MA = lMa.MA AndAlso sContext.CONTEXT = sp.CONTEXT.Value).FirstOrDefault()
         End If
 
         result.MaterialValue = lMa.MA_VALUE
@@ -89,12 +89,12 @@ Partial Public Class Specification
         result.AvailableVersions = lSpecs.Select(Function(item) item.SP_VERSION).ToList()
         result.Context = sp.CONTEXT.GetValueOrDefault()
         result.FrameContexts = Me.Frame.GetFrameContexts(lFr.FR_VALUE).FrameContexts
-        If uvSpContext IsNot Nothing Then
-            result.ContextKey1 = uvSpContext.SP_KEY1
-            result.ContextKey2 = uvSpContext.SP_KEY2
-            result.ContextKey3 = uvSpContext.SP_KEY3
-            result.ContextKey4 = uvSpContext.SP_KEY4
-            result.ContextKey5 = uvSpContext.SP_KEY5
+        If lSpContext IsNot Nothing Then
+            result.ContextKey1 = lSpContext.SP_KEY1
+            result.ContextKey2 = lSpContext.SP_KEY2
+            result.ContextKey3 = lSpContext.SP_KEY3
+            result.ContextKey4 = lSpContext.SP_KEY4
+            result.ContextKey5 = lSpContext.SP_KEY5
         End If
 
         Return result
