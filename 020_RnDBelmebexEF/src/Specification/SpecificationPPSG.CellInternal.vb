@@ -57,9 +57,9 @@ Namespace Specification
                 ' is removed instead of updated.
                 Dim wIsCleaned As Boolean = (String.IsNullOrWhiteSpace(aValue.ValueS)) AndAlso (Not aValue.ValueF.HasValue)
                 If aValue.HasValue AndAlso (Not wIsCleaned) Then
-                    Dim w_A_Format = AttributeTranslatorPPSG.GetFormatForAttributes(aColumn, aPpsgAttributeStub, wPpsgCell)
+                    Dim wAttributeFormat = AttributeTranslatorPPSG.GetFormatForAttributes(aColumn, aPpsgAttributeStub, wPpsgCell)
                     ' A Nothing format keeps the cell's current InternalFormat.
-                    If w_A_Format IsNot Nothing Then wPpsgCell.InternalFormat = w_A_Format
+                    If wAttributeFormat IsNot Nothing Then wPpsgCell.InternalFormat = wAttributeFormat
                     wHasChanged = aValue.SetValueFor(wPpsgCell)
                     aHistorySetter.SetUpdateWhatString(wPpsgCell, GetWhatAdditionalProperties(wPpsgCell.SP, wPpsgCell.IC,
                                                                                           wPpsgCell.ICNODE, wPpsgCell.IINODE,
