@@ -106,10 +106,10 @@ Namespace Specification
         ''' </summary>
         Private Function GetProcedureArguments(ByVal aODataQueryOptions As ODataQueryOptions(Of SpecificationDescribedKeysDTO)) As ProcedureArguments
 
-            Dim vleProcedureArguments As ProcedureArguments
-            vleProcedureArguments = New ProcedureArguments
+            Dim vProcedureArguments As ProcedureArguments
+            vProcedureArguments = New ProcedureArguments
 
-            With vleProcedureArguments
+            With vProcedureArguments
                 ' The database preference is read from the current session each time arguments are
                 ' built.
                 .DbPref = BomContextPreference.GetPreference(Session)
@@ -144,7 +144,7 @@ Namespace Specification
                 End If
             End With
 
-            Return vleProcedureArguments
+            Return vProcedureArguments
         End Function
 
         Private mDynamicQuery As DynamicQueryHelper
