@@ -117,16 +117,16 @@ Partial Public Class Specification
 
         ' A database query does not return entities added to the context but not yet saved, hence
         ' the change tracker fallback.
-        Dim aSpech = Session.Context.RndvSp.FirstOrDefault(Function(s) s.SP_VALUE.Equals(aSpecValue) AndAlso s.SP_VERSION = aVersion)
-        If aSpech Is Nothing Then
-            aSpech = Session.Context.ChangeTracker.Entries(Of RndvSp).Where(Function(x) x.Entity.SP_VALUE.Equals(aSpecValue) AndAlso x.Entity.SP_VERSION = aVersion).Select(Function(x) x.Entity).FirstOrDefault()
+        Dim lRndvSp = Session.Context.RndvSp.FirstOrDefault(Function(s) s.SP_VALUE.Equals(aSpecValue) AndAlso s.SP_VERSION = aVersion)
+        If lRndvSp Is Nothing Then
+            lRndvSp = Session.Context.ChangeTracker.Entries(Of RndvSp).Where(Function(x) x.Entity.SP_VALUE.Equals(aSpecValue) AndAlso x.Entity.SP_VERSION = aVersion).Select(Function(x) x.Entity).FirstOrDefault()
         End If
         ' Thrown only when neither the database nor the tracked entities hold this value and
         ' version.
-        If aSpech Is Nothing Then Throw New BusinessException(GetTranslatedException("SpecificationNotFound"))
+        If lRndvSp Is Nothing Then Throw New BusinessException(GetTranslatedException("SpecificationNotFound"))
 
         Dim aSpecDto = New SpecificationHeaderDTO()
-        aSpecDto = Assembler.Map(aSpech)
+        aSpecDto = Assembler.Map(lRndvSp)
 
         ' ID.Value and Version.Value throw if the mapped header has no id or version.
         Dim aInfoFields = SpecificationInfoFields.GetBomInfoFields(aSpecDto.ID.Value, aSpecDto.Version.Value)
@@ -143,11 +143,11 @@ Partial Public Class Specification
         As IQueryable(Of InfoFieldFullDTO) Implements ISpecification.GetSpecificationInfoFieldsOfTypeComponentListLazy
 
         ' SingleOrDefault throws if more than one row matches the id and version.
-        Dim aspech = Session.Context.RndvSp.SingleOrDefault(Function(s) s.SP.Equals(aSpecId) AndAlso s.SP_VERSION = aVersion)
-        If aspech Is Nothing Then Throw New BusinessException(GetTranslatedException("SpecificationNotFound"))
+        Dim lRndvSp = Session.Context.RndvSp.SingleOrDefault(Function(s) s.SP.Equals(aSpecId) AndAlso s.SP_VERSION = aVersion)
+        If lRndvSp Is Nothing Then Throw New BusinessException(GetTranslatedException("SpecificationNotFound"))
 
         Dim aSpec = New SpecificationHeaderDTO()
-        aSpec = Assembler.Map(aspech)
+        aSpec = Assembler.Map(lRndvSp)
 
         Dim aInfoFields = SpecificationInfoFields.GetComponentListInfoFields(aSpec.ID.Value, aSpec.Version.Value)
 
