@@ -327,7 +327,7 @@ Public Class Material
     ''' </summary>
     ''' <param name="lNewMaterialDTO">Updated Material object.</param>
     Private Sub InsertEventToUpdateSpecsInDev(lNewMaterialDTO As MaterialDTO)
-        Dim lkeyValPairAr As Utilities.CustomKeyValuePair(Of String, Object)() = New Utilities.CustomKeyValuePair(Of String, Object)() {
+        Dim lEventDetails As Utilities.CustomKeyValuePair(Of String, Object)() = New Utilities.CustomKeyValuePair(Of String, Object)() {
             New Utilities.CustomKeyValuePair(Of String, Object)("MA", lNewMaterialDTO.ID.Value)
         }
 
@@ -335,7 +335,7 @@ Public Class Material
         lPrimaryKeyList.Add(New Common.Model.PrimaryKey() With {.Name = "Material", .Value = lNewMaterialDTO.ID.Value})
         ' This is the same event that UpdateOrAddMaterialRecord raises when a reimported
         ' material's description changes.
-        InsertEvent(lPrimaryKeyList, ObjectType.Material, lNewMaterialDTO.ID.Value, EventType.MATERIAL_REIMPORTED, lkeyValPairAr)
+        InsertEvent(lPrimaryKeyList, ObjectType.Material, lNewMaterialDTO.ID.Value, EventType.MATERIAL_REIMPORTED, lEventDetails)
     End Sub
 
     ''' <summary>
@@ -475,13 +475,13 @@ Public Class Material
             If aNewMaterial.MaterialSource <> "ELRIVEL" AndAlso aNewMaterial.Description <> aOldMaterial.Description Then
                 ' The description has been restored by now, so the check compares the user's text
                 ' with the old one. Materials with source "ELRIVEL" never raise this event.
-                Dim lkeyValPairAr As Utilities.CustomKeyValuePair(Of String, Object)() = New Utilities.CustomKeyValuePair(Of String, Object)() {
+                Dim lEventDetails As Utilities.CustomKeyValuePair(Of String, Object)() = New Utilities.CustomKeyValuePair(Of String, Object)() {
                     New Utilities.CustomKeyValuePair(Of String, Object)("MA", aNewMaterial.ID.Value)
                 }
 
                 Dim lPrimaryKeyList = New List(Of Common.Model.PrimaryKey)()
                 lPrimaryKeyList.Add(New Common.Model.PrimaryKey() With {.Name = "Material", .Value = aNewMaterial.ID.Value})
-                InsertEvent(lPrimaryKeyList, ObjectType.Material, aNewMaterial.ID.Value, EventType.MATERIAL_REIMPORTED, lkeyValPairAr)
+                InsertEvent(lPrimaryKeyList, ObjectType.Material, aNewMaterial.ID.Value, EventType.MATERIAL_REIMPORTED, lEventDetails)
             End If
         End If
     End Sub
