@@ -181,9 +181,9 @@ Namespace Component
 
 			' Short descriptions must be unique regardless of case, not counting the record
 			' itself; the throw comes before AddFast, so nothing is added.
-			Dim lDoublons = Session.Context.RndvReg.Where(Function(lReg) lReg.SHORT_DESC.ToLower() = lRegulationDb.SHORT_DESC.ToLower() AndAlso lReg.REG <> lRegulationDb.REG).Select(Function(lReg) lReg)
+			Dim lDuplicates = Session.Context.RndvReg.Where(Function(lReg) lReg.SHORT_DESC.ToLower() = lRegulationDb.SHORT_DESC.ToLower() AndAlso lReg.REG <> lRegulationDb.REG).Select(Function(lReg) lReg)
 
-			If lDoublons.Any() Then
+			If lDuplicates.Any() Then
 				Throw New Common.Exceptions.BusinessException(GetTranslatedException("SameObjectShortDesc"))
 			End If
 
