@@ -34,7 +34,7 @@ Namespace Component
         ''' <exclude />
         Public Sub UpdateGroup(aNewGroup As ComponentGroupDTO, aOldGroup As ComponentGroupDTO) Implements IGroup.UpdateGroup
 
-            Dim ojbectComparer As CompareNetObjects.CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ComponentGroupDTO))
+            Dim objectComparer As CompareNetObjects.CompareLogic = CompareObjectsUtils.GetObjectComparer(GetType(ComponentGroupDTO))
             Dim differences As CompareNetObjects.ComparisonResult
 
             Dim alignDefDetected As Boolean = False
@@ -53,7 +53,7 @@ Namespace Component
                 ' other edit, or an update with no translation change, is rejected with
                 ' ReadOnlyItem.
                 If lRndvGr IsNot Nothing AndAlso Not lRndvGr.ALLOW_MODIFY = AllowModify.Yes Then 'It's not possible modify the object
-                    differences = ojbectComparer.Compare(aNewGroup.Translations, aOldGroup.Translations)
+                    differences = objectComparer.Compare(aNewGroup.Translations, aOldGroup.Translations)
                     If differences.Differences.Any Then
                         MultiLanguage.UpdateTranslations(aNewGroup)
                         lRndvGr.TRANSFERRED = NullableBool.Yes
@@ -66,12 +66,12 @@ Namespace Component
 
             ' The difference list is passed on so that an existing row takes only the changed
             ' fields.
-            differences = ojbectComparer.Compare(aNewGroup, aOldGroup)
+            differences = objectComparer.Compare(aNewGroup, aOldGroup)
             If differences.Differences.Any Then
                 UpdateGroupRecord(aNewGroup, differences, aOldGroup)
             End If
 
-            differences = ojbectComparer.Compare(aNewGroup.Translations, aOldGroup.Translations)
+            differences = objectComparer.Compare(aNewGroup.Translations, aOldGroup.Translations)
             ' Translation changes also stamp the group row as transferred and modified, so those
             ' changes are picked up like a field edit.
             If differences.Differences.Any OrElse alignDefDetected Then
