@@ -593,14 +593,14 @@ Namespace Frame
             Dim lSql = (From x In Session.Context.RndvFrLang
                         Where x.FR = aParentID.Value AndAlso x.FR_VERSION = aParentVersion.Value)
 
-            For Each xrecord In lSql
-                Dim newXRecord As New RndvFrLang() With {
-                    .FR = xrecord.FR,
+            For Each langRecord In lSql
+                Dim newLangRecord As New RndvFrLang() With {
+                    .FR = langRecord.FR,
                     .FR_VERSION = aCurrentVersion,
-                    .LANG_ID = xrecord.LANG_ID,
-                    .CONTEXT = xrecord.CONTEXT,
-                    .DESCRIPTION = xrecord.DESCRIPTION}
-				Session.Context.RndvFrLang.Add(newXRecord)
+                    .LANG_ID = langRecord.LANG_ID,
+                    .CONTEXT = langRecord.CONTEXT,
+                    .DESCRIPTION = langRecord.DESCRIPTION}
+				Session.Context.RndvFrLang.Add(newLangRecord)
             Next
 		End Sub
 
