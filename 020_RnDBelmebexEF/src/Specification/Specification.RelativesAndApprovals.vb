@@ -64,13 +64,13 @@ Partial Public Class Specification
         'load special fields
 
 
-        Dim aIsCreatorUserNameNeeded = LayoutHelpers.IsCreatorUserNameRequired(aLayoutFields)
+        Dim lIsCreatorUserNameNeeded = LayoutHelpers.IsCreatorUserNameRequired(aLayoutFields)
         ' A single loader is created here and reused for every spec in the loop.
         Dim creatorLoader As New UserNameLoader(Session)
 
         ' The layout check runs once, outside the loop. When EffectiveFrom is absent,
         ' PreActiveStatus is never set and keeps its default.
-        Dim aIsEfectiveFromNeeded = LayoutHelpers.ContainsProperty(aLayoutFields, EFFECTIVE_FROM, LayoutColumnType.LayoutColumn)
+        Dim lIsEffectiveFromNeeded = LayoutHelpers.ContainsProperty(aLayoutFields, EFFECTIVE_FROM, LayoutColumnType.LayoutColumn)
 
         For Each spec In specifications
 
@@ -82,11 +82,11 @@ Partial Public Class Specification
                 spec.Attributes = SpecificationAttributes.FormatAttributeValues(spec.Attributes.ToList())
             End If
 
-            If aIsCreatorUserNameNeeded Then
+            If lIsCreatorUserNameNeeded Then
                 creatorLoader.Load(spec)
             End If
 
-            If aIsEfectiveFromNeeded Then
+            If lIsEffectiveFromNeeded Then
                 spec.PreActiveStatus = IsPreActiveStatus(spec.LifeCycle, spec.LifeCycleVersion, spec.Status)
 
                 If spec.PreActiveStatus Then
