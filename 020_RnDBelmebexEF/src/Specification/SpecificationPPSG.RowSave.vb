@@ -24,9 +24,9 @@ Namespace Specification
 
       For Each layoutFieldOrig In aLayoutFields
         If layoutFieldOrig.IsValueField Then
-          Dim aFieldName As String = layoutFieldOrig.GetFieldNameFromLayout()
-          If IsValueField(aFieldName) Then
-            Dim success As Boolean = Me.CreateOrUpdatePpsgCell(found.Row, aPpsgRowStub, layoutFieldOrig, aFieldName, cellHistorySetter)
+          Dim lFieldName As String = layoutFieldOrig.GetFieldNameFromLayout()
+          If IsValueField(lFieldName) Then
+            Dim success As Boolean = Me.CreateOrUpdatePpsgCell(found.Row, aPpsgRowStub, layoutFieldOrig, lFieldName, cellHistorySetter)
             ' CreateOrUpdatePpsgCell runs before the OrElse, so every cell is still saved after
             ' IsUpdated is True. IsUpdated only goes from False to True.
             found.IsUpdated = found.IsUpdated OrElse success
@@ -74,13 +74,13 @@ Namespace Specification
     Protected Overrides Function AddOrUpdatePpsgRow(aNewSpec As ParameterPPSGFullDTO, aParent As InfoFieldDTO, aLayoutColumns As List(Of PPSGLayoutColumnDTO), aRowHistorySetter As IHistorySetter, Optional aLayoutDetails As List(Of LayoutDetailDTO) = Nothing) As Boolean
 
       Dim row = ParameterSpecSetAssembler.Map(aNewSpec, aParent)
-      Dim aAttributes = ParameterAttributeAssembler.Map(aNewSpec.Attributes.ToList())
+      Dim lAttributes = ParameterAttributeAssembler.Map(aNewSpec.Attributes.ToList())
 
       ' DYNAMIC_ATTRIBUTES must be set before CreateOrUpdatePpsgRow, which looks up dynamic
       ' columns in it.
       row.DYNAMIC_ATTRIBUTES = DynamicAttributeUtils.GetPossibleDynamicAttributesForParameter(Me.Session, aParent, aNewSpec.ParameterDefinition.Value, aNewSpec.Sequence)
       row.UNIT = UnitPropertyHandler.GetUnitMainProperty(aNewSpec.Unit)
-      Dim result = CreateOrUpdatePpsgRow(row, aAttributes, aLayoutColumns, aRowHistorySetter)
+      Dim result = CreateOrUpdatePpsgRow(row, lAttributes, aLayoutColumns, aRowHistorySetter)
       Return result.IsUpdated
     End Function
 
