@@ -27,10 +27,10 @@ Partial Public Class Specification
         ' Switching inlinecount from allpages to none lets ApplyTo page and filter without also
         ' computing a total. Only that exact text is replaced, and every other query option in the
         ' URI is kept.
-        Dim aQueryString As String = aQueryOptions.Request.RequestUri.AbsoluteUri.ToString.Replace("inlinecount=allpages", "inlinecount=none")
+        Dim lQueryString As String = aQueryOptions.Request.RequestUri.AbsoluteUri.ToString.Replace("inlinecount=allpages", "inlinecount=none")
         ' The rewritten URI is wrapped in a new GET request. The original entity model context is
         ' reused, so the same property names resolve.
-        Dim odataQueryOptionsWithoutCount = New ODataQueryOptions(aQueryOptions.Context, New Net.Http.HttpRequestMessage(Net.Http.HttpMethod.Get, aQueryString))
+        Dim odataQueryOptionsWithoutCount = New ODataQueryOptions(aQueryOptions.Context, New Net.Http.HttpRequestMessage(Net.Http.HttpMethod.Get, lQueryString))
         strongTypeQueryable = odataQueryOptionsWithoutCount.ApplyTo(aQueryable)
         Return strongTypeQueryable
     End Function
