@@ -199,7 +199,7 @@ Partial Public Class Specification
         Dim listOfAttributes = New List(Of AttributeDTO)()
         If aListOfAttributes.Any() Then
             ' Fetched once before the loop and shared by all specifications.
-            Dim aListOfLatestAttributes = GetLatestAttributeValues(aListOfAttributes)
+            Dim lListOfLatestAttributes = GetLatestAttributeValues(aListOfAttributes)
             'for each specification we should find attributes
             For Each spec As SpecValues In aListOfMaterials
                 'create flag list for every iterate item
@@ -220,7 +220,7 @@ Partial Public Class Specification
                             'key not in list;
                             'so we have to find the attribute in gloabal attribute list
                             Dim attrLast As AttributeDTO =
-                                    aListOfLatestAttributes.FirstOrDefault(Function(x) x.ID = pr)
+                                    lListOfLatestAttributes.FirstOrDefault(Function(x) x.ID = pr)
                             If attrLast IsNot Nothing Then
                                 ' Copied because the same latest value serves every specification.
                                 ' Setting ParentId on the shared object would reassign it for all
