@@ -37,59 +37,59 @@ Namespace Specification
             Next
 
             For Each item In componentEntities
-                Dim aComponentEntity = New RndvSpIiComp
-                ComponentAssembler.Map(item, aComponentEntity)
+                Dim lComponentEntity = New RndvSpIiComp
+                ComponentAssembler.Map(item, lComponentEntity)
 
-                aComponentEntity.UNIQUE_ID = uniqueIdOldNewPairs(item.UNIQUE_ID)
+                lComponentEntity.UNIQUE_ID = uniqueIdOldNewPairs(item.UNIQUE_ID)
                 ' Every parent id must be among the copied rows' UNIQUE_ID values, or the
                 ' dictionary lookup throws. Mapping through the same table keeps the tree shape:
                 ' if old 7 becomes 501, a child whose parent was 7 now points to 501.
-                aComponentEntity.PARENT_IDENTIFIER = If(item.PARENT_IDENTIFIER Is Nothing, CType(Nothing, Decimal?),
+                lComponentEntity.PARENT_IDENTIFIER = If(item.PARENT_IDENTIFIER Is Nothing, CType(Nothing, Decimal?),
                         uniqueIdOldNewPairs(item.PARENT_IDENTIFIER.Value))
-                aComponentEntity.SP = aTargetInfoFieldEntity.SP
-                aComponentEntity.SP_VERSION = aTargetInfoFieldEntity.SP_VERSION
-                aComponentEntity.IINODE = aTargetInfoFieldEntity.IINODE
-                aComponentEntity.ICNODE = aTargetInfoFieldEntity.ICNODE
+                lComponentEntity.SP = aTargetInfoFieldEntity.SP
+                lComponentEntity.SP_VERSION = aTargetInfoFieldEntity.SP_VERSION
+                lComponentEntity.IINODE = aTargetInfoFieldEntity.IINODE
+                lComponentEntity.ICNODE = aTargetInfoFieldEntity.ICNODE
                 ' CP_VERSION is set after Map and replaces the copied version, so the alternative
                 ' and author lookups below read the component's active version, not the source
                 ' one.
-                aComponentEntity.CP_VERSION = MyBase.VersionValidator.GetActiveVersion(Of RndvComp)(aComponentEntity.CP, -1D)
+                lComponentEntity.CP_VERSION = MyBase.VersionValidator.GetActiveVersion(Of RndvComp)(lComponentEntity.CP, -1D)
                 ' Rows are only staged in the context. Nothing here calls SaveChanges.
-                Session.Context.RndvSpIiComp.Add(aComponentEntity)
+                Session.Context.RndvSpIiComp.Add(lComponentEntity)
 
                 'handle component langs entity
                 Dim compLangEntities = Me.Session.Context.RndvSpIiCompLang.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
                 ' Language texts are found by the old UNIQUE_ID and stored under the new one.
                 If compLangEntities.Any Then
-                    Dim compLangEntitiesToMerge As List(Of RndvSpIiCompLang) = compLangEntities.Select(Function(x) New RndvSpIiCompLang() With {.SHORT_DESC = x.SHORT_DESC, .DESCRIPTION = x.DESCRIPTION, .LANG_ID = x.LANG_ID, .UNIQUE_ID = aComponentEntity.UNIQUE_ID}).ToList
+                    Dim compLangEntitiesToMerge As List(Of RndvSpIiCompLang) = compLangEntities.Select(Function(x) New RndvSpIiCompLang() With {.SHORT_DESC = x.SHORT_DESC, .DESCRIPTION = x.DESCRIPTION, .LANG_ID = x.LANG_ID, .UNIQUE_ID = lComponentEntity.UNIQUE_ID}).ToList
 
                     Session.Context.RndvSpIiCompLang.AddRange(compLangEntitiesToMerge)
                 End If
 
                 'handle alternative components
-                Dim aCompAlEntities = Me.Session.Context.RndvSpIiCompAl.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
-                If aCompAlEntities.Any Then
-                    Dim aCompAlEntitiesToMerge As New List(Of RndvSpIiCompAl)
-                    Dim targetCompAlEntities = Me.Session.Context.RndvCompAl.Where(Function(x) x.CP = aComponentEntity.CP AndAlso x.VERSION = aComponentEntity.CP_VERSION).ToList()
-                    aCompAlEntities.ForEach(Sub(aCompAlEntity)
-                                                Dim aNewCompAlEntity As New RndvSpIiCompAl() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID}
+                Dim lCompAlEntities = Me.Session.Context.RndvSpIiCompAl.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).ToList()
+                If lCompAlEntities.Any Then
+                    Dim lCompAlEntitiesToMerge As New List(Of RndvSpIiCompAl)
+                    Dim targetCompAlEntities = Me.Session.Context.RndvCompAl.Where(Function(x) x.CP = lComponentEntity.CP AndAlso x.VERSION = lComponentEntity.CP_VERSION).ToList()
+                    lCompAlEntities.ForEach(Sub(aCompAlEntity)
+                                                Dim lNewCompAlEntity As New RndvSpIiCompAl() With {.UNIQUE_ID = lComponentEntity.UNIQUE_ID}
                                                 ' Each source alternative must exist among the
                                                 ' target version's alternatives. Otherwise
                                                 ' FirstOrDefault returns Nothing and reading its id
                                                 ' throws.
-                                                aNewCompAlEntity.AL = targetCompAlEntities.FirstOrDefault(Function(x) x.AL = aCompAlEntity.AL).AL
-                                                aNewCompAlEntity.IS_DIRECT = aCompAlEntity.IS_DIRECT
-                                                aCompAlEntitiesToMerge.Add(aNewCompAlEntity)
+                                                lNewCompAlEntity.AL = targetCompAlEntities.FirstOrDefault(Function(x) x.AL = aCompAlEntity.AL).AL
+                                                lNewCompAlEntity.IS_DIRECT = aCompAlEntity.IS_DIRECT
+                                                lCompAlEntitiesToMerge.Add(lNewCompAlEntity)
                                             End Sub)
-                    Session.Context.RndvSpIiCompAl.AddRange(aCompAlEntitiesToMerge)
+                    Session.Context.RndvSpIiCompAl.AddRange(lCompAlEntitiesToMerge)
                 End If
 
                 'handle standard/new authors
                 Dim compAuEntities = Me.Session.Context.RndvSpIiCompAu.Where(Function(x) x.UNIQUE_ID = item.UNIQUE_ID).OrderBy(Function(x) x.AUSEQ).ToList()
                 If compAuEntities.Any Then
                     Dim compAuEntitiesToMerge As New List(Of RndvSpIiCompAu)
-                    Dim selected As Collections.Generic.List(Of RndvCompAu) = Me.Session.Context.RndvCompAu.Where(Function(x) x.CP = aComponentEntity.CP AndAlso x.VERSION = aComponentEntity.CP_VERSION).OrderBy(Function(x) x.AUSEQ).ToList()
-                    Dim targetAuNewSeqId = Me.GetMaxAUSEQ(aComponentEntity.UNIQUE_ID)
+                    Dim selected As Collections.Generic.List(Of RndvCompAu) = Me.Session.Context.RndvCompAu.Where(Function(x) x.CP = lComponentEntity.CP AndAlso x.VERSION = lComponentEntity.CP_VERSION).OrderBy(Function(x) x.AUSEQ).ToList()
+                    Dim targetAuNewSeqId = Me.GetMaxAUSEQ(lComponentEntity.UNIQUE_ID)
                     compAuEntities.ForEach(Sub(x)
                                                ' A source author whose CHECKSUM matches a standard
                                                ' author is skipped, because the standard authors
@@ -97,8 +97,8 @@ Namespace Specification
                                                ' as new ones.
                                                Dim targetCompAu = selected.Where(Function(a) a.AU = x.AU).FirstOrDefault
                                                If targetCompAu Is Nothing Then
-                                                   Dim aNewCompAuEntity As New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = targetAuNewSeqId}
-                                                   compAuEntitiesToMerge.Add(aNewCompAuEntity)
+                                                   Dim lNewCompAuEntity As New RndvSpIiCompAu() With {.UNIQUE_ID = lComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = targetAuNewSeqId}
+                                                   compAuEntitiesToMerge.Add(lNewCompAuEntity)
                                                    ' New authors are numbered in a row from the
                                                    ' starting value, so a start of 5 with two new
                                                    ' authors gives 5 and 6.
@@ -108,7 +108,7 @@ Namespace Specification
                     ' Standard authors keep their own AUSEQ and are added only when the source
                     ' component had authors.
                     If selected.Any Then
-                        selected.ForEach(Sub(x) Session.Context.RndvSpIiCompAu.Add(New RndvSpIiCompAu() With {.UNIQUE_ID = aComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = x.AUSEQ}))
+                        selected.ForEach(Sub(x) Session.Context.RndvSpIiCompAu.Add(New RndvSpIiCompAu() With {.UNIQUE_ID = lComponentEntity.UNIQUE_ID, .AU = x.AU, .AU_VERSION = x.AU_VERSION, .VALUE = x.VALUE, .AUSEQ = x.AUSEQ}))
                     End If
                     MyBase.Session.Context.RndvSpIiCompAu.AddRange(compAuEntitiesToMerge)
 
