@@ -184,19 +184,19 @@ Partial Public Class FormulationPrices
 
         ' The default date is today with the time cut off. A specification that is not active
         ' but has EFFECTIVE_FROM set is priced at that date instead.
-        Dim aCurEffectiveDate As DateTimeOffset = DateTimeOffset.Now.Date
+        Dim lCurEffectiveDate As DateTimeOffset = DateTimeOffset.Now.Date
         Dim lCurSp = Session.Context.RndvSp.SingleOrDefault(Function(s) s.SP = aMaterial.Specification AndAlso
                                                                 s.SP_VERSION = aMaterial.SpecificationVersion)
 
         If lCurSp IsNot Nothing AndAlso lCurSp.ACTIVE <> NullableBool.yes AndAlso lCurSp.EFFECTIVE_FROM IsNot Nothing Then
-            aCurEffectiveDate = lCurSp.EFFECTIVE_FROM.Value.Date
+            lCurEffectiveDate = lCurSp.EFFECTIVE_FROM.Value.Date
         End If
 
         ' The third tuple item (dynamic) is always False here. The lookup key built in the
         ' loop below must use the same value, or the indexer throws.
         Dim lPriceTypes As List(Of Tuple(Of Decimal, Decimal, Boolean)) = aSelectedItemsList.Select(Function(aPrice) New Tuple(Of Decimal, Decimal, Boolean)(aPrice.PriceType, aPrice.PlantLO, False)).ToList()
         Dim lDistinctMaterials As Dictionary(Of Decimal, List(Of MaterialWithChildsDTO)) = GetDistinctMaterials(aMaterial)
-        Dim lSelectedPrices As Dictionary(Of Tuple(Of Decimal, Decimal, Boolean), List(Of FormulationPriceDTO)) = GetPrices(lDistinctMaterials, aCurEffectiveDate, lPriceTypes, Nothing)
+        Dim lSelectedPrices As Dictionary(Of Tuple(Of Decimal, Decimal, Boolean), List(Of FormulationPriceDTO)) = GetPrices(lDistinctMaterials, lCurEffectiveDate, lPriceTypes, Nothing)
 
         For Each lPriceHeader In aSelectedItemsList
             ' Tuples compare by value, so a freshly built key finds the entry that GetPrices
