@@ -32,10 +32,10 @@ Public Class FormulationBuilderCellCreator
 
 		Dim result As New List(Of FormulationMaterialDTO)
 		For i = 0 To mConfig.Length - 1
-			Dim aRq = mConfig(i).Request
+			Dim lRequest = mConfig(i).Request
 			Dim firstRInSameRCG As FormulationMaterialDTO = aFrom.FirstOrDefault(
 				Function(x)
-					Return x.Request = aRq AndAlso x.Specification = aSp AndAlso x.SpecificationVersion = aVersion
+					Return x.Request = lRequest AndAlso x.Specification = aSp AndAlso x.SpecificationVersion = aVersion
 				End Function
 			)
 			If firstRInSameRCG IsNot Nothing Then
@@ -53,20 +53,20 @@ Public Class FormulationBuilderCellCreator
 		aBuilderRow As FormulationBuilderRowDTO, aParent As FormulationBuilderRowDTO, aMaterials As List(Of FormulationMaterialDTO))
 
 		For i = 0 To mConfig.Length - 1
-			Dim aRootInfos As RootInfos = mConfig(i)
-			Dim aMat As FormulationMaterialDTO =
-				aMaterials.FirstOrDefault(Function(x) x.Request = aRootInfos.Request)
-			Dim aCell As FormulationBuilderRowCellDTO
-			If (aMat Is Nothing) Then
-				aCell = New FormulationBuilderRowCellDTO With {.FormulationId = aRootInfos.FormulationId}
+			Dim lRootInfos As RootInfos = mConfig(i)
+			Dim lMaterial As FormulationMaterialDTO =
+				aMaterials.FirstOrDefault(Function(x) x.Request = lRootInfos.Request)
+			Dim lCell As FormulationBuilderRowCellDTO
+			If (lMaterial Is Nothing) Then
+				lCell = New FormulationBuilderRowCellDTO With {.FormulationId = lRootInfos.FormulationId}
 				' The empty cell is paired with the parent row's cell in this column, so the
 				' parent row must be filled first; a top-level row pairs it with a new cell
 				' holding the column's MAT_UNIQUE_ID.
-				mEmptyCells.Add(Tuple.Create(aCell, If(aParent IsNot Nothing, aParent.Cells(i), New FormulationBuilderRowCellDTO With {.MaterialUniqueId = aRootInfos.MUID})))
+				mEmptyCells.Add(Tuple.Create(lCell, If(aParent IsNot Nothing, aParent.Cells(i), New FormulationBuilderRowCellDTO With {.MaterialUniqueId = lRootInfos.MUID})))
 			Else
-				aCell = FormulationBuilderMapper.MapCell(aMat, aRootInfos.FormulationId)
+				lCell = FormulationBuilderMapper.MapCell(lMaterial, lRootInfos.FormulationId)
 			End If
-			aBuilderRow.Cells.Add(aCell)
+			aBuilderRow.Cells.Add(lCell)
 		Next
 	End Sub
 
@@ -85,9 +85,9 @@ Public Class FormulationBuilderCellCreator
 		If nextId > 0 Then
 			Dim newMuids As List(Of Decimal) = aFormulationMaterials.GetFormulationMaterialUniqueIDs(nextId)
 			For i As Integer = 0 To nextId - 1
-				Dim mpair = mEmptyCells(i)
-				With mpair.Item1
-					.ParentUniqueId = mpair.Item2.MaterialUniqueId
+				Dim lEmptyCellAndParent = mEmptyCells(i)
+				With lEmptyCellAndParent.Item1
+					.ParentUniqueId = lEmptyCellAndParent.Item2.MaterialUniqueId
 					.MaterialUniqueId = newMuids(i)
 				End With
 			Next
