@@ -538,10 +538,10 @@ Public Class FormulationCompare
     Private Sub ConcatenateRowData(ByRef aOutRow As MaterialCompareRowDTO, ByVal aInRow As MaterialCompareRowDTO)
         If aOutRow.Cells.Count = aInRow.Cells.Count Then
             For i As Integer = 0 To aOutRow.Cells.Count - 1
-                Dim aOutCell = aOutRow.Cells.Item(String.Format("Cell{0}", i))
-                If aOutCell.Value Is Nothing Then
-                    Dim aInCell = aInRow.Cells.Item(String.Format("Cell{0}", i))
-                    aOutCell.Value = aInCell.Value
+                Dim lOutCell = aOutRow.Cells.Item(String.Format("Cell{0}", i))
+                If lOutCell.Value Is Nothing Then
+                    Dim lInCell = aInRow.Cells.Item(String.Format("Cell{0}", i))
+                    lOutCell.Value = lInCell.Value
                 End If
             Next
         End If
@@ -557,18 +557,18 @@ Public Class FormulationCompare
     Private Sub SetData(ByRef aRow As MaterialCompareRowDTO, ByVal aMatHierarchy As FormulationMaterialComparisonDTO, ByVal lIndex As Decimal, ByVal aFormulationIndex As Integer)
         Dim lCell As MaterialCompareROwCellDTO = aRow.Cells(String.Format("Cell{0}", aFormulationIndex))
         If Not lCell.Value Is Nothing Then
-            Dim aDecValue As Decimal
-            Dim aCellDecValue As Decimal
-            If Decimal.TryParse(aMatHierarchy.DisplayedValue, aDecValue) AndAlso Decimal.TryParse(lCell.Value.ToString(), aCellDecValue) Then
-                Dim lNewCellValue = aCellDecValue
-                lNewCellValue += aDecValue
+            Dim lDecValue As Decimal
+            Dim lCellDecValue As Decimal
+            If Decimal.TryParse(aMatHierarchy.DisplayedValue, lDecValue) AndAlso Decimal.TryParse(lCell.Value.ToString(), lCellDecValue) Then
+                Dim lNewCellValue = lCellDecValue
+                lNewCellValue += lDecValue
                 lCell.Value = lNewCellValue
                 Exit Sub
             End If
         Else
-            Dim aDecValue As Decimal
-            If Decimal.TryParse(aMatHierarchy.DisplayedValue, aDecValue) Then
-                lCell.Value = aDecValue
+            Dim lDecValue As Decimal
+            If Decimal.TryParse(aMatHierarchy.DisplayedValue, lDecValue) Then
+                lCell.Value = lDecValue
                 Exit Sub
             End If
             lCell.Value = aMatHierarchy.DisplayedValue
