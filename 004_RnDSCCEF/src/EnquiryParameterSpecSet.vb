@@ -130,21 +130,21 @@ Public Class EnquiryParameterSpecSet
 
     Private Sub AddParameter(aNewSpec As ParameterPPSGFullDTO, aParent As InfoFieldDTO)
         Dim lNewVersionNumber As Decimal = VersionValidator.GetActiveVersion(Of RndvPr)(aNewSpec.ParameterDefinition.Value, -1)
-        Dim aEnquiryParameterDefinitionSpecificationEntity = ParameterSpecSetAssembler.MapEn(aNewSpec, aParent, lNewVersionNumber)
-        Session.Context.RndvEnIiPs.AddFast(Session.Context, aEnquiryParameterDefinitionSpecificationEntity)
+        Dim lEnquiryParameterDefinitionSpecificationEntity = ParameterSpecSetAssembler.MapEn(aNewSpec, aParent, lNewVersionNumber)
+        Session.Context.RndvEnIiPs.AddFast(Session.Context, lEnquiryParameterDefinitionSpecificationEntity)
         If aNewSpec.Attributes IsNot Nothing AndAlso aNewSpec.Attributes.Any Then
             'Careful EnquiryParameterSpecsAttributes.Update(aNewSpec,new,item) doesn't work here !!!
             Dim lAttributes = aNewSpec.Attributes.ToList
             For Each lAttribute In lAttributes     'Update force keys for inserting
                 ' Attribute keys are copied from the new entity so the attributes are inserted
                 ' under the row just added.
-                lAttribute.ParentId = aEnquiryParameterDefinitionSpecificationEntity.EN
-                lAttribute.ParentNode = aEnquiryParameterDefinitionSpecificationEntity.ICNODE
-                lAttribute.SecondaryParentId = aEnquiryParameterDefinitionSpecificationEntity.IC
-                lAttribute.SecondaryParentSequence = aEnquiryParameterDefinitionSpecificationEntity.IINODE
-                lAttribute.ParameterNode = aEnquiryParameterDefinitionSpecificationEntity.PR_SEQ
+                lAttribute.ParentId = lEnquiryParameterDefinitionSpecificationEntity.EN
+                lAttribute.ParentNode = lEnquiryParameterDefinitionSpecificationEntity.ICNODE
+                lAttribute.SecondaryParentId = lEnquiryParameterDefinitionSpecificationEntity.IC
+                lAttribute.SecondaryParentSequence = lEnquiryParameterDefinitionSpecificationEntity.IINODE
+                lAttribute.ParameterNode = lEnquiryParameterDefinitionSpecificationEntity.PR_SEQ
             Next
-            EnquiryParameterSpecSetAttributes.Update(lAttributes, New List(Of AttributeDTO), aEnquiryParameterDefinitionSpecificationEntity)
+            EnquiryParameterSpecSetAttributes.Update(lAttributes, New List(Of AttributeDTO), lEnquiryParameterDefinitionSpecificationEntity)
         End If
     End Sub
 
