@@ -12,43 +12,43 @@ Public Class EnquiryInfoFieldAssembler
     Friend Function Map(aRndvEnIi As RndvEnIi) As BusinessLayer.Interfaces.Model.InfoFieldFullDTO
 
 
-        Dim aDTO As New BusinessLayer.Interfaces.Model.InfoFieldFullDTO
+        Dim lDTO As New BusinessLayer.Interfaces.Model.InfoFieldFullDTO
 
 
-        aDTO.ParentId = aRndvEnIi.EN
-        aDTO.InfoCard = aRndvEnIi.IC
-        aDTO.InfoCardNodeNumber = aRndvEnIi.ICNODE
-        aDTO.ID = aRndvEnIi.II
-        aDTO.AccessRight = aRndvEnIi.AR
-        aDTO.ShortDescription = aRndvEnIi.II_SHORT_DESC
-        aDTO.InfoFieldNodeNumber = aRndvEnIi.IINODE
-        aDTO.ObjectVersion = aRndvEnIi.IE_VERSION
-        aDTO.InfoFieldValue = aRndvEnIi.IIVALUE
-        aDTO.InfoFieldValueF = aRndvEnIi.IIVALUEF
-        aDTO.PositionX = aRndvEnIi.POS_X
-        aDTO.PositionY = aRndvEnIi.POS_Y
-        aDTO.IsProtected = aRndvEnIi.IS_PROTECTED
-        aDTO.IsMandatory = aRndvEnIi.MANDATORY
-        aDTO.IsHidden = aRndvEnIi.HIDDEN
-        aDTO.DisplayTitle = aRndvEnIi.DSP_TITLE
-        aDTO.DisplayLength = aRndvEnIi.DSP_LEN
-        aDTO.DisplayType = aRndvEnIi.DSP_TP
-        aDTO.DisplayRows = aRndvEnIi.DSP_ROWS
-        aDTO.InfoFieldClass = aRndvEnIi.II_CLASS
-        aDTO.LogHistory = aRndvEnIi.LOG_HS
-        aDTO.Active = aRndvEnIi.ACTIVE
-        aDTO.LifeCycle = aRndvEnIi.LC
-        aDTO.LifeCycleVersion = aRndvEnIi.LC_VERSION
-        aDTO.Status = aRndvEnIi.SS
-        aDTO.CommentRequired = aRndvEnIi.COMMENT_REQUIRED
+        lDTO.ParentId = aRndvEnIi.EN
+        lDTO.InfoCard = aRndvEnIi.IC
+        lDTO.InfoCardNodeNumber = aRndvEnIi.ICNODE
+        lDTO.ID = aRndvEnIi.II
+        lDTO.AccessRight = aRndvEnIi.AR
+        lDTO.ShortDescription = aRndvEnIi.II_SHORT_DESC
+        lDTO.InfoFieldNodeNumber = aRndvEnIi.IINODE
+        lDTO.ObjectVersion = aRndvEnIi.IE_VERSION
+        lDTO.InfoFieldValue = aRndvEnIi.IIVALUE
+        lDTO.InfoFieldValueF = aRndvEnIi.IIVALUEF
+        lDTO.PositionX = aRndvEnIi.POS_X
+        lDTO.PositionY = aRndvEnIi.POS_Y
+        lDTO.IsProtected = aRndvEnIi.IS_PROTECTED
+        lDTO.IsMandatory = aRndvEnIi.MANDATORY
+        lDTO.IsHidden = aRndvEnIi.HIDDEN
+        lDTO.DisplayTitle = aRndvEnIi.DSP_TITLE
+        lDTO.DisplayLength = aRndvEnIi.DSP_LEN
+        lDTO.DisplayType = aRndvEnIi.DSP_TP
+        lDTO.DisplayRows = aRndvEnIi.DSP_ROWS
+        lDTO.InfoFieldClass = aRndvEnIi.II_CLASS
+        lDTO.LogHistory = aRndvEnIi.LOG_HS
+        lDTO.Active = aRndvEnIi.ACTIVE
+        lDTO.LifeCycle = aRndvEnIi.LC
+        lDTO.LifeCycleVersion = aRndvEnIi.LC_VERSION
+        lDTO.Status = aRndvEnIi.SS
+        lDTO.CommentRequired = aRndvEnIi.COMMENT_REQUIRED
         ' RndvIe may be Nothing. The null-conditional then leaves PostAction and ValidationCF as
         ' Nothing instead of throwing.
-        aDTO.PostAction = aRndvEnIi.RndvIe?.POSTACTION_CF
-        aDTO.StatusAllowModify = aRndvEnIi.ALLOW_MODIFY
-        aDTO.ValidationCF = aRndvEnIi.RndvIe?.VALID_CF
-        aDTO.CalculationFormula = aRndvEnIi.CALC_FORMULA
-        aDTO.Identifier = aRndvEnIi.IDENTIFIER
-        Return aDTO
+        lDTO.PostAction = aRndvEnIi.RndvIe?.POSTACTION_CF
+        lDTO.StatusAllowModify = aRndvEnIi.ALLOW_MODIFY
+        lDTO.ValidationCF = aRndvEnIi.RndvIe?.VALID_CF
+        lDTO.CalculationFormula = aRndvEnIi.CALC_FORMULA
+        lDTO.Identifier = aRndvEnIi.IDENTIFIER
+        Return lDTO
 
     End Function
 
