@@ -385,7 +385,7 @@ Public Class Enquiry
 
     End Function
 
-    Private Sub SetContextInformations(lReturnData As EnquiryHeaderDTO)
+    Private Sub SetContextInformations(aReturnData As EnquiryHeaderDTO)
 
     End Sub
 
