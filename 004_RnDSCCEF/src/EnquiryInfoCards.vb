@@ -322,16 +322,16 @@ Public Class EnquiryInfoCards
         Return aInfoFields
     End Function
 
-    Private Sub DeleteInfoFields(lInfoFieldsToDelete As IEnumerable(Of Model.EF.RndvEnIi))
+    Private Sub DeleteInfoFields(aInfoFieldsToDelete As IEnumerable(Of Model.EF.RndvEnIi))
         ' Each field gets its own InfoFieldDeleted event; nothing here removes the entities
         ' from the context.
-        For Each lInfoFieldToDelete As Model.EF.RndvEnIi In lInfoFieldsToDelete
+        For Each lInfoFieldToDelete As Model.EF.RndvEnIi In aInfoFieldsToDelete
             Me.InsertEvent(lInfoFieldToDelete, Global.RnD.Common.Enums.EventType.DeleteInfoField)
         Next
     End Sub
 
 
-    Private Sub CreateNewInfoField(aParentId As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, lInfoField As InfoFieldDTO, lInfoFieldNode As Decimal)
+    Private Sub CreateNewInfoField(aParentId As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, aInfoField As InfoFieldDTO, aInfoFieldNode As Decimal)
         Dim lEnic As Model.EF.RndvEnIc = Session.Context.RndvEnIc.FindFast(Session.Context, aParentId, aInfoCardId, aInfoCardNode)
 
         Dim lInfoCardStub As New Stubs.InfoCardStub
@@ -339,26 +339,26 @@ Public Class EnquiryInfoCards
         lInfoCardStub.ID = aInfoCardId
         lInfoCardStub.NodeNumber = aInfoCardNode
 
-        lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
+        lInfoCardStub.SpreadSheet = aInfoField.SpreadSheet
 
-        Dim lInfoFieldDefinition As Model.EF.RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
+        Dim lInfoFieldDefinition As Model.EF.RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
         ' This RndvIpIe is built only to carry the layout from the DTO into CreateInfoField
         ' and is not added to the context here.
         Dim lEnicIe As Model.EF.RndvIpIe = New Model.EF.RndvIpIe
-        lEnicIe.IE = Convert.ToDecimal(lInfoField.ID, Globalization.CultureInfo.InvariantCulture)
-        lEnicIe.POS_X = lInfoField.PositionX
-        lEnicIe.POS_Y = lInfoField.PositionY
-        lEnicIe.IS_PROTECTED = lInfoField.IsProtected
-        lEnicIe.MANDATORY = lInfoField.IsMandatory
-        lEnicIe.HIDDEN = lInfoField.IsHidden
-        lEnicIe.DSP_TITLE = lInfoField.DisplayTitle
-        lEnicIe.DSP_ROWS = lInfoField.DisplayRows
-        lEnicIe.DSP_LEN = lInfoField.DisplayLength
-        lEnicIe.IDENTIFIER = lInfoField.Identifier
+        lEnicIe.IE = Convert.ToDecimal(aInfoField.ID, Globalization.CultureInfo.InvariantCulture)
+        lEnicIe.POS_X = aInfoField.PositionX
+        lEnicIe.POS_Y = aInfoField.PositionY
+        lEnicIe.IS_PROTECTED = aInfoField.IsProtected
+        lEnicIe.MANDATORY = aInfoField.IsMandatory
+        lEnicIe.HIDDEN = aInfoField.IsHidden
+        lEnicIe.DSP_TITLE = aInfoField.DisplayTitle
+        lEnicIe.DSP_ROWS = aInfoField.DisplayRows
+        lEnicIe.DSP_LEN = aInfoField.DisplayLength
+        lEnicIe.IDENTIFIER = aInfoField.Identifier
 
         Dim lInfoFieldRndvObject As Model.EF.RndvObjects = Me.Session.Cache.GetRndvObjects(Common.Enums.ObjectType.InfoField, Session.Context)
 
-        InfoFields.CreateInfoField(lInfoCardStub, lInfoFieldDefinition, lEnicIe, Convert.ToInt32(lInfoFieldNode), lInfoFieldRndvObject, Convert.ToDecimal(lInfoField.ObjectVersion, Globalization.CultureInfo.InvariantCulture))
+        InfoFields.CreateInfoField(lInfoCardStub, lInfoFieldDefinition, lEnicIe, Convert.ToInt32(aInfoFieldNode), lInfoFieldRndvObject, Convert.ToDecimal(aInfoField.ObjectVersion, Globalization.CultureInfo.InvariantCulture))
 
         ' History is written on the card after the field has been created.
         History.AddHistoryToEntity(lEnic, Common.Enums.What.SSAdded.GetDescription(),
