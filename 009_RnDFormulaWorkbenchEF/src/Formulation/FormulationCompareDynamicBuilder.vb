@@ -70,13 +70,13 @@ Namespace Formulation
         ''' these names. The value column is taken from the alias passed in, which is "r" for plain
         ''' materials and "s" for the joined entity.
         ''' </summary>
-        Private Sub BuildSelectClause(ByRef lSelect As StringBuilder, aValueField As String, aNavigationPropertyEntity As String)
+        Private Sub BuildSelectClause(ByRef aSelect As StringBuilder, aValueField As String, aNavigationPropertyEntity As String)
             ' When the value column is already one of the r columns, it is projected only once.
             Dim lValueColumn As String = String.Format(", {0}.{1}", aNavigationPropertyEntity, aValueField)
             If aNavigationPropertyEntity = "r" AndAlso (String.Equals(aValueField, MaterialValue, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(aValueField, MaterialDescription, StringComparison.OrdinalIgnoreCase)) Then
                 lValueColumn = String.Empty
             End If
-            lSelect.AppendFormat("SELECT r.{0}, r.{1}, r.{2}, r.{3}, r.{4}, r.{5}, r.{6}{7} ",
+            aSelect.AppendFormat("SELECT r.{0}, r.{1}, r.{2}, r.{3}, r.{4}, r.{5}, r.{6}{7} ",
                                  Request, MaterialUniqueId, MaterialParent, MaterialLevel, MaterialOrder, MaterialValue, MaterialDescription, lValueColumn)
         End Sub
 
@@ -85,7 +85,7 @@ Namespace Formulation
         ''' least one non-null value: an empty list makes the trim below fail, and a null entry
         ''' fails on .Value.
         ''' </summary>
-        Private Sub BuildMatWhereClause(ByRef lWhere As StringBuilder, aWhereParameters As List(Of Decimal?))
+        Private Sub BuildMatWhereClause(ByRef aWhere As StringBuilder, aWhereParameters As List(Of Decimal?))
             Dim whereparameter As String = "("
             For Each param As Decimal? In aWhereParameters
                 whereparameter = whereparameter & "r.RQ = " & param.Value.ToString & " OR "
@@ -93,7 +93,7 @@ Namespace Formulation
             ' This removes the trailing " OR ", which is exactly four characters.
             whereparameter = whereparameter.Substring(0, whereparameter.Length - 4)
             whereparameter = whereparameter & ")"
-            lWhere.AppendFormat("WHERE {0}", whereparameter)
+            aWhere.AppendFormat("WHERE {0}", whereparameter)
         End Sub
 
         ''' <summary>
