@@ -449,28 +449,28 @@ Public Class FormulationCompare
     End Function
 
 
-    Private Sub SetHierarchyData(ByRef aInnerData As FormulationCompareResultsTreeListDTO, ByRef lRowId As Integer, ByVal aMatHierarchy As FormulationMaterialComparisonDTO, ByVal lParentRow As MaterialCompareRowDTO, ByVal aNrOfCells As Integer, ByVal aFormulationIndex As Integer, ByVal aFormat As String)
+    Private Sub SetHierarchyData(ByRef aInnerData As FormulationCompareResultsTreeListDTO, ByRef aRowId As Integer, ByVal aMatHierarchy As FormulationMaterialComparisonDTO, ByVal aParentRow As MaterialCompareRowDTO, ByVal aNrOfCells As Integer, ByVal aFormulationIndex As Integer, ByVal aFormat As String)
         Dim lNewDataRow As MaterialCompareRowDTO = Nothing
         Dim lParentId As Nullable(Of Integer)
-        If Not lParentRow Is Nothing Then
-            lParentId = lParentRow.Id
+        If Not aParentRow Is Nothing Then
+            lParentId = aParentRow.Id
         End If
         ' Rows are shared across formulations. A material with the same value and level under
         ' the same parent row reuses one row, and each formulation only fills its own cell.
-        ' lRowId is ByRef and only grows when a new row is added, so row ids are unique over
+        ' aRowId is ByRef and only grows when a new row is added, so row ids are unique over
         ' the whole result, not per formulation.
         If aInnerData.Rows.Any(Function(p) p.Material.Equals(aMatHierarchy.MaterialValue) AndAlso p.Level.Equals(aMatHierarchy.Level) AndAlso p.ParentId.Equals(lParentId)) Then
             lNewDataRow = aInnerData.Rows.FirstOrDefault(Function(p) p.Material.Equals(aMatHierarchy.MaterialValue) AndAlso p.Level.Equals(aMatHierarchy.Level) AndAlso p.ParentId.Equals(lParentId))
         Else
-            lRowId += 1
-            lNewDataRow = GetNewDataRow(lRowId, lParentRow, aMatHierarchy, aNrOfCells, aFormat)
+            aRowId += 1
+            lNewDataRow = GetNewDataRow(aRowId, aParentRow, aMatHierarchy, aNrOfCells, aFormat)
             aInnerData.Rows.Add(lNewDataRow)
         End If
-        SetData(lNewDataRow, aMatHierarchy, lRowId, aFormulationIndex)
+        SetData(lNewDataRow, aMatHierarchy, aRowId, aFormulationIndex)
 
         If aMatHierarchy.Children.Count > 0 Then
             For Each lChildMaterial In aMatHierarchy.Children
-                SetHierarchyData(aInnerData, lRowId, lChildMaterial, lNewDataRow, aNrOfCells, aFormulationIndex, aFormat)
+                SetHierarchyData(aInnerData, aRowId, lChildMaterial, lNewDataRow, aNrOfCells, aFormulationIndex, aFormat)
             Next
         End If
     End Sub
@@ -509,9 +509,9 @@ Public Class FormulationCompare
     ''' lNextRowsToBeChanged is re-evaluated on each use, so a child re-parented earlier in this
     ''' loop can absorb a later sibling with the same Material.
     ''' </summary>
-    Private Sub ChangeChildRowParents(ByRef aInnerData As FormulationCompareResultsTreeListDTO, ByVal lCurrentParentRow As MaterialCompareRowDTO, ByVal lNewParentRow As MaterialCompareRowDTO)
-        Dim lRowsToBeChanged = aInnerData.Rows.Where(Function(p) p.ParentId.Equals(lCurrentParentRow.Id))
-        Dim lNextRowsToBeChanged = aInnerData.Rows.Where(Function(p) p.ParentId.Equals(lNewParentRow.Id))
+    Private Sub ChangeChildRowParents(ByRef aInnerData As FormulationCompareResultsTreeListDTO, ByVal aCurrentParentRow As MaterialCompareRowDTO, ByVal aNewParentRow As MaterialCompareRowDTO)
+        Dim lRowsToBeChanged = aInnerData.Rows.Where(Function(p) p.ParentId.Equals(aCurrentParentRow.Id))
+        Dim lNextRowsToBeChanged = aInnerData.Rows.Where(Function(p) p.ParentId.Equals(aNewParentRow.Id))
         ' ToList takes a snapshot because rows are removed from aInnerData.Rows inside the
         ' loop.
         For Each lRowToBeChanged In lRowsToBeChanged.ToList
@@ -525,7 +525,7 @@ Public Class FormulationCompare
                 End If
                 aInnerData.Rows.Remove(lRowToBeChanged)
             Else
-                lRowToBeChanged.ParentId = lNewParentRow.Id
+                lRowToBeChanged.ParentId = aNewParentRow.Id
             End If
         Next
     End Sub
@@ -554,7 +554,7 @@ Public Class FormulationCompare
     ''' the first value stays. An empty cell gets a Decimal when the value parses, else the raw
     ''' string.
     ''' </summary>
-    Private Sub SetData(ByRef aRow As MaterialCompareRowDTO, ByVal aMatHierarchy As FormulationMaterialComparisonDTO, ByVal lIndex As Decimal, ByVal aFormulationIndex As Integer)
+    Private Sub SetData(ByRef aRow As MaterialCompareRowDTO, ByVal aMatHierarchy As FormulationMaterialComparisonDTO, ByVal aIndex As Decimal, ByVal aFormulationIndex As Integer)
         Dim lCell As MaterialCompareROwCellDTO = aRow.Cells(String.Format("Cell{0}", aFormulationIndex))
         If Not lCell.Value Is Nothing Then
             Dim lDecValue As Decimal
@@ -576,7 +576,7 @@ Public Class FormulationCompare
 
     End Sub
 
-    Private Function GetNewDataRow(ByVal aRowId As Integer, ByVal aParent As MaterialCompareRowDTO, ByVal aMaterialComparison As FormulationMaterialComparisonDTO, ByVal laNrOfCells As Integer, ByVal aFormat As String) As MaterialCompareRowDTO
+    Private Function GetNewDataRow(ByVal aRowId As Integer, ByVal aParent As MaterialCompareRowDTO, ByVal aMaterialComparison As FormulationMaterialComparisonDTO, ByVal aNrOfCells As Integer, ByVal aFormat As String) As MaterialCompareRowDTO
         Dim lDataObjectRow As MaterialCompareRowDTO
         If Not aParent Is Nothing Then
             ' UniqueHierarchyId is the parent's id plus "_" plus the material value. A root
@@ -592,7 +592,7 @@ Public Class FormulationCompare
 
         ' One editable cell per formulation, Cell0…Cell{n-1}, each carrying the display
         ' format.
-        For idx = 0 To laNrOfCells - 1
+        For idx = 0 To aNrOfCells - 1
             lDataObjectRow.Cells.Add(String.Format("Cell{0}", idx), New MaterialCompareROwCellDTO() With {.Status = RnDSuiteGridCellStatus.Editable, .Format = aFormat})
         Next
 
@@ -758,12 +758,12 @@ Public Class FormulationCompare
     End Function
 
 
-    Private Sub PopulateRolledupComponentCellData(ByVal lRolledup As FormulationRolledupComponentDTO, ByVal aComponentRow As MaterialComponentCompareRowDTO, ByVal aCellIndex As Integer)
-        aComponentRow.Cells.Item(String.Format("Cell{0}", aCellIndex)).Value = lRolledup.RolledupQuantity
+    Private Sub PopulateRolledupComponentCellData(ByVal aRolledup As FormulationRolledupComponentDTO, ByVal aComponentRow As MaterialComponentCompareRowDTO, ByVal aCellIndex As Integer)
+        aComponentRow.Cells.Item(String.Format("Cell{0}", aCellIndex)).Value = aRolledup.RolledupQuantity
     End Sub
 
-    Private Sub PopulateComponentCellData(ByVal lRolledup As FormulationComponentDTO, ByVal aComponentRow As MaterialComponentCompareRowDTO, ByVal aCellIndex As Integer)
-        aComponentRow.Cells.Item(String.Format("Cell{0}", aCellIndex)).Value = lRolledup.Quantity
+    Private Sub PopulateComponentCellData(ByVal aRolledup As FormulationComponentDTO, ByVal aComponentRow As MaterialComponentCompareRowDTO, ByVal aCellIndex As Integer)
+        aComponentRow.Cells.Item(String.Format("Cell{0}", aCellIndex)).Value = aRolledup.Quantity
     End Sub
 
     ''' <summary>
