@@ -60,14 +60,14 @@ Public Class ComponentExploder
 	End Sub
 
 	<LogAndDontThrowAspect>
-	Private Function CalculateChildQuantity(aTargetNode As ComponentTreeNode, aSumOfChildren As Decimal, lChild As ComponentTreeNode) As Decimal?
+	Private Function CalculateChildQuantity(aTargetNode As ComponentTreeNode, aSumOfChildren As Decimal, aChild As ComponentTreeNode) As Decimal?
 		'Parent quantity or child quantity is null
 		If (aSumOfChildren = 0 OrElse aTargetNode.Data.Quantity Is Nothing OrElse
-				lChild.Data.Quantity Is Nothing) Then
+				aChild.Data.Quantity Is Nothing) Then
 			Return Nothing
 		End If
 
-		Return aTargetNode.Data.Quantity * lChild.Data.Quantity / aSumOfChildren
+		Return aTargetNode.Data.Quantity * aChild.Data.Quantity / aSumOfChildren
 	End Function
 
 	<LogAndDontThrowAspect>
