@@ -325,17 +325,17 @@ Public Class Material
     ''' <summary>
     ''' Insert Event to WORK_OBJ table for Material update in /Material/MaterialsDetails screen.
     ''' </summary>
-    ''' <param name="lNewMaterialDTO">Updated Material object.</param>
-    Private Sub InsertEventToUpdateSpecsInDev(lNewMaterialDTO As MaterialDTO)
+    ''' <param name="aNewMaterialDTO">Updated Material object.</param>
+    Private Sub InsertEventToUpdateSpecsInDev(aNewMaterialDTO As MaterialDTO)
         Dim lEventDetails As Utilities.CustomKeyValuePair(Of String, Object)() = New Utilities.CustomKeyValuePair(Of String, Object)() {
-            New Utilities.CustomKeyValuePair(Of String, Object)("MA", lNewMaterialDTO.ID.Value)
+            New Utilities.CustomKeyValuePair(Of String, Object)("MA", aNewMaterialDTO.ID.Value)
         }
 
         Dim lPrimaryKeyList = New List(Of Common.Model.PrimaryKey)()
-        lPrimaryKeyList.Add(New Common.Model.PrimaryKey() With {.Name = "Material", .Value = lNewMaterialDTO.ID.Value})
+        lPrimaryKeyList.Add(New Common.Model.PrimaryKey() With {.Name = "Material", .Value = aNewMaterialDTO.ID.Value})
         ' This is the same event that UpdateOrAddMaterialRecord raises when a reimported
         ' material's description changes.
-        InsertEvent(lPrimaryKeyList, ObjectType.Material, lNewMaterialDTO.ID.Value, EventType.MATERIAL_REIMPORTED, lEventDetails)
+        InsertEvent(lPrimaryKeyList, ObjectType.Material, aNewMaterialDTO.ID.Value, EventType.MATERIAL_REIMPORTED, lEventDetails)
     End Sub
 
     ''' <summary>
@@ -676,9 +676,9 @@ Public Class Material
         Next
     End Sub
 
-    Private Function GetImportedMaterialEntity(lOldMaterial As RndvMaterial, aNewMaterial As ERPMaterialDTO) As RndvMaterial
+    Private Function GetImportedMaterialEntity(aOldMaterial As RndvMaterial, aNewMaterial As ERPMaterialDTO) As RndvMaterial
         ' This changes the given entity in place and returns it. No copy is made.
-        Dim lNewMaterial As RndvMaterial = lOldMaterial
+        Dim lNewMaterial As RndvMaterial = aOldMaterial
         lNewMaterial.MA_VALUE = aNewMaterial.ERPMaterialValue
         lNewMaterial.MA_SOURCE = aNewMaterial.MaterialSource
         lNewMaterial.DESCRIPTION = aNewMaterial.Description
