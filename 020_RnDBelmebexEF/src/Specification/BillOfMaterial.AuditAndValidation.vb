@@ -67,12 +67,12 @@ Partial Public Class BillOfMaterial
     ''' Removes the access and language rows and every item that shares the header's SP, SP_VERSION,
     ''' ICNODE, IINODE, LO, ALTERNATIVE and BOM_USAGE, then the header itself.
     ''' </summary>
-    Private Sub DeleteRndvBomHeader(ByVal lOldEntity As RndvBomHeader)
-        lOldEntity.RndvBomHeaderAc.Clear()
-        lOldEntity.RndvBomHeaderLang.Clear()
+    Private Sub DeleteRndvBomHeader(ByVal aOldEntity As RndvBomHeader)
+        aOldEntity.RndvBomHeaderAc.Clear()
+        aOldEntity.RndvBomHeaderLang.Clear()
 
         ' Items are matched on the header's whole key, so only this header's items are deleted.
-        Dim lItems = Session.Context.RndvBomItem.Where(Function(x) x.SP = lOldEntity.SP AndAlso x.SP_VERSION = lOldEntity.SP_VERSION AndAlso x.ICNODE = lOldEntity.ICNODE AndAlso x.IINODE = lOldEntity.IINODE AndAlso x.LO = lOldEntity.LO AndAlso x.ALTERNATIVE = lOldEntity.ALTERNATIVE AndAlso x.BOM_USAGE = lOldEntity.BOM_USAGE).ToList
+        Dim lItems = Session.Context.RndvBomItem.Where(Function(x) x.SP = aOldEntity.SP AndAlso x.SP_VERSION = aOldEntity.SP_VERSION AndAlso x.ICNODE = aOldEntity.ICNODE AndAlso x.IINODE = aOldEntity.IINODE AndAlso x.LO = aOldEntity.LO AndAlso x.ALTERNATIVE = aOldEntity.ALTERNATIVE AndAlso x.BOM_USAGE = aOldEntity.BOM_USAGE).ToList
 
         ' Each item gets its deletion audit text before RemoveRange, so the text is already on the
         ' entity when it is deleted.
@@ -82,8 +82,8 @@ Partial Public Class BillOfMaterial
 
         Session.Context.RndvBomItem.RemoveRange(lItems)
         ' The header's audit text is likewise set before Remove.
-        SetAuditMessage(lOldEntity, What.bomHasBeenDeleted.GetDescription)
-        Session.Context.RndvBomHeader.Remove(lOldEntity)
+        SetAuditMessage(aOldEntity, What.bomHasBeenDeleted.GetDescription)
+        Session.Context.RndvBomHeader.Remove(aOldEntity)
     End Sub
 
     ''' <summary>
