@@ -157,13 +157,13 @@ Public Class BillOfMaterialExplosion
     ''' the level before. Without a level 0 row this returns Nothing, and deeper rows have no
     ''' parents, so they are dropped.
     ''' </summary>
-    Private Function ProcessBomTree(ByVal lLevelOrderedExplosionResult As Dictionary(Of Integer, List(Of Model.EF.RndprBomTree_Result))) As BillOfMaterialExplosionItemDTO
+    Private Function ProcessBomTree(ByVal aLevelOrderedExplosionResult As Dictionary(Of Integer, List(Of Model.EF.RndprBomTree_Result))) As BillOfMaterialExplosionItemDTO
         Dim lFinalBomTree As BillOfMaterialExplosionItemDTO = Nothing
         Dim lBomExplosionResult = New List(Of BillOfMaterialExplosionItemDTO)
         'add entry level data first
-        If lLevelOrderedExplosionResult.ContainsKey(0) Then
+        If aLevelOrderedExplosionResult.ContainsKey(0) Then
             ' Only the first level-0 row is used as the root.
-            Dim lRoot = lLevelOrderedExplosionResult(0).First
+            Dim lRoot = aLevelOrderedExplosionResult(0).First
 
             ' Single throws unless exactly one header matches the root row.
             Dim lRootToInsert = Session.Context.RndvBomHeader.Single(Function(i) i.SP = lRoot.SP AndAlso i.SP_VERSION = lRoot.SP_VERSION.Value AndAlso i.LO = lRoot.LO AndAlso i.BOM_USAGE = lRoot.BOM_USAGE AndAlso i.ALTERNATIVE = lRoot.ALTERNATIVE)
@@ -190,14 +190,14 @@ Public Class BillOfMaterialExplosion
 
             lBomExplosionResult.Add(lFinalBomTree)
             ' Level 0 is removed so the ordered loop below starts at level 1.
-            lLevelOrderedExplosionResult.Remove(0)
+            aLevelOrderedExplosionResult.Remove(0)
         End If
 
         'add subitems from levels starting from level 1
-        For Each lLevel In lLevelOrderedExplosionResult.Keys.OrderBy(Function(i) i)
+        For Each lLevel In aLevelOrderedExplosionResult.Keys.OrderBy(Function(i) i)
             ' lBomExplosionResult is replaced on each pass with the items of the level just built.
             ' A missing level number leaves it empty, and every deeper level is then dropped.
-            ProcessLevel(lBomExplosionResult, lLevelOrderedExplosionResult(lLevel))
+            ProcessLevel(lBomExplosionResult, aLevelOrderedExplosionResult(lLevel))
         Next
 
         Return lFinalBomTree
