@@ -167,26 +167,26 @@ Namespace Specification.BoMExplosionQuantityCalculation
         ''' Raises a BusinessException when only one side has a unit. Returns True only when both
         ''' have units that differ as strings.
         ''' </summary>
-        Private Function UnitConversionNeeded(aSpecToAdd As RndvSpIiPpsgRow, lAlreadyAdded As NutritionalParameterDTO) As Boolean
+        Private Function UnitConversionNeeded(aSpecToAdd As RndvSpIiPpsgRow, aAlreadyAdded As NutritionalParameterDTO) As Boolean
 
             'If both have no unit, then no conversion needed
-            If (Not HasUnit(aSpecToAdd) AndAlso Not HasUnit(lAlreadyAdded)) Then
+            If (Not HasUnit(aSpecToAdd) AndAlso Not HasUnit(aAlreadyAdded)) Then
                 Return False
             End If
 
             'If the spec to add has a unit but not the previous one -> exception
             'If the spec to add does not have a unit but the previous one has one -> exception
-            If ((HasUnit(aSpecToAdd) AndAlso Not HasUnit(lAlreadyAdded)) OrElse (Not HasUnit(aSpecToAdd) AndAlso HasUnit(lAlreadyAdded))) Then
-                Throw New BusinessException(GetConversionErrorMessage(aSpecToAdd, lAlreadyAdded))
+            If ((HasUnit(aSpecToAdd) AndAlso Not HasUnit(aAlreadyAdded)) OrElse (Not HasUnit(aSpecToAdd) AndAlso HasUnit(aAlreadyAdded))) Then
+                Throw New BusinessException(GetConversionErrorMessage(aSpecToAdd, aAlreadyAdded))
             End If
 
-            Return aSpecToAdd.UNIT <> lAlreadyAdded.Unit
+            Return aSpecToAdd.UNIT <> aAlreadyAdded.Unit
         End Function
 
-        Private Function GetConversionErrorMessage(aSpecToAdd As RndvSpIiPpsgRow, lAlreadyAdded As NutritionalParameterDTO) As String
+        Private Function GetConversionErrorMessage(aSpecToAdd As RndvSpIiPpsgRow, aAlreadyAdded As NutritionalParameterDTO) As String
             Dim lSpName As String = aSpecToAdd.SHORT_DESC
             Dim lSpUnit As String = If(HasUnit(aSpecToAdd), aSpecToAdd.UNIT, "undefined")
-            Dim lTotalUnit As String = If(HasUnit(lAlreadyAdded), lAlreadyAdded.Unit, "undefined")
+            Dim lTotalUnit As String = If(HasUnit(aAlreadyAdded), aAlreadyAdded.Unit, "undefined")
             Dim lSpecification As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aSpecToAdd.SP, aSpecToAdd.SP_VERSION)
             ' The message takes, in order, the parameter name, the row's unit, the total's unit,
             ' the specification value and the version as an integer.
