@@ -330,8 +330,8 @@ Namespace Specification
             Return lMayContainSpecSets.Any()
         End Function
 
-        Private Function MayContainChecked(ByVal lSpecSet As ParameterPPSGFullDTO, ByVal lMayContainAuName As String) As Boolean
-            Dim lAttribute = lSpecSet.Attributes.FirstOrDefault(Function(x) x.ShortDescription = lMayContainAuName)
+        Private Function MayContainChecked(ByVal aSpecSet As ParameterPPSGFullDTO, ByVal aMayContainAuName As String) As Boolean
+            Dim lAttribute = aSpecSet.Attributes.FirstOrDefault(Function(x) x.ShortDescription = aMayContainAuName)
             If lAttribute Is Nothing OrElse String.IsNullOrEmpty(lAttribute.Value) Then
                 Return False
             End If
