@@ -16,46 +16,46 @@ Partial Public Class Specification
     Inherits BusinessLayer.EF.Base.BusinessObject
     Implements BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification
 
-    Private Sub SetContextInformations(lReturnData As SpecificationHeaderDTO)
+    Private Sub SetContextInformations(aReturnData As SpecificationHeaderDTO)
         ' SingleOrDefault throws if more than one context row exists for the same specification
         ' and version.
-        Dim lSpContext As RndvSpContext = Session.Context.RndvSpContext.Where(Function(x) x.SP = lReturnData.ID.Value AndAlso x.SP_VERSION = lReturnData.Version.Value).SingleOrDefault()
-        Dim lSpecification As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, lReturnData.ID, lReturnData.Version)
+        Dim lSpContext As RndvSpContext = Session.Context.RndvSpContext.Where(Function(x) x.SP = aReturnData.ID.Value AndAlso x.SP_VERSION = aReturnData.Version.Value).SingleOrDefault()
+        Dim lSpecification As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aReturnData.ID, aReturnData.Version)
 
         ' Without a context row, neither the keys nor any descriptions are set.
         If lSpContext Is Nothing Then Return
 
-        lReturnData.ContextKey1 = lSpContext.SP_KEY1
-        lReturnData.ContextKey2 = lSpContext.SP_KEY2
-        lReturnData.ContextKey3 = lSpContext.SP_KEY3
-        lReturnData.ContextKey4 = lSpContext.SP_KEY4
-        lReturnData.ContextKey5 = lSpContext.SP_KEY5
+        aReturnData.ContextKey1 = lSpContext.SP_KEY1
+        aReturnData.ContextKey2 = lSpContext.SP_KEY2
+        aReturnData.ContextKey3 = lSpContext.SP_KEY3
+        aReturnData.ContextKey4 = lSpContext.SP_KEY4
+        aReturnData.ContextKey5 = lSpContext.SP_KEY5
 
         If lSpecification.RndvContext IsNot Nothing Then
-            lReturnData.ContextDescription = lSpecification.RndvContext.DESCRIPTION
+            aReturnData.ContextDescription = lSpecification.RndvContext.DESCRIPTION
 
             ' Context details map to keys 1 to 5 by position, and filling stops at the first
             ' missing detail. With three details, descriptions 1 to 3 are set and 4 and 5 stay as
             ' they were.
             Dim lContextDetail As RndvContextDetails = lSpecification.RndvContext.RndvContextDetails.ElementAtOrDefault(0)
             If lContextDetail Is Nothing Then Return
-            lReturnData.ContextKey1Description = lContextDetail.DESCRIPTION
+            aReturnData.ContextKey1Description = lContextDetail.DESCRIPTION
 
             lContextDetail = lSpecification.RndvContext.RndvContextDetails.ElementAtOrDefault(1)
             If lContextDetail Is Nothing Then Return
-            lReturnData.ContextKey2Description = lContextDetail.DESCRIPTION
+            aReturnData.ContextKey2Description = lContextDetail.DESCRIPTION
 
             lContextDetail = lSpecification.RndvContext.RndvContextDetails.ElementAtOrDefault(2)
             If lContextDetail Is Nothing Then Return
-            lReturnData.ContextKey3Description = lContextDetail.DESCRIPTION
+            aReturnData.ContextKey3Description = lContextDetail.DESCRIPTION
 
             lContextDetail = lSpecification.RndvContext.RndvContextDetails.ElementAtOrDefault(3)
             If lContextDetail Is Nothing Then Return
-            lReturnData.ContextKey4Description = lContextDetail.DESCRIPTION
+            aReturnData.ContextKey4Description = lContextDetail.DESCRIPTION
 
             lContextDetail = lSpecification.RndvContext.RndvContextDetails.ElementAtOrDefault(4)
             If lContextDetail Is Nothing Then Return
-            lReturnData.ContextKey5Description = lContextDetail.DESCRIPTION
+            aReturnData.ContextKey5Description = lContextDetail.DESCRIPTION
         End If
     End Sub
 
