@@ -38,13 +38,13 @@ Partial Public Class Specification
 #Region "Methods"
 
     'Load lifecycle from the db and cache it in static dictionary.
-    Private Sub GetStatusesBeforeTheActive(aLcId As Decimal, aLcVersion As Decimal, ByRef lStatuses As List(Of decimal?))
+    Private Sub GetStatusesBeforeTheActive(aLcId As Decimal, aLcVersion As Decimal, ByRef aStatuses As List(Of decimal?))
         ' The key is the two numbers joined as text with a separator: lifecycle 12 with version 3 gives "12_3".
         Dim uniqueId As String = aLcId & "_" & aLcVersion
         If _lifeCycleCache.ContainsKey(uniqueId) Then
             ' The caller receives the cached list instance itself, so changing it changes what
             ' later calls get for the same lifecycle.
-            lStatuses = _lifeCycleCache(uniqueId)
+            aStatuses = _lifeCycleCache(uniqueId)
             Return
         End If
         ' All transitions of this lifecycle version are loaded once and passed on to
@@ -68,13 +68,13 @@ Partial Public Class Specification
             End If
         Next
 
-        StatusModifierProperty.GetPreviousStatuses(actStatus, lcTrs, lStatuses)
+        StatusModifierProperty.GetPreviousStatuses(actStatus, lcTrs, aStatuses)
         ' The active status itself is excluded, leaving only the statuses before it. Remove drops
         ' only the first occurrence.
-        lStatuses.Remove(actStatus)
+        aStatuses.Remove(actStatus)
         ' Dictionary.Add throws on a duplicate key, so the entry is added only when absent.
         If Not _lifeCycleCache.ContainsKey(uniqueId) Then
-            _lifeCycleCache.Add(uniqueId, lStatuses)
+            _lifeCycleCache.Add(uniqueId, aStatuses)
         End If
     End Sub
 
