@@ -174,7 +174,7 @@ Namespace Specification
         ''' or an unversioned request. For example, with parent 10 version 2, a request for 10
         ''' version -1 is rejected.
         ''' </summary>
-        Private Shared Function IsSameSpec(ByVal aId As Decimal, ByVal aVersion As Decimal, ByVal aObject As GenericDTOKeys, ByVal lChildSpec As MODELS.RndvSp) As Boolean
+        Private Shared Function IsSameSpec(ByVal aId As Decimal, ByVal aVersion As Decimal, ByVal aObject As GenericDTOKeys, ByVal aChildSpec As MODELS.RndvSp) As Boolean
             Return aObject.ID = aId AndAlso (aObject.Version = aVersion OrElse aObject.Version = -1)
         End Function
         Private Shared Function IsAssignedTwice(ByVal aSpec As MODELS.RndvSp, ByVal aObject As GenericDTOKeys) As Boolean
