@@ -433,7 +433,7 @@ Namespace Specification
             Next
         End Sub
 
-        Private Function CreateInfoField(ByVal aInfoFieldToCreate As RndvIpIe, ByRef aMaxIiNodeNumber As Decimal, lObject As RndvObjects, lIcStub As InfoCardStub) As SpecificationInfoItemRecord
+        Private Function CreateInfoField(ByVal aInfoFieldToCreate As RndvIpIe, ByRef aMaxIiNodeNumber As Decimal, aObject As RndvObjects, aIcStub As InfoCardStub) As SpecificationInfoItemRecord
             ' Node numbers step by 1000000, leaving gaps between them.
             aMaxIiNodeNumber += 1000000
             Dim lInfoFieldDefinition As RndvIe = SpecificationInfoFields.GetInfoFieldDefinition(aInfoFieldToCreate)
@@ -443,7 +443,7 @@ Namespace Specification
                 ' The entity is created from the overruled definition, found at the version of the
                 ' base definition.
                 Dim lInfoFieldOverrule As RndvIe = SpecificationInfoFields.GetOverruledInfoFieldDefinition(aInfoFieldToCreate, lInfoFieldDefinition.VERSION)
-                Return SpecificationInfoFields.CreateInfoFieldEntity(lIcStub, lInfoFieldOverrule, aInfoFieldToCreate, aMaxIiNodeNumber, lObject, lInfoFieldDefinition.VERSION)
+                Return SpecificationInfoFields.CreateInfoFieldEntity(aIcStub, lInfoFieldOverrule, aInfoFieldToCreate, aMaxIiNodeNumber, aObject, lInfoFieldDefinition.VERSION)
             End If
 
             Return New SpecificationInfoItemRecord
