@@ -109,7 +109,7 @@ Namespace Specification
             Next
         End Sub
 
-        Private Sub CreateNewInfoField(aParentId As Decimal, aParentVersion As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, lInfoField As InfoFieldDTO, lInfoFieldNode As Decimal)
+        Private Sub CreateNewInfoField(aParentId As Decimal, aParentVersion As Decimal, aInfoCardId As Decimal, aInfoCardNode As Decimal, aInfoField As InfoFieldDTO, aInfoFieldNode As Decimal)
             Dim lRndvSpIc As SpecificationInfoCardRecord = Session.Context.RndvSpIc.FindFast(Session.Context, aParentId, aParentVersion, aInfoCardId, aInfoCardNode)
 
             Dim lInfoCardStub As New InfoCardStub
@@ -117,28 +117,28 @@ Namespace Specification
             lInfoCardStub.ParentVersion = aParentVersion
             lInfoCardStub.ID = aInfoCardId
             lInfoCardStub.NodeNumber = aInfoCardNode
-            lInfoCardStub.SpreadSheet = lInfoField.SpreadSheet
+            lInfoCardStub.SpreadSheet = aInfoField.SpreadSheet
 
-            Dim lRndvIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, lInfoField.ID, lInfoField.ObjectVersion)
+            Dim lRndvIe As RndvIe = Session.Context.RndvIe.FindFast(Session.Context, aInfoField.ID, aInfoField.ObjectVersion)
 
             'create object to store infofield data
             Dim lRndvIpIe As New RndvIpIe
 
             ' ID and Version are nullable and read through .Value, so both must be set or this
             ' throws InvalidOperationException.
-            lRndvIpIe.IE = lInfoField.ID.Value
-            lRndvIpIe.POS_X = lInfoField.PositionX
-            lRndvIpIe.POS_Y = lInfoField.PositionY
-            lRndvIpIe.IS_PROTECTED = lInfoField.IsProtected
-            lRndvIpIe.MANDATORY = lInfoField.IsMandatory
-            lRndvIpIe.HIDDEN = lInfoField.IsHidden
-            lRndvIpIe.DSP_TITLE = lInfoField.DisplayTitle
-            lRndvIpIe.DSP_ROWS = lInfoField.DisplayRows
-            lRndvIpIe.DSP_LEN = lInfoField.DisplayLength
-            lRndvIpIe.IDENTIFIER = lInfoField.Identifier
+            lRndvIpIe.IE = aInfoField.ID.Value
+            lRndvIpIe.POS_X = aInfoField.PositionX
+            lRndvIpIe.POS_Y = aInfoField.PositionY
+            lRndvIpIe.IS_PROTECTED = aInfoField.IsProtected
+            lRndvIpIe.MANDATORY = aInfoField.IsMandatory
+            lRndvIpIe.HIDDEN = aInfoField.IsHidden
+            lRndvIpIe.DSP_TITLE = aInfoField.DisplayTitle
+            lRndvIpIe.DSP_ROWS = aInfoField.DisplayRows
+            lRndvIpIe.DSP_LEN = aInfoField.DisplayLength
+            lRndvIpIe.IDENTIFIER = aInfoField.Identifier
             Dim lRndvObj As RndvObjects = Session.Cache.GetRndvObjects(ObjectType.TS, Session.Context)
 
-            InfoFields.CreateInfoField(lInfoCardStub, lRndvIe, lRndvIpIe, lInfoFieldNode, lRndvObj, lInfoField.ObjectVersion.Value)
+            InfoFields.CreateInfoField(lInfoCardStub, lRndvIe, lRndvIpIe, aInfoFieldNode, lRndvObj, aInfoField.ObjectVersion.Value)
 
             ' The history entry goes on the info card record, not on the new field, and names the
             ' field definition's SHORT_DESC and VERSION.
@@ -208,11 +208,11 @@ Namespace Specification
             Return lSpic.Count > 0
         End Function
 
-        Private Function GetSpecificationInfoCardStubs(aParams As InitializerStub, lRndvFrIps As List(Of RndvFrIp), aFilterFrequency As Boolean) As List(Of InfoCardStub)
+        Private Function GetSpecificationInfoCardStubs(aParams As InitializerStub, aRndvFrIps As List(Of RndvFrIp), aFilterFrequency As Boolean) As List(Of InfoCardStub)
             ' Not binds tighter than And, so this passes every flag bit except IpName and
             ' IpDescription. For example, with four flag bits where those two are 1 and 2, the
             ' result has bits 4 and 8 set.
-            Return InitSpecificationInfoDetails(aParams, Not ModifyFlag.IpName And Not ModifyFlag.IpDescription, lRndvFrIps, aFilterFrequency)
+            Return InitSpecificationInfoDetails(aParams, Not ModifyFlag.IpName And Not ModifyFlag.IpDescription, aRndvFrIps, aFilterFrequency)
         End Function
 #End Region
 
