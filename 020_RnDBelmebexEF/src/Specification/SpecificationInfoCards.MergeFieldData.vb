@@ -30,39 +30,39 @@ Namespace Specification
             End If
         End Sub
 
-        Private Sub MergeSimpleInfoFieldValues(lSource As SpecificationInfoItemRecord, lTarget As SpecificationInfoItemRecord, lTargetDto As InfoFieldFullDTO)
+        Private Sub MergeSimpleInfoFieldValues(aSource As SpecificationInfoItemRecord, aTarget As SpecificationInfoItemRecord, aTargetDto As InfoFieldFullDTO)
             ' A protected field is skipped only when it already holds a value. A protected field
             ' with an empty value is still overwritten.
-            If ((lTarget.IS_PROTECTED = ThreeState.Yes) AndAlso Not String.IsNullOrEmpty(lTarget.IIVALUE)) Then
+            If ((aTarget.IS_PROTECTED = ThreeState.Yes) AndAlso Not String.IsNullOrEmpty(aTarget.IIVALUE)) Then
                 Return
             End If
-            Dim targetType As Type = lTarget.[GetType]()
-            Dim mappedProperties = lSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
+            Dim targetType As Type = aTarget.[GetType]()
+            Dim mappedProperties = aSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
 
             ' Only properties marked with MappedField are copied.
             For Each lTargetPropertyInfo In targetType.GetProperties().Where(Function(x) mappedProperties.Contains(x) AndAlso x.GetCustomAttributes(Of MappedField)().Any)
-                lTargetPropertyInfo.SetValue(lTarget, lTargetPropertyInfo.GetValue(lSource))
+                lTargetPropertyInfo.SetValue(aTarget, lTargetPropertyInfo.GetValue(aSource))
             Next
-            lTarget.IIVALUEF = lSource.IIVALUEF
-            lTargetDto.InfoFieldValue = lSource.IIVALUE
-            lTargetDto.InfoFieldValueF = lSource.IIVALUEF
-            lTargetDto.DisplayTitle = lSource.DSP_TITLE
+            aTarget.IIVALUEF = aSource.IIVALUEF
+            aTargetDto.InfoFieldValue = aSource.IIVALUE
+            aTargetDto.InfoFieldValueF = aSource.IIVALUEF
+            aTargetDto.DisplayTitle = aSource.DSP_TITLE
         End Sub
 
-        Private Sub MergeInfoCardStandardProperties(lSource As SpecificationInfoCardRecord, lTarget As SpecificationInfoCardRecord, lTargetDto As InfoCardFullDTO)
+        Private Sub MergeInfoCardStandardProperties(aSource As SpecificationInfoCardRecord, aTarget As SpecificationInfoCardRecord, aTargetDto As InfoCardFullDTO)
             ' A protected card is never changed, whatever its values.
-            If lTarget.IS_PROTECTED = ThreeState.Yes Then
+            If aTarget.IS_PROTECTED = ThreeState.Yes Then
                 Return
             End If
-            Dim targetType As Type = lTarget.[GetType]()
-            Dim mappedProperties = lSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
+            Dim targetType As Type = aTarget.[GetType]()
+            Dim mappedProperties = aSource.LocalizablePropertyNameMapping.Select(Function(x) x.Key)
 
             For Each lTargetPropertyInfo In targetType.GetProperties().Where(Function(x) mappedProperties.Contains(x) AndAlso x.GetCustomAttributes(Of MappedField)().Any)
-                lTargetPropertyInfo.SetValue(lTarget, lTargetPropertyInfo.GetValue(lSource))
+                lTargetPropertyInfo.SetValue(aTarget, lTargetPropertyInfo.GetValue(aSource))
             Next
-            lTarget.UseConfigurationalLanguageData = False
-            lTargetDto.Description = lSource.DESCRIPTION
-            lTargetDto.DisplayTitle = lSource.DSP_TITLE
+            aTarget.UseConfigurationalLanguageData = False
+            aTargetDto.Description = aSource.DESCRIPTION
+            aTargetDto.DisplayTitle = aSource.DSP_TITLE
         End Sub
 
         ''' <summary>
