@@ -68,23 +68,23 @@ Partial Public Class SpecificationPPSG
     End Function
 
 
-    Private Function CreatePpsgRowEntity(lPpsgRowStub As RnD.BusinessLayer.EF.Stubs.SpPpsgRowStub, aRowHistorySetter As BusinessLayer.EF.IHistorySetter) As RndvSpIiPpsgRow
+    Private Function CreatePpsgRowEntity(aPpsgRowStub As RnD.BusinessLayer.EF.Stubs.SpPpsgRowStub, aRowHistorySetter As BusinessLayer.EF.IHistorySetter) As RndvSpIiPpsgRow
         'Create a new RndvSpIiPpsgRow object
 
-        Dim lRndvSpIiPpsgRow As New RndvSpIiPpsgRow With {.SP = lPpsgRowStub.SP _
-            , .SP_VERSION = lPpsgRowStub.SP_VERSION _
-            , .IC = lPpsgRowStub.IC _
-            , .ICNODE = lPpsgRowStub.ICNODE _
-            , .IINODE = lPpsgRowStub.IINODE _
-            , .FORMAT = lPpsgRowStub.FORMAT _
-            , .FREQ_TP = lPpsgRowStub.FREQ_TP _
-            , .ORDER_NUMBER = lPpsgRowStub.ORDER_NUMBER _
-            , .PR = lPpsgRowStub.PR _
-            , .PR_VERSION = lPpsgRowStub.PR_VERSION _
-            , .UNIT = lPpsgRowStub.UNIT _
-            , .PR_SEQ = lPpsgRowStub.PR_SEQ _
-            , .SHORT_DESC = lPpsgRowStub.SHORT_DESC _
-            , .DESCRIPTION = lPpsgRowStub.DESCRIPTION}
+        Dim lRndvSpIiPpsgRow As New RndvSpIiPpsgRow With {.SP = aPpsgRowStub.SP _
+            , .SP_VERSION = aPpsgRowStub.SP_VERSION _
+            , .IC = aPpsgRowStub.IC _
+            , .ICNODE = aPpsgRowStub.ICNODE _
+            , .IINODE = aPpsgRowStub.IINODE _
+            , .FORMAT = aPpsgRowStub.FORMAT _
+            , .FREQ_TP = aPpsgRowStub.FREQ_TP _
+            , .ORDER_NUMBER = aPpsgRowStub.ORDER_NUMBER _
+            , .PR = aPpsgRowStub.PR _
+            , .PR_VERSION = aPpsgRowStub.PR_VERSION _
+            , .UNIT = aPpsgRowStub.UNIT _
+            , .PR_SEQ = aPpsgRowStub.PR_SEQ _
+            , .SHORT_DESC = aPpsgRowStub.SHORT_DESC _
+            , .DESCRIPTION = aPpsgRowStub.DESCRIPTION}
 
         ' The stub's SHORT_DESC and DESCRIPTION are replaced by the main descriptions of the
         ' process found by PR and PR_VERSION.
@@ -145,14 +145,14 @@ Partial Public Class SpecificationPPSG
     ''' <summary>
     ''' aFieldName becomes COL_TP, and the layout fields come from aColumn.
     ''' </summary>
-    Private Function CreatePpsgCellEntity(aSp As Decimal, aSpVersion As Decimal, aIc As Decimal, aIcNode As Decimal, aIiNode As Decimal, aPrSeq As Decimal, aColumn As RnD.BusinessLayer.Interfaces.Belmebex.Model.PPSGLayoutColumnDTO, aFieldName As String, lValue As BusinessLayer.EF.Values(Of RndvSpIiPpsgCell), aHistorySetter As BusinessLayer.EF.IHistorySetter, Optional aPpsgAttributeStub As RnD.BusinessLayer.EF.Stubs.PPSGAttributeStub = Nothing) As RndvSpIiPpsgCell
+    Private Function CreatePpsgCellEntity(aSp As Decimal, aSpVersion As Decimal, aIc As Decimal, aIcNode As Decimal, aIiNode As Decimal, aPrSeq As Decimal, aColumn As RnD.BusinessLayer.Interfaces.Belmebex.Model.PPSGLayoutColumnDTO, aFieldName As String, aValue As BusinessLayer.EF.Values(Of RndvSpIiPpsgCell), aHistorySetter As BusinessLayer.EF.IHistorySetter, Optional aPpsgAttributeStub As RnD.BusinessLayer.EF.Stubs.PPSGAttributeStub = Nothing) As RndvSpIiPpsgCell
         Dim lRndvSpIiPpsgCell = New RndvSpIiPpsgCell With {.SP = aSp _
                 , .SP_VERSION = aSpVersion _
                 , .IC = aIc _
                 , .ICNODE = aIcNode _
                 , .IINODE = aIiNode _
                 , .COL_TP = aFieldName _
-                , .VALUE = lValue.ValueF _
+                , .VALUE = aValue.ValueF _
                 , .PR_SEQ = aPrSeq _
                 , .LY_DSP_TITLE = aColumn.DISPLAY_TITLE _
                 , .LY_SEQ = aColumn.SEQ _
@@ -165,7 +165,7 @@ Partial Public Class SpecificationPPSG
             lRndvSpIiPpsgCell.InternalFormat = AttributeTranslatorPPSG.GetFormatForAttributes(aColumn, aPpsgAttributeStub, lRndvSpIiPpsgCell)
             lRndvSpIiPpsgCell.AddLanguageInstanceDelegate = AttributeTranslatorPPSG.GetReferenceForLocalizationDelegate()
         End If
-        lRndvSpIiPpsgCell.VALUE_S = lValue.ValueS
+        lRndvSpIiPpsgCell.VALUE_S = aValue.ValueS
 
         Session.Context.RndvSpIiPpsgCell.Add(lRndvSpIiPpsgCell)
 
