@@ -92,11 +92,11 @@ Namespace Specification
         ''' caller must keep the returned list to reuse it across calls. IP_VERSION must have a
         ''' value, or .Value throws.
         ''' </summary>
-        Private Function GetPossibleAttributesForThisParam(lPossibleDynamicAttributesForThisParam As List(Of Decimal), aTargetRow As RndvSpIiPpsgRow, aTargetInfoFieldEntity As SpecificationInfoItemRecord, aTargetInfoCardEntity As SpecificationInfoCardRecord, aLayoutField As PPSGLayoutColumnDTO) As List(Of Decimal)
-            If lPossibleDynamicAttributesForThisParam Is Nothing Then
-                lPossibleDynamicAttributesForThisParam = DynamicAttributeUtils.GetInfoFieldDynamicAttributeConfigurationsForParameter(Session, aTargetInfoCardEntity.IC, aTargetInfoCardEntity.IP_VERSION.Value, aTargetInfoFieldEntity.II, aTargetRow.PR, aTargetRow.PR_SEQ, aLayoutField.LY)
+        Private Function GetPossibleAttributesForThisParam(aPossibleDynamicAttributesForThisParam As List(Of Decimal), aTargetRow As RndvSpIiPpsgRow, aTargetInfoFieldEntity As SpecificationInfoItemRecord, aTargetInfoCardEntity As SpecificationInfoCardRecord, aLayoutField As PPSGLayoutColumnDTO) As List(Of Decimal)
+            If aPossibleDynamicAttributesForThisParam Is Nothing Then
+                aPossibleDynamicAttributesForThisParam = DynamicAttributeUtils.GetInfoFieldDynamicAttributeConfigurationsForParameter(Session, aTargetInfoCardEntity.IC, aTargetInfoCardEntity.IP_VERSION.Value, aTargetInfoFieldEntity.II, aTargetRow.PR, aTargetRow.PR_SEQ, aLayoutField.LY)
             End If
-            Return lPossibleDynamicAttributesForThisParam
+            Return aPossibleDynamicAttributesForThisParam
         End Function
 
         ''' <summary>
