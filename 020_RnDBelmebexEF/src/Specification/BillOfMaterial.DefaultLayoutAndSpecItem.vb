@@ -32,9 +32,9 @@ Namespace Specification
                     lRndvLy = (From x In Me.Session.Context.RndvLy
                             Where x.LY = lLayoutHeader.ID.Value AndAlso x.ACTIVE = 1).FirstOrDefault
                 Catch ex As Exception
-                    ' Takes the first active layout with LY_TP 1, without regard to the info
+                    ' Takes the first active layout with LY_TP BomItemList, without regard to the info
                     ' field.
-                    lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY_TP = 1 AndAlso x.ACTIVE = 1).FirstOrDefault
+                    lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = 1).FirstOrDefault
                 End Try
             Else
                 ' A linked layout is returned only if it is active; an inactive one yields

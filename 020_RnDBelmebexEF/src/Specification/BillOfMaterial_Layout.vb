@@ -58,11 +58,11 @@ Namespace Specification
                     ' Copies the loop variable into a local so that the query lambda uses this
                     ' iteration's layout link.
                     Dim vLayoutLink = vRndvIeLy
-                    ' Only the first active layout row with LY_TP equal to 1 is taken for each
+                    ' Only the first active layout row with LY_TP BomItemList is taken for each
                     ' linked LY, so each link adds at most one header.
                     Dim vRes = Session.Context.RndvLy.Where(Function(x) x.LY = vLayoutLink.LY _
                                                      AndAlso x.ACTIVE = 1 _
-                                                     AndAlso x.LY_TP = 1).Select(CustomMapper.RndvLyHeaders_Dto).FirstOrDefault
+                                                     AndAlso x.LY_TP = LayoutType.BomItemList).Select(CustomMapper.RndvLyHeaders_Dto).FirstOrDefault
                     ' Links with no matching active layout are skipped silently.
                     If vRes IsNot Nothing Then
                         vResult.Add(vRes)

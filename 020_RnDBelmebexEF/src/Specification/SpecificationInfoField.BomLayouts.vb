@@ -43,7 +43,7 @@ Partial Public Class SpecificationInfoField
 
         ' When either the layout ID or its version is 0, the grid layout is resolved in order: the
         ' info field definition, then the "bomitemlistLy" preference, then the first active layout
-        ' with LY_TP 1. Only a layout found on the info field definition is written back to
+        ' with LY_TP BomItemList. Only a layout found on the info field definition is written back to
         ' aBomInformation.
         If defaultBomGridLy = 0 OrElse defaultBomGridLyVersion = 0 Then
             Dim defaultBomGridLayout = BoM.GetDefaultLayoutOfInfoFieldDefinition(aSpecInfoField.RndvIe, RnD.Common.Enums.LayoutType.BomItemList)
@@ -53,7 +53,7 @@ Partial Public Class SpecificationInfoField
                     defaultBomGridLy = lyData.ID
                     defaultBomGridLyVersion = lyData.ObjectVersion
                 Catch ex As Exception
-                    Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = 1 AndAlso x.ACTIVE = 1)
+                    Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = 1)
                     If activeLayout IsNot Nothing Then
                         defaultBomGridLy = activeLayout.LY
                         defaultBomGridLyVersion = activeLayout.VERSION
