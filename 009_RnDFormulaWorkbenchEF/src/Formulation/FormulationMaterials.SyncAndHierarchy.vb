@@ -248,17 +248,17 @@ Partial Public Class FormulationMaterials
         ' of the new nodes.
         Dim firstId = SequenceGenerator.GetSequenceRange(Of RndvFmMat)(itemsCount)
 
-        Dim expolsion = New FormulationMaterialDTO(requestId, aExplosionResult, firstId, Nothing, QuantityCalculator)
-        BuildMaterialHierarchy(expolsion, aExplosionResult, requestId, firstId)
+        Dim intermediateLevel = New FormulationMaterialDTO(requestId, aExplosionResult, firstId, Nothing, QuantityCalculator)
+        BuildMaterialHierarchy(intermediateLevel, aExplosionResult, requestId, firstId)
         Dim layout = If(aRequest.FormulaWorkbench.FormulationGridLayouts IsNot Nothing, aRequest.FormulaWorkbench.FormulationGridLayouts.FirstOrDefault(Function(x) x.LayoutType = LayoutType.Material), Nothing)
-        LoadAllData(expolsion, layout, bomHeader, aExplosionResult, Nothing)
+        LoadAllData(intermediateLevel, layout, bomHeader, aExplosionResult, Nothing)
 
         ' Runs before attaching, so the new level takes values from matching materials already in
         ' the hierarchy.
-        SynchronizeMaterialsHierarchy(materialHierarchy, expolsion, bomHeader)
+        SynchronizeMaterialsHierarchy(materialHierarchy, intermediateLevel, bomHeader)
 
-        AttachAndRemoveMaterials(aParentMaterial, expolsion, aSelectedMaterials)
-        Return expolsion
+        AttachAndRemoveMaterials(aParentMaterial, intermediateLevel, aSelectedMaterials)
+        Return intermediateLevel
     End Function
 
 
