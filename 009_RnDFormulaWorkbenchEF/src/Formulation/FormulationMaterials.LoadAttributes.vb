@@ -211,11 +211,11 @@ Namespace Formulation
                     Dim syncMat As FormulationMaterialDTO = Nothing
 
                     If dictOfSpecsChildren.TryGetValue(mat.Specification, index) Then
-                        Dim syncTmpNext As List(Of FormulationMaterialDTO) = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.Where(Function(m) m.Specification = mat.Specification).ToList(), Nothing)
+                        Dim syncSameSpecChildren As List(Of FormulationMaterialDTO) = If(aSyncMaterial IsNot Nothing, aSyncMaterial.Children.Where(Function(m) m.Specification = mat.Specification).ToList(), Nothing)
                         ' If the sync material has fewer children with this specification, syncMat
                         ' stays Nothing and the count is not advanced.
-                        If syncTmpNext IsNot Nothing AndAlso index + 1 <= syncTmpNext.Count Then
-                            syncMat = syncTmpNext(index)
+                        If syncSameSpecChildren IsNot Nothing AndAlso index + 1 <= syncSameSpecChildren.Count Then
+                            syncMat = syncSameSpecChildren(index)
                             index += 1
                             dictOfSpecsChildren(mat.Specification) = index
                         End If
