@@ -336,7 +336,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
     End Sub
 
     Private Function ComputeIntermediateComponents(ByVal aParent As BomItemWithRolledupComponents, ByVal aUnit As String, aInfoCard As InfoCardFullDTO) As ComponentList.ComponentTreeNode
-      Dim intermadiatesList As New List(Of IntermediateList)
+      Dim intermediatesList As New List(Of IntermediateList)
       Dim currentLevelComponents As New List(Of ComponentsList)
       'Function calculateing Intermediates
       Dim sumOfChildBomItems As Decimal = GetSumOfBomItems(aParent.BomItem.Items, aUnit)
@@ -396,7 +396,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
           ' bypassed items, are rolled up as raw materials. A leaf with no component list adds
           ' nothing.
           If Not bypassLowerLevels AndAlso childItem.Items.Count > 0 Then
-            ComputeIntermediatesForChildItems(aParent, aUnit, aInfoCard, intermadiatesList, childItem, explosionQuantity, contributionOfChildItem)
+            ComputeIntermediatesForChildItems(aParent, aUnit, aInfoCard, intermediatesList, childItem, explosionQuantity, contributionOfChildItem)
           ElseIf (Not bypassLowerLevels AndAlso (childItem.Items.Count = 0 AndAlso Not currentInfoField Is Nothing)) OrElse bypassLowerLevels Then
             Dim childBomItem = New BomItemWithRolledupComponents(childItem) With {.Contribution = contributionOfChildItem}
             Dim itemList As List(Of ComponentFullDTO) = Nothing
@@ -405,10 +405,10 @@ Namespace Specification.BoMExplosionQuantityCalculation
               Try
                 ' currentInfoField is never Nothing in this branch, because both conditions that
                 ' reach it require it.
-                Dim intermadiateComp = New IntermadiateComponents(Guid.NewGuid().ToString(), explosionQuantity, currentInfoField.ComponentList, childItem)
+                Dim intermediateComp = New IntermadiateComponents(Guid.NewGuid().ToString(), explosionQuantity, currentInfoField.ComponentList, childItem)
 
                 Using scope As New CustomCodeStopwatchScope(Session, CustomFunction)
-                  InvokeOnRawMaterialRollup(aParent, aUnit, aInfoCard, sumOfChildBomItems, currentLevelComponents, childItem, explosionQuantity, contributionOfChildItem, componentlistDTO.GUID, childBomItem, itemList, intermadiateComp)
+                  InvokeOnRawMaterialRollup(aParent, aUnit, aInfoCard, sumOfChildBomItems, currentLevelComponents, childItem, explosionQuantity, contributionOfChildItem, componentlistDTO.GUID, childBomItem, itemList, intermediateComp)
                 End Using
               Catch ex As Exception
                 Log.Error(String.Format("Custom function invocation '{0}' of type '{1}' failed!", CF_NAME, GetType(IComponentDeclarationGroupOperations).Name), ex)
@@ -429,12 +429,12 @@ Namespace Specification.BoMExplosionQuantityCalculation
           End If
         Else
           'If grouping is on level 1 then load all Components of the component group
-          ComputeIntermediatesForChildItems(aParent, aUnit, aInfoCard, intermadiatesList, childItem, explosionQuantity, contributionOfChildItem)
+          ComputeIntermediatesForChildItems(aParent, aUnit, aInfoCard, intermediatesList, childItem, explosionQuantity, contributionOfChildItem)
         End If
       Next
 
       Dim childIndexes As New Dictionary(Of String, Integer)
-      For Each list In intermadiatesList
+      For Each list In intermediatesList
         childIndexes(list.GUID) = aParent.ChildItems.FindIndex(Function(child) child.BomItem Is list.BomExplosionItem)
       Next
       For Each list In currentLevelComponents
@@ -444,10 +444,10 @@ Namespace Specification.BoMExplosionQuantityCalculation
       ' Deep copies are taken so that the zero cleanup and the hook below change only these lists.
       ' The trees in aParent.ChildItems keep their values, and GroupComponents later reads those
       ' trees.
-      intermadiatesList = intermadiatesList.DeepClone()
+      intermediatesList = intermediatesList.DeepClone()
       currentLevelComponents = currentLevelComponents.DeepClone()
 
-      For Each list In intermadiatesList
+      For Each list In intermediatesList
         If list.UsedAsGroup Then
           CleanupAfterGrouping(list.IntermediateTree)
         End If
@@ -472,7 +472,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
         Try
           Dim intermediateRollupResult = New ComponentListIntermediateRollup()
 
-          For Each result In intermadiatesList
+          For Each result In intermediatesList
             Dim comps = mComponentListTree.ToComponentFlatList(result.IntermediateTree, False)
             Dim flatComponentListDto As New ComponentListFullDTO() With {
               .Components = comps,
@@ -489,7 +489,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
 
           mRollupChildIndexes = childIndexes
           Using scope As New CustomCodeStopwatchScope(Session, CustomFunction)
-            InvokeOnIntermediateRollup(aParent, aUnit, aInfoCard, sumOfChildBomItems, intermadiatesList, currentLevelComponents, intermediateRollupResult)
+            InvokeOnIntermediateRollup(aParent, aUnit, aInfoCard, sumOfChildBomItems, intermediatesList, currentLevelComponents, intermediateRollupResult)
           End Using
         Catch ex As Exception
           Log.Error(String.Format("Custom function invocation '{0}' of type '{1}' failed!", CF_NAME, GetType(IComponentDeclarationGroupOperations).Name), ex)
@@ -498,7 +498,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
 
       ' Intermediates are merged first and current-level components second, then the whole tree is
       ' resequenced once.
-      Dim linkedTree = MergeIntermediateRollups(intermadiatesList)
+      Dim linkedTree = MergeIntermediateRollups(intermediatesList)
 
       MergeCurrentLevelComponents(currentLevelComponents, linkedTree)
       mComponentListTree.Resequence(linkedTree)
@@ -679,7 +679,7 @@ Namespace Specification.BoMExplosionQuantityCalculation
 
       ' The intermediate is the same tree object as childBomItem.Intermediate, because
       ' ComputeIntermediateComponents stores its result on the item it was given. The two stay
-      ' shared until the caller deep-copies intermadiatesList.
+      ' shared until the caller deep-copies intermediatesList.
       aIntermediatesList.Add(New IntermediateList With {.BomExplosionItem = aChildItem,
                                                  .ItemQuantity = aChildItemQuantity, .ItemContribution = aContribution, .IntermediateTree = intermediate})
       aParent.ChildItems.Add(childBomItem)
