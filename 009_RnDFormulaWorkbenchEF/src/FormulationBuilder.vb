@@ -1150,11 +1150,11 @@ Public Class FormulationBuilder
 
 		Dim lResultMaterials = New List(Of FormulationMaterialDTO)
 		For Each y In lListMaterials
-			Dim fmp = RnD.BusinessLayer.EF.Common.CustomMapper.RndvFmMat_FullDtoCompiled.Invoke(y)
+			Dim lResultMaterial = RnD.BusinessLayer.EF.Common.CustomMapper.RndvFmMat_FullDtoCompiled.Invoke(y)
 
 			Dim lPriceMat = lPriceMats.FirstOrDefault(Function(x) x.MAT_UNIQUE_ID = y.UNIQUE_ID)
 			If lPriceMat IsNot Nothing Then
-				fmp.Prices.Add(New FormulationPriceDTO() With {
+				lResultMaterial.Prices.Add(New FormulationPriceDTO() With {
 							.MaterialUniqueID = lPriceMat.MAT_UNIQUE_ID,
 							.ContributedPrice = lPriceMat.CONTRIBUTED_PRICE,
 							.Price = lPriceMat.PRICE,
@@ -1163,7 +1163,7 @@ Public Class FormulationBuilder
 			End If
 
 			For Each z As RndvFmMatAu In y.RndvFmMatAu
-				fmp.Attributes.Add(New FormulationAttributeDTO() With {
+				lResultMaterial.Attributes.Add(New FormulationAttributeDTO() With {
 											.Request = z.RQ,
 											.MaterialUniqueID = z.MAT,
 											.AttributeId = z.AU,
@@ -1172,7 +1172,7 @@ Public Class FormulationBuilder
 											.Value = z.VALUE
 											})
 			Next
-			lResultMaterials.Add(fmp)
+			lResultMaterials.Add(lResultMaterial)
 		Next
 
 		Dim lMaterialsInColumns As New List(Of FormulationMaterialDTO)
