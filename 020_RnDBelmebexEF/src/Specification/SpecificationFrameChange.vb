@@ -487,7 +487,7 @@ Namespace Specification
                 If (lRndvSpIi.DSP_TP = DisplayType.ParameterProfileGrid) Then
                     UpdatePPSG(lRndvSpIc, lIcStub, lRndvSpIi, lRndvFrieFrameInfoField)
                 ElseIf (lRndvSpIi.DSP_TP = DisplayType.ComponentList) Then
-                    UpdateCompontent(lRndvSpIi)
+                    UpdateComponent(lRndvSpIi)
                 ElseIf (lRndvSpIi.DSP_TP = DisplayType.BillOfMaterial) Then
                     UpdateBillOfMaterial(lRndvSpIi)
                 End If
@@ -512,7 +512,7 @@ Namespace Specification
             BillOfMaterial.UpdateBomItemAttributes(lBomHeader)
         End Sub
 
-        Private Sub UpdateCompontent(aRndvSpIi As SpecificationInfoItemRecord)
+        Private Sub UpdateComponent(aRndvSpIi As SpecificationInfoItemRecord)
             Dim lRndvSpIiComp As List(Of RndvSpIiComp) = New List(Of RndvSpIiComp)()
 
             ' Tracked entities, including rows added but not yet saved, are searched first. The
