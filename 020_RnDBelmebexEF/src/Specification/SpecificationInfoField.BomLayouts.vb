@@ -73,7 +73,7 @@ Partial Public Class SpecificationInfoField
     ''' <summary>
     ''' Initializes Plant InitialPlant in aBomInformation
     ''' </summary>
-    Private Sub InicializePlant(aBomInformation As BillOfMaterialFullDTO)
+    Private Sub InitializePlant(aBomInformation As BillOfMaterialFullDTO)
         Dim CustomFunctionResolver = Me.CustomFunctionResolver
         ' Nothing is returned when no such custom function is configured, and then aBomInformation
         ' is left as it is.

@@ -64,7 +64,7 @@ Namespace Specification
             SetFormat(vBillOfMaterial, aSpecInfoFieldDTO.Format)
             SetBomHeaderLayout(aSpecInfoField, vBillOfMaterial)
             SetBomItemGridLayout(aSpecInfoField, vBillOfMaterial)
-            InicializePlant(vBillOfMaterial)
+            InitializePlant(vBillOfMaterial)
             ' The BOM is attached only after format, layouts and plant are set, so the DTO never
             ' holds a partly built one.
             aSpecInfoFieldDTO.BillOfMaterial = vBillOfMaterial
