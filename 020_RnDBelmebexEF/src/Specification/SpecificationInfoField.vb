@@ -29,7 +29,7 @@ Namespace Specification
         Private _mBillOfMaterialAssembler As BillOfMaterialAssembler
         Private _mParameterSpecSetAssembler As ParameterSpecSetAssembler = Nothing
 
-        Private _mSpecificationInfoFieldAssambler As SpecificationInfoFieldAssembler
+        Private _mSpecificationInfoFieldAssembler As SpecificationInfoFieldAssembler
         Private _mBillOfMaterial As BillOfMaterial
         Private _mSpecificationParameterSpecSet As SpecificationParameterSpecSet = Nothing
 
@@ -84,11 +84,11 @@ Namespace Specification
 
         Private ReadOnly Property SpecificationInfoFieldAssambler As SpecificationInfoFieldAssembler
             Get
-                If _mSpecificationInfoFieldAssambler Is Nothing Then
-                    _mSpecificationInfoFieldAssambler = New SpecificationInfoFieldAssembler
+                If _mSpecificationInfoFieldAssembler Is Nothing Then
+                    _mSpecificationInfoFieldAssembler = New SpecificationInfoFieldAssembler
                 End If
 
-                Return _mSpecificationInfoFieldAssambler
+                Return _mSpecificationInfoFieldAssembler
             End Get
         End Property
 
