@@ -16,7 +16,7 @@ Public Class ComponentDeclarationConfiguration
     Inherits RegulatoryExplosionConfigurationBase
     Implements IComponentDeclarationConfiguration
 
-    Private mExplostionRoot As RegulatoryExplosionRoot
+    Private mExplosionRoot As RegulatoryExplosionRoot
     Private mFormat As String
     Private mComponentLevel As ComponentLevel = Nothing
 
@@ -31,7 +31,7 @@ Public Class ComponentDeclarationConfiguration
         mFormat = aFormat
         ' The root is looked up after the base constructor has received the session. Both header
         ' properties read from this stored root and do not query again.
-        mExplostionRoot = FindRegulatoryExplosionRoot(aSP, aVersion, aCalculationDate)
+        mExplosionRoot = FindRegulatoryExplosionRoot(aSP, aVersion, aCalculationDate)
     End Sub
 
     ''' <summary>
@@ -40,7 +40,7 @@ Public Class ComponentDeclarationConfiguration
     ''' <returns>Specification header.</returns>
     Public ReadOnly Property SpecificationHeader As SpecificationHeaderDTO Implements IComponentDeclarationConfiguration.SpecificationHeader
         Get
-            Return mExplostionRoot.SpecificationHeader
+            Return mExplosionRoot.SpecificationHeader
         End Get
     End Property
 
@@ -50,7 +50,7 @@ Public Class ComponentDeclarationConfiguration
     ''' <returns>Bill of material header.</returns>
     Public ReadOnly Property BillOfMaterialHeader As BillOfMaterialHeaderDTO Implements IComponentDeclarationConfiguration.BillOfMaterialHeader
         Get
-            Return mExplostionRoot.BillofMaterialHeader
+            Return mExplosionRoot.BillofMaterialHeader
         End Get
     End Property
 
