@@ -359,13 +359,13 @@ Namespace Specification
             End Get
         End Property
 
-        Private _mMaterialAttribures As Material.MaterialAttributes
+        Private _mMaterialAttributes As Material.MaterialAttributes
         Friend Overridable ReadOnly Property MaterialAttributes As Material.MaterialAttributes
             Get
-                If _mMaterialAttribures Is Nothing Then
-                    _mMaterialAttribures = New Material.MaterialAttributes(Session)
+                If _mMaterialAttributes Is Nothing Then
+                    _mMaterialAttributes = New Material.MaterialAttributes(Session)
                 End If
-                Return _mMaterialAttribures
+                Return _mMaterialAttributes
             End Get
         End Property
 
