@@ -475,8 +475,8 @@ Namespace TransferObjects
 							   Where lRndvTkPref.TK = ObjectFromSourceDB.TK AndAlso lRndvTkPref.VERSION = ObjectFromSourceDB.VERSION AndAlso lRndvTkPref.PREF_NAME.EndsWith("Tk")
 							   Select lRndvTkPref.PREF_VALUE).ToList())
 			For Each lId As Decimal In lTaskDefinitionIds
-				Dim lRndvTk As RndvTk = (From aRndvLy As RndvTk In SourceUnitOfWork.TaskRepository.Read()
-							 Where aRndvLy.TK = lId AndAlso aRndvLy.ACTIVE = 1).FirstOrDefault()
+				Dim lRndvTk As RndvTk = (From aRndvTk As RndvTk In SourceUnitOfWork.TaskRepository.Read()
+							 Where aRndvTk.TK = lId AndAlso aRndvTk.ACTIVE = 1).FirstOrDefault()
 				If Not lRndvTk Is Nothing Then
 					' Referenced tasks get their own TkTransferObject, whose associations are
 					' gathered separately.

@@ -395,10 +395,10 @@ Public Class TkTransferObject
         For Each auId As Decimal In attributes
             ' Only the active version of an attribute is linked. Its VERSION goes into the DTO, so
             ' the target receives that version and not the one the column was built against.
-            Dim aRndvAu As RndvAu = SourceUnitOfWork.AttributeDefinitionRepository.Read().FirstOrDefault(Function(x) auId = x.AU AndAlso x.ACTIVE = NullableBool.True)
+            Dim rndvAu As RndvAu = SourceUnitOfWork.AttributeDefinitionRepository.Read().FirstOrDefault(Function(x) auId = x.AU AndAlso x.ACTIVE = NullableBool.True)
 
-            If aRndvAu IsNot Nothing Then
-                AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvAu.SHORT_DESC, .Version = aRndvAu.VERSION, .Type = ObjectType.Attribute},
+            If rndvAu IsNot Nothing Then
+                AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvAu.SHORT_DESC, .Version = rndvAu.VERSION, .Type = ObjectType.Attribute},
                                                               SourceUnitOfWork,
                                                               TargetUnitOfWork,
                                                               SyncCommon,
@@ -441,9 +441,9 @@ Public Class TkTransferObject
                       lRndvTkPref.PREF_NAME.EndsWith("Ly")
                  Select lRndvTkPref.PREF_VALUE).ToList())
         For Each lyId As Decimal In layouts
-            Dim aRndvLy As RndvLy = SourceUnitOfWork.LayoutRepository.Read().FirstOrDefault(Function(x) x.LY = lyId AndAlso x.ACTIVE = NullableBool.True)
-            If aRndvLy IsNot Nothing Then
-                AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Layout, .LayoutType = aRndvLy.LY_TP},
+            Dim rndvLy As RndvLy = SourceUnitOfWork.LayoutRepository.Read().FirstOrDefault(Function(x) x.LY = lyId AndAlso x.ACTIVE = NullableBool.True)
+            If rndvLy IsNot Nothing Then
+                AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvLy.SHORT_DESC, .Version = rndvLy.VERSION, .Type = ObjectType.Layout, .LayoutType = rndvLy.LY_TP},
                                                               SourceUnitOfWork,
                                                               TargetUnitOfWork,
                                                               SyncCommon,
@@ -462,17 +462,17 @@ Public Class TkTransferObject
                       lRndvTkPref.VERSION = Me.ObjectFromSourceDB.VERSION AndAlso
                       lRndvTkPref.PREF_NAME.EndsWith("Tk")
                  Select lRndvTkPref.PREF_VALUE).ToList())
-        For Each tId As Decimal In taskDefinitions
-            Dim aRndvLy As RndvTk = SourceUnitOfWork.TaskRepository.Read().FirstOrDefault(Function(x) x.TK = tId AndAlso x.ACTIVE = NullableBool.True)
-            If aRndvLy IsNot Nothing Then
-                AssociatedTaskDefinitions.Add(New TkTransferObject(New SyncObjectDTO() With {.ShortDescription = aRndvLy.SHORT_DESC, .Version = aRndvLy.VERSION, .Type = ObjectType.Task, .TaskType = aRndvLy.TK_TP},
+        For Each tkId As Decimal In taskDefinitions
+            Dim rndvTk As RndvTk = SourceUnitOfWork.TaskRepository.Read().FirstOrDefault(Function(x) x.TK = tkId AndAlso x.ACTIVE = NullableBool.True)
+            If rndvTk IsNot Nothing Then
+                AssociatedTaskDefinitions.Add(New TkTransferObject(New SyncObjectDTO() With {.ShortDescription = rndvTk.SHORT_DESC, .Version = rndvTk.VERSION, .Type = ObjectType.Task, .TaskType = rndvTk.TK_TP},
                                                                    SourceUnitOfWork,
                                                                    TargetUnitOfWork,
                                                                    SyncCommon,
                                                                    StatusModifierApi,
                                                                    Me.LanguageEntityTransferer))
             Else
-                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Task.ToString(), tId.ToString())
+                Throw New SynchronizationException("No active version found for association of type ""{0}"" with id ""{1}""", ObjectType.Task.ToString(), tkId.ToString())
             End If
         Next
     End Sub
