@@ -48,21 +48,21 @@ Public Class LcTypeTransferObject
         MyBase.CheckTransferability()
 
         ' The request class is matched by LCTYPE_VALUE, not by the numeric LCTYPE.
-        Dim rColbTypeClassFromSourceDB As RndvRtCl = SourceUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
+        Dim rRtClFromSourceDB As RndvRtCl = SourceUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
             Function(x) x.RT_CL = ObjectFromSourceDB.LCTYPE_VALUE)
 
         ' A missing source request class is not rejected here. TransferRtCl throws for it later.
-        If rColbTypeClassFromSourceDB IsNot Nothing Then
-            Dim rColbTypeClassFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
+        If rRtClFromSourceDB IsNot Nothing Then
+            Dim rRtClFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
                 Function(x) x.RT_CL = ObjectFromSourceDB.LCTYPE_VALUE)
 
             ' In case the RtCl from the source database does already exist in the target database,
             ' it must be a transferred object.
-            If rColbTypeClassFromTargetDB IsNot Nothing Then
+            If rRtClFromTargetDB IsNot Nothing Then
                 ' Any TRANSFERRED value other than fTrue rejects the whole lifecycle type,
                 ' including an unset value.
-                If rColbTypeClassFromTargetDB.TRANSFERRED <> NullableBool.True Then
-                    Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = rColbTypeClassFromSourceDB.RT_CL, .Type = ObjectType.RequestTemplateClass}
+                If rRtClFromTargetDB.TRANSFERRED <> NullableBool.True Then
+                    Dim rSyncObjectDTO As New SyncObjectDTO With {.ShortDescription = rRtClFromSourceDB.RT_CL, .Type = ObjectType.RequestTemplateClass}
                     Logger.Instance.ErrorFormat("{0} is not transferable because target object is not a transferred object.",
                                                 rSyncObjectDTO.GetIdentityInformation())
                     Throw New SynchronizationException("{0} is not transferable because target object is not a transferred object.",
@@ -121,24 +121,24 @@ Public Class LcTypeTransferObject
 
         ' Only the request class decides whether anything changed. The lifecycle type's own
         ' columns are never compared.
-        Dim rColbTypeClassFromSourceDB As RndvRtCl = SourceUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
+        Dim rRtClFromSourceDB As RndvRtCl = SourceUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
             Function(x) x.RT_CL = ObjectFromSourceDB.LCTYPE_VALUE)
 
-        If rColbTypeClassFromSourceDB IsNot Nothing Then
-            Dim rColbTypeClassFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
+        If rRtClFromSourceDB IsNot Nothing Then
+            Dim rRtClFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
                 Function(x) x.RT_CL = ObjectFromSourceDB.LCTYPE_VALUE)
 
             ' Returns False when either request class is missing or either LAST_MODIFIED is
             ' Nothing.
-            If rColbTypeClassFromTargetDB IsNot Nothing Then
-                If rColbTypeClassFromSourceDB.LAST_MODIFIED IsNot Nothing AndAlso
-                    rColbTypeClassFromTargetDB.LAST_MODIFIED IsNot Nothing Then
-                    Dim rLastModifiedCompareResult As Integer = DateTimeOffset.Compare(rColbTypeClassFromSourceDB.LAST_MODIFIED.Value,
-                                                                                       rColbTypeClassFromTargetDB.LAST_MODIFIED.Value)
+            If rRtClFromTargetDB IsNot Nothing Then
+                If rRtClFromSourceDB.LAST_MODIFIED IsNot Nothing AndAlso
+                    rRtClFromTargetDB.LAST_MODIFIED IsNot Nothing Then
+                    Dim rLastModifiedCompareResult As Integer = DateTimeOffset.Compare(rRtClFromSourceDB.LAST_MODIFIED.Value,
+                                                                                       rRtClFromTargetDB.LAST_MODIFIED.Value)
                     ' Any difference counts, in either direction. Source 10:00 against target
                     ' 09:00 compares to 1, and the reverse to -1; both are modified. A target that
                     ' is not transferred yields False here instead of an error.
-                    Return (rColbTypeClassFromTargetDB.TRANSFERRED = NullableBool.True AndAlso
+                    Return (rRtClFromTargetDB.TRANSFERRED = NullableBool.True AndAlso
                             rLastModifiedCompareResult <> 0)
                 End If
             End If
@@ -148,7 +148,7 @@ Public Class LcTypeTransferObject
     End Function
 
     ''' <summary>
-    ''' Transfer the ColbTypeClass related to colbtype object.
+    ''' Transfer the RtCl related to the LcType object.
     ''' </summary>
     Private Sub TransferRtCl()
         ' NOTE: Since the database contains already the RtCl, which refers to the LcType, no additional transfer is needed.
@@ -164,14 +164,14 @@ Public Class LcTypeTransferObject
         ' transfer is aborted.
         If rRtClFromSource IsNot Nothing Then
             ' Get RtCl from the target database
-            Dim rColbTypeClassFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
+            Dim rRtClFromTargetDB As RndvRtCl = TargetUnitOfWork.RequestTypeClass.Read().FirstOrDefault(
                 Function(x) x.RT_CL = rRtClFromSource.RT_CL)
 
-            If rColbTypeClassFromTargetDB Is Nothing Then
+            If rRtClFromTargetDB Is Nothing Then
                 CreateNewRtClInTargetDB(rRtClFromSource)
             Else
                 ' The RtCl already exists in the target database, therefore it will be updated there.
-                UpdateRtClInTargetDB(rRtClFromSource, rColbTypeClassFromTargetDB)
+                UpdateRtClInTargetDB(rRtClFromSource, rRtClFromTargetDB)
             End If
         Else
             ' In the case the referenced RtCl doesn't exist in the source database - log an error and do not transfer the LcType.
