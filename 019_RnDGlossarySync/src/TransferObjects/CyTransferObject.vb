@@ -154,14 +154,14 @@ Public Class CyTransferObject
     End Sub
 
     Protected Overrides Sub GetAccessRights(ByVal aSourceEntity As RndvCy)
-        Dim socRights As List(Of CustomKeyValuePair(Of String, Object)) = New List(Of CustomKeyValuePair(Of String, Object))()
-        Dim socRightsForEntities As IQueryable(Of RndvCyAc) = Me.SourceUnitOfWork.ChartTypeAccessRights.Read().Where(Function(x) x.CY = aSourceEntity.CY AndAlso x.VERSION = aSourceEntity.VERSION)
+        Dim lAccessRights As List(Of CustomKeyValuePair(Of String, Object)) = New List(Of CustomKeyValuePair(Of String, Object))()
+        Dim lCyAcs As IQueryable(Of RndvCyAc) = Me.SourceUnitOfWork.ChartTypeAccessRights.Read().Where(Function(x) x.CY = aSourceEntity.CY AndAlso x.VERSION = aSourceEntity.VERSION)
         ' With no access rights on the source, EventDetails ends up as an empty array rather than
         ' Nothing.
-        If socRightsForEntities IsNot Nothing AndAlso socRightsForEntities.Count > 0 Then
-            socRights = GetAccessRightsFromList(socRightsForEntities)
+        If lCyAcs IsNot Nothing AndAlso lCyAcs.Count > 0 Then
+            lAccessRights = GetAccessRightsFromList(lCyAcs)
         End If
-        Me.EventDetails = socRights.ToArray()
+        Me.EventDetails = lAccessRights.ToArray()
     End Sub
 
     Protected Overrides Sub OperationalLifecycleExists()

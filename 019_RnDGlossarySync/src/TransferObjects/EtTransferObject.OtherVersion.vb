@@ -64,13 +64,13 @@ Public Class EtTransferObject
     End Sub
     Protected Overrides Sub GetAccessRights(aSourceEntity As RndvEt)
         ' With no access-right rows, EventDetails becomes an empty array, not Nothing.
-        Dim temp As New List(Of CustomKeyValuePair(Of String, Object))()
+        Dim lAccessRights As New List(Of CustomKeyValuePair(Of String, Object))()
         Dim lEtAcList = SourceUnitOfWork.EventTemplateAccessRights.Read() _
                                          .Where(Function(x) x.ET = aSourceEntity.ET AndAlso x.VERSION = aSourceEntity.VERSION)
         If lEtAcList IsNot Nothing AndAlso lEtAcList.Count() > 0 Then
-            temp = GetAccessRightsFromList(lEtAcList)
+            lAccessRights = GetAccessRightsFromList(lEtAcList)
         End If
-        EventDetails = temp.ToArray()
+        EventDetails = lAccessRights.ToArray()
     End Sub
 
     Protected Overrides Function GetReferencedData() As List(Of ITransferObject)

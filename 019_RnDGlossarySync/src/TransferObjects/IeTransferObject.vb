@@ -213,12 +213,12 @@ Public Class IeTransferObject
         ' Rights are matched on both IE and VERSION, so only this exact version's rights are
         ' carried over.
         Dim accessRights = SourceUnitOfWork.InfoFieldDefinitionAccessRights.Read().Where(Function(x) x.IE = aSourceEntity.IE AndAlso x.VERSION = aSourceEntity.VERSION)
-        Dim ld As New List(Of CustomKeyValuePair(Of String, Object))
+        Dim lAccessRights As New List(Of CustomKeyValuePair(Of String, Object))
         If ((Not accessRights Is Nothing) AndAlso (accessRights.Count > 0)) Then
-            ld = GetAccessRightsFromList(accessRights)
+            lAccessRights = GetAccessRightsFromList(accessRights)
         End If
         ' With no matching rights, EventDetails becomes an empty array rather than Nothing.
-        EventDetails = ld.ToArray
+        EventDetails = lAccessRights.ToArray
     End Sub
 
     ''' <summary>

@@ -210,14 +210,14 @@ Namespace TransferObjects
         ''' becomes an empty array.
         ''' </summary>
         Protected Overrides Sub GetAccessRights(aSourceEntity As RndvMt)
-            Dim mAccessRightsEventDetails As New List(Of CustomKeyValuePair(Of String, Object))
-            Dim lStringAccessRightses = SourceUnitOfWork.MethodDefinitionAccessRights.Read
-            Dim lAccessRightses = lStringAccessRightses.Where(Function(x) x.MT = aSourceEntity.MT AndAlso x.VERSION = aSourceEntity.VERSION)
-            If lAccessRightses IsNot Nothing AndAlso lAccessRightses.Count > 0 Then
-                mAccessRightsEventDetails = GetAccessRightsFromList(lAccessRightses)
+            Dim lAccessRightsEventDetails As New List(Of CustomKeyValuePair(Of String, Object))
+            Dim lAllAccessRights = SourceUnitOfWork.MethodDefinitionAccessRights.Read
+            Dim lAccessRights = lAllAccessRights.Where(Function(x) x.MT = aSourceEntity.MT AndAlso x.VERSION = aSourceEntity.VERSION)
+            If lAccessRights IsNot Nothing AndAlso lAccessRights.Count > 0 Then
+                lAccessRightsEventDetails = GetAccessRightsFromList(lAccessRights)
             End If
 
-            EventDetails = mAccessRightsEventDetails.ToArray()
+            EventDetails = lAccessRightsEventDetails.ToArray()
         End Sub
 
         ''' <summary>
