@@ -287,13 +287,13 @@ Public Class Synchronizer
             For Each refObj In associatedObjects
                 If refObj IsNot Nothing Then
 
-                    Dim reftakeOverObject = refObj.CheckIfMustBeTransfered()
+                    Dim refObjMustBeTransfered = refObj.CheckIfMustBeTransfered()
 
                     ' Or evaluates both sides, so CheckIfMustBeTransfered runs for every
                     ' associated object. An object seen before is skipped only when it needs
                     ' no transfer. One that needs transfer is recursed into again, and the
                     ' already-transferred check above stops it once it has been transferred.
-                    If Not mAlreadyCheckedForTransferedObjects.Contains(refObj, New GenericTransferObjectEqualityComparer) Or reftakeOverObject Then
+                    If Not mAlreadyCheckedForTransferedObjects.Contains(refObj, New GenericTransferObjectEqualityComparer) Or refObjMustBeTransfered Then
                         mAlreadyCheckedForTransferedObjects.Add(refObj)
                         TransferObject(refObj)
                     End If
