@@ -444,14 +444,14 @@ Namespace TransferObjects
                     ' target attribute at version 5 gives 5, and AU_VERSION -1 gives -1. IIf
                     ' evaluates both branches, so NewTargetObjectToTransfer must be set even for
                     ' -1 rows. IIf returns Object, hence Convert.ToDecimal.
-                    Dim mLastVersion As Decimal = Convert.ToDecimal(IIf(lRtAuItem.AU_VERSION = -1, -1, aAssociatedAuTransferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim lTargetVersion As Decimal = Convert.ToDecimal(IIf(lRtAuItem.AU_VERSION = -1, -1, aAssociatedAuTransferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
 
                     Dim lNewRtAu As New RndvRtAu() With
                     {
                         .RT = NewTargetObjectToTransfer.RT,
                         .VERSION = NewTargetObjectToTransfer.VERSION,
                         .AU = aAssociatedAuTransferObject.NewTargetObjectToTransfer.AU,
-                        .AU_VERSION = mLastVersion,
+                        .AU_VERSION = lTargetVersion,
                         .AUSEQ = lRtAuItem.AUSEQ,
                         .VALUE = lRtAuItem.VALUE
                     }
@@ -516,7 +516,7 @@ Namespace TransferObjects
                 For Each lRtIpItem As RndvRtIp In lRtIpItemColl
                     ' Same rule as for attributes: -1 stays -1, and any other version becomes the
                     ' target info profile's version.
-                    Dim mLastVersion As Decimal = Convert.ToDecimal(IIf(lRtIpItem.IP_VERSION.Value = -1, -1, aAssociatedIpTranferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim lTargetVersion As Decimal = Convert.ToDecimal(IIf(lRtIpItem.IP_VERSION.Value = -1, -1, aAssociatedIpTranferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
 
                     ' The copy keeps SEQ, flags, frequency settings and POSITION. The key columns
                     ' and the LAST_ fields are overwritten just below.
@@ -524,7 +524,7 @@ Namespace TransferObjects
                     lNewRtIp.RT = NewTargetObjectToTransfer.RT
                     lNewRtIp.VERSION = NewTargetObjectToTransfer.VERSION
                     lNewRtIp.IP = aAssociatedIpTranferObject.NewTargetObjectToTransfer.IP
-                    lNewRtIp.IP_VERSION = mLastVersion
+                    lNewRtIp.IP_VERSION = lTargetVersion
 
                     ' The profile's ObjectFromTargetDB is passed so that counters can be inherited
                     ' from the row it already has on the target.
@@ -598,13 +598,13 @@ Namespace TransferObjects
                 For Each lRtStItem As RndvRtSt In lRtStItemColl
                     ' Same version rule: -1 stays -1, and any other version becomes the target
                     ' sample type's version.
-                    Dim mLastVersion As Decimal = Convert.ToDecimal(IIf(lRtStItem.ST_VERSION.Value = -1, -1, aAssociatedStTranferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
+                    Dim lTargetVersion As Decimal = Convert.ToDecimal(IIf(lRtStItem.ST_VERSION.Value = -1, -1, aAssociatedStTranferObject.NewTargetObjectToTransfer.VERSION), System.Globalization.CultureInfo.InvariantCulture)
 
                     Dim lNewRtSt As RndvRtSt = GetShallowCopyRndvRtSt(lRtStItem)
                     lNewRtSt.RT = NewTargetObjectToTransfer.RT
                     lNewRtSt.VERSION = NewTargetObjectToTransfer.VERSION
                     lNewRtSt.ST = aAssociatedStTranferObject.NewTargetObjectToTransfer.ST
-                    lNewRtSt.ST_VERSION = mLastVersion
+                    lNewRtSt.ST_VERSION = lTargetVersion
 
                     ' Counters follow the same rule as for info profiles, matched against the
                     ' target sample type.
@@ -657,7 +657,7 @@ Namespace TransferObjects
                 For Each lRtRtItem As RndvRtRt In lRtRtItemColl
                     ' -1 stays -1, and any other child version becomes the version of the child as
                     ' written to the target.
-                    Dim mLastVersion As Decimal = Convert.ToDecimal(IIf(lRtRtItem.RT_CHILD_VERSION.Value = -1, -1,
+                    Dim lTargetVersion As Decimal = Convert.ToDecimal(IIf(lRtRtItem.RT_CHILD_VERSION.Value = -1, -1,
                                                                         aAssociatedRtTranferObject.NewTargetObjectToTransfer.
                                                                                                    VERSION),
                                                                     System.Globalization.CultureInfo.InvariantCulture)
@@ -666,7 +666,7 @@ Namespace TransferObjects
                     lNewRtRt.RT = NewTargetObjectToTransfer.RT
                     lNewRtRt.VERSION = NewTargetObjectToTransfer.VERSION
                     lNewRtRt.RT_CHILD = aAssociatedRtTranferObject.NewTargetObjectToTransfer.RT
-                    lNewRtRt.RT_CHILD_VERSION = mLastVersion
+                    lNewRtRt.RT_CHILD_VERSION = lTargetVersion
 
                     ' Counters follow the same rule, matched against the target child request
                     ' type.

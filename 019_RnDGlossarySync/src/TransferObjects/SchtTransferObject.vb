@@ -263,12 +263,12 @@ Public Class SchtTransferObject
 				' version of the attribute created on the target. Example: a source row with
 				' AU_VERSION 3, whose attribute was created on the target as version 5, is written
 				' with 5.
-				Dim lTargetslSchtAuAuVersion As Decimal = Convert.ToDecimal(IIf(lCurrSchtAu.AU_VERSION = -1, -1, aAssociatedAuTransferObject.NewTargetObjectToTransfer.VERSION), CultureInfo.InvariantCulture)
+				Dim lTargetSchtAuAuVersion As Decimal = Convert.ToDecimal(IIf(lCurrSchtAu.AU_VERSION = -1, -1, aAssociatedAuTransferObject.NewTargetObjectToTransfer.VERSION), CultureInfo.InvariantCulture)
 				Dim lTargetSchtAuToTransferTo As New RndvSchtAu With {
 					.SCHT = NewTargetObjectToTransfer.SCHT,
 					.VERSION = NewTargetObjectToTransfer.VERSION,
 					.AU = aAssociatedAuTransferObject.NewTargetObjectToTransfer.AU,
-					.AU_VERSION = lTargetslSchtAuAuVersion,
+					.AU_VERSION = lTargetSchtAuAuVersion,
 					.AUSEQ = lCurrSchtAu.AUSEQ,
 					.VALUE = lCurrSchtAu.VALUE
 					}
