@@ -18,10 +18,10 @@ Public Class GlossarySynchronizer
     ''' <param name="aNotificationClient"></param>
     Sub SynchronizeOnline(aSyncObjectDTOs As List(Of SyncObjectDTO), aSourceDbConnection As String, aTargetDbConnection As String, aTargetUserName As String, aTimeZoneId As TimeZoneId, Optional aSourceUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aNotificationClient As ISynchronizationFeedbackProvider = Nothing) Implements IGlossarySynchronizer.SynchronizeOnline
         ' Optional source user and browser Guid are passed through unchanged when omitted.
-        Dim mSynchronizer As New Synchronizer(aSourceDbConnection, aTargetDbConnection, aTargetUserName, aTimeZoneId, Nothing, Nothing, Nothing, aSourceUserName, aBrowserGuid)
+        Dim lSynchronizer As New Synchronizer(aSourceDbConnection, aTargetDbConnection, aTargetUserName, aTimeZoneId, Nothing, Nothing, Nothing, aSourceUserName, aBrowserGuid)
         ' Without a provider, progress goes to the browser session through
         ' SimpleFeedbackProvider, so feedback is always sent.
-        mSynchronizer.Execute(aSyncObjectDTOs, If(aNotificationClient Is Nothing, New SimpleFeedbackProvider(), aNotificationClient))
+        lSynchronizer.Execute(aSyncObjectDTOs, If(aNotificationClient Is Nothing, New SimpleFeedbackProvider(), aNotificationClient))
     End Sub
 
     ''' <summary>
@@ -31,7 +31,7 @@ Public Class GlossarySynchronizer
     Function CheckSynchronisationStatus(aSyncObjectDTOs As List(Of SyncObjectDTO), aSourceDbConnection As String, aTargetDbConnection As String, aExecutingUsername As String, aTimeZoneId As TimeZoneId) As List(Of SyncObjectResponseDTO) Implements IGlossarySynchronizer.CheckSynchronisationStatus
         ' Unlike the online run, the check gets no source user, browser Guid or feedback
         ' provider, so no progress notices are sent.
-        Dim mSynchronizer As New Synchronizer(aSourceDbConnection, aTargetDbConnection, aExecutingUsername, aTimeZoneId, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Return mSynchronizer.CheckIfSynchronisationIsNeeded(aSyncObjectDTOs)
+        Dim lSynchronizer As New Synchronizer(aSourceDbConnection, aTargetDbConnection, aExecutingUsername, aTimeZoneId, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Return lSynchronizer.CheckIfSynchronisationIsNeeded(aSyncObjectDTOs)
     End Function
 End Class
