@@ -236,28 +236,28 @@ Public Class DomainObjectFactory
                 result = New DomainModel.InfoProfile(Session, ip)
                 sLogger.Info("InfoProfile  domain object successfully created.")
             Case ObjectType.MethodDefinition
-                Dim ip As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aEvent.ObjectIdsArray)
-                If ip Is Nothing Then
+                Dim mt As RndvMt = Session.Context.RndvMt.FindFast(Session.Context, aEvent.ObjectIdsArray)
+                If mt Is Nothing Then
                     Throw New EventManagerException("MethodDefinition not found.", ed)
                 End If
 
-                result = New DomainModel.MethodDefinition(Session, ip)
+                result = New DomainModel.MethodDefinition(Session, mt)
                 sLogger.Info("MethodDefinition domain object successfully created.")
             Case ObjectType.ParameterDefinition
-                Dim pa As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aEvent.ObjectIdsArray)
-                If pa Is Nothing Then
+                Dim pr As RndvPr = Session.Context.RndvPr.FindFast(Session.Context, aEvent.ObjectIdsArray)
+                If pr Is Nothing Then
                     Throw New EventManagerException("ParameterDefinition not found.", ed)
                 End If
 
-                result = New DomainModel.ParameterDefinition(Session, pa)
+                result = New DomainModel.ParameterDefinition(Session, pr)
                 sLogger.Info("ParameterDefinition domain object successfully created.")
             Case ObjectType.ParameterProfile
-                Dim pr As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aEvent.ObjectIdsArray)
-                If pr Is Nothing Then
+                Dim pp As RndvPp = Session.Context.RndvPp.FindFast(Session.Context, aEvent.ObjectIdsArray)
+                If pp Is Nothing Then
                     Throw New EventManagerException("ParameterProfile not found.", ed)
                 End If
 
-                result = New DomainModel.ParameterProfile(Session, pr)
+                result = New DomainModel.ParameterProfile(Session, pp)
                 sLogger.Info("ParameterProfile domain object successfully created.")
             Case ObjectType.WorksheetType
                 Dim WrkshtType As RndvWt = Session.Context.RndvWt.FindFast(Session.Context, aEvent.ObjectIdsArray)
@@ -280,12 +280,12 @@ Public Class DomainObjectFactory
                 ' branch's success line.
                 sLogger.Info("Plate domain object sucessfully created.")
             Case ObjectType.Workspace
-                Dim ws As RndvWp = Session.Context.RndvWp.FindFast(Session.Context, aEvent.ObjectIdsArray)
-                If ws Is Nothing Then
+                Dim wp As RndvWp = Session.Context.RndvWp.FindFast(Session.Context, aEvent.ObjectIdsArray)
+                If wp Is Nothing Then
                     Throw New EventManagerException("Workspace not found.", ed)
                 End If
 
-                result = New DomainModel.Workspace(Session, ws)
+                result = New DomainModel.Workspace(Session, wp)
                 sLogger.Info("Workspace domain object successfully created.")
 
             ' This branch, like the enquiry, user, contact, chart type and scheduler event
@@ -350,12 +350,12 @@ Public Class DomainObjectFactory
 
                 result = New DomainModel.User(Session, usr)
             Case ObjectType.Contact
-                Dim usr As RndvContact = Session.Context.RndvContact.FindFast(Session.Context, aEvent.ObjectIdsArray)
-                If usr Is Nothing Then
+                Dim contact As RndvContact = Session.Context.RndvContact.FindFast(Session.Context, aEvent.ObjectIdsArray)
+                If contact Is Nothing Then
                     Throw New EventManagerException("Contact not found.", ed)
                 End If
 
-                result = New DomainModel.Contact(Session, usr)
+                result = New DomainModel.Contact(Session, contact)
 
             Case ObjectType.ChartType
                 Dim ct As RndvCy = Session.Context.RndvCy.FindFast(Session.Context, aEvent.ObjectIdsArray)
