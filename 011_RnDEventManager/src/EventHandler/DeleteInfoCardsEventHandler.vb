@@ -33,15 +33,15 @@ Public Class DeleteInfoCardsEventHandler
             Dim icNodeKeyPair = mEvent.EventDetails.Find(Function(x) x.Key = currentInfoCardNodekey)
 
             Try
-                Dim tempEquipmentVersion As Decimal = Convert.ToDecimal(icKeyPair.Value)
-                Dim tempICNode As Decimal = Convert.ToDecimal(icNodeKeyPair.Value)
+                Dim infoCardId As Decimal = Convert.ToDecimal(icKeyPair.Value)
+                Dim infoCardNode As Decimal = Convert.ToDecimal(icNodeKeyPair.Value)
 
                 ' The first two object ids are the same for every card in the event; only the
-                ' version and node vary.
-                Dim tempEq = mEvent.ObjectIdsArray(0)
-                Dim tempVar = mEvent.ObjectIdsArray(1)
+                ' card id and node vary.
+                Dim specificationId = mEvent.ObjectIdsArray(0)
+                Dim specificationVersion = mEvent.ObjectIdsArray(1)
 
-                Dim link As Model.EF.RndvSpIc = Session.Context.RndvSpIc.FindFast(Session.Context, tempEq, tempVar, tempEquipmentVersion, tempICNode)
+                Dim link As Model.EF.RndvSpIc = Session.Context.RndvSpIc.FindFast(Session.Context, specificationId, specificationVersion, infoCardId, infoCardNode)
                 Dim infoCardObject As New DomainModel.SpecificationInfoCard(Session, link)
                 ' Client notification is switched off before each card is deleted.
                 infoCardObject.SetNofifyClient(False)
