@@ -52,20 +52,20 @@ Namespace EventHandler
 #Region " Public Methods "
 
         Public Sub Process() Implements IEventHandler.Process
-            Dim mStandardTests = New List(Of TestPlanItemDTO)()
+            Dim lStandardTests = New List(Of TestPlanItemDTO)()
             For Each lTestPlanItems As CustomKeyValuePair(Of String, Object) In mEvent.EventDetails
                 ' Every detail value must be a List(Of TestPlanItemDTO), otherwise CType throws
                 ' InvalidCastException.
-                mStandardTests.AddRange(CType(lTestPlanItems.Value, List(Of TestPlanItemDTO)))
+                lStandardTests.AddRange(CType(lTestPlanItems.Value, List(Of TestPlanItemDTO)))
             Next
 
             ' With no items nothing is loaded or saved, and ALLOW_MODIFY is left untouched.
-            If mStandardTests.Count > 0 Then
+            If lStandardTests.Count > 0 Then
                 Dim lSampleFound = Session.Context.RndvSc.FindFast(Session.Context, mEvent.ObjectId)
 
                 ' Ordering by ParameterProfileSeq lets each insert see the groups inserted before
                 ' it, so plan order carries into the list.
-                Dim lParameterProfile = (From x In mStandardTests Where x.ObjectType = ObjectType.SampleParameterGroup Order By x.ParameterProfileSeq Select SampleParameterGroups.MapTestPlanItemToStub(lSampleFound, x, mEvent.UserName)).ToList()
+                Dim lParameterProfile = (From x In lStandardTests Where x.ObjectType = ObjectType.SampleParameterGroup Order By x.ParameterProfileSeq Select SampleParameterGroups.MapTestPlanItemToStub(lSampleFound, x, mEvent.UserName)).ToList()
 
                 If lParameterProfile.Count > 0 Then
                     Dim lSampleParameterGroupHeaders = SampleParameterGroups.GetHeaders(mEvent.ObjectId)
@@ -91,17 +91,17 @@ Namespace EventHandler
 
                 ' Both parameter and method items must carry ParameterProfileId; reading Value on
                 ' an empty Nullable throws InvalidOperationException.
-                Dim lParameterProfilesProcessed = From x In mStandardTests Where x.ObjectType = ObjectType.SampleTypeParameterProfile OrElse x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition Select x.ParameterProfileId.Value Distinct
+                Dim lParameterProfilesProcessed = From x In lStandardTests Where x.ObjectType = ObjectType.SampleTypeParameterProfile OrElse x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition Select x.ParameterProfileId.Value Distinct
 
                 For Each lParameterProfileId In lParameterProfilesProcessed
-                    Dim lProfile = mStandardTests.FirstOrDefault(Function(x) x.ObjectType = ObjectType.SampleParameterGroup AndAlso x.ParameterProfileId.Value = lParameterProfileId)
+                    Dim lProfile = lStandardTests.FirstOrDefault(Function(x) x.ObjectType = ObjectType.SampleParameterGroup AndAlso x.ParameterProfileId.Value = lParameterProfileId)
                     ' If no group item exists for this profile, the state stays at its default
                     ' value.
                     Dim lProfileState As ThreeState = Nothing
                     If lProfile IsNot Nothing Then
                         lProfileState = lProfile.AssignmentState
                     End If
-                    Dim lParameterDefinitions = (From x In mStandardTests Where x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterProfileId.Value = lParameterProfileId Order By x.ParameterDefinitionSeq Select SampleParameters.MapTestPlanItemToStub(lSampleFound, x, lProfileState, mEvent.UserName)).ToList()
+                    Dim lParameterDefinitions = (From x In lStandardTests Where x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterProfileId.Value = lParameterProfileId Order By x.ParameterDefinitionSeq Select SampleParameters.MapTestPlanItemToStub(lSampleFound, x, lProfileState, mEvent.UserName)).ToList()
 
                     Dim lParameterDefinitionsToSave = New List(Of ParameterStub)()
                     For Each lParameter In lParameterDefinitions
@@ -123,7 +123,7 @@ Namespace EventHandler
                         Dim lSampleParameterHeaders = New List(Of ParameterStub)
                         ' First cannot fail here: a non-empty save list means at least one
                         ' Rndv_St_Pp item exists for this profile.
-                        Dim lParameterDefinitionHeader = mStandardTests.First(Function(x) x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterProfileId.Value = lParameterProfileId)
+                        Dim lParameterDefinitionHeader = lStandardTests.First(Function(x) x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterProfileId.Value = lParameterProfileId)
 
                         'Try to load the existing parameter headers to preserve Profiles, unless Profile is going to restore to user selection
                         If lParameterDefinitionHeader.ParameterGroupNode IsNot Nothing AndAlso (lProfile Is Nothing OrElse (lProfile IsNot Nothing AndAlso lProfile.AssignmentState <> ThreeState.FromProject)) Then
@@ -156,17 +156,17 @@ Namespace EventHandler
 
                     ' Collected over all profiles; the profile filter is applied when the methods
                     ' are mapped.
-                    Dim lParameterProfilesForMethods = From x In mStandardTests Where x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition Order By x.ParameterDefinitionSeq Select x.ParameterDefinitionId.Value Distinct
+                    Dim lParameterProfilesForMethods = From x In lStandardTests Where x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition Order By x.ParameterDefinitionSeq Select x.ParameterDefinitionId.Value Distinct
 
                     For Each lParameterDefinitionId In lParameterProfilesForMethods
-                        Dim lParameterState = mStandardTests.FirstOrDefault(Function(x) x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId)
+                        Dim lParameterState = lStandardTests.FirstOrDefault(Function(x) x.ObjectType = ObjectType.SampleTypeParameterProfile AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId)
                         ' lProfileState is declared outside this loop, so a parameter without its
                         ' own item keeps the state left by the previous one. Once the state is
                         ' FromProject, it is never overwritten.
                         If lParameterState IsNot Nothing AndAlso lProfileState <> ThreeState.FromProject Then
                             lProfileState = lParameterState.AssignmentState
                         End If
-                        Dim lMethodDefinitions = (From x In mStandardTests Where x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition AndAlso x.ParameterProfileId.Value = lParameterProfileId AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId Order By x.MethodDefinitionSeq Select SampleParameterMethods.MapTestPlanItemToStub(lSampleFound, x, lProfileState, mEvent.UserName, lParameterDefinitions)).ToList()
+                        Dim lMethodDefinitions = (From x In lStandardTests Where x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition AndAlso x.ParameterProfileId.Value = lParameterProfileId AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId Order By x.MethodDefinitionSeq Select SampleParameterMethods.MapTestPlanItemToStub(lSampleFound, x, lProfileState, mEvent.UserName, lParameterDefinitions)).ToList()
 
                         Dim lMethodDefinitionsToSave = New List(Of MethodStub)()
                         For Each lMethod In lMethodDefinitions
@@ -185,7 +185,7 @@ Namespace EventHandler
                             Dim lSampleMethodHeaders = New List(Of MethodStub)()
                             ' First cannot fail, since a non-empty save list implies a matching
                             ' Rndv_Pr_Mt item.
-                            Dim lParameterHeader = mStandardTests.First(Function(x) x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition AndAlso x.ParameterProfileId.Value = lParameterProfileId AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId)
+                            Dim lParameterHeader = lStandardTests.First(Function(x) x.ObjectType = ObjectType.ParameterDefinitionMethodDefinition AndAlso x.ParameterProfileId.Value = lParameterProfileId AndAlso x.ParameterDefinitionId.Value = lParameterDefinitionId)
 
                             'Try to load the existing parameter headers to preserve Profiles, unless Profile is going to restore to user selection
                             If lParameterHeader.ParameterGroupNode IsNot Nothing AndAlso lParameterHeader.ParameterNode IsNot Nothing AndAlso (lParameterState Is Nothing OrElse (lParameterState IsNot Nothing AndAlso lProfileState <> ThreeState.FromProject)) Then

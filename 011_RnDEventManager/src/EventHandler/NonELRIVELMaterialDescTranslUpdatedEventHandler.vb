@@ -41,27 +41,27 @@ Namespace EventHandler
             sLogger.Info("NonELRIVELMaterialDescTranslUpdatedEventHandler: processing started.")
             ' The event must carry an "MA" detail that converts to Decimal. This conversion uses
             ' the current culture.
-            Dim mMAID As Decimal = Convert.ToDecimal(mEvent.EventDetails.Find(Function(x) x.Key.Equals("MA")).Value.ToString())
+            Dim lMaterialId As Decimal = Convert.ToDecimal(mEvent.EventDetails.Find(Function(x) x.Key.Equals("MA")).Value.ToString())
 
             ' SingleOrDefault throws if several materials share the id. If none is found, nothing
             ' is changed or saved.
-            Dim mMaterial = Session.Context.RndvMaterial.SingleOrDefault(Function(x) x.MA.Equals(mMAID))
-            If mMaterial IsNot Nothing Then
-                Dim lListSp = Session.Context.RndvSp.Where(Function(x) x.SP_VALUE.Equals(mMaterial.MA_VALUE)).ToList
+            Dim lMaterial = Session.Context.RndvMaterial.SingleOrDefault(Function(x) x.MA.Equals(lMaterialId))
+            If lMaterial IsNot Nothing Then
+                Dim lListSp = Session.Context.RndvSp.Where(Function(x) x.SP_VALUE.Equals(lMaterial.MA_VALUE)).ToList
                 For Each lItem In lListSp
                     If lItem.ACTIVE = NullableBool.YES AndAlso lItem.ALLOW_MODIFY = AllowModify.YES Then
-                        lItem.DESCRIPTION = mMaterial.DESCRIPTION
+                        lItem.DESCRIPTION = lMaterial.DESCRIPTION
                         lItem.WHAT = What.Default.GetDescription
-                        Dim mListTranslations = Session.Context.RndvMaterialLang.Where(Function(s) s.MA.Equals(mMaterial.MA)).ToList
-                        For Each lTrans In mListTranslations
+                        Dim lTranslations = Session.Context.RndvMaterialLang.Where(Function(s) s.MA.Equals(lMaterial.MA)).ToList
+                        For Each lTrans In lTranslations
                             ' Only existing specification language rows are updated. A translation
                             ' with no matching SP, SP_VERSION and LANG_ID row is skipped, and no
                             ' row is created.
-                            Dim mSpLang = Session.Context.RndvSpLang.FirstOrDefault(Function(s) s.SP.Equals(lItem.SP) AndAlso
+                            Dim lSpLang = Session.Context.RndvSpLang.FirstOrDefault(Function(s) s.SP.Equals(lItem.SP) AndAlso
                                                                          s.SP_VERSION.Equals(lItem.SP_VERSION) AndAlso
                                                                          s.LANG_ID.Equals(lTrans.LANG_ID))
-                            If mSpLang IsNot Nothing Then
-                                mSpLang.DESCRIPTION = lTrans.DESCRIPTION
+                            If lSpLang IsNot Nothing Then
+                                lSpLang.DESCRIPTION = lTrans.DESCRIPTION
                             End If
                         Next
                     End If

@@ -36,9 +36,9 @@ Namespace EventHandler
         Public Sub Process() Implements IEventHandler.Process
             ' InvariantCulture keeps the id parsing independent of the server culture. A missing
             ' or non-numeric detail makes Process fail before any replanning.
-            Dim mTrainingId As Decimal = Convert.ToDecimal(mEvent.EventDetails.Find(Function(x) x.Key.Equals("TrainingId")).Value, CultureInfo.InvariantCulture)
-            Dim mTraining As Training = New Training(MyBase.Session)
-            mTraining.ReplanTraining(mTrainingId)
+            Dim lTrainingId As Decimal = Convert.ToDecimal(mEvent.EventDetails.Find(Function(x) x.Key.Equals("TrainingId")).Value, CultureInfo.InvariantCulture)
+            Dim lTraining As Training = New Training(MyBase.Session)
+            lTraining.ReplanTraining(lTrainingId)
         End Sub
 
 #End Region
