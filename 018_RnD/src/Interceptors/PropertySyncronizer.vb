@@ -17,9 +17,9 @@ Public Class PropertySyncronizer
     ''' so the getter reflects the entity's current state.
     ''' </summary>
     Public Overrides Sub OnGetValue(args As LocationInterceptionArgs)
-        Dim mInstance As RnD.Model.BaseTypes.ISynchronizable = TryCast(args.Instance, RnD.Model.BaseTypes.ISynchronizable)
-        If mInstance IsNot Nothing Then
-            If Not mInstance.DataLayerSyncronizationEnabled Then
+        Dim lInstance As RnD.Model.BaseTypes.ISynchronizable = TryCast(args.Instance, RnD.Model.BaseTypes.ISynchronizable)
+        If lInstance IsNot Nothing Then
+            If Not lInstance.DataLayerSyncronizationEnabled Then
                 MyBase.OnGetValue(args)
             Else 
                 SyncronizeInstances(args)            
@@ -34,18 +34,18 @@ Public Class PropertySyncronizer
     ''' keeping the two equal for that property.
     ''' </summary>
     Private Sub SyncronizeInstances(args As LocationInterceptionArgs)
-        Dim mInstance As RnD.Model.IInternalCustomizationObject = TryCast(args.Instance, RnD.Model.IInternalCustomizationObject)
-        If mInstance Is Nothing Then
+        Dim lInstance As RnD.Model.IInternalCustomizationObject = TryCast(args.Instance, RnD.Model.IInternalCustomizationObject)
+        If lInstance Is Nothing Then
             Exit Sub
         End If
-        Dim mLocation As String = args.LocationName
-        Dim mMapToEnties As Action(Of Common.IEntity, Common.Interfaces.IBaseDTO) = mInstance.GetPropertyMapping(mLocation)
+        Dim lLocation As String = args.LocationName
+        Dim lMapToEntities As Action(Of Common.IEntity, Common.Interfaces.IBaseDTO) = lInstance.GetPropertyMapping(lLocation)
         ' With no mapping for this property, or no entity yet, the DTOs are left unchanged.
-        If mMapToEnties Is Nothing OrElse mInstance.Entity Is Nothing Then
+        If lMapToEntities Is Nothing OrElse lInstance.Entity Is Nothing Then
             Exit Sub
         End If
-        mMapToEnties(mInstance.Entity, mInstance.InternalDTO)
-        mMapToEnties(mInstance.Entity, mInstance.InitialInternalDTO)
+        lMapToEntities(lInstance.Entity, lInstance.InternalDTO)
+        lMapToEntities(lInstance.Entity, lInstance.InitialInternalDTO)
     End Sub
 
 End Class

@@ -497,13 +497,13 @@ Public Class Sample
     ''' SaveTranslations.
     ''' </summary>
     Friend Function GetAllTranslations() As IEnumerable(Of Common.Interfaces.ITranslation) Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetAllTranslations
-        Dim mTranslations As List(Of BusinessLayer.Interfaces.Model.TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Me.Entity)
+        Dim lTranslations As List(Of BusinessLayer.Interfaces.Model.TranslationDTO) = InstanceAPI.BusinessObjectFactory.MultiLanguage.GetTranslations(Me.Entity)
 
-        For Each mDTO In mTranslations
-            AdaptToCustomizationPropertyNames(mDTO.LocalizedProperties)
+        For Each lDTO In lTranslations
+            AdaptToCustomizationPropertyNames(lDTO.LocalizedProperties)
         Next
 
-        Return mTranslations
+        Return lTranslations
     End Function
 
     Friend Overrides Function GetTranslationInstance(aLanguageId As Integer) As Common.Interfaces.ITranslation Implements Global.RnD.Model.BaseTypes.ICustomizationObjectWithTranslations.GetTranslationInstance
