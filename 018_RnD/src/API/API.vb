@@ -250,27 +250,27 @@ Namespace API
             Dim wUserDTO As UserFullDTO = If(aContext.User Is Nothing, Nothing, aContext.User.GetInternalDTO(Of UserFullDTO))
             Dim wPlateDTO As PlateFullDTO = If(aContext.Plate Is Nothing, Nothing, aContext.Plate.GetInternalDTO(Of PlateFullDTO))
 
-            Dim wEvalutationContext As BusinessLayer.Interfaces.SubstitutionSyntax.ISubstitutionEvaluationContext = BusinessObjectFactory.SubstitutionSyntax.GetSubstitutionContextInstance()
+            Dim wEvaluationContext As BusinessLayer.Interfaces.SubstitutionSyntax.ISubstitutionEvaluationContext = BusinessObjectFactory.SubstitutionSyntax.GetSubstitutionContextInstance()
             ' A new provider factory is set on every call, so no provider state carries over
             ' between evaluations.
-            wEvalutationContext.ContextProviderFactory = New BusinessLayer.EF.SubstitutionContextFactory
-            wEvalutationContext.Request = wRequestDTO
-            wEvalutationContext.Sample = wSampleDTO
-            wEvalutationContext.Specification = wSpecificationDTO
-            wEvalutationContext.SchedulerEvent = wEventDTO
-            wEvalutationContext.ParameterGroup = wParameterGroupDTO
-            wEvalutationContext.Parameter = wParameterDTO
-            wEvalutationContext.Method = wMethodDTO
-            wEvalutationContext.User = wUserDTO
-            wEvalutationContext.Plate = wPlateDTO
+            wEvaluationContext.ContextProviderFactory = New BusinessLayer.EF.SubstitutionContextFactory
+            wEvaluationContext.Request = wRequestDTO
+            wEvaluationContext.Sample = wSampleDTO
+            wEvaluationContext.Specification = wSpecificationDTO
+            wEvaluationContext.SchedulerEvent = wEventDTO
+            wEvaluationContext.ParameterGroup = wParameterGroupDTO
+            wEvaluationContext.Parameter = wParameterDTO
+            wEvaluationContext.Method = wMethodDTO
+            wEvaluationContext.User = wUserDTO
+            wEvaluationContext.Plate = wPlateDTO
             ' Functions are optional, and each one given is added to the evaluation context before
             ' substitution.
             If aContext.Functions IsNot Nothing Then
                 For Each wFunction As ISubstitutable In aContext.Functions
-                    wEvalutationContext.Add(wFunction)
+                    wEvaluationContext.Add(wFunction)
                 Next
             End If
-            Return BusinessObjectFactory.SubstitutionSyntax.Substitute(aTemplate, wEvalutationContext)
+            Return BusinessObjectFactory.SubstitutionSyntax.Substitute(aTemplate, wEvaluationContext)
         End Function
 
 #End Region
@@ -1013,32 +1013,32 @@ Namespace API
             ' In the initial list, the cell's entry is replaced by the cell's initial DTO at the
             ' same position. This keeps the initial and working lists aligned entry by entry for
             ' the update.
-            Dim wWrkMeCellDTOs = wOrgMeDTO.MethodCells.ToList()
+            Dim wOrgCells = wOrgMeDTO.MethodCells.ToList()
             ' First throws InvalidOperationException when the cell is not among the method's
             ' cells.
-            Dim wCellIndex = wWrkMeCellDTOs.First(Function(ix) ix.CellId.Value = aCell.Cell.Value AndAlso
+            Dim wOrgCell = wOrgCells.First(Function(ix) ix.CellId.Value = aCell.Cell.Value AndAlso
                                                    ix.CellNode.Value = aCell.CellNode.Value)
-            Dim wAtIndex = wWrkMeCellDTOs.IndexOf(wCellIndex)
-            wWrkMeCellDTOs.Remove(wCellIndex)
+            Dim wOrgCellIndex = wOrgCells.IndexOf(wOrgCell)
+            wOrgCells.Remove(wOrgCell)
             Dim wNewCellDTO = aCell.GetInitialInternalDTO(Of MethodCellHeaderDTO)
-            wWrkMeCellDTOs.Insert(wAtIndex, wNewCellDTO)
+            wOrgCells.Insert(wOrgCellIndex, wNewCellDTO)
 
 
-            wOrgMeDTO.MethodCells = wWrkMeCellDTOs
+            wOrgMeDTO.MethodCells = wOrgCells
 
 
             ' The working list gets the cell's current DTO at the same index. For this cell, the
             ' difference between the two lists is then exactly the cell's own edit.
-            Dim wInitialCells = wWrkMeDto.MethodCells.ToList()
-            Dim wCellFromIndex = wInitialCells.First(Function(jx) jx.CellId.Value = aCell.Cell.Value AndAlso
+            Dim wWrkCells = wWrkMeDto.MethodCells.ToList()
+            Dim wWrkCell = wWrkCells.First(Function(jx) jx.CellId.Value = aCell.Cell.Value AndAlso
                                                    jx.CellNode.Value = aCell.CellNode.Value)
 
-            Dim wCellFromIndex2 = wInitialCells.IndexOf(wCellFromIndex)
-            wInitialCells.Remove(wCellFromIndex)
+            Dim wWrkCellIndex = wWrkCells.IndexOf(wWrkCell)
+            wWrkCells.Remove(wWrkCell)
             Dim wNewCellFromDTO = aCell.GetInternalDTO(Of MethodCellHeaderDTO)
-            wInitialCells.Insert(wCellFromIndex2, wNewCellFromDTO)
+            wWrkCells.Insert(wWrkCellIndex, wNewCellFromDTO)
 
-            wWrkMeDto.MethodCells = wInitialCells
+            wWrkMeDto.MethodCells = wWrkCells
 
             Dim wMeList As New List(Of MethodFullDTO)
             wMeList.Add(wWrkMeDto)
