@@ -189,20 +189,20 @@ Namespace API.Procedures
                 lBomToAdd.BomInfoField = lInfoFieldToAdd
                 lBomToAdd.BomHeader = lBomHeaderToAdd
                 lBomToAdd.BomItems = New List(Of Model.Belmebex.BomItem)
-                For Each lStruktur As RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO In lBomInternal.BomItems
+                For Each lBomItemInternal As RnD.BusinessLayer.Interfaces.Model.BillOfMaterialItemFullDTO In lBomInternal.BomItems
                     ' The tri-state CalculationFlag becomes a Boolean: only NullableBool.True
                     ' gives True, and every other state gives False.
-                    Dim lApiStruktur As New Model.Belmebex.BomItem(lStruktur.SP, lStruktur.MaterialValue, lStruktur.SP_Version,
-                                                                    lStruktur.Alternative, lStruktur.BomUsage, lStruktur.ComponentSp,
-                                                                    lStruktur.ComponentMaterialValue, lStruktur.ComponentSpVersion,
-                                                                    lStruktur.ComponentLocation, lStruktur.ComponentLocationShortDescription,
-                                                                    lStruktur.ComponentUniqueId, lStruktur.EnableUnitEditing, lStruktur.AssemblyScrap,
-                                                                    lStruktur.ComponentScrap, lStruktur.LeadTimeOffset, lStruktur.ItemCategory, lStruktur.IssueLocation,
-                                                                    lStruktur.BomItemType, lStruktur.OperationalStep, lStruktur.Code, lStruktur.AlternativeGroup, lStruktur.AlternativePriority,
-                                                                    lStruktur.RelevencyToCosting, lStruktur.BulkMaterial, lStruktur.FixedQuantity, lStruktur.MakeUp,
-                                                                    lStruktur.ItemNumber, lStruktur.Quantity, lStruktur.MinimumQuantity, lStruktur.MaximumQuantity,
-                                                                    lStruktur.Unit, lStruktur.ConversionQuantity, lStruktur.ToUnit, lStruktur.CalculationFlag = NullableBool.True, lStruktur.Yield)
-                    lBomToAdd.BomItems.Add(lApiStruktur)
+                    Dim lBomItemToAdd As New Model.Belmebex.BomItem(lBomItemInternal.SP, lBomItemInternal.MaterialValue, lBomItemInternal.SP_Version,
+                                                                    lBomItemInternal.Alternative, lBomItemInternal.BomUsage, lBomItemInternal.ComponentSp,
+                                                                    lBomItemInternal.ComponentMaterialValue, lBomItemInternal.ComponentSpVersion,
+                                                                    lBomItemInternal.ComponentLocation, lBomItemInternal.ComponentLocationShortDescription,
+                                                                    lBomItemInternal.ComponentUniqueId, lBomItemInternal.EnableUnitEditing, lBomItemInternal.AssemblyScrap,
+                                                                    lBomItemInternal.ComponentScrap, lBomItemInternal.LeadTimeOffset, lBomItemInternal.ItemCategory, lBomItemInternal.IssueLocation,
+                                                                    lBomItemInternal.BomItemType, lBomItemInternal.OperationalStep, lBomItemInternal.Code, lBomItemInternal.AlternativeGroup, lBomItemInternal.AlternativePriority,
+                                                                    lBomItemInternal.RelevencyToCosting, lBomItemInternal.BulkMaterial, lBomItemInternal.FixedQuantity, lBomItemInternal.MakeUp,
+                                                                    lBomItemInternal.ItemNumber, lBomItemInternal.Quantity, lBomItemInternal.MinimumQuantity, lBomItemInternal.MaximumQuantity,
+                                                                    lBomItemInternal.Unit, lBomItemInternal.ConversionQuantity, lBomItemInternal.ToUnit, lBomItemInternal.CalculationFlag = NullableBool.True, lBomItemInternal.Yield)
+                    lBomToAdd.BomItems.Add(lBomItemToAdd)
                 Next
                 lApiBomList.Add(lBomToAdd)
             Next
