@@ -63,8 +63,7 @@ Public MustInherit Class CustomizationObject(Of TType As {Class, IBaseDTO}, TEnt
             ' A lookup that finds nothing leaves mEntity as Nothing, so every later read tries
             ' again.
             If mEntity Is Nothing Then
-                Dim ee = InternalDTO.TryGetEntity(Of TEntity)(InstanceAPI.BusinessObjectFactory.GenericFactorySession)
-                mEntity = ee
+                mEntity = InternalDTO.TryGetEntity(Of TEntity)(InstanceAPI.BusinessObjectFactory.GenericFactorySession)
             End If
             Return mEntity
         End Get
