@@ -59,18 +59,18 @@ Namespace Model
                     ' A format already on the DTO wins over aFormat. aFormat is used only while
                     ' the DTO has none.
                     If String.IsNullOrEmpty(InternalDTO.Format) Then
-                        Dim value1 = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(Nothing, aStringValue, aFormat).StringValue
-                        Dim value2 = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(valueF, String.Empty, aFormat)
+                        Dim formattedText = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(Nothing, aStringValue, aFormat).StringValue
+                        Dim formattedNumber = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(valueF, String.Empty, aFormat)
                         ' The formatted text input is preferred, and the formatted number fills
                         ' ValueS only when that text comes out empty. ValueF always comes from the
                         ' number.
-                        newFormattedValue.StringValue = If(String.IsNullOrEmpty(value1), value2.StringValue, value1)
-                        newFormattedValue.DecimalValue = value2.DecimalValue
+                        newFormattedValue.StringValue = If(String.IsNullOrEmpty(formattedText), formattedNumber.StringValue, formattedText)
+                        newFormattedValue.DecimalValue = formattedNumber.DecimalValue
                     Else
-                        Dim value1 = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(Nothing, aStringValue, InternalDTO.Format).StringValue
-                        Dim value2 = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(valueF, String.Empty, InternalDTO.Format)
-                        newFormattedValue.StringValue = If(String.IsNullOrEmpty(value1), value2.StringValue, value1)
-                        newFormattedValue.DecimalValue = value2.DecimalValue
+                        Dim formattedText = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(Nothing, aStringValue, InternalDTO.Format).StringValue
+                        Dim formattedNumber = InstanceAPI.BusinessObjectFactory.ValueFormatter.FormatResult(valueF, String.Empty, InternalDTO.Format)
+                        newFormattedValue.StringValue = If(String.IsNullOrEmpty(formattedText), formattedNumber.StringValue, formattedText)
+                        newFormattedValue.DecimalValue = formattedNumber.DecimalValue
                     End If
 
                     ' This only fills a Format or Unit that is still empty, so the first save

@@ -403,12 +403,12 @@ Namespace Model
             ' Sample DTOs come through the session cache, so a sample already loaded in this
             ' session is reused instead of rebuilt. The cast throws InvalidCastException if the
             ' factory session is not an IBusinessLayerSession.
-            Dim samp = InstanceAPI.BusinessObjectFactory.Plate.GetSamples(InternalDTO.ID).ToList.Select(Function(lSampleId) CType(InstanceAPI.BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(lSampleId, InstanceAPI.BusinessObjectFactory, Nothing)).ToList
-            InternalDTO.Samples = samp
+            Dim lSampleDTOs = InstanceAPI.BusinessObjectFactory.Plate.GetSamples(InternalDTO.ID).ToList.Select(Function(lSampleId) CType(InstanceAPI.BusinessObjectFactory.GenericFactorySession, IBusinessLayerSession).Cache.GetOrAddSampleFullDTO(lSampleId, InstanceAPI.BusinessObjectFactory, Nothing)).ToList
+            InternalDTO.Samples = lSampleDTOs
             ' A deep copy keeps the initial DTO from sharing sample objects with the working DTO.
             ' Otherwise edits to a sample would also change the initial state they are compared
             ' against.
-            InitialInternalDTO.Samples = GetDeepCopy(Of List(Of SampleFullDTO))(samp)
+            InitialInternalDTO.Samples = GetDeepCopy(Of List(Of SampleFullDTO))(lSampleDTOs)
           End If
           mSamples = WrapperConverter.GetSamples(InternalDTO.Samples, API)
         End If

@@ -158,15 +158,15 @@ Public Class SpecificationComponentList
         ' and A2 are children of A and A1a is a child of A1, this returns A2 and the child lands
         ' at index 4, before B.
         Dim lastParentChild = GetLastChildOf(parentCI, InternalDTO.Components)
-        Dim latsParentChildIndex = InternalDTO.Components.IndexOf(lastParentChild)
-        InternalDTO.Components.Insert(latsParentChildIndex + 1, componentDTO)
+        Dim lastParentChildIndex = InternalDTO.Components.IndexOf(lastParentChild)
+        InternalDTO.Components.Insert(lastParentChildIndex + 1, componentDTO)
         DirectCast(aComponentToAdd, IHasParent(Of IInfoField)).Parent = mInfoField
         DirectCast(aComponentToAdd, IHasChangeTracking).ChangeTrackingEnabled = ChangeTrackingEnabled
         aComponentToAdd.Attributes.Cast(Of IHasChangeTracking).ToList().ForEach(Sub(x)
                                                                                    x.ChangeTrackingEnabled = ChangeTrackingEnabled
                                                                                End Sub)
         ' The same index as the DTO insert keeps both lists aligned.
-        mComponents.Insert(latsParentChildIndex + 1, aComponentToAdd)
+        mComponents.Insert(lastParentChildIndex + 1, aComponentToAdd)
 
         ' Inserting shifts every later entry, so each OrderNumber is reset to its zero-based
         ' index.
