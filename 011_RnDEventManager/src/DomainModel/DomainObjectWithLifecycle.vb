@@ -47,7 +47,7 @@ Namespace DomainModel
 
             ' Only a missing status is filled in; a record that already has one keeps it.
             If Not aEntity.SS.HasValue Then
-                aEntity.SS = 1000000D
+                aEntity.SS = RnD.Common.Constant.DBConstants.INITIAL_STATUS
             End If
         End Sub
 

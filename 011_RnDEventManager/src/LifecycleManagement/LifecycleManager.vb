@@ -27,7 +27,7 @@ Namespace LifecycleManagement
         Private Shared ReadOnly sLogger As ILog = LogManager.GetLogger(GetType(LifecycleManager))
 
         Private mCustomizationHelper As CustomizationHelper = Nothing
-        Private mAccessRighs As AccessRightsManager = Nothing
+        Private mAccessRights As AccessRightsManager = Nothing
         ''' <summary>
         ''' Shared by all instances, so an event stopped by one manager is also skipped by other
         ''' managers for the same transaction.
@@ -43,7 +43,7 @@ Namespace LifecycleManagement
         Public Sub New(aSession As RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))
             MyBase.New(aSession)
             sLogger.Info("LifecycleManager instance created.")
-            mAccessRighs = New AccessRightsManager(aSession)
+            mAccessRights = New AccessRightsManager(aSession)
         End Sub
 
         Public Sub EvaluateLifecycle(aDomainObject As DomainModel.DomainObjectWithLifecycle, aEvent As Model.IEventData)
@@ -126,10 +126,10 @@ Namespace LifecycleManagement
 
             sLogger.DebugFormat("There are {0} transition actions to be executed.", aStatusTransition.Actions.Count)
 
-            ' 1000000D is the initial status, the same one handled by
+            ' INITIAL_STATUS is the initial status, the same one handled by
             ' GetPossibleStatusTransitionsTreatInitialStatus. Leaving it never runs actions, even
             ' configured ones.
-            If aStatusTransition.Entity.SS_FROM = 1000000D Then
+            If aStatusTransition.Entity.SS_FROM = RnD.Common.Constant.DBConstants.INITIAL_STATUS Then
                 If aStatusTransition.Actions.Count > 0 Then
                     sLogger.Debug("Domain object is in initial status ('@~'), configured transition actions won't be executed.")
                 Else
@@ -146,7 +146,7 @@ Namespace LifecycleManagement
 
         Private Function EvaluateWorkflow(aEntity As RnD.Model.EF.RndvWf, aStatusTransition As StatusTransition) As Boolean
             ' Leaving the initial status is never blocked by workflow steps.
-            If aStatusTransition.Entity.SS_FROM = 1000000D Then
+            If aStatusTransition.Entity.SS_FROM = RnD.Common.Constant.DBConstants.INITIAL_STATUS Then
                 Return True
             Else
                 ' Workflow's status transition is from original status to 'I' - Initiated.
@@ -173,7 +173,7 @@ Namespace LifecycleManagement
 
             ' From the initial status the condition is ignored, so a configured condition never
             ' blocks this transition.
-            If lLcTr.SS_FROM = 1000000D Then
+            If lLcTr.SS_FROM = RnD.Common.Constant.DBConstants.INITIAL_STATUS Then
                 If String.IsNullOrEmpty(lLcTr.CONDITION) Then
                     sLogger.Debug("Domain object is in system status ('SY'), transition is always possible.")
                 Else
@@ -277,12 +277,12 @@ Namespace LifecycleManagement
 
         Private Function GetPossibleStatusTransitionsTreatInitialStatus(aDomainObject As DomainModel.DomainObjectWithLifecycle) As List(Of RndvLcTr)
             ' The initial status is never looked up in the cache. It always yields one synthetic
-            ' transition to 1000002D with no condition.
-            If aDomainObject.Entity.SS = 1000000D Then
+            ' transition to AFTER_INITIAL_STATUS with no condition.
+            If aDomainObject.Entity.SS = RnD.Common.Constant.DBConstants.INITIAL_STATUS Then
                 Dim lInitialTransition = New List(Of RndvLcTr)
                 Dim lTrans = New Model.EF.RndvLcTr With {
-                        .SS_FROM = 1000000D,
-                        .SS_TO = 1000002D
+                        .SS_FROM = RnD.Common.Constant.DBConstants.INITIAL_STATUS,
+                        .SS_TO = RnD.Common.Constant.DBConstants.AFTER_INITIAL_STATUS
                     }
                 lInitialTransition.Add(lTrans)
                 Return lInitialTransition
