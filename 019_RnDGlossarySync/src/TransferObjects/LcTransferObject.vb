@@ -325,13 +325,13 @@ Namespace TransferObjects
                         ' LCFA_TP 2 means user profiles and 1 means users. For any other type, the
                         ' function row and its new LCFA_ID are still copied, but no child rows
                         ' are.
-                        If lRndvLcFa.LCFA_TP = 2 Then
+                        If lRndvLcFa.LCFA_TP = RnD.BusinessLayer.EF.Constants.CustomConstants.UserProfileSpecifier Then
                             ' The source LCFA_ID selects the child rows in the source database.
                             ' The newly drawn target LCFA_ID links the copies. That id is taken
                             ' from lNewEntity, so the children are created only after the function
                             ' row.
                             Me.TransferLcFaUpAssociation(lRndvLcFa.LCFA_ID.Value, lNewEntity.LCFA_ID.Value)
-                        ElseIf lRndvLcFa.LCFA_TP = 1 Then
+                        ElseIf lRndvLcFa.LCFA_TP = RnD.BusinessLayer.EF.Constants.CustomConstants.UserSpecifier Then
                             Me.TransferLcFaUsAssociation(lRndvLcFa.LCFA_ID.Value, lNewEntity.LCFA_ID.Value)
                         End If
                     End If
