@@ -45,8 +45,8 @@ Public Class FormulationBuilderAfterSaveEventHandler : Inherits BusinessLayer.EF
           Dim lBuilderSession = RnD.BusinessLayer.EF.Factory.SessionFactoryLocator.Factory.Create(Session.ConnectionName, Common.Enums.DatabaseAccessMode.SaveChanges, Session.TimeZoneId, Session.Cache, Session.Licenses, Session, Nothing, False, True)
           lSessions.Add(New OrderedSession(lSequence, lBuilderSession, lBuilderSession.CustomizationObjectFactory))
           '-add a new material if required
-          Dim lCreateTaskFactory As New RnD.BusinessLayer.EF.Factory.BusinessObjectFactory(lBuilderSession)
-          lCreateTaskFactory.FWB.FormulaWorkbench.HandleMaterialsDataAfterBuilderSave(lKeyValue.Key, lKeyValue.Value)
+          Dim lBusinessObjectFactory As New RnD.BusinessLayer.EF.Factory.BusinessObjectFactory(lBuilderSession)
+          lBusinessObjectFactory.FWB.FormulaWorkbench.HandleMaterialsDataAfterBuilderSave(lKeyValue.Key, lKeyValue.Value)
 
         End Sub)
       lCount += 1

@@ -30,8 +30,8 @@ Public Class DeleteSchedulerEventHandler
 
         ' Only IRemovableObject is relied on here. What Delete removes is decided by the factory's
         ' choice.
-        Dim roomObject As IRemovableObject = domainFactory.Create(mEvent)
-        roomObject.Delete()
+        Dim removableObject As IRemovableObject = domainFactory.Create(mEvent)
+        removableObject.Delete()
     End Sub
 
 

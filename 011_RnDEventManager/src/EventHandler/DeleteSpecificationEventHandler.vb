@@ -27,8 +27,8 @@ Public Class DeleteSpecificationEventHandler
 
         ' The factory decides the concrete object from the event data. This handler only needs it
         ' to support Delete.
-        Dim roomObject As IRemovableObject = domainFactory.Create(mEvent)
-        roomObject.Delete()
+        Dim removableObject As IRemovableObject = domainFactory.Create(mEvent)
+        removableObject.Delete()
     End Sub
 
 End Class

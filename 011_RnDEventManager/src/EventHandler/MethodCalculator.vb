@@ -204,13 +204,13 @@ Namespace EventHandler
 
                         ' more than one method has results
                         ' build average value
-                        For Each lPa1Me1 In aMethod.Parameter.Methods
+                        For Each lParameterMethod In aMethod.Parameter.Methods
                             ' Only numeric results are averaged. String-only results count towards
                             ' MIN_NR_RESULTS but are skipped here. Each value is converted into
                             ' lNewUnit before summing, e.g. 10 and 20 in the same unit give a sum
                             ' of 30 over 2 methods, so 15.
-                            If (lPa1Me1.Entity.SS <> DBConstants.CANCELED_SS) AndAlso lPa1Me1.Entity.VALUE_F IsNot Nothing Then
-                                lCalculateValue += UnitConverter.Convert(lPa1Me1.Entity.UNIT, lPa1Me1.Entity.VALUE_F.Value, lNewUnit)
+                            If (lParameterMethod.Entity.SS <> DBConstants.CANCELED_SS) AndAlso lParameterMethod.Entity.VALUE_F IsNot Nothing Then
+                                lCalculateValue += UnitConverter.Convert(lParameterMethod.Entity.UNIT, lParameterMethod.Entity.VALUE_F.Value, lNewUnit)
                                 lNumberOfMethods += 1
                             End If
                         Next
