@@ -85,13 +85,13 @@ Namespace Extensions
         ''' <returns>List of sample attribute values</returns>
         <Extension()>
         Public Function GetAttributes(aSample As ISample, aAttributeDefinition As RndvAu, aDatabaseContext As RnDConnection) As List(Of RndvScAu)
-            Dim lLocalScUAs As New List(Of RndvScAu)
-            lLocalScUAs = aDatabaseContext.RndvScAu.Where(Function(x) x.SC = aSample.ID AndAlso
+            Dim lScAus As New List(Of RndvScAu)
+            lScAus = aDatabaseContext.RndvScAu.Where(Function(x) x.SC = aSample.ID AndAlso
                                                                       x.AU = aAttributeDefinition.AU).ToList
-            Dim lLocaldbContext = aDatabaseContext.RndvScAu.Local.Where(Function(x) x.SC = aSample.ID AndAlso
+            Dim lLocalScAus = aDatabaseContext.RndvScAu.Local.Where(Function(x) x.SC = aSample.ID AndAlso
                                                                             x.AU = aAttributeDefinition.AU).ToList
-            lLocalScUAs.AddRange(lLocaldbContext.Except(lLocalScUAs).ToList())
-            Return lLocalScUAs
+            lScAus.AddRange(lLocalScAus.Except(lScAus).ToList())
+            Return lScAus
         End Function
 
         <Extension()>

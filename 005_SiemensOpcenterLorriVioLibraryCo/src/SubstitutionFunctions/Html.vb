@@ -44,24 +44,24 @@ Namespace SubstitutionFunctions
 
             ' All rows share one context. The setter overwrites its Parameter or Request before
             ' each row, so rows must be evaluated one after another.
-            Dim substitutionEvaluationContextSample = New SubstitutionContext()
+            Dim rowSubstitutionContext = New SubstitutionContext()
 
-            SubstitutionManager.LoadSubstitutionFunctions(substitutionEvaluationContextSample, Me.Api, Me.DatabaseContext)
+            SubstitutionManager.LoadSubstitutionFunctions(rowSubstitutionContext, Me.Api, Me.DatabaseContext)
 
             Dim htmlRowTemplate = aHtmlRowCellTemplate.Replace(cRowTemplateSubstitutionOpeningTag, cSubstitutionOpeningTag).Replace(cRowTemplateSubstitutionClosingTag, cSubstitutionClosingTag)
 
             ' Select is lazy. Rows are evaluated only when ToArray runs, in input order, and each
             ' is wrapped in <tr>...</tr>.
-            Dim columns = aObjects.Select(Function(aObject)
-                                              aSetObjectContextFunc(aObject, substitutionEvaluationContextSample)
+            Dim rows = aObjects.Select(Function(aObject)
+                                              aSetObjectContextFunc(aObject, rowSubstitutionContext)
 
-                                              Dim customizedRow = Me.Api.EvaluateSubstitutionSyntax(htmlRowTemplate, substitutionEvaluationContextSample)
+                                              Dim customizedRow = Me.Api.EvaluateSubstitutionSyntax(htmlRowTemplate, rowSubstitutionContext)
                                               Return $"<tr>{customizedRow}</tr>"
                                           End Function)
 
             ' Only the rows are returned, with no <table> element. An empty input gives an empty
             ' string.
-            Return String.Join("", columns.ToArray())
+            Return String.Join("", rows.ToArray())
         End Function
     End Class
 End Namespace
