@@ -25,9 +25,9 @@ namespace Actions
             {
                 Log.DebugFormat("fenverex Executing action for event type {0} ...", aContext.Event.EventType);
 
-                var entity = aContext.Entity.GetType();
+                var entityType = aContext.Entity.GetType();
 
-                if (IsLike<ISample>(entity))
+                if (IsLike<ISample>(entityType))
                 {
                     var lSample = API.Sample.GetSample(((ISample) aContext.Entity).ID);
 
@@ -92,7 +92,7 @@ namespace Actions
                 }
                 else
                 {
-                    Log.WarnFormat("Cannot handle the following domain object type: '{0}'.", entity.FullName);
+                    Log.WarnFormat("Cannot handle the following domain object type: '{0}'.", entityType.FullName);
                 }
             }
             catch (Exception ex)
@@ -163,12 +163,12 @@ namespace Actions
             string locationName="";
             // locationName is filled but not used in the composed number.
             getLocation(sample, ref locationId, ref locationName);
-            string nNew = updateNumber(locationId);
+            string newNumber = updateNumber(locationId);
 
-            string loValue = getFormedNumber(nNew);
+            string formedNumber = getFormedNumber(newNumber);
             string createdDate = getDate();
             // Result has the form counter-site-MMyy, e.g. "0042-6-0325".
-            return loValue + "-" + locationId + "-" + createdDate;
+            return formedNumber + "-" + locationId + "-" + createdDate;
         }
     }
 }
