@@ -49,7 +49,7 @@ Namespace API
         Private _mBusinessObjectFactory As BusinessObjectFactory
 
         Private mBusinessLayerAPI As BusinessLayerAPI
-        Private mAccessRigthManager As BusinessLayer.EF.AccessRight.AccessRightsManager
+        Private mAccessRightManager As BusinessLayer.EF.AccessRight.AccessRightsManager
         Private mUtilities As Utilities
         Private mCustomFunctionResolver As RnD.BusinessLayer.Interfaces.CustomFunctions.ICustomFunctionResolver
         Private mTimeZone As RnD.API.Procedures.ITimeZoneProcedures
@@ -964,7 +964,7 @@ Namespace API
             Dim wAccessRightDTOs = aAccessRights.Select(Function(s) s.GetInternalDTO(Of AccessRightDTO)).ToList
 
 
-            AccessRigthManager.CreateAccessRights(wEntity, wAccessRightDTOs)
+            AccessRightManager.CreateAccessRights(wEntity, wAccessRightDTOs)
 
         End Sub
 
@@ -973,7 +973,7 @@ Namespace API
             Dim wAccessRightDTOs = aAccessRights.Select(Function(s) s.GetInternalDTO(Of AccessRightDTO)).ToList
 
 
-            AccessRigthManager.UpdateAccessRights(wEntity, wAccessRightDTOs)
+            AccessRightManager.UpdateAccessRights(wEntity, wAccessRightDTOs)
 
         End Sub
 
@@ -988,7 +988,7 @@ Namespace API
                                                         }
                                                         ).ToList
 
-            AccessRigthManager.RemoveAccessRights(wEntity, wAccessRightDTOs, False)
+            AccessRightManager.RemoveAccessRights(wEntity, wAccessRightDTOs, False)
 
         End Sub
 
@@ -1665,13 +1665,13 @@ Namespace API
         End Property
 
 
-        Private ReadOnly Property AccessRigthManager As BusinessLayer.EF.AccessRight.AccessRightsManager
+        Private ReadOnly Property AccessRightManager As BusinessLayer.EF.AccessRight.AccessRightsManager
             Get
-                If mAccessRigthManager Is Nothing Then
-                    mAccessRigthManager = New BusinessLayer.EF.AccessRight.AccessRightsManager(BusinessObjectFactory.GenericFactorySession)
+                If mAccessRightManager Is Nothing Then
+                    mAccessRightManager = New BusinessLayer.EF.AccessRight.AccessRightsManager(BusinessObjectFactory.GenericFactorySession)
                 End If
 
-                Return mAccessRigthManager
+                Return mAccessRightManager
             End Get
         End Property
 
