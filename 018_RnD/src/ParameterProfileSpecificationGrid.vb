@@ -117,11 +117,11 @@ Public Class ParameterProfileSpecificationGrid
         NotifyPropertyChanged()
     End Sub
 
-    Private Function IsAssignableParameterSpecification(aParameterSepcification As IParameterSpecification) As Boolean
-        Dim parameterSepcificationType = aParameterSepcification.GetType()
-        Return GetType(IHasInternalDTO(Of ParameterPPSGFullDTO)).IsAssignableFrom(parameterSepcificationType) AndAlso
-                GetType(IHasChangeTracking).IsAssignableFrom(parameterSepcificationType) AndAlso
-                GetType(IHasParent(Of IInfoField)).IsAssignableFrom(parameterSepcificationType)
+    Private Function IsAssignableParameterSpecification(aParameterSpecification As IParameterSpecification) As Boolean
+        Dim parameterSpecificationType = aParameterSpecification.GetType()
+        Return GetType(IHasInternalDTO(Of ParameterPPSGFullDTO)).IsAssignableFrom(parameterSpecificationType) AndAlso
+                GetType(IHasChangeTracking).IsAssignableFrom(parameterSpecificationType) AndAlso
+                GetType(IHasParent(Of IInfoField)).IsAssignableFrom(parameterSpecificationType)
     End Function
 
     ''' <summary>
