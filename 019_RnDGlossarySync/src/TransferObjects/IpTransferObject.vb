@@ -615,16 +615,16 @@ Namespace TransferObjects
         ''' PR_VERSION in the message.
         ''' </summary>
         Private Function GetAssociatedPrFromTarget(aIpIePsSource As RndvIpIePs) As PrTransferObject
-            Dim aNewPstod As Tuple(Of RndvIpIePs, PrTransferObject) = AssociatedParameterDefinitions.FirstOrDefault(Function(x) x.Item1.IP = aIpIePsSource.IP AndAlso
+            Dim aIpIePsTuple As Tuple(Of RndvIpIePs, PrTransferObject) = AssociatedParameterDefinitions.FirstOrDefault(Function(x) x.Item1.IP = aIpIePsSource.IP AndAlso
                                                                                                                                 x.Item1.VERSION = aIpIePsSource.VERSION AndAlso
                                                                                                                                 x.Item1.IE = aIpIePsSource.IE AndAlso
                                                                                                                                 x.Item1.IE_SEQ = aIpIePsSource.IE_SEQ AndAlso
                                                                                                                                 x.Item1.PR_SEQ = aIpIePsSource.PR_SEQ)
-            If aNewPstod Is Nothing Then
+            If aIpIePsTuple Is Nothing Then
                 Logger.Instance.Error($"Association of type ""{ObjectType.ParameterDefinition.ToString()}"" with id ""{aIpIePsSource.PR.ToString()}"" and version ""{aIpIePsSource.PR_VERSION.ToString(".")}"" not found")
                 Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.ParameterDefinition.ToString(), aIpIePsSource.PR.ToString(), aIpIePsSource.PR_VERSION.ToString("."))
             End If
-            Return aNewPstod.Item2
+            Return aIpIePsTuple.Item2
         End Function
 
         ''' <summary>
@@ -632,18 +632,18 @@ Namespace TransferObjects
         ''' parameter reference themselves.
         ''' </summary>
         Private Function GetAssociatedPrFromTarget(aIpIePsDaSource As RndvIpIePsDa) As PrTransferObject
-            Dim aNewPstod As Tuple(Of RndvIpIePs, PrTransferObject) = AssociatedParameterDefinitions.FirstOrDefault(Function(x) x.Item1.IP = aIpIePsDaSource.IP AndAlso
+            Dim aIpIePsTuple As Tuple(Of RndvIpIePs, PrTransferObject) = AssociatedParameterDefinitions.FirstOrDefault(Function(x) x.Item1.IP = aIpIePsDaSource.IP AndAlso
                                                                                                                                 x.Item1.VERSION = aIpIePsDaSource.VERSION AndAlso
                                                                                                                                 x.Item1.IE = aIpIePsDaSource.IE AndAlso
                                                                                                                                 x.Item1.IE_SEQ = aIpIePsDaSource.IE_SEQ AndAlso
                                                                                                                                 x.Item1.PR = aIpIePsDaSource.PR AndAlso
                                                                                                                                 x.Item1.PR_VERSION = aIpIePsDaSource.PR_VERSION AndAlso
                                                                                                                                 x.Item1.PR_SEQ = aIpIePsDaSource.PR_SEQ)
-            If aNewPstod Is Nothing Then
+            If aIpIePsTuple Is Nothing Then
                 Logger.Instance.Error($"Association of type ""{ObjectType.ParameterDefinition.ToString()}"" with id ""{aIpIePsDaSource.PR.ToString()}"" and version ""{aIpIePsDaSource.PR_VERSION.ToString(".")}"" not found")
                 Throw New SynchronizationException("Association of type ""{0}"" with id ""{1}"" and version ""{2}"" not found", ObjectType.ParameterDefinition.ToString(), aIpIePsDaSource.PR.ToString(), aIpIePsDaSource.PR_VERSION.ToString("."))
             End If
-            Return aNewPstod.Item2
+            Return aIpIePsTuple.Item2
         End Function
 
         Private Function GetAssociatedPrAuFromTarget(aIpIePsAuSource As RndvIpIePsAu) As AuTransferObject

@@ -197,9 +197,9 @@ Public Class SchtTransferObject
 		Dim lUniqueAttributeDefinitions As HashSet(Of RndvAu) = GetSetOfAssociatedRndvAu()
 
 		For Each lAttributeDefinition As RndvAu In lUniqueAttributeDefinitions
-			Dim lAuto As New AuTransferObject(lAttributeDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
+			Dim lAuTransferObject As New AuTransferObject(lAttributeDefinition, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
 
-			AssociatedAttributes.Add(lAuto)
+			AssociatedAttributes.Add(lAuTransferObject)
 		Next
 	End Sub
 
