@@ -90,7 +90,7 @@ Partial Public Class Competence
         Dim xReturnDto = Mapper.Map(Of CompetenceHeaderDTO, CompetenceFullDTO)(GetHeader(aCompetenceId))
 
         If xReturnDto IsNot Nothing Then
-            ' 11871 (buttons for document and replanning)
+            ' Buttons for document and replanning
             'Trainings
             xReturnDto.Trainings = New List(Of RequestTemplateHeaderDTO)
 

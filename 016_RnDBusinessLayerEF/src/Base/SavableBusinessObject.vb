@@ -126,7 +126,6 @@ Namespace Base
                 End If
             End If
 
-            'RND-22310
             CreateAdditionalDetails(aInitializedStubs)
 
             Return lResult.Results
@@ -162,7 +161,7 @@ Namespace Base
                 Dim lResultEntity As TResult = Nothing
                 Dim lAuthorization As ObjectAuthorization
 
-                'RND-23099: CheckVersion before validation for every lStub, because on that stage Version is checked, so if is found to be invalid an exception should be thrown. Other way the Version will be checked based on the modifyflag instead
+                'CheckVersion before validation for every lStub, because on that stage Version is checked, so if is found to be invalid an exception should be thrown. Other way the Version will be checked based on the modifyflag instead
                 CheckVersion(lStub)
 
                 ' check if user is authorized
@@ -224,7 +223,7 @@ Namespace Base
                             End If
                         End If
                         lResults.Add(lResultEntity)
-                    'RND-32356 - Include the Detail for Save with Detail - START
+                    'Include the Detail for Save with Detail - START
                     Case ModifyFlag.Assignment
                         lResultEntity = GetEntity(lStub)
 
@@ -235,7 +234,7 @@ Namespace Base
                         End If
 
                         lResults.Add(lResultEntity)
-                    'RND-32356 - Include the Detail for Save with Detail - END
+                    'Include the Detail for Save with Detail - END
                     Case ModifyFlag.Delete
                         ' Throwing here abandons the rest of the batch, while stubs processed
                         ' earlier in the loop keep their changes.
@@ -379,7 +378,6 @@ Namespace Base
                         UpdateNodeNumberAndDependencies(lInstancesInMemoryOnly, lP1, 1000000)
                     End If
 
-                    'RND-14185
                     If lAllRelationsAreInMemoryOnly Then
                         Dim lFirstNodeInstance As TStub = aInstances(0)
                         ' Runs only when GetNewlyAddedInstances found nothing in the whole batch.
@@ -387,7 +385,6 @@ Namespace Base
                         ' ran.
                         lFirstNodeInstance.NodeNumber = lP1 + lStep
                     End If
-                    'end RND-14185
 
                     If lInstancesWithUpdatedFlagTMP.Any Then
                         Dim lInstancesWithUpdatedFlag = GetNewlyAddedInstances(lInstancesWithUpdatedFlagTMP)
@@ -452,7 +449,7 @@ Namespace Base
         ''' <param name="aPrimaryKeys">Primary Key list from the object that has changed the NodeNumber</param>
         ''' <param name="aNewNodeNr">New calculated NodeNumber</param>
         ''' <remarks>
-        ''' RND-22548 Assure to update all founded Objects
+        ''' Assure to update all founded Objects
         ''' </remarks>
         Private Shared Sub UpdateEventsNodeNr(lEvent As DomainObjectNode, aPrimaryKeys As List(Of PrimaryKey), aNewNodeNr As Decimal)
             If lEvent.Children IsNot Nothing Then
@@ -464,7 +461,7 @@ Namespace Base
                     ' For each children we verify the next level of children
                     UpdateEventsNodeNr(lChildNode, aPrimaryKeys, aNewNodeNr)
                     ' Verify if the List of PK's sent is the same as the Event Object PKs
-                    ' RND-23076 - make sure to take into account the last PK of the node event list.
+                    ' Make sure to take into account the last PK of the node event list.
                     If lChildNode.ObjectIds.SequenceEqual(aPrimaryKeys, New PrimaryKeyComparer) Then
                         ' The last key of a matching node holds the node number and is replaced
                         ' with the new one.
@@ -484,13 +481,13 @@ Namespace Base
                     Dim lPrimaryKeyList As List(Of PrimaryKey) = lEvent.ObjectIds.Take(aPrimaryKeys.Count).ToList
                     ' Verify if the List of PK's sent is the same as the Event Object PKs
                     ' and if TypeId are the same
-                    ' RND-23076 - make sure to take into account the last PK of the node event list.
+                    ' Make sure to take into account the last PK of the node event list.
                     If lPrimaryKeyList.SequenceEqual(aPrimaryKeys, New PrimaryKeyComparer) Then
                         lPrimaryKeyList.Last.Value = aNewNodeNr
                     End If
                     ' Verify if the List of PK's sent is the same as the Event Object PKs
                     ' and if TypeId are the same
-                    ' RND-23076 - make sure to take into account the last PK of the node event list.
+                    ' Make sure to take into account the last PK of the node event list.
                     If lEvent.ObjectIds.SequenceEqual(aPrimaryKeys, New PrimaryKeyComparer) Then
                         lEvent.ObjectIds.Last.Value = aNewNodeNr
                     End If

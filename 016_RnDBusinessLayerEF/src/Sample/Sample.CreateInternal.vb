@@ -294,7 +294,7 @@ Namespace Sample
             lResult.CREATED_BY = Session.User.UserId
             lResult.CREATION_DATE = lCreatedDate
 
-            'Task RND-1153: From the sampling date we should not do any conversion, because it is used for labeling purposes. 
+            'From the sampling date we should not do any conversion, because it is used for labeling purposes. 
             'We imagine the label being printed at the customer where this time needs to be same as possibly written on the label.
             'Converting the user time to UTC is responsability of accessing layers.
 

@@ -43,7 +43,6 @@ Partial Public Class TaskDefinition
                                                lWFeature,
                                                lWTopic) Then _
                                                        Throw New BusinessException(GetTranslatedException("UnauthorizedNoUserFar"))
-        ' Changes on 26/02/2013 for bug: 11359
         Dim lTaskSequenceUpdatedByAdmin As Boolean = False
         ' An ID of 0 with version 1 marks a new task. Both ID and Version must have values,
         ' because .Value throws on an empty nullable.

@@ -293,7 +293,7 @@ Public Class ComponentListTree
     ''' <param name="aNewParentQuantity">The new parent quantity</param>
     ''' <remarks>aNewParentQauantity may not be bigger than 100, so Sum of 100 can be avoided!</remarks>
     ''' <amendments>
-    ''' 000754: Define Measure units when components are mixed with different root measure units.
+    ''' Define Measure units when components are mixed with different root measure units.
     ''' In normal cases when a recipe is declared or a component should be merged, 
     ''' the quantity is absolute, except for the root level where the relative 
     ''' percentage values are taken into account for merging and declaring.

@@ -221,7 +221,6 @@ Namespace Frame
                 ResetAFCounters(aNewFrame)
                 lInsertFrame = True
             Else
-                'Fix for bug 20173
                 Dim lFrame = (From lFr In Session.Context.RndvFr
                             Where lFr.FR = aOldFrame.ID AndAlso lFr.FR_VERSION = aOldFrame.Version AndAlso
                             lFr.CONTEXT = aOldFrame.FrameContext
