@@ -204,7 +204,7 @@ Partial Public Class FormulationMaterials
         Dim lResult As Dictionary(Of Decimal, ParameterDefinitionFullDTO) = New Dictionary(Of Decimal, ParameterDefinitionFullDTO)
         ' Inactive parameters are left out, so not every requested ID becomes a key. If an ID
         ' repeats, the first definition is kept.
-        Dim lParameters = (From lPr In Session.Context.RndvPr Where aParametersIds.Contains(lPr.PR) AndAlso lPr.ACTIVE = 1).[Select](CustomMapper.RndvPr_Dto).ToList
+        Dim lParameters = (From lPr In Session.Context.RndvPr Where aParametersIds.Contains(lPr.PR) AndAlso lPr.ACTIVE = NullableBool.True).[Select](CustomMapper.RndvPr_Dto).ToList
 
         For Each lParam In lParameters
             If Not lResult.ContainsKey(lParam.ID.Value) Then
