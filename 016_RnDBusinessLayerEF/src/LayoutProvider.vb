@@ -36,7 +36,7 @@ Public Class LayoutProvider
         ' enumeration queries again. Only rows with ACTIVE = 1 are returned, and any other ACTIVE
         ' value is left out.
         Return mLayouts.
-                Where(Function(layout) layout.LY_TP = aLayoutType And layout.ACTIVE = 1).
+                Where(Function(layout) layout.LY_TP = aLayoutType And layout.ACTIVE = NullableBool.True).
                 Select(Function(layout) New LayoutForTaskPreferenceDTO With {.ID = layout.LY,
                                                                              .ShortDescription = layout.SHORT_DESC})
 

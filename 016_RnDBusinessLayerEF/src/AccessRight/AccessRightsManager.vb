@@ -534,7 +534,7 @@ Namespace AccessRight
         ''' </summary>
         Private Function GetAllActiveUserProfiles() As IQueryable(Of RndvUp)
             Dim lResult = From lUp In Session.Context.RndvUp
-                          Where lUp.ACTIVE = 1
+                          Where lUp.ACTIVE = NullableBool.True
                           Select lUp
 
             Return lResult

@@ -29,7 +29,7 @@ Partial Public Class SpecificationApprover
 
             ' Only users with ACTIVE = 1 get an approval row; unknown or inactive user IDs are
             ' skipped without notice.
-            If Session.Context.RndvUs.FirstOrDefault(Function(x) x.US = lApprover.UserID And x.ACTIVE = 1) IsNot Nothing Then
+            If Session.Context.RndvUs.FirstOrDefault(Function(x) x.US = lApprover.UserID And x.ACTIVE = NullableBool.True) IsNot Nothing Then
                 ' The row is recorded against the target status aSsTo, not the source status.
                 Session.Context.RndvSpApproval.AddFast(Session.Context, New RndvSpApproval With {
                     .SP = lSP,

@@ -142,7 +142,7 @@ Namespace Attribute
                         aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.VERSION = aAttribute.ObjectVersion).ToList.FirstOrDefault.FORMAT
                     End If
                 Else
-                    aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.ACTIVE = 1).ToList.Select(Function(au) au.FORMAT).LastOrDefault
+                    aAttribute.Format = Session.Context.RndvAu.Where(Function(au) au.AU = aAttribute.ID AndAlso au.ACTIVE = NullableBool.True).ToList.Select(Function(au) au.FORMAT).LastOrDefault
                 End If
             End If
 

@@ -26,7 +26,7 @@ Namespace Attribute
       Dim lTr = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lObject.DEF_LC AndAlso lSs.SS_FROM = 1000002).Select(Function(lSs) lSs).FirstOrDefault
       Dim lStatus = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lTr.SS_TO).Select(Function(lFlags) lFlags).FirstOrDefault
       ' Only the active lifecycle row is used; its VERSION becomes LC_VERSION.
-      Dim lLc = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = lObject.DEF_LC And lLifeCycle.ACTIVE = 1).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
+      Dim lLc = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = lObject.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault
 
       lAttributeEf.AU = SequenceGenerator.GetSequence(Of Global.RnD.Model.EF.RndvAu)()
       lAttributeEf.ACTIVE = lStatus.ACTIVE
@@ -90,7 +90,7 @@ Namespace Attribute
     Friend Function GetEditableVersion(aId As Decimal?) As Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO Implements IAttribute.GetEditableVersion
       Dim lAttributeEf = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = aId.Value AndAlso
                                                                          x.ALLOW_MODIFY = 2 AndAlso
-                                                                         x.ACTIVE = 2)
+                                                                         x.ACTIVE = NullableBool.False)
 
       If lAttributeEf Is Nothing Then Return Nothing
 
@@ -106,7 +106,7 @@ Namespace Attribute
     ''' </summary>
     Friend Function GetAttributeList(aId As List(Of Decimal)) As List(Of Global.RnD.BusinessLayer.Interfaces.Model.AttributeDTO) Implements IAttribute.GetList
       Return Session.Context.RndvAu.Where(Function(x) aId.Contains(x.AU) AndAlso
-                                                      x.ACTIVE = 1).
+                                                      x.ACTIVE = NullableBool.True).
                                      Select(CustomMapper.RndvAu_Dto).ToList
     End Function
 

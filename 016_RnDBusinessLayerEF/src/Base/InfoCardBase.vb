@@ -689,7 +689,7 @@ Namespace Base
 				Dim lAllVersions As IQueryable(Of RndvIp)
 				Dim lActiveVersion As RndvIp
 				lAllVersions = Session.Context.RndvIp.Where(Function(x) x.IP = lInfoProfileKey.ID)
-				lActiveVersion = lAllVersions.Where(Function(lIp) lIp.ACTIVE = 1).FirstOrDefault()
+				lActiveVersion = lAllVersions.Where(Function(lIp) lIp.ACTIVE = NullableBool.True).FirstOrDefault()
 
 				If Not lAllVersions.Any() Then
 					Throw New BusinessException(GetTranslatedException("InfoProfileNull"))

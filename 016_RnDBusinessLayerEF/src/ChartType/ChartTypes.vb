@@ -21,7 +21,7 @@ Namespace ChartType
       ' match.
       Dim lFilter = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()
       ' Ordering must precede Skip for paging to be stable.
-      Return Session.Context.RndvCy.Where(Function(x) x.ACTIVE = 1).OrderBy(Function(i) i.SHORT_DESC).ThenBy(Function(i) i.VERSION).Select(Function(au) au).Select(Common.CustomMapper.RndvCy_Dto).Where(Function(x) x.ShortDescription.ToLower().Contains(lFilter) OrElse x.Description.ToLower().Contains(lFilter)).Skip(aSkip).Take(aTake)
+      Return Session.Context.RndvCy.Where(Function(x) x.ACTIVE = NullableBool.True).OrderBy(Function(i) i.SHORT_DESC).ThenBy(Function(i) i.VERSION).Select(Function(au) au).Select(Common.CustomMapper.RndvCy_Dto).Where(Function(x) x.ShortDescription.ToLower().Contains(lFilter) OrElse x.Description.ToLower().Contains(lFilter)).Skip(aSkip).Take(aTake)
     End Function
 
     Friend Function GetHeaders(aOqo As ODataQueryOptions(Of ChartTypeFullDTO)) As IQueryable(Of ChartTypeFullDTO) Implements IChartTypes.GetHeaders
@@ -43,9 +43,9 @@ Namespace ChartType
         For Each lUcyAu In lUcy.RndvCyAu
           If lUcyAu.AU_VERSION = -1 Then
             'latest version wanted
-            Dim lRndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUcyAu.AU AndAlso x.ACTIVE = 1)
+            Dim lRndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUcyAu.AU AndAlso x.ACTIVE = NullableBool.True)
             If lRndvAu Is Nothing Then
-              lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUcyAu.AU AndAlso x.ACTIVE = 1)
+              lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUcyAu.AU AndAlso x.ACTIVE = NullableBool.True)
             End If
             lUcyAu.RndvAu = lRndvAu
           End If

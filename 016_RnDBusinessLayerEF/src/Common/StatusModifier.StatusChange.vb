@@ -158,8 +158,8 @@ Partial Public Class StatusModifier
 
                 ValidateTransitionFA(lTransition, lEntity, lUser, True)
                 ' Both flags must be computed before ACTIVE is overwritten below.
-                Dim lDeactivated As Boolean = (lEntity.ACTIVE = 1 AndAlso lStatus.ACTIVE = 2)
-                Dim lActivated As Boolean = (lEntity.ACTIVE = 2 AndAlso lStatus.ACTIVE = 1)
+                Dim lDeactivated As Boolean = (lEntity.ACTIVE = NullableBool.True AndAlso lStatus.ACTIVE = NullableBool.False)
+                Dim lActivated As Boolean = (lEntity.ACTIVE = NullableBool.False AndAlso lStatus.ACTIVE = NullableBool.True)
 
                 Dim lNewObject As IStatusChangingConfigurationEntity = TryCast(lEntity, IStatusChangingConfigurationEntity)
                 If lNewObject IsNot Nothing Then

@@ -22,13 +22,13 @@ Partial Public Class StatusModifier
         ' Entities the context already tracks are searched first, so a match there needs no
         ' database query.
         Dim retVal As RndvUs =
-            Session.Context.RndvUs.Local.FirstOrDefault(Function(x) x.USERNAME.ToUpper() = aUsername AndAlso x.ACTIVE = 1)
+            Session.Context.RndvUs.Local.FirstOrDefault(Function(x) x.USERNAME.ToUpper() = aUsername AndAlso x.ACTIVE = NullableBool.True)
         If retVal Is Nothing Then
             aUsername = aUsername.ToUpperInvariant()
             ' Both sides are upper-cased, so the database match ignores case, and only users with
             ' ACTIVE = 1 qualify.
             retVal = Session.Context.RndvUs.FirstOrDefault(Function(x) x.USERNAME.ToUpper() = aUsername AndAlso
-                                                                       x.ACTIVE = 1)
+                                                                       x.ACTIVE = NullableBool.True)
         End If
         Return retVal
     End Function

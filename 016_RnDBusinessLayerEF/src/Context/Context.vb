@@ -105,7 +105,7 @@ Partial Public Class Context
             'It is a SU with ValueList
             If lKey.KeyType = 1 Then
                 ' SingleOrDefault throws if more than one active row matches this attribute.
-                Dim lAu As RndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lKey.Key AndAlso x.ACTIVE = 1)
+                Dim lAu As RndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lKey.Key AndAlso x.ACTIVE = NullableBool.True)
                 If lAu Is Nothing Then
                     Throw New BusinessException(String.Format(GetTranslatedException("AttributeNotFound")))
                 End If
@@ -115,7 +115,7 @@ Partial Public Class Context
                 lValueList.Add(" ")
                 ' Lists distinct active state descriptions, skipping empty ones, after a blank
                 ' entry.
-                lValueList.AddRange(Session.Context.RndvSt.Where(Function(lSt) lSt.SHORT_DESC IsNot Nothing AndAlso lSt.ACTIVE = 1).Select(Function(lSt) lSt.SHORT_DESC).Distinct().ToList())
+                lValueList.AddRange(Session.Context.RndvSt.Where(Function(lSt) lSt.SHORT_DESC IsNot Nothing AndAlso lSt.ACTIVE = NullableBool.True).Select(Function(lSt) lSt.SHORT_DESC).Distinct().ToList())
                 lKey.ValueList = lValueList
             ElseIf lKey.KeyType = 2 Then 'it is a Location
                 Dim lValueList As New List(Of String)

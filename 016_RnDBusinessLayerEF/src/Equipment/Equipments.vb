@@ -45,9 +45,9 @@ Namespace Equipment
                         ' The change tracker's local cache is checked first, so an active AU
                         ' already loaded is not fetched again. SingleOrDefault throws if more than
                         ' one row with ACTIVE = 1 exists for the same AU.
-                        Dim lUau As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUeqau.AU AndAlso x.ACTIVE = 1)
+                        Dim lUau As RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lUeqau.AU AndAlso x.ACTIVE = NullableBool.True)
                         If lUau Is Nothing Then
-                            lUau = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUeqau.AU AndAlso x.ACTIVE = 1)
+                            lUau = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lUeqau.AU AndAlso x.ACTIVE = NullableBool.True)
                         End If
                         lUeqau.RndvAu = lUau
                     End If

@@ -91,7 +91,7 @@ Namespace EventTemplate
 
 			' The lifecycle version comes from the active row of the default lifecycle.
 			Dim lLifeCycle = (From x In Session.Context.RndvLc
-			Where ((x.LC = lDef.DEF_LC) And (x.ACTIVE = 1))).FirstOrDefault
+			Where ((x.LC = lDef.DEF_LC) And (x.ACTIVE = NullableBool.True))).FirstOrDefault
 			lNewRndvEt.ACTIVE = lFlags.ACTIVE
 			lNewRndvEt.AR = RnD.Common.Enums.AccessRight.Write
 			lNewRndvEt.ALLOW_MODIFY = lFlags.ALLOW_MODIFY

@@ -52,7 +52,7 @@ Namespace History
       If result Is Nothing Then
         ' Only the database fallback filters on ACTIVE = 1, so a tracked inactive user is still
         ' returned.
-        result = Me.Session.Context.RndvUs.SingleOrDefault(Function(x) x.US = aUserId AndAlso x.ACTIVE = 1)
+        result = Me.Session.Context.RndvUs.SingleOrDefault(Function(x) x.US = aUserId AndAlso x.ACTIVE = NullableBool.True)
       End If
 
       If Not result Is Nothing Then

@@ -121,7 +121,7 @@ Namespace InfoFieldDefinition
             ' highest-version fallback below applies.
             If aInfoFieldVersion = -1 Then
                 lResult = (From lUvie In Session.Context.RndvIe
-                           Where lUvie.IE = aInfoFieldId AndAlso lUvie.ACTIVE = 1).Select(CustomMapper.RndvIe_Dto).FirstOrDefault
+                           Where lUvie.IE = aInfoFieldId AndAlso lUvie.ACTIVE = NullableBool.True).Select(CustomMapper.RndvIe_Dto).FirstOrDefault
             Else
                 lResult = (From lUvie In Session.Context.RndvIe
                            Where lUvie.IE = aInfoFieldId AndAlso lUvie.VERSION = aInfoFieldVersion).Select(CustomMapper.RndvIe_Dto).FirstOrDefault
@@ -248,7 +248,7 @@ Namespace InfoFieldDefinition
         Friend Function GetEditableVersion(aId As Decimal?) As InterfacesModel.InfoFieldFullDTO Implements IInfoFieldDefinition.GetEditableVersion
             ' SingleOrDefault throws if more than one row of this id matches both flag values, so
             ' at most one editable version may exist per id.
-            Dim lInfoField = Session.Context.RndvIe.SingleOrDefault(Function(x) x.IE = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = 2)
+            Dim lInfoField = Session.Context.RndvIe.SingleOrDefault(Function(x) x.IE = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = NullableBool.False)
             Dim lResult As InterfacesModel.InfoFieldFullDTO
             If lInfoField IsNot Nothing Then
                 Dim lConverted As New InterfacesModel.InfoFieldFullDTO
@@ -301,7 +301,7 @@ Namespace InfoFieldDefinition
             Dim lSs = (From x In Session.Context.RndvSs Where x.SS = lLcTr.SS_TO Select x).FirstOrDefault
             ' If this query, or any of the three above it except the row-4 lookup, returns
             ' nothing, a later dereference throws.
-            Dim lLifeCycle = (From x In Session.Context.RndvLc Where x.LC = lDef.DEF_LC And x.ACTIVE = 1 Select x).FirstOrDefault
+            Dim lLifeCycle = (From x In Session.Context.RndvLc Where x.LC = lDef.DEF_LC And x.ACTIVE = NullableBool.True Select x).FirstOrDefault
 
             lRndvIeInstance.IE = SequenceGenerator.GetSequence(Of RndvIe)()
             lRndvIeInstance.ACTIVE = lSs.ACTIVE

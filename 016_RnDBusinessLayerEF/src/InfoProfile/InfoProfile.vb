@@ -104,7 +104,7 @@ Namespace InfoProfile
         Friend Function GetEditableVersion(aId As Decimal?) As InfoProfileFullDTO Implements IInfoProfile.GetEditableVersion
             ' SingleOrDefault throws if more than one editable, active version exists. It returns
             ' Nothing when there is none.
-            Dim foundObject = Session.Context.RndvIp.SingleOrDefault(Function(x) x.IP = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = 2)
+            Dim foundObject = Session.Context.RndvIp.SingleOrDefault(Function(x) x.IP = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = NullableBool.False)
             If foundObject IsNot Nothing Then
                 Dim result As New InfoProfileFullDTO
                 CustomMapper.Map(foundObject, result)
@@ -135,7 +135,7 @@ Namespace InfoProfile
                 Session.Context.RndvIp.Where(Function(ip) _
                     Not CType(ip.RndvIpIe, IEnumerable(Of RnD.Model.EF.RndvIpIe)) _
                         .Any(Function(x) x.DSP_TP = 27 OrElse x.DSP_TP = 28 OrElse x.DSP_TP = 30 OrElse x.DSP_TP = 33) AndAlso
-                          ip.ACTIVE = 1).Select(CustomMapper.RndvIp_FullDto)
+                          ip.ACTIVE = NullableBool.True).Select(CustomMapper.RndvIp_FullDto)
 
             If aOqo Is Nothing Then Return qr
             Return CType(aOqo.ApplyTo(qr), IQueryable(Of InfoProfileFullDTO)).AsNoTracking.AsQueryable
@@ -169,9 +169,9 @@ Namespace InfoProfile
                     ' including one loaded by an earlier iteration, is not queried again. If no
                     ' active version exists, the link is set to Nothing.
                     If lRndvIpAu.AU_VERSION = -1 Then
-                        Dim lRndvAu As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = 1)
+                        Dim lRndvAu As Global.RnD.Model.EF.RndvAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         If lRndvAu Is Nothing Then
-                            lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = 1)
+                            lRndvAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lRndvIpAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         End If
                         lRndvIpAu.RndvAu = lRndvAu
                     End If
@@ -203,7 +203,7 @@ Namespace InfoProfile
                     .Select(Function(lFlags) lFlags).FirstOrDefault()
             Dim lActiveLifeCycle As Global.RnD.Model.EF.RndvLc =
                 Session.Context.RndvLc.Where(
-                    Function(lLifeCycle) lLifeCycle.LC = defObj.DEF_LC AndAlso lLifeCycle.ACTIVE = 1) _
+                    Function(lLifeCycle) lLifeCycle.LC = defObj.DEF_LC AndAlso lLifeCycle.ACTIVE = NullableBool.True) _
                     .Select(Function(lLifeCycle) lLifeCycle).FirstOrDefault()
 
             ' The ID is drawn from the sequence now, although nothing is added to the context by

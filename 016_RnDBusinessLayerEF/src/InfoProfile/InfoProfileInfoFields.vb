@@ -156,7 +156,7 @@ Namespace InfoProfile
     ''' The active info field definitions, one column each in the layouts that show info fields.
     ''' </summary>
     Friend Function GetHeadersForLayout() As IQueryable(Of InfoFieldDTO) Implements IInfoProfileInfoFields.GetHeadersForLayout
-      Return Session.Context.RndvIe.Where(Function(x) x.ACTIVE = 1).Select(CustomMapper.RndvIe_Dto)
+      Return Session.Context.RndvIe.Where(Function(x) x.ACTIVE = NullableBool.True).Select(CustomMapper.RndvIe_Dto)
     End Function
 
     Friend Function GetAllHeaders(ByVal aOqo As ODataQueryOptions(Of InfoFieldFullDTO), ByVal aInfoFieldType As Decimal) As IQueryable(Of InfoFieldFullDTO) Implements IInfoProfileInfoFields.GetAllHeaders

@@ -14,7 +14,7 @@ Partial Public Class Layout
         Dim lLayoutType As Decimal = aLayoutType
         Return (From lLy In Session.Context.RndvLy
                 Join lPref In Session.Context.RndvLyPref On lLy.LY Equals lPref.LY And lLy.VERSION Equals lPref.VERSION
-                Where lLy.LY_TP = lLayoutType AndAlso lLy.ACTIVE = 1 AndAlso lPref.PREF_NAME = lPrefKey
+                Where lLy.LY_TP = lLayoutType AndAlso lLy.ACTIVE = NullableBool.True AndAlso lPref.PREF_NAME = lPrefKey
                 Select lLy.LY).FirstOrDefault()
     End Function
 

@@ -34,7 +34,7 @@ Namespace Layout
 
             ' An active row wins; otherwise the highest version for the short description and type
             ' is used, even if inactive.
-            Dim lRndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix As RndvLy) ix.SHORT_DESC = aShortDescription AndAlso ix.LY_TP = aType AndAlso ix.ACTIVE = 1)
+            Dim lRndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix As RndvLy) ix.SHORT_DESC = aShortDescription AndAlso ix.LY_TP = aType AndAlso ix.ACTIVE = NullableBool.True)
             If lRndvLy Is Nothing Then
                 lRndvLy = Session.Context.RndvLy.Where(Function(ix As RndvLy) ix.SHORT_DESC = aShortDescription AndAlso ix.LY_TP = aType).OrderByDescending(Function(x) x.VERSION).FirstOrDefault
                 ' The message gets the short description and the type as its two format arguments.
@@ -53,7 +53,7 @@ Namespace Layout
 
         Public Function GetLayoutDetails(ByVal aID As Decimal, ByVal aType As LayoutType) As System.Linq.IQueryable(Of LayoutDetailDTO) Implements ILayout.GetLayoutDetails
             ' Same lookup as above, but by layout id and type.
-            Dim lRndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix As RndvLy) ix.LY = aID AndAlso ix.LY_TP = aType AndAlso ix.ACTIVE = 1)
+            Dim lRndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix As RndvLy) ix.LY = aID AndAlso ix.LY_TP = aType AndAlso ix.ACTIVE = NullableBool.True)
             If lRndvLy Is Nothing Then
                 lRndvLy = Session.Context.RndvLy.Where(Function(ix As RndvLy) ix.LY = aID AndAlso ix.LY_TP = aType).OrderByDescending(Function(x) x.VERSION).FirstOrDefault
                 If lRndvLy Is Nothing Then Throw New BusinessException(GetTranslatedException("LayoutNotFound"))

@@ -45,7 +45,7 @@ Namespace Layout
 
             'Get aLy object
             Dim lLy As RndvLy = Session.Context.RndvLy _
-                .FirstOrDefault(Function(ix) ix.LY = aLayout AndAlso ix.LY_TP = aLayoutType AndAlso ix.ACTIVE = 1)
+                .FirstOrDefault(Function(ix) ix.LY = aLayout AndAlso ix.LY_TP = aLayoutType AndAlso ix.ACTIVE = NullableBool.True)
 
             If lLy Is Nothing Then
 
@@ -76,11 +76,11 @@ Namespace Layout
             Dim lTuple As New List(Of Tuple(Of String, String, String))
 
             'Get the layout Id
-            Dim lsht = Session.Context.RndvTk.FirstOrDefault(Function(tk) tk.TK = CDec(aTask.Task) AndAlso tk.TK_TP = aTask.TaskType AndAlso tk.ACTIVE = 1)
+            Dim lsht = Session.Context.RndvTk.FirstOrDefault(Function(tk) tk.TK = CDec(aTask.Task) AndAlso tk.TK_TP = aTask.TaskType AndAlso tk.ACTIVE = NullableBool.True)
             If lsht IsNot Nothing Then
                 Dim lLayoutId As Decimal = Layout.GetLayoutIdForTaskType(aTask.TaskType, lsht.SHORT_DESC, aLayoutPreference.GetDescription)
                 'Get Ly object
-                Dim lLy As RndvLy = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLayoutId AndAlso x.ACTIVE = 1)
+                Dim lLy As RndvLy = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLayoutId AndAlso x.ACTIVE = NullableBool.True)
                 If lLy IsNot Nothing Then
                     For Each lLyDet In lLy.RndvLyDetails
                         ' COL_TP must contain an "@", or reading element 1 throws. The part before

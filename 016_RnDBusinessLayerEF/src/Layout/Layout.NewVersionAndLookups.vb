@@ -89,7 +89,7 @@ Namespace Layout
 
     Public Function GetLayoutDetailsForTaskType(ByVal aType As String, ByVal aTaskid As Decimal, ByVal aPreference As String) As IQueryable(Of LayoutDetailDTO) Implements ILayout.GetLayoutDetailsForTaskType
       ' Only an active task is matched, and its short description selects the preference.
-      Dim task As RndvTk = Session.Context.RndvTk.FirstOrDefault(Function(ix) ix.TK = aTaskid AndAlso ix.ACTIVE = 1)
+      Dim task As RndvTk = Session.Context.RndvTk.FirstOrDefault(Function(ix) ix.TK = aTaskid AndAlso ix.ACTIVE = NullableBool.True)
       If task IsNot Nothing Then
         Dim taskShortDesc As String = task.SHORT_DESC
         Return GetLayoutDetailsForTaskType(aType, taskShortDesc, aPreference)
@@ -151,7 +151,7 @@ Namespace Layout
     Public Function GetActiveLayout(ByVal aId As Decimal) As LayoutHeaderDTO Implements ILayout.GetActiveLayout
 
       Dim layoutDB As RndvLy = Session.Context.RndvLy.FirstOrDefault(Function(ix) ix.LY = aId AndAlso
-                                   ix.ACTIVE = 1)
+                                   ix.ACTIVE = NullableBool.True)
 
       If layoutDB Is Nothing Then
         Throw New BusinessException(GetTranslatedException("LayoutNotFound"))

@@ -25,7 +25,7 @@ Namespace Layout
       ' A version of -1 selects the currently active version. SingleOrDefault returns Nothing when
       ' no row matches and throws when more than one does.
       If aLayoutVersion = -1 Then
-        lLayout = (From lLy In Session.Context.RndvLy Where lLy.LY = aLayoutId AndAlso lLy.ACTIVE = 1).Select(CustomMapper.RndvLy_FullDto).SingleOrDefault
+        lLayout = (From lLy In Session.Context.RndvLy Where lLy.LY = aLayoutId AndAlso lLy.ACTIVE = NullableBool.True).Select(CustomMapper.RndvLy_FullDto).SingleOrDefault
       Else
         lLayout = (From lLy In Session.Context.RndvLy Where lLy.LY = aLayoutId AndAlso lLy.VERSION = aLayoutVersion).Select(CustomMapper.RndvLy_FullDto).SingleOrDefault
       End If
@@ -56,7 +56,7 @@ Namespace Layout
       Dim lTransition = (From lSs In Session.Context.RndvLcTr Where lSs.LC = lObjectDef.DEF_LC AndAlso lSs.SS_FROM = 1000002D Select lSs).FirstOrDefault
       Dim lStatus = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lTransition.SS_TO Select lFlags).FirstOrDefault
       ' Only an active lifecycle matches. Its VERSION and NAME are copied onto the new layout.
-      Dim lCycle = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lObjectDef.DEF_LC And lLifeCycle.ACTIVE = 1 Select lLifeCycle).FirstOrDefault
+      Dim lCycle = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lObjectDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True Select lLifeCycle).FirstOrDefault
 
       ' The layout is new and unsaved, so LY and LY_TP are 0 and VERSION starts at 1.
       lRndvLy.LY = 0

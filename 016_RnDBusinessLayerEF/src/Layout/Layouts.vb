@@ -101,7 +101,7 @@ Namespace Layout
                                            .Where(Function(x) x.SHORT_DESC.ToLower().Contains(lShortDescFilter) _
                                                      AndAlso
                                                      lLayoutTypesFilter.Contains(x.LY_TP))
-            If aActivesOnly Then lLayoutsFiltered = lLayoutsFiltered.Where(Function(x) x.ACTIVE = 1)
+            If aActivesOnly Then lLayoutsFiltered = lLayoutsFiltered.Where(Function(x) x.ACTIVE = NullableBool.True)
             ' LINQ to Entities accepts Skip only on ordered input, so the OrderBy must stay ahead
             ' of Skip. With aSkip = 20 and aTake = 10 this returns rows 21 to 30 by short
             ' description.
@@ -396,7 +396,7 @@ Namespace Layout
                 ' leaves no entry.
                 Dim lLayout As RndvLy = Session.Context.RndvLy.Where(
                         Function(x) x.LY = lLayoutId AndAlso
-                                    x.ACTIVE = 1).FirstOrDefault()
+                                    x.ACTIVE = NullableBool.True).FirstOrDefault()
 
                 If (lLayout IsNot Nothing) Then
                     Dim lNewHeader As New LayoutHeaderDTO()
@@ -432,7 +432,7 @@ Namespace Layout
                                           .ToString()
             ' ToList runs the query once, before the per-layout lookups start.
             Dim lLayouts As List(Of RndvLy) = Session.Context.RndvLy.Where(Function(x) x.LY_TP = lLayoutType AndAlso
-                                                                                        x.ACTIVE = 1).ToList()
+                                                                                        x.ACTIVE = NullableBool.True).ToList()
             For Each lLayout In lLayouts
                 ' This runs one query per plate layout and matches on LY alone, across all
                 ' versions. A layout is kept only when no row under the default-layout key points

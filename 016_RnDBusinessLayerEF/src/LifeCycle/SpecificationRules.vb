@@ -56,12 +56,12 @@ Namespace LifeCycle
         aCtx.CachedResult = aSession.Context.RndvSp.Join(aSession.Context.RndvSs, Function(x) x.SS, Function(y) CType(y.SS, Decimal?), Function(sp, ss) New With {.RndvSp = sp, .RndvSs = ss}).Any(
                               Function(x) x.RndvSp.SP = Entity.SP AndAlso
                                           x.RndvSp.SP_VERSION < Entity.SP_VERSION AndAlso
-                                          x.RndvSs.ACTIVE = 2 AndAlso
+                                          x.RndvSs.ACTIVE = NullableBool.False AndAlso
                                           (x.RndvSs.ALLOW_MODIFY = 3 OrElse
                                            x.RndvSs.ALLOW_MODIFY = 2 OrElse
-                                           x.RndvSs.APPROVED = 1 OrElse
-                                           x.RndvSs.REJECTED = 1 OrElse
-                                           x.RndvSs.RndvLcTrs.Join(aSession.Context.RndvSs, Function(x1) x1.SS_TO, Function(y1) y1.SS, Function(lctr, ss) ss).Any(Function(ss) ss.APPROVED = 1))) 'Check the condition of transitions when specification is final. It could be changed only if is remain current until last version in valid status.
+                                           x.RndvSs.APPROVED = NullableBool.True OrElse
+                                           x.RndvSs.REJECTED = NullableBool.True OrElse
+                                           x.RndvSs.RndvLcTrs.Join(aSession.Context.RndvSs, Function(x1) x1.SS_TO, Function(y1) y1.SS, Function(lctr, ss) ss).Any(Function(ss) ss.APPROVED = NullableBool.True))) 'Check the condition of transitions when specification is final. It could be changed only if is remain current until last version in valid status.
       End If
       Return aCtx.CachedResult
     End Function
@@ -73,11 +73,11 @@ Namespace LifeCycle
         ' APPROVED on the version's own status is not tested.
         aCtx.CachedResult = aSession.Context.RndvSp.Join(aSession.Context.RndvSs, Function(x) x.SS, Function(y) CType(y.SS, Decimal?), Function(sp, ss) New With {.RndvSp = sp, .RndvSs = ss}).Any(
                               Function(x) x.RndvSp.SP = Entity.SP AndAlso
-                                          x.RndvSs.ACTIVE = 2 AndAlso
+                                          x.RndvSs.ACTIVE = NullableBool.False AndAlso
                                           (x.RndvSs.ALLOW_MODIFY = 3 OrElse
                                            x.RndvSs.ALLOW_MODIFY = 2 OrElse
-                                           x.RndvSs.REJECTED = 1 OrElse
-                                           x.RndvSs.RndvLcTrs.Join(aSession.Context.RndvSs, Function(x1) x1.SS_TO, Function(y1) y1.SS, Function(lctr, ss) ss).Any(Function(ss) ss.APPROVED = 1))) 'Check the condition of transitions when specification is final. It could be changed only if is remain current until last version in valid status.
+                                           x.RndvSs.REJECTED = NullableBool.True OrElse
+                                           x.RndvSs.RndvLcTrs.Join(aSession.Context.RndvSs, Function(x1) x1.SS_TO, Function(y1) y1.SS, Function(lctr, ss) ss).Any(Function(ss) ss.APPROVED = NullableBool.True))) 'Check the condition of transitions when specification is final. It could be changed only if is remain current until last version in valid status.
       End If
       Return aCtx.CachedResult
     End Function

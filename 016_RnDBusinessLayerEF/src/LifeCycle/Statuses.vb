@@ -133,9 +133,9 @@ Namespace LifeCycle
     ''' </summary>
     Public Function GetStatusesForApproval() As List(Of BaseStatusDTO) Implements IStatuses.GetStatusesForApproval
       Return (From lc In Session.Context.RndvLc
-              Where lc.ACTIVE = 1
+              Where lc.ACTIVE = NullableBool.True
               Join lctr In Session.Context.RndvLcTr On lc.LC Equals lctr.LC And lc.VERSION Equals lctr.VERSION
-              Where lctr.SIGNOFF_REQUIRED = 1
+              Where lctr.SIGNOFF_REQUIRED = NullableBool.True
               Join ss In Session.Context.RndvSs On lctr.SS_FROM Equals ss.SS
               Select New BaseStatusDTO With
                   {

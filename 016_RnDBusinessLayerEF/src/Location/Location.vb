@@ -69,7 +69,7 @@ Namespace Location
                                  Where lFlags.SS = LifeCycleTransition.SS_FROM
                                  Select lFlags).FirstOrDefault
             Dim DefaultLifeCycle = (From lLifeCycle In Me.Session.Context.RndvLc
-                                    Where lLifeCycle.LC = DefaultObject.DEF_LC And lLifeCycle.ACTIVE = 1
+                                    Where lLifeCycle.LC = DefaultObject.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True
                                     Select lLifeCycle).FirstOrDefault
 
             resultEntity.LO = 0
@@ -307,7 +307,7 @@ Namespace Location
             ' active rows of this type are fetched.
             Return (From x In Me.Session.Context.RndvLo
                     Where x.LO_TYPE.Equals(aLocationType) AndAlso
-                        x.ACTIVE = 1).Select(CustomMapper.RndvLoBase_Dto).OrderBy(orderByFunction)
+                        x.ACTIVE = NullableBool.True).Select(CustomMapper.RndvLoBase_Dto).OrderBy(orderByFunction)
         End Function
 
         Private Sub UpdateAllergens(aNewAllergens As List(Of AllergenDTO), aOldAllergens As List(Of AllergenDTO),

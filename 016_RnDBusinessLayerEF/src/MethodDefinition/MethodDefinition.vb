@@ -157,7 +157,7 @@ Namespace MethodDefinition
         Friend Function GetEditableVersion(aId As Decimal?) As MethodDefinitionFullDTO Implements IMethodDefinition.GetEditableVersion
             ' SingleOrDefault throws if more than one version of this MT has ALLOW_MODIFY = 2 and
             ' ACTIVE = 2.
-            Dim lEditableVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.SingleOrDefault(Function(x) x.MT = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = 2)
+            Dim lEditableVersion As Global.RnD.Model.EF.RndvMt = Session.Context.RndvMt.SingleOrDefault(Function(x) x.MT = aId.Value AndAlso x.ALLOW_MODIFY = 2 AndAlso x.ACTIVE = NullableBool.False)
             If lEditableVersion IsNot Nothing Then
                 Dim lResult As New MethodDefinitionFullDTO
                 ' Only the header part is mapped. Child collections of the result stay unset.
@@ -419,7 +419,7 @@ Namespace MethodDefinition
                           Select lSsFlags).FirstOrDefault
 
             Dim lLifeCycle = (From lLc In Session.Context.RndvLc
-                              Where lLc.LC = lDefDc.DEF_LC And lLc.ACTIVE = 1
+                              Where lLc.LC = lDefDc.DEF_LC And lLc.ACTIVE = NullableBool.True
                               Select lLc).FirstOrDefault
 
             ' An ID is drawn from the sequence although nothing is stored yet.

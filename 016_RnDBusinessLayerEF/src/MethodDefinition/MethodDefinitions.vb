@@ -28,7 +28,7 @@ Namespace MethodDefinition
         ''' in the layouts that show method cells.
         ''' </summary>
         Friend Function GetHeadersForLayout() As IQueryable(Of MethodCellHeaderDTO) Implements IMethodDefinitions.GetHeadersForLayout
-            Dim lActiveMethods = Session.Context.RndvMt.Where(Function(x) x.ACTIVE = 1)
+            Dim lActiveMethods = Session.Context.RndvMt.Where(Function(x) x.ACTIVE = NullableBool.True)
             Dim lCells = (From lCell In Session.Context.RndvMtCell
                           Join lMethod In lActiveMethods On lCell.MT Equals lMethod.MT And lCell.VERSION Equals lMethod.VERSION
                           Select lCell.CELL_SHORT_DESC, lCell.CELL_TP).Distinct().ToList()
@@ -52,7 +52,7 @@ Namespace MethodDefinition
 
             ' The database order is a default. OData options applied below can reorder or
             ' filter on top of it.
-            Dim result = Session.Context.RndvMt.Where(Function(x) x.ACTIVE = 1).OrderBy(Function(x) x.SHORT_DESC).Select(Common.CustomMapper.RndvMt_FullDto)
+            Dim result = Session.Context.RndvMt.Where(Function(x) x.ACTIVE = NullableBool.True).OrderBy(Function(x) x.SHORT_DESC).Select(Common.CustomMapper.RndvMt_FullDto)
 
             If aOqo Is Nothing Then
                 Return result
@@ -107,7 +107,7 @@ Namespace MethodDefinition
                 ' were already dropped in GetActivePrs.
                 Dim lCurrentSampleFullMtIds = From x In Session.Context.RndvMt
                                               Where lCurrentSampleMtIds.Contains(x.MT) _
-                                              AndAlso x.ACTIVE = 1
+                                              AndAlso x.ACTIVE = NullableBool.True
                                               Select x.MT
 
                 ' Intersact all methods of all samples
@@ -147,9 +147,9 @@ Namespace MethodDefinition
                         ' Entities already in the context are checked first, which saves a
                         ' database round trip. SingleOrDefault throws if more than one active
                         ' row shares the AU.
-                        Dim lLocalAtAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lMtAu.AU AndAlso x.ACTIVE = 1)
+                        Dim lLocalAtAu = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lMtAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         If lLocalAtAu Is Nothing Then
-                            lLocalAtAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lMtAu.AU AndAlso x.ACTIVE = 1)
+                            lLocalAtAu = Session.Context.RndvAu.SingleOrDefault(Function(x) x.AU = lMtAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         End If
                         lMtAu.RndvAu = lLocalAtAu
                     End If
@@ -212,7 +212,7 @@ Namespace MethodDefinition
                 For Each lCurMethod In aMethods
                     Dim lResultItem = (From x In Session.Context.RndvMt
                             Where x.MT = lCurMethod _
-                            And x.ACTIVE = 1
+                            And x.ACTIVE = NullableBool.True
                             Select x).Select(Common.CustomMapper.RndvMt_FullDtoCompiled).FirstOrDefault
                     If lResultItem Is Nothing = False Then
                         lResult.Add(lResultItem)
@@ -231,7 +231,7 @@ Namespace MethodDefinition
 
             Dim lAllMethods = New List(Of MethodDefinitionFullDTO)
 
-            Dim lResult = (Session.Context.RndvMt.Where(Function(x) x.ACTIVE = 1).OrderBy(Function(x) x.SHORT_DESC).Select(Common.CustomMapper.RndvMt_FullDtoCompiled)).ToList
+            Dim lResult = (Session.Context.RndvMt.Where(Function(x) x.ACTIVE = NullableBool.True).OrderBy(Function(x) x.SHORT_DESC).Select(Common.CustomMapper.RndvMt_FullDtoCompiled)).ToList
 
             For Each lRes In lResult
 
@@ -266,7 +266,7 @@ Namespace MethodDefinition
                                Select x.PR
                                )
             Dim lAllowAnyList = (From x In Session.Context.RndvPr
-                  Where lActivePrIds.Contains(x.PR) AndAlso x.ACTIVE = 1
+                  Where lActivePrIds.Contains(x.PR) AndAlso x.ACTIVE = NullableBool.True
                   Select New EntityWithAllowAny With {
                       .ID = x.PR,
                       .AllowAny = x.ALLOW_ANY_MT}
@@ -328,7 +328,7 @@ Namespace MethodDefinition
                               )
 
             Dim lAllowAnyList = From x In Session.Context.RndvPp
-                             Where lActivePpIds.Contains(x.PP) AndAlso x.ACTIVE = 1
+                             Where lActivePpIds.Contains(x.PP) AndAlso x.ACTIVE = NullableBool.True
                              Select New EntityWithAllowAny With {
                                     .ID = x.PP,
                                     .AllowAny = x.ALLOW_ANY_PR}

@@ -131,7 +131,7 @@ Namespace ParameterDefinition
             ' An MT_VERSION of -1 takes the active method version instead of a fixed one.
             If aRndvPrMtAu.MT_VERSION = -1 Then
                 lUvMtDto = (From lUvMt In Session.Context.RndvMt
-                            Where lUvMt.MT = aRndvPrMtAu.MT AndAlso lUvMt.ACTIVE = 1).Select(CustomMapper.RndvMt_Dto).FirstOrDefault
+                            Where lUvMt.MT = aRndvPrMtAu.MT AndAlso lUvMt.ACTIVE = NullableBool.True).Select(CustomMapper.RndvMt_Dto).FirstOrDefault
 
             Else
                 lUvMtDto = (From lUvMt In Session.Context.RndvMt

@@ -367,7 +367,7 @@ Namespace ParameterDefinition
                                 Where lPpPr.PR = aParentId _
                                 AndAlso lPpPr.MT IsNot Nothing
                                 Join lPp In Session.Context.RndvPp On lPpPr.PP Equals lPp.PP And lPpPr.VERSION Equals lPp.VERSION
-                                Where lPp.ACTIVE = 1 OrElse lPp.ALLOW_MODIFY = 2
+                                Where lPp.ACTIVE = NullableBool.True OrElse lPp.ALLOW_MODIFY = 2
                                 Select lPpPr.MT.Value).ToList()
 
             If lPpPrMtMtIds.Count <> 0 Then

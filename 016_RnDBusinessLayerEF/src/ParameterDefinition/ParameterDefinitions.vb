@@ -20,7 +20,7 @@ Namespace ParameterDefinition
             ' ToList runs the query now so each record can be filled in below; later filters on
             ' the returned queryable run in memory, not SQL.
             Dim result = (From lUvpr In Session.Context.RndvPr
-                          Where lUvpr.ACTIVE = 1
+                          Where lUvpr.ACTIVE = NullableBool.True
                           Select lUvpr).Select(CustomMapper.RndvPr_FullDto).ToList
 
             For Each lRecord In result
@@ -33,7 +33,7 @@ Namespace ParameterDefinition
         Friend Function GetHeaders() As IQueryable(Of ParameterDefinitionHeaderDTO) Implements IParameterDefinitions.GetHeaders
             ' Deferred: this runs in the database only when enumerated.
             Return (From lUvpr In Session.Context.RndvPr
-                    Where lUvpr.ACTIVE = 1
+                    Where lUvpr.ACTIVE = NullableBool.True
                     Select lUvpr).Select(CustomMapper.RndvPr_Dto)
 
         End Function

@@ -223,7 +223,7 @@ Namespace ParameterProfile
             Dim lDefaultStatus As RnD.Model.EF.RndvLcTr = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lDEFLIFECYCLE.DEF_LC AndAlso lSs.SS_FROM = SystemStatus.Prototype).Select(Function(lSs) lSs).FirstOrDefault
             Dim lFlags As RnD.Model.EF.RndvSs = Session.Context.RndvSs.Where(Function(lStatus) lStatus.SS = lDefaultStatus.SS_TO).Select(Function(lStatus) lStatus).FirstOrDefault
             Dim lLifeCycle As RnD.Model.EF.RndvLc = Session.Context.RndvLc.Where(Function(lLc) lLc.LC = lDEFLIFECYCLE.DEF_LC _
-                                                                                And lLc.ACTIVE = 1).Select(Function(lLc) lLc).FirstOrDefault
+                                                                                And lLc.ACTIVE = NullableBool.True).Select(Function(lLc) lLc).FirstOrDefault
 
             Dim lResult As New ParameterProfileFullDTO
             Dim lRNDVPP As New RnD.Model.EF.RndvPp

@@ -111,7 +111,7 @@ Public Class ParameterProfiles
             Dim lRndPp = .RndvPp
 
             ' Filter only the active
-            lReturn = lRndPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).Select(CustomMapper.RndvPp_Dto).ToList().AsQueryable
+            lReturn = lRndPp.Where(Function(lUvpp) lUvpp.ACTIVE = NullableBool.True).Select(CustomMapper.RndvPp_Dto).ToList().AsQueryable
         End With
         Return lReturn
     End Function
@@ -146,9 +146,9 @@ Public Class ParameterProfiles
                     ' cache is tried first to avoid a query. SingleOrDefault throws if more than
                     ' one active version exists.
                     If lRndvPpAu.AU_VERSION = -1 Then
-                        Dim lRndvAu = .RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvPpAu.AU AndAlso x.ACTIVE = 1)
+                        Dim lRndvAu = .RndvAu.Local.SingleOrDefault(Function(x) x.AU = lRndvPpAu.AU AndAlso x.ACTIVE = NullableBool.True)
                         If lRndvAu Is Nothing Then
-                            lRndvAu = .RndvAu.Where(Function(x) x.AU = lRndvPpAu.AU AndAlso x.ACTIVE = 1).SingleOrDefault
+                            lRndvAu = .RndvAu.Where(Function(x) x.AU = lRndvPpAu.AU AndAlso x.ACTIVE = NullableBool.True).SingleOrDefault
                         End If
                         lRndvPpAu.RndvAu = lRndvAu
                     End If
@@ -162,7 +162,7 @@ Public Class ParameterProfiles
         Implements IParameterProfiles.GetFull
         Dim ParameterProfiles As List(Of ParameterProfileFullDTO)
         With Session.Context
-            ParameterProfiles = .RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).Select(CustomMapper.RndvPp_FullDto).ToList
+            ParameterProfiles = .RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = NullableBool.True).Select(CustomMapper.RndvPp_FullDto).ToList
             For Each lParameterProfile In ParameterProfiles
                 ' This runs one extra relations lookup per active profile.
                 lParameterProfile.ParameterDefinitions = New ParameterProfileParameterDefinitions(Session).GetFullRelations(lParameterProfile.ObjectId, lParameterProfile.ObjectVersion, lParameterProfile.Context, lParameterProfile.CONTEXT_KEY1, lParameterProfile.CONTEXT_KEY2, lParameterProfile.CONTEXT_KEY3, lParameterProfile.CONTEXT_KEY4, lParameterProfile.CONTEXT_KEY5, False)
@@ -273,7 +273,7 @@ Public Class ParameterProfiles
 
     '   Return All Possible Parameter Profile Parameter Definitions
     Private Function GetAllPossibleParameterProfiles() As IEnumerable(Of ParameterProfileFullDTO)
-        Return Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).Select(CustomMapper.RndvPp_FullDto).ToList
+        Return Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = NullableBool.True).Select(CustomMapper.RndvPp_FullDto).ToList
     End Function
 
     ' Validate that no duplicates are available in NEW relations of Parameter Profile

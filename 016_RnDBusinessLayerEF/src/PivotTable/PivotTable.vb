@@ -100,12 +100,12 @@ Namespace PivotTable
         End Sub
 
         Private Function GetSamples(aRequestId As Decimal, aSkip As Int32, aTake As Int32) As List(Of SampleFullDTO)
-            Dim lActiveTk = Session.Context.RndvTk.FirstOrDefault(Function(tk) tk.TK = CType(Session.Task.Task, Decimal) AndAlso tk.TK_TP = Session.Task.TaskType AndAlso tk.ACTIVE = 1)
+            Dim lActiveTk = Session.Context.RndvTk.FirstOrDefault(Function(tk) tk.TK = CType(Session.Task.Task, Decimal) AndAlso tk.TK_TP = Session.Task.TaskType AndAlso tk.ACTIVE = NullableBool.True)
             If lActiveTk Is Nothing Then
                 Throw New RnD.Common.Exceptions.BusinessException($"There's no active task of type '{Session.Task.TaskType}' and id '{Session.Task.Task}' in the database!")
             End If
             Dim lLyId = Layout.GetLayoutIdForTaskType(Session.Task.TaskType, lActiveTk.SHORT_DESC, Preferences.rqlistScHeaderLy.GetDescription())
-            Dim lActiveLayout = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLyId AndAlso x.ACTIVE = 1)
+            Dim lActiveLayout = Session.Context.RndvLy.SingleOrDefault(Function(x) x.LY = lLyId AndAlso x.ACTIVE = NullableBool.True)
             If lActiveLayout Is Nothing Then
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format("There's no active layout of type '{0}' in the database!", "rnd_sc_header"))
             Else

@@ -45,11 +45,11 @@ Namespace Plate
         End Function
 
         Public Function GetActivePlates() As IQueryable(Of Decimal) Implements IPlates.GetActivePlates
-            Return Session.Context.RndvPl.Where(Function(x) x.ACTIVE = 1).Select(Function(x) x.PL)
+            Return Session.Context.RndvPl.Where(Function(x) x.ACTIVE = RnD.Common.Enums.NullableBool.True).Select(Function(x) x.PL)
         End Function
 
         Public Function GetPlatesActive() As IQueryable(Of PlateFullDTO) Implements IPlates.GetPlatesActive
-            Return Session.Context.RndvPl.Where(Function(x) x.ACTIVE = 1).Select(CustomMapper.RndvPl_FullDto)
+            Return Session.Context.RndvPl.Where(Function(x) x.ACTIVE = RnD.Common.Enums.NullableBool.True).Select(CustomMapper.RndvPl_FullDto)
         End Function
 
         ''' <summary>

@@ -97,7 +97,7 @@ Namespace PlateType
             ' An IP_VERSION of -1 links to whichever profile version is currently active.
             If alRndvPltIpAu.IP_VERSION = -1 Then
                 '' last version available.
-                lRndvIp = (From lUvIp In Me.Session.Context.RndvIp Where lUvIp.IP = alRndvPltIpAu.IP AndAlso lUvIp.ACTIVE = 1).Select(CustomMapper.RndvIp_Dto).FirstOrDefault
+                lRndvIp = (From lUvIp In Me.Session.Context.RndvIp Where lUvIp.IP = alRndvPltIpAu.IP AndAlso lUvIp.ACTIVE = NullableBool.True).Select(CustomMapper.RndvIp_Dto).FirstOrDefault
             Else
                 lRndvIp = (From lUvIp In Me.Session.Context.RndvIp Where lUvIp.IP = alRndvPltIpAu.IP AndAlso lUvIp.VERSION = alRndvPltIpAu.IP_VERSION).Select(CustomMapper.RndvIp_Dto).FirstOrDefault
             End If

@@ -36,7 +36,7 @@ Namespace PlateType
             Dim newWellType As New WellTypeDTO
             ' New well types start with LOG_HS = 1 and a green style, and take their ID from the
             ' well type sequence.
-            Common.CustomMapper.Map(New RndvWellType() With {.WELL_TP = SequenceGenerator.GetSequence(Of RndvWellType)(), .LOG_HS = 1, .STYLE = "COLOR:green;"}, newWellType)
+            Common.CustomMapper.Map(New RndvWellType() With {.WELL_TP = SequenceGenerator.GetSequence(Of RndvWellType)(), .LOG_HS = NullableBool.True, .STYLE = "COLOR:green;"}, newWellType)
             Return newWellType
         End Function
 

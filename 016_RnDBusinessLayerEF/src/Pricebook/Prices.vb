@@ -172,7 +172,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                     ' record if the group has one, otherwise the highest VERSION. The text filter
                     ' runs before grouping. So if only an older version's description matches,
                     ' that older version is the row shown.
-                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.ST).Select(Of SampleTypeRecord)(Function(x) If(x.Any(Function(y) y.ACTIVE = 1), x.FirstOrDefault(Function(y) y.ACTIVE = 1), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
+                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.ST).Select(Of SampleTypeRecord)(Function(x) If(x.Any(Function(y) y.ACTIVE = NullableBool.True), x.FirstOrDefault(Function(y) y.ACTIVE = NullableBool.True), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
 
                     ' LINQ to Entities needs an OrderBy before Skip/Take. Ordering by Description
                     ' must stay ahead of the paging calls.
@@ -188,7 +188,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                 Case GetType(RequestTemplateRecord).Name
                     Dim lFilteredData = Session.Context.RndvRt.Where(Function(x As RequestTemplateRecord) (String.IsNullOrEmpty(lContains) OrElse ((x.DESCRIPTION.ToLower.Contains(lContains.ToLower)) OrElse (x.SHORT_DESC.ToLower.Contains(lContains.ToLower)))))
 
-                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.RT).Select(Of RequestTemplateRecord)(Function(x) If(x.Any(Function(y) y.ACTIVE = 1), x.FirstOrDefault(Function(y) y.ACTIVE = 1), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
+                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.RT).Select(Of RequestTemplateRecord)(Function(x) If(x.Any(Function(y) y.ACTIVE = NullableBool.True), x.FirstOrDefault(Function(y) y.ACTIVE = NullableBool.True), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
 
                     lReturn = lGrouped.Select(Function(x) New PriceDropdownInfoDTO() With {.Description = x.DESCRIPTION,
                                                                                        .ShortDescription = x.SHORT_DESC,
@@ -200,7 +200,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                 Case GetType(RndvPp).Name
                     Dim lFilteredData = Session.Context.RndvPp.Where(Function(x As RndvPp) (String.IsNullOrEmpty(lContains) OrElse ((x.DESCRIPTION.ToLower.Contains(lContains.ToLower)) OrElse (x.SHORT_DESC.ToLower.Contains(lContains.ToLower)))))
 
-                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.PP).Select(Of RndvPp)(Function(x) If(x.Any(Function(y) y.ACTIVE = 1), x.FirstOrDefault(Function(y) y.ACTIVE = 1), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
+                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.PP).Select(Of RndvPp)(Function(x) If(x.Any(Function(y) y.ACTIVE = NullableBool.True), x.FirstOrDefault(Function(y) y.ACTIVE = NullableBool.True), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
 
                     lReturn = lGrouped.Select(Function(x) New PriceDropdownInfoDTO() With {.Description = x.DESCRIPTION,
                                                                                        .ShortDescription = x.SHORT_DESC,
@@ -212,7 +212,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                 Case GetType(RndvPr).Name
                     Dim lFilteredData = Session.Context.RndvPr.Where(Function(x As RndvPr) (String.IsNullOrEmpty(lContains) OrElse ((x.DESCRIPTION.ToLower.Contains(lContains.ToLower)) OrElse (x.SHORT_DESC.ToLower.Contains(lContains.ToLower)))))
 
-                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.PR).Select(Of RndvPr)(Function(x) If(x.Any(Function(y) y.ACTIVE = 1), x.FirstOrDefault(Function(y) y.ACTIVE = 1), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
+                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.PR).Select(Of RndvPr)(Function(x) If(x.Any(Function(y) y.ACTIVE = NullableBool.True), x.FirstOrDefault(Function(y) y.ACTIVE = NullableBool.True), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
 
                     lReturn = lGrouped.Select(Function(x) New PriceDropdownInfoDTO() With {.Description = x.DESCRIPTION,
                                                                                        .ShortDescription = x.SHORT_DESC,
@@ -224,7 +224,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                 Case GetType(RndvMt).Name
                     Dim lFilteredData = Session.Context.RndvMt.Where(Function(x As RndvMt) (String.IsNullOrEmpty(lContains) OrElse ((x.DESCRIPTION.ToLower.Contains(lContains.ToLower)) OrElse (x.SHORT_DESC.ToLower.Contains(lContains.ToLower)))))
 
-                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.MT).Select(Of RndvMt)(Function(x) If(x.Any(Function(y) y.ACTIVE = 1), x.FirstOrDefault(Function(y) y.ACTIVE = 1), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
+                    Dim lGrouped = lFilteredData.GroupBy(Function(x) x.MT).Select(Of RndvMt)(Function(x) If(x.Any(Function(y) y.ACTIVE = NullableBool.True), x.FirstOrDefault(Function(y) y.ACTIVE = NullableBool.True), x.OrderByDescending(Function(y) y.VERSION).FirstOrDefault))
 
                     lReturn = lGrouped.Select(Function(x) New PriceDropdownInfoDTO() With {.Description = x.DESCRIPTION,
                                                                                        .ShortDescription = x.SHORT_DESC,
@@ -236,7 +236,7 @@ Optional aFilterExpression As String = Nothing) As Integer Implements IPrices.Ge
                     ' group, so inactive materials are excluded even when the text filter is off.
                     ' The match also checks MA_VALUE, which is returned as ShortDescription, and
                     ' the ID is MA rather than UNIQUE_ID.
-                    Dim lFilteredData = Session.Context.RndvMaterial.Where(Function(x As RndvMaterial) (String.IsNullOrEmpty(lContains) OrElse x.DESCRIPTION.ToLower.Contains(lContains.ToLower) OrElse x.MA_VALUE.ToLower.Contains(lContains.ToLower)) AndAlso (x.ACTIVE = 1))
+                    Dim lFilteredData = Session.Context.RndvMaterial.Where(Function(x As RndvMaterial) (String.IsNullOrEmpty(lContains) OrElse x.DESCRIPTION.ToLower.Contains(lContains.ToLower) OrElse x.MA_VALUE.ToLower.Contains(lContains.ToLower)) AndAlso (x.ACTIVE = NullableBool.True))
 
                     lReturn = lFilteredData.Select(Function(x) New PriceDropdownInfoDTO() With {.Description = x.DESCRIPTION,
                                                                                    .ShortDescription = x.MA_VALUE,

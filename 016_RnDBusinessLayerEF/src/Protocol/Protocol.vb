@@ -356,7 +356,7 @@ Namespace Protocol
             ' SingleOrDefault throws if more than one row of this PT matches, so at most one
             ' modifiable row with ACTIVE 2 may exist per PT. aId must not be Nothing.
             Dim lProtocolInEdit = Session.Context.RndvPt.SingleOrDefault(Function(x) x.PT = aId.Value _
-                                                                         AndAlso (x.ALLOW_MODIFY = AllowModify.Yes) AndAlso x.ACTIVE = 2)
+                                                                         AndAlso (x.ALLOW_MODIFY = AllowModify.Yes) AndAlso x.ACTIVE = NullableBool.False)
 
             Dim lProtocolInEditDTO As ProtocolFullDTO = Nothing
             If Not lProtocolInEdit Is Nothing Then

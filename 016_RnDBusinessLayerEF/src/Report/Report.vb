@@ -27,7 +27,7 @@ Public Class Report
     Public Function GetHeader(aReportId As Decimal) As ReportHeaderDTO Implements RnD.BusinessLayer.Interfaces.Report.IReport.GetHeader
         ' Only active reports are found. SingleOrDefault throws if more than one active row shares
         ' the ID.
-        Dim lReport = Session.Context.RndvRp.Where(Function(i) i.RP = aReportId AndAlso i.ACTIVE = 1).Select(Function(item) New ReportHeaderDTO() With {
+        Dim lReport = Session.Context.RndvRp.Where(Function(i) i.RP = aReportId AndAlso i.ACTIVE = NullableBool.True).Select(Function(item) New ReportHeaderDTO() With {
                                                              .ID = item.RP,
                                                              .Version = item.VERSION,
                                                              .Description = item.DESCRIPTION,

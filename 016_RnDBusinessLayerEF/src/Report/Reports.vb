@@ -19,7 +19,7 @@ Public Class Reports
         ' Only rows with ACTIVE = 1 are returned, ordered by ID. The query runs when the caller
         ' enumerates it.
         Return (From lRp In Session.Context.RndvRp
-                Where lRp.ACTIVE = 1).Select(CustomMapper.RndvRpHeader_Dto).OrderBy(Function(x) x.ID)
+                Where lRp.ACTIVE = RnD.Common.Enums.NullableBool.True).Select(CustomMapper.RndvRpHeader_Dto).OrderBy(Function(x) x.ID)
     End Function
     Public Function GetHeaders(ByVal aReportType As String, ByVal aTaskId As Decimal) As System.Linq.IQueryable(Of Global.RnD.BusinessLayer.Interfaces.Model.ReportHeaderDTO) Implements Global.RnD.BusinessLayer.Interfaces.Report.IReports.GetHeaders
         ' Rows come from RndfGetRpList for the given report type and task. Ordering is by

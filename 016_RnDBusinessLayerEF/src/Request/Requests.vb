@@ -222,7 +222,7 @@ Namespace Request
         ''' ordered by RQ_VALUE.
         ''' </summary>
         Friend Function GetActiveRequests() As IQueryable(Of RequestFullDTO) Implements IRequests.GetActiveRequests
-            Return Session.Context.RndvRq.Where(Function(x) x.ACTIVE = 1).
+            Return Session.Context.RndvRq.Where(Function(x) x.ACTIVE = NullableBool.True).
                 OrderBy(Function(x) x.RQ_VALUE).
                 Select(CustomMapper.RndvRq_FullDto)
         End Function
@@ -630,7 +630,7 @@ Namespace Request
                 If rtType.RT_CHILD_VERSION = -1 Then
                     'RT_CHILD_VERSION = -1 means that the current version of the request template is used for the link
                     Dim currentVersionOfChildRt As RequestTemplateRecord = Session.Context.RndvRt.Where(
-                        Function(lRt) lRt.RT = rtType.RT AndAlso lRt.ACTIVE = 1).SingleOrDefault()
+                        Function(lRt) lRt.RT = rtType.RT AndAlso lRt.ACTIVE = NullableBool.True).SingleOrDefault()
                     If Not currentVersionOfChildRt Is Nothing Then
                         result.Add(currentVersionOfChildRt.RT_CL)
                     End If

@@ -77,7 +77,7 @@ Namespace RequestTemplate
             Dim lHeader As RequestTemplateHeaderDTO
             ' A child version of -1 stands for whichever version of the child template is active.
             If aRndvRtRtAu.RT_CHILD_VERSION = -1 Then
-                lHeader = Session.Context.RndvRt.Where(Function(lUvRT) lUvRT.RT = aRndvRtRtAu.RT_CHILD AndAlso lUvRT.ACTIVE = 1).Select(Common.CustomMapper.RndvRt_Dto).FirstOrDefault
+                lHeader = Session.Context.RndvRt.Where(Function(lUvRT) lUvRT.RT = aRndvRtRtAu.RT_CHILD AndAlso lUvRT.ACTIVE = NullableBool.True).Select(Common.CustomMapper.RndvRt_Dto).FirstOrDefault
             Else
                 lHeader = Session.Context.RndvRt.Where(Function(lUvRT) lUvRT.RT = aRndvRtRtAu.RT_CHILD AndAlso lUvRT.VERSION = aRndvRtRtAu.RT_CHILD_VERSION).Select(Common.CustomMapper.RndvRt_Dto).FirstOrDefault
             End If

@@ -92,7 +92,7 @@ Namespace RequestTemplate
             ' An ST_VERSION of -1 selects the active version of the sample type rather than a
             ' fixed one.
             If aRndvRtStAu.ST_VERSION = -1 Then
-                lSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.ACTIVE = 1).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
+                lSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.ACTIVE = NullableBool.True).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
             Else
                 lSampleTypeHeaderDTO = Me.[Session].Context.RndvSt.Where(Function(lUvSt) lUvSt.ST = aRndvRtStAu.ST AndAlso lUvSt.VERSION = aRndvRtStAu.ST_VERSION).Select(CustomMapper.RndvSt_Dto).FirstOrDefault()
             End If

@@ -131,7 +131,7 @@ Namespace RequestTemplate
         Friend Function GetRequestTemplatesSampleTypes() As IQueryable(Of RequestTemplateFullDTO) Implements IRequestTemplateSampleTypes.GetRequestTemplatesSampleTypes
             Dim lFull = New List(Of RequestTemplateFullDTO)
             Dim lConvert = (From lUvrt In Session.Context.RndvRt
-                            Where lUvrt.ACTIVE = 1
+                            Where lUvrt.ACTIVE = NullableBool.True
                             Select New RequestTemplateFullDTO With {
                                       .ID = lUvrt.RT,
                                       .ObjectVersion = lUvrt.VERSION,

@@ -312,7 +312,7 @@ Namespace Sample
 
             ' SingleOrDefault throws if more than one active lifecycle has this code, and leaves
             ' RndvLc unset if there is none.
-            Dim lSampleLc = Session.Context.RndvLc.Where(Function(lLc) lLc.LC = aSampleType.SC_LC AndAlso lLc.ACTIVE = 1).SingleOrDefault()
+            Dim lSampleLc = Session.Context.RndvLc.Where(Function(lLc) lLc.LC = aSampleType.SC_LC AndAlso lLc.ACTIVE = NullableBool.True).SingleOrDefault()
 
             If lSampleLc IsNot Nothing Then lResult.RndvLc = lSampleLc
 

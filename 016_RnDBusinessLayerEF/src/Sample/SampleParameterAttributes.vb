@@ -112,7 +112,7 @@ Namespace Sample
       Dim layoutVersion = (From tk In Session.Context.RndvTk
                    Where tk.TK.ToString.Equals(Session.Task.Task) AndAlso
                          tk.TK_TP.Equals(Session.Task.TaskType) AndAlso
-                         tk.ACTIVE = 1
+                         tk.ACTIVE = NullableBool.True
                    Select tk.VERSION).SingleOrDefault
 
       Dim preference = (From tk In Session.Context.RndvTkPref
@@ -313,7 +313,7 @@ Namespace Sample
         Dim layoutName = (From tk In Session.Context.RndvTk
                           Where tk.TK.ToString.Equals(Session.Task.Task) AndAlso
                                 tk.TK_TP.Equals(Session.Task.TaskType) AndAlso
-                                tk.ACTIVE = 1
+                                tk.ACTIVE = NullableBool.True
                           Select tk.SHORT_DESC).SingleOrDefault
 
         Dim layoutDetails = New Layout.Layout(Session).GetLayoutDetailsForTaskType(Session.Task.TaskType, layoutName, aPreference.ToString)

@@ -20,7 +20,7 @@ Partial Class SampleParameterGroups
     Public Function MapTestPlanItemToStub(aRndvSc As SampleSequenceRecord, aTestPlanItem As ITestPlanItem, aUserId As Decimal?) As ParameterGroupStub
         ' SingleOrDefault throws if more than one active row matches the profile, context and all
         ' five keys, so at most one active version may exist per key combination.
-        Dim rndvPp = Session.Context.RndvPp.SingleOrDefault(Function(x) x.PP = aTestPlanItem.ParameterProfileId.Value And x.ACTIVE = 1 And x.CONTEXT = If(aTestPlanItem.Context, 0) And x.CONTEXT_KEY1 = aTestPlanItem.ContextKey1 And x.CONTEXT_KEY2 = aTestPlanItem.ContextKey2 And x.CONTEXT_KEY3 = aTestPlanItem.ContextKey3 And x.CONTEXT_KEY4 = aTestPlanItem.ContextKey4 And x.CONTEXT_KEY5 = aTestPlanItem.ContextKey5)
+        Dim rndvPp = Session.Context.RndvPp.SingleOrDefault(Function(x) x.PP = aTestPlanItem.ParameterProfileId.Value And x.ACTIVE = NullableBool.True And x.CONTEXT = If(aTestPlanItem.Context, 0) And x.CONTEXT_KEY1 = aTestPlanItem.ContextKey1 And x.CONTEXT_KEY2 = aTestPlanItem.ContextKey2 And x.CONTEXT_KEY3 = aTestPlanItem.ContextKey3 And x.CONTEXT_KEY4 = aTestPlanItem.ContextKey4 And x.CONTEXT_KEY5 = aTestPlanItem.ContextKey5)
         If rndvPp Is Nothing Then
             Throw New BusinessException(String.Format(GetTranslatedException("ParameterProfileNotActive"), aTestPlanItem.ParameterProfileId, aTestPlanItem.Context, aTestPlanItem.ContextKey1, aTestPlanItem.ContextKey2, aTestPlanItem.ContextKey3, aTestPlanItem.ContextKey4, aTestPlanItem.ContextKey5))
         End If

@@ -184,7 +184,7 @@ Partial Public Class SampleResultValidation
         Dim lTaskTypeDescription As String =
                 Session.Context.RndvTk.Where(
                     Function(tk) tk.TK.ToString().Equals(Session.Task.Task) AndAlso tk.TK_TP.Equals(Session.Task.TaskType) AndAlso
-                                 tk.ACTIVE = 1).[Select](Function(tk) tk.SHORT_DESC).SingleOrDefault()
+                                 tk.ACTIVE = NullableBool.True).[Select](Function(tk) tk.SHORT_DESC).SingleOrDefault()
         Dim lLayout As New Layout.Layout(Session)
         Dim lLayoutHeader As LayoutHeaderDTO = lLayout.GetLayoutForTaskType(Session.Task.TaskType,
                                                                             lTaskTypeDescription,

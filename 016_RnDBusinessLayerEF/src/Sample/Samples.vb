@@ -457,7 +457,7 @@ Namespace Sample
         ''' </summary>
         Friend Function GetActiveSamples() As IQueryable(Of SampleFullDTO) Implements ISamples.GetActiveSamples
             Return (From x In Session.Context.RndvSc
-                    Where x.ACTIVE = 1
+                    Where x.ACTIVE = NullableBool.True
                     Order By x.DESCRIPTION).
                     Select(CustomMapper.RndvSc_FullDto)
         End Function

@@ -98,7 +98,7 @@ Namespace SampleType
             ' An IP_VERSION of -1 means the active version of the profile is used.
             If aRndvStIpAu.IP_VERSION = -1D Then
                 lInfoProfile = (From lUvIp In Session.Context.RndvIp Where lUvIp.IP = aRndvStIpAu.IP _
-                                    AndAlso lUvIp.ACTIVE = 1).Select(Common.CustomMapper.RndvIp_Dto).FirstOrDefault
+                                    AndAlso lUvIp.ACTIVE = NullableBool.True).Select(Common.CustomMapper.RndvIp_Dto).FirstOrDefault
             Else
                 lInfoProfile = (From lUvIp In Session.Context.RndvIp Where lUvIp.IP = aRndvStIpAu.IP _
                                     AndAlso lUvIp.VERSION = aRndvStIpAu.IP_VERSION).Select(Common.CustomMapper.RndvIp_Dto).FirstOrDefault

@@ -35,7 +35,7 @@ Namespace SampleType
         Friend Function GetFull() As IEnumerable(Of SampleTypeFullDTO) Implements ISampleTypeInfoProfiles.GetFull
             Dim lSampleTypes = New List(Of SampleTypeFullDTO)()
 
-            Dim lDTOlist = CType(Session.Context.RndvSt, IQueryable(Of SampleTypeRecord)).Where(Function(lUvst) lUvst.ACTIVE = 1).Select(CustomMapper.RndvSt_FullDto) _
+            Dim lDTOlist = CType(Session.Context.RndvSt, IQueryable(Of SampleTypeRecord)).Where(Function(lUvst) lUvst.ACTIVE = NullableBool.True).Select(CustomMapper.RndvSt_FullDto) _
                 .ToList()
 
             Dim lSampleTypeDto As SampleTypeFullDTO
@@ -292,7 +292,7 @@ Namespace SampleType
                 ' -1 means "current version": the active version is used, and if none is active,
                 ' the highest version number is used.
                 If aInfoProfile.IP_Version = -1 Then
-                    lRndvIp = Session.Context.RndvIp.Where(Function(aRndvIp) aRndvIp.IP = aInfoProfile.IP AndAlso aRndvIp.ACTIVE = 1).FirstOrDefault()
+                    lRndvIp = Session.Context.RndvIp.Where(Function(aRndvIp) aRndvIp.IP = aInfoProfile.IP AndAlso aRndvIp.ACTIVE = NullableBool.True).FirstOrDefault()
 
                     If lRndvIp Is Nothing Then
                         lRndvIp = Session.Context.RndvIp.Where(Function(aRndvIp) aRndvIp.IP = aInfoProfile.IP).OrderByDescending(

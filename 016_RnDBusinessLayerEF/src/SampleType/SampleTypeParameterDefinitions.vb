@@ -99,10 +99,10 @@ Public Class SampleTypeParameterDefinitions
                     ' Rows already tracked in the context are checked first, so each attribute is
                     ' loaded from the database at most once per session. SingleOrDefault throws if
                     ' more than one active row shares the same AU.
-                    Dim lUvau = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lLink.AU AndAlso x.ACTIVE = 1)
+                    Dim lUvau = Session.Context.RndvAu.Local.SingleOrDefault(Function(x) x.AU = lLink.AU AndAlso x.ACTIVE = NullableBool.True)
                     If lUvau Is Nothing Then
                         lUvau = (From lLocalUvau In Session.Context.RndvAu
-                                 Where lLocalUvau.AU = lLink.AU AndAlso lLocalUvau.ACTIVE = 1).SingleOrDefault
+                                 Where lLocalUvau.AU = lLink.AU AndAlso lLocalUvau.ACTIVE = NullableBool.True).SingleOrDefault
                     End If
                     lLink.RndvAu = lUvau
                 End If
@@ -139,7 +139,7 @@ Public Class SampleTypeParameterDefinitions
             lConfirmAssign = aUvscpg.CONFIRM_ASSIGN
         End If
 
-        If lUvpp.ALLOW_ANY_PR = 1 Then
+        If lUvpp.ALLOW_ANY_PR = NullableBool.True Then
             Dim lResult = GetAllPossibleMixedParameterDefinitions(lConfirmAssign)
             For Each lLink As RndvPpPr In lUvpp.RndvPpPr
                 ' The Is Nothing check makes each link fill a different entry. A second link to
@@ -233,7 +233,7 @@ Public Class SampleTypeParameterDefinitions
         ' are all walked and the same definition can appear more than once; duplicates are not
         ' removed.
         Dim lUvpp As List(Of RndvPp) = (From lPp In Session.Context.RndvPp
-                                        Where lPp.PP = aParameterProfileId AndAlso lPp.ACTIVE = 1
+                                        Where lPp.PP = aParameterProfileId AndAlso lPp.ACTIVE = NullableBool.True
                                         Select lPp).ToList
 
         Dim lResult = New List(Of ParameterDefinitionHeaderDTO)
@@ -241,7 +241,7 @@ Public Class SampleTypeParameterDefinitions
         For Each lUvpp1 As RndvPp In lUvpp
             For Each lLink As RndvPpPr In lUvpp1.RndvPpPr
                 Dim lUvpr As List(Of ParameterDefinitionHeaderDTO) = (From lPr In Session.Context.RndvPr
-                                                                      Where lPr.PR = lLink.PR AndAlso lPr.ACTIVE = 1
+                                                                      Where lPr.PR = lLink.PR AndAlso lPr.ACTIVE = NullableBool.True
                                                                       Select New ParameterDefinitionHeaderDTO With {.Description = lPr.DESCRIPTION,
                                                                                                                     .ShortDescription = lPr.SHORT_DESC,
                                                                                                                     .Active = lPr.ACTIVE,
@@ -257,7 +257,7 @@ Public Class SampleTypeParameterDefinitions
 
     Private Function GetAllPossibleParameterDefinitions(Optional aWithChildren As Boolean = False) As IEnumerable(Of ParameterDefinitionFullDTO)
         Dim lResult = (From lUvpr In Session.Context.RndvPr
-                      Where lUvpr.ACTIVE = 1
+                      Where lUvpr.ACTIVE = NullableBool.True
                       Select New ParameterDefinitionFullDTO With {.Description = lUvpr.DESCRIPTION,
                                                                   .ShortDescription = lUvpr.SHORT_DESC,
                                                                   .Active = lUvpr.ACTIVE,
@@ -270,7 +270,7 @@ Public Class SampleTypeParameterDefinitions
     Private Function GetAllPossibleMixedParameterDefinitions(ByVal aConfirmAssign As NullableBool, Optional aWithChildren As Boolean = False) As IEnumerable(Of MixedParameterDTO)
         Dim lResult = GetInitialParameterDefinitions()
         lResult.AddRange((From lUvpr In Session.Context.RndvPr
-                          Where lUvpr.ACTIVE = 1
+                          Where lUvpr.ACTIVE = NullableBool.True
                           Order By lUvpr.DESCRIPTION
                           Select New MixedParameterDTO With {.Description = lUvpr.DESCRIPTION,
                                                              .ShortDescription = lUvpr.SHORT_DESC,

@@ -110,7 +110,7 @@ Namespace SampleType
 
         Friend Function GetFull() As IEnumerable(Of SampleTypeFullDTO) Implements ISampleTypeParameterProfiles.GetFull
             ' Only sample types with ACTIVE = 1 are returned.
-            Return Me.Session.Context.RndvSt.Where(Function(lUvst) lUvst.ACTIVE = 1).Select(CustomMapper.RndvSt_FullDto).ToList
+            Return Me.Session.Context.RndvSt.Where(Function(lUvst) lUvst.ACTIVE = NullableBool.True).Select(CustomMapper.RndvSt_FullDto).ToList
         End Function
 
         ''' <summary>
@@ -602,7 +602,7 @@ Namespace SampleType
         Private Function GetAllPossibleAsignableParameterProfiles() As IEnumerable(Of MixedParameterGroupDTO)
             ' Description falls back to the short description, then to the PP number converted to
             ' text in SQL. The query is not run here.
-            Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).
+            Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = NullableBool.True).
                         Select(Function(lUvpp) New MixedParameterGroupDTO() With {
                             .Context = lUvpp.CONTEXT,
                             .ParameterProfileId = lUvpp.PP,
@@ -623,7 +623,7 @@ Namespace SampleType
 
         Private Function GetAllPossibleParameterProfiles() As IEnumerable(Of ParameterProfileFullDTO)
             ' Materialized immediately with ToList.
-            Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = 1).
+            Dim lPpList = (Session.Context.RndvPp.Where(Function(lUvpp) lUvpp.ACTIVE = NullableBool.True).
                         Select(Function(lUvpp) New ParameterProfileFullDTO() With {
                             .ObjectId = lUvpp.PP,
                             .ObjectVersion = lUvpp.VERSION,

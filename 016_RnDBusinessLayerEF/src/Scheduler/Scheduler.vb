@@ -72,7 +72,7 @@ Namespace Scheduler
             Dim schedulerHeader = Session.Context.RndvSch.FirstOrDefault(Function(x) x.SCH = aSchedulerId)
             ' Only an active scheduler type row is used; if none is active, the list of templates
             ' stays empty and an empty result is returned.
-            Dim schedulerType = Session.Context.RndvScht.FirstOrDefault(Function(x) x.SCHT = schedulerHeader.SCHT AndAlso x.ACTIVE = 1)
+            Dim schedulerType = Session.Context.RndvScht.FirstOrDefault(Function(x) x.SCHT = schedulerHeader.SCHT AndAlso x.ACTIVE = NullableBool.True)
             Dim stets = New List(Of RndvSchtEt)()
             If schedulerType IsNot Nothing Then
                 ' Templates are taken for the exact version of the active type row found above.
@@ -82,7 +82,7 @@ Namespace Scheduler
 
             For Each stet In stets
                 ' Event templates without an active row are skipped rather than reported.
-                Dim et = Session.Context.RndvEt.FirstOrDefault(Function(x) x.ET = stet.ET AndAlso x.ACTIVE = 1)
+                Dim et = Session.Context.RndvEt.FirstOrDefault(Function(x) x.ET = stet.ET AndAlso x.ACTIVE = NullableBool.True)
                 If et IsNot Nothing Then
                     result.Add(New EventTemplateHeaderDTO() With {.ID = et.ET, .ShortDescription = et.SHORT_DESC, .Description = et.DESCRIPTION})
                 End If
@@ -259,7 +259,7 @@ Namespace Scheduler
             lScheduler.CREATION_DATE = New DateTimeOffset?(lCurrentTime)
             ' SingleOrDefault throws if more than one active lifecycle row has this ID; with none,
             ' only the LC value set above is kept.
-            Dim lLc As RndvLc = Me.Session.Context.RndvLc.Where(Function(lLc1 As RndvLc) lLc1.LC = aSchedulerType.SCH_LC AndAlso lLc1.ACTIVE = 1).SingleOrDefault()
+            Dim lLc As RndvLc = Me.Session.Context.RndvLc.Where(Function(lLc1 As RndvLc) lLc1.LC = aSchedulerType.SCH_LC AndAlso lLc1.ACTIVE = NullableBool.True).SingleOrDefault()
 
             If lLc IsNot Nothing Then
                 lScheduler.RndvLc = lLc

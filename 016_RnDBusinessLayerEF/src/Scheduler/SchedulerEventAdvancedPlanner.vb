@@ -252,7 +252,7 @@ Public Class SchedulerEventAdvancedPlanner
             Dim lSchedulerGroupOGB = Session.Context.RndvSchGroup.SingleOrDefault(Function(x) x.SHORT_DESC = aSchedulerGroup)
 
             If lSchedulerGroupOGB IsNot Nothing Then
-                lSchedulers = Session.Context.RndvSch.Where(Function(x) x.ACTIVE = 1 AndAlso x.SCH_GROUP.Value = lSchedulerGroupOGB.SCH_GROUP).ToList()
+                lSchedulers = Session.Context.RndvSch.Where(Function(x) x.ACTIVE = NullableBool.True AndAlso x.SCH_GROUP.Value = lSchedulerGroupOGB.SCH_GROUP).ToList()
             Else
                 ' An unknown group leaves the list empty, so the job plans nothing but still
                 ' records its start and end.
@@ -260,7 +260,7 @@ Public Class SchedulerEventAdvancedPlanner
             End If
         Else
             ' Without a group, only active schedulers that belong to no group are processed.
-            lSchedulers = Session.Context.RndvSch.Where(Function(x) x.ACTIVE = 1 AndAlso Not x.SCH_GROUP.HasValue).ToList()
+            lSchedulers = Session.Context.RndvSch.Where(Function(x) x.ACTIVE = NullableBool.True AndAlso Not x.SCH_GROUP.HasValue).ToList()
         End If
         Return lSchedulers
     End Function

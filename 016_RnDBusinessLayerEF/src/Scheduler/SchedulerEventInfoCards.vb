@@ -228,7 +228,7 @@ Namespace Scheduler
             Dim lEventTemplate = Session.Context.RndvEt.FirstOrDefault(Function(x) x.ET = aInitializer.EventTemplateId _
                 AndAlso x.VERSION = aInitializer.EventTemplateVersion)
 
-            Dim lInfoProfileEntity = Session.Context.RndvIp.FirstOrDefault(Function(X) X.IP = lEventTemplate.EV_IP AndAlso X.ACTIVE = 1)
+            Dim lInfoProfileEntity = Session.Context.RndvIp.FirstOrDefault(Function(X) X.IP = lEventTemplate.EV_IP AndAlso X.ACTIVE = NullableBool.True)
 
             ' Exactly one card stub is built per event, from the template's active information
             ' profile.

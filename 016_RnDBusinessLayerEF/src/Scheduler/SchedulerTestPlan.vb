@@ -34,15 +34,15 @@ Namespace Scheduler
 
                 Select Case testPlan.ObjectType
                     Case ObjectType.SampleType
-                        testPlanTextInfo = (From x In Me.Session.Context.RndvSt Where x.ST = testPlan.ObjectId AndAlso x.ACTIVE = 1).FirstOrDefault
+                        testPlanTextInfo = (From x In Me.Session.Context.RndvSt Where x.ST = testPlan.ObjectId AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
                     Case ObjectType.ParameterProfile
                         ' Parameter profiles also match on context and all five context keys, not
                         ' only on the ID.
-                        testPlanTextInfo = (From x In Me.Session.Context.RndvPp Where x.PP = testPlan.ObjectId AndAlso x.ACTIVE = 1 AndAlso x.CONTEXT = testPlan.ObjectContext.Value AndAlso x.CONTEXT_KEY1 = testPlan.ObjectContextKey1 AndAlso x.CONTEXT_KEY2 = testPlan.ObjectContextKey2 AndAlso x.CONTEXT_KEY3 = testPlan.ObjectContextKey3 AndAlso x.CONTEXT_KEY4 = testPlan.ObjectContextKey4 AndAlso x.CONTEXT_KEY5 = testPlan.ObjectContextKey5).FirstOrDefault
+                        testPlanTextInfo = (From x In Me.Session.Context.RndvPp Where x.PP = testPlan.ObjectId AndAlso x.ACTIVE = NullableBool.True AndAlso x.CONTEXT = testPlan.ObjectContext.Value AndAlso x.CONTEXT_KEY1 = testPlan.ObjectContextKey1 AndAlso x.CONTEXT_KEY2 = testPlan.ObjectContextKey2 AndAlso x.CONTEXT_KEY3 = testPlan.ObjectContextKey3 AndAlso x.CONTEXT_KEY4 = testPlan.ObjectContextKey4 AndAlso x.CONTEXT_KEY5 = testPlan.ObjectContextKey5).FirstOrDefault
                     Case ObjectType.ParameterDefinition
-                        testPlanTextInfo = (From x In Me.Session.Context.RndvPr Where x.PR = testPlan.ObjectId AndAlso x.ACTIVE = 1).FirstOrDefault
+                        testPlanTextInfo = (From x In Me.Session.Context.RndvPr Where x.PR = testPlan.ObjectId AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
                     Case ObjectType.MethodDefinition
-                        testPlanTextInfo = (From x In Me.Session.Context.RndvMt Where x.MT = testPlan.ObjectId AndAlso x.ACTIVE = 1).FirstOrDefault
+                        testPlanTextInfo = (From x In Me.Session.Context.RndvMt Where x.MT = testPlan.ObjectId AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
                 End Select
 
                 ' Items with no active match keep empty descriptions.

@@ -61,7 +61,7 @@ Namespace Task
             ' further filters run in memory, not in the database. Only active rows of task type
             ' "schevlist" are included.
             Return Session.Context.RndvTk.
-                Where(Function(sch) sch.TK_TP = "schevlist" AndAlso sch.ACTIVE = 1).
+                Where(Function(sch) sch.TK_TP = "schevlist" AndAlso sch.ACTIVE = NullableBool.True).
                 Select(CustomMapper.RndvTk_HeaderDto).
                 ToList.
                 AsQueryable
@@ -92,7 +92,7 @@ Namespace Task
             ' aId.Value throws when aId is Nothing. SingleOrDefault returns Nothing when no row
             ' matches and throws when more than one does, so the flag combination must pick out at
             ' most one row per task.
-            Dim theTk = Session.Context.RndvTk.SingleOrDefault(Function(aTk) aTk.TK = aId.Value AndAlso aTk.ALLOW_MODIFY = 2 AndAlso aTk.ACTIVE = 2)
+            Dim theTk = Session.Context.RndvTk.SingleOrDefault(Function(aTk) aTk.TK = aId.Value AndAlso aTk.ALLOW_MODIFY = 2 AndAlso aTk.ACTIVE = NullableBool.False)
 
             If (theTk IsNot Nothing) Then
                 Dim rVal As New TaskDefinitionFullDTO()
@@ -108,7 +108,7 @@ Namespace Task
         Public Function GetActiveVersion(aTaskType As String, aTaskId As Decimal) As TaskDefinitionHeaderDTO Implements ITaskDefinition.GetActiveVersion
             ' SingleOrDefault throws if more than one active row matches this type and id. Nothing
             ' is returned when none match.
-            Dim theTk = Session.Context.RndvTk.SingleOrDefault(Function(aTk) aTk.TK_TP = aTaskType And aTk.TK = aTaskId AndAlso aTk.ACTIVE = 1)
+            Dim theTk = Session.Context.RndvTk.SingleOrDefault(Function(aTk) aTk.TK_TP = aTaskType And aTk.TK = aTaskId AndAlso aTk.ACTIVE = NullableBool.True)
 
             If (theTk IsNot Nothing) Then
                 Dim rVal As New TaskDefinitionFullDTO()

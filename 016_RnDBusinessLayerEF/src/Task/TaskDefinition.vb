@@ -28,7 +28,7 @@ Partial Public Class TaskDefinition : Inherits BusinessObject
         Dim lTransition = (From lTK In Session.Context.RndvLcTr Where lTK.LC = lTKDef.DEF_LC AndAlso lTK.SS_FROM = TaskSSEnum.TASK_DEFINITION_CREATED Select lTK).First()
         Dim lStatusFlags As RnDvSs = (From lFlags In Session.Context.RndvSs Where lFlags.SS = lTransition.SS_TO).First()
         Dim lActiveLifeCycle As RnD.Model.EF.RndvLc = (From lLifeCycle In Session.Context.RndvLc
-                                                       Where lLifeCycle.LC = lTKDef.DEF_LC And lLifeCycle.ACTIVE = 1).First()
+                                                       Where lLifeCycle.LC = lTKDef.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).First()
         lDBO.TK = Decimal.Zero
         lDBO.TK_TP = ""
         lDBO.VERSION = Decimal.One

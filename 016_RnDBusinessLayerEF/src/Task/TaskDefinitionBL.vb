@@ -55,7 +55,7 @@ Namespace Task
             ' stays at its default. All other types come from RndvMyTkList.
             If lTaskType = "selectDialog" Then
                 res = Session.Context.RndvTk.
-                    Where(Function(i) i.TK_TP = lTaskType And i.TK = lTaskID And i.ACTIVE = 1).
+                    Where(Function(i) i.TK_TP = lTaskType And i.TK = lTaskID And i.ACTIVE = NullableBool.True).
                     Select(Function(item) New TaskDefinitionHeaderDTO With {
                         .TaskType = item.TK_TP,
                 .ID = item.TK,

@@ -501,7 +501,7 @@ Namespace Task
                     If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.Attribute.GetDescription()) Then
 
                         Dim lAu = (From Au As RndvAu In Session.Context.RndvAu
-                                   Where Au.AU = lKey And Au.ACTIVE = 1
+                                   Where Au.AU = lKey And Au.ACTIVE = NullableBool.True
                                    Order By Au.SHORT_DESC
                                    Select Au).ToList().FirstOrDefault()
 
@@ -513,7 +513,7 @@ Namespace Task
                     If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.InfoFieldDefinition.GetDescription()) Then
 
                         Dim lIe = (From Ie As RndvIe In Session.Context.RndvIe
-                                   Where Ie.IE = lKey And Ie.ACTIVE = 1
+                                   Where Ie.IE = lKey And Ie.ACTIVE = NullableBool.True
                                    Order By Ie.SHORT_DESC
                                    Select Ie).ToList().FirstOrDefault()
                         If Not lIe Is Nothing Then
@@ -524,7 +524,7 @@ Namespace Task
                     If aTaskKeyDTO.ColumnType.ToLowerInvariant().EndsWith(ObjectType.LocationType.GetDescription()) Then
 
                         Dim lLoType = (From LoType As RndvLoType In Session.Context.RndvLoType
-                                       Where LoType.LO_TYPE = lKey And LoType.ACTIVE = 1
+                                       Where LoType.LO_TYPE = lKey And LoType.ACTIVE = NullableBool.True
                                        Order By LoType.DESCRIPTION
                                        Select LoType).ToList.FirstOrDefault()
                         If Not lLoType Is Nothing Then

@@ -30,7 +30,7 @@ Namespace UserManagement
 
             ' ToList runs the query first, so the DTOs are built and ordered in memory. UserId 0
             ' marks the entry as a profile.
-            profiles = Session.Context.RndvUp.Where(Function(up) up.ACTIVE = 1).ToList() _
+            profiles = Session.Context.RndvUp.Where(Function(up) up.ACTIVE = NullableBool.True).ToList() _
                 .Select(Function(up) New AccessRightDTO() With {
                             .UserId = 0,
                             .UserProfileId = up.UP,
@@ -40,7 +40,7 @@ Namespace UserManagement
             Dim invalidUserNames As String() = {"LimsAdministrator", "RnDAdmin", "EventManager"}
             ' GetUserFullName runs in .NET after ToList. Users without a contact get a Nothing
             ' full name and sort ahead of all others.
-            users = Session.Context.RndvUs.Where(Function(us) us.ACTIVE = 1 AndAlso Not invalidUserNames.Contains(us.USERNAME)).ToList() _
+            users = Session.Context.RndvUs.Where(Function(us) us.ACTIVE = NullableBool.True AndAlso Not invalidUserNames.Contains(us.USERNAME)).ToList() _
                 .Select(Function(us) New AccessRightDTO() With {
                             .UserProfileId = 0,
                             .UserId = us.US,

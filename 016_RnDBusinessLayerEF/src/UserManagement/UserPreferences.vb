@@ -89,7 +89,7 @@ Namespace UserManagement
 
                 ' A numeric task is resolved to the short description of its one active version.
                 ' More than one active row makes SingleOrDefault throw rather than pick one.
-                Dim version = Session.Context.RndvTk.Where(Function(lTk) lTk.TK = taskNumber AndAlso lTk.ACTIVE = 1).SingleOrDefault()
+                Dim version = Session.Context.RndvTk.Where(Function(lTk) lTk.TK = taskNumber AndAlso lTk.ACTIVE = NullableBool.True).SingleOrDefault()
                 If version Is Nothing Then
                     Throw New BusinessException(String.Format(GetTranslatedException("TaskActiveVersion"), aTask))
                 End If

@@ -61,7 +61,7 @@ Namespace UserManagement
       ' Without a version, exactly one active row must exist. SingleOrDefault throws if several
       ' rows for this profile are active, and no active row returns Nothing.
       If Not aVersion.HasValue Then
-        Dim lUp As Global.RnD.Model.EF.RndvUp = (From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.ACTIVE = 1).SingleOrDefault
+        Dim lUp As Global.RnD.Model.EF.RndvUp = (From lUp1 In Session.Context.RndvUp Where lUp1.UP = aUserProfile AndAlso lUp1.ACTIVE = NullableBool.True).SingleOrDefault
         If lUp Is Nothing Then
           Return Nothing
         End If
@@ -85,7 +85,7 @@ Namespace UserManagement
       ' cycle to exist. Every default below is read from them.
       Dim lDefObject As Global.RnD.Model.EF.RndvObjects = (From lDef In Session.Context.RndvObjects Where lDef.OBJECT = 23).FirstOrDefault
       Dim lDefFlags = (From lFlags In Session.Context.RndvSs Where lFlags.SS = 1000006D).FirstOrDefault
-      Dim lDefLc As Global.RnD.Model.EF.RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefObject.DEF_LC And lLifeCycle.ACTIVE = 1).FirstOrDefault
+      Dim lDefLc As Global.RnD.Model.EF.RndvLc = (From lLifeCycle In Session.Context.RndvLc Where lLifeCycle.LC = lDefObject.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).FirstOrDefault
 
       ' The ID is taken from the sequence now, but no row is added to the context. The result is
       ' only a DTO to be submitted later.
@@ -168,7 +168,7 @@ Namespace UserManagement
       Dim lFilter As String = If(String.IsNullOrEmpty(aFilter), "", aFilter).ToLower()
       ' Ordering by description then version comes before Skip/Take so paging stays stable between
       ' calls.
-      Return (From x In Session.Context.RndvUp Where x.ACTIVE = 1 Order By x.DESCRIPTION, x.VERSION).Select(CustomMapper.RndvUp_Dto).Where(Function(x) x.Description.ToLower.Contains(lFilter)).Skip(aSkip).Take(aTake)
+      Return (From x In Session.Context.RndvUp Where x.ACTIVE = NullableBool.True Order By x.DESCRIPTION, x.VERSION).Select(CustomMapper.RndvUp_Dto).Where(Function(x) x.Description.ToLower.Contains(lFilter)).Skip(aSkip).Take(aTake)
     End Function
 
     ''' <summary>

@@ -49,7 +49,7 @@ Namespace UserManagement
 
             Dim lResult = Session.Context.RndvUpFa.Where(Function(lRndvUpFa) lRndvUpFa.UP = aUserProfileID AndAlso
             lRndvUpFa.VERSION = aUserProfileVersion AndAlso lRndvUpFa.APPLIC = FAR.Application.ToString AndAlso
-            lRndvUpFa.FA = 1).FirstOrDefault
+            lRndvUpFa.FA = NullableBool.True).FirstOrDefault
 
             Return lResult IsNot Nothing
 

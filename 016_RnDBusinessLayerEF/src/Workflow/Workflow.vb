@@ -424,7 +424,7 @@ Public Partial Class Workflow
     Private Function GetValidatedTemplate(ByVal aTemplate As Decimal) As RndvWfTp
         ' FirstOrDefault yields 0 when no active version exists, and 0 is the signal used below.
         ' If several versions are active, an arbitrary one is taken because there is no ordering.
-        Dim lVersion = (From t In Session.Context.RndvWfTp Where t.WF_TP = aTemplate AndAlso t.ACTIVE = 1 Select t.WF_TP_VERSION).FirstOrDefault()
+        Dim lVersion = (From t In Session.Context.RndvWfTp Where t.WF_TP = aTemplate AndAlso t.ACTIVE = NullableBool.True Select t.WF_TP_VERSION).FirstOrDefault()
         If lVersion = 0 Then Throw New BusinessException(GetTranslatedException("FrameWithContextNotActive"))
         Return Session.Context.RndvWfTp.FindFast(Session.Context, aTemplate, lVersion)
     End Function
@@ -535,7 +535,7 @@ Public Partial Class Workflow
         ' SingleOrDefault throws if the lifecycle has more than one active row. With none, the
         ' navigation property is simply left unset.
         Dim lRndvLc = Session.Context.RndvLc.Where(Function(lLc) lLc.LC = lRndvWf.LC AndAlso
-                                                                 lLc.ACTIVE = 1).SingleOrDefault()
+                                                                 lLc.ACTIVE = NullableBool.True).SingleOrDefault()
         If lRndvLc IsNot Nothing Then lRndvWf.RndvLc = lRndvLc
         lRndvWf.RndvWfTp = aTemplate
 

@@ -45,7 +45,7 @@ Namespace Worksheet
         End Function
 
         Public Function GetActiveWorksheets() As IQueryable(Of WorksheetFullDTO) Implements IWorksheets.GetActiveWorksheets
-            Return Session.Context.RndvWs.Where(Function(x) x.ACTIVE = 1).Select(CustomMapper.RndvWs_FullDto)
+            Return Session.Context.RndvWs.Where(Function(x) x.ACTIVE = RnD.Common.Enums.NullableBool.True).Select(CustomMapper.RndvWs_FullDto)
         End Function
 
         Private ReadOnly Property DynamicQueryHelper As DynamicQueryHelper

@@ -188,7 +188,7 @@ Namespace WorksheetType
             Dim lWt = Session.Context.RndvWt.SingleOrDefault(
                 Function(x) x.WT = aId.Value AndAlso
                              x.ALLOW_MODIFY = 2 AndAlso
-                             x.ACTIVE = 2)
+                             x.ACTIVE = NullableBool.False)
 
             If lWt IsNot Nothing Then
                 Dim lWorksheetTypeFullDto = New WorksheetTypeFullDTO
@@ -225,7 +225,7 @@ Namespace WorksheetType
                             Select(Function(lFlags) lFlags).
                             FirstOrDefault
             Dim lWcmLc = Session.Context.RndvLc.Where(
-                                Function(lLifeCycle) lLifeCycle.LC = lWtObject.DEF_LC And lLifeCycle.ACTIVE = 1).
+                                Function(lLifeCycle) lLifeCycle.LC = lWtObject.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).
                                 Select(Function(lLifeCycle) lLifeCycle).
                                 FirstOrDefault
 

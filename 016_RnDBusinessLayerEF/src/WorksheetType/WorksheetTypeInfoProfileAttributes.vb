@@ -111,7 +111,7 @@ Friend Class WorksheetTypeInfoProfileAttributes
         If alRndvWtIpAu.IP_VERSION = -1 Then
             'get the most recent version..
             lIPHeader = Session.Context().RndvIp.Where(Function(lUvIp) lUvIp.IP = alRndvWtIpAu.IP AndAlso
-                                          lUvIp.ACTIVE = 1) _
+                                          lUvIp.ACTIVE = NullableBool.True) _
                              .Select(CustomMapper.RndvIp_Dto) _
                              .FirstOrDefault()
         Else
