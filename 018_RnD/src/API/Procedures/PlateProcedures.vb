@@ -79,7 +79,7 @@ Namespace API.Procedures
             ' throws if two active types share it.
             Dim lRndvPlt = BusinessObjectFactory.GenericFactorySession.Context. _
                                RndvPlt.Where(
-                                   Function(lRndvWt) lRndvWt.SHORT_DESC = aShortDescription AndAlso lRndvWt.ACTIVE = 1).
+                                   Function(lRndvWt) lRndvWt.SHORT_DESC = aShortDescription AndAlso lRndvWt.ACTIVE = NullableBool.True).
                                SingleOrDefault()
             If lRndvPlt Is Nothing Then
                 Throw New BusinessException("Plate Type with ShortDescription: '" & aShortDescription & "' was not found!")

@@ -42,7 +42,7 @@ Namespace API.Procedures
         Function CreateRequest(aShortDescription As String, Optional aCreationType As RqCreateSc = RqCreateSc.NormalCreation) As Model.IRequest Implements IRequestProcedures.CreateRequest
             ' Only active templates count. SingleOrDefault throws if two active templates share
             ' the short description.
-            Dim lRequestTemplate = BusinessObjectFactory.GenericFactorySession.Context.RndvRt.Where(Function(lRndvRt) lRndvRt.SHORT_DESC = aShortDescription AndAlso lRndvRt.ACTIVE = 1).SingleOrDefault
+            Dim lRequestTemplate = BusinessObjectFactory.GenericFactorySession.Context.RndvRt.Where(Function(lRndvRt) lRndvRt.SHORT_DESC = aShortDescription AndAlso lRndvRt.ACTIVE = NullableBool.True).SingleOrDefault
             If lRequestTemplate Is Nothing Then
                 Throw New BusinessException(String.Format("Request Template with ShortDescription: '{0}' was not found!", aShortDescription))
             End If

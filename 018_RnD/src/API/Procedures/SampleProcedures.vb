@@ -112,7 +112,7 @@ Namespace API.Procedures
             ' Only active sample types match. SingleOrDefault throws if several active types share
             ' the description; none found raises a BusinessException.
             Dim lSampleType = (From lRndvSt In BusinessObjectFactory.GenericFactorySession.Context.RndvSt
-                               Where lRndvSt.SHORT_DESC = aShortDescription AndAlso lRndvSt.ACTIVE = 1
+                               Where lRndvSt.SHORT_DESC = aShortDescription AndAlso lRndvSt.ACTIVE = NullableBool.True
                              ).SingleOrDefault()
 
             If lSampleType Is Nothing Then

@@ -70,7 +70,7 @@ Namespace API.Procedures
         ''' active version per SP_VALUE.
         ''' </summary>
         Public Function GetSpecification(ByVal aSpecificationShortDesc As String) As Model.ISpecification Implements ISpecificationProcedures.GetSpecification
-            Dim lSpecification As RnD.Model.EF.RndvSp = BusinessObjectFactory.GenericFactorySession.Context.RndvSp.SingleOrDefault(Function(x) x.SP_VALUE = aSpecificationShortDesc AndAlso x.ACTIVE = 1)
+            Dim lSpecification As RnD.Model.EF.RndvSp = BusinessObjectFactory.GenericFactorySession.Context.RndvSp.SingleOrDefault(Function(x) x.SP_VALUE = aSpecificationShortDesc AndAlso x.ACTIVE = NullableBool.True)
             If lSpecification Is Nothing Then
                 Throw New BusinessException(String.Format("No active specification with short description '{0}' was found!", aSpecificationShortDesc))
             End If

@@ -80,7 +80,7 @@ Namespace API.Procedures
             ' the description.
             Dim lRndvWfTp = (From ix As Model.EF.RndvWfTp In BusinessObjectFactory.GenericFactorySession.Context.RndvWfTp
                              Where ix.SHORT_DESC = aShortDescription AndAlso
-                                   ix.ACTIVE = 1).SingleOrDefault()
+                                   ix.ACTIVE = NullableBool.True).SingleOrDefault()
 
             If lRndvWfTp Is Nothing Then
                 Throw New BusinessException($"Workflow Template with ShortDescription: '{aShortDescription}' was not found!")

@@ -43,7 +43,7 @@ Namespace API.Procedures
             ' Only active types match. SingleOrDefault throws if two active types share the short
             ' description. The version is taken from the match.
             Dim lValue = (From lRndvWt In Me.BusinessObjectFactory.GenericFactorySession.Context.RndvWt
-                          Where lRndvWt.SHORT_DESC = aShortDescription AndAlso lRndvWt.ACTIVE = 1).SingleOrDefault
+                          Where lRndvWt.SHORT_DESC = aShortDescription AndAlso lRndvWt.ACTIVE = NullableBool.True).SingleOrDefault
 
             If lValue Is Nothing Then
                 Throw New BusinessException(String.Format("WorkSheet Type with ShortDescription: '{0}' was not found!", aShortDescription))
