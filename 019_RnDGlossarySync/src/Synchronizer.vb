@@ -403,7 +403,7 @@ Public Class Synchronizer
             Dim userName As String = aUsername.ToLower()
             Return unitOfWork.UserRepository.
                 Read().
-                Where(Function(x) x.USERNAME.ToLower = userName AndAlso x.ACTIVE = 1).
+                Where(Function(x) x.USERNAME.ToLower = userName AndAlso x.ACTIVE = NullableBool.True).
                 First
         End Using
     End Function

@@ -193,7 +193,7 @@ Public Class EtTransferObject
             If ObjectFromSourceDB.EV_IP_VERSION > 0 Then
                 lIp = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.VERSION = ObjectFromSourceDB.EV_IP_VERSION).FirstOrDefault()
             Else
-                lIp = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.ACTIVE = 1).FirstOrDefault()
+                lIp = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.ACTIVE = NullableBool.True).FirstOrDefault()
             End If
 
             If Not lIp Is Nothing Then

@@ -276,7 +276,7 @@ Namespace TransferObjects
                 If ObjectFromSourceDB.EV_IP_VERSION > 0 Then
                     newIP = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.VERSION = ObjectFromSourceDB.EV_IP_VERSION).FirstOrDefault()
                 Else
-                    newIP = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.ACTIVE = 1).FirstOrDefault()
+                    newIP = SourceUnitOfWork.InfoProfileRepository.Read().Where(Function(x) x.IP = ObjectFromSourceDB.EV_IP And x.ACTIVE = NullableBool.True).FirstOrDefault()
                 End If
                 If newIP IsNot Nothing Then
                     ReferencedInfoProfile = New IpTransferObject(newIP, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)

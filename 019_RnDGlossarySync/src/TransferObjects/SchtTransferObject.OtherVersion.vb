@@ -228,7 +228,7 @@ Namespace TransferObjects
             ' missing one.
             If ObjectFromSourceDB.SCH_TK > 0 Then
                 Dim lAssociatedTask = (From x In SourceUnitOfWork.TaskRepository.Read()
-                                       Where x.TK = ObjectFromSourceDB.SCH_TK AndAlso x.ACTIVE = 1).FirstOrDefault()
+                                       Where x.TK = ObjectFromSourceDB.SCH_TK AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault()
                 If lAssociatedTask IsNot Nothing Then
                     ReferencedTask = New TkTransferObject(lAssociatedTask, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)
                 Else

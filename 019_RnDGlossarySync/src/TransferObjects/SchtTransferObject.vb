@@ -221,7 +221,7 @@ Public Class SchtTransferObject
 		' A SCH_TK of 0 or less means no task. An inactive task is treated like a missing one and
 		' stops the transfer.
 		If ObjectFromSourceDB.SCH_TK > 0 Then
-			Dim lAssociatedTask As RndvTk = SourceUnitOfWork.TaskRepository.Read.Where(Function(x) x.TK = ObjectFromSourceDB.SCH_TK AndAlso x.ACTIVE = 1).FirstOrDefault
+			Dim lAssociatedTask As RndvTk = SourceUnitOfWork.TaskRepository.Read.Where(Function(x) x.TK = ObjectFromSourceDB.SCH_TK AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
 
 			If lAssociatedTask IsNot Nothing Then
 				ReferencedTask = New TkTransferObject(lAssociatedTask, SourceUnitOfWork, TargetUnitOfWork, SyncCommon, StatusModifierApi, LanguageEntityTransferer)

@@ -413,7 +413,7 @@ Namespace TransferObjects
 			' whole gathering step throws.
 			For Each lAttributeDefinitionId As Decimal In lAttributeDefinitionIds
 				Dim lRndvAu As RndvAu = (From aRndvAu In SourceUnitOfWork.AttributeDefinitionRepository.Read()
-					Where lAttributeDefinitionId = aRndvAu.AU AndAlso aRndvAu.ACTIVE = 1).FirstOrDefault()
+					Where lAttributeDefinitionId = aRndvAu.AU AndAlso aRndvAu.ACTIVE = NullableBool.True).FirstOrDefault()
 				If Not lRndvAu Is Nothing Then
 					AssociatedAttributes.Add(New AuTransferObject(New SyncObjectDTO With {
 						.ShortDescription = lRndvAu.SHORT_DESC,
@@ -434,7 +434,7 @@ Namespace TransferObjects
 
 			For Each lInfoFieldDefinitionId As Decimal In lInfoFieldDefinitionIds
 				Dim lRndvIe As RndvIe = (From aRndvIe In SourceUnitOfWork.InfoFieldDefinitionRepository.Read()
-					Where lInfoFieldDefinitionId = aRndvIe.IE AndAlso aRndvIe.ACTIVE = 1).FirstOrDefault()
+					Where lInfoFieldDefinitionId = aRndvIe.IE AndAlso aRndvIe.ACTIVE = NullableBool.True).FirstOrDefault()
 				If Not lRndvIe Is Nothing Then
 					AssociatedInfoFields.Add(New IeTransferObject(New SyncObjectDTO With {
 						.ShortDescription = lRndvIe.SHORT_DESC,
@@ -455,7 +455,7 @@ Namespace TransferObjects
 
 			For Each lLayoutId As Decimal In lLayoutIds
 				Dim lRndvLy As RndvLy = (From aRndvLy As RndvLy In SourceUnitOfWork.LayoutRepository.Read()
-							 Where aRndvLy.LY = lLayoutId AndAlso aRndvLy.ACTIVE = 1).FirstOrDefault()
+							 Where aRndvLy.LY = lLayoutId AndAlso aRndvLy.ACTIVE = NullableBool.True).FirstOrDefault()
 				If Not lRndvLy Is Nothing Then
 					AssociatedLayouts.Add(New LyTransferObject(New SyncObjectDTO With {
 						.ShortDescription = lRndvLy.SHORT_DESC,
@@ -476,7 +476,7 @@ Namespace TransferObjects
 							   Select lRndvTkPref.PREF_VALUE).ToList())
 			For Each lId As Decimal In lTaskDefinitionIds
 				Dim lRndvTk As RndvTk = (From aRndvTk As RndvTk In SourceUnitOfWork.TaskRepository.Read()
-							 Where aRndvTk.TK = lId AndAlso aRndvTk.ACTIVE = 1).FirstOrDefault()
+							 Where aRndvTk.TK = lId AndAlso aRndvTk.ACTIVE = NullableBool.True).FirstOrDefault()
 				If Not lRndvTk Is Nothing Then
 					' Referenced tasks get their own TkTransferObject, whose associations are
 					' gathered separately.
