@@ -105,7 +105,7 @@ Namespace Component
 			' FirstOrDefault gives Nothing otherwise, and the next query dereferences it.
 			Dim lSynonymLifeCycle = Session.Context.RndvLcTr.Where(Function(lSs) lSs.LC = lSynonymDefinition.DEF_LC AndAlso lSs.SS_FROM = 1000006).FirstOrDefault()
 			Dim lStatusDefault = Session.Context.RndvSs.Where(Function(lFlags) lFlags.SS = lSynonymLifeCycle.SS_FROM).FirstOrDefault()
-			Dim lActiveLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = lSynonymDefinition.DEF_LC And lLifeCycle.ACTIVE = 1).FirstOrDefault()
+			Dim lActiveLifeCycle = Session.Context.RndvLc.Where(Function(lLifeCycle) lLifeCycle.LC = lSynonymDefinition.DEF_LC And lLifeCycle.ACTIVE = NullableBool.True).FirstOrDefault()
 
 			' SY 0 makes UpdateSynonym treat this DTO as new and assign a sequence ID when it is
 			' saved.

@@ -72,7 +72,7 @@ Public Class InfoFieldComponentList : Inherits BusinessObject
 
             ' This uses the active version of the linked layout, not the layout version stored on
             ' the link, which GetHeader uses.
-            Dim lAct As Model.EF.RndvLy = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY = lLy.LY AndAlso x.ACTIVE = 1)
+            Dim lAct As Model.EF.RndvLy = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY = lLy.LY AndAlso x.ACTIVE = NullableBool.True)
             Return Layout.GetLayoutDetails(lAct.LY, lAct.VERSION)
 
         Else

@@ -354,7 +354,7 @@ Namespace Frame
                     Where x.FR = aId.Value AndAlso
                     x.CONTEXT = aContext AndAlso
                     x.ALLOW_MODIFY = 2 AndAlso
-                    x.ACTIVE = 2).SingleOrDefault()
+                    x.ACTIVE = NullableBool.False).SingleOrDefault()
             If lFrame IsNot Nothing Then
                 Return FrameAssembler.Map(lFrame)
             Else

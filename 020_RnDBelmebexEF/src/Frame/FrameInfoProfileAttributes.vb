@@ -183,7 +183,7 @@ Namespace Frame
         ' Header
         lHeader = (From lUvIp In Session.Context.RndvIp
                    Where lUvIp.IP = aRndvFrIpAu.IP _
-                   AndAlso lUvIp.ACTIVE = 1).Select(RndvIp_Dto).FirstOrDefault
+                   AndAlso lUvIp.ACTIVE = NullableBool.True).Select(RndvIp_Dto).FirstOrDefault
 
       Else
         ' Attribute

@@ -68,7 +68,7 @@ Public Class FrameInfoProfiles
 
         ' Only frames with ACTIVE = 1 are listed. The query runs in full before the loop.
         For Each lDto As FrameFullDTO In (From lUvfr In Session.Context.RndvFr
-                                          Where lUvfr.ACTIVE = 1).Select(FrameAssembler.RndvFr_FullDto).ToList()
+                                          Where lUvfr.ACTIVE = NullableBool.True).Select(FrameAssembler.RndvFr_FullDto).ToList()
             lDtos.Add(lDto)
         Next
 

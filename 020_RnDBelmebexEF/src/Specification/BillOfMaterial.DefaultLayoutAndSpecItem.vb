@@ -30,16 +30,16 @@ Namespace Specification
                     ' Item layouts and header layouts are read from different preference names.
                     Dim lLayoutHeader = Me.Layout.GetLayoutDefinitionFromPreference("us", If(aLayoutType = LayoutType.BomItemList, "bomitemlistLy", "bomheaderLy"))
                     lRndvLy = (From x In Me.Session.Context.RndvLy
-                            Where x.LY = lLayoutHeader.ID.Value AndAlso x.ACTIVE = 1).FirstOrDefault
+                            Where x.LY = lLayoutHeader.ID.Value AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
                 Catch ex As Exception
                     ' Takes the first active layout with LY_TP BomItemList, without regard to the info
                     ' field.
-                    lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = 1).FirstOrDefault
+                    lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
                 End Try
             Else
                 ' A linked layout is returned only if it is active; an inactive one yields
                 ' Nothing, with no further fallback.
-                lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY = lRndvIeLy.LY AndAlso x.ACTIVE = 1).FirstOrDefault
+                lRndvLy = (From x In Me.Session.Context.RndvLy Where x.LY = lRndvIeLy.LY AndAlso x.ACTIVE = NullableBool.True).FirstOrDefault
             End If
             ' Callers must handle Nothing when no active layout matches.
             Return lRndvLy

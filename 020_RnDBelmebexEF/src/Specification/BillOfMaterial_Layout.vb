@@ -61,7 +61,7 @@ Namespace Specification
                     ' Only the first active layout row with LY_TP BomItemList is taken for each
                     ' linked LY, so each link adds at most one header.
                     Dim vRes = Session.Context.RndvLy.Where(Function(x) x.LY = vLayoutLink.LY _
-                                                     AndAlso x.ACTIVE = 1 _
+                                                     AndAlso x.ACTIVE = NullableBool.True _
                                                      AndAlso x.LY_TP = LayoutType.BomItemList).Select(CustomMapper.RndvLyHeaders_Dto).FirstOrDefault
                     ' Links with no matching active layout are skipped silently.
                     If vRes IsNot Nothing Then

@@ -143,7 +143,7 @@ Namespace Specification
             End If
 
             Dim lComponents = (From lComp As RndvComp In Session.Context.RndvComp
-                               Where lComp.RndvCompAu.Any(Function(x) x.AU = lGuid) AndAlso lComp.ACTIVE = 1).ToList()
+                               Where lComp.RndvCompAu.Any(Function(x) x.AU = lGuid) AndAlso lComp.ACTIVE = NullableBool.True).ToList()
             Return lComponents.Select(AddressOf RnD.BusinessLayer.EF.Common.CustomMapper.RndvComp_HeaderInfoToFullDto).ToList()
         End Function
 

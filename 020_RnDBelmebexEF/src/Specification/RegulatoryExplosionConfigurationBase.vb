@@ -37,7 +37,7 @@ Public Class RegulatoryExplosionConfigurationBase : Inherits BusinessObject
         'Check if SPST.RELEVANT_TO_REG_ROLLUP = 1
         Dim sp = Session.Context.RndvSp.FindFast(Session.Context, aSP, aVersion)
         If sp IsNot Nothing AndAlso sp.RndvStype IsNot Nothing Then
-            Return sp.RndvStype.RELEVANT_TO_REG_ROLLUP = 1
+            Return sp.RndvStype.RELEVANT_TO_REG_ROLLUP = NullableBool.True
         End If
         Return False
     End Function
@@ -73,7 +73,7 @@ Public Class RegulatoryExplosionConfigurationBase : Inherits BusinessObject
         ElseIf sp.CONTEXT > 0 Then
             'Find spec matching same material
             Dim contextSpList As List(Of RndvSp) = (From x In Session.Context.RndvSp
-                      Where x.SP_VALUE = sp.SP_VALUE AndAlso x.SP <> aSP AndAlso x.RndvSs IsNot Nothing AndAlso x.RndvSs.HISTORIC <> 1
+                      Where x.SP_VALUE = sp.SP_VALUE AndAlso x.SP <> aSP AndAlso x.RndvSs IsNot Nothing AndAlso x.RndvSs.HISTORIC <> NullableBool.True
                       ).ToList
             If Not contextSpList.Any Then
                 Throw New BusinessException(String.Format(GetTranslatedException("NoSpecificationWithMaterial"), sp.SP_VALUE))

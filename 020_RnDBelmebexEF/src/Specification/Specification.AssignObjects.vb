@@ -30,7 +30,7 @@ Partial Public Class Specification
         Dim lCandidates = (From lSp In Me.Session.Context.RndvSp
                            Where lSp.SP = aChildSpecId
                            Join lSs In Me.Session.Context.RndvSs On lSp.SS Equals lSs.SS
-                           Where lSp.ACTIVE = 1 OrElse lSs.APPROVED = 1 OrElse lSs.ALLOW_MODIFY = 2 OrElse lSs.HISTORIC = 1
+                           Where lSp.ACTIVE = NullableBool.True OrElse lSs.APPROVED = NullableBool.True OrElse lSs.ALLOW_MODIFY = 2 OrElse lSs.HISTORIC = NullableBool.True
                            Select New AssignedPhantomSpecificationDTO With {.AccessRight = lSp.AR,
                                                                             .ID = lSp.SP,
                                                                             .Description = lSp.DESCRIPTION,

@@ -94,7 +94,7 @@ Partial Public Class Specification
     Public Function GetSpecFromBomItem(aId As Decimal) As SpecificationHeaderDTO Implements ISpecification.GetSpecFromBomItem
 
         ' An active version wins over any newer inactive one.
-        Dim iSpecEntity As RndvSp = Session.Context.RndvSp.Where(Function(s) s.SP.Equals(aId) AndAlso s.ACTIVE = 1).FirstOrDefault()
+        Dim iSpecEntity As RndvSp = Session.Context.RndvSp.Where(Function(s) s.SP.Equals(aId) AndAlso s.ACTIVE = NullableBool.True).FirstOrDefault()
         If iSpecEntity Is Nothing Then
             ' When no version of this SP has ACTIVE = 1, the highest SP_VERSION is used. If no row
             ' has this SP at all, Max has no value to return and the query throws.

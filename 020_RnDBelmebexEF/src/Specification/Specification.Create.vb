@@ -21,7 +21,7 @@ Namespace Specification
             ' The statuses returned are the from-states of lifecycle transitions that require
             ' sign-off. Several such transitions can leave the same status, so Distinct keeps one
             ' entry each.
-            Return (From lVSp In Session.Context.RndvSp Where (lVSp.SP = aSpecId) AndAlso (lVSp.SP_VERSION = aSpecVersion) Join lVLcTr In Session.Context.RndvLcTr On lVSp.LC Equals lVLcTr.LC And lVSp.LC_VERSION Equals lVLcTr.VERSION Where lVLcTr.SIGNOFF_REQUIRED = 1 Join lVSs In Session.Context.RndvSs On lVSs.SS Equals lVLcTr.SS_FROM Select New BaseStatusDTO With {.ID = lVSs.SS, .Description = lVSs.DESCRIPTION, .ShortDescription = lVSs.NAME}).Distinct.OrderBy(Function(x) x.Description).ToList()
+            Return (From lVSp In Session.Context.RndvSp Where (lVSp.SP = aSpecId) AndAlso (lVSp.SP_VERSION = aSpecVersion) Join lVLcTr In Session.Context.RndvLcTr On lVSp.LC Equals lVLcTr.LC And lVSp.LC_VERSION Equals lVLcTr.VERSION Where lVLcTr.SIGNOFF_REQUIRED = NullableBool.True Join lVSs In Session.Context.RndvSs On lVSs.SS Equals lVLcTr.SS_FROM Select New BaseStatusDTO With {.ID = lVSs.SS, .Description = lVSs.DESCRIPTION, .ShortDescription = lVSs.NAME}).Distinct.OrderBy(Function(x) x.Description).ToList()
         End Function
 
         ''' <summary>

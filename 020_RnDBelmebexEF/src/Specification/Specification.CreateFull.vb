@@ -39,7 +39,7 @@ Partial Public Class Specification
         lSpec.LC = aCreationObject.LifeCycle
         ' SingleOrDefault throws if more than one active row matches. With no match, LC is still
         ' set but the navigation property is left unset.
-        Dim lLC = MyBase.Session.Context.RndvLc.SingleOrDefault(Function(lc) lc.LC = aCreationObject.LifeCycle AndAlso lc.ACTIVE = 1)
+        Dim lLC = MyBase.Session.Context.RndvLc.SingleOrDefault(Function(lc) lc.LC = aCreationObject.LifeCycle AndAlso lc.ACTIVE = NullableBool.True)
         If lLC IsNot Nothing Then
             lSpec.RndvLc = lLC
         End If

@@ -74,7 +74,7 @@ Namespace Specification
             Dim sp As RndvSp = Session.Context.RndvSp.FindFast(Session.Context, aSpecId, aSpecVersion)
             ' Only the active frame row for this frame and context is used; if none matches,
             ' Nothing is passed on.
-            Dim fr As RndvFr = Session.Context.RndvFr.FirstOrDefault(Function(x) x.FR = keys.FrameId AndAlso x.CONTEXT = keys.ContextId AndAlso x.ACTIVE = 1)
+            Dim fr As RndvFr = Session.Context.RndvFr.FirstOrDefault(Function(x) x.FR = keys.FrameId AndAlso x.CONTEXT = keys.ContextId AndAlso x.ACTIVE = NullableBool.True)
 
             FrameChange.ChangeSpecificationStructure(sp, fr)
 

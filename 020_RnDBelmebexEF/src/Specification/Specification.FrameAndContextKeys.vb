@@ -42,7 +42,7 @@ Namespace Specification
       End If
 
       Dim lRndvFrame = (From lRndvFr In Session.Context.RndvFr
-                        Where lRndvFr.FR_VALUE = aFrameValue AndAlso lRndvFr.CONTEXT = aFrameContext AndAlso lRndvFr.ACTIVE = 1
+                        Where lRndvFr.FR_VALUE = aFrameValue AndAlso lRndvFr.CONTEXT = aFrameContext AndAlso lRndvFr.ACTIVE = NullableBool.True
                         Select lRndvFr).FirstOrDefault()
 
       If (lRndvFrame Is Nothing) Then

@@ -89,7 +89,7 @@ Partial Public Class Specification
     Public Function GetSpecificationTypes() As List(Of SpecificationTypeDTO) Implements RnD.BusinessLayer.Interfaces.Belmebex.Specifications.ISpecification.GetSpecificationTypes
         Dim lResult = New List(Of SpecificationTypeDTO)
         ' Only active types are returned, ordered by STYPE_VALUE.
-        For Each lStype In Session.Context.RndvStype.Where(Function(x) x.ACTIVE = 1).OrderBy(Function(x) x.STYPE_VALUE).ToList
+        For Each lStype In Session.Context.RndvStype.Where(Function(x) x.ACTIVE = NullableBool.True).OrderBy(Function(x) x.STYPE_VALUE).ToList
             lResult.Add(SpecificationTypeAssembler.Map(lStype))
         Next
         Return lResult

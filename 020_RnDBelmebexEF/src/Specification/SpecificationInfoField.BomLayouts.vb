@@ -53,7 +53,7 @@ Partial Public Class SpecificationInfoField
                     defaultBomGridLy = lyData.ID
                     defaultBomGridLyVersion = lyData.ObjectVersion
                 Catch ex As Exception
-                    Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = 1)
+                    Dim activeLayout = Session.Context.RndvLy.FirstOrDefault(Function(x) x.LY_TP = LayoutType.BomItemList AndAlso x.ACTIVE = NullableBool.True)
                     If activeLayout IsNot Nothing Then
                         defaultBomGridLy = activeLayout.LY
                         defaultBomGridLyVersion = activeLayout.VERSION
