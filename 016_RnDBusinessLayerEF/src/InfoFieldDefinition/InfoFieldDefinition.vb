@@ -24,8 +24,8 @@ Namespace InfoFieldDefinition
         ''' Standard infofield queries drop display types 30, 28 and 27, while request-input queries
         ''' drop only 30 and 28. Type 27 is the only difference between the two filters.
         ''' </summary>
-        Private Shared ReadOnly ExcludingNonStandardInfoFieldTypeExpression As Expression(Of Func(Of RndvIe, Boolean)) = EnumExtensions.ConvertEnumToString(Of RndvIe)(Function(x) Not x.DSP_TP = 30 AndAlso Not x.DSP_TP = 28 AndAlso Not x.DSP_TP = 27)
-        Private Shared ReadOnly ExcludingNonRequestInfoFieldTypeExpression As Expression(Of Func(Of RndvIe, Boolean)) = EnumExtensions.ConvertEnumToString(Of RndvIe)(Function(x) Not x.DSP_TP = 30 AndAlso Not x.DSP_TP = 28)
+        Private Shared ReadOnly ExcludingNonStandardInfoFieldTypeExpression As Expression(Of Func(Of RndvIe, Boolean)) = EnumExtensions.ConvertEnumToString(Of RndvIe)(Function(x) Not x.DSP_TP = DisplayType.ComponentList AndAlso Not x.DSP_TP = DisplayType.BillOfMaterial AndAlso Not x.DSP_TP = DisplayType.ParameterProfileGrid)
+        Private Shared ReadOnly ExcludingNonRequestInfoFieldTypeExpression As Expression(Of Func(Of RndvIe, Boolean)) = EnumExtensions.ConvertEnumToString(Of RndvIe)(Function(x) Not x.DSP_TP = DisplayType.ComponentList AndAlso Not x.DSP_TP = DisplayType.BillOfMaterial)
 
         Private _mInfoFieldDefinitionAccessRights As InfoFieldDefinitionAccessRights
         Private _mDefinitionAttributes As InfoFieldDefinitionAttributes
@@ -814,7 +814,7 @@ Namespace InfoFieldDefinition
             lInfoField.ACTIVE = lSs.ACTIVE
             lInfoField.ALIGN = If(lInfoField.ALIGN IsNot Nothing, lInfoField.ALIGN, "L")
             ' A DEF_VAL_TP of 0 is stored as 1.
-            lInfoField.DEF_VAL_TP = If(lInfoField.DEF_VAL_TP = 0, 1, lInfoField.DEF_VAL_TP)
+            lInfoField.DEF_VAL_TP = If(lInfoField.DEF_VAL_TP = DefaultValueType.Undefined, DefaultValueType.Fixed, lInfoField.DEF_VAL_TP)
             lInfoField.IS_PROTECTED = If(aNewInfoField.IsProtected = ThreeState.Yes OrElse aNewInfoField.IsProtected = ThreeState.No, aNewInfoField.IsProtected, ThreeState.No)
             lInfoField.HIDDEN = If(aNewInfoField.IsHidden = ThreeState.Yes OrElse aNewInfoField.IsHidden = ThreeState.No, aNewInfoField.IsHidden, ThreeState.No)
             lInfoField.MANDATORY = If(aNewInfoField.IsMandatory = ThreeState.Yes OrElse aNewInfoField.IsMandatory = ThreeState.No, aNewInfoField.IsMandatory, ThreeState.No)

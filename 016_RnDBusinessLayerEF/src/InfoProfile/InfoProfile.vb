@@ -134,7 +134,7 @@ Namespace InfoProfile
             Dim qr As IQueryable(Of InfoProfileFullDTO) =
                 Session.Context.RndvIp.Where(Function(ip) _
                     Not CType(ip.RndvIpIe, IEnumerable(Of RnD.Model.EF.RndvIpIe)) _
-                        .Any(Function(x) x.DSP_TP = 27 OrElse x.DSP_TP = 28 OrElse x.DSP_TP = 30 OrElse x.DSP_TP = 33) AndAlso
+                        .Any(Function(x) x.DSP_TP = DisplayType.ParameterProfileGrid OrElse x.DSP_TP = DisplayType.BillOfMaterial OrElse x.DSP_TP = DisplayType.ComponentList OrElse x.DSP_TP = DisplayType.SpreadSheet) AndAlso
                           ip.ACTIVE = NullableBool.True).Select(CustomMapper.RndvIp_FullDto)
 
             If aOqo Is Nothing Then Return qr

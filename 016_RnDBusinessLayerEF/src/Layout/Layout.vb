@@ -60,7 +60,7 @@ Namespace Layout
 
       ' The layout is new and unsaved, so LY and LY_TP are 0 and VERSION starts at 1.
       lRndvLy.LY = 0
-      lRndvLy.LY_TP = 0
+      lRndvLy.LY_TP = LayoutType.Undefined
       lRndvLy.VERSION = 1
       lRndvLy.ACTIVE = lStatus.ACTIVE
       lRndvLy.ALLOW_MODIFY = lStatus.ALLOW_MODIFY

@@ -344,7 +344,7 @@ Namespace ParameterDefinition
             ' A zero or missing value means unset, and the defaults apply only then.
             lNewRndvPr.ALARM_ORDER = If(lNewRndvPr.ALARM_ORDER, "abc")
             lNewRndvPr.ALLOW_ANY_MT = If(aNewParameterDefinitionDto.AllowAnyMethod = 0, NullableBool.Undefined, aNewParameterDefinitionDto.AllowAnyMethod)
-            lNewRndvPr.CALC_METHOD = If(lNewRndvPr.CALC_METHOD = 0, CalculationMethod.Evaluate, lNewRndvPr.CALC_METHOD)
+            lNewRndvPr.CALC_METHOD = If(lNewRndvPr.CALC_METHOD = CalculationMethod.Undefined, CalculationMethod.Evaluate, lNewRndvPr.CALC_METHOD)
             lNewRndvPr.CONFIRM_UID = If(lNewRndvPr.CONFIRM_UID = 0, NullableBool.Undefined, lNewRndvPr.CONFIRM_UID)
             lNewRndvPr.SC_LC = If(lNewRndvPr.SC_LC.HasValue, lNewRndvPr.SC_LC, 1000006)
 

@@ -96,7 +96,7 @@ Namespace Worksheet
             ' The list is materialized here so that the flags and values set below stay on the
             ' returned objects.
             Dim lIcs = (From lIC In Session.Context.RndvWsIc
-                       Where lIC.WS = aWorksheetID AndAlso lIC.HIDDEN <> 2).OrderBy(Function(lIC) lIC.ICNODE).Select(CustomMapper.RndvWsIc_FullDTO).ToList()
+                       Where lIC.WS = aWorksheetID AndAlso lIC.HIDDEN <> ThreeState.Yes).OrderBy(Function(lIC) lIC.ICNODE).Select(CustomMapper.RndvWsIc_FullDTO).ToList()
 
 
             'Set a flag to inform if at least the InfoCard has one mandatory field.

@@ -163,7 +163,7 @@ Namespace Specification
         <Log>
         Private Function areConfigured(aFr As Decimal, aFrVersion As Decimal, aInfoProfilesToAdd As List(Of GenericDTOKeys)) As Boolean
             ' Only template entries with FREQ_TP 2 or 3 count as configured.
-            Dim lRndvFrIps As List(Of RndvFrIp) = Session.Context.RndvFrIp.Where(Function(x) x.FR = aFr AndAlso x.FR_VERSION = aFrVersion AndAlso (x.FREQ_TP = 3 OrElse x.FREQ_TP = 2)).ToList
+            Dim lRndvFrIps As List(Of RndvFrIp) = Session.Context.RndvFrIp.Where(Function(x) x.FR = aFr AndAlso x.FR_VERSION = aFrVersion AndAlso (x.FREQ_TP = FrequencyType.Manual OrElse x.FREQ_TP = FrequencyType.Once)).ToList
             ' True only if every requested profile is on the template with one of those types. An
             ' empty request list gives True.
             Return aInfoProfilesToAdd.All(Function(aInfoProfileToAdd) lRndvFrIps.Any(Function(x) x.IP = aInfoProfileToAdd.ID))

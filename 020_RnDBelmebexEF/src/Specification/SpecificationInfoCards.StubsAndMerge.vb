@@ -86,7 +86,7 @@ Namespace Specification
             Dim lTargetSpecificationObjectInfoCardStubs = aTargetSpecificationProvider.GetInfoCardEntities()
             Dim lSourceSpecificationFrameInfoProfiles As List(Of RndvFrIp) = Session.Context.RndvFrIp.
                 Where(Function(x) x.FR = aTargetSpecificationProvider.FrameId AndAlso
-                                  x.FR_VERSION = aTargetSpecificationProvider.FrameVersion AndAlso (x.FREQ_TP = 3 OrElse x.FREQ_TP = 2)).ToList()
+                                  x.FR_VERSION = aTargetSpecificationProvider.FrameVersion AndAlso (x.FREQ_TP = FrequencyType.Manual OrElse x.FREQ_TP = FrequencyType.Once)).ToList()
             Dim lNotAssignedFrameInfoProfiles As New List(Of RndvFrIp)
             For Each lSpecificationObjectInfoCard In lSourceSpecificationObjectInfoCards
                 Dim lInfoProfile = lSourceSpecificationFrameInfoProfiles.FirstOrDefault(Function(y) lSpecificationObjectInfoCard.IC = y.IP)
