@@ -91,27 +91,27 @@ Namespace Attribute
 
 
         Friend Function GetAssociatedAttributeEntity(ByVal lAttribute As RndvAu, ByVal lAssociation As IAttributeEntity) As BusinessLayer.Interfaces.Model.AttributeDTO
-            Dim lAociationAttributeDTO As New BusinessLayer.Interfaces.Model.AttributeDTO
+            Dim lAssociationAttributeDTO As New BusinessLayer.Interfaces.Model.AttributeDTO
             If lAttribute Is Nothing Then
-                CustomMapper.Map(lAssociation, lAociationAttributeDTO)
+                CustomMapper.Map(lAssociation, lAssociationAttributeDTO)
                 ' With no definition passed in, the highest VERSION of the association's AU is
                 ' used. If none exists, an InconsistencyException is thrown.
                 Dim lAttribute2 As RndvAu = Session.Context.RndvAu.Where(Function(x) x.AU = lAssociation.AU).OrderByDescending(Function(y) y.VERSION).FirstOrDefault
                 If lAttribute2 Is Nothing Then
                     Throw New Exceptions.InconsistencyException(String.Format(Me.GetTranslatedException("AttributeNotFound")))
                 End If
-                lAociationAttributeDTO.ShortDescription = lAttribute2.SHORT_DESC
-                lAociationAttributeDTO.Description = lAttribute2.DESCRIPTION
-                lAociationAttributeDTO.OriginalValue = lAttribute2.DEFAULT_VALUE
-                lAociationAttributeDTO.Format = lAttribute2.FORMAT
+                lAssociationAttributeDTO.ShortDescription = lAttribute2.SHORT_DESC
+                lAssociationAttributeDTO.Description = lAttribute2.DESCRIPTION
+                lAssociationAttributeDTO.OriginalValue = lAttribute2.DEFAULT_VALUE
+                lAssociationAttributeDTO.Format = lAttribute2.FORMAT
             Else
-                CustomMapper.Map(lAttribute, lAociationAttributeDTO)
+                CustomMapper.Map(lAttribute, lAssociationAttributeDTO)
             End If
             ' Sequence and Value always come from the association, overriding whatever the mapping
             ' copied.
-            lAociationAttributeDTO.Sequence = lAssociation.AUSEQ
-            lAociationAttributeDTO.Value = lAssociation.VALUE
-            Return lAociationAttributeDTO
+            lAssociationAttributeDTO.Sequence = lAssociation.AUSEQ
+            lAssociationAttributeDTO.Value = lAssociation.VALUE
+            Return lAssociationAttributeDTO
         End Function
 
         ' Because OriginalValue = Raw Value as TEXT, that normally will not be

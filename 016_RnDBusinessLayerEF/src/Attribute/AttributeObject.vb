@@ -375,8 +375,8 @@ Namespace Attribute
       lAttributeEf.ACTIVE = lStatus.ACTIVE
       lAttributeEf.SS = RnD.Common.Constant.DBConstants.INITIAL_CONFIGURATIONAL_STATUS
 
-      Dim lLifeCyleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeEf.LC, -1)
-      lAttributeEf.LC_VERSION = lLifeCyleVersion
+      Dim lLifeCycleVersion = VersionValidator.GetActiveVersion(Of Global.RnD.Model.EF.RndvLc)(lAttributeEf.LC, -1)
+      lAttributeEf.LC_VERSION = lLifeCycleVersion
 
       lAttributeEf.IS_PROTECTED = If(aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.Yes OrElse aNewAttribute.IsProtected = Global.RnD.Common.Enums.ThreeState.No, aNewAttribute.IsProtected, Global.RnD.Common.Enums.ThreeState.No)
 

@@ -272,8 +272,8 @@ Namespace Base
 		''' Get the image for the info card stored as a document
 		Friend Overridable Sub AttachImage(aInfoCardDto As InfoCardFullDTO)
 			If Not String.IsNullOrEmpty(aInfoCardDto.ImageLink) Then
-				Dim lSeperators() As Char = {"#"c}
-				Dim lImageLinkArray As String() = aInfoCardDto.ImageLink.Split(lSeperators)
+				Dim lSeparators() As Char = {"#"c}
+				Dim lImageLinkArray As String() = aInfoCardDto.ImageLink.Split(lSeparators)
 				If lImageLinkArray.Length = 2 Then
 					' Invariant culture means "." is the decimal separator. A non-numeric part
 					' throws a FormatException.

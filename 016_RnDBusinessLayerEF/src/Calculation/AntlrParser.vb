@@ -12,8 +12,8 @@ Namespace Calculation
         ''' during parsing, not here.
         ''' </summary>
         Public Function GetTokens(aString As String, ByVal aErrorListener As IAntlrErrorListener(Of Integer)) As CommonTokenStream
-            Dim InputStreamm As AntlrInputStream = New AntlrInputStream(GenerateStreamFromString(aString))
-            Dim lexer As Global.Calculation.ClsCalculationLexer = New Global.Calculation.ClsCalculationLexer(InputStreamm)
+            Dim inputStream As AntlrInputStream = New AntlrInputStream(GenerateStreamFromString(aString))
+            Dim lexer As Global.Calculation.ClsCalculationLexer = New Global.Calculation.ClsCalculationLexer(inputStream)
             lexer.AddErrorListener(aErrorListener)
 
             Dim tokens As CommonTokenStream = New CommonTokenStream(lexer)

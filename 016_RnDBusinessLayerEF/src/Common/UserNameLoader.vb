@@ -51,7 +51,7 @@ Namespace Common
             If Decimal.TryParse(value.ToString(), userId) Then
               ' Change detection is off during the lookups so that reading Local and querying skip
               ' a scan of all tracked entities; the previous setting is restored afterwards.
-              Dim cahceAutoDetectChangesEnabled = mSession.Context.Configuration.AutoDetectChangesEnabled
+              Dim cacheAutoDetectChangesEnabled = mSession.Context.Configuration.AutoDetectChangesEnabled
               mSession.Context.Configuration.AutoDetectChangesEnabled = False
               Try
               ' Users already loaded into the context are checked first to avoid a database round
@@ -65,7 +65,7 @@ Namespace Common
                 ' Falls back to any user with this id so an inactive user's name is still set.
                 liUser = mSession.Context.RndvUs.FirstOrDefault(Function(x) x.US = userId)
               End If
-              mSession.Context.Configuration.AutoDetectChangesEnabled = cahceAutoDetectChangesEnabled
+              mSession.Context.Configuration.AutoDetectChangesEnabled = cacheAutoDetectChangesEnabled
               If liUser IsNot Nothing AndAlso liUser.RndvContact IsNot Nothing Then
                 ' Gives "Last, First", or just the first name when the last name is empty.
                 If Not String.IsNullOrEmpty(liUser.RndvContact.LAST_NAME) Then
@@ -77,7 +77,7 @@ Namespace Common
                 Throw New RnD.Common.Exceptions.BusinessException(String.Format("User with Id {0} is not found!", userId))
               End If
               Finally
-                mSession.Context.Configuration.AutoDetectChangesEnabled = cahceAutoDetectChangesEnabled
+                mSession.Context.Configuration.AutoDetectChangesEnabled = cacheAutoDetectChangesEnabled
               End Try
             Else
               Throw New RnD.Common.Exceptions.BusinessException("UserId for " & fioAttrMtdt.PropertyName & " is not a decimal")

@@ -51,11 +51,11 @@ Namespace Workflow
 
         Private ReadOnly Property WorkflowInfoFieldAssambler As WorkflowInfoFieldAssembler
             Get
-                If _mWorkflowInfoFieldAssambler Is Nothing Then
-                    _mWorkflowInfoFieldAssambler = New WorkflowInfoFieldAssembler
+                If _mWorkflowInfoFieldAssembler Is Nothing Then
+                    _mWorkflowInfoFieldAssembler = New WorkflowInfoFieldAssembler
                 End If
 
-                Return _mWorkflowInfoFieldAssambler
+                Return _mWorkflowInfoFieldAssembler
             End Get
         End Property
 
@@ -666,7 +666,7 @@ Namespace Workflow
         Private _mSampleInfoField As SampleInfoField = Nothing
         Private _mWorksheet As Worksheet.Worksheet = Nothing
         Private _mDocument As Document = Nothing
-        Private _mWorkflowInfoFieldAssambler As WorkflowInfoFieldAssembler
+        Private _mWorkflowInfoFieldAssembler As WorkflowInfoFieldAssembler
         Private _mReferencedItemIds As List(Of Decimal)
         Private _mAssignedDocument As AssignedDocument(Of Global.RnD.Model.EF.RndvWfIiDc, Global.RnD.Model.EF.RndvWfIi)
 #End Region

@@ -185,7 +185,7 @@ Namespace Worksheet
         Private ReadOnly mMethodCellIsHiddenProperty As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMeCell, ThreeState)(Function(x As RndvScMeCell) x.HIDDEN) & "_STR"
         Private ReadOnly mMethodResultEditablePropery As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMe, NullableBool)(Function(x As RndvScMe) x.ME_RESULT_EDITABLE) & "_STR"
         Private ReadOnly mMethodDefinitionVersionProperty As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMe, Decimal?)(Function(x As RndvScMe) x.MT_VERSION)
-        Private ReadOnly mMethodCellRadioButtionGroupProperty As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMeCell, String)(Function(x As RndvScMeCell) x.RADIO_BUTTON_GROUP)
+        Private ReadOnly mMethodCellRadioButtonGroupProperty As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMeCell, String)(Function(x As RndvScMeCell) x.RADIO_BUTTON_GROUP)
         Private ReadOnly mMethodCellCommentRequired As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMeCell, NullableBool)(Function(x As RndvScMeCell) x.COMMENT_REQUIRED) & "_STR"
         Private ReadOnly mMethodUsedEquipmentId As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMe, Decimal?)(Function(x As RndvScMe) x.EQ)
         Private ReadOnly mMethodUsedEquipmentVersion As String = RnD.Common.Utils.GetLocalizedPropertyName(Of RndvScMe, Decimal?)(Function(x As RndvScMe) x.EQ_VERSION)
@@ -752,8 +752,8 @@ Namespace Worksheet
                 lReturnedProperties.Add("Component", aMethodCellProperties.Items("Component"))
             End If
 
-            If aMethodCellProperties.Items.ContainsKey(mMethodCellRadioButtionGroupProperty) Then
-                lReturnedProperties.Add(RadioButtonGroup, aMethodCellProperties.Items(mMethodCellRadioButtionGroupProperty))
+            If aMethodCellProperties.Items.ContainsKey(mMethodCellRadioButtonGroupProperty) Then
+                lReturnedProperties.Add(RadioButtonGroup, aMethodCellProperties.Items(mMethodCellRadioButtonGroupProperty))
             End If
 
             Return lReturnedProperties
