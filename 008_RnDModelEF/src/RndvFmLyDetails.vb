@@ -481,15 +481,15 @@ Partial Public Class RndvFmLyDetails
     End Property
 
     ''' <summary>
-    ''' Once WHAT holds the SQL_Update description, later assignments are dropped. Setting
-    ''' SQL_Update and then any other value leaves SQL_Update in place.
+    ''' Once WHAT holds the VirtualEntityDeleted description, later assignments are dropped.
+    ''' Setting VirtualEntityDeleted and then any other value leaves VirtualEntityDeleted in place.
     ''' </summary>
     Public Property WHAT() As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(value As String)
-            If (mWHAT <> Global.RnD.Common.Enums.What.SQL_Update.GetDescription()) Then
+            If (mWHAT <> Global.RnD.Common.Enums.What.VirtualEntityDeleted.GetDescription()) Then
                 mWHAT = value
             End If
         End Set

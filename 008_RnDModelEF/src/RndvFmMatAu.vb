@@ -89,14 +89,15 @@ Partial Public Class RndvFmMatAu
     End Property
 
     ''' <summary>
-    ''' Once WHAT holds the SQL_Update description, later assignments are ignored.
+    ''' Once WHAT holds the VirtualEntityDeleted description, later assignments are ignored, as in
+    ''' RndvFmMat.
     ''' </summary>
     Public Property WHAT() As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get
         Set(value As String)
-            If (mWHAT <> Global.RnD.Common.Enums.What.SQL_Update.GetDescription()) Then
+            If (mWHAT <> Global.RnD.Common.Enums.What.VirtualEntityDeleted.GetDescription()) Then
                 mWHAT = value
             End If
         End Set

@@ -1,5 +1,6 @@
 Imports System.Reflection
 Imports RnD.Common.Enums
+Imports RnD.Common.History
 Imports RnD.Model.EF
 Imports RnD.Model.EF.Attributes
 Imports RnD.Model.EF.Enums
@@ -43,6 +44,18 @@ Public Class Part008Tests
 
         Assert.NotEmpty(lIds)
         Assert.Equal(lIds.Count, lIds.Distinct().Count())
+    End Sub
+
+    ''' <summary>Sets WHAT to aMarker and then to a later change, both through IAuditable, and reads it back.</summary>
+    Private Shared Function WhatAfterALaterChange(aRow As IAuditable, aMarker As What) As String
+        aRow.WHAT = aMarker.GetDescription()
+        aRow.WHAT = What.Update.GetDescription()
+        Return aRow.WHAT
+    End Function
+
+    <Fact>
+    Public Sub WhatKeepsADeletedOrCreatedMarkerWhenALaterChangeIsAssigned()
+        Assert.Equal(What.VirtualEntityDeleted.GetDescription(), WhatAfterALaterChange(New RndvFmMatAu, What.VirtualEntityDeleted))
     End Sub
 
 End Class
