@@ -121,8 +121,8 @@ Public Class RndvPltAu
             Return mWHAT
         End Get
         Set(value As String)
-            ' After WHAT holds the UNDEFINED description, further assignments have no effect.
-            If mWHAT <> Global.RnD.Common.Enums.What.UNDEFINED.GetDescription() Then mWHAT = value
+            ' After WHAT holds the ObjectCreated description, further assignments have no effect.
+            If mWHAT <> Global.RnD.Common.Enums.What.ObjectCreated.GetDescription() Then mWHAT = value
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION

@@ -86,10 +86,10 @@ Partial Public Class RndvPtIpAu
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' UNDEFINED is sticky. Once mWHAT holds its description, later assignments are
-            ' silently ignored. Any other current value, including an unset one, can still be
-            ' overwritten.
-            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.UNDEFINED) Then
+            ' ObjectCreated is sticky, as in RndvPlAu. Once mWHAT holds its description, later
+            ' assignments are silently ignored. Any other current value, including an unset one,
+            ' can still be overwritten.
+            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.ObjectCreated) Then
                 mWHAT = value
             End If
         End Set

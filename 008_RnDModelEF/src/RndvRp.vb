@@ -150,9 +150,9 @@ Public Class RndvRp
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' Same sticky rule as elsewhere. After WHAT is set to the UNDEFINED description,
+            ' Same sticky rule as elsewhere. After WHAT is set to the ObjectCreated description,
             ' further assignments have no effect.
-            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.UNDEFINED) Then
+            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.ObjectCreated) Then
                 mWHAT = value
             End If
         End Set

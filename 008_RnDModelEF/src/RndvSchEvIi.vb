@@ -682,9 +682,9 @@ Public Class RndvSchEvIi
             Return mWHAT
         End Get
         Set(value As String)
-            ' Once mWHAT holds the description of What.Undefined, every later assignment is
+            ' Once mWHAT holds the description of What.ObjectCreated, every later assignment is
             ' ignored.
-            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.Undefined) Then mWHAT = value
+            If mWHAT <> EnumExtensions.GetDescription(Common.Enums.What.ObjectCreated) Then mWHAT = value
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String _

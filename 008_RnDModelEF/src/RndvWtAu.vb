@@ -122,9 +122,9 @@ Public Class RndvWtAu
             Return mWHAT
         End Get
         Set(value As String)
-            ' Once the stored value equals the UNDEFINED description, later assignments are
+            ' Once the stored value equals the ObjectCreated description, later assignments are
             ' ignored.
-            If mWHAT <> Global.RnD.Common.Enums.What.UNDEFINED.GetDescription() Then mWHAT = value
+            If mWHAT <> Global.RnD.Common.Enums.What.ObjectCreated.GetDescription() Then mWHAT = value
         End Set
     End Property
     Public Property WHAT_DESCRIPTION As String Implements IAuditable.WHAT_DESCRIPTION

@@ -56,6 +56,7 @@ Public Class Part008Tests
     <Fact>
     Public Sub WhatKeepsADeletedOrCreatedMarkerWhenALaterChangeIsAssigned()
         Assert.Equal(What.VirtualEntityDeleted.GetDescription(), WhatAfterALaterChange(New RndvFmMatAu, What.VirtualEntityDeleted))
+        Assert.Equal(What.ObjectCreated.GetDescription(), WhatAfterALaterChange(New RndvPtIpAu, What.ObjectCreated))
     End Sub
 
 End Class
