@@ -202,13 +202,12 @@ Partial Public Class RndvMaterial
     Public Property BASE_QUANTITY As Decimal?
 
     ''' <summary>
-    ''' This private property is the IDeactivatableEntity.WHAT implementation, so writes made
-    ''' through that interface reach mWHAT directly and bypass the Deleted check in the public
-    ''' WHAT setter.
+    ''' Backing store of WHAT; writes made through IAuditable go through the Deleted check in the
+    ''' public WHAT setter.
     ''' </summary>
-    Private Property mWHAT As String Implements IAuditable.WHAT
+    Private Property mWHAT As String
 
-    Public Property WHAT As String
+    Public Property WHAT As String Implements IAuditable.WHAT
         Get
             Return mWHAT
         End Get

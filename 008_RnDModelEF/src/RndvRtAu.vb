@@ -183,8 +183,8 @@ Public Property [VERSION] As Decimal
 	End Property
 
 
-	Private Property mWHAT As String Implements IAuditable.WHAT
-	Public Property WHAT As String
+	Private Property mWHAT As String
+	Public Property WHAT As String Implements IAuditable.WHAT
 		Get
 			Return mWHAT
 		End Get

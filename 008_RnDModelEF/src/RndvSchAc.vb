@@ -43,11 +43,11 @@ Partial Public Class RndvSchAc
     End Property
 
     ''' <summary>
-    ''' Code holding this entity as IAuditable reads and writes this field directly, bypassing the
-    ''' check in the public WHAT setter.
+    ''' Backing store of WHAT; code holding this entity as IAuditable goes through the check in the
+    ''' public WHAT setter.
     ''' </summary>
-    Private Property mWHAT As String Implements RnD.Common.History.IAuditable.WHAT
-    Public Property WHAT As String
+    Private Property mWHAT As String
+    Public Property WHAT As String Implements RnD.Common.History.IAuditable.WHAT
         Get
             Return mWHAT
         End Get

@@ -57,6 +57,7 @@ Public Class Part008Tests
     Public Sub WhatKeepsADeletedOrCreatedMarkerWhenALaterChangeIsAssigned()
         Assert.Equal(What.VirtualEntityDeleted.GetDescription(), WhatAfterALaterChange(New RndvFmMatAu, What.VirtualEntityDeleted))
         Assert.Equal(What.ObjectCreated.GetDescription(), WhatAfterALaterChange(New RndvPtIpAu, What.ObjectCreated))
+        Assert.Equal(What.Specifier.GetDescription(), WhatAfterALaterChange(New RndvRtAu, What.Specifier))
     End Sub
 
 End Class
