@@ -98,9 +98,9 @@ Public Class RndvFrIpLang
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' Once WHAT holds the Nochange description, later assignments are dropped. That marker
+            ' Once WHAT holds the Delete description, later assignments are dropped. That marker
             ' stays for the life of this instance.
-            If mWHAT <> RnD.Common.Enums.What.Nochange.GetDescription Then
+            If mWHAT <> RnD.Common.Enums.What.Delete.GetDescription Then
                 mWHAT = value
             End If
         End Set

@@ -116,9 +116,9 @@ Public Class RndvIpIeAuLang
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' After WHAT takes the Nochange description, later assignments are ignored for this
+            ' After WHAT takes the Delete description, later assignments are ignored for this
             ' instance.
-            If mWHAT <> RnD.Common.Enums.What.Nochange.GetDescription Then
+            If mWHAT <> RnD.Common.Enums.What.Delete.GetDescription Then
                 mWHAT = value
             End If
         End Set

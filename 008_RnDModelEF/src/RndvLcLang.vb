@@ -85,9 +85,9 @@ Public Class RndvLcLang
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' Once WHAT equals the Nochange description, further sets are dropped, so the marker
+            ' Once WHAT equals the Delete description, further sets are dropped, so the marker
             ' cannot be overwritten.
-            If mWHAT <> RnD.Common.Enums.What.Nochange.GetDescription Then
+            If mWHAT <> RnD.Common.Enums.What.Delete.GetDescription Then
                 mWHAT = value
             End If
         End Set

@@ -91,9 +91,9 @@ Public Class RndvRtIpLang
             Return mWHAT
         End Get
         Set(ByVal value As String)
-            ' The Nochange marker is sticky. After WHAT equals its description, every later set is
-            ' ignored.
-            If mWHAT <> RnD.Common.Enums.What.Nochange.GetDescription Then
+            ' The Delete marker is sticky, as in RndvRtAuLang. After WHAT equals its description,
+            ' every later set is ignored.
+            If mWHAT <> RnD.Common.Enums.What.Delete.GetDescription Then
                 mWHAT = value
             End If
         End Set

@@ -247,9 +247,9 @@ Public Partial Class RndvTk
     Private Property mWHAT As String
     Public Property WHAT As String Implements IAuditable.WHAT
         Set
-            ' Once WHAT holds the description of What.Unchanged, every later assignment is
+            ' Once WHAT holds the description of What.Delete, every later assignment is
             ' ignored, so that marker cannot be overwritten on this instance.
-            If mWHAT = EnumExtensions.GetDescription(Global.RnD.Common.Enums.What.Unchanged) Then Exit Property
+            If mWHAT = EnumExtensions.GetDescription(Global.RnD.Common.Enums.What.Delete) Then Exit Property
             mWHAT = Value
         End Set
         Get

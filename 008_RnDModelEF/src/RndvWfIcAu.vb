@@ -168,8 +168,8 @@ Partial Public Class RndvWfIcAu
       Return mWHAT
     End Get
     Set(value As String)
-      ' Once WHAT holds the NOCHANGE description, later assignments are ignored.
-      If Me.mWHAT <> Global.RnD.Common.Enums.What.NOCHANGE.GetDescription() Then
+      ' Once WHAT holds the Delete description, later assignments are ignored.
+      If Me.mWHAT <> Global.RnD.Common.Enums.What.Delete.GetDescription() Then
         Me.mWHAT = value
       End If
     End Set

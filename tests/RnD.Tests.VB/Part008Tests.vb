@@ -58,6 +58,7 @@ Public Class Part008Tests
         Assert.Equal(What.VirtualEntityDeleted.GetDescription(), WhatAfterALaterChange(New RndvFmMatAu, What.VirtualEntityDeleted))
         Assert.Equal(What.ObjectCreated.GetDescription(), WhatAfterALaterChange(New RndvPtIpAu, What.ObjectCreated))
         Assert.Equal(What.Specifier.GetDescription(), WhatAfterALaterChange(New RndvRtAu, What.Specifier))
+        Assert.Equal(What.Delete.GetDescription(), WhatAfterALaterChange(New RndvRtIpLang, What.Delete))
     End Sub
 
 End Class
