@@ -64,9 +64,9 @@ Partial Public Class RndvSdAu
             Return mWHAT
         End Get
         Set(value As String)
-            ' Once WHAT holds the History description it is frozen, and any later assignment is
-            ' silently ignored.
-            If Not Me.mWHAT = Global.RnD.Common.Enums.What.History.GetDescription Then
+            ' Once WHAT holds the RecordSaved description it is frozen, as in RndvSdCs, and any
+            ' later assignment is silently ignored.
+            If Not Me.mWHAT = Global.RnD.Common.Enums.What.RecordSaved.GetDescription Then
                 mWHAT = value
             End If
         End Set

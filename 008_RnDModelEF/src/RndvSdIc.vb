@@ -244,9 +244,9 @@ Public Class RndvSdIc
             Return mWHAT
         End Get
         Set(value As String)
-            ' Once WHAT holds the History description, further assignments are ignored, and
+            ' Once WHAT holds the RecordSaved description, further assignments are ignored, and
             ' IStatusChangingEntity sees the same frozen value.
-            If Not Me.mWHAT = Global.RnD.Common.Enums.What.History.GetDescription Then
+            If Not Me.mWHAT = Global.RnD.Common.Enums.What.RecordSaved.GetDescription Then
                 mWHAT = value
             End If
         End Set

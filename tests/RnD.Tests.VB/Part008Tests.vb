@@ -59,6 +59,7 @@ Public Class Part008Tests
         Assert.Equal(What.ObjectCreated.GetDescription(), WhatAfterALaterChange(New RndvPtIpAu, What.ObjectCreated))
         Assert.Equal(What.Specifier.GetDescription(), WhatAfterALaterChange(New RndvRtAu, What.Specifier))
         Assert.Equal(What.Delete.GetDescription(), WhatAfterALaterChange(New RndvRtIpLang, What.Delete))
+        Assert.Equal(What.RecordSaved.GetDescription(), WhatAfterALaterChange(New RndvSdAu, What.RecordSaved))
     End Sub
 
 End Class
