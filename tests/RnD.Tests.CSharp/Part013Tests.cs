@@ -90,7 +90,7 @@ namespace RnD.Tests.CSharp
         }
 
         /// <summary>
-        /// Status, method result and event sets are keyed by every column that tells their rows apart, and the
+        /// Status, method result, event and workflow info card attribute sets are keyed by every column that tells their rows apart, and the
         /// bound CreateBom action declares its string result.
         /// </summary>
         [Fact]
@@ -101,11 +101,13 @@ namespace RnD.Tests.CSharp
             new RndvRScMe_ModelBuilder().BuildModel(lBuilder);
             new RndvSchEv_ModelBuilder().BuildModel(lBuilder);
             new RndvSpIi_ModelBuilder().BuildModel(lBuilder);
+            new RndvWfIcAu_ModelBuilder().BuildModel(lBuilder);
 
             Func<string, string[]> lKeys = aSet => lBuilder.EntitySets.Single(s => s.Name == aSet).EntityType.Keys.Select(k => k.Name).ToArray();
             Assert.Equal(new[] { "LC", "VERSION", "SS" }, lKeys("RndvLcSs"));
             Assert.Contains("REANALYSIS", lKeys("RndvRScMe"));
             Assert.Equal(new[] { "SCH", "EV" }, lKeys("RndvSchEv"));
+            Assert.Equal(new[] { "WF", "IC", "ICNODE", "AU", "AUSEQ" }, lKeys("RndvWfIcAu"));
             Assert.NotNull(lBuilder.Operations.Single(p => p.Name == "CreateBom").ReturnType);
         }
 

@@ -7,8 +7,13 @@ namespace GenericIntegrationLayer.Helpers.ModelBuilders
     {
         protected override void RegisterEntityKeys(Microsoft.AspNet.OData.Builder.EntityTypeConfiguration<RnD.Model.EF.RndvWfIcAu> typeConfig)
         {
-            // WF alone is the key here, so it must identify each entry by itself.
+            // Each HasKey call adds to the composite key of WF, IC, ICNODE, AU and AUSEQ, as for
+            // RndvScIcAu and RndvWsIcAu.
             typeConfig.HasKey(x => x.WF);
+            typeConfig.HasKey(x => x.IC);
+            typeConfig.HasKey(x => x.ICNODE);
+            typeConfig.HasKey(x => x.AU);
+            typeConfig.HasKey(x => x.AUSEQ);
         }
 
         protected override Microsoft.AspNet.OData.Builder.EntitySetConfiguration<RnD.Model.EF.RndvWfIcAu> RegisterEntitySet(Microsoft.AspNet.OData.Builder.ODataModelBuilder builder)
