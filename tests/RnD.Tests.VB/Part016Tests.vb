@@ -268,4 +268,16 @@ Public Class Part016Tests
         Assert.Equal("Connection String with name 'NoSuchConnection' can not be found.", lError.Message)
     End Sub
 
+    ''' <summary>A select dialog's statement comes back from its token; each token is new, and a token changed on the way is refused.</summary>
+    <Fact>
+    Public Sub SqlStatementToken_RoundTrips_DiffersEachTime_AndRefusesAChangedToken()
+        Dim lStatement = "SELECT DESCRIPTION, STYPE as VALUEFIELD_STYPE FROM RndSuite.RndvStype"
+        Dim lToken = MultiColumn.MultiColumnValueList.SqlStatementEncryption.EncryptString(lStatement)
+        Assert.Equal(lStatement, MultiColumn.MultiColumnValueList.SqlStatementEncryption.DecryptString(lToken))
+        Assert.NotEqual(lToken, MultiColumn.MultiColumnValueList.SqlStatementEncryption.EncryptString(lStatement))
+        Dim lChanged = Convert.FromBase64String(lToken)
+        lChanged(0) = lChanged(0) Xor CByte(1)
+        Assert.Throws(Of System.Security.Cryptography.CryptographicException)(Function() MultiColumn.MultiColumnValueList.SqlStatementEncryption.DecryptString(Convert.ToBase64String(lChanged)))
+    End Sub
+
 End Class

@@ -114,26 +114,36 @@ Namespace MultiColumn
         ''' </summary>
         Public Class SqlStatementEncryption
             ''' <summary>
-            ''' Encryption key used for SQL statement encryption.
+            ''' Keys for the encryption and the HMAC of SQL statements, made at random once per process:
+            ''' only this process can make or read a token.
             ''' </summary>
-            Private Shared ReadOnly Property mEncryptionKey As String = "REPLACE_WITH_32_CHAR_SECRET_KEY!"
+            Private Shared ReadOnly mEncryptionKey(31) As Byte
+            Private Shared ReadOnly mAuthenticationKey(31) As Byte
+
+            Shared Sub New()
+                Using lRandom As System.Security.Cryptography.RandomNumberGenerator = System.Security.Cryptography.RandomNumberGenerator.Create()
+                    lRandom.GetBytes(mEncryptionKey)
+                    lRandom.GetBytes(mAuthenticationKey)
+                End Using
+            End Sub
 
             ''' <summary>
-            ''' Encrypts the SQL statement using AES encryption.
+            ''' Encrypts the SQL statement using AES encryption with a random IV, followed by an HMAC
+            ''' over IV and ciphertext.
             ''' </summary>
             ''' <param name="aSqlStatement">The SQL statement to encrypt.</param>
-            ''' <returns>The encrypted SQL statement.</returns>
+            ''' <returns>The encrypted SQL statement: IV, ciphertext and HMAC in Base64.</returns>
             Public Shared Function EncryptString(ByVal aSqlStatement As String) As String
-                Dim IV(15) As Byte
                 Dim encryptedBytes() As Byte
                 Dim encryptedSqlStatement As String
 
                 Using aesAlgorithm As System.Security.Cryptography.Aes = System.Security.Cryptography.Aes.Create()
-                    aesAlgorithm.Key = System.Text.Encoding.UTF8.GetBytes(mEncryptionKey)
-                    aesAlgorithm.IV = IV
+                    aesAlgorithm.Key = mEncryptionKey
+                    aesAlgorithm.GenerateIV()
                     Dim encryptor As System.Security.Cryptography.ICryptoTransform = aesAlgorithm.CreateEncryptor(aesAlgorithm.Key, aesAlgorithm.IV)
 
                     Using memoryStream As New System.IO.MemoryStream()
+                        memoryStream.Write(aesAlgorithm.IV, 0, aesAlgorithm.IV.Length)
                         Using cryptoStream As New System.Security.Cryptography.CryptoStream(memoryStream, encryptor, System.Security.Cryptography.CryptoStreamMode.Write)
                             Using streamWriter As New System.IO.StreamWriter(cryptoStream)
                                 streamWriter.Write(aSqlStatement)
@@ -142,27 +152,46 @@ Namespace MultiColumn
                         End Using
                     End Using
                 End Using
+                Using hmac As New System.Security.Cryptography.HMACSHA256(mAuthenticationKey)
+                    encryptedBytes = encryptedBytes.Concat(hmac.ComputeHash(encryptedBytes)).ToArray()
+                End Using
 
                 encryptedSqlStatement = Convert.ToBase64String(encryptedBytes)
                 Return encryptedSqlStatement
             End Function
 
             ''' <summary>
-            ''' Decrypts the encrypted SQL statement using AES decryption.
+            ''' Decrypts the encrypted SQL statement using AES decryption, after its HMAC is checked.
             ''' </summary>
             ''' <param name="aEncryptedSqlStatement">The encrypted SQL statement to decrypt.</param>
             ''' <returns>The decrypted SQL statement.</returns>
+            ''' <exception cref="System.Security.Cryptography.CryptographicException">The token was not made by EncryptString in this process, or was changed.</exception>
             Public Shared Function DecryptString(ByVal aEncryptedSqlStatement As String) As String
                 Dim IV(15) As Byte
                 Dim buffer() As Byte = Convert.FromBase64String(aEncryptedSqlStatement)
                 Dim decryptedSqlStatement As String
 
+                Dim dataLength As Integer = buffer.Length - 32
+                Dim difference As Integer = If(dataLength < IV.Length, 1, 0)
+                If difference = 0 Then
+                    Using hmac As New System.Security.Cryptography.HMACSHA256(mAuthenticationKey)
+                        Dim mac() As Byte = hmac.ComputeHash(buffer, 0, dataLength)
+                        For i As Integer = 0 To mac.Length - 1
+                            difference = difference Or (mac(i) Xor buffer(dataLength + i))
+                        Next
+                    End Using
+                End If
+                If difference <> 0 Then
+                    Throw New System.Security.Cryptography.CryptographicException("The SQL statement token is not valid.")
+                End If
+                Array.Copy(buffer, IV, IV.Length)
+
                 Using aesAlgorithm As System.Security.Cryptography.Aes = System.Security.Cryptography.Aes.Create()
-                    aesAlgorithm.Key = System.Text.Encoding.UTF8.GetBytes(mEncryptionKey)
+                    aesAlgorithm.Key = mEncryptionKey
                     aesAlgorithm.IV = IV
                     Dim decryptor As System.Security.Cryptography.ICryptoTransform = aesAlgorithm.CreateDecryptor(aesAlgorithm.Key, aesAlgorithm.IV)
 
-                    Using memoryStream As New System.IO.MemoryStream(buffer)
+                    Using memoryStream As New System.IO.MemoryStream(buffer, IV.Length, dataLength - IV.Length)
                         Using cryptoStream As New System.Security.Cryptography.CryptoStream(memoryStream, decryptor, System.Security.Cryptography.CryptoStreamMode.Read)
                             Using streamReader As New System.IO.StreamReader(cryptoStream)
                                 decryptedSqlStatement = streamReader.ReadToEnd()
