@@ -61,32 +61,35 @@ Partial Public Class SampleMethodCellOutputPropagation
     Friend Sub HandleMethodCellOutput(aMethodCell As Stubs.MethodCellStub)
         Dim lSavedAccesRightCheck = Session.Configuration.IsAccessRightCheckDisabled
         ' Access-right checks stay off until propagation finishes, and the saved setting is put
-        ' back on both return paths.
+        ' back on every way out, an exception included.
         Session.Configuration.IsAccessRightCheckDisabled = True
-        Dim lMethodCellDefinition = GetMethodCellDefinition(aMethodCell)
-        ' SaveType.None means the cell has nothing to propagate; a missing definition does not end
-        ' the method here.
-        If lMethodCellDefinition IsNot Nothing AndAlso lMethodCellDefinition.SAVE_TP = RnD.Common.Enums.SaveType.Undefined Then
-            ' Restore the setting before the early return so the session is not left with checks
-            ' disabled.
-            Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
-            Return
-        End If
-
-        If aMethodCell.CellType = RnD.Common.Enums.CellType.SpreadSheet Then
-            EnsureSpreadSheetLoaded(aMethodCell)
-            For Each lOutputCell In GetSpreadSheetCellOutputStubs(aMethodCell, lMethodCellDefinition)
-                If OutputCellHasValue(lOutputCell) Then
-                    OutputPropagation(lOutputCell, aMethodCell)
-                End If
-            Next
-        Else
-            Dim lOutputCellResult = GetMethodCellOutputStubs(aMethodCell, lMethodCellDefinition)
-            If OutputCellHasValue(lOutputCellResult) Then
-                OutputPropagation(lOutputCellResult, aMethodCell)
+        Try
+            Dim lMethodCellDefinition = GetMethodCellDefinition(aMethodCell)
+            ' SaveType.None means the cell has nothing to propagate; a missing definition does not end
+            ' the method here.
+            If lMethodCellDefinition IsNot Nothing AndAlso lMethodCellDefinition.SAVE_TP = RnD.Common.Enums.SaveType.Undefined Then
+                ' Restore the setting before the early return so the session is not left with checks
+                ' disabled.
+                Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
+                Return
             End If
-        End If
-        Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
+
+            If aMethodCell.CellType = RnD.Common.Enums.CellType.SpreadSheet Then
+                EnsureSpreadSheetLoaded(aMethodCell)
+                For Each lOutputCell In GetSpreadSheetCellOutputStubs(aMethodCell, lMethodCellDefinition)
+                    If OutputCellHasValue(lOutputCell) Then
+                        OutputPropagation(lOutputCell, aMethodCell)
+                    End If
+                Next
+            Else
+                Dim lOutputCellResult = GetMethodCellOutputStubs(aMethodCell, lMethodCellDefinition)
+                If OutputCellHasValue(lOutputCellResult) Then
+                    OutputPropagation(lOutputCellResult, aMethodCell)
+                End If
+            End If
+        Finally
+            Session.Configuration.IsAccessRightCheckDisabled = lSavedAccesRightCheck
+        End Try
     End Sub
 
     Private Function GetMethodCellOutputStubs(aMethodCell As Stubs.MethodCellStub, aMethodCellDefinition As Global.RnD.Model.EF.RndvMtCell) As Stubs.MethodCellOutputStub
