@@ -403,8 +403,8 @@ Public Partial Class Workflow
 #Region "Get"
     Private Sub Validate(aNewWorkflow As WorkflowFullDTO,
                          aOldWorkflow As WorkflowFullDTO)
-        ' Authorization is decided from the incoming values: template, lifecycle, status and
-        ' AllowModify. The stored row is not used for this decision.
+        ' The authorizer finds the stored row by the workflow id and judges its access right,
+        ' AllowModify and status; the stub's other values are overwritten with the stored ones.
         Dim lWorkflow As New Stubs.WorkflowStub With
                 {.WorkflowTemplateId = aNewWorkflow.WorkflowTemplate,
                  .WorkflowTemplateVersion = aNewWorkflow.WorkflowTemplateVersion, .WorkflowId = aNewWorkflow.ID.Value,
