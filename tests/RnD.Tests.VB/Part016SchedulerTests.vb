@@ -1,4 +1,8 @@
+Imports System.Reflection
+Imports RnD.BusinessLayer.EF.AssignmentFrequency
 Imports RnD.BusinessLayer.EF.Scheduler
+Imports RnD.Common.Enums
+Imports RnD.Model.EF
 Imports Xunit
 
 Public Class Part016SchedulerTests
@@ -15,6 +19,18 @@ Public Class Part016SchedulerTests
     <Fact>
     Public Sub ParseDateTime_OfADayPastTheEndOfItsMonth_GivesNothing()
         Assert.Null(SchedulerEventUtils.ParseDateTime("20230230T120000Z"))
+    End Sub
+
+    ''' <summary>An inverted frequency turns the answer round: assign-once then does not assign, never-assign does, and every 7 days assigns 2 days after the last time.</summary>
+    <Theory>
+    <InlineData(FrequencyType.Once, False)>
+    <InlineData(FrequencyType.Manual, True)>
+    <InlineData(FrequencyType.TimeBased, True)>
+    Public Sub AnInvertedFrequency_GivesTheOppositeAnswer(aType As FrequencyType, aExpected As Boolean)
+        Dim lFrequency = DirectCast(Activator.CreateInstance(GetType(Frequency), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, New Object() {Nothing}, Nothing), Frequency)
+        Dim lLast As New DateTimeOffset(2024, 3, 1, 0, 0, 0, TimeSpan.Zero)
+        Dim lEntity As New RndvStIp With {.FREQ_TP = aType, .FREQ_VAL = 7D, .FREQ_UNIT = "DD", .LAST_SCHED = lLast, .INVERT_FREQ = NullableBool.True}
+        Assert.Equal(aExpected, lFrequency.EvaluateAssignmentFrequency(ObjectType.SampleType, 1D, lEntity, lLast.AddDays(2)).EvaluationResult)
     End Sub
 
 End Class

@@ -26,7 +26,7 @@ Namespace AssignmentFrequency
         ''' <returns>The evaluation result and the last scheduled date according to the object's frequency</returns>
         Public Function EvaluateAssignmentFrequency(aMainObjectType As ObjectType, aMainObjectId As Decimal, aEntity As IHasAssignmentFrequency, ByVal aReferenceDate As DateTimeOffset?) As EvaluateFrequencyResults
 
-            Dim lInvertFrequency As Boolean
+            Dim lInvertFrequency As Boolean = aEntity.INVERT_FREQ = NullableBool.True
             ' An undefined invert flag is rejected before any evaluation or logging.
             If aEntity.INVERT_FREQ = NullableBool.UNDEFINED Then
                 Throw New BusinessException(String.Format("INVERT_FREQ property not set!"))
@@ -97,8 +97,9 @@ Namespace AssignmentFrequency
 
             End If
 
-            ' Inversion is applied to the final result of every branch.
-            If lInvertFrequency Then lReturn.EvaluationResult = Not lReturn.EvaluationResult
+            ' Inversion is applied to the final result of every branch but the time-based one,
+            ' whose evaluation has applied it already.
+            If lInvertFrequency AndAlso lFrequencyType <> FrequencyType.TimeBased Then lReturn.EvaluationResult = Not lReturn.EvaluationResult
             Return lReturn
 
         End Function
