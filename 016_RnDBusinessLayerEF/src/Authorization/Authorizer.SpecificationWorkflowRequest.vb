@@ -225,7 +225,7 @@ Namespace Authorization
                 ' Unknown workflows get DefaultAccessGranted. LifeCycleVersion and
                 ' WorkflowTemplateVersion keep the stub's existing values.
                 lRetVal.AuthorizationResult = AuthorizationResult.NoObject
-                Dim lDefaultValues As New ObjectDefaultValues(Session, ObjectType.Specification)
+                Dim lDefaultValues As New ObjectDefaultValues(Session, ObjectType.Workflow)
                 aSpec.Active = lDefaultValues.Active
                 aSpec.AllowModify = lDefaultValues.AllowModify
                 aSpec.LifeCycle = lDefaultValues.LifeCycle
