@@ -213,7 +213,7 @@ Namespace Authorization
                                         Else
                                             If mSampleAllowModify <> AllowModify.No Then
                                                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.Success
-                                                If mRequestAllowModify = AllowModify.No Then
+                                                If mRequestAllowModify <> AllowModify.No Then
                                                 Else
                                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                                     lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the request is not modifiable.", lInfoCard.IC_SHORT_DESC)
@@ -286,7 +286,7 @@ Namespace Authorization
                             Else
                                 If mSampleAllowModify <> AllowModify.No Then
                                     lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject
-                                    If mRequestAllowModify = AllowModify.No Then
+                                    If mRequestAllowModify <> AllowModify.No Then
                                     Else
                                         lObjectAuthorization.AuthorizationResult = AuthorizationResult.NotAuthorised
                                         lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The info card '{0}' can not be modified because the request is not modifiable.", aInfoCard.ShortDescription)
