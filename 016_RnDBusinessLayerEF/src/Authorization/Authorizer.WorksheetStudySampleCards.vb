@@ -192,6 +192,17 @@ Namespace Authorization
                 lInfoCard = Me.Session.Context.RndvScIc.FindFast(Me.Session.Context, aInfoCard.ParentId, aInfoCard.ID, aInfoCard.NodeNumber)
             End If
 
+            ' The stub takes the stored card's settings, on a cache hit too.
+            If lInfoCard IsNot Nothing Then
+                aInfoCard.IsActive = lInfoCard.ACTIVE
+                aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
+                aInfoCard.Lifecycle = lInfoCard.LC
+                aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
+                aInfoCard.LogHistory = lInfoCard.LOG_HS
+                aInfoCard.Status = lInfoCard.SS
+                aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
+            End If
+
             If mSampleInfoCardAuthorizationCache.ContainsKey(aInfoCard) Then
                 Return mSampleInfoCardAuthorizationCache.Item(aInfoCard)
             Else
@@ -262,14 +273,6 @@ Namespace Authorization
                             lObjectAuthorization.AuthorizationResultMessage = String.Format(CustomConstants.Culture, "The user does not have access to the following infocard: '{0}'", lInfoCard.IC_SHORT_DESC)
                         End If
                     End If
-
-                    aInfoCard.IsActive = lInfoCard.ACTIVE
-                    aInfoCard.AllowModify = lInfoCard.ALLOW_MODIFY
-                    aInfoCard.Lifecycle = lInfoCard.LC
-                    aInfoCard.LifeCycleVersion = lInfoCard.LC_VERSION
-                    aInfoCard.LogHistory = lInfoCard.LOG_HS
-                    aInfoCard.Status = lInfoCard.SS
-                    aInfoCard.InfoProfileVersion = lInfoCard.IP_VERSION
 
                 Else
                     Dim lSampleAuth = GetSampleAuthorization(lParentSample, False)
