@@ -165,7 +165,8 @@ Namespace Common
             End If
 
             ''Empty values get a substitute value so that they are sorted after all other values.
-            ''For strings a high text value is used, for decimals a large number.
+            ''For strings a high text value is used, for decimals a large number; other types have
+            ''none and are sorted as they are.
             Dim lNullSortValue As String = String.Empty
             Dim lType As Type = lQueryHelper.GetTypeOfProperty(lSort.ColumnType, lSort.PropertyName)
             If lType = GetType(String) Then
@@ -184,9 +185,10 @@ Namespace Common
                 Dim lOrderByClause As String = String.Format(" ANYELEMENT(SELECT VALUE DISTINCT {0}.{1} FROM RnDConnection.{2} AS {0} " &
                                                            "WHERE {3}.{4} = {0}.{5}) ",
                                                            ComputedAlias, lSort.PropertyName, lSort.ColumnType, EntityName, lCompProp, lCurrId)
-                ' Descending keys emit the bare expression. Ascending keys are wrapped in a CASE
-                ' so that null is replaced by lNullSortValue and sorts after real values.
-                If lSort.Direction = SortDirection.Descending Then
+                ' Descending keys, and keys with no null substitute, emit the bare expression.
+                ' Other ascending keys are wrapped in a CASE so that null is replaced by
+                ' lNullSortValue and sorts after real values.
+                If lSort.Direction = SortDirection.Descending OrElse lNullSortValue.Length = 0 Then
                     lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                 Else
                     lOrderBy.sb.Append(" (CASE WHEN ")
@@ -221,7 +223,7 @@ Namespace Common
                             SecondLevelComputedAlias, lSort.PropertyName, lSort.ColumnType, lJoinToEntityId, ComputedAlias,
                             EntityOfProperty, lCompProp, EntityName, lJoinToEntity, lCurrId)
 
-                        If lSort.Direction = SortDirection.Descending Then
+                        If lSort.Direction = SortDirection.Descending OrElse lNullSortValue.Length = 0 Then
                             lOrderBy.sb.Append(lOrderByClause).Append(If(lSort.Direction = SortDirection.Descending, "DESC,", ","))
                         Else
                             lOrderBy.sb.Append(" (CASE WHEN ")
