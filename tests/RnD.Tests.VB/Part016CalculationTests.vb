@@ -4,6 +4,7 @@ Imports RnD.BusinessLayer.EF.MethodDefinition
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
 Imports RnD.Common.Enums
+Imports Moq
 Imports Xunit
 
 Public Class Part016CalculationTests
@@ -38,6 +39,18 @@ Public Class Part016CalculationTests
     <InlineData(2020, 3, 31, 2020, 4, 30, 1.0)>
     Public Sub MonthsBetween_MonthEnds_CountsWholeMonths(aYear1 As Integer, aMonth1 As Integer, aDay1 As Integer, aYear2 As Integer, aMonth2 As Integer, aDay2 As Integer, aExpected As Double)
         Assert.Equal(aExpected, New Date(aYear2, aMonth2, aDay2).MonthsBetween(New Date(aYear1, aMonth1, aDay1)))
+    End Sub
+
+    ''' <summary>A formula with isnull that fails, is calculated once more and fails again asks for no further recalculation.</summary>
+    <Fact>
+    Public Sub AnIsNullFormulaFailingItsRetry_AsksForNoMoreRecalculation()
+        Dim lGetter As New Mock(Of ICellValueTypeGetter)
+        lGetter.Setup(Function(g) g.GetCellValueType(It.IsAny(Of String))).Returns(CellValueType.Text)
+        Dim lCell As New CalculatedMethodCellEvaluator(New MethodCellHeaderDTO With {.CalculationFormula = "isnull(Mass, 0)"}, lGetter.Object, Nothing)
+        lCell.CalculationFailed()
+        Assert.True(lCell.RecalculationNeeded)
+        lCell.SetResult(RnD.EmptyValue.Instance)
+        Assert.False(lCell.RecalculationNeeded)
     End Sub
 
     Private Shared Function SheetWithA1(aName As String, aValue As String) As WorkSheetDTO
