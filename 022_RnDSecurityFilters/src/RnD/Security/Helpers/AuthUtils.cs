@@ -336,10 +336,12 @@ namespace RnD.Security.Helpers
 
         private static bool AuthenticateDomainUser(string userName, string domainName, string password)
         {
-            string domainAndUsername = string.Format("LDAP://{0}", domainName);
+            // Serverless bind: the machine's own domain checks the qualified account, so the
+            // domain part of the name never chooses the directory server.
+            string domainAndUsername = string.Format(@"{0}\{1}", domainName, userName);
             try
             {
-                DirectoryEntry entry = new DirectoryEntry(domainAndUsername, userName, password);
+                DirectoryEntry entry = new DirectoryEntry(string.Empty, domainAndUsername, password);
                 DirectorySearcher search = new DirectorySearcher(entry);
 
                 search.FindOne();
