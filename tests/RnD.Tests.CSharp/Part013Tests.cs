@@ -111,6 +111,23 @@ namespace RnD.Tests.CSharp
             Assert.NotNull(lBuilder.Operations.Single(p => p.Name == "CreateBom").ReturnType);
         }
 
+        /// <summary>
+        /// A material update that leaves the active flag out keeps the stored state, as it does for the
+        /// other fields left out.
+        /// </summary>
+        [Fact]
+        public void UpdateMaterial_WithoutTheActiveFlag_KeepsAnInactiveMaterialInactive()
+        {
+            var lBof = new Moq.Mock<RnD.BusinessLayer.Interfaces.Factory.IEventAwareObjectFactory> { DefaultValue = Moq.DefaultValue.Mock };
+            lBof.Setup(b => b.Belmebex.Material.GetFull(5m)).Returns(() => new RnD.BusinessLayer.Interfaces.Belmebex.Model.MaterialDTO { Description = "Resin", IsActive = RnD.Common.Enums.NullableBool.False });
+            lBof.Setup(b => b.Utilities.GetUnits()).Returns(new System.Collections.Generic.List<string>());
+
+            var lMaterial = new RALSATO.Common.Operations.RndvMaterialOperations().UpdateMaterial(lBof.Object, 5m, new RALSATO.Common.Models.MaterialArguments { DESCRIPTION = "Resin base" });
+
+            Assert.Equal("Resin base", lMaterial.Description);
+            Assert.Equal(RnD.Common.Enums.NullableBool.False, lMaterial.IsActive);
+        }
+
         [Fact]
         public void Service_AnswersMetadataAndServiceDocumentToTheIntegrationUserOnly()
         {

@@ -118,10 +118,8 @@ namespace RALSATO.Common.Operations
             material.BaseToUnit = baseToUnit ?? material.BaseToUnit;
             var baseUnit = units.FirstOrDefault(u => u.Equals(arguments.BASE_UOM));
             material.BaseUom = baseUnit ?? material.BaseUom;
-            // Unlike the other fields, IsActive does not keep the stored value when ACTIVE is
-            // null; it resets to TRUE, so an update that omits the flag reactivates an inactive
-            // material.
-            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.True : NullableBool.False) : NullableBool.True;
+            // Like the other fields, IsActive keeps the stored value when ACTIVE is null.
+            material.IsActive = arguments.ACTIVE.HasValue ? (arguments.ACTIVE.Value ? NullableBool.True : NullableBool.False) : material.IsActive;
 
             bof.Belmebex.Material.UpdateMaterial(material, originalMaterial);
 
