@@ -82,4 +82,22 @@ Public Class Part009Tests
         Assert.Equal({1D, 2D}, lResults.PricesResults.Select(Function(x) x.MaterialUniqueID))
     End Sub
 
+    ''' <summary>
+    ''' Removing a material from the workbench also takes it off the request's favorites.
+    ''' </summary>
+    <Fact>
+    Public Sub RemovingAMaterialTakesItOffTheFavorites()
+        Dim lSession As New Moq.Mock(Of RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))
+        lSession.SetupGet(Function(x) x.Cache).Returns(New RnD.BusinessLayer.EF.Common.ThreadSafeCache())
+        Dim lChild As New FormulationMaterialDTO With {.MaterialUniqueID = 2}
+        Dim lRoot As New FormulationMaterialDTO With {.MaterialUniqueID = 1, .Children = New List(Of FormulationMaterialDTO) From {lChild}}
+        Dim lRequest As New RnD.BusinessLayer.Interfaces.Model.RequestFullDTO With {.FormulaWorkbench = New FormulaWorkbenchDTO With {
+            .FormulationMaterial = lRoot,
+            .FormulationFavorites = New List(Of FormulationFavoriteDTO) From {New FormulationFavoriteDTO With {.MaterialID = 2}, New FormulationFavoriteDTO With {.MaterialID = 3}}}}
+
+        Call New RnD.FormulaWorkbench.EF.Formulation.FormulationMaterials(lSession.Object).RemoveMaterial(lRequest, lRoot, lChild)
+
+        Assert.Equal({3D}, lRequest.FormulaWorkbench.FormulationFavorites.Select(Function(x) x.MaterialID))
+    End Sub
+
 End Class

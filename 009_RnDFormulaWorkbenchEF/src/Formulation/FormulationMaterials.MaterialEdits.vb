@@ -64,6 +64,7 @@ Namespace Formulation
                     If lAllFavorites IsNot Nothing AndAlso lAllFavorites.Any() Then
                         ' Remove favorites
                         lAllFavorites.RemoveAll(Function(aFavMat) aFavMat.MaterialID = aMaterialToRemove.MaterialUniqueID)
+                        aRequest.FormulaWorkbench.FormulationFavorites = lAllFavorites
                     End If
                 End If
             End If
