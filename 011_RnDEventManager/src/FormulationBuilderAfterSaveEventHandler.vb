@@ -29,7 +29,7 @@ Public Class FormulationBuilderAfterSaveEventHandler : Inherits BusinessLayer.EF
         lKeyValues(lKeyMat).Add(lValMat)
       ElseIf lValMat > 0 Then
         lKeyValues.Add(lKeyMat, New List(Of Decimal)({lValMat}))
-      Else
+      ElseIf Not lKeyValues.ContainsKey(lKeyMat) Then
         lKeyValues.Add(lKeyMat, New List(Of Decimal))
       End If
     Next

@@ -84,4 +84,18 @@ Public Class Part011Tests
         Assert.Equal(GetType(RnD.EventManager.EventHandler.DefaultEventHandler), lHandlerOf(RnD.Common.Enums.EventType.SampleStatusChanged))
     End Sub
 
+    ''' <summary>
+    ''' The formulation builder's after-save event may name a material more than once, once with no new
+    ''' copy (0): its details are grouped, and one task per material goes on to open that material's
+    ''' session (which a stand-in parent session cannot give).
+    ''' </summary>
+    <Fact>
+    Public Sub FormulationBuilderAfterSave_GroupsTheDetailsOfOneMaterialIntoOneTask()
+        Dim lEvent As New RnD.BusinessLayer.EF.EventManager.EventData With {.EventDetails = New List(Of RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)) From {
+            New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("5", "7"), New RnD.Common.Utilities.CustomKeyValuePair(Of String, Object)("5", "0")}}
+        Dim lHandler As New FormulationBuilderAfterSaveEventHandler(New Moq.Mock(Of RnD.BusinessLayer.EF.Interfaces.ISession(Of RnD.Model.EF.RnDConnection))().Object, lEvent)
+
+        Assert.Single(Assert.Throws(Of AggregateException)(Sub() lHandler.Process()).InnerExceptions)
+    End Sub
+
 End Class
