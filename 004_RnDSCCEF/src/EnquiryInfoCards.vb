@@ -192,7 +192,7 @@ Public Class EnquiryInfoCards
             If lStub.NodeNumber = 0 Then
                 lRVal.Add(New StubEntityPair(Of IHasNodeNumber) With {.Stub = lStub, .Entity = New Model.EF.RndvWsIc()})
             Else
-                Dim lIc As Model.EF.RndvWsIc = Me.Session.Context.RndvWsIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
+                Dim lIc As Model.EF.RndvEnIc = Me.Session.Context.RndvEnIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
 
                 ' Nonzero nodes count as new only while the context tracks them as Added.
                 ' Entities that are already saved, or not found, are left out.

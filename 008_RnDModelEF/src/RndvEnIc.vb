@@ -22,6 +22,7 @@ Public Class RndvEnIc
   Implements IDeactivatableEntity
   Implements IStatusChangingEntity
   Implements IEntityWithLastComment
+  Implements IHasNodeNumber
 
   ''' <summary>
   ''' Collections are created up front so navigation adds work on new entities. History is on
@@ -281,6 +282,17 @@ Public Class RndvEnIc
   End Property
   <Attributes.EntityKey(5)>
   Public Property ICNODE As Decimal
+  ''' <summary>
+  ''' Aliases ICNODE, the last key part, so setting NodeNumber changes the entity's key.
+  ''' </summary>
+  Public Property NodeNumber As Decimal Implements IHasNodeNumber.NodeNumber
+    Get
+      Return ICNODE
+    End Get
+    Set(value As Decimal)
+      ICNODE = value
+    End Set
+  End Property
   Public Property IP_VERSION As Decimal?
   Private _DESCRIPTION_COMPUTED As String
   <Obsolete()>
