@@ -28,6 +28,7 @@ Public Class RndvSchEvIc
   Implements IHasAuditableEntity
   Implements IDeactivatableEntity
   Implements IStatusChangingEntity
+  Implements IHasNodeNumber
 
   ''' <summary>
   ''' Stays Nothing until LifeCycleEvaluationPath is first read.
@@ -313,6 +314,17 @@ Public Class RndvSchEvIc
   <EntityKey(4)>
   Public Shadows Property ICNODE As Decimal
 #End Region
+  ''' <summary>
+  ''' Aliases ICNODE, the last key part, so setting NodeNumber changes the entity's key.
+  ''' </summary>
+  Public Property NodeNumber As Decimal Implements IHasNodeNumber.NodeNumber
+    Get
+      Return ICNODE
+    End Get
+    Set(value As Decimal)
+      ICNODE = value
+    End Set
+  End Property
 
   ''' <summary> Версия ИР </summary>
   Public Shadows Property IP_VERSION As Decimal

@@ -28,6 +28,7 @@ Public Class RndvSpIc
     Implements IStatusChangingEntity
     Implements IAssignableToWorkspace
     Implements IEventRules
+    Implements IHasNodeNumber
 
     ''' <summary>
     ''' All child collections start empty so that items can be added to a new card before it is
@@ -427,6 +428,17 @@ Public Class RndvSpIc
 
     <EntityKey(7)>
     Public Property ICNODE As Decimal
+    ''' <summary>
+    ''' Aliases ICNODE, the last key part, so setting NodeNumber changes the entity's key.
+    ''' </summary>
+    Public Property NodeNumber As Decimal Implements IHasNodeNumber.NodeNumber
+        Get
+            Return ICNODE
+        End Get
+        Set(value As Decimal)
+            ICNODE = value
+        End Set
+    End Property
 
     Public Property IP_VERSION As Decimal?
 

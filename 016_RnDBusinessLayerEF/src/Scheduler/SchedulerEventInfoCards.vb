@@ -96,7 +96,7 @@ Namespace Scheduler
                         .Entity = New RndvWsIc()
                     })
                 Else
-                    Dim lExistingEntity As RndvWsIc = Session.Context.RndvWsIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
+                    Dim lExistingEntity As RndvSchEvIc = Session.Context.RndvSchEvIc.Find(lStub.ParentId, lStub.ID, lStub.NodeNumber)
                     ' A nonzero node number can still belong to a card added earlier in this unit
                     ' of work. Only entities the context tracks as Added count as new, so cards
                     ' already saved are skipped.

@@ -130,9 +130,9 @@ Partial Public Class SpecificationInfoCards
                             .Entity = New RndvWsIc()
                         })
             Else
-                ' The key order is ParentId, ID, InfoCardNode, matching the key of RndvWsIc.
-                Dim entity = Session.Context.RndvWsIc. _
-                        Find(stub.ParentId, stub.ID, stub.NodeNumber)
+                ' The key order is ParentId, ParentVersion, ID, InfoCardNode, matching the key of RndvSpIc.
+                Dim entity = Session.Context.RndvSpIc. _
+                        Find(stub.ParentId, stub.ParentVersion, stub.ID, stub.NodeNumber)
                 If entity IsNot Nothing AndAlso Session.Context.Entry(entity).State = EntityState.Added Then
                     logList.Add(New StubEntityPair(Of IHasNodeNumber)() With {
                         .Stub = stub,
