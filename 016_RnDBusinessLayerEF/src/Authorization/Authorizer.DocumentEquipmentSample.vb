@@ -23,7 +23,7 @@ Namespace Authorization
         Friend Function GetDocumentAuthorization(aUvdc As RndvDc) As ObjectAuthorization
             Dim lObjectAuthorization As New ObjectAuthorization
             Dim lUvdc = Session.Context.RndvDc.FindFast(Session.Context, aUvdc.DC, aUvdc.VERSION) ' document numbers are unique -> only one document version can be active at the same time
-            ' With no matching record the result is ObjectIsDisabled, and aUvdc receives the
+            ' With no matching record the result is NoObject, and aUvdc receives the
             ' ObjectDefaultValues settings instead of stored ones.
             If lUvdc Is Nothing Then
                 lObjectAuthorization.AuthorizationResult = AuthorizationResult.NoObject

@@ -222,7 +222,7 @@ Namespace Authorization
                 aSpec.Status = lWf.SS
                 aSpec.WorkflowTemplateVersion = lWf.WF_TP_VERSION
             Else
-                ' Unknown workflows get DefaultAccessGranted. LifeCycleVersion and
+                ' Unknown workflows get NoObject and the workflow defaults. LifeCycleVersion and
                 ' WorkflowTemplateVersion keep the stub's existing values.
                 lRetVal.AuthorizationResult = AuthorizationResult.NoObject
                 Dim lDefaultValues As New ObjectDefaultValues(Session, ObjectType.Workflow)
