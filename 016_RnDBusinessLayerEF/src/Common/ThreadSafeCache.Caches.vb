@@ -40,14 +40,14 @@ Partial Public NotInheritable Class ThreadSafeCache
     ''' Unlike the caches above, these are plain Dictionary instances with no locking here. The
     ''' properties hand them out by reference, and the setters replace the whole dictionary.
     ''' </summary>
-    Private _CustomisationDocument As Dictionary(Of String, IDocument)
-    Private _CustomisationSample As Dictionary(Of Decimal, ISample)
-    Private _CustomisationChartCache As Dictionary(Of Decimal, IChart)
-    Private _CustomisationEquipmentCache As Dictionary(Of Decimal, IEquipment)
-    Private _CustomisationSpecification As Dictionary(Of String, ISpecification)
-    Private _CustomisationUser As Dictionary(Of Decimal, IUser)
-    Private _CustomisationContact As Dictionary(Of Decimal, IContact)
-    Private _CustomisationEnquiry As Dictionary(Of Decimal, IEnquiry)
+    Private _CustomisationDocument As New Dictionary(Of String, IDocument)
+    Private _CustomisationSample As New Dictionary(Of Decimal, ISample)
+    Private _CustomisationChartCache As New Dictionary(Of Decimal, IChart)
+    Private _CustomisationEquipmentCache As New Dictionary(Of Decimal, IEquipment)
+    Private _CustomisationSpecification As New Dictionary(Of String, ISpecification)
+    Private _CustomisationUser As New Dictionary(Of Decimal, IUser)
+    Private _CustomisationContact As New Dictionary(Of Decimal, IContact)
+    Private _CustomisationEnquiry As New Dictionary(Of Decimal, IEnquiry)
     Private _RndvLcAfCache As Dictionary(Of RndvLcTr, List(Of RndvLcAf))
 
     #End Region
