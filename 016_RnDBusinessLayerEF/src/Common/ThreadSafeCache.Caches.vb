@@ -43,7 +43,7 @@ Partial Public NotInheritable Class ThreadSafeCache
     Private _CustomisationDocument As New Dictionary(Of String, IDocument)
     Private _CustomisationSample As New Dictionary(Of Decimal, ISample)
     Private _CustomisationChartCache As New Dictionary(Of Decimal, IChart)
-    Private _CustomisationEquipmentCache As New Dictionary(Of Decimal, IEquipment)
+    Private _CustomisationEquipmentCache As New Dictionary(Of String, IEquipment)
     Private _CustomisationSpecification As New Dictionary(Of String, ISpecification)
     Private _CustomisationUser As New Dictionary(Of Decimal, IUser)
     Private _CustomisationContact As New Dictionary(Of Decimal, IContact)
@@ -95,11 +95,11 @@ Partial Public NotInheritable Class ThreadSafeCache
         End Set
     End Property
 
-    Friend Property CustomisationEquipmentCache As Dictionary(Of Decimal, IEquipment)
+    Friend Property CustomisationEquipmentCache As Dictionary(Of String, IEquipment)
         Get
             Return _CustomisationEquipmentCache
         End Get
-        Set(value As Dictionary(Of Decimal, IEquipment))
+        Set(value As Dictionary(Of String, IEquipment))
             _CustomisationEquipmentCache = value
         End Set
     End Property

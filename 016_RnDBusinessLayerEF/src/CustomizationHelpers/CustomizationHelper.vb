@@ -255,14 +255,15 @@ Namespace CustomizationHelpers
                 Throw New BusinessException(GetTranslatedException("EquipmentNotFound"))
             End If
             Dim equip As IEquipment = Nothing
-            ' The object cache is keyed by equipment id alone, while the record lookup also uses
-            ' the version.
-            Session.Cache.CustomisationEquipmentCache.TryGetValue(aEquipmentId, equip)
+            ' The object cache is keyed by id and version, as the record lookup is, for example id
+            ' 10 and version 2 give "10,2". Each version of an equipment has its own object.
+            Dim lKey As String = String.Format("{0},{1}", aEquipmentId, aEquipmentVersion)
+            Session.Cache.CustomisationEquipmentCache.TryGetValue(lKey, equip)
             If equip Is Nothing Then
                 equip = Session.CustomizationObjectFactory.BusinessLayerAPI.GetInstance(Of IEquipment)(lEquipmentFull)
                 ' Add runs only after the lookup missed, so the key is not already present at this
                 ' point.
-                Session.Cache.CustomisationEquipmentCache.Add(aEquipmentId, equip)
+                Session.Cache.CustomisationEquipmentCache.Add(lKey, equip)
             Else
                 ' A reused object is rebound to the current API instance. A new one gets it later
                 ' in GetCustomizationObject.
