@@ -44,15 +44,15 @@ Public Class AsyncEventManagerClient
         Catch ex As Exception
             'Use the alternate channel to notify the EventManager service
             Logger.Warn("An error has occurred during the EventManager notification process. Notifying the EventManager through the alternate HTTP method.", ex)
-            SendMessageOverHttp(aTransactionId, aConnectionName, aTimeZoneId, aUserName, aBrowserGuid)
+            SendMessageOverHttp(aTransactionId, aConnectionName, aTimeZoneId, aUserName, aBrowserGuid, aIsGsmSession)
         End Try
     End Sub
 
     ''' <summary>
     ''' Each message is sent as its own single-message transaction.
     ''' </summary>
-    Private Sub SendMessageOverHttp(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing)
-        Dim lMessage As New Message(New EventDataMessage With {.TransactionId = aTransactionId, .ConnectionName = aConnectionName, .TimeZoneId = aTimeZoneId, .UserName = aUserName, .BrowserGuid = aBrowserGuid})
+    Private Sub SendMessageOverHttp(aTransactionId As Decimal, aConnectionName As String, aTimeZoneId As Global.RnD.Common.TimeZone.TimeZoneId, Optional aUserName As String = Nothing, Optional aBrowserGuid As Guid = Nothing, Optional aIsGsmSession As Boolean = False)
+        Dim lMessage As New Message(New EventDataMessage With {.TransactionId = aTransactionId, .ConnectionName = aConnectionName, .TimeZoneId = aTimeZoneId, .UserName = aUserName, .BrowserGuid = aBrowserGuid, .IsGsmSession = aIsGsmSession})
         HttpMessageQueue.Send(lMessage, MessageQueueTransactionType.Single)
     End Sub
 
