@@ -242,8 +242,9 @@ Partial Public Class InfoFieldPostChangeActions
                     CellOldStringValues.Add(postAction.Id, cellValue.ValueS)
                     cellValue.SetValue(changesToApply.DecimalValue, changesToApply.StringValue)
                 Case DisplayType.BillOfMaterial
-                    ' DeleteBomItem actions apply an item cell edit. None means a header-only
-                    ' edit. Any other BOM action type writes nothing and records no old value.
+                    ' An item cell edit applies its value to one BOM item, a header cell edit to
+                    ' a header field. Any other BOM action type writes nothing and records no old
+                    ' value.
                     If postAction.BomAction IsNot Nothing AndAlso postAction.BomAction.Type = BomActionType.BomItemCellEdit Then
                         Dim bomItemAction As BomItemChangeDTO = postAction.BomAction.ModifiedBomItems.First()
 
