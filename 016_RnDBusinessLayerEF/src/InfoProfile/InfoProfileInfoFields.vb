@@ -324,9 +324,9 @@ Namespace InfoProfile
       Dim lOldDocumentHeaders As List(Of DocumentHeaderDTO) = If(aOldInfoFieldDto IsNot Nothing AndAlso aOldInfoFieldDto.DocumentHeaders IsNot Nothing, aOldInfoFieldDto.DocumentHeaders, New List(Of DocumentHeaderDTO))
       Dim lCultureDependentAttributes As Dictionary(Of String, Object) = New Dictionary(Of String, Object) From {{"IE_SHORT_DESC", aNewInfoFieldDto.ShortDescription}}
       Dim lWhat = New Dictionary(Of DocumentsWhatType, What) From {{DocumentsWhatType.DocumentsAdded, What.Add}, {DocumentsWhatType.DocumentsUpdated, What.AddEDSC}, {DocumentsWhatType.DocumentsRemoved, What.AddSIMILAR_EDSC}}
-      ' For a row added in this context, the Documents entry uses What.Remove in place of
-      ' What.Add.
-      If Session.Context.Entry(lDatabaseInfoFieldDefinition).State = EntityState.Added Then lWhat(DocumentsWhatType.DocumentsAdded) = What.Remove
+      ' For a row added in this context, its documents are audited as documents added to the
+      ' new info field definition in place of What.Add.
+      If Session.Context.Entry(lDatabaseInfoFieldDefinition).State = EntityState.Added Then lWhat(DocumentsWhatType.DocumentsAdded) = What.InfoFieldDefinitionDocumentAddedToList
       AssignedDocument.UpdateAssignedDocuments(aNewInfoFieldDto.DocumentHeaders, lOldDocumentHeaders, lDatabaseInfoFieldDefinition, lWhat, lCultureDependentAttributes)
 
     End Sub
