@@ -191,7 +191,7 @@ Namespace Layout
                 Case CellType.LinkedDoc
                     Return DisplayType.Hyperlink
                 Case CellType.FixedTextBox
-                    Return DisplayType.DateTimeControl
+                    Return DisplayType.FixedText
                 Case CellType.RichTextBox
                     Return DisplayType.RichTextBox
                 Case CellType.CheckBox
