@@ -108,8 +108,8 @@ Partial Public Class SampleMethodCellOutputPropagation
         Else
             If lMethodOutputCell.RndvScMeCell Is Nothing Then
                 ' Before mapping, the navigation is filled from tracked method cells matched on
-                ' all seven keys; SingleOrDefault throws if more than one tracked row matches.
-                lMethodOutputCell.RndvScMeCell = Session.Context.RndvScMeCell.Local.Where(Function(methodCell) methodCell.SC = aMethodCell.SampleId AndAlso methodCell.PG = aMethodCell.ParameterGroup AndAlso methodCell.PGNODE = aMethodCell.ParameterGroupNode AndAlso methodCell.PA = aMethodCell.Parameter AndAlso methodCell.PANODE = aMethodCell.ParameterNode AndAlso methodCell.ME = aMethodCell.Method AndAlso methodCell.MENODE = aMethodCell.MethodNode).SingleOrDefault
+                ' all eight keys; SingleOrDefault throws if more than one tracked row matches.
+                lMethodOutputCell.RndvScMeCell = Session.Context.RndvScMeCell.Local.Where(Function(methodCell) methodCell.SC = aMethodCell.SampleId AndAlso methodCell.PG = aMethodCell.ParameterGroup AndAlso methodCell.PGNODE = aMethodCell.ParameterGroupNode AndAlso methodCell.PA = aMethodCell.Parameter AndAlso methodCell.PANODE = aMethodCell.ParameterNode AndAlso methodCell.ME = aMethodCell.Method AndAlso methodCell.MENODE = aMethodCell.MethodNode AndAlso methodCell.CELL = aMethodCell.Cell).SingleOrDefault
             End If
             Common.CustomMapper.Map(lMethodOutputCell, lResult)
             lMethodCellOutputStub = lResult
