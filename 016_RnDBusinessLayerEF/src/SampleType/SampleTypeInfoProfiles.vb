@@ -40,9 +40,9 @@ Namespace SampleType
 
             Dim lSampleTypeDto As SampleTypeFullDTO
             For Each lSampleTypeDto In lDTOlist
-                ' A link whose info profile cannot be resolved makes GetInfoProfiles throw, so one
-                ' such link fails the whole call.
-                GetInfoProfiles(lSampleTypeDto.ID.Value, lSampleTypeDto.ObjectVersion.Value)
+                ' Filled as SampleTypes.GetFull fills it: a link whose info profile cannot be resolved
+                ' is left out instead of failing the whole call.
+                lSampleTypeDto.InfoProfiles = GetFullRelations(lSampleTypeDto.ID, lSampleTypeDto.ObjectVersion)
                 lSampleTypes.Add(lSampleTypeDto)
             Next
 
