@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports RnD.BusinessLayer.EF
 Imports RnD.BusinessLayer.EF.SpreadSheet
 Imports RnD.BusinessLayer.EF.Task.Expression
 Imports RnD.BusinessLayer.EF.Unilink.FilterResolvers
@@ -33,6 +35,16 @@ Public Class Part016FilterTests
         Dim lSheet = SpreadSheetMapper.Map(Of RndvSpreadSheetOpWs)(New WorkSheetDTO With {.ID = 1D, .Name = "Sheet1"})
         Assert.Null(lSheet.SHOW_GRID_LINES)
         Assert.True(SpreadSheetMapper.Map(lSheet).ShowGridLines)
+    End Sub
+
+    ''' <summary>A request's info field is found by its own node number, on its node column.</summary>
+    <Fact>
+    Public Sub ARequestInfoFieldNodeFilter_MatchesTheFieldNodeColumn()
+        Dim lAssembly = GetType(Unilink.EntityLoader).Assembly
+        Dim lLoader = Activator.CreateInstance(lAssembly.GetType("RnD.BusinessLayer.EF.Unilink.EntityLoaders.InfoFieldOfRequestEntityLoader"), New Object() {Nothing, Nothing, 1D, Nothing, Nothing})
+        Dim lFilter = Activator.CreateInstance(lAssembly.GetType("RnD.BusinessLayer.EF.Unilink.EntityLoaders.Filters.Property.InfoFieldOfRequestPropertyFilter"), True)
+        Assert.True(CBool(lFilter.GetType().GetMethod("Apply").Invoke(lFilter, New Object() {lLoader, "InfoFieldNodeNumber", "2"})))
+        Assert.Equal(" WHERE entity.IINODE = @p0", CStr(lLoader.GetType().GetProperty("WhereClause", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(lLoader)))
     End Sub
 
 End Class

@@ -18,7 +18,7 @@ Friend Class InfoFieldOfRequestPropertyFilter
             End Sub
          },
          {
-            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoCardNodeNumber),
+            Global.RnD.Common.Utils.GetLocalizedPropertyName(Of InfoFieldDTO, Decimal?)(Function(aValue As InfoFieldDTO) aValue.InfoFieldNodeNumber),
             Sub(aEntityLoader As IEntityLoaderWithLoaders, aValue As String)
                 ' Decimal.Parse uses the current culture and throws on empty, Nothing or
                 ' non-numeric text, so "1,5" reads as 1.5 only where comma is the decimal

@@ -7,8 +7,7 @@ Friend Class InfoFieldOfSamplePropertyFilter
     Inherits GeneralFilterHandlerBase(Of RndvScIi)
 
     ''' <summary>
-    ''' Same keys as the request filter, except that the node number comes from InfoFieldNodeNumber
-    ''' rather than InfoCardNodeNumber. The columns belong to RndvScIi.
+    ''' Same keys as the request filter. The columns belong to RndvScIi.
     ''' </summary>
     Private Shared ReadOnly _sFilterExpressions As New Dictionary(Of String, Action(Of IEntityLoaderWithLoaders, String)) From {
          {
