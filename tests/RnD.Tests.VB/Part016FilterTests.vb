@@ -1,10 +1,12 @@
 Imports System.Reflection
+Imports Moq
 Imports RnD.BusinessLayer.EF
 Imports RnD.BusinessLayer.EF.SpreadSheet
 Imports RnD.BusinessLayer.EF.Task.Expression
 Imports RnD.BusinessLayer.EF.Unilink.FilterResolvers
 Imports RnD.BusinessLayer.Interfaces.Model
 Imports RnD.BusinessLayer.Interfaces.Model.SpreadSheet
+Imports RnD.Common.Enums
 Imports RnD.Model.EF
 Imports Xunit
 
@@ -45,6 +47,16 @@ Public Class Part016FilterTests
         Dim lFilter = Activator.CreateInstance(lAssembly.GetType("RnD.BusinessLayer.EF.Unilink.EntityLoaders.Filters.Property.InfoFieldOfRequestPropertyFilter"), True)
         Assert.True(CBool(lFilter.GetType().GetMethod("Apply").Invoke(lFilter, New Object() {lLoader, "InfoFieldNodeNumber", "2"})))
         Assert.Equal(" WHERE entity.IINODE = @p0", CStr(lLoader.GetType().GetProperty("WhereClause", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(lLoader)))
+    End Sub
+
+    ''' <summary>The sample creation screen offers the active tasks of the sample list's task type.</summary>
+    <Fact>
+    Public Sub SampleCreationPreferences_OfferTheSampleListTasks()
+        Dim lTasks As New TaskProvider(New List(Of RndvTk) From {New RndvTk With {.TK = 7D, .TK_TP = "sclist", .SHORT_DESC = "Samples", .ACTIVE = NullableBool.True}}.AsQueryable())
+        Dim lPreferences As New Mock(Of IPreferenceProvider)
+        lPreferences.Setup(Function(x) x.GetPreferenceValues(It.IsAny(Of List(Of String)))).Returns(New Dictionary(Of String, String))
+        Dim lConfiguration = New Task.SampleCreationPreferenceConfiguration(New Mock(Of ILayoutProvider)().Object, lTasks, lPreferences.Object).LoadConfiguration()
+        Assert.Equal("7", lConfiguration.PreferenceOptions.Single(Function(x) x.PreferenceName = "sclistTk").Values.Single().PreferenceValue)
     End Sub
 
 End Class

@@ -111,7 +111,7 @@ Public Class SampleCreationPreferenceConfiguration : Inherits TaskPreferenceConf
                             }
                         }
                     },
-                    GetTaskPreferenceOption(Preferences.sclistTk.ToString(), LayoutType.SampleList.ToString())
+                    GetTaskPreferenceOption(Preferences.sclistTk.ToString(), LayoutType.SampleList.GetDescription())
                 }
             }
     End Function
@@ -144,7 +144,7 @@ Public Class RequestCreationPreferenceConfiguration : Inherits TaskPreferenceCon
 
     Protected Overrides Function GetPreferences() As TaskPreferenceConfigurationDTO
         Dim lPreferenceConfiguration = New TaskPreferenceConfigurationDTO
-        Dim lRqListTasktPreference = GetTaskPreferenceOption(Preferences.rqlistTk.ToString(), LayoutType.RequestList.ToString())
+        Dim lRqListTasktPreference = GetTaskPreferenceOption(Preferences.rqlistTk.ToString(), LayoutType.RequestList.GetDescription())
 
         ' mTaskType is Nothing unless the four-argument constructor was used. In that case only
         ' the request list task types are offered.
@@ -256,7 +256,7 @@ Public Class WorksheetCreationPreferenceConfiguration : Inherits TaskPreferenceC
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
                     GetLayoutPreferenceOption(Preferences.wscreateWsLy.ToString(), LayoutType.WorkSheetCreation),
-                    GetTaskPreferenceOption(Preferences.wslistTk.ToString(), LayoutType.WorkSheetList.ToString()),
+                    GetTaskPreferenceOption(Preferences.wslistTk.ToString(), LayoutType.WorkSheetList.GetDescription()),
                     New TaskPreferenceOptionDTO() With {
                         .PreferenceName = Preferences.wsCreateSc.ToString(),
                         .Values = New List(Of PossibleTaskPreferenceDTO) From {
@@ -316,7 +316,7 @@ Public Class PlateCreationPreferenceConfiguration : Inherits TaskPreferenceConfi
         Return New TaskPreferenceConfigurationDTO With {
                 .PreferenceOptions = New List(Of TaskPreferenceOptionDTO) From {
                     GetLayoutPreferenceOption(Preferences.plcreatePlLy.ToString(), LayoutType.PlateCreation),
-                    GetTaskPreferenceOption(Preferences.pllistTk.ToString(), LayoutType.PlateList.ToString()),
+                    GetTaskPreferenceOption(Preferences.pllistTk.ToString(), LayoutType.PlateList.GetDescription()),
                     New TaskPreferenceOptionDTO() With {
                         .PreferenceName = Preferences.plCreateSc.ToString(),
                         .Values = New List(Of PossibleTaskPreferenceDTO) From {
