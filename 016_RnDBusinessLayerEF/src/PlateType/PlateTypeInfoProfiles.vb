@@ -330,7 +330,7 @@ Namespace PlateType
                     If (lNewInfoProfileToAdd.FREQ_TP = FrequencyType.TimeBased) Then
                         lNewInfoProfileToAdd.LAST_SCHED = If(lNewInfoProfileToAdd.LAST_SCHED Is Nothing, TimeZone.ClientTimeZoneNow(), lNewInfoProfileToAdd.LAST_SCHED)
                     End If
-                    lNewInfoProfileToAdd.FREQ_UNIT = If(lNewInfoProfileToAdd.FREQ_TP = FrequencyType.CountBased, "pl", lNewInfoProfileToAdd.FREQ_UNIT)
+                    lNewInfoProfileToAdd.FREQ_UNIT = If(lNewInfoProfileToAdd.FREQ_TP = FrequencyType.CountBased, "rq", lNewInfoProfileToAdd.FREQ_UNIT)
                     lNewInfoProfileToAdd.WHAT = What.RndvPltIp_UPD.ToString
                     'Search Ip Description
                     ldicNewValues.Clear()
@@ -339,7 +339,7 @@ Namespace PlateType
                     Session.Context.RndvPltIp.AddFast(Session.Context, lNewInfoProfileToAdd)
                 Else
                     CustomMapper.Map(lNewInfoProfile, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "pl", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", aItemFromDb.FREQ_UNIT)
                 End If 'If lNewInfoProfile.Sequence.Value <> aItemFromDb.SEQ Then
             End If 'If lCompObj.Differences.Any Then
 

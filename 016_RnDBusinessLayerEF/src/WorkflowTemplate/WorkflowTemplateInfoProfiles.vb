@@ -338,7 +338,7 @@ Namespace WorkflowTemplate
           If lNewDbEntry.FREQ_TP = FrequencyType.TimeBased Then
             lNewDbEntry.LAST_SCHED = If(lNewDbEntry.LAST_SCHED.HasValue, lNewDbEntry.LAST_SCHED, TimeZone.ClientTimeZoneNow())
           End If
-          lNewDbEntry.FREQ_UNIT = If(lNewDbEntry.FREQ_TP = FrequencyType.CountBased, "ws", lNewDbEntry.FREQ_UNIT)
+          lNewDbEntry.FREQ_UNIT = If(lNewDbEntry.FREQ_TP = FrequencyType.CountBased, "rq", lNewDbEntry.FREQ_UNIT)
           lNewDbEntry.WHAT = What.RNDVWFTPIP_UPDATED.ToString()
           lShortDescriptions.Clear()
           lShortDescriptions.Add("IP_SHORT_DESC", aNewInfoProfile.ShortDescription)
@@ -346,7 +346,7 @@ Namespace WorkflowTemplate
           Session.Context.RndvWfTpIp.AddFast(Session.Context, lNewDbEntry)
         Else
           CustomMapper.Map(lInfoProfileDTO, aItemFromDb)
-          aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "ws", aItemFromDb.FREQ_UNIT)
+          aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", aItemFromDb.FREQ_UNIT)
         End If
       End If
       ' The lookup uses the new sequence, so after a resequence the attributes go to the

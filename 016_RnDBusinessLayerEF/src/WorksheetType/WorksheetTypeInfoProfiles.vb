@@ -390,7 +390,7 @@ Namespace WorksheetType
                         ''apply time-zone conversion
                         lAddedItem.LAST_SCHED = If(lAddedItem.LAST_SCHED.HasValue, lAddedItem.LAST_SCHED, TimeZone.ClientTimeZoneNow())
                     End If
-                    lAddedItem.FREQ_UNIT = If(lAddedItem.FREQ_TP = FrequencyType.CountBased, "ws", lAddedItem.FREQ_UNIT)
+                    lAddedItem.FREQ_UNIT = If(lAddedItem.FREQ_TP = FrequencyType.CountBased, "rq", lAddedItem.FREQ_UNIT)
                     lAddedItem.WHAT = What.HDR_UPD.ToString
                     lAuditDescription.Clear()
                     lAuditDescription.Add("IP_SHORT_DESC", aNewInfoProfile.ShortDescription)
@@ -399,7 +399,7 @@ Namespace WorksheetType
                     Session.Context.RndvWtIp.AddFast(Session.Context, lAddedItem)
                 Else
                     CustomMapper.Map(lNewItem, aItemFromDb)
-                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "ws", aItemFromDb.FREQ_UNIT)
+                    aItemFromDb.FREQ_UNIT = If(aItemFromDb.FREQ_TP = FrequencyType.CountBased, "rq", aItemFromDb.FREQ_UNIT)
                 End If
             End If
             ' Attributes are compared against the row found under the new key, which is the
