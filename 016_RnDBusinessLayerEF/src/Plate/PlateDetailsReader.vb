@@ -589,12 +589,13 @@ Namespace Plate
                         aWell.WellLayoutFields = New List(Of WellLayoutField)
                     End If
 
-                    If Not String.IsNullOrEmpty(cell.VALUE_S) AndAlso (cell.CELL_TP = CellType.DateControl Or cell.CELL_TP = CellType.DateTimeControl) Then
+                    If Not String.IsNullOrEmpty(lValue) AndAlso (cell.CELL_TP = CellType.DateControl Or cell.CELL_TP = CellType.DateTimeControl) Then
                         Dim Culture = New Globalization.CultureInfo(Session.UserApplicationCulture)
-                        ' Convert.ToDateTime parses the stored text with the current thread
-                        ' culture and throws FormatException on unparseable text. The result is
-                        ' then written in the user's application culture.
-                        lValue = Convert.ToDateTime(cell.VALUE_S).ToString(Culture)
+                        ' Convert.ToDateTime parses the chosen text (the reanalysis value where
+                        ' one was taken) with the current thread culture and throws
+                        ' FormatException on unparseable text. The result is then written in the
+                        ' user's application culture.
+                        lValue = Convert.ToDateTime(lValue).ToString(Culture)
                     End If
 
                     Dim lCellWellLayoutField As WellLayoutField = New WellLayoutField With {.PropertyName = "ValueS",
