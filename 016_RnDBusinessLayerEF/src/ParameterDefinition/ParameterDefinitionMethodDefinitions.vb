@@ -353,7 +353,7 @@ Namespace ParameterDefinition
             ' The row is fetched again by the new key, so after a sequence change the attributes
             ' attach to the re-added row and not to the removed one.
             Dim lMethodDefinition As RndvPrMt = Session.Context.RndvPrMt.FindFast(Session.Context, aNewMethodDefinition.PR, aNewMethodDefinition.Version, aNewMethodDefinition.MT, aNewMethodDefinition.Sequence)
-            Attributes.Update(If(aNewMethodDefinition.Attributes IsNot Nothing, aNewMethodDefinition.Attributes.ToList, New List(Of AttributeDTO)), If(aOldMethodDefinition.Attributes IsNot Nothing, aOldMethodDefinition.Attributes.ToList, New List(Of AttributeDTO)), lMethodDefinition)
+            Attributes.Update(If(aNewMethodDefinition.Attributes IsNot Nothing, aNewMethodDefinition.Attributes.ToList, New List(Of AttributeDTO)), If(lOldMethodDefinition.Attributes IsNot Nothing, lOldMethodDefinition.Attributes.ToList, New List(Of AttributeDTO)), lMethodDefinition)
             aItemFromDb.WHAT = What.InsDel.ToString()
             AddDescriptionToAudit(aItemFromDb)
         End Sub
