@@ -329,7 +329,7 @@ Public Class ParameterProfileParameterDefinitions
             CustomMapper.Map(aItemFromDb, objUpdated)
             comparisonRes.SetObjectDifferenceOnly(objUpdated)
             objUpdated.InheritAttributes = If(aNewParameterDefinition.InheritAttributes = ThreeState.NotSet, ThreeState.No, aNewParameterDefinition.InheritAttributes)
-            objUpdated.InvertFrequency = If(aNewParameterDefinition.InvertFrequency = NullableBool.Undefined, NullableBool.True, aItemFromDb.INVERT_FREQ)
+            objUpdated.InvertFrequency = If(aNewParameterDefinition.InvertFrequency = NullableBool.Undefined, NullableBool.True, aNewParameterDefinition.InvertFrequency)
             objUpdated.IsPP = If(Not String.IsNullOrEmpty(objUpdated.IsPP), aItemFromDb.IS_PP, "0")
             ' A measurement count of 0 is stored as 1.
             objUpdated.NrMeasure = If(objUpdated.NrMeasure = 0, 1, objUpdated.NrMeasure)
