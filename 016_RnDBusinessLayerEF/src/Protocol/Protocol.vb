@@ -318,9 +318,11 @@ Namespace Protocol
             ' The version being copied is kept to be passed to InsertProtocol for the audit
             ' description.
             Dim lOldBaseVersion = lProtocol.ObjectVersion
+            ' The copy takes the protocol's next version: the highest stored version plus one.
+            lProtocol.ObjectVersion = Session.Context.RndvPt.Where(Function(x) x.PT = aId.Value).Select(Function(x) x.VERSION).Max() + 1
 
-            ' Protocols whose version is below 2 are refused with the translated
-            ' "ParameterProfileMaxVersion" message.
+            ' A next version below 2 is refused with the translated "ParameterProfileMaxVersion"
+            ' message.
             Dim lDiff = lProtocol.ObjectVersion < 2
 
             If lDiff Then
