@@ -452,9 +452,9 @@ Namespace Protocol
             'Transfer properties from DTO object to entity object
             CustomMapper.Map(lOldProtocolDto, lProtocolDef)
 
-            ' Whenever FREQ_TP is NotScheduled, FREQ_UNIT is overwritten with "st", whatever the
-            ' DTO carried.
-            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.CountBased, "st", lProtocolDef.FREQ_UNIT)
+            ' Whenever FREQ_TP is CountBased, FREQ_UNIT is overwritten with "sd", as on insert,
+            ' whatever the DTO carried.
+            lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.CountBased, "sd", lProtocolDef.FREQ_UNIT)
 
             lProtocolDef.WHAT = What.ModifyObject.ToString()
 
@@ -482,7 +482,7 @@ Namespace Protocol
             ' field is Nothing.
             lProtocolDef.SD_LC = If(lProtocolDef.SD_LC, 1000006D)
             lProtocolDef.SD_LC_VERSION = If(lProtocolDef.SD_LC_VERSION, 1D)
-            ' On insert a NotScheduled frequency type forces FREQ_UNIT to "sd".
+            ' On insert a CountBased frequency type forces FREQ_UNIT to "sd".
             lProtocolDef.FREQ_UNIT = If(lProtocolDef.FREQ_TP = FrequencyType.CountBased, "sd", lProtocolDef.FREQ_UNIT)
 
             lProtocolDef.WHAT = What.InsertObject.ToString()
