@@ -75,6 +75,17 @@ Public Class Part018Tests
     End Sub
 
     ''' <summary>
+    ''' A method cell with no input or output identifier falls back to keyboard input and to
+    ''' saving the method result.
+    ''' </summary>
+    <Fact>
+    Public Sub AMethodCellWithoutIdentifiersFallsBackToKeyboardAndMethodResult()
+        Dim lCell As New MethodCell(New RnD.BusinessLayer.Interfaces.Model.MethodCellHeaderDTO(), Nothing)
+        Assert.Equal(InputType.Keyboard, lCell.InputType)
+        Assert.Equal(SaveType.SaveMethodResult, lCell.SaveType)
+    End Sub
+
+    ''' <summary>
     ''' A plain-text label: only the members the formatters call do anything.
     ''' </summary>
     Private Class TextLabel

@@ -112,14 +112,14 @@ Public Class MethodCell
     Public ReadOnly Property InputType As InputType Implements IMethodCell.InputType
         Get
             ' Falls back to keyboard input when there is no input identifier or its type is unset.
-            Return InternalDTO.InputIdentifier?.InputType.GetValueOrDefault(Enums.InputType.Keyboard)
+            Return If(InternalDTO.InputIdentifier?.InputType, Enums.InputType.Keyboard)
         End Get
     End Property
 
     Public ReadOnly Property SaveType As SaveType Implements IMethodCell.SaveType
         Get
             ' Falls back to the method result when there is no output identifier or its type is unset.
-            Return InternalDTO.OutputIdentifier?.OutputType.GetValueOrDefault(Enums.SaveType.SaveMethodResult)
+            Return If(InternalDTO.OutputIdentifier?.OutputType, Enums.SaveType.SaveMethodResult)
         End Get
     End Property
 
