@@ -119,7 +119,7 @@ Namespace Model
             Get
                 ' As with Attributes, an empty profile list is fetched again on each read.
                 If (InternalDTO.UserProfiles Is Nothing) OrElse (Not InternalDTO.UserProfiles.Any()) Then
-                    InternalDTO.UserProfiles = InstanceAPI.BusinessObjectFactory.User.GetUserProfiles()
+                    InternalDTO.UserProfiles = InstanceAPI.BusinessObjectFactory.User.GetUserProfiles(InternalDTO.Id).ToList()
                 End If
 
                 ' The profile wrappers are rebuilt from the DTO list on every call.
