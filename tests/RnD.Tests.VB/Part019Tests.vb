@@ -253,4 +253,20 @@ Public Class Part019Tests
         Assert.False(lComparer.Equals(New RndvIe With {.IE = 9D, .VERSION = 1D}, New RndvIe With {.IE = 9D, .VERSION = 2D}))
     End Sub
 
+    <Fact>
+    Public Sub ARequestTypeReachedFromACompetenceEntityDeactivatesItsOldTargetVersion()
+        Dim lSource As New Mock(Of IUnitOfWork), lTarget As New Mock(Of IUnitOfWork), lSyncCommon As New Mock(Of ISyncCommon), lStatuses As New Mock(Of IStatusModifierApi)
+        Dim lCompetence As New RndvCm With {.CM = 1D, .SHORT_DESC = "Welding"}
+        Dim lOldRequestType As New RndvRt With {.SHORT_DESC = "Audit", .VERSION = 2D, .ACTIVE = NullableBool.True}
+        lSource.Setup(Function(x) x.GetRepository(Of RndvCm)().Read()).Returns({lCompetence}.AsQueryable())
+        lSource.Setup(Function(x) x.CompetenceTrainingsRepository.Read()).Returns({New RndvCmRt With {.CM = 1D, .RT = 5D, .RT_VERSION = 2D}}.AsQueryable())
+        lSyncCommon.Setup(Function(x) x.GetRequestTypeByAssocIdAndVersion(lSource.Object, 5D, 2D)).Returns(New RndvRt With {.SHORT_DESC = "Audit", .VERSION = 2D})
+        lTarget.Setup(Function(x) x.GetRepository(Of RndvRt)().Read()).Returns({lOldRequestType}.AsQueryable())
+        Dim lCompetenceObject As ITransferObject = New TransferObjects.CmTransferObject(lCompetence, lSource.Object, lTarget.Object, lSyncCommon.Object, lStatuses.Object, Nothing)
+
+        lCompetenceObject.GetAssociatedTransferObjects().Single().DeactivateOldObjectInTargetDatabase()
+
+        lStatuses.Verify(Sub(x) x.DeactivateOldObject(lOldRequestType), Times.Once())
+    End Sub
+
 End Class

@@ -27,6 +27,7 @@ Namespace TransferObjects
 
         Public Sub New(aEntity As RndvCm, aSourceUoW As IUnitOfWork, aTargetUoW As IUnitOfWork, aSyncCommon As ISyncCommon, aStatusModifierApi As IStatusModifierApi, aLanguageEntityTransferer As ILanguageEntityTransferer)
             MyBase.New(New SyncObjectDTO With {.ShortDescription = aEntity.SHORT_DESC, .Type = ObjectType.Competence}, aSourceUoW, aTargetUoW, aSyncCommon, aLanguageEntityTransferer)
+            Me.StatusModifierApi = aStatusModifierApi
         End Sub
 
         Public Sub New()
