@@ -269,4 +269,29 @@ Public Class Part019Tests
         lStatuses.Verify(Sub(x) x.DeactivateOldObject(lOldRequestType), Times.Once())
     End Sub
 
+    ''' <summary>A component "Copper" of the given source database.</summary>
+    Private Class ComponentTransfer
+        Inherits TransferObjects.CpTransferObject
+
+        Public Sub New(aSource As IUnitOfWork)
+            MyBase.New(New SyncObjectDTO With {.ShortDescription = "Copper", .Type = ObjectType.Component}, aSource, Nothing, Nothing, Nothing)
+        End Sub
+
+        Public Sub Update(aTarget As RndvCp)
+            UpdateTargetObject(aTarget)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub AnUpdatedComponentKeepsItsTargetKey()
+        Dim lSource As New Mock(Of IUnitOfWork)
+        lSource.Setup(Function(x) x.GetRepository(Of RndvCp)().Read()).Returns({New RndvCp With {.CP = 3D, .SHORT_DESC = "Copper"}}.AsQueryable())
+        Dim lTarget As New RndvCp With {.CP = 8D, .SHORT_DESC = "copper"}
+
+        Call New ComponentTransfer(lSource.Object).Update(lTarget)
+
+        Assert.Equal(8D, lTarget.CP)
+        Assert.Equal("Copper", lTarget.SHORT_DESC)
+    End Sub
+
 End Class

@@ -94,11 +94,9 @@ Namespace TransferObjects
 #End Region
 
         ''' <summary>
-        ''' Also overwrites the target's CP with the source CP, not only the description.
+        ''' Copies the description only; the target's CP stays the key from the target sequence.
         ''' </summary>
         Protected Sub UpdateTargetObject(ByRef aRndvCpToUpdate As RndvCp)
-            aRndvCpToUpdate.CP = ObjectFromSourceDB.CP
-
             aRndvCpToUpdate.SHORT_DESC = ObjectFromSourceDB.SHORT_DESC
 
         End Sub
