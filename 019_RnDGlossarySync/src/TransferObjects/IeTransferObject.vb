@@ -194,8 +194,8 @@ Public Class IeTransferObject
         For Each associatedLayout As LyTransferObject In AssociatedLayouts
             TransferIeLyAssociation(associatedLayout)
         Next
-        ' This runs after the other associations and overwrites IEVALUE that was copied from the
-        ' source.
+        ' This runs after the other associations and, for a button select dialog, overwrites the
+        ' task id in IEVALUE that was copied from the source.
         TransferIeTkAssociation()
     End Sub
 
@@ -379,15 +379,13 @@ Public Class IeTransferObject
     End Sub
 
     ''' <summary>
-    ''' Maps the IEVALUE of the new target IE to the id of the associated task on the target database,
-    ''' or clears it when there is no associated task.
+    ''' Maps the IEVALUE of the new target IE to the id of the associated task on the target database;
+    ''' without an associated task, the default value copied from the source stays.
     ''' </summary>
     ''' <remarks>NOT actually transferring - just mapping</remarks>
     Private Sub TransferIeTkAssociation()
         If AssociatedTask IsNot Nothing Then
             NewTargetObjectToTransfer.IEVALUE = AssociatedTask.NewTargetObjectToTransfer.TK.ToString()
-        Else
-            NewTargetObjectToTransfer.IEVALUE = Nothing
         End If
     End Sub
 
